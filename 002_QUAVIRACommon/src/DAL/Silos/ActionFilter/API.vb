@@ -1,0 +1,134 @@
+Imports System.Collections.Concurrent
+Imports System.ComponentModel
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Linq
+Imports System.Threading
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.ActionFilter
+	''' <summary>
+	''' Loads the ActionFilter list through usp_GetActionFilter and keeps it in memory until it
+	''' expires.
+	''' </summary>
+	Public Class API
+
+#Region " Variables "
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+#End Region
+
+#Region " Properties "
+		Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "ActionFilter"
+#End Region
+
+#Region " Constructor "
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+#End Region
+
+#Region " Public Methods "
+		Public Function [Get]() As CacheItem
+			Dim result = New CacheItem With {
+				.ProcName = "usp_GetActionFilter",
+				.RootName = "ActionFilter",
+				.RootDisplayName = "ActionFilter"
+			}
+			Dim webUserName As String = Nothing
+			RENNONOR.LastActivityDateTime = DateTime.Now
+
+			' The outer Finally hides the hourglass on every path, including cache hits where it
+			' was never shown.
+			Try
+				' Remove expired items
+				For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
+					Dim removed As CacheItem = Nothing
+					CacheItemList.TryTake(removed)
+				Next
+
+				' Get current data in descending order by ExpiryDateTime
+				For Each item In CacheItemList.OrderByDescending(Function(cached) cached.ExpiryDateTime)
+					result = item
+					Exit For
+				Next
+
+				' If the DAL hasn't got any items currently cached.
+				If result.MasterData Is Nothing Then
+					' The creation time in ticks is the ID that CacheExists looks up.
+					result.CacheItemID = DateTime.Now.Ticks
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10600)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10600)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(10600)
+
+					Dim conn As New Connection
+					Dim sqlComm As SqlCommand
+					Dim sqlDataAdapt As New SqlDataAdapter
+					Dim dt As New DataTable
+					' Taken before the connection opens, so ExecutionTime includes connection
+					' time.
+					Dim timer As Long = DateTime.Now.Ticks
+					result.Parameters = result.SQLParameters
+
+					Try
+						RENNONOR.ShowDALHourGlass?.Invoke()
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+						sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+						sqlComm.Parameters.AddRange(result.SQLParameters.ToArray)
+						sqlDataAdapt.SelectCommand = sqlComm
+						dt.BeginLoadData()
+						sqlDataAdapt.Fill(dt)
+						dt.EndLoadData()
+						' Extra rows are dropped and flagged. For example, 620 rows with a MaxRows
+						' of 500 keep the first 500 and set IsMaxRows.
+						If dt.Rows.Count > result.MaxRows Then
+							result.IsMaxRows = True
+							dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+						End If
+						result.MasterData = dt
+
+						' Add the result to the cache.
+						CacheItemList.Add(result)
+
+						' Finalise
+						result.Finalise(webUserName, timer)
+					Catch ex As SqlException
+						result.Finalise(webUserName, timer, sqlException:=ex)
+					Catch ex As Exception
+						result.Finalise(webUserName, timer, exception:=ex)
+					Finally
+						conn?.CloseConn()
+						conn.Dispose()
+						sqlDataAdapt.Dispose()
+					End Try
+
+					' Only a successful load reaches Add, so failures are never cached and the
+					' next call queries again.
+					If Not result.Success Then
+						Return result
+					End If
+
+				End If
+
+				If result.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+				Return result
+			Finally
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+#End Region
+
+#Region " Derived Properties "
+		''' <summary>
+		''' True only when exactly one cached entry has this ID; duplicates give False.
+		''' </summary>
+		Public ReadOnly Property CacheExists(id As Long) As Boolean
+			Get
+				Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+			End Get
+		End Property
+#End Region
+
+	End Class
+End Namespace

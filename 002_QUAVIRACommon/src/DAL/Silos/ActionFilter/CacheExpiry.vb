@@ -1,0 +1,7 @@
+Namespace DAL.Silos.ActionFilter
+	''' <summary>
+	''' Empty class: it declares no members and inherits only from Object.
+	''' </summary>
+	Public Class CacheExpiry
+	End Class
+End Namespace

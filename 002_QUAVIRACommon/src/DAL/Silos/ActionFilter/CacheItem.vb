@@ -1,0 +1,27 @@
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.ActionFilter
+	''' <summary>
+	''' Cache item for the ActionFilter list; the procedure takes no parameters, so both lists are
+	''' empty.
+	''' </summary>
+	Public Class CacheItem
+		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+
+		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+			Get
+				Dim param As New List(Of SqlParameter)
+				Return param
+			End Get
+		End Property
+
+		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+			Get
+				Dim param As New List(Of SqlParameter)
+				param.AddRange(SQLParameters)
+				Return param
+			End Get
+		End Property
+
+	End Class
+End Namespace

@@ -1,0 +1,132 @@
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Linq
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.ActionPriority
+	''' <summary>
+	''' Loads the ActionPriority list through usp_GetActionPriority and keeps it in memory until it
+	''' expires.
+	''' </summary>
+	Public Class API
+
+#Region " Variables "
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+#End Region
+
+#Region " Properties "
+		Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "ActionPriority"
+#End Region
+
+#Region " Constructor "
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+#End Region
+
+#Region " Public Methods "
+		Public Function [Get]() As CacheItem
+			Dim result = New CacheItem With {
+				.ProcName = "usp_GetActionPriority",
+				.RootName = "ActionPriority",
+				.RootDisplayName = "ActionPriority"
+			}
+			Dim webUserName As String = Nothing
+			RENNONOR.LastActivityDateTime = DateTime.Now
+
+			' The outer Finally hides the hourglass on every path, even when the data came from
+			' the cache.
+			Try
+				' Remove expired items
+				For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
+					Dim removed As CacheItem = Nothing
+					CacheItemList.TryTake(removed)
+				Next
+
+				' Get current data in descending order by ExpiryDateTime
+				For Each item In CacheItemList.OrderByDescending(Function(cached) cached.ExpiryDateTime)
+					result = item
+					Exit For
+				Next
+
+				' If the DAL hasn't got any items currently cached.
+				If result.MasterData Is Nothing Then
+					' The creation time in ticks becomes the ID that CacheExists checks.
+					result.CacheItemID = DateTime.Now.Ticks
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(49)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(49)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(49)
+
+					Dim conn As New Connection
+					Dim sqlComm As SqlCommand
+					Dim sqlDataAdapt As New SqlDataAdapter
+					Dim dt As New DataTable
+					' Started before the connection opens, so the logged time covers opening the
+					' connection too.
+					Dim timer As Long = DateTime.Now.Ticks
+					result.Parameters = result.SQLParameters
+
+					Try
+						RENNONOR.ShowDALHourGlass?.Invoke()
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+						sqlComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+						sqlComm.Parameters.AddRange(result.SQLParameters.ToArray)
+						sqlDataAdapt.SelectCommand = sqlComm
+						dt.BeginLoadData()
+						sqlDataAdapt.Fill(dt)
+						dt.EndLoadData()
+						' Rows past MaxRows are cut off. For example, 300 rows with a MaxRows of
+						' 200 keep 200 and set IsMaxRows for the handler.
+						If dt.Rows.Count > result.MaxRows Then
+							result.IsMaxRows = True
+							dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+						End If
+						result.MasterData = dt
+
+						' Add the result to the cache.
+						CacheItemList.Add(result)
+
+						' Finalise
+						result.Finalise(webUserName, timer)
+					Catch ex As SqlException
+						result.Finalise(webUserName, timer, sqlException:=ex)
+					Catch ex As Exception
+						result.Finalise(webUserName, timer, exception:=ex)
+					Finally
+						conn?.CloseConn()
+						conn.Dispose()
+						sqlDataAdapt.Dispose()
+					End Try
+
+					' A failed load never reaches Add, so nothing is cached and the next call
+					' retries.
+					If Not result.Success Then
+						Return result
+					End If
+
+				End If
+
+				If result.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+				Return result
+			Finally
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+#End Region
+
+#Region " Derived Properties "
+		''' <summary>
+		''' True only for exactly one match; zero or duplicate entries give False.
+		''' </summary>
+		Public ReadOnly Property CacheExists(id As Long) As Boolean
+			Get
+				Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+			End Get
+		End Property
+#End Region
+
+	End Class
+End Namespace

@@ -1,0 +1,389 @@
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Address
+    ''' <summary>
+    ''' Reads, saves and deletes addresses through stored procedures. Get results are kept in this
+    ''' instance's CacheItemList; database and connection errors are passed to Finalise rather than
+    ''' rethrown.
+    ''' </summary>
+    Public Class API
+
+#Region " Properties & Accessors "
+
+        ''' <summary>
+        ''' BlockingCollection allows concurrent Add and TryTake from callers sharing this instance
+        ''' without extra locking.
+        ''' </summary>
+        Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "Address"
+
+        Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+            Get
+                ' True only for exactly one match; two entries with the same id, possible when two
+                ' fills share a clock tick, give False.
+                Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+
+#End Region
+
+#Region " Constructor & Private Variables "
+
+        Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+        Public Sub New(ByVal appDbCredentials As Framework.AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+#End Region
+
+#Region " Data Access Procedures "
+
+        ''' <summary>
+        ''' Returns a cached entry for AddressID when one matches, otherwise fills a new one from
+        ''' usp_GetAddress. Database errors come back on the item through Success, not as
+        ''' exceptions.
+        ''' </summary>
+        Public Function [Get](
+                    Optional ByVal AddressID As Int32? = Nothing
+                    ) As CacheItem
+
+            ' Fallback for a miss. Cached entries always have MasterData set before Add, so the
+            ' Nothing check below tells a hit from a miss.
+            Dim requiredCacheItem As New CacheItem(AddressID)
+            requiredCacheItem.ProcName = "usp_GetAddress"
+            requiredCacheItem.RootName = "Address"
+            requiredCacheItem.RootDisplayName = "Address"
+
+            Dim error_message As String = Nothing
+
+
+            'Write the Date to the Last Activity file 
+            RENNONOR.LastActivityDateTime = DateTime.Now
+
+            ' The Finally hides the hour glass on every exit, including cache hits where it was
+            ' never shown.
+            Try
+
+
+                'Read cache, Expire stale and remove out of date!
+                For Each result In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
+                    CacheItemList.TryTake(result)
+                Next
+
+
+                'Locate cached result that matches
+                For Each result In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
+                    'Obtains the Cache result for the most accurate use, 
+                    'Give the paramters supplied.
+
+                    If result.IsMaxRows Then
+                        'check if what i want lies within the range
+                        If (GeneralHelpers.ExactMatch(result.AddressID, AddressID)) Then
+                            ' Entries are scanned latest expiry first, so the freshest match wins;
+                            ' a truncated entry is reused only for an exact AddressID match.
+                            requiredCacheItem = result
+                            Exit For
+                        End If
+                    Else
+                        If Not (GeneralHelpers.ExactMatch(result.AddressID, AddressID)) Then
+                            'that will not do!
+                            Continue For
+                        End If
+
+                        requiredCacheItem = result
+                        Exit For
+                    End If
+
+                Next
+
+
+                'Check Result Found is not nothing.
+                If requiredCacheItem.MasterData Is Nothing Then
+
+
+                    'Generate a cache id for the item, 
+                    'defining and open its values as we enter the DAL Request.
+                    requiredCacheItem.CacheItemID = DateTime.Now.Ticks
+                    ' Timeout, expiry and row limit are read on each miss, so changed settings
+                    ' apply to new entries only.
+                    requiredCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CacheTypes.Address)
+                    requiredCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CacheTypes.Address)
+                    requiredCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(CacheTypes.Address)
+
+                    'connect, copy data, stop connection.
+                    Dim conn As New Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim ad As New SqlClient.SqlDataAdapter
+                    Dim dt As New DataTable
+                    ' Start time in ticks, handed to Finalise with the outcome.
+                    Dim execution_time As Long = DateTime.Now.Ticks
+
+                    'Add the parameters found by our list to the object giving the call.
+                    requiredCacheItem.Parameters = requiredCacheItem.SQLParameters
+
+
+                    Try
+
+                        'Show hour glass
+                        RENNONOR.ShowDALHourGlass?.Invoke
+
+                        With conn
+
+                            ' OpenConn reports failure by returning False; throwing here routes
+                            ' ConnectionError through the general Catch and Finalise.
+                            If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
+
+                            cmd = New SqlClient.SqlCommand With {
+                                    .Connection = conn.Conn,
+                                    .CommandType = CommandType.StoredProcedure,
+                                    .CommandTimeout = requiredCacheItem.QueryTimeout,
+                                    .CommandText = requiredCacheItem.ProcName
+                                }
+
+                            cmd.Parameters.AddRange(requiredCacheItem.SQLParameters.ToArray)
+
+                            ad.SelectCommand = cmd
+
+                            ' BeginLoadData suspends notifications, index upkeep and constraint
+                            ' checks during Fill; EndLoadData restores them and can throw if
+                            ' loaded rows break a constraint.
+                            dt.BeginLoadData()
+                            ad.Fill(dt)
+                            dt.EndLoadData()
+
+                            ' The server still sends every row; only the first MaxRows are kept.
+                            ' Example: MaxRows 500 with 620 rows returned keeps rows 1 to 500 and
+                            ' sets IsMaxRows.
+                            If dt.Rows.Count > requiredCacheItem.MaxRows Then
+                                requiredCacheItem.IsMaxRows = True
+                                ' With MaxRows of zero or less, Take yields no rows and
+                                ' CopyToDataTable throws, which the general Catch records.
+                                dt = dt.AsEnumerable().Take(requiredCacheItem.MaxRows).CopyToDataTable()
+                            End If
+
+                        End With
+
+                        ' Set before Add so no cached entry holds Nothing.
+                        requiredCacheItem.MasterData = dt
+
+                        'Add our new result to our cache store
+                        CacheItemList.Add(requiredCacheItem)
+
+                        requiredCacheItem.Finalise(error_message, execution_time)
+
+                    Catch ex As SqlClient.SqlException
+                        ' SQL errors and other exceptions go to different Finalise arguments so
+                        ' Finalise can tell them apart.
+                        requiredCacheItem.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                    Catch ex As Exception
+                        requiredCacheItem.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                    Finally
+                        'Disconnect from Database, destroy all leftover structures
+                        If conn IsNot Nothing Then conn.CloseConn()
+
+                        conn.Dispose()
+                        ad.Dispose()
+
+                    End Try
+
+                    'We had a problem retrieving this database request, so break out of loop 
+                    '   and get back to the calling function to handle this
+                    If Not requiredCacheItem.Success Then
+                        ' An exception before Add keeps the item out of the cache; its failure
+                        ' state is returned to the caller here.
+                        Return requiredCacheItem
+                    End If
+
+                End If
+
+                'Finally, if we have some data, but not quite enough then check the Max Row
+                'status and run a dal event as we rebound the function to the API
+                If requiredCacheItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(requiredCacheItem)
+
+                Return requiredCacheItem
+
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke
+            End Try
+
+        End Function
+
+
+        Public Function Save(
+                    ByVal Address1 As String,
+                    ByVal Address2 As String,
+                    ByVal Address3 As String,
+                    ByVal AddressID As Int32?,
+                    ByVal Country As String,
+                    ByVal County As String,
+                    ByVal Postcode As String,
+                    ByVal Town As String,
+                    ByVal ClientID As Int32?,
+                    ByVal IsMainDeliveryAddress As Boolean,
+                    ByVal IsMainInvoiceAddress As Boolean
+                    ) As Framework.ProcResult
+
+            Dim Parameters As New List(Of SqlClient.SqlParameter)
+            Dim error_message As String = Nothing
+
+
+            'Write the Date to the Last Activity file 
+            RENNONOR.LastActivityDateTime = DateTime.Now
+
+            Try
+
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
+                ' InputOutput so the procedure can return the id; this name must match the
+                ' @AddressID lookup after ExecuteNonQuery.
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.InputOutput, AddressID))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("IsMainDeliveryAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainDeliveryAddress))
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
+
+                ' Built before connecting so every Catch has a result to Finalise.
+                Dim save_result As New Framework.ProcResult With {
+                                                                .ProcName = "usp_SaveAddress",
+                                                                .RootName = "Address",
+                                                                .Parameters = Parameters,
+                                                                .ProcType = Constants.Enums.ProcType.SAVE
+                                                            }
+
+
+                'Show hour glass
+                RENNONOR.ShowDALHourGlass?.Invoke
+
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim execution_time As Long = DateTime.Now.Ticks
+
+                ' The Finally expires save-related cache whether or not the save succeeded, then
+                ' closes the connection.
+                Try
+
+                    With conn
+
+                        If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
+
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CType(284, CacheTypes)), .CommandText = save_result.ProcName}
+                        cmd.Parameters.AddRange(Parameters.ToArray)
+
+                        cmd.ExecuteNonQuery()
+
+
+                        ' A DBNull id throws into the general Catch, so the save is finalised with
+                        ' that error.
+                        If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
+                        save_result.ReturnValue = cmd.Parameters("@AddressID").Value
+
+                        save_result.Finalise(error_message, execution_time)
+
+                    End With
+
+                Catch ex As SqlClient.SqlException
+                    save_result.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                Catch ex As Exception
+                    save_result.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                Finally
+                    'Expire cache for environment as data has been updated!
+                    CacheExpiry.ExpireSaveRelatedCache()
+
+                    'Disconnect from Database, destroy all leftover structures
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+
+                End Try
+
+                Return save_result
+
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke
+            End Try
+
+        End Function
+
+
+        Public Function Delete(
+                    ByVal AddressID As Int32?
+                    ) As Framework.ProcResult
+
+            Dim Parameters As New List(Of SqlClient.SqlParameter)
+            Dim error_message As String = Nothing
+
+
+            'Write the Date to the Last Activity file 
+            RENNONOR.LastActivityDateTime = DateTime.Now
+
+            Try
+
+                Parameters.Add(Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
+
+                Dim delete_result As New Framework.ProcResult With {
+                                                                .ProcName = "usp_DeleteAddress",
+                                                                .RootName = "Address",
+                                                                .Parameters = Parameters,
+                                                                .ProcType = Constants.Enums.ProcType.DELETE
+                                                            }
+
+
+                'Show hour glass
+                RENNONOR.ShowDALHourGlass?.Invoke
+
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim execution_time As Long = DateTime.Now.Ticks
+
+                ' The Finally expires delete-related cache on success and on failure before
+                ' closing.
+                Try
+
+                    With conn
+
+                        If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
+
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CType(20036, CacheTypes)), .CommandText = delete_result.ProcName}
+                        cmd.Parameters.AddRange(Parameters.ToArray)
+
+                        ' The affected-row count is discarded, so a delete matching no row takes
+                        ' the same path as one that removes a row.
+                        cmd.ExecuteNonQuery()
+
+
+                        delete_result.Finalise(error_message, execution_time)
+
+                    End With
+
+                Catch ex As SqlClient.SqlException
+                    delete_result.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                Catch ex As Exception
+                    delete_result.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                Finally
+                    'Expire cache for environment as data has been updated!
+                    CacheExpiry.ExpireDeleteRelatedCache()
+
+                    'Disconnect from Database, destroy all leftover structures
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+
+                End Try
+
+                Return delete_result
+
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke
+            End Try
+
+        End Function
+
+
+#End Region
+
+    End Class
+End Namespace

@@ -1,0 +1,119 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.Helpers
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Helpers
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.Address_Copy
+
+''' <summary>
+''' Runs usp_ProcessAddress_Copy, then clears every address-dependent cache, whether or not the
+''' procedure succeeded.
+''' </summary>
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Address_Copy"
+
+#Region "Cache"
+    ''' <summary>
+    ''' True only when exactly one cached item has this id; none or duplicates give False.
+    ''' </summary>
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return (Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+        End Get
+    End Property
+#End Region
+
+#Region "Constructor"
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+
+#Region "EXECUTE PROC"
+    ''' <summary>
+    ''' Failures are recorded in the returned ProcResult rather than thrown.
+    ''' </summary>
+    Public Function Execute(Optional ByVal AddressID As Integer? = Nothing) As ProcResult
+        Dim procParameters As New List(Of SqlClient.SqlParameter)()
+        Dim exceptionMessage As String = Nothing
+
+        'Ensures that the last activity date/time is initiated before each procedure call execution (class level tracking not procedure level tracking)
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        ' This Try exists so the hourglass is always hidden again.
+        Try
+            procParameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
+
+            Dim pr As New ProcResult With {
+                .ProcName = "usp_ProcessAddress_Copy",
+                .RootName = "Address_Copy",
+                .Parameters = procParameters,
+                .ProcType = Enums.ProcType.PROCESS
+            }
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Framework.Connection()
+            Dim cm As New SqlClient.SqlCommand()
+            Dim startTicks As Long = DateTime.Now.Ticks
+
+            Try
+                ' A failed connect throws into the general catch below and is recorded like any
+                ' other error.
+                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+
+                With cm
+                    .Connection = cn.Conn
+                    .CommandType = CommandType.StoredProcedure
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20024)
+                    .CommandText = pr.ProcName
+                    .Parameters.AddRange(procParameters.ToArray)
+
+                    _infoMessage = New StringBuilder
+
+                    ' Attached before executing so server messages raised by the procedure end up
+                    ' in pr.Information.
+                    AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                    .ExecuteNonQuery()
+                    pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, Nothing, False)
+                End With
+            Catch ex As SqlClient.SqlException
+                ' SqlException must be caught before Exception, which would otherwise take it into
+                ' the other argument slot.
+                pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, ex, False)
+            Catch ex As Exception
+                pr.Finalise(exceptionMessage, startTicks, Nothing, ex, Nothing, False)
+            Finally
+                pr.Information = _infoMessage
+
+                If cm.Connection IsNot Nothing Then RemoveHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                ' Placed in Finally, so caches are cleared even after a failure.
+                CacheExpiry.ExpireProcessRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+
+            Return pr
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Log ADO InfoMessage"
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+#End Region
+
+
+End Class
+End Namespace

@@ -1,0 +1,114 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.Helpers
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Helpers
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.Address_DeleteOrphans
+
+''' <summary>
+''' Runs usp_ProcessAddress_DeleteOrphans, which takes no parameters, then expires related caches
+''' whether or not it succeeded.
+''' </summary>
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Address_DeleteOrphans"
+
+#Region "Cache"
+    ''' <summary>
+    ''' Only an exact single match counts; a duplicated id reports False.
+    ''' </summary>
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return (Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+        End Get
+    End Property
+#End Region
+
+#Region "Constructor"
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+
+#Region "EXECUTE PROC"
+    ''' <summary>
+    ''' Connection and SQL errors are not thrown; they are recorded in the returned ProcResult.
+    ''' </summary>
+    Public Function Execute() As ProcResult
+        ' Stays empty but is still passed on, so the result and command always hold a list.
+        Dim procParameters As New List(Of SqlClient.SqlParameter)()
+        Dim exceptionMessage As String = Nothing
+
+        'Ensures that the last activity date/time is initiated before each procedure call execution (class level tracking not procedure level tracking)
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+            Dim pr As New ProcResult With {
+                .ProcName = "usp_ProcessAddress_DeleteOrphans",
+                .RootName = "Address_DeleteOrphans",
+                .Parameters = procParameters,
+                .ProcType = Enums.ProcType.PROCESS
+            }
+
+            ' Hidden again in the outer Finally even if anything below throws.
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Framework.Connection()
+            Dim cm As New SqlClient.SqlCommand()
+            Dim startTicks As Long = DateTime.Now.Ticks
+
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+
+                With cm
+                    .Connection = cn.Conn
+                    .CommandType = CommandType.StoredProcedure
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10398)
+                    .CommandText = pr.ProcName
+                    .Parameters.AddRange(procParameters.ToArray)
+
+                    ' Reset per call so Information holds only this run's messages.
+                    _infoMessage = New StringBuilder
+
+                    AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                    .ExecuteNonQuery()
+                    pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, Nothing, False)
+                End With
+            Catch ex As SqlClient.SqlException
+                pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, ex, False)
+            Catch ex As Exception
+                pr.Finalise(exceptionMessage, startTicks, Nothing, ex, Nothing, False)
+            Finally
+                pr.Information = _infoMessage
+
+                ' Detached before closing so the handler does not outlive this call.
+                If cm.Connection IsNot Nothing Then RemoveHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                ' Runs on every path, including failed connects and SQL errors.
+                CacheExpiry.ExpireProcessRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+
+            Return pr
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Log ADO InfoMessage"
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+#End Region
+
+
+End Class
+End Namespace

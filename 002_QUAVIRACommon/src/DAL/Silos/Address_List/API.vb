@@ -1,0 +1,180 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.RENNONOR
+
+Namespace DAL.Silos.Address_List
+''' <summary>
+''' Loads a client's addresses through usp_GetAddress_List and keeps each result in an in-memory
+''' cache matched by ClientID.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem)
+
+    Friend Property CacheName As String
+
+    ''' <summary>
+    ''' True only when exactly one cached entry has this ID. No match or a duplicate gives False.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        CacheItemList = New BlockingCollection(Of CacheItem)
+        CacheName = "Address_List"
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' This proc returns a list of addresses for the selected client(s).
+    ''' </summary>
+    ''' <remarks>
+    '''   If value null passed to ClientID value returned for all clients.
+    ''' </remarks>
+    Public Function [Get](Optional ClientID? As Integer = Nothing) As CacheItem
+
+        ' If no cached entry matches, this item keeps a MasterData of Nothing, which triggers the
+        ' database load below.
+        Dim cachedItem As New CacheItem(ClientID) With {.ProcName = "usp_GetAddress_List",
+                                                        .RootName = "Address_List",
+                                                        .RootDisplayName = "Address_List"}
+
+        Dim message As String = Nothing
+        LastActivityDateTime = Now
+
+        Try 'manage the hour glass cursor.
+
+            'Expire unwanted cache.
+            For Each item In From i In CacheItemList Where i.ExpiryDateTime <= Now
+                CacheItemList.TryTake(item)
+            Next
+
+            'does cache exist?
+            For Each item In From i In CacheItemList Order By i.ExpiryDateTime Descending
+                'if previous call returned max rows then the rule for return required record has changed.
+                If item.IsMaxRows Then
+                    'for a max row return previous request then ClientID has to match.
+                    If ExactMatch(item.ClientID, ClientID) Then
+                        ' Entries are checked latest expiry first, so the most recently loaded
+                        ' match wins.
+                        cachedItem = item
+                        Exit For
+                    End If
+                Else
+                    'clientID match ?
+                    If Not ExactMatch(item.ClientID, ClientID) Then
+                        Continue For 'no.
+                    End If
+                    cachedItem = item
+                    Exit For
+                End If
+            Next item
+
+            'need to get master data.
+            If cachedItem.MasterData Is Nothing Then
+
+                ' The load time in ticks becomes the ID that CacheExists looks up.
+                cachedItem.CacheItemID = Now.Ticks
+                ' All three settings are read with the same key, so they stay in step for this
+                ' silo.
+                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20007)
+                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20007)
+                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20007)
+
+                Dim dba As New Connection
+                Dim command As SqlCommand
+                Dim adaptor As New SqlDataAdapter
+                Dim dataTable As New DataTable
+                Dim startTime As Long = System.DateTime.Now.Ticks
+                cachedItem.Parameters = cachedItem.SQLParameters
+                Try
+                    ShowDALHourGlass?.Invoke()
+
+                    If Not dba.OpenConn(_appDbCredentials.Server,
+                                        _appDbCredentials.Database,
+                                        _appDbCredentials.UserName,
+                                        _appDbCredentials.Password) Then
+                        'could not open connection.
+                        Throw New Exception(dba.ConnectionError)
+                    End If
+
+                    'create, populate & execute command.
+                    command = New SqlCommand With {
+                                        .Connection = dba.Conn,
+                                        .CommandType = CommandType.StoredProcedure,
+                                        .CommandTimeout = cachedItem.QueryTimeout,
+                                        .CommandText = cachedItem.ProcName}
+                    ' SQLParameters builds new SqlParameter objects on each read. SqlClient
+                    ' rejects a parameter that already belongs to another command.
+                    command.Parameters.AddRange(cachedItem.SQLParameters.ToArray)
+
+                    'Execute query.
+                    adaptor.SelectCommand = command
+                    ' BeginLoadData suspends notifications, index upkeep and constraints during
+                    ' Fill, and EndLoadData re-checks them.
+                    dataTable.BeginLoadData()
+                    adaptor.Fill(dataTable)
+                    dataTable.EndLoadData()
+
+                    'do we need to cap the number of rows returned?
+                    If dataTable.Rows.Count > cachedItem.MaxRows Then
+                        cachedItem.IsMaxRows = True
+                        ' Example: 1200 rows with MaxRows 1000 keeps the first 1000 in procedure
+                        ' order and flags the item. Exactly MaxRows rows is not flagged.
+                        dataTable = dataTable.AsEnumerable.Take(cachedItem.MaxRows).CopyToDataTable
+                    End If
+
+                    'assign output table.
+                    cachedItem.MasterData = dataTable
+
+                    'Add cachedItem to the cache expiry list.
+                    CacheItemList.Add(cachedItem)
+
+                    'report success.
+                    cachedItem.Finalise(message, startTime)
+
+                Catch ex As SqlException
+                    ' On failure Finalise reports the error and nothing is added to the cache, so
+                    ' the next call queries again.
+                    cachedItem.Finalise(message, startTime, , , ex)
+
+                Catch ex As Exception
+                    cachedItem.Finalise(message, startTime, , ex)
+
+                Finally
+                    'Cleardown.
+                    dba?.CloseConn()
+                    dba.Dispose()
+                    adaptor.Dispose()
+                End Try
+                ' A failed load returns here and skips the max-rows notice.
+                If Not cachedItem.Success Then
+                    Return cachedItem
+                End If
+            End If
+
+            ' do we need to notified the user that not all rows are being displayed?
+            If cachedItem.IsMaxRows Then
+                ' This also runs on cache hits, so every capped result served raises the notice.
+                HandleDALIsMaxRows?.Invoke(cachedItem)
+            End If
+
+            Return cachedItem
+
+        Finally
+            ' Runs on every exit path, including cache hits, where the hour glass was never shown.
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+End Class
+End Namespace

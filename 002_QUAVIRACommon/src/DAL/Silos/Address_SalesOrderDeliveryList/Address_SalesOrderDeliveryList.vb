@@ -1,0 +1,161 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports System.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Address_SalesOrderDeliveryList
+    ''' <summary>
+    ''' Fetches delivery address lists for a sales order. Each API instance holds its own cache, so
+    ''' results are shared only through the same instance.
+    ''' </summary>
+    Public Class API
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        Sub New(ByVal appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+        Friend Property CacheItemList() As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+        Friend Property CacheName() As String = "Address_SalesOrderDeliveryList"
+        ''' <summary>
+        ''' True only when exactly one cached item has this id; no match and a duplicate id both
+        ''' read as absent.
+        ''' </summary>
+        Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+            Get
+                Dim controlCount = (From item In CacheItemList
+                                    Where item.CacheItemID = id).Count
+                Return controlCount = 1
+            End Get
+        End Property
+
+
+        ''' <summary>
+        ''' Returns a cached item on a match, otherwise queries the database. A failed fetch is
+        ''' returned but never cached, so the next call queries again.
+        ''' </summary>
+        Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As CacheItem
+            Dim ret As CacheItem = New CacheItem(SalesOrderID)
+            ret.ProcName = "usp_GetAddress_SalesOrderDeliveryList"
+            ret.RootName = "Address_SalesOrderDeliveryList"
+            ret.RootDisplayName = "Address_SalesOrderDeliveryList"
+            Dim userUID As String = Nothing
+            RENNONOR.LastActivityDateTime = Now()
+            Try
+                For Each item In (From ci In CacheItemList
+                                  Where ci.ExpiryDateTime <= (Now)) : CacheItemList.TryTake(item) : Next
+                ' The match with the latest expiry wins. A capped item is reused like a complete
+                ' one, so a truncated list stays truncated until it leaves the cache.
+                For Each item In (From ci In CacheItemList
+                                  Order By ci.ExpiryDateTime Descending)
+                    If item.IsMaxRows Then
+                        If ExactMatch(item.SalesOrderID, SalesOrderID) Then
+                            ret = item : Exit For
+                        End If
+                    Else
+                        If ExactMatch(item.SalesOrderID, SalesOrderID) Then
+                            ret = item : Exit For
+                        End If
+                    End If
+                Next
+                ' Items are cached only after their table is set, so this branch runs only on a
+                ' miss.
+                If ret.MasterData Is Nothing Then
+                    ' The fetch time in ticks becomes the id that CacheExists looks up.
+                    ret.CacheItemID = Now.Ticks
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20022)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20022)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(20022)
+                    Dim Conn As New Connection()
+                    Dim Comm As SqlCommand
+                    Dim DA As New SqlDataAdapter
+                    Dim DT As New DataTable
+                    Dim t1 As Long = Now.Ticks
+                    ret.Parameters = ret.SQLParameters
+                    Try
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(Conn.ConnectionError)
+                        End If
+                        Comm = New SqlCommand With {
+                            .Connection = Conn.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = ret.QueryTimeout,
+                            .CommandText = ret.ProcName
+                        }
+                        Comm.Parameters.AddRange(ret.SQLParameters.ToArray)
+                        DA.SelectCommand = Comm
+                        DT.BeginLoadData()
+                        DA.Fill(DT)
+                        DT.EndLoadData()
+
+                        Dim v = DT.Rows.Count
+                        ' Rows beyond MaxRows are dropped and the item is flagged. For example,
+                        ' with a MaxRows of 500 and 620 rows returned, the first 500 are kept.
+                        If v > ret.MaxRows Then
+                            ret.IsMaxRows = True
+                            DT = DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable
+                        End If
+                        ret.MasterData = DT
+                        ' Only a fetch that got this far is cached.
+                        CacheItemList.Add(ret)
+                        ret.Finalise(userUID, t1, Nothing, Nothing, Nothing, False)
+                    Catch ex As SqlException
+                        ret.Finalise(userUID, t1, Nothing, Nothing, ex, False)
+                    Catch ex As Exception
+                        ret.Finalise(userUID, t1, Nothing, ex, Nothing, False)
+                    Finally
+                        Conn?.CloseConn()
+                        Conn.Dispose()
+                        DA.Dispose()
+                    End Try
+                    ' A failure returns here without the max-rows notice.
+                    If Not ret.Success Then Return ret
+                End If
+                ' This also runs on cache hits, so every reuse of a capped list notifies the host
+                ' again.
+                If ret.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(ret)
+                Return ret
+            Finally
+                ' Runs on every exit, including cache hits where the hourglass was never shown.
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+    End Class
+
+    Public Class CacheExpiry
+    End Class
+
+    Public Class CacheItem
+        Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+        Public Property SalesOrderID As Integer?
+
+        ''' <summary>
+        ''' Builds a new list on each read, so Parameters and the command get separate lists.
+        ''' </summary>
+        Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
+            Get
+                Dim ret As New List(Of SqlParameter)
+                ret.Add(ParameterHelper.CreateParameter("SalesOrderID", Data.SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                Return ret
+            End Get
+        End Property
+
+        Public ReadOnly Property LinqParameters() As List(Of SqlParameter)
+            Get
+                Dim ret As New List(Of SqlParameter)
+                ret.AddRange(SQLParameters)
+                Return ret
+            End Get
+        End Property
+
+        Public Sub New()
+            MyBase.New()
+        End Sub
+        Public Sub New(ByVal SalesOrderID As Integer?)
+            Me.New()
+            Me.SalesOrderID = SalesOrderID
+        End Sub
+    End Class
+
+End Namespace

@@ -1,0 +1,147 @@
+Option Explicit On
+
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.Address_SalesOrderInvoice
+
+  Partial Public Class API
+
+    ''' <summary>
+    ''' Returns a live cached entry whose AddressID matches, or else runs the stored procedure and
+    ''' caches the result. Database errors are recorded on the item through Finalise, not thrown.
+    ''' </summary>
+    Public Function [Get](Optional AddressID As Integer? = Nothing) As CacheItem
+
+      '---------------------------------------------------------------------------------
+      Dim resultItem As New CacheItem(AddressID) _
+          With {
+            .ProcName = "usp_GetAddress_SalesOrderInvoice",
+            .RootName = "Address_SalesOrderInvoice",
+            .RootDisplayName = "Address_SalesOrderInvoice"
+          }
+      '---------------------------------------------------------------------------------
+      Dim resultMessage As String = Nothing
+      RENNONOR.LastActivityDateTime = Date.Now      '-> Can be used to autoclose the database at off-peak periods.
+      Try
+
+        '-------------------------------------------------------------------------------
+        '-> Clear any expired cache entries in this cache list.
+        For Each cachedItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+          ' Expired entries leave only here, so CacheExists still counts them until the next Get.
+          CacheItemList.TryTake(cachedItem)
+        Next
+        '-------------------------------------------------------------------------------
+
+        '-------------------------------------------------------------------------------
+        For Each existingItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+          ' Truncated and complete entries are reused alike. Latest expiry first makes the newest
+          ' matching load win.
+          If existingItem.IsMaxRows Then
+            If ExactMatch(existingItem.AddressID,
+                          AddressID) Then
+              resultItem = existingItem
+              Exit For
+            End If
+          Else
+            If ExactMatch(existingItem.AddressID,
+                          AddressID) Then
+              resultItem = existingItem
+              Exit For
+            End If
+          End If
+        Next
+        '-------------------------------------------------------------------------------
+
+        '-------------------------------------------------------------------------------
+        If resultItem.MasterData Is Nothing Then
+          ' The load time in ticks becomes the entry's ID, which is the key CacheExists looks up.
+          resultItem.CacheItemID = Date.Now.Ticks
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcID:=20029)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcID:=20029)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcID:=20029)
+
+          Dim dbConn As New Connection
+          Dim sqlCmd As SqlCommand
+          Dim sqlDA As New SqlDataAdapter
+          Dim dt As New DataTable
+          Dim start As Long = Date.Now.Ticks
+          resultItem.Parameters = resultItem.SQLParameters
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              sqlCmd = New SqlCommand With {
+                              .Connection = dbConn.Conn,
+                              .CommandType = CommandType.StoredProcedure,
+                              .CommandTimeout = resultItem.QueryTimeout,
+                              .CommandText = resultItem.ProcName
+                            }
+              sqlCmd.Parameters.AddRange(resultItem.SQLParameters.ToArray)
+              sqlDA.SelectCommand = sqlCmd
+              ' BeginLoadData suspends constraint checks during Fill. EndLoadData restores them
+              ' and can throw, which ends as a failed load.
+              dt.BeginLoadData()
+              sqlDA.Fill(dt)
+              dt.EndLoadData()
+              ' Every row is fetched before the cap applies. With MaxRows 500 and 620 rows, only
+              ' the first 500 are kept and IsMaxRows is set. A MaxRows of 0 makes CopyToDataTable
+              ' throw.
+              If dt.Rows.Count > resultItem.MaxRows Then
+                resultItem.IsMaxRows = True
+                dt = dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable
+              End If
+              resultItem.MasterData = dt
+              ' Only a completed load gets here, so failed loads are never cached.
+              CacheItemList.Add(resultItem)
+              '------------------------------------------------------------------------------
+              resultItem.Finalise(resultMessage,
+                                 start)
+              '------------------------------------------------------------------------------
+            Else
+              Throw New Exception(dbConn.ConnectionError)
+            End If
+
+          Catch sqlEx As SqlException
+            resultItem.Finalise(resultMessage,
+                               start,
+                               sqlEx:=sqlEx)
+          Catch ex As Exception
+            resultItem.Finalise(resultMessage,
+                               start,
+                               ex:=ex)
+          Finally
+            ' Runs on success and on failure, so the connection and adapter are released even when
+            ' Fill throws.
+            If dbConn IsNot Nothing Then dbConn.CloseConn()
+            dbConn.Dispose()
+            sqlDA.Dispose()
+          End Try
+
+          If Not resultItem.Success Then
+            Return resultItem
+          End If
+        End If
+        '-------------------------------------------------------------------------------
+
+        If resultItem.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(resultItem)
+        End If
+
+        '-------------------------------------------------------------------------------
+        Return resultItem
+        '-------------------------------------------------------------------------------
+
+      Finally
+        '-----------------------------------------------------------------------------
+        RENNONOR.HideDALHourGlass?.Invoke()
+        '-----------------------------------------------------------------------------
+      End Try
+
+    End Function
+
+  End Class
+
+End Namespace

@@ -1,0 +1,272 @@
+Imports System.Collections.Concurrent
+Imports System.Collections.Generic
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Linq
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.BondedPickList
+''' <summary>
+''' Reads, saves and deletes bonded pick lists. Reads go through a cache held per instance, and
+''' saves and deletes call CacheExpiry afterwards.
+''' </summary>
+Public Class API
+
+#Region " Properties For Caching "
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "BondedPickList"
+    ''' <summary>
+    ''' True only when exactly one cached item carries this ID.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+#End Region
+
+
+#Region " Public Functions And Subs "
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' Reuses a cached table only when its BondedPickListID passes ExactMatch with the requested
+    ''' one, otherwise loads from the database. A failed load returns with Success False and is
+    ''' never cached.
+    ''' </summary>
+    Public Function [Get](
+                          Optional BondedPickListID As Integer? = Nothing) As CacheItem
+
+        'Set Defaults
+        Dim procName As String = "usp_GetBondedPickList"
+        Dim masterCacheItem As New CacheItem(BondedPickListID)
+        masterCacheItem.ProcName = procName
+        masterCacheItem.RootName = "BondedPickList"
+        masterCacheItem.RootDisplayName = "BondedPickList"
+        Dim connectionError As String = Nothing
+        ' Marks activity even when the cache answers the call.
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+
+            'Remove any cache items that has expired
+            Dim toDelete = From item In CacheItemList
+                           Where item.ExpiryDateTime <= Date.Now
+            For Each dItem In toDelete
+                CacheItemList.TryTake(dItem)
+            Next
+
+            'Get the first successful cache item ordered by ExpiryDateTime, ensuring succesful caches take preference
+            Dim cacheItems = From item In CacheItemList
+                             Order By item.ExpiryDateTime Descending
+            ' Both branches take the latest-expiring item whose ID matches, so a capped item is
+            ' reused just like a complete one.
+            For Each item In cacheItems
+                If item.IsMaxRows Then
+                    If GeneralHelpers.ExactMatch(item.BondedPickListID, BondedPickListID) Then
+                        masterCacheItem = item
+                        Exit For
+                    End If
+                Else
+                    If Not GeneralHelpers.ExactMatch(item.BondedPickListID, BondedPickListID) Then Continue For
+                    masterCacheItem = item
+                    Exit For
+                End If
+            Next
+
+            'Check if we have something in the cache
+            If masterCacheItem.MasterData Is Nothing Then
+
+                masterCacheItem.CacheItemID = Date.Now.Ticks
+                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(589)
+                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(589)
+                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(589)
+
+                ' Nothing in the cache - reload data from the database
+                Dim cnSql As New Framework.Connection
+                Dim cmSQL As SqlCommand
+                Dim adpSQL As New SqlDataAdapter
+                Dim tblDB As New DataTable
+                Dim startTick As Long = Date.Now.Ticks
+
+                ' Each read of SQLParameters builds a new list, so this stored list and the one
+                ' given to the command are separate lists.
+                masterCacheItem.Parameters = masterCacheItem.SQLParameters
+
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+
+                    ' Create DB connection object 
+                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
+
+                    ' Create command and parameters
+                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = masterCacheItem.QueryTimeout, .CommandText = masterCacheItem.ProcName}
+                    cmSQL.Parameters.AddRange(masterCacheItem.SQLParameters.ToArray)
+                    adpSQL.SelectCommand = cmSQL
+
+                    tblDB.BeginLoadData()
+                    adpSQL.Fill(tblDB)
+                    tblDB.EndLoadData()
+
+                    Dim rowCount As Integer = tblDB.Rows.Count
+
+                    'Check if too many rows are being returned, and if so, don't return all rows, just the allowable amount
+                    If rowCount > masterCacheItem.MaxRows Then
+                        ' Example: MaxRows 500 with 750 rows fetched keeps the first 500. A
+                        ' MaxRows of zero or less leaves no rows, and CopyToDataTable then throws,
+                        ' failing the load.
+                        masterCacheItem.IsMaxRows = True
+                        tblDB = tblDB.AsEnumerable.Take(masterCacheItem.MaxRows).CopyToDataTable
+                    End If
+
+                    ' Only a completed Fill reaches here, so a failed load is never added to the
+                    ' cache.
+                    masterCacheItem.MasterData = tblDB
+
+                    'cache the item
+                    CacheItemList.Add(masterCacheItem)
+
+                    'Finalise the cache item
+                    masterCacheItem.Finalise(connectionError, startTick)
+
+                Catch ex As SqlException
+                    masterCacheItem.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                Catch ex As Exception
+                    masterCacheItem.Finalise(connectionError, startTick, Nothing, ex)
+                Finally
+                    ' Free resources
+                    If cnSql IsNot Nothing Then cnSql.CloseConn()
+                    cnSql.Dispose()
+                    adpSQL.Dispose()
+                End Try
+
+                ' A failed load returns here, so the max-rows handler never runs for it.
+                If Not masterCacheItem.Success Then Return masterCacheItem
+
+            End If
+
+            ' Runs on every call that returns a capped table, whether fresh or from the cache.
+            If masterCacheItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(masterCacheItem)
+
+            Return masterCacheItem
+
+        Finally
+            ' Runs on every exit, including cache hits where no hourglass was shown.
+            RENNONOR.HideDALHourGlass?.Invoke
+        End Try
+
+    End Function
+
+#End Region
+
+#Region " Public Functions & Procedures "
+
+        ''' <summary>
+        ''' Returns the saved BondedPickListID in ReturnValue, read from the output parameter.
+        ''' Exceptions raised while running the procedure are caught and passed to Finalise rather
+        ''' than thrown to the caller.
+        ''' </summary>
+        Public Function Save(BondedPickListID As Integer?, BondedPickListTypeID As Integer?, ClientID As Integer?, FromLocationID As Integer?, ToLocationID As Integer?,
+               Notes As String, RelatedBondedPickListID As Integer?) As Framework.ProcResult
+            Dim params As New List(Of SqlParameter)
+            Dim connectionError As String = Nothing
+            RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+                ' InputOutput so the procedure can write the ID back. It is read only after
+                ' ExecuteNonQuery.
+                params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.InputOutput, BondedPickListID))
+                params.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
+                params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                params.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
+                params.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
+                params.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                params.Add(ParameterHelper.CreateParameter("RelatedBondedPickListID", SqlDbType.Int, ParameterDirection.Input, RelatedBondedPickListID))
+
+                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_SaveBondedPickList", .RootName = "BondedPickList", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE}
+                RENNONOR.ShowDALHourGlass?.Invoke()
+                Dim cnSql As New Framework.Connection
+                Dim cmSQL As SqlCommand
+                Dim startTick As Long = DateTime.Now.Ticks
+                Try
+                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
+                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(592), .CommandText = procResult.ProcName}
+                    cmSQL.Parameters.AddRange(params.ToArray)
+                    cmSQL.ExecuteNonQuery()
+                    ' A DBNull output counts as failure and is finalised as a general exception,
+                    ' leaving ReturnValue unset.
+                    If cmSQL.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
+                    procResult.ReturnValue = CType(cmSQL.Parameters.Item("@BondedPickListID").Value, Integer?)
+                    procResult.Finalise(connectionError, startTick)
+                Catch ex As SqlException
+                    procResult.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                Catch ex As Exception
+                    procResult.Finalise(connectionError, startTick, Nothing, ex)
+                Finally
+                    ' Free resources
+                    CacheExpiry.ExpireSaveRelatedCache()
+                    If cnSql IsNot Nothing Then cnSql.CloseConn()
+                    cnSql.Dispose()
+                End Try
+
+                Return procResult
+            Finally
+                ' Runs even when building parameters threw before the hourglass was shown.
+                RENNONOR.HideDALHourGlass?.Invoke
+            End Try
+        End Function
+
+
+        ''' <summary>
+        ''' The rows-affected count from ExecuteNonQuery is not checked, so the result fails only
+        ''' when an exception is raised.
+        ''' </summary>
+        Public Function Delete(BondedPickListID As Integer?) As Framework.ProcResult
+            Dim params As New List(Of SqlParameter)
+            Dim connectionError As String = Nothing
+            RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+                params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+
+                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_DeleteBondedPickList", .RootName = "BondedPickList", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+                RENNONOR.ShowDALHourGlass?.Invoke()
+                Dim cnSql As New Framework.Connection
+                Dim cmSQL As SqlCommand
+                Dim startTick As Long = DateTime.Now.Ticks
+                Try
+                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
+                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(602), .CommandText = procResult.ProcName}
+                    cmSQL.Parameters.AddRange(params.ToArray)
+                    cmSQL.ExecuteNonQuery()
+                    procResult.Finalise(connectionError, startTick)
+                Catch ex As SqlException
+                    procResult.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                Catch ex As Exception
+                    procResult.Finalise(connectionError, startTick, Nothing, ex)
+                Finally
+                    ' Free resources
+                    CacheExpiry.ExpireDeleteRelatedCache()
+                    If cnSql IsNot Nothing Then cnSql.CloseConn()
+                    cnSql.Dispose()
+                End Try
+
+                Return procResult
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke
+            End Try
+        End Function
+
+#End Region
+
+End Class
+End Namespace

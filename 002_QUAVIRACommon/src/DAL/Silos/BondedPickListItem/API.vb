@@ -1,0 +1,60 @@
+Option Explicit On
+Option Infer Off
+
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Net.Cache
+
+Namespace DAL.Silos.BondedPickListItem
+
+  Partial Public Class API
+
+#Region "Declarations"
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+#End Region
+
+#Region "Properties"
+
+#Region "Cache Relevant"
+
+#Enable Warning BC42105 ' Function doesn't return a value on all code paths
+    ''' <summary>
+    ''' This silo's cached results. Get adds fresh loads, and Save clears the list held by
+    ''' RENNONOR.DataLayer.BondedPickListItem.
+    ''' </summary>
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "BondedPickListItem"
+#Enable Warning BC42105 ' Function doesn't return a value on all code paths
+
+    ''' <summary>
+    ''' Default indexer: True only when exactly one cached entry has that CacheItemID, so no match
+    ''' and duplicates both give False.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#End Region
+
+#End Region
+
+#Region "Constructors"
+
+    Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+
+    End Sub
+
+#End Region
+
+  End Class
+
+End Namespace

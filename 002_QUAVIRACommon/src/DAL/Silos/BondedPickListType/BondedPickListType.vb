@@ -1,0 +1,180 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.BondedPickListType
+''' <summary>
+''' Pick-list types take no filter, so SQLParameters is always empty and one cached result serves
+''' every call.
+''' </summary>
+Public Class CacheItem
+    Inherits Framework.CacheItem
+
+#Region " Properties "
+
+        Public Overloads ReadOnly Property SQLParameters As List(Of SqlParameter)
+            Get
+                Dim params As New List(Of SqlParameter)
+                Return params
+            End Get
+        End Property
+
+        Public Overloads ReadOnly Property LinqParameters As List(Of SqlParameter)
+            Get
+                Dim params As New List(Of SqlParameter)
+                params.AddRange(SQLParameters)
+                Return params
+            End Get
+        End Property
+
+#End Region
+
+End Class   
+
+Public Class API
+
+#Region " Properties For Caching "
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "BondedPickListType"
+    ''' <summary>
+    ''' True only when exactly one cached item carries this ID.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+#End Region
+
+#Region " Public Functions And Subs "
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' Returns a cached table when one is held, otherwise loads one. A failed load returns with
+    ''' Success False and is never cached.
+    ''' </summary>
+    Public Function [Get]() As CacheItem
+
+        'Set Defaults
+        Dim procName As String = "usp_GetBondedPickListType"
+        Dim masterCacheItem As New CacheItem()
+        masterCacheItem.ProcName = procName
+        masterCacheItem.RootName = "BondedPickListType"
+        masterCacheItem.RootDisplayName = "BondedPickListType"
+        Dim connectionError As String = Nothing
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+
+            'Remove any cache items that has expired
+            Dim toDelete = From item In CacheItemList
+                           Where item.ExpiryDateTime <= Date.Now
+            For Each dItem In toDelete
+                CacheItemList.TryTake(dItem)
+            Next
+
+            'Get the first successful cache item ordered by ExpiryDateTime, ensuring succesful caches take preference
+            Dim cacheItems = From item In CacheItemList
+                             Order By item.ExpiryDateTime Descending
+            ' Only the first item by latest expiry is taken. With an empty list the new item stays
+            ' in place and is loaded below.
+            For Each item In cacheItems
+                masterCacheItem = item
+                Exit For
+            Next
+
+            'Check if we have something in the cache
+            If masterCacheItem.MasterData Is Nothing Then
+
+                masterCacheItem.CacheItemID = Date.Now.Ticks
+                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(591)
+                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(591)
+                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(591)
+
+                ' Nothing in the cache - reload data from the database
+                Dim cnSql As New Framework.Connection
+                Dim cmSQL As SqlCommand
+                Dim adpSQL As New SqlDataAdapter
+                Dim tblDB As New DataTable
+                Dim startTick As Long = Date.Now.Ticks
+
+                ' Each read of SQLParameters builds a new list, so this stored list and the one
+                ' given to the command are separate lists.
+                masterCacheItem.Parameters = masterCacheItem.SQLParameters
+
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+
+                    ' Create DB connection object 
+                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
+
+                    ' Create command and parameters
+                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = masterCacheItem.QueryTimeout, .CommandText = masterCacheItem.ProcName}
+                    cmSQL.Parameters.AddRange(masterCacheItem.SQLParameters.ToArray)
+                    adpSQL.SelectCommand = cmSQL
+
+                    tblDB.BeginLoadData()
+                    adpSQL.Fill(tblDB)
+                    tblDB.EndLoadData()
+
+                    Dim rowCount As Integer = tblDB.Rows.Count
+
+                    'Check if too many rows are being returned, and if so, don't return all rows, just the allowable amount
+                    If rowCount > masterCacheItem.MaxRows Then
+                        masterCacheItem.IsMaxRows = True
+                        tblDB = tblDB.AsEnumerable.Take(masterCacheItem.MaxRows).CopyToDataTable
+                    End If
+
+                    ' Only a completed Fill reaches here, so a failed load is never added to the
+                    ' cache.
+                    masterCacheItem.MasterData = tblDB
+
+                    'cache the item
+                    CacheItemList.Add(masterCacheItem)
+
+                    'Finalise the cache item
+                    masterCacheItem.Finalise(connectionError, startTick)
+
+                Catch ex As SqlException
+                    masterCacheItem.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                Catch ex As Exception
+                    masterCacheItem.Finalise(connectionError, startTick, Nothing, ex)
+                Finally
+                    ' Free resources
+                    If cnSql IsNot Nothing Then cnSql.CloseConn()
+                    cnSql.Dispose()
+                    adpSQL.Dispose()
+                End Try
+
+                ' A failed load returns here, so the max-rows handler never runs for it.
+                If Not masterCacheItem.Success Then Return masterCacheItem
+
+            End If
+
+            ' Runs on every call that returns a capped table, whether fresh or from the cache.
+            If masterCacheItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(masterCacheItem)
+
+            Return masterCacheItem
+
+        Finally
+            ' Runs on every exit, including cache hits where no hourglass was shown.
+            RENNONOR.HideDALHourGlass?.Invoke
+        End Try
+
+    End Function
+#End Region
+
+End Class
+End Namespace

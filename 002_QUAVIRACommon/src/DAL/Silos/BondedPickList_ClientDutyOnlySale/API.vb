@@ -1,0 +1,113 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.BondedPickList_ClientDutyOnlySale
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As New BlockingCollection(Of DAL.Framework.CacheItem)
+    Friend Property CacheName As String = "BondedPickList_ClientDutyOnlySale"
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' True only when exactly one cached item has this id; none, or two with the same id, give
+    ''' False.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+        Get
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Private _infoMessage As Text.StringBuilder
+
+    Public Function Execute(Optional ByVal BondedPickListID? As Integer = Nothing,
+                            Optional SalesOrderID? As Integer = Nothing) As ProcResult
+
+        Dim ParameterList As New List(Of SqlParameter)
+        Dim auditID As String = Nothing
+        Dim procResultInstance As ProcResult
+
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+            ParameterList.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+            ' InputOutput so the procedure can send back the sales order number it creates; that
+            ' value becomes ReturnValue.
+            ParameterList.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+            procResultInstance = New ProcResult With {
+                .ProcName = "usp_ProcessBondedPickList_ClientDutyOnlySale",
+                .RootName = "BondedPickList_ClientDutyOnlySale",
+                .Parameters = ParameterList,
+                .ProcType = Enums.ProcType.PROCESS
+            }
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            Dim conn As New Connection, sc As New SqlCommand
+            Dim started = Date.Now.Ticks
+            Try
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                sc.Connection = conn.Conn
+                sc.CommandType = CommandType.StoredProcedure
+                sc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(596)
+
+                sc.CommandText = procResultInstance.ProcName
+                sc.Parameters.AddRange(ParameterList.ToArray)
+                ' A fresh builder on each call, so messages from an earlier run are not carried
+                ' over.
+                _infoMessage = New Text.StringBuilder
+                ' Attached before execution so that messages the procedure prints while running
+                ' are collected.
+                AddHandler sc.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                sc.ExecuteNonQuery()
+
+                ' DBNull means no order number came back; it is mapped to Nothing, not cast.
+                If sc.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+                    procResultInstance.ReturnValue = Nothing
+                Else
+                    procResultInstance.ReturnValue = CType(sc.Parameters("@SalesOrderID").Value, Integer?)
+                End If
+
+                procResultInstance.Finalise(auditID, started, Nothing, Nothing, Nothing, False)
+            Catch ex As SqlException
+                procResultInstance.Finalise(auditID, started, Nothing, Nothing, ex, False)
+            Catch ex As Exception
+                procResultInstance.Finalise(auditID, started, Nothing, ex, Nothing, False)
+            Finally
+                procResultInstance.Information = _infoMessage
+                ' Detached so later messages on this connection are not appended to this
+                ' instance's builder.
+                If sc.Connection IsNot Nothing Then RemoveHandler sc.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                ' Runs whether or not the procedure succeeded, so cached lists are never served
+                ' from before the call.
+                CacheExpiry.ExpireProcessRelatedCache()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
+            End Try
+
+            Return procResultInstance
+        Finally
+            ' Outer Finally hides the hourglass on every path, including failures while building
+            ' parameters.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,103 @@
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.BondedPickList_ClientDutyOnlySale
+''' <summary>
+''' Clears every cache that the bonded pick list process can leave stale: addresses, pick lists,
+''' bonded and broking stock, clients, receipts, statements, movements, purchase and sales orders,
+''' vouchers and web-shop import/export data.
+''' </summary>
+Public Class CacheExpiry
+
+    ''' <summary>
+    ''' Each list is emptied whole, not per item ID, so every entry of these types is reloaded on
+    ''' its next read. A new cached type whose data the process changes must be added here, or
+    ''' callers will keep serving the old rows after processing.
+    ''' </summary>
+    Public Shared Sub ExpireProcessRelatedCache()
+        RENNONOR.DataLayer.Address_SalesOrderDelivery.CacheItemList.Clear()
+        RENNONOR.DataLayer.Address_SalesOrderDeliveryList.CacheItemList.Clear()
+        RENNONOR.DataLayer.Address_SalesOrderInvoice.CacheItemList.Clear()
+        RENNONOR.DataLayer.Address_SalesOrderInvoiceList.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedPickList.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedPickList_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedPickListItem.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedPickListItem_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockPurchaseDetails.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockPurchaseSummary.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockSaleDetails.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockSaleDutyDetails.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockSaleSummary.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockSaleSummary_Search.CacheItemList.Clear()
+        RENNONOR.DataLayer.BondedStockSummary.CacheItemList.Clear()
+        RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear()
+        RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear()
+        ' Client, receipt and statement caches are cleared because their balances and statement
+        ' contents are read separately from the order data.
+        RENNONOR.DataLayer.Client.CacheItemList.Clear()
+        RENNONOR.DataLayer.Client_DirectDebitList.CacheItemList.Clear()
+        RENNONOR.DataLayer.Client_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.Client_Search.CacheItemList.Clear()
+        RENNONOR.DataLayer.Client_SimpleList.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientReceipt.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientReceipt_Balance.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientReceipt_BalanceList.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientReceiptReconciliation.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientStatement.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientStatement_EmailList.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientStatement_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
+        RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+        RENNONOR.DataLayer.Movement_DiscontinuationStock.CacheItemList.Clear()
+        RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear()
+        RENNONOR.DataLayer.Product_BySalesOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_GRNIAnalysisList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_Search.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_StockReturnList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_Unallocated.CacheItemList.Clear()
+        ' Sales order caches include list, report, editor and analysis views; each holds its own
+        ' copy, so clearing only the base entity would leave these views out of date.
+        RENNONOR.DataLayer.SalesOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_ClientInvoiceSummaryList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_ClientInvoiceSummaryReport.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_DispatchList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_Editor.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_InvoiceReport.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_Report.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_TastingNotes.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrder_Unallocated.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderCreditLine.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderCreditLine_GridLIst.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_DispatchList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_PendingList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_PickList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis_EMailAddress.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_Search.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_ShortQty.CacheItemList.Clear()
+        RENNONOR.DataLayer.SalesOrderLine_VCISList.CacheItemList.Clear()
+        RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear()
+        RENNONOR.DataLayer.VoucherNo.CacheItemList.Clear()
+        RENNONOR.DataLayer.VoucherNo_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.VoucherNo_Search.CacheItemList.Clear()
+        ' Web-shop export and import caches are included, so product and log data for the web shop
+        ' are reread after processing.
+        RENNONOR.DataLayer.WooCommerceExport_ProductBySKU.CacheItemList.Clear()
+        RENNONOR.DataLayer.WooCommerceImport_Log.CacheItemList.Clear()
+        RENNONOR.DataLayer.WooCommerceImport_LogRetryList.CacheItemList.Clear()
+    End Sub
+
+End Class
+End Namespace

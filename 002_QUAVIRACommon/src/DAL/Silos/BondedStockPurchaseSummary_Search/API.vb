@@ -1,0 +1,150 @@
+Imports System.Collections.Concurrent
+Imports System.ComponentModel
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.BondedStockPurchaseSummary_Search
+
+    ''' <summary>
+    ''' Runs the search stored procedure and keeps results in an in-memory cache held by this
+    ''' instance.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+        Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+
+        Friend Property CacheName As String = "BondedStockPurchaseSummary_Search"
+
+        ''' <summary>
+        ''' True only when exactly one cached item has this ID. Two items with the same ID also give
+        ''' False.
+        ''' </summary>
+        Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        ''' <summary>
+        ''' On success returns a filtered copy, never the cached item itself. On a failed load
+        ''' returns the unfiltered item.
+        ''' </summary>
+        Public Function [Get](Optional DBSearchText As String = Nothing,
+                              Optional LocationID As Integer? = Nothing,
+                              Optional ProductID As Integer? = Nothing,
+                              Optional PurchaseOrderLineID As Integer? = Nothing) As CacheItem
+
+            Dim result As New CacheItem(DBSearchText, LocationID, ProductID, PurchaseOrderLineID)
+
+            result.ProcName = "usp_GetBondedStockPurchaseSummary_Search"
+            result.RootName = "BondedStockPurchaseSummary_Search"
+            result.RootDisplayName = "BondedStockPurchaseSummary_Search"
+
+            Dim errCode As String = Nothing
+            RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                'ALWAYS remove expired objects from cache
+                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
+                    Dim removeItem As CacheItem = Nothing
+                    CacheItemList.TryTake(removeItem)
+                Next
+
+                'Try to find cache item with same parameters in our cache
+                For Each cachedItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
+                    If cachedItem.IsMaxRows Then
+                        If GeneralHelpers.ExactMatch(cachedItem.DBSearchText, DBSearchText) AndAlso
+                           GeneralHelpers.ExactMatch(cachedItem.LocationID, LocationID) AndAlso
+                           GeneralHelpers.ExactMatch(cachedItem.ProductID, ProductID) AndAlso
+                           GeneralHelpers.ExactMatch(cachedItem.PurchaseOrderLineID, PurchaseOrderLineID) Then
+
+                            result = cachedItem
+                            Exit For
+                        End If
+                    Else
+                        If cachedItem.DBSearchText = DBSearchText AndAlso
+                           (Not cachedItem.LocationID.HasValue OrElse GeneralHelpers.ExactMatch(cachedItem.LocationID, LocationID)) AndAlso
+                           (Not cachedItem.ProductID.HasValue OrElse GeneralHelpers.ExactMatch(cachedItem.ProductID, ProductID)) AndAlso
+                           (Not cachedItem.PurchaseOrderLineID.HasValue OrElse GeneralHelpers.ExactMatch(cachedItem.PurchaseOrderLineID, PurchaseOrderLineID)) Then
+
+                            result = cachedItem
+                            Exit For
+                        End If
+                    End If
+                Next
+
+                ' No cache hit, so the rows come from the database. Timeout, expiry and row cap
+                ' are all read with the same key.
+                If result.MasterData Is Nothing Then
+                    ' The current tick count becomes the cache ID that CacheExists looks up.
+                    result.CacheItemID = Date.Now.Ticks
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15243)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15243)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15243)
+                    Dim cn As New Framework.Connection
+                    Dim daCmd As SqlCommand
+                    Dim da As New SqlDataAdapter
+                    Dim dt As New DataTable
+                    Dim timeElapsed As Long = Date.Now.Ticks
+                    result.Parameters = result.SQLParameters
+                    Try
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+                        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(cn.ConnectionError)
+                        End If
+                        daCmd = New SqlCommand() With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = result.QueryTimeout, .CommandText = result.ProcName}
+                        daCmd.Parameters.AddRange(result.SQLParameters.ToArray)
+                        da.SelectCommand = daCmd
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+                        'If the number of rows returned is > MaxRows, then we need to flag this
+                        'whole set of data as Is MaxRows (meaning that this data set is a subset
+                        'of all possible data) 
+                        If dt.Rows.Count > result.MaxRows Then
+                            result.IsMaxRows = True
+                            ' Example: with MaxRows 500 and 620 rows returned, the flag is set and
+                            ' the first 500 rows are kept. A Nothing MaxRows never trims.
+                            dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                        End If
+                        result.MasterData = dt
+                        ' Reached only after a fill without an exception, so a failed load is
+                        ' never cached.
+                        CacheItemList.Add(result)
+                        result.Finalise(errCode, timeElapsed)
+                    Catch ex As SqlException
+                        result.Finalise(errCode, timeElapsed, Nothing, Nothing, ex)
+                    Catch ex As Exception
+                        result.Finalise(errCode, timeElapsed, Nothing, ex)
+                    Finally
+                        If cn IsNot Nothing Then
+                            cn.CloseConn()
+                        End If
+                        cn.Dispose()
+                        da.Dispose()
+                    End Try
+                    ' A failed item is returned as it stands, without filtering.
+                    If result.Success = False Then
+                        Return result
+                    End If
+                End If
+
+                ' Also fires when a capped item is served from the cache, each time it is served.
+                If result.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+                ' The caller gets a new table, so changes to it do not reach the cached rows.
+                Return result.ApplyLinq(LocationID, ProductID, PurchaseOrderLineID)
+            Finally
+                ' Runs on every path, including cache hits where the hourglass was never shown.
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,34 @@
+Option Explicit On
+Option Strict On
+
+Namespace DAL.Silos.BondedStockSaleDetails
+
+''' <summary>
+''' Column names in the procedure's result set. ApplyLinq filters on CLIENTID and LOCATIONID, so
+''' those two must stay in the result as integer columns.
+''' </summary>
+Public Module Fields
+
+Public  CLIENTID As String = "CLIENTID"
+Public  CLIENTNAME As String = "CLIENTNAME"
+Public  ITEMQTY As String = "ITEMQTY"
+Public  LOCATIONID As String = "LOCATIONID"
+Public  LOCATIONNAME As String = "LOCATIONNAME"
+Public  MOVEMENTID As String = "MOVEMENTID"
+Public  MOVEMENTTYPENAME As String = "MOVEMENTTYPENAME"
+Public  PRODUCTFULLNAME As String = "PRODUCTFULLNAME"
+Public  RELATEDPURCHASEORDERID As String = "RELATEDPURCHASEORDERID"
+Public  RELATEDPURCHASEORDERLINEID As String = "RELATEDPURCHASEORDERLINEID"
+Public  RELATEDPURCHASEORDERLINENOTEXT As String = "RELATEDPURCHASEORDERLINENOTEXT"
+Public  ROTATIONNO As String = "ROTATIONNO"
+Public  SALESORDERID As String = "SALESORDERID"
+Public  SALESORDERLINEID As String = "SALESORDERLINEID"
+Public  SALESORDERLINENOTEXT As String = "SALESORDERLINENOTEXT"
+Public  TRANSACTIONDATETIME As String = "TRANSACTIONDATETIME"
+Public  BONDEDPICKLISTID As String = "BONDEDPICKLISTID"
+Public  BONDEDPICKLISTNO As String = "BONDEDPICKLISTNO"
+Public  HASBONDEDPICKLIST As String = "HASBONDEDPICKLIST"
+
+End Module
+
+End Namespace

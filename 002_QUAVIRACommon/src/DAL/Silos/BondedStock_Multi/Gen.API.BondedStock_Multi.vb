@@ -1,0 +1,100 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Text
+
+Namespace DAL.Silos.BondedStock_Multi
+Partial Public Class API
+
+  Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+
+  Public Sub New(ByVal appDbCredentials As Framework.AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  ''' <summary>
+  ''' Collects the server's info messages during one Execute call.
+  ''' </summary>
+  Private _infoMessage As StringBuilder
+  ''' <summary>
+  ''' Runs a bonded stock move through usp_ProcessBondedStock_Multi. The result carries the outcome
+  ''' and any server messages, and stock caches are cleared on success and failure alike.
+  ''' </summary>
+  Public Function Execute(Optional ByVal LocationID As Integer? = Nothing, Optional ByVal NewLocationID As Integer? = Nothing, Optional ByVal NewRotationNo As String = Nothing, Optional ByVal PurchaseOrderLineID As Integer? = Nothing, Optional ByVal RotationNo As String = Nothing, Optional ByVal ProductID As Integer? = Nothing, Optional ByVal CurrentClientStockQty As Integer? = Nothing, Optional ByVal CurrentStockQty As Integer? = Nothing) As Framework.ProcResult
+    Dim cList = New List(Of SqlClient.SqlParameter)
+
+    Dim _scopeIdentity As String = Nothing
+    RENNONOR.LastActivityDateTime = Date.Now
+    Try
+      cList.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+      cList.Add(ParameterHelper.CreateParameter("NewLocationID", SqlDbType.Int, ParameterDirection.Input, NewLocationID))
+      cList.Add(ParameterHelper.CreateParameter("NewRotationNo", SqlDbType.VarChar, ParameterDirection.Input, NewRotationNo))
+      cList.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+      cList.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+      cList.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+      cList.Add(ParameterHelper.CreateParameter("CurrentClientStockQty", SqlDbType.Int, ParameterDirection.Input, CurrentClientStockQty))
+      cList.Add(ParameterHelper.CreateParameter("CurrentStockQty", SqlDbType.Int, ParameterDirection.Input, CurrentStockQty))
+
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_ProcessBondedStock_Multi", .RootName = "BondedStock_Multi", .Parameters = cList, .ProcType = Constants.Enums.ProcType.PROCESS}
+
+      ' Shown before the inner Try; the outer Finally hides it on every path.
+      RENNONOR.ShowDALHourGlass?.Invoke()
+
+      Dim dbConn As New Connection
+      Dim sqlComm As New SqlClient.SqlCommand
+      Dim iStart As Long = Date.Now.Ticks
+
+      Try
+
+        If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          Throw New Exception(dbConn.ConnectionError)
+        End If
+
+        With sqlComm
+          .Connection = dbConn.Conn
+          .CommandType = CommandType.StoredProcedure
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18456)
+          .CommandText = result.ProcName
+        End With
+
+        sqlComm.Parameters.AddRange(cList.ToArray)
+        ' A new builder each call, so messages from an earlier call are not carried over.
+        _infoMessage = New StringBuilder
+        ' PRINT and low-severity server messages arrive through this event. The handler must come
+        ' off the connection again in Finally.
+        AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+        sqlComm.ExecuteNonQuery()
+
+        result.Finalise(_scopeIdentity, iStart, Nothing, Nothing, Nothing, False)
+
+      Catch ex As SqlClient.SqlException
+        result.Finalise(_scopeIdentity, iStart, Nothing, Nothing, ex, False)
+      Catch ex As Exception
+        result.Finalise(_scopeIdentity, iStart, Nothing, ex, Nothing, False)
+      Finally
+        result.Information = _infoMessage
+        ' Connection is still unset when OpenConn fails, because the With block never ran.
+        If sqlComm.Connection IsNot Nothing Then RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        ' Runs even when the procedure failed, so no stock cache survives an attempted move.
+        CacheExpiry.ExpireProcessRelatedCache()
+        dbConn.CloseConn()
+        dbConn.Dispose()
+      End Try
+
+      Return result
+
+    Finally
+      RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+  End Function
+
+  Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+    _infoMessage.AppendLine(e.Message)
+  End Sub
+
+End Class
+
+End Namespace

@@ -1,0 +1,287 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.BrokingBondedStock
+    ''' <summary>
+    ''' Data access for bonded stock: Get serves reads from an in-memory cache, and Save and Delete
+    ''' clear the related caches once they finish.
+    ''' </summary>
+    Public Class API
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        ''' <summary>
+        ''' Cleared from outside through CacheExpiry, which reaches this list via the data layer's
+        ''' BrokingBondedStock instance.
+        ''' </summary>
+        Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "BrokingBondedStock"
+
+        Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                ' True only when exactly one entry has this ID, so two entries sharing an ID also
+                ' give False.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        ''' <summary>
+        ''' An ID left Nothing puts no filter on that column. The caller always gets a new item
+        ''' filtered from the cached rows, never the cached entry itself.
+        ''' </summary>
+        Public Function [Get](Optional BrokingBondedStockID As Integer? = Nothing,
+                              Optional ClientID As Integer? = Nothing,
+                              Optional LocationID As Integer? = Nothing,
+                              Optional ProductID As Integer? = Nothing) As CacheItem
+
+            Dim cacheResult As New CacheItem(BrokingBondedStockID, ClientID, LocationID, ProductID)
+            cacheResult.ProcName = "usp_GetBrokingBondedStock"
+            cacheResult.RootName = "BrokingBondedStock"
+            cacheResult.RootDisplayName = "BrokingBondedStock"
+            Dim ErrorMessage As String = Nothing
+            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                Dim itemX As CacheItem
+                For Each itemX In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(itemX)
+                Next
+
+                Dim use As CacheItem
+                ' Latest expiry first, so the most recently fetched entry that qualifies is the
+                ' one reused.
+                For Each use In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                    ' A truncated entry may lack rows a narrower query needs, so it is reused only
+                    ' when all four IDs match exactly.
+                    If use.IsMaxRows Then
+                        If GeneralHelpers.ExactMatch(use.BrokingBondedStockID, BrokingBondedStockID) AndAlso
+                           GeneralHelpers.ExactMatch(use.ClientID, ClientID) AndAlso
+                           GeneralHelpers.ExactMatch(use.LocationID, LocationID) AndAlso
+                           GeneralHelpers.ExactMatch(use.ProductID, ProductID) Then
+                            cacheResult = use
+                            Exit For
+                        End If
+                    Else
+                        ' An ID the cached entry left Nothing was not filtered when it was
+                        ' fetched, so that entry can serve any value for it. ApplyLinq narrows the
+                        ' rows afterwards.
+                        If use.BrokingBondedStockID IsNot Nothing AndAlso Not GeneralHelpers.ExactMatch(use.BrokingBondedStockID, BrokingBondedStockID) Then
+                            Continue For
+                        End If
+                        If use.ClientID IsNot Nothing AndAlso Not GeneralHelpers.ExactMatch(use.ClientID, ClientID) Then
+                            Continue For
+                        End If
+                        If use.LocationID IsNot Nothing AndAlso Not GeneralHelpers.ExactMatch(use.LocationID, LocationID) Then
+                            Continue For
+                        End If
+                        If use.ProductID IsNot Nothing AndAlso Not GeneralHelpers.ExactMatch(use.ProductID, ProductID) Then
+                            Continue For
+                        End If
+                        cacheResult = use
+                        Exit For
+                    End If
+                Next
+
+                ' MasterData is still Nothing only when no cached entry qualified, so the database
+                ' is queried.
+                If cacheResult.MasterData Is Nothing Then
+                    ' Tick count at creation becomes the ID that CacheExists looks up.
+                    cacheResult.CacheItemID = Date.Now.Ticks
+                    ' Timeout, expiry and row limit share one key for this fetch; Save and Delete
+                    ' read theirs under their own keys.
+                    cacheResult.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10219)
+                    cacheResult.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10219)
+                    cacheResult.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(10219)
+
+                    Using dbConn As New Connection
+
+                        Dim sqlComm As SqlCommand
+                        Dim da As New SqlDataAdapter
+                        Dim proxyData As New DataTable
+                        Dim start As Long = Now.Ticks
+
+                        cacheResult.Parameters = cacheResult.SQLParameters
+
+                        Try
+                            RENNONOR.ShowDALHourGlass?.Invoke()
+                            ' OpenConn reports failure by returning False, so this throws to route
+                            ' ConnectionError through the catch blocks into Finalise.
+                            If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
+                            sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheResult.QueryTimeout, .CommandText = cacheResult.ProcName}
+                            ' SQLParameters builds new SqlParameter objects on every read, so
+                            ' these are not the ones stored in Parameters. One parameter cannot
+                            ' sit in two command collections.
+                            sqlComm.Parameters.AddRange(cacheResult.SQLParameters.ToArray)
+                            da.SelectCommand = sqlComm
+
+                            ' Suspends notifications and constraint checks while Fill loads the
+                            ' rows.
+                            proxyData.BeginLoadData()
+                            da.Fill(proxyData)
+                            proxyData.EndLoadData()
+
+                            ' Example: with MaxRows 500 and 620 rows returned, only the first 500
+                            ' are kept and the entry is flagged as truncated.
+                            If proxyData.Rows.Count > cacheResult.MaxRows Then
+                                cacheResult.IsMaxRows = True
+                                proxyData = proxyData.AsEnumerable.Take(cacheResult.MaxRows).CopyToDataTable
+                            End If
+
+                            ' An entry is cached only after Fill succeeds; a failed query leaves
+                            ' nothing in the list.
+                            cacheResult.MasterData = proxyData
+                            CacheItemList.Add(cacheResult)
+                            cacheResult.Finalise(ErrorMessage, start)
+
+                        Catch sqlEx As SqlException
+                            cacheResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                        Catch ex As Exception
+                            cacheResult.Finalise(ErrorMessage, start, Nothing, ex)
+                        Finally
+                            dbConn.CloseConn()
+                            dbConn.Dispose()
+                            da.Dispose()
+                        End Try
+
+                        ' On failure the unfiltered result goes back with MasterData still
+                        ' Nothing, since ApplyLinq needs rows to filter.
+                        If cacheResult.Success = False Then Return cacheResult
+                    End Using
+                End If
+                ' Runs for fresh and cached truncated results alike, so the handler hears about
+                ' every truncated read.
+                If cacheResult.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheResult)
+
+                Return cacheResult.ApplyLinq(BrokingBondedStockID, ClientID, LocationID, ProductID)
+            Finally
+                ' Also runs on a cache hit, where ShowDALHourGlass was never invoked.
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The ID goes in and is read back as ReturnValue. A missing returned ID is recorded as a
+        ''' failure even though the procedure ran.
+        ''' </summary>
+        Public Function Save(BatchSize As Integer?,
+                             BrokingBondedStockID As Integer?,
+                             ClientID As Integer?,
+                             CommissionExcVAT As Decimal?,
+                             ItemPriceExcVAT As Decimal?,
+                             ItemQty As Decimal?,
+                             LocationID As Integer?,
+                             Notes As String,
+                             ProductID As Integer?,
+                             RotationNo As String,
+                             SalesOrderLineID As Integer?) As ProcResult
+
+            Dim lstParams As New List(Of SqlParameter)
+            Dim ErrorMessage As String = Nothing
+
+            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                lstParams.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+                ' The read below looks up "@BrokingBondedStockID", so the name this parameter ends
+                ' up with must match it.
+                lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.InputOutput, BrokingBondedStockID))
+                lstParams.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                lstParams.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
+                lstParams.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
+                lstParams.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+                lstParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                lstParams.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                lstParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                lstParams.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+                lstParams.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+
+                Dim procResult = New ProcResult With {.ProcName = "usp_SaveBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.SAVE}
+
+                RENNONOR.ShowDALHourGlass?.Invoke()
+
+                Using dbConn As New Connection
+                    Dim sqlComm As SqlCommand
+                    Dim start As Long = Now.Ticks
+
+                    Try
+                        If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                            Throw New Exception(dbConn.ConnectionError)
+                        End If
+
+                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10220), .CommandText = procResult.ProcName}
+                        sqlComm.Parameters.AddRange(lstParams.ToArray)
+                        sqlComm.ExecuteNonQuery()
+
+                        ' A DBNull output counts as a failure, even though ExecuteNonQuery has
+                        ' already completed.
+                        If sqlComm.Parameters("@BrokingBondedStockID").Value Is DBNull.Value Then
+                            Throw New Exception("No value was returned for BrokingBondedStockID")
+                        Else
+                            procResult.ReturnValue = sqlComm.Parameters("@BrokingBondedStockID").Value
+                        End If
+
+                        procResult.Finalise(ErrorMessage, start)
+
+                    Catch sqlEx As SqlException
+                        procResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                    Catch ex As Exception
+                        ' Every exception is recorded in procResult rather than rethrown, so
+                        ' callers must check the result.
+                        procResult.Finalise(ErrorMessage, start, Nothing, ex)
+                    Finally
+                        ' In Finally, so the caches are cleared even when the save fails partway.
+                        CacheExpiry.ExpireSaveRelatedCache()
+                        dbConn.CloseConn()
+                    End Try
+                End Using
+
+                Return procResult
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+
+        Public Function Delete(BrokingBondedStockID As Integer?) As ProcResult
+
+            Dim lstParams As New List(Of SqlParameter)
+            Dim ErrorMessage As String = Nothing
+
+            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
+                Dim procResult = New ProcResult With {.ProcName = "usp_DeleteBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.DELETE}
+                RENNONOR.ShowDALHourGlass?.Invoke()
+                Using dbConn As New Connection
+
+                    Dim sqlComm As SqlCommand
+                    Dim start As Long = Now.Ticks
+
+                    Try
+                        If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
+                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10221), .CommandText = procResult.ProcName}
+                        sqlComm.Parameters.AddRange(lstParams.ToArray)
+                        sqlComm.ExecuteNonQuery()
+
+                        procResult.Finalise(ErrorMessage, start)
+                    Catch sqlEx As SqlException
+                        procResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                    Catch ex As Exception
+                        procResult.Finalise(ErrorMessage, start, Nothing, ex)
+                    Finally
+                        ' In Finally, so the caches are cleared whether or not the delete
+                        ' succeeds.
+                        CacheExpiry.ExpireDeleteRelatedCache()
+                        dbConn.CloseConn()
+                    End Try
+                End Using
+
+                Return procResult
+            Finally
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+    End Class
+End Namespace

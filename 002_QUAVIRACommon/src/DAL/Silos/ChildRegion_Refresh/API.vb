@@ -1,0 +1,108 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.Text
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Linq
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Constants
+
+Namespace DAL.Silos.ChildRegion_Refresh
+
+    ''' <summary>
+    ''' Runs the child-region refresh procedure with no parameters and returns the server's
+    ''' informational messages with the result.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        Private _infoMessage As StringBuilder
+
+        Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "ChildRegion_Refresh"
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Default ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Errors inside the run are recorded on the result through Finalise rather than thrown.
+        ''' </summary>
+        Public Function Execute() As ProcResult
+
+            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim perfLogName As String = Nothing
+
+            RENNONOR.LastActivityDateTime = Date.Now
+
+            Try
+
+                Dim result As New ProcResult With {.ProcName = "usp_ProcessChildRegion_Refresh", .RootName = "ChildRegion_Refresh", .Parameters = params, .ProcType = Enums.ProcType.PROCESS}
+
+                RENNONOR.ShowDALHourGlass?.Invoke()
+
+                Dim connection As New Connection
+                Dim command As New SqlClient.SqlCommand
+                Dim dtStart As Long = DateTime.Now.Ticks
+
+                Try
+
+                    If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
+
+                    command.Connection = connection.Conn
+                    command.CommandType = System.Data.CommandType.StoredProcedure
+                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.ProcName.usp_ProcessChildRegion_Refresh)
+                    command.CommandText = result.ProcName
+
+                    command.Parameters.AddRange(params.ToArray)
+
+                    ' A new builder per run keeps messages from earlier runs out of this result.
+                    _infoMessage = New StringBuilder
+                    ' Attached before execution so messages printed during the procedure are
+                    ' collected.
+                    AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    command.ExecuteNonQuery()
+
+                    result.Finalise(perfLogName, dtStart, Nothing, Nothing, Nothing, False)
+
+                Catch ex As SqlClient.SqlException
+                    result.Finalise(perfLogName, dtStart, Nothing, Nothing, ex, False)
+                Catch ex As Exception
+                    result.Finalise(perfLogName, dtStart, Nothing, ex, Nothing, False)
+                Finally
+                    ' Set even on failure, keeping any messages received before the error.
+                    result.Information = _infoMessage
+                    ' The command's connection is set only after a successful open, so it is
+                    ' Nothing when opening failed.
+                    If Not command.Connection Is Nothing Then
+                        RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    End If
+                    ' Inside Finally, so related cache is expired whether or not the procedure
+                    ' succeeded.
+                    CacheExpiry.ExpireProcessRelatedCache()
+                    connection?.CloseConn()
+                    connection.Dispose()
+                End Try
+
+                Return result
+
+            Finally
+                ' Runs on every exit from Execute.
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        Private Sub Proc_InfoMessage(sender As Object, e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+            _infoMessage.AppendLine(e.Message)
+        End Sub
+
+    End Class
+
+End Namespace

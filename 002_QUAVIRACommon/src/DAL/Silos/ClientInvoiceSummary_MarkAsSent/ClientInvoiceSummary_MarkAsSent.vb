@@ -1,0 +1,99 @@
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.ClientInvoiceSummary_MarkAsSent
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        Me._appDbCredentials = appDbCredentials
+    End Sub
+    Private _infoMessage As System.Text.StringBuilder
+
+    Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem) = New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "ClientInvoiceSummary_MarkAsSent"
+
+    ''' <summary>
+    ''' True only when exactly one cached item has this ID. No match or duplicate IDs give False.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Function Execute(Optional ClientInvoiceSummaryID As Integer? = Nothing) As ProcResult
+        Dim l_Params As New List(Of SqlParameter)
+        Dim l_ParamStrings As String = Nothing
+        QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            l_Params.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
+            Dim x_res As New ProcResult() With {.ProcName = "usp_ProcessClientInvoiceSummary_MarkAsSent",
+                                                       .RootName = "ClientInvoiceSummary_MarkAsSent",
+                                                       .Parameters = l_Params,
+                                                       .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS}
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim l_conn As New Connection
+            Dim l_cmd As New SqlCommand
+            Dim l_Start As Long = Date.Now.Ticks
+            Try
+                If Not l_conn.OpenConn(Me._appDbCredentials.Server,Me._appDbCredentials.Database,
+                                       Me._appDbCredentials.UserName,Me._appDbCredentials.Password) Then
+                    Throw New Exception(l_conn.ConnectionError)
+                Else
+                    l_cmd.Connection = l_conn.Conn
+                    l_cmd.CommandType = CommandType.StoredProcedure
+                    l_cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(565)
+                    l_cmd.CommandText = x_res.ProcName
+                    l_cmd.Parameters.AddRange(l_Params.ToArray)
+                    ' A fresh buffer on each call keeps server messages from different executions
+                    ' apart. The handler is attached before execution so that messages raised
+                    ' during it are caught.
+                    Me._infoMessage = New StringBuilder
+                    AddHandler l_cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    l_cmd.ExecuteNonQuery()
+                    ' Finalise takes a SQL error and any other error in separate slots, so each
+                    ' Catch passes its exception in a different position.
+                    x_res.Finalise(l_ParamStrings, l_Start, Nothing, Nothing, Nothing, False)
+                End If
+            Catch ex As SqlException
+                x_res.Finalise(l_ParamStrings, l_Start, Nothing, Nothing, ex, False)
+            Catch ex As Exception
+                x_res.Finalise(l_ParamStrings, l_Start, Nothing, ex, Nothing, False)
+            Finally
+                ' Runs on the success path and the failure path alike.
+                x_res.Information = Me._infoMessage
+                If Not l_cmd.Connection Is Nothing Then
+                    RemoveHandler l_cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                End If
+                ' The related caches are cleared whether the procedure succeeded or failed. This
+                ' keeps cached summary lists from showing a sent state they can no longer trust.
+                CacheExpiry.ExpireProcessRelatedCache()
+                If Not l_conn Is Nothing Then l_conn.CloseConn()
+                l_conn.Dispose()
+            End Try
+            Return x_res
+        Finally
+            ' The outer Finally hides the hourglass even when setup before the inner Try throws.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+        Me._infoMessage.AppendLine(e.Message)
+    End Sub
+End Class
+Public Class CacheExpiry
+    ''' <summary>
+    ''' Empties the caches that hold summary sent state, so their next reads go back to the
+    ''' database.
+    ''' </summary>
+    Public Shared Sub ExpireProcessRelatedCache()
+        RENNONOR.DataLayer.ClientInvoiceSummary.CacheItemList.Clear()
+        RENNONOR.DataLayer.CommType_ByClientInvoiceSummary.CacheItemList.Clear()
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,274 @@
+Namespace DAL.Silos.ClientReceiptReconciliation
+
+    ''' <summary>
+    ''' Reads client receipt reconciliation data through stored procedures and caches the read
+    ''' results in a thread-safe collection. Save and delete clear related caches.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+
+        Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "ClientReceiptReconciliation"
+
+        ''' <summary>
+        ''' True only when exactly one cached item has this ID. Two items sharing an ID make this
+        ''' return False.
+        ''' </summary>
+        Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+            Get
+                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        Public Sub New(ByVal appDbCredentials As DAL.Framework.AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        ''' <summary>
+        ''' Get ClientReceiptReconciliation data.
+        ''' </summary>
+        Public Function [Get](
+          Optional ByVal DateFrom As DateTime? = Nothing,
+Optional ByVal DateTo As DateTime? = Nothing,
+Optional ByVal ClientID As Integer? = Nothing,
+Optional ByVal LocationID As Integer? = Nothing,
+Optional ByVal PaymentMethodID As Integer? = Nothing,
+Optional ByVal SalesOrderID As Integer? = Nothing,
+Optional ByVal IsNotWWAgency As Boolean = Nothing,
+Optional ByVal IsWWAgency As Boolean = Nothing
+            ) As CacheItem
+            Dim result As CacheItem
+            Dim i As CacheItem
+            ' Init the cache item with a blank master data
+            i = New CacheItem(
+                DateFrom,
+DateTo,
+ClientID,
+LocationID,
+PaymentMethodID,
+SalesOrderID,
+IsNotWWAgency,
+IsWWAgency
+            )
+            With i
+                .ProcName = "usp_GetClientReceiptReconciliation"
+                .RootName = "ClientReceiptReconciliation"
+                .RootDisplayName = "ClientReceiptReconciliation"
+            End With
+            Dim errMsg As String = Nothing
+
+            ' Activity is stamped before any work, so it is updated even when the call fails.
+            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+                ' Remove expired items
+                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
+                    CacheItemList.TryTake(expiredItem)
+                Next
+
+                ' Get any matching and non-expired cache item ordered by the latest created item first then get its MasterData.
+                For Each item In (From cacheItem In CacheItemList Order By cacheItem.ExpiryDateTime Descending)
+
+                    ' Check if the item has MaxRows
+                    If item.IsMaxRows Then
+                        ' Check for exact match
+                        If Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.IsNotWWAgency, IsNotWWAgency) AndAlso Helpers.GeneralHelpers.ExactMatch(item.IsWWAgency, IsWWAgency) Then
+                            i = item
+                            Exit For
+                        End If
+                    Else
+                        ' Check if master parameters are equal including DateFrom/DateTo/ClientID/LocationID/PaymentMethodID/SalesOrderID/IsNotWWAgency/IsWWAgency
+                        If Not Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
+                        If Not Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
+                        If item.ClientID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
+                        If item.LocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then Continue For
+                        If item.PaymentMethodID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) Then Continue For
+                        If item.SalesOrderID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then Continue For
+                        ' IsNotWWAgency and IsWWAgency are Boolean, so an omitted argument is
+                        ' False, not missing.
+                        If item.IsNotWWAgency AndAlso item.IsNotWWAgency <> IsNotWWAgency Then Continue For
+                        If item.IsWWAgency AndAlso item.IsWWAgency <> IsWWAgency Then Continue For
+                        i = item
+                        Exit For
+                    End If
+                Next
+
+                ' Get the master data if there aren't any existing data in the cache item
+                If i.MasterData Is Nothing Then
+                    ' The tick count serves as the item ID. CacheExists treats two items created
+                    ' in the same tick as not existing.
+                    i.CacheItemID = DateTime.Now.Ticks
+                    i.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(69)
+                    i.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(69)
+                    i.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(69)
+                    Dim conn As New DAL.Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim dt As New DataTable
+                    Dim sqlStartTime As Long = DateTime.Now.Ticks
+                    i.Parameters = i.SQLParameters
+                    Try
+                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = i.QueryTimeout, .CommandText = i.ProcName}
+                        cmd.Parameters.AddRange(i.SQLParameters.ToArray)
+                        da.SelectCommand = cmd
+                        ' BeginLoadData suspends notifications and constraint checks while Fill
+                        ' runs. EndLoadData restores them.
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+                        Dim rowCount = dt.Rows.Count
+                        ' Get MaxRows
+                        If rowCount > i.MaxRows Then
+                            i.IsMaxRows = True
+                            dt = dt.AsEnumerable.Take(i.MaxRows).CopyToDataTable
+                        End If
+                        i.MasterData = dt
+                        ' The item is cached only after the fill succeeds. A failed query leaves
+                        ' nothing in the cache.
+                        CacheItemList.Add(i)
+                        i.Finalise(errMsg, sqlStartTime)
+                    Catch ex As SqlClient.SqlException
+                        i.Finalise(errMsg, sqlStartTime, , , ex)
+                    Catch ex As Exception
+                        i.Finalise(errMsg, sqlStartTime, , ex)
+                    Finally
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+                    ' On failure the unfiltered item carrying the error is returned, and ApplyLinq
+                    ' is skipped.
+                    If Not i.Success Then
+                        Return i
+                    End If
+
+                End If
+                ' The handler fires for truncated data on every call, whether the data came fresh
+                ' or from the cache.
+                If i.IsMaxRows Then
+                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(i)
+                End If
+
+                ' The caller receives the filtered view from ApplyLinq, so several requests can
+                ' share one cached master set.
+                result = i.ApplyLinq(
+                   ClientID,
+LocationID,
+PaymentMethodID,
+SalesOrderID,
+IsNotWWAgency,
+IsWWAgency)
+            Finally
+                ' Hide runs on every exit, including cache hits where Show was never called.
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+            Return result
+
+        End Function
+
+        ''' <summary>
+        ''' Save ClientReceiptReconciliation data.
+        ''' </summary>
+        Public Function Save(
+          ByVal ClientReceiptID As Integer?, ByVal SalesOrderID As Integer?
+        ) As DAL.Framework.ProcResult
+            Dim result As DAL.Framework.ProcResult
+            Dim SQLParams As New List(Of SqlClient.SqlParameter)
+            Dim errMsg As String = Nothing
+
+            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            ' Errors while building parameters are outside the inner Try. They propagate to the
+            ' caller rather than being recorded in a result.
+            Try
+                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
+                ' The procedure writes the saved SalesOrderID back through this InputOutput
+                ' parameter.
+                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+                ' Save DB data
+                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Dim conn As New DAL.Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim sqlStartTime As Long = DateTime.Now.Ticks
+                Try
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(291), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(SQLParams.ToArray)
+                    cmd.ExecuteNonQuery()
+                    ' A save that returns no SalesOrderID counts as a failure, even though the
+                    ' procedure itself ran. The lookup relies on the parameter being named with
+                    ' the "@" prefix.
+                    If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
+                    result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
+                    result.Finalise(errMsg, sqlStartTime)
+                Catch ex As SqlClient.SqlException
+                    result.Finalise(errMsg, sqlStartTime, , , ex)
+                Catch ex As Exception
+                    result.Finalise(errMsg, sqlStartTime, , ex)
+                Finally
+                    ' Related caches are expired in Finally, so they are cleared even when the
+                    ' save fails partway.
+                    CacheExpiry.ExpireSaveRelatedCache()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                End Try
+            Finally
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+            Return result
+
+        End Function
+
+        ''' <summary>
+        ''' Delete ClientReceiptReconciliation data.
+        ''' </summary>
+        Public Function Delete(
+          ByVal ClientReceiptID As Integer?, ByVal SalesOrderID As Integer?
+        ) As DAL.Framework.ProcResult
+            Dim result As DAL.Framework.ProcResult
+            Dim SQLParams As New List(Of SqlClient.SqlParameter)
+            Dim errMsg As String = Nothing
+
+            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
+                ' Unlike Save, SalesOrderID is input only here, and no value is read back.
+                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
+                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Dim conn As New DAL.Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim sqlStartTime As Long = DateTime.Now.Ticks
+                Try
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(1933), .CommandText = result.ProcName}
+                    cmd.Parameters.AddRange(SQLParams.ToArray)
+                    cmd.ExecuteNonQuery()
+                    result.Finalise(errMsg, sqlStartTime)
+                Catch ex As SqlClient.SqlException
+                    result.Finalise(errMsg, sqlStartTime, , , ex)
+                Catch ex As Exception
+                    result.Finalise(errMsg, sqlStartTime, , ex)
+                Finally
+                    ' Related caches are expired in Finally, so they are cleared even when the
+                    ' delete fails.
+                    CacheExpiry.ExpireDeleteRelatedCache()
+                    conn?.CloseConn()
+                    conn.Dispose()
+                End Try
+            Finally
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+            Return result
+
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,30 @@
+Namespace DAL.Silos.ClientReceipt_BalanceList
+''' <summary>
+''' Column names in the list procedure's result. ApplyLinq reads the manager, client type, flag and
+''' last sale location columns by these names, so renaming a procedure column means changing it here
+''' too.
+''' </summary>
+Public Module Fields
+  Public ACCOUNTMANAGERUID As String = "ACCOUNTMANAGERUID"
+  Public CLIENTBALANCE As String = "CLIENTBALANCE"
+  Public CLIENTID As String = "CLIENTID"
+  Public CLIENTNAME As String = "CLIENTNAME"
+  Public CLIENTTYPEID As String = "CLIENTTYPEID"
+  Public CLIENTTYPENAME As String = "CLIENTTYPENAME"
+  Public DIRECTDEBITSCHEDULETYPENAME As String = "DIRECTDEBITSCHEDULETYPENAME"
+  Public FILTERDIRECTDEBITSCHEDULETYPEID As String = "FILTERDIRECTDEBITSCHEDULETYPEID"
+  Public ISACTIVE As String = "ISACTIVE"
+  Public ISNOTRECONCILED As String = "ISNOTRECONCILED"
+  Public ISNOTWWAGENCY As String = "ISNOTWWAGENCY"
+  Public ISSENTSTATEMENTS As String = "ISSENTSTATEMENTS"
+  Public ISWWAGENCY As String = "ISWWAGENCY"
+  Public LASTINVOICEDATE As String = "LASTINVOICEDATE"
+  Public LASTSALELOCATIONID As String = "LASTSALELOCATIONID"
+  Public LASTSALELOCATIONNAME As String = "LASTSALELOCATIONNAME"
+  Public LASTUNALLOCATEDINVOICEDATE As String = "LASTUNALLOCATEDINVOICEDATE"
+  Public SAGEREF As String = "SAGEREF"
+  Public UNALLOCATEDINVOICEAMT As String = "UNALLOCATEDINVOICEAMT"
+  Public UNALLOCATEDRECEIPTAMT As String = "UNALLOCATEDRECEIPTAMT"
+  Public ACCOUNTMANAGERUSERDISPLAYNAME As String = "ACCOUNTMANAGERUSERDISPLAYNAME"
+End Module
+End Namespace

@@ -1,0 +1,226 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.ClientStatement
+Public Class API
+  Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+  Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "ClientStatement"
+
+  Sub New(appDbCredentials As Framework.AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  ''' <summary>
+  ''' True only when exactly one entry has this ID; two entries created in the same tick share an ID
+  ''' and give False.
+  ''' </summary>
+  Default ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' Returns a cached entry for ClientStatementID when one matches, else runs
+  ''' usp_GetClientStatement and caches the rows. Load exceptions are caught and passed to Finalise,
+  ''' never thrown.
+  ''' </summary>
+  Public Function [Get](
+    Optional ClientStatementID As Integer? = Nothing) As DAL.Silos.ClientStatement.CacheItem
+
+    Dim cacheItem As New DAL.Silos.ClientStatement.CacheItem(ClientStatementID)
+    cacheItem.ProcName = "usp_GetClientStatement"
+    cacheItem.RootName = "ClientStatement"
+    cacheItem.RootDisplayName = "ClientStatement"
+
+    Dim errMessage As String = Nothing
+
+    ' Updated on every call, including cache hits.
+    RENNONOR.LastActivityDateTime = Now
+
+    Try
+
+      For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Now)
+        CacheItemList.TryTake(item)
+      Next
+
+      ' Newest expiry first, so when several entries share a key the latest load is reused.
+      For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+
+        If item.IsMaxRows Then
+          If GeneralHelpers.ExactMatch(item.ClientStatementID, ClientStatementID) Then
+            cacheItem = item
+            Exit For
+          End If
+        Else
+          If Not GeneralHelpers.ExactMatch(item.ClientStatementID, ClientStatementID) Then Continue For
+          cacheItem = item
+          Exit For
+        End If
+
+      Next
+
+      ' A fresh item from the constructor has no MasterData, so this runs only on a cache miss.
+      If cacheItem.MasterData Is Nothing Then
+
+        ' Ticks at creation time; this is the ID CacheExists looks up.
+        cacheItem.CacheItemID = DateTime.Now.Ticks
+        ' Timeout, expiry and row limit are read on each load, so changed settings apply to the
+        ' next miss.
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Views.ClientStatement)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DAL.Constants.Views.ClientStatement)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DAL.Constants.Views.ClientStatement)
+
+        Dim conn As New Framework.Connection
+        Dim cmd As SqlClient.SqlCommand
+        Dim da As New SqlClient.SqlDataAdapter
+        Dim dt As New Data.DataTable
+        Dim starttime = DateTime.Now.Ticks
+        cacheItem.Parameters = cacheItem.SQLParameters
+
+        Try
+          RENNONOR.ShowDALHourGlass?.Invoke()
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+          cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+          da.SelectCommand = cmd
+          dt.BeginLoadData()
+          da.Fill(dt)
+          dt.EndLoadData()
+
+          ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags the item.
+          ' With MaxRows 0, Take yields no rows and CopyToDataTable throws, so the load ends in
+          ' the generic catch.
+          If dt.Rows.Count > cacheItem.MaxRows Then
+            cacheItem.IsMaxRows = True
+            dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+          End If
+
+          cacheItem.MasterData = dt
+          ' Added only after the rows are in place; a load that throws is not cached and the next
+          ' call queries again.
+          CacheItemList.Add(cacheItem)
+          cacheItem.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
+        Catch exSQL As SqlClient.SqlException
+          cacheItem.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+        Catch ex As Exception
+          cacheItem.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+        Finally
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          da.Dispose()
+        End Try
+
+        ' Failed loads return here without the max-rows callback; callers check Success.
+        If Not cacheItem.Success Then Return cacheItem
+
+      End If
+
+      ' Raised on cache hits as well as fresh loads, every time a truncated entry is returned.
+      If cacheItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+      Return cacheItem
+
+    Finally
+      ' Runs on every return, including cache hits where ShowDALHourGlass was not called.
+      RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+  End Function
+
+  ''' <summary>
+  ''' ReturnValue carries the ClientStatementID the procedure writes back.
+  ''' </summary>
+  Public Function Save(
+    ClientStatementID As Integer?,
+    LocationID As Integer?,
+    Notes As String) As Framework.ProcResult
+
+    Dim params As New List(Of SqlClient.SqlParameter)
+    Dim errMessage As String = Nothing
+
+    RENNONOR.LastActivityDateTime = Now
+
+    Try
+
+      ' InputOutput so the procedure's ID can be read back after execution.
+      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
+      params.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+      params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_SaveClientStatement", .RootName = "ClientStatement", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE}
+
+      RENNONOR.ShowDALHourGlass?.Invoke()
+
+      Dim conn As New Framework.Connection
+      Dim cmd As SqlClient.SqlCommand
+      Dim starttime = DateTime.Now.Ticks
+      Try
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Procedures.DTODBO_usp_SaveClientStatement), .CommandText = result.ProcName}
+        cmd.Parameters.AddRange(params.ToArray)
+        cmd.ExecuteNonQuery()
+        ' A missing output ID counts as a failure through the generic catch.
+        If cmd.Parameters("@ClientStatementID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientStatementID")
+        result.ReturnValue = DirectCast(cmd.Parameters("@ClientStatementID").Value, Integer?)
+        result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
+      Catch exSQL As SqlClient.SqlException
+        result.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+      Catch ex As Exception
+        result.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+      Finally
+        ' Runs whether or not the procedure succeeded, so the next Get always reloads.
+        Call CacheExpiry.ExpireSaveRelatedCache
+        If conn IsNot Nothing Then conn.CloseConn()
+        conn.Dispose()
+      End Try
+
+      Return result
+
+    Finally
+      RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+  End Function
+
+  Public Function Delete(ClientStatementID As Integer?) As Framework.ProcResult
+
+    Dim params As New List(Of SqlClient.SqlParameter)
+    Dim errMessage As String = Nothing
+
+    RENNONOR.LastActivityDateTime = Now
+
+    Try
+
+      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteClientStatement", .RootName = "ClientStatement", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+
+      RENNONOR.ShowDALHourGlass?.Invoke()
+
+      Dim conn As New Framework.Connection
+      Dim cmd As SqlClient.SqlCommand
+      Dim starttime = DateTime.Now.Ticks
+      Try
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Procedures.DTODBO_usp_DeleteClientStatement), .CommandText = result.ProcName}
+        cmd.Parameters.AddRange(params.ToArray)
+        cmd.ExecuteNonQuery()
+        result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
+      Catch exSQL As SqlClient.SqlException
+        result.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+      Catch ex As Exception
+        result.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+      Finally
+        ' Runs whether or not the delete succeeded, so the next Get always reloads.
+        Call CacheExpiry.ExpireDeleteRelatedCache
+        If conn IsNot Nothing Then conn.CloseConn()
+        conn.Dispose()
+      End Try
+
+      Return result
+
+    Finally
+      RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+  End Function
+
+End Class
+
+End Namespace

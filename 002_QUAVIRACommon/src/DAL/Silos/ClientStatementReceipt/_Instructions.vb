@@ -1,0 +1,46 @@
+Namespace DAL.Silos.ClientStatementReceipt
+''' <summary>
+''' Creation date: 2022.03.30
+''' </summary>
+''' <remarks>Each property is a filted parameter for the proc and the entity is a transaction</remarks>
+Public Class CacheItem
+    Inherits DAL.Framework.CacheItem
+    ''' <summary>
+    ''' Nothing is allowed; it is passed to the proc as the ClientStatementID parameter and is
+    ''' compared by API.Get against cached entries.
+    ''' </summary>
+    Public Property ClientStatementID As Integer?
+
+    ''' <summary>
+    ''' Builds a new list holding one new parameter on every read.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
+        Get
+            Dim result As New List(Of SqlClient.SqlParameter)
+
+            result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, Me.ClientStatementID))
+            Return result
+        End Get
+    End Property
+
+    Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
+        Get
+            Dim result As New List(Of SqlClient.SqlParameter)
+
+            result.AddRange(Me.SQLParameters)
+            Return result
+        End Get
+    End Property
+
+    Public Sub New()
+    End Sub
+    Public Sub New(ClientStatementID As Integer?)
+        Me.ClientStatementID = ClientStatementID
+    End Sub
+End Class
+
+Public Class CacheExpiry
+    Public Sub New()
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,16 @@
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.ClientStatement_Generate
+Public Class CacheExpiry
+
+    ' CacheExpireStatement  ExpireProcessRelatedCache
+    Public Shared Sub ExpireProcessRelatedCache()
+        Helpers.RENNONOR.DataLayer.ClientStatement.CacheItemList.Clear()
+        Helpers.RENNONOR.DataLayer.ClientStatement_EmailList.CacheItemList.Clear()
+        Helpers.RENNONOR.DataLayer.ClientStatement_List.CacheItemList.Clear()
+        Helpers.RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
+        Helpers.RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
+    End Sub
+
+End Class
+End Namespace

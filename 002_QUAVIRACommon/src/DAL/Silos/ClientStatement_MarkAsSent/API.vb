@@ -1,0 +1,106 @@
+Option Strict On
+Option Explicit On
+Imports System.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.DAL.Constants.Enums
+
+Namespace DAL.Silos.ClientStatement_MarkAsSent
+''' <summary>
+''' Runs usp_ProcessClientStatement_MarkAsSent and then drops the cached statement data.
+''' </summary>
+Public Class API
+  Private ReadOnly _appDbCredentials As AppDBCredentials
+  Private _infoMessage As StringBuilder
+  Friend Property CacheItemList As New BlockingCollection(Of QUAVIRA.Common.DAL.Framework.CacheItem)
+  Friend Property CacheName As String = "ClientStatement_MarkAsSent"
+  ''' <summary>
+  ''' True only when exactly one cached item has the ID. Duplicates give False.
+  ''' </summary>
+  Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+  Public Sub New(appDbCredentials As AppDBCredentials)
+    MyBase.New()
+    _appDbCredentials = appDbCredentials
+  End Sub
+  ''' <summary>
+  ''' SQL and other errors raised during the call are recorded in the returned result through
+  ''' Finalise rather than thrown.
+  ''' </summary>
+  Public Function Execute(Optional ClientStatementID As Integer? = Nothing) As ProcResult
+    Dim _plist As New List(Of SqlParameter)
+    Dim _retMsg As String = Nothing
+    RENNONOR.LastActivityDateTime = Date.Now
+    Try
+      _plist.Add(ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+      Dim _result As New ProcResult With {.ProcName = "usp_ProcessClientStatement_MarkAsSent",
+                                                      .RootName = "ClientStatement_MarkAsSent",
+                                                      .Parameters = _plist,
+                                                      .ProcType = ProcType.PROCESS}
+      RENNONOR.ShowDALHourGlass?.Invoke()
+      Dim _cn As New Connection
+      Dim _cm As New SqlCommand
+      ' Start time in ticks, which Finalise receives for timing.
+      Dim _ticks As Long = Date.Now.Ticks
+
+      Try
+        If Not _cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          Throw New Exception(_cn.ConnectionError)
+        Else
+          _cm.Connection = _cn.Conn
+          _cm.CommandType = CommandType.StoredProcedure
+          _cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(216)
+          _cm.CommandText = _result.ProcName
+          _cm.Parameters.AddRange(_plist.ToArray)
+          ' Server info messages for this call are collected here and attached to the result as
+          ' Information.
+          _infoMessage = New StringBuilder
+          ' Attached before ExecuteNonQuery so that messages raised by the procedure are captured.
+          ' It is removed in Finally.
+          AddHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          _cm.ExecuteNonQuery()
+          _result.Finalise(_retMsg, _ticks, Nothing, Nothing, Nothing, False)
+        End If
+      Catch _sqlExc As SqlException
+        _result.Finalise(_retMsg, _ticks, Nothing, Nothing, _sqlExc, False)
+      Catch _exc As Exception
+        _result.Finalise(_retMsg, _ticks, Nothing, _exc, Nothing, False)
+      Finally
+        _result.Information = _infoMessage
+        If _cm.Connection IsNot Nothing Then RemoveHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        ' Runs in Finally, so the statement caches are cleared even when the call fails.
+        CacheExpiry.ExpireProcessRelatedCache()
+        If _cn IsNot Nothing Then _cn.CloseConn()
+        _cn.Dispose()
+      End Try
+      Return _result
+    Finally
+      ' The outer Finally hides the hourglass even when building the parameters or the result
+      ' throws.
+      RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+  End Function
+  Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+    _infoMessage.AppendLine(e.Message)
+  End Sub
+End Class
+''' <summary>
+''' Empties the cached items of the statement, email list, list, receipt and sales order silos,
+''' which share statement data.
+''' </summary>
+Public Class CacheExpiry
+  Public Shared Sub ExpireProcessRelatedCache()
+    RENNONOR.DataLayer.ClientStatement.CacheItemList.Clear()
+    RENNONOR.DataLayer.ClientStatement_EmailList.CacheItemList.Clear()
+    RENNONOR.DataLayer.ClientStatement_List.CacheItemList.Clear()
+    RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
+    RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
+  End Sub
+End Class
+End Namespace

@@ -1,0 +1,152 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Namespace DAL.Silos.Client_DirectDebitList
+
+    ''' <summary>
+    ''' Serves usp_GetClient_DirectDebitList results, keeping one CacheItem per filter set so calls
+    ''' with compatible filters skip the database.
+    ''' </summary>
+    Public Class API
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "Client_DirectDebitList"
+        ''' <summary>
+        ''' True only when exactly one cached entry has this ID; no match and duplicate IDs both
+        ''' give False.
+        ''' </summary>
+        Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Public Function [Get](Optional DateFrom As DateTime? = Nothing, Optional DateTo As DateTime? = Nothing, Optional DirectDebitScheduleTypeID As Integer? = Nothing, Optional IsNotCredit As Boolean = False, Optional IsNotZero As Boolean = False, Optional IsNotWWAgency As Boolean = False, Optional IsWWAgency As Boolean = False) As CacheItem
+            Dim item As New CacheItem(DateFrom, DateTo, DirectDebitScheduleTypeID, IsNotCredit, IsNotZero, IsNotWWAgency, IsWWAgency)
+            item.ProcName = "usp_GetClient_DirectDebitList"
+            item.RootName = "Client_DirectDebitList"
+            item.RootDisplayName = "Client_DirectDebitList"
+            Dim appInstanceID As String = Nothing
+            RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+                ' Remove old cache entries
+                For Each i In CacheItemList.Where(Function(s) s.ExpiryDateTime <= DateTime.Now)
+                    Dim x As CacheItem
+                    CacheItemList.TryTake(x)
+                Next
+
+                ' Find first valid cached item
+                For Each ci In CacheItemList.OrderByDescending(Function(s) s.ExpiryDateTime)
+                    ' A truncated result lacks rows, so narrowing it locally could drop matches;
+                    ' it is reused only when every filter matches exactly.
+                    If ci.IsMaxRows Then
+                        ' If the previous query gave the maximum number of rows permitted then ignore the qp_xxx filters
+                        If ci.DateFrom.ExactMatch(DateFrom) AndAlso ci.DateTo.ExactMatch(DateTo) AndAlso
+                           ci.DirectDebitScheduleTypeID.ExactMatch(DirectDebitScheduleTypeID) AndAlso
+                           ci.IsNotCredit.ExactMatch(IsNotCredit) AndAlso
+                           ci.IsNotZero.ExactMatch(IsNotZero) AndAlso
+                           ci.IsNotWWAgency.ExactMatch(IsNotWWAgency) AndAlso
+                           ci.IsWWAgency.ExactMatch(IsWWAgency) Then
+                            item = ci
+                            Exit For
+                        End If
+                    Else
+                        If ci.DateFrom.ExactMatch(DateFrom) AndAlso ci.DateTo.ExactMatch(DateTo) AndAlso ci.DirectDebitScheduleTypeID.ExactMatch(DirectDebitScheduleTypeID) Then
+                            ' A set flag on the cached entry serves only requests with that flag
+                            ' set; a clear flag serves either value, as ApplyLinq narrows
+                            ' afterwards. E.g. cached IsNotZero False serves a request with True,
+                            ' not the reverse.
+                            If ci.IsNotCredit AndAlso Not ci.IsNotCredit = IsNotCredit Then Continue For
+                            If ci.IsNotZero AndAlso Not ci.IsNotZero = IsNotZero Then Continue For
+                            If ci.IsNotWWAgency AndAlso Not ci.IsNotWWAgency = IsNotWWAgency Then Continue For
+                            If ci.IsWWAgency AndAlso Not ci.IsWWAgency = IsWWAgency Then Continue For
+                            item = ci
+                            Exit For
+                        End If
+                    End If
+                Next
+
+                ' Still Nothing means no cached entry matched and item is the fresh one built
+                ' above.
+                If item.MasterData Is Nothing Then
+                    ' No valid cache entry, run query and cache the results
+                    item.CacheItemID = DateTime.Now.Ticks
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15758)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15758)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(15758)
+
+                    Dim conn As New Connection
+                    Dim cmd As SqlCommand
+                    Dim da As New SqlDataAdapter
+                    Dim dt As New DataTable
+                    Dim startTimestamp = Date.Now.Ticks
+                    item.Parameters = item.SQLParameters
+
+                    Try
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+                        ' A failed open is thrown so the general catch records ConnectionError
+                        ' through Finalise.
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                        cmd = New SqlCommand With {
+                            .Connection = conn.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = item.QueryTimeout,
+                            .CommandText = item.ProcName
+                        }
+                        cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                        da.SelectCommand = cmd
+                        ' Suspends notifications, index upkeep and constraints while Fill loads
+                        ' rows.
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+
+                        Dim totalRows = dt.Rows.Count
+                        ' E.g. MaxRows 500 and 620 rows: the first 500 are kept and IsMaxRows is
+                        ' set. With MaxRows 0, CopyToDataTable gets no rows and throws into the
+                        ' general catch.
+                        If totalRows > item.MaxRows Then
+                            item.IsMaxRows = True
+                            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+                        End If
+                        item.MasterData = dt
+
+                        ' Reached only on success, so failures are never cached and the next call
+                        ' queries again.
+                        CacheItemList.Add(item)
+                        item.Finalise(appInstanceID, startTimestamp, Nothing, Nothing, Nothing, False)
+                    Catch ex As SqlException
+                        item.Finalise(appInstanceID, startTimestamp, Nothing, Nothing, ex, False)
+                    Catch ex As Exception
+                        item.Finalise(appInstanceID, startTimestamp, Nothing, ex, Nothing, False)
+                    Finally
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+
+                    ' A failed item returns with its error, skipping the max-rows handler and the
+                    ' filters.
+                    If Not item.Success Then
+                        Return item ' return error
+                    End If
+
+                End If
+
+                ' Fires for cached truncated entries as well as fresh ones.
+                If item.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+                ' Flag filters are applied on every return, cached or fresh.
+                Return item.ApplyLinq(IsNotCredit, IsNotZero, IsNotWWAgency, IsWWAgency)
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+    End Class
+
+
+End Namespace

@@ -1,0 +1,157 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports System.Linq
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.CommType
+
+	''' <summary>
+	''' Loads the unfiltered CommType list through usp_GetCommType and caches the result in this
+	''' instance's CacheItemList.
+	''' </summary>
+	Public Class API
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+
+		''' <summary>
+		''' No capacity is given, so the collection is unbounded and Add never blocks.
+		''' </summary>
+		Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "CommType"
+		''' <summary>
+		''' True only when exactly one cached item has the ID; zero or duplicate matches both give
+		''' False.
+		''' </summary>
+		Public ReadOnly Property CacheExists(id As Long) As Boolean
+			Get
+				Dim count As Integer = CacheItemList.Where(Function(item) item.CacheItemID = id).Count
+				Return (count = 1)
+			End Get
+		End Property
+
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+		Public Function [Get](
+													) As CacheItem
+
+			' Starts with no MasterData; a cache hit replaces it, which is how a miss is detected
+			' below.
+			Dim cacheitem As New CacheItem
+			cacheitem.ProcName = "usp_GetCommType"
+			cacheitem.RootName = "CommType"
+			cacheitem.RootDisplayName = "CommType"
+			Dim errorMessage As String = Nothing
+			RENNONOR.LastActivityDateTime = Date.Now
+
+
+			' The outer Finally runs on every exit. An expiry equal to now counts as expired.
+			Try
+				'delete all items from the cache where expiry date is < now
+				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
+					Dim removeditem As CacheItem = item
+					CacheItemList.TryTake(removeditem)
+				Next
+
+				'find the latest (in date) cache item not deleted above
+				For Each item As CacheItem In (From i In CacheItemList Order By i.ExpiryDateTime Descending)
+					' The newest item by expiry is taken with no key to match, so any live item is
+					' a hit.
+					cacheitem = item
+					Exit For
+				Next
+
+				'if record not found in cache then go to database
+				If cacheitem.MasterData Is Nothing Then
+
+					'populate expiry date before executing the query
+					cacheitem.CacheItemID = DateTime.Now.Ticks
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20174)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20174)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20174)
+					Dim dbConnection As New Connection
+					Dim sqlCommand As SqlCommand
+					Dim sqlDataAdapter As New SqlDataAdapter
+					Dim dataTable As New DataTable
+					Dim startTicks As Long = DateTime.Now.Ticks
+
+					cacheitem.Parameters = cacheitem.SQLParameters
+					Try
+
+						' Shown only on a database trip. A failed open is thrown so the general
+						' handler reports it.
+						RENNONOR.ShowDALHourGlass?.Invoke()
+
+						'Get data from database
+						If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+						sqlCommand = New SqlCommand
+						With cacheitem
+							With sqlCommand
+								.Connection = dbConnection.Conn
+								.CommandType = CommandType.StoredProcedure
+								.CommandTimeout = cacheitem.QueryTimeout
+								.CommandText = cacheitem.ProcName
+							End With
+						End With
+						' The getter builds a fresh list on every read, because an SqlParameter
+						' cannot belong to two parameter collections.
+						sqlCommand.Parameters.AddRange(cacheitem.SQLParameters.ToArray)
+						sqlDataAdapter.SelectCommand = sqlCommand
+						' Load mode suspends constraint checks until EndLoadData, which can then
+						' throw into the general handler.
+						dataTable.BeginLoadData()
+						sqlDataAdapter.Fill(dataTable)
+						dataTable.EndLoadData()
+						Dim recordCount As Integer = dataTable.Rows.Count
+						' If MaxRows is Nothing, the comparison gives Nothing, which If treats as
+						' False, so nothing is trimmed.
+						If recordCount > cacheitem.MaxRows Then
+							cacheitem.IsMaxRows = True
+							' 1,500 rows with MaxRows 1,000 keeps the first 1,000. MaxRows of 0 or
+							' less leaves no rows, and CopyToDataTable throws.
+							dataTable = dataTable.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable
+						End If
+						cacheitem.MasterData = dataTable
+						' Reached only after a fill and trim succeed, so failed loads are never
+						' cached.
+						CacheItemList.Add(cacheitem)
+						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+
+
+					Catch sqlException As SqlClient.SqlException
+
+						' This handler must stay before the general one, or SQL errors would go
+						' there instead.
+						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlException, False)
+
+					Catch generalException As Exception
+
+						cacheitem.Finalise(errorMessage, startTicks, Nothing, generalException, Nothing, False)
+
+					Finally
+						If dbConnection IsNot Nothing Then
+							dbConnection.CloseConn()
+						End If
+						dbConnection.Dispose()
+						sqlDataAdapter.Dispose()
+					End Try
+
+					' Failed loads return here and skip the max-rows handler.
+					If Not cacheitem.Success Then Return cacheitem
+
+				End If
+
+				' Runs for cache hits too, because a cached truncated item keeps IsMaxRows.
+				If cacheitem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(cacheitem)
+				Return cacheitem
+
+			Finally
+
+				' Runs even on cache hits, where the hourglass was never shown.
+				RENNONOR.HideDALHourGlass?.Invoke()
+
+			End Try
+		End Function
+
+	End Class
+End Namespace

@@ -1,0 +1,11 @@
+Namespace DAL.Silos.CommType_ByPurchaseOrder
+
+	''' <summary>
+	''' Declares no members; API.Get checks each CacheItem's ExpiryDateTime instead.
+	''' </summary>
+	Public Class CacheExpiry
+
+
+	End Class
+
+End Namespace

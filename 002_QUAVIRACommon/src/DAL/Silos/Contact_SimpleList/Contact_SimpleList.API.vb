@@ -1,0 +1,173 @@
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Contact_SimpleList
+
+Public Class API
+
+  Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "Contact_SimpleList"
+  Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+
+  ''' <summary>
+  ''' True only when exactly one cached item has this ID; none or duplicates give False.
+  ''' </summary>
+  Public Default ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+    Get
+      Return 1 = (From item In Me.CacheItemList
+                  Where item.CacheItemID = id).Count
+    End Get
+  End Property
+
+
+  Public Sub New(appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+
+  ''' <summary>
+  ''' A Boolean parameter defaulted to Nothing is False.
+  ''' </summary>
+  Public Function [Get](Optional ByVal ClientID As Integer? = Nothing, Optional ByVal IsActive As Boolean = Nothing, Optional ByVal IsInvoiceContact As Boolean = Nothing) As CacheItem
+    Dim result As New QUAVIRA.Common.DAL.Silos.Contact_SimpleList.CacheItem(ClientID, IsActive, IsInvoiceContact)
+    result.ProcName = "usp_GetContact_SimpleList"
+    result.RootName = "Contact_SimpleList"
+    result.RootDisplayName = "Contact_SimpleList"
+    Dim outputParams As String = Nothing
+
+    QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+    Try
+      '*clear cache items that have expired
+      For Each item In (From cached In Me.CacheItemList
+                       Where cached.ExpiryDateTime <= DateTime.Now)
+        Me.CacheItemList.TryTake(item)
+      Next
+
+      '*look for a cache object in the cache
+
+      'report max rows objects higher on the bag so that they are more likely to be found first in the 'For Each'
+      For Each existingItem In (From item In Me.CacheItemList
+                                Order By item.ExpiryDateTime Descending)
+
+        'maxrows tend to result in a cacheItem that the user cannot use as it's maxrows - but they got there 'faster' as there is less data
+        If existingItem.IsMaxRows Then
+          ' Max-row items are reused only on an exact match of all three values, because their
+          ' rows are already cut short.
+          If GeneralHelpers.ExactMatch(existingItem.ClientID, ClientID) AndAlso GeneralHelpers.ExactMatch(existingItem.IsActive, IsActive) AndAlso GeneralHelpers.ExactMatch(existingItem.IsInvoiceContact, IsInvoiceContact) Then
+            result = existingItem
+            Exit For
+          End If
+        Else
+          ' A full item can serve a narrower request, because the requested values are handed to
+          ' ApplyLinq below. An item loaded without a ClientID matches any ClientID. One loaded
+          ' with IsActive or IsInvoiceContact False matches either value. For example, cached
+          ' (Nothing, False, False) serves a request for (7, True, False).
+          If existingItem.ClientID IsNot Nothing AndAlso Not (GeneralHelpers.ExactMatch(existingItem.ClientID, ClientID)) Then
+            Continue For
+          ElseIf existingItem.IsActive AndAlso Not (existingItem.IsActive = IsActive) Then 'make sure user doesn't get active records when they don't want them
+            Continue For
+          ElseIf existingItem.IsInvoiceContact AndAlso Not (existingItem.IsInvoiceContact = IsInvoiceContact) Then 'make sure user doesn't get invoice contact records when they don't want them
+            Continue For
+          Else
+            result = existingItem
+            Exit For
+          End If
+        End If
+
+      Next
+
+      If result.MasterData Is Nothing Then
+        '*got to do a DB call for a fresh cache item
+        result.CacheItemID = DateTime.Now.Ticks
+
+        '************************ fields to change - start ************************
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15203)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15203)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15203)
+        '************************ fields to change - end **************************
+
+        Dim conn As New Framework.Connection
+        Dim sqlCmd As SqlClient.SqlCommand
+        Dim da As New SqlClient.SqlDataAdapter
+        Dim dt As New DataTable
+        Dim timeStarted As Long = DateTime.Now.Ticks
+
+        result.Parameters = result.SQLParameters
+
+        Try
+          RENNONOR.ShowDALHourGlass?.Invoke
+
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)  '*will be handled below
+          End If
+
+          sqlCmd = New SqlClient.SqlCommand
+          sqlCmd.Connection = conn.Conn
+          sqlCmd.CommandType = CommandType.StoredProcedure
+          sqlCmd.CommandTimeout = result.QueryTimeout
+          sqlCmd.CommandText = result.ProcName
+          ' SQLParameters builds fresh objects, so these are not the ones stored in
+          ' result.Parameters. An SqlParameter can belong to only one command's collection.
+          sqlCmd.Parameters.AddRange(result.SQLParameters.ToArray)
+          da.SelectCommand = sqlCmd
+
+          ' BeginLoadData suspends notifications, index upkeep and constraints during Fill.
+          ' EndLoadData restores them and can throw ConstraintException.
+          dt.BeginLoadData()
+
+          da.Fill(dt)
+
+          dt.EndLoadData()
+
+
+          Dim maxRowsInt As Integer = dt.Rows.Count
+          ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows is set.
+          If maxRowsInt > result.MaxRows Then
+            result.IsMaxRows = True
+            dt = (From row In dt
+                  Take result.MaxRows).CopyToDataTable
+          End If
+
+          result.MasterData = dt
+          ' Reached only after Fill and trimming succeed, so a failed load is returned but never
+          ' cached.
+          Me.CacheItemList.Add(result)
+
+          result.Finalise(outputParams, timeStarted)
+
+        Catch ex1 As SqlClient.SqlException
+          result.Finalise(outputParams, timeStarted, , , ex1)
+
+        Catch ex2 As Exception
+          result.Finalise(outputParams, timeStarted, , ex2)
+
+        Finally
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          da.Dispose()
+        End Try
+
+        If result.Success = False Then
+          Return result
+        End If
+      End If
+
+      If result.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+      ' The matched item may hold more rows than asked for, because the lookup above only checks
+      ' that it covers the request. The requested values are applied here instead.
+      Return result.ApplyLinq(ClientID, IsActive, IsInvoiceContact)
+
+    Finally
+      ' Runs on every exit, including cache hits where the hourglass was never shown.
+      RENNONOR.HideDALHourGlass?.Invoke
+    End Try
+  End Function
+
+End Class
+
+
+Public Class CacheExpiry
+End Class
+
+End Namespace

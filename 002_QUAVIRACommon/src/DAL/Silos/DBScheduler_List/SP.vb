@@ -1,0 +1,172 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.DBScheduler_List
+
+    ''' <summary>
+    ''' Reads the full scheduler list through a stored procedure and caches it in this instance
+    ''' until it expires.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "DBScheduler_List"
+        ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                ' Count = 1, so an id held by two items reads as absent.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        Public Function [Get]() As CacheItem
+            Dim CacheItem As New CacheItem
+            CacheItem.ProcName = "usp_System_GetDBScheduler_List"
+            CacheItem.RootName = "DBScheduler_List"
+            CacheItem.RootDisplayName = "DBScheduler_List"
+            Dim Source As String = Nothing
+
+            RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                For Each item As CacheItem In CacheItemList.Where(Function(i) Date.Compare(i.ExpiryDateTime, Date.Now) <= 0)
+                    Dim RemovedItem As CacheItem
+                    CacheItemList.TryTake(RemovedItem)
+                Next
+
+                ' The procedure takes no parameters, so any unexpired item serves every call; the
+                ' one expiring last wins.
+                For Each item As CacheItem In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+                    CacheItem = item
+                    Exit For
+                Next
+
+                ' MasterData still Nothing means the cache was empty after the expiry pass.
+                If CacheItem.MasterData Is Nothing Then
+                    CacheItem.CacheItemID = Date.Now.Ticks
+                    ' Timeout, expiry and row limit are all read with this query's key.
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15713)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15713)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15713)
+
+
+                    Dim Connection As New Connection
+                    Dim Command As SqlCommand
+                    Dim Adapter As New SqlClient.SqlDataAdapter
+                    Dim Datatable As New DataTable
+                    Dim StartTicks As Long = DateTime.Now.Ticks
+
+                    CacheItem.Parameters = CacheItem.SQLParameters
+                    Try
+                        ' The outer Finally hides the indicator on every exit, including cache
+                        ' hits.
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        ' A failed open becomes an exception so the general Catch records it.
+                        If Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                            Throw New Exception(Connection.ConnectionError)
+                        Else
+                            Command = New SqlCommand
+                            Command.Connection = Connection.Conn
+                            Command.CommandType = CommandType.StoredProcedure
+                            Command.CommandTimeout = CacheItem.QueryTimeout
+                            Command.CommandText = CacheItem.ProcName
+                            Command.Parameters.AddRange(CacheItem.SQLParameters.ToArray)
+                            Adapter.SelectCommand = Command
+
+                            Datatable.BeginLoadData()
+                            Adapter.Fill(Datatable)
+                            Datatable.EndLoadData()
+
+                            Dim LoadedRows As Integer = Datatable.Rows.Count
+                            ' If MaxRows is Nothing this comparison is Nothing and nothing is cut;
+                            ' otherwise rows past MaxRows are dropped and IsMaxRows is set.
+                            If LoadedRows > CacheItem.MaxRows Then
+                                CacheItem.IsMaxRows = True
+                                Datatable = Datatable.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable
+                            End If
+                            CacheItem.MasterData = Datatable
+
+                            ' Only a successful load is cached.
+                            CacheItemList.Add(CacheItem)
+
+                            CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, Nothing, False)
+                        End If
+
+                    Catch ex As SqlException
+                        CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, ex, False)
+                    Catch ex As Exception
+                        CacheItem.Finalise(Source, StartTicks, Nothing, ex, Nothing, False)
+                    Finally
+                        Connection?.CloseConn()
+                        Connection.Dispose()
+                        Adapter.Dispose()
+                    End Try
+                    If Not CacheItem.Success Then Return CacheItem
+                End If
+
+                ' Runs on every call that returns a truncated item, cached or fresh.
+                If CacheItem.IsMaxRows Then
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(CacheItem)
+                End If
+
+                Return CacheItem
+
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+
+    End Class
+
+    Public Class CacheExpiry
+    End Class
+
+    Public Class CacheItem
+        Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+        ''' <summary>
+        ''' Always empty; AddRange on the command adds nothing.
+        ''' </summary>
+        Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
+            Get
+                Dim _SQLParameters = New List(Of SqlClient.SqlParameter)
+                Return _SQLParameters
+            End Get
+        End Property
+        Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+            Get
+                Dim _LinqParameters = New List(Of SqlClient.SqlParameter)
+                _LinqParameters.AddRange(SQLParameters)
+                Return _LinqParameters
+            End Get
+        End Property
+
+        Public Sub New()
+        End Sub
+
+    End Class
+
+
+    Public Module Fields
+
+
+        Public DATABASEID As String = "DATABASEID"
+
+        Public DATABASENAME As String = "DATABASENAME"
+
+        Public DATABASESERVERNAME As String = "DATABASESERVERNAME"
+
+        Public SCHEDULERID As String = "SCHEDULERID"
+
+        Public SCHEDULERSERVERNAME As String = "SCHEDULERSERVERNAME"
+
+        Public SCHEDULERNAME As String = "SCHEDULERNAME"
+    End Module
+
+End Namespace

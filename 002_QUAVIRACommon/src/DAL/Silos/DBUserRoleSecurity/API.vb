@@ -1,0 +1,266 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.DBUserRoleSecurity
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+
+#Region " Cache Fields and CacheExists indexer"
+        Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "DBUserRoleSecurity"
+        Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+            Get
+                ' True only when exactly one cached item has this ID; no match and duplicate IDs
+                ' both give False.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+#End Region
+
+#Region " Constructor "
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+#End Region
+
+#Region " Get "
+        Public Function [Get](Optional UserRoleSecurityID As Integer? = Nothing) As CacheItem
+
+            ' This starts with no MasterData; if no cached item is chosen below, that is the
+            ' signal to load from the database.
+            Dim useFromCache As CacheItem = New CacheItem(UserRoleSecurityID) With {.ProcName = "usp_Permissions_GetDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .RootDisplayName = "DBUserRoleSecurity"}
+
+            Dim cacheExpiryDateTime As String
+
+            RENNONOR.LastActivityDateTime = Date.Now
+
+            Try
+
+                ' Clear down expired cache
+                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(item)
+                Next
+
+                '****************************************
+                '* .Get with no ID it selects the first Record in Cache
+                ' or gets the first record from DB if not in Cache 
+                '* .Get with an ID it selects the record with the specified ID if the ID is in Cache
+                ' or gets the record with the specified ID from DB if not in Cache 
+                '****************************************
+
+                ' Check whether we already have a Cache item then use the first or specific cache item
+                For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+
+                    ' Items are scanned newest expiry first, so the latest matching item wins.
+                    ' Both branches take the first item whose ID passes GeneralHelpers.ExactMatch.
+                    If item.IsMaxRows Then
+
+                        If GeneralHelpers.ExactMatch(item.UserRoleSecurityID, UserRoleSecurityID) Then
+
+                            useFromCache = item
+
+                            Exit For
+
+                        End If
+
+                    Else
+
+                        If Not GeneralHelpers.ExactMatch(item.UserRoleSecurityID, UserRoleSecurityID) Then Continue For
+
+                        useFromCache = item
+
+                        Exit For
+
+                    End If
+
+
+                Next
+
+                ' Reached with MasterData still Nothing only when no cached item matched.
+                If useFromCache.MasterData Is Nothing Then
+
+                    ' Ticks serve as the ID that CacheExists looks up. Two loads in the same tick
+                    ' would share an ID, and CacheExists would then return False.
+                    useFromCache.CacheItemID = DateTime.Now.Ticks
+                    useFromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(718)
+                    useFromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(718)
+                    useFromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(718)
+
+                    ' New connection
+                    Dim conn As Connection = New Connection()
+
+                    Dim dbCommand As SqlCommand
+
+                    Dim dbDataAdapter As SqlDataAdapter = New SqlDataAdapter()
+
+                    Dim dt As DataTable = New DataTable
+
+                    ' Set to current date time
+                    Dim startTime As Long = DateTime.Now.Ticks
+
+                    useFromCache.Parameters = useFromCache.SQLParameters
+
+                    Try
+
+                        'Show Mouse Hour Glass Effect
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        'Open Connection
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                        'Create Command
+                        dbCommand = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = useFromCache.QueryTimeout, .CommandText = useFromCache.ProcName}
+
+                        'add parameters
+                        dbCommand.Parameters.AddRange(useFromCache.SQLParameters.ToArray)
+
+                        'Set up the adapter to transfer data between SQL server and the data table
+                        dbDataAdapter.SelectCommand = dbCommand
+
+                        'start load data into datatable
+                        dt.BeginLoadData()
+
+                        ' Add rows to the data table.
+                        dbDataAdapter.Fill(dt)
+
+                        'end load data
+                        dt.EndLoadData()
+
+                        'If result is greater than Max rows then resize
+                        If dt.Rows.Count > useFromCache.MaxRows Then
+
+                            ' If MaxRows is Nothing, the count comparison above is not True, so
+                            ' nothing is cut. Example: MaxRows 500 with 750 rows keeps the first
+                            ' 500 and flags IsMaxRows. MaxRows 0 leaves no rows, and
+                            ' CopyToDataTable throws on an empty sequence, which the general Catch
+                            ' records as a failure.
+                            useFromCache.IsMaxRows = True
+                            dt = dt.AsEnumerable.Take(useFromCache.MaxRows.Value).CopyToDataTable()
+
+                        End If
+
+                        ' Only a fill that completed gets here, so a failed load never enters the
+                        ' cache.
+                        useFromCache.MasterData = dt
+
+                        'Add to list
+                        CacheItemList.Add(useFromCache)
+
+                        useFromCache.Finalise(cacheExpiryDateTime, startTime)
+
+                    Catch ex As SqlException
+
+                        useFromCache.Finalise(cacheExpiryDateTime, startTime, , , ex)
+
+                    Catch ex As Exception
+
+                        useFromCache.Finalise(cacheExpiryDateTime, startTime, , ex)
+
+                    Finally
+
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        dbDataAdapter.Dispose()
+
+                    End Try
+
+                    ' A failed load returns here, before the max-rows handler runs.
+                    If Not useFromCache.Success Then Return useFromCache
+
+                End If
+
+                ' This runs for cache hits as well as fresh loads, so the handler fires each time
+                ' a truncated item is served.
+                If useFromCache.IsMaxRows Then
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(useFromCache)
+                End If
+
+                Return useFromCache
+
+            Finally
+
+                ' The hourglass is shown only on the database path but hidden on every return.
+                RENNONOR.HideDALHourGlass?.Invoke()
+
+            End Try
+
+        End Function
+#End Region
+
+#Region "Save"
+        Public Function Save(
+                            ByVal PermissionTypeID As Integer?,
+                            ByVal UserRoleSecurityID As Integer?
+        ) As ProcResult
+
+            Dim sqlParams As New List(Of SqlParameter)
+
+            Dim cacheExpiryDateTime As String
+
+            RENNONOR.LastActivityDateTime = Date.Now
+
+            Try
+
+                'Add Parameters
+                sqlParams.Add(ParameterHelper.CreateParameter("PermissionTypeID", SqlDbType.Int, ParameterDirection.Input, PermissionTypeID))
+                ' InputOutput lets the procedure write the resulting ID back, and it is read after
+                ' execution.
+                sqlParams.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleSecurityID))
+
+                Dim procResult As New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .Parameters = sqlParams, .ProcType = Constants.Enums.ProcType.SAVE}
+
+                RENNONOR.ShowDALHourGlass?.Invoke()
+
+                Dim conn As New Connection()
+
+                Dim dbComm As SqlCommand
+                Dim startTime = Date.Now.Ticks
+
+                Try
+
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                    'onto processing
+                    dbComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(741), .CommandText = procResult.ProcName}
+                    dbComm.Parameters.AddRange(sqlParams.ToArray)
+                    dbComm.ExecuteNonQuery()
+                    ' CType on DBNull would throw a cast error, so an empty output gets a clear
+                    ' message instead.
+                    If dbComm.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
+                    procResult.ReturnValue = CType(dbComm.Parameters("@UserRoleSecurityID").Value, Integer)
+
+                    procResult.Finalise(cacheExpiryDateTime, startTime)
+
+                Catch ex As SqlException
+
+                    procResult.Finalise(cacheExpiryDateTime, startTime, , , ex)
+
+                Catch ex As Exception
+
+                    procResult.Finalise(cacheExpiryDateTime, startTime, , ex)
+
+                Finally
+                    ' Runs in Finally, so save-related caches are expired even when the save
+                    ' failed.
+                    CacheExpiry.ExpireSaveRelatedCache()
+
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
+
+                End Try
+
+                Return procResult
+
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke()
+
+            End Try
+
+        End Function
+#End Region
+
+    End Class
+End Namespace

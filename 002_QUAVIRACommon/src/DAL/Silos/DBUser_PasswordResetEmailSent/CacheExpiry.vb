@@ -1,0 +1,191 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Attributes
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.DBUser_PasswordResetEmailSent
+	''' <summary>
+	''' Manages the expiry of cached data for the life of the logged in user
+	''' </summary>
+	Public Class CacheExpiry
+
+		''' <summary>
+		''' Empties every cached list named below in one call, so the next read of any of them
+		''' cannot see data that was held before the call. The lists are cleared one by one with no
+		''' error handling. If any Clear throws, the lists after it are left as they were. A cached
+		''' type that is missing from this method is never expired by it, so each new cached list
+		''' needs its own line here.
+		''' </summary>
+		Public Shared Sub ExpireProcessRelatedCache()
+			'PICKLIST
+			RENNONOR.DataLayer.BondedPickList.CacheItemList.Clear()
+			' Each single item cache and its _List, _Search or _SimpleList view is a separate
+			' list. Clearing one leaves the others filled, so every view is cleared by its own
+			' line.
+			RENNONOR.DataLayer.BondedPickList_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedPickListItem.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedPickListItem_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockPurchaseDetails.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockPurchaseDutyDetails.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockSaleDetails.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockSaleDutyDetails.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockSaleSummary.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockSaleSummary_Search.CacheItemList.Clear()
+			RENNONOR.DataLayer.BondedStockSummary.CacheItemList.Clear()
+			RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear()
+
+			RENNONOR.DataLayer.BrokingClientPrice.CacheItemList.Clear()
+			RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear()
+			RENNONOR.DataLayer.Client.CacheItemList.Clear()
+			RENNONOR.DataLayer.Client_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.Client_Search.CacheItemList.Clear()
+			RENNONOR.DataLayer.Client_SimpleList.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientInvoiceSummary.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientPrice.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientPrice_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientPriceGroupPrice.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientReceipt.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientReceipt_Balance.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientReceipt_BalanceList.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientReceiptReconciliation.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientStatement.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientStatement_EmailList.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientStatement_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
+			RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
+			RENNONOR.DataLayer.CommType_ByClientInvoiceSummary.CacheItemList.Clear()
+			RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
+			RENNONOR.DataLayer.ContactLog.CacheItemList.Clear()
+			RENNONOR.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
+			' The menu refresh flag is set right after ContactLog_ActionCount is cleared. A
+			' failure in any Clear above this line leaves the flag unchanged, so the menu counts
+			' are not marked for refresh.
+			RENNONOR.IsRefreshMenuCount = True
+			RENNONOR.DataLayer.ContactLog_ActionList.CacheItemList.Clear()
+			RENNONOR.DataLayer.ContactLog_List.CacheItemList.Clear()
+			' DBUser_SimpleList is cleared here rather than with the user management lists below.
+			' It is still cleared on every call, so where it sits in the method changes nothing
+			' except how much gets cleared before an exception.
+			RENNONOR.DataLayer.DBUser_SimpleList.CacheItemList.Clear()
+			RENNONOR.DataLayer.EventLog_Sage.CacheItemList.Clear()
+			RENNONOR.DataLayer.EventLog_WooCommerce.CacheItemList.Clear()
+			RENNONOR.DataLayer.EventLog_WooCommerceFullSync.CacheItemList.Clear()
+
+			RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_BrokingStock.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_CurrentStock.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_CurrentStock_Editor.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_DiscontinuationStock.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_LocationStock_DutyPaidList.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_LocationStockList.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_RetailStock.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_TotalStockList.CacheItemList.Clear()
+			RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear()
+			' The plain PickList caches are separate from the BondedPickList caches at the top of
+			' the method. Both sets have to be cleared for pick list data to be fully expired.
+			RENNONOR.DataLayer.PickList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PickList_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.PickListItem.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_AgedStockReport.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_ByClientID.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_BySalesOrder.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_FlagList.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_LabelList.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_Search.CacheItemList.Clear()
+			RENNONOR.DataLayer.Product_SimpleList.CacheItemList.Clear()
+			RENNONOR.DataLayer.ProductItemCost_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.ProductPrice.CacheItemList.Clear()
+			RENNONOR.DataLayer.ProductPrice_InvalidImport.CacheItemList.Clear()
+			RENNONOR.DataLayer.ProductPrice_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.ProductPrice_validImport.CacheItemList.Clear()
+			RENNONOR.DataLayer.ProductSelection.CacheItemList.Clear()
+
+			RENNONOR.DataLayer.PurchaseOrder.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_GRNIAnalysisList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_Search.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_StockReturnList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrder_Unallocated.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderCreditLine.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderLine.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderLine_AnalysisList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderLine_List.CacheItemList.Clear()
+
+			RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheItemList.Clear()
+			RENNONOR.DataLayer.PurchaseOrderLine_StockReturnList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_ClientInvoiceSummaryList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_ClientInvoiceSummaryReport.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_DispatchList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_Editor.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_InvoiceReport.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_Report.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrder_TastingNotes.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderCreditLine.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderCreditLine_GridLIst.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_DispatchList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_PendingList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_PickList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis_EMailAddress.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_Search.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_ShortQty.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_TradingComparison.CacheItemList.Clear()
+			RENNONOR.DataLayer.SalesOrderLine_VCISList.CacheItemList.Clear()
+			RENNONOR.DataLayer.StockTake.CacheItemList.Clear()
+			RENNONOR.DataLayer.StockTake_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.StocktakeItem.CacheItemList.Clear()
+			RENNONOR.DataLayer.StocktakeItem_InvalidCorrectionList.CacheItemList.Clear()
+			RENNONOR.DataLayer.StocktakeItem_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.StocktakeItem_Totals.CacheItemList.Clear()
+			RENNONOR.DataLayer.StockTarget.CacheItemList.Clear()
+			RENNONOR.DataLayer.StockTarget_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear()
+			RENNONOR.DataLayer.SupplierPrice.CacheItemList.Clear()
+			RENNONOR.DataLayer.SupplierPrice_InvalidImport.CacheItemList.Clear()
+			RENNONOR.DataLayer.SupplierPrice_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.SupplierPrice_SimpleList.CacheItemList.Clear()
+			RENNONOR.DataLayer.SupplierPrice_ValidImport.CacheItemList.Clear()
+			RENNONOR.DataLayer.TillReconciliation.CacheItemList.Clear()
+			RENNONOR.DataLayer.TillReconciliation_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.WooCommerceExport_ProductBySKU.CacheItemList.Clear()
+
+			'USERMANAGEMENT
+			RENNONOR.DataLayer.DBUser.CacheItemList.Clear()
+			' These pending flag lists are kept apart from the DBUser cache. Clearing DBUser alone
+			' would leave the old pending states cached.
+			RENNONOR.DataLayer.DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
+			RENNONOR.DataLayer.DBUser_IsTwoFactorAuthenticatorEmailPending.CacheItemList.Clear()
+			RENNONOR.DataLayer.DBUser_IsVerifyEmailPending.CacheItemList.Clear()
+
+			RENNONOR.DataLayer.DBUser_List.CacheItemList.Clear()
+			RENNONOR.DataLayer.DBUser_SQLServerList.CacheItemList.Clear()
+			RENNONOR.DataLayer.DBUserPermission.CacheItemList.Clear()
+			RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
+			RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
+			' Permission and role lists are cleared in the same call as the user lists. After this
+			' call, user and permission data are both read again from the same point.
+			RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
+			RENNONOR.DataLayer.Permissions_Web.CacheItemList.Clear()
+			RENNONOR.DataLayer.SQLUser_Invalid.CacheItemList.Clear()
+			RENNONOR.DataLayer.SQLUser_Missing.CacheItemList.Clear()
+			RENNONOR.DataLayer.UnauthorisedSession.CacheItemList.Clear()
+
+			'BASE
+			RENNONOR.DataLayer.DBScheduleJob.CacheItemList.Clear()
+			RENNONOR.DataLayer.WebsiteAction.CacheItemList.Clear()
+		End Sub
+
+	End Class
+End Namespace

@@ -1,0 +1,89 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.DBUser_SqlLoginAgentPassword
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As Text.StringBuilder
+
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "DBUser_SqlLoginAgentPassword"
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return (From item In CacheItemList
+                    Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+#Region " Constructors "
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' SQL and connection errors are recorded on the result through Finalise and are not thrown.
+    ''' </summary>
+    Public Function Execute(Optional UserPassword As String = Nothing) As ProcResult
+        Dim parms As New List(Of SqlParameter)
+        Const infoMessage As String = Nothing
+        QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            parms.Add(ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
+
+            Dim result As New ProcResult With {
+                .ProcName = "usp_Permissions_ProcessDBUser_SqlLoginAgentPassword",
+                .RootName = "DBUser_SqlLoginAgentPassword",
+                .Parameters = parms,
+                .ProcType = Constants.Enums.ProcType.PROCESS
+            }
+            QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim conn As New Connection
+            Dim sqlComm As New SqlClient.SqlCommand
+            Dim timeStarted As Long = Date.Now.Ticks
+            Try
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                sqlComm.Connection = conn.Conn
+                sqlComm.CommandType = CommandType.StoredProcedure
+                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18269)
+                sqlComm.CommandText = result.ProcName
+                sqlComm.Parameters.AddRange(parms.ToArray)
+                ' A fresh builder for each call. The handler appends the server's informational
+                ' messages raised during ExecuteNonQuery.
+                _infoMessage = New Text.StringBuilder
+                AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                sqlComm.ExecuteNonQuery()
+                result.Finalise(infoMessage, timeStarted, Nothing, Nothing, Nothing, False)
+            Catch sqlExp As SqlException
+                result.Finalise(infoMessage, timeStarted, Nothing, Nothing, sqlExp, False)
+            Catch exp As Exception
+                result.Finalise(infoMessage, timeStarted, Nothing, exp, Nothing, False)
+            Finally
+                ' Set in Finally so the messages are attached whether the proc succeeded or
+                ' failed.
+                result.Information = _infoMessage
+                ' The handler is removed so it does not keep writing to this API's builder on
+                ' later use of the connection.
+                If sqlComm.Connection IsNot Nothing Then RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                ' Caches are cleared even when the proc failed, so the next reads go back to the
+                ' database.
+                CacheExpiry.ExpireProcessRelatedCache()
+                conn.CloseConn() 'Always close the connection
+                conn.Dispose()
+            End Try
+            Return result
+        Finally
+            QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,193 @@
+Imports System.Data.SqlClient
+Imports System.Threading
+Imports System.ComponentModel
+
+Namespace DAL.Silos.DeliveryMethod_List
+
+  Public Class API
+
+#Region "Properties"
+
+    Friend property CacheItemList As new Concurrent.BlockingCollection(Of CacheItem)
+    Friend property CacheName As String = "DeliveryMethod_List"
+
+    ''' <summary>
+    ''' True only when exactly one cached entry has this ID. Two entries sharing an ID give False.
+    ''' </summary>
+    Public readonly Property CacheExists( Byval id As Long ) As Boolean
+      Get
+        Return CacheItemList.Where( Function( item ) item.CacheItemID = id ).Count = 1
+      End Get
+    End Property
+
+    Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+
+#End Region
+
+#Region "Constructors"
+
+    Public Sub New( appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials )
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+
+#End Region
+
+#Region "Methods"
+
+    ''' <summary>
+    ''' For a Boolean, Nothing means False, so calling without an argument is the same as passing
+    ''' False.
+    ''' </summary>
+    Public Function [Get]( Optional IsActive As Boolean = Nothing ) As CacheItem
+
+   	  'declare variables
+      Dim DDA As SqlDataAdapter
+      Dim DT As DataTable
+      Dim SQLConn As QUAVIRA.Common.DAL.Framework.Connection
+      Dim SQLComm As SqlCommand
+      Dim ProfilingID As Long
+
+      Dim CacheItem As New CacheItem( IsActive )
+
+      'setup the Silo variables
+      CacheItem.ProcName = "usp_GetDeliveryMethod_List"
+      CacheItem.RootName = "DeliveryMethod_List"
+      CacheItem.RootDisplayName = "DeliveryMethod_List"
+
+      Dim ErrorMessage As String = Nothing
+
+      'we only want to clean the cache periodically
+      QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+        'clean any expired items
+        For Each item In (From x In CacheItemList
+                          Where x.ExpiryDateTime <= DateTime.Now)
+          CacheItemList.TryTake( item )
+        Next
+
+        'they could be more than one entry, but the specified one or the max rows one
+        For Each item In (From x In CacheItemList
+                          Order By x.ExpiryDateTime Descending)
+          'dont check database values for max rows
+          If item.IsMaxRows Then
+            'if the Max rows is within the cache time
+            If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch( item.IsActive, IsActive ) Then
+              ' Entries are visited newest expiry first, so the most recently loaded match is the
+              ' one reused. A truncated entry is reused only for the exact same IsActive value.
+              CacheItem = item
+              Exit For
+            End If
+          Else
+            'ccheck matching parameters (if any)
+            If item.IsActive Then
+              ' An entry loaded with IsActive False is reused for any request. ApplyLinq applies
+              ' the requested IsActive filter afterwards.
+              If item.IsActive <> IsActive Then Continue For
+            End If
+            CacheItem = item
+            Exit For
+          End If
+        Next
+
+        ' MasterData is still Nothing only when no cached entry matched.
+        If CacheItem.MasterData Is Nothing Then
+
+          'setup the timer and profiling details
+          CacheItem.CacheItemID = DateTime.Now.Ticks
+
+          ' The same setting key is passed for timeout, expiry and max rows.
+          CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout( 17429 )
+          CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins( 17429 )
+          CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows( 17429 )
+
+          SQLConn = New QUAVIRA.Common.DAL.Framework.Connection
+          DDA = New SqlDataAdapter
+          DT = New DataTable
+          ProfilingID = DateTime.Now.Ticks
+
+
+          CacheItem.Parameters = CacheItem.SQLParameters
+
+          Try
+            QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.
+              Invoke()
+
+            'open the connection
+            If Not SQLConn.OpenConn( _appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password ) Then Throw New Exception( SQLConn.ConnectionError )
+
+            'setup the command
+            SQLComm = New SqlCommand With {
+             .Connection = SQLConn.Conn,
+             .CommandType = CommandType.StoredProcedure,
+             .CommandTimeout = CacheItem.QueryTimeout,
+             .CommandText = CacheItem.ProcName}
+            SQLComm.Parameters.AddRange( CacheItem.SQLParameters.ToArray )
+
+            'setup the adapter
+            DDA.SelectCommand = SQLComm
+
+            'load the data
+            DT.BeginLoadData()
+            DDA.Fill( DT )
+            DT.EndLoadData()
+
+            'dont cache the whole thing if were over max rows
+            If DT.Rows.Count > CacheItem.MaxRows Then
+              ' If MaxRows is Nothing, the comparison above gives Nothing, which If treats as
+              ' False, so nothing is truncated. Example: 1,200 rows with MaxRows 1,000 keeps the
+              ' first 1,000 rows and marks the entry as truncated.
+              CacheItem.IsMaxRows = True
+              DT = DT.AsEnumerable.Take( CacheItem.MaxRows.Value ).CopyToDataTable
+            End If
+
+            'copy the dt to the cache item
+            CacheItem.MasterData = DT
+
+            ' Reached only after a successful fill, so a failed load is never cached and the next
+            ' call queries the database again.
+            CacheItemList.Add( CacheItem )
+
+            CacheItem.Finalise( ErrorMessage, ProfilingID, Nothing, Nothing, Nothing, False )
+          Catch SQLex As SqlException
+            CacheItem.Finalise( ErrorMessage, ProfilingID, Nothing, Nothing, SQLex, False )
+          Catch ex As Exception
+            CacheItem.Finalise( ErrorMessage, ProfilingID, Nothing, ex, Nothing, False )
+          Finally
+            If SQLConn IsNot Nothing Then SQLConn.CloseConn()
+            SQLConn.Dispose()
+            DDA.Dispose()
+          End Try
+
+          ' On failure the uncached item is returned with its error, skipping the max rows handler
+          ' and ApplyLinq.
+          If Not CacheItem.Success Then Return CacheItem
+
+        End If
+
+        If CacheItem.IsMaxRows Then
+          ' Raised for cache hits as well as fresh loads whenever the entry was truncated.
+          QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke( CacheItem )
+        End If
+
+        'standard cache return to the client
+        Return CacheItem.ApplyLinq( IsActive )
+
+      Finally
+        ' Runs on every path, including cache hits where ShowDALHourGlass was never invoked.
+        QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.
+          Invoke()
+
+      End Try
+
+    End Function
+#End Region
+
+  End Class
+
+  Public Class CacheExpiry
+
+  End Class
+
+End Namespace

@@ -1,0 +1,386 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports System.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Constants
+
+Namespace DAL.Silos.DeliveryOrderLine
+  ''' <summary>
+  ''' Reads, saves and deletes delivery order lines through stored procedures, holding read results
+  ''' in a memory cache. Save and Delete report failures through ProcResult rather than throwing.
+  ''' </summary>
+  Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "DeliveryOrderLine"
+    ''' <summary>
+    ''' True only when exactly one cached item has the ID; none or a duplicate gives False.
+    ''' </summary>
+    Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+      Get
+        Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#Region "Constructors"
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+
+#Region "Get"
+    ''' <summary>
+    ''' A Nothing ID is passed straight into the entry and the cache match.
+    ''' </summary>
+    Public Function [Get](Optional ByVal DeliveryOrderLineID As Integer? = Nothing) As CacheItem
+      Dim cacheEntry As New CacheItem(DeliveryOrderLineID)
+      cacheEntry.ProcName = "usp_GetDeliveryOrderLine"
+      cacheEntry.RootName = "DeliveryOrderLine"
+      cacheEntry.RootDisplayName = "DeliveryOrderLine"
+
+      Dim errorMsg As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+      Try
+        'Expire cache items
+        For Each cI In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+          Me.CacheItemList.TryTake(cI)
+        Next
+
+        ' Latest expiry first, so when several items match, the newest copy is used.
+        For Each item In Me.CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+          If item.IsMaxRows Then
+            If GeneralHelpers.ExactMatch(item.DeliveryOrderLineID, DeliveryOrderLineID) Then
+              'try and use the max rows from the db if possible.
+              cacheEntry = item
+              Exit For
+            End If
+          Else
+            If GeneralHelpers.ExactMatch(item.DeliveryOrderLineID, DeliveryOrderLineID) Then
+              cacheEntry = item
+              Exit For
+            End If
+          End If
+        Next
+
+        ' Goes to the database only when the chosen entry has no data yet.
+        If cacheEntry.MasterData Is Nothing Then
+
+          ' Current time in 100 ns ticks serves as the cache item ID.
+          cacheEntry.CacheItemID = DateTime.Now.Ticks
+          ' Timeout, expiry and row limit are looked up per procedure, so each procedure can have
+          ' its own settings.
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayer.ProcLookups.usp_GetDeliveryOrderLine)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DataLayer.ProcLookups.usp_GetDeliveryOrderLine)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(DataLayer.ProcLookups.usp_GetDeliveryOrderLine)
+
+          Dim conn As Connection = New Connection
+          Dim selectCmd As SqlCommand
+          Dim adapter As SqlDataAdapter = New SqlDataAdapter
+          Dim newMasterData As DataTable = New DataTable
+          Dim timeExecStart As Long = DateTime.Now.Ticks
+
+          'set up the cacheitem parameters
+          cacheEntry.Parameters = cacheEntry.SQLParameters
+
+          Try
+
+            ' Only shown when the database is used; the outer Finally hides it on every path.
+            RENNONOR.ShowDALHourGlass?.Invoke
+
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+
+              selectCmd = New SqlCommand()
+              With selectCmd
+                .Connection = conn.Conn
+                .CommandType = CommandType.StoredProcedure
+                .CommandTimeout = cacheEntry.QueryTimeout
+                .CommandText = cacheEntry.ProcName
+              End With
+
+              selectCmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
+
+              adapter.SelectCommand = selectCmd
+
+              ' Load mode suspends notifications, index upkeep and constraints during Fill and
+              ' restores them at EndLoadData.
+              newMasterData.BeginLoadData()
+              adapter.Fill(newMasterData)
+              newMasterData.EndLoadData()
+
+              Dim returned As Integer = newMasterData.Rows.Count
+              ' Nothing when there is no limit, and If treats Nothing as False, so nothing is cut.
+              ' With MaxRows 500 and 620 rows returned, the entry is flagged and the first 500
+              ' rows are kept.
+              Dim isMaxRowsExceeded As Boolean? = If(cacheEntry.MaxRows Is Nothing, Nothing, returned > cacheEntry.MaxRows)
+              If isMaxRowsExceeded Then
+                cacheEntry.IsMaxRows = True
+                newMasterData = (From row In newMasterData Take cacheEntry.MaxRows).CopyToDataTable
+              End If
+
+              cacheEntry.MasterData = newMasterData
+
+              ' Reached only after a successful fill, so a failed read never adds to the cache.
+              Me.CacheItemList.Add(cacheEntry)
+
+              cacheEntry.Finalise(errorMsg, timeExecStart)
+
+            Else
+              ' Sends the connection message to the general handler, so it ends up in Finalise
+              ' like any other error.
+              Throw New Exception(conn.ConnectionError)
+            End If
+
+          Catch exSql As SqlException
+            ' Handled before the general Exception because it is more specific. It goes to a
+            ' different Finalise argument.
+            cacheEntry.Finalise(errorMsg, timeExecStart, , , exSql)
+
+          Catch ex As Exception
+            cacheEntry.Finalise(errorMsg, timeExecStart, , ex)
+          Finally
+            If conn IsNot Nothing Then
+              conn.CloseConn()
+            End If
+
+            ' Runs whether the read succeeded or failed.
+            conn.Dispose()
+            adapter.Dispose()
+          End Try
+
+          'raise success checks
+          If Not cacheEntry.Success Then
+            ' A failed entry comes back without raising the max rows event.
+            Return cacheEntry
+          End If
+
+        End If
+
+        'raise max rows exceeded event here in case the data is from cache.
+        If cacheEntry.IsMaxRows Then
+          ' Raised for cached and fresh entries alike, so callers are told each time a trimmed set
+          ' is handed out.
+          RENNONOR.HandleDALIsMaxRows?.Invoke(cacheEntry)
+        End If
+
+        Return cacheEntry
+
+      Finally
+        ' Also runs on a cache hit, where the hourglass was never shown.
+        RENNONOR.HideDALHourGlass?.Invoke
+
+      End Try
+    End Function
+#End Region
+
+#Region "Save"
+    ''' <summary>
+    ''' Creates a new Record or updates the existing matching record in the system.
+    ''' </summary>
+    ''' <param name="ApproxWeight">Optional: Approximate weight of the goods to be transported</param>
+    ''' <param name="CollectionDate">Optional: Date of the collection</param>
+    ''' <param name="CollectionLocation">Optional: Preferred pickup location for the goods</param> 
+    ''' <param name="DeliveryLocation">Optional: The address where the goods are to be delivered to.</param>
+    ''' <param name="DeliveryOrderLineID">Optional: ID of the deliveryorderline to be updated, if empty a new deliveryorderline will be created.</param>
+    ''' <param name="DeliveryServiceLevelID">Optional: Transportation service level for the delivery</param>
+    ''' <param name="LinePrice">Optional: The price per line, this is a summation of other relevant lineprices.</param>
+    ''' <param name="NoOfCases">Optional: The total number of cases to be transported</param>
+    ''' <param name="NoOfPallets">Optional: The total number of pallets to be Transported</param>
+    ''' <param name="Note">Optional: Any special information or instructions that should be recorded for the courier.</param> 
+    ''' <param name="PurchaseOrderID">Optional: The purchase order id that this line relates to.</param>
+    ''' <param name="RedsExcVAT">Optional: Calculated total cost</param>
+    ''' <param name="RelatedPurchaseOrderID">Optional: The purchaseorderline for which the returns where raised.</param> 
+    ''' <param name="ReleaseCode">Optional: The release code required for the collection</param>
+    ''' <param name="ScheduledDeliveryDate">Optional: The date the goods are to be delivered</param>
+    ''' <returns>Procedure Result object</returns>
+    Public Function Save(
+                        ByVal ApproxWeight As Decimal?,
+                        ByVal CollectionDate As Date?,
+                        ByVal CollectionLocation As String,
+                        ByVal DeliveryLocation As String,
+                        ByVal DeliveryOrderLineID As Integer?,
+                        ByVal DeliveryServiceLevelID As Integer?,
+                        ByVal LinePrice As Decimal?,
+                        ByVal NoOfCases As Integer?,
+                        ByVal NoOfPallets As Integer?,
+                        ByVal Note As String,
+                        ByVal PurchaseOrderID As Integer?,
+                        ByVal RedsExcVAT As Decimal?,
+                        ByVal RelatedPurchaseOrderID As Integer?,
+                        ByVal ReleaseCode As String,
+                        ByVal ScheduledDeliveryDate As Date?
+                           ) As ProcResult
+
+      ' Errors are recorded on the ProcResult and not thrown to the caller.
+      Dim parameterlist As New List(Of SqlParameter)
+      Dim errorMsg As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+      Try
+        'Add parameters for each required field.
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ApproxWeight", SqlDbType.Decimal, ParameterDirection.Input, ApproxWeight))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionDate", SqlDbType.Date, ParameterDirection.Input, CollectionDate))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionLocation", SqlDbType.VarChar, ParameterDirection.Input, CollectionLocation))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLocation", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLocation))
+        ' InputOutput lets a Nothing ID ask the procedure to create a line. The procedure writes
+        ' the new or existing ID back here.
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryOrderLineID))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryServiceLevelID", SqlDbType.Int, ParameterDirection.Input, DeliveryServiceLevelID))
+        ' Money type keeps prices in SQL Server's fixed money scale.
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("LinePrice", SqlDbType.Money, ParameterDirection.Input, LinePrice))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfCases", SqlDbType.Int, ParameterDirection.Input, NoOfCases))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfPallets", SqlDbType.Int, ParameterDirection.Input, NoOfPallets))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("Note", SqlDbType.VarChar, ParameterDirection.Input, Note))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("RedsExcVAT", SqlDbType.Money, ParameterDirection.Input, RedsExcVAT))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("RelatedPurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderID))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReleaseCode", SqlDbType.VarChar, ParameterDirection.Input, ReleaseCode))
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
+
+
+        Dim pResult As New ProcResult
+        pResult.ProcName = "usp_SaveDeliveryOrderLine"
+        pResult.RootName = "DeliveryOrderLine"
+        pResult.Parameters = parameterlist
+        pResult.ProcType = Enums.ProcType.SAVE
+
+        RENNONOR.ShowDALHourGlass?.Invoke
+
+        Dim conn As New Connection
+        Dim command As SqlCommand
+        Dim timeExecStart As Long = DateTime.Now.Ticks
+
+        Try
+          ' Moves a failed connection into the general handler, so it is reported through
+          ' Finalise.
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
+          End If
+
+          command = New SqlCommand
+          With command
+            .Connection = conn.Conn
+            .CommandType = CommandType.StoredProcedure
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayer.ProcLookups.usp_SaveDeliveryOrderLine)
+            .CommandText = pResult.ProcName
+          End With
+
+          command.Parameters.AddRange(parameterlist.ToArray)
+          command.ExecuteNonQuery()
+
+          ' A missing output ID counts as failure, so ReturnValue is set only when an ID came
+          ' back.
+          If command.Parameters("@DeliveryOrderLineID").Value Is DBNull.Value Then
+            Throw New Exception("No value was returned for DeliveryOrderLineID")
+          Else
+            pResult.ReturnValue = command.Parameters("@DeliveryOrderLineID").Value
+          End If
+
+          'checks for success / failure
+          pResult.Finalise(errorMsg, timeExecStart)
+
+        Catch exSQL As SqlException
+          pResult.Finalise(errorMsg, timeExecStart, , , exSQL)
+
+        Catch ex As Exception
+          pResult.Finalise(errorMsg, timeExecStart, , ex)
+
+        Finally
+          ' Runs in Finally, so related cache is cleared even when the save fails, and later reads
+          ' go back to the database.
+          CacheExpiry.ExpireSaveRelatedCache()
+
+          If conn IsNot Nothing Then
+            conn.CloseConn()
+          End If
+          conn.Dispose()
+        End Try
+
+        Return pResult
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke
+
+      End Try
+    End Function
+#End Region
+
+#Region "Delete"
+    ''' <summary>
+    ''' Delete a DeliveryOrderLine from the system.
+    ''' </summary>
+    ''' <param name="DeliveryOrderLineID">Required:ID of the deliveryorderline to be Deleted.</param>
+    ''' <returns>Procedure Result object</returns>
+    Public Function Delete(ByVal DeliveryOrderLineID As Integer?) As ProcResult
+
+      ' Input only; a Nothing ID is passed on to the procedure unchanged.
+      Dim parameterlist As New List(Of SqlParameter)
+      Dim errorMsg As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+      Try
+        'Add parameters for each required field.
+        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
+
+
+        Dim pResult As New ProcResult
+        pResult.ProcName = "usp_DeleteDeliveryOrderLine"
+        pResult.RootName = "DeliveryOrderLine"
+        pResult.Parameters = parameterlist
+        pResult.ProcType = Enums.ProcType.DELETE
+
+        RENNONOR.ShowDALHourGlass?.Invoke
+
+        Dim conn As New Connection
+        Dim command As SqlCommand
+        Dim timeExecStart As Long = DateTime.Now.Ticks
+
+        Try
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
+          End If
+
+          command = New SqlCommand
+          With command
+            .Connection = conn.Conn
+            .CommandType = CommandType.StoredProcedure
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayer.ProcLookups.usp_DeleteDeliveryOrderLine)
+            .CommandText = pResult.ProcName
+          End With
+
+          command.Parameters.AddRange(parameterlist.ToArray)
+          command.ExecuteNonQuery()
+
+          'checks for success / failure
+          pResult.Finalise(errorMsg, timeExecStart)
+
+        Catch exSQL As SqlException
+          pResult.Finalise(errorMsg, timeExecStart, , , exSQL)
+
+        Catch ex As Exception
+          pResult.Finalise(errorMsg, timeExecStart, , ex)
+
+        Finally
+          ' Runs in Finally, so related cache is cleared whether or not the delete succeeded.
+          CacheExpiry.ExpireDeleteRelatedCache()
+
+          If conn IsNot Nothing Then
+            conn.CloseConn()
+          End If
+          conn.Dispose()
+        End Try
+
+        Return pResult
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke
+
+      End Try
+    End Function
+#End Region
+
+
+  End Class
+
+End Namespace

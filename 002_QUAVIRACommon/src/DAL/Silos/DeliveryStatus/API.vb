@@ -1,0 +1,148 @@
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.DeliveryStatus
+
+    ''' <summary>
+    ''' Loads the delivery status list through a stored procedure and keeps it in memory until it
+    ''' expires.
+    ''' </summary>
+    Public Class API
+
+#Region "Construction And Destruction"
+        Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+
+        Public Sub New(appDbCredentials As DAL.Framework.AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+#End Region
+
+#Region "Properties"
+        Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "DeliveryStatus"
+#End Region
+
+#Region "Functions"
+        ''' <summary>
+        ''' Returns the newest unexpired cached item, or queries and caches a new one; a failed
+        ''' query returns its item uncached.
+        ''' </summary>
+        Public Function [Get]() As CacheItem
+            Dim newCacheItem As New CacheItem With {
+                .ProcName = "usp_GetDeliveryStatus",
+                .RootName = "DeliveryStatus",
+                .RootDisplayName = "DeliveryStatus"
+                }
+            Dim sqlExecutesAt As String = Nothing
+            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+
+            Try
+                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(expiredItem)
+                Next
+
+                ' Only the item with the latest expiry is used; the loop exits after the first.
+                For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                    newCacheItem = cachedItem
+                    Exit For
+                Next
+
+                ' Cached items always hold MasterData, since they are added only after the fill,
+                ' so Nothing here means no usable cache entry.
+                If newCacheItem.MasterData Is Nothing Then
+                    'No valid CacheItem found, so build a new one...
+                    newCacheItem.CacheItemID = Date.Now.Ticks
+                    ' One setting id feeds the timeout, expiry and row limit.
+                    newCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(85)
+                    newCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(85)
+                    newCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(85)
+
+                    Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                    Dim cmd As SqlClient.SqlCommand
+                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim dt As New DataTable
+
+                    Dim sqlExecutedAt = Date.Now.Ticks
+                    newCacheItem.Parameters = newCacheItem.SQLParameters
+                    Try
+                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            ' A failed open becomes a general exception and is finalised through
+                            ' the non-SQL branch.
+                            Throw New Exception(conn.ConnectionError)
+                        End If
+
+                        cmd = New SqlClient.SqlCommand With {
+                                .Connection = conn.Conn,
+                                .CommandType = CommandType.StoredProcedure,
+                                .CommandTimeout = newCacheItem.QueryTimeout,
+                                .CommandText = newCacheItem.ProcName
+                            }
+                        cmd.Parameters.AddRange(newCacheItem.SQLParameters.ToArray)
+
+                        da.SelectCommand = cmd
+
+                        ' Suspends notifications, index upkeep and constraint checks during Fill;
+                        ' EndLoadData turns them back on.
+                        dt.BeginLoadData()
+                        da.Fill(dt)
+                        dt.EndLoadData()
+
+                        'If MaxRows has been specified, then trim as necessary
+                        Dim iRows = dt.Rows.Count
+                        ' Example: 250 rows with MaxRows 200 keeps the first 200 and sets
+                        ' IsMaxRows; exactly 200 rows stay as they are.
+                        If iRows > newCacheItem.MaxRows Then
+                            newCacheItem.IsMaxRows = True
+                            dt = dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable
+                        End If
+
+                        newCacheItem.MasterData = dt
+
+                        ' Added only after the fill and trim succeed.
+                        CacheItemList.Add(newCacheItem)
+
+                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, Nothing, Nothing, False)
+
+                    Catch sqlX As SqlClient.SqlException
+                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, Nothing, sqlX, False)
+
+                    Catch x As Exception
+                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, x, Nothing, False)
+
+                    Finally
+                        conn?.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+
+                    'If the SqlCall fails, return the CacheItem immediately...
+                    If Not newCacheItem.Success Then Return newCacheItem
+                End If
+
+                ' IsMaxRows stays set on the cached item, so this also fires on cache hits of a
+                ' trimmed list.
+                If newCacheItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newCacheItem)
+                Return newCacheItem
+
+            Finally
+                ' Runs on every exit, including cache hits where it was never shown.
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+#End Region
+
+#Region "Indexers"
+        ''' <summary>
+        ''' True only when exactly one cached item has this ID; none or duplicates give False.
+        ''' </summary>
+        Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+#End Region
+
+    End Class
+
+End Namespace

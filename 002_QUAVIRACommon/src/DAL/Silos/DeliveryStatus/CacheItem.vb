@@ -1,0 +1,38 @@
+Namespace DAL.Silos.DeliveryStatus
+
+    ''' <summary>
+    ''' Cache entry for this lookup; adds only the procedure's parameter lists to the shared base.
+    ''' </summary>
+    Public Class CacheItem
+        Inherits DAL.Framework.CacheItem
+
+#Region "Construction and Destruction"
+#End Region
+
+#Region "Properties"
+        ''' <summary>
+        ''' Builds a new, empty list on each call, so the procedure runs without parameters.
+        ''' </summary>
+        Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
+            Get
+                Dim parameterList As New List(Of SqlClient.SqlParameter)
+
+                Return parameterList
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Copy of SQLParameters, so it is empty as well.
+        ''' </summary>
+        Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+            Get
+                Dim linqParameterList As New List(Of SqlClient.SqlParameter)
+                linqParameterList.AddRange(SQLParameters)
+                Return linqParameterList
+            End Get
+        End Property
+#End Region
+
+    End Class
+
+End Namespace

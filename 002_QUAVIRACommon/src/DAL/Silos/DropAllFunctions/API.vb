@@ -1,0 +1,96 @@
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.DropAllFunctions
+  Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Private _infoMessage As Text.StringBuilder
+    Friend Property CacheItemList As BlockingCollection(Of QUAVIRA.Common.DAL.Framework.CacheItem) = New BlockingCollection(Of QUAVIRA.Common.DAL.Framework.CacheItem)
+    Friend Property CacheName As String = "DropAllFunctions"
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      MyBase.New
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' True only when exactly one item has this id. No match or a duplicate id gives False.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+    Public Function Execute() As ProcResult
+      Dim ParamList As New List(Of SqlParameter)
+      Dim ProcError As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+        Dim tmpProcResult As New ProcResult With {.ProcName = "usp_Admin_ProcessDropAllFunctions", .RootName = "DropAllFunctions",
+          .Parameters = ParamList, .ProcType = Enums.ProcType.PROCESS}
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+        Dim MyConnection As New Connection
+        Dim MyCommand As New SqlCommand
+        Dim ExecutionTicks = DateTime.Now.Ticks
+        Try
+          If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(MyConnection.ConnectionError)
+          End If
+          MyCommand.Connection = MyConnection.Conn
+          MyCommand.CommandType = System.Data.CommandType.StoredProcedure
+          MyCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17301)
+          MyCommand.CommandText = tmpProcResult.ProcName
+          MyCommand.Parameters.AddRange(ParamList.ToArray)
+          ' A fresh buffer per call keeps messages from an earlier run out of this result. The
+          ' handler is attached before ExecuteNonQuery so that server messages raised by the
+          ' procedure are captured.
+          _infoMessage = New Text.StringBuilder
+          AddHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          MyCommand.ExecuteNonQuery()
+          'Check for success
+          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
+        Catch sex As SqlException
+          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+        Catch ex As Exception
+          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
+        Finally
+          ' Set on the failure paths too, so messages printed before an error still reach the
+          ' caller.
+          tmpProcResult.Information = _infoMessage
+          ' Connection is only assigned after OpenConn succeeds, so it is Nothing when the open
+          ' failed.
+          If MyCommand.Connection IsNot Nothing Then RemoveHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          ' Runs whether the procedure succeeded or not.
+          CacheExpiry.ExpireProcessRelatedCache()
+          If MyConnection IsNot Nothing Then MyConnection.CloseConn()
+          MyConnection.Dispose()
+        End Try
+        Return tmpProcResult
+      Finally
+        ' The hourglass is hidden on every path, including when Finalise throws.
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+    End Function
+
+    ''' <summary>
+    ''' Each server message goes on its own line.
+    ''' </summary>
+    Private Sub Proc_InfoMessage(sender As Object, e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+      _infoMessage.AppendLine(e.Message)
+    End Sub
+  End Class
+
+  Public Class CacheExpiry
+    Public Shared Sub ExpireProcessRelatedCache()
+      'DropAllFunctions does not need any process related cache to be expired
+    End Sub
+  End Class
+End Namespace

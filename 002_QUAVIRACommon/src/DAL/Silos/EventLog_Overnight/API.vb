@@ -1,0 +1,119 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Helpers
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+Imports System.Text
+
+Namespace DAL.Silos.EventLog_Overnight
+
+
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        Dim _infoMessage As StringBuilder
+
+        Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem) = New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "EventLog_Overnight"
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+
+            _appDbCredentials = appDbCredentials
+
+        End Sub
+
+        ''' <summary>
+        ''' True only when exactly one cached item has this id; two items sharing an id report
+        ''' False.
+        ''' </summary>
+        ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return (CacheItemList.Count(Function(item) item.CacheItemID = id) = 1)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Runs the overnight event-log procedure once and returns the result, with any server
+        ''' messages in Information. SQL and other errors are caught and recorded through Finalise
+        ''' rather than rethrown.
+        ''' </summary>
+        Public Function Execute() As ProcResult
+
+            Dim processrslt As ProcResult
+            Dim sParams As New List(Of SqlParameter)
+            Dim exemessage As String = Nothing
+
+            RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+
+                processrslt = New ProcResult With {
+                    .ProcName = "usp_System_ProcessEventLog_Overnight",
+                    .RootName = "EventLog_Overnight",
+                    .Parameters = sParams,
+                    .ProcType = Enums.ProcType.PROCESS
+                }
+                RENNONOR.ShowDALHourGlass?.Invoke()
+
+                Dim DataBaseConn As New Connection
+                Dim sqlCmd As New SqlCommand
+                ' Start ticks are taken before the connection opens, so the duration passed to
+                ' Finalise includes connect time.
+                Dim exeDuration = DateTime.Now.Ticks
+                Try
+
+                    If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
+                    sqlCmd.Connection = DataBaseConn.Conn
+                    sqlCmd.CommandType = CommandType.StoredProcedure
+                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20076)
+                    sqlCmd.CommandText = processrslt.ProcName
+                    sqlCmd.Parameters.AddRange(sParams.ToArray)
+                    ' The buffer exists before the handler is attached, so the first message
+                    ' raised during the run has somewhere to go.
+                    _infoMessage = New StringBuilder
+                    AddHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+                    sqlCmd.ExecuteNonQuery()
+                    processrslt.Finalise(exemessage, exeDuration, , , , False)
+
+                Catch ex As SqlException
+                    processrslt.Finalise(exemessage, exeDuration, , , ex, False)
+                Catch ex As Exception
+                    processrslt.Finalise(exemessage, exeDuration, , ex, , False)
+                Finally
+                    processrslt.Information = _infoMessage
+                    ' Connection is only set after OpenConn succeeds, so after a failed open there
+                    ' is no handler to remove.
+                    If sqlCmd.Connection IsNot Nothing Then RemoveHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+                    ' Runs in Finally, so the dependent caches are cleared even when the procedure
+                    ' fails.
+                    CacheExpiry.ExpireProcessRelatedCache()
+                    If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
+                    DataBaseConn.Dispose()
+                End Try
+                Return processrslt
+
+            Finally
+                ' Hidden in the outer Finally so the indicator is cleared on every exit path.
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As SqlInfoMessageEventArgs)
+            _infoMessage.AppendLine(e.Message)
+        End Sub
+
+    End Class
+
+    Public Class CacheExpiry
+
+        Public Shared Sub ExpireProcessRelatedCache()
+            RENNONOR.DataLayer.EventLog_Sage.CacheItemList.Clear()
+            RENNONOR.DataLayer.EventLog_WooCommerce.CacheItemList.Clear()
+            RENNONOR.DataLayer.EventLog_WooCommerceFullSync.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBScheduleJob.CacheItemList.Clear()
+            RENNONOR.DataLayer.EventLog_DeploymentList.CacheItemList.Clear()
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,184 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.Helpers
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Silos.EventLog_Overnight
+Imports System.Reflection
+
+Namespace DAL.Silos.EventLog_Sage
+
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem) = New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "EventLog_Sage"
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+
+            _appDbCredentials = appDbCredentials
+
+        End Sub
+
+        ''' <summary>
+        ''' Needs exactly one match; duplicate ids report False.
+        ''' </summary>
+        ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return (CacheItemList.Count(Function(item) item.CacheItemID = id) = 1)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Returns an unexpired cached event log if there is one; otherwise queries the database,
+        ''' caps the rows and caches the result. Only successful loads are cached, so a failure is
+        ''' retried on the next call.
+        ''' </summary>
+        Public Function [Get]() As CacheItem
+
+            Dim processrslt As New CacheItem With {
+                .ProcName = "usp_GetEventLog_Sage",
+                .RootName = "EventLog_Sage",
+                .RootDisplayName = "EventLog_Sage"
+            }
+            Dim exemessage As String = Nothing
+
+            RENNONOR.LastActivityDateTime = DateTime.Now
+            Try
+
+                ' An item whose ExpiryDateTime equals the current time already counts as expired.
+                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+                    CacheItemList.TryTake(expiredItem)
+                Next
+                ' Picks the item that expires last. With an empty list the new item keeps
+                ' MasterData Nothing and the database is queried.
+                For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                    processrslt = cachedItem
+                    Exit For
+                Next
+                If processrslt.MasterData Is Nothing Then
+                    ' Ticks serve as the id; two loads in the same tick would share one, which
+                    ' CacheExists then reports as False.
+                    processrslt.CacheItemID = DateTime.Now.Ticks
+                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15527)
+                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15527)
+                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(15527)
+                    Dim DataBaseConn As New Connection
+                    Dim sqlCmd As SqlCommand
+                    Dim sqlDA As New SqlDataAdapter
+                    Dim sqlDT As New DataTable
+                    Dim exeDuration = DateTime.Now.Ticks
+                    processrslt.Parameters = processrslt.SQLParameters
+                    Try
+                        ' The indicator is shown only on a cache miss, but the outer Finally hides
+                        ' it on every exit.
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+                        If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
+
+                        sqlCmd = New SqlCommand
+                        sqlCmd.Connection = DataBaseConn.Conn
+                        sqlCmd.CommandType = CommandType.StoredProcedure
+                        sqlCmd.CommandTimeout = processrslt.QueryTimeout
+                        sqlCmd.CommandText = processrslt.ProcName
+                        sqlCmd.Parameters.AddRange(processrslt.SQLParameters.ToArray)
+                        sqlDA.SelectCommand = sqlCmd
+                        sqlDT.BeginLoadData()
+                        sqlDA.Fill(sqlDT)
+                        sqlDT.EndLoadData()
+                        Dim _actualrows = sqlDT.Rows.Count
+                        ' Keeps the first MaxRows rows and flags truncation, e.g. 1,200 rows with
+                        ' MaxRows 1,000 caches rows 1 to 1,000. A MaxRows below one leaves Take
+                        ' empty, and CopyToDataTable throws on an empty sequence, ending in the
+                        ' general exception branch.
+                        If _actualrows > processrslt.MaxRows Then
+                            processrslt.IsMaxRows = True
+                            sqlDT = sqlDT.AsEnumerable.Take(processrslt.MaxRows).CopyToDataTable
+                        End If
+                        processrslt.MasterData = sqlDT
+                        ' Reached only after a successful fill, so failed loads never enter the
+                        ' cache.
+                        CacheItemList.Add(processrslt)
+                        processrslt.Finalise(exemessage, exeDuration, , , , False)
+
+                    Catch ex As SqlException
+                        processrslt.Finalise(exemessage, exeDuration, , , ex, False)
+                    Catch ex As Exception
+                        processrslt.Finalise(exemessage, exeDuration, , ex, , False)
+                    Finally
+                        If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
+                        DataBaseConn.Dispose()
+                        sqlDA.Dispose()
+
+                    End Try
+
+                    ' A failed load returns here and skips the max-rows handler.
+                    If processrslt.Success = False Then Return processrslt
+                End If
+                ' Also fires for a truncated item served from cache, so the handler runs on every
+                ' such Get until the item expires or the cache is cleared.
+                If processrslt.IsMaxRows = True Then
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(processrslt)
+                End If
+                Return processrslt
+            Finally
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+    End Class
+
+    Public Class CacheExpiry
+    End Class
+
+    Public Class CacheItem
+
+        Inherits Framework.CacheItem
+
+        ''' <summary>
+        ''' Built fresh on every read; this procedure takes no parameters, so the list is always
+        ''' empty.
+        ''' </summary>
+        Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+            Get
+
+                Dim sParams As New List(Of SqlParameter)
+
+                Return sParams
+
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' A separate list on every read, filled from SQLParameters.
+        ''' </summary>
+        Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+            Get
+
+                LinqParameters = New List(Of SqlParameter)
+                LinqParameters.AddRange(SQLParameters)
+
+            End Get
+        End Property
+
+    End Class
+
+    Public Module Fields
+
+        Public EVENTLOGID As String = "EVENTLOGID"
+        Public EVENTSECONDS As String = "EVENTSECONDS"
+        Public ISNOTQUEUED As String = "ISNOTQUEUED"
+        Public JOBDISPLAYNAME As String = "JOBDISPLAYNAME"
+        Public SCHEDULEDATETIME As String = "SCHEDULEDATETIME"
+        Public SCHEDULENAME As String = "SCHEDULENAME"
+        Public TRAFFICLIGHTID As String = "TRAFFICLIGHTID"
+        Public USERNAME As String = "USERNAME"
+        Public ENDLOCALDATETIME As String = "ENDLOCALDATETIME"
+        Public STARTLOCALDATETIME As String = "STARTLOCALDATETIME"
+        Public ISALLPENDING As String = "ISALLPENDING"
+        Public ISCRITICALERROR As String = "ISCRITICALERROR"
+        Public COMPOSITEEVENTSTATUSNAME As String = "COMPOSITEEVENTSTATUSNAME"
+        Public SCHEDULERNAME As String = "SCHEDULERNAME"
+
+    End Module
+
+End Namespace

@@ -1,0 +1,282 @@
+Imports QUAVIRA.Common.Constants
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.Location
+  Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Location"
+
+    Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+      Get
+        ' True only when exactly one item has this id; none or duplicates give False.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public Function [Get](Optional ByVal IsActive As Boolean = False, Optional ByVal IsHeadOffice As Boolean = False, Optional ByVal LocationID As Integer? = Nothing, Optional ByVal IsWWAgency As Boolean = False) As CacheItem
+      Dim cacheItem As New CacheItem(IsActive, IsHeadOffice, LocationID, IsWWAgency) With {.ProcName = "usp_GetLocation", .RootName = "Location", .RootDisplayName = "Location"}
+      Dim AuditLogID As String = Nothing
+
+      ' This is recorded even when the result comes from the cache.
+      RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+
+        ' ### remove expired cache items
+        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+          Dim tempItem As CacheItem = Nothing
+          CacheItemList.TryTake(tempItem)
+        Next
+
+        ' ### try getting a result from the cache
+        For Each maxRowsItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+          ' Check for MaxRows case first
+          If maxRowsItem.IsMaxRows Then
+            ' A truncated result holds only the first MaxRows rows, so it is reused only when all
+            ' four filters match exactly; any looser reuse could miss rows that were cut off.
+            If GeneralHelpers.ExactMatch(maxRowsItem.IsActive, IsActive) AndAlso GeneralHelpers.ExactMatch(maxRowsItem.IsHeadOffice, IsHeadOffice) AndAlso
+               GeneralHelpers.ExactMatch(maxRowsItem.LocationID, LocationID) AndAlso GeneralHelpers.ExactMatch(maxRowsItem.IsWWAgency, IsWWAgency) Then
+              cacheItem = maxRowsItem
+              Exit For
+            End If
+            Continue For
+          End If
+
+          ' A complete cached result can serve a narrower request: a flag that is false or a
+          ' LocationID with no value on the cached item means those rows were not filtered, so
+          ' only filters actually set on the cached item must agree. ApplyLinq then narrows the
+          ' rows to this request.
+          If maxRowsItem.IsActive AndAlso maxRowsItem.IsActive <> IsActive Then Continue For
+          If maxRowsItem.IsHeadOffice AndAlso maxRowsItem.IsHeadOffice <> IsHeadOffice Then Continue For
+          Dim CompareLocationID As Integer? = maxRowsItem.LocationID
+          If CompareLocationID.HasValue AndAlso Not GeneralHelpers.ExactMatch(maxRowsItem.LocationID, LocationID) Then Continue For
+          If maxRowsItem.IsWWAgency AndAlso maxRowsItem.IsWWAgency <> IsWWAgency Then Continue For
+          ' Taking a cached item replaces the new one, so MasterData is set and the database step
+          ' below is skipped.
+          cacheItem = maxRowsItem
+          Exit For
+        Next
+
+        ' ### no valid result in cache so get from the DB
+        If cacheItem.MasterData Is Nothing Then
+
+          ' setup cache params
+          cacheItem.CacheItemID = DateTime.Now.Ticks
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(88)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(88)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(88)
+
+          ' setup sql params
+          Dim dbConnection As New Connection
+          Dim cmdSQL As SqlCommand
+          Dim adpSQL As New SqlDataAdapter
+          Dim dstSQL As New DataTable
+          Dim SQLTicks As Long = DateTime.Now.Ticks
+
+          ' copy the latest values to the sql param objects
+          cacheItem.Parameters = cacheItem.SQLParameters
+
+          Try
+
+            ' inform any linked UIs that data access is starting
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            ' open the connection and create the data adapter and table
+            If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+
+            cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
+            cmdSQL.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+
+            adpSQL.SelectCommand = cmdSQL
+
+            ' Fill the datatable
+            dstSQL.BeginLoadData()
+            adpSQL.Fill(dstSQL)
+            dstSQL.EndLoadData()
+
+            ' Track if the max rows value for the procedure has been exceeded
+            Dim rows As Integer = dstSQL.Rows.Count
+            ' MaxRows is nullable; with no value the comparison yields Nothing, which If treats as
+            ' false, so nothing is truncated. For example, MaxRows 500 and 620 rows keep the first
+            ' 500 and set IsMaxRows.
+            If rows > cacheItem.MaxRows Then
+              cacheItem.IsMaxRows = True
+              ' CopyToDataTable throws on an empty sequence, so a MaxRows of 0 with any rows ends
+              ' in the general catch as a failed lookup.
+              dstSQL = dstSQL.AsEnumerable().Take(cacheItem.MaxRows.Value).CopyToDataTable()
+            End If
+
+            ' associate the results with the cache item
+            cacheItem.MasterData = dstSQL
+            ' add the cache item to the cache collection
+            CacheItemList.Add(cacheItem)
+
+            ' update the cache item and the query audit
+            cacheItem.Finalise(AuditLogID, SQLTicks)
+
+          Catch ex As SqlException
+            cacheItem.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+          Catch ex As Exception
+            cacheItem.Finalise(AuditLogID, SQLTicks, exception:=ex)
+          Finally
+            dbConnection?.CloseConn()
+            dbConnection.Dispose()
+            adpSQL.Dispose()
+          End Try
+
+          ' A failed lookup returns before ApplyLinq and the max rows handler. It was never added
+          ' to the cache because the Add comes after the fill.
+          If Not cacheItem.Success Then Return cacheItem
+
+        End If
+
+        ' This handler fires for truncated results from the cache as well as from the database.
+        If cacheItem.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+
+        Return cacheItem.ApplyLinq(IsActive, IsHeadOffice, LocationID, IsWWAgency)
+      Finally
+        ' Hide runs on every exit, including cache hits and failures before Show was ever invoked.
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+    End Function
+
+    Public Function Save(ByVal AddressText As String, ByVal ContactText As String, ByVal DefaultStockLocationID As Integer?, ByVal DepartmentCode As String, ByVal IsActive As Boolean, ByVal LocationID As Integer?, ByVal LocationName As String, ByVal LocationTypeID As Integer?, ByVal RemoteServerID As Integer?, ByVal SortOrder As Integer?, ByVal SupplierID As Integer?) As ProcResult
+      Dim saveParams As New List(Of SqlParameter)
+      Dim AuditLogID As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+
+        ' create the sql parameters
+        saveParams.Add(ParameterHelper.CreateParameter("AddressText", SqlDbType.VarChar, ParameterDirection.Input, AddressText))
+        saveParams.Add(ParameterHelper.CreateParameter("ContactText", SqlDbType.VarChar, ParameterDirection.Input, ContactText))
+        saveParams.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
+        saveParams.Add(ParameterHelper.CreateParameter("DepartmentCode", SqlDbType.VarChar, ParameterDirection.Input, DepartmentCode))
+        saveParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        ' InputOutput lets a caller pass no value for a new location and receive the id the
+        ' procedure assigns.
+        saveParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.InputOutput, LocationID))
+        saveParams.Add(ParameterHelper.CreateParameter("LocationName", SqlDbType.VarChar, ParameterDirection.Input, LocationName))
+        saveParams.Add(ParameterHelper.CreateParameter("LocationTypeID", SqlDbType.Int, ParameterDirection.Input, LocationTypeID))
+        saveParams.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID))
+        saveParams.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+        saveParams.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+        Dim saveResult As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = saveParams, .ProcType = Enums.ProcType.SAVE}
+
+        ' inform any linked UIs that data access is starting
+        RENNONOR.ShowDALHourGlass?.Invoke()
+
+        Dim dbConnection As New Connection
+        Dim cmdSQL As SqlCommand
+        Dim SQLTicks As Long = DateTime.Now.Ticks
+
+        Try
+
+          ' open the connection and create the procedure command object
+          If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(301), .CommandText = saveResult.ProcName}
+          cmdSQL.Parameters.AddRange(saveParams.ToArray)
+
+          ' execute the procedure
+          cmdSQL.ExecuteNonQuery()
+
+          ' get the value for any output parameters that have been explicitly identified
+          If cmdSQL.Parameters("@LocationID").Value Is DBNull.Value Then
+            ' A missing id is treated as a failed save. The general catch records it, and the
+            ' caller sees it only through the returned result.
+            Throw New Exception("No value was returned for LocationID")
+          Else
+            saveResult.ReturnValue = CType(cmdSQL.Parameters("@LocationID").Value, Integer?)
+          End If
+
+          ' update the process result and write to the query audit
+          saveResult.Finalise(AuditLogID, SQLTicks)
+
+        Catch ex As SqlException
+          saveResult.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+        Catch ex As Exception
+          saveResult.Finalise(AuditLogID, SQLTicks, exception:=ex)
+        Finally
+
+          ' Expire RelatedTo Cache
+          CacheExpiry.ExpireSaveRelatedCache()
+
+          ' dispose of any resources
+          dbConnection?.CloseConn()
+          dbConnection.Dispose()
+        End Try
+
+        ' SQL and other errors are recorded on the result rather than rethrown, so callers must
+        ' check it for success.
+        Return saveResult
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+    End Function
+
+    Public Function Delete(ByVal LocationID As Integer?) As ProcResult
+      Dim deleteParams As New List(Of SqlParameter)
+      Dim AuditLogID As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+
+        ' create the sql parameters
+        deleteParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        ' Errors from the procedure are recorded on this result rather than rethrown, so callers
+        ' must check it.
+        Dim deleteResult As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = deleteParams, .ProcType = Enums.ProcType.DELETE}
+
+        ' inform any linked UIs that data access is starting
+        RENNONOR.ShowDALHourGlass?.Invoke()
+
+        Dim dbConnection As New Connection
+        Dim cmdSQL As SqlCommand
+        Dim SQLTicks As Long = DateTime.Now.Ticks
+
+        Try
+
+          ' open the connection and create the procedure command object
+          If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17), .CommandText = deleteResult.ProcName}
+          cmdSQL.Parameters.AddRange(deleteParams.ToArray)
+
+          ' execute the procedure
+          cmdSQL.ExecuteNonQuery()
+
+          ' update the process result and write to the query audit
+          deleteResult.Finalise(AuditLogID, SQLTicks)
+
+        Catch ex As SqlException
+          deleteResult.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+        Catch ex As Exception
+          deleteResult.Finalise(AuditLogID, SQLTicks, exception:=ex)
+        Finally
+
+          ' Expire RelatedTo Cache
+          CacheExpiry.ExpireDeleteRelatedCache()
+
+          ' dispose of any resources
+          dbConnection?.CloseConn()
+          dbConnection.Dispose()
+        End Try
+
+        Return deleteResult
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+    End Function
+
+  End Class
+End Namespace

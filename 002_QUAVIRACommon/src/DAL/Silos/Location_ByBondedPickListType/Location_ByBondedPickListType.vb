@@ -1,0 +1,246 @@
+Namespace DAL.Silos.Location_ByBondedPickListType
+
+
+    ''' <summary>
+    ''' Each instance keeps its own cache list, so entries are shared only by callers that use the
+    ''' same API object.
+    ''' </summary>
+    Public Class API
+
+#Region "Member Variables"
+
+        Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+#End Region
+
+#Region "Properties"
+
+        Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "Location_ByBondedPickListType"
+
+        ''' <summary>
+        ''' True only when exactly one cached item carries this id.
+        ''' </summary>
+        ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+
+                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+
+            End Get
+        End Property
+
+#End Region
+
+#Region "Constructors"
+
+        Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+#End Region
+
+#Region "Functions"
+
+        ''' <summary>
+        ''' Serves an unexpired cached entry when BondedPickListTypeID matches. Otherwise it runs
+        ''' the procedure and caches the rows. Query exceptions are caught and passed to Finalise,
+        ''' and the item is returned early when Success is False.
+        ''' </summary>
+        Public Function [Get](Optional BondedPickListTypeID As Integer? = Nothing) As CacheItem
+
+            Dim result As New CacheItem(BondedPickListTypeID)
+            result.ProcName = "usp_GetLocation_ByBondedPickListType"
+            result.RootName = "Location_ByBondedPickListType"
+            result.RootDisplayName = "Location_ByBondedPickListType"
+
+            Dim errorMsg As String = Nothing
+
+            QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+
+            Try
+
+                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
+                    Dim discard As CacheItem
+                    CacheItemList.TryTake(discard)
+                Next
+
+                ' Latest expiry first, so the most recently fetched matching entry is the one
+                ' used.
+                For Each cached In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
+                    If cached.IsMaxRows Then
+                        If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(cached.BondedPickListTypeID, BondedPickListTypeID) Then
+                            result = cached
+                            Exit For
+                        End If
+                    ElseIf Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(cached.BondedPickListTypeID, BondedPickListTypeID) Then
+                        Continue For
+                    Else
+                        result = cached
+                        Exit For
+                    End If
+                Next
+
+                ' MasterData stays Nothing only when no cached entry matched.
+                If result.MasterData Is Nothing Then
+
+                    ' The creation time in ticks doubles as the entry id read by CacheExists.
+                    result.CacheItemID = Date.Now.Ticks
+
+                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(WWTables.[Location_ByBondedPickListType])
+                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(WWTables.[Location_ByBondedPickListType])
+                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(WWTables.[Location_ByBondedPickListType])
+
+                    Dim cn As New Framework.Connection
+                    Dim cm As SqlClient.SqlCommand
+                    Dim dp As New SqlClient.SqlDataAdapter
+                    Dim dt As New DataTable
+                    Dim t As Long = Date.Now.Ticks
+
+                    ' Keeps a record of the values sent with this query on the item.
+                    result.Parameters = result.SQLParameters
+
+                    Try
+
+                        ' The outer Finally hides the hourglass on every path, including cache
+                        ' hits where it was never shown.
+                        QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(cn.ConnectionError)
+                        Else
+
+                            cm = New SqlClient.SqlCommand With {
+                                .Connection = cn.Conn,
+                                .CommandType = CommandType.StoredProcedure,
+                                .CommandTimeout = result.QueryTimeout,
+                                .CommandText = result.ProcName
+                            }
+                            cm.Parameters.AddRange(result.SQLParameters.ToArray)
+
+                            dp.SelectCommand = cm
+
+                            ' BeginLoadData suspends notifications, index upkeep and constraints
+                            ' while Fill loads rows. EndLoadData turns them back on.
+                            dt.BeginLoadData()
+                            dp.Fill(dt)
+                            dt.EndLoadData()
+
+                            Dim rowCount As Integer = dt.Rows.Count
+                            ' Rows past MaxRows are dropped and the entry is flagged. For example,
+                            ' MaxRows 500 with 620 rows returned keeps the first 500. If MaxRows
+                            ' is Nothing the comparison is not True, so nothing is cut.
+                            If rowCount > result.MaxRows Then
+                                result.IsMaxRows = True
+                                dt = dt.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                            End If
+
+                            result.MasterData = dt
+
+                            ' This line is reached only after a fill without an exception, so a
+                            ' failed query never adds a cache entry.
+                            CacheItemList.Add(result)
+
+                            result.Finalise(errorMsg, t, Nothing, Nothing, Nothing, False)
+
+                        End If
+
+                    Catch ex As SqlClient.SqlException
+                        result.Finalise(errorMsg, t, Nothing, Nothing, ex, False)
+                    Catch ex As Exception
+                        result.Finalise(errorMsg, t, Nothing, ex, Nothing, False)
+                    Finally
+                        If cn IsNot Nothing Then
+                            cn.CloseConn()
+                        End If
+                        cn.Dispose()
+                        dp.Dispose()
+                    End Try
+
+                    If Not result.Success Then
+                        Return result
+                    End If
+
+                End If
+
+                ' This also runs on cache hits, so the handler fires each time a capped entry is
+                ' served.
+                If result.IsMaxRows Then
+                    QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+                End If
+
+                Return result
+            Finally
+                QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+#End Region
+
+    End Class
+
+    Public Class CacheExpiry
+
+    End Class
+
+    Public Class CacheItem
+        Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+
+
+#Region "Properties"
+
+
+        Property BondedPickListTypeID As Integer?
+
+#End Region
+
+#Region "Read Only Properties"
+
+        Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
+            Get
+                Dim output As New List(Of SqlClient.SqlParameter)
+
+                output.Add(Helpers.ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
+
+                Return output
+            End Get
+        End Property
+
+
+        Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
+            Get
+                Dim output As New List(Of SqlClient.SqlParameter)
+
+                output.AddRange(SQLParameters)
+
+                Return output
+            End Get
+        End Property
+
+#End Region
+
+#Region "Constructors"
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(BondedPickListTypeID As Integer?)
+            Me.New()
+
+            Me.BondedPickListTypeID = BondedPickListTypeID
+
+        End Sub
+
+#End Region
+
+    End Class
+
+
+    Public Module Fields
+        Public BONDEDPICKLISTTYPEID As String = "BONDEDPICKLISTTYPEID"
+        Public LOCATIONID As String = "LOCATIONID"
+        Public LOCATIONNAME As String = "LOCATIONNAME"
+    End Module
+
+
+End Namespace

@@ -1,0 +1,113 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.IO.Compression
+Imports System.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports System.Linq.Expressions
+Imports QUAVIRA.Common.Enums
+
+Namespace DAL.Silos.Location_CompositeList
+  Public Class API
+
+    ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Location_CompositeList"
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' True only when exactly one cached item has this ID. IDs are the Date.Now ticks taken when
+    ''' the item was fetched.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return (From item As CacheItem In CacheItemList
+                Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' Takes no arguments, so any cached item answers every call, and the one with the latest
+    ''' expiry is chosen.
+    ''' </summary>
+    Public Function [Get]() As CacheItem
+      Dim lrsp As CacheItem
+      Dim lrs As CacheItem = New CacheItem() With {.ProcName = "usp_GetLocation_CompositeList", .RootName = "Location_CompositeList", .RootDisplayName = "Location_CompositeList"}
+      Dim cnnErr As String = Nothing
+      RENNONOR.LastActivityDateTime = Date.Now
+      Try
+        'Handle any expired results
+        For Each itemRemoving As CacheItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= Date.Now)
+          CacheItemList.TryTake(itemRemoving)
+        Next
+        'Search for any match returning the most recent one first
+        For Each item As CacheItem In From ci As CacheItem In CacheItemList Order By ci.ExpiryDateTime Descending
+          lrs = item
+          Exit For
+        Next
+        ' MasterData is still Nothing only when the cache held no item, so the database is
+        ' queried.
+        If lrs.MasterData Is Nothing Then
+          'Call API
+          lrs.CacheItemID = Date.Now.Ticks
+          ' The same setting ID supplies the timeout, the cache expiry and the row cap.
+          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15983)
+          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15983)
+          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(15983)
+          Dim appDBConn As Connection = New Connection()
+          Dim SQLComm As SqlCommand
+          Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()
+          Dim apiData As DataTable = New DataTable()
+          Dim startDate As Long = Date.Now.Ticks
+          lrs.Parameters = lrs.SQLParameters()
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            If Not appDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(appDBConn.ConnectionError)
+            SQLComm = New SqlCommand() With {.Connection = appDBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lrs.QueryTimeout, .CommandText = lrs.ProcName}
+            SQLComm.Parameters.AddRange(lrs.SQLParameters.ToArray())
+            DataAdapt.SelectCommand = SQLComm
+            apiData.BeginLoadData()
+            DataAdapt.Fill(apiData)
+            apiData.EndLoadData()
+            Dim rowCount As Integer = apiData.Rows.Count
+            ' Rows beyond MaxRows are dropped and the item is flagged. For example, with MaxRows
+            ' 500 and 620 rows returned, the first 500 are kept.
+            If rowCount > lrs.MaxRows Then
+              lrs.IsMaxRows = True
+              apiData = (From R In apiData Take lrs.MaxRows).CopyToDataTable
+            End If
+            lrs.MasterData = apiData
+            ' Only a filled result reaches this line, so a failed call is never cached.
+            CacheItemList.Add(lrs)
+            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, Nothing, False)
+          Catch sqlex As SqlException
+            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, sqlex, False)
+          Catch ex As Exception
+            lrs.Finalise(cnnErr, startDate, Nothing, ex, Nothing, False)
+          Finally
+            appDBConn?.CloseConn()
+            appDBConn.Dispose()
+            DataAdapt.Dispose()
+          End Try
+          ' Returning here still runs the outer Finally, so the hourglass is hidden on failure
+          ' too.
+          If Not lrs.Success Then Return lrs
+        End If
+        ' IsMaxRows is stored on the cached item, so the handler also fires when a capped result
+        ' is served from cache.
+        If lrs.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(lrs)
+        End If
+        lrsp = lrs
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+      Return lrsp
+    End Function
+
+
+  End Class
+End Namespace

@@ -1,0 +1,120 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.IO.Compression
+Imports System.Data.SqlClient
+Imports System.Collections.Concurrent
+Imports System.Linq.Expressions
+Imports QUAVIRA.Common.Enums
+
+Namespace DAL.Silos.Location_List
+  Public Class API
+
+    ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Location_List"
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return (From item As CacheItem In CacheItemList
+                Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' Defaults are no search text, IsActive False and no location type.
+    ''' </summary>
+    Public Function [Get](Optional DBSearchText As String = Nothing, Optional IsActive As Boolean = False, Optional LocationTypeID As Integer? = Nothing) As CacheItem
+      Dim lrsp As CacheItem
+      Dim lrs As CacheItem = New CacheItem(DBSearchText, IsActive, LocationTypeID) With {.ProcName = "usp_GetLocation_List", .RootName = "Location_List", .RootDisplayName = "Location_List"}
+      Dim cnnErr As String = Nothing
+      RENNONOR.LastActivityDateTime = Date.Now
+      Try
+        'Handle any expired results
+        For Each itemRemoving As CacheItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= Date.Now)
+          CacheItemList.TryTake(itemRemoving)
+        Next
+        'Search for any match returning the most recent one first
+        For Each item As CacheItem In (From ci As CacheItem In CacheItemList Order By ci.ExpiryDateTime Descending)
+          ' A capped item holds only part of the rows, so it is reused only when all three inputs
+          ' match exactly.
+          If item.IsMaxRows Then
+            If (QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.LocationTypeID, LocationTypeID)) Then
+              lrs = item
+              Exit For
+            End If
+          ElseIf item.DBSearchText <> DBSearchText Then
+            Continue For
+          ElseIf item.IsActive AndAlso item.IsActive <> IsActive Then
+            Continue For
+          ElseIf item.LocationTypeID IsNot Nothing AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.LocationTypeID, LocationTypeID) Then
+            Continue For
+          Else
+            lrs = item
+            Exit For
+          End If
+        Next
+        If lrs.MasterData Is Nothing Then
+          'Call API
+          lrs.CacheItemID = Date.Now.Ticks
+          ' The same setting ID supplies the timeout, the cache expiry and the row cap.
+          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(89)
+          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(89)
+          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(89)
+          Dim appDBConn As Connection = New Connection()
+          Dim SQLComm As SqlCommand
+          Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()
+          Dim apiData As DataTable = New DataTable()
+          Dim startDate As Long = Date.Now.Ticks
+          lrs.Parameters = lrs.SQLParameters()
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            If Not appDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(appDBConn.ConnectionError)
+            SQLComm = New SqlCommand() With {.Connection = appDBConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = lrs.QueryTimeout, .CommandText = lrs.ProcName}
+            SQLComm.Parameters.AddRange(lrs.SQLParameters.ToArray())
+            DataAdapt.SelectCommand = SQLComm
+            apiData.BeginLoadData()
+            DataAdapt.Fill(apiData)
+            apiData.EndLoadData()
+            Dim rowCount As Integer = apiData.Rows.Count
+            ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept and
+            ' IsMaxRows is set.
+            If rowCount > lrs.MaxRows Then
+              lrs.IsMaxRows = True
+              apiData = (From R In apiData Take lrs.MaxRows).CopyToDataTable
+            End If
+            lrs.MasterData = apiData
+            CacheItemList.Add(lrs)
+            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, Nothing, False)
+          Catch sqlex As SqlException
+            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, sqlex, False)
+          Catch ex As Exception
+            lrs.Finalise(cnnErr, startDate, Nothing, ex, Nothing, False)
+          Finally
+            appDBConn?.CloseConn()
+            appDBConn.Dispose()
+            DataAdapt.Dispose()
+          End Try
+          ' Returning here still runs the outer Finally, so the hourglass is hidden on failure
+          ' too.
+          If Not lrs.Success Then Return lrs
+        End If
+        If lrs.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(lrs)
+        End If
+        ' A cached item can be broader than this request, so the result passes through ApplyLinq
+        ' with this call's IsActive and LocationTypeID.
+        lrsp = lrs.ApplyLinq(IsActive, LocationTypeID)
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+      Return lrsp
+    End Function
+
+
+  End Class
+End Namespace

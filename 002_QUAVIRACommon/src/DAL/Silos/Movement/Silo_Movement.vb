@@ -1,0 +1,171 @@
+Option Explicit On
+Option Strict On
+
+Imports System.ComponentModel
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.Movement
+
+
+  ''' <summary>
+  ''' Loads stock movements through usp_GetMovement. Cached entries are reused according to the
+  ''' filters they were loaded with.
+  ''' </summary>
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Movement"
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return (From item In CacheItemList
+            Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+    Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+
+    Public Function [Get](Optional DateFrom As Date? = Nothing, Optional DateTo As Date? = Nothing, Optional AddedByUID As Integer? = Nothing, Optional ClientID As Integer? = Nothing, Optional IsCurrent As Boolean = False, Optional IsOurStock As Boolean = False, Optional LocationID As Integer? = Nothing, Optional MovementTypeID As Integer? = Nothing, Optional ProductID As Integer? = Nothing, Optional StockLocationID As Integer? = Nothing, Optional StockTypeID As Integer? = Nothing, Optional PurchaseOrderNo As Integer? = Nothing, Optional ProductTypeID As Integer? = Nothing) As CacheItem
+      Dim newItem As New CacheItem(DateFrom, DateTo, AddedByUID, ClientID, IsCurrent, IsOurStock, LocationID, MovementTypeID, ProductID, StockLocationID, StockTypeID, PurchaseOrderNo, ProductTypeID)
+
+      With newItem
+        .ProcName = "usp_GetMovement"
+        .RootName = "Movement"
+        .RootDisplayName = "Movement"
+
+      End With
+
+      Dim AppName As String = Nothing
+
+      Helpers.RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+        For Each item In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= Date.Now)
+          Dim outItem As CacheItem
+          CacheItemList.TryTake(outItem)
+        Next
+        ' Live entries are checked latest expiry first, and the first entry that passes is used.
+        For Each item In CacheItemList.OrderByDescending(Function(i As CacheItem) i.ExpiryDateTime)
+          ' A truncated entry does not hold every matching row, so it is reused only when every
+          ' filter equals the request's.
+          If item.IsMaxRows Then
+            If Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso Helpers.GeneralHelpers.ExactMatch(item.AddedByUID, AddedByUID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso Helpers.GeneralHelpers.Exactmatch(item.IsCurrent, IsCurrent) AndAlso Helpers.GeneralHelpers.Exactmatch(item.IsOurStock, IsOurStock) AndAlso Helpers.GeneralHelpers.Exactmatch(item.LocationID, LocationID) AndAlso Helpers.GeneralHelpers.Exactmatch(item.MovementTypeID, MovementTypeID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.StockLocationID, StockLocationID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderNo, PurchaseOrderNo) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then
+              newItem = item
+              Exit For
+            End If
+          Else
+            ' For a complete entry the two dates must always match exactly. A filter the entry was
+            ' loaded without accepts any request value, while a filter it was loaded with must
+            ' equal the request's. Example: an entry with ClientID Nothing serves a request for
+            ' ClientID 5, but an entry with ClientID 5 is skipped for a request with ClientID
+            ' Nothing.
+            If Not Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
+            If Not Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
+            If item.AddedByUID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.AddedByUID, AddedByUID) Then Continue For
+            If item.ClientID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
+            ' A cached False accepts either request value, while a cached True needs True.
+            If item.IsCurrent AndAlso item.IsCurrent <> IsCurrent Then Continue For
+            If item.IsOurStock AndAlso item.IsOurStock <> IsOurStock Then Continue For
+            If item.LocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then Continue For
+            If item.MovementTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.MovementTypeID, MovementTypeID) Then Continue For
+            If item.ProductID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then Continue For
+            If item.StockLocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.StockLocationID, StockLocationID) Then Continue For
+            If item.StockTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) Then Continue For
+            If item.PurchaseOrderNo IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderNo, PurchaseOrderNo) Then Continue For
+            If item.ProductTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then Continue For
+            newItem = item
+            Exit For
+          End If
+        Next
+
+        ' MasterData is still Nothing only when no entry matched, so the database is queried.
+        If newItem.MasterData Is Nothing Then
+
+          newItem.CacheItemID = Date.Now.Ticks
+          newItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(91)
+          newItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(91)
+          newItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(91)
+
+          Dim dbOperator As New Framework.Connection
+          Dim cmd As SqlClient.SqlCommand
+          Dim da As New SqlClient.SqlDataAdapter
+          Dim dt As New DataTable
+          Dim sqlStart As Long = Date.Now.Ticks
+
+          newItem.Parameters = newItem.SQLParameters
+
+          Try
+            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+            If Not dbOperator.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbOperator.ConnectionError)
+
+            cmd = New SqlClient.SqlCommand With {
+              .Connection = dbOperator.Conn,
+              .CommandType = System.Data.CommandType.StoredProcedure,
+              .CommandTimeout = newItem.QueryTimeout,
+              .CommandText = newItem.ProcName
+            }
+
+            cmd.Parameters.AddRange(newItem.SQLParameters.ToArray)
+
+            da.SelectCommand = cmd
+
+            dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
+
+            Dim rowCount As Integer = dt.Rows.Count
+
+            ' Rows past MaxRows are dropped and IsMaxRows is set, which later limits reuse to
+            ' identical filters. Example: MaxRows 500 with 800 rows returned leaves 500.
+            If rowCount > newItem.MaxRows Then
+              newItem.IsMaxRows = True
+              dt = (From row In dt.AsEnumerable Take CInt(newItem.MaxRows)).CopyToDataTable
+            End If
+
+            newItem.MasterData = dt
+
+            ' Only a successful load reaches this point, so failures are never cached.
+            CacheItemList.Add(newItem)
+
+            newItem.Finalise(AppName, sqlStart)
+
+          Catch ex As SqlClient.SqlException
+            newItem.Finalise(AppName, sqlStart, sqlException:=ex)
+          Catch ex As Exception
+            newItem.Finalise(AppName, sqlStart, ex:=ex)
+          Finally
+            dbOperator?.CloseConn()
+            dbOperator.Dispose()
+            da.Dispose()
+          End Try
+
+          If Not newItem.Success Then Return newItem
+
+        End If
+
+        If newItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
+
+        ' The request's filters are passed to ApplyLinq whether the rows came from the cache or
+        ' the database. A failed load returned earlier and skips this step.
+        Return newItem.ApplyLinq(AddedByUID, ClientID, IsCurrent, IsOurStock, LocationID, MovementTypeID, ProductID, StockLocationID, StockTypeID, PurchaseOrderNo, ProductTypeID)
+
+      Finally
+        ' This runs on every exit, including cache hits where the hourglass was never shown.
+        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+
+  End Class
+
+  Public Class CacheExpiry
+
+  End Class
+
+End Namespace

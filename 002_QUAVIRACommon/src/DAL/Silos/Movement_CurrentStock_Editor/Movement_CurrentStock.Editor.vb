@@ -1,0 +1,196 @@
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Movement_CurrentStock_Editor
+	''' <summary>
+	''' Loads current stock for editing through a stored procedure and keeps each result in this
+	''' instance's cache until it expires.
+	''' </summary>
+	Public Class API
+
+		Friend Property CacheItemList As Collections.Concurrent.BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String
+
+		Public ReadOnly Property CacheExists(id as Long) As Boolean
+		Get
+			' True only when exactly one cached item has this ID; a duplicate ID gives False.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		End Get
+		End Property
+
+    Public Sub New(ByVal appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
+       _appDbCredentials = appDbCredentials
+			CacheItemList = New Collections.Concurrent.BlockingCollection(Of CacheItem)
+			CacheName = "Movement_CurrentStock_Editor"
+    End Sub
+
+		Public Function [Get](Optional CurrentStockID As Integer? = Nothing) As CacheItem
+			Dim cacheItemToReturn As New CacheItem(CurrentStockID)
+				cacheItemToReturn.ProcName = "usp_GetMovement_CurrentStock_Editor"
+			cacheItemToReturn.RootName = "Movement_CurrentStock_Editor"
+			cacheItemToReturn.RootDisplayName = "Movement_CurrentStock_Editor"
+			Dim CheckCreatedDateTime As String = Nothing
+			RENNONOR.LastActivityDateTime = Date.Now
+			Try
+
+        For Each item In From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now
+			  CacheItemList.TryTake(item)
+	   Next
+      ' Latest expiry first, so the most recently loaded matching entry is reused.
+      For Each item In From ci In CacheItemList Order By ci.ExpiryDateTime Descending
+         ' Both branches require an exact CurrentStockID match.
+         If item.IsMaxRows = True Then
+					If GeneralHelpers.ExactMatch(item.CurrentStockID, CurrentStockID) Then
+            cacheItemToReturn = item
+            Exit For
+          End If
+        Else
+					If Not GeneralHelpers.ExactMatch(item.CurrentStockID, CurrentStockID) Then
+						Continue For
+					End If
+          cacheItemToReturn = item
+          Exit For
+        End If
+      Next
+
+				' No cached rows means no entry matched, so the query is run.
+				If cacheItemToReturn.MasterData Is Nothing Then
+          cacheItemToReturn.CacheItemID = Date.Now.Ticks
+          ' Timeout, expiry and row limit are all read with the same key, so they change together.
+          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15230)
+          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15230)
+          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(15230)
+
+          Dim conn As New Framework.Connection
+          Dim sqlCN As SqlClient.SqlCommand
+          Dim da As New SqlClient.SqlDataAdapter
+          Dim dt As New DataTable
+
+          Dim GetItemsStartTicks As Long = Date.Now.Ticks
+          ' Keeps the values this result was loaded with alongside the cached rows.
+          cacheItemToReturn.Parameters = cacheItemToReturn.SQLParameters
+
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            ' A failed open is raised so that it is reported through Finalise like any other
+            ' error.
+            If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+
+            sqlCN = New SqlClient.SqlCommand
+            sqlCN.Connection = conn.Conn
+            sqlCN.CommandType = CommandType.StoredProcedure
+            sqlCN.CommandTimeout = cacheItemToReturn.QueryTimeout
+            sqlCN.CommandText = cacheItemToReturn.ProcName
+            sqlCN.Parameters.AddRange(cacheItemToReturn.SQLParameters.ToArray)
+            da.SelectCommand = sqlCN
+
+            dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
+            ' With MaxRows 1000 and 1200 rows returned, the first 1000 are kept and the item is
+            ' flagged. If MaxRows is 0, CopyToDataTable gets no rows and throws, so the load is
+            ' reported as failed.
+            If dt.Rows.Count > cacheItemToReturn.MaxRows Then
+              cacheItemToReturn.IsMaxRows = True
+              dt = dt.AsEnumerable.Take(cacheItemToReturn.MaxRows).CopyToDataTable
+            End If
+            cacheItemToReturn.MasterData = dt
+
+            ' Only reached when the fill succeeds, so failed loads are never cached.
+            CacheItemList.Add(cacheItemToReturn)
+            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
+          Catch sqlEX As SqlClient.SqlException
+            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
+          Catch ex As Exception
+            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, ex, Nothing, False)
+          Finally
+            conn?.CloseConn()
+            conn.Dispose()
+            da.Dispose()
+          End Try
+
+          ' A failed load returns without the max-rows notice; the outer Finally still hides the
+          ' hourglass.
+          If cacheItemToReturn.Success = False Then Return cacheItemToReturn
+
+				End If
+
+				' This also runs on a cache hit, so every return of a truncated result notifies
+				' again.
+				If cacheItemToReturn.IsMaxRows Then
+					RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItemToReturn)
+				End If
+        
+				Return cacheItemToReturn
+			Finally
+        ' This runs on cache hits too, even though the hourglass was never shown for them.
+        RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+
+    '======================================================================
+
+		Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+
+	End Class
+
+	Public Class CacheExpiry
+	End Class
+
+	Public Class CacheItem
+    Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+
+		Public Property CurrentStockID As Integer?
+
+		Public ReadOnly Property SQLParameters as List(of SqlClient.SqlParameter)
+			Get
+				Dim params AS new List(of SQLClient.SqlParameter)
+
+				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrentStockID", SqlDbType.Int, ParameterDirection.Input, CurrentStockID))
+
+				return params
+			End Get
+		End Property
+
+		''' <summary>
+		''' Holds the same parameters as SQLParameters.
+		''' </summary>
+		Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+			Get
+				Dim params As new List(Of SqlClient.SqlParameter)
+
+				params.AddRange(SQLParameters)
+
+				return params
+			End Get
+		End Property
+
+		Public Sub New()
+		End Sub
+
+		Public Sub New (CurrentStockID As Integer?)
+			Me.CurrentStockID = CurrentStockID
+		End Sub
+	End Class
+
+	''' <summary>
+	''' Column names of the result rows.
+	''' </summary>
+	Public Module Fields
+    '~~~~~ Alphabetical list of fields.
+
+    Public CLIENTID As String = "CLIENTID"
+    Public CLIENTNAME As String = "CLIENTNAME"
+    Public CURRENTSTOCKID As String = "CURRENTSTOCKID"
+    Public LOCATIONID As String = "LOCATIONID"
+    Public LOCATIONNAME As String = "LOCATIONNAME"
+    Public NOTES As String = "NOTES"
+    Public PRODUCTFULLNAME As String = "PRODUCTFULLNAME"
+    Public PRODUCTID As String = "PRODUCTID"
+    Public STOCKLOCATIONID As String = "STOCKLOCATIONID"
+    Public STOCKLOCATIONNAME As String = "STOCKLOCATIONNAME"
+    Public STOCKQTY As String = "STOCKQTY"
+    Public STOCKTYPEID As String = "STOCKTYPEID"
+
+	End Module
+
+End Namespace

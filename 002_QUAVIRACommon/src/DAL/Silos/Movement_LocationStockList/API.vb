@@ -1,0 +1,221 @@
+Namespace DAL.Silos.Movement_LocationStockList
+''' <summary>
+''' Holds its own cache of loaded lists. Entries are keyed by ProductID and live in a thread-safe
+''' collection shared by all calls on this instance.
+''' </summary>
+Public Class API
+
+  Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+  Public Sub New(ByVal appDbCredentials As Framework.AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "Movement_LocationStockList"
+
+  ''' <summary>
+  ''' True only when exactly one cached item carries the id, so both none and duplicates give False.
+  ''' </summary>
+  Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+    Get
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+
+#Region "Cache Management, Data Entity Retrieval"
+
+  ''' <summary>
+  ''' Retrieve the Movement_LocationStockList list.
+  ''' </summary>
+  Public Function [Get](Optional ByVal ProductID? As Integer = Nothing) As CacheItem
+    ' Starts with no MasterData. Unless a cached match replaces it below, that empty MasterData is
+    ' what triggers the database load.
+    Dim result As New CacheItem(ProductID)
+
+    result.ProcName = "usp_GetMovement_LocationStockList"
+    result.RootName = "Movement_LocationStockList"
+    result.RootDisplayName = "Movement_LocationStockList"
+    Dim tempUserID As String = Nothing
+
+    Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+    Try
+      ' Evict expired cache items.
+      For Each item In CacheItemList.Where(Function(city) city.ExpiryDateTime <= DateTime.Now)
+        Dim expiredItem As CacheItem = Nothing
+        CacheItemList.TryTake(expiredItem)
+      Next
+
+      ' Attempt to retrieve existing latest cache item.
+      For Each item In CacheItemList.OrderByDescending(Function(city) city.ExpiryDateTime)
+        If item.IsMaxRows _
+        AndAlso (
+          Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID)
+          ) Then
+          result = item
+          Exit For
+        Else
+          If Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then
+            result = item
+            Exit For
+          End If
+        End If
+      Next
+
+      ' Retrieve from the DB if required.
+      If result.MasterData Is Nothing Then
+        ' Ticks serve as the cache id. Two loads in the same tick would share an id, and
+        ' CacheExists would then report False for it.
+        result.CacheItemID = DateTime.Now.Ticks
+
+        ' All three settings use the same key; change them together.
+        result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17946)
+        result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17946)
+        result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17946)
+
+        Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
+          Dim cmd As SqlClient.SqlCommand
+          Dim dt As New DataTable
+
+          Dim startDate As Long = DateTime.Now.Ticks
+
+          result.Parameters = result.SQLParameters
+
+          Try
+            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
+            End If
+
+            cmd = New SqlClient.SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = result.QueryTimeout
+
+            ' Add parameters, ready to execute.
+            cmd.CommandText = result.ProcName
+
+            cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+
+            '' Execute query.
+            da.SelectCommand = cmd
+            dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
+
+            ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!
+            If dt.Rows.Count > result.MaxRows Then
+              result.IsMaxRows = True
+              dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+            End If
+
+            result.MasterData = dt
+
+            ' Add the master data to the cache store.
+            CacheItemList.Add(result)
+
+            ' Finalise data access operation.
+            result.Finalise(tempUserID, startDate, Nothing, Nothing, Nothing, False)
+          Catch ex As SqlClient.SqlException
+            result.Finalise(tempUserID, startDate, Nothing, Nothing, ex, False)
+          Catch ex As Exception
+            result.Finalise(tempUserID, startDate, Nothing, ex, Nothing, False)
+          Finally
+            If conn IsNot Nothing Then
+              conn.CloseConn()
+            End If
+          End Try
+        End Using
+
+        ' On failure, return before the max-rows handler so the caller sees the error through
+        ' Success.
+        If Not result.Success Then
+          Return result
+        End If
+      End If
+
+      If result.IsMaxRows Then
+        Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+      End If
+
+      Return result
+    Finally
+      ' Runs on every exit, including cache hits where the hourglass was never shown.
+      Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+  End Function
+
+#End Region
+
+End Class
+
+''' <summary>
+''' The filter values here serve as both the cache match key and the procedure parameters.
+''' </summary>
+Public Class CacheItem
+  Inherits Framework.CacheItem
+
+  Public Property ProductID As Integer?
+
+  Public Overloads ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
+    Get
+      Dim result As New List(Of SqlClient.SqlParameter)
+
+      result.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+
+      Return result
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' At present the same parameters as SQLParameters.
+  ''' </summary>
+  Public Overloads ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+    Get
+      Dim result As New List(Of SqlClient.SqlParameter)
+
+      result.AddRange(SQLParameters)
+
+      Return result
+    End Get
+  End Property
+
+#Region "CRUD"
+
+  Public Sub New()
+    ' Default constructor.
+  End Sub
+
+  Public Sub New(ByVal ProductID As Integer?)
+    Me.ProductID = ProductID
+  End Sub
+
+#End Region
+
+End Class
+
+''' <summary>
+''' Each constant's value is its own name as text.
+''' </summary>
+Public Module Fields
+
+  Public CURRENTSTOCKQTY As String = "CURRENTSTOCKQTY"
+  Public DAYSSINCELASTSALE As String = "DAYSSINCELASTSALE"
+  Public ISOURLOCATION As String = "ISOURLOCATION"
+  Public LOCATIONID As String = "LOCATIONID"
+  Public LOCATIONNAME As String = "LOCATIONNAME"
+  Public NETSTOCKQTY As String = "NETSTOCKQTY"
+  Public PENDINGSALEQTY As String = "PENDINGSALEQTY"
+  Public PRODUCTFULLNAME As String = "PRODUCTFULLNAME"
+  Public PRODUCTID As String = "PRODUCTID"
+  Public SALESDAYS As String = "SALESDAYS"
+  Public STOCKLOCATIONNAME As String = "STOCKLOCATIONNAME"
+  Public STOCKTYPEID As String = "STOCKTYPEID"
+  Public STOCKTYPENAME As String = "STOCKTYPENAME"
+  Public ISBONDED As String = "ISBONDED"
+
+End Module
+
+End Namespace

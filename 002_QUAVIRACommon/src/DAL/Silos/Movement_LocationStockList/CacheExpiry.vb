@@ -1,0 +1,8 @@
+Namespace DAL.Silos.Movement_LocationStockList
+''' <summary>
+''' Has no members; expiry is read from each item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,98 @@
+Option Strict On
+Option Explicit On
+Option Infer Off
+
+Imports QUAVIRA.Common.Extensions
+Imports QUAVIRA.Common.DAL.Extensions
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.Data.SqlClient
+Imports System.Text
+
+Namespace DAL.Silos.Movement_PopulateSalesOrderStock
+
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+
+    Friend Property CacheItemList() As System.Collections.Concurrent.BlockingCollection(Of CacheItem) = New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+
+    Friend Property CacheName() As String = "Movement_PopulateSalesOrderStock"
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public Function Execute(Optional SalesOrderID As Int32? = Nothing) As ProcResult
+
+        Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
+        Dim errorMessage As String = Nothing
+
+        RENNONOR.LastActivityDateTime = DateTime.Now
+
+        Try
+            ' Create parameters
+            params.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+
+            Dim result As New ProcResult With {
+                .ProcName = "usp_ProcessMovement_PopulateSalesOrderStock",
+                .RootName = "Movement_PopulateSalesOrderStock",
+                .Parameters = params,
+                .ProcType = Constants.Enums.ProcType.PROCESS
+            }
+
+            ' Create and open the database connection and then create command
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim conn As New Connection()
+            Dim cmd As New SqlCommand()
+            Dim startTime As Long = DateTime.Now.Ticks
+
+            Try
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13165)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(params.ToArray())
+
+                _infoMessage = New StringBuilder()
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                ' Execute the command
+                cmd.ExecuteNonQuery()
+                result.Finalise(errorMessage, startTime)
+
+            Catch ex As SqlException
+                result.Finalise(errorMessage, startTime, , , ex)
+            Catch ex As Exception
+                result.Finalise(errorMessage, startTime, , ex)
+            Finally
+                result.Information = _infoMessage
+                If Not cmd.Connection Is Nothing Then
+                    RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                End If
+                CacheExpiry.ExpireProcessRelatedCache()
+                If Not conn Is Nothing Then conn.CloseConn()
+                conn.Dispose()
+
+            End Try
+            Return result
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,136 @@
+Option Strict On
+Option Explicit On
+Option Infer Off
+
+Imports System.Text
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Movement_PurchaseStockReturn
+
+  ''' <summary>
+  ''' Runs usp_ProcessMovement_PurchaseStockReturn and returns a ProcResult with its outcome and the
+  ''' server's info messages.
+  ''' </summary>
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+
+#Region "Silo Cache"
+
+    Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Movement_PurchaseStockReturn"
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' True only when exactly one cached item has this id, so a duplicate id gives False.
+        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#End Region
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' Failures while connecting or running the procedure are recorded in the returned ProcResult
+    ''' instead of being thrown.
+    ''' </summary>
+    Public Function Execute(Optional ByVal Notes As String = Nothing, Optional ByVal PurchaseOrderLineID As Integer? = Nothing, Optional ByVal ReturnQty As Decimal? = Nothing, Optional ByVal ReturnStockLocationID As Integer? = Nothing, Optional ByVal RotationNo As String = Nothing) As ProcResult
+
+      Dim presult As ProcResult
+      Dim sqlparams As New List(Of SqlParameter)
+      Dim errorMessagePrefix As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+
+        'add all the sql params
+        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ReturnQty", SqlDbType.Decimal, ParameterDirection.Input, ReturnQty))
+        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ReturnStockLocationID", SqlDbType.Int, ParameterDirection.Input, ReturnStockLocationID))
+        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+
+        'create a proc result
+        presult = New ProcResult() With {.ProcName = "usp_ProcessMovement_PurchaseStockReturn", .RootName = "Movement_PurchaseStockReturn", .Parameters = sqlparams, .ProcType = Constants.Enums.ProcType.PROCESS}
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+
+        Dim oConn As New Connection()
+        Dim oComm As New SqlCommand
+        ' Taken before connecting, so any duration measured from it includes the connect time. One
+        ' second is 10,000,000 ticks.
+        Dim startedticks As Long = DateTime.Now.Ticks
+
+        Try
+
+          If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(oConn.ConnectionError)
+          End If
+
+          oComm.Connection = oConn.Conn
+          oComm.CommandType = CommandType.StoredProcedure
+          oComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(225)
+
+          oComm.CommandText = presult.ProcName
+
+          'add the parameters to the params collection
+          oComm.Parameters.AddRange(sqlparams.ToArray)
+          _infoMessage = New StringBuilder()
+          ' Attached before executing so that every info message the procedure raises is
+          ' collected, one line each.
+          AddHandler oComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+          'execute the command
+          oComm.ExecuteNonQuery()
+
+          presult.Finalise(errorMessagePrefix, startedticks, Nothing, Nothing, Nothing, False)
+
+        Catch ex As SqlException
+          presult.Finalise(errorMessagePrefix, startedticks, Nothing, Nothing, ex, False)
+
+        Catch ex As Exception
+          presult.Finalise(errorMessagePrefix, startedticks, Nothing, ex, Nothing, False)
+
+        Finally
+          presult.Information = _infoMessage
+          ' Connection is still Nothing if opening failed, and RemoveHandler would then throw.
+          If oComm.Connection IsNot Nothing Then
+            RemoveHandler oComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          End If
+
+          ' Runs on success and on failure alike. This resolves to the CacheExpiry in this
+          ' namespace, which is the shorter return list.
+          CacheExpiry.ExpireProcessRelatedCache()
+
+          If oConn IsNot Nothing Then
+            oConn.CloseConn()
+          End If
+
+          oConn.Dispose()
+
+        End Try
+
+      Finally
+        ' Placed in the outer Finally so the hourglass is hidden even if the inner block throws.
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+      'return the proc result
+      Return presult
+
+    End Function
+
+    Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As SqlInfoMessageEventArgs)
+      _infoMessage.AppendLine(e.Message)
+    End Sub
+
+  End Class
+
+End Namespace

@@ -1,0 +1,118 @@
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Models.SysSecurity
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Constants
+
+
+Namespace DAL.Silos.Movement_SaleStockDispatch
+	''' <summary>
+	''' Runs usp_ProcessMovement_SaleStockDispatch for one dispatch, using the credentials given at
+	''' construction.
+	''' </summary>
+	Public Class API
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+		Private _infoMessage As StringBuilder
+
+		Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "Movement_SaleStockDispatch"
+
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+
+		''' <summary>
+		''' True only when exactly one cached item has this id; none or duplicates give False.
+		''' </summary>
+		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+
+			Get
+				Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+			End Get
+		End Property
+
+		''' <summary>
+		''' IsSaleProcess defaults to Nothing, which for a Boolean is False, not null.
+		''' </summary>
+		Public Function Execute(Optional DispatchQty As Decimal? = Nothing, Optional DispatchStockLocationID As Int32? = Nothing, Optional IsSaleProcess As Boolean = Nothing, Optional Notes As String = Nothing, Optional SalesOrderID As Int32? = Nothing, Optional SalesOrderLineID As Int32? = Nothing) As ProcResult
+			Dim pList As New List(Of SqlParameter)
+			Dim cacheKey As String = Nothing
+
+			'Update LastActivityDateTime so we know when we last used an API. (May not have asked for any data from the SS).
+			RENNONOR.LastActivityDateTime = DateTime.Now
+			Try
+
+				pList.Add(ParameterHelper.CreateParameter("DispatchQty", SqlDbType.Decimal, ParameterDirection.Input, DispatchQty))
+				pList.Add(ParameterHelper.CreateParameter("DispatchStockLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchStockLocationID))
+				pList.Add(ParameterHelper.CreateParameter("IsSaleProcess", SqlDbType.Bit, ParameterDirection.Input, IsSaleProcess))
+				pList.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+				' InputOutput, so the procedure can hand back the order id, which is read after
+				' execution.
+				pList.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+				pList.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+
+				Dim result As New ProcResult With {
+					.ProcName = "usp_ProcessMovement_SaleStockDispatch",
+					.RootName = "Movement_SaleStockDispatch",
+					.Parameters = pList,
+					.ProcType = Enums.ProcType.PROCESS
+				}
+
+				RENNONOR.ShowDALHourGlass?.Invoke()
+
+				Dim DBConn As New Connection
+				Dim SQLCmd As New SqlCommand
+				Dim DateTimeStartTicks As Long = DateTime.Now.Ticks
+				Try
+					Dim isConnected As Boolean = DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
+					If Not isConnected Then
+						Throw New Exception(DBConn.ConnectionError)
+					End If
+					SQLCmd.Connection = DBConn.Conn
+					SQLCmd.CommandType = CommandType.StoredProcedure
+					SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(226)
+					SQLCmd.CommandText = result.ProcName
+					SQLCmd.Parameters.AddRange(pList.ToArray)
+					' A fresh buffer on each call keeps one call's server messages out of the next
+					' call's result.
+					_infoMessage = New StringBuilder()
+					AddHandler SQLCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+					SQLCmd.ExecuteNonQuery()
+					' A null order id becomes Nothing rather than failing the Int32? cast.
+					If SQLCmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+						result.ReturnValue = Nothing
+					Else
+						result.ReturnValue = CType(SQLCmd.Parameters("@SalesOrderID").Value, Int32?)
+					End If
+
+					result.Finalise(cacheKey, DateTimeStartTicks, Nothing, Nothing, Nothing, False)
+				Catch ex2 As SqlClient.SqlException
+					result.Finalise(cacheKey, DateTimeStartTicks, Nothing, Nothing, ex2, False)
+				Catch ex As Exception
+					result.Finalise(cacheKey, DateTimeStartTicks, Nothing, ex, Nothing, False)
+				Finally
+					' Runs on success or failure, so server messages and cache expiry happen
+					' either way.
+					result.Information = _infoMessage
+					If SQLCmd.Connection IsNot Nothing Then RemoveHandler SQLCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+					CacheExpiry.ExpireProcessRelatedCache()
+					If DBConn IsNot Nothing Then DBConn.CloseConn()
+					DBConn.Dispose()
+				End Try
+				Return result
+			Finally
+				' The outer Finally hides the hourglass even if building the parameters throws.
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+
+		Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+			_infoMessage.AppendLine(e.Message)
+		End Sub
+
+	End Class
+End Namespace

@@ -1,0 +1,165 @@
+Imports System.Collections.Concurrent
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Movement_StockMove
+''' <summary>
+''' Runs usp_ProcessMovement_StockMove for one stock move and returns a ProcResult. Failures from
+''' opening the connection onward are recorded in the result rather than thrown.
+''' </summary>
+Public Class API
+	Private ReadOnly _appDbCredentials As AppDBCredentials
+	Private _infoMessage As StringBuilder
+	Friend Property CacheItemList() As New BlockingCollection(Of CacheItem)
+	Friend Property CacheName() As String
+	''' <summary>
+	''' True only when exactly one cached item has this id; no match and a duplicate id both give
+	''' False.
+	''' </summary>
+	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+		Get
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+
+	Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+		CacheName = "Movement_StockMove"
+		_appDbCredentials = appDbCredentials
+	End Sub
+
+	''' <summary>
+	''' Any argument may be left as Nothing, and none is checked here, so the stored procedure
+	''' decides which values are required.
+	''' </summary>
+	Public Function Execute(Optional ByVal ClientID As Integer? = Nothing, _
+	 Optional ByVal FromStockLocationID As Integer? = Nothing, _
+	 Optional ByVal Notes As String = Nothing, _
+	 Optional ByVal ProductID As Integer? = Nothing, _
+	 Optional ByVal StockQty As Decimal? = Nothing, _
+	 Optional ByVal StockTypeID As Integer? = Nothing, _
+	 Optional ByVal ToStockLocationID As Integer? = Nothing) As ProcResult
+
+		Dim Parameters As New List(Of SqlClient.SqlParameter)
+		' Stays Nothing for the whole call and is passed unchanged to every Finalise.
+		Dim PreviousProcName As String = Nothing
+		RENNONOR.LastActivityDateTime = Date.Now
+
+		Try
+
+			'Set the parameters...
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("FromStockLocationID", SqlDbType.Int, ParameterDirection.Input, FromStockLocationID))
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+			' InputOutput so the procedure can send the product id back; it is read after
+			' execution.
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("StockQty", SqlDbType.Decimal, ParameterDirection.Input, StockQty))
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ToStockLocationID", SqlDbType.Int, ParameterDirection.Input, ToStockLocationID))
+
+			'Set the return object...
+			Dim retObject As New ProcResult With { _
+				.ProcName = "usp_ProcessMovement_StockMove", _
+				.RootName = "Movement_StockMove", _
+				.Parameters = Parameters, _
+				.ProcType = DAL.Constants.Enums.ProcType.PROCESS _
+			}
+
+			'Show the global hour glass whilst in the data layer...
+			If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
+
+			'Create a new connection and an instance of a command object...
+			Dim oDBConn As New Connection
+			Dim oDBComm As New SqlClient.SqlCommand
+
+			'Get ticks in order to start a stopwatch for timing the process...
+			Dim milliseconds As Long = Date.Now.Ticks
+
+			Try
+
+				'Try opening the connection...
+				If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					' Turns an open failure into an exception so the general catch records the
+					' connection error text in the result.
+					Throw New Exception(oDBConn.ConnectionError)
+				End If
+
+				'Set the command for execution...
+				oDBComm.Connection = oDBConn.Conn
+				oDBComm.CommandType = CommandType.StoredProcedure
+				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(230)
+				oDBComm.CommandText = retObject.ProcName
+
+				'Add the parameter collection...
+				oDBComm.Parameters.AddRange(Parameters.ToArray())
+
+				'Add the info message delegate...
+				_infoMessage = New StringBuilder
+				' The handler writes to an instance field, so two calls on the same instance must
+				' not overlap.
+				AddHandler oDBComm.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+
+				'Execute the stored procedure...
+				oDBComm.ExecuteNonQuery()
+
+				'GET THE OUTPUT PARAMETER VALUE(S)...
+				If oDBComm.Parameters("@ProductID").Value Is DBNull.Value Then
+					' A NULL output becomes Nothing instead of failing the conversion to Integer?.
+					retObject.ReturnValue = Nothing
+				Else
+					retObject.ReturnValue = CType(oDBComm.Parameters("@ProductID").Value, Integer?)
+				End If
+
+				'Finalise the result...
+				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, Nothing, False)
+
+			Catch ex As SqlClient.SqlException
+
+				'Finalise the result with any error...
+				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, ex, False)
+
+			Catch ex As Exception
+
+				'Finalise the result with any error...
+				retObject.Finalise(PreviousProcName, milliseconds, Nothing, ex, Nothing, False)
+
+			Finally
+
+				'Set the proc info message...
+				retObject.Information = _infoMessage
+
+				'Remove the info message delegate (if we have a connection)
+				If oDBComm.Connection IsNot Nothing Then RemoveHandler oDBComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+				'Expire the cache irrespective of what happens with the SP...
+				CacheExpiry.ExpireProcessRelatedCache()
+
+				'Safely close and dispose of the connection...
+				If oDBConn IsNot Nothing Then oDBConn.CloseConn()
+				oDBConn.Dispose()
+
+			End Try
+
+			' Also reached after a failure in the inner block, so callers must check the result
+			' for errors. A failure while building the parameters still throws.
+			Return retObject
+
+		Finally
+
+			'Hide the global hiurglass...
+			If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
+
+		End Try
+
+	End Function
+
+	Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+
+		_infoMessage.AppendLine(e.Message)
+
+	End Sub
+
+End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace DAL.Silos.Movement_WineSearcherReport
+''' <summary>
+''' Declares no members, so it carries no state or behaviour.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,123 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Overnight
+
+   Public Class API
+
+#Region "Private Non-Shared Properties"
+
+      Private ReadOnly _appDbCredentials As AppDBCredentials
+
+      Private _infoMessage As StringBuilder
+
+#End Region
+
+#Region "Cache Properties"
+
+      Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+
+      Friend Property CacheName As String = "Overnight"
+
+      Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+         Get
+            ' True only when exactly one item has this id. No match and duplicates both give
+            ' False; for example, two items with id 7 return False.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+         End Get
+      End Property
+
+#End Region
+
+
+      ' Constructors
+
+      Public Sub New(appDbCredentials As AppDBCredentials)
+         _appDbCredentials = appDbCredentials
+      End Sub
+
+
+      Public Function Execute() As ProcResult
+         Dim a_ProcResult As ProcResult
+         Dim SqlParameterList As New List(Of SqlParameter)
+
+         Dim a_ScalarValue As String = Nothing
+
+         RENNONOR.LastActivityDateTime = DateTime.Now
+         Try
+            a_ProcResult = New ProcResult With {.ProcName = "usp_System_ProcessOvernight", .RootName = "Overnight", .Parameters = SqlParameterList, .ProcType = Constants.Enums.ProcType.PROCESS}
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            Dim a_I_Connection = New Framework.Connection
+            Dim objComm As New SqlClient.SqlCommand
+
+            Dim a_StartTicks As Long = DateTime.Now.Ticks
+            Try
+               If Not a_I_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                  ' A failed open is raised as a plain Exception, so it reaches the general
+                  ' handler carrying the connection error text.
+                  Throw New Exception(a_I_Connection.ConnectionError)
+               End If
+
+               objComm.Connection = a_I_Connection.Conn
+               objComm.CommandType = CommandType.StoredProcedure
+               objComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20223)
+               objComm.CommandText = a_ProcResult.ProcName
+               objComm.Parameters.AddRange(SqlParameterList.ToArray())
+
+               ' Initialise the StringBuilder so we collect any InfoMessages, then hook up a method to handle the event
+               _infoMessage = New StringBuilder()
+               ' The handler is attached before ExecuteNonQuery so that messages raised during the
+               ' run are captured. The builder is created fresh on each run.
+               AddHandler objComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+               ' Run the proc
+               objComm.ExecuteNonQuery()
+
+               a_ProcResult.Finalise(a_ScalarValue, a_StartTicks, Nothing, Nothing, Nothing, False)
+            Catch e As SqlClient.SqlException
+               ' SqlException must be caught before Exception, or the general handler would take
+               ' it. Server errors go in the fifth Finalise argument and other errors in the
+               ' fourth.
+               a_ProcResult.Finalise(a_ScalarValue, a_StartTicks, Nothing, Nothing, e, False)
+            Catch e As Exception
+               a_ProcResult.Finalise(a_ScalarValue, a_StartTicks, Nothing, e, Nothing, False)
+            Finally
+               ' Store any InfoMessage(s) before we unhook the method
+               a_ProcResult.Information = _infoMessage
+
+               ' Connection is still Nothing when OpenConn fails, so the handler is removed only
+               ' when one was attached.
+               If objComm.Connection IsNot Nothing Then
+                  RemoveHandler objComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+               End If
+
+               ' Clear all cache groups allowing new values to be calculated
+               CacheExpiry.ExpireProcessRelatedCache()
+
+               If a_I_Connection IsNot Nothing Then a_I_Connection.CloseConn()
+               a_I_Connection.Dispose()
+            End Try
+
+            Return a_ProcResult
+         Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+         End Try
+      End Function
+
+#Region "Events Handlers"
+
+      Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+         ' Add each message to the StringBuilder
+         _infoMessage.AppendLine(e.Message)
+      End Sub
+
+#End Region
+
+   End Class
+
+End Namespace

@@ -1,0 +1,17 @@
+Namespace DAL.Silos.PermissionType
+''' <summary>
+''' Permission-type field names; each string is spelled exactly as its member name.
+''' </summary>
+Public Module Fields
+  Public ADMINNAME As String = "ADMINNAME"
+  Public ISNOTREADONLY As String = "ISNOTREADONLY"
+  Public PERMISSIONTYPEID As String = "PERMISSIONTYPEID"
+  Public PERMISSIONTYPENAME As String = "PERMISSIONTYPENAME"
+
+  Public ISNOTACCESSDENIED As String = "ISNOTACCESSDENIED"
+  Public ISACCESSDENIED As String = "ISACCESSDENIED"
+  Public ISFULLACCESS As String = "ISFULLACCESS"
+  Public ISREADONLY As String = "ISREADONLY"
+
+End Module
+End Namespace

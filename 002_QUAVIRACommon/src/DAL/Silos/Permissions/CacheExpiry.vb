@@ -1,0 +1,11 @@
+Namespace DAL.Silos.Permissions
+''' <summary>
+''' Has no members; creating one has no effect.
+''' </summary>
+Public Class CacheExpiry
+
+    Public Sub New()
+    End Sub
+
+End Class
+End Namespace

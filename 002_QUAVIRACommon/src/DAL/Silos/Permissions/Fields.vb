@@ -1,0 +1,21 @@
+Namespace DAL.Silos.Permissions
+''' <summary>
+''' Result column names for the permissions data. Only USERROLEID is used for filtering in
+''' ApplyLinq.
+''' </summary>
+Public Module Fields
+
+    Public DBUSERID As String = "DBUSERID"
+    Public PERMISSIONTYPEID As String = "PERMISSIONTYPEID"
+    Public PERMISSIONTYPENAME As String = "PERMISSIONTYPENAME"
+    Public SECURITYGROUPID As String = "SECURITYGROUPID"
+    Public SECURITYGROUPNAME As String = "SECURITYGROUPNAME"
+    Public SQLROLENAME As String = "SQLROLENAME"
+    Public USERNAME As String = "USERNAME"
+    Public USERROLEADMINNAME As String = "USERROLEADMINNAME"
+    Public USERROLEID As String = "USERROLEID"
+    Public USERROLENAME As String = "USERROLENAME"
+    Public ISNOTACCESSDENIED As String = "ISNOTACCESSDENIED"
+
+End Module
+End Namespace

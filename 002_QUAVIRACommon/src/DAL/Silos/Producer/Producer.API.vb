@@ -1,0 +1,257 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.Helpers
+
+
+Namespace DAL.Silos.Producer
+''' <summary>
+''' Producer data access: cached lookups plus save and delete through stored procedures.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    ''' <summary>
+    ''' BlockingCollection allows cache entries to be added and taken from several threads.
+    ''' </summary>
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Producer"
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one entry has this ID; two entries with the same ID give
+            ' False.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+
+    ''' <summary>
+    ''' Returns a cached result for this ProducerID when one has not expired, otherwise queries and
+    ''' caches it. Errors are recorded on the returned item, not thrown.
+    ''' </summary>
+    Public Function [Get](Optional ProducerID As Integer? = Nothing) As CacheItem
+        Dim item As New CacheItem(ProducerID)
+        item.ProcName = "usp_GetProducer"
+        item.RootName = "Producer"
+        item.RootDisplayName = "Producer"
+        Dim User As String = Nothing
+
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            'Remove expired items from the cache 
+            For Each obj In (From item1 In CacheItemList Where item1.ExpiryDateTime <= Date.Now)
+                Dim x As CacheItem = Nothing
+                CacheItemList.TryTake(x)
+            Next
+
+            'Try to get this item from the cache
+            For Each obj In (From item1 In CacheItemList Order By item1.ExpiryDateTime Descending)
+                If obj.IsMaxRows Then
+                    If GeneralHelpers.ExactMatch(obj.ProducerID, ProducerID) Then
+                        item = obj
+                        Exit For
+                    End If
+                Else
+                    If GeneralHelpers.ExactMatch(obj.ProducerID, ProducerID) Then
+                        item = obj
+                        Exit For
+                    End If
+
+                End If
+
+            Next
+            ' MasterData is still Nothing only when no cached entry matched, so the database is
+            ' queried.
+            If item.MasterData Is Nothing Then
+                ' Ticks count 100-nanosecond intervals, giving each new cache entry a time-based
+                ' ID.
+                item.CacheItemID = Date.Now.Ticks
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(102)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(102)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(102)
+
+                'Get this item from the database
+                Dim cn1 As New Connection
+                Dim cmd1 As SqlCommand
+                Dim da1 As New SqlDataAdapter
+                Dim dt1 As New DataTable
+                Dim ProcStartTime As Long = Date.Now.Ticks
+                item.Parameters = item.SQLParameters
+
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+                    If Not cn1.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(cn1.ConnectionError)
+                    End If
+
+                    cmd1 = New SqlCommand With {
+                               .Connection = cn1.Conn,
+                               .CommandType = CommandType.StoredProcedure,
+                               .CommandTimeout = item.QueryTimeout,
+                               .CommandText = item.ProcName
+                           }
+                    cmd1.Parameters.AddRange(item.SQLParameters.ToArray)
+                    da1.SelectCommand = cmd1
+
+                    dt1.BeginLoadData()
+                    da1.Fill(dt1)
+                    dt1.EndLoadData()
+
+                    'Check whether the DataTable satifies MaxRows
+                    If dt1.Rows.Count > item.MaxRows Then
+                        item.IsMaxRows = True
+                        ' Keeps only the first MaxRows rows and flags the item, so with MaxRows
+                        ' 500 and 620 rows returned the cached table holds 500 rows.
+                        dt1 = (From dr1 In dt1 Take item.MaxRows).CopyToDataTable
+                    End If
+
+                    'Add the DataTable to the Item and to the CacheItemList
+                    item.MasterData = dt1
+                    ' Added to the cache only after a successful fill, so failed lookups are never
+                    ' cached and are retried on the next call.
+                    CacheItemList.Add(item)
+                    item.Finalise(User, ProcStartTime)
+
+                Catch sqlex As SqlException
+                    item.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                Catch ex As Exception
+                    item.Finalise(User, ProcStartTime, Nothing, ex)
+                Finally
+                    If cn1 IsNot Nothing Then
+                        cn1.CloseConn()
+                    End If
+                    cn1.Dispose()
+                    da1.Dispose()
+                End Try
+                ' A failed lookup returns here and never reaches the max-rows handler.
+                If Not item.Success Then
+                    Return item
+                End If
+            End If
+
+            ' Runs for cache hits too, so the host is told about truncation every time a capped
+            ' result is served.
+            If item.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+            Return item
+        Finally
+            ' Runs on every exit, including cache hits where the hourglass was never shown.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Saves a producer and returns the outcome with the ProducerID the procedure wrote back.
+    ''' Errors are recorded on the result, not thrown.
+    ''' </summary>
+    Public Function Save(IsActive As Boolean, ProducerID As Integer?, ProducerName As String, Notes As String) As ProcResult
+        Dim sqlparams As New List(Of SqlParameter)
+        Dim User As String = Nothing
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            ' InputOutput so the procedure can write back the ProducerID, which becomes the
+            ' ReturnValue.
+            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.InputOutput, ProducerID))
+            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerName", SqlDbType.VarChar, ParameterDirection.Input, ProducerName))
+            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+
+            Dim proc As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = sqlparams, .ProcType = ProcType.SAVE}
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection
+            Dim cmd As SqlCommand
+            Dim ProcStartTime As Long = Date.Now.Ticks
+
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+
+                cmd = New SqlCommand With {
+                    .Connection = cn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(306),
+                    .CommandText = proc.ProcName
+                }
+                cmd.Parameters.AddRange(sqlparams.ToArray)
+                cmd.ExecuteNonQuery()
+                ' Without this check the cast below would throw a less specific error when the
+                ' procedure leaves the output empty.
+                If cmd.Parameters("@ProducerID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for ProducerID")
+                Else
+                    proc.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
+                End If
+                proc.Finalise(User, ProcStartTime)
+            Catch sqlex As SqlException
+                proc.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+            Catch ex As Exception
+                proc.Finalise(User, ProcStartTime, Nothing, ex)
+            Finally
+                ' Runs in Finally, so related cached data is cleared even when the save fails.
+                CacheExpiry.ExpireSaveRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return proc
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Deletes a producer. Errors are recorded on the returned result, not thrown.
+    ''' </summary>
+    Public Function Delete(ProducerID As Integer?) As ProcResult
+        Dim sqlparams As New List(Of SqlParameter)
+        Dim User As String = Nothing
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+
+            Dim proc As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = sqlparams, .ProcType = ProcType.DELETE}
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim cn As New Connection
+            Dim cmd As SqlCommand
+            Dim ProcStartTime As Long = Date.Now.Ticks
+
+            Try
+                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(cn.ConnectionError)
+                End If
+
+                cmd = New SqlCommand With {
+                    .Connection = cn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20),
+                    .CommandText = proc.ProcName
+                }
+                cmd.Parameters.AddRange(sqlparams.ToArray)
+                cmd.ExecuteNonQuery()
+
+                proc.Finalise(User, ProcStartTime)
+            Catch sqlex As SqlException
+                proc.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+            Catch ex As Exception
+                proc.Finalise(User, ProcStartTime, Nothing, ex)
+            Finally
+                ' Runs in Finally, so related cached data is cleared even when the delete fails.
+                CacheExpiry.ExpireDeleteRelatedCache()
+                If cn IsNot Nothing Then cn.CloseConn()
+                cn.Dispose()
+            End Try
+            Return proc
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+End Class
+End Namespace

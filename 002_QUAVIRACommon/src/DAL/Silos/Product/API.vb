@@ -1,0 +1,344 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Product
+
+Public Class API
+
+	Private ReadOnly _appDbCredentials As AppDBCredentials
+
+	Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+	Friend Property CacheName As String = "Product"
+
+#Region " Constructors "
+	Public Sub New(appDbCredentials As AppDBCredentials)
+		_appDbCredentials = appDbCredentials
+	End Sub
+#End Region
+
+	Public ReadOnly Property CacheExists(id As Long) As Boolean
+		Get
+			' Exactly one match is required, so duplicate CacheItemID values make this report
+			' False.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+
+	Public Function [Get](Optional ByVal ProductID As Integer? = Nothing) As CacheItem
+
+		Dim nci As New CacheItem(ProductID)
+		nci.ProcName = "usp_GetProduct"
+		nci.RootName = "Product"
+		nci.RootDisplayName = "Product"
+
+		Dim ErrorInfo As String = Nothing
+
+		' Activity is stamped before the cache lookup, so cache hits also count as activity.
+		RENNONOR.LastActivityDateTime = Date.Now
+
+		Try
+			For Each item In CacheItemList.Where(Function(c) c.ExpiryDateTime <= Date.Now)
+				CacheItemList.TryTake(item)
+			Next
+
+			' Newest expiry first, so the most recently cached match for this ProductID wins. Both
+			' branches take the same match whether or not the item was truncated.
+			For Each item In CacheItemList.OrderByDescending(Function(c) c.ExpiryDateTime)
+				If item.IsMaxRows Then
+					If ExactMatch(item.ProductID, ProductID) Then
+						nci = item
+						Exit For
+					End If
+				ElseIf ExactMatch(item.ProductID, ProductID) Then
+					nci = item
+					Exit For
+				End If
+			Next
+
+			If nci.MasterData Is Nothing Then
+
+				' The ID comes from the clock ticks. Two items created within the same tick would
+				' share an ID and break CacheExists.
+				nci.CacheItemID = Date.Now.Ticks
+				nci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(103)
+				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(103)
+				nci.MaxRows = RENNONOR.DataLayer.GetMaxRows(103)
+
+				Dim dataLayerConn As New Connection
+				Dim sqlCmd As SqlCommand
+				Dim da As New SqlDataAdapter
+				Dim dt As New DataTable
+				Dim timerCounter As Long = Date.Now.Ticks
+
+				nci.Parameters = nci.SQLParameters
+
+				Try
+
+					RENNONOR.ShowDALHourGlass?.Invoke()
+
+					' A failed open is raised as an exception so that Finalise records the
+					' connection error on the result.
+					If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+
+					sqlCmd = New SqlCommand With {
+						.Connection = dataLayerConn.Conn,
+						.CommandType = CommandType.StoredProcedure,
+						.CommandTimeout = nci.QueryTimeout,
+						.CommandText = nci.ProcName
+						}
+					sqlCmd.Parameters.AddRange(nci.SQLParameters.ToArray)
+
+					da.SelectCommand = sqlCmd
+
+					dt.BeginLoadData
+					da.Fill(dt)
+					dt.EndLoadData
+
+					Dim rowsReturned As Integer = dt.Rows.Count
+
+					' Rows beyond MaxRows are dropped and IsMaxRows is set. For example, with
+					' MaxRows 500 and 650 rows returned, the first 500 are kept. If MaxRows is 0
+					' or less, Take yields no rows and CopyToDataTable throws, which lands in the
+					' general catch.
+					If rowsReturned > nci.MaxRows Then
+						nci.IsMaxRows = True
+						dt = dt.AsEnumerable.Take(nci.MaxRows).CopyToDataTable
+					End If
+
+					nci.MasterData = dt
+
+					' The item is cached only after a successful fill, so failed queries are never
+					' served from the cache.
+					CacheItemList.Add(nci)
+
+					nci.Finalise(ErrorInfo, timerCounter, Nothing)
+
+				Catch ex As SqlException
+					nci.Finalise(ErrorInfo, timerCounter, Nothing, , ex)
+				Catch ex As Exception
+					nci.Finalise(ErrorInfo, timerCounter, Nothing, ex)
+				Finally
+					If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
+					dataLayerConn.Dispose()
+					da.Dispose()
+				End Try
+
+				' Failures return before HandleDALIsMaxRows runs, and the outer Finally still
+				' hides the busy indicator.
+				If Not nci.Success Then
+					Return nci
+				End If
+
+			End If
+
+			' The flag is stored on the cached item, so the handler also fires on cache hits, not
+			' only on fresh queries.
+			If nci.IsMaxRows Then
+				RENNONOR.HandleDALIsMaxRows?.Invoke(nci)
+			End If
+
+			Return nci
+
+		Finally
+			' This runs on every exit, including cache hits and early returns, even when
+			' ShowDALHourGlass was never invoked.
+			RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+
+	End Function
+
+	Public Function Save(
+			ByVal ColourID As Integer?,
+			ByVal IsActive As Boolean,
+			ByVal ProducerID As Integer?,
+			ByVal ProductCategoryID As Integer?,
+			ByVal ProductCode As String,
+			ByVal ProductID As Integer?,
+			ByVal ProductName As String,
+			ByVal ProductStrength As Decimal?,
+			ByVal ProductSubCategoryID As Integer?,
+			ByVal ProductTypeID As Integer?,
+			ByVal ProductVolume As Decimal?,
+			ByVal ProductWeight As Decimal?,
+			ByVal RegionID As Integer?,
+			ByVal VATTypeID As Integer?,
+			ByVal Vintage As Integer?) As ProcResult
+
+		'@ColourID int - Input
+		'@IsActive bit - Input
+		'@ProducerID int - Input
+		'@ProductCategoryID int - Input
+		'@ProductCode varchar(255) - Input
+		'@ProductID int - InputOutput
+		'@ProductName varchar(255) - Input
+		'@ProductStrength decimal(18, 2) - Input
+		'@ProductSubCategoryID int - Input
+		'@ProductTypeID int - Input
+		'@ProductVolume decimal(18, 2) - Input
+		'@ProductWeight decimal(18, 2) - Input
+		'@RegionID int - Input
+		'@VATTypeID int - Input
+		'@Vintage int - Input
+
+		Dim sqlParams As New List(Of SqlParameter)
+
+		Dim ErrorInfo As String = Nothing
+
+		RENNONOR.LastActivityDateTime = Date.Now
+
+		Try
+			sqlParams.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+			sqlParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductCode", SqlDbType.VarChar, ParameterDirection.Input, ProductCode))
+			' ProductID is sent in and read back after the call, and the value read back becomes
+			' ReturnValue.
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductStrength", SqlDbType.Decimal, ParameterDirection.Input, ProductStrength))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductVolume", SqlDbType.Decimal, ParameterDirection.Input, ProductVolume))
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductWeight", SqlDbType.Decimal, ParameterDirection.Input, ProductWeight))
+			sqlParams.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+			sqlParams.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, VATTypeID))
+			sqlParams.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
+
+			Dim _ProcResult As New ProcResult With {
+				.ProcName = "usp_SaveProduct",
+				.RootName = "Product",
+				.Parameters = sqlParams,
+				.ProcType = ProcType.SAVE
+				}
+
+			' The indicator is shown only after the parameters are built. If building them throws,
+			' the outer Finally still calls Hide.
+			RENNONOR.ShowDALHourGlass?.Invoke()
+
+			Dim dataLayerConn As New Connection
+			Dim cmd As SqlCommand
+			Dim timerCounter As Long = Date.Now.Ticks
+
+			Try
+				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+
+				cmd = New SqlCommand With {
+					.Connection = dataLayerConn.Conn,
+					.CommandType = CommandType.StoredProcedure,
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(307),
+					.CommandText = _ProcResult.ProcName
+				}
+
+				cmd.Parameters.AddRange(sqlParams.ToArray)
+				cmd.ExecuteNonQuery()
+
+				' Add any output variables to the .ReturnValue property if required
+				If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
+					' A null output is treated as a failure, so the caller never receives a
+					' success without an ID.
+					Throw New Exception("No value was returned for ProductID")
+				Else
+					_ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
+				End If
+
+				_ProcResult.Finalise(ErrorInfo, timerCounter, Nothing)
+
+			Catch ex As SqlException
+				_ProcResult.Finalise(ErrorInfo, timerCounter, , , ex)
+
+			Catch ex As Exception
+				_ProcResult.Finalise(ErrorInfo, timerCounter, , ex)
+
+			Finally
+				' Save-related cache is expired in Finally, so it runs even when the save fails.
+				CacheExpiry.ExpireSaveRelatedCache()
+
+				If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
+				dataLayerConn.Dispose()
+
+			End Try
+
+			Return _ProcResult
+
+		Finally
+			RENNONOR.HideDALHourGlass?.Invoke()
+
+		End Try
+
+	End Function
+
+	Public Function Delete(ProductID As Integer?) As ProcResult
+
+		'@ProductID int - Input
+
+		Dim sqlParams As New List(Of SqlParameter)
+
+		Dim ErrorInfo As String = Nothing
+
+		RENNONOR.LastActivityDateTime = Date.Now
+
+		Try
+			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+
+			Dim _ProcResult As New ProcResult With {
+				.ProcName = "usp_DeleteProduct",
+				.RootName = "Product",
+				.Parameters = sqlParams,
+				.ProcType = ProcType.DELETE
+				}
+
+			RENNONOR.ShowDALHourGlass?.Invoke()
+
+			Dim dataLayerConn As New Connection
+			Dim cmd As SqlCommand
+			Dim timerCounter As Long = Date.Now.Ticks
+
+			Try
+				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+
+				cmd = New SqlCommand With {
+					.Connection = dataLayerConn.Conn,
+					.CommandType = CommandType.StoredProcedure,
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21),
+					.CommandText = _ProcResult.ProcName
+					}
+
+				cmd.Parameters.AddRange(sqlParams.ToArray)
+
+				cmd.ExecuteNonQuery()
+
+				_ProcResult.Finalise(ErrorInfo, timerCounter, Nothing)
+
+			Catch ex As SqlException
+				_ProcResult.Finalise(ErrorInfo, timerCounter, , , ex)
+
+			Catch ex As Exception
+				_ProcResult.Finalise(ErrorInfo, timerCounter, , ex)
+
+			Finally
+				' Delete-related cache is expired in Finally, so it runs even when the delete
+				' fails.
+				CacheExpiry.ExpireDeleteRelatedCache()
+
+				If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
+				dataLayerConn.Dispose()
+
+			End Try
+
+			Return _ProcResult
+
+		Finally
+			RENNONOR.HideDALHourGlass?.Invoke()
+
+		End Try
+
+	End Function
+
+End Class
+End Namespace

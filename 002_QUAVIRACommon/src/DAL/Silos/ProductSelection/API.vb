@@ -1,0 +1,318 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Runtime.CompilerServices
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+
+Namespace DAL.Silos.ProductSelection
+    ''' <summary>
+    ''' Product-selection data access for one set of database credentials, with its own in-memory
+    ''' cache. Each instance keeps a separate CacheItemList, so instances never share cached
+    ''' results.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+
+        Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "ProductSelection"
+
+        Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                ' Count = 1 means two items with the same ID report False. CacheItemID comes from
+                ' Date.Now.Ticks, so two loads in the same tick would share an ID.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        ' constructor: allows multiple instances of this class with different credentials
+        Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Public Function [Get](Optional DBSearchText As String = Nothing, Optional IsActive As Boolean = False, Optional ProductID As Integer? = Nothing, Optional ChildProductID As Integer? = Nothing) As CacheItem
+
+            Dim cacheItemFromGet As New CacheItem(DBSearchText, IsActive, ProductID, ChildProductID)
+            cacheItemFromGet.ProcName = "usp_GetProductSelection"
+            cacheItemFromGet.RootName = "ProductSelection"
+            cacheItemFromGet.RootDisplayName = "ProductSelection"
+            Dim exceptionMessage As String = Nothing
+
+            ' track last activity for the api
+            RENNONOR.LastActivityDateTime = Date.Now
+
+            ' There is no Catch here, so errors from the cache scan reach the caller. Only
+            ' database errors below are turned into an unsuccessful CacheItem.
+            Try
+
+                '///////////////////////////////////////////////////////////////////////////////////////////////
+                '  remove all expired items from the cache
+                For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
+                    CacheItemList.TryTake(item)
+                Next
+
+                '///////////////////////////////////////////////////////////////////////////////////////////////
+                '  TASK: see if this cacheItemFromGet already exist in the cache and, if so, get it
+
+                ' iterate through all cached items in descending order of ExpiryDateTime
+                For Each item In (From row In CacheItemList Order By row.ExpiryDateTime Descending)
+                    ' if the cache contains the maxRows item 
+                    If item.IsMaxRows = True Then
+                        ' check whether all stored parameters match those in this get
+                        If GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
+                            GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso
+                            GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
+                            GeneralHelpers.ExactMatch(item.ChildProductID, ChildProductID) Then
+
+                            ' return the maxRows item
+                            cacheItemFromGet = item
+                            ' A capped item lacks the rows beyond MaxRows, so it is reused only
+                            ' when all four parameters match exactly. A narrower request could
+                            ' otherwise miss rows.
+                            Exit For
+                        End If
+                    Else
+                        ' skip this item if the source text doesn't match
+                        If item.DBSearchText <> DBSearchText Then
+                            ' VB string comparison treats Nothing and "" as equal, so a get with
+                            ' no search text reuses an item cached with an empty one.
+                            Continue For
+                        End If
+
+                        ' skip this item if the item has IsActive=True and the get has a different IsActive
+                        If item.IsActive = True AndAlso item.IsActive <> IsActive Then
+                            ' An item loaded with IsActive False is reused for either IsActive
+                            ' value. ApplyLinq below receives the get's IsActive to narrow it.
+                            Continue For
+                        End If
+
+                        ' skip this item if the item has ID and it doesn't match the get ID
+                        If item.ProductID IsNot Nothing AndAlso Not GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then
+                            ' An item with no ProductID covers all products and can serve a get
+                            ' for one product. An item with a ProductID serves only that ID.
+                            Continue For
+                        End If
+
+                        ' skip this item if the ChildProductID doesn't match the get ChildProductID
+                        If Not GeneralHelpers.ExactMatch(item.ChildProductID, ChildProductID) Then
+                            ' ChildProductID is never widened and must match exactly.
+                            Continue For
+                        End If
+
+                        ' return this item
+                        cacheItemFromGet = item
+                        ' The first match wins. The loop runs in descending ExpiryDateTime order,
+                        ' so this is the item with the latest expiry.
+                        Exit For
+                    End If
+                Next
+
+                '///////////////////////////////////////////////////////////////////////////////////////////////
+                '  TASK: if the item doesn't exist in the cache, load it from the database 
+                If cacheItemFromGet.MasterData Is Nothing Then
+
+                    ' assign the ID to the CacheItemID 
+                    cacheItemFromGet.CacheItemID = Date.Now.Ticks
+                    ' Timeout, expiry and row cap are read on each load, so changed settings apply
+                    ' to the next load.
+                    cacheItemFromGet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(111)
+                    cacheItemFromGet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(111)
+                    cacheItemFromGet.MaxRows = RENNONOR.DataLayer.GetMaxRows(111)
+
+                    Dim dbConnection As New Connection
+                    Dim dbCommand As SqlCommand
+                    Dim dbDataAdapter As New SqlDataAdapter
+                    Dim dbDataTable As New DataTable
+
+                    ' track performance
+                    Dim dbStartMs As Long = Date.Now.Ticks
+
+                    ' assign parameters
+                    cacheItemFromGet.Parameters = cacheItemFromGet.SQLParameters
+
+                    Try
+                        ' show the hourglass
+                        RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        ' open db connection
+                        If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then : Throw New Exception(dbConnection.ConnectionError) : End If
+                        dbCommand = New SqlCommand With {
+                            .Connection = dbConnection.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = cacheItemFromGet.QueryTimeout,
+                            .CommandText = cacheItemFromGet.ProcName
+                        }
+                        dbCommand.Parameters.AddRange(cacheItemFromGet.SQLParameters.ToArray)
+                        dbDataAdapter.SelectCommand = dbCommand
+
+                        ' load and process results
+                        dbDataTable.BeginLoadData()
+                        dbDataAdapter.Fill(dbDataTable)
+                        ' EndLoadData re-enables the constraints suspended by BeginLoadData and
+                        ' throws if the filled rows violate them.
+                        dbDataTable.EndLoadData()
+
+                        ' if row count>maxrows then return only maxrows
+                        If dbDataTable.Rows.Count > cacheItemFromGet.MaxRows Then
+                            ' With MaxRows 500 and 620 rows returned, the first 500 are kept and
+                            ' the item is flagged. If MaxRows is 0, Take yields nothing and
+                            ' CopyToDataTable throws. That error is caught below.
+                            cacheItemFromGet.IsMaxRows = True
+                            dbDataTable = dbDataTable.AsEnumerable.Take(cacheItemFromGet.MaxRows).CopyToDataTable
+                        End If
+
+                        ' add to cache
+                        cacheItemFromGet.MasterData = dbDataTable
+                        ' Only loads that reach this line are cached. A failed load leaves the
+                        ' cache unchanged, so the next call retries the database.
+                        CacheItemList.Add(cacheItemFromGet)
+
+                        ' finalise the get
+                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs)
+
+                    Catch ex As SqlException
+                        ' SqlException must be caught before Exception, because it derives from
+                        ' it. It is passed in its own Finalise slot.
+                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs, , , ex)
+                    Catch ex As Exception
+                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs, , ex)
+                    Finally
+                        ' close the connection
+                        If dbConnection IsNot Nothing Then : dbConnection.CloseConn()
+                        End If
+                        dbConnection.Dispose()
+                        dbDataAdapter.Dispose()
+                    End Try
+
+                    ' if the get was not successful, then return the Get with the Success <> true, LastException and ExceptionMessage values set
+                    If Not cacheItemFromGet.Success Then
+                        ' A failed load skips the max-rows warning and ApplyLinq. The outer
+                        ' Finally still hides the hourglass.
+                        Return cacheItemFromGet
+                    End If
+
+                End If
+
+                ' The warning is raised again on every cache hit of a capped item, not only when
+                ' it is loaded.
+                If cacheItemFromGet.IsMaxRows Then
+                    ' warn client that data is only partial
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItemFromGet)
+                End If
+
+                ' return required items
+                Return cacheItemFromGet.ApplyLinq(IsActive, ProductID)
+
+            Finally
+                ' hide the hourglass in the event of success or failure
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        ''' <summary>
+        ''' ProductID is InputOutput. The procedure's value is returned as ReturnValue, and a NULL
+        ''' comes back as a failed ProcResult, not a thrown error.
+        ''' </summary>
+        Public Function Save(
+                  ByVal IsActive As Boolean,
+                  ByVal LongTastingNote As String,
+                  ByVal ProductID As Integer?,
+                  ByVal ProductName As String,
+                  ByVal ShortTastingNote As String) As ProcResult
+
+
+            ' populate ProcResult params
+            Dim params As New List(Of SqlParameter)
+            Dim exceptionMessage As String = Nothing
+
+            ' track last activity for the api
+            RENNONOR.LastActivityDateTime = Date.Now
+
+            Try
+
+                params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                params.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
+                ' The value is read back as @ProductID after execution, so its direction must stay
+                ' InputOutput.
+                params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+                params.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
+                params.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
+
+                Dim procResultToReturn As New ProcResult With {
+                .ProcName = "usp_SaveProductSelection",
+                .RootName = "ProductSelection",
+                .Parameters = params,
+                .ProcType = Enums.ProcType.SAVE
+            }
+
+                ' show the hourglass
+                RENNONOR.ShowDALHourGlass?.Invoke()
+
+                Dim dbConnection As New Connection
+                Dim dbCommand As SqlCommand
+                Dim dbStartMs As Long = Date.Now.Ticks
+
+
+                Try
+                    ' open the database
+                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(dbConnection.ConnectionError)
+                    End If
+
+                    dbCommand = New SqlCommand With {
+                    .Connection = dbConnection.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(310),
+                    .CommandText = procResultToReturn.ProcName
+                }
+
+                    dbCommand.Parameters.AddRange(params.ToArray)
+
+                    ' save the data
+                    dbCommand.ExecuteNonQuery()
+
+                    ' if an ID was passed or created assign it
+                    If dbCommand.Parameters("@ProductID").Value Is DBNull.Value Then
+                        ' Throwing here routes a missing ID through the same Finalise path as
+                        ' database errors.
+                        Throw New Exception("No value was returned for ProductID")
+                    Else
+                        procResultToReturn.ReturnValue = dbCommand.Parameters("@ProductID").Value
+                    End If
+
+                    ' finalise the procResult
+                    procResultToReturn.Finalise(exceptionMessage, dbStartMs)
+
+                Catch ex As SqlException
+                    procResultToReturn.Finalise(exceptionMessage, dbStartMs, , , ex)
+                Catch ex As Exception
+                    procResultToReturn.Finalise(exceptionMessage, dbStartMs, , ex)
+                Finally
+                    ' in all cases:
+                    ' expire the relevant cache
+                    CacheExpiry.ExpireSaveRelatedCache()
+
+                    ' close the connection
+                    If dbConnection IsNot Nothing Then
+                        dbConnection.CloseConn()
+                    End If
+                    dbConnection.Dispose()
+                End Try
+
+                ' return the procResult
+                Return procResultToReturn
+
+            Finally
+                ' hide the hourglass in the event of success or failure
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+    End Class
+
+End Namespace

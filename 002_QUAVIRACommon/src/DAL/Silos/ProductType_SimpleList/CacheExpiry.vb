@@ -1,0 +1,8 @@
+Namespace DAL.Silos.ProductType_SimpleList
+''' <summary>
+''' Has no members; expiry checks in API.Get read each item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

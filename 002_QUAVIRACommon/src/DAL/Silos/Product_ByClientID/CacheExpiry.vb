@@ -1,0 +1,11 @@
+Namespace DAL.Silos.Product_ByClientID
+
+
+''' <summary>
+''' Declares no members, so it carries no state or behaviour.
+''' </summary>
+Public Class CacheExpiry
+
+
+End Class
+End Namespace

@@ -1,0 +1,184 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Product_LabelList
+''' <summary>
+''' Any unexpired cached item answers every call, because this stored procedure takes no parameters.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Product_LabelList"
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' True only when exactly one cached item has this ID; two items sharing an ID give False.
+        Return (CacheItemList.Where(Function(item) _
+                                      item.CacheItemID = id).Count = 1)
+      End Get
+    End Property
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public Function [Get]() As CacheItem
+
+      Dim cacheItem As New CacheItem()
+
+      With cacheItem
+        .ProcName = "usp_GetProduct_LabelList"
+        .RootName = "Product_LabelList"
+        .RootDisplayName = "Product_LabelList"
+      End With
+
+      Dim format As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+
+        ' Expired items are dropped first, so the lookup below can never return stale data.
+        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+          CacheItemList.TryTake(item)
+        Next
+
+        ' Takes the item with the latest expiry and stops. With no items left, the new empty item
+        ' stays and triggers a fetch.
+        For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+          cacheItem = item
+          Exit For
+        Next
+
+        If cacheItem.MasterData Is Nothing Then
+
+          cacheItem.CacheItemID = Date.Now.Ticks
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17915)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17915)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17915)
+
+          Dim conn As New Connection()
+          Dim cmd As SqlClient.SqlCommand
+          Dim adaptor As New SqlClient.SqlDataAdapter
+          Dim dt As New DataTable
+
+          Dim logUsage As Long = Date.Now.Ticks
+
+          cacheItem.Parameters = cacheItem.SQLParameters
+
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
+            End If
+
+            cmd = New SqlClient.SqlCommand With {
+              .Connection = conn.Conn,
+              .CommandType = CommandType.StoredProcedure,
+              .CommandTimeout = cacheItem.QueryTimeout,
+              .CommandText = cacheItem.ProcName
+            }
+
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+            adaptor.SelectCommand = cmd
+
+            dt.BeginLoadData()
+            adaptor.Fill(dt)
+            dt.EndLoadData()
+
+            ' With MaxRows 500 and 650 rows returned, the first 500 are kept and IsMaxRows is set.
+            If dt.Rows.Count > cacheItem.MaxRows Then
+              cacheItem.IsMaxRows = True
+              dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+            End If
+
+            cacheItem.MasterData = dt
+            ' Added only after a successful fill, so a failed query leaves nothing in the cache.
+            CacheItemList.Add(cacheItem)
+            cacheItem.Finalise(format, logUsage)
+
+          Catch ex As SqlClient.SqlException
+            cacheItem.Finalise(format, logUsage, Nothing, Nothing, ex)
+          Catch ex As Exception
+            cacheItem.Finalise(format, logUsage, Nothing, ex)
+          Finally
+            conn?.CloseConn()
+            conn.Dispose()
+            adaptor.Dispose()
+          End Try
+
+          ' On failure the item is returned at once and the row-limit handler is skipped.
+          If Not cacheItem.Success Then Return cacheItem
+
+        End If
+
+        ' Runs for cached and fresh results alike, so every call that returns truncated data
+        ' reports it.
+        If cacheItem.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+        End If
+
+        Return cacheItem
+
+      Finally
+        ' Always hides the hourglass, even when data came from cache and it was never shown.
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+
+  End Class
+
+  Public Class CacheExpiry
+  End Class
+
+  Public Class CacheItem : Inherits Framework.CacheItem
+
+    ''' <summary>
+    ''' This procedure takes no parameters, so this is always an empty list.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
+
+      Get
+        Dim result As New List(Of SqlClient.SqlParameter)
+
+        Return result
+
+      End Get
+
+    End Property
+
+    Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+
+      Get
+        Dim result As New List(Of SqlClient.SqlParameter)
+
+        result.AddRange(SQLParameters)
+
+        Return result
+
+      End Get
+
+    End Property
+
+
+  End Class
+
+  Public Module Fields
+
+    Public COUNTRYNAME As String = "COUNTRYNAME"
+    Public PRODUCERNAME As String = "PRODUCERNAME"
+    Public PRODUCTID As String = "PRODUCTID"
+    Public PRODUCTNAME As String = "PRODUCTNAME"
+    Public REGIONNAME As String = "REGIONNAME"
+    Public SHORTTASTINGNOTE As String = "SHORTTASTINGNOTE"
+    Public VINTAGE As String = "VINTAGE"
+    Public RETAILPRICETEXT As String = "RETAILPRICETEXT"
+
+  End Module
+
+
+End Namespace

@@ -1,0 +1,32 @@
+Namespace DAL.Silos.PurchaseOrderCreditLine
+
+''' <summary>
+''' These are the result-set column names. ApplyLinq looks up PURCHASEORDERCREDITLINEID and
+''' PURCHASEORDERID by these strings, so a renamed procedure column must be renamed here too.
+''' </summary>
+Public Module Fields
+	Public CREDITITEMPRICE As String = "CREDITITEMPRICE"
+	Public CREDITITEMQTY As String = "CREDITITEMQTY"
+	Public CREDITITEMSUMMARYTEXT As String = "CREDITITEMSUMMARYTEXT"
+	Public CREDITLINEPRICE As String = "CREDITLINEPRICE"
+	Public CREDITTYPEID As String = "CREDITTYPEID"
+	Public CREDITTYPENAME As String = "CREDITTYPENAME"
+	Public CURRENCYCODE As String = "CURRENCYCODE"
+	Public ISCONFIRMED As String = "ISCONFIRMED"
+	Public ISPENDING As String = "ISPENDING"
+	Public NOTES As String = "NOTES"
+	Public ORDERDATE As String = "ORDERDATE"
+	Public ORDERLINESUMMARY As String = "ORDERLINESUMMARY"
+	Public PRODUCTID As String = "PRODUCTID"
+	Public PURCHASEORDERCREDITLINEID As String = "PURCHASEORDERCREDITLINEID"
+	Public PURCHASEORDERID As String = "PURCHASEORDERID"
+	Public PURCHASEORDERLINEID As String = "PURCHASEORDERLINEID"
+	Public PURCHASEORDERLINENOTEXT As String = "PURCHASEORDERLINENOTEXT"
+	Public SHORTNOTES As String = "SHORTNOTES"
+	Public STOCKTYPEID As String = "STOCKTYPEID"
+	Public SUBTITLETEXT As String = "SUBTITLETEXT"
+	Public SUPPLIERID As String = "SUPPLIERID"
+	Public SUPPLIERNAME As String = "SUPPLIERNAME"
+End Module
+
+End Namespace

@@ -1,0 +1,196 @@
+Namespace DAL.Silos.PurchaseOrderLine
+
+Partial Public Class API
+
+#Region " Stored Procedure Methods "
+
+    ''' <summary> Save Purchase Order Line </summary>
+    ''' <remarks>
+    ''' </remarks>
+    Public Function Save(
+        BatchPrice As Decimal?,
+        BatchSize As Integer?,
+        DeliveryLocationID As Integer?,
+        DeliveryRotationNo As String,
+        ItemQty As Decimal?,
+        Notes As String,
+        ProductID As Integer?,
+        PurchaseOrderID As Integer?,
+        PurchaseOrderLineID As Integer?,
+        StockTypeID As Integer?,
+        SupplierQuoteID As Integer?
+    ) As Framework.ProcResult
+
+        ' define procedure
+        Dim proc As New Framework.ProcResult
+        ' Errors while opening, executing or reading the ID come back in the ProcResult through
+        ' Finalise. An exception while building parameters escapes to the caller.
+        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim enderror As String = Nothing
+
+        ' A save counts as activity even if it fails.
+        QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+        Try
+
+            ' create parameters
+            params.Add(Helpers.ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
+            params.Add(Helpers.ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryRotationNo", SqlDbType.VarChar, ParameterDirection.Input, DeliveryRotationNo))
+            params.Add(Helpers.ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+            params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            params.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            ' InputOutput: pass Nothing for a new line. The procedure writes the line ID back, and
+            ' it is read after execution.
+            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderLineID))
+            params.Add(Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+            params.Add(Helpers.ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
+
+            ' set procedure attributes
+            proc.ProcName = "usp_SavePurchaseOrderLine"
+            proc.ProcType = Constants.Enums.ProcType.SAVE
+            proc.Parameters = params
+            proc.RootName = "PurchaseOrderLine"
+
+            ' show hour glass
+            QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+            ' define infrastructure
+            Dim conn As New Framework.Connection
+            Dim sqlCmd As SqlClient.SqlCommand
+            ' Taken before the connection opens, so the logged time includes connect time.
+            Dim logStartTicks As Long = DateTime.Now.Ticks
+
+            Try
+
+                ' open database connection
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                ' create stored procedure command
+                sqlCmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(318), .CommandText = proc.ProcName}
+
+                ' add parameters
+                sqlCmd.Parameters.AddRange(params.ToArray)
+
+                ' execute procedure
+                sqlCmd.ExecuteNonQuery()
+
+                ' get ident
+                If sqlCmd.Parameters("@PurchaseOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderLineID")
+                ' ReturnValue holds the saved line's ID. A DBNull here is reported as a failure
+                ' even though the procedure has already run.
+                proc.ReturnValue = sqlCmd.Parameters("@PurchaseOrderLineID").Value
+
+                ' finalise dal
+                proc.Finalise(enderror, logStartTicks)
+
+            Catch sqlEx As SqlClient.SqlException
+                ' finalise dal
+                proc.Finalise(enderror, logStartTicks, Nothing, Nothing, sqlEx)
+            Catch ex As Exception
+                ' finalise dal
+                proc.Finalise(enderror, logStartTicks, Nothing, ex)
+            Finally
+                ' This sits in Finally, so related cache entries are expired whether or not the
+                ' save succeeded, and before the connection closes.
+                CacheExpiry.ExpireSaveRelatedCache()
+                ' close connection
+                If Not conn Is Nothing Then conn.CloseConn()
+                conn.Dispose()
+            End Try
+
+            ' Returned on success and failure alike; callers read the outcome from proc.
+            Return proc
+
+        Finally
+
+            ' hide hour glass
+            QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+
+        End Try
+
+    End Function
+
+    ''' <summary> Delete Purchase Order Line </summary>
+    ''' <remarks>
+    ''' </remarks>
+    Public Function Delete(
+        PurchaseOrderLineID As Integer?
+    ) As Framework.ProcResult
+
+        ' define procedure
+        Dim proc As New Framework.ProcResult
+        ' Same flow as Save, but with no output parameter and no ReturnValue.
+        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim enderror As String = Nothing
+
+        QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+        Try
+
+            ' create parameters
+            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+
+            ' set procedure attributes
+            proc.ProcName = "usp_DeletePurchaseOrderLine"
+            proc.ProcType = Constants.Enums.ProcType.DELETE
+            proc.Parameters = params
+            proc.RootName = "PurchaseOrderLine"
+
+            ' show hour glass
+            QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+            ' define infrastructure
+            Dim conn As New Framework.Connection
+            Dim sqlCmd As SqlClient.SqlCommand
+            Dim logStartTicks As Long = DateTime.Now.Ticks
+
+            Try
+
+                ' open database connection
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+
+                ' create stored procedure command
+                sqlCmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(30), .CommandText = proc.ProcName}
+
+                ' add parameters
+                sqlCmd.Parameters.AddRange(params.ToArray)
+
+                ' execute procedure
+                sqlCmd.ExecuteNonQuery()
+
+                ' finalise dal
+                proc.Finalise(enderror, logStartTicks)
+
+            Catch sqlEx As SqlClient.SqlException
+                ' finalise dal
+                proc.Finalise(enderror, logStartTicks, Nothing, Nothing, sqlEx)
+            Catch ex As Exception
+                ' finalise dal
+                proc.Finalise(enderror, logStartTicks, Nothing, ex)
+            Finally
+                ' Related cache entries are expired even when the delete failed.
+                CacheExpiry.ExpireDeleteRelatedCache()
+                ' close connection
+                If Not conn Is Nothing Then conn.CloseConn()
+                conn.Dispose()
+            End Try
+
+            Return proc
+
+        Finally
+
+            ' hide hour glass
+            QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+
+        End Try
+
+    End Function
+
+#End Region
+
+End Class
+
+End Namespace

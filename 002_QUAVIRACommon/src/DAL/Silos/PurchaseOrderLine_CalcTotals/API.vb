@@ -1,0 +1,142 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.PurchaseOrderLine_CalcTotals
+#Region "API component"
+''' <summary>
+''' Runs the order line totals procedure and hands back its outcome together with any messages it
+''' printed.
+''' </summary>
+Public Class API
+  Private ReadOnly _appDbCredentials As AppDBCredentials
+  ''' <summary>
+  ''' Rebuilt on each execution, so it holds the informational messages of the latest call only.
+  ''' </summary>
+  Private _infoMessage As System.Text.StringBuilder
+  Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "PurchaseOrderLine_CalcTotals"
+  Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+#Region "Constructor"
+  Public Sub New(appDbCredentials As AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+#End Region
+
+#Region "Execute Stored Proc"
+  ''' <summary>
+  ''' Always clears the related caches before returning, whether the procedure succeeded or failed.
+  ''' Errors from the call are recorded in the result, not thrown.
+  ''' </summary>
+  Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing,
+                          Optional SalesOrderID As Integer? = Nothing) As ProcResult
+
+    'prepare parameters
+    Dim cmdParms As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+    Dim TracLogStorageSeq As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
+
+    'show the hourglass
+    Try
+
+      'add parameters to list
+      cmdParms.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+      cmdParms.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+
+      Dim result As New ProcResult With {.ProcName = "usp_ProcessPurchaseOrderLine_CalcTotals",
+                                         .RootName = "PurchaseOrderLine_CalcTotals",
+                                         .Parameters = cmdParms,
+                                         .ProcType = Constants.Enums.ProcType.PROCESS}
+
+      'show the hourglass
+      RENNONOR.ShowDALHourGlass?.Invoke
+
+      Dim _let As New Framework.Connection
+      Dim sqlCmd As New SqlClient.SqlCommand
+
+      Dim TracLogStartTicks As Long = System.DateTime.Now.Ticks
+      ' If the connection fails to open, no handler is attached and the command never runs, but
+      ' the caches are still expired.
+      Try
+
+        'open the connection
+        If Not _let.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(_let.ConnectionError)
+
+        'create the sql command
+        sqlCmd.Connection = _let.Conn
+        sqlCmd.CommandType = CommandType.StoredProcedure
+        sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(251)
+        sqlCmd.CommandText = result.ProcName
+
+        'add parameters and execute stored proc
+        sqlCmd.Parameters.AddRange(cmdParms.ToArray)
+
+        'clear information messages
+        _infoMessage = New System.Text.StringBuilder
+
+        'add event to capture print statement information messages
+        AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+        'execute the proc
+        sqlCmd.ExecuteNonQuery()
+
+        'finalise the result
+        result.Finalise(TracLogStorageSeq, TracLogStartTicks)
+
+      Catch ex_OR As System.Data.SqlClient.SqlException
+        ' Both catch paths still fall through to the Finally, so messages are attached and caches
+        ' expired even when the procedure fails part-way.
+        result.Finalise(TracLogStorageSeq, TracLogStartTicks, sqlException:=ex_OR)
+      Catch ex_SY As Exception
+        result.Finalise(TracLogStorageSeq, TracLogStartTicks, exception:=ex_SY)
+      Finally
+
+        'just before we leave set the information property
+        result.Information = _infoMessage
+
+        'remove event
+        If sqlCmd.Connection IsNot Nothing Then RemoveHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+        'expire the cache
+        CacheExpiry.ExpireProcessRelatedCache
+
+        'close any open connection
+        If _let IsNot Nothing Then _let.CloseConn()
+        _let.Dispose()
+
+      End Try
+
+      'return the result
+      Return result
+
+    Finally
+
+      'hide the hourglass
+      RENNONOR.HideDALHourGlass?.Invoke
+
+    End Try
+
+  End Function
+
+#End Region
+
+#Region "Proc Events"
+  ''' <summary>
+  ''' Receives messages the server sends on the connection while the handler is attached, such as
+  ''' PRINT output, one line per message.
+  ''' </summary>
+  Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+
+    'add message to list
+    _infoMessage.AppendLine(e.Message)
+
+  End Sub
+#End Region
+
+End Class
+#End Region
+
+End Namespace

@@ -1,0 +1,164 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports System.Data.SqlClient
+Imports System.Data
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.PurchaseOrderLine_Search
+    ''' <summary>
+    ''' Searches purchase order lines through usp_GetPurchaseOrderLine_Search by text, order, line
+    ''' and supplier, caching each successful result until it expires.
+    ''' </summary>
+    Public Class API
+
+        Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "PurchaseOrderLine_Search"
+
+        Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+
+        Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                ' True only when exactly one cached item has this id; no match and duplicate ids
+                ' both give False.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Creates a new instance of the <see cref="T:PurchaseOrderLine_Search.API" /> class.
+        ''' </summary>
+        Public Sub New(appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+
+        Public Function [Get](
+                        Optional DBSearchText As String = Nothing,
+                        Optional PurchaseOrderID As Integer? = Nothing,
+                        Optional PurchaseOrderLineID As Integer? = Nothing,
+                        Optional SupplierID As Integer? = Nothing
+                        ) As CacheItem
+
+            ' All four criteria go on the new item for cache matching and for the procedure
+            ' parameters.
+            Dim outputItem As New CacheItem(DBSearchText, PurchaseOrderID, PurchaseOrderLineID, SupplierID)
+            outputItem.ProcName = "usp_GetPurchaseOrderLine_Search"
+
+            'If the field/column is the same as alias then it is probably a root
+            outputItem.RootName = "PurchaseOrderLine_Search"
+            outputItem.RootDisplayName = "PurchaseOrderLine_Search"
+            Dim ErrorText As String = Nothing
+            ' Set on every call, including calls served from the cache.
+            QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                'remove old items... remove returns void so use tryremove
+                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
+                    Dim x As CacheItem
+                    CacheItemList.TryTake(x)
+                Next
+
+                'return the first in the list?
+                For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+                    ' A truncated result is reused only when all four criteria match exactly.
+                    If item.IsMaxRows Then
+                        If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
+                            QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderID, PurchaseOrderID) AndAlso
+                            QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderLineID, PurchaseOrderLineID) AndAlso
+                            QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+                            outputItem = item
+                            Exit For
+                        End If
+                    Else
+                        ' VB string comparison treats Nothing and an empty string as equal here.
+                        If item.DBSearchText <> DBSearchText Then
+                            Continue For
+                        End If
+                        ' A cached item without a PurchaseOrderID matches any requested value; one
+                        ' that has a value must match exactly. The same rule applies to line and
+                        ' supplier.
+                        If item.PurchaseOrderID IsNot Nothing AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderID, PurchaseOrderID) Then
+                            Continue For
+                        End If
+                        If item.PurchaseOrderLineID IsNot Nothing AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderLineID, PurchaseOrderLineID) Then
+                            Continue For
+                        End If
+                        If item.SupplierID IsNot Nothing AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+                            Continue For
+                        End If
+
+                        outputItem = item
+                        Exit For
+                    End If
+                Next
+
+                ' Reached only when no cached item matched.
+                If outputItem.MasterData Is Nothing Then
+                    outputItem.CacheItemID = DateTime.Now.Ticks
+                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(124)
+                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(124)
+                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(124)
+
+                    Dim _DBConnection As New QUAVIRA.Common.DAL.Framework.Connection
+                    Dim command As SqlCommand
+                    Dim adapter As New SqlDataAdapter
+                    Dim MasterData As New DataTable
+                    Dim ActivityTicks As Long = DateTime.Now.Ticks
+                    outputItem.Parameters = outputItem.SQLParameters
+                    Try
+                        QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+
+                        If _DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            command = New SqlCommand() With {.Connection = _DBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = outputItem.QueryTimeout, .CommandText = outputItem.ProcName}
+                            command.Parameters.AddRange(outputItem.SQLParameters.ToArray)
+                            adapter.SelectCommand = command
+
+
+                            MasterData.BeginLoadData()
+                            adapter.Fill(MasterData)
+                            MasterData.EndLoadData()
+                            Dim RowCount As Integer = MasterData.Rows.Count
+                            If RowCount > outputItem.MaxRows Then
+                                outputItem.IsMaxRows = True
+                                MasterData = MasterData.AsEnumerable().Take(outputItem.MaxRows).CopyToDataTable()
+                            End If
+                            outputItem.MasterData = MasterData
+                            ' Only a load that got this far is cached; failed loads are never
+                            ' added.
+                            CacheItemList.Add(outputItem)
+                            outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, Nothing, False)
+                        Else
+                            ' Raised so that the general catch records ConnectionError through
+                            ' Finalise.
+                            Throw (New System.Exception(_DBConnection.ConnectionError))
+                        End If
+
+                    Catch ex As SqlException
+                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, ex, False)
+
+                    Catch ex As System.Exception
+                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, ex, Nothing, False)
+
+                    Finally
+                        If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()
+                        _DBConnection.Dispose()
+                        adapter.Dispose()
+                    End Try
+                    ' A failed load returns here, before the max-rows handler and ApplyLinq.
+                    If outputItem.Success = False Then Return outputItem
+                End If
+
+                ' Also fires for truncated results served from the cache.
+                If outputItem.IsMaxRows Then
+                    QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(outputItem)
+                End If
+                ' Fresh and cached results alike pass through ApplyLinq with the requested ids.
+                Return outputItem.ApplyLinq(PurchaseOrderID, PurchaseOrderLineID,
+                                     SupplierID)
+
+            Finally
+                ' Runs on every call, even when the hourglass was never shown.
+                QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+    End Class
+End Namespace

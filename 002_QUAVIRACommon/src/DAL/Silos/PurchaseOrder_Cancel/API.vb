@@ -1,0 +1,129 @@
+Namespace DAL.Silos.PurchaseOrder_Cancel
+
+''' <summary>
+''' Execute assigns _infoMessage on every call, so each call on an instance should finish before
+''' another starts on it.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+    Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+    
+    Private _infoMessage As Text.StringBuilder
+    Friend Property CacheItemList As Concurrent.BlockingCollection(Of Framework.CacheItem) = New Concurrent.BlockingCollection(Of Framework.CacheItem)
+    Friend Property CacheName As String = "PurchaseOrder_Cancel"
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one item has this id. A duplicate id yields False, the same
+            ' as no match.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Exceptions from opening the connection or running the procedure are caught and recorded on
+    ''' the returned ProcResult through Finalise.
+    ''' </summary>
+    Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As Framework.ProcResult
+        
+        Dim _fiParameters As New List(Of SqlClient.SqlParameter)
+        Dim _json As String = Nothing
+
+        QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        
+        Try
+        
+            _fiParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+
+            Dim _procResult As New Framework.ProcResult
+
+            With _procResult
+
+                .ProcName = "usp_ProcessPurchaseOrder_Cancel"
+                .RootName = "PurchaseOrder_Cancel"
+                .Parameters = _fiParameters
+                .ProcType = Constants.Enums.ProcType.PROCESS
+
+                QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            
+                Dim ConnObj As New DAL.Framework.Connection
+                Dim cmdObj As New SqlClient.SqlCommand
+                Dim _startTime As Long = Date.Now.Ticks
+
+                Try
+                
+                    If Not ConnObj.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        ' Thrown only so the general Catch below reports a failed open through
+                        ' Finalise.
+                        Throw New Exception(ConnObj.ConnectionError)
+                    Else
+                        
+                        cmdObj.Connection = ConnObj.Conn
+                        cmdObj.CommandType = CommandType.StoredProcedure
+                        cmdObj.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13371)
+                        cmdObj.CommandText = .ProcName
+                        cmdObj.Parameters.AddRange(_fiParameters.ToArray)
+                    
+                        ' Assigned before the handler is attached, so messages raised during
+                        ' ExecuteNonQuery have a builder to go into.
+                        _infoMessage = New Text.StringBuilder
+                
+                        AddHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    
+                        cmdObj.ExecuteNonQuery()
+
+                        .Finalise(_json, _startTime, Nothing, Nothing, Nothing, False)
+
+                    End If
+            
+                Catch sqlEx As SqlClient.SqlException
+                
+                    .Finalise(_json, _startTime, Nothing, Nothing, sqlEx, False)
+
+                Catch ex As Exception
+
+                    .Finalise(_json, _startTime, Nothing, ex, Nothing, False)
+
+                Finally
+
+                    ' Set in Finally so messages collected before an error still reach the caller.
+                    .Information = _infoMessage
+                
+                    ' Detached so later use of the connection no longer appends to this instance's
+                    ' builder.
+                    If cmdObj?.Connection IsNot Nothing Then
+                        RemoveHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    End If
+                
+                    ' Runs even after a failed or partial cancel, so screens reload from the
+                    ' database whatever the outcome.
+                    CacheExpiry.ExpireProcessRelatedCache()
+                    ConnObj?.CloseConn()
+                    ConnObj.Dispose()
+
+                End Try
+            
+                Return _procResult
+
+            End With
+        
+        Finally
+
+            ' Hides the hourglass even when an exception escapes the inner block.
+            QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        
+        End Try
+            
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+
+End Class
+
+End Namespace

@@ -1,0 +1,117 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports PurchaseOrder_Cancel = QUAVIRA.Common.DAL.Silos.PurchaseOrder_Cancel
+
+Namespace DAL.Silos.PurchaseOrder_Confirm
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+    Private _infoMessage As Text.StringBuilder
+
+
+#Region "***Cache management"
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "PurchaseOrder_Confirm"
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' Exactly one match counts as cached, so duplicate entries for an id report False.
+        Return (From item As CacheItem In CacheItemList
+                Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#End Region
+
+#Region "***Constructors"
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+#End Region
+
+#Region "***Execute"
+
+    ''' <summary>
+    ''' Runs the confirm procedure once. Database and connection errors are not thrown: they are
+    ''' recorded in the returned ProcResult, so callers must check it.
+    ''' </summary>
+    Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
+
+      Dim params As New List(Of SqlClient.SqlParameter)
+      Dim result As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Now
+      Try
+
+#Region "Create parameters"
+
+        params.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+
+#End Region
+
+        Dim ProcResult As New ProcResult() With {
+            .ProcName = "usp_ProcessPurchaseOrder_Confirm",
+            .RootName = "PurchaseOrder_Confirm",
+            .Parameters = params,
+            .ProcType = Constants.Enums.ProcType.PROCESS
+         }
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+        Dim conn As New Connection
+        Dim cmd As New SqlClient.SqlCommand
+        ' Captured before connecting, so the time passed to Finalise includes connection setup.
+        Dim tick As Long = Now.Ticks
+        Try
+
+          ' A failed open becomes an exception so the general Catch records it in the result like
+          ' any other failure.
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
+          End If
+
+          cmd.Connection = conn.Conn
+
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(246)
+          cmd.CommandText = ProcResult.ProcName
+          cmd.Parameters.AddRange(params.ToArray)
+
+          _infoMessage = New Text.StringBuilder
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
+          ProcResult.Finalise(result, tick, Nothing, Nothing, Nothing, False)
+        Catch sqlEx As SqlClient.SqlException
+          ProcResult.Finalise(result, tick, Nothing, Nothing, sqlEx, False)
+        Catch ex As Exception
+          ProcResult.Finalise(result, tick, Nothing, ex, Nothing, False)
+        Finally
+          ' Set on success and failure alike, so messages the server sent before an error still
+          ' reach the caller.
+          ProcResult.Information = _infoMessage
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+          ' Clear cache as we aren't tracking all cache name-tables
+          PurchaseOrder_Cancel.CacheExpiry.ExpireProcessRelatedCache
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+        End Try
+
+        Return ProcResult
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+      _infoMessage.AppendLine(e.Message)
+    End Sub
+
+#End Region
+
+  End Class
+End Namespace

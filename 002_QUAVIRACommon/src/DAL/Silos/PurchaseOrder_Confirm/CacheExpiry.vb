@@ -1,0 +1,98 @@
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.PurchaseOrder_Confirm
+    ''' <summary>
+    ''' Expires any cache entries that may be effected by inserts, updates and deletes for the Purchase Order CheckIn page
+    ''' </summary>
+    Public Class CacheExpiry
+
+        ''' <summary>
+        ''' Empties each listed cache completely, whatever the filters or expiry of its entries, so
+        ''' the next Get on any of these silos reads from the database. Each call stands alone, so
+        ''' the order of the lines does not matter.
+        ''' </summary>
+        Public Shared Sub ExpireProcessRelatedCache()
+            ' Any cache whose data confirming a purchase order can change must be listed here. A
+            ' cache that is left out keeps serving its stored rows until they expire.
+            RENNONOR.DataLayer.BondedPickList.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedPickList_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedPickListItem.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedPickListItem_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockPurchaseDetails.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockPurchaseDutyDetails.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockPurchaseSummary.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockSaleDetails.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockSaleDutyDetails.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockSaleSummary.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockSaleSummary_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.BondedStockSummary.CacheItemList.Clear()
+            ' Broking stock views are cleared along with bonded stock, since both are built from
+            ' purchase data.
+            RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear()
+            RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ClientReceipt.CacheItemList.Clear()
+            RENNONOR.DataLayer.ClientReceiptReconciliation.CacheItemList.Clear()
+            RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
+            RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.DeliveryOrderLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.DeliveryOrderLine_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+            RENNONOR.DataLayer.Movement_DiscontinuationStock.CacheItemList.Clear()
+            RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear()
+            RENNONOR.DataLayer.Product_BySalesOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductItemCost_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder.CacheItemList.Clear()
+            ' Includes the check-in list itself, so its next Get rebuilds it from
+            ' usp_GetPurchaseOrder_DeliveryCheckInList.
+            RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_GRNIAnalysisList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_StockReturnList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_Unallocated.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderCreditLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_AnalysisList.CacheItemList.Clear()
+            ' The line-level check-in list is cleared together with the order-level one, so the
+            ' two lists stay in step.
+            RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_StockReturnList.CacheItemList.Clear()
+            ' Sales order and invoicing caches are cleared too, because stock received against a
+            ' purchase order can change their figures.
+            RENNONOR.DataLayer.SalesOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_ClientInvoiceSummaryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_ClientInvoiceSummaryReport.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_DispatchList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_Editor.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_InvoiceReport.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrder_Report.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderCreditLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderCreditLine_GridLIst.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_DispatchList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_PendingList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_PickList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis_EMailAddress.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_ShortQty.CacheItemList.Clear()
+            RENNONOR.DataLayer.SalesOrderLine_VCISList.CacheItemList.Clear()
+            RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear()
+            RENNONOR.DataLayer.SupplierInvoiceReconciliation.CacheItemList.Clear()
+            RENNONOR.DataLayer.WooCommerceExport_ProductBySKU.CacheItemList.Clear()
+
+        End Sub
+
+    End Class
+End Namespace

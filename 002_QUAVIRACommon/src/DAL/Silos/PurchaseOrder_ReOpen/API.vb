@@ -1,0 +1,133 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.PurchaseOrder_ReOpen
+''' <summary>
+''' Wraps the usp_ProcessPurchaseOrder_ReOpen stored procedure. _infoMessage is replaced on every
+''' call, so one instance must not run Execute from two threads at once.
+''' </summary>
+Public Class API
+
+    Friend Property CacheItemList As BlockingCollection(Of Framework.CacheItem) = New BlockingCollection(Of Framework.CacheItem)
+    Friend Property CacheName As String = "PurchaseOrder_ReOpen"
+    Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+    Private _infoMessage As Text.StringBuilder
+
+    Public ReadOnly Property CacheExists(id As Int64) As Boolean
+        Get
+            ' This is True only when exactly one entry has the id. A duplicated id makes it False,
+            ' just as a missing one does.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    '**************************************************
+    Public Function Execute(Optional PurchaseOrderID As System.Nullable(Of System.Int32) = Nothing) As Framework.ProcResult
+
+        Dim returnValue As Framework.ProcResult
+
+        Dim parameterList As New List(Of SqlParameter)
+        Dim errorMessage As String = Nothing
+
+        ' This is stamped before connecting, so a failed attempt still counts as activity.
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        Try
+
+            '### Add the incoming Params to our parameterList collection
+            parameterList.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+
+            '### Instantiate the ProcResult class to hold & track results of calling the DB (after the call is made)
+            returnValue = New Framework.ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_ReOpen", .RootName = "PurchaseOrder_ReOpen", .Parameters = parameterList, .ProcType = ProcType.PROCESS}
+
+            ' It is shown inside the outer Try so the outer Finally always hides it, whatever
+            ' fails below.
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            '### Instantiate the Connection class to connect to the DB
+            Dim myConnection As New Framework.Connection
+            Dim myCmd As New SqlCommand
+
+            Dim startTicks As Int64 = Date.Now.Ticks
+
+            Try
+
+                ' OpenConn reports failure by returning False rather than by throwing. Throwing
+                ' here sends its error text into the ProcResult through the general Catch.
+                If myConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(myConnection.ConnectionError)
+                End If
+
+                myCmd.Connection = myConnection.Conn
+                myCmd.CommandType = CommandType.StoredProcedure
+                myCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(250)
+                myCmd.CommandText = returnValue.ProcName
+
+                myCmd.Parameters.AddRange(parameterList.ToArray)
+
+                ' The handler is attached before ExecuteNonQuery, so low-severity server messages
+                ' such as PRINT output raised during the procedure are collected.
+                _infoMessage = New Text.StringBuilder
+                AddHandler myCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                '### Now perform the Execution of the Proc
+                myCmd.ExecuteNonQuery()
+
+                '### If no failure in the query executing, we get to this point. 
+                '### Notify the user that the query completed and that we have some results to work with
+                returnValue.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+
+            Catch sqlEx As SqlException
+
+                ' Errors are recorded, not rethrown, so callers must inspect the returned
+                ' ProcResult to detect failure.
+                returnValue.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx, False)
+
+            Catch ex As Exception
+
+                returnValue.Finalise(errorMessage, startTicks, Nothing, ex, Nothing, False)
+
+            Finally
+
+                ' Information is set on every path, so messages raised before an error are kept
+                ' with the failed result.
+                returnValue.Information = _infoMessage
+                ' Detach so this instance's handler is not called by the connection after the call
+                ' ends.
+                If myCmd.Connection IsNot Nothing Then RemoveHandler myCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                '### Now that we may have added a new CacheItem, Lets remove any out of date ListCache and/or ItemCache that we have stored
+                CacheExpiry.ExpireProcessRelatedCache()
+
+                '### Clean up the Connection (which will trap/swallow any Conn closing errors when its Disposed of)
+                If myConnection IsNot Nothing Then myConnection.CloseConn()
+                myConnection.Dispose()
+
+            End Try
+
+            ' The Return sits inside the outer Try, so the hourglass is hidden after the result is
+            ' built.
+            Return returnValue
+
+        Finally
+
+            RENNONOR.HideDALHourGlass?.Invoke()
+
+        End Try
+
+    End Function
+    '**************************************************
+
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+
+End Class
+
+End Namespace

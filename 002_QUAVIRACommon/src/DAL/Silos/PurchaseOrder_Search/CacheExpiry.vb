@@ -1,0 +1,5 @@
+Namespace DAL.Silos.PurchaseOrder_Search
+    Public Class CacheExpiry
+
+    End Class
+End Namespace

@@ -1,0 +1,136 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Silos.RefreshViews
+
+Namespace DAL.Silos.RefreshViews
+
+  ''' <summary>
+  ''' Runs the view-refresh procedure and returns the server's informational messages in the
+  ''' result's Information property.
+  ''' </summary>
+  Public Class API
+
+#Region " - Cache Repository - "
+    Default Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
+      Get
+        ' True only when exactly one cached item has this id; if two items share an id, this
+        ' returns False.
+        Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count) = 1
+      End Get
+    End Property
+    Friend Property CacheItemList As Concurrent.BlockingCollection(Of Framework.CacheItem)
+    Friend Property CacheName As String
+#End Region
+
+#Region " - Construction - "
+    Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+    Public Sub New(ByVal appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
+      CacheItemList = New Concurrent.BlockingCollection(Of Framework.CacheItem)
+      CacheName = "RefreshViews"
+      _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+
+    Public Function Execute() As Framework.ProcResult
+      'setup the process
+      Dim result As Framework.ProcResult
+      Dim sqlParameters As New List(Of SqlClient.SqlParameter)
+      Dim returnValue As String = Nothing
+
+      ' The activity time is stamped before any work starts, so calls that fail still count as
+      ' activity.
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+
+        'load procResult
+        result = New Framework.ProcResult With
+               {
+                .ProcName = "usp_Admin_ProcessRefreshViews",
+                .RootName = "RefreshViews",
+                .Parameters = sqlParameters,
+                .ProcType = Enums.ProcType.PROCESS
+               }
+
+        ' The outer Finally hides the indicator on every path, including a failed connection.
+        RENNONOR.ShowDALHourGlass?.Invoke()
+        'procedure can run
+        Dim cnnDB As New Framework.Connection
+        Dim cmdInsert As New SqlClient.SqlCommand
+        Dim starTicks As Int64 = Date.Now.Ticks
+
+        Try
+          ' OpenConn reports failure through its return value rather than by throwing, so the
+          ' error is rethrown here for the generic Catch to record in the result.
+          If Not cnnDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(cnnDB.ConnectionError)
+          End If
+
+          cmdInsert.Connection = cnnDB.Conn
+          cmdInsert.CommandType = CommandType.StoredProcedure
+          cmdInsert.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(3540)
+          cmdInsert.CommandText = result.ProcName
+
+          cmdInsert.Parameters.AddRange(sqlParameters.ToArray)
+
+          'handle the process info message
+          _infoMessage = New System.Text.StringBuilder
+          ' The handler must be attached before execution; each server message raised during the
+          ' call is appended to _infoMessage.
+          AddHandler cmdInsert.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+          'execute the proc
+          cmdInsert.ExecuteNonQuery()
+
+          'finalise the result
+          result.Finalise(returnValue, starTicks, Nothing, Nothing, Nothing, False)
+        Catch sqlX As SqlClient.SqlException
+          'finalise the result
+          result.Finalise(returnValue, starTicks, Nothing, Nothing, sqlX, False)
+        Catch ex As Exception
+          'finalise the result
+          result.Finalise(returnValue, starTicks, Nothing, ex, Nothing, False)
+        Finally
+          'enclose execution meta test
+          result.Information = _infoMessage
+          ' The handler is detached in Finally, so it is removed whether or not the procedure
+          ' failed.
+          If Not cmdInsert.Connection Is Nothing Then
+            RemoveHandler cmdInsert.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          End If
+
+          'expire cache (donot reload, lazy)
+          CacheExpiry.ExpireProcessRelatedCache()
+
+          'tidy connections
+          If Not cnnDB Is Nothing Then
+            cnnDB.CloseConn()
+          End If
+          cnnDB.Dispose()
+        End Try
+
+        ' Errors are captured in the result rather than thrown, so callers must check the result.
+        Return result
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+    End Function
+
+#Region " - Info - "
+    Private _infoMessage As Text.StringBuilder
+    Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As SqlClient.SqlInfoMessageEventArgs)
+      ' Each server message becomes one line, in the order it was received.
+      _infoMessage.AppendLine(e.Message)
+    End Sub
+#End Region
+
+  End Class
+
+  Public Class CacheExpiry
+
+    Public Shared Sub ExpireProcessRelatedCache()
+    End Sub
+
+  End Class
+
+End Namespace

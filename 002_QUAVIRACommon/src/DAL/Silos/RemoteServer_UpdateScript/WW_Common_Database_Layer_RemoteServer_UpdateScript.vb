@@ -1,0 +1,182 @@
+Imports System.Data.Common
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.RemoteServer_UpdateScript
+''' <summary>
+''' Reads the remote-server update script through a stored procedure and caches the whole result
+''' table. Each call first tries the cache and queries the database only when nothing usable is
+''' cached.
+''' </summary>
+Public Class API
+
+#Region "Global Variables"
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+#End Region
+#Region "Properties"
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "RemoteServer_UpdateScript"
+
+    ''' <summary>
+    ''' Does cache id exist in CacheItemList
+    ''' </summary>
+    ''' <param name="id">MasterDetailID (Long)</param>
+    ''' <value>Boolean</value>
+    ''' <returns>True / False</returns>
+    ''' <remarks></remarks>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' An ID that appears more than once gives False, because the check needs exactly one
+            ' match.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+#End Region
+    ''' <summary>
+    ''' Constructor (With args)
+    ''' </summary>
+    ''' <param name="appDbCredentials">AppCredentials object</param>
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        Me._appDbCredentials = appDbCredentials
+    End Sub
+
+    Public Function [Get]() As CacheItem
+
+        Dim result As New CacheItem With {
+                                            .ProcName = "usp_System_GetRemoteServer_UpdateScript",
+                                            .RootName = "RemoteServer_UpdateScript",
+                                            .RootDisplayName = "RemoteServer_UpdateScript"
+                                            }
+        Dim errorText As String = Nothing
+        RENNONOR.LastActivityDateTime = Date.Now
+
+        ' Items whose ExpiryDateTime has passed are dropped first. The item with the latest
+        ' ExpiryDateTime is then served. Only items with MasterData already filled are ever added,
+        ' so a cache hit skips the database block.
+        Try
+#Region "Get object from cache if exists and valid"
+            'Expire Items in the future cache collection.
+            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                CacheItemList.TryTake(expiredItem)
+            Next
+
+            'Find newest item
+            For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                result = cachedItem
+                Exit For
+            Next
+#End Region
+#Region "Get object from db if not in cache"
+            ' MasterData is still Nothing only when no cached item was taken.
+            If result.MasterData Is Nothing Then
+                'Define processing variables
+                result.CacheItemID = Date.Now.Ticks
+                ' The query timeout, cache expiry and row limit are all looked up with the same
+                ' key.
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21575)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21575)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21575)
+                Dim DBConn As New Connection
+                Dim SQLQueryCommand As SqlCommand
+                Dim SQLDataAdapter As New SqlDataAdapter
+                Dim SQLDataTable = New DataTable
+                Dim startTicks As Long = Date.Now.Ticks
+#Region " Parameters "
+                ' SQLParameters builds a new empty list on every read. The procedure is therefore
+                ' called with no parameters, and Parameters is a separate list from the one added
+                ' to the command.
+                result.Parameters = result.SQLParameters
+#End Region
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+                    ' OpenConn reports failure by returning False. Throwing here sends it to the
+                    ' general Catch, so Finalise records ConnectionError.
+                    If Not DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(DBConn.ConnectionError)
+                    End If
+                    SQLQueryCommand = New SqlCommand With {
+                                                            .Connection = DBConn.Conn,
+                                                            .CommandType = CommandType.StoredProcedure,
+                                                            .CommandTimeout = result.QueryTimeout,
+                                                            .CommandText = result.ProcName
+                                                            }
+                    SQLQueryCommand.Parameters.AddRange(result.SQLParameters.ToArray())
+                    SQLDataAdapter.SelectCommand = SQLQueryCommand
+                    SQLDataTable.BeginLoadData()
+                    SQLDataAdapter.Fill(SQLDataTable)
+                    SQLDataTable.EndLoadData()
+                    Dim totalRows As Integer = SQLDataTable.Rows.Count
+                    ' If MaxRows is Nothing, the comparison is Nothing and no rows are trimmed.
+                    ' For example, 1,200 rows with a MaxRows of 1,000 keeps the first 1,000 rows
+                    ' and sets IsMaxRows. A MaxRows of 0 makes Take empty, and CopyToDataTable
+                    ' throws on an empty sequence.
+                    If totalRows > result.MaxRows Then
+                        result.IsMaxRows = True
+                        SQLDataTable = SQLDataTable.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                    End If
+                    result.MasterData = SQLDataTable
+                    ' The item is added only after Fill succeeds, so a failed query is never
+                    ' cached and the next call goes back to the database.
+                    CacheItemList.Add(result)
+                    result.Finalise(errorText, startTicks)
+                Catch exSQL As SqlException
+                    result.Finalise(errorText, startTicks, , , exSQL)
+                Catch ex As Exception
+                    result.Finalise(errorText, startTicks, , ex)
+                Finally
+                    If DBConn IsNot Nothing Then DBConn.CloseConn()
+                    DBConn.Dispose()
+                    SQLDataAdapter.Dispose()
+                End Try
+                ' Failed results return here, before the max-rows handler runs.
+                If result.Success = False Then
+                    Return result
+                End If
+            End If
+#End Region
+            ' This also fires on a cache hit, so the handler sees the truncated result every time
+            ' it is served.
+            If result.IsMaxRows = True Then
+                RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+            End If
+            Return result
+        Finally
+            ' This runs on every call, including cache hits where ShowDALHourGlass was never
+            ' invoked.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+End Class
+
+Public Class CacheExpiry
+
+End Class
+
+Public Class CacheItem
+    Inherits Framework.CacheItem
+
+    Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+        Get
+            Dim parameters As New List(Of SqlParameter)
+            Return parameters
+        End Get
+    End Property
+
+    Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+        Get
+            Dim parameters As New List(Of SqlParameter)
+            parameters.AddRange(SQLParameters)
+            Return parameters
+        End Get
+    End Property
+
+End Class
+
+Public Module Fields
+    Public UPDATESCRIPT As String = "UPDATESCRIPT"
+End Module
+End Namespace

@@ -1,0 +1,94 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.SalesOrderLineTotal_Populate
+Public Class API
+	Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+	Private _infoMessage As System.Text.StringBuilder
+
+	Friend Property CacheItemList As New Concurrent.BlockingCollection(Of Framework.CacheItem)
+	Friend Property CacheName As String = "SalesOrderLineTotal_Populate"
+	Public Default ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+		Get
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+
+
+	Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+		_appDbCredentials = appDbCredentials
+	End Sub
+
+	Public Function Execute() As Framework.ProcResult
+		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim info As String = Nothing
+
+		RENNONOR.LastActivityDateTime = System.DateTime.Now
+
+		Try
+			Dim res As New Framework.ProcResult With {.ProcName = "usp_ProcessSalesOrderLineTotal_Populate", .RootName = "SalesOrderLineTotal_Populate", .Parameters = params, .ProcType = Constants.Enums.ProcType.PROCESS}
+			RENNONOR.ShowDALHourGlass?.Invoke()
+
+			Dim dbConnection As New Framework.Connection
+			Dim dbCmd As New SqlClient.SqlCommand
+			Dim startProcedureRuntime As Long = System.DateTime.Now.Ticks
+
+			Try
+
+				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+
+				dbCmd.Connection = dbConnection.Conn
+				dbCmd.CommandType = CommandType.StoredProcedure
+				dbCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17120)
+				dbCmd.CommandText = res.ProcName
+				dbCmd.Parameters.AddRange(params.ToArray)
+
+				' A new builder on each run, so messages from an earlier run are not carried over.
+				_infoMessage = New System.Text.StringBuilder
+				' SqlClient raises InfoMessage for server messages below error severity, such as
+				' PRINT output. They are collected for the result.
+				AddHandler dbCmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+
+				dbCmd.ExecuteNonQuery()
+
+				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+			Catch ex As SqlClient.SqlException
+				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+			Catch ex As Exception
+				res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+			Finally
+				' Set in Finally so that messages received before a failure are still returned.
+				res.Information = _infoMessage
+
+				' A new delegate for the same method on the same instance is equal to the added
+				' one, so this detaches the earlier handler.
+				If dbCmd.Connection IsNot Nothing Then RemoveHandler dbCmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+				' Runs in Finally, so the comparison cache is cleared even when the procedure
+				' fails.
+				CacheExpiry.ExpireProcessRelatedCache()
+
+				dbConnection?.CloseConn()
+				dbConnection.Dispose()
+			End Try
+
+			Return res
+		Finally
+			RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+	End Function
+
+	Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+		_infoMessage.AppendLine(e.Message)
+	End Sub
+
+
+End Class
+
+Public Class CacheExpiry
+
+	Public Shared Sub ExpireProcessRelatedCache()
+		RENNONOR.DataLayer.SalesOrderLine_TradingComparison.CacheItemList.Clear()
+	End Sub
+End Class
+
+End Namespace

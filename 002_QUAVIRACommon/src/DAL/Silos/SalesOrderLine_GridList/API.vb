@@ -1,0 +1,159 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Framework
+
+' <to-document>
+
+Namespace DAL.Silos.SalesOrderLine_GridList
+''' <summary>
+''' Reads the sales order line grid through the stored procedure. Each result is cached per
+''' SalesOrderID in CacheItemList until its expiry time.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    ''' <summary>
+    ''' BlockingCollection allows Add and TryTake from concurrent callers. The cache belongs to this
+    ''' API instance.
+    ''' </summary>
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "SalesOrderLine_GridList"
+
+    Public Function [Get](Optional SalesOrderID As Integer? = Nothing) As CacheItem
+        Dim result As CacheItem = New CacheItem(SalesOrderID)
+        result.ProcName = "usp_GetSalesOrderLine_GridList"
+        result.RootName = "SalesOrderLine_GridList"
+        result.RootDisplayName = "SalesOrderLine_GridList"
+
+        Dim LastChangedRowVersion As String = Nothing
+
+        With QUAVIRA.Common.Helpers.RENNONOR
+            ' Set on every call, whether the result comes from the cache or the database.
+            .LastActivityDateTime = DateTime.Now
+            Try
+                ' Expire any old cache
+                For Each expiredItem In CacheItemList _
+                                                .Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
+                    CacheItemList.TryTake(expiredItem)
+                Next
+
+                ' Check for match
+                For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                    ' Items are checked newest expiry first. Both branches accept only an exact
+                    ' SalesOrderID match, so a capped result is only reused for the same order.
+                    If cachedItem.IsMaxRows Then
+                        ' This is the max rows version, so we'll only return it if the parameter matches
+                        If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.SalesOrderID, SalesOrderID) Then
+                            result = cachedItem
+                            Exit For
+                        End If
+                    Else
+                        ' Return any match
+                        If Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.SalesOrderID, SalesOrderID) Then
+                            Continue For
+                        End If
+                        result = cachedItem
+                        Exit For
+                    End If
+                Next
+
+                ' Load if cache miss
+                If result.MasterData Is Nothing Then
+                    ' Clock ticks serve as the ID that CacheExists looks up.
+                    result.CacheItemID = DateTime.Now.Ticks
+                    ' The timeout, the expiry and the row cap are all read with the same settings
+                    ' key.
+                    result.QueryTimeout = .DataLayer.GetQueryTimeout(15278)
+                    result.CacheExpiryMins = .DataLayer.GetCacheExpiryMins(15278)
+                    result.MaxRows = .DataLayer.GetMaxRows(15278)
+
+                    Dim conn As New DAL.Framework.Connection
+                    Dim Command As SqlClient.SqlCommand
+                    Dim da As New SqlClient.SqlDataAdapter
+                    Dim dt As New DataTable
+                    Dim StartDateTime As Long = DateTime.Now.Ticks
+                    result.Parameters = result.SQLParameters
+                    Try
+                        If .ShowDALHourGlass IsNot Nothing Then .ShowDALHourGlass()
+
+                        ' A failed open throws, so the general Catch records the error through
+                        ' Finalise.
+                        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                            Throw New Exception(conn.ConnectionError)
+                        Else
+                            Command = New SqlClient.SqlCommand() With {.Connection = conn.Conn _
+                                        , .CommandType = CommandType.StoredProcedure _
+                                        , .CommandTimeout = result.QueryTimeout _
+                                        , .CommandText = result.ProcName _
+                                    }
+                            Command.Parameters.AddRange(result.SQLParameters.ToArray)
+                            da.SelectCommand = Command
+                            dt.BeginLoadData()
+                            da.Fill(dt)
+                            dt.EndLoadData()
+                            ' Check Max Rows
+                            Dim RowsCount As Integer = dt.Rows.Count
+                            ' For example, with MaxRows 500 and 620 rows returned, IsMaxRows is
+                            ' set and only the first 500 are kept. Exactly 500 rows are not
+                            ' capped. If MaxRows is 0 or less, Take yields no rows and
+                            ' CopyToDataTable throws, which is recorded as a failure.
+                            If RowsCount > result.MaxRows Then
+                                result.IsMaxRows = True
+                                dt = dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable()
+                            End If
+
+                            result.MasterData = dt
+                            ' Only a successful fill is added, so failed loads are never cached.
+                            CacheItemList.Add(result)
+                            result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, Nothing, Nothing, False)
+                        End If
+                    Catch ex As SqlClient.SqlException
+                        ' Nothing is rethrown here. Callers must check Success on the returned
+                        ' item.
+                        result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, Nothing, ex, False)
+                    Catch ex As Exception
+                        result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, ex, Nothing, False)
+                    Finally
+                        If conn IsNot Nothing Then conn.CloseConn()
+                        conn.Dispose()
+                        da.Dispose()
+                    End Try
+                    ' A failed result skips max-rows handling, but the outer Finally still hides
+                    ' the hourglass.
+                    If Not result.Success Then
+                        Return result
+                    End If
+                End If
+
+                ' Check for MaxRows
+                If result.IsMaxRows Then
+                    ' This also runs on a cache hit of a capped item, so the handler fires on
+                    ' every such Get.
+                    If .HandleDALIsMaxRows IsNot Nothing Then .HandleDALIsMaxRows(result)
+                End If
+
+                Return result
+
+            Finally
+                ' Runs on every exit path, including cache hits where the hourglass was never
+                ' shown.
+                If .HideDALHourGlass IsNot Nothing Then .HideDALHourGlass()
+            End Try
+
+        End With
+
+    End Function
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one item has this ID. Two loads in the same tick would share
+            ' an ID and make this False.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+End Class
+End Namespace

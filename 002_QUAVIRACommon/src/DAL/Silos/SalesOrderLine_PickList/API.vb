@@ -1,0 +1,171 @@
+Option Explicit On
+
+Imports QUAVIRA.Common.DAL.ComBridge
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.SalesOrderLine_PickList
+''' <summary>
+''' Serves pick lists for one sales order, reusing cached results until they expire.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "SalesOrderLine_PickList"
+
+    ''' <summary>
+    ''' True only when exactly one cached item has this id; duplicates report false.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+        Get
+            Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+        End Get
+    End Property
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        CacheItemList = New BlockingCollection(Of CacheItem)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public Function [Get](
+      Optional SalesOrderID As Integer? = Nothing
+        ) As CacheItem
+
+        ' ========================================================================
+        ' get item from cache object
+        ' ========================================================================
+        Dim item As New CacheItem(SalesOrderID)
+        item.ProcName = "usp_GetSalesOrderLine_PickList"
+        item.RootName = "SalesOrderLine_PickList"
+        item.RootDisplayName = "SalesOrderLine_PickList"
+
+        ' ========================================================================
+        ' get item from cache object - START
+        ' ========================================================================
+        Dim errorText As String = Nothing
+
+        ' check cache everytime a cached item is requested, remove any expired item(s)
+        RENNONOR.LastActivityDateTime = DateTime.Now
+        Try
+            For Each cacheItem As CacheItem In (CacheItemList.Where(Function(c) c.ExpiryDateTime <= DateTime.Now))
+                Dim removeItem As CacheItem = Nothing
+                CacheItemList.TryTake(removeItem)
+            Next
+
+            ' Latest expiry first, so the most recently loaded match is reused.
+            For Each cacheItem As CacheItem In (CacheItemList.OrderByDescending(Function(c) c.ExpiryDateTime))
+                If cacheItem.IsMaxRows Then
+                    If ExactMatch(cacheItem.SalesOrderID, SalesOrderID) Then
+                        item = cacheItem
+                        Exit For
+                    End If
+                Else
+                    If ExactMatch(cacheItem.SalesOrderID, SalesOrderID) Then
+                        item = cacheItem
+                        Exit For
+                    End If
+                End If
+            Next
+
+            ' A cached match already has MasterData, so the database is only hit on a miss.
+            If item.MasterData Is Nothing Then
+                ' ========================================================================
+                ' get item from database - START
+                ' ========================================================================
+                item.CacheItemID = Date.Now.Ticks
+
+                ' The same key is passed for timeout, expiry and row limit.
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12235)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12235)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(12235)
+
+                Dim cn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
+                Dim da As New SqlClient.SqlDataAdapter()
+                Dim dt As New DataTable
+                Dim processStartTicks As Long = Date.Now.Ticks
+
+                item.Parameters = item.SQLParameters
+
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(cn.ConnectionError)
+                    End If
+
+                    cmd = New SqlClient.SqlCommand() With {
+                  .Connection = cn.Conn,
+                  .CommandType = CommandType.StoredProcedure,
+                  .CommandTimeout = item.QueryTimeout,
+                  .CommandText = item.ProcName
+                }
+
+                    ' A fresh parameter set from the getter, since a SqlParameter can only belong
+                    ' to one command's collection.
+                    cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+                    da.SelectCommand = cmd
+                    ' Suspends notifications and index upkeep while the adapter fills, then
+                    ' restores them.
+                    dt.BeginLoadData()
+                    da.Fill(dt)
+                    dt.EndLoadData()
+
+                    ' trim to max rows
+                    If dt.Rows.Count > item.MaxRows Then
+                        item.IsMaxRows = True
+                        dt = dt.AsEnumerable.Take(CInt(item.MaxRows)).CopyToDataTable
+                    End If
+                    item.MasterData = dt
+
+                    ' add item to cache
+                    Me.CacheItemList.Add(item)
+
+                    item.Finalise(errorText, processStartTicks)
+
+                Catch exSQL As SqlClient.SqlException
+                    item.Finalise(errorText, processStartTicks, Nothing, Nothing, exSQL)
+                Catch ex As Exception
+                    item.Finalise(errorText, processStartTicks, Nothing, ex)
+                Finally
+                    If Not cn Is Nothing Then
+                        cn.CloseConn()
+                    End If
+                    cn.Dispose()
+                    da.Dispose()
+                End Try
+                ' ========================================================================
+                ' get item from database - END
+                ' ========================================================================
+
+                If Not item.Success Then
+                    ' return unsuccessful item
+                    Return item
+                End If
+
+            End If
+
+            ' run maxrows handler if exists
+            If item.IsMaxRows Then
+                RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+            End If
+
+        Finally
+            ' Runs on every path, including cache hits where the hourglass was never shown.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+        ' return item
+        Return item
+
+        ' ========================================================================
+        ' get item from cache object - END
+        ' ========================================================================
+
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,187 @@
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.SalesOrderLine_ShortQty
+    ''' <summary>
+    ''' Data access for sales order lines with short quantities, keeping each query result in an
+    ''' in-memory cache until its expiry time.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+        Friend Property CacheItemList As BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String
+
+        Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+            Get
+                ' True only when exactly one entry has this id; two entries created in the same
+                ' tick share an id and give False.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+
+        Public Sub New(ByVal appDbCredentials As Framework.AppDBCredentials)
+            Me.CacheItemList = New BlockingCollection(Of CacheItem)
+            Me.CacheName = "SalesOrderLine_ShortQty"
+            Me._appDbCredentials = appDbCredentials
+        End Sub
+
+        ''' <summary>
+        ''' Returns a cached result when one covers the filters, otherwise runs the procedure and
+        ''' caches the new result.
+        ''' </summary>
+        Public Function [Get](Optional ByVal OrderDateFrom As Date? = Nothing, Optional ByVal OrderDateTo As Date? = Nothing, Optional ByVal AccountManagerUID As Integer? = Nothing, Optional ByVal ClientID As Integer? = Nothing, Optional ByVal ProductID As Integer? = Nothing, Optional ByVal StockTypeID As Integer? = Nothing, Optional ByVal FilterOrderStatusID As Integer? = Nothing, Optional ByVal DispatchDateFrom As Date? = Nothing, Optional ByVal DispatchDateTo As Date? = Nothing, Optional ByVal ProducerID As Integer? = Nothing, Optional ByVal ProductCategoryID As Integer? = Nothing, Optional ByVal ProductTypeID As Integer? = Nothing, Optional ByVal SupplierID As Integer? = Nothing) As CacheItem
+            Dim result As CacheItem
+            Dim c As CacheItem = New CacheItem(OrderDateFrom, OrderDateTo, AccountManagerUID, ClientID, ProductID, StockTypeID, FilterOrderStatusID, DispatchDateFrom, DispatchDateTo, ProducerID, ProductCategoryID, ProductTypeID, SupplierID) With {
+                    .ProcName = "usp_GetSalesOrderLine_ShortQty",
+                    .RootName = "SalesOrderLine_ShortQty",
+                    .RootDisplayName = "SalesOrderLine_ShortQty"
+                }
+            Dim SQLCacheExists As String = Nothing
+            ' Updated on every call, including cache hits.
+            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+            Try
+                'Invalidate cache items set to expire
+                For Each x As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+                    CacheItemList.TryTake(x)
+                Next
+
+                'get latest exact cacheitem that hasn't expired
+                For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+                    Dim match As Boolean = False
+                    ' A capped result is missing rows, so it can't be narrowed further; every
+                    ' filter must match exactly.
+                    If item.IsMaxRows Then
+                        If Helpers.GeneralHelpers.ExactMatch(item.OrderDateFrom, OrderDateFrom) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.OrderDateTo, OrderDateTo) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.DispatchDateFrom, DispatchDateFrom) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.DispatchDateTo, DispatchDateTo) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
+                                   Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+
+                            match = True
+                        End If
+                    Else
+                        ' Uncapped result: a Nothing filter on the cached entry covers any value
+                        ' of the seven filters that ApplyLinq re-applies below. Dates, order
+                        ' status and supplier are not re-applied, so they must match exactly.
+                        If Helpers.GeneralHelpers.ExactMatch(item.OrderDateFrom, OrderDateFrom) AndAlso
+                                 Helpers.GeneralHelpers.ExactMatch(item.OrderDateTo, OrderDateTo) AndAlso
+            (If(item.AccountManagerUID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID))) AndAlso
+                                 (If(item.ClientID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID))) AndAlso
+                                 (If(item.ProductID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID))) AndAlso
+                                 (If(item.StockTypeID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID))) AndAlso
+                                 Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
+                                 Helpers.GeneralHelpers.ExactMatch(item.DispatchDateFrom, DispatchDateFrom) AndAlso
+                                 Helpers.GeneralHelpers.ExactMatch(item.DispatchDateTo, DispatchDateTo) AndAlso
+            (If(item.ProducerID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID))) AndAlso
+            (If(item.ProductCategoryID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID))) AndAlso
+            (If(item.ProductTypeID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID))) AndAlso
+                                 Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+                            match = True
+                        End If
+                    End If
+
+
+                    If match Then
+                        c = item
+                        Exit For
+                    End If
+                Next
+
+                ' MasterData is still Nothing only when no cached entry matched.
+                If c.MasterData Is Nothing Then
+                    ' Tick-based id; not unique for calls within the same tick.
+                    c.CacheItemID = DateTime.Now.Ticks
+                    ' Timeout, expiry and row cap are read only on a cache miss.
+                    c.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15988)
+                    c.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15988)
+                    c.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(15988)
+
+                    Dim dbc As New QUAVIRA.Common.DAL.Framework.Connection
+                    Dim SqlCmd As SqlClient.SqlCommand
+                    Dim ad As New SqlClient.SqlDataAdapter
+                    Dim da As New DataTable
+                    Dim startTicks As Long = DateTime.Now.Ticks
+
+                    c.Parameters = c.SQLParameters
+
+                    Try
+                        'connect to db
+                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        ' A failed open is raised so the catch below records it through Finalise.
+                        If dbc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                            Throw New System.Exception(dbc.ConnectionError)
+                        End If
+
+                        'get data
+                        SqlCmd = New SqlClient.SqlCommand With {
+                        .Connection = dbc.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = c.QueryTimeout,
+                        .CommandText = c.ProcName
+                        }
+                        SqlCmd.Parameters.AddRange(c.SQLParameters.ToArray())
+                        ad.SelectCommand = SqlCmd
+
+                        ' Suspends notifications and constraint checks while the adapter fills the
+                        ' table.
+                        da.BeginLoadData()
+                        ad.Fill(da)
+                        da.EndLoadData()
+
+                        Dim fullRowCount As Integer = da.Rows.Count
+                        ' When MaxRows is Nothing the comparison is Nothing and no cap applies.
+                        ' With MaxRows 500 and 650 rows, the first 500 are kept and the entry is
+                        ' only reused for identical filters.
+                        If fullRowCount > c.MaxRows Then
+                            c.IsMaxRows = True
+                            da = da.AsEnumerable().Take(c.MaxRows.Value).CopyToDataTable
+                        End If
+                        c.MasterData = da
+
+                        'finalise
+                        CacheItemList.Add(c)
+                        c.Finalise(SQLCacheExists, startTicks, Nothing, Nothing, Nothing, False)
+
+                    Catch ex As SqlClient.SqlException
+                        ' SQL errors go to their own Finalise argument, separate from other
+                        ' exceptions.
+                        c.Finalise(SQLCacheExists, startTicks, Nothing, Nothing, ex, False)
+                    Catch ex As System.Exception
+                        c.Finalise(SQLCacheExists, startTicks, Nothing, ex, Nothing, False)
+                    Finally
+                        If dbc IsNot Nothing Then dbc.CloseConn()
+                        dbc.Dispose()
+                        ad.Dispose()
+                    End Try
+                    ' On failure the unfiltered item is returned; the outer Finally still hides
+                    ' the hourglass.
+                    If c.Success = False Then
+                        Return c
+                    End If
+                End If
+
+                ' Raised for cache hits too, since IsMaxRows stays set on the cached entry.
+                If c.IsMaxRows = True Then
+                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(c)
+                End If
+
+                ' Narrows the possibly broader cached rows to the requested filters.
+                result = c.ApplyLinq(AccountManagerUID, ClientID, ProductID, StockTypeID, ProducerID, ProductCategoryID, ProductTypeID)
+            Finally
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+            Return result
+        End Function
+    End Class
+
+End Namespace

@@ -1,0 +1,136 @@
+Imports System.Data.SqlClient
+Imports System.Text
+
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
+  ''' <summary>
+  ''' Wraps usp_ProcessSalesOrder_AddToClientInvoiceSummary, which adds one sales order to the
+  ''' client invoice summary. It returns no value.
+  ''' </summary>
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Private _infoMessage As StringBuilder
+
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+
+    Friend Property CacheName As String = "SalesOrder_AddToClientInvoiceSummary"
+
+    ''' <summary>
+    ''' This is True only when exactly one cached item has this ID. Both no match and duplicate
+    ''' matches give False.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+      Get
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#Region "Constructor"
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' SqlException and other errors end up in the returned ProcResult, not thrown to the caller.
+    ''' </summary>
+    Public Function Execute(Optional SalesOrderID? As Integer = Nothing) As ProcResult
+
+      Dim parameters As New List(Of SqlParameter)
+
+      Dim cacheItemId As String = Nothing
+
+      QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+        ' Input only, so nothing is read back after execution.
+        parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+
+        Dim result As New ProcResult With {
+          .ProcName = "usp_ProcessSalesOrder_AddToClientInvoiceSummary",
+          .RootName = "SalesOrder_AddToClientInvoiceSummary",
+          .Parameters = parameters,
+          .ProcType = Enums.ProcType.PROCESS
+        }
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim command As New SqlCommand
+
+        Dim startTime As Long = DateTime.Now.Ticks
+
+        Try
+
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
+          End If
+
+          command.Connection = conn.Conn
+          command.CommandType = CommandType.StoredProcedure
+          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(555)
+          command.CommandText = result.ProcName
+          command.Parameters.AddRange(parameters.ToArray)
+
+          ' A new buffer each call, set before the handler is attached, so only this call's server
+          ' messages are collected.
+          _infoMessage = New StringBuilder
+          AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          command.ExecuteNonQuery()
+
+          ' ReturnValue is never set on this path; success is recorded only through Finalise.
+          result.Finalise(cacheItemId,
+                                startTime,
+                                Nothing,
+                                Nothing,
+                                Nothing,
+                                False)
+        Catch sqlEx As SqlException
+          result.Finalise(cacheItemId,
+                                startTime,
+                                Nothing,
+                                Nothing,
+                                sqlEx,
+                                False)
+        Catch ex As Exception
+          result.Finalise(cacheItemId,
+                                startTime,
+                                Nothing,
+                                ex,
+                                Nothing,
+                                False)
+        Finally
+          result.Information = _infoMessage
+          If command.Connection IsNot Nothing Then
+            ' Detached so later messages on this connection don't reach this instance.
+            RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          End If
+          ' Cache expiry runs even when the procedure failed.
+          CacheExpiry.ExpireProcessRelatedCache()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+        End Try
+
+        Return result
+      Finally
+        ' The hourglass is hidden on every exit path.
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object,
+                                            e As SqlInfoMessageEventArgs)
+      _infoMessage.AppendLine(e.Message)
+    End Sub
+
+  End Class
+End Namespace

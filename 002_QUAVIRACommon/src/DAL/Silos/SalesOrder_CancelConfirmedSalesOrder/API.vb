@@ -1,0 +1,127 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
+
+    ''' <summary>
+    ''' Runs one cancellation procedure. The server-message buffer is an instance field that each
+    ''' call replaces, so one instance should not run overlapping calls.
+    ''' </summary>
+    Public Class API
+
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+        Private _infoMessage As System.Text.StringBuilder
+
+        Friend Property CacheItemList As System.Collections.Concurrent.BlockingCollection(Of CacheItem) = New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "SalesOrder_CancelConfirmedSalesOrder"
+
+        ''' <summary>
+        ''' True only when exactly one cached item has the id; none or duplicates both give False.
+        ''' </summary>
+        Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+            Get
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            End Get
+        End Property
+
+        Public Sub New(appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        ''' <summary>
+        ''' Failures after the result object exists are recorded in the returned result rather than
+        ''' thrown.
+        ''' </summary>
+        Public Function Execute(
+            Optional SalesOrderID As Integer? = Nothing) As ProcResult
+
+            Dim plParams As New List(Of SqlParameter)
+            Dim SPRC As String = Nothing
+
+            ' Stamped before the call, so activity is recorded even when the call fails.
+            RENNONOR.LastActivityDateTime = Date.Now
+            Try
+                plParams.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+
+                Dim PR As New ProcResult _
+        With {
+            .ProcName = "usp_ProcessSalesOrder_CancelConfirmedSalesOrder",
+            .RootName = "SalesOrder_CancelConfirmedSalesOrder",
+            .Parameters = plParams,
+            .ProcType = Enums.ProcType.PROCESS
+        }
+
+                RENNONOR.ShowDALHourGlass?.Invoke()
+
+                Dim oSQLConn As New Framework.Connection
+                Dim oSQLComm As New SqlCommand
+                ' Start time in ticks of 100 ns, not milliseconds.
+                Dim ms As Long = DateTime.Now.Ticks
+
+                Try
+                    ' OpenConn reports failure by returning False, so its message is rethrown here
+                    ' to be caught and recorded below.
+                    If Not oSQLConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(oSQLConn.ConnectionError)
+                    End If
+
+                    oSQLComm.Connection = oSQLConn.Conn
+                    oSQLComm.CommandType = CommandType.StoredProcedure
+                    oSQLComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21938)
+                    oSQLComm.CommandText = PR.ProcName
+
+                    oSQLComm.Parameters.AddRange(plParams.ToArray)
+
+                    ' A fresh buffer for each call keeps messages from earlier calls out of this
+                    ' result.
+                    _infoMessage = New System.Text.StringBuilder
+                    ' Attached before executing, so messages raised while the procedure runs are
+                    ' captured.
+                    AddHandler oSQLComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+                    oSQLComm.ExecuteNonQuery()
+
+                    PR.Finalise(SPRC, ms, Nothing, Nothing, Nothing, False)
+
+                Catch ex As SqlException
+                    PR.Finalise(SPRC, ms, Nothing, Nothing, ex, False)
+                Catch ex As Exception
+                    PR.Finalise(SPRC, ms, Nothing, ex, Nothing, False)
+                Finally
+                    ' Set in Finally so server messages come back on failure as well as on
+                    ' success.
+                    PR.Information = _infoMessage
+                    If oSQLComm.Connection IsNot Nothing Then
+                        ' Detached so later messages on the same connection are not appended to
+                        ' this buffer.
+                        RemoveHandler oSQLComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    End If
+
+                    'remove any related caching that may now be invalid.
+                    CacheExpiry.ExpireProcessRelatedCache()
+                    ' Caches are cleared whether the procedure succeeded or failed.
+                    If oSQLConn IsNot Nothing Then
+                        oSQLConn.CloseConn()
+                    End If
+                    oSQLConn.Dispose()
+
+                End Try
+
+                Return PR
+            Finally
+                ' The hourglass is hidden even if building the parameters throws.
+                RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+
+        End Function
+
+        Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+            _infoMessage.AppendLine(e.Message)
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,176 @@
+Imports System.Transactions
+Imports System.ComponentModel
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryList
+
+''' <summary>
+''' Fetches the client invoice summary list through a stored procedure. Results are cached per
+''' filter combination for a limited time.
+''' </summary>
+Public Class API
+
+  Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
+
+  Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "SalesOrder_ClientInvoiceSummaryList"
+
+  Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      ' This is true only when exactly one item has the id. IDs come from clock ticks, so two
+      ' loads in the same tick would make it report False.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+  Public Sub New(appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  ''' <summary>
+  ''' HasInvoiceSummary is a plain Boolean, so leaving it out passes False.
+  ''' </summary>
+  Public Function [Get](Optional ClientID As Integer? = Nothing, Optional ClientInvoiceSummaryID As Integer? = Nothing, Optional HasInvoiceSummary As Boolean = Nothing, Optional SaleByUID As Integer? = Nothing, Optional SalesOrderNo As Integer? = Nothing) As CacheItem
+
+    Dim currentCacheItem As New CacheItem(ClientID, ClientInvoiceSummaryID, HasInvoiceSummary, SaleByUID, SalesOrderNo)
+    currentCacheItem.ProcName = "usp_GetSalesOrder_ClientInvoiceSummaryList"
+    currentCacheItem.RootName = "SalesOrder_ClientInvoiceSummaryList"
+    currentCacheItem.RootDisplayName = "SalesOrder_ClientInvoiceSummaryList"
+
+    Dim strSQLAdditionalInfo As String = Nothing
+
+    QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
+    Try
+      ' remove expired cache items
+      For Each item As CacheItem In (CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now))
+        CacheItemList.TryTake(item)
+      Next
+
+      ' get most recent matching cache item
+      For Each item As CacheItem In (From item1 In CacheItemList Order By item1.ExpiryDateTime Descending)
+        ' A truncated item may lack rows a query needs, so it is reused only when every filter
+        ' matches exactly.
+        If item.IsMaxRows Then
+          If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso _
+             QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.ClientInvoiceSummaryID, ClientInvoiceSummaryID) AndAlso _
+             QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.HasInvoiceSummary, HasInvoiceSummary) AndAlso _
+             QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.SaleByUID, SaleByUID) AndAlso _
+             QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderNo, SalesOrderNo) Then
+
+            currentCacheItem = item
+            Exit For
+          End If
+
+        Else
+          ' A full item loaded without a filter serves any value of it. An item loaded with
+          ' ClientID Nothing and SalesOrderNo 1001 serves ClientID 42 with SalesOrderNo 1001, but
+          ' not SalesOrderNo 1002.
+          If item.ClientID.HasValue AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
+          If item.ClientInvoiceSummaryID.HasValue AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.ClientInvoiceSummaryID, ClientInvoiceSummaryID) Then Continue For
+          ' An item loaded with False accepts either request value.
+          If item.HasInvoiceSummary Then
+            If Not item.HasInvoiceSummary = HasInvoiceSummary Then Continue For
+          End If
+          If item.SaleByUID.HasValue AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.SaleByUID, SaleByUID) Then Continue For
+          If item.SalesOrderNo.HasValue AndAlso Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderNo, SalesOrderNo) Then Continue For
+
+          currentCacheItem = item
+          Exit For
+
+        End If
+      Next
+
+      ' Items are cached only after MasterData is set, so Nothing here means no cached item
+      ' matched.
+      If currentCacheItem.MasterData Is Nothing Then
+        currentCacheItem.CacheItemID = Date.Now.Ticks
+        ' All three settings are read with the same key.
+        currentCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15257)
+        currentCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15257)
+        currentCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15257)
+
+        ' load data from database
+        Dim appConnection As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim command As SqlCommand
+        Dim dataAdapter As New SqlDataAdapter
+        Dim MasterDataTable As New DataTable
+        Dim ProcStartDateTime As Long = Date.Now.Ticks
+
+        currentCacheItem.Parameters = currentCacheItem.SQLParameters
+
+        Try
+          QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+          ' A failed open becomes an exception so the general Catch reports it through Finalise.
+          If Not appConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(appConnection.ConnectionError)
+          End If
+
+          command = New SqlCommand With {
+            .Connection = appConnection.Conn,
+            .CommandType = CommandType.StoredProcedure,
+            .CommandTimeout = currentCacheItem.QueryTimeout,
+            .CommandText = currentCacheItem.ProcName
+          }
+          command.Parameters.AddRange(currentCacheItem.SQLParameters.ToArray)
+
+          dataAdapter.SelectCommand = command
+          MasterDataTable.BeginLoadData()
+          dataAdapter.Fill(MasterDataTable)
+          MasterDataTable.EndLoadData()
+
+          Dim RowCount As Integer = MasterDataTable.Rows.Count
+          ' MaxRows is nullable. When it is Nothing the comparison is not True, so nothing is cut.
+          ' Example: MaxRows 500 and 812 rows keep the first 500 and set IsMaxRows.
+          If RowCount > currentCacheItem.MaxRows Then
+            currentCacheItem.IsMaxRows = True
+            MasterDataTable = MasterDataTable.AsEnumerable.Take(currentCacheItem.MaxRows.Value).CopyToDataTable
+          End If
+          currentCacheItem.MasterData = MasterDataTable
+
+          ' Only a successful fill reaches the cache; a failure never does.
+          CacheItemList.Add(currentCacheItem)
+          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, Nothing, Nothing, False)
+
+        Catch odbcEx As SqlException
+          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, Nothing, odbcEx, False)
+
+        Catch ex As Exception
+          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, ex, Nothing, False)
+
+        Finally
+          ' Runs on every path, so the connection is closed even when the fill fails.
+          If appConnection IsNot Nothing Then appConnection.CloseConn()
+          appConnection.Dispose()
+          dataAdapter.Dispose()
+
+        End Try
+
+        ' On failure the item is returned without ApplyLinq or the max-rows handler. Callers must
+        ' check Success.
+        If Not currentCacheItem.Success Then
+          Return currentCacheItem
+        End If
+      End If
+
+      ' This also fires on cache hits, each time a truncated item is served.
+      If currentCacheItem.IsMaxRows Then QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(currentCacheItem)
+
+      Return currentCacheItem.ApplyLinq(ClientID, ClientInvoiceSummaryID, HasInvoiceSummary, SaleByUID, SalesOrderNo)
+    Finally
+      ' Runs on every exit, including cache hits where the hourglass was never shown.
+      QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+
+  End Function
+
+End Class
+
+Public Class CacheExpiry
+
+End Class
+
+End Namespace

@@ -1,0 +1,114 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.SalesOrder_Delivery
+
+''' <summary>
+''' Data access for one stored procedure. Each instance keeps the credentials it uses to open a new
+''' connection on every save.
+''' </summary>
+Public Class API
+	Private ReadOnly _appDbCredentials As AppDBCredentials
+
+	Friend Property CacheItemList As BlockingCollection(Of QUAVIRA.Common.DAL.Framework.CacheItem) = New BlockingCollection(Of CacheItem)
+	Friend Property CacheName As String = "SalesOrder_Delivery"
+
+	''' <summary>
+	''' True only when exactly one cached item has this ID. No match and a duplicate ID both give
+	''' False.
+	''' </summary>
+	Public ReadOnly Property CacheExists(id As Int64) As Boolean
+		Get
+			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+
+	Public Sub New(appDbCredentials As AppDBCredentials)
+		_appDbCredentials = appDbCredentials
+	End Sub
+
+
+	''' <summary>
+	''' Saves the delivery details. The returned ProcResult carries the order number that the
+	''' procedure writes back, in ReturnValue.
+	''' </summary>
+	Public Function [Save](
+		ByVal DeliveryContactID As Integer?,
+		ByVal GiftMsg As String,
+		ByVal PersonalMsg As String,
+		ByVal PickListMsg As String,
+		ByVal SalesOrderID As Integer?,
+		ByVal ScheduledDispatchDate As Date?,
+		ByVal DeliveryFirstName As String,
+		ByVal DeliveryLastName As String,
+		ByVal DeliveryMethodID As Integer?,
+		ByVal OverrideDeliveryCost As Decimal?,
+		ByVal DeliveryAddressID As Integer?
+	) As ProcResult
+		Dim pr As ProcResult
+		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim callingProcName As String = Nothing
+		' Set before any work is done, so a failed save still counts as activity.
+		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+		Try
+
+			params.Add(ParameterHelper.CreateParameter("DeliveryContactID", SqlDbType.Int, ParameterDirection.Input, DeliveryContactID))
+			params.Add(ParameterHelper.CreateParameter("GiftMsg", SqlDbType.VarChar, ParameterDirection.Input, GiftMsg))
+			params.Add(ParameterHelper.CreateParameter("PersonalMsg", SqlDbType.VarChar, ParameterDirection.Input, PersonalMsg))
+			params.Add(ParameterHelper.CreateParameter("PickListMsg", SqlDbType.VarChar, ParameterDirection.Input, PickListMsg))
+			' InputOutput, so the value the procedure leaves here replaces the one passed in.
+			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+			params.Add(ParameterHelper.CreateParameter("ScheduledDispatchDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDispatchDate))
+			params.Add(ParameterHelper.CreateParameter("DeliveryFirstName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryFirstName))
+			params.Add(ParameterHelper.CreateParameter("DeliveryLastName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLastName))
+			params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+			params.Add(ParameterHelper.CreateParameter("OverrideDeliveryCost", SqlDbType.Money, ParameterDirection.Input, OverrideDeliveryCost))
+			params.Add(ParameterHelper.CreateParameter("DeliveryAddressID", SqlDbType.Int, ParameterDirection.Input, DeliveryAddressID))
+
+			pr = New ProcResult
+			pr.ProcName = "usp_SaveSalesOrder_Delivery"
+			pr.RootName = "SalesOrder_Delivery"
+			pr.Parameters = params
+			pr.ProcType = ProcType.SAVE
+
+			QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+			Using conn As New Framework.Connection
+
+				Dim comm As SqlClient.SqlCommand
+				' Start time in ticks, handed to Finalise with the outcome.
+				Dim sw As Long = Date.Now.Ticks
+
+				Try
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+					comm = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15656), .CommandText = pr.ProcName}
+					comm.Parameters.AddRange(params.ToArray)
+					comm.ExecuteNonQuery()
+
+					' A null order number after execution counts as a failure and reaches Finalise
+					' through the general catch.
+					If comm.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
+					pr.ReturnValue = CType(comm.Parameters("@SalesOrderID").Value, Integer?)
+
+					pr.Finalise(callingProcName, sw, Nothing, Nothing, Nothing, False)
+				Catch sqlEx As SqlClient.SqlException
+					pr.Finalise(callingProcName, sw, Nothing, Nothing, sqlEx, False)
+				Catch ex As Exception
+					pr.Finalise(callingProcName, sw, Nothing, ex, Nothing, False)
+				Finally
+					' Runs on success and failure alike, even when the connection never opened, so
+					' the caches are cleared after every attempt.
+					CacheExpiry.ExpireSaveRelatedCache()
+					conn?.CloseConn()
+				End Try
+			End Using
+			Return pr
+		Finally
+			' Pairs with the hourglass shown above on every exit path. A null delegate is skipped.
+			QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+	End Function
+End Class
+End Namespace

@@ -1,0 +1,228 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.RENNONOR
+
+Namespace DAL.Silos.SalesOrder_DispatchList
+  ''' <summary>
+  ''' Loads the sales-order dispatch list through usp_GetSalesOrder_DispatchList. Each result is
+  ''' kept in CacheItemList with its filter values until it expires.
+  ''' </summary>
+  Public Class API
+
+#Region "Construction"
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+#End Region
+
+#Region "Caching"
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)()
+    Friend Property CacheName As String = "SalesOrder_DispatchList"
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' True only when exactly one cached item has this ID. No match or a duplicate ID gives
+        ' False.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#End Region
+
+#Region "Implementation"
+
+    Public Function [Get](
+               Optional ScheduledFromDate As Date? = Nothing,
+               Optional ScheduledToDate As Date? = Nothing,
+               Optional ClientID As Integer? = Nothing,
+               Optional DeliveryLocationID As Integer? = Nothing,
+               Optional DispatchLocationID As Integer? = Nothing,
+               Optional IsDispatchCheckout As Boolean = False,
+               Optional SalesOrderNo As Integer? = Nothing,
+               Optional FilterSaleLocationID As Integer? = Nothing,
+               Optional DeliveryMethodID As Integer? = Nothing
+               ) As CacheItem
+
+      Dim item As New CacheItem(
+                  ScheduledFromDate,
+                  ScheduledToDate,
+                  ClientID,
+                  DeliveryLocationID,
+                  DispatchLocationID,
+                  IsDispatchCheckout,
+                  SalesOrderNo,
+                  FilterSaleLocationID,
+                  DeliveryMethodID)
+      item.ProcName = "usp_GetSalesOrder_DispatchList"
+      item.RootName = "SalesOrder_DispatchList"
+      item.RootDisplayName = "SalesOrder_DispatchList"
+
+      Dim sqlCommandText As String = Nothing
+      LastActivityDateTime = Date.Now
+      Try
+        'Remove expired cache
+        For Each cachedItem In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now)
+          CacheItemList.TryTake(cachedItem)
+        Next
+
+        'Look for Master Items from Cache before request from server
+        For Each cachedItem In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+          ' A truncated list lacks the rows beyond MaxRows, so it is reused only when every filter
+          ' matches exactly. A wider list could have cut off the rows wanted.
+          If cachedItem.IsMaxRows Then
+            If cachedItem.ScheduledFromDate.ExactMatch(ScheduledFromDate) AndAlso
+               cachedItem.ScheduledToDate.ExactMatch(ScheduledToDate) AndAlso
+               cachedItem.ClientID.ExactMatch(ClientID) AndAlso
+               cachedItem.DeliveryLocationID.ExactMatch(DeliveryLocationID) AndAlso
+               cachedItem.DispatchLocationID.ExactMatch(DispatchLocationID) AndAlso
+               cachedItem.IsDispatchCheckout.ExactMatch(IsDispatchCheckout) AndAlso
+               cachedItem.SalesOrderNo.ExactMatch(SalesOrderNo) AndAlso
+               cachedItem.FilterSaleLocationID.ExactMatch(FilterSaleLocationID) AndAlso
+               cachedItem.DeliveryMethodID.ExactMatch(DeliveryMethodID) Then
+              item = cachedItem
+              Exit For
+            End If
+          Else
+            ' A complete list is reused only when the dates, dispatch location and sale location
+            ' match exactly. For ClientID, DeliveryLocationID, SalesOrderNo and DeliveryMethodID,
+            ' a cached Nothing also matches any requested value. Those filters and
+            ' IsDispatchCheckout are passed to ApplyLinq at the end.
+            If cachedItem.ScheduledFromDate.ExactMatch(ScheduledFromDate) Then
+              If cachedItem.ScheduledToDate.ExactMatch(ScheduledToDate) Then
+
+                If cachedItem.ClientID IsNot Nothing AndAlso
+                 Not cachedItem.ClientID.ExactMatch(ClientID) Then
+                  Continue For
+                End If
+                If cachedItem.DeliveryLocationID IsNot Nothing AndAlso
+                 Not cachedItem.DeliveryLocationID.ExactMatch(DeliveryLocationID) Then
+                  Continue For
+                End If
+
+                If cachedItem.DispatchLocationID.ExactMatch(DispatchLocationID) Then
+
+                  ' A list loaded with IsDispatchCheckout True is reused only for True requests;
+                  ' one loaded with False serves either.
+                  If cachedItem.IsDispatchCheckout AndAlso
+                     cachedItem.IsDispatchCheckout <> IsDispatchCheckout Then
+                    Continue For
+                  End If
+
+                  If cachedItem.SalesOrderNo IsNot Nothing AndAlso
+                   Not cachedItem.SalesOrderNo.ExactMatch(SalesOrderNo) Then
+                    Continue For
+                  End If
+
+                  If cachedItem.FilterSaleLocationID.ExactMatch(FilterSaleLocationID) Then
+                    If cachedItem.DeliveryMethodID IsNot Nothing AndAlso
+                     Not cachedItem.DeliveryMethodID.ExactMatch(DeliveryMethodID) Then
+                      Continue For
+                    End If
+                    item = cachedItem
+                    Exit For
+                  End If
+
+                End If
+              End If
+            End If
+          End If
+        Next
+
+        ' MasterData is still Nothing only when no cached item matched, so item is the new one
+        ' built above.
+        If item.MasterData Is Nothing Then
+
+          ' The tick count becomes the ID that CacheExists looks up.
+          item.CacheItemID = Date.Now.Ticks
+          item.QueryTimeout = DataLayer.GetQueryTimeout(15256)
+          item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(15256)
+          item.MaxRows = DataLayer.GetMaxRows(15256)
+
+          Dim sqlServerConnection As New Connection
+          Dim sqlCommand1 As SqlClient.SqlCommand
+          Dim masterDataAdapter As New SqlClient.SqlDataAdapter
+          Dim resultTable As New DataTable
+          Dim queryStartTick As Long = Date.Now.Ticks
+
+          item.Parameters = item.SQLParameters
+          Try
+            ShowDALHourGlass?.Invoke()
+
+            If Not sqlServerConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(sqlServerConnection.ConnectionError)
+            End If
+
+            sqlCommand1 = New SqlClient.SqlCommand With {
+                      .Connection = sqlServerConnection.Conn,
+                      .CommandType = CommandType.StoredProcedure,
+                      .CommandTimeout = item.QueryTimeout,
+                      .CommandText = item.ProcName
+                  }
+
+            sqlCommand1.Parameters.AddRange(item.SQLParameters.ToArray)
+            masterDataAdapter.SelectCommand = sqlCommand1
+            resultTable.BeginLoadData()
+            masterDataAdapter.Fill(resultTable)
+            resultTable.EndLoadData()
+
+            Dim retrievedRows As Integer = resultTable.Rows.Count
+            ' Example: MaxRows 500 and 650 rows returned keeps the first 500 and sets IsMaxRows,
+            ' so this list is later reused only on an exact filter match.
+            If retrievedRows > item.MaxRows Then
+              item.IsMaxRows = True
+              resultTable = (From row As DataRow In resultTable.AsEnumerable() Take item.MaxRows).CopyToDataTable()
+            End If
+
+            item.MasterData = resultTable
+            ' Only a load that got this far is cached; a failed query never enters CacheItemList.
+            CacheItemList.Add(item)
+            item.Finalise(sqlCommandText, queryStartTick, Nothing, Nothing, Nothing, False)
+
+          Catch exc As SqlClient.SqlException
+            ' Errors are not rethrown. Finalise records them on the item, and the caller checks
+            ' Success.
+            item.Finalise(sqlCommandText, queryStartTick, Nothing, Nothing, exc, False)
+          Catch exc As Exception
+            item.Finalise(sqlCommandText, queryStartTick, Nothing, exc, Nothing, False)
+          Finally
+            If sqlServerConnection IsNot Nothing Then
+              sqlServerConnection.CloseConn()
+            End If
+            sqlServerConnection.Dispose()
+            masterDataAdapter.Dispose()
+          End Try
+
+          ' A failed item is returned as it stands, without ApplyLinq.
+          If Not item.Success Then
+            Return item
+          End If
+
+        End If
+
+        If item.IsMaxRows Then
+          HandleDALIsMaxRows?.Invoke(item)
+        End If
+
+        Return item.ApplyLinq(ClientID, DeliveryLocationID, IsDispatchCheckout, SalesOrderNo, DeliveryMethodID)
+      Finally
+        ' Runs on every exit, including cache hits where the hourglass was never shown.
+        HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+
+#End Region
+
+  End Class
+
+  Public Class CacheExpiry
+
+  End Class
+
+End Namespace

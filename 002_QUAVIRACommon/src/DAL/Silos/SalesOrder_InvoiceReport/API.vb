@@ -1,0 +1,102 @@
+Imports System.ComponentModel
+Imports System.Data
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Namespace DAL.Silos.SalesOrder_InvoiceReport
+''' <summary>
+''' Each instance keeps its own in-memory cache, keyed only by SalesOrderID.
+''' </summary>
+Public Class API
+Private ReadOnly _appDbCredentials As AppDBCredentials
+	Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+	Friend Property CacheName As String = "SalesOrder_InvoiceReport"
+Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+	Get
+		Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+	End Get
+End Property
+Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+	_appDbCredentials = appDbCredentials
+End Sub
+Public Function [Get](
+		Optional ByVal SalesOrderID As Integer? = Nothing) As CacheItem
+	Dim DALCache As CacheItem = New CacheItem(SalesOrderID)
+	DALCache.ProcName = "usp_GetSalesOrder_InvoiceReport"
+	DALCache.RootName = "SalesOrder_InvoiceReport"
+	DALCache.RootDisplayName = "SalesOrder_InvoiceReport"
+	Dim errorMessage As String = Nothing
+	RENNONOR.LastActivityDateTime = System.DateTime.Now
+	Try
+		For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= System.DateTime.Now)
+			CacheItemList.TryTake(item)
+		Next
+		' Newest expiry first. Truncated or not, an entry is reused only when SalesOrderID matches
+		' exactly.
+		For Each item As CacheItem In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
+			If item.IsMaxRows Then
+				If GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then
+					DALCache = item
+					Exit For
+				End If
+			ElseIf GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then
+				DALCache = item
+				Exit For
+			End If
+		Next
+		' Nothing here means no cached entry matched.
+		If DALCache.MasterData Is Nothing Then
+			DALCache.CacheItemID = System.DateTime.Now.Ticks
+			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15798)
+			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15798)
+			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(15798)
+			Dim DBCon As Connection = New Connection
+			Dim SQLCmd As SqlCommand
+			Dim SQLAdp As New SqlDataAdapter
+			Dim DT As New DataTable
+			Dim DALCallStart As Long = DateTime.Now.Ticks
+			DALCache.Parameters = DALCache.SQLParameters
+			Try
+				RENNONOR.ShowDALHourGlass?.Invoke()
+				If Not DBCon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DBCon.ConnectionError)
+					SQLCmd = New SqlCommand With {.Connection = DBCon.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DALCache.QueryTimeout, .CommandText = DALCache.ProcName}
+					' The getter builds fresh SqlParameter objects, separate from those stored in
+					' Parameters.
+					SQLCmd.Parameters.AddRange(DALCache.SQLParameters.ToArray)
+					SQLAdp.SelectCommand = SQLCmd
+					DT.BeginLoadData()
+					SQLAdp.Fill(DT)
+					DT.EndLoadData()
+					Dim rowCount As Integer = DT.Rows.Count
+					' When MaxRows is Nothing, nothing is truncated. Example: MaxRows 10 with 14
+					' rows keeps the first 10.
+					If rowCount > DALCache.MaxRows Then
+						DALCache.IsMaxRows = True
+						DT = DT.AsEnumerable.Take(DALCache.MaxRows.Value).CopyToDataTable
+					End If
+					DALCache.MasterData = DT
+					' Only successful fills are cached.
+					CacheItemList.Add(DALCache)
+					DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, Nothing, False)
+			Catch sqlEx As SqlException
+				DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, sqlEx, False)
+			Catch ex As Exception
+				DALCache.Finalise(errorMessage, DALCallStart, Nothing, ex, Nothing, False)
+			Finally
+				If DBCon IsNot Nothing Then DBCon.CloseConn()
+				DBCon.Dispose()
+				SQLAdp.Dispose()
+			End Try
+			If Not DALCache.Success Then Return DALCache
+		End If
+		If DALCache.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(DALCache)
+		' Returned without further filtering, since the single key matched exactly.
+		Return DALCache
+	Finally
+		' This also runs on cache hits, where the hourglass was never shown.
+		RENNONOR.HideDALHourGlass?.Invoke()
+	End Try
+End Function
+End Class
+End Namespace

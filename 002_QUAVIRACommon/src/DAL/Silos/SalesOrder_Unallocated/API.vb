@@ -1,0 +1,155 @@
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.SalesOrder_Unallocated
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+
+Friend Property CacheName As String = "SalesOrder_Unallocated"
+
+    ''' <summary>
+    ''' True only when exactly one cached entry carries this ID. IDs are taken from Date.Now.Ticks
+    ''' at fill time.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+    End Property
+
+
+Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
+
+    Dim cacheItem As New CacheItem(ClientID)
+    cacheItem.ProcName = "usp_GetSalesOrder_Unallocated"
+    cacheItem.RootName = "SalesOrder_Unallocated"
+    cacheItem.RootDisplayName = "SalesOrder_Unallocated"
+
+    Dim errorMsg As String = Nothing
+    RENNONOR.LastActivityDateTime = Date.Now
+
+    Try
+
+    ' Entries whose expiry time has passed are dropped before the lookup, so a stale result is not
+    ' returned from this list.
+    For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+        CacheItemList.TryTake(item)
+    Next
+
+    ' Entries are checked newest expiry first. One is reused only when its ClientID matches
+    ' exactly, whether or not it was row-capped.
+    For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+        If item.IsMaxRows Then
+            If GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then
+                cacheItem = item
+                Exit For
+            End If
+        Else
+            If Not GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then
+                Continue For
+            End If
+            cacheItem = item
+            Exit For
+        End If
+    Next
+
+    ' MasterData is set only after a successful fill, so Nothing here means nothing was reused.
+    If cacheItem.MasterData Is Nothing Then
+
+        cacheItem.CacheItemID = Date.Now.Ticks
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(140)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(140)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(140)
+
+        Dim conn As New Connection
+
+        Dim cmd As SqlCommand
+        Dim da As New SqlDataAdapter
+
+        Dim resultsTable As New DataTable
+
+
+        Dim startTicks As Long = Date.Now.Ticks
+
+        cacheItem.Parameters = cacheItem.SQLParameters
+
+        Try
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                Throw New Exception(conn.ConnectionError)
+            End If
+
+            cmd = New SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = cacheItem.QueryTimeout
+            cmd.CommandText = cacheItem.ProcName
+
+
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+
+            da.SelectCommand = cmd
+            resultsTable.BeginLoadData()
+            da.Fill(resultsTable)
+            resultsTable.EndLoadData()
+
+            ' For example, with MaxRows 1000 and 1200 rows fetched, the first 1000 rows are kept
+            ' and the item is flagged.
+            If resultsTable.Rows.Count > cacheItem.MaxRows Then
+                cacheItem.IsMaxRows = True
+                resultsTable = resultsTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable()
+            End If
+
+            cacheItem.MasterData = resultsTable
+            ' Only a fill that reaches this point is cached. A failed fill is returned below
+            ' without being stored.
+            CacheItemList.Add(cacheItem)
+
+            cacheItem.Finalise(errorMsg, startTicks)
+
+        Catch ex As SqlException
+            cacheItem.Finalise(errorMsg, startTicks, sqlEx:=ex)
+        Catch ex As Exception
+            cacheItem.Finalise(errorMsg, startTicks, generalEx:=ex)
+        Finally
+            If conn IsNot Nothing Then
+                conn.CloseConn()
+            End If
+            conn.Dispose()
+            da.Dispose()
+        End Try
+        ' A failed fetch returns here and skips the max-rows handler.
+        If Not cacheItem.Success Then
+            Return cacheItem
+        End If
+
+    End If
+
+    If cacheItem.IsMaxRows Then
+        RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+    End If
+
+    Return cacheItem
+
+    Finally
+        ' This runs on every exit, including cache hits where the hourglass was never shown.
+        RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+
+End Function
+
+
+
+End Class
+End Namespace

@@ -1,0 +1,141 @@
+Imports System.Collections.Concurrent
+Imports System.Data
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.ServerEdition
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+
+Friend Property CacheName As String = "ServerEdition"
+
+    ''' <summary>
+    ''' True only when exactly one cached entry has this ID. The ID is set from Date.Now.Ticks.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+    End Property
+
+
+Public Function [Get]() As CacheItem
+
+    Dim cacheItem As New CacheItem
+    cacheItem.ProcName = "usp_System_GetServerEdition"
+    cacheItem.RootName = "ServerEdition"
+    cacheItem.RootDisplayName = "ServerEdition"
+
+    Dim errorMsg As String = Nothing
+    RENNONOR.LastActivityDateTime = Date.Now
+
+    Try
+
+    ' Expired entries are dropped first, so only unexpired results can be reused.
+    For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+        CacheItemList.TryTake(item)
+    Next
+
+    ' No parameter tells entries apart, so the newest-expiring entry, if any, is reused as it is.
+    For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
+        cacheItem = item
+        Exit For
+    Next
+
+    ' MasterData is set only on a successful fill, so Nothing here means a fresh fetch.
+    If cacheItem.MasterData Is Nothing Then
+
+        cacheItem.CacheItemID = Date.Now.Ticks
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(808)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(808)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(808)
+
+        Dim conn As New Connection
+
+        Dim cmd As SqlCommand
+        Dim da As New SqlDataAdapter
+
+        Dim resultsTable As New DataTable
+
+
+        Dim startTicks As Long = Date.Now.Ticks
+
+        cacheItem.Parameters = cacheItem.SQLParameters
+
+        Try
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                Throw New Exception(conn.ConnectionError)
+            End If
+
+            cmd = New SqlCommand
+            cmd.Connection = conn.Conn
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.CommandTimeout = cacheItem.QueryTimeout
+            cmd.CommandText = cacheItem.ProcName
+
+
+            cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
+
+            da.SelectCommand = cmd
+            resultsTable.BeginLoadData()
+            da.Fill(resultsTable)
+            resultsTable.EndLoadData()
+
+            ' Rows beyond MaxRows are cut. If MaxRows is 0 and any rows come back, CopyToDataTable
+            ' throws, and the general handler records the failure.
+            If resultsTable.Rows.Count > cacheItem.MaxRows Then
+                cacheItem.IsMaxRows = True
+                resultsTable = resultsTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable()
+            End If
+
+            cacheItem.MasterData = resultsTable
+            ' The item is stored before Finalise, and only when the fill succeeded.
+            CacheItemList.Add(cacheItem)
+
+            cacheItem.Finalise(errorMsg, startTicks)
+
+        Catch ex As SqlException
+            cacheItem.Finalise(errorMsg, startTicks, sqlEx:=ex)
+        Catch ex As Exception
+            cacheItem.Finalise(errorMsg, startTicks, generalEx:=ex)
+        Finally
+            If conn IsNot Nothing Then
+                conn.CloseConn()
+            End If
+            conn.Dispose()
+            da.Dispose()
+        End Try
+        ' A failed fetch returns without being cached and skips the max-rows handler.
+        If Not cacheItem.Success Then
+            Return cacheItem
+        End If
+
+    End If
+
+    If cacheItem.IsMaxRows Then
+        RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+    End If
+
+    Return cacheItem
+
+    Finally
+        ' This runs on every exit, including cache hits where the hourglass was never shown.
+        RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+
+End Function
+
+
+
+End Class
+End Namespace

@@ -1,0 +1,316 @@
+Imports System.Collections.Generic
+Imports System.ComponentModel
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Linq
+Imports System.Runtime.CompilerServices
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.StockTake
+	''' <summary>
+	''' Reads a stock take through an in-memory cache, and saves or deletes one with stored
+	''' procedures. Database errors are caught and passed to Finalise on the returned object; they
+	''' are not rethrown here.
+	''' </summary>
+	Public Class API
+
+#Region "Vars and Properties"
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+
+		''' <summary>
+		''' Friend so the CacheExpiry classes can clear it after any change that makes cached stock
+		''' takes stale.
+		''' </summary>
+		Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "StockTake"
+
+		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+			Get
+				' True only when exactly one entry carries the ID; no entry, or more than one,
+				' gives False.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			End Get
+		End Property
+#End Region
+
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+
+#Region "Get"
+		Public Function [Get](
+		 Optional ByVal StocktakeID As Int32? = Nothing
+		) As CacheItem
+
+			Dim ciStockTake As New CacheItem(StocktakeID)
+			With ciStockTake
+				.ProcName = "usp_GetStockTake"
+				.RootName = "StockTake"
+				.RootDisplayName = "StockTake"
+			End With
+
+			Dim errorMessage As String = Nothing
+			' Stamped before the cache lookup, so a cache hit also counts as activity.
+			RENNONOR.LastActivityDateTime = Date.Now
+			Try
+
+				'Perform expire first
+				'Find all Invalid items and remove/invalidate them
+				'See if we have any old cache 
+				For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+					CacheItemList.TryTake(expiredItem)
+				Next
+				'Try and get a valid Entry 
+				For Each ci As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+					' Entries are visited latest-expiry first, so the first StocktakeID match is
+					' the most recently fetched one.
+					If ci.IsMaxRows Then
+						If GeneralHelpers.ExactMatch(ci.StocktakeID, StocktakeID) Then
+							ciStockTake = ci
+							Exit For
+						End If
+					Else
+						If GeneralHelpers.ExactMatch(ci.StocktakeID, StocktakeID) Then
+							ciStockTake = ci
+							Exit For
+						End If
+					End If
+				Next
+
+				'We always need to get at least the basic data
+				If ciStockTake.MasterData Is Nothing Then
+					' Only a miss gets here. An item goes into the cache only after MasterData is
+					' set, so a cached item never reaches this block.
+					With ciStockTake
+						.CacheItemID = Date.Now.Ticks()
+						.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(150)
+						.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(150)
+						.MaxRows = RENNONOR.DataLayer.GetMaxRows(150)
+					End With
+
+					Dim conn As New Connection
+
+					Dim sqlComm As SqlCommand
+					Dim da As New SqlDataAdapter
+					Dim dt As New DataTable
+
+					Dim procStartTicks As Long = Date.Now.Ticks
+					ciStockTake.Parameters = ciStockTake.SQLParameters
+
+					Try
+						RENNONOR.ShowDALHourGlass?.Invoke()
+
+						'Open connection 
+						If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+							'Failed to open the connection
+							Throw New Exception(conn.ConnectionError)
+						End If
+
+						'Setup command object 
+						sqlComm = New SqlCommand
+						With sqlComm
+							.Connection = conn.Conn
+							.CommandType = CommandType.StoredProcedure
+							.CommandTimeout = ciStockTake.QueryTimeout
+							.CommandText = ciStockTake.ProcName
+						End With
+						' SQLParameters builds new SqlParameter objects on each read, so these are
+						' not the ones stored in Parameters. A SqlParameter can belong to only one
+						' collection.
+						sqlComm.Parameters.AddRange(ciStockTake.SQLParameters.ToArray)
+						'Get everything all the data into a data table
+						da.SelectCommand = sqlComm
+						' Suspends notifications, index upkeep and constraint checks while Fill
+						' loads; they are applied once at EndLoadData.
+						dt.BeginLoadData()
+						da.Fill(dt)
+						dt.EndLoadData()
+
+						'Check to see if we reached the max rows or not
+						Dim rowCount As Integer = dt.Rows.Count
+						' Fill reads every row and the cap is applied afterwards. With MaxRows 500
+						' and 620 rows, the first 500 are kept and IsMaxRows is set. With MaxRows
+						' 0, Take yields nothing and CopyToDataTable throws, which ends up in the
+						' general Catch.
+						If rowCount > ciStockTake.MaxRows Then
+							ciStockTake.IsMaxRows = True
+							'Change the contents of dt to reduce size
+							dt = dt.AsEnumerable.Take(ciStockTake.MaxRows).CopyToDataTable
+						End If
+						'Save the datatable against cache object 
+						ciStockTake.MasterData = dt
+						' Cached only after a full load. A failed load is returned uncached, so
+						' the next call goes back to the database.
+						CacheItemList.Add(ciStockTake)
+
+						'Finished - call finalise routine
+						ciStockTake.Finalise(errorMessage, procStartTicks)
+
+					Catch sqlEx As SqlException
+						ciStockTake.Finalise(errorMessage, procStartTicks, Nothing, Nothing, sqlEx)
+					Catch ex As Exception
+						ciStockTake.Finalise(errorMessage, procStartTicks, Nothing, ex)
+					Finally
+						conn?.CloseConn
+						conn.Dispose
+						'should always dispose of the da object
+						da.Dispose
+					End Try
+
+					If Not ciStockTake.Success Then
+						Return ciStockTake
+					End If
+				End If
+
+				' Runs on cache hits too, so the handler sees a capped result every time one is
+				' served.
+				If ciStockTake.IsMaxRows Then
+					RENNONOR.HandleDALIsMaxRows?.Invoke(ciStockTake)
+				End If
+				Return ciStockTake
+
+			Finally
+				' Runs on every exit, including cache hits where ShowDALHourGlass was never
+				' invoked.
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+#End Region
+
+#Region "Save"
+
+		Public Function Save(ByVal LocationID As Int32?,
+		 ByVal StockTakeID As Int32?,
+		 ByVal StockTakeTypeID As Int32?
+		 ) As ProcResult
+
+			Dim params As New List(Of SqlParameter)
+			Dim errorMessage As String = Nothing
+			RENNONOR.LastActivityDateTime = Date.Now
+			Try
+
+				params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+				' InputOutput: the procedure writes a StockTakeID back into this parameter, and it
+				' becomes ReturnValue.
+				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeID))
+				params.Add(ParameterHelper.CreateParameter("StockTakeTypeID", SqlDbType.Int, ParameterDirection.Input, StockTakeTypeID))
+				Dim procResult As New ProcResult With {
+				 .ProcName = "usp_SaveStockTake",
+				 .RootName = "StockTake",
+				 .Parameters = params,
+				 .ProcType = Enums.ProcType.SAVE
+				}
+
+				RENNONOR.ShowDALHourGlass?.Invoke()
+
+				Dim conn As New Connection
+				Dim startTicks As Long = Date.Now.Ticks
+				Dim comm As SqlCommand
+				Try
+					'2: Open DB connection 
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						'Failed to open the connection
+						Throw New Exception(conn.ConnectionError)
+					End If
+
+					'4: Setup command object (sql stored proc command, parameters) 
+					comm = New SqlCommand
+					With comm
+						.Connection = conn.Conn
+						.CommandType = CommandType.StoredProcedure
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(330)
+						.CommandText = procResult.ProcName
+					End With
+					comm.Parameters.AddRange(params.ToArray)
+					comm.ExecuteNonQuery()
+
+					' The lookup name carries the @ prefix and must match the name CreateParameter
+					' gave. A NULL output is treated as a failed save.
+					If comm.Parameters("@StockTakeID").Value Is DBNull.Value Then
+						Throw New Exception("No value was returned for StockTakeID")
+					Else
+						procResult.ReturnValue = DirectCast(comm.Parameters("@StockTakeID").Value, Integer?)
+					End If
+					procResult.Finalise(errorMessage, startTicks)
+				Catch sqlEx As SqlException
+					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+				Catch ex As Exception
+					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+				Finally
+					' In Finally, so the caches are cleared whether the save succeeded or failed.
+					CacheExpiry.ExpireSaveRelatedCache()
+					conn?.CloseConn()
+					conn.Dispose()
+				End Try
+
+				Return procResult
+
+			Finally
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+#End Region
+
+#Region "Delete"
+		Public Function Delete(ByVal StockTakeID As Int32?) As ProcResult
+
+			Dim params As New List(Of SqlParameter)
+			Dim errorMessage As String = Nothing
+			RENNONOR.LastActivityDateTime = Date.Now
+			Try
+
+				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
+				Dim procResult As New ProcResult With {
+				 .ProcName = "usp_DeleteStockTake",
+				 .RootName = "StockTake",
+				 .Parameters = params,
+				 .ProcType = Enums.ProcType.DELETE
+				}
+
+				RENNONOR.ShowDALHourGlass?.Invoke()
+
+				Dim conn As New Connection
+				Dim startTicks As Long = Date.Now.Ticks
+				Dim comm As SqlCommand
+				Try
+					'2: Open DB connection 
+					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						'Failed to open the connection
+						Throw New Exception(conn.ConnectionError)
+					End If
+
+					'4: Setup command object (sql stored proc command, parameters) 
+					comm = New SqlCommand
+					With comm
+						.Connection = conn.Conn
+						.CommandType = CommandType.StoredProcedure
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(36)
+						.CommandText = procResult.ProcName
+					End With
+					comm.Parameters.AddRange(params.ToArray)
+					comm.ExecuteNonQuery()
+
+					procResult.Finalise(errorMessage, startTicks)
+				Catch sqlEx As SqlException
+					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+				Catch ex As Exception
+					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+				Finally
+					' In Finally, so a failed delete also empties the caches.
+					CacheExpiry.ExpireDeleteRelatedCache()
+					conn?.CloseConn()
+					conn.Dispose()
+				End Try
+
+				Return procResult
+			Finally
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+#End Region
+
+	End Class
+End Namespace

@@ -1,0 +1,5 @@
+Namespace DAL.Silos.StocktakeItem_List
+    Public Class CacheExpiry
+        ' nothing, yet
+    End Class
+End Namespace

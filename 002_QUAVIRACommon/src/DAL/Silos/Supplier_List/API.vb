@@ -1,0 +1,172 @@
+Option Explicit On
+Option Infer Off
+Option Strict On
+Imports System.Data.SqlClient
+Imports System.Linq
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.Supplier_List
+  ''' <summary>
+  ''' Loads supplier lists through usp_GetSupplier_List and keeps each result in a shared in-memory
+  ''' list, so a later request can be answered from a cached list and filtered locally.
+  ''' </summary>
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Friend Property CacheItemList As System.Collections.Concurrent.BlockingCollection(Of CacheItem) = New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Supplier_List"
+
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      Me._appDbCredentials = appDbCredentials
+    End Sub
+
+    ''' <summary>
+    ''' True only when exactly one cached item has this id; two items with the same id also give
+    ''' False.
+    ''' </summary>
+    ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Dim itemCount As Integer = CacheItemList.Where(Function(item) item.CacheItemID = id).Count()
+        Return itemCount = 1
+      End Get
+    End Property
+
+    Public Function [Get](Optional DBSearchText As String = Nothing, Optional IsActive As Boolean = False, Optional SupplierTypeID As Integer? = Nothing, Optional CurrencyID As Integer? = Nothing) As CacheItem
+
+      Dim cacheEntry As New CacheItem(DBSearchText, IsActive, SupplierTypeID, CurrencyID)
+      'Supplier_List
+      cacheEntry.ProcName = "usp_GetSupplier_List"
+      cacheEntry.RootName = "Supplier_List"
+      cacheEntry.RootDisplayName = "Supplier_List"
+      Dim errorText As String = Nothing
+
+      RENNONOR.LastActivityDateTime = DateTime.Now
+      Try
+
+        For Each item As CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
+          Dim oldItem As CacheItem
+          CacheItemList.TryTake(oldItem)
+        Next
+
+        'Check that the cache item we want hasn't just been added by another user.
+        For Each item As CacheItem In CacheItemList.OrderByDescending(Function(cached) cached.ExpiryDateTime)
+
+          ' A capped list holds only its first MaxRows rows, so rows for other criteria may be
+          ' missing; it is reused only when every criterion is identical.
+          If item.IsMaxRows Then
+
+            If ExactMatch(item.DBSearchText, DBSearchText) _
+                        AndAlso ExactMatch(item.IsActive, IsActive) _
+                             AndAlso ExactMatch(item.SupplierTypeID, SupplierTypeID) _
+                             AndAlso ExactMatch(item.CurrencyID, CurrencyID) Then
+              cacheEntry = item
+              Exit For
+            End If
+
+          Else
+
+            ' A complete list can serve a narrower request, since ApplyLinq filters it afterwards.
+            ' For example, a list cached for "AB" with IsActive False and no type serves "AB" with
+            ' IsActive True and type 3. The search text must still be equal.
+            If item.DBSearchText = DBSearchText _
+                        AndAlso (Not item.IsActive OrElse item.IsActive = IsActive) _
+                             AndAlso (item.SupplierTypeID Is Nothing OrElse ExactMatch(item.SupplierTypeID, SupplierTypeID)) _
+                             AndAlso (item.CurrencyID Is Nothing OrElse ExactMatch(item.CurrencyID, CurrencyID)) Then
+              cacheEntry = item
+              Exit For
+            End If
+
+          End If
+        Next
+
+        ' MasterData is still Nothing only when no cached list was matched.
+        If cacheEntry.MasterData Is Nothing Then
+
+          cacheEntry.CacheItemID = DateTime.Now.Ticks
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15241)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15241)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(15241)
+
+          Dim conn As New Connection()
+          Dim Cmd As SqlCommand
+          Dim da As New SqlDataAdapter()
+          Dim dt As New DataTable
+          Dim startTimeTicks As Long = DateTime.Now.Ticks
+          cacheEntry.Parameters = cacheEntry.SQLParameters
+
+          Try
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
+            End If
+
+            Cmd = New SqlCommand With {
+              .Connection = conn.Conn,
+              .CommandType = CommandType.StoredProcedure,
+              .CommandTimeout = cacheEntry.QueryTimeout,
+              .CommandText = cacheEntry.ProcName
+            }
+            ' SQLParameters builds new parameter objects on each read. A SqlParameter already held
+            ' by another command's collection cannot be added, so the list stored in Parameters is
+            ' not passed here.
+            Cmd.Parameters.AddRange(cacheEntry.SQLParameters.ToArray)
+            da.SelectCommand = Cmd
+
+            dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
+
+            Dim totalRowsFound As Integer = dt.Rows.Count
+            ' For example, MaxRows 500 with 620 rows found keeps the first 500 and flags the item.
+            ' When MaxRows is Nothing the comparison is not True, so no cap applies.
+            If totalRowsFound > cacheEntry.MaxRows Then
+              cacheEntry.IsMaxRows = True
+              dt = (From row In dt Take cacheEntry.MaxRows.Value).CopyToDataTable
+            End If
+
+            cacheEntry.MasterData = dt
+            ' Only a list that loaded without error is cached; a failed load is never added.
+            CacheItemList.Add(cacheEntry)
+
+            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, Nothing, Nothing, False)
+
+          Catch ex As SqlException
+            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, Nothing, ex, False)
+          Catch ex As Exception
+            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, ex, Nothing, False)
+          Finally
+            If conn IsNot Nothing Then
+              conn.CloseConn()
+            End If
+            conn.Dispose()
+            da.Dispose()
+          End Try
+
+          ' A failed load returns the unfiltered entry with its error, skipping the max-rows
+          ' handler and ApplyLinq.
+          If Not cacheEntry.Success Then Return cacheEntry
+
+        End If
+
+        If cacheEntry.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(cacheEntry)
+        End If
+
+        ' The caller gets a filtered copy; the cached item and its table stay whole for later
+        ' requests.
+        cacheEntry = cacheEntry.ApplyLinq(IsActive, SupplierTypeID, CurrencyID)
+        Return cacheEntry
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+
+  End Class
+
+End Namespace

@@ -1,0 +1,164 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.SysDateTime
+''' <summary>
+''' Each instance keeps its own cache, so separate instances never share results.
+''' </summary>
+Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "SysDateTime"
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one entry has this id; duplicate ids report False.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+
+    Public Function [Get]() As CacheItem
+
+
+        Dim CacheData = New CacheItem()
+
+
+        CacheData.ProcName = "usp_System_GetSysDateTime"
+        CacheData.RootName = "SysDateTime"
+        CacheData.RootDisplayName = "SysDateTime"
+
+        Dim ErrorMsg As String = Nothing
+
+
+        Try
+
+
+            ' Expired entries are cleared before a cached result is chosen. One entry is taken for
+            ' each expired entry seen.
+            For Each CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+                CacheItemList.TryTake(CacheItem)
+            Next
+
+            ' Serves the entry that expires last. If none is left, the new item keeps MasterData
+            ' Nothing, which forces a query.
+            For Each CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                CacheData = CacheItem
+                Exit For
+            Next
+
+            If CacheData.MasterData Is Nothing Then
+
+                CacheData.CacheItemID = DateTime.Now.Ticks
+                ' Settings are read again on every cache miss, so changes apply to the next query.
+                CacheData.QueryTimeout = helpers.RENNONOR.DataLayer.GetQueryTimeout(810)
+                CacheData.CacheExpiryMins = helpers.RENNONOR.DataLayer.GetCacheExpiryMins(810)
+                CacheData.MaxRows = helpers.RENNONOR.DataLayer.GetMaxRows(810)
+
+
+                Dim _Conn As New Connection
+                Dim _SqlCmd As SqlCommand
+                Dim _MasterSqlDA As New SqlDataAdapter
+                Dim _MasterDT As New DataTable
+
+                ' Captured before connecting, so the time passed to Finalise includes the query.
+                Dim _CacheItemCreationDateTime As Long = Date.Now.Ticks
+
+                CacheData.Parameters = CacheData.SQLParameters
+
+                Try
+
+                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+                    ' A failed open becomes an ordinary Exception, which the general Catch
+                    ' records.
+                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(_Conn.ConnectionError)
+                    End If
+
+                    _SqlCmd = New SqlCommand() With {
+                                    .Connection = _Conn.Conn,
+                                    .CommandType = CommandType.StoredProcedure,
+                                    .CommandTimeout = CacheData.QueryTimeout,
+                                    .CommandText = CacheData.ProcName
+                                }
+                    _SqlCmd.Parameters.AddRange(CacheData.SQLParameters.ToArray())
+
+                    _MasterSqlDA.SelectCommand = _SqlCmd
+
+                    _MasterDT.BeginLoadData()
+                    _MasterSqlDA.Fill(_MasterDT)
+                    _MasterDT.EndLoadData()
+
+                    Dim rowCount = _MasterDT.Rows.Count
+
+                    ' Keeps only the first MaxRows rows, e.g. MaxRows 100 with 150 rows gives 100
+                    ' and sets IsMaxRows. With MaxRows 0, CopyToDataTable throws on the empty
+                    ' sequence.
+                    Dim MaxRowsExceeded = rowCount > CacheData.MaxRows
+                    If MaxRowsExceeded Then
+                        CacheData.IsMaxRows = True
+                        _MasterDT = _MasterDT.AsEnumerable().Take(CacheData.MaxRows).CopyToDataTable()
+                    End If
+
+                    CacheData.MasterData = _MasterDT
+
+                    ' Only fully loaded results are cached. Failures skip Add, so the next call
+                    ' queries again.
+                    CacheItemList.Add(CacheData)
+
+                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime)
+
+
+                Catch sqlex As SqlException
+
+                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , , sqlex)
+
+                Catch ex As Exception
+
+                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , ex)
+
+                Finally
+
+                    If _Conn IsNot Nothing Then _Conn.CloseConn()
+                    _Conn.Dispose()
+
+                    _MasterSqlDA.Dispose()
+
+                End Try
+
+
+                ' Failed items are returned without the max-rows handler. The outer Finally still
+                ' hides the hourglass.
+                If Not CacheData.Success Then
+                    Return CacheData
+                End If
+
+            End If
+
+            ' This also runs on cache hits, so the handler fires each time a truncated item is
+            ' served.
+            If CacheData.IsMaxRows Then
+                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(CacheData)
+            End If
+
+
+            Return CacheData
+
+        Finally
+            ' Runs on every path, including cache hits where the hourglass was never shown.
+            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+
+
+    End Function
+
+
+End Class
+End Namespace

@@ -1,0 +1,424 @@
+Option Explicit On
+Imports System.Collections.Concurrent, System.Collections.Generic, System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.TillReconciliation
+
+  ''' <summary>
+  ''' Single-record access: a cached Get, plus Save and Delete through stored procedures.
+  ''' </summary>
+  Public Class API
+
+#Region " Properties "
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    ''' <summary>
+    ''' BlockingCollection allows concurrent Add and TryTake. Entries leave on expiry in Get, or all
+    ''' at once through CacheExpiry.
+    ''' </summary>
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "TillReconciliation"
+#End Region
+
+#Region " CacheExists "
+    ''' <summary>
+    ''' Default property, so api(id) reads it. True only when exactly one entry has this ID, and IDs
+    ''' are taken from DateTime.Now.Ticks.
+    ''' </summary>
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+#End Region
+
+#Region " Constructors "
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+
+#Region " Get: Get a single TillReconciliation record "
+    ''' <summary>
+    ''' Returns an unexpired cached entry with the same TillReconciliationID if there is one.
+    ''' Otherwise it runs the procedure and caches a successful result.
+    ''' </summary>
+    Public Function [Get](Optional TillReconciliationID As Integer? = Nothing) As CacheItem
+
+      Dim ci As CacheItem = New CacheItem(TillReconciliationID)
+      ci.ProcName = "usp_GetTillReconciliation"
+
+      ci.RootName = "TillReconciliation"
+      ci.RootDisplayName = "TillReconciliation"
+
+
+      Dim methodName As String = Nothing
+
+      ' Set before the cache check, so a cache hit also counts as activity.
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      ' This outer Try exists so the hourglass is hidden on every path, including cache hits where
+      ' it was never shown.
+      Try
+
+
+        ' Expire items in cache that have passed their expiry time
+
+        For Each ceiItem In From item In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now
+          CacheItemList.TryTake(ceiItem)
+        Next
+
+
+        ' Check whether the method results already exist
+
+        For Each item In From x In Me.CacheItemList Order By x.ExpiryDateTime Descending
+
+          ' Entries are visited latest expiry first, so the newest of any duplicates wins.
+          ' Truncated and full entries match on the same key, so a truncated result is served from
+          ' cache too.
+          If item.IsMaxRows Then
+
+            If GeneralHelpers.ExactMatch(item.TillReconciliationID, TillReconciliationID) Then
+
+              ' The cached item replaces the new one. Its MasterData is already set, so the
+              ' database call below is skipped.
+              ci = item
+
+              Exit For
+
+            End If
+
+          Else
+
+            If GeneralHelpers.ExactMatch(item.TillReconciliationID, TillReconciliationID) Then
+
+              ci = item
+
+              Exit For
+
+            End If
+
+          End If
+
+        Next
+
+
+        ' If method result doesn't already exist, call the DB
+
+        If ci.MasterData Is Nothing Then
+
+          ' Prepare for the call
+
+          ci.CacheItemID = DateTime.Now.Ticks
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(165)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(165)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(165)
+
+          Dim l_Connection As New Connection
+          Dim l_SQLCommand As SqlCommand
+          Dim l_SQLDataAdapter As New SqlDataAdapter
+          Dim l_DataTable As New DataTable
+
+          ' Taken after the settings lookups, so the time given to Finalise covers the connection
+          ' and the query.
+          Dim startTicks As Long = DateTime.Now.Ticks
+
+          ' Records what was sent. This is a separate list from the one added to the command
+          ' below.
+          ci.Parameters = ci.SQLParameters
+
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            ' Open the DB connection
+
+            If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                                         _appDbCredentials.UserName, _appDbCredentials.Password) Then
+
+              ' Raised inside the Try so a connection failure comes back as an unsuccessful
+              ' result, not as an exception to the caller.
+              Throw New Exception(l_Connection.ConnectionError)
+
+            End If
+
+
+            ' Prepare and call the procedure
+
+            l_SQLCommand = New SqlCommand With
+              {
+                .Connection = l_Connection.Conn,
+                .CommandType = CommandType.StoredProcedure,
+                .CommandTimeout = ci.QueryTimeout,
+                .CommandText = ci.ProcName
+              }
+
+            l_SQLCommand.Parameters.AddRange(ci.SQLParameters.ToArray)
+
+            l_SQLDataAdapter.SelectCommand = l_SQLCommand
+
+            ' BeginLoadData suspends notifications, index upkeep and constraints during Fill, and
+            ' EndLoadData reapplies them.
+            l_DataTable.BeginLoadData()
+            l_SQLDataAdapter.Fill(l_DataTable)
+            l_DataTable.EndLoadData()
+
+            ' Deal with returned rows
+
+            Dim l_ReturnedRows As Integer = l_DataTable.Rows.Count
+
+            ' Example: with MaxRows 500, 650 rows are cut to the first 500 and flagged, while
+            ' exactly 500 are kept as they are. With MaxRows 0, Take yields no rows,
+            ' CopyToDataTable throws, and the call ends as a failed result.
+            If l_ReturnedRows > ci.MaxRows Then
+
+              ci.IsMaxRows = True
+              l_DataTable = (From r In l_DataTable.AsEnumerable Take ci.MaxRows).CopyToDataTable
+            End If
+
+            ' Save the method result, and add cache item
+
+            ci.MasterData = l_DataTable
+            ' Added only after a successful fill, so a failed call leaves no entry and the next
+            ' Get goes to the database again.
+            Me.CacheItemList.Add(ci)
+
+            ' Finalise
+
+            ci.Finalise(methodName, startTicks)
+
+          Catch ex As SqlException
+            ' A SqlException goes in the fifth argument and any other exception in the fourth.
+            ci.Finalise(methodName, startTicks, , , ex)
+
+          Catch ex As Exception
+            ci.Finalise(methodName, startTicks, , ex)
+
+          Finally
+
+            ' Close the DB connection and tidy up
+            If l_Connection IsNot Nothing Then
+              ' Runs on every path, including connection and query failures.
+              l_Connection.CloseConn()
+            End If
+            l_Connection.Dispose()
+            l_SQLDataAdapter.Dispose()
+
+          End Try
+
+
+          ' If the procedure failed, return the result to the caller
+
+          If Not ci.Success Then
+
+            ' A failed result returns before truncation handling and is not cached.
+            Return ci
+          End If
+
+        End If
+
+
+        ' Handle data truncation
+
+        If ci.IsMaxRows Then
+          ' Also runs for cache hits, so the callback fires each time a truncated entry is served.
+          RENNONOR.HandleDALIsMaxRows?.Invoke(ci)
+        End If
+
+        ' Return the results
+
+        Return ci
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+#End Region
+
+#Region " Save: Save a single TillReconciliation record "
+    ''' <summary>
+    ''' Writes one record. The procedure must send back TillReconciliationID, and a NULL there makes
+    ''' the result a failure.
+    ''' </summary>
+    Public Function Save(CardsActualBalance As Decimal?,
+                         CashActualBalance As Decimal?,
+                         CashBanked As Decimal?,
+                         CashFromSafe As Decimal?,
+                         CashSpent As Decimal?,
+                         CashToSafe As Decimal?,
+                         ChequesActualBalance As Decimal?,
+                         ChequesBanked As Decimal?,
+                         Notes As String,
+                         TillReconciliationID As Integer?) As ProcResult
+
+      Dim l_SQLParameters As New List(Of SqlParameter)
+
+      Const cl_ProcName As String = "usp_SaveTillReconciliation"
+
+      Dim methodName As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CardsActualBalance", SqlDbType.Money, ParameterDirection.Input, CardsActualBalance))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashActualBalance", SqlDbType.Money, ParameterDirection.Input, CashActualBalance))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashBanked", SqlDbType.Money, ParameterDirection.Input, CashBanked))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashFromSafe", SqlDbType.Money, ParameterDirection.Input, CashFromSafe))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashSpent", SqlDbType.Money, ParameterDirection.Input, CashSpent))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashToSafe", SqlDbType.Money, ParameterDirection.Input, CashToSafe))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesActualBalance", SqlDbType.Money, ParameterDirection.Input, ChequesActualBalance))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesBanked", SqlDbType.Money, ParameterDirection.Input, ChequesBanked))
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+        ' InputOutput so the ID set by the procedure comes back in this parameter.
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
+
+        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+                                                 .RootName = "TillReconciliation",
+                                                 .Parameters = l_SQLParameters,
+                                                 .ProcType = ProcType.SAVE}
+
+        ' Placed inside the outer Try so the Hide in its Finally always pairs with this Show.
+        RENNONOR.ShowDALHourGlass?.Invoke()
+        Dim l_Connection As New Connection
+        Dim ClientSQLConnection As SqlCommand
+        Dim startTicks As Long = Date.Now.Ticks
+
+        Try
+          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                                       _appDbCredentials.UserName, _appDbCredentials.Password) Then
+
+            Throw New Exception(l_Connection.ConnectionError)
+
+          End If
+
+          ClientSQLConnection = New SqlCommand With
+            {
+              .Connection = l_Connection.Conn,
+              .CommandType = CommandType.StoredProcedure,
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(340),
+              .CommandText = l_ProcResult.ProcName
+            }
+
+          ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
+          ClientSQLConnection.ExecuteNonQuery()
+
+          ' ADO.NET reports an SQL NULL output as DBNull.Value, not Nothing. Throwing here marks
+          ' the result failed even though the procedure has already run.
+          If ClientSQLConnection.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
+
+            Throw New Exception("No value was returned for TillReconciliationID")
+
+          Else
+
+            l_ProcResult.ReturnValue = ClientSQLConnection.Parameters("@TillReconciliationID").Value
+
+          End If
+
+          l_ProcResult.Finalise(methodName, startTicks)
+
+        Catch ex As SqlException
+          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+
+        Catch ex As Exception
+          l_ProcResult.Finalise(methodName, startTicks, , ex)
+
+        Finally
+          ' In Finally, so a failed or timed-out save still forces the next Get and list load to
+          ' read from the database.
+          CacheExpiry.ExpireSaveRelatedCache()
+          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
+          l_Connection.Dispose()
+
+        End Try
+
+        Return l_ProcResult
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+#End Region
+
+#Region " Delete: Delete a single TillReconciliation record "
+    ''' <summary>
+    ''' Success means only that the procedure raised no error. The affected row count is not
+    ''' checked, so a missing ID is not reported.
+    ''' </summary>
+    Public Function Delete(ByVal TillReconciliationID As Integer?) As ProcResult
+
+      Dim l_SQLParameters As New List(Of SqlParameter)
+
+      Const cl_ProcName As String = "usp_DeleteTillReconciliation"
+
+      Dim methodName As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+
+        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
+
+        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+                                                 .RootName = "TillReconciliation",
+                                                 .Parameters = l_SQLParameters,
+                                                 .ProcType = ProcType.DELETE}
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+        Dim l_Connection As New Connection
+
+        Dim ClientSQLConnection As SqlCommand
+        Dim startTicks As Long = Date.Now.Ticks
+
+        Try
+          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                                       _appDbCredentials.UserName, _appDbCredentials.Password) Then
+
+            Throw New Exception(l_Connection.ConnectionError)
+
+          End If
+
+          ClientSQLConnection = New SqlCommand With
+            {
+              .Connection = l_Connection.Conn,
+              .CommandType = CommandType.StoredProcedure,
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(43),
+              .CommandText = l_ProcResult.ProcName
+            }
+
+          ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
+          ClientSQLConnection.ExecuteNonQuery()
+
+          l_ProcResult.Finalise(methodName, startTicks)
+
+        Catch ex As SqlException
+          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+
+        Catch ex As Exception
+          l_ProcResult.Finalise(methodName, startTicks, , ex)
+
+        Finally
+
+          ' Cleared on failure too, as in Save.
+          CacheExpiry.ExpireDeleteRelatedCache()
+          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
+          l_Connection.Dispose()
+
+        End Try
+
+        Return l_ProcResult
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+#End Region
+
+  End Class
+
+End Namespace

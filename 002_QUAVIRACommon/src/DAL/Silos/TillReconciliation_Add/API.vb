@@ -1,0 +1,143 @@
+Option Explicit On
+Imports System.Collections.Concurrent, System.Collections.Generic, System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Constants
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.TillReconciliation_Add
+
+  ''' <summary>
+  ''' Runs the process procedure for the add screen for a location. Returns the ID from the
+  ''' procedure and any server info messages.
+  ''' </summary>
+  Public Class API
+#Region " Properties "
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As Text.StringBuilder
+    ''' <summary>
+    ''' Execute neither reads nor adds to this list.
+    ''' </summary>
+    Friend Property CacheItemList As New BlockingCollection(Of QUAVIRA.Common.DAL.Framework.CacheItem)
+    Friend Property CacheName As String = "TillReconciliation_Add"
+#End Region
+#Region " CacheExists "
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+#End Region
+#Region " Constructors "
+    Public Sub New(appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+#End Region
+#Region " Execute: Processing for the Add Till Reconciliation screen "
+    Public Function Execute(Optional LocationID As Integer? = Nothing,
+                            Optional TillReconciliationID As Integer? = Nothing) As ProcResult
+
+      Dim l_LinqParameters As New List(Of SqlParameter)
+
+      Const cl_ProcName As String = "usp_ProcessTillReconciliation_Add"
+
+      Dim methodName As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+
+        l_LinqParameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        ' A NULL output here gives ReturnValue Nothing instead of a failure, unlike Save.
+        l_LinqParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
+
+        Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
+                                                 .RootName = "TillReconciliation_Add",
+                                                 .Parameters = l_LinqParameters,
+                                                 .ProcType = ProcType.PROCESS}
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+        Dim l_Connection As New Connection
+        Dim ClientSQLConnection As New SqlCommand
+        Dim startTicks As Long = Date.Now.Ticks
+
+        Try
+          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                                       _appDbCredentials.UserName, _appDbCredentials.Password) Then
+
+            Throw New Exception(l_Connection.ConnectionError)
+
+          End If
+
+          ClientSQLConnection.Connection = l_Connection.Conn
+          ClientSQLConnection.CommandType = CommandType.StoredProcedure
+          ClientSQLConnection.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(282)
+          ClientSQLConnection.CommandText = l_ProcResult.ProcName
+          ClientSQLConnection.Parameters.AddRange(l_LinqParameters.ToArray)
+
+          ' A fresh builder for each call. It has to exist before the handler is attached, because
+          ' messages arrive during ExecuteNonQuery.
+          _infoMessage = New Text.StringBuilder
+          ' InfoMessage carries PRINT output and low-severity messages raised by the procedure,
+          ' which would otherwise be lost.
+          AddHandler ClientSQLConnection.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+          ClientSQLConnection.ExecuteNonQuery()
+
+          If ClientSQLConnection.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
+
+            l_ProcResult.ReturnValue = Nothing
+
+          Else
+
+            l_ProcResult.ReturnValue = ClientSQLConnection.Parameters("@TillReconciliationID").Value
+
+          End If
+
+          l_ProcResult.Finalise(methodName, startTicks)
+
+        Catch ex As SqlException
+          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+
+        Catch ex As Exception
+          l_ProcResult.Finalise(methodName, startTicks, , ex)
+
+        Finally
+
+          ' Set in Finally so messages sent before a failure still reach the caller.
+          l_ProcResult.Information = _infoMessage
+
+          ' Disconnect the Proc_InfoMessage event handler
+          If ClientSQLConnection.Connection IsNot Nothing Then
+            ' Detached before the connection closes so the connection holds no reference to this
+            ' instance.
+            RemoveHandler ClientSQLConnection.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          End If
+
+          ' Runs on failure too.
+          CacheExpiry.ExpireProcessRelatedCache()
+
+          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
+          l_Connection.Dispose()
+
+        End Try
+
+        Return l_ProcResult
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+    ''' <summary>
+    ''' Appends each server message as its own line.
+    ''' </summary>
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+      _infoMessage.AppendLine(e.Message)
+    End Sub
+#End Region
+
+  End Class
+
+End Namespace

@@ -1,0 +1,194 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.TrafficLight
+	Public Class API
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+		Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem) = New Concurrent.BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "TrafficLight"
+		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+			Get
+				' True only when exactly one cached item has this id, so duplicate ids report
+				' False.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			End Get
+		End Property
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+		Public Function [Get](Optional TrafficLightID As Integer? = Nothing) As CacheItem
+			Dim newItem As New CacheItem With {.ProcName = "usp_System_GetTrafficLight", .RootName = "TrafficLight", .RootDisplayName = "TrafficLight"}
+			Dim callingMethod As String = Nothing
+			RENNONOR.LastActivityDateTime = Date.Now
+			Try
+				For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+					CacheItemList.TryTake(expiredItem)
+				Next
+				' The table is cached unfiltered, so the newest unexpired item serves every
+				' TrafficLightID. The id filter is applied afterwards by ApplyLinq.
+				For Each updatedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+					newItem = updatedItem
+					Exit For
+				Next
+				' MasterData is Nothing only when no cached item was picked, so the database is
+				' queried.
+				If newItem.MasterData Is Nothing Then
+					newItem.CacheItemID = Date.Now.Ticks
+					' Timeout, expiry and row limit are read again on each load, so a settings
+					' change applies from the next load.
+					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(811)
+					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(811)
+					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(811)
+					Dim APIConn As New Connection
+					Dim APICommand As SqlCommand
+					Dim APIDataAdapter As New SqlDataAdapter
+					Dim DT As New DataTable
+					Dim dtStart = Date.Now.Ticks
+					newItem.Parameters = newItem.SQLParameters
+					Try
+						' The hourglass is hidden in the outer Finally. That also runs on cache
+						' hits, where it was never shown.
+						RENNONOR.ShowDALHourGlass?.Invoke()
+						' A failed open becomes an exception, so it reaches Finalise like any
+						' other error.
+						If APIConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+							Throw New Exception(APIConn.ConnectionError)
+						End If
+						APICommand = New SqlCommand With {.Connection = APIConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newItem.QueryTimeout, .CommandText = newItem.ProcName}
+						' For this cache SQLParameters is always empty, so the procedure takes no
+						' arguments.
+						APICommand.Parameters.AddRange(newItem.SQLParameters.ToArray)
+						APIDataAdapter.SelectCommand = APICommand
+						DT.BeginLoadData()
+						APIDataAdapter.Fill(DT)
+						DT.EndLoadData()
+						Dim totalRows As Integer = DT.Rows.Count
+						' For example, MaxRows 500 with 620 rows returned keeps the first 500 and
+						' sets IsMaxRows. If MaxRows is 0, Take yields nothing and CopyToDataTable
+						' throws, which the general Catch then handles.
+						If totalRows > newItem.MaxRows Then
+							newItem.IsMaxRows = True
+							DT = DT.AsEnumerable.Take(newItem.MaxRows).CopyToDataTable
+						End If
+						newItem.MasterData = DT
+						' The item is cached only after a successful fill, so a failed load is
+						' retried on the next call.
+						CacheItemList.Add(newItem)
+						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, Nothing, False)
+					Catch sqlEX As SqlException
+						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, sqlEX, False)
+					Catch ex As Exception
+						newItem.Finalise(callingMethod, dtStart, Nothing, ex, Nothing, False)
+					Finally
+						If APIConn IsNot Nothing Then APIConn.CloseConn()
+						APIConn.Dispose()
+						APIDataAdapter.Dispose()
+					End Try
+					' On failure the item is returned unfiltered; callers must check Success.
+					If newItem.Success = False Then
+						Return newItem
+					End If
+				End If
+				' Raised for cache hits as well as fresh loads while the cached table stays
+				' truncated.
+				If newItem.IsMaxRows Then
+					RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
+				End If
+				Return newItem.ApplyLinq(TrafficLightID)
+			Finally
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+	End Class
+	Public Class CacheExpiry
+	End Class
+	Public Class CacheItem
+		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+			Get
+				Dim sqlParams As New List(Of SqlParameter)
+				Return sqlParams
+			End Get
+		End Property
+		Public Property TrafficLightID As Integer?
+		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+			Get
+				Dim sqlParams As New List(Of SqlParameter)
+				sqlParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TrafficLightID", SqlDbType.Int, ParameterDirection.Input, TrafficLightID))
+				sqlParams.AddRange(SQLParameters)
+				Return sqlParams
+			End Get
+		End Property
+		''' <summary>
+		''' Builds a new item, so filtering never changes the cached MasterData.
+		''' </summary>
+		Public Function ApplyLinq(TrafficLightID As Integer?) As CacheItem
+			Dim updatedItem As New CacheItem With {.TrafficLightID = TrafficLightID, .CacheItemID = CacheItemID, .CacheExpiryMins = CacheExpiryMins, .ExpiryDateTime = ExpiryDateTime, .ProcName = ProcName, .RootName = RootName, .RootDisplayName = RootDisplayName}
+			updatedItem.IsMaxRows = IsMaxRows
+			' LinqParameters always holds the TrafficLightID parameter, so this test is always
+			' true.
+			If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
+				Dim LinqResult As IEnumerable(Of System.Data.DataRow)
+				Try
+					' A Nothing id keeps every row. A row whose id is DBNull never matches a given
+					' id.
+					LinqResult = MasterData.AsEnumerable.Where(Function(row As DataRow) (TrafficLightID Is Nothing OrElse row.Field(Of Integer?)(Fields.TRAFFICLIGHTID) = TrafficLightID)).Select(Function(row As DataRow) row)
+				Catch ex As Exception
+					Throw New Exception("Linq filtering exception for TrafficLight", ex)
+				End Try
+				If LinqResult IsNot Nothing AndAlso LinqResult.Count > 0 Then
+					updatedItem.MasterData = LinqResult.CopyToDataTable
+				Else
+					' CopyToDataTable throws on an empty sequence. Clone gives an empty table with
+					' the same columns instead.
+					updatedItem.MasterData = MasterData.Clone
+				End If
+			Else
+				updatedItem.MasterData = MasterData.Copy
+			End If
+			Return updatedItem
+		End Function
+	End Class
+	''' <summary>
+	''' Result-set column names; TRAFFICLIGHTID is the one ApplyLinq filters on.
+	''' </summary>
+	Public Module Fields
+		Public ADMINNAME As String = "ADMINNAME"
+		Public BACKCOLORHEX As String = "BACKCOLORHEX"
+		Public FORECOLORHEX As String = "FORECOLORHEX"
+		Public TRAFFICLIGHTID As String = "TRAFFICLIGHTID"
+		Public TRAFFICLIGHTNAME As String = "TRAFFICLIGHTNAME"
+		Public ISAMBER As String = "ISAMBER"
+		Public ISBLACK As String = "ISBLACK"
+		Public ISBLUE As String = "ISBLUE"
+		Public ISBROWN As String = "ISBROWN"
+		Public ISCYAN As String = "ISCYAN"
+		Public ISDARKBLUE As String = "ISDARKBLUE"
+		Public ISDARKGREY As String = "ISDARKGREY"
+		Public ISGREEN As String = "ISGREEN"
+		Public ISGREY As String = "ISGREY"
+		Public ISGREYEDOUT As String = "ISGREYEDOUT"
+		Public ISLIGHTPURPLE As String = "ISLIGHTPURPLE"
+		Public ISPURPLE As String = "ISPURPLE"
+		Public ISRED As String = "ISRED"
+		Public ISWHITE As String = "ISWHITE"
+		Public ISYELLOW As String = "ISYELLOW"
+		Public ISDARKBROWN As String = "ISDARKBROWN"
+		Public ISDARKGREEN As String = "ISDARKGREEN"
+		Public ISDARKPURPLE As String = "ISDARKPURPLE"
+		Public ISLIGHTBLUE As String = "ISLIGHTBLUE"
+		Public ISLIGHTBROWN As String = "ISLIGHTBROWN"
+		Public ISLIGHTCYAN As String = "ISLIGHTCYAN"
+		Public ISLIGHTGREEN As String = "ISLIGHTGREEN"
+		Public ISLIGHTTURQOUISE As String = "ISLIGHTTURQOUISE"
+		Public ISMAGENTA As String = "ISMAGENTA"
+		Public ISORANGE As String = "ISORANGE"
+		Public ISPALEBLUE As String = "ISPALEBLUE"
+		Public ISPINK As String = "ISPINK"
+		Public ISROYALBLUE As String = "ISROYALBLUE"
+		Public ISSALMON As String = "ISSALMON"
+		Public ISTEAL As String = "ISTEAL"
+		Public ISTURQUOISE As String = "ISTURQUOISE"
+	End Module
+End Namespace

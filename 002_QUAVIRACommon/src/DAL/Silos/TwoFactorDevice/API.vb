@@ -1,0 +1,139 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.TwoFactorDevice
+	Public Class API
+		Private ReadOnly _appDbCredentials As AppDBCredentials
+		Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem) = New Concurrent.BlockingCollection(Of CacheItem)
+		Friend Property CacheName As String = "TwoFactorDevice"
+		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+			Get
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			End Get
+		End Property
+		Public Sub New(appDbCredentials As AppDBCredentials)
+			_appDbCredentials = appDbCredentials
+		End Sub
+		Public Function [Get](Optional DBUserID As Integer? = Nothing, Optional DeviceName As String = Nothing) As CacheItem
+			' The arguments go to the procedure and are also the cache key, since rows are
+			' filtered on the server.
+			Dim newItem As New CacheItem(DBUserID, DeviceName) With {.ProcName = "usp_Permissions_GetTwoFactorDevice", .RootName = "TwoFactorDevice", .RootDisplayName = "TwoFactorDevice"}
+			Dim callingMethod As String = Nothing
+			RENNONOR.LastActivityDateTime = Date.Now
+			Try
+				For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+					CacheItemList.TryTake(expiredItem)
+				Next
+				' A truncated entry is reused only when both arguments ExactMatch. Otherwise
+				' DeviceName is compared with VB "=", which treats Nothing and "" as equal.
+				For Each updatedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+					If updatedItem.IsMaxRows Then
+						If updatedItem.DBUserID.ExactMatch(DBUserID) AndAlso updatedItem.DeviceName.ExactMatch(DeviceName) Then
+							newItem = updatedItem
+							Exit For
+						End If
+					ElseIf updatedItem.DBUserID.ExactMatch(DBUserID) Then
+						If updatedItem.DeviceName = DeviceName Then
+							newItem = updatedItem
+							Exit For
+						End If
+					End If
+				Next
+				If newItem.MasterData Is Nothing Then
+					' Timeout, expiry and row limit are read again on each load, so a settings
+					' change applies from the next load.
+					newItem.CacheItemID = Date.Now.Ticks
+					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21800)
+					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21800)
+					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(21800)
+					Dim APIConn As New Connection
+					Dim APICommand As SqlCommand
+					Dim APIDataAdapter As New SqlDataAdapter
+					Dim DT As New DataTable
+					Dim dtStart = Date.Now.Ticks
+					' Each SQLParameters call builds new SqlParameter objects. A parameter can
+					' belong to only one SqlParameterCollection, so the command must not reuse the
+					' ones stored in Parameters.
+					newItem.Parameters = newItem.SQLParameters
+					Try
+						RENNONOR.ShowDALHourGlass?.Invoke()
+						If APIConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+							Throw New Exception(APIConn.ConnectionError)
+						End If
+						APICommand = New SqlCommand With {.Connection = APIConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = newItem.QueryTimeout, .CommandText = newItem.ProcName}
+						APICommand.Parameters.AddRange(newItem.SQLParameters.ToArray)
+						APIDataAdapter.SelectCommand = APICommand
+						DT.BeginLoadData()
+						APIDataAdapter.Fill(DT)
+						DT.EndLoadData()
+						Dim totalRows As Integer = DT.Rows.Count
+						' For example, MaxRows 50 with 80 rows keeps 50 and sets IsMaxRows.
+						' MaxRows 0 makes CopyToDataTable throw on the empty result.
+						If totalRows > newItem.MaxRows Then
+							newItem.IsMaxRows = True
+							DT = DT.AsEnumerable.Take(newItem.MaxRows).CopyToDataTable
+						End If
+						newItem.MasterData = DT
+						' Only successful loads are cached, so a failure is retried on the next
+						' call.
+						CacheItemList.Add(newItem)
+						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, Nothing, False)
+					Catch sqlEX As SqlException
+						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, sqlEX, False)
+					Catch ex As Exception
+						newItem.Finalise(callingMethod, dtStart, Nothing, ex, Nothing, False)
+					Finally
+						If APIConn IsNot Nothing Then APIConn.CloseConn()
+						APIConn.Dispose()
+						APIDataAdapter.Dispose()
+					End Try
+					If newItem.Success = False Then
+						Return newItem
+					End If
+				End If
+				If newItem.IsMaxRows Then
+					RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
+				End If
+				' This is the cached instance itself, not a copy, so callers share it with the
+				' cache.
+				Return newItem
+			Finally
+				RENNONOR.HideDALHourGlass?.Invoke()
+			End Try
+		End Function
+	End Class
+	Public Class CacheExpiry
+	End Class
+	Public Class CacheItem
+		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+		Public Property DBUserID As Integer?
+		Public Property DeviceName As String
+		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+			Get
+				Dim sqlParams As New List(Of SqlParameter)
+				sqlParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
+				sqlParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeviceName", SqlDbType.VarChar, ParameterDirection.Input, DeviceName))
+				Return sqlParams
+			End Get
+		End Property
+		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+			Get
+				Dim sqlParams As New List(Of SqlParameter)
+				sqlParams.AddRange(SQLParameters)
+				Return sqlParams
+			End Get
+		End Property
+		Public Sub New()
+		End Sub
+		Public Sub New(DBUserID As Integer?, DeviceName As String)
+			Me.DBUserID = DBUserID
+			Me.DeviceName = DeviceName
+		End Sub
+	End Class
+	Public Module Fields
+		Public DBUSERID As String = "DBUSERID"
+		Public DEVICENAME As String = "DEVICENAME"
+		Public SESSIONID As String = "SESSIONID"
+	End Module
+End Namespace

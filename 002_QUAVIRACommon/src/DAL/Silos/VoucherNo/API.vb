@@ -1,0 +1,165 @@
+Imports System.Collections.Concurrent
+Imports System.Diagnostics.CodeAnalysis
+
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.VoucherNo
+''' <summary>
+''' Caches usp_GetVoucherNo results per VoucherNo and reuses them until they expire.
+''' </summary>
+Public Class API
+
+  Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
+
+  Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "VoucherNo"
+
+  Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+    Get
+      ' True only when exactly one cached item has this ID.
+      Return CacheItemList.Where(Function(i As CacheItem) i.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+
+  ''' <summary>
+  ''' Same as usp_GetVoucherNo
+  ''' </summary>
+  Public Sub New(appDbCredentials As Framework.AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+
+  Public Function [Get](Optional VoucherNo As Integer? = Nothing) As CacheItem
+    Dim item = New CacheItem(VoucherNo)
+    item.ProcName = "usp_GetVoucherNo"
+    item.RootName = "VoucherNo"
+    item.RootDisplayName = "VoucherNo"
+
+
+    Dim errMsg As String = Nothing
+
+    RENNONOR.LastActivityDateTime = Date.Now
+    Try
+      '  Remove cache items that have expired and find the cache item which matches requirements
+      For Each Cache As CacheItem In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now)
+        Dim PopOut As CacheItem = Nothing
+        CacheItemList.TryTake(PopOut)
+      Next
+
+      '  Start with the newest cache item and find the first cache item that matches requirements
+      For Each ci As CacheItem In CacheItemList.OrderByDescending(Function(item1) item1.ExpiryDateTime)
+        ' A truncated item may lack rows, so it is reused only for an identical request.
+        If ci.IsMaxRows Then
+          If GeneralHelpers.ExactMatch(ci.VoucherNo, VoucherNo) Then
+            '  This cache item has reached Max Rows and the request matches, use this cache item
+            item = ci
+
+            Exit For
+
+          End If
+        Else
+          If Not GeneralHelpers.ExactMatch(ci.VoucherNo, VoucherNo) Then
+            '  This mastercache item does not match what was requested, skip it
+            Continue For
+
+          End If
+
+          '  This master has not exceeded Max rows and matches everything requested, use it.
+
+          item = ci
+          Exit For
+
+        End If
+      Next
+
+      ' MasterData is still Nothing only when no cached item was picked, so the database must be
+      ' queried.
+      If item.MasterData Is Nothing Then
+        '  Unique cacheitemid
+        item.CacheItemID = Date.Now.Ticks
+
+        ' All three settings are read with the same key.
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14853)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14853)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(14853)
+        '  setup data adapter
+        Dim dc As New Framework.Connection
+        Dim cmd As SqlClient.SqlCommand
+        Dim da As New SqlClient.SqlDataAdapter
+        Dim dt As New DataTable
+        Dim timerStart As Long = Date.Now.Ticks
+
+        item.Parameters = item.SQLParameters
+        Try   'These two catch statements are purely to make it easier when debugging.
+          RENNONOR.ShowDALHourGlass?.Invoke()
+          ' Throwing sends a connection failure through the general catch, so Finalise reports it
+          ' like any other error.
+          If dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+            Throw New Exception(dc.ConnectionError)
+          End If
+          cmd = New SqlClient.SqlCommand With {.Connection = dc.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
+          cmd.Parameters.AddRange(item.SQLParameters.ToArray)
+          da.SelectCommand = cmd
+
+          dt.BeginLoadData()
+          da.Fill(dt)
+          dt.EndLoadData()
+
+          Dim rows = dt.Rows.Count
+          ' With MaxRows 500 and 730 rows returned, the first 500 are kept and IsMaxRows is set.
+          If rows > item.MaxRows Then
+            '  exceeded maxrows so set maxrows flag and prune dt
+            item.IsMaxRows = True
+            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable()
+
+          End If
+
+          item.MasterData = dt
+          ' Added only after a successful fill, so failed calls are never cached.
+          CacheItemList.Add(item)
+
+          item.Finalise(errMsg, timerStart, Nothing, Nothing, Nothing, False)
+
+        Catch ex As SqlClient.SqlException
+          item.Finalise(errMsg, timerStart, Nothing, Nothing, ex, False)
+
+        Catch ex As Exception
+          item.Finalise(errMsg, timerStart, Nothing, ex, Nothing, False)
+
+        Finally
+          If dc IsNot Nothing Then
+            dc.CloseConn()
+          End If
+
+          dc.Dispose()
+          da.Dispose()
+
+        End Try
+
+        If item.Success = False Then
+          '  Problem getting data
+          Return item
+
+        End If
+
+      End If
+
+      ' Runs for cache hits as well as fresh fetches, so the host is told on every truncated
+      ' result.
+      If item.IsMaxRows Then RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+
+      Return item
+
+    Finally
+      ' Runs on every return, including cache hits where the hourglass was never shown.
+      RENNONOR.HideDALHourGlass?.Invoke()
+
+    End Try
+
+  End Function
+
+
+End Class
+
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace DAL.Silos.VoucherNo_List
+''' <summary>
+''' Has no members; expiry uses each item's ExpiryDateTime.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

@@ -1,0 +1,231 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.WebsiteAction
+
+  ''' <summary>
+  ''' Caches the result of usp_System_GetWebsiteAction. The proc takes no parameters, so one cached
+  ''' item serves every call.
+  ''' </summary>
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+
+#Region " ----- Properties ----- "
+
+    Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WebsiteAction"
+
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' Two items built in the same clock tick share an ID, and this then returns False.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+#End Region
+
+#Region " ----- Constructor ----- "
+
+    Public Sub New(appDbCredentials As DAL.Framework.AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+
+#End Region
+
+#Region " ----- Methods ----- "
+
+    Public Function [Get]() As CacheItem
+
+      Dim ci = New CacheItem()
+      ci.ProcName = "usp_System_GetWebsiteAction"
+      ci.RootName = "WebsiteAction"
+      ci.RootDisplayName = "WebsiteAction"
+      Dim errMsg As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+
+        ' Remove any cache items that have expired
+        For Each cachedItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+          CacheItemList.TryTake(cachedItem)
+        Next
+
+        ' Only one cache item should exist here.
+        For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+
+          ci = cachedItem
+
+          Exit For
+
+        Next
+
+        ' This is true only when no unexpired item exists, since a new item has no data.
+        If ci.MasterData Is Nothing Then
+
+          ' Instantiate the cache item
+          ci.CacheItemID = Date.Now.Ticks
+          ' All three settings are read with the same key.
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21315)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21315)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(21315)
+
+          ' Load the data
+          Dim cn As New DAL.Framework.Connection
+          Dim cmd As SqlCommand
+          Dim da As New SqlDataAdapter
+          Dim dt As New DataTable
+          Dim audStart As Long = Date.Now.Ticks
+          ' This is set before the Try, so the item records its parameters even when the load
+          ' fails.
+          ci.Parameters = ci.SQLParameters
+
+          Try
+
+            ' Hidden in the outer Finally, which also runs when the result came from the cache.
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            ' Open the database connection
+            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                               _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              ' A connection failure becomes an exception so the Catch below records it on the
+              ' item.
+              Throw New Exception(cn.ConnectionError)
+            End If
+
+            ' Create the command object
+            cmd = New SqlCommand With {
+              .Connection = cn.Conn,
+              .CommandType = Global.System.Data.CommandType.StoredProcedure,
+              .CommandTimeout = ci.QueryTimeout,
+              .CommandText = ci.ProcName
+            }
+
+            ' Add the parameters to the proc
+            cmd.Parameters.AddRange(ci.SQLParameters.ToArray())
+
+            ' Execute the procedure and fill the data table
+            ' (completely replaces any data that was previously in the table).
+            da.SelectCommand = cmd
+            dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
+
+            ' Adjust the table if the max row count has been exceeded.
+            Dim rowCount As Integer = dt.Rows.Count
+            ' A MaxRows of Nothing makes this comparison Nothing, which If treats as False, so
+            ' nothing is cut.
+            If rowCount > ci.MaxRows Then
+              ci.IsMaxRows = True
+              dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable
+            End If
+
+            ' Set up the cache item
+            ci.MasterData = dt
+            ' Only a successful load is cached, because any exception above skips this line.
+            CacheItemList.Add(ci)
+
+            ' Success!
+            ci.Finalise(errMsg, audStart, Nothing, Nothing, Nothing, False)
+
+          Catch sqlex As SqlException
+            ci.Finalise(errMsg, audStart, Nothing, Nothing, sqlex, False)
+          Catch ex As Exception
+            ci.Finalise(errMsg, audStart, Nothing, ex, Nothing, False)
+          Finally
+            If Not (cn Is Nothing) Then cn.CloseConn()
+            cn.Dispose()
+            da.Dispose()
+          End Try
+
+          ' A failed load returns before the max-rows handler is raised.
+          If Not ci.Success Then
+            Return ci
+          End If
+
+        End If
+
+        ' This is also raised on a cache hit, since IsMaxRows stays on the cached item.
+        If ci.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(ci)
+        End If
+
+        Return ci
+
+      Finally
+        RENNONOR.HideDALHourGlass?.Invoke()
+      End Try
+
+    End Function
+
+#End Region
+
+  End Class
+
+  Public Class CacheExpiry
+
+  End Class
+
+  Public Class CacheItem
+
+    Inherits DAL.Framework.CacheItem
+
+#Region " ----- SQL Parameters ----- "
+
+    ''' <summary>
+    ''' Always empty, so the proc is called with no parameters.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+
+      Get
+
+        Dim pars = New List(Of SqlParameter)
+
+        Return pars
+
+      End Get
+
+    End Property
+
+#End Region
+
+#Region " ----- LINQ Parameters ----- "
+
+    Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+
+      Get
+
+        Dim pars = New List(Of SqlParameter)
+        pars.AddRange(SQLParameters)
+
+        Return pars
+
+      End Get
+
+    End Property
+
+#End Region
+
+#Region " ----- Constructors ----- "
+
+    Public Sub New()
+    End Sub
+
+#End Region
+
+  End Class
+
+  ''' <summary>
+  ''' Column names of the proc's result set.
+  ''' </summary>
+  Public Module Fields
+
+    Public ADDEDBYUSERDISPLAYNAME As String = "ADDEDBYUSERDISPLAYNAME"
+    Public ADDEDDATETIME As String = "ADDEDDATETIME"
+    Public ISWEBSITEOFFLINE As String = "ISWEBSITEOFFLINE"
+
+  End Module
+
+End Namespace

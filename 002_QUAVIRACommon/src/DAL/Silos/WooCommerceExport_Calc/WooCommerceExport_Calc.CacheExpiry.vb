@@ -1,0 +1,153 @@
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.WooCommerceExport_Calc
+  ''' <summary>
+  ''' Groups the cache expiry for a processing run. It reaches well beyond web-shop export data,
+  ''' into stock, orders, prices, users, permissions, configuration and schedules.
+  ''' </summary>
+  Public Class CacheExpiry
+
+
+#Region " Methods "
+
+    ''' <summary>
+    ''' Empties every cache list below in place, with no parameters and no return value. Calling it
+    ''' twice is harmless, because clearing an empty list does nothing. Because each list is cleared
+    ''' rather than replaced, any code holding a reference to one of these lists sees it empty as
+    ''' soon as this runs.
+    ''' </summary>
+    Public Shared Sub ExpireProcessRelatedCache()
+
+      ' There is no error handling here. If one Clear throws, every list after it keeps its cached
+      ' entries. Any new cached lookup that a processing run can make stale must be added to this
+      ' sequence, or it will go on serving old data.
+      RENNONOR.DataLayer.BondedPickListItem.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedPickListItem_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockPurchaseDetails.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockPurchaseDutyDetails.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockSaleDetails.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockSaleDutyDetails.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockSaleSummary.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockSaleSummary_Search.CacheItemList.Clear()
+      RENNONOR.DataLayer.BondedStockSummary.CacheItemList.Clear()
+      RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear()
+      RENNONOR.DataLayer.BrokingClientPrice.CacheItemList.Clear()
+      RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear()
+      RENNONOR.DataLayer.ClientPrice.CacheItemList.Clear()
+      RENNONOR.DataLayer.ClientPrice_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.ClientPriceGroupPrice.CacheItemList.Clear()
+      RENNONOR.DataLayer.ContactLog.CacheItemList.Clear()
+      RENNONOR.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
+      ' The menu-count flag is raised just after the action-count cache is emptied, so a refresh
+      ' prompted by the flag cannot pick up counts cached before the run.
+      RENNONOR.IsRefreshMenuCount = True
+      RENNONOR.DataLayer.ContactLog_ActionList.CacheItemList.Clear()
+      RENNONOR.DataLayer.ContactLog_List.CacheItemList.Clear()
+      ' This user list is cleared here among the contact and log caches. The other user caches are
+      ' cleared further down.
+      RENNONOR.DataLayer.DBUser_SimpleList.CacheItemList.Clear()
+      RENNONOR.DataLayer.EventLog_Sage.CacheItemList.Clear()
+      RENNONOR.DataLayer.EventLog_WooCommerce.CacheItemList.Clear()
+      RENNONOR.DataLayer.EventLog_WooCommerceFullSync.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_BrokingStock.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_CurrentStock.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_CurrentStock_Editor.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_DiscontinuationStock.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_LocationStock_DutyPaidList.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_LocationStockList.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_RetailStock.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_TotalStockList.CacheItemList.Clear()
+      RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear()
+      RENNONOR.DataLayer.PickListItem.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_AgedStockReport.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_ByClientID.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_BySalesOrder.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_FlagList.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_LabelList.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_Search.CacheItemList.Clear()
+      RENNONOR.DataLayer.Product_SimpleList.CacheItemList.Clear()
+      RENNONOR.DataLayer.ProductItemCost_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.ProductPrice.CacheItemList.Clear()
+      RENNONOR.DataLayer.ProductPrice_InvalidImport.CacheItemList.Clear()
+      RENNONOR.DataLayer.ProductPrice_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.ProductPrice_validImport.CacheItemList.Clear()
+      RENNONOR.DataLayer.ProductSelection.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderCreditLine.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine_AnalysisList.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheItemList.Clear()
+      RENNONOR.DataLayer.PurchaseOrderLine_StockReturnList.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrder_TastingNotes.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderCreditLine.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderCreditLine_GridLIst.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_DispatchList.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_GridList.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_PendingList.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_PickList.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis_EMailAddress.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_Search.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_ShortQty.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_TradingComparison.CacheItemList.Clear()
+      RENNONOR.DataLayer.SalesOrderLine_VCISList.CacheItemList.Clear()
+      RENNONOR.DataLayer.StockTake.CacheItemList.Clear()
+      RENNONOR.DataLayer.StockTake_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.StocktakeItem.CacheItemList.Clear()
+      RENNONOR.DataLayer.StocktakeItem_InvalidCorrectionList.CacheItemList.Clear()
+      RENNONOR.DataLayer.StocktakeItem_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.StocktakeItem_Totals.CacheItemList.Clear()
+      RENNONOR.DataLayer.StockTarget.CacheItemList.Clear()
+      RENNONOR.DataLayer.StockTarget_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.SupplierPrice.CacheItemList.Clear()
+      RENNONOR.DataLayer.SupplierPrice_InvalidImport.CacheItemList.Clear()
+      RENNONOR.DataLayer.SupplierPrice_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.SupplierPrice_SimpleList.CacheItemList.Clear()
+      RENNONOR.DataLayer.SupplierPrice_ValidImport.CacheItemList.Clear()
+      RENNONOR.DataLayer.VATRate.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceExport_Product.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceExport_ProductAttribute.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceExport_ProductBySKU.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceExport_ProductCategory.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceExport_ProductTag.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceImport_Log.CacheItemList.Clear()
+      RENNONOR.DataLayer.WooCommerceImport_LogList.CacheItemList.Clear()
+      ' User, permission and session caches are also emptied, so the next lookup after a run
+      ' rereads them instead of reusing what was cached before.
+      RENNONOR.DataLayer.DBUser.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBUser_IsTwoFactorAuthenticatorEmailPending.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBUser_IsVerifyEmailPending.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBUser_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBUser_SQLServerList.CacheItemList.Clear()
+      RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
+      RENNONOR.DataLayer.SQLUser_Invalid.CacheItemList.Clear()
+      RENNONOR.DataLayer.SQLUser_Missing.CacheItemList.Clear()
+      RENNONOR.DataLayer.UnauthorisedSession.CacheItemList.Clear()
+      ' Configuration and schedule lookups are cleared as well, so settings changed during a run
+      ' take effect on the next read.
+      RENNONOR.DataLayer.Config.CacheItemList.Clear()
+      RENNONOR.DataLayer.Config_UpdateScript.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBSchedule.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBScheduleJob.CacheItemList.Clear()
+      RENNONOR.DataLayer.DBScheduler_List.CacheItemList.Clear()
+      RENNONOR.DataLayer.ErrorLog_SQLTimeoutAlertText.CacheItemList.Clear()
+      RENNONOR.DataLayer.ErrorLog_SQLTimeoutList.CacheItemList.Clear()
+      RENNONOR.DataLayer.WebsiteAction.CacheItemList.Clear()
+    End Sub
+
+#End Region
+
+  End Class
+End Namespace

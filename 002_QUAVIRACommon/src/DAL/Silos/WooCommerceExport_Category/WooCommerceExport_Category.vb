@@ -1,0 +1,195 @@
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.WooCommerceExport_Category
+
+Public Module Fields
+	Public CATEGORYID As String = "CATEGORYID"
+	Public CATEGORYNAME As String = "CATEGORYNAME"
+	Public ISADD As String = "ISADD"
+	Public PARENTWOOCOMMERCECATEGORYID As String = "PARENTWOOCOMMERCECATEGORYID"
+	Public WOOCOMMERCECATEGORYID As String = "WOOCOMMERCECATEGORYID"
+	Public LEVELNO As String = "LEVELNO"
+	Public ISUPDATE As String = "ISUPDATE"
+	Public PREVCATEGORYNAME As String = "PREVCATEGORYNAME"
+	Public PREVPARENTWOOCOMMERCECATEGORYID As String = "PREVPARENTWOOCOMMERCECATEGORYID"
+End Module
+
+''' <summary>
+''' Cache entry keyed by LevelNo. The parameterless constructor leaves LevelNo as Nothing.
+''' </summary>
+Public Class CacheItem
+	Inherits DAL.Framework.CacheItem
+	
+	Public Property LevelNo() As Integer?
+	
+	''' <summary>
+	''' Rebuilt on each read, so each command gets fresh SqlParameter objects. One parameter cannot
+	''' sit in two SqlParameterCollections.
+	''' </summary>
+	Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
+		Get
+			
+			Dim p = New List(Of SqlClient.SqlParameter)
+			p.Add(Helpers.ParameterHelper.CreateParameter("LevelNo", SqlDbType.Int, ParameterDirection.Input, LevelNo))
+			
+			Return p
+		End Get
+	End Property
+	
+	Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
+		Get
+			Dim p = New List(Of SqlClient.SqlParameter)
+			
+			p.AddRange(SQLParameters)
+			
+			Return p
+		End Get
+	End Property
+	
+	Public Sub New()
+
+	End Sub
+	
+	Public Sub New(
+		ByVal LevelNo As Integer?
+	)
+		Me.LevelNo = LevelNo
+	End Sub
+	
+End Class
+
+Public Class API
+	
+	Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+	
+	Friend Property CacheItemList As BlockingCollection(Of CacheItem)
+	Friend Property CacheName As String
+	
+	''' <summary>
+	''' Exactly one cached entry must carry the id; zero or duplicate ids return False.
+	''' </summary>
+	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+		Get
+			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+	
+	Public Sub New(ByVal appDbCredentials As DAL.Framework.AppDBCredentials)
+		CacheItemList = New BlockingCollection(Of CacheItem)
+		CacheName = "WooCommerceExport_Category"
+		_appDbCredentials = appDbCredentials
+	End Sub
+	
+	''' <summary>
+	''' Returns a cached entry for this LevelNo if one exists, otherwise queries
+	''' usp_GetWooCommerceExport_Category and caches the result. The CategorySent process clears
+	''' this cache.
+	''' </summary>
+	Public Function [Get](Optional ByVal LevelNo As Integer? = Nothing) As CacheItem
+		Dim item As CacheItem = New CacheItem(LevelNo)
+		
+		With item
+			.ProcName = "usp_GetWooCommerceExport_Category"
+			.RootName = "WooCommerceExport_Category"
+			.RootDisplayName = "WooCommerceExport_Category"
+		End With
+		
+		Dim ExceptionMessage As String = Nothing
+		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+		Try
+			For Each CacheItem_ As CacheItem In CacheItemList.Where(Function(ByVal _item As CacheItem) As Boolean
+				 Return _item.ExpiryDateTime <= DateTime.Now
+			End Function)
+				Dim result As CacheItem = Nothing
+				CacheItemList.TryTake(result)
+			Next
+			
+			' Descending expiry puts the latest load first, so it wins when several entries share
+			' a LevelNo.
+			For Each CacheItem_ As CacheItem In CacheItemList.OrderByDescending(Function(_item As CacheItem) _item.ExpiryDateTime)
+				If CacheItem_.IsMaxRows Then
+					If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(CacheItem_.LevelNo, LevelNo) Then
+						item = CacheItem_
+						Exit For
+					End If
+				ElseIf QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(CacheItem_.LevelNo, LevelNo) Then
+					item = CacheItem_
+					Exit For
+				End If
+			Next
+			
+			If item.MasterData Is Nothing Then
+				' The load-time ticks become the id that CacheExists looks up.
+				item.CacheItemID = DateTime.Now.Ticks
+				' Timeout, expiry and row limit are all read with the same setting key.
+				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18152)
+				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18152)
+				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18152)
+				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
+				Dim command As SqlClient.SqlCommand
+				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
+				Dim DT As DataTable = New DataTable
+				Dim BeginTicks As Long = DateTime.Now.Ticks
+				item.Parameters = item.SQLParameters
+				Try
+					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+					If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(dc.ConnectionError)
+					End If
+					command = New SqlClient.SqlCommand With {
+						.Connection = dc.Conn,
+						.CommandType = System.Data.CommandType.StoredProcedure,
+						.CommandTimeout = item.QueryTimeout,
+						.CommandText = item.ProcName
+					}
+					command.Parameters.AddRange(item.SQLParameters.ToArray)
+					DA.SelectCommand = command
+					' Suspends notifications, index upkeep and constraint checks while rows load.
+					' EndLoadData turns them back on.
+					DT.BeginLoadData()
+					DA.Fill(DT)
+					DT.EndLoadData()
+					' Example: MaxRows 200 with 350 rows keeps 200 and sets IsMaxRows. With
+					' MaxRows 0, Take yields nothing and CopyToDataTable throws, so the general
+					' catch finalises the item.
+					If item.MaxRows.HasValue AndAlso DT.Rows.Count > item.MaxRows Then
+						item.IsMaxRows = True
+						DT = DT.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+					End If
+					item.MasterData = DT
+					' Cached only once the fill has worked; query failures add nothing.
+					CacheItemList.Add(item)
+					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+				Catch ex As SqlClient.SqlException
+					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+				Catch ex As Exception
+					item.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+				Finally
+					If dc IsNot Nothing Then
+						dc.CloseConn
+					End If
+					dc.Dispose
+					DA.Dispose
+				End Try
+				' Failed loads skip the max-rows handler.
+				If Not item.Success Then
+					Return item
+				End If
+			End If
+			If item.IsMaxRows Then
+				QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+			End If
+			
+			Return item
+		Finally
+			QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+	End Function
+	
+End Class
+
+Public Class CacheExpiry
+
+End Class
+
+End Namespace

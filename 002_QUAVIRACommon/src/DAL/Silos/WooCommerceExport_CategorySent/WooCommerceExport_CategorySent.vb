@@ -1,0 +1,113 @@
+Imports System.Collections.Concurrent
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.WooCommerceExport_CategorySent
+
+Public Class API
+	
+	Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+	Private _infoMessage As System.Text.StringBuilder
+	
+	Friend Property CacheItemList As BlockingCollection(Of DAL.Framework.CacheItem)
+	Friend Property CacheName As String
+	
+	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+		Get
+			Return CacheItemList.Where(Function(item As DAL.Framework.CacheItem) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+	
+	Public Sub New(ByVal appDbCredentials As DAL.Framework.AppDBCredentials)
+		CacheItemList = New BlockingCollection(Of DAL.Framework.CacheItem)
+		CacheName = "WooCommerceExport_CategorySent"
+		_appDbCredentials = appDbCredentials
+	End Sub
+	
+	''' <summary>
+	''' Runs the process procedure and reads no result set. It keeps no cache of its own but clears
+	''' dependent caches when done.
+	''' </summary>
+	Public Function Execute(
+		Optional CategoryID As Integer? = Nothing, 
+		Optional WooCommerceCategoryID As Integer? = Nothing
+	) As DAL.Framework.ProcResult
+		Dim SqlParameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
+		Dim ExceptionMessage As String = Nothing
+		Dim Proc As DAL.Framework.ProcResult
+		
+		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+		Try
+			SqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CategoryID", SqlDbType.Int, ParameterDirection.Input, CategoryID))
+			SqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCategoryID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCategoryID))
+			Proc = New DAL.Framework.ProcResult
+			With Proc
+				.ProcName = "usp_ProcessWooCommerceExport_CategorySent"
+				.RootName = "WooCommerceExport_CategorySent"
+				.Parameters = SqlParameters
+				.ProcType = DAL.Constants.Enums.ProcType.PROCESS
+			End With
+			
+			QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+			Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
+			Dim command As SqlClient.SqlCommand = New SqlClient.SqlCommand
+			Dim BeginTicks As Long = DateTime.Now.Ticks
+			Try
+				If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(dc.ConnectionError)
+				End If
+				command.Connection = dc.Conn
+				command.CommandType = System.Data.CommandType.StoredProcedure
+				command.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18140)
+				command.CommandText = Proc.ProcName
+				command.Parameters.AddRange(SqlParameters.ToArray)
+				
+				' A fresh builder for each call collects the informational messages (PRINT output
+				' and low-severity RAISERROR) raised during this execution.
+				_infoMessage = New Text.StringBuilder
+				AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				command.ExecuteNonQuery()
+				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+			Catch ex As SqlClient.SqlException
+				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+			Catch ex As Exception
+				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+			Finally
+				Proc.Information = _infoMessage
+				' Connection is set only after OpenConn succeeds, so it is Nothing when opening
+				' failed.
+				If command.Connection IsNot Nothing Then
+					' Detached so the connection no longer calls back into this instance.
+					RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				End If
+				' Runs in Finally, so the Category and ProductCategory caches are cleared even
+				' when the procedure failed. The ProductAttribute cache is left as is.
+				CacheExpiry.ExpireProcessRelatedCache
+				If dc IsNot Nothing Then
+					dc.CloseConn
+				End If
+				dc.Dispose
+			End Try
+			Return Proc
+		Finally
+			QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+	End Function
+	
+	''' <summary>
+	''' Raised on the connection once for each informational message while the handler is attached.
+	''' </summary>
+	Private Sub Proc_InfoMessage(sender As Object, e As SqlClient.SqlInfoMessageEventArgs)
+		_infoMessage.AppendLine(e.Message)
+	End Sub
+	
+End Class
+
+Public Class CacheExpiry
+	
+	Public Shared Sub ExpireProcessRelatedCache
+		QUAVIRA.Common.Helpers.RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear
+		QUAVIRA.Common.Helpers.RENNONOR.DataLayer.WooCommerceExport_ProductCategory.CacheItemList.Clear
+	End Sub
+	
+End Class
+End Namespace

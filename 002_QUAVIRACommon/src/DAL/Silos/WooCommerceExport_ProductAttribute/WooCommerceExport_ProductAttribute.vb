@@ -1,0 +1,178 @@
+Imports System.Collections.Concurrent
+
+Namespace DAL.Silos.WooCommerceExport_ProductAttribute
+
+Public Module Fields
+	Public ATTRIBUTENAME As String = "ATTRIBUTENAME"
+	Public ATTRIBUTEVALUE As String = "ATTRIBUTEVALUE"
+	Public EXPORTPRODUCTID As String = "EXPORTPRODUCTID"
+End Module
+
+''' <summary>
+''' Cache entry keyed by ExportProductID. Its SQLParameters become the procedure input, and the key
+''' decides which entry API.Get reuses.
+''' </summary>
+Public Class CacheItem
+	Inherits DAL.Framework.CacheItem
+	
+	Public Property ExportProductID() As Integer?
+	Public ReadOnly Property SQLParameters() As List(Of SqlClient.SqlParameter)
+		Get			
+			' A new list of new SqlParameter objects is built on every read, so each command gets
+			' its own instances. A SqlParameter can belong to only one SqlParameterCollection.
+			Dim p = New List(Of SqlClient.SqlParameter)			
+			p.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))			
+			Return p
+		End Get
+	End Property
+	
+	Public ReadOnly Property LinqParameters() As List(Of SqlClient.SqlParameter)
+		Get
+			Dim p = New List(Of SqlClient.SqlParameter)			
+			p.AddRange(SQLParameters)			
+			Return p
+		End Get
+	End Property
+	
+	Public Sub New()
+		MyBase.New()
+	End Sub
+	
+	Public Sub New(
+		ByVal ExportProductID As Integer?
+	)
+		MyBase.New()
+		Me.ExportProductID = ExportProductID
+	End Sub
+End Class
+
+Public Class API
+	
+	Private ReadOnly _appDbCredentials As DAL.Framework.AppDBCredentials
+	
+	Friend Property CacheItemList As BlockingCollection(Of CacheItem)
+	Friend Property CacheName As String
+	
+	''' <summary>
+	''' True only when exactly one cached entry has this id; no match or duplicate ids give False.
+	''' </summary>
+	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+		Get
+			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+		End Get
+	End Property
+	
+	Public Sub New(ByVal appDbCredentials As DAL.Framework.AppDBCredentials)
+		CacheItemList = New BlockingCollection(Of CacheItem)
+		CacheName = "WooCommerceExport_ProductAttribute"
+		_appDbCredentials = appDbCredentials
+	End Sub
+	
+	Public Function [Get](Optional ByVal ExportProductID As Integer? = Nothing) As CacheItem
+		Dim item As CacheItem = New CacheItem(ExportProductID)
+		
+		With item
+			.ProcName = "usp_GetWooCommerceExport_ProductAttribute"
+			.RootName = "WooCommerceExport_ProductAttribute"
+			.RootDisplayName = "WooCommerceExport_ProductAttribute"
+		End With
+		
+		Dim ExceptionMessage As String = Nothing
+		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+		Try
+			For Each CacheItem_ As CacheItem In CacheItemList.Where(Function(ByVal _item As CacheItem) As Boolean
+				 Return _item.ExpiryDateTime <= DateTime.Now
+			End Function)
+				Dim result As CacheItem = Nothing
+				CacheItemList.TryTake(result)
+			Next
+			
+			' Newest expiry first, so among entries with the same key the most recently loaded one
+			' is reused.
+			For Each CacheItem_ As CacheItem In CacheItemList.OrderByDescending(Function(_item As CacheItem) _item.ExpiryDateTime)
+				If CacheItem_.IsMaxRows Then
+					If QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(CacheItem_.ExportProductID, ExportProductID) Then
+						item = CacheItem_
+						Exit For
+					End If
+				ElseIf QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(CacheItem_.ExportProductID, ExportProductID) Then
+					item = CacheItem_
+					Exit For
+				End If
+			Next
+			
+			' No MasterData means no cached match was found, so the item built above is loaded and
+			' then cached.
+			If item.MasterData Is Nothing Then
+				' The ticks of the load time become the id that CacheExists looks up.
+				item.CacheItemID = DateTime.Now.Ticks
+				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18153)
+				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18153)
+				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18153)
+				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
+				Dim command As SqlClient.SqlCommand
+				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
+				Dim DT As DataTable = New DataTable
+				Dim BeginTicks As Long = DateTime.Now.Ticks
+				item.Parameters = item.SQLParameters
+				Try
+					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+					If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						Throw New Exception(dc.ConnectionError)
+					End If
+					command = New SqlClient.SqlCommand With {
+						.Connection = dc.Conn,
+						.CommandType = System.Data.CommandType.StoredProcedure,
+						.CommandTimeout = item.QueryTimeout,
+						.CommandText = item.ProcName
+					}
+					command.Parameters.AddRange(item.SQLParameters.ToArray)
+					DA.SelectCommand = command
+					DT.BeginLoadData()
+					DA.Fill(DT)
+					DT.EndLoadData()
+					' Example: MaxRows 500 with 620 rows returned keeps the first 500 and sets
+					' IsMaxRows. A MaxRows of 0 makes Take yield no rows, and CopyToDataTable
+					' throws on an empty sequence, so the call ends in the general catch.
+					If item.MaxRows.HasValue AndAlso DT.Rows.Count > item.MaxRows Then
+						item.IsMaxRows = True
+						DT = DT.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+					End If
+					item.MasterData = DT
+					' Added only after a successful fill, so a failed query adds nothing to the
+					' cache.
+					CacheItemList.Add(item)
+					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+				Catch ex As SqlClient.SqlException
+					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+				Catch ex As Exception
+					item.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+				Finally
+					If dc IsNot Nothing Then
+						dc.CloseConn
+					End If
+					dc.Dispose
+					DA.Dispose
+				End Try
+				' A failed load returns before the max-rows handler runs.
+				If Not item.Success Then
+					Return item
+				End If
+			End If
+			' Also runs on a cache hit, so every reuse of a truncated result reports it again.
+			If item.IsMaxRows Then
+				QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+			End If
+			
+			Return item
+		Finally
+			QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+		End Try
+	End Function
+	
+End Class
+
+Public Class CacheExpiry
+End Class
+
+End Namespace

@@ -1,0 +1,173 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace DAL.Silos.WooCommerceExport_ProductBySKU
+  Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WooCommerceExport_ProductBySKU"
+    Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+      Get
+        ' True only when exactly one cached item carries this ID; zero or duplicate matches both
+        ' give False.
+        Return CacheItemList _
+                  .Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+    Sub New(ByVal appDbCredentials As AppDBCredentials)
+      _appDbCredentials = appDbCredentials
+    End Sub
+    ''' <summary>
+    ''' Returns the most recently cached result for this SKU, or queries the stored procedure and
+    ''' caches the result. Failures come back as an unsuccessful CacheItem rather than an exception.
+    ''' </summary>
+    Public Function [Get](Optional ByVal SKU As String = Nothing) As CacheItem
+      Dim returnValue As New CacheItem(SKU) With {.ProcName = "usp_GetWooCommerceExport_ProductBySKU", .RootName = "WooCommerceExport_ProductBySKU", .RootDisplayName = "WooCommerceExport_ProductBySKU"}
+      Dim errMsg As String = Nothing
+
+      RENNONOR.LastActivityDateTime = Date.Now
+
+      Try
+        For Each expiredItem In _
+          CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+          Dim discard As CacheItem = Nothing
+          CacheItemList.TryTake(discard)
+        Next
+
+        ' Latest expiry first, so when several items match, the most recently cached one is
+        ' returned.
+        For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+          If cachedItem.IsMaxRows Then
+            If GeneralHelpers.ExactMatch(cachedItem.SKU, SKU) Then
+              returnValue = cachedItem
+              Exit For
+            End If
+          Else
+            If cachedItem.SKU = SKU Then
+              returnValue = cachedItem
+              Exit For
+            End If
+          End If
+        Next
+        ' MasterData is only set after a successful fill, so Nothing here means no usable cached
+        ' result for this SKU.
+        If returnValue.MasterData Is Nothing Then
+          ' The tick count becomes the cache ID that CacheExists looks up.
+          returnValue.CacheItemID = Date.Now.Ticks
+          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18643)
+          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18643)
+          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(18643)
+          Dim db As New Connection
+          Dim cmd As SqlCommand
+          Dim da As New SqlDataAdapter
+          Dim dt As New DataTable
+          Dim startTicks As Long = Date.Now.Ticks
+
+          returnValue.Parameters = returnValue.SQLParameters
+
+          Try
+            RENNONOR.ShowDALHourGlass?.Invoke
+            If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(db.ConnectionError)
+            End If
+
+            ' SQLParameters builds a new list on each read, so the command gets its own parameter
+            ' objects rather than the list stored in Parameters.
+            cmd = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = returnValue.QueryTimeout, .CommandText = returnValue.ProcName}
+            cmd.Parameters.AddRange(returnValue.SQLParameters.ToArray)
+
+            da.SelectCommand = cmd
+
+            dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
+
+            ' MaxRows is nullable. When it is Nothing the comparison yields Nothing, which If
+            ' treats as False, so no rows are cut. Example: 1200 rows with MaxRows 1000 keeps the
+            ' first 1000 and sets IsMaxRows.
+            If dt.Rows.Count > returnValue.MaxRows Then
+              returnValue.IsMaxRows = True
+              dt = dt.AsEnumerable.Take(returnValue.MaxRows.Value).CopyToDataTable
+            End If
+
+            returnValue.MasterData = dt
+            ' Only a successful fill reaches the cache; failed queries are never stored.
+            CacheItemList.Add(returnValue)
+            returnValue.Finalise(errMsg, startTicks)
+
+          Catch ex As SqlException
+            returnValue.Finalise(errMsg, startTicks, Nothing, Nothing, ex)
+          Catch ex As Exception
+            returnValue.Finalise(errMsg, startTicks, Nothing, ex)
+          Finally
+            db?.CloseConn()
+            db.Dispose()
+            da.Dispose()
+          End Try
+
+          ' A failed query returns here and skips the max-rows handler.
+          If Not returnValue.Success Then
+            Return returnValue
+          End If
+        End If
+
+        ' IsMaxRows is stored on the cached item, so cache hits also raise the handler.
+        If returnValue.IsMaxRows Then
+          RENNONOR.HandleDALIsMaxRows?.Invoke(returnValue)
+        End If
+
+        Return returnValue
+
+      Finally
+        ' Runs on every exit, including cache hits, where the hourglass was never shown.
+        RENNONOR.HideDALHourGlass?.Invoke
+      End Try
+    End Function
+  End Class
+
+  Public Class CacheExpiry
+
+  End Class
+
+  Public Class CacheItem
+    Inherits Framework.CacheItem
+
+    Public Property SKU As String
+
+#Region " Helper Properties "
+    ''' <summary>
+    ''' Builds a new list on every read.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+      Get
+        Dim returnValue As New List(Of SqlParameter)
+        returnValue.Add(DAL.Helpers.ParameterHelper.CreateParameter("SKU", SqlDbType.VarChar, ParameterDirection.Input, Me.SKU))
+        Return returnValue
+      End Get
+    End Property
+    Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+      Get
+        Dim returnValue As New List(Of SqlParameter)
+        returnValue.AddRange(Me.SQLParameters)
+        Return returnValue
+      End Get
+    End Property
+#End Region
+
+    Sub New()
+    End Sub
+    Sub New(ByVal SKU As String)
+      Me.SKU = SKU
+    End Sub
+  End Class
+
+  Public Module Fields
+    Public CASESIZE As String = "CASESIZE"
+    Public PRODUCTID As String = "PRODUCTID"
+    Public SKU As String = "SKU"
+    Public ISBONDED As String = "ISBONDED"
+    Public ISDUTYPAID As String = "ISDUTYPAID"
+  End Module
+End Namespace

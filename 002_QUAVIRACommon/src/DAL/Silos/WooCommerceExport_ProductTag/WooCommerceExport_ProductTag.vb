@@ -1,0 +1,171 @@
+Imports QUAVIRA.Common.DAL.Constants.Enums
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+
+Namespace DAL.Silos.WooCommerceExport_ProductTag
+Public Module Fields
+    Public EXPORTPRODUCTID As String = "EXPORTPRODUCTID"
+    Public WOOCOMMERCETAGID As String = "WOOCOMMERCETAGID"
+End Module
+
+''' <summary>
+''' Fetches product-tag rows through a stored procedure and caches one result per ExportProductID
+''' until it expires.
+''' </summary>
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WooCommerceExport_ProductTag"
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one cached item has this ID; no match and a duplicate both
+            ' give False.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+    Public Function [Get](Optional ExportProductID As Integer? = Nothing) As CacheItem
+        Dim _Item As New CacheItem(ExportProductID)
+        _Item.ProcName = "usp_GetWooCommerceExport_ProductTag"
+        _Item.RootName = "WooCommerceExport_ProductTag"
+        _Item.RootDisplayName = "WooCommerceExport_ProductTag"
+        Dim ErrorMsg As String = Nothing
+        ' Stamped on every call, whether or not the cache answers it.
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            For Each item In (From I In CacheItemList Where I.ExpiryDateTime <= Date.Now)
+                Dim ignoreout As CacheItem = Nothing
+                CacheItemList.TryTake(ignoreout)
+            Next
+            '    Take the latest object matching the cache identifier
+            For Each item In (From I In CacheItemList Order By I.ExpiryDateTime Descending)
+                ' Both branches take an item only when its ExportProductID passes ExactMatch, so a
+                ' truncated result is reused exactly like a full one.
+                If item.IsMaxRows Then
+                    If GeneralHelpers.ExactMatch(item.ExportProductID, ExportProductID) Then
+                        _Item = item
+                        Exit For
+                    End If
+                Else
+                    If Not GeneralHelpers.ExactMatch(item.ExportProductID, ExportProductID) Then
+                        Continue For
+                    End If
+                    _Item = item
+                    Exit For
+                End If
+            Next
+
+            '    If the required cache object does not exist then
+            '    Create a new object
+            If _Item.MasterData Is Nothing Then
+                ' IDs are clock ticks of 100 ns, so two items built within one tick share an ID
+                ' and CacheExists then reports False for it.
+                _Item.CacheItemID = Date.Now.Ticks
+                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18155)
+                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18155)
+                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18155)
+                Dim p_DBConnection As New Connection
+                Dim p_SqlCommand As SqlCommand
+                Dim p_SqlAdapter As New SqlDataAdapter
+                Dim p_Table As New DataTable
+                Dim SProcStartTime = Date.Now.Ticks
+                _Item.Parameters = _Item.SQLParameters
+                '    Get data
+                Try
+                    RENNONOR.ShowDALHourGlass?.Invoke()
+                    If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        p_SqlCommand = New SqlCommand With {
+                            .Connection = p_DBConnection.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = _Item.QueryTimeout,
+                            .CommandText = _Item.ProcName
+                        }
+                        p_SqlCommand.Parameters.AddRange(_Item.SQLParameters.ToArray())
+                        p_SqlAdapter.SelectCommand = p_SqlCommand
+                        p_Table.BeginLoadData()
+                        p_SqlAdapter.Fill(p_Table)
+                        p_Table.EndLoadData()
+                        Dim rowCount As Integer = p_Table.Rows.Count
+                        ' When MaxRows is Nothing the comparison yields Nothing and no cap
+                        ' applies. Example: MaxRows 500 with 720 rows keeps the first 500 and sets
+                        ' IsMaxRows.
+                        If rowCount > _Item.MaxRows Then
+                            _Item.IsMaxRows = True
+                            ' A cap of 0 gives an empty sequence, which CopyToDataTable rejects
+                            ' with an exception, so the load ends in the general Catch.
+                            p_Table = p_Table.AsEnumerable.Take(_Item.MaxRows.Value).CopyToDataTable
+                        End If
+                        _Item.MasterData = p_Table
+                        ' Added only after a completed fill; a failed load is returned uncached
+                        ' and the next call runs the procedure again.
+                        CacheItemList.Add(_Item)
+                        _Item.Finalise(ErrorMsg, SProcStartTime)
+                    Else
+                        Throw New Exception(p_DBConnection.ConnectionError)
+                    End If
+                Catch sqlEx As SqlException
+                    _Item.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+                Catch ex As Exception
+                    _Item.Finalise(ErrorMsg, SProcStartTime, , ex)
+                Finally
+                    If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
+                    p_DBConnection.Dispose()
+                    p_SqlAdapter.Dispose()
+                End Try
+                '        If we failed to load data then return the results
+                If Not _Item.Success Then
+                    Return _Item
+                End If
+            End If
+            ' Raised on every return of a truncated item, whether it came from the cache or a
+            ' fresh load.
+            If _Item.IsMaxRows Then
+                RENNONOR.HandleDALIsMaxRows?.Invoke(_Item)
+            End If
+            Return _Item
+        Finally
+            ' Runs on every exit, including cache hits where the hourglass was never shown.
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+End Class
+
+''' <summary>
+''' Holds one fetch result; ExportProductID is both the cache key and the procedure's only argument.
+''' </summary>
+Public Class CacheItem
+    Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+    Public Property ExportProductID As Integer?
+    Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+        Get
+            ' A new list is built on each read, so Parameters and the command each get their own
+            ' list.
+            Dim response As New List(Of SqlParameter)
+            response.Add(Helpers.ParameterHelper.CreateParameter("ExportProductID", SqlDbType.Int, ParameterDirection.Input, ExportProductID))
+            Return response
+        End Get
+    End Property
+    Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+        Get
+            Dim response As New List(Of SqlParameter)
+            response.AddRange(SQLParameters)
+            Return response
+        End Get
+    End Property
+    Public Sub New()
+    End Sub
+    Public Sub New(ExportProductID As Integer?)
+        Me.ExportProductID = ExportProductID
+    End Sub
+End Class
+
+Public Class CacheExpiry
+End Class
+End Namespace

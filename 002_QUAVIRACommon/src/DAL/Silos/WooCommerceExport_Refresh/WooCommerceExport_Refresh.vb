@@ -1,0 +1,102 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.DAL.Helpers
+Imports QUAVIRA.Common.Helpers
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+
+Namespace DAL.Silos.WooCommerceExport_Refresh
+''' <summary>
+''' Runs the export refresh procedure, gathers its server messages into the result, then clears the
+''' export caches.
+''' </summary>
+Public Class API
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+
+    Sub New(appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WooCommerceExport_Refresh"
+    Default Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+    Public Function Execute() As ProcResult
+        ' Stays empty; the procedure is given no arguments.
+        Dim _Parameters As New List(Of SqlParameter)
+        Dim ErrorMsg As String = Nothing
+        RENNONOR.LastActivityDateTime = Date.Now
+        Try
+            Dim response As New ProcResult
+            response.ProcName = "usp_ProcessWooCommerceExport_Refresh"
+            response.RootName = "WooCommerceExport_Refresh"
+            response.Parameters = _Parameters
+            response.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+            Dim p_DBConnection As New Connection
+            Dim p_SQLCommand As New SqlCommand
+            Dim SProcStartTime = Date.Now.Ticks
+            Try
+                If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(p_DBConnection.ConnectionError)
+                Else
+                    p_SQLCommand.Connection = p_DBConnection.Conn
+                    p_SQLCommand.CommandType = CommandType.StoredProcedure
+                    p_SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18165)
+                    p_SQLCommand.CommandText = response.ProcName
+                    p_SQLCommand.Parameters.AddRange(_Parameters.ToArray())
+                    '    Attach the info message event handler
+                    _infoMessage = New StringBuilder
+                    ' SQL Server delivers PRINT output and low-severity RAISERROR messages through
+                    ' InfoMessage instead of raising them as errors.
+                    AddHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    p_SQLCommand.ExecuteNonQuery()
+                    response.Finalise(ErrorMsg, SProcStartTime)
+                End If
+            Catch sqlEx As SqlException
+                response.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+            Catch ex As Exception
+                response.Finalise(ErrorMsg, SProcStartTime, , ex)
+            Finally
+                ' If opening the connection fails, this holds whatever the previous Execute left,
+                ' or Nothing on the first call.
+                response.Information = _infoMessage
+                ' Detached so later messages on this connection are not appended to this builder.
+                If p_SQLCommand.Connection IsNot Nothing Then RemoveHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                ' Inside the Finally, so the caches are cleared whether the procedure succeeded or
+                ' failed.
+                CacheExpiry.ExpireProcessRelatedCache()
+                If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
+                p_DBConnection.Dispose()
+            End Try
+            Return response
+        Finally
+            RENNONOR.HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object, e As System.Data.SqlClient.SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+
+End Class
+
+''' <summary>
+''' Empties all five WooCommerceExport caches; this API's own CacheItemList is not touched.
+''' </summary>
+Public Class CacheExpiry
+    Public Shared Sub ExpireProcessRelatedCache()
+        RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear()
+        RENNONOR.DataLayer.WooCommerceExport_Product.CacheItemList.Clear()
+        RENNONOR.DataLayer.WooCommerceExport_ProductCategory.CacheItemList.Clear()
+        RENNONOR.DataLayer.WooCommerceExport_ProductTag.CacheItemList.Clear()
+        RENNONOR.DataLayer.WooCommerceExport_Tag.CacheItemList.Clear()
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,137 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.WooCommerceExport_Tag
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
+    Sub New(appDbCredentials As AppDBCredentials)
+
+      _appDbCredentials = appDbCredentials
+
+    End Sub
+
+    ''' <summary>
+    ''' Returns the tag export list. It reuses a cached result when one is found and queries the
+    ''' database only when none is.
+    ''' </summary>
+    Function [Get]() As CacheItem
+
+      Dim result As New CacheItem With {
+          .ProcName = "usp_GetWooCommerceExport_Tag",
+          .RootName = "WooCommerceExport_Tag",
+          .RootDisplayName = "WooCommerceExport_Tag"
+        }
+
+      Dim errNumber As String = Nothing
+
+      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+      ' The hourglass is shown only when querying, but the Finally hides it on every path,
+      ' including cache hits.
+      Try
+
+        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+          Dim removedItem As CacheItem = Nothing
+          CacheItemList.TryTake(removedItem)
+        Next
+        ' Takes the entry with the latest expiry. The loop exits after the first item.
+        For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+          result = cachedItem
+          Exit For
+        Next
+
+        ' MasterData is Nothing only on the freshly built item, because cached entries always have
+        ' data. So this branch means no cached entry was picked.
+        If result.MasterData Is Nothing Then
+
+          ' The creation time in ticks also serves as the ID that CacheExists looks up.
+          result.CacheItemID = DateTime.Now.Ticks
+          result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceExport_Tag_Sync)
+          result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(ProcQueryTimeout.WooCommerceExport_Tag_Sync)
+          result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(ProcQueryTimeout.WooCommerceExport_Tag_Sync)
+
+          Dim dbConn As New Connection
+          Dim cmd As SqlCommand
+          Dim dataAdaptor As New SqlDataAdapter
+          Dim dataTable As New DataTable
+          Dim queryStartTicks As Long = DateTime.Now.Ticks
+          result.Parameters = result.SQLParameters
+          Try
+
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+                                   _appDbCredentials.Password) Then _
+              Throw New Exception(dbConn.ConnectionError)
+
+            cmd = New SqlCommand With {
+              .Connection = dbConn.Conn,
+              .CommandType = CommandType.StoredProcedure,
+              .CommandTimeout = result.QueryTimeout,
+              .CommandText = result.ProcName
+            }
+
+            cmd.Parameters.AddRange(result.SQLParameters.ToArray)
+
+            dataAdaptor.SelectCommand = cmd
+            ' BeginLoadData turns off notifications, index upkeep and constraints while Fill loads
+            ' the rows.
+            dataTable.BeginLoadData()
+            dataAdaptor.Fill(dataTable)
+            dataTable.EndLoadData()
+
+            ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows is set.
+            ' If MaxRows is Nothing, the comparison is not True, so nothing is trimmed.
+            If dataTable.Rows.Count > result.MaxRows Then
+              result.IsMaxRows = True
+              dataTable = dataTable.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+            End If
+            result.MasterData = dataTable
+            ' Only a load that got this far is cached. A failed query never leaves an entry.
+            CacheItemList.Add(result)
+
+            result.Finalise(errNumber, queryStartTicks)
+
+          Catch sqlEx As SqlException
+            result.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+          Catch ex As Exception
+            result.Finalise(errNumber, queryStartTicks, ex:=ex)
+          Finally
+            If dbConn IsNot Nothing Then dbConn.CloseConn
+            dbConn.Dispose()
+            dataAdaptor.Dispose()
+          End Try
+
+          ' A failed query returns here and skips the max-rows handler.
+          If Not result.Success Then Return result
+
+        End If
+
+        ' This also runs for cached results, so a capped list raises the handler every time it is
+        ' served.
+        If result.IsMaxRows Then
+          Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+        End If
+
+        Return result
+
+      Finally
+
+        RENNONOR.HideDALHourGlass?.Invoke()
+
+      End Try
+
+    End Function
+
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WooCommerceExport_Tag"
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+  End Class
+End Namespace

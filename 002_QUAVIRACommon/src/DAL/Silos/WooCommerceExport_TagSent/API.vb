@@ -1,0 +1,111 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.WooCommerceExport_TagSent
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As Text.StringBuilder
+
+    Sub New(appDbCredentials As AppDBCredentials)
+
+      _appDbCredentials = appDbCredentials
+
+    End Sub
+
+    ''' <summary>
+    ''' Runs the tag-sent process for one tag. Both IDs are optional, but both parameters are always
+    ''' added to the call, even when they are Nothing.
+    ''' </summary>
+    Function Execute(Optional TagID As Integer? = Nothing, Optional WooCommerceTagID As Integer? = Nothing) As ProcResult
+
+      Dim procParams As New List(Of SqlParameter)
+      Dim errNumber As String = Nothing
+
+      ' Activity is stamped before any work, so a call that fails still counts as activity.
+      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+      ' The outer Try makes sure the hourglass is hidden even if building parameters or opening
+      ' the connection throws.
+      Try
+
+        procParams.Add(CreateParameter("TagID", SqlDbType.Int, ParameterDirection.Input, TagID))
+        procParams.Add(CreateParameter("WooCommerceTagID", SqlDbType.Int, ParameterDirection.Input, WooCommerceTagID))
+
+        '  careful what is returned in the info buffer. Usually used for Print statements
+        '  do not just return all the context info
+        Execute = New ProcResult With {
+          .ProcName = "usp_ProcessWooCommerceExport_TagSent",
+          .RootName = "WooCommerceExport_TagSent",
+          .Parameters = procParams,
+          .ProcType = Enums.ProcType.PROCESS
+        }
+
+        RENNONOR.ShowDALHourGlass?.Invoke()
+
+        Dim dbConn As New Connection
+        Dim cmd As New SqlCommand
+        Dim queryStartTicks As Long = DateTime.Now.Ticks
+        Try
+          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+                                 _appDbCredentials.Password) Then _
+            Throw New Exception(dbConn.ConnectionError)
+
+          cmd.Connection = dbConn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceExport_TagSent_Sync)
+          cmd.CommandText = Execute.ProcName
+          cmd.Parameters.AddRange(procParams.ToArray)
+
+          ' A new buffer is made for each call, so print output from an earlier run never shows up
+          ' in this result.
+          _infoMessage = New Text.StringBuilder
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+          cmd.ExecuteNonQuery()
+
+          ' Errors are recorded through Finalise and not rethrown, so callers must check the
+          ' returned result.
+          Execute.Finalise(errNumber, queryStartTicks)
+
+        Catch sqlEx As SqlException
+          Execute.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+        Catch ex As Exception
+          Execute.Finalise(errNumber, queryStartTicks, ex:=ex)
+        Finally
+          ' This is set in Finally so print output gathered before a failure is still returned.
+          Execute.Information = _infoMessage
+          ' The handler is detached before closing, so later messages on this connection are not
+          ' appended here.
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          ' The tag caches are cleared whether or not the procedure succeeded.
+          CacheExpiry.ExpireProcessRelatedCache
+          If dbConn IsNot Nothing Then dbConn.CloseConn
+          dbConn.Dispose()
+        End Try
+
+      Finally
+
+        RENNONOR.HideDALHourGlass?.Invoke()
+
+      End Try
+
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+
+      _infoMessage.AppendLine(e.Message)
+
+    End Sub
+
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WooCommerceExport_TagSent"
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' This is true only when exactly one cached item has this ID.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+  End Class
+End Namespace

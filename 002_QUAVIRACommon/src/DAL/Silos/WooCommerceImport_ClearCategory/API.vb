@@ -1,0 +1,106 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Framework
+
+Namespace DAL.Silos.WooCommerceImport_ClearCategory
+  Public Class API
+
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As Text.StringBuilder
+
+    Sub New(appDbCredentials As AppDBCredentials)
+
+      _appDbCredentials = appDbCredentials
+
+    End Sub
+
+    ''' <summary>
+    ''' Clears imported categories. It takes no parameters, so procParams stays empty.
+    ''' </summary>
+    Function Execute() As ProcResult
+
+      Dim procParams As New List(Of SqlParameter)
+      Dim errNumber As String = Nothing
+
+      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+      Try
+
+        '  careful what is returned in the info buffer. Usually used for Print statements
+        '  do not just return all the context info
+        Execute = New ProcResult With {
+          .ProcName = "usp_ProcessWooCommerceImport_ClearCategory",
+          .RootName = "WooCommerceImport_ClearCategory",
+          .Parameters = procParams,
+          .ProcType = Enums.ProcType.PROCESS
+        }
+
+        ' Shown inside the outer Try so the Finally below always hides it again.
+        RENNONOR.ShowDALHourGlass?.Invoke()
+
+        Dim dbConn As New Connection
+        Dim cmd As New SqlCommand
+        Dim queryStartTicks As Long = DateTime.Now.Ticks
+        Try
+          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+                                 _appDbCredentials.Password) Then _
+            Throw New Exception(dbConn.ConnectionError)
+
+          cmd.Connection = dbConn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceImport_ClearCategory_Sync)
+          cmd.CommandText = Execute.ProcName
+          cmd.Parameters.AddRange(procParams.ToArray)
+
+          ' A new buffer is made for each run, so print output from an earlier run never shows up
+          ' in this result.
+          _infoMessage = New Text.StringBuilder
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+          cmd.ExecuteNonQuery()
+
+          ' Errors are recorded through Finalise and not rethrown, so callers must check the
+          ' returned result.
+          Execute.Finalise(errNumber, queryStartTicks)
+
+        Catch sqlEx As SqlException
+          Execute.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+        Catch ex As Exception
+          Execute.Finalise(errNumber, queryStartTicks, ex:=ex)
+        Finally
+          ' This is set in Finally so print output collected before a failure is still returned.
+          Execute.Information = _infoMessage
+          ' The handler is detached before closing, so later messages on this connection are not
+          ' appended here.
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          ' This runs after failures too, so the category export cache is dropped after every
+          ' attempt.
+          CacheExpiry.ExpireProcessRelatedCache
+          If dbConn IsNot Nothing Then dbConn.CloseConn
+          dbConn.Dispose()
+        End Try
+
+      Finally
+
+        RENNONOR.HideDALHourGlass?.Invoke()
+
+      End Try
+
+    End Function
+
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+
+      _infoMessage.AppendLine(e.Message)
+
+    End Sub
+
+    Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "WooCommerceImport_ClearCategory"
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+      Get
+        ' This is true only when exactly one cached item has this ID.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      End Get
+    End Property
+
+  End Class
+End Namespace

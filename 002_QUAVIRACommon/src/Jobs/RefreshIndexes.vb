@@ -1,0 +1,36 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Jobs
+Imports QUAVIRA.Common.Jobs.Models
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers.RENNONOR.DataLayer
+
+Namespace Jobs
+  ''' <summary>
+  ''' Runs usp_Admin_ProcessRefreshIndexes with no parameters. A failed result ends the job with
+  ''' that result.
+  ''' </summary>
+  Public Class RefreshIndexes : Inherits BaseJob
+    Public Sub New(jobExecution As JobExecution)
+      MyBase.New(jobExecution)
+    End Sub
+
+    Public Overrides Function Execute() As JobExecutionResult
+      Dim procResult As ProcResult
+
+#Region " ProcessRefreshIndexes "
+
+      AddInfo("EXEC usp_Admin_ProcessRefreshIndexes")
+
+      procResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.RefreshIndexes.Execute
+      If Not procResult.Success Then Return Result(procResult)
+      ' Information returned by the procedure is added to the job log.
+      If procResult.HasInformation Then AddInfo(procResult.InformationString, True)
+
+#End Region
+
+      ' return results
+      Return JobCompletionResult
+    End Function
+  End Class
+
+End Namespace

@@ -1,0 +1,20 @@
+Imports CloudStreet.WinForms.Interfaces
+Namespace ClientPriceGroup.List
+
+Public Class SpawnParameters
+    Implements ISpawnParameters
+
+    Public Property HasSpawnCallValue As Boolean
+    Public Property HasVisibleFilterSpawnCallValue As Boolean
+
+    ''' <summary>
+    ''' Both flags start False until the caller sets them.
+    ''' </summary>
+    Public Sub New()
+        HasSpawnCallValue = False
+        HasVisibleFilterSpawnCallValue = False
+    End Sub
+
+End Class
+
+End Namespace

@@ -1,0 +1,25 @@
+Imports QUAVIRA.Common
+
+Namespace ClientStatement.Details
+Public Class SpawnParameters
+  Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
+
+  Public Property HasSpawnCallValue As Boolean = False
+
+  Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+
+  Private _ClientStatementID As Integer? = Nothing
+  Public Property ClientStatementID As Integer?
+    Get
+      Return _ClientStatementID
+    End Get
+    Set(value As Integer?)
+      _ClientStatementID = value
+      ' Setting Nothing leaves HasSpawnCallValue unchanged, so once any ID has been set the flag
+      ' stays True.
+      If value.HasValue Then HasSpawnCallValue = True
+    End Set
+  End Property
+
+End Class
+End Namespace

@@ -1,0 +1,20 @@
+Namespace Contact_Supplier.Editor
+
+	''' <summary>
+	''' Fixed Add and Edit flags, set only through the constructor.
+	''' </summary>
+	Public Structure State
+
+		Public ReadOnly Property Add As Boolean
+		Public ReadOnly Property Edit As Boolean
+
+		Public Sub New(Add As Boolean, Edit As Boolean)
+
+			_Add = Add
+			_Edit = Edit
+
+		End Sub
+
+	End Structure
+
+End Namespace

@@ -1,0 +1,11 @@
+Namespace DirectDebitScheduleType.List
+''' <summary>
+''' This list has no filter and no buttons, only the grid tab and the grid.
+''' </summary>
+Module Constants
+
+  Public Const TAB_GRID As String = "Grid"
+  Public Const GRID As String = "Grid"
+
+End Module
+End Namespace

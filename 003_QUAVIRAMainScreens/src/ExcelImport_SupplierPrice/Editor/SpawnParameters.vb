@@ -1,0 +1,13 @@
+Imports QUAVIRA.Main.Screens.ExcelImport_SupplierPrice.Editor
+
+Namespace ExcelImport_SupplierPrice.Editor
+''' <summary>
+''' Received by Initialise, and both flags default to False.
+''' </summary>
+Public Class SpawnParameters
+    Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
+
+    Public Property HasSpawnCallValue As Boolean = False
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+End Class
+End Namespace

@@ -1,0 +1,43 @@
+Namespace PurchaseOrderLine_Analysis.List
+''' <summary>
+''' Holds the product and order number passed in when another screen opens this list.
+''' </summary>
+Public Class SpawnParameters : Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
+
+    Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+
+    Public Property ProductID As Integer?
+
+        Get
+            Return CType(Me._ProductID, Integer?)
+        End Get
+        Set(value As Integer?)
+            Me._ProductID = CType(value, Integer?)
+            ' Setting either value raises both flags; assigning Nothing never clears flags already
+            ' raised.
+            If value.HasValue Then Me.HasSpawnCallValue = True
+            If value.HasValue Then Me.HasVisibleFilterSpawnCallValue = True
+        End Set
+
+    End Property
+    Dim _ProductID As Integer?
+
+    Public Property PurchaseOrderNo As Integer?
+
+        Get
+            Return CType(Me._PurchaseOrderNo, Integer?)
+        End Get
+        Set(value As Integer?)
+            Me._PurchaseOrderNo = CType(value, Integer?)
+            If value.HasValue Then Me.HasSpawnCallValue = True
+            If value.HasValue Then Me.HasVisibleFilterSpawnCallValue = True
+        End Set
+
+    End Property
+    Dim _PurchaseOrderNo As Integer?
+
+
+End Class
+End Namespace

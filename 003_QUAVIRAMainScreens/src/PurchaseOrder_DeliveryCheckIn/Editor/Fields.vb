@@ -1,0 +1,99 @@
+Imports QUAVIRA.Common.Helpers
+Imports RalnoRo.WinForms.Helpers
+
+Namespace PurchaseOrder_DeliveryCheckIn.Editor
+''' <summary>
+''' Holds the controls and values for the delivery check-in editor. The constructor creates every
+''' control property except HeaderPanelUserInfoLabel, which stays Nothing until assigned elsewhere.
+''' </summary>
+Public Class Fields
+    Implements RalnoRo.WinForms.Interfaces.IFields
+
+    Private ReadOnly _cfg As Configuration
+
+    Public Sub New(configuration As Configuration)
+        _cfg = configuration
+
+        HeaderPanelTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = System.Drawing.Color.White, .Caption = "Confirm Order Delivery"}
+
+        ' The subtitle has no caption here, so it stays blank until other code sets one.
+        HeaderPanelSubTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = System.Drawing.Color.Yellow}
+
+        Dim bok = New RalnoRo.WinForms.Controls.Buttons.Button With {
+            .Name = "CancelButton",
+            .Caption = "&Close"
+        }
+        bok.Height = 29
+        bok.DefaultTabStop = False
+        Me.MainCancelButton = bok
+
+        Dim bom = New RalnoRo.WinForms.Controls.Buttons.Button With {
+            .IsDataAction = True, .Caption = "&Save"
+        }
+        bom.Height = 29
+        bom.DefaultTabStop = False
+        Me.MainSaveButton = bom
+        ' Save belongs to the "Deliveries" security group like the fields, while the Close button
+        ' is given no group.
+        Me.MainSaveButton.ControlPermissions.SecurityGroup = "Deliveries"
+
+        Dim boo = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PurchaseOrderNoTextTextBox"}
+        boo.Height = 23
+        Me.PurchaseOrderNoTextTextBox = boo
+        Me.PurchaseOrderNoTextTextBox.ControlPermissions.SecurityGroup = "Deliveries"
+        ' The order number is shown for reference and is set read-only at design level, so it
+        ' cannot be edited on this screen.
+        Me.PurchaseOrderNoTextTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read_Only
+
+        PurchaseOrderNoTextTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Order No:"}
+        PurchaseOrderNoTextTextBox_Label.ControlPermissions.SecurityGroup = "Deliveries"
+
+        Dim bos = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SupplierNameTextBox"}
+        bos.Height = 23
+        Me.SupplierNameTextBox = bos
+        Me.SupplierNameTextBox.ControlPermissions.SecurityGroup = "Deliveries"
+        ' The supplier name is read-only at design level for the same reason as the order number.
+        Me.SupplierNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read_Only
+
+        SupplierNameTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Supplier:"}
+        SupplierNameTextBox_Label.ControlPermissions.SecurityGroup = "Deliveries"
+
+    End Sub
+
+#Region "Header Labels"
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property AppScreenID As Integer? = 303 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+
+#End Region
+
+#Region "Control Data Fields"
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+    ''' <summary>
+    ''' These values start as Nothing, so a field that was never loaded or entered stays distinct
+    ''' from an entered zero or date.
+    ''' </summary>
+    Public Property DeliveryLocationID As Integer? = Nothing
+    Public Property PurchaseOrderID As Integer? = Nothing
+    Public Property PurchaseOrderNo As Integer? = Nothing
+    Public Property SupplierID As Integer? = Nothing
+    Public Property DeliveryFromDate As Date? = Nothing
+    Public Property DeliveryQty As Integer? = Nothing
+    Public Property DeliveryToDate As Date? = Nothing
+    Public Property FaultyQty As Integer? = Nothing
+    Public Property NonDeliveryQty As Integer? = Nothing
+    Public Property Notes As String = Nothing
+    Public Property PurchaseOrderLineID As Integer? = Nothing
+    Public Property RejectQty As Integer? = Nothing
+    Public Property PurchaseOrderNoTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property PurchaseOrderNoTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Property SupplierNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
+    Public Property SupplierNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+
+#End Region
+
+End Class
+
+End Namespace

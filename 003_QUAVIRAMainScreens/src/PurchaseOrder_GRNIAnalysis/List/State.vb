@@ -1,0 +1,13 @@
+Namespace PurchaseOrder_GRNIAnalysis.List
+  ''' <summary>
+  ''' Immutable. HasNoGridData is set only through the constructor.
+  ''' </summary>
+  Public Structure State
+
+    Public ReadOnly Property HasNoGridData As Boolean
+
+    Public Sub New(HasNoGridData As Boolean)
+      _HasNoGridData = HasNoGridData
+    End Sub
+  End Structure
+End Namespace

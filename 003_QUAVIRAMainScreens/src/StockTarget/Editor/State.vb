@@ -1,0 +1,15 @@
+Namespace StockTarget.Editor
+
+    ''' <summary>
+    ''' Immutable pair of flags, set only through the constructor.
+    ''' </summary>
+    Public Structure State
+        Public ReadOnly Property Add As Boolean
+        Public ReadOnly Property Edit As Boolean
+        Public Sub New(Add As Boolean, Edit As Boolean)
+            Me.Add = Add
+            Me.Edit = Edit
+        End Sub
+    End Structure
+
+End Namespace

@@ -1,0 +1,23 @@
+Namespace Supplier.Selector
+
+Public Class Controller
+
+
+    Public Sub New(config As Configuration)
+        With config
+
+            ' Enter runs the same search without leaving the box. The change check in the handler
+            ' keeps the Validated that follows from querying again.
+            AddHandler .Fields.SearchTextBox.Validated, AddressOf .BusinessLogic.SearchTextBox_Validated
+            AddHandler .Fields.SearchTextBox.EnterKeyPressed, AddressOf .BusinessLogic.SearchTextBox_Validated
+            AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick
+            AddHandler .Fields.Grid.RowDoubleClick, AddressOf .BusinessLogic.Grid_RowDoubleClick
+
+            AddHandler .Fields.MainClearButton.Click, AddressOf .BusinessLogic.ClearButton_Click
+            AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+
+        End With
+    End Sub
+End Class
+
+End Namespace

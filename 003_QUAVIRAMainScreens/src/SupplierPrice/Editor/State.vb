@@ -1,0 +1,17 @@
+Option Explicit On
+
+
+Namespace SupplierPrice.Editor
+    ''' <summary>
+    ''' Add and Edit are fixed when the structure is constructed and have no setters.
+    ''' </summary>
+    Public Structure State
+        Public ReadOnly Property Add As Boolean
+        Public ReadOnly Property Edit As Boolean
+        Public Sub New(ByVal Add As Boolean, ByVal Edit As Boolean)
+            _Add = Add
+            _Edit = Edit
+        End Sub
+    End Structure
+
+End Namespace

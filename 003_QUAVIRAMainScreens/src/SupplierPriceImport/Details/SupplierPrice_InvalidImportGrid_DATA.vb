@@ -1,0 +1,23 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace SupplierPriceImport.Details
+''' <summary>
+''' Same rules as the valid grid, but checked against the invalid-import cache.
+''' </summary>
+Friend Module SupplierPrice_InvalidImportGrid_DATA
+  Public Property CacheItem As CacheItem
+  Public Function IsValid() As Boolean
+    If CacheItem Is Nothing Then Return False
+    If RENNONOR.DataLayer.SupplierPrice_InvalidImport.CacheExists(CacheItem.CacheItemID) = False _
+      OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+      ' Clearing the stale item makes later calls return False at the first check, with no further
+      ' cache lookup.
+      CacheItem = Nothing
+      Return False
+    Else
+      Return True
+    End If
+  End Function
+End Module
+End Namespace

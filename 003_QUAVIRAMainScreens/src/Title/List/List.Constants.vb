@@ -1,0 +1,13 @@
+Namespace Title.List
+
+    Module Constants
+        ''' <summary>
+        ''' There is no FILTER_DATA key here, unlike the Variety list.
+        ''' </summary>
+        Public Const TAB_GRID As String = "Grid"
+        Public Const GRID As String = "Grid"
+
+        Public Const GRID_DELETEBUTTON As String = "GRID_DELETEBUTTON"
+    End Module
+
+End Namespace
