@@ -1,7 +1,7 @@
 Imports QUAVIRA.Common.DAL.Silos
 
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Descriptors
 Imports QUAVIRA.Common.Helpers
@@ -55,7 +55,7 @@ Namespace Action.List
             Grid_DATA.CacheItem = contactLogRecords
             '-------------------------------------------------------------------------------------
             If (Not Grid_DATA.CacheItem.Success) Then Throw New ScreenDataException(Grid_DATA.CacheItem)
-            fields.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.ReadWrite
+            fields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
 
             Dim gridDataTable = Grid_DATA.CacheItem.Data
             ' ItemArray is copied by position when error rows are merged below, so ErrorData must
@@ -101,11 +101,11 @@ Namespace Action.List
                 ' The error button stays read-only if at least one error row was merged into the
                 ' grid, and is hidden when none were. For example, 3 error rows with 1 missing
                 ' leaves it read-only, while 3 rows with 3 missing hides it.
-                If fields.Grid.ErrorData.Rows.Count > invalidContactLogIDList.Count Then Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly Else Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                If fields.Grid.ErrorData.Rows.Count > invalidContactLogIDList.Count Then Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly Else Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
                 ' Merged rows are still unsaved, so the grid stays dirty.
                 fields.Grid.IsDirty = True
             Else
-                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
                 fields.Grid.IsDirty = False
             End If
             ' Cleared so the next refresh does not merge the same rows again.
@@ -159,9 +159,9 @@ Namespace Action.List
 
             ' The filter button is hidden until an action filter is chosen.
             If _cfg.DataBinder.Filters_IsValid Then
-                fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadWrite
+                fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
             Else
-                fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
             End If
 
         End Sub

@@ -1,11 +1,11 @@
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Controls.UserControls
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Controls.UserControls
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers
 
 
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 
 
 Namespace Address_Client.Editor

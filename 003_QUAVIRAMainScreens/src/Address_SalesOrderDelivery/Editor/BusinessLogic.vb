@@ -1,6 +1,6 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Security
 
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures

@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms.Base
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Constants
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Constants
 
 
 Namespace Address_SalesOrderDelivery.Editor
@@ -16,7 +16,7 @@ Namespace Address_SalesOrderDelivery.Editor
 ''' dialog. The base class drives Initialise, ShowScreen and Refresh.
 ''' </summary>
 Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
 	Private _view As View
 	Private _dataBinder As DataBinder
@@ -58,7 +58,7 @@ Public Class Configuration
         End Get
     End Property
 
-    Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+    Public Overrides Sub Initialise(spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
         Me.SpawnParameters = spawnParameters
         ' With IsInitialised False, the next RefreshControls blanks every control and reloads from
         ' SpawnParameters.AddressID.
@@ -175,7 +175,7 @@ Public Class Configuration
     End Sub
 
 
-    Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+    Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
         Return _view.CreateScreen()
     End Function
 

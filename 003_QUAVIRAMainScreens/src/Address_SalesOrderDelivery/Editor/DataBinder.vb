@@ -3,9 +3,9 @@ Imports QUAVIRA.Common.DAL.Silos
 
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
 
 Namespace Address_SalesOrderDelivery.Editor
 ''' <summary>

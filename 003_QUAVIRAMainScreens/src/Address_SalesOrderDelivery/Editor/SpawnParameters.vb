@@ -1,14 +1,14 @@
 Namespace Address_SalesOrderDelivery.Editor
-Public Class SpawnParameters : Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+Public Class SpawnParameters : Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
 #Region " Properties "
 
-    Public Property HasSpawnCallValue() As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasSpawnCallValue() As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
     ''' <summary>
     ''' No setter in this class changes this flag; it stays False unless assigned directly.
     ''' </summary>
-    Public Property HasVisibleFilterSpawnCallValue() As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue() As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Public Property AddressID() As Integer?
         Get

@@ -1,6 +1,6 @@
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.Constants
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures

@@ -2,17 +2,17 @@ Option Explicit On
 Option Strict On
 
 Imports QUAVIRA.Common.DAL.Silos
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Images
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Controls.CheckBoxes
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Images
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Controls.CheckBoxes
 Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
 
 Namespace BondedPickList.Details
@@ -23,19 +23,19 @@ Namespace BondedPickList.Details
     ''' are populated once New returns.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements CloudStreet.WinForms.Interfaces.IFields
 
         Private ReadOnly _cfg As Configuration
-        Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property HeaderPanelTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+        Public Property FilterPanelClearButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
+        Public Property FilterPanelFilterButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
+        Public Property FilterPanelExpandedFilterLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapseButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+        Public Property FilterPanelExpandButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
+        Public Property Filter_ValidationLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
         Public Property AppScreenID As Integer? = 244
         Public Property Tabs As TabStrip
         Public Property MainTab As Tab

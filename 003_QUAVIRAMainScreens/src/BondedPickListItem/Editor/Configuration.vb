@@ -4,15 +4,15 @@ Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Types
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Settings
 
 Namespace BondedPickListItem.Editor
     Public Class Configuration
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
 
         Private _view As View
         Private _dataBinder As DataBinder
@@ -53,7 +53,7 @@ Namespace BondedPickListItem.Editor
             End Get
         End Property
 
-        Public Overrides Sub Initialise(ByVal spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+        Public Overrides Sub Initialise(ByVal spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
             Me.SpawnParameters = spawnParameters
             _IsInitialised = False
             ' Resets any earlier abort so that the Finally block reports only failures from this
@@ -194,9 +194,9 @@ Namespace BondedPickListItem.Editor
         Friend Sub SelectFirstControl()
             ' Starts from the form itself with wrap on, so focus lands on the first tab stop.
             Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
-            If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
+            If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
                 ' Resets the text selection after focus moves into a plain text box.
-                DirectCast(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+                DirectCast(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
             End If
         End Sub
 

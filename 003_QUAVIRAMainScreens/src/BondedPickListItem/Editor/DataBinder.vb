@@ -4,8 +4,8 @@ Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 
 Namespace BondedPickListItem.Editor
     Public Class DataBinder
@@ -110,9 +110,9 @@ Namespace BondedPickListItem.Editor
                 ' The product selector button is enabled only when the row has a product type, so
                 ' it is always disabled for a new item.
                 If (.ProductTypeID) IsNot Nothing Then
-                    .ToProductIDSelector_Button.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal
+                    .ToProductIDSelector_Button.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 Else
-                    .ToProductIDSelector_Button.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+                    .ToProductIDSelector_Button.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If
                 ' ToProductID must be set before ToProductIDSelector_SetDisplayValue, which reads
                 ' it to find the display name.

@@ -1,9 +1,9 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Main.Screens.PurchaseOrder.Details

@@ -1,11 +1,11 @@
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
@@ -16,7 +16,7 @@ Namespace BondedStock.Details
 ''' every Refresh.
 ''' </summary>
 Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region "Members"
     Private _view As View

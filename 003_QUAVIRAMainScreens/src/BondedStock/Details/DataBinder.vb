@@ -34,7 +34,7 @@ Public Class DataBinder
 #Region "********** Control Constraints && Initial Values **********"
     Public Sub RefreshControls()
         With _cfg.Fields
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
             If _cfg.IsInitialised = False Then
                 'First time initialising screen
@@ -51,7 +51,7 @@ Public Class DataBinder
             If _cfg.IsAbortAndClose = True Then
                 ' Events must be turned back on before leaving, or they stay suppressed for the
                 ' whole screen.
-                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
                 Exit Sub
             End If
 
@@ -60,7 +60,7 @@ Public Class DataBinder
                 .BondedStockSubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.PurchaseOrderLine.Fields.BONDEDSTOCKSUBTITLETEXT, True)
             End If
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
             IsDirty = False
 
@@ -83,7 +83,7 @@ Public Class DataBinder
                     Throw New Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
                 End If
 
-                .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
                 Dim dt As DataTable = Grid_DATA.CacheItem.Data
 
@@ -132,7 +132,7 @@ Public Class DataBinder
                     Next
 
                     If missingRows.Count > 0 Then
-                        RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(
+                        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(
                                 "Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user." &
                                 vbCrLf & vbCrLf &
                                 "Rows affected:" &
@@ -144,15 +144,15 @@ Public Class DataBinder
                     ' New rows count as shown. E.g. 3 error rows with 3 missing hides it; 3 with 1
                     ' missing shows it.
                     If .Grid.ErrorData.Rows.Count > missingRows.Count Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Visible
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible
                     Else
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
                     End If
 
                     ' Restored errors count as unsaved changes, so Save stays available.
                     .Grid.IsDirty = True 'Enable Save button
                 Else
-                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
                     .Grid.IsDirty = False 'Disable Save button
                 End If
 
@@ -161,14 +161,14 @@ Public Class DataBinder
 
                 .Grid.RefreshGrid(dt, Nothing)
 
-                .Grid.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                .Grid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
 
             Else
                 'If we have come to BondedStockPurchase, from Pogo PurchaseOrder Details, 
                 'i.e.If we have opened the screen from a PurchaseOrderLine (Bonded Stock)
                 '     we should have a Grid to display the specific order line (PurchaseOrderLineID)
-                .Grid.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                .Grid.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
             End If
             .Grid.ControlPermissions.ApplyPermissionType()
         End With
@@ -180,7 +180,7 @@ Public Class DataBinder
     Public Sub RefreshMainFilters()
         With _cfg.Fields
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
             If _cfg.IsInitialised = False Then
                 'First time initialising screen
@@ -196,13 +196,13 @@ Public Class DataBinder
 
             .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Common.DAL.Silos.Location_SimpleList.Fields.LocationID, Common.DAL.Silos.Location_SimpleList.Fields.LocationName)
 
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
             ' Filters_IsValid returns True in all cases, so the filter button is always enabled.
             If _cfg.DataBinder.Filters_IsValid() Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
             End If
 
         End With

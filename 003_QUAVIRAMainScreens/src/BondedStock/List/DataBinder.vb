@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Enumerations

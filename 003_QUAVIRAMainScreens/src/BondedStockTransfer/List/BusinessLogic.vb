@@ -1,9 +1,9 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Grids
 Imports QUAVIRA.Main
 Imports QUAVIRA.Main.Screens.BondedStockTransfer.List
 Imports QUAVIRA.Common
@@ -118,7 +118,7 @@ Public Class BusinessLogic
         Grid_RefreshControlPermissions(UserInteractionType.Modals, _cfg.Fields.Grid.Name)
     End Sub
 
-    Friend Sub Grid_RowClick(ByVal sender As Object, ByVal column As RalnoRo.WinForms.Controls.Grids.GridColumn, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Friend Sub Grid_RowClick(ByVal sender As Object, ByVal column As CloudStreet.WinForms.Controls.Grids.GridColumn, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
         With _cfg.Fields
 
             ' ---------------------------------------------------------------------------
@@ -174,7 +174,7 @@ Public Class BusinessLogic
 
     Public Sub PurchaseOrderIDFilterSelector_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         With _cfg.Fields
-            Dim ReturnScreenResult As RalnoRo.WinForms.Layout.Screens.ScreenResult = App.MainForm.OpenDialog(GetType(PurchaseOrder.Selector.Configuration), New PurchaseOrder.Selector.SpawnParameters With {.PurchaseOrderID = Nothing})
+            Dim ReturnScreenResult As CloudStreet.WinForms.Layout.Screens.ScreenResult = App.MainForm.OpenDialog(GetType(PurchaseOrder.Selector.Configuration), New PurchaseOrder.Selector.SpawnParameters With {.PurchaseOrderID = Nothing})
             ' Cancelling the selector leaves the current purchase order ID and text unchanged.
             If ReturnScreenResult.Result <> DialogResult.Cancel Then
                 ' The ID and the displayed purchase order number are set together so they stay in

@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Editor
-Imports RalnoRo.WinForms.Base.UC
-Imports RalnoRo.WinForms.Base.UC.FilterSelector
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Editor
+Imports CloudStreet.WinForms.Base.UC
+Imports CloudStreet.WinForms.Base.UC.FilterSelector
 
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
@@ -16,7 +16,7 @@ Imports QUAVIRA.Common.Helpers.Constants
 Namespace BrokingBondedStock.Editor
 
     Public Class CustomMethods
-        Inherits RalnoRo.WinForms.Base.CustomMethods
+        Inherits CloudStreet.WinForms.Base.CustomMethods
 
 		Private _cfg As Configuration
 

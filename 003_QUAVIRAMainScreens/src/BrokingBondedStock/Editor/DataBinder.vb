@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.Helpers

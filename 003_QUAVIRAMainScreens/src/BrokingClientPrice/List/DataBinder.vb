@@ -2,9 +2,9 @@ Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers
 Imports System.Linq
 Imports Fields = QUAVIRA.Main.Screens.BrokingClientPrice.List.Fields
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 
 
 Namespace BrokingClientPrice.List
@@ -40,7 +40,7 @@ Namespace BrokingClientPrice.List
       ' A failed fetch stops the refresh before the grid or its error data are touched.
       If Not Grid_DATA.CacheItem.Success Then Throw New Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
       'Only Read Permission will be applied going forwards. Ensure Design Permission and RunTime are valid
-      screenFields.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+      screenFields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
       Dim gridData As DataTable = Grid_DATA.CacheItem.Data
 
@@ -106,10 +106,10 @@ Namespace BrokingClientPrice.List
         ' so the error button column is shown.
         If screenFields.Grid.ErrorData.Rows.Count > errorsNotFound.Count Then
           'Grid has unhandled Errors
-          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
         Else
           'Grid has no unhandled Errors
-          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.None
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
         End If
         ' While failed rows are shown, new rows cannot be added. The grid stays dirty so the next
         ' save retries them.
@@ -117,7 +117,7 @@ Namespace BrokingClientPrice.List
 
         screenFields.Grid.IsDirty = True
       Else
-        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.None
+        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
 
         screenFields.Grid.IsInsertable = True
         screenFields.Grid.IsDirty = False
@@ -248,9 +248,9 @@ Namespace BrokingClientPrice.List
       'override default permission type access
       If _cfg.DataBinder.Filters_IsValid Then
         ' Filters_IsValid currently always returns True, so the filter button always gets Read.
-        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
       Else
-        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.None
+        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.None
       End If
       screenFields = Nothing
 

@@ -1,10 +1,10 @@
-Imports RalnoRo.Reporting.Helpers
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout.Screens
+Imports CloudStreet.Reporting.Helpers
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Screens
 Imports QUAVIRA.Common
 
 Namespace BrokingStock.List

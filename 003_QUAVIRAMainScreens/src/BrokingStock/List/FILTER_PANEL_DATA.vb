@@ -12,7 +12,7 @@ Namespace BrokingStock.List
 	  Public Function IsValid(fields As Fields) As Boolean
 
 			' Only a Filtered combo needs the cached list; any other permission counts as valid.
-			If fields.LocationIDFilterComboBox.ControlPermissions.CurrentPermissionType <> RalnoRo.WinForms.Security.PermissionType.Filtered Then
+			If fields.LocationIDFilterComboBox.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Filtered Then
 				Return True
 			End If
 

@@ -4,7 +4,7 @@ Namespace BrokingStock.List
     ''' Each ID setter raises both spawn flags when given a value; the flags only ever go True here.
     ''' </summary>
     Public Class SpawnParameters
-        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+        Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
         Public Property ClientID() As Integer?
             Get
@@ -33,8 +33,8 @@ Namespace BrokingStock.List
         Private _ProductID As Integer? = Nothing
 
 
-        Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+        Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     End Class
 

@@ -1,9 +1,9 @@
 Imports QUAVIRA.Main.Screens.Client_WithAdd
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos

@@ -1,11 +1,11 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Main.Screens.Client.Details.UserInteraction
 Namespace Client.Details
 Public Class Configuration
 
-  Inherits RalnoRo.WinForms.Base.Configuration
+  Inherits CloudStreet.WinForms.Base.Configuration
 
 
   Private _view As View
@@ -28,7 +28,7 @@ Public Class Configuration
 
   Friend ReadOnly Property Screen
     Get
-      Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
+      Return Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
     End Get
   End Property
 
@@ -68,7 +68,7 @@ Public Class Configuration
 
 #Region " Screen Overrides"
 
-  Public Overrides Sub Initialise(ByVal spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+  Public Overrides Sub Initialise(ByVal spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
     Me.SpawnParameters = spawnParameters
     ' Resetting both flags makes the next Refresh reload every control and rebuild the contact
     ' filters, even when the screen object is reused.
@@ -235,9 +235,9 @@ Public Class Configuration
       ' their grids. Contact does both after its filters are settled.
       Select Case Fields.Tabs.SelectedTab
         Case "Main"
-          _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.NotSet)
+          _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
         Case "AccountDetails"
-          _businessLogic.AccountDetails_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.NotSet)
+          _businessLogic.AccountDetails_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
         Case "Address"
           If Me.IsContentShowing Then _businessLogic.RefreshGrids_AddressTab()
         Case "Contact"
@@ -251,7 +251,7 @@ Public Class Configuration
           End If
           Me.IsScreenTabFilterRefreshInProgress = False
           If Me.IsContentShowing Then _businessLogic.RefreshGrids_ContactTab()
-          _businessLogic.Contact_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.NotSet)
+          _businessLogic.Contact_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
           ' Set only after the first full contact-tab refresh, so later visits keep the user's
           ' filter values unless they become invalid.
           Me.ContactTab_IsInitialised = True
@@ -275,14 +275,14 @@ Public Class Configuration
         ' On abort, the dirty flag is cleared and the main tab's permissions are recomputed before
         ' the screen is handed to the critical-error handler.
         Me.DataBinder.IsDirty = False
-        Me.BusinessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.NotSet)
+        Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
         MainForm.ScreenCriticalError(Me)
       End If
     End Try
   End Sub
 
 
-  Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+  Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
     Return _view.CreateScreen
   End Function
 
@@ -328,8 +328,8 @@ Public Class Configuration
     ' Passing the panel itself as the starting control selects its first tab stop, including
     ' nested controls. Wrapping is on.
     Screen.SelectNextControl(Screen, True, true, true, true)
-    If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then 
-       CType(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+    If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then 
+       CType(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
     End If
   End Sub
 

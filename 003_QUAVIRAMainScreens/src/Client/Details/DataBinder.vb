@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports Silos = QUAVIRA.Common.DAL.Silos
 

@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Interfaces
 Namespace Client.Editor
 Public Class SpawnParameters
   Implements ISpawnParameters

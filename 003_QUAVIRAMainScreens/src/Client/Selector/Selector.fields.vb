@@ -4,14 +4,14 @@ Namespace Client.Selector
 ''' every control, so the properties below are Nothing only if a caller replaces them.
 ''' </summary>
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
     ''' <summary>
     ''' The configuration argument is not read here. Each new instance reassigns the shared
     ''' Grid_Columns properties, so the last instance built determines the column definitions seen
     ''' by all.
     ''' </summary>
-    Public Sub New(ByVal configuration As RalnoRo.WinForms.Config.Configuration)
+    Public Sub New(ByVal configuration As CloudStreet.WinForms.Config.Configuration)
 
         'Reset Variables
         ClientID = Nothing
@@ -19,88 +19,88 @@ Public Class Fields
         ClientName = Nothing
 
         'Header Controls
-        HeaderPanelTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label
-        HeaderPanelTitleLabel.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14, False, False)
+        HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label
+        HeaderPanelTitleLabel.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False)
         HeaderPanelTitleLabel.ForeColor = Color.White
         HeaderPanelTitleLabel.Caption = "Select Client"
         ' No caption is set on the subtitle here, so it starts empty until filled in elsewhere.
-        HeaderPanelSubTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label
-        HeaderPanelSubTitleLabel.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12, False, False)
+        HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label
+        HeaderPanelSubTitleLabel.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12, False, False)
         HeaderPanelSubTitleLabel.ForeColor = Color.Yellow
 
         'Seperator Buttons
-        MainCancelButton = New RalnoRo.WinForms.Controls.Buttons.Button
+        MainCancelButton = New CloudStreet.WinForms.Controls.Buttons.Button
         ' The ampersand marks the access key, so Cancel uses C.
         MainCancelButton.Caption = "&Cancel"
         MainCancelButton.DefaultTabStop = False
-        MainClearButton = New RalnoRo.WinForms.Controls.Buttons.Button
+        MainClearButton = New CloudStreet.WinForms.Controls.Buttons.Button
         ' The access key is L so it does not clash with the C of Cancel.
         MainClearButton.Caption = "C&lear"
         MainClearButton.DefaultTabStop = False
 
         'Search Textbox
-        SearchTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label
+        SearchTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label
         SearchTextBox_Label.Caption = "Search:"
-        SearchTextBox_Label.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.None
-        SearchTextBox = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+        SearchTextBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
+        SearchTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
         ' This is the only control given an explicit Name in this class.
         SearchTextBox.Name = "SearchTextBox"
         SearchTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
-        SearchTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.None
+        SearchTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.None
 
         'Define Grid Columns
-        Grid_Columns.ClientID = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTID, RalnoRo.WinForms.Controls.Grids.ColumnType.TextBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsActive = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISACTIVE, RalnoRo.WinForms.Controls.Grids.ColumnType.Bit, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsNotAnonymous = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISNOTANONYMOUS, RalnoRo.WinForms.Controls.Grids.ColumnType.Bit, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsNotWWAgency = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISNOTWWAGENCY, RalnoRo.WinForms.Controls.Grids.ColumnType.Bit, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientID = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTID, CloudStreet.WinForms.Controls.Grids.ColumnType.TextBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsActive = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISACTIVE, CloudStreet.WinForms.Controls.Grids.ColumnType.Bit, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsNotAnonymous = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISNOTANONYMOUS, CloudStreet.WinForms.Controls.Grids.ColumnType.Bit, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsNotWWAgency = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISNOTWWAGENCY, CloudStreet.WinForms.Controls.Grids.ColumnType.Bit, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The client name is pinned left with a read-only permission, so it stays in view while
         ' the other columns scroll.
-        Grid_Columns.ClientName = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME, RalnoRo.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.Left, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientName = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME, CloudStreet.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' This separator has a literal name and a width of 5. It is pinned left as well, so it
         ' stays next to the client name.
-        Grid_Columns.PostSeparator34006 = New RalnoRo.WinForms.Controls.Grids.GridColumn("PostSeparator34006", RalnoRo.WinForms.Controls.Grids.ColumnType.Separator, Nothing, 5, Telerik.WinControls.UI.PinnedColumnPosition.Left, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.ClientTypeName = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTTYPENAME, RalnoRo.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Client Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.PostSeparator34006 = New CloudStreet.WinForms.Controls.Grids.GridColumn("PostSeparator34006", CloudStreet.WinForms.Controls.Grids.ColumnType.Separator, Nothing, 5, Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientTypeName = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTTYPENAME, CloudStreet.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Client Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The CrLf splits the caption over two lines so it fits the 60-wide column. The flag is
         ' centred.
-        Grid_Columns.IsWooCommerce = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISWOOCOMMERCE, RalnoRo.WinForms.Controls.Grids.ColumnType.Bit, "Web" & ControlChars.CrLf & "Client?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsWWAgency = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISWWAGENCY, RalnoRo.WinForms.Controls.Grids.ColumnType.Bit, "QUAVIRA" & ControlChars.CrLf & "Agencies?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsWooCommerce = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISWOOCOMMERCE, CloudStreet.WinForms.Controls.Grids.ColumnType.Bit, "Web" & ControlChars.CrLf & "Client?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsWWAgency = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.ISWWAGENCY, CloudStreet.WinForms.Controls.Grids.ColumnType.Bit, "QUAVIRA" & ControlChars.CrLf & "Agencies?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
-        Grid_Columns.KeyContactName = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.KEYCONTACTNAME, RalnoRo.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Key Contact", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.KeyContactEmail = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.KEYCONTACTEMAIL, RalnoRo.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Key Contact Email", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MainDeliveryShortAddress = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.MAINDELIVERYSHORTADDRESS, RalnoRo.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Address", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.SageRef = New RalnoRo.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.SAGEREF, RalnoRo.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Sage Ref", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.KeyContactName = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.KEYCONTACTNAME, CloudStreet.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Key Contact", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.KeyContactEmail = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.KEYCONTACTEMAIL, CloudStreet.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Key Contact Email", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MainDeliveryShortAddress = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.MAINDELIVERYSHORTADDRESS, CloudStreet.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Address", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.SageRef = New CloudStreet.WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.SAGEREF, CloudStreet.WinForms.Controls.Grids.ColumnType.MemoTextBox, "Sage Ref", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' The select button uses a literal field name that is not taken from the search fields. It
         ' is pinned right at width 55 so every row keeps a visible Select button. Unlike the data
         ' columns, it is the only one passing True in the first flag.
-        Grid_Columns.SelectButton = New RalnoRo.WinForms.Controls.Grids.GridColumn("GRID_SELECTBUTTON", RalnoRo.WinForms.Controls.Grids.ColumnType.Button, "Select", 55, Telerik.WinControls.UI.PinnedColumnPosition.Right, RalnoRo.WinForms.Security.PermissionType.None, True, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.SelectButton = New CloudStreet.WinForms.Controls.Grids.GridColumn("GRID_SELECTBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.Button, "Select", 55, Telerik.WinControls.UI.PinnedColumnPosition.Right, CloudStreet.WinForms.Security.PermissionType.None, True, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         'Define Grids
-        Grid = New RalnoRo.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTID, RalnoRo.WinForms.Security.PermissionType.None, False, False, False, False, True, False, "Universal Full Access", False, Nothing, Nothing, Nothing, False, False)
+        Grid = New CloudStreet.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTID, CloudStreet.WinForms.Security.PermissionType.None, False, False, False, False, True, False, "Universal Full Access", False, Nothing, Nothing, Nothing, False, False)
 
     End Sub
 
 
 #Region "Header Fields"
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 #End Region
 
 #Region "Bottom Panel"
-    Public Property MainClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainClearButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainClearButton
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
 #End Region
 
     ''' <summary>
     ''' Not set in the constructor, so it starts as False.
     ''' </summary>
-    Public Property HasFiltersChanged As Boolean Implements RalnoRo.WinForms.Interfaces.IFields.HasFiltersChanged
+    Public Property HasFiltersChanged As Boolean Implements CloudStreet.WinForms.Interfaces.IFields.HasFiltersChanged
 
 #Region "Search TextBox Fields"
-    Public Property SearchTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.SearchTextBox_Label
-    Public Property SearchTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements RalnoRo.WinForms.Interfaces.IFields.SearchTextBox
+    Public Property SearchTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.SearchTextBox_Label
+    Public Property SearchTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements CloudStreet.WinForms.Interfaces.IFields.SearchTextBox
 #End Region
 
 #Region "Form Variables"
@@ -121,11 +121,11 @@ Public Class Fields
 #End Region
 
 #Region "Grid Fields"
-    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
     ''' <summary>
     ''' Not assigned in the constructor, so it holds Nothing until set elsewhere.
     ''' </summary>
-    Public Property Grid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Grid_Label
+    Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Grid_Label
 #End Region
 
     ''' <summary>
@@ -134,20 +134,20 @@ Public Class Fields
     ''' columns are defined in the constructor.
     ''' </summary>
     Friend Structure Grid_Columns
-        Public Shared Property ClientID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsActive As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsNotAnonymous As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsNotWWAgency As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ClientName As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property PostSeparator34006 As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ClientTypeName As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsWooCommerce As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsWWAgency As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property KeyContactName As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property KeyContactEmail As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property MainDeliveryShortAddress As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property SageRef As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property SelectButton As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsActive As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsNotAnonymous As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsNotWWAgency As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientName As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property PostSeparator34006 As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientTypeName As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsWooCommerce As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsWWAgency As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property KeyContactName As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property KeyContactEmail As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property MainDeliveryShortAddress As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property SageRef As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property SelectButton As CloudStreet.WinForms.Controls.Grids.GridColumn
     End Structure
 
 End Class

@@ -1,11 +1,11 @@
-Imports RalnoRo.WinForms.Controls.Extensions
+Imports CloudStreet.WinForms.Controls.Extensions
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.Reporting.Interfaces
+Imports CloudStreet.Reporting.Interfaces
 Imports QUAVIRA.Common.Reports
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.DAL.Silos
 
 Namespace ClientInvoiceSummary_Process.Editor
@@ -14,7 +14,7 @@ Namespace ClientInvoiceSummary_Process.Editor
 ''' summary and its order invoices.
 ''' </summary>
 Public Class CustomMethods
-    Inherits RalnoRo.WinForms.Base.CustomMethods
+    Inherits CloudStreet.WinForms.Base.CustomMethods
 
     Private _cfg As Configuration
 

@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Common
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Common
 
 Namespace ClientPriceGroup.Editor
 
@@ -114,7 +114,7 @@ Namespace ClientPriceGroup.Editor
           ' leave the screen dirty.
           _cfg.DataBinder.IsDirty = True
 
-          Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.DataChanged)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.DataChanged)
 
         End With
 
@@ -141,7 +141,7 @@ Namespace ClientPriceGroup.Editor
     ''' </summary>
     Private WasDirty As Boolean
 
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
 
       With _cfg.Fields
 

@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Exceptions
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Exceptions
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 
@@ -12,7 +12,7 @@ Namespace ClientPriceGroup.Editor
   ''' Owns the screen's parts. Initialise creates them once and reuses them on later calls.
   ''' </summary>
   Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
     Private _view As View
     Private _dataBinder As DataBinder
@@ -158,7 +158,7 @@ Namespace ClientPriceGroup.Editor
 
         ' Runs after the controls are loaded, because the permissions read IsDirty and the name
         ' value.
-        _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.RefreshScreen)
+        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.RefreshScreen)
 
         'Maintain Current State (after controls set to bound data)
         _businessLogic.RefreshState()
@@ -211,8 +211,8 @@ Namespace ClientPriceGroup.Editor
 
     Friend Sub SelectFirstControl()
       Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
-      If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
-        CType(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+      If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
+        CType(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
       End If
     End Sub
 

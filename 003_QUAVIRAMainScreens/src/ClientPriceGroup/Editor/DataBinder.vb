@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
@@ -109,7 +109,7 @@ Namespace ClientPriceGroup.Editor
 
         ' No pre-save checks are added, so this always returns True.
         If messages.Count > 0 Then
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, messages), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, messages), False)
         End If
 
         Return (messages.Count = 0)
@@ -136,7 +136,7 @@ Namespace ClientPriceGroup.Editor
           If saveResult.IsNotValidation Then
             MainForm.LogScreenProcResultError(saveResult)
           End If
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(saveResult.UserErrorMessage(), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(saveResult.UserErrorMessage(), False)
         End If
 
         ' This is recorded whether or not the save succeeded.

@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace ClientPriceGroup.Editor
 Public Class Fields
@@ -31,14 +31,14 @@ Public Class Fields
         _cfg = configuration
 
         HeaderPanelTitleLabel = New Label With {
-            .Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14, False, False),
+            .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False),
             .ForeColor = Color.White,
             .Caption = "Exception Group"
         }
 
 
         HeaderPanelSubTitleLabel = New Label With {
-            .Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12, False, False),
+            .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12, False, False),
             .ForeColor = Color.Yellow
         }
 
@@ -72,7 +72,7 @@ Public Class Fields
         }
 
         ClientPriceGroupNameTextBox.ControlPermissions.SecurityGroup = "Product Prices"
-        ClientPriceGroupNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Update
+        ClientPriceGroupNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Update
 
         ClientPriceGroupNameTextBox_Label = New Label With {
             .Caption = "Group: *"

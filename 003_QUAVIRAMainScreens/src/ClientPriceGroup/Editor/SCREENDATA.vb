@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms
+Imports CloudStreet.WinForms
 
 Namespace ClientPriceGroup.Editor
 Module SCREENDATA

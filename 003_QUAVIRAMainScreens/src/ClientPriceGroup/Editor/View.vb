@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Layout.Views
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.Separators
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms
+Imports CloudStreet.WinForms.Layout.Views
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.Separators
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms
 
 Namespace ClientPriceGroup.Editor
 Public Class View
@@ -25,7 +25,7 @@ Public Class View
 		}
 
 		sections(0).AddViewColumn(New ViewColumn With {
-			.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
+			.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
 			.BackColor = MAINFORMSV.ApplicationColor,
 			.ForeColor = MAINFORMSV.ForeColor,
 			.Padding = New Padding(10, 10, 10, 10)
@@ -55,7 +55,7 @@ Public Class View
 
 		' The content section has no height setting, unlike the fixed header above it.
 		sections.Add(New ViewSection())
-		sections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
+		sections(1).AddViewColumn(New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 		sections(1).ViewColumns(0).AddViewRow(New ViewRow With {
 			.ViewCells = New List(Of ViewCell) From {
 				New ViewCell With {
@@ -66,7 +66,7 @@ Public Class View
 		})
 
 		Dim panel = New LayoutPanel(sections, Nothing)
-		panel.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
+		panel.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL
 
 		Return panel
 	End Function

@@ -1,14 +1,14 @@
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.Reporting
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.Reporting.Helpers
-Imports RalnoRo.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.Reporting
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.Reporting.Helpers
+Imports CloudStreet.WinForms.Controls.Base
 
 Namespace ClientPriceGroupPrice.Details
 	''' <summary>

@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers
 
@@ -376,7 +376,7 @@ Namespace ClientReceipt.Editor
     ''' Recomputes the Save and Cancel permissions and the Cancel caption from the current dirty and
     ''' valid flags.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
       ' A Static local keeps its value between calls on this instance and records the dirty flag
       ' seen last time, so this block runs only when the flag flips between clean and dirty.
       Static previousDirtyState As Boolean

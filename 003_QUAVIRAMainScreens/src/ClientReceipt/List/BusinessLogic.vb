@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Layout.Screens
 
 Imports QUAVIRA.Main.Screens.ClientReceipt.Editor
 Imports QUAVIRA.Main.Screens.ClientPayment.Editor
@@ -16,8 +16,8 @@ Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Enums
 
-Imports RalnoRo.Reporting.Interfaces
-Imports RalnoRo.Reporting.Helpers
+Imports CloudStreet.Reporting.Interfaces
+Imports CloudStreet.Reporting.Helpers
 
 Namespace ClientReceipt.List
     ''' <summary>

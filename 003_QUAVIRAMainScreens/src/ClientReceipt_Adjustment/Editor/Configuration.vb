@@ -1,13 +1,13 @@
 Option Explicit On
 Option Infer Off
 
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
@@ -21,7 +21,7 @@ Namespace ClientReceipt_Adjustment.Editor
     ''' instance, so a later Initialise call reuses the parts that already exist.
     ''' </summary>
     Public Class Configuration
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
 
         Private _view As View
         Private _dataBinder As DataBinder
@@ -89,7 +89,7 @@ Namespace ClientReceipt_Adjustment.Editor
 
 #End Region
 
-        Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+        Public Overrides Sub Initialise(spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
             Me.SpawnParameters = DirectCast(spawnParameters, SpawnParameters)
 
             Me.IsInitialised = False
@@ -255,8 +255,8 @@ Namespace ClientReceipt_Adjustment.Editor
 
             'This restriction was added after an attempt to position the cursor in the date part of the time field.
             'Here we attempt to set the current position in the TimeTextBoxes.
-            If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
-                CType(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+            If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
+                CType(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
             End If
         End Sub
 

@@ -1,8 +1,8 @@
 Option Explicit On
 Option Infer Off
 
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers

@@ -1,5 +1,5 @@
-Imports RALNONO.Classes
-Imports RALNONO.Constants.MainForm
+Imports CloudStreet.Classes
+Imports CloudStreet.Constants.MainForm
 Imports CloudStreet.WinForms.Base
 Imports CloudStreet.WinForms.Constants
 Imports CloudStreet.WinForms.Controls.Base

@@ -1,9 +1,9 @@
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.Grid
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.Grid
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Extensions
 Imports QUAVIRA.Common.Helpers

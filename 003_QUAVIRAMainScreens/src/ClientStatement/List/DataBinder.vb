@@ -1,6 +1,6 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Main.Screens.ClientStatement.List.Fields

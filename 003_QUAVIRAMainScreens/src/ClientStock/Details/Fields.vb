@@ -1,15 +1,15 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Services
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Services
+Imports CloudStreet.WinForms.Settings
 Imports Telerik.WinControls.UI
 Imports QUAVIRA.Common.DAL.Silos
 
@@ -101,7 +101,7 @@ Namespace ClientStock.Details
             HeaderPanelSubTitleLabel = New Label With {.Font = StyleHelper.GetFont(12, False, False), .ForeColor = Color.Yellow}
             ' The user's name and role are read once here. The caption does not follow a later
             ' change of the current user.
-            HeaderPanelUserInfoLabel = New Label With {.Caption = RalnoRo.WinForms.Settings.WFSV.CurrentUser.DisplayName & " - " & RalnoRo.WinForms.Settings.WFSV.CurrentUser.UserRole, .AutoSize = False, .Font = StyleHelper.GetFont(8.25, False, False), .ForeColor = Color.White, .TextAlignment = ContentAlignment.TopRight}
+            HeaderPanelUserInfoLabel = New Label With {.Caption = CloudStreet.WinForms.Settings.WFSV.CurrentUser.DisplayName & " - " & CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRole, .AutoSize = False, .Font = StyleHelper.GetFont(8.25, False, False), .ForeColor = Color.White, .TextAlignment = ContentAlignment.TopRight}
 
             FilterPanelExpandedFilterLabel = New Label With {.Caption = "Filters", .Font = StyleHelper.GetFont(14, False, False), .ForeColor = Color.White}
             FilterPanelCollapsedFilterLabel = New Label With {.Caption = "Filters", .Font = StyleHelper.GetFont(14, False, False), .ForeColor = Color.White, .TextOrientation = Orientation.Vertical}

@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Events
-Imports RalnoRo.WinForms.Forms.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Structures
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Events
+Imports CloudStreet.WinForms.Forms.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Structures
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos

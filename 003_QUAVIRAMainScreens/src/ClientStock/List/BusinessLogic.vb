@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms
+Imports CloudStreet.WinForms
 Imports Telerik.WinControls
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Reports.ClientStock.Excel
@@ -105,7 +105,7 @@ Namespace ClientStock.List
     Public Sub ExportReportButton_Click(sender As Object, e As EventArgs)
       With _cfg.Fields
         Try
-          Dim reportHelper As New RalnoRo.Reporting.Helpers.ReportHelper(New QUAVIRA.Common.Reports.ClientStock.Excel.Report(
+          Dim reportHelper As New CloudStreet.Reporting.Helpers.ReportHelper(New QUAVIRA.Common.Reports.ClientStock.Excel.Report(
                                                                  .DBSearchTextFilterTextBox.Value,
                                                                  .LocationIDFilterComboBox.SelectedValue,
                                                                  .ClientID,
@@ -134,12 +134,12 @@ Namespace ClientStock.List
           ' OpenAsExcel reports failure by returning False, and the message shown comes from the
           ' helper.
           If Not reportHelper.OpenAsExcel(Nothing, Nothing) Then
-            RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(reportHelper.ErrorMessage, False)
+            CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(reportHelper.ErrorMessage, False)
           End If
         Catch ex1 As CacheItemException
           ' CacheItemException carries its own user-facing text, so it is both logged and shown.
           MainForm.LogCustomMethodException(ex1)
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(ex1.UserErrorMessage, False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(ex1.UserErrorMessage, False)
         Catch ex As Exception
           ' Any other failure is only logged, and no message reaches the user.
           MainForm.LogCustomMethodException(ex)
@@ -159,7 +159,7 @@ Namespace ClientStock.List
             ' A zero-width expanded-filter column means the panel is collapsed, so F4 points the
             ' user at Expand, and otherwise at Collapse. The key only highlights the button and
             ' never clicks it.
-            If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -170,7 +170,7 @@ Namespace ClientStock.List
           If e.Alt And e.KeyCode = Keys.F Then
             ' The shortcut acts only when the Filter button itself is Enabled, so Alt+F cannot run
             ' a filter that the button would refuse.
-            If CType(.Fields.FilterPanelFilterButton, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
+            If CType(.Fields.FilterPanelFilterButton, CloudStreet.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
               ' Selecting the button first moves focus off the filter being edited, so that
               ' control's Leave handler, such as the order-number range check, runs before the
               ' filter does.
@@ -183,7 +183,7 @@ Namespace ClientStock.List
 
           If e.Alt And e.KeyCode = Keys.L Then
             ' The same rule applies to Alt+L and the Clear button.
-            If CType(.Fields.FilterPanelClearButton, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
+            If CType(.Fields.FilterPanelClearButton, CloudStreet.WinForms.Controls.Base.BaseControl).ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled Then
               .Fields.FilterPanelClearButton.Select()
               .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
             End If
@@ -228,12 +228,12 @@ Namespace ClientStock.List
     ''' Every button first needs a SalesOrderLineID on the row, whatever ID it then passes on. Rows
     ''' without one do nothing, and button names not listed here are ignored.
     ''' </summary>
-    Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+    Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
       With _cfg.Fields
         Select Case buttonName
           Case "GRID_VIEWBONDEDSTOCKBUTTON"
             If row.Value(Fields.Grid_Columns.SalesOrderLineID) Is Nothing Then Exit Sub
-            With RalnoRo.WinForms.Base.App.MainForm
+            With CloudStreet.WinForms.Base.App.MainForm
               ' Bonded stock opens for this row's product with the non-zero-stock filter off.
               .OpenScreen(GetType(BondedStock.List.Configuration),
                         New BondedStock.List.SpawnParameters() With {
@@ -242,14 +242,14 @@ Namespace ClientStock.List
             End With
           Case "GRID_EDITCLIENTSTOCKBUTTON"
             If row.Value(Fields.Grid_Columns.SalesOrderLineID) Is Nothing Then Exit Sub
-            With RalnoRo.WinForms.Base.App.MainForm
+            With CloudStreet.WinForms.Base.App.MainForm
               .OpenScreen(GetType(Details.Configuration),
                         New Details.SpawnParameters() With {
                             .SalesOrderLineID = row.Value(Fields.Grid_Columns.SalesOrderLineID)}, False)
             End With
           Case "GRID_EDITCLIENTSTOCK_DUTYONLYBUTTON"
             If row.Value(Fields.Grid_Columns.SalesOrderLineID) Is Nothing Then Exit Sub
-            With RalnoRo.WinForms.Base.App.MainForm
+            With CloudStreet.WinForms.Base.App.MainForm
               .OpenScreen(GetType(ClientStock_DutyOnly.Details.Configuration),
                         New ClientStock_DutyOnly.Details.SpawnParameters() With {
                             .SalesOrderLineID = row.Value(Fields.Grid_Columns.SalesOrderLineID)}, False)
@@ -257,7 +257,7 @@ Namespace ClientStock.List
 
           Case "GRID_EDITSALESORDERBUTTON"
             If row.Value(Fields.Grid_Columns.SalesOrderLineID) Is Nothing Then Exit Sub
-            With RalnoRo.WinForms.Base.App.MainForm
+            With CloudStreet.WinForms.Base.App.MainForm
               .OpenScreen(GetType(SalesOrder.Details.Configuration),
                           New SalesOrder.Details.SpawnParameters() With {
                               .SalesOrderID = row.Value(Fields.Grid_Columns.SalesOrderID)
@@ -329,14 +329,14 @@ Namespace ClientStock.List
     End Sub
 
     Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
-      RalnoRo.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
+      CloudStreet.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' Focus moves on from the first child of the content panel. That panel must be a
       ' TableLayoutPanel with at least one control, or this line throws.
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
-      RalnoRo.WinForms.Base.App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
+      CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
       ' Expanding the panel puts focus on the first filter.
       _cfg.SelectFirstFilter()
     End Sub
@@ -344,9 +344,9 @@ Namespace ClientStock.List
 
     Public Sub ClientIDFilterSelector_Button_Click(sender As Object, e As EventArgs)
       With _cfg.Fields
-        Dim result As RalnoRo.WinForms.Layout.Screens.ScreenResult
+        Dim result As CloudStreet.WinForms.Layout.Screens.ScreenResult
         ' The client dialog opens with no client preselected.
-        result = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Client.Selector.Configuration),
+        result = CloudStreet.WinForms.Base.App.MainForm.OpenDialog(GetType(Client.Selector.Configuration),
                                                 New Client.Selector.SpawnParameters With {.ClientID = Nothing})
         ' Any result other than Cancel counts as a choice. The ID is stored as the filter value
         ' and the name for display.
@@ -359,11 +359,11 @@ Namespace ClientStock.List
 
     Public Sub ProductIDFilterSelector_Button_Click(sender As Object, e As EventArgs)
       With _cfg.Fields
-        Dim result As RalnoRo.WinForms.Layout.Screens.ScreenResult
+        Dim result As CloudStreet.WinForms.Layout.Screens.ScreenResult
         ' The selector starts from the current product filters, so it lists products matching
         ' them, and no product is preselected. The checkbox states are passed as nullable values
         ' here, not through .Value.
-        result = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(Product.Selector.Configuration),
+        result = CloudStreet.WinForms.Base.App.MainForm.OpenDialog(GetType(Product.Selector.Configuration),
                                                 New Product.Selector.SpawnParameters With {.Main_ColourID = _cfg.Fields.ColourIDFilterComboBox.SelectedValue,
                                                                                            .Main_RegionID = _cfg.Fields.FilterRegionIDFilterComboBox.SelectedValue,
                                                                                            .Main_ProductVarietyID = _cfg.Fields.FilterVarietyIDFilterComboBox.SelectedValue,
@@ -529,11 +529,11 @@ Namespace ClientStock.List
             ' Events are suppressed while the list is refilled so that filling the combo does not
             ' re-enter the SelectedValueChanged handlers. They are switched back on straight
             ' after.
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
             .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data,
                                                         QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID,
                                                         QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
             .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
           Else
             ' Without a type, the category list is emptied and made read-only, so a category can
@@ -579,11 +579,11 @@ Namespace ClientStock.List
             If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then
               Throw New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, False, False)
             End If
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
             .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data,
                                                            QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID,
                                                            QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
-            RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
             .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
           Else
             ' Without a category, the subcategory list is emptied and made read-only.
@@ -1325,13 +1325,13 @@ Namespace ClientStock.List
            .SalesOrderNoFilterTextBox.Value < .SalesOrderNoFilterTextBox.MinValue Then
           ' The custom format prints the bound as plain digits with no group separators or
           ' decimals, so 99999999 shows as "99999999".
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Sales Order No' cannot be less than {.SalesOrderNoFilterTextBox.MinValue:#################}", False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Sales Order No' cannot be less than {.SalesOrderNoFilterTextBox.MinValue:#################}", False)
           .SalesOrderNoFilterTextBox.Value = Nothing
         End If
         ' If the minimum check already cleared the box, the Nothing guard skips this check.
         If .SalesOrderNoFilterTextBox.Value IsNot Nothing AndAlso
            .SalesOrderNoFilterTextBox.Value > .SalesOrderNoFilterTextBox.MaxValue Then
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Sales Order No' cannot be greater than {.SalesOrderNoFilterTextBox.MaxValue:#################}", False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Sales Order No' cannot be greater than {.SalesOrderNoFilterTextBox.MaxValue:#################}", False)
           .SalesOrderNoFilterTextBox.Value = Nothing
         End If
       End With
@@ -1344,12 +1344,12 @@ Namespace ClientStock.List
       With _cfg.Fields
         If .PurchaseOrderNoFilterTextBox.Value IsNot Nothing AndAlso
            .PurchaseOrderNoFilterTextBox.Value < .PurchaseOrderNoFilterTextBox.MinValue Then
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Purchase Order No' cannot be less than {.PurchaseOrderNoFilterTextBox.MinValue:#################}", False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Purchase Order No' cannot be less than {.PurchaseOrderNoFilterTextBox.MinValue:#################}", False)
           .PurchaseOrderNoFilterTextBox.Value = Nothing
         End If
         If .PurchaseOrderNoFilterTextBox.Value IsNot Nothing AndAlso
            .PurchaseOrderNoFilterTextBox.Value > .PurchaseOrderNoFilterTextBox.MaxValue Then
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Purchase Order No' cannot be greater than {.PurchaseOrderNoFilterTextBox.MaxValue:#################}", False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"'Purchase Order No' cannot be greater than {.PurchaseOrderNoFilterTextBox.MaxValue:#################}", False)
           .PurchaseOrderNoFilterTextBox.Value = Nothing
         End If
       End With
@@ -1479,7 +1479,7 @@ Namespace ClientStock.List
           If pr.IsNotValidation Then
             MainForm.LogScreenProcResultError(pr)
           End If
-          RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(pr.UserErrorMessage(Nothing, Nothing), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(pr.UserErrorMessage(Nothing, Nothing), False)
         End If
 
         ' Refresh runs even after a failure, so the grid shows whatever the summary now holds.

@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
 
 Namespace ClientStock.List
 ''' <summary>
@@ -7,7 +7,7 @@ Namespace ClientStock.List
 ''' controller and view, and drives initialisation, permissions, showing and refreshing.
 ''' </summary>
 Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 #Region "To Be Overridden"
     Private _view As View
     Private _dataBinder As DataBinder
@@ -27,7 +27,7 @@ Public Class Configuration
     Friend ReadOnly Property Screen() As Object
         Get
             Return ScreenWindow.ScreenPanel.FindPanelById(
-                RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
+                CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
     Friend ReadOnly Property BusinessLogic As BusinessLogic
@@ -54,7 +54,7 @@ Public Class Configuration
             Return Screen.ActiveControl.Name = "CancelButton"
         End Get
     End Property
-    Public Overrides Sub Initialise(ByVal spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+    Public Overrides Sub Initialise(ByVal spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
         Me.SpawnParameters = spawnParameters
 
         ' Cleared so the next Refresh takes the first-time path, resetting super filter values and
@@ -179,7 +179,7 @@ Public Class Configuration
                 Case Else
             End Select
             ScreenWindow.ScreenPanel.FindPanelById(
-                RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
+                CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
             _businessLogic.RefreshState()
 
@@ -205,7 +205,7 @@ Public Class Configuration
             End If
         End Try
     End Sub
-    Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+    Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
         Return _view.CreateScreen()
     End Function
     Public Overrides Sub KeyDown(key As System.Windows.Forms.KeyEventArgs)
@@ -236,11 +236,11 @@ Public Class Configuration
         ' Moves forward from the collapse button through tab stops, nested and wrapping, so focus
         ' lands on the first filter after it in the expanded panel.
         CType(ScreenWindow.ScreenPanel.FindPanelById(
-            RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+            CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
     Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
         With Fields
-            Dim c As RalnoRo.WinForms.Layout.Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
+            Dim c As CloudStreet.WinForms.Layout.Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             ' If the content panel does not exist yet, nothing changes, including the collapse
             ' button permission.
             If c Is Nothing Then Exit Sub
@@ -249,10 +249,10 @@ Public Class Configuration
             ' would otherwise leave an empty screen.
             If isVisible Then
                 'You can now collapse filterpanel.
-                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Normal
+                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
             Else
                 'Can't collapse when content panel is not visible.
-                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Residual
+                .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Residual
             End If
         End With
     End Sub

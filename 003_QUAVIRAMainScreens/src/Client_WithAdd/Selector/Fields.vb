@@ -4,38 +4,38 @@ Imports QUAVIRA.Common.DAL.Silos
 Namespace Client_WithAdd.Selector
 
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
     Public Sub New(ByVal configuration As Configuration) 
 
-        HeaderPanelTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label()
-        HeaderPanelTitleLabel.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14.0F, False, False)
+        HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label()
+        HeaderPanelTitleLabel.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14.0F, False, False)
         HeaderPanelTitleLabel.ForeColor = System.Drawing.Color.White
         HeaderPanelTitleLabel.Caption = "Select / Add Client"
 
-        HeaderPanelSubTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label()
-        HeaderPanelSubTitleLabel.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12.0F, False, False)
+        HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label()
+        HeaderPanelSubTitleLabel.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12.0F, False, False)
         HeaderPanelSubTitleLabel.ForeColor = System.Drawing.Color.Yellow
 
-        MainCancelButton = New RalnoRo.WinForms.Controls.Buttons.Button()
+        MainCancelButton = New CloudStreet.WinForms.Controls.Buttons.Button()
         ' The ampersand marks the access key. Clear uses L because C is already taken by Cancel.
         MainCancelButton.Caption = "&Cancel"
         MainCancelButton.DefaultTabStop = False
 
-        MainClearButton = New RalnoRo.WinForms.Controls.Buttons.Button()
+        MainClearButton = New CloudStreet.WinForms.Controls.Buttons.Button()
         MainClearButton.Caption = "C&lear"
         MainClearButton.DefaultTabStop = False
 
-        SearchTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label()
+        SearchTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label()
         SearchTextBox_Label.Caption = "Search:"
-        SearchTextBox_Label.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+        SearchTextBox_Label.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
-        SearchTextBox = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox()
+        SearchTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox()
         SearchTextBox.Name = "SearchTextBox"
         SearchTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
-        SearchTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+        SearchTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
-        Main_AddClientButton = New RalnoRo.WinForms.Controls.Buttons.Button()
+        Main_AddClientButton = New CloudStreet.WinForms.Controls.Buttons.Button()
         Main_AddClientButton.Caption = "&Add Client"
         Main_AddClientButton.Name = "AddClient"
         ' Unlike the search box and the grid columns, this button is tied to the "Clients"
@@ -44,36 +44,36 @@ Public Class Fields
 
         ' The first six columns are Hidden, so they stay in the grid's data without being shown.
         ' ClientID's field name is also passed to the grid below.
-        Grid_Columns.ClientID = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTID, RalnoRo.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.ClientTypeID = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTTYPEID, RalnoRo.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsActive = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISACTIVE, RalnoRo.WinForms.Controls.Grids.ColumnType.CheckBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsNotAnonymous = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISNOTANONYMOUS, RalnoRo.WinForms.Controls.Grids.ColumnType.CheckBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.IsNotWWAgency = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISNOTWWAGENCY, RalnoRo.WinForms.Controls.Grids.ColumnType.CheckBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.ParentClientTypeID = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.PARENTCLIENTTYPEID, RalnoRo.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientID = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTID, CloudStreet.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientTypeID = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTTYPEID, CloudStreet.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsActive = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISACTIVE, CloudStreet.WinForms.Controls.Grids.ColumnType.CheckBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsNotAnonymous = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISNOTANONYMOUS, CloudStreet.WinForms.Controls.Grids.ColumnType.CheckBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsNotWWAgency = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISNOTWWAGENCY, CloudStreet.WinForms.Controls.Grids.ColumnType.CheckBox, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ParentClientTypeID = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.PARENTCLIENTTYPEID, CloudStreet.WinForms.Controls.Grids.ColumnType.Integer, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Client name and the separator after it are both pinned left, so they stay in view
         ' together while the other columns scroll sideways.
-        Grid_Columns.ClientName = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTNAME, RalnoRo.WinForms.Controls.Grids.ColumnType.Text, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.Left, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientName = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTNAME, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Client", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The separator has no silo field behind it, so its name is a literal rather than a
         ' Client_Search field.
-        Grid_Columns.PostSeparator5647 = New RalnoRo.WinForms.Controls.Grids.GridColumn("PostSeparator5647", RalnoRo.WinForms.Controls.Grids.ColumnType.Separator, Nothing, 5, Telerik.WinControls.UI.PinnedColumnPosition.Left, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, Nothing, RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.ClientTypeName = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTTYPENAME, RalnoRo.WinForms.Controls.Grids.ColumnType.Text, "Client Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.PostSeparator5647 = New CloudStreet.WinForms.Controls.Grids.GridColumn("PostSeparator5647", CloudStreet.WinForms.Controls.Grids.ColumnType.Separator, Nothing, 5, Telerik.WinControls.UI.PinnedColumnPosition.Left, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, Nothing, CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.ClientTypeName = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.CLIENTTYPENAME, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Client Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' vbCrLf splits the header over two lines so it fits the fixed width of 60, and the check
         ' box is centred under it.
-        Grid_Columns.IsWooCommerce = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISWOOCOMMERCE, RalnoRo.WinForms.Controls.Grids.ColumnType.CheckBox, "Web" & vbCrLf & "Client?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsWooCommerce = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISWOOCOMMERCE, CloudStreet.WinForms.Controls.Grids.ColumnType.CheckBox, "Web" & vbCrLf & "Client?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Same two-line header and width as the web client column, so the two flag columns line
         ' up.
-        Grid_Columns.IsWWAgency = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISWWAGENCY, RalnoRo.WinForms.Controls.Grids.ColumnType.CheckBox, "QUAVIRA" & vbCrLf & "Agencies?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.KeyContactName = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.KEYCONTACTNAME, RalnoRo.WinForms.Controls.Grids.ColumnType.Text, "Key Contact", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.KeyContactEmail = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.KEYCONTACTEMAIL, RalnoRo.WinForms.Controls.Grids.ColumnType.Text, "Key Contact Email", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.MainDeliveryShortAddress = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.MAINDELIVERYSHORTADDRESS, RalnoRo.WinForms.Controls.Grids.ColumnType.Text, "Address", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-        Grid_Columns.SageRef = New RalnoRo.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.SAGEREF, RalnoRo.WinForms.Controls.Grids.ColumnType.Text, "Sage Ref", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, RalnoRo.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.IsWWAgency = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.ISWWAGENCY, CloudStreet.WinForms.Controls.Grids.ColumnType.CheckBox, "QUAVIRA" & vbCrLf & "Agencies?", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.KeyContactName = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.KEYCONTACTNAME, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Key Contact", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.KeyContactEmail = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.KEYCONTACTEMAIL, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Key Contact Email", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.MainDeliveryShortAddress = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.MAINDELIVERYSHORTADDRESS, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Address", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.SageRef = New CloudStreet.WinForms.Controls.Grids.GridColumn(Client_Search.Fields.SAGEREF, CloudStreet.WinForms.Controls.Grids.ColumnType.Text, "Sage Ref", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.Editable, False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Pinned right so the Select button stays visible at any scroll position. It has no silo
         ' field, so its name is a literal.
-        Grid_Columns.SelectButton = New RalnoRo.WinForms.Controls.Grids.GridColumn("GRID_SELECTBUTTON", RalnoRo.WinForms.Controls.Grids.ColumnType.Button, "Select", 55, Telerik.WinControls.UI.PinnedColumnPosition.Right, RalnoRo.WinForms.Security.PermissionType.ReadOnly, True, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", RalnoRo.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Grid_Columns.SelectButton = New CloudStreet.WinForms.Controls.Grids.GridColumn("GRID_SELECTBUTTON", CloudStreet.WinForms.Controls.Grids.ColumnType.Button, "Select", 55, Telerik.WinControls.UI.PinnedColumnPosition.Right, CloudStreet.WinForms.Security.PermissionType.ReadOnly, True, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         ' Keep this after the column assignments. The grid is handed the Grid_Columns type, and
         ' that type's shared properties are only filled by the lines above.
-        Grid = New RalnoRo.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), Client_Search.Fields.CLIENTID, RalnoRo.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, True, False, "Universal Full Access", False, Nothing, Nothing, Nothing, False, False)
+        Grid = New CloudStreet.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), Client_Search.Fields.CLIENTID, CloudStreet.WinForms.Security.PermissionType.ReadOnly, False, False, False, False, True, False, "Universal Full Access", False, Nothing, Nothing, Nothing, False, False)
     End Sub
 
 #Region "Property Declarations"
@@ -82,22 +82,22 @@ Public Class Fields
 #Region "Main Form Declarations"
 
 #Region "Header"
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 #End Region
 #Region "Footer"
-    Public Property MainClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainClearButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainClearButton
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
 #End Region
 #Region "General"
-    Public Property HasFiltersChanged As Boolean Implements RalnoRo.WinForms.Interfaces.IFields.HasFiltersChanged
+    Public Property HasFiltersChanged As Boolean Implements CloudStreet.WinForms.Interfaces.IFields.HasFiltersChanged
 #End Region
 #End Region
 
 #Region "Filter Form Declarations"
 #Region "Search Filters"
-    Public Property SearchTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property SearchTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Property SearchTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property SearchTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
     ''' <summary>
     ''' These are nullable and start as Nothing, so "no client given" stays distinct from an ID of
@@ -123,9 +123,9 @@ Public Class Fields
     ''' </summary>
     Public Property Main_ClientTypeIDFilter As Integer?
     Public Property Main_ParentClientTypeIDFilter As Integer?
-    Public Property Main_AddClientButton As RalnoRo.WinForms.Controls.Buttons.Button
-    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
-    Public Property Grid_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Grid_Label
+    Public Property Main_AddClientButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Grid_Label
 
     ''' <summary>
     ''' All members are Shared, so one set of columns serves every Fields instance. Each new Fields
@@ -134,24 +134,24 @@ Public Class Fields
     ''' </summary>
     Friend Structure Grid_Columns
 
-        Public Shared Property ClientID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ClientTypeID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsActive As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsNotAnonymous As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsNotWWAgency As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ParentClientTypeID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ClientName As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property PostSeparator5647 As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ClientTypeName As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsWooCommerce As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property IsWWAgency As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property KeyContactName As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property KeyContactEmail As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property MainDeliveryShortAddress As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property SageRef As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientTypeID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsActive As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsNotAnonymous As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsNotWWAgency As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ParentClientTypeID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientName As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property PostSeparator5647 As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ClientTypeName As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsWooCommerce As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property IsWWAgency As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property KeyContactName As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property KeyContactEmail As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property MainDeliveryShortAddress As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property SageRef As CloudStreet.WinForms.Controls.Grids.GridColumn
 
         'Non Silo Columns
-        Public Shared Property SelectButton As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property SelectButton As CloudStreet.WinForms.Controls.Grids.GridColumn
 
     End Structure
 

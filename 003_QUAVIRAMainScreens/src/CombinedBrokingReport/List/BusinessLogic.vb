@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms.Constants
+Imports CloudStreet.WinForms.Constants
 Imports QUAVIRA.Common
-Imports RalnoRo.Reporting
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.Reporting
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Reports
 
 Namespace CombinedBrokingReport.List
@@ -31,7 +31,7 @@ Namespace CombinedBrokingReport.List
                     ' Reads the filter values straight from the controls. A filter change clears
                     ' the cached data and hides this button, so a visible export always matches
                     ' the filters behind the grid.
-                    Dim reportHelper As New RalnoRo.Reporting.Helpers.ReportHelper(New CombinedBroking.Excel.Report(
+                    Dim reportHelper As New CloudStreet.Reporting.Helpers.ReportHelper(New CombinedBroking.Excel.Report(
                         .ClientID, .ProductID, .LocationIDFilterComboBox.SelectedValue, .VintageFilterTextBox.Value, .FilterRegionIDFilterComboBox.SelectedValue))
 
                     ' A false result means the workbook could not be opened, and the helper's
@@ -171,7 +171,7 @@ Namespace CombinedBrokingReport.List
         Public Sub ClientIDFilterSelector_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
             With _cfg.Fields
                 ' The selector opens with no client preselected.
-                Dim result As RalnoRo.WinForms.Layout.Screens.ScreenResult =
+                Dim result As CloudStreet.WinForms.Layout.Screens.ScreenResult =
                     App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.Client.Selector.Configuration),
                                             New QUAVIRA.Main.Screens.Client.Selector.SpawnParameters With {.ClientID = Nothing})
 
@@ -187,7 +187,7 @@ Namespace CombinedBrokingReport.List
 
         Public Sub ProductIDFilterSelector_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
             With _cfg.Fields
-                Dim result As RalnoRo.WinForms.Layout.Screens.ScreenResult =
+                Dim result As CloudStreet.WinForms.Layout.Screens.ScreenResult =
                     App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.Product.Selector.Configuration),
                                             New QUAVIRA.Main.Screens.Product.Selector.SpawnParameters With {.ProductID = Nothing})
 
@@ -389,14 +389,14 @@ Namespace CombinedBrokingReport.List
                 If .VintageFilterTextBox.Value IsNot Nothing AndAlso (.VintageFilterTextBox.Value < .VintageFilterTextBox.MinValue) Then
                     ' The custom format prints whole digits with no separators or decimals, so a
                     ' limit of 1000.0 shows as 1000.
-                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Vintage' cannot be less than {0:#################}", .VintageFilterTextBox.MinValue))
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Vintage' cannot be less than {0:#################}", .VintageFilterTextBox.MinValue))
                     .VintageFilterTextBox.Value = Nothing
                 End If
 
                 ' The Nothing check matters here because the minimum check above may already have
                 ' cleared the value.
                 If .VintageFilterTextBox.Value IsNot Nothing AndAlso (.VintageFilterTextBox.Value > .VintageFilterTextBox.MaxValue) Then
-                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Vintage' cannot be greater than {0:#################}", .VintageFilterTextBox.MaxValue))
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Vintage' cannot be greater than {0:#################}", .VintageFilterTextBox.MaxValue))
                     .VintageFilterTextBox.Value = Nothing
                 End If
             End With

@@ -1,7 +1,7 @@
-Imports RalnoRo
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Repositories
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Repositories
+Imports CloudStreet.WinForms.Helpers
 
 Namespace DBUser.Editor
 
@@ -44,7 +44,7 @@ Public Class Fields
         ' Each input pairs the Admin group with PermissionType.Disabled. Buttons and labels set
         ' only the group and no permission type, so keep that split when adding fields.
         Me.CurrentLocationIDComboBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.CurrentLocationIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.CurrentLocationIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         ' The depot combo is not required, so its caption has no "*". The role combo below is
         ' required and does have one.
         Me.CurrentLocationIDComboBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Current Sale Depot:"}
@@ -55,32 +55,32 @@ Public Class Fields
         ' unmarked, or the reverse.
         Me.DisplayNameTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DisplayNameTextBox", .IsRequired = True, .MaxLength = 30, .Height = 23}
         Me.DisplayNameTextBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.DisplayNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.DisplayNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.DisplayNameTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Display Name: *"}
         Me.DisplayNameTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
         Me.EmailAddressTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "EmailAddressTextBox", .IsRequired = True, .MaxLength = 100, .Height = 23}
         Me.EmailAddressTextBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.EmailAddressTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.EmailAddressTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.EmailAddressTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Email Address: *"}
         Me.EmailAddressTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
         Me.IsAccountManagerCheckBox = New WinForms.Controls.CheckBoxes.CheckBox With {.Name = "IsAccountManagerCheckBox", .Height = 23}
         Me.IsAccountManagerCheckBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.IsAccountManagerCheckBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.IsAccountManagerCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.IsAccountManagerCheckBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Account Manager:"}
         Me.IsAccountManagerCheckBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
         Me.IsActiveCheckBox = New WinForms.Controls.CheckBoxes.CheckBox With {.Name = "IsActiveCheckBox", .Height = 23}
         Me.IsActiveCheckBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.IsActiveCheckBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.IsActiveCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.IsActiveCheckBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Active?:"}
         Me.IsActiveCheckBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
         ' Office phone is the only text input that is not required, so it may be left empty.
         Me.OfficePhoneTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "OfficePhoneTextBox", .MaxLength = 50, .Height = 23}
         Me.OfficePhoneTextBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.OfficePhoneTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.OfficePhoneTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.OfficePhoneTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Office Phone:"}
         Me.OfficePhoneTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
@@ -88,19 +88,19 @@ Public Class Fields
         ' display name, 50 for phone and 100 for email.
         Me.UserInitialsTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "UserInitialsTextBox", .IsRequired = True, .MaxLength = 4, .Height = 23}
         Me.UserInitialsTextBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.UserInitialsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.UserInitialsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.UserInitialsTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Initials: *"}
         Me.UserInitialsTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
         Me.UserNameTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "UserNameTextBox", .IsRequired = True, .MaxLength = 25, .Height = 23}
         Me.UserNameTextBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.UserNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.UserNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.UserNameTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Username: *"}
         Me.UserNameTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
         Me.UserRoleIDComboBox = New WinForms.Controls.ComboBoxes.ComboBox With {.Name = "UserRoleIDComboBox", .IsRequired = True, .Height = 23}
         Me.UserRoleIDComboBox.ControlPermissions.SecurityGroup = "Admin"
-        Me.UserRoleIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+        Me.UserRoleIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         Me.UserRoleIDComboBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "User Role: *"}
         Me.UserRoleIDComboBox_Label.ControlPermissions.SecurityGroup = "Admin"
     End Sub

@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Base
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Helpers.RENNONOR.DataLayer
-Imports RalnoRo.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Layout.Screens
 
 Namespace DBUser.List
     ''' <summary>
@@ -47,8 +47,8 @@ Namespace DBUser.List
         Public Sub ExportReportButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
             With _cfg.Fields
                 Try
-                    Dim report As RalnoRo.Reporting.Helpers.ReportHelper = _
-                        New RalnoRo.Reporting.Helpers.ReportHelper( _
+                    Dim report As CloudStreet.Reporting.Helpers.ReportHelper = _
+                        New CloudStreet.Reporting.Helpers.ReportHelper( _
                         New Common.Reports.DBUser.Excel.Report( _
                                 CStr(.DBSearchTextFilterTextBox.Value), _
                                 .UserRoleIDFilterComboBox.SelectedValue, _
@@ -82,7 +82,7 @@ Namespace DBUser.List
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' A zero-width expanded filter panel means it is collapsed. F4 only
                         ' highlights the matching button; it does not click it.
-                        If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             .Fields.FilterPanelExpandButton.Highlight()
                         Else
                             .Fields.FilterPanelCollapseButton.Highlight()
@@ -135,7 +135,7 @@ Namespace DBUser.List
 #End Region '/Tab Events
 
 #Region "Grid Button Click Events"
-        Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+        Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 Select Case buttonName
                     Case "GRID_RESETPASSWORDBUTTON"
@@ -194,7 +194,7 @@ Namespace DBUser.List
             ' Expects the content panel to be a TableLayoutPanel with at least one control; the
             ' casts or Item(0) throw otherwise. Focus moves from the collapsed filters into the
             ' content.
-            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls.Item(0), System.Windows.Forms.Control), True)
+            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls.Item(0), System.Windows.Forms.Control), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -330,7 +330,7 @@ Namespace DBUser.List
             End Try
         End Sub
 
-        Friend Sub Grid_ResetPasswordButton_Action(ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+        Friend Sub Grid_ResetPasswordButton_Action(ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 ' Answering No leaves everything unchanged.
                 If MessageBoxHelper.ShowYesNo(String.Format("Are you sure you want to reset the password for User '{0}'?", row(Fields.Grid_Columns.DisplayName))) = DialogResult.Yes Then

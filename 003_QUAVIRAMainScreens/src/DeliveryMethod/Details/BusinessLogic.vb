@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
@@ -194,7 +194,7 @@ Namespace DeliveryMethod.Details
         ''' </summary>
         Public Sub DeliveryItemCostGrid_GridChanged(sender As Object, row As GridRow)
             If row IsNot Nothing Then row.Value(Fields.DeliveryItemCostGrid_Columns.COLUMN_ISVALID) = DeliveryItemCostGrid_RowIsValid(row)
-            DeliveryItemCost_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.CellChanged, _cfg.Fields.DeliveryItemCostGrid.Name)
+            DeliveryItemCost_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.CellChanged, _cfg.Fields.DeliveryItemCostGrid.Name)
         End Sub
 
         ''' <summary>
@@ -203,7 +203,7 @@ Namespace DeliveryMethod.Details
         ''' </summary>
         Public Sub DeliveryBandCostGrid_GridChanged(sender As Object, row As GridRow)
             If row IsNot Nothing Then row.Value(Fields.DeliveryBandCostGrid_Columns.COLUMN_ISVALID) = DeliveryBandCostGrid_RowIsValid(row)
-            DeliveryBandCost_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.CellChanged, _cfg.Fields.DeliveryBandCostGrid.Name)
+            DeliveryBandCost_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.CellChanged, _cfg.Fields.DeliveryBandCostGrid.Name)
         End Sub
 
 #End Region
@@ -588,7 +588,7 @@ Namespace DeliveryMethod.Details
         ''' Full while dirty or while the record has no ID, so an unsaved new record can always be
         ''' abandoned.
         ''' </summary>
-        Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
             With _cfg.Fields
 
@@ -602,23 +602,23 @@ Namespace DeliveryMethod.Details
                 If isDirty <> _wasDirty Then
 
                     _wasDirty = isDirty
-                    RalnoRo.WinForms.Base.App.MainForm.IsModal = isDirty
+                    CloudStreet.WinForms.Base.App.MainForm.IsModal = isDirty
 
                     ' Alter modal permissiontype
-                    Dim permission As RalnoRo.WinForms.Security.PermissionType
-                    Dim deletePermission As RalnoRo.WinForms.Security.PermissionType
+                    Dim permission As CloudStreet.WinForms.Security.PermissionType
+                    Dim deletePermission As CloudStreet.WinForms.Security.PermissionType
                     If isDirty Then
-                        permission = RalnoRo.WinForms.Security.PermissionType.ReadOnly
-                        deletePermission = RalnoRo.WinForms.Security.PermissionType.Locked
+                        permission = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                        deletePermission = CloudStreet.WinForms.Security.PermissionType.Locked
                     Else
-                        permission = RalnoRo.WinForms.Security.PermissionType.Full
-                        deletePermission = RalnoRo.WinForms.Security.PermissionType.Full
+                        permission = CloudStreet.WinForms.Security.PermissionType.Full
+                        deletePermission = CloudStreet.WinForms.Security.PermissionType.Full
                     End If
-                    RalnoRo.WinForms.Base.App.MainForm.SetNonActiveWindows(permission)
+                    CloudStreet.WinForms.Base.App.MainForm.SetNonActiveWindows(permission)
 
                     ' Main Menu, Top Menu & Tab Change are restricted by modal permission
-                    RalnoRo.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permission
-                    RalnoRo.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permission
+                    CloudStreet.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permission
+                    CloudStreet.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permission
                     SetScreenTabModalPermissionType("Main", permission)
 
                     ' Alter the modal permissions for all the controls not included in the data binding - as they form part of the datafields
@@ -649,7 +649,7 @@ Namespace DeliveryMethod.Details
         ''' Dirtiness here also counts the main binder flag, so unsaved main-field edits also make
         ''' this tab dirty.
         ''' </summary>
-        Public Sub DeliveryItemCost_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub DeliveryItemCost_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
             With _cfg.Fields
 
@@ -663,25 +663,25 @@ Namespace DeliveryMethod.Details
                 ' If we went from a clean to a dirty state then change all readonly/locked screen controls
                 If isDirty <> _wasDirty_DeliveryItemCostTab Then
 
-                    Dim permission As RalnoRo.WinForms.Security.PermissionType
-                    Dim deletePermission As RalnoRo.WinForms.Security.PermissionType
+                    Dim permission As CloudStreet.WinForms.Security.PermissionType
+                    Dim deletePermission As CloudStreet.WinForms.Security.PermissionType
                     _wasDirty_DeliveryItemCostTab = isDirty
-                    RalnoRo.WinForms.Base.App.MainForm.IsModal = isDirty
+                    CloudStreet.WinForms.Base.App.MainForm.IsModal = isDirty
 
                     ' Alter modal permissiontype
                     If isDirty Then
-                        permission = RalnoRo.WinForms.Security.PermissionType.ReadOnly
-                        deletePermission = RalnoRo.WinForms.Security.PermissionType.Locked
+                        permission = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                        deletePermission = CloudStreet.WinForms.Security.PermissionType.Locked
 
                     Else
-                        permission = RalnoRo.WinForms.Security.PermissionType.Full
-                        deletePermission = RalnoRo.WinForms.Security.PermissionType.Full
+                        permission = CloudStreet.WinForms.Security.PermissionType.Full
+                        deletePermission = CloudStreet.WinForms.Security.PermissionType.Full
                     End If
-                    RalnoRo.WinForms.Base.App.MainForm.SetNonActiveWindows(permission)
+                    CloudStreet.WinForms.Base.App.MainForm.SetNonActiveWindows(permission)
 
                     ' Main Menu, Top Menu & Tab Change are restricted by modal permission
-                    RalnoRo.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permission
-                    RalnoRo.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permission
+                    CloudStreet.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permission
+                    CloudStreet.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permission
                     SetScreenTabModalPermissionType("DeliveryItemCost", permission)
 
                     ' Alter the modal permissions for all the controls not included in the data binding - as they form part of the datafields
@@ -709,7 +709,7 @@ Namespace DeliveryMethod.Details
         End Sub
 
         Dim _wasDirty_DeliveryBandCostTab As Boolean
-        Public Sub DeliveryBandCost_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub DeliveryBandCost_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
             With _cfg.Fields
 
@@ -723,25 +723,25 @@ Namespace DeliveryMethod.Details
                 ' If we went from a clean to a dirty state then change all readonly/locked screen controls
                 If isDirty <> _wasDirty_DeliveryBandCostTab Then
 
-                    Dim permission As RalnoRo.WinForms.Security.PermissionType
-                    Dim deletePermission As RalnoRo.WinForms.Security.PermissionType
+                    Dim permission As CloudStreet.WinForms.Security.PermissionType
+                    Dim deletePermission As CloudStreet.WinForms.Security.PermissionType
                     _wasDirty_DeliveryBandCostTab = isDirty
-                    RalnoRo.WinForms.Base.App.MainForm.IsModal = isDirty
+                    CloudStreet.WinForms.Base.App.MainForm.IsModal = isDirty
 
                     ' Alter modal permissiontype
                     If isDirty Then
-                        permission = RalnoRo.WinForms.Security.PermissionType.ReadOnly
-                        deletePermission = RalnoRo.WinForms.Security.PermissionType.Locked
+                        permission = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                        deletePermission = CloudStreet.WinForms.Security.PermissionType.Locked
 
                     Else
-                        permission = RalnoRo.WinForms.Security.PermissionType.Full
-                        deletePermission = RalnoRo.WinForms.Security.PermissionType.Full
+                        permission = CloudStreet.WinForms.Security.PermissionType.Full
+                        deletePermission = CloudStreet.WinForms.Security.PermissionType.Full
                     End If
-                    RalnoRo.WinForms.Base.App.MainForm.SetNonActiveWindows(permission)
+                    CloudStreet.WinForms.Base.App.MainForm.SetNonActiveWindows(permission)
 
                     ' Main Menu, Top Menu & Tab Change are restricted by modal permission
-                    RalnoRo.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permission
-                    RalnoRo.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permission
+                    CloudStreet.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = permission
+                    CloudStreet.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = permission
                     SetScreenTabModalPermissionType("DeliveryBandCost", permission)
 
                     ' Alter the modal permissions for all the controls not included in the data binding - as they form part of the datafields
@@ -772,7 +772,7 @@ Namespace DeliveryMethod.Details
         ''' Sets every tab except the named one. For example, ("DeliveryItemCost", ReadOnly) makes
         ''' Main and DeliveryBandCost read-only while the item tab stays usable.
         ''' </summary>
-        Friend Sub SetScreenTabModalPermissionType(excludeScreenTab As String, permissionType As RalnoRo.WinForms.Security.PermissionType)
+        Friend Sub SetScreenTabModalPermissionType(excludeScreenTab As String, permissionType As CloudStreet.WinForms.Security.PermissionType)
             With _cfg.Fields
 
                 If excludeScreenTab <> "Main" Then .MainTab.ControlPermissions.ModalPermissionType = permissionType
@@ -1122,7 +1122,7 @@ Namespace DeliveryMethod.Details
                 If alwaysClose Then
                     _cfg.DataBinder.IsDirty = False
                     Main_RefreshControlPermissions(UserInteractionType.Cancel)
-                    RalnoRo.WinForms.Base.App.MainForm.CloseScreen(_cfg)
+                    CloudStreet.WinForms.Base.App.MainForm.CloseScreen(_cfg)
                 Else
                     _cfg.Refresh()
                 End If
@@ -1141,7 +1141,7 @@ Namespace DeliveryMethod.Details
 
                 Dim result As Boolean = False
                 result = _cfg.DataBinder.Delete()
-                If result Then RalnoRo.WinForms.Base.App.MainForm.CloseScreen(_cfg)
+                If result Then CloudStreet.WinForms.Base.App.MainForm.CloseScreen(_cfg)
 
             End With
 

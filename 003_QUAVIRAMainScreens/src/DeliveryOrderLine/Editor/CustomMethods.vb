@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms
+Imports CloudStreet.WinForms
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.DAL
@@ -6,7 +6,7 @@ Imports QUAVIRA.Common.Helpers
 
 Namespace DeliveryOrderLine.Editor
 
-    Public Class CustomMethods : Inherits RalnoRo.WinForms.Base.CustomMethods
+    Public Class CustomMethods : Inherits CloudStreet.WinForms.Base.CustomMethods
 
         Private _cfg As Configuration
 

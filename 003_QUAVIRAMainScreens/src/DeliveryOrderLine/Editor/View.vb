@@ -1,12 +1,12 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Containers
-Imports RalnoRo.WinForms.Controls.Data
-Imports RalnoRo.WinForms.Controls.Editors
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.Navigation
-Imports RalnoRo.WinForms.Controls.Separators
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Layout.Views
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Containers
+Imports CloudStreet.WinForms.Controls.Data
+Imports CloudStreet.WinForms.Controls.Editors
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.Navigation
+Imports CloudStreet.WinForms.Controls.Separators
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Views
 Imports QUAVIRA.Main.Screens.DeliveryOrderLine.Editor
 
 Namespace DeliveryOrderLine.Editor

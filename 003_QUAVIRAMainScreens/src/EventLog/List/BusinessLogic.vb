@@ -1,11 +1,11 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Helpers.MessageBoxHelper
-Imports RalnoRo.WinForms.Settings.WFSV
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Helpers.MessageBoxHelper
+Imports CloudStreet.WinForms.Settings.WFSV
 
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Client
@@ -45,7 +45,7 @@ Public Class BusinessLogic
                     ' A zero-width expanded filter column means the filter panel is collapsed, so
                     ' F4 points at the button that will open it. F4 only highlights the button and
                     ' never toggles the panel.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -182,7 +182,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
         'Collapse the FilterPanel and move focus to the first element of the contentPanel
-        _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls.Item(0), True)
+        _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL).Controls.Item(0), True)
 
     End Sub
 
@@ -437,7 +437,7 @@ Public Class BusinessLogic
     ''' This returns False when the call fails. Non-validation failures are logged, every failure
     ''' shows its user message, and the list always refreshes, even after a failure.
     ''' </summary>
-    Friend Function AutoComplete(row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
+    Friend Function AutoComplete(row As CloudStreet.WinForms.Controls.Grids.GridRow) As Boolean
         With _cfg.Fields
 
             Dim success As Boolean = True
@@ -457,7 +457,7 @@ Public Class BusinessLogic
         End With
     End Function
 
-    Friend Function DBScheduleJob_ClearBlockedUntilDateTime(row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
+    Friend Function DBScheduleJob_ClearBlockedUntilDateTime(row As CloudStreet.WinForms.Controls.Grids.GridRow) As Boolean
         With _cfg.Fields
 
             Dim success As Boolean = True
@@ -478,7 +478,7 @@ Public Class BusinessLogic
         End With
     End Function
 
-    Friend Function DBScheduleJob_Reset(row As RalnoRo.WinForms.Controls.Grids.GridRow) As Boolean
+    Friend Function DBScheduleJob_Reset(row As CloudStreet.WinForms.Controls.Grids.GridRow) As Boolean
         With _cfg.Fields
 
             Dim success As Boolean = True

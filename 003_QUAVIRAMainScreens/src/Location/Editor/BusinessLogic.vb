@@ -1,12 +1,12 @@
 Option Explicit On
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers

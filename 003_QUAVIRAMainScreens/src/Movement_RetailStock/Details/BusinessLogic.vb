@@ -3,16 +3,16 @@ Option Infer On
 
 #Region "Imports"
 
-Imports RalnoRo.Reporting.Base
-Imports RalnoRo.Reporting.Helpers
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.ValueObjects
+Imports CloudStreet.Reporting.Base
+Imports CloudStreet.Reporting.Helpers
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.ValueObjects
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Reports
@@ -28,7 +28,7 @@ Imports QUAVIRA.Main.Screens.Stock_Manage
 Imports QUAVIRA.Main.Screens.Stock_Movement
 Imports QUAVIRA.Main.Screens.Stock_Total
 Imports QUAVIRA.Main.Screens.Supplier
-Imports RalnoRo.Reporting.Interfaces
+Imports CloudStreet.Reporting.Interfaces
 Imports QUAVIRA.Main.Screens.Movement_RetailStock.Details
 Imports QUAVIRA.Common.Reports.RetailStock_Categorised
 

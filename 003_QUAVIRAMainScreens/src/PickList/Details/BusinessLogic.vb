@@ -1,16 +1,16 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Structures
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Structures
 
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Grids
 
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL.Framework
@@ -1686,7 +1686,7 @@ Namespace PickList.Details
                 ' with the screen already gone.
                 If success Then
                     ' Close the screen.
-                    MainForm.CloseScreen(CType(_cfg, RalnoRo.WinForms.Base.Configuration))
+                    MainForm.CloseScreen(CType(_cfg, CloudStreet.WinForms.Base.Configuration))
                 End If
                 If success Then
                     MessageBoxHelper.ShowOK("The Pick List has been discarded", False)

@@ -1,6 +1,6 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL

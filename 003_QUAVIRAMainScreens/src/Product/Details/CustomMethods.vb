@@ -5,7 +5,7 @@ Namespace Product.Details
     ''' Each hook returns a cancel, error or success result.
     ''' </summary>
     Public Class CustomMethods
-        Inherits RalnoRo.WinForms.Base.CustomMethods
+        Inherits CloudStreet.WinForms.Base.CustomMethods
 
 
         '==========================================================================================
@@ -24,7 +24,7 @@ Namespace Product.Details
             With _cfg.Fields
                 ' Any answer other than Yes returns a cancel before the copy is made, so no
                 ' product is created.
-                If RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowYesNo("Are you sure you want to copy '" + .ProductNameTextBox.Value + "'?", False) <> DialogResult.Yes Then Return New QUAVIRA.Common.Structures.CustomMethodCancel
+                If CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowYesNo("Are you sure you want to copy '" + .ProductNameTextBox.Value + "'?", False) <> DialogResult.Yes Then Return New QUAVIRA.Common.Structures.CustomMethodCancel
 
                 ' create copy
                 Dim result As QUAVIRA.Common.DAL.Framework.ProcResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Copy.Execute(Nothing, .ProductID)
@@ -43,7 +43,7 @@ Namespace Product.Details
             With _cfg.Fields
                 ' AndAlso short-circuits, so the prompt appears only when the box is unchecked and
                 ' stock is above zero. Any answer other than Yes cancels the save.
-                If .IsActiveCheckBox.IsChecked = False AndAlso .TotalStockQty > 0 AndAlso RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowYesNo("This product is currently in stock. Are you sure you want to mark this product as inactive?", False) <> DialogResult.Yes Then Return New QUAVIRA.Common.Structures.CustomMethodCancel
+                If .IsActiveCheckBox.IsChecked = False AndAlso .TotalStockQty > 0 AndAlso CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowYesNo("This product is currently in stock. Are you sure you want to mark this product as inactive?", False) <> DialogResult.Yes Then Return New QUAVIRA.Common.Structures.CustomMethodCancel
             End With
 
             Return New QUAVIRA.Common.Structures.CustomMethodSuccess

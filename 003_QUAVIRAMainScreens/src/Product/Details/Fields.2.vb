@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Controls.CheckBoxes
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Controls.CheckBoxes
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.Grids
 
 Namespace Product.Details
   Partial Public Class Fields

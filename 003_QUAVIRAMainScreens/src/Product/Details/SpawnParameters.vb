@@ -1,9 +1,9 @@
 Namespace Product.Details
 Public Class SpawnParameters
-  Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+  Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
-  Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-  Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+  Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+  Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
   ''' <summary>
   ''' Defaults to False, not Nothing, so reading it before any set gives False.

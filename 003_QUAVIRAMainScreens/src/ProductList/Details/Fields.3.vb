@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Grids
 
 Namespace ProductList.Details
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements CloudStreet.WinForms.Interfaces.IFields
 
 #Region "Grid_Columns"
         ''' <summary>

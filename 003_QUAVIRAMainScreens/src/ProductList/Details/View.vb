@@ -1,9 +1,9 @@
 Imports Telerik.WinControls.UI
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Layout.Views
-Imports RalnoRo.WinForms.Enums
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Views
+Imports CloudStreet.WinForms.Enums
 
 Namespace ProductList.Details
 

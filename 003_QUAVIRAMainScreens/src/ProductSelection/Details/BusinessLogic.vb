@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Base
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers.RENNONOR
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Helpers
 
 
 Namespace ProductSelection.Details

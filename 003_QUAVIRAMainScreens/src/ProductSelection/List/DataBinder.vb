@@ -33,7 +33,7 @@ Namespace ProductSelection.List
                                                                                          IncludeCacheItemDetails:=
                                                                                             False,
                                                                                          DisplayErrorTrace:=False)
-      f.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
+      f.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
       With Grid_DATA.CacheItem.Data
         ' These status columns are added after loading, so error rows copied by ItemArray must
         ' have the same columns in the same order as this table.
@@ -82,17 +82,17 @@ Namespace ProductSelection.List
             End If
           Next
           '-- inform user of rows that were updated elsewhere
-          If messages.Count > 0 Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(
+          If messages.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(
             $"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbNewLine & vbNewLine}Rows affected:{vbNewLine & vbNewLine}{String.Join(vbNewLine, messages.ToArray)}",
             False)
           '-- reset buttons etc.
           Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType =
-            If(f.Grid.ErrorData.Rows.Count > messages.Count, RalnoRo.WinForms.Security.PermissionType.Viewable,
-               RalnoRo.WinForms.Security.PermissionType.Hidden)
+            If(f.Grid.ErrorData.Rows.Count > messages.Count, CloudStreet.WinForms.Security.PermissionType.Viewable,
+               CloudStreet.WinForms.Security.PermissionType.Hidden)
           ' Merged error rows still hold unsaved changes, so the grid stays dirty.
           f.Grid.IsDirty = True
         Else
-          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.
                                                                                              PermissionType.Hidden
           f.Grid.IsDirty = False
         End If
@@ -109,7 +109,7 @@ Namespace ProductSelection.List
       '-- setup
       Dim f As Fields = _cfg.Fields
       '-- build filter states
-      RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
       ' Filters are reset only on first load, and later refreshes keep what the user chose.
       If Not _cfg.IsInitialised Then
         f.DBSearchTextFilterTextBox.Value = Nothing
@@ -126,12 +126,12 @@ Namespace ProductSelection.List
       '-- special selectors
       ChildProductIDFilterSelector_SetDisplayValue()
       '-- display values
-      RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
       '-- display with filters values
       If _cfg.DataBinder.Filters_IsValid Then
-        f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
+        f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
       Else
-        f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+        f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
       End If
       f = Nothing
     End Sub

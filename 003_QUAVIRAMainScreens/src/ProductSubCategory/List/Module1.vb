@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Generic
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Generic
 Imports QUAVIRA.Common.DAL.Framework
-Imports RalnoRo.WinForms.Interfaces.Security
+Imports CloudStreet.WinForms.Interfaces.Security
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers.RENNONOR
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Security
 
 Namespace ProductSubCategory.List
 

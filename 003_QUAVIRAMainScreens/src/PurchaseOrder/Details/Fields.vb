@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.CheckBoxes
-Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.CheckBoxes
+Imports CloudStreet.WinForms.Controls.ComboBoxes
 Imports QUAVIRA.Common.Reports.PurchaseOrder.Custom
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Layout.Tabs
 Imports QUAVIRA.Main.BusinessLogic
 
 

@@ -3,18 +3,18 @@ Option Strict Off
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Main.Helpers
 Imports QUAVIRA.Common.Constants
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Base
 Imports ErrorType = QUAVIRA.Common.Constants.ErrorType
-Imports RalnoRo.WinForms.Extensions
-Imports RalnoRo.WinForms.Screens
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Layout.Screens.Reports
+Imports CloudStreet.WinForms.Extensions
+Imports CloudStreet.WinForms.Screens
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Layout.Screens.Reports
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Constants.MasterViews
 

@@ -1,15 +1,15 @@
 Option Explicit On
 Option Infer On
 
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Settings
-Imports Theme = RalnoRo.WinForms.Constants.ThemeColours
-Imports Layout = RalnoRo.WinForms.Constants.Layout
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Settings
+Imports Theme = CloudStreet.WinForms.Constants.ThemeColours
+Imports Layout = CloudStreet.WinForms.Constants.Layout
 
 Namespace PurchaseOrder.Editor
 
   Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
 
     ''' <summary>
@@ -140,7 +140,7 @@ Namespace PurchaseOrder.Editor
     ''' 
     ''' -------------------------------------------------------------------------------------------------
     Public Overrides Sub Initialise( _
-      ByVal spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+      ByVal spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
 
       ' The cast happens before the Try block, so parameters of another type raise an
       ' InvalidCastException to the caller rather than going through the abort-and-close path.
@@ -390,7 +390,7 @@ Namespace PurchaseOrder.Editor
     ''' </summary>
     ''' <returns>The screen layout panel</returns>
     ''' -------------------------------------------------------------------------------------------------
-    Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+    Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
       Return _view.CreateScreen()
     End Function
 

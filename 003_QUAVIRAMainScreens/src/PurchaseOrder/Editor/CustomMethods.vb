@@ -1,5 +1,5 @@
 Namespace PurchaseOrder.Editor
-Public Class CustomMethods : Inherits RalnoRo.WinForms.Base.CustomMethods
+Public Class CustomMethods : Inherits CloudStreet.WinForms.Base.CustomMethods
   Private _cfg As Configuration
   Friend Sub New(config As Configuration)
     _cfg = config

@@ -4,7 +4,7 @@ Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Structures
 Imports System.Windows.Forms
 
-Imports RalnoRo.WinForms.Constants
+Imports CloudStreet.WinForms.Constants
 
 #End Region
 
@@ -16,7 +16,7 @@ Namespace PurchaseOrder.List
   ''' Refresh cycle.
   ''' </summary>
   Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region "Private Declarations"
 
@@ -52,7 +52,7 @@ Namespace PurchaseOrder.List
       Get
         ' Late bound as Object, so members such as ActiveControl and SelectNextControl are
         ' resolved at run time.
-        Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
+        Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing)
       End Get
     End Property
 
@@ -91,7 +91,7 @@ Namespace PurchaseOrder.List
 
 #Region "Initialise, Show and Refresh"
 
-    Public Overrides Sub Initialise(spawnParams As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+    Public Overrides Sub Initialise(spawnParams As CloudStreet.WinForms.Interfaces.ISpawnParameters)
       SpawnParameters = spawnParams
       IsInitialised = False
       ' Clears any earlier abort so the Finally check reacts only to an error raised during this
@@ -180,7 +180,7 @@ Namespace PurchaseOrder.List
 
       ' Events are suppressed while the cached combo box items and the grid are cleared, so the
       ' clearing does not trigger the filter change handlers.
-      RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
       FILTER_PANEL_DATA.DeliveryLocationID_CACHEITEM = Nothing
       FILTER_PANEL_DATA.CurrencyID_CACHEITEM = Nothing
@@ -190,7 +190,7 @@ Namespace PurchaseOrder.List
       Grid_DATA.CacheItem = Nothing
       Fields.Grid.Clear()
 
-      RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
       'Refresh all the screen's fields (as well as BusinessLogic)
       Refresh()
@@ -231,7 +231,7 @@ Namespace PurchaseOrder.List
             End If
         End Select
 
-        ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
+        ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
 
         _businessLogic.RefreshState()
 
@@ -242,10 +242,10 @@ Namespace PurchaseOrder.List
         End If
 
         'Collapse the filter panel if setting is on
-        If IsContentShowing AndAlso RalnoRo.WinForms.Settings.WFSV.IsAutoCollapseFilterPanel Then
-          RalnoRo.WinForms.Base.App.MainForm.CollapseFilterPanel(IsContentShowing)
+        If IsContentShowing AndAlso CloudStreet.WinForms.Settings.WFSV.IsAutoCollapseFilterPanel Then
+          CloudStreet.WinForms.Base.App.MainForm.CollapseFilterPanel(IsContentShowing)
         Else
-          RalnoRo.WinForms.Base.App.MainForm.ExpandFilterPanel(IsContentShowing)
+          CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(IsContentShowing)
         End If
 
         Fields.Tabs.ResumeDrawing()
@@ -268,7 +268,7 @@ Namespace PurchaseOrder.List
 
 #Region "GetScreenView"
 
-    Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+    Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
       Return _view.CreateScreen()
     End Function
 
@@ -320,7 +320,7 @@ Namespace PurchaseOrder.List
     Friend Sub SelectFirstFilter()
       ' Starts from the collapse button and moves forward, so focus lands on the first tab stop
       ' after it and wraps round if none follows.
-      DirectCast(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+      DirectCast(ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
 #End Region
@@ -329,7 +329,7 @@ Namespace PurchaseOrder.List
 
     Friend Sub SetContentPanelVisibility(isVisible As Boolean)
       With Fields
-        Dim contentPanel = RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
+        Dim contentPanel = CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
         ' If the content panel is missing, nothing changes, including the collapse button
         ' permission.
         If contentPanel Is Nothing Then
@@ -340,9 +340,9 @@ Namespace PurchaseOrder.List
 
         ' The collapse button gets Full permission only while the content panel is visible.
         If isVisible Then
-          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Full
+          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
         Else
-          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+          .FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         End If
       End With
     End Sub

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 
-Imports QUAVIRA.Main.Constants.RalnoRo
+Imports QUAVIRA.Main.Constants.CloudStreet
 
 #Region "Imports"
 

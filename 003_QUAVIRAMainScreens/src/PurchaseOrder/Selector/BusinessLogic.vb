@@ -38,7 +38,7 @@ Namespace PurchaseOrder.Selector
             End Try
         End Sub
 
-        Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+        Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             Try
                 With _cfg.Fields
                     Select Case buttonName
@@ -83,12 +83,12 @@ Namespace PurchaseOrder.Selector
         End Sub
 
 
-        Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
+        Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 ' A double-click acts as the select button only when that button is enabled, or is
                 ' visible but is neither a data action nor modal.
-                If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled OrElse
-                  (Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Visible AndAlso
+                If Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled OrElse
+                  (Fields.Grid_Columns.SelectButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible AndAlso
                    Not Fields.Grid_Columns.SelectButton.IsDataAction AndAlso
                    Not Fields.Grid_Columns.SelectButton.ControlPermissions.IsModal) Then
                     ' Reuses the select path so the row is read and the dialog closed in one

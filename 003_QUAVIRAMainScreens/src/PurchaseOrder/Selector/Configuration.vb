@@ -1,7 +1,7 @@
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms.Base
 
 Namespace PurchaseOrder.Selector
 
@@ -9,7 +9,7 @@ Namespace PurchaseOrder.Selector
     ''' Owns the selector's parts and the flags that tell first display apart from later refreshes.
     ''' </summary>
     Public Class Configuration
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
 
         Private _view As View
 
@@ -60,7 +60,7 @@ Namespace PurchaseOrder.Selector
 
 #End Region
 
-        Public Overrides Sub Initialise(initialParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+        Public Overrides Sub Initialise(initialParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
             ' The cast is outside the Try, so a parameter of another type throws to the caller
             ' instead of aborting the screen.
             Me.SpawnParameters = CType(initialParameters, SpawnParameters)
@@ -153,7 +153,7 @@ Namespace PurchaseOrder.Selector
             End Try
         End Sub
 
-        Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+        Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
             Return Me._view.CreateScreen
         End Function
 

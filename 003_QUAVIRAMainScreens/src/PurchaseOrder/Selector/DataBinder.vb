@@ -2,7 +2,7 @@ Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Interfaces.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Settings
 
 Namespace PurchaseOrder.Selector
 
@@ -33,10 +33,10 @@ Namespace PurchaseOrder.Selector
                 If Not .PurchaseOrderID.HasValue And .SearchTextBox.Value Is Nothing _
                   And Not Filters_IsSelected() And Not _cfg.IsDisplayOnLoad Then
 
-                    .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+                    .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
                 Else
-                    .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+                    .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
                     If (.PurchaseOrderID.HasValue OrElse .SearchTextBox.Value IsNot Nothing _
                         OrElse _cfg.IsInitialised) OrElse _cfg.IsDisplayOnLoad Then

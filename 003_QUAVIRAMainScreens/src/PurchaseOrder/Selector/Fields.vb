@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Interfaces
 Imports QUAVIRA.Common.DAL.Silos
 
 Imports Telerik.WinControls.UI

@@ -1,6 +1,6 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers

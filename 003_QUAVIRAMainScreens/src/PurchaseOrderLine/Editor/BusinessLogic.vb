@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.Constants
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.DAL.Framework
@@ -8,10 +8,10 @@ Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Helpers.GeneralHelpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Structures.Constants
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 
 Namespace PurchaseOrderLine.Editor
 

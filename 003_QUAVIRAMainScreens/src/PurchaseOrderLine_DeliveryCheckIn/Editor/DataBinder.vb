@@ -1,8 +1,8 @@
-Imports RalnoRo.Reporting
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.Reporting
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.DAL.Framework

@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Constants
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
@@ -16,7 +16,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
     ''' Initialise again reuses the existing parts.
     ''' </summary>
     Public Class Configuration
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
 
         'These fields are accessible through their corresponding Properties
         Private _view As View
@@ -181,7 +181,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             End Try
         End Sub
 
-        Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+        Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
             Return _view.CreateScreen()
         End Function
 
@@ -207,7 +207,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
             ' Only a NonMaskedTextBox has its selection reset. Other controls keep whatever
             ' selection focus gives them.
-            If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then DirectCast(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+            If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then DirectCast(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
         End Sub
 
     End Class

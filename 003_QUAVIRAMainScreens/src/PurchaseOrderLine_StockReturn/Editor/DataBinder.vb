@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
 
@@ -94,12 +94,12 @@ Namespace PurchaseOrderLine_StockReturn.Editor
                 ' location. With no delivery location, the combo is excluded and its list is not
                 ' loaded.
                 If .DeliveryLocationID.HasValue Then
-                    .ReturnStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Include
+                    .ReturnStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Include
                     SCREENDATA.ReturnStockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(, .DeliveryLocationID)
                     If Not SCREENDATA.ReturnStockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ReturnStockLocationIDComboBox_CACHEITEM)
                     .ReturnStockLocationIDComboBox.Initialize(SCREENDATA.ReturnStockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 Else
-                    .ReturnStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Exclude
+                    .ReturnStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Exclude
                 End If
                 ' The default location is selected after the list is loaded, so that the value can
                 ' match an item in the list.

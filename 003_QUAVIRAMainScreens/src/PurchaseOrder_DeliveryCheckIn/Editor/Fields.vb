@@ -1,5 +1,5 @@
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 
 Namespace PurchaseOrder_DeliveryCheckIn.Editor
 ''' <summary>
@@ -7,19 +7,19 @@ Namespace PurchaseOrder_DeliveryCheckIn.Editor
 ''' control property except HeaderPanelUserInfoLabel, which stays Nothing until assigned elsewhere.
 ''' </summary>
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
     Private ReadOnly _cfg As Configuration
 
     Public Sub New(configuration As Configuration)
         _cfg = configuration
 
-        HeaderPanelTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = System.Drawing.Color.White, .Caption = "Confirm Order Delivery"}
+        HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label With {.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False), .ForeColor = System.Drawing.Color.White, .Caption = "Confirm Order Delivery"}
 
         ' The subtitle has no caption here, so it stays blank until other code sets one.
-        HeaderPanelSubTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = System.Drawing.Color.Yellow}
+        HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label With {.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = System.Drawing.Color.Yellow}
 
-        Dim bok = New RalnoRo.WinForms.Controls.Buttons.Button With {
+        Dim bok = New CloudStreet.WinForms.Controls.Buttons.Button With {
             .Name = "CancelButton",
             .Caption = "&Close"
         }
@@ -27,7 +27,7 @@ Public Class Fields
         bok.DefaultTabStop = False
         Me.MainCancelButton = bok
 
-        Dim bom = New RalnoRo.WinForms.Controls.Buttons.Button With {
+        Dim bom = New CloudStreet.WinForms.Controls.Buttons.Button With {
             .IsDataAction = True, .Caption = "&Save"
         }
         bom.Height = 29
@@ -37,40 +37,40 @@ Public Class Fields
         ' is given no group.
         Me.MainSaveButton.ControlPermissions.SecurityGroup = "Deliveries"
 
-        Dim boo = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PurchaseOrderNoTextTextBox"}
+        Dim boo = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PurchaseOrderNoTextTextBox"}
         boo.Height = 23
         Me.PurchaseOrderNoTextTextBox = boo
         Me.PurchaseOrderNoTextTextBox.ControlPermissions.SecurityGroup = "Deliveries"
         ' The order number is shown for reference and is set read-only at design level, so it
         ' cannot be edited on this screen.
-        Me.PurchaseOrderNoTextTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read_Only
+        Me.PurchaseOrderNoTextTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
 
-        PurchaseOrderNoTextTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Order No:"}
+        PurchaseOrderNoTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order No:"}
         PurchaseOrderNoTextTextBox_Label.ControlPermissions.SecurityGroup = "Deliveries"
 
-        Dim bos = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SupplierNameTextBox"}
+        Dim bos = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SupplierNameTextBox"}
         bos.Height = 23
         Me.SupplierNameTextBox = bos
         Me.SupplierNameTextBox.ControlPermissions.SecurityGroup = "Deliveries"
         ' The supplier name is read-only at design level for the same reason as the order number.
-        Me.SupplierNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read_Only
+        Me.SupplierNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only
 
-        SupplierNameTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Supplier:"}
+        SupplierNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Supplier:"}
         SupplierNameTextBox_Label.ControlPermissions.SecurityGroup = "Deliveries"
 
     End Sub
 
 #Region "Header Labels"
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 303 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property AppScreenID As Integer? = 303 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
 
 #End Region
 
 #Region "Control Data Fields"
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
     ''' <summary>
     ''' These values start as Nothing, so a field that was never loaded or entered stays distinct
     ''' from an entered zero or date.
@@ -87,10 +87,10 @@ Public Class Fields
     Public Property Notes As String = Nothing
     Public Property PurchaseOrderLineID As Integer? = Nothing
     Public Property RejectQty As Integer? = Nothing
-    Public Property PurchaseOrderNoTextTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property PurchaseOrderNoTextTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
-    Public Property SupplierNameTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label
-    Public Property SupplierNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Property PurchaseOrderNoTextTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property PurchaseOrderNoTextTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
+    Public Property SupplierNameTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property SupplierNameTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
 
 #End Region
 

@@ -1,8 +1,8 @@
 Option Strict On
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Providers.Preferences
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Providers.Preferences
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.Extensions
 Imports QUAVIRA.Common.Helpers
@@ -120,7 +120,7 @@ Public Class DataBinder
     Dim errors As List(Of String) = New List(Of String)
 
     ' Display Errors
-    If errors.Count > 0 Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, errors), False)
+    If errors.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, errors), False)
 
     ' Return False if Validation Errors or Warnings found.
     Return errors.Count = 0

@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Providers.Filters
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Providers.Filters
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL.Helpers
 Namespace PurchaseOrder_DeliveryCheckInMulti.Editor
 ''' <summary>

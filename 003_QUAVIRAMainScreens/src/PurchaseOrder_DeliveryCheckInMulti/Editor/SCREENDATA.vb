@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports ent = QUAVIRA.Common.DAL.Helpers.Entity
 Imports util = QUAVIRA.Common.DAL.Framework

@@ -1,5 +1,5 @@
 Imports System.ComponentModel
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace PurchaseOrder_DeliveryCheckInMulti.Editor
 ''' <summary>

@@ -1,16 +1,16 @@
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.Reporting.Helpers
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Constants
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.Reporting.Helpers
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Constants
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Constants
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Reports.GRNIAnalysis
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Main.Screens.PurchaseOrder_GRNIAnalysis
 
 Namespace PurchaseOrder_GRNIAnalysis.List
@@ -140,7 +140,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 
 #Region " Grid events "
 
-		Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+		Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
 			With _cfg.Fields
 
@@ -155,7 +155,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			End With
 		End Sub
 
-		Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+		Friend Sub Grid_RowDoubleClick(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
 			With _cfg.Fields
 				'PERMISSION IMPACT

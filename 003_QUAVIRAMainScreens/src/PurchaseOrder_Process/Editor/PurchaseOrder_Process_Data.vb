@@ -1,10 +1,10 @@
 Imports System.ComponentModel
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.CheckBoxes
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.CheckBoxes
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.DAL.Framework
 
 Namespace PurchaseOrder_Process.Editor
@@ -14,22 +14,22 @@ Namespace PurchaseOrder_Process.Editor
 	''' here is placed in the "Purchases" security group.
 	''' </summary>
 	Public Class Fields
-		Implements RalnoRo.WinForms.Interfaces.IFields
+		Implements CloudStreet.WinForms.Interfaces.IFields
 
 		Private ReadOnly _cfg As Configuration
 
-		Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-		Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-		Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 1052 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-		Public Property MainSaveButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+		Public Property HeaderPanelTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+		Public Property AppScreenID As Integer? = 1052 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+		Public Property MainSaveButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
+		Public Property MainCancelButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
 
 		Public Sub New(ByVal configuration As Configuration)
 			_cfg = configuration
 
-			HeaderPanelTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label() With {.Font = StyleHelper.GetFont(14, False, False), .ForeColor = Color.White, .Caption = "Purchase Order Processing"}
-			HeaderPanelSubTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label() With {.Font = StyleHelper.GetFont(12, False, False), .ForeColor = Color.Yellow}
+			HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {.Font = StyleHelper.GetFont(14, False, False), .ForeColor = Color.White, .Caption = "Purchase Order Processing"}
+			HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {.Font = StyleHelper.GetFont(12, False, False), .ForeColor = Color.Yellow}
 
 			MainCancelButton = New Button() With {.Name = "CancelButton", .Caption = "&Close", .Height = 29, .DefaultTabStop = False}
 			MainSaveButton = New Button() With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}
@@ -42,27 +42,27 @@ Namespace PurchaseOrder_Process.Editor
 			DutyOnlySupplierIDSelector.ControlPermissions.SecurityGroup = "Purchases"
 			' Both text boxes are designed read-only, while the check boxes and combo box are
 			' designed read-write.
-			DutyOnlySupplierIDSelector.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+			DutyOnlySupplierIDSelector.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 			DutyOnlySupplierIDSelector_Label = New Label() With {.Caption = "Duty PO Supplier:"}
 			DutyOnlySupplierIDSelector_Label.ControlPermissions.SecurityGroup = "Purchases"
 			SupplierContactEmailTextBox = New NonMaskedTextBox() With {.Name = "SupplierContactEmailTextBox", .Height = 23}
 			SupplierContactEmailTextBox.ControlPermissions.SecurityGroup = "Purchases"
-			SupplierContactEmailTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+			SupplierContactEmailTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 			SupplierContactEmailTextBox_Label = New Label() With {.Caption = "Email To:"}
 			SupplierContactEmailTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
 			IsConfirmCheckBox = New CheckBox() With {.Name = "IsConfirmCheckBox", .Height = 23}
 			IsConfirmCheckBox.ControlPermissions.SecurityGroup = "Purchases"
-			IsConfirmCheckBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadWrite
+			IsConfirmCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
 			IsConfirmCheckBox_Label = New Label() With {.Caption = "Confirm Purchase Order:"}
 			IsConfirmCheckBox_Label.ControlPermissions.SecurityGroup = "Purchases"
 			SendPurchaseOrderCheckBox = New CheckBox() With {.Name = "SendPurchaseOrderCheckBox", .Height = 23}
 			SendPurchaseOrderCheckBox.ControlPermissions.SecurityGroup = "Purchases"
-			SendPurchaseOrderCheckBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadWrite
+			SendPurchaseOrderCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
 			SendPurchaseOrderCheckBox_Label = New Label() With {.Caption = "Send Purchase Order (Print or Email):"}
 			SendPurchaseOrderCheckBox_Label.ControlPermissions.SecurityGroup = "Purchases"
 			CommTypeIDComboBox = New ComboBox() With {.Name = "CommTypeIDComboBox", .Height = 23}
 			CommTypeIDComboBox.ControlPermissions.SecurityGroup = "Purchases"
-			CommTypeIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadWrite
+			CommTypeIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
 			CommTypeIDComboBox_Label = New Label() With {.Caption = "Print or Email:"}
 			CommTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Purchases"
 
@@ -142,15 +142,15 @@ Namespace PurchaseOrder_Process.Editor
 	''' with a call value.
 	''' </summary>
 	Public Class SpawnParameters
-		Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+		Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
 		Private _PurchaseOrderID As Integer? = Nothing
 
 		''' <summary>
 		''' Both flags start False, and this class never sets the visible-filter flag.
 		''' </summary>
-		Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-		Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+		Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+		Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 		Public Property PurchaseOrderID As Integer?
 			Get
 				Return _PurchaseOrderID

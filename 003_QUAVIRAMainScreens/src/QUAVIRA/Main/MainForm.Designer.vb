@@ -4,7 +4,7 @@ Namespace Global.QUAVIRA.Main
     <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
     Partial Class MainForm
 
-        Inherits RalnoRo.WinForms.Base.MainForm
+        Inherits CloudStreet.WinForms.Base.MainForm
 
         'Form overrides dispose to clean up the component list.
         <System.Diagnostics.DebuggerNonUserCode()>

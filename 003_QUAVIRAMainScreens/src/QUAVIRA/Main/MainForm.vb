@@ -1,9 +1,9 @@
 Imports QUAVIRA.Main.Screens
 Imports System.Reflection
 Imports System.Threading
-Imports RalnoRo.Reporting
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.Reporting
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.Helpers
@@ -12,7 +12,7 @@ Imports QUAVIRA.Common.Structures
 Namespace Global.QUAVIRA.Main
     Partial Public Class MainForm
 
-        Inherits RalnoRo.WinForms.Base.MainForm
+        Inherits CloudStreet.WinForms.Base.MainForm
 
 #Region " Constants "
 
@@ -417,7 +417,7 @@ Namespace Global.QUAVIRA.Main
                         ' once for type 2 and shown in the validate dialog.
                         Dim SetupTextVisible As Boolean = Not LoginResult.IsTwoFactorAuthenticatorEmailSent
                         Dim IsAppSetupTextVisible As Boolean = Not LoginResult.IsTwoFactorAuthenticatorEmailSent
-                        Dim TwoFactorEditor As RalnoRo.WinForms.Layout.Screens.ScreenResult
+                        Dim TwoFactorEditor As CloudStreet.WinForms.Layout.Screens.ScreenResult
 
                         TwoFactorEditor = OpenDialog(GetType(Main.Screens.Login_TwoFactor.Editor.Configuration),
                                                      New Main.Screens.Login_TwoFactor.Editor.SpawnParameters With {.TwoFactorTypeID = LoginResult.DefaultTwoFactorTypeID})
@@ -464,7 +464,7 @@ Namespace Global.QUAVIRA.Main
                         ' Wrong codes show the service message and reopen the code dialog. Only
                         ' Cancel leaves without success.
                         While Not IsTwoFactorSuccess
-                            Dim TwoFactorValidateEditor As RalnoRo.WinForms.Layout.Screens.ScreenResult = OpenDialog(GetType(Main.Screens.Login_TwoFactorValidate.Editor.Configuration),
+                            Dim TwoFactorValidateEditor As CloudStreet.WinForms.Layout.Screens.ScreenResult = OpenDialog(GetType(Main.Screens.Login_TwoFactorValidate.Editor.Configuration),
                                                                                                                          New Main.Screens.Login_TwoFactorValidate.Editor.SpawnParameters With {.CompositeUserName = Credentials.Username, .SecurityWebServiceURL = Credentials.SecurityWebServiceURL,
                                                                                                                          .TwoFactorTypeID = TwoFactorTypeID, .TwoFactorExpiryDays = LoginResult.TwoFactorExpiryDays, .MaskedEmailAddress = LoginResult.MaskedEmailAddress, .IsAppSetupTextVisible = IsAppSetupTextVisible})
 
@@ -530,14 +530,14 @@ Namespace Global.QUAVIRA.Main
                                 ' IsUserLoggedIn is set only when every check passes. Otherwise
                                 ' the connection is closed below and the loop asks again.
                                 WFSV.IsUserLoggedIn = True
-                                WFSV.CurrentUser = New RalnoRo.WinForms.Security.DBUser With {.UserID = DBUserID,
+                                WFSV.CurrentUser = New CloudStreet.WinForms.Security.DBUser With {.UserID = DBUserID,
                                                                                  .UserRoleID = UserRoleID,
                                                                                  .UserName = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_ByUserName.Fields.USERNAME),
                                                                                  .DisplayName = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_ByUserName.Fields.DISPLAYNAME),
                                                                                  .UserRole = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_ByUserName.Fields.USERROLENAME),
                                                                                  .EmailAddress = dbUserResult.Data.Rows(0).Field(Of String)(Silos.DBUser_ByUserName.Fields.EMAILADDRESS),
                                                                                  .IsTemporaryPassword = dbUserResult.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_ByUserName.Fields.ISTEMPORARYPASSWORD),
-                                                                                 .SecurityContext = New RalnoRo.WinForms.Security.SecurityContext(PermissionsResult.Data)}
+                                                                                 .SecurityContext = New CloudStreet.WinForms.Security.SecurityContext(PermissionsResult.Data)}
                                 WFSV.IsAutoCollapseLeftMenu = dbUserResult.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_ByUserName.Fields.ISAUTOCOLLAPSELEFTMENU)
                                 WFSV.IsAutoCollapseFilterPanel = dbUserResult.Data.Rows(0).Field(Of Boolean)(Silos.DBUser_ByUserName.Fields.ISAUTOCOLLAPSEFILTERPANEL)
 
@@ -858,7 +858,7 @@ Namespace Global.QUAVIRA.Main
 
 #Region " Error Handling "
 
-        Public Overrides Sub ScreenCriticalError(configuration As RalnoRo.WinForms.Base.Configuration,
+        Public Overrides Sub ScreenCriticalError(configuration As CloudStreet.WinForms.Base.Configuration,
                                                  Optional screenName As String = vbNullString,
                                                  <Runtime.CompilerServices.CallerFilePath> Optional filePath As String = vbNullString,
                                                  <Runtime.CompilerServices.CallerMemberName> Optional methodName As String = vbNullString)
@@ -930,8 +930,8 @@ Namespace Global.QUAVIRA.Main
             configuration.ClearAbortAndClose()
             ' Menus may have been set to a modal permission while the screen was open. They are
             ' made editable again so the user can open other screens.
-            LeftMenu.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
-            TopMenu.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
+            LeftMenu.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+            TopMenu.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
 
             ' Windows not released so reset them.
             MyBase.ResetAllWindows()
@@ -1181,7 +1181,7 @@ Namespace Global.QUAVIRA.Main
         End Sub
 
         Public Sub MenuItemSelected(ByVal sender As Object,
-                                    e As RalnoRo.WinForms.Events.MenuItemSelectedEventArgs)
+                                    e As CloudStreet.WinForms.Events.MenuItemSelectedEventArgs)
 
             ' This is to prevent the MainForm stealing focus when the F10 key has been pressed.
             LeftMenu.Focus()

@@ -5,9 +5,9 @@ Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.CONSTANTS
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
 
 Namespace Region.Editor
 

@@ -6,15 +6,15 @@ Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.CONSTANTS
 Imports QUAVIRA.Common.Structures
 
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Settings
 
 Namespace Region.Editor
 

@@ -1,7 +1,7 @@
 Namespace SageExport.Details
 
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements CloudStreet.WinForms.Interfaces.IFields
 
 
 
@@ -16,30 +16,30 @@ Namespace SageExport.Details
             ''' that handles validity, changes, deletion and errors can treat every grid alike. Keep
             ''' the three sets in step when adding a status column.
             ''' </summary>
-            Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
             ''' <summary>
             ''' The columns from here on hold the record's own values. The ones above are the flags
             ''' used to mark and explain problem rows.
             ''' </summary>
-            Public Shared Property [ID] As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ACCOUNT_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property [NAME] As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_1 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_2 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_3 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_4 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_5 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property CONTACT_NAME As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property TELEPHONE As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property FAX As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property CREDIT_LIMIT As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property VAT_REG_NUMBER As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property DEF_NOM_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [ID] As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ACCOUNT_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [NAME] As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_1 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_2 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_3 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_4 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_5 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property CONTACT_NAME As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property TELEPHONE As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property FAX As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property CREDIT_LIMIT As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property VAT_REG_NUMBER As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property DEF_NOM_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
 
         End Structure
 
@@ -49,30 +49,30 @@ Namespace SageExport.Details
         ''' DEF_TAX_CODE, the bank details and CURRENCY.
         ''' </summary>
         Friend Structure Sage_ExportSupplierGrid_Columns
-            Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property [ID] As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ACCOUNT_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property [NAME] As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_1 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_2 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_3 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_4 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ADDRESS_5 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property CONTACT_NAME As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property TELEPHONE As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property FAX As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property VAT_REG_NUMBER As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property DEF_TAX_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property BANK_NAME As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property BANK_ADDRESS_1 As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property BANK_SORT_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property BANK_ACCOUNT_NUMBER As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property CURRENCY As RalnoRo.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [ID] As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ACCOUNT_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [NAME] As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_1 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_2 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_3 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_4 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ADDRESS_5 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property CONTACT_NAME As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property TELEPHONE As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property FAX As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property VAT_REG_NUMBER As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property DEF_TAX_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property BANK_NAME As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property BANK_ADDRESS_1 As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property BANK_SORT_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property BANK_ACCOUNT_NUMBER As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property CURRENCY As CloudStreet.WinForms.Controls.Grids.GridColumn
 
         End Structure
 
@@ -82,26 +82,26 @@ Namespace SageExport.Details
         ''' the customer and supplier sets.
         ''' </summary>
         Friend Structure Sage_ExportSalesInvoiceGrid_Columns
-            Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property [ID] As RalnoRo.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [ID] As CloudStreet.WinForms.Controls.Grids.GridColumn
             ''' <summary>
             ''' The brackets let TYPE serve as a member name even though Type is a reserved word in
             ''' Visual Basic.
             ''' </summary>
-            Public Shared Property [TYPE] As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property ACCOUNT_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property INV_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property NET_AMOUNT As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property SaleDate As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property [DETAILS] As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property DEPT_NUMBER As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property TAX_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-            Public Shared Property NOMINAL_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [TYPE] As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property ACCOUNT_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property INV_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property NET_AMOUNT As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property SaleDate As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property [DETAILS] As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property DEPT_NUMBER As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property TAX_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+            Public Shared Property NOMINAL_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
 
         End Structure
 

@@ -1,6 +1,6 @@
 Namespace SageExport.Details
 Partial Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
 
     Partial Friend Structure Sage_ExportSalesInvoiceGrid_Columns
@@ -10,23 +10,23 @@ Partial Public Class Fields
         ''' copy of this screen reads and writes the same column objects. Each one is Nothing until
         ''' it is assigned, so reading it before the grid columns are set up gives Nothing.
         ''' </summary>
-        Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
 
-        Public Shared Property ID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TYPE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ACCOUNT_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property INV_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property NET_AMOUNT As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TYPE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ACCOUNT_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property INV_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property NET_AMOUNT As CloudStreet.WinForms.Controls.Grids.GridColumn
         ''' <summary>
         ''' The date column has a different name in each grid (SaleDate, ReceiptDate, InvoiceDate,
         ''' JournalDate), so code shared across grids cannot reach one common date property.
         ''' </summary>
-        Public Shared Property SaleDate As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property DETAILS As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property DEPT_NUMBER As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TAX_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property NOMINAL_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property SaleDate As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property DETAILS As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property DEPT_NUMBER As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TAX_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property NOMINAL_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
 
     End Structure
 
@@ -37,24 +37,24 @@ Partial Public Class Fields
     ''' </summary>
     Friend Structure Sage_ExportClientReceiptGrid_Columns
 
-        Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
 
-        Public Shared Property ID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TYPE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ACCOUNT_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property INV_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property INTERNAL_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property NET_AMOUNT As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ReceiptDate As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property DEPT_NUMBER As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TAX_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property BANK_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property DETAILS As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TYPE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ACCOUNT_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property INV_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property INTERNAL_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property NET_AMOUNT As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ReceiptDate As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property DEPT_NUMBER As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TAX_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property BANK_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property DETAILS As CloudStreet.WinForms.Controls.Grids.GridColumn
 
     End Structure
 
@@ -64,25 +64,25 @@ Partial Public Class Fields
     ''' </summary>
     Friend Structure Sage_ExportSupplierInvoiceGrid_Columns
 
-        Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
 
-        Public Shared Property ID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TYPE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property ACCOUNT_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property INV_REF As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property NET_AMOUNT As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property FOREIGN_NET_AMOUNT As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property InvoiceDate As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property FOREIGN_RATE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property CURRENCY As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TAX_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property NOMINAL_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property DETAILS As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TYPE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ACCOUNT_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property INV_REF As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property NET_AMOUNT As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property FOREIGN_NET_AMOUNT As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property InvoiceDate As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property FOREIGN_RATE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property CURRENCY As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TAX_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property NOMINAL_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property DETAILS As CloudStreet.WinForms.Controls.Grids.GridColumn
 
     End Structure
 
@@ -92,19 +92,19 @@ Partial Public Class Fields
     ''' </summary>
     Friend Structure Sage_ExportJournalGrid_Columns
 
-        Public Shared Property COLUMN_ISVALID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_HASCHANGED As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ISDELETED As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORFLAG As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORBUTTON As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property COLUMN_ERRORTEXT As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_HASCHANGED As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ISDELETED As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORFLAG As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORBUTTON As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property COLUMN_ERRORTEXT As CloudStreet.WinForms.Controls.Grids.GridColumn
 
-        Public Shared Property ID As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property TYPE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property BANK_CODE As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property JournalDate As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property NET_AMOUNT As RalnoRo.WinForms.Controls.Grids.GridColumn
-        Public Shared Property DETAILS As RalnoRo.WinForms.Controls.Grids.GridColumn
+        Public Shared Property ID As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property TYPE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property BANK_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property JournalDate As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property NET_AMOUNT As CloudStreet.WinForms.Controls.Grids.GridColumn
+        Public Shared Property DETAILS As CloudStreet.WinForms.Controls.Grids.GridColumn
 
     End Structure
 

@@ -2,19 +2,19 @@ Option Explicit On
 
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Structures
 
 Namespace SalesOrder.Details
   Public Class CustomMethods
-    Inherits RalnoRo.WinForms.Base.CustomMethods
+    Inherits CloudStreet.WinForms.Base.CustomMethods
 
     Private _cfg As Configuration
 

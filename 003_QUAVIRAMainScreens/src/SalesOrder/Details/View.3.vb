@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Layout.Views
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Views
 Imports QUAVIRA.Main.Screens.SalesOrder.Details
 Imports QUAVIRA.Main.Screens.SalesOrder.Details.Configuration
 Imports QUAVIRA.Main.Screens.SalesOrder.Details.Presenter

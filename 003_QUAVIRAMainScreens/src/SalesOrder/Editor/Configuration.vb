@@ -1,8 +1,8 @@
 Option Explicit On
 
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
@@ -17,7 +17,7 @@ Namespace SalesOrder.Editor
 
 #Region " Initialisation "
 
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
         Private _view As View
         Private _dataBinder As DataBinder
         Private _businessLogic As BusinessLogic
@@ -31,7 +31,7 @@ Namespace SalesOrder.Editor
         ''' <remarks>
         ''' Override to initialise configuration events and classes.</remarks>
         ''' <exception cref="ScreenDataException"></exception>
-        Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+        Public Overrides Sub Initialise(spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
             ' This cast is outside the Try, so parameters of another type throw to the caller
             ' instead of setting abort and close.
             Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
@@ -195,7 +195,7 @@ Namespace SalesOrder.Editor
 #End Region
 
 #Region " Screen Display "
-        Public Overrides Function GetScreenView() As RalnoRo.WinForms.Layout.Panels.LayoutPanel
+        Public Overrides Function GetScreenView() As CloudStreet.WinForms.Layout.Panels.LayoutPanel
             Return _view.CreateScreen()
 
         End Function
@@ -242,9 +242,9 @@ Namespace SalesOrder.Editor
             Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
             ' Starting from the form itself lands on the first tab stop. Only a NonMaskedTextBox
             ' has its selection reset.
-            If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
+            If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then
                 '  Select the text box contents
-                CType(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+                CType(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
             End If
 
         End Sub

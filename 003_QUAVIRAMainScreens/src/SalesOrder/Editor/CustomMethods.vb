@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms.Helpers.MessageBoxHelper
+Imports CloudStreet.WinForms.Helpers.MessageBoxHelper
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers.RENNONOR
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL
 
 Namespace SalesOrder.Editor
 
     Public Class CustomMethods
-        Inherits RalnoRo.WinForms.Base.CustomMethods
+        Inherits CloudStreet.WinForms.Base.CustomMethods
 
         Private _cfg As Configuration
 

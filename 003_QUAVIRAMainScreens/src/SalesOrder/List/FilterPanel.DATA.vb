@@ -1,4 +1,4 @@
-Imports RalnoRo
+Imports CloudStreet
 Imports QUAVIRA.Common.Helpers
 
 Namespace SalesOrder.List
@@ -67,10 +67,10 @@ Namespace SalesOrder.List
 
       ' The Nothing check must come before the ElseIf. Without it the ElseIf would dereference a
       ' Nothing cache item when it reads CacheItemID.
-      If fields.FilterSaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.FilterSaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso FilterSaleLocationID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.FilterSaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.FilterSaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.Location_CompositeList.CacheExists(FilterSaleLocationID_CACHEITEM.CacheItemID) _
           Or FilterSaleLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           ' Clearing a stale item makes the next call return False at the Nothing check, with no
@@ -79,10 +79,10 @@ Namespace SalesOrder.List
           Return False
       End If
 
-      If fields.ClientTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.ClientTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso ClientTypeID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.ClientTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.ClientTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) _
           Or ClientTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           ClientTypeID_CACHEITEM = Nothing
@@ -91,10 +91,10 @@ Namespace SalesOrder.List
 
       ' AccountManagerUID and SaleByUID are both checked against the DBUser_SimpleList cache, but
       ' each keeps its own cache item and expiry.
-      If fields.AccountManagerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.AccountManagerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso AccountManagerUID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.AccountManagerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.AccountManagerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(AccountManagerUID_CACHEITEM.CacheItemID) _
           Or AccountManagerUID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           AccountManagerUID_CACHEITEM = Nothing
@@ -103,40 +103,40 @@ Namespace SalesOrder.List
 
       ' This uses the same data-layer cache as AccountManagerUID, yet its item is cleared on its
       ' own. One combo can therefore be stale while the other is still live.
-      If fields.SaleByUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.SaleByUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso SaleByUID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.SaleByUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.SaleByUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(SaleByUID_CACHEITEM.CacheItemID) _
           Or SaleByUID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           SaleByUID_CACHEITEM = Nothing
           Return False
       End If
 
-      If fields.FilterOrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.FilterOrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso FilterOrderStatusID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.FilterOrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.FilterOrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.SalesOrderStatus.CacheExists(FilterOrderStatusID_CACHEITEM.CacheItemID) _
           Or FilterOrderStatusID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           FilterOrderStatusID_CACHEITEM = Nothing
           Return False
       End If
 
-      If fields.StockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.StockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso StockTypeID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.StockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.StockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
           Or StockTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           StockTypeID_CACHEITEM = Nothing
           Return False
       End If
 
-      If fields.PaymentMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      If fields.PaymentMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso PaymentMethodID_CACHEITEM Is Nothing Then
         Return False
-      ElseIf fields.PaymentMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.VISIBLE _
+      ElseIf fields.PaymentMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.VISIBLE _
         AndAlso (Not RENNONOR.DataLayer.PaymentMethod.CacheExists(PaymentMethodID_CACHEITEM.CacheItemID) _
           Or PaymentMethodID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
           PaymentMethodID_CACHEITEM = Nothing

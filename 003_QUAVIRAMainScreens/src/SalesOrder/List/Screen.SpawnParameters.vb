@@ -1,5 +1,5 @@
-Imports RalnoRo
-Imports WinForms = RalnoRo.WinForms
+Imports CloudStreet
+Imports WinForms = CloudStreet.WinForms
 
 Namespace SalesOrder.List
   ''' <summary>
@@ -7,7 +7,7 @@ Namespace SalesOrder.List
   ''' starting value for that filter.
   ''' </summary>
   Public Class SpawnParameters
-    Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+    Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
 #Region "INTERFACE IMPLEMENTATIONS"
 
@@ -16,14 +16,14 @@ Namespace SalesOrder.List
     ''' </summary>
     ''' <value></value>
     ''' <remarks>Will automatically be set to TRUE if a value is set upon a public SpawnParameter property</remarks>
-    Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+    Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
     ''' <summary>
     ''' Defines whether a FilteredSpawnCall has values (whereas for some screens no values are provided)
     ''' </summary>
     ''' <value></value>
     ''' <remarks>Will automatically be set to TRUE if a value is set upon a public SpawnParameter property</remarks>
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 #End Region 'INTERFACE IMPLEMENTATIONS
 

@@ -1,4 +1,4 @@
-Imports RalnoRo
+Imports CloudStreet
 Imports QUAVIRA.Common.Helpers.RENNONOR
 
 Namespace SalesOrderCreditLine.Editor

@@ -1,7 +1,7 @@
-Imports RalnoRo.Main.WinForms.Classes
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers.MessageBoxHelper
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.Main.WinForms.Classes
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers.MessageBoxHelper
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
@@ -277,7 +277,7 @@ Public Class DataBinder
         ' The product list is scoped to the sales order and the line. A new line passes Nothing as
         ' the line ID. Without an order the combo is hidden and its list is left as it was.
         If screenFields.SalesOrderID IsNot Nothing Then
-            screenFields.ProductIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
+            screenFields.ProductIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
             SCREENDATA.ProductIDComboBox_CACHEITEM = RENNONOR.DataLayer.Product_BySalesOrder.Get(screenFields.SalesOrderID, screenFields.SalesOrderLineID)
             If Not SCREENDATA.ProductIDComboBox_CACHEITEM.Success Then
                 Throw New Common.Structures.ScreenDataException(SCREENDATA.ProductIDComboBox_CACHEITEM, False, False)
@@ -286,7 +286,7 @@ Public Class DataBinder
             ' has no item to match.
             screenFields.ProductIDComboBox.Initialize(SCREENDATA.ProductIDComboBox_CACHEITEM.Data, Silos.Product_BySalesOrder.Fields.PRODUCTID, Silos.Product_BySalesOrder.Fields.PRODUCTFULLNAME)
         Else
-            screenFields.ProductIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+            screenFields.ProductIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
         End If
         If screenFields.SalesOrderLineID IsNot Nothing Then
             screenFields.ProductIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.SalesOrderLine.Fields.PRODUCTID, True)

@@ -1,17 +1,17 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Enumerations
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Enumerations
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Constants
 Imports QUAVIRA.Common.Enumerations
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 Imports Telerik.WinControls.UI
-Imports RalnoRo.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Panels
 
 Namespace SalesOrderLine_Broking.Editor
 	Public Class Configuration
-		Inherits RalnoRo.WinForms.Base.Configuration
+		Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region "Constructor"
 
@@ -77,7 +77,7 @@ Namespace SalesOrderLine_Broking.Editor
 
 #Region "Initialise"
 
-		Public Overrides Sub Initialise(spawnParams As RalnoRo.WinForms.Interfaces.ISpawnParameters)
+		Public Overrides Sub Initialise(spawnParams As CloudStreet.WinForms.Interfaces.ISpawnParameters)
 
 			SpawnParameters = spawnParams
 
@@ -305,7 +305,7 @@ Namespace SalesOrderLine_Broking.Editor
 			' including controls nested in containers.
 			Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
 			' A NonMaskedTextBox gets its selection reset after receiving focus this way.
-			If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then DirectCast(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+			If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then DirectCast(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
 		End Sub
 
 #End Region

@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Structures
 
 Namespace SalesOrderLine_Broking.Editor
 Public Class CustomMethods
-    Inherits RalnoRo.WinForms.Base.CustomMethods
+    Inherits CloudStreet.WinForms.Base.CustomMethods
 
 #Region " Base Code for CustomMethods "
 

@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Bases
+Imports CloudStreet.WinForms.Bases
 
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers.RENNONOR
@@ -42,15 +42,15 @@ Namespace SalesOrderLine_Broking.Editor
 	End Module
 
 	Public Class SpawnParameters
-		Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+		Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
 		Public Sub New()
 			HasSpawnCallValue = False
 			HasVisibleFilterSpawnCallValue = False
 		End Sub
 
-		Public Property HasSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-		Public Property HasVisibleFilterSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+		Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+		Public Property HasVisibleFilterSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 		Private _SalesOrderID As Integer?
 		Private _SalesOrderLineID As Integer?

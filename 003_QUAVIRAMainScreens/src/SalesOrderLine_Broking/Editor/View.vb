@@ -1,7 +1,7 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Separators
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Layout.Views
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Separators
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Views
 
 Namespace SalesOrderLine_Broking.Editor
 ''' <summary>
@@ -32,7 +32,7 @@ Public Class View
     }
 
     screenSections(0).AddViewColumn(New ViewColumn() With {
-        .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
+        .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
         .BackColor = MAINFORMSV.ApplicationColor,
         .ForeColor = MAINFORMSV.ForeColor,
       .Padding = New Padding(10, 10, 10, 10)
@@ -65,7 +65,7 @@ Public Class View
     ' The content section is given no fixed height, unlike the header above it.
     screenSections.Add(New ViewSection())
     screenSections(1).AddViewColumn(New ViewColumn() With {
-        .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
+        .Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL
     })
 
     screenSections(1).ViewColumns(0).AddViewRow(New ViewRow() With {
@@ -77,7 +77,7 @@ Public Class View
         }
     })
 
-    Return New LayoutPanel(screenSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
+    Return New LayoutPanel(screenSections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
   End Function
 
   ''' <summary>

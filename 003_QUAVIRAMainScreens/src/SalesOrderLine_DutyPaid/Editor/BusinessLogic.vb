@@ -1,17 +1,17 @@
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Enums
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Controls.Grid
+Imports CloudStreet.WinForms.Controls.Grid
 Imports System.ComponentModel
 
 Namespace SalesOrderLine_DutyPaid.Editor
@@ -45,7 +45,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
     ''' </summary>
     Public Sub MAIN_EDITPURCHASEORDERLINE_ROTATIONNOBUTTON_Click(sender As Object, e As EventArgs)
       With _cfg.Fields
-        Dim screenResult As ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.PurchaseOrderLine_RotationNo.Selector.Configuration), _
+        Dim screenResult As ScreenResult = CloudStreet.WinForms.Base.App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.PurchaseOrderLine_RotationNo.Selector.Configuration), _
             New QUAVIRA.Main.Screens.PurchaseOrderLine_RotationNo.Selector.SpawnParameters With {.Main_LocationID = _cfg.Fields.DispatchLocationID, .Main_ProductID = _cfg.Fields.ProductIDComboBox.SelectedValue, .PurchaseOrderLineID = _cfg.Fields.RelatedPurchaseOrderLineID})
 
         If screenResult.Result <> DialogResult.Cancel Then

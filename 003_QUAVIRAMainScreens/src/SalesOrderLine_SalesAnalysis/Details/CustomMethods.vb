@@ -1,9 +1,9 @@
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Helpers.CSVExportHelper
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Base
+Imports CloudStreet.WinForms.Base
 Imports QUAVIRA.Common.Helpers.CSVExportHelper.Model
-Imports RalnoRo.Reporting
+Imports CloudStreet.Reporting
 Imports QUAVIRA.Main.WinForms.ExtensionMethods
 
 Namespace SalesOrderLine_SalesAnalysis.Details
@@ -11,7 +11,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
     ''' Custom handlers for the sales-line analysis details screen; each returns a cancel, error or
     ''' success result to the base framework.
     ''' </summary>
-    Public Class CustomMethods : Inherits RalnoRo.WinForms.Base.CustomMethods
+    Public Class CustomMethods : Inherits CloudStreet.WinForms.Base.CustomMethods
         Private _cfg As Configuration
 
         ''' <summary>

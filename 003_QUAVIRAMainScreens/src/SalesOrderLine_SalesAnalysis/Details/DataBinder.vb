@@ -1,10 +1,10 @@
 #Region " Directives "
 
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports Security = RalnoRo.WinForms.Security
+Imports Security = CloudStreet.WinForms.Security
 
 #End Region
 

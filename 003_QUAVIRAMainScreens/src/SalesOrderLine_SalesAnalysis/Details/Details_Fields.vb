@@ -1,6 +1,6 @@
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Grids
 
 Namespace SalesOrderLine_SalesAnalysis.Details
 

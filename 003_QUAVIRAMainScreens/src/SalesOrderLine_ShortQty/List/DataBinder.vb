@@ -5,7 +5,7 @@ Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Main.Screens.SalesOrderLine_ShortQty.List.DataSources
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 
 Namespace SalesOrderLine_ShortQty.List
   Public Class DataBinder
@@ -45,7 +45,7 @@ Namespace SalesOrderLine_ShortQty.List
         ' This throws before any columns are added or the grid is touched, so a failed fetch
         ' leaves the grid showing its previous rows.
         If Not DataSources.Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(DataSources.Grid_DATA.CacheItem, False, False)
-        .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
+        .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
         Dim binderData As DataTable = DataSources.Grid_DATA.CacheItem.Data
 
         ' The bookkeeping columns must be added before the error rows are merged below. ItemArray
@@ -102,7 +102,7 @@ Namespace SalesOrderLine_ShortQty.List
 
           Next
           If cantDisplayRowsError.Count > 0 Then
-            RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(
+            CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(
                                   $"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbNewLine & vbNewLine}" &
                                   $"Rows affected:{vbNewLine & vbNewLine}{String.Join(vbNewLine, cantDisplayRowsError.ToArray)}", False)
           End If
@@ -110,15 +110,15 @@ Namespace SalesOrderLine_ShortQty.List
           ' the grid. Rows without an ID always count as shown. For example, 3 error rows with 1
           ' unmatched keeps the button, while 3 rows with 3 unmatched hides it.
           If .Grid.ErrorData.Rows.Count > cantDisplayRowsError.Count Then
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
           Else
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
           End If
           ' Restored error rows are still unsaved changes, so the grid is marked dirty even though
           ' the data was just reloaded.
           .Grid.IsDirty = True
         Else
-          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+          Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
           .Grid.IsDirty = False
         End If
         ' This is cleared so the same failed rows are not merged again on the next refresh.
@@ -141,7 +141,7 @@ Namespace SalesOrderLine_ShortQty.List
 
         ' This stops the value changes below from firing filter events one by one. It is switched
         ' back on only after every control has been set.
-        RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+        CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
         ' On first load every filter starts empty. On later calls the user's current selections
         ' are kept while the lists are reloaded.
@@ -218,10 +218,10 @@ Namespace SalesOrderLine_ShortQty.List
           .ProductCategoryIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data,
                                                ProductCategory.Fields.PRODUCTCATEGORYID,
                                                ProductCategory.Fields.PRODUCTCATEGORYNAME)
-          .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
+          .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
         Else
           .ProductCategoryIDFilterComboBox.SelectedValue = Nothing
-          .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+          .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         End If
 
         '================================================================================================================== .ClientName Filter
@@ -229,14 +229,14 @@ Namespace SalesOrderLine_ShortQty.List
         ProductIDFilterSelector_SetDisplayValue()
         SupplierIDFilterSelector_SetDisplayValue()
 
-        RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+        CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
         ' This runs after events are re-enabled and after all values are set, so the check sees
         ' the final filter state.
         If _cfg.DataBinder.Filters_IsValid Then
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
         Else
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
         End If
 
       End With

@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Controls.Grids
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 
 Namespace SalesOrder_Dispatch.List
     ''' <summary>
@@ -58,7 +58,7 @@ Namespace SalesOrder_Dispatch.List
                     ' filter column means the panel is collapsed, so Expand is highlighted;
                     ' otherwise Collapse is.
                     If e.KeyCode = Keys.F4 Then
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -69,7 +69,7 @@ Namespace SalesOrder_Dispatch.List
                     ' Alt+F and Alt+L act only when the button's current permission is
                     ' ActionAllow. Otherwise the key is swallowed and nothing happens.
                     If e.Alt And e.KeyCode = Keys.F Then
-                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow Then
+                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow Then
 
                             ' Moving focus to the button first raises Leave on the control being
                             ' edited. That lets its range check run before the filter is applied.
@@ -80,7 +80,7 @@ Namespace SalesOrder_Dispatch.List
                         Exit Sub
 
                     ElseIf e.Alt And e.KeyCode = Keys.L Then
-                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow Then
+                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow Then
 
                             .Fields.FilterPanelClearButton.Select()
                             .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
@@ -163,7 +163,7 @@ Namespace SalesOrder_Dispatch.List
             End With
 
         End Sub
-        Friend Sub Grid_RowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+        Friend Sub Grid_RowDoubleClick(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
             With _cfg.Fields
                 ' Double-click opens the dispatch editor only under one of two conditions. Either
@@ -176,7 +176,7 @@ Namespace SalesOrder_Dispatch.List
         ''' <summary>
         ''' This is the child-row equivalent of the rule above, using the line dispatch button.
         ''' </summary>
-        Friend Sub Grid_ChildRowDoubleClick(sender As Object, row As RalnoRo.WinForms.Controls.Grids.GridRow)
+        Friend Sub Grid_ChildRowDoubleClick(sender As Object, row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
             With _cfg.Fields
                 If Fields.Grid_Columns.Child.EditSalesOrderLine_DispatchButton.ControlPermissions.CurrentPermissionType = PermissionType.ActionAllow OrElse (Fields.Grid_Columns.Child.EditSalesOrderLine_DispatchButton.ControlPermissions.CurrentPermissionType = PermissionType.ActionConditional AndAlso Not Fields.Grid_Columns.Child.EditSalesOrderLine_DispatchButton.IsDataAction AndAlso Not Fields.Grid_Columns.Child.EditSalesOrderLine_DispatchButton.ControlPermissions.IsModal) Then Grid_ButtonClick(sender, "GRID_EDITSALESORDERLINE_DISPATCHBUTTON", row)
@@ -255,7 +255,7 @@ Namespace SalesOrder_Dispatch.List
         Public Sub CollapseFilterButton_Click(sender As Object, e As System.EventArgs)
 
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 
         End Sub
         Public Sub ExpandFilterButton_Click(sender As Object, e As System.EventArgs)
@@ -468,13 +468,13 @@ Namespace SalesOrder_Dispatch.List
                         .ScheduledToDateFilterDatePicker.Value = _ScheduledToDateLockValue
                         ' The lock permissions are set back to ActionAllow. This is the same state
                         ' that ResetSuperFilterValues produces.
-                        .DeliveryLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                        .FilterSaleLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                        .DeliveryMethodIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                        .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                        .ClientIDFilterSelector_Button.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                        .ScheduledFromDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                        .ScheduledToDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
+                        .DeliveryLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                        .FilterSaleLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                        .DeliveryMethodIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                        .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                        .ClientIDFilterSelector_Button.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                        .ScheduledFromDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                        .ScheduledToDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
                     Else
                         ' Only the first change from empty to a value takes the snapshot. Later
                         ' keystrokes would otherwise overwrite the saved values with the Nothing
@@ -497,13 +497,13 @@ Namespace SalesOrder_Dispatch.List
                             .ScheduledToDateFilterDatePicker.Value = Nothing
                             ' The filter controls become conditional, but the client selector
                             ' button is denied outright, so no client can be picked while locked.
-                            .DeliveryLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionConditional
-                            .FilterSaleLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionConditional
-                            .DeliveryMethodIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionConditional
-                            .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionConditional
-                            .ClientIDFilterSelector_Button.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionDeny
-                            .ScheduledFromDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionConditional
-                            .ScheduledToDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionConditional
+                            .DeliveryLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionConditional
+                            .FilterSaleLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionConditional
+                            .DeliveryMethodIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionConditional
+                            .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionConditional
+                            .ClientIDFilterSelector_Button.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionDeny
+                            .ScheduledFromDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionConditional
+                            .ScheduledToDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionConditional
                         End If
                     End If
 
@@ -656,13 +656,13 @@ Namespace SalesOrder_Dispatch.List
                 _ClientIDLockValue = Nothing
                 _ScheduledFromDateLockValue = Nothing
                 _ScheduledToDateLockValue = Nothing
-                .DeliveryLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                .FilterSaleLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                .DeliveryMethodIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                .ClientIDFilterSelector_Button.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                .ScheduledFromDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
-                .ScheduledToDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = RalnoRo.WinForms.Security.PermissionType.ActionAllow
+                .DeliveryLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                .FilterSaleLocationIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                .DeliveryMethodIDFilterComboBox.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                .ClientIDFilterSelector.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                .ClientIDFilterSelector_Button.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                .ScheduledFromDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
+                .ScheduledToDateFilterDatePicker.ControlPermissions.SuperFilterLockPermissionType = CloudStreet.WinForms.Security.PermissionType.ActionAllow
             End With
         End Sub
 #End Region

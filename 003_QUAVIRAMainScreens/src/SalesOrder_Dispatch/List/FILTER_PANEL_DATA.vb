@@ -18,7 +18,7 @@ Namespace SalesOrder_Dispatch.List
 
             With fields
 
-                If .DispatchLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Available Then
+                If .DispatchLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Available Then
                     If DispatchLocationID_CACHEITEM Is Nothing Then Return False
                     ' Or does not short-circuit, so CacheExists runs even when the item has
                     ' already expired.
@@ -30,7 +30,7 @@ Namespace SalesOrder_Dispatch.List
                     End If
                 End If
 
-                If .DeliveryLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Available Then
+                If .DeliveryLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Available Then
                     If DeliveryLocationID_CACHEITEM Is Nothing Then Return False
                     If Not Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) Or (DeliveryLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                         DeliveryLocationID_CACHEITEM = Nothing
@@ -38,7 +38,7 @@ Namespace SalesOrder_Dispatch.List
                     End If
                 End If
 
-                If .FilterSaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Available Then
+                If .FilterSaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Available Then
                     If FilterSaleLocationID_CACHEITEM Is Nothing Then Return False
                     ' This filter is checked against Location_CompositeList, not
                     ' Location_SimpleList like the other location filters.
@@ -48,7 +48,7 @@ Namespace SalesOrder_Dispatch.List
                     End If
                 End If
 
-                If .DeliveryMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Available Then
+                If .DeliveryMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Available Then
                     If DeliveryMethodID_CACHEITEM Is Nothing Then Return False
                     If Not DeliveryMethod_List.CacheExists(DeliveryMethodID_CACHEITEM.CacheItemID) Or (DeliveryMethodID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                         DeliveryMethodID_CACHEITEM = Nothing

@@ -1,6 +1,6 @@
 Namespace SalesOrder_Dispatch.List
     Public Class SpawnParameters
-        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+        Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
         ''' <summary>
         ''' Both flags start False, so no spawn-call values apply until the caller sets them.
@@ -10,8 +10,8 @@ Namespace SalesOrder_Dispatch.List
             Me.HasVisibleFilterSpawnCallValue = False
         End Sub
 
-        Public Property HasSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+        Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     End Class
 End Namespace

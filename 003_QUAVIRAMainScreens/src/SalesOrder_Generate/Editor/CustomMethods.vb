@@ -1,15 +1,15 @@
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Settings
 Imports DAL = QUAVIRA.Common.DAL
 
 Namespace SalesOrder_Generate.Editor
 
     Public Class CustomMethods
 
-        Inherits RalnoRo.WinForms.Base.CustomMethods
+        Inherits CloudStreet.WinForms.Base.CustomMethods
 
         Private _cfg As Configuration
 

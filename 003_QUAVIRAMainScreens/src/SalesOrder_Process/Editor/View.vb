@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Layout
-Imports RalnoRo.WinForms.Layout.Views
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Separators
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Layout
+Imports CloudStreet.WinForms.Layout.Views
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Separators
 Namespace SalesOrder_Process.Editor
 ''' <summary>
 ''' Builds the layout for the sales order process screen from the controls held in the

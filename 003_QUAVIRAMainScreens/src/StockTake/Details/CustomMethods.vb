@@ -1,6 +1,6 @@
 Namespace StockTake.Details
     Public Class CustomMethods
-        Inherits RalnoRo.WinForms.Base.CustomMethods
+        Inherits CloudStreet.WinForms.Base.CustomMethods
 
         Private _cfg As Configuration
 
@@ -8,7 +8,7 @@ Namespace StockTake.Details
             _cfg = config
         End Sub
 
-        Friend Function Grid_CellValueChanged(sender As Object, column As RalnoRo.WinForms.Controls.Grids.GridColumn, row As RalnoRo.WinForms.Controls.Grids.GridRow) As QUAVIRA.Common.Structures.ICustomMethodResult
+        Friend Function Grid_CellValueChanged(sender As Object, column As CloudStreet.WinForms.Controls.Grids.GridColumn, row As CloudStreet.WinForms.Controls.Grids.GridRow) As QUAVIRA.Common.Structures.ICustomMethodResult
             With _cfg.Fields
                 ' Edits to other columns change nothing.
                 If column Is .Grid_Columns.ActualItemQty Then

@@ -1,8 +1,8 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports Security = RalnoRo.WinForms.Security
+Imports Security = CloudStreet.WinForms.Security
 
 Namespace StockTake.Details
 Public Class DataBinder

@@ -1,15 +1,15 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.CheckBoxes
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.CheckBoxes
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Interfaces
 Imports QUAVIRA.Common.DAL.Silos
 Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
 

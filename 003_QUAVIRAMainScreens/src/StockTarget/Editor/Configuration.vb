@@ -2,24 +2,24 @@ Imports QUAVIRA.Common
 Imports QUAVIRA.Common.Extensions
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Extensions
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Buttons
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Controls.DateTimePickers
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Extensions
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Controls.DateTimePickers
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Controls.TextBoxes
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos
 
 Namespace StockTarget.Editor
 
     Public Class Configuration
-        Inherits RalnoRo.WinForms.Base.Configuration
+        Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region " Screen construction methods "
 

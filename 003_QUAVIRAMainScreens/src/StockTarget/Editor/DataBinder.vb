@@ -6,11 +6,11 @@ Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Extensions
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Extensions
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Extensions
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
 
 Namespace StockTarget.Editor
 

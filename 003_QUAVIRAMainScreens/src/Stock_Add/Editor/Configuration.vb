@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 
 Namespace Stock_Add.Editor
   Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
     Private _view As QUAVIRA.Main.Screens.Stock_Add.Editor.View
     Private _dataBinder As QUAVIRA.Main.Screens.Stock_Add.Editor.DataBinder
@@ -148,7 +148,7 @@ Namespace Stock_Add.Editor
 
         IsContentShowing = True
 
-        _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Main_Refresh, Nothing)
+        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Main_Refresh, Nothing)
         _businessLogic.RefreshState()
         SelectInitialControl()
 
@@ -190,7 +190,7 @@ Namespace Stock_Add.Editor
     Friend Sub SelectFirstControl()
       ' Starting from the form itself selects its first tab-stop control.
       Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
-      If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then CType(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+      If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then CType(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
     End Sub
 
   End Class

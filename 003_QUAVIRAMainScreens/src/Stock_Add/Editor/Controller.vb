@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Controls.TextBoxes
 
 Namespace Stock_Add.Editor
   ''' <summary>

@@ -1,5 +1,5 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Settings
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 
@@ -73,12 +73,12 @@ Namespace Stock_Add.Editor
 
         ' StockLocationIDComboBox Initialisation
         If .LocationIDComboBox.SelectedValue IsNot Nothing Then
-          .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Active
+          .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Active
           SCREENDATA.StockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Nothing, .LocationIDComboBox.SelectedValue)
           If SCREENDATA.StockLocationIDComboBox_CACHEITEM.Success = False Then Throw New ScreenDataException(SCREENDATA.StockLocationIDComboBox_CACHEITEM)
           .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
         Else
-          .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Inactive
+          .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Inactive
         End If
         If .CurrentStockID IsNot Nothing Then .StockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Movement_CurrentStock_Editor.Fields.STOCKLOCATIONID)
         If .CurrentStockID Is Nothing AndAlso Not _cfg.IsInitialised Then .StockLocationIDComboBox.SelectedValue = _cfg.SpawnParameters.StockLocationID

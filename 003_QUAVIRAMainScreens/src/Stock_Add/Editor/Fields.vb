@@ -1,10 +1,10 @@
-Imports RalnoRo.WinForms.Controls.Labels
-Imports RalnoRo.WinForms.Controls.TextBoxes
-Imports RalnoRo.WinForms.Controls.Buttons
+Imports CloudStreet.WinForms.Controls.Labels
+Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Controls.Buttons
 Imports QUAVIRA.Common.BO
-Imports RalnoRo.WinForms.Controls.ComboBoxes
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace Stock_Add.Editor
 
@@ -13,7 +13,7 @@ Namespace Stock_Add.Editor
     ''' "Stock Control" security group, as do its label and the Save button.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements CloudStreet.WinForms.Interfaces.IFields
 
         Private ReadOnly _cfg As Configuration
 
@@ -88,7 +88,7 @@ Namespace Stock_Add.Editor
             Me.MainSaveButton.ControlPermissions.SecurityGroup = "Stock Control"
 
 
-            Me.LocationIDComboBox = New RalnoRo.WinForms.Controls.ComboBoxes.ComboBox With
+            Me.LocationIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With
             {
                 .Name = "LocationIDComboBox",
                 .IsRequired = True,
@@ -96,7 +96,7 @@ Namespace Stock_Add.Editor
             }
             Me.LocationIDComboBox.ControlPermissions.SecurityGroup = "Stock Control"
             ' Each input sets ReadOnly as its design permission type. Labels only set the group.
-            Me.LocationIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            Me.LocationIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
             ' The trailing "*" in each caption marks the field as required. It has to match
             ' IsRequired on the paired control.
@@ -104,14 +104,14 @@ Namespace Stock_Add.Editor
             Me.LocationIDComboBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
 
 
-            Me.ProductIDComboBox = New RalnoRo.WinForms.Controls.ComboBoxes.ComboBox With
+            Me.ProductIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With
             {
                 .Name = "ProductIDComboBox",
                 .IsRequired = True,
                 .Height = 23
             }
             Me.ProductIDComboBox.ControlPermissions.SecurityGroup = "Stock Control"
-            Me.ProductIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            Me.ProductIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
             Me.ProductIDComboBox_Label = New Label With {.Caption = "Product: *"}
             Me.ProductIDComboBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
@@ -128,7 +128,7 @@ Namespace Stock_Add.Editor
                                                                             .FormatString = "n0",
                                                                             .Height = 23}
             Me.StockQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
-            Me.StockQtyTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            Me.StockQtyTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             Me.StockQtyTextBox_Label = New Label With {.Caption = "Actual Qty: *"}
             Me.StockQtyTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
 
@@ -140,21 +140,21 @@ Namespace Stock_Add.Editor
                                                          .IsMultiLine = True,
                                                          .Height = 23}
             Me.NotesTextBox.ControlPermissions.SecurityGroup = "Stock Control"
-            Me.NotesTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            Me.NotesTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             Me.NotesTextBox_Label = New Label With {.Caption = "Notes: *"}
             Me.NotesTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
 
 
             ' This is a separate combo from the depot selector. It is backed by its own cache
             ' entry in SCREENDATA.
-            Me.StockLocationIDComboBox = New RalnoRo.WinForms.Controls.ComboBoxes.ComboBox With
+            Me.StockLocationIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With
             {
                 .Name = "StockLocationIDComboBox",
                 .IsRequired = True,
                 .Height = 23
             }
             Me.StockLocationIDComboBox.ControlPermissions.SecurityGroup = "Stock Control"
-            Me.StockLocationIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            Me.StockLocationIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 
             Me.StockLocationIDComboBox_Label = New Label With {.Caption = "Stock Location: *"}
             Me.StockLocationIDComboBox_Label.ControlPermissions.SecurityGroup = "Stock Control"

@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Interfaces
+Imports CloudStreet.WinForms.Interfaces
 
 Namespace Stock_Add.Editor
 
@@ -6,7 +6,7 @@ Namespace Stock_Add.Editor
     ''' Preset values supplied when the screen is opened.
     ''' </summary>
     Public Class SpawnParameters
-        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+        Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
         Public Sub New()
 

@@ -1,8 +1,8 @@
 Imports System.ComponentModel
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.Helpers
@@ -130,7 +130,7 @@ Namespace Stock_AgedReport.List
 
                 ' Change events are held back while values and lists are set. This stops handlers
                 ' from reloading data halfway through the rebuild. They are released further down.
-                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
                 ' On first load every filter starts empty or False.
                 If Not _cfg.IsInitialised Then
@@ -214,7 +214,7 @@ Namespace Stock_AgedReport.List
                 End If
                 ProductIDFilterSelector_SetDisplayValue()
 
-                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED

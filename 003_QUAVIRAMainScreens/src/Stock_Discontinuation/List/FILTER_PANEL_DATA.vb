@@ -1,5 +1,5 @@
 Imports QUAVIRA.Common.Helpers.RENNONOR.DataLayer
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Security
 
 Namespace Stock_Discontinuation.List
     Module FILTER_PANEL_DATA

@@ -1,6 +1,6 @@
-Imports RalnoRo.Reporting
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.Reporting
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 

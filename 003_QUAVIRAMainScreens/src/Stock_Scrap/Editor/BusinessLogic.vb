@@ -4,9 +4,9 @@ Option Infer Off
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.Helpers.RENNONOR.DataLayer
 Imports QUAVIRA.Common.Structures
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
 
 Namespace Stock_Scrap.Editor
 
@@ -84,7 +84,7 @@ Namespace Stock_Scrap.Editor
           ' Any text change marks the screen dirty, even if the text goes back to its first value.
           ' No comparison is made here.
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Update)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Update)
         End With
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -99,7 +99,7 @@ Namespace Stock_Scrap.Editor
       Try
         With _cfg.Fields
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Update)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Update)
         End With
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
@@ -113,7 +113,7 @@ Namespace Stock_Scrap.Editor
 #End Region
 
 
-    Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
       With _cfg.Fields
         'Cache Current States
         Dim isDirty As Boolean = _cfg.DataBinder.IsDirty

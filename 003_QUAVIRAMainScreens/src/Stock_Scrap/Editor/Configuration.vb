@@ -3,13 +3,13 @@ Option Infer Off
 
 Imports QUAVIRA.Common.Structures
 
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Enums
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Panels
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Enums
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Security
 
 
 Namespace Stock_Scrap.Editor
@@ -19,7 +19,7 @@ Namespace Stock_Scrap.Editor
   ''' view.
   ''' </summary>
   Public Class Configuration
-    Inherits RalnoRo.WinForms.Base.Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
 
     Public Sub New()
       'PLACE CONFIG VALUES HERE
@@ -129,9 +129,9 @@ Namespace Stock_Scrap.Editor
 
     Public Overrides Sub ShowScreen()
       'SET SCREEN FIELDS TO INITIAL VALUES
-      RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
       SCREENDATA.CacheItem = Nothing
-      RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
       Refresh()
 
       'BIND BUTTONS
@@ -153,7 +153,7 @@ Namespace Stock_Scrap.Editor
         If Not (IsInitialised AndAlso Not _dataBinder.IsDirty) OrElse Not SCREENDATA.IsValid() Then _dataBinder.RefreshControls()
         IsContentShowing = True
 
-        _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.None)
+        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
         ' Runs after the permission pass, because it resets and reapplies the save button's
         ' permission.
         _businessLogic.RefreshState()
@@ -203,7 +203,7 @@ Namespace Stock_Scrap.Editor
     Friend Sub SelectFirstControl()
       ' Starting from the form itself gives focus to its first tab-stop control.
       Screen.SelectNextControl(Screen, True, True, True, True)
-      If TypeOf Screen.ActiveControl Is RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Then DirectCast(Screen.ActiveControl, RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
+      If TypeOf Screen.ActiveControl Is CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Then DirectCast(Screen.ActiveControl, CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox).ResetSelection()
     End Sub
 
 

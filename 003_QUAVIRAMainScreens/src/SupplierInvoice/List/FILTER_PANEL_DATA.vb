@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Models
+Imports CloudStreet.WinForms.Models
 Imports QUAVIRA.Common.Helpers.RENNONOR
 
 Namespace SupplierInvoice.List
@@ -10,7 +10,7 @@ Namespace SupplierInvoice.List
         Public Function IsValid(fields As Fields) As Boolean
             ' Without Granted permission on the currency combo box, its cache is neither checked
             ' nor cleared, and the panel counts as valid.
-            If fields.CurrencyIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Granted Then
+            If fields.CurrencyIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Granted Then
                 If CurrencyID_CACHEITEM Is Nothing Then
                     Return False
                 End If

@@ -1,4 +1,4 @@
-Imports RalnoRo.WinForms.Models
+Imports CloudStreet.WinForms.Models
 Imports QUAVIRA.Common.Helpers.RENNONOR
 
 Namespace SupplierInvoice.List

@@ -1,7 +1,7 @@
 Namespace SupplierInvoice.List
 
     Public Class SpawnParameters
-        Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
+        Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
         ''' <summary>
         ''' A new instance reports neither flag until a caller sets them.
@@ -11,8 +11,8 @@ Namespace SupplierInvoice.List
             HasVisibleFilterSpawnCallValue = False
         End Sub
 
-        Public Property HasSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+        Public Property HasSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     End Class
 

@@ -5,11 +5,11 @@ Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Main
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.DropDowns
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.DropDowns
+Imports CloudStreet.WinForms.Helpers
 
 Namespace SupplierInvoice_Allocation.List
 Public Class DataBinder

@@ -1,10 +1,10 @@
 Imports QUAVIRA.Common.Enums
 Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
 
 Namespace SupplierPriceImport.Details
 ''' <summary>

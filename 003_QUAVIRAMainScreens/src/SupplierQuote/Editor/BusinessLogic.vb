@@ -1,15 +1,15 @@
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.DAL.Domains
 Imports QUAVIRA.Common.Structures.ScreenDatas
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Security
-Imports RalnoRo.WinForms.Structures
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Structures
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Layout.Screens
 Imports QUAVIRA.Main.DAL
-Imports RalnoRo.WinForms.Helpers
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.DAL.Framework
 
 Namespace SupplierQuote.Editor

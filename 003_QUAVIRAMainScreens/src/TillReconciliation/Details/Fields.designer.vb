@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Controls
-Imports RalnoRo.WinForms.Controls.Grid
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Layout.Tabs
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Controls
+Imports CloudStreet.WinForms.Controls.Grid
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Layout.Tabs
+Imports CloudStreet.WinForms.Settings
 
 Namespace TillReconciliation.Details
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
     Private ReadOnly _cfg As Configuration
 
@@ -107,7 +107,7 @@ Public Class Fields
         CardExpectedBalanceTextBox.Name = "CardExpectedBalanceTextBox"
         CardExpectedBalanceTextBox.FormatString = "c2"
         CardExpectedBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CardExpectedBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CardExpectedBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CardReceiptsTextBox
@@ -118,7 +118,7 @@ Public Class Fields
         CardReceiptsTextBox.Name = "CardReceiptsTextBox"
         CardReceiptsTextBox.FormatString = "c2"
         CardReceiptsTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CardReceiptsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CardReceiptsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CardsActualBalanceTextBox
@@ -132,7 +132,7 @@ Public Class Fields
         CardsActualBalanceTextBox.MinValue = -1000000000000D
         CardsActualBalanceTextBox.MaxValue = 1000000000000D
         CardsActualBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CardsActualBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        CardsActualBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         '
         'CardsWriteOffTextBox
@@ -143,7 +143,7 @@ Public Class Fields
         CardsWriteOffTextBox.Name = "CardsWriteOffTextBox"
         CardsWriteOffTextBox.FormatString = "c2"
         CardsWriteOffTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CardsWriteOffTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CardsWriteOffTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CashActualBalanceTextBox
@@ -158,7 +158,7 @@ Public Class Fields
         CashActualBalanceTextBox.MinValue = -1000000000000D
         CashActualBalanceTextBox.MaxValue = 1000000000000D
         CashActualBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashActualBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        CashActualBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         CashActualBalanceTextBox_Label = New Labels.Label
         CashActualBalanceTextBox_Label.Caption = "Actual Closing Balance: *"
@@ -177,7 +177,7 @@ Public Class Fields
         CashBankedTextBox.MinValue = -1000000000000D
         CashBankedTextBox.MaxValue = 1000000000000D
         CashBankedTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashBankedTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        CashBankedTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         CashBankedTextBox_Label = New Labels.Label
         CashBankedTextBox_Label.Caption = "Cash / Cheques To Bank: *"
@@ -191,7 +191,7 @@ Public Class Fields
         CashExpectedBalanceTextBox.Name = "CashExpectedBalanceTextBox"
         CashExpectedBalanceTextBox.FormatString = "c2"
         CashExpectedBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashExpectedBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CashExpectedBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CashExpectedBalanceTextBox_Label
@@ -210,7 +210,7 @@ Public Class Fields
         CashFloatBalanceTextBox.Name = "CashFloatBalanceTextBox"
         CashFloatBalanceTextBox.FormatString = "c2"
         CashFloatBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashFloatBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CashFloatBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         CashFloatBalanceTextBox_Label = New Labels.Label
         CashFloatBalanceTextBox_Label.Caption = "Till Float Balance:"
@@ -228,7 +228,7 @@ Public Class Fields
         CashFromSafeTextBox.MinValue = 0.0
         CashFromSafeTextBox.MaxValue = 1000000000000D
         CashFromSafeTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashFromSafeTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        CashFromSafeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         '
         'CashFromSafeTextBox_Label
@@ -247,7 +247,7 @@ Public Class Fields
         CashOpeningBalanceTextBox.Name = "CashOpeningBalanceTextBox"
         CashOpeningBalanceTextBox.FormatString = "c2"
         CashOpeningBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashOpeningBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CashOpeningBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CashOpeningBalanceTextBox_Label
@@ -266,7 +266,7 @@ Public Class Fields
         CashReceiptsTextBox.Name = "CashReceiptsTextBox"
         CashReceiptsTextBox.FormatString = "c2"
         CashReceiptsTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashReceiptsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CashReceiptsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CashReceiptsTextBox_Label
@@ -288,7 +288,7 @@ Public Class Fields
         CashSpentTextBox.MinValue = 0.0
         CashSpentTextBox.MaxValue = 1000000000000D
         CashSpentTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashSpentTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        CashSpentTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         '
         'CashSpentTextBox_Label
@@ -310,7 +310,7 @@ Public Class Fields
         CashToSafeTextBox.MinValue = 0.0
         CashToSafeTextBox.MaxValue = 1000000000000D
         CashToSafeTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashToSafeTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        CashToSafeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         '
         'CashToSafeTextBox_Label
@@ -329,7 +329,7 @@ Public Class Fields
         CashWriteOffTextBox.Name = "CashWriteOffTextBox"
         CashWriteOffTextBox.FormatString = "c2"
         CashWriteOffTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        CashWriteOffTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        CashWriteOffTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'CashWriteOffTextBox_Label
@@ -348,7 +348,7 @@ Public Class Fields
         ChequeReceiptsTextBox.Name = "ChequeReceiptsTextBox"
         ChequeReceiptsTextBox.FormatString = "c2"
         ChequeReceiptsTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequeReceiptsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        ChequeReceiptsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
 
         '
@@ -372,7 +372,7 @@ Public Class Fields
         ChequesActualBalanceTextBox.MinValue = 0.0
         ChequesActualBalanceTextBox.MaxValue = 1000000000000D
         ChequesActualBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequesActualBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        ChequesActualBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
         '
         'ChequesBankedTextBox
@@ -386,7 +386,7 @@ Public Class Fields
         ChequesBankedTextBox.MinValue = 0.0
         ChequesBankedTextBox.MaxValue = 1000000000000D
         ChequesBankedTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequesBankedTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        ChequesBankedTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
 
         '
@@ -397,7 +397,7 @@ Public Class Fields
         ChequesExpectedBalanceTextBox.Name = "ChequesExpectedBalanceTextBox"
         ChequesExpectedBalanceTextBox.FormatString = "c2"
         ChequesExpectedBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequesExpectedBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        ChequesExpectedBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
 
         '
@@ -418,7 +418,7 @@ Public Class Fields
         ChequesFloatBalanceTextBox.Name = "ChequesFloatBalanceTextBox"
         ChequesFloatBalanceTextBox.FormatString = "c2"
         ChequesFloatBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequesFloatBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        ChequesFloatBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'ChequesOpeningBalanceTextBox
@@ -429,7 +429,7 @@ Public Class Fields
         ChequesOpeningBalanceTextBox.Name = "ChequesOpeningBalanceTextBox"
         ChequesOpeningBalanceTextBox.FormatString = "c2"
         ChequesOpeningBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequesOpeningBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        ChequesOpeningBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'ChequesOpeningBalanceTextBox_Label
@@ -448,7 +448,7 @@ Public Class Fields
         ChequesWriteOffTextBox.Name = "ChequesWriteOffTextBox"
         ChequesWriteOffTextBox.FormatString = "c2"
         ChequesWriteOffTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ChequesWriteOffTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        ChequesWriteOffTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
 
         '
@@ -461,7 +461,7 @@ Public Class Fields
         NotesTextBox.MaxLength = 250000
         NotesTextBox.IsMultiLine = True
         NotesTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        NotesTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+        NotesTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
 
 
         '
@@ -480,7 +480,7 @@ Public Class Fields
         SafeFloatBalanceTextBox.Name = "SafeFloatBalanceTextBox"
         SafeFloatBalanceTextBox.FormatString = "c2"
         SafeFloatBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        SafeFloatBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        SafeFloatBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
         '
         'SafeFloatBalanceTextBox_Label
         '
@@ -497,7 +497,7 @@ Public Class Fields
         SafeOpeningBalanceTextBox.Name = "SafeOpeningBalanceTextBox"
         SafeOpeningBalanceTextBox.FormatString = "c2"
         SafeOpeningBalanceTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        SafeOpeningBalanceTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        SafeOpeningBalanceTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
         '
         'SafeOpeningBalanceTextBox_Label
         '
@@ -514,7 +514,7 @@ Public Class Fields
         AddedDateTimeTextBox.Name = "AddedDateTimeTextBox"
         AddedDateTimeTextBox.FormatString = "dd MMM yyyy HH:mm"
         AddedDateTimeTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        AddedDateTimeTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        AddedDateTimeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         AddedDateTimeTextBox_Label = New Labels.Label
         AddedDateTimeTextBox_Label.Caption = "Till Reconcilliation Date:"
@@ -529,7 +529,7 @@ Public Class Fields
         ConfirmedDateTimeTextBox.Name = "ConfirmedDateTimeTextBox"
         ConfirmedDateTimeTextBox.FormatString = "dd MMM yyyy HH:mm"
         ConfirmedDateTimeTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        ConfirmedDateTimeTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        ConfirmedDateTimeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         ConfirmedDateTimeTextBox_Label = New Labels.Label
         ConfirmedDateTimeTextBox_Label.Caption = "Confirmed Date:"
@@ -544,7 +544,7 @@ Public Class Fields
         LocationNameTextBox.Height = 23
         LocationNameTextBox.Name = "LocationNameTextBox"
         LocationNameTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        LocationNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        LocationNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         LocationNameTextBox_Label = New Labels.Label
         LocationNameTextBox_Label.Caption = "Depot:"
@@ -559,7 +559,7 @@ Public Class Fields
         PrevDateTimeTextBox.Name = "PrevDateTimeTextBox"
         PrevDateTimeTextBox.FormatString = "dd MMM yyyy HH:mm"
         PrevDateTimeTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        PrevDateTimeTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        PrevDateTimeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         PrevDateTimeTextBox_Label = New Labels.Label
         PrevDateTimeTextBox_Label.Caption = "Prev Reconciliation Date:"
@@ -574,7 +574,7 @@ Public Class Fields
         TotalReceiptsTextBox.Name = "TotalReceiptsTextBox"
         TotalReceiptsTextBox.FormatString = "c2"
         TotalReceiptsTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        TotalReceiptsTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        TotalReceiptsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'TotalReceiptsTextBox_Label
@@ -593,7 +593,7 @@ Public Class Fields
         TotalSalesTextBox.Name = "TotalSalesTextBox"
         TotalSalesTextBox.FormatString = "c2"
         TotalSalesTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        TotalSalesTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        TotalSalesTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'TotalSalesTextBox_Label
@@ -612,7 +612,7 @@ Public Class Fields
         VouchersRedeemedTextBox.Name = "VouchersRedeemedTextBox"
         VouchersRedeemedTextBox.FormatString = "c2"
         VouchersRedeemedTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        VouchersRedeemedTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        VouchersRedeemedTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
         '
         'VouchersRedeemedTextBox_Label
@@ -631,7 +631,7 @@ Public Class Fields
         VouchersSoldTextBox.Name = "VouchersSoldTextBox"
         VouchersSoldTextBox.FormatString = "c2"
         VouchersSoldTextBox.ControlPermissions.SecurityGroup = "Till Reconciliation"
-        VouchersSoldTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
+        VouchersSoldTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
 
 
         '
@@ -652,14 +652,14 @@ Public Class Fields
 
 
 
-    Public Property ConfirmedByUID() As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.ConfirmedByUID
+    Public Property ConfirmedByUID() As Integer? Implements CloudStreet.WinForms.Interfaces.IFields.ConfirmedByUID
     Public Property SubtitleText() As String
-    Public Property TillReconciliationID() As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.PrimaryID
+    Public Property TillReconciliationID() As Integer? Implements CloudStreet.WinForms.Interfaces.IFields.PrimaryID
 
-    Public Property HeaderPanelTitleLabel() As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Public Property HeaderPanelSubTitleLabel() As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel() As Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID() As Integer? = 311 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property HeaderPanelTitleLabel() As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel() As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel() As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property AppScreenID() As Integer? = 311 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
 
     '--------------------------- TAb Strip -------------------------''
     Public Property Tabs As TabStrip

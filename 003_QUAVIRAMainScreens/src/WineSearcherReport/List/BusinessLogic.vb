@@ -1,10 +1,10 @@
-Imports RalnoRo.Reporting.Helpers
-Imports RalnoRo.WinForms.Base
-Imports RalnoRo.WinForms.Constants
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Interfaces
-Imports RalnoRo.WinForms.Layout.Screens
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.Reporting.Helpers
+Imports CloudStreet.WinForms.Base
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Interfaces
+Imports CloudStreet.WinForms.Layout.Screens
+Imports CloudStreet.WinForms.Security
 Imports System.Windows.Forms
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
@@ -12,8 +12,8 @@ Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Reports
 Imports QUAVIRA.Common.Reports.WineSearcher.Excel
 Imports Selector = QUAVIRA.Main.Screens.Product.Selector
-Imports SETTINGS = RalnoRo.WinForms.Settings
-Imports RalnoRo.WinForms.Extensions
+Imports SETTINGS = CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Extensions
 
 Namespace WineSearcherReport.List
 
@@ -240,7 +240,7 @@ Namespace WineSearcherReport.List
             App.MainForm.CollapseFilterPanel(Me._cfg.IsContentShowing)
             ' After collapsing, focus moves to the content panel. This assumes the panel is a
             ' TableLayoutPanel with at least one control.
-            Me._cfg.SelectNextControl(CType(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
+            Me._cfg.SelectNextControl(CType(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
 
         End Sub
 

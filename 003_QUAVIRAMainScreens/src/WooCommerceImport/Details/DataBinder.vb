@@ -1,13 +1,13 @@
-Imports RalnoRo.WinForms
-Imports RalnoRo.WinForms.Controls.Base
-Imports RalnoRo.WinForms.Controls.Grids
-Imports RalnoRo.WinForms.Extensions
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports CloudStreet.WinForms
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Extensions
+Imports CloudStreet.WinForms.Helpers
+Imports CloudStreet.WinForms.Security
 Imports QUAVIRA.Common.DAL.Framework
 Imports QUAVIRA.Common.DAL.Silos.CustomQueries
 Imports QUAVIRA.Common.Helpers
-Imports RalnoRo.WinForms.Settings
+Imports CloudStreet.WinForms.Settings
 
 Namespace WooCommerceImport.Details
 ''' <summary>
