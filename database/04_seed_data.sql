@@ -1,0 +1,101 @@
+-- Seed rows the program assumes: the Config row, the current version, security groups and the
+-- permissions of roles 1 (Admin) and 8 (System), Client 1 Anonymous, Supplier 4 and Producer 1, the
+-- e-mail and security web service RemoteServer rows, the first administrator and the scheduler.
+-- Existing rows are left alone, so this runs again safely.
+
+-- The program's version check (Helpers/VersionHelper.vb) compares Major, Minor and Revision of the
+-- QUAVIRA.Common assembly with MAJORVERSION, MINORVERSION and BUILDVERSION: the build gives 1.0.0.0.
+INSERT INTO currentversion (currentversionid, majorversion, minorversion, buildversion)
+VALUES (1, 1, 0, 0) ON CONFLICT DO NOTHING;
+
+INSERT INTO config (configid, appid, appnamespace, databaseid, companyname, reporttitle, downloadurl,
+  alertemailaddress, smsalertemailaddress, testemailaddress, purchaseorderemailcc,
+  bankdetailstext, companyfootertext, wwagencybankdetailstext, wwagencycompanyfootertext,
+  applicationcolor, criticalstocklevelpercent, rrpmargin, maxtimerintervalmins, sessionlogouthours,
+  sessionlogoutinactivitymins, timersleepinactivitymins, scheduledispatchwarningdays,
+  passwordminlength, passwordmaxlength, passwordmaxchangesperday, passwordresetrequestexpirymins,
+  verifyrequestexpirymins, twofactoraccesscodeexpirymins, twofactorexpirydays,
+  sqltimeoutalertcount, sqltimeoutelevatecount, defaultazurelevelname, elevatedazurelevelname,
+  woocommerceimporthours, woocommerceimporttimeout)
+VALUES (1, 1, 'QUAVIRA', 6, 'QUAVIRA Wine Merchants', 'QUAVIRA', 'http://localhost/quavira/download',
+  'alerts@quavira.example', 'sms@quavira.example', 'test@quavira.example', 'purchasing@quavira.example',
+  'Bank: Example Bank, Sort code 00-00-00, Account 00000000', 'QUAVIRA Wine Merchants',
+  'Bank: Example Bank, Sort code 00-00-00, Account 00000001', 'QUAVIRA Wine Agency',
+  -14774017, 20, 30, 5, 12,
+  60, 15, 3,
+  8, 50, 5, 60,
+  1440, 10, 30,
+  5, 10, 'S0', 'S3',
+  24, 100)
+ON CONFLICT DO NOTHING;
+
+INSERT INTO remoteserver (remoteserverid, servertypeid, remoteservername, servername, displayname, username, loginpassword, port, issecure, emailsignature)
+VALUES (1, 3, 'Main Email', '127.0.0.1', 'QUAVIRA', 'quavira@quavira.example', NULL, 25, false, 'QUAVIRA Wine Merchants'),
+       (6, 5, 'Security Web Service', 'securityservice.example', 'QUAVIRA Security', NULL, NULL, 443, true, NULL)
+ON CONFLICT DO NOTHING;
+
+INSERT INTO dbscheduler (schedulerid, schedulername, schedulerservername, databaseid)
+VALUES (1, 'Job Manager Service', 'localhost', 6) ON CONFLICT DO NOTHING;
+
+INSERT INTO dbsecuritygroup (securitygroupid, securitygroupname, adminname, dbmenusectionid, issystem, isuniversalfullaccess, isuserconfigurable) VALUES
+  (1, 'Addresses', 'ADDRESSES', 24, false, false, true),
+  (76, 'Admin', 'ADMIN', 20, false, false, false),
+  (2, 'Client Types', 'CLIENT_TYPES', 21, false, false, true),
+  (3, 'Clients', 'CLIENTS', 24, false, false, true),
+  (4, 'Colours', 'COLOURS', 21, false, false, true),
+  (5, 'Contact Log', 'CONTACT_LOG', 24, false, false, true),
+  (6, 'Contacts', 'CONTACTS', 24, false, false, true),
+  (7, 'Currencies', 'CURRENCIES', 21, false, false, true),
+  (8, 'Deliveries', 'DELIVERIES', 23, false, false, true),
+  (9, 'Delivery Methods', 'DELIVERY_METHODS', 21, false, false, true),
+  (10, 'Depots', 'DEPOTS', 23, false, false, true),
+  (11, 'Discontinue Stock', 'DISCONTINUE_STOCK', 23, false, false, true),
+  (12, 'Excise Codes', 'EXCISE_CODES', 21, false, false, true),
+  (13, 'Geo Tree', 'GEO_TREE', 21, false, false, true),
+  (14, 'Investment Stock', 'INVESTMENT_STOCK', 22, false, false, true),
+  (15, 'Pick Lists', 'PICK_LISTS', 23, false, false, true),
+  (16, 'Producers', 'PRODUCERS', 21, false, false, true),
+  (17, 'Product Prices', 'PRODUCT_PRICES', 24, false, false, true),
+  (18, 'Product Selection', 'PRODUCT_SELECTION', 21, false, false, true),
+  (19, 'Product Tags', 'PRODUCT_TAGS', 21, false, false, true),
+  (20, 'Product Types', 'PRODUCT_TYPES', 21, false, false, true),
+  (21, 'Products', 'PRODUCTS', 21, false, false, true),
+  (22, 'Purchases', 'PURCHASES', 23, false, false, true),
+  (23, 'Sage Export', 'SAGE_EXPORT', 22, false, false, true),
+  (24, 'Sales', 'SALES', 24, false, false, true),
+  (25, 'Sales Receipt Date', 'SALES_RECEIPT_DATE', 22, false, false, true),
+  (26, 'Stock Control', 'STOCK_CONTROL', 23, false, false, true),
+  (27, 'Stock Locations', 'STOCK_LOCATIONS', 23, false, false, true),
+  (28, 'Supplier Invoices', 'SUPPLIER_INVOICES', 22, false, false, true),
+  (29, 'Supplier Prices', 'SUPPLIER_PRICES', 23, false, false, true),
+  (30, 'Supplier Types', 'SUPPLIER_TYPES', 21, false, false, true),
+  (31, 'Suppliers', 'SUPPLIERS', 23, false, false, true),
+  (74, 'System', 'SYSTEM', 20, true, false, false),
+  (32, 'Till Reconciliation', 'TILL_RECONCILIATION', 22, false, false, true),
+  (33, 'Titles', 'TITLES', 21, false, false, true),
+  (75, 'Universal Full Access', 'UNIVERSAL_FULL_ACCESS', 20, false, true, false),
+  (34, 'VAT Rates', 'VAT_RATES', 21, false, false, true),
+  (35, 'VAT Types', 'VAT_TYPES', 21, false, false, true),
+  (36, 'Varieties', 'VARIETIES', 21, false, false, true),
+  (37, 'WooCommerce Sync', 'WOOCOMMERCE_SYNC', 25, false, false, true)
+ON CONFLICT DO NOTHING;
+
+-- Roles 1 (Admin) and 8 (System) have full access to every group.
+INSERT INTO dbuserrolesecurity (userroleid, securitygroupid, permissiontypeid)
+SELECT r.userroleid, g.securitygroupid, 1
+FROM dbuserrole r CROSS JOIN dbsecuritygroup g
+WHERE r.userroleid IN (1, 8)
+ON CONFLICT DO NOTHING;
+
+-- The first administrator. Its first password is temporary (ISTEMPORARYPASSWORD): the program asks
+-- for a new one after the first login. Its login role QUAVIRA_admin is made in 90_grants.sql.
+INSERT INTO dbuser (dbuserid, username, displayname, emailaddress, userinitials, userroleid,
+  istemporarypassword, temporarypassword, passworddatetime)
+VALUES (1, 'admin', 'Administrator', 'admin@quavira.example', 'ADM', 1, true, 'Quavira-Admin-1', localtimestamp)
+ON CONFLICT DO NOTHING;
+
+INSERT INTO client (clientid, clientname, clientshortname, clienttypeid, isactive, isallowedsales)
+VALUES (1, 'Anonymous', 'Anonymous', 1, true, true) ON CONFLICT DO NOTHING;
+INSERT INTO producer (producerid, producername) VALUES (1, 'OUR') ON CONFLICT DO NOTHING;
+INSERT INTO supplier (supplierid, suppliername, suppliershortname, isactive)
+VALUES (4, 'QUAVIRA Internal', 'Internal', true) ON CONFLICT DO NOTHING;

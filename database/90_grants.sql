@@ -1,0 +1,29 @@
+-- Sets the identity counters past the seeded keys, grants the program's group role its rights, and
+-- makes a login role QUAVIRA_<user name> for every active user that has none yet, with the user's
+-- temporary password (DESIGN.md section 3). Safe to run again: existing login roles keep their password.
+SET client_min_messages = warning;
+DO $$
+DECLARE t record;
+BEGIN
+  FOR t IN SELECT c.table_name, c.column_name FROM information_schema.columns c
+           WHERE c.table_schema = 'dbo' AND c.is_identity = 'YES' LOOP
+    EXECUTE format('SELECT setval(pg_get_serial_sequence(%L, %L), greatest(coalesce((SELECT max(%I) FROM %I), 0), 1), (SELECT max(%I) FROM %I) IS NOT NULL)',
+                   'dbo.' || t.table_name, t.column_name, t.column_name, t.table_name, t.column_name, t.table_name);
+  END LOOP;
+END $$;
+
+GRANT CONNECT ON DATABASE "QUAVIRA" TO quavira_users;
+GRANT USAGE ON SCHEMA dbo TO quavira_users;
+GRANT SELECT, INSERT, UPDATE, DELETE, TRUNCATE ON ALL TABLES IN SCHEMA dbo TO quavira_users;
+GRANT USAGE, SELECT, UPDATE ON ALL SEQUENCES IN SCHEMA dbo TO quavira_users;
+GRANT EXECUTE ON ALL FUNCTIONS IN SCHEMA dbo TO quavira_users;
+
+DO $$
+DECLARE u record;
+BEGIN
+  FOR u IN SELECT username, temporarypassword FROM dbuser
+           WHERE isactive AND temporarypassword IS NOT NULL
+             AND NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = 'QUAVIRA_' || dbuser.username) LOOP
+    EXECUTE format('CREATE ROLE %I LOGIN PASSWORD %L IN ROLE quavira_users', 'QUAVIRA_' || u.username, u.temporarypassword);
+  END LOOP;
+END $$;
