@@ -99,3 +99,15 @@ VALUES (1, 'Anonymous', 'Anonymous', 1, true, true) ON CONFLICT DO NOTHING;
 INSERT INTO producer (producerid, producername) VALUES (1, 'OUR') ON CONFLICT DO NOTHING;
 INSERT INTO supplier (supplierid, suppliername, suppliershortname, isactive)
 VALUES (4, 'QUAVIRA Internal', 'Internal', true) ON CONFLICT DO NOTHING;
+
+INSERT INTO dayofweek (dayofweekid, dayofweekname) VALUES
+  (1, 'Monday'), (2, 'Tuesday'), (3, 'Wednesday'), (4, 'Thursday'), (5, 'Friday'), (6, 'Saturday'), (7, 'Sunday')
+ON CONFLICT DO NOTHING;
+INSERT INTO hourofday (hourofdayid, hourofdayname)
+SELECT h, lpad(h::text, 2, '0') || ':00' FROM generate_series(0, 23) h ON CONFLICT DO NOTHING;
+
+-- The overnight jobs of this database (6) run from the Job Manager Service's scheduler each night.
+INSERT INTO dbschedule (schedulename, schedulerid, jobid, hourofdayid, nextrundatetime)
+SELECT j.jobdisplayname, 1, j.jobid, 2, current_date + 1 + interval '2 hours'
+FROM dbschedulejob j
+WHERE j.jobid IN (1949, 1612, 1614, 1616) AND NOT EXISTS (SELECT 1 FROM dbschedule s WHERE s.jobid = j.jobid);
