@@ -111,3 +111,11 @@ INSERT INTO dbschedule (schedulename, schedulerid, jobid, hourofdayid, nextrunda
 SELECT j.jobdisplayname, 1, j.jobid, 2, current_date + 1 + interval '2 hours'
 FROM dbschedulejob j
 WHERE j.jobid IN (1949, 1612, 1614, 1616) AND NOT EXISTS (SELECT 1 FROM dbschedule s WHERE s.jobid = j.jobid);
+
+-- A database backup job (BakBackup, operation sub type 30) for this database, run on request.
+INSERT INTO dbschedulejobdef (jobdefid, jobname, jobdisplayname, operationsubtypeid)
+VALUES (900, 'BackupDatabase', 'Backup Database', 30) ON CONFLICT DO NOTHING;
+INSERT INTO dbschedulejob (jobid, jobdefid, databaseid, jobname, jobdisplayname, operationsubtypeid, isimmediate,
+  backupfilefolder, todatabasename)
+VALUES (9000, 900, 6, 'BackupDatabasejhzx0qn7udWW', 'Backup Database', 30, false, '/var/tmp/quavira-backups', 'QUAVIRA')
+ON CONFLICT DO NOTHING;

@@ -10,7 +10,7 @@ BEGIN
     RAISE EXCEPTION '*A backup file path is required';
   END IF;
   EXECUTE format('COPY (SELECT 1) TO PROGRAM %L',
-    format('pg_dump --format=custom --no-owner --file=%s %s', quote_literal(p_backupfilepath), quote_literal(current_database())));
+    format('pg_dump --format=custom --no-owner --file=%s %s && chmod 644 %s', quote_literal(p_backupfilepath), quote_literal(current_database()), quote_literal(p_backupfilepath)));
   SELECT (pg_stat_file(p_backupfilepath)).size INTO v_size;
   UPDATE config SET backupdatetime = localtimestamp;
   RAISE NOTICE 'Database % backed up to % (% bytes)', current_database(), p_backupfilepath, v_size;
