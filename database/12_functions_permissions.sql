@@ -592,9 +592,10 @@ DECLARE m record;
 BEGIN
   FOR m IN SELECT p.rolname AS login, r.sqlrolename FROM dbuser u JOIN dbuserrole r ON r.userroleid = u.userroleid
            JOIN pg_roles p ON lower(p.rolname) = lower('QUAVIRA_' || u.username)
-           WHERE u.isactive AND EXISTS (SELECT 1 FROM pg_roles q WHERE q.rolname = r.sqlrolename) LOOP
+           WHERE u.isactive AND EXISTS (SELECT 1 FROM pg_roles q WHERE q.rolname = r.sqlrolename)
+             AND NOT EXISTS (SELECT 1 FROM pg_auth_members a JOIN pg_roles g ON g.oid = a.roleid
+                             WHERE a.member = p.oid AND g.rolname = r.sqlrolename) LOOP
     EXECUTE format('GRANT %I TO %I', m.sqlrolename, m.login);
-    EXECUTE format('GRANT quavira_users TO %I', m.login);
     RAISE NOTICE 'GRANT % TO %', m.sqlrolename, m.login;
   END LOOP;
 END $$;

@@ -18,12 +18,22 @@ GRANT SELECT, INSERT, UPDATE, DELETE, TRUNCATE ON ALL TABLES IN SCHEMA dbo TO qu
 GRANT USAGE, SELECT, UPDATE ON ALL SEQUENCES IN SCHEMA dbo TO quavira_users;
 GRANT EXECUTE ON ALL FUNCTIONS IN SCHEMA dbo TO quavira_users;
 
+-- Each user role's SQL role (DBUserRole.SQLROLENAME) holds the program's rights through quavira_users.
+DO $$
+DECLARE r record;
+BEGIN
+  FOR r IN SELECT sqlrolename FROM dbuserrole WHERE sqlrolename IS NOT NULL
+             AND NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = dbuserrole.sqlrolename) LOOP
+    EXECUTE format('CREATE ROLE %I NOLOGIN IN ROLE quavira_users', r.sqlrolename);
+  END LOOP;
+END $$;
+
 DO $$
 DECLARE u record;
 BEGIN
-  FOR u IN SELECT username, temporarypassword FROM dbuser
-           WHERE isactive AND temporarypassword IS NOT NULL
-             AND NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = 'QUAVIRA_' || dbuser.username) LOOP
-    EXECUTE format('CREATE ROLE %I LOGIN PASSWORD %L IN ROLE quavira_users', 'QUAVIRA_' || u.username, u.temporarypassword);
+  FOR u IN SELECT d.username, d.temporarypassword, r.sqlrolename FROM dbuser d JOIN dbuserrole r ON r.userroleid = d.userroleid
+           WHERE d.isactive AND d.temporarypassword IS NOT NULL
+             AND NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = 'QUAVIRA_' || d.username) LOOP
+    EXECUTE format('CREATE ROLE %I LOGIN PASSWORD %L IN ROLE quavira_users, %I', 'QUAVIRA_' || u.username, u.temporarypassword, u.sqlrolename);
   END LOOP;
 END $$;
