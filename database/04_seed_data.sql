@@ -119,3 +119,27 @@ INSERT INTO dbschedulejob (jobid, jobdefid, databaseid, jobname, jobdisplayname,
   backupfilefolder, todatabasename)
 VALUES (9000, 900, 6, 'BackupDatabasejhzx0qn7udWW', 'Backup Database', 30, false, '/var/tmp/quavira-backups', 'QUAVIRA')
 ON CONFLICT DO NOTHING;
+
+-- Flags of the fixed look-ups, and the first rows of the editable ones.
+UPDATE paymentmethod SET isnonvoucher = paymentmethodid <> 5,
+  isinsertable = paymentmethodid NOT IN (6, 8),
+  isprocess = paymentmethodid IN (1, 2, 3, 4, 5, 7)
+WHERE isnonvoucher IS NULL;
+UPDATE deliverycosttype SET isitemcost = deliverycosttypeid = 1, isbatchcost = deliverycosttypeid = 2,
+  isbandcost = deliverycosttypeid = 3, isflatcost = deliverycosttypeid = 4 WHERE isitemcost IS NULL;
+UPDATE directdebitscheduletype SET isdirectdebit = directdebitscheduletypeid <> 5, isnotcomposite = true WHERE isdirectdebit IS NULL;
+UPDATE bondedpicklisttype SET hasclient = bondedpicklisttypeid IN (5, 6, 7, 8),
+  hastolocation = bondedpicklisttypeid IN (1, 5, 9) WHERE hasclient IS NULL;
+UPDATE purchaseorderstatus SET isuseroption = orderstatusid IN (1, 4, 8, 11);
+UPDATE vattype SET sortorder = vattypeid WHERE sortorder IS NULL;
+UPDATE producttype SET sortorder = producttypeid, isstockitem = producttypeid <> 4 WHERE sortorder IS NULL;
+
+INSERT INTO title (titleid, titlename) VALUES (1, 'Mr'), (2, 'Mrs'), (3, 'Miss'), (4, 'Ms'), (5, 'Dr')
+ON CONFLICT DO NOTHING;
+INSERT INTO currency (currencyid, currencycode, currencyname, exchangerate, sagecurrency)
+VALUES (1, 'GBP', 'Pound Sterling', 1, 1), (2, 'EUR', 'Euro', 1.15, 2), (3, 'USD', 'US Dollar', 1.25, 3)
+ON CONFLICT DO NOTHING;
+INSERT INTO creditfromtype (creditfromtypeid, creditfromtypename) VALUES (1, 'Invoice Date'), (2, 'Month End')
+ON CONFLICT DO NOTHING;
+INSERT INTO deliveryservicelevel (deliveryservicelevelid, deliveryservicelevelname) VALUES (1, 'Standard'), (2, 'Next Day')
+ON CONFLICT DO NOTHING;
