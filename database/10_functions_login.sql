@@ -8,8 +8,8 @@ LANGUAGE sql STABLE AS $$
   FROM dbprocdata WHERE p_procid IS NULL OR procid = p_procid ORDER BY procid
 $$;
 
--- The single Config row.
-CREATE FUNCTION usp_system_getconfig()
+-- The single Config row (the DAL sends no parameter; a ConfigID, if sent, picks that row).
+CREATE FUNCTION usp_system_getconfig(p_configid int DEFAULT NULL)
 RETURNS TABLE ("CONFIGID" int, "ADDITIONALREPORTIMAGE" bytea, "ALERTEMAILADDRESS" varchar, "APPID" int,
   "APPLICATIONCOLOR" int, "APPLICATIONIMAGE" bytea, "APPNAMESPACE" varchar, "AZURELEVELELEVATEDDATETIME" timestamp,
   "BACKUPDATETIME" timestamp, "BANKDETAILSTEXT" varchar, "COMPANYFOOTERTEXT" varchar, "COMPANYNAME" varchar,
@@ -53,7 +53,7 @@ LANGUAGE sql STABLE AS $$
     woocommercebondedlocationid, woocommercedutypaidlocationid, woocommerceimporthours,
     woocommerceimportstartdatetime, woocommerceimporttimeout, woocommerceimportuid, woocommerceremoteserverid,
     woocommercesalelocationid, wwagencybankdetailstext, wwagencycompanyfootertext
-  FROM config ORDER BY configid LIMIT 1
+  FROM config WHERE p_configid IS NULL OR configid = p_configid ORDER BY configid LIMIT 1
 $$;
 
 -- The user behind a login name (the plain user name, as typed), with its role.
