@@ -1,0 +1,145 @@
+-- Seed rows the program assumes: the Config row, the current version, security groups and the
+-- permissions of roles 1 (Admin) and 8 (System), Client 1 Anonymous, Supplier 4 and Producer 1, the
+-- e-mail and security web service RemoteServer rows, the first administrator and the scheduler.
+-- Existing rows are left alone, so this runs again safely.
+
+-- The program's version check (Helpers/VersionHelper.vb) compares Major, Minor and Revision of the
+-- QUAVIRA.Common assembly with MAJORVERSION, MINORVERSION and BUILDVERSION: the build gives 1.0.0.0.
+INSERT INTO currentversion (currentversionid, majorversion, minorversion, buildversion)
+VALUES (1, 1, 0, 0) ON CONFLICT DO NOTHING;
+
+INSERT INTO config (configid, appid, appnamespace, databaseid, companyname, reporttitle, downloadurl,
+  alertemailaddress, smsalertemailaddress, testemailaddress, purchaseorderemailcc,
+  bankdetailstext, companyfootertext, wwagencybankdetailstext, wwagencycompanyfootertext,
+  applicationcolor, criticalstocklevelpercent, rrpmargin, maxtimerintervalmins, sessionlogouthours,
+  sessionlogoutinactivitymins, timersleepinactivitymins, scheduledispatchwarningdays,
+  passwordminlength, passwordmaxlength, passwordmaxchangesperday, passwordresetrequestexpirymins,
+  verifyrequestexpirymins, twofactoraccesscodeexpirymins, twofactorexpirydays,
+  sqltimeoutalertcount, sqltimeoutelevatecount, defaultazurelevelname, elevatedazurelevelname,
+  woocommerceimporthours, woocommerceimporttimeout)
+VALUES (1, 1, 'QUAVIRA', 6, 'QUAVIRA Wine Merchants', 'QUAVIRA', 'http://localhost/quavira/download',
+  'alerts@quavira.example', 'sms@quavira.example', 'test@quavira.example', 'purchasing@quavira.example',
+  'Bank: Example Bank, Sort code 00-00-00, Account 00000000', 'QUAVIRA Wine Merchants',
+  'Bank: Example Bank, Sort code 00-00-00, Account 00000001', 'QUAVIRA Wine Agency',
+  -14774017, 20, 30, 5, 12,
+  60, 15, 3,
+  8, 50, 5, 60,
+  1440, 10, 30,
+  5, 10, 'S0', 'S3',
+  24, 100)
+ON CONFLICT DO NOTHING;
+
+INSERT INTO remoteserver (remoteserverid, servertypeid, remoteservername, servername, displayname, username, loginpassword, port, issecure, emailsignature)
+VALUES (1, 3, 'Main Email', '127.0.0.1', 'QUAVIRA', 'quavira@quavira.example', NULL, 25, false, 'QUAVIRA Wine Merchants'),
+       (6, 5, 'Security Web Service', 'securityservice.example', 'QUAVIRA Security', NULL, NULL, 443, true, NULL)
+ON CONFLICT DO NOTHING;
+
+INSERT INTO dbscheduler (schedulerid, schedulername, schedulerservername, databaseid)
+VALUES (1, 'Job Manager Service', 'localhost', 6) ON CONFLICT DO NOTHING;
+
+INSERT INTO dbsecuritygroup (securitygroupid, securitygroupname, adminname, dbmenusectionid, issystem, isuniversalfullaccess, isuserconfigurable) VALUES
+  (1, 'Addresses', 'ADDRESSES', 24, false, false, true),
+  (76, 'Admin', 'ADMIN', 20, false, false, false),
+  (2, 'Client Types', 'CLIENT_TYPES', 21, false, false, true),
+  (3, 'Clients', 'CLIENTS', 24, false, false, true),
+  (4, 'Colours', 'COLOURS', 21, false, false, true),
+  (5, 'Contact Log', 'CONTACT_LOG', 24, false, false, true),
+  (6, 'Contacts', 'CONTACTS', 24, false, false, true),
+  (7, 'Currencies', 'CURRENCIES', 21, false, false, true),
+  (8, 'Deliveries', 'DELIVERIES', 23, false, false, true),
+  (9, 'Delivery Methods', 'DELIVERY_METHODS', 21, false, false, true),
+  (10, 'Depots', 'DEPOTS', 23, false, false, true),
+  (11, 'Discontinue Stock', 'DISCONTINUE_STOCK', 23, false, false, true),
+  (12, 'Excise Codes', 'EXCISE_CODES', 21, false, false, true),
+  (13, 'Geo Tree', 'GEO_TREE', 21, false, false, true),
+  (14, 'Investment Stock', 'INVESTMENT_STOCK', 22, false, false, true),
+  (15, 'Pick Lists', 'PICK_LISTS', 23, false, false, true),
+  (16, 'Producers', 'PRODUCERS', 21, false, false, true),
+  (17, 'Product Prices', 'PRODUCT_PRICES', 24, false, false, true),
+  (18, 'Product Selection', 'PRODUCT_SELECTION', 21, false, false, true),
+  (19, 'Product Tags', 'PRODUCT_TAGS', 21, false, false, true),
+  (20, 'Product Types', 'PRODUCT_TYPES', 21, false, false, true),
+  (21, 'Products', 'PRODUCTS', 21, false, false, true),
+  (22, 'Purchases', 'PURCHASES', 23, false, false, true),
+  (23, 'Sage Export', 'SAGE_EXPORT', 22, false, false, true),
+  (24, 'Sales', 'SALES', 24, false, false, true),
+  (25, 'Sales Receipt Date', 'SALES_RECEIPT_DATE', 22, false, false, true),
+  (26, 'Stock Control', 'STOCK_CONTROL', 23, false, false, true),
+  (27, 'Stock Locations', 'STOCK_LOCATIONS', 23, false, false, true),
+  (28, 'Supplier Invoices', 'SUPPLIER_INVOICES', 22, false, false, true),
+  (29, 'Supplier Prices', 'SUPPLIER_PRICES', 23, false, false, true),
+  (30, 'Supplier Types', 'SUPPLIER_TYPES', 21, false, false, true),
+  (31, 'Suppliers', 'SUPPLIERS', 23, false, false, true),
+  (74, 'System', 'SYSTEM', 20, true, false, false),
+  (32, 'Till Reconciliation', 'TILL_RECONCILIATION', 22, false, false, true),
+  (33, 'Titles', 'TITLES', 21, false, false, true),
+  (75, 'Universal Full Access', 'UNIVERSAL_FULL_ACCESS', 20, false, true, false),
+  (34, 'VAT Rates', 'VAT_RATES', 21, false, false, true),
+  (35, 'VAT Types', 'VAT_TYPES', 21, false, false, true),
+  (36, 'Varieties', 'VARIETIES', 21, false, false, true),
+  (37, 'WooCommerce Sync', 'WOOCOMMERCE_SYNC', 25, false, false, true)
+ON CONFLICT DO NOTHING;
+
+-- Roles 1 (Admin) and 8 (System) have full access to every group.
+INSERT INTO dbuserrolesecurity (userroleid, securitygroupid, permissiontypeid)
+SELECT r.userroleid, g.securitygroupid, 1
+FROM dbuserrole r CROSS JOIN dbsecuritygroup g
+WHERE r.userroleid IN (1, 8)
+ON CONFLICT DO NOTHING;
+
+-- The first administrator. Its first password is temporary (ISTEMPORARYPASSWORD): the program asks
+-- for a new one after the first login. Its login role QUAVIRA_admin is made in 90_grants.sql.
+INSERT INTO dbuser (dbuserid, username, displayname, emailaddress, userinitials, userroleid,
+  istemporarypassword, temporarypassword, passworddatetime)
+VALUES (1, 'admin', 'Administrator', 'admin@quavira.example', 'ADM', 1, true, 'Quavira-Admin-1', localtimestamp)
+ON CONFLICT DO NOTHING;
+
+INSERT INTO client (clientid, clientname, clientshortname, clienttypeid, isactive, isallowedsales)
+VALUES (1, 'Anonymous', 'Anonymous', 1, true, true) ON CONFLICT DO NOTHING;
+INSERT INTO producer (producerid, producername) VALUES (1, 'OUR') ON CONFLICT DO NOTHING;
+INSERT INTO supplier (supplierid, suppliername, suppliershortname, isactive)
+VALUES (4, 'QUAVIRA Internal', 'Internal', true) ON CONFLICT DO NOTHING;
+
+INSERT INTO dayofweek (dayofweekid, dayofweekname) VALUES
+  (1, 'Monday'), (2, 'Tuesday'), (3, 'Wednesday'), (4, 'Thursday'), (5, 'Friday'), (6, 'Saturday'), (7, 'Sunday')
+ON CONFLICT DO NOTHING;
+INSERT INTO hourofday (hourofdayid, hourofdayname)
+SELECT h, lpad(h::text, 2, '0') || ':00' FROM generate_series(0, 23) h ON CONFLICT DO NOTHING;
+
+-- The overnight jobs of this database (6) run from the Job Manager Service's scheduler each night.
+INSERT INTO dbschedule (schedulename, schedulerid, jobid, hourofdayid, nextrundatetime)
+SELECT j.jobdisplayname, 1, j.jobid, 2, current_date + 1 + interval '2 hours'
+FROM dbschedulejob j
+WHERE j.jobid IN (1949, 1612, 1614, 1616) AND NOT EXISTS (SELECT 1 FROM dbschedule s WHERE s.jobid = j.jobid);
+
+-- A database backup job (BakBackup, operation sub type 30) for this database, run on request.
+INSERT INTO dbschedulejobdef (jobdefid, jobname, jobdisplayname, operationsubtypeid)
+VALUES (900, 'BackupDatabase', 'Backup Database', 30) ON CONFLICT DO NOTHING;
+INSERT INTO dbschedulejob (jobid, jobdefid, databaseid, jobname, jobdisplayname, operationsubtypeid, isimmediate,
+  backupfilefolder, todatabasename)
+VALUES (9000, 900, 6, 'BackupDatabasejhzx0qn7udWW', 'Backup Database', 30, false, '/var/tmp/quavira-backups', 'QUAVIRA')
+ON CONFLICT DO NOTHING;
+
+-- Flags of the fixed look-ups, and the first rows of the editable ones.
+UPDATE paymentmethod SET isnonvoucher = paymentmethodid <> 5,
+  isinsertable = paymentmethodid NOT IN (6, 8),
+  isprocess = paymentmethodid IN (1, 2, 3, 4, 5, 7)
+WHERE isnonvoucher IS NULL;
+UPDATE deliverycosttype SET isitemcost = deliverycosttypeid = 1, isbatchcost = deliverycosttypeid = 2,
+  isbandcost = deliverycosttypeid = 3, isflatcost = deliverycosttypeid = 4 WHERE isitemcost IS NULL;
+UPDATE directdebitscheduletype SET isdirectdebit = directdebitscheduletypeid <> 5, isnotcomposite = true WHERE isdirectdebit IS NULL;
+UPDATE bondedpicklisttype SET hasclient = bondedpicklisttypeid IN (5, 6, 7, 8),
+  hastolocation = bondedpicklisttypeid IN (1, 5, 9) WHERE hasclient IS NULL;
+UPDATE purchaseorderstatus SET isuseroption = orderstatusid IN (1, 4, 8, 11);
+UPDATE vattype SET sortorder = vattypeid WHERE sortorder IS NULL;
+UPDATE producttype SET sortorder = producttypeid, isstockitem = producttypeid <> 4 WHERE sortorder IS NULL;
+
+INSERT INTO title (titleid, titlename) VALUES (1, 'Mr'), (2, 'Mrs'), (3, 'Miss'), (4, 'Ms'), (5, 'Dr')
+ON CONFLICT DO NOTHING;
+INSERT INTO currency (currencyid, currencycode, currencyname, exchangerate, sagecurrency)
+VALUES (1, 'GBP', 'Pound Sterling', 1, 1), (2, 'EUR', 'Euro', 1.15, 2), (3, 'USD', 'US Dollar', 1.25, 3)
+ON CONFLICT DO NOTHING;
+INSERT INTO creditfromtype (creditfromtypeid, creditfromtypename) VALUES (1, 'Invoice Date'), (2, 'Month End')
+ON CONFLICT DO NOTHING;
+INSERT INTO deliveryservicelevel (deliveryservicelevelid, deliveryservicelevelname) VALUES (1, 'Standard'), (2, 'Next Day')
+ON CONFLICT DO NOTHING;
