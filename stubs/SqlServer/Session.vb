@@ -572,6 +572,7 @@ Friend Class Session
         ElseIf TypeOf ex Is TSqlError Then
             w.Message(DirectCast(ex, TSqlError).Number, DirectCast(ex, TSqlError).Cls, ex.Message, proc)
         Else
+            Log($"session {_spid}: {ex}")
             w.Message(50000, 16, ex.Message, proc)
         End If
     End Sub

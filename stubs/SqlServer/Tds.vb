@@ -258,7 +258,7 @@ Friend Class TdsReader
                 End If
                 Dim d1 = I32()
                 Dim ticks = U32()
-                Return Epoch1900.AddDays(d1).AddTicks(CLng(Math.Round(ticks * 10000000.0R / 300.0R)))
+                Return Epoch1900.AddDays(d1).AddMilliseconds(Math.Floor(ticks * 10.0R / 3.0R + 0.5R)) ' as SqlDateTime reads 1/300 s
             Case &H2A
                 Dim tm = Time(t.Scale, len - 3)
                 Return Epoch.AddDays(Int24()).Add(tm)
@@ -523,7 +523,7 @@ Friend Class TdsWriter
             Case ColKind.Dec
                 Dim d = Decimal.Round(Convert.ToDecimal(v), c.Scale, MidpointRounding.AwayFromZero)
                 Dim bits = Decimal.GetBits(d)
-                Dim m = (New BigInteger(CUInt(bits(2))) << 64) Or (New BigInteger(CUInt(bits(1))) << 32) Or New BigInteger(CUInt(bits(0)))
+                Dim m = (New BigInteger(bits(2) And &HFFFFFFFFL) << 64) Or (New BigInteger(bits(1) And &HFFFFFFFFL) << 32) Or New BigInteger(bits(0) And &HFFFFFFFFL)
                 m *= BigInteger.Pow(10, c.Scale - ((bits(3) >> 16) And &HFF))
                 Dim mb = m.ToByteArray()
                 Dim buf(15) As Byte
