@@ -322,6 +322,13 @@ Friend Class Session
         End Try
     End Function
 
+    ''' <summary>The existing role named so in any case (the exact spelling first), or the name itself.</summary>
+    Private Function RoleName(name As String) As String
+        Using reader = Run("SELECT rolname::text FROM pg_roles WHERE lower(rolname) = lower($1) ORDER BY rolname = $1 DESC LIMIT 1", {New NpgsqlParameter With {.Value = name}})
+            Return If(reader.Read(), reader.GetString(0), name)
+        End Using
+    End Function
+
 #End Region
 
 #Region "SQL batch"
@@ -342,7 +349,7 @@ Friend Class Session
             Return
         End If
         Dim affected As Long = 0
-        For Each statement In TSql.Translate(sql, _pgDatabase, AddressOf CheckPassword)
+        For Each statement In TSql.Translate(sql, _pgDatabase, AddressOf CheckPassword, AddressOf RoleName)
             Using reader = Run(statement)
                 affected += Math.Max(0, WriteResults(w, reader, TK_DONE))
             End Using

@@ -6,6 +6,8 @@
 '                           (role membership: GRANT role TO u) reaches the login
 '   database role r       = a NOLOGIN role r
 '   CHECK_POLICY          = nothing (PostgreSQL has no password policy)
+' Names of existing logins, users and roles match whatever their case, as under SQL Server's
+' case-insensitive default collation.
 ' Everything else has only its T-SQL spelling changed ([names], N'literals', COUNT(*) as int).
 Imports System.Text.RegularExpressions
 
@@ -33,50 +35,52 @@ Friend Module TSql
 
     ''' <summary>
     ''' The PostgreSQL statements for one T-SQL batch, run in order. checkPassword(login, password)
-    ''' tells whether that login's password is right (ALTER LOGIN ... OLD_PASSWORD).
+    ''' tells whether that login's password is right (ALTER LOGIN ... OLD_PASSWORD); role(name) gives
+    ''' the existing role whose name matches regardless of case, or the name itself.
     ''' </summary>
-    Public Function Translate(sql As String, database As String, checkPassword As Func(Of String, String, Boolean)) As List(Of String)
+    Public Function Translate(sql As String, database As String, checkPassword As Func(Of String, String, Boolean), role As Func(Of String, String)) As List(Of String)
         Dim s = sql.Trim().TrimEnd(";"c).Trim()
         Dim m As Match
+        Dim R = Function(id As String) Q(role(Unquote(id)))
 
         m = Regex.Match(s, $"^CREATE\s+LOGIN\s+{Id}\s+WITH\s+PASSWORD\s*=\s*{Lit}(\s*,\s*CHECK_POLICY\s*=\s*(ON|OFF))?$", Opts)
         If m.Success Then Return {$"CREATE ROLE {Q(m.Groups(1).Value)} LOGIN PASSWORD '{m.Groups(2).Value}'"}.ToList()
 
         m = Regex.Match(s, $"^ALTER\s+LOGIN\s+{Id}\s+WITH\s+PASSWORD\s*=\s*{Lit}\s*,?\s*OLD_PASSWORD\s*=\s*{Lit}$", Opts)
         If m.Success Then
-            Dim login = Unquote(m.Groups(1).Value)
+            Dim login = role(Unquote(m.Groups(1).Value))
             If Not checkPassword(login, m.Groups(3).Value.Replace("''", "'")) Then
-                Throw New TSqlError(15151, 16, $"Cannot alter the login '{login}', because it does not exist or you do not have permission.")
+                Throw New TSqlError(15151, 16, $"Cannot alter the login '{Unquote(m.Groups(1).Value)}', because it does not exist or you do not have permission.")
             End If
-            Return {$"ALTER ROLE {Q(m.Groups(1).Value)} PASSWORD '{m.Groups(2).Value}'"}.ToList()
+            Return {$"ALTER ROLE {Q(login)} PASSWORD '{m.Groups(2).Value}'"}.ToList()
         End If
 
         m = Regex.Match(s, $"^ALTER\s+LOGIN\s+{Id}\s+WITH\s+PASSWORD\s*=\s*{Lit}$", Opts)
-        If m.Success Then Return {$"ALTER ROLE {Q(m.Groups(1).Value)} PASSWORD '{m.Groups(2).Value}'"}.ToList()
+        If m.Success Then Return {$"ALTER ROLE {R(m.Groups(1).Value)} PASSWORD '{m.Groups(2).Value}'"}.ToList()
 
         m = Regex.Match(s, $"^ALTER\s+LOGIN\s+{Id}\s+WITH\s+CHECK_POLICY\s*=\s*(ON|OFF)$", Opts)
         If m.Success Then Return New List(Of String)
 
         m = Regex.Match(s, $"^ALTER\s+LOGIN\s+{Id}\s+(DISABLE|ENABLE)$", Opts)
-        If m.Success Then Return {$"ALTER ROLE {Q(m.Groups(1).Value)} {If(m.Groups(2).Value.ToUpperInvariant() = "DISABLE", "NOLOGIN", "LOGIN")}"}.ToList()
+        If m.Success Then Return {$"ALTER ROLE {R(m.Groups(1).Value)} {If(m.Groups(2).Value.ToUpperInvariant() = "DISABLE", "NOLOGIN", "LOGIN")}"}.ToList()
 
-        m = Regex.Match(s, $"^DROP\s+(LOGIN|USER)\s+{Id}$", Opts)
-        If m.Success Then Return {$"DROP ROLE {Q(m.Groups(2).Value)}"}.ToList()
+        m = Regex.Match(s, $"^DROP\s+(LOGIN|USER|ROLE)\s+{Id}$", Opts)
+        If m.Success Then Return {$"DROP ROLE {R(m.Groups(2).Value)}"}.ToList()
 
         m = Regex.Match(s, $"^CREATE\s+USER\s+{Id}\s+(?:FOR|FROM)\s+LOGIN\s+{Id}(?:\s+WITH\s+DEFAULT_SCHEMA\s*=\s*{Id})?$", Opts)
         If m.Success Then
             Dim user = Q(m.Groups(1).Value)
             Dim result As New List(Of String) From {
                 $"DO $$BEGIN IF NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = '{Unquote(m.Groups(1).Value).Replace("'", "''")}') THEN CREATE ROLE {user}; END IF; END$$",
-                $"GRANT {user} TO {Q(m.Groups(2).Value)}"}
-            If m.Groups(3).Success Then result.Add($"ALTER ROLE {Q(m.Groups(2).Value)} IN DATABASE {Q(database)} SET search_path = {Q(m.Groups(3).Value)}")
+                $"GRANT {user} TO {R(m.Groups(2).Value)}"}
+            If m.Groups(3).Success Then result.Add($"ALTER ROLE {R(m.Groups(2).Value)} IN DATABASE {Q(database)} SET search_path = {Q(m.Groups(3).Value)}")
             Return result
         End If
 
         m = Regex.Match(s, $"^ALTER\s+ROLE\s+{Id}\s+(ADD|DROP)\s+MEMBER\s+{Id}$", Opts)
         If m.Success Then
-            If m.Groups(2).Value.ToUpperInvariant() = "ADD" Then Return {$"GRANT {Q(m.Groups(1).Value)} TO {Q(m.Groups(3).Value)}"}.ToList()
-            Return {$"REVOKE {Q(m.Groups(1).Value)} FROM {Q(m.Groups(3).Value)}"}.ToList()
+            If m.Groups(2).Value.ToUpperInvariant() = "ADD" Then Return {$"GRANT {R(m.Groups(1).Value)} TO {R(m.Groups(3).Value)}"}.ToList()
+            Return {$"REVOKE {R(m.Groups(1).Value)} FROM {R(m.Groups(3).Value)}"}.ToList()
         End If
 
         ' The catalog look-ups, case-insensitive name matches as under the server's default collation.
