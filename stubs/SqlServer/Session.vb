@@ -99,7 +99,6 @@ Friend Class Session
     End Sub
 
     Private Function Login(data As Byte()) As Boolean
-        Dim r As New TdsReader(data)
         Dim field = Function(at As Integer) As String
                         Dim off = BitConverter.ToUInt16(data, at)
                         Dim len = BitConverter.ToUInt16(data, at + 2)
@@ -222,6 +221,9 @@ Friend Class Session
                 _command = Nothing
             End Try
         End SyncLock
+        ' A PostgreSQL connection that has broken (server restarted) ends the session, so that the
+        ' client's pool lets it go.
+        If _pg.FullState.HasFlag(Data.ConnectionState.Broken) OrElse _pg.State = Data.ConnectionState.Closed Then _client.Close()
     End Sub
 
     ''' <summary>Runs one PostgreSQL statement unless an attention has come; the reader is the caller's.</summary>
