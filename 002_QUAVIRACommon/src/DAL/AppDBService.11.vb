@@ -39,11 +39,6 @@ Partial Public Class AppDBService
     ''' </summary>
     Private WithEvents _sage_ExportClientReceipt As QUAVIRA.Common.DAL.Silos.Sage_ExportClientReceipt.API
     ''' <summary>
-    ''' The auto-property starts False and becomes True on the first read of the getter below that
-    ''' completes. Nothing in this region sets it back to False.
-    ''' </summary>
-    Private Property _sage_ExportClientReceipt_IsInstantiated As Boolean
-    ''' <summary>
     ''' This returns one instance per AppDbService. Every caller gets the same object, so any state
     ''' the helper holds is shared between them.
     ''' </summary>
@@ -72,7 +67,6 @@ Partial Public Class AppDBService
     ''' Until the getter below runs, the field is Nothing and the flag is False.
     ''' </summary>
     Private WithEvents _sage_ExportCustomer As QUAVIRA.Common.DAL.Silos.Sage_ExportCustomer.API
-    Private Property _sage_ExportCustomer_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this never builds the helper. Callers can check whether the customer export helper
     ''' has been requested without constructing it.
@@ -101,7 +95,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportErrorClientReceipt "
 
     Private WithEvents _sage_ExportErrorClientReceipt As QUAVIRA.Common.DAL.Silos.Sage_ExportErrorClientReceipt.API
-    Private Property _sage_ExportErrorClientReceipt_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this has no side effect. It reports False until Sage_ExportErrorClientReceipt has
     ''' been read at least once and its constructor has returned.
@@ -131,7 +124,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportErrorCustomer "
 
     Private WithEvents _sage_ExportErrorCustomer As QUAVIRA.Common.DAL.Silos.Sage_ExportErrorCustomer.API
-    Private Property _sage_ExportErrorCustomer_IsInstantiated As Boolean
     ''' <summary>
     ''' The flag reports use of the getter, not use of the helper's own members. A caller that reads
     ''' the getter once and never calls anything on it still sees True here.
@@ -159,7 +151,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportErrorJournal "
 
     Private WithEvents _sage_ExportErrorJournal As QUAVIRA.Common.DAL.Silos.Sage_ExportErrorJournal.API
-    Private Property _sage_ExportErrorJournal_IsInstantiated As Boolean
     ''' <summary>
     ''' This stays True for the lifetime of this AppDbService instance once set, because nothing
     ''' here clears the field or the flag.
@@ -186,7 +177,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportErrorSalesInvoice "
 
     Private WithEvents _sage_ExportErrorSalesInvoice As QUAVIRA.Common.DAL.Silos.Sage_ExportErrorSalesInvoice.API
-    Private Property _sage_ExportErrorSalesInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' This reads only the private flag. It does not touch _sage_ExportErrorSalesInvoice, so it
     ''' cannot trigger construction.
@@ -213,7 +203,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportErrorSupplier "
 
     Private WithEvents _sage_ExportErrorSupplier As QUAVIRA.Common.DAL.Silos.Sage_ExportErrorSupplier.API
-    Private Property _sage_ExportErrorSupplier_IsInstantiated As Boolean
     ''' <summary>
     ''' False means the Sage_ExportErrorSupplier getter has not yet completed on this AppDbService
     ''' instance. It does not say anything about the state of the database.
@@ -240,7 +229,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportErrorSupplierInvoice "
 
     Private WithEvents _sage_ExportErrorSupplierInvoice As QUAVIRA.Common.DAL.Silos.Sage_ExportErrorSupplierInvoice.API
-    Private Property _sage_ExportErrorSupplierInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' Like the other flag readers, this is read-only from outside. Only the getter below can
     ''' change the value.
@@ -267,7 +255,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportJournal "
 
     Private WithEvents _sage_ExportJournal As QUAVIRA.Common.DAL.Silos.Sage_ExportJournal.API
-    Private Property _sage_ExportJournal_IsInstantiated As Boolean
     ''' <summary>
     ''' This reports True once any caller has read Sage_ExportJournal, whichever caller it was,
     ''' because the instance and the flag are shared per AppDbService.
@@ -296,7 +283,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportSalesInvoice "
 
     Private WithEvents _sage_ExportSalesInvoice As QUAVIRA.Common.DAL.Silos.Sage_ExportSalesInvoice.API
-    Private Property _sage_ExportSalesInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' This stays False if the getter has only ever thrown during construction.
     ''' </summary>
@@ -322,7 +308,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportSupplier "
 
     Private WithEvents _sage_ExportSupplier As QUAVIRA.Common.DAL.Silos.Sage_ExportSupplier.API
-    Private Property _sage_ExportSupplier_IsInstantiated As Boolean
     ''' <summary>
     ''' This can be checked before deciding whether to use the helper, without causing construction.
     ''' </summary>
@@ -348,7 +333,6 @@ Partial Public Class AppDBService
 #Region " Sage_ExportSupplierInvoice "
 
     Private WithEvents _sage_ExportSupplierInvoice As QUAVIRA.Common.DAL.Silos.Sage_ExportSupplierInvoice.API
-    Private Property _sage_ExportSupplierInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' The value is held in a private auto-property, so it exists per AppDbService instance, not
     ''' per process.
@@ -375,7 +359,6 @@ Partial Public Class AppDBService
 #Region " Sage_ImportClearTables "
 
     Private WithEvents _sage_ImportClearTables As QUAVIRA.Common.DAL.Silos.Sage_ImportClearTables.API
-    Private Property _sage_ImportClearTables_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this property alone never constructs the table-clearing helper.
     ''' </summary>
@@ -401,7 +384,6 @@ Partial Public Class AppDBService
 #Region " Sage_ImportCustomer "
 
     Private WithEvents _sage_ImportCustomer As QUAVIRA.Common.DAL.Silos.Sage_ImportCustomer.API
-    Private Property _sage_ImportCustomer_IsInstantiated As Boolean
     ''' <summary>
     ''' True only after Sage_ImportCustomer has returned at least once.
     ''' </summary>
@@ -427,7 +409,6 @@ Partial Public Class AppDBService
 #Region " Sage_ImportSupplier "
 
     Private WithEvents _sage_ImportSupplier As QUAVIRA.Common.DAL.Silos.Sage_ImportSupplier.API
-    Private Property _sage_ImportSupplier_IsInstantiated As Boolean
     ''' <summary>
     ''' The flag is not shared with Sage_PopulateImportSupplier or any other helper; each helper in
     ''' this class keeps its own flag.
@@ -454,7 +435,6 @@ Partial Public Class AppDBService
 #Region " Sage_ImportTransaction "
 
     Private WithEvents _sage_ImportTransaction As QUAVIRA.Common.DAL.Silos.Sage_ImportTransaction.API
-    Private Property _sage_ImportTransaction_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this has no side effect on _sage_ImportTransaction.
     ''' </summary>
@@ -480,7 +460,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateExportClientReceipt "
 
     Private WithEvents _sage_PopulateExportClientReceipt As QUAVIRA.Common.DAL.Silos.Sage_PopulateExportClientReceipt.API
-    Private Property _sage_PopulateExportClientReceipt_IsInstantiated As Boolean
     ''' <summary>
     ''' This reports getter use for the receipt populate helper only. The export and error receipt
     ''' helpers have their own separate flags.
@@ -507,7 +486,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateExportCustomer "
 
     Private WithEvents _sage_PopulateExportCustomer As QUAVIRA.Common.DAL.Silos.Sage_PopulateExportCustomer.API
-    Private Property _sage_PopulateExportCustomer_IsInstantiated As Boolean
     ''' <summary>
     ''' False until Sage_PopulateExportCustomer has been read and its constructor has returned.
     ''' </summary>
@@ -531,7 +509,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateExportJournal "
 
     Private WithEvents _sage_PopulateExportJournal As QUAVIRA.Common.DAL.Silos.Sage_PopulateExportJournal.API
-    Private Property _sage_PopulateExportJournal_IsInstantiated As Boolean
     ''' <summary>
     ''' The flag is never cleared here, so it stays True once set.
     ''' </summary>
@@ -555,7 +532,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateExportSalesInvoice "
 
     Private WithEvents _sage_PopulateExportSalesInvoice As QUAVIRA.Common.DAL.Silos.Sage_PopulateExportSalesInvoice.API
-    Private Property _sage_PopulateExportSalesInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this leaves _sage_PopulateExportSalesInvoice untouched.
     ''' </summary>
@@ -579,7 +555,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateExportSupplier "
 
     Private WithEvents _sage_PopulateExportSupplier As QUAVIRA.Common.DAL.Silos.Sage_PopulateExportSupplier.API
-    Private Property _sage_PopulateExportSupplier_IsInstantiated As Boolean
     ''' <summary>
     ''' Per-instance state: two AppDbService objects report independently.
     ''' </summary>
@@ -603,7 +578,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateExportSupplierInvoice "
 
     Private WithEvents _sage_PopulateExportSupplierInvoice As QUAVIRA.Common.DAL.Silos.Sage_PopulateExportSupplierInvoice.API
-    Private Property _sage_PopulateExportSupplierInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' True once the getter below has run to completion at least once.
     ''' </summary>
@@ -627,7 +601,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateImportCustomer "
 
     Private WithEvents _sage_PopulateImportCustomer As QUAVIRA.Common.DAL.Silos.Sage_PopulateImportCustomer.API
-    Private Property _sage_PopulateImportCustomer_IsInstantiated As Boolean
     ''' <summary>
     ''' A check that causes no construction of the customer import populate helper.
     ''' </summary>
@@ -651,7 +624,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateImportJournal "
 
     Private WithEvents _sage_PopulateImportJournal As QUAVIRA.Common.DAL.Silos.Sage_PopulateImportJournal.API
-    Private Property _sage_PopulateImportJournal_IsInstantiated As Boolean
     ''' <summary>
     ''' The flag is set only by the getter below, after construction succeeds.
     ''' </summary>
@@ -675,7 +647,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateImportSupplier "
 
     Private WithEvents _sage_PopulateImportSupplier As QUAVIRA.Common.DAL.Silos.Sage_PopulateImportSupplier.API
-    Private Property _sage_PopulateImportSupplier_IsInstantiated As Boolean
     ''' <summary>
     ''' Independent of Sage_ImportSupplier's flag, even though both helpers relate to supplier
     ''' import.
@@ -700,7 +671,6 @@ Partial Public Class AppDBService
 #Region " Sage_PopulateImportSupplierInvoice "
 
     Private WithEvents _sage_PopulateImportSupplierInvoice As QUAVIRA.Common.DAL.Silos.Sage_PopulateImportSupplierInvoice.API
-    Private Property _sage_PopulateImportSupplierInvoice_IsInstantiated As Boolean
     ''' <summary>
     ''' Stays False if construction has thrown on every attempt so far.
     ''' </summary>
@@ -724,7 +694,6 @@ Partial Public Class AppDBService
 #Region " Sage_RecordCount "
 
     Private WithEvents _sage_RecordCount As QUAVIRA.Common.DAL.Silos.Sage_RecordCount.API
-    Private Property _sage_RecordCount_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this does not construct the record count helper.
     ''' </summary>
@@ -754,7 +723,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder "
 
     Private WithEvents _salesOrder As QUAVIRA.Common.DAL.Silos.SalesOrder.API
-    Private Property _salesOrder_IsInstantiated As Boolean
     ''' <summary>
     ''' Reports whether the SalesOrder getter has completed. It is unrelated to whether any sales
     ''' order exists.
@@ -781,7 +749,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_AddFromClientPrice "
 
     Private WithEvents _salesOrder_AddFromClientPrice As QUAVIRA.Common.DAL.Silos.SalesOrder_AddFromClientPrice.API
-    Private Property _salesOrder_AddFromClientPrice_IsInstantiated As Boolean
     ''' <summary>
     ''' False until SalesOrder_AddFromClientPrice has been read successfully.
     ''' </summary>
@@ -805,7 +772,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_AddToClientInvoiceSummary "
 
     Private WithEvents _salesOrder_AddToClientInvoiceSummary As QUAVIRA.Common.DAL.Silos.SalesOrder_AddToClientInvoiceSummary.API
-    Private Property _salesOrder_AddToClientInvoiceSummary_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this leaves the invoice summary helper unbuilt if it has not been requested.
     ''' </summary>
@@ -829,7 +795,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_CalcTotals "
 
     Private WithEvents _salesOrder_CalcTotals As QUAVIRA.Common.DAL.Silos.SalesOrder_CalcTotals.API
-    Private Property _salesOrder_CalcTotals_IsInstantiated As Boolean
     ''' <summary>
     ''' Separate from SalesOrderLine_CalcTotals_IsInstantiated; the order-level and line-level
     ''' helpers are flagged separately.
@@ -854,7 +819,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_Cancel "
 
     Private WithEvents _salesOrder_Cancel As QUAVIRA.Common.DAL.Silos.SalesOrder_Cancel.API
-    Private Property _salesOrder_Cancel_IsInstantiated As Boolean
     ''' <summary>
     ''' Reports only getter use. It does not reflect whether any order has been cancelled.
     ''' </summary>
@@ -878,7 +842,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_CancelConfirmedSalesOrder "
 
     Private WithEvents _salesOrder_CancelConfirmedSalesOrder As QUAVIRA.Common.DAL.Silos.SalesOrder_CancelConfirmedSalesOrder.API
-    Private Property _salesOrder_CancelConfirmedSalesOrder_IsInstantiated As Boolean
     ''' <summary>
     ''' Kept separate from SalesOrder_Cancel's flag; each cancel helper is created and flagged on
     ''' its own.
@@ -903,7 +866,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_ClientInvoiceSummaryList "
 
     Private WithEvents _salesOrder_ClientInvoiceSummaryList As QUAVIRA.Common.DAL.Silos.SalesOrder_ClientInvoiceSummaryList.API
-    Private Property _salesOrder_ClientInvoiceSummaryList_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrder_ClientInvoiceSummaryList_IsInstantiated As Boolean
         Get
             Return _salesOrder_ClientInvoiceSummaryList_IsInstantiated
@@ -924,7 +886,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_ClientInvoiceSummaryReport "
 
     Private WithEvents _salesOrder_ClientInvoiceSummaryReport As QUAVIRA.Common.DAL.Silos.SalesOrder_ClientInvoiceSummaryReport.API
-    Private Property _salesOrder_ClientInvoiceSummaryReport_IsInstantiated As Boolean
     ''' <summary>
     ''' No side effect; this reads the private flag only.
     ''' </summary>
@@ -948,7 +909,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_Confirm "
 
     Private WithEvents _salesOrder_Confirm As QUAVIRA.Common.DAL.Silos.SalesOrder_Confirm.API
-    Private Property _salesOrder_Confirm_IsInstantiated As Boolean
     ''' <summary>
     ''' Reports getter use. It does not reflect whether any order is confirmed.
     ''' </summary>
@@ -972,7 +932,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_Delivery "
 
     Private WithEvents _salesOrder_Delivery As QUAVIRA.Common.DAL.Silos.SalesOrder_Delivery.API
-    Private Property _salesOrder_Delivery_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this does not construct the delivery helper.
     ''' </summary>
@@ -996,7 +955,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_DeliveryAddress "
 
     Private WithEvents _salesOrder_DeliveryAddress As QUAVIRA.Common.DAL.Silos.SalesOrder_DeliveryAddress.API
-    Private Property _salesOrder_DeliveryAddress_IsInstantiated As Boolean
     ''' <summary>
     ''' Independent of SalesOrder_InvoiceAddress_IsInstantiated.
     ''' </summary>
@@ -1020,7 +978,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_DispatchList "
 
     Private WithEvents _salesOrder_DispatchList As QUAVIRA.Common.DAL.Silos.SalesOrder_DispatchList.API
-    Private Property _salesOrder_DispatchList_IsInstantiated As Boolean
     ''' <summary>
     ''' Kept separate from SalesOrderLine_DispatchList_IsInstantiated; the order-level and
     ''' line-level dispatch helpers are independent.
@@ -1045,7 +1002,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_Editor "
 
     Private WithEvents _salesOrder_Editor As QUAVIRA.Common.DAL.Silos.SalesOrder_Editor.API
-    Private Property _salesOrder_Editor_IsInstantiated As Boolean
     ''' <summary>
     ''' True once the editor helper has been handed out at least once.
     ''' </summary>
@@ -1069,7 +1025,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_InvoiceAddress "
 
     Private WithEvents _salesOrder_InvoiceAddress As QUAVIRA.Common.DAL.Silos.SalesOrder_InvoiceAddress.API
-    Private Property _salesOrder_InvoiceAddress_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrder_InvoiceAddress_IsInstantiated As Boolean
         Get
             Return _salesOrder_InvoiceAddress_IsInstantiated
@@ -1090,7 +1045,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_InvoiceReport "
 
     Private WithEvents _salesOrder_InvoiceReport As QUAVIRA.Common.DAL.Silos.SalesOrder_InvoiceReport.API
-    Private Property _salesOrder_InvoiceReport_IsInstantiated As Boolean
     ''' <summary>
     ''' A read here never builds the invoice report helper.
     ''' </summary>
@@ -1114,7 +1068,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_List "
 
     Private WithEvents _salesOrder_List As QUAVIRA.Common.DAL.Silos.SalesOrder_List.API
-    Private Property _salesOrder_List_IsInstantiated As Boolean
     ''' <summary>
     ''' The flag stays True once the list helper has been created.
     ''' </summary>
@@ -1138,7 +1091,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_ReOpen "
 
     Private WithEvents _salesOrder_ReOpen As QUAVIRA.Common.DAL.Silos.SalesOrder_ReOpen.API
-    Private Property _salesOrder_ReOpen_IsInstantiated As Boolean
     ''' <summary>
     ''' Reports getter use. It does not reflect whether any order has been reopened.
     ''' </summary>
@@ -1162,7 +1114,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_Report "
 
     Private WithEvents _salesOrder_Report As QUAVIRA.Common.DAL.Silos.SalesOrder_Report.API
-    Private Property _salesOrder_Report_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrder_Report_IsInstantiated As Boolean
         Get
             Return _salesOrder_Report_IsInstantiated
@@ -1183,7 +1134,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_TastingNotes "
 
     Private WithEvents _salesOrder_TastingNotes As QUAVIRA.Common.DAL.Silos.SalesOrder_TastingNotes.API
-    Private Property _salesOrder_TastingNotes_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrder_TastingNotes_IsInstantiated As Boolean
         Get
             Return _salesOrder_TastingNotes_IsInstantiated
@@ -1204,7 +1154,6 @@ Partial Public Class AppDBService
 #Region " SalesOrder_Unallocated "
 
     Private WithEvents _salesOrder_Unallocated As QUAVIRA.Common.DAL.Silos.SalesOrder_Unallocated.API
-    Private Property _salesOrder_Unallocated_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrder_Unallocated_IsInstantiated As Boolean
         Get
             Return _salesOrder_Unallocated_IsInstantiated
@@ -1225,7 +1174,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderCreditLine "
 
     Private WithEvents _salesOrderCreditLine As QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine.API
-    Private Property _salesOrderCreditLine_IsInstantiated As Boolean
     ''' <summary>
     ''' Independent of SalesOrderLine_IsInstantiated; credit lines and order lines each have their
     ''' own helper and flag.
@@ -1250,7 +1198,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderCreditLine_GridLIst "
 
     Private WithEvents _salesOrderCreditLine_GridLIst As QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine_GridLIst.API
-    Private Property _salesOrderCreditLine_GridLIst_IsInstantiated As Boolean
     ''' <summary>
     ''' The flag's name repeats the getter's spelling exactly, so callers must use the same
     ''' capitalisation.
@@ -1275,7 +1222,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderLine "
 
     Private WithEvents _salesOrderLine As QUAVIRA.Common.DAL.Silos.SalesOrderLine.API
-    Private Property _salesOrderLine_IsInstantiated As Boolean
     ''' <summary>
     ''' False until the SalesOrderLine getter has completed at least once.
     ''' </summary>
@@ -1299,7 +1245,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderLine_Bonded "
 
     Private WithEvents _salesOrderLine_Bonded As QUAVIRA.Common.DAL.Silos.SalesOrderLine_Bonded.API
-    Private Property _salesOrderLine_Bonded_IsInstantiated As Boolean
     ''' <summary>
     ''' Separate from the Broking and DutyPaid line flags; each line variant keeps its own.
     ''' </summary>
@@ -1323,7 +1268,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderLine_Broking "
 
     Private WithEvents _salesOrderLine_Broking As QUAVIRA.Common.DAL.Silos.SalesOrderLine_Broking.API
-    Private Property _salesOrderLine_Broking_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrderLine_Broking_IsInstantiated As Boolean
         Get
             Return _salesOrderLine_Broking_IsInstantiated
@@ -1344,7 +1288,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderLine_CalcTotals "
 
     Private WithEvents _salesOrderLine_CalcTotals As QUAVIRA.Common.DAL.Silos.SalesOrderLine_CalcTotals.API
-    Private Property _salesOrderLine_CalcTotals_IsInstantiated As Boolean
     ''' <summary>
     ''' Tracks the line-level totals helper only. The order-level SalesOrder_CalcTotals is flagged
     ''' separately.
@@ -1369,7 +1312,6 @@ Partial Public Class AppDBService
 #Region " SalesOrderLine_DispatchList "
 
     Private WithEvents _salesOrderLine_DispatchList As QUAVIRA.Common.DAL.Silos.SalesOrderLine_DispatchList.API
-    Private Property _salesOrderLine_DispatchList_IsInstantiated As Boolean
     Public ReadOnly Property SalesOrderLine_DispatchList_IsInstantiated As Boolean
         Get
             Return _salesOrderLine_DispatchList_IsInstantiated
@@ -1394,7 +1336,6 @@ Partial Public Class AppDBService
     ''' class.
     ''' </summary>
     Private WithEvents _salesOrderLine_DutyPaid As QUAVIRA.Common.DAL.Silos.SalesOrderLine_DutyPaid.API
-    Private Property _salesOrderLine_DutyPaid_IsInstantiated As Boolean
     ''' <summary>
     ''' Reading this never constructs the duty-paid line helper. It reports only whether that
     ''' helper's getter has run to completion.

@@ -23,12 +23,6 @@ Partial Public Class AppDBService
     Public Property IsAzure As Boolean
     Public Property IsLiveDatabase As Boolean
     Public Property IsLiveServer As Boolean
-    ''' <summary>
-    ''' This is a public field, not a property, so callers can replace the StringBuilder itself as
-    ''' well as append to it. It starts empty and only grows until someone clears it. StringBuilder
-    ''' is not thread-safe, so two threads writing to one instance's buffer need their own locking.
-    ''' </summary>
-    Public InfoMessage As New System.Text.StringBuilder("")
 
 #End Region
 

@@ -64,8 +64,8 @@ Namespace DAL
                         Return False
                     End If
 
-                    IsLiveDatabase = result.Data.Rows(0).Field(Of Boolean)(Config.Fields.ISLIVEDATABASE)
-                    IsLiveServer = result.Data.Rows(0).Field(Of Boolean)(Config.Fields.ISLIVESERVER)
+                    IsLiveDatabase = result.Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.ISLIVEDATABASE)
+                    IsLiveServer = result.Data.Rows(0).Field(Of Boolean)(Silos.Config.Fields.ISLIVESERVER)
 
                     _isInitialised = True
                 End If
@@ -87,10 +87,10 @@ Namespace DAL
 
             If ProcID = 18544 Then Return DefaultTimeoutSecs 'Prevent unnecessary self call
 
-            Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
+            Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
             ' A ProcID with no row gives a Nothing Row, so it gets the default just like a row
             ' whose value is null.
-            Dim TimeoutSecs As Integer? = Row?.Field(Of Integer?)(DBProcData.Fields.QUERYTIMEOUT)
+            Dim TimeoutSecs As Integer? = Row?.Field(Of Integer?)(Silos.DBProcData.Fields.QUERYTIMEOUT)
             If Not TimeoutSecs.HasValue Then 'ie. The TimeoutSecs value is missing from the DB record.
                 Return DefaultTimeoutSecs
             Else
@@ -108,8 +108,8 @@ Namespace DAL
 
             If ProcID = 18544 Then Return DefaultExpiryMins 'Prevent unnecessary self call
 
-            Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-            Dim ExpiryMins As Integer? = Row?.Field(Of Integer?)(DBProcData.Fields.CACHEEXPIRYMINS)
+            Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+            Dim ExpiryMins As Integer? = Row?.Field(Of Integer?)(Silos.DBProcData.Fields.CACHEEXPIRYMINS)
 
             If Not ExpiryMins.HasValue Then 'ie. The ExpiryMins value is missing from the DB record.
                 Return DefaultExpiryMins
@@ -126,8 +126,8 @@ Namespace DAL
 
             If ProcID = 18544 Then Return DefaultMaxRows 'Prevent unnecessary self call
 
-            Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-            Dim MaxRows As Integer? = Row?.Field(Of Integer?)(DBProcData.Fields.MAXROWS)
+            Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+            Dim MaxRows As Integer? = Row?.Field(Of Integer?)(Silos.DBProcData.Fields.MAXROWS)
 
             If Not MaxRows.HasValue Then 'ie. The MaxRows value is PostNull in the DB record or the row could not be found at all.
                 Return DefaultMaxRows

@@ -20,12 +20,12 @@ Namespace DAL
 			Try
 
 				cmd.ExecuteNonQuery()
-				Result.Finalise(lngStartTicks:=lngStartTicks)
+				Result.Finalise(startTimer:=lngStartTicks)
 
 			Catch ex As SqlException
-				Result.Finalise(lngStartTicks:=lngStartTicks, SqlEx:=ex)
+				Result.Finalise(startTimer:=lngStartTicks, sqlException:=ex)
 			Catch ex As Exception
-				Result.Finalise(lngStartTicks:=lngStartTicks, Ex:=ex)
+				Result.Finalise(startTimer:=lngStartTicks, exception:=ex)
 			Finally
 				' This is set in Finally so server messages come back on failure too.
 				Result.Information = Me.InfoMessage
@@ -77,24 +77,24 @@ Namespace DAL
 				Next
 				objTrans.Commit()
 
-				Result.Finalise(lngStartTicks:=lngStartTicks)
+				Result.Finalise(startTimer:=lngStartTicks)
 
 			Catch ex As SqlException
 				Try
 					' If the server has already ended the transaction, its Connection is Nothing
 					' and Rollback would throw.
 					If objTrans.Connection IsNot Nothing Then objTrans.Rollback()
-					Result.Finalise(lngStartTicks:=lngStartTicks, SqlEx:=ex)
+					Result.Finalise(startTimer:=lngStartTicks, sqlException:=ex)
 				Catch ex2 As SqlException
 					' A failed rollback replaces the batch error in the result.
-					Result.Finalise(lngStartTicks:=lngStartTicks, SqlEx:=ex2)
+					Result.Finalise(startTimer:=lngStartTicks, sqlException:=ex2)
 				End Try
 			Catch ex As Exception
 				Try
 					If objTrans.Connection IsNot Nothing Then objTrans.Rollback()
-					Result.Finalise(lngStartTicks:=lngStartTicks, Ex:=ex)
+					Result.Finalise(startTimer:=lngStartTicks, exception:=ex)
 				Catch ex2 As SqlException
-					Result.Finalise(lngStartTicks:=lngStartTicks, SqlEx:=ex2)
+					Result.Finalise(startTimer:=lngStartTicks, sqlException:=ex2)
 				End Try
 			Finally
 				Result.Information = Me.InfoMessage
@@ -131,12 +131,12 @@ Namespace DAL
 
         cacheItem.MasterData = ds
         cacheItem.CacheItemID = DateTime.Now.Ticks
-        cacheItem.Finalise(lngStartTicks:=lngStartTicks)
+        cacheItem.Finalise(startTimer:=lngStartTicks)
 
       Catch ex As SqlException
-        cacheItem.Finalise(lngStartTicks:=lngStartTicks, SqlEx:=ex)
+        cacheItem.Finalise(startTimer:=lngStartTicks, sqlException:=ex)
       Catch ex As Exception
-        cacheItem.Finalise(lngStartTicks:=lngStartTicks, Ex:=ex)
+        cacheItem.Finalise(startTimer:=lngStartTicks, exception:=ex)
       Finally
         da.Dispose()
         ds.Dispose()

@@ -24,30 +24,6 @@ Partial Public Class AppDBService
 #End Region
 
 #Region "Property - Connection"
-    ''' <summary>
-    ''' This auto-implemented property is Nothing until assigned. Anything that dereferences it
-    ''' before then throws NullReferenceException.
-    ''' </summary>
-    Public Property DBConnection As Framework.Connection
-    ''' <summary>
-    ''' This starts as Nothing rather than an empty string. Code comparing or concatenating it has
-    ''' to handle Nothing.
-    ''' </summary>
-    Public Property APPNAMESPACE As String
-    ''' <summary>
-    ''' IsAzure, IsLiveDatabase and IsLiveServer are independent auto-properties that all default to
-    ''' False. Nothing here ties one to another, so any combination of the three can be set.
-    ''' </summary>
-    Public Property IsAzure As Boolean
-    Public Property IsLiveDatabase As Boolean
-    Public Property IsLiveServer As Boolean
-
-    ''' <summary>
-    ''' This is Nothing until a StringBuilder is assigned, so calling Append before then throws
-    ''' NullReferenceException. StringBuilder is not thread-safe, so appends from more than one
-    ''' thread to the same instance need outside locking.
-    ''' </summary>
-    Public Property InfoMessage As System.Text.StringBuilder
 #End Region
 
 #Region "Silos"

@@ -255,6 +255,9 @@ Public Module Enums
   ''' ErrorType.
   ''' </summary>
   Public Enum ErrorType
+    ' Success and NonSuccessCode mark calls that did not fail; LogError writes no row for them.
+    NonSuccessCode = -1
+    Success = 0
     SQLException = 1
     SQLPerformance = 2
     AppCriticalError = 4

@@ -108,9 +108,9 @@ Namespace DAL.Silos.Address
                     requiredCacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are read on each miss, so changed settings
                     ' apply to new entries only.
-                    requiredCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CacheTypes.Address)
-                    requiredCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CacheTypes.Address)
-                    requiredCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(CacheTypes.Address)
+                    requiredCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress)
+                    requiredCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress)
+                    requiredCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress)
 
                     'connect, copy data, stop connection.
                     Dim conn As New Framework.Connection
@@ -272,7 +272,7 @@ Namespace DAL.Silos.Address
 
                         If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
 
-                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CType(284, CacheTypes)), .CommandText = save_result.ProcName}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress), .CommandText = save_result.ProcName}
                         cmd.Parameters.AddRange(Parameters.ToArray)
 
                         cmd.ExecuteNonQuery()
@@ -348,7 +348,7 @@ Namespace DAL.Silos.Address
 
                         If (Not .OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(.ConnectionError)
 
-                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CType(20036, CacheTypes)), .CommandText = delete_result.ProcName}
+                        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteAddress), .CommandText = delete_result.ProcName}
                         cmd.Parameters.AddRange(Parameters.ToArray)
 
                         ' The affected-row count is discarded, so a delete matching no row takes

@@ -135,7 +135,7 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
                 Dim ret As New List(Of SqlParameter)
-                ret.Add(ParameterHelper.CreateParameter("AddressID", Data.SqlDbType.Int, ParameterDirection.Input, AddressID))
+                ret.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
                 Return ret
             End Get
         End Property

@@ -136,7 +136,7 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
         Public ReadOnly Property SQLParameters() As List(Of SqlParameter)
             Get
                 Dim ret As New List(Of SqlParameter)
-                ret.Add(ParameterHelper.CreateParameter("SalesOrderID", Data.SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                ret.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
                 Return ret
             End Get
         End Property

@@ -107,11 +107,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
           Catch sqlEx As SqlException
             resultItem.Finalise(resultMessage,
                                start,
-                               sqlEx:=sqlEx)
+                               sqlException:=sqlEx)
           Catch ex As Exception
             resultItem.Finalise(resultMessage,
                                start,
-                               ex:=ex)
+                               exception:=ex)
           Finally
             ' Runs on success and on failure, so the connection and adapter are released even when
             ' Fill throws.

@@ -109,11 +109,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
           Catch sqlEx As SqlException
             resultItem.Finalise(resultMessage,
                                start,
-                               sqlEx:=sqlEx)
+                               sqlException:=sqlEx)
           Catch ex As Exception
             resultItem.Finalise(resultMessage,
                                start,
-                               ex:=ex)
+                               exception:=ex)
           Finally
             If dbConn IsNot Nothing Then
               dbConn.CloseConn()

@@ -45,6 +45,8 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
 
 #Region "Constructors"
 
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+
     Sub New(appDbCredentials As AppDBCredentials)
       _appDbCredentials = appDbCredentials
 

@@ -103,11 +103,11 @@ Namespace DAL.Silos.BondedPickListItem
         Catch sqlEx As SqlException
           result.Finalise(resultMessage,
                            start,
-                           sqlEx:=sqlEx)
+                           sqlException:=sqlEx)
         Catch ex As Exception
           result.Finalise(resultMessage,
                            start,
-                           ex:=ex)
+                           exception:=ex)
         Finally
           ' This is in Finally, so dependent caches are cleared after every attempt, failed saves
           ' and failed connections included.

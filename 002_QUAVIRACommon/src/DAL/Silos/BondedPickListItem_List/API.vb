@@ -88,9 +88,9 @@ Public Class API
                 searchCacheItem.CacheItemID = Date.Now.Ticks
 
                 ' Timeout, expiry and row limit are looked up per stored procedure on every load.
-                searchCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.StoredProcedure.usp_GetBondedPickListItem_List) ' <><><>
-                searchCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.StoredProcedure.usp_GetBondedPickListItem_List) ' <><><>
-                searchCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.StoredProcedure.usp_GetBondedPickListItem_List) ' <><><>
+                searchCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
+                searchCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
+                searchCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickListItem_List) ' <><><>
 
                 Dim objConnection = New Connection()
                 Dim objCommand As SqlCommand

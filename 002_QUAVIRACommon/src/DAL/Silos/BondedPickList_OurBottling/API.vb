@@ -74,7 +74,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
                 Catch ex As SqlClient.SqlException
                     procResult.Finalise(data, callDateEpoch, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(data, callDateEpoch, generalException:=ex)
+                    procResult.Finalise(data, callDateEpoch, exception:=ex)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

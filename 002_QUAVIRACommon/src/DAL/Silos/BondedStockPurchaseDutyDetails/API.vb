@@ -114,9 +114,9 @@ Public Class API
             If resultItem.MasterData Is Nothing Then
                 ' The tick count at load time becomes the ID that CacheExists looks up.
                 resultItem.CacheItemID = DateTime.Now.Ticks
-                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CommandID.GetBondedStockPurchaseDutyDetails)
-                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CommandID.GetBondedStockPurchaseDutyDetails)
-                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(CommandID.GetBondedStockPurchaseDutyDetails)
+                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDutyDetails)
+                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDutyDetails)
+                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDutyDetails)
 
                 Dim dbConnection As Connection = New Connection
                 Dim sqlCmd As SqlCommand

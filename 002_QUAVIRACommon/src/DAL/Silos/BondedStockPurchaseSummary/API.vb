@@ -197,9 +197,9 @@ Public Class API
             If resultItem.MasterData Is Nothing Then
                 ' The tick count at load time becomes the ID that CacheExists looks up.
                 resultItem.CacheItemID = DateTime.Now.Ticks
-                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CommandID.GetBondedStockPurchaseSummary)
-                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CommandID.GetBondedStockPurchaseSummary)
-                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(CommandID.GetBondedStockPurchaseSummary)
+                resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary)
+                resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary)
+                resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary)
 
                 Dim dbConnection As Connection = New Connection
                 Dim sqlCmd As SqlCommand

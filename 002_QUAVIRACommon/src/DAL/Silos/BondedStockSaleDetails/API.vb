@@ -101,9 +101,9 @@ Namespace DAL.Silos.BondedStockSaleDetails
                     result.CacheItemID = Date.Now.Ticks
                     ' These settings are read only on a cache miss. A cached item keeps the
                     ' timeout, expiry and row cap it was loaded with.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CacheID.BondedStockSaleDetails)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CacheID.BondedStockSaleDetails)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(CacheID.BondedStockSaleDetails)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleDetails)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleDetails)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleDetails)
 
                     Dim cn As New Connection
                     Dim cm As SqlCommand

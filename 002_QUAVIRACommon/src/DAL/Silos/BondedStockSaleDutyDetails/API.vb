@@ -88,9 +88,9 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
                     result.CacheItemID = Date.Now.Ticks
                     ' Read only on a cache miss. A cached item keeps the settings it was loaded
                     ' with.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(CacheID.BondedStockSaleDutyDetails)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(CacheID.BondedStockSaleDutyDetails)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(CacheID.BondedStockSaleDutyDetails)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleDutyDetails)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleDutyDetails)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleDutyDetails)
 
                     Dim cn As New Connection
                     Dim cm As SqlCommand

@@ -80,9 +80,9 @@ Public Class API
 
                 ' Two fetches in the same tick share an id, and CacheExists then reports False.
                 requestItem.CacheItemID = DateTime.Now.Ticks
-                requestItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(FileIndex.BondedStockSaleSummary)
-                requestItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(FileIndex.BondedStockSaleSummary)
-                requestItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(FileIndex.BondedStockSaleSummary)
+                requestItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary)
+                requestItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary)
+                requestItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary)
 
                 Dim conn As New Connection()
                 Dim cmd As SqlClient.SqlCommand

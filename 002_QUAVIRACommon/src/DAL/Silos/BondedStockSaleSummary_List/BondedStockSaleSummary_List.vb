@@ -42,7 +42,7 @@ Public Class API
         Dim paramRowCreatedByID As String = Nothing
 
         ' Updated on every call, cache hits included.
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
@@ -223,9 +223,9 @@ Public Class API
             If result.MasterData Is Nothing Then 'needs to be (re)loaded 
                 ' The load time in ticks becomes the id that CacheExists looks up.
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15905)
-                result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15905)
-                result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(15905)
+                result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15905)
+                result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15905)
+                result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15905)
 
                 Dim db As New DAL.Framework.Connection
                 Dim rowCmd As SqlClient.SqlCommand
@@ -238,7 +238,7 @@ Public Class API
                 result.Parameters = result.SQLParameters
 
                 Try
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' A failed open is turned into an exception so the general Catch below records
                     ' it through Finalise.
@@ -293,7 +293,7 @@ Public Class API
             End If 'cache not loaded
 
             ' Also runs when a cached max-rows entry is reused, not only on a fresh load.
-            If result.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+            If result.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
 
             'always apply the filtering to all cached results (max rows deliver all rows, the rest apply filters)
             Return result.ApplyLinq(ClientID, ColourID, IsBiodynamic, IsFineWine, IsOrganic, IsSparkling, LocationID, ProducerID, ProductCategoryID, ProductID, ProductSubCategoryID, ProductTypeID, PurchaseOrderNo, SalesOrderNo, IsNotWWAgency, IsWWAgency, IsVegan, IsVegetarian, IsNotWooCommerce, IsWooCommerce, IsNonZeroStock)
@@ -301,7 +301,7 @@ Public Class API
         Finally
             ' Always runs, including on cache hits and early returns, although the hourglass is
             ' shown only when loading.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
         End Try
 

@@ -44,7 +44,7 @@ Namespace DAL.Silos.BrokingBondedStock
             cacheResult.RootName = "BrokingBondedStock"
             cacheResult.RootDisplayName = "BrokingBondedStock"
             Dim ErrorMessage As String = Nothing
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 Dim itemX As CacheItem
                 For Each itemX In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
@@ -93,9 +93,9 @@ Namespace DAL.Silos.BrokingBondedStock
                     cacheResult.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit share one key for this fetch; Save and Delete
                     ' read theirs under their own keys.
-                    cacheResult.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10219)
-                    cacheResult.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10219)
-                    cacheResult.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(10219)
+                    cacheResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10219)
+                    cacheResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10219)
+                    cacheResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10219)
 
                     Using dbConn As New Connection
 
@@ -154,12 +154,12 @@ Namespace DAL.Silos.BrokingBondedStock
                 End If
                 ' Runs for fresh and cached truncated results alike, so the handler hears about
                 ' every truncated read.
-                If cacheResult.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheResult)
+                If cacheResult.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheResult)
 
                 Return cacheResult.ApplyLinq(BrokingBondedStockID, ClientID, LocationID, ProductID)
             Finally
                 ' Also runs on a cache hit, where ShowDALHourGlass was never invoked.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
 
@@ -182,7 +182,7 @@ Namespace DAL.Silos.BrokingBondedStock
             Dim lstParams As New List(Of SqlParameter)
             Dim ErrorMessage As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 lstParams.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
                 ' The read below looks up "@BrokingBondedStockID", so the name this parameter ends
@@ -249,7 +249,7 @@ Namespace DAL.Silos.BrokingBondedStock
             Dim lstParams As New List(Of SqlParameter)
             Dim ErrorMessage As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
                 Dim procResult = New ProcResult With {.ProcName = "usp_DeleteBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.DELETE}
@@ -280,7 +280,7 @@ Namespace DAL.Silos.BrokingBondedStock
 
                 Return procResult
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
     End Class

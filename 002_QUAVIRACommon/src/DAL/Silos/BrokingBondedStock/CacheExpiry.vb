@@ -9,17 +9,17 @@ Namespace DAL.Silos.BrokingBondedStock
         ''' </summary>
         Public Shared Sub ExpireSaveRelatedCache()
 
-            Helpers.RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear
-            Helpers.RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear
-            Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear
+            Common.Helpers.RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear
+            Common.Helpers.RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear
+            Common.Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear
 
         End Sub
 
         Public Shared Sub ExpireDeleteRelatedCache()
 
-            Helpers.RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear
-            Helpers.RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear
-            Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear
+            Common.Helpers.RENNONOR.DataLayer.BrokingBondedStock.CacheItemList.Clear
+            Common.Helpers.RENNONOR.DataLayer.BrokingStock_CombinedList.CacheItemList.Clear
+            Common.Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.CacheItemList.Clear
 
         End Sub
     End Class

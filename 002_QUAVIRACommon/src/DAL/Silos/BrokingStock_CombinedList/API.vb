@@ -105,9 +105,9 @@ Namespace DAL.Silos.BrokingStock_CombinedList
 
                     ' The fetch time in ticks serves as the entry ID.
                     CacheItem.CacheItemID = Date.Now.Ticks
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.ProcName.usp_GetBrokingStock_CombinedList)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.ProcName.usp_GetBrokingStock_CombinedList)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.ProcName.usp_GetBrokingStock_CombinedList)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingStock_CombinedList)
                     Dim connection As New Connection
                     Dim command As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter

@@ -57,7 +57,7 @@ Namespace DAL.Silos.ChildRegion_Refresh
 
                     command.Connection = connection.Conn
                     command.CommandType = System.Data.CommandType.StoredProcedure
-                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.ProcName.usp_ProcessChildRegion_Refresh)
+                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessChildRegion_Refresh)
                     command.CommandText = result.ProcName
 
                     command.Parameters.AddRange(params.ToArray)

@@ -79,11 +79,11 @@ Public Class API
                 CacheItem.CacheItemID = DateTime.Now.Ticks
 
                 'Calculate cache sttings
-                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcRequestType.Query)
+                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient)
                 ' Expiry and the row limit come from the Query settings, the same category used
                 ' for the timeout.
-                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcRequestType.Query)
-                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcRequestType.Query)
+                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient)
+                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient)
 
                 Dim Conn As New Connection
                 Dim Comm As SqlCommand
@@ -236,7 +236,7 @@ Public Class API
                     Comm = New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcRequestType.Save),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClient),
                         .CommandText = ProcResult.ProcName
                     }
 
@@ -316,7 +316,7 @@ Public Class API
                     Comm = New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcRequestType.Delete),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClient),
                         .CommandText = ProcResult.ProcName
                     }
 

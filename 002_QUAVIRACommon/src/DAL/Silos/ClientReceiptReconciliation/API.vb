@@ -59,7 +59,7 @@ IsWWAgency
             Dim errMsg As String = Nothing
 
             ' Activity is stamped before any work, so it is updated even when the call fails.
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove expired items
                 For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
@@ -72,18 +72,18 @@ IsWWAgency
                     ' Check if the item has MaxRows
                     If item.IsMaxRows Then
                         ' Check for exact match
-                        If Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.IsNotWWAgency, IsNotWWAgency) AndAlso Helpers.GeneralHelpers.ExactMatch(item.IsWWAgency, IsWWAgency) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.IsNotWWAgency, IsNotWWAgency) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.IsWWAgency, IsWWAgency) Then
                             i = item
                             Exit For
                         End If
                     Else
                         ' Check if master parameters are equal including DateFrom/DateTo/ClientID/LocationID/PaymentMethodID/SalesOrderID/IsNotWWAgency/IsWWAgency
-                        If Not Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
-                        If Not Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
-                        If item.ClientID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
-                        If item.LocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then Continue For
-                        If item.PaymentMethodID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) Then Continue For
-                        If item.SalesOrderID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then Continue For
+                        If Not Common.Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
+                        If Not Common.Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
+                        If item.ClientID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
+                        If item.LocationID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then Continue For
+                        If item.PaymentMethodID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) Then Continue For
+                        If item.SalesOrderID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then Continue For
                         ' IsNotWWAgency and IsWWAgency are Boolean, so an omitted argument is
                         ' False, not missing.
                         If item.IsNotWWAgency AndAlso item.IsNotWWAgency <> IsNotWWAgency Then Continue For
@@ -98,9 +98,9 @@ IsWWAgency
                     ' The tick count serves as the item ID. CacheExists treats two items created
                     ' in the same tick as not existing.
                     i.CacheItemID = DateTime.Now.Ticks
-                    i.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(69)
-                    i.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(69)
-                    i.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(69)
+                    i.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(69)
+                    i.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(69)
+                    i.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(69)
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
                     Dim da As New SqlClient.SqlDataAdapter
@@ -108,7 +108,7 @@ IsWWAgency
                     Dim sqlStartTime As Long = DateTime.Now.Ticks
                     i.Parameters = i.SQLParameters
                     Try
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = i.QueryTimeout, .CommandText = i.ProcName}
                         cmd.Parameters.AddRange(i.SQLParameters.ToArray)
@@ -148,7 +148,7 @@ IsWWAgency
                 ' The handler fires for truncated data on every call, whether the data came fresh
                 ' or from the cache.
                 If i.IsMaxRows Then
-                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(i)
+                    Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(i)
                 End If
 
                 ' The caller receives the filtered view from ApplyLinq, so several requests can
@@ -162,7 +162,7 @@ IsNotWWAgency,
 IsWWAgency)
             Finally
                 ' Hide runs on every exit, including cache hits where Show was never called.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
             Return result
 
@@ -178,7 +178,7 @@ IsWWAgency)
             Dim SQLParams As New List(Of SqlClient.SqlParameter)
             Dim errMsg As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             ' Errors while building parameters are outside the inner Try. They propagate to the
             ' caller rather than being recorded in a result.
             Try
@@ -189,13 +189,13 @@ IsWWAgency)
 
                 result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
                 ' Save DB data
-                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim sqlStartTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(291), .CommandText = result.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(291), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(SQLParams.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A save that returns no SalesOrderID counts as a failure, even though the
@@ -216,7 +216,7 @@ IsWWAgency)
                     conn.Dispose()
                 End Try
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
 
             Return result
@@ -233,20 +233,20 @@ IsWWAgency)
             Dim SQLParams As New List(Of SqlClient.SqlParameter)
             Dim errMsg As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
                 ' Unlike Save, SalesOrderID is input only here, and no value is read back.
                 SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
                 result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
-                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim sqlStartTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(1933), .CommandText = result.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(1933), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(SQLParams.ToArray)
                     cmd.ExecuteNonQuery()
                     result.Finalise(errMsg, sqlStartTime)
@@ -262,7 +262,7 @@ IsWWAgency)
                     conn.Dispose()
                 End Try
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
 
             Return result

@@ -58,9 +58,9 @@ Public Class API
             If sqlItem.MasterData Is Nothing Then
                 'Check db
                 sqlItem.CacheItemID = Date.Now.Ticks
-                sqlItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALInfo.ProcedureID.GetClientReceipt_Unallocated)
-                sqlItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALInfo.ProcedureID.GetClientReceipt_Unallocated)
-                sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALInfo.ProcedureID.GetClientReceipt_Unallocated)
+                sqlItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceipt_Unallocated)
+                sqlItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt_Unallocated)
+                sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt_Unallocated)
 
                 Dim conn As New Framework.Connection
                 Dim comm As SqlClient.SqlCommand

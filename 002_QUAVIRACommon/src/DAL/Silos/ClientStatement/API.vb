@@ -68,9 +68,9 @@ Public Class API
         cacheItem.CacheItemID = DateTime.Now.Ticks
         ' Timeout, expiry and row limit are read on each load, so changed settings apply to the
         ' next miss.
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Views.ClientStatement)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DAL.Constants.Views.ClientStatement)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DAL.Constants.Views.ClientStatement)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientStatement)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientStatement)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatement)
 
         Dim conn As New Framework.Connection
         Dim cmd As SqlClient.SqlCommand
@@ -155,7 +155,7 @@ Public Class API
       Dim starttime = DateTime.Now.Ticks
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Procedures.DTODBO_usp_SaveClientStatement), .CommandText = result.ProcName}
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientStatement), .CommandText = result.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()
         ' A missing output ID counts as a failure through the generic catch.
@@ -199,7 +199,7 @@ Public Class API
       Dim starttime = DateTime.Now.Ticks
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Procedures.DTODBO_usp_DeleteClientStatement), .CommandText = result.ProcName}
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientStatement), .CommandText = result.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()
         result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)

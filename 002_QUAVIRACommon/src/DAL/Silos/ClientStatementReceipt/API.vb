@@ -60,9 +60,9 @@ Public Class API
             If sqlItem.MasterData Is Nothing Then
                 'Check db
                 sqlItem.CacheItemID = Date.Now.Ticks
-                sqlItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALInfo.ProcedureID.GetClientStatementReceipt)
-                sqlItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALInfo.ProcedureID.GetClientStatementReceipt)
-                sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALInfo.ProcedureID.GetClientStatementReceipt)
+                sqlItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientStatementReceipt)
+                sqlItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientStatementReceipt)
+                sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatementReceipt)
 
                 Dim conn As New Framework.Connection
                 Dim comm As SqlClient.SqlCommand

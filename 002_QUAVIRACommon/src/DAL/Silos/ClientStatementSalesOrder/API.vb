@@ -60,9 +60,9 @@ Public Class API
             If sqlItem.MasterData Is Nothing Then
                 'Check db
                 sqlItem.CacheItemID = Date.Now.Ticks
-                sqlItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DALInfo.ProcedureID.GetClientStatementSalesOrder)
-                sqlItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DALInfo.ProcedureID.GetClientStatementSalesOrder)
-                sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DALInfo.ProcedureID.GetClientStatementSalesOrder)
+                sqlItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientStatementSalesOrder)
+                sqlItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientStatementSalesOrder)
+                sqlItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatementSalesOrder)
 
                 Dim conn As New Framework.Connection
                 Dim comm As SqlClient.SqlCommand

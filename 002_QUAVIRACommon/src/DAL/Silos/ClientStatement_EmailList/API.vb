@@ -44,7 +44,7 @@ Public Class API
         currentCacheItem.RootDisplayName = "ClientStatement_EmailList"
 
         Dim originatedFrom As String = Nothing
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Clear any expired cache items from the cache list.
@@ -58,14 +58,14 @@ Public Class API
                 ' A truncated result is reused only on an exact match; with a single key both
                 ' branches test the same thing.
                 If item.IsMaxRows Then
-                    If Helpers.GeneralHelpers.ExactMatch(item.ClientStatementID, ClientStatementID) Then
+                    If Common.Helpers.GeneralHelpers.ExactMatch(item.ClientStatementID, ClientStatementID) Then
                         currentCacheItem = item
                         Exit For
                     End If
                 Else
                     ' Search for a cache item that matches the current method parameters.
 
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.ClientStatementID, ClientStatementID) Then
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientStatementID, ClientStatementID) Then
                         Continue For
                     End If
 
@@ -80,9 +80,9 @@ Public Class API
                 ' Set up the current cache item based on the settings in the resource file specified against the database.
                 currentCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' 72 selects this silo's timeout, expiry and row limit settings.
-                currentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(72)
-                currentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(72)
-                currentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(72)
+                currentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(72)
+                currentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(72)
+                currentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(72)
 
                 ' Create objects needed to get information from the database.
                 Dim conn As New DAL.Framework.Connection()
@@ -94,7 +94,7 @@ Public Class API
 
                 Try
                     ' Get the dynamic data from the database.
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A failed open throws, so the connection error reaches the general exception
                     ' branch and Finalise.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
@@ -125,7 +125,7 @@ Public Class API
                 Catch sqlEx As SqlClient.SqlException
                     currentCacheItem.Finalise(originatedFrom, startOfGet, sqlexception:=sqlEx)
                 Catch ex As Exception
-                    currentCacheItem.Finalise(originatedFrom, startOfGet, generalexception:=ex)
+                    currentCacheItem.Finalise(originatedFrom, startOfGet, exception:=ex)
                 Finally
                     ' Runs on success and failure, so the connection and adapter are released
                     ' either way.
@@ -142,13 +142,13 @@ Public Class API
 
             ' Raised for truncated results whether they were just loaded or came from the cache.
             If currentCacheItem.IsMaxRows Then
-                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(currentCacheItem)
+                Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(currentCacheItem)
             End If
 
             Return currentCacheItem
         Finally
             ' Runs on every return, including cache hits where the hourglass was never shown.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
 

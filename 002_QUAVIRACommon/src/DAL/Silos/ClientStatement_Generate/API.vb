@@ -49,7 +49,7 @@ Public Class API
 
         Dim sqlParameters As New List(Of SqlClient.SqlParameter)
         Dim originatedFrom As String = Nothing
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Add the parameters.
@@ -63,7 +63,7 @@ Public Class API
                 .Parameters = sqlParameters,
                 .ProcType = ProcType.PROCESS
             }
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New DAL.Framework.Connection()
             Dim cmd As New SqlClient.SqlCommand
@@ -75,7 +75,7 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 ' 2094 selects this procedure's timeout setting.
-                cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(2094)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(2094)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
 
@@ -98,7 +98,7 @@ Public Class API
                 procResult.Finalise(originatedFrom, startOfProc, sqlexception:=sqlex)
 
             Catch ex As Exception
-                procResult.Finalise(originatedFrom, startOfProc, generalexception:=ex)
+                procResult.Finalise(originatedFrom, startOfProc, exception:=ex)
 
             Finally
                 ' Set in Finally, so messages received before a failure are still reported.
@@ -113,7 +113,7 @@ Public Class API
 
             Return procResult
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
     End Function

@@ -5,11 +5,11 @@ Public Class CacheExpiry
 
     ' CacheExpireStatement  ExpireProcessRelatedCache
     Public Shared Sub ExpireProcessRelatedCache()
-        Helpers.RENNONOR.DataLayer.ClientStatement.CacheItemList.Clear()
-        Helpers.RENNONOR.DataLayer.ClientStatement_EmailList.CacheItemList.Clear()
-        Helpers.RENNONOR.DataLayer.ClientStatement_List.CacheItemList.Clear()
-        Helpers.RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
-        Helpers.RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
+        Common.Helpers.RENNONOR.DataLayer.ClientStatement.CacheItemList.Clear()
+        Common.Helpers.RENNONOR.DataLayer.ClientStatement_EmailList.CacheItemList.Clear()
+        Common.Helpers.RENNONOR.DataLayer.ClientStatement_List.CacheItemList.Clear()
+        Common.Helpers.RENNONOR.DataLayer.ClientStatementReceipt.CacheItemList.Clear()
+        Common.Helpers.RENNONOR.DataLayer.ClientStatementSalesOrder.CacheItemList.Clear()
     End Sub
 
 End Class

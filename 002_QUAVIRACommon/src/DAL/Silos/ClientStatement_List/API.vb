@@ -53,7 +53,7 @@ Public Class API
         currentCacheItem.RootDisplayName = "ClientStatement_List"
 
         Dim originatedFrom As String = Nothing
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Clear any expired cache items from the cache list.
@@ -66,19 +66,19 @@ Public Class API
                 ' A truncated result lacks rows beyond MaxRows, so it is reused only when every
                 ' parameter matches exactly.
                 If item.IsMaxRows Then
-                    If Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.FromDate, FromDate) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ToDate, ToDate) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsNotSent, IsNotSent) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.FilterDirectDebitScheduleTypeID, FilterDirectDebitScheduleTypeID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsNotWWAgency, IsNotWWAgency) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsWWAgency, IsWWAgency) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.LastSaleLocationID, LastSaleLocationID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.HasPositiveStatementBalance, HasPositiveStatementBalance) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.HasStatementContact, HasStatementContact) Then
+                    If Common.Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.FromDate, FromDate) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ToDate, ToDate) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsNotSent, IsNotSent) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.FilterDirectDebitScheduleTypeID, FilterDirectDebitScheduleTypeID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsNotWWAgency, IsNotWWAgency) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsWWAgency, IsWWAgency) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.LastSaleLocationID, LastSaleLocationID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.HasPositiveStatementBalance, HasPositiveStatementBalance) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.HasStatementContact, HasStatementContact) Then
                         currentCacheItem = item
                         Exit For
                     End If
@@ -90,21 +90,21 @@ Public Class API
 
                     ' Dates and the direct debit filter must match exactly, since ApplyLinq does
                     ' not receive them.
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.FromDate, FromDate) Then
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.FromDate, FromDate) Then
                         Continue For
                     End If
 
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.ToDate, ToDate) Then
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.ToDate, ToDate) Then
                         Continue For
                     End If
 
                     ' A cached ClientID of Nothing serves any request, e.g. a request for 5; a
                     ' cached ClientID of 5 serves only 5.
-                    If item.ClientID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then
+                    If item.ClientID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then
                         Continue For
                     End If
 
-                    If item.ClientTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) Then
+                    If item.ClientTypeID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) Then
                         Continue For
                     End If
 
@@ -114,7 +114,7 @@ Public Class API
                         Continue For
                     End If
 
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.FilterDirectDebitScheduleTypeID, FilterDirectDebitScheduleTypeID) Then
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.FilterDirectDebitScheduleTypeID, FilterDirectDebitScheduleTypeID) Then
                         Continue For
                     End If
 
@@ -126,11 +126,11 @@ Public Class API
                         Continue For
                     End If
 
-                    If item.AccountManagerUID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) Then
+                    If item.AccountManagerUID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) Then
                         Continue For
                     End If
 
-                    If item.LastSaleLocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.LastSaleLocationID, LastSaleLocationID) Then
+                    If item.LastSaleLocationID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.LastSaleLocationID, LastSaleLocationID) Then
                         Continue For
                     End If
 
@@ -152,9 +152,9 @@ Public Class API
                 ' Set up the current cache item based on the settings in the resource file specified against the database.
                 currentCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' 15240 selects this silo's timeout, expiry and row limit settings.
-                currentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15240)
-                currentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15240)
-                currentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(15240)
+                currentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15240)
+                currentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15240)
+                currentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15240)
 
                 ' Create objects needed to get information from the database.
                 Dim conn As New DAL.Framework.Connection()
@@ -166,7 +166,7 @@ Public Class API
 
                 Try
                     ' Get the dynamic data from the database.
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                     ' A failed open throws, so the connection error reaches the general exception
                     ' branch and Finalise.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
@@ -197,7 +197,7 @@ Public Class API
                 Catch sqlEx As SqlClient.SqlException
                     currentCacheItem.Finalise(originatedFrom, startOfGet, sqlexception:=sqlEx)
                 Catch ex As Exception
-                    currentCacheItem.Finalise(originatedFrom, startOfGet, generalexception:=ex)
+                    currentCacheItem.Finalise(originatedFrom, startOfGet, exception:=ex)
                 Finally
                     ' Runs on success and failure, so the connection and adapter are released
                     ' either way.
@@ -213,7 +213,7 @@ Public Class API
             End If
 
             If currentCacheItem.IsMaxRows Then
-                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(currentCacheItem)
+                Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(currentCacheItem)
             End If
 
             ' Applied to fresh and cached results alike, narrowing a broader cached set to this
@@ -221,7 +221,7 @@ Public Class API
             Return currentCacheItem.ApplyLinq(ClientID, ClientTypeID, IsNotSent, IsNotWWAgency, IsWWAgency, AccountManagerUID, LastSaleLocationID, HasPositiveStatementBalance, HasStatementContact)
         Finally
             ' Runs on every return, including cache hits where the hourglass was never shown.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
 

@@ -72,7 +72,7 @@ Public Class API
 			Catch sqlEx As SqlException
 				procResult.Finalise(errLogID, ticksStart, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(errLogID, ticksStart, ex:=ex)
+				procResult.Finalise(errLogID, ticksStart, exception:=ex)
 			Finally
 				' This is set in Finally, so the messages gathered before a failure still reach
 				' the caller.

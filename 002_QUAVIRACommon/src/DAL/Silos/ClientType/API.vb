@@ -118,7 +118,7 @@ Public Class API
 				Catch ex As SqlException
 					cacheItem.Finalise(errLogID, ticksStart, sqlException:=ex)
 				Catch ex As Exception
-					cacheItem.Finalise(errLogID, ticksStart, ex:=ex)
+					cacheItem.Finalise(errLogID, ticksStart, exception:=ex)
 				Finally
 					thisConnection?.CloseConn
 					thisConnection.Dispose
@@ -186,7 +186,7 @@ Public Class API
 			Catch sqlEx As SqlException
 				procResult.Finalise(errLogID, ticksStart, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(errLogID, ticksStart, ex:=ex)
+				procResult.Finalise(errLogID, ticksStart, exception:=ex)
 			Finally
 				' Runs in Finally, so caches are expired even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache

@@ -55,9 +55,9 @@ Public Class API
             ' cached item was found and the database must be queried.
             If objCacheItem.MasterData Is Nothing Then
                 objCacheItem.CacheItemID = DateTime.Now.Ticks 'Because each unique query is cached this will have a unique id
-                objCacheItem.QueryTimeout = DataLayer.GetQueryTimeout(AppConst.APIDataLayer.Colour)
-                objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(AppConst.APIDataLayer.Colour)
-                objCacheItem.MaxRows = DataLayer.GetMaxRows(AppConst.APIDataLayer.Colour)
+                objCacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetColour)
+                objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetColour)
+                objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetColour)
 
 
                 Dim objConnn As New Connection
@@ -159,7 +159,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = objConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = DataLayer.GetQueryTimeout(AppConst.APIDataLayer.SaveColour),
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveColour),
                     .CommandText = objSaveResult.ProcName
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
@@ -225,7 +225,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = objConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = DataLayer.GetQueryTimeout(AppConst.APIDataLayer.DeleteColour),
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteColour),
                     .CommandText = objDeleteResult.ProcName
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)

@@ -113,9 +113,9 @@ Namespace DAL.Silos.Config
                     ' The tick count gives the item an ID that CacheExists can look up later.
                     cacheItem.CacheItemID = DateTime.Now.Ticks
 
-                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(CachedLookupDataType.Config)
-                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(CachedLookupDataType.Config)
-                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(CachedLookupDataType.Config)
+                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetConfig)
+                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetConfig)
+                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetConfig)
 
                     Dim dbconn As New Framework.Connection
                     Dim cmd As SqlCommand
@@ -256,7 +256,7 @@ Namespace DAL.Silos.Config
                         .CommandType = CommandType.StoredProcedure
                         ' The save uses the SaveConfig timeout, separate from the one used for
                         ' reading Config.
-                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(CachedLookupDataType.SaveConfig)
+                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveConfig)
                         .CommandText = procResult.ProcName
                     End With
 

@@ -21,7 +21,7 @@ Public Class CacheItem
 	Public ReadOnly Property LinqParameters As List(Of SqlParameter)
 		Get
 			Dim parameters As New List(Of SqlParameter)
-			parameters.Add(ParameterHelper.CreateParameter("ConfigID", Data.SqlDbType.Int, Data.ParameterDirection.Input, ConfigID))
+			parameters.Add(ParameterHelper.CreateParameter("ConfigID", SqlDbType.Int, ParameterDirection.Input, ConfigID))
 			parameters.AddRange(SQLParameters)
 			Return parameters
 		End Get

@@ -25,10 +25,10 @@ Public Class CacheItem
   Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
       Dim result As New List(Of SqlClient.SqlParameter)
-      result.Add(CreateParameter("ClientID", Data.SqlDbType.Int, Data.ParameterDirection.Input, ClientID))
-      result.Add(CreateParameter("ContactID", Data.SqlDbType.Int, Data.ParameterDirection.Input, ContactID))
-      result.Add(CreateParameter("IsActive", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsActive))
-      result.Add(CreateParameter("SupplierID", Data.SqlDbType.Int, Data.ParameterDirection.Input, SupplierID))
+      result.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+      result.Add(CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
+      result.Add(CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+      result.Add(CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
       Return result
     End Get
   End Property

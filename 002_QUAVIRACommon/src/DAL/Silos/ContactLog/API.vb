@@ -78,9 +78,9 @@ Namespace DAL.Silos.ContactLog
                     'No valid cache exists
 
                     Result.CacheItemID = Now.Ticks
-                    Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Tables.ContactLog)
-                    Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Tables.ContactLog)
-                    Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Tables.ContactLog)
+                    Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLog)
+                    Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLog)
+                    Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog)
                     Dim db As New Connection
                     Dim comm As SqlCommand
                     Dim dad As New SqlDataAdapter
@@ -157,7 +157,7 @@ Namespace DAL.Silos.ContactLog
                     If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(db.ConnectionError)
                     End If
-                    comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CType(12, Tables)), .CommandText = Result.ProcName}
+                    comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = Result.ProcName}
                     comm.Parameters.AddRange(SQLParams.ToArray)
                     comm.ExecuteNonQuery()
                     Result.Finalise(SilentError, startTicks)

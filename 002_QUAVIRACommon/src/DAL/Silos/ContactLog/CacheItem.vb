@@ -63,7 +63,6 @@ Namespace DAL.Silos.ContactLog
             End If
 
             ' RowCount reflects the filtered rows, not the count returned by SQL.
-            RowCount = MasterData.Rows.Count
             Return Me
         End Function
 

@@ -55,9 +55,9 @@ Namespace DAL.Silos.ContactLogStatus
                     'No valid cache exists
 
                     Result.CacheItemID = Now.Ticks
-                    Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Tables.ContactLogStatus)
-                    Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Tables.ContactLogStatus)
-                    Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Tables.ContactLogStatus)
+                    Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLogStatus)
+                    Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLogStatus)
+                    Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLogStatus)
                     Dim db As New Connection
                     Dim comm As SqlCommand
                     Dim dad As New SqlDataAdapter

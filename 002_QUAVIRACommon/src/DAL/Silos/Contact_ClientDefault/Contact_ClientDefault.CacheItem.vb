@@ -15,7 +15,7 @@ Public Class CacheItem
   Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
     Get
       Dim result As New List(Of SqlClient.SqlParameter)
-      result.Add(CreateParameter("ClientID", Data.SqlDbType.Int, Data.ParameterDirection.Input, ClientID))
+      result.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
       Return result
     End Get
   End Property

@@ -15,7 +15,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
             Dim list As New List(Of SqlParameter)
-            list.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", Data.SqlDbType.Bit, Data.ParameterDirection.Input, Me.IsActive))
+            list.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
             Return list
         End Get
     End Property

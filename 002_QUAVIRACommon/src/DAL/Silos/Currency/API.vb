@@ -91,9 +91,9 @@ Public Class API
             If o.MasterData Is Nothing Then
                 ' The ticks at fetch time become the ID that CacheExists looks up.
                 o.CacheItemID = Date.Now.Ticks
-                o.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcIndex.usp_GetCurrency)
-                o.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcIndex.usp_GetCurrency)
-                o.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcIndex.usp_GetCurrency)
+                o.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCurrency)
+                o.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCurrency)
+                o.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCurrency)
                 Dim dbConn As New Connection
                 Dim sqlcmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -197,7 +197,7 @@ Public Class API
                 With sqlcmd
                     .Connection = dbConn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcIndex.usp_SaveCurrency)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCurrency)
                     .CommandText = result.ProcName
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
@@ -255,7 +255,7 @@ Public Class API
                 With sqlcmd
                     .Connection = dbConn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcIndex.usp_DeleteCurrency)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteCurrency)
                     .CommandText = result.ProcName
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()

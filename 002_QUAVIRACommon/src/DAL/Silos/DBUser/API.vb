@@ -100,7 +100,7 @@ Namespace DAL.Silos.DBUser
                     Catch ex As SqlException
                         CacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
                     Catch ex As Exception
-                        CacheItem.Finalise(callerModuleName, startTime, ex:=ex)
+                        CacheItem.Finalise(callerModuleName, startTime, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -163,7 +163,7 @@ Namespace DAL.Silos.DBUser
                 Catch ex As SqlException
                     SaveCacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
                 Catch ex As Exception
-                    SaveCacheItem.Finalise(callerModuleName, startTime, ex:=ex)
+                    SaveCacheItem.Finalise(callerModuleName, startTime, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the save succeeded
                     ' or failed.
@@ -204,7 +204,7 @@ Namespace DAL.Silos.DBUser
                 Catch ex As SqlException
                     DeleteCacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
                 Catch ex As Exception
-                    DeleteCacheItem.Finalise(callerModuleName, startTime, ex:=ex)
+                    DeleteCacheItem.Finalise(callerModuleName, startTime, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the delete succeeded
                     ' or failed.

@@ -59,7 +59,7 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = System.Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.DBQueryTimeoutSetting.Process)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessDBUser_UpdateCurrentLocation)
                     cmd.CommandText = Result.ProcName
                     cmd.Parameters.AddRange(Parameters.ToArray)
 

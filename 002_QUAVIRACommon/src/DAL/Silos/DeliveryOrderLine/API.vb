@@ -71,9 +71,9 @@ Namespace DAL.Silos.DeliveryOrderLine
           cacheEntry.CacheItemID = DateTime.Now.Ticks
           ' Timeout, expiry and row limit are looked up per procedure, so each procedure can have
           ' its own settings.
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayer.ProcLookups.usp_GetDeliveryOrderLine)
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DataLayer.ProcLookups.usp_GetDeliveryOrderLine)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(DataLayer.ProcLookups.usp_GetDeliveryOrderLine)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine)
 
           Dim conn As Connection = New Connection
           Dim selectCmd As SqlCommand
@@ -262,7 +262,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           With command
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayer.ProcLookups.usp_SaveDeliveryOrderLine)
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryOrderLine)
             .CommandText = pResult.ProcName
           End With
 
@@ -345,7 +345,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           With command
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayer.ProcLookups.usp_DeleteDeliveryOrderLine)
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryOrderLine)
             .CommandText = pResult.ProcName
           End With
 

@@ -33,7 +33,7 @@ Namespace DAL.Silos.DeliveryServiceLevel
                 .RootDisplayName = "DeliveryServiceLevel"
                 }
             Dim sqlExecutesAt As String = Nothing
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
                 For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
@@ -52,9 +52,9 @@ Namespace DAL.Silos.DeliveryServiceLevel
                     'No valid CacheItem found, so build a new one...
                     newCacheItem.CacheItemID = Date.Now.Ticks
                     ' One setting id feeds the timeout, expiry and row limit.
-                    newCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(84)
-                    newCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(84)
-                    newCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(84)
+                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(84)
+                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(84)
+                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(84)
 
                     Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
@@ -64,7 +64,7 @@ Namespace DAL.Silos.DeliveryServiceLevel
                     Dim sqlExecutedAt = Date.Now.Ticks
                     newCacheItem.Parameters = newCacheItem.SQLParameters
                     Try
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             ' A failed open becomes a general exception and is finalised through
@@ -122,12 +122,12 @@ Namespace DAL.Silos.DeliveryServiceLevel
 
                 ' IsMaxRows stays set on the cached item, so this also fires on cache hits of a
                 ' trimmed list.
-                If newCacheItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newCacheItem)
+                If newCacheItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newCacheItem)
                 Return newCacheItem
 
             Finally
                 ' Runs on every exit, including cache hits where it was never shown.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
 #End Region

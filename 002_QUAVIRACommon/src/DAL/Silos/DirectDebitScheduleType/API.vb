@@ -28,7 +28,7 @@ Namespace DAL.Silos.DirectDebitScheduleType
                 .RootDisplayName = "DirectDebitScheduleType"
                 }
             Dim sqlExecutesAt As String = Nothing
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
                 For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
@@ -39,7 +39,7 @@ Namespace DAL.Silos.DirectDebitScheduleType
                     ' A trimmed item may lack rows another filter needs, so it is reused only when
                     ' both flags match exactly.
                     If cachedItem.IsMaxRows Then
-                        If Helpers.GeneralHelpers.ExactMatch(cachedItem.IsDirectDebit, IsDirectDebit) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.IsNotComposite, IsNotComposite) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.IsDirectDebit, IsDirectDebit) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.IsNotComposite, IsNotComposite) Then
                             newCacheItem = cachedItem
                             Exit For
                         End If
@@ -60,9 +60,9 @@ Namespace DAL.Silos.DirectDebitScheduleType
                     'No valid CacheItem found, so build a new one...
                     newCacheItem.CacheItemID = Date.Now.Ticks
                     ' One setting id feeds the timeout, expiry and row limit.
-                    newCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15757)
-                    newCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15757)
-                    newCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(15757)
+                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15757)
+                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15757)
+                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15757)
 
                     Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
@@ -72,7 +72,7 @@ Namespace DAL.Silos.DirectDebitScheduleType
                     Dim sqlExecutedAt = Date.Now.Ticks
                     newCacheItem.Parameters = newCacheItem.SQLParameters
                     Try
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                             ' A failed open becomes a general exception and is finalised through
@@ -127,14 +127,14 @@ Namespace DAL.Silos.DirectDebitScheduleType
                 End If
 
                 ' The handler gets the item before the flag filter is applied.
-                If newCacheItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newCacheItem)
+                If newCacheItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newCacheItem)
                 ' Applied to fresh and cached items alike; failed builds return earlier,
                 ' unfiltered.
                 Return newCacheItem.ApplyLinq(IsDirectDebit, IsNotComposite)
 
             Finally
                 ' Runs on every exit, including cache hits where it was never shown.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
 #End Region

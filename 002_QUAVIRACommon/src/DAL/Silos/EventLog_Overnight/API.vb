@@ -28,7 +28,7 @@ Namespace DAL.Silos.EventLog_Overnight
         ''' </summary>
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return (CacheItemList.Count(Function(item) item.CacheItemID = id) = 1)
+                Return (CacheItemList.AsEnumerable.Count(Function(item) item.CacheItemID = id) = 1)
             End Get
         End Property
 

@@ -24,7 +24,7 @@ Namespace DAL.Silos.EventLog_Sage
         ''' </summary>
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return (CacheItemList.Count(Function(item) item.CacheItemID = id) = 1)
+                Return (CacheItemList.AsEnumerable.Count(Function(item) item.CacheItemID = id) = 1)
             End Get
         End Property
 

@@ -86,9 +86,9 @@ Namespace DAL.Silos.Location_ByBondedPickListType
                     ' The creation time in ticks doubles as the entry id read by CacheExists.
                     result.CacheItemID = Date.Now.Ticks
 
-                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(WWTables.[Location_ByBondedPickListType])
-                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(WWTables.[Location_ByBondedPickListType])
-                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(WWTables.[Location_ByBondedPickListType])
+                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_ByBondedPickListType)
+                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_ByBondedPickListType)
+                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_ByBondedPickListType)
 
                     Dim cn As New Framework.Connection
                     Dim cm As SqlClient.SqlCommand

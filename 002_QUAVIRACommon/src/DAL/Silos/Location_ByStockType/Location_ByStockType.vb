@@ -88,9 +88,9 @@ Namespace DAL.Silos.Location_ByStockType
                     ' The creation time in ticks becomes the entry id.
                     result.CacheItemID = Date.Now.Ticks
 
-                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(WWTables.[Location_ByStockType])
-                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(WWTables.[Location_ByStockType])
-                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(WWTables.[Location_ByStockType])
+                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_ByStockType)
+                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_ByStockType)
+                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_ByStockType)
 
                     Dim cn As New Framework.Connection
                     Dim cm As SqlClient.SqlCommand

@@ -42,7 +42,7 @@ Namespace DAL.Silos.Movement
 
       Dim AppName As String = Nothing
 
-      Helpers.RENNONOR.LastActivityDateTime = Date.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
       Try
         For Each item In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= Date.Now)
@@ -54,7 +54,7 @@ Namespace DAL.Silos.Movement
           ' A truncated entry does not hold every matching row, so it is reused only when every
           ' filter equals the request's.
           If item.IsMaxRows Then
-            If Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso Helpers.GeneralHelpers.ExactMatch(item.AddedByUID, AddedByUID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso Helpers.GeneralHelpers.Exactmatch(item.IsCurrent, IsCurrent) AndAlso Helpers.GeneralHelpers.Exactmatch(item.IsOurStock, IsOurStock) AndAlso Helpers.GeneralHelpers.Exactmatch(item.LocationID, LocationID) AndAlso Helpers.GeneralHelpers.Exactmatch(item.MovementTypeID, MovementTypeID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.StockLocationID, StockLocationID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderNo, PurchaseOrderNo) AndAlso Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then
+            If Common.Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.AddedByUID, AddedByUID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso Common.Helpers.GeneralHelpers.Exactmatch(item.IsCurrent, IsCurrent) AndAlso Common.Helpers.GeneralHelpers.Exactmatch(item.IsOurStock, IsOurStock) AndAlso Common.Helpers.GeneralHelpers.Exactmatch(item.LocationID, LocationID) AndAlso Common.Helpers.GeneralHelpers.Exactmatch(item.MovementTypeID, MovementTypeID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.StockLocationID, StockLocationID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderNo, PurchaseOrderNo) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then
               newItem = item
               Exit For
             End If
@@ -64,20 +64,20 @@ Namespace DAL.Silos.Movement
             ' equal the request's. Example: an entry with ClientID Nothing serves a request for
             ' ClientID 5, but an entry with ClientID 5 is skipped for a request with ClientID
             ' Nothing.
-            If Not Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
-            If Not Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
-            If item.AddedByUID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.AddedByUID, AddedByUID) Then Continue For
-            If item.ClientID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
+            If item.AddedByUID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.AddedByUID, AddedByUID) Then Continue For
+            If item.ClientID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
             ' A cached False accepts either request value, while a cached True needs True.
             If item.IsCurrent AndAlso item.IsCurrent <> IsCurrent Then Continue For
             If item.IsOurStock AndAlso item.IsOurStock <> IsOurStock Then Continue For
-            If item.LocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then Continue For
-            If item.MovementTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.MovementTypeID, MovementTypeID) Then Continue For
-            If item.ProductID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then Continue For
-            If item.StockLocationID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.StockLocationID, StockLocationID) Then Continue For
-            If item.StockTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) Then Continue For
-            If item.PurchaseOrderNo IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderNo, PurchaseOrderNo) Then Continue For
-            If item.ProductTypeID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then Continue For
+            If item.LocationID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then Continue For
+            If item.MovementTypeID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.MovementTypeID, MovementTypeID) Then Continue For
+            If item.ProductID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then Continue For
+            If item.StockLocationID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.StockLocationID, StockLocationID) Then Continue For
+            If item.StockTypeID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) Then Continue For
+            If item.PurchaseOrderNo IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.PurchaseOrderNo, PurchaseOrderNo) Then Continue For
+            If item.ProductTypeID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then Continue For
             newItem = item
             Exit For
           End If
@@ -87,9 +87,9 @@ Namespace DAL.Silos.Movement
         If newItem.MasterData Is Nothing Then
 
           newItem.CacheItemID = Date.Now.Ticks
-          newItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(91)
-          newItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(91)
-          newItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(91)
+          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(91)
+          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(91)
+          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(91)
 
           Dim dbOperator As New Framework.Connection
           Dim cmd As SqlClient.SqlCommand
@@ -100,7 +100,7 @@ Namespace DAL.Silos.Movement
           newItem.Parameters = newItem.SQLParameters
 
           Try
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             If Not dbOperator.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbOperator.ConnectionError)
 
@@ -138,7 +138,7 @@ Namespace DAL.Silos.Movement
           Catch ex As SqlClient.SqlException
             newItem.Finalise(AppName, sqlStart, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(AppName, sqlStart, ex:=ex)
+            newItem.Finalise(AppName, sqlStart, exception:=ex)
           Finally
             dbOperator?.CloseConn()
             dbOperator.Dispose()
@@ -149,7 +149,7 @@ Namespace DAL.Silos.Movement
 
         End If
 
-        If newItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
+        If newItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
 
         ' The request's filters are passed to ApplyLinq whether the rows came from the cache or
         ' the database. A failed load returned earlier and skips this step.
@@ -157,7 +157,7 @@ Namespace DAL.Silos.Movement
 
       Finally
         ' This runs on every exit, including cache hits where the hourglass was never shown.
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
       End Try
 
     End Function

@@ -46,7 +46,7 @@ Namespace DAL.Silos.MovementType
 
       Dim AppName As String = Nothing
 
-      Helpers.RENNONOR.LastActivityDateTime = Date.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
 
       Try
@@ -64,9 +64,9 @@ Namespace DAL.Silos.MovementType
         If newItem.MasterData Is Nothing Then
 
           newItem.CacheItemID = Date.Now.Ticks
-          newItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(95)
-          newItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(95)
-          newItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(95)
+          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(95)
+          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(95)
+          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(95)
 
           Dim dbOperator As New Framework.Connection
           Dim cmd As System.Data.SqlClient.SqlCommand
@@ -77,7 +77,7 @@ Namespace DAL.Silos.MovementType
           newItem.Parameters = newItem.SQLParameters
 
           Try
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             If Not dbOperator.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbOperator.ConnectionError)
 
@@ -116,7 +116,7 @@ Namespace DAL.Silos.MovementType
           Catch ex As SqlClient.SqlException
             newItem.Finalise(AppName, sqlStart, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(AppName, sqlStart, ex:=ex)
+            newItem.Finalise(AppName, sqlStart, exception:=ex)
           Finally
             dbOperator?.CloseConn()
             dbOperator.Dispose()
@@ -129,13 +129,13 @@ Namespace DAL.Silos.MovementType
         End If
 
 
-        If newItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
+        If newItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(newItem)
 
 
         Return newItem
       Finally
         ' This runs on every exit, including cache hits where the hourglass was never shown.
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
       End Try
 
     End Function

@@ -39,7 +39,7 @@ Public Class API
     result.RootDisplayName = "Movement_LocationStockList"
     Dim tempUserID As String = Nothing
 
-    Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+    Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
     Try
       ' Evict expired cache items.
@@ -52,12 +52,12 @@ Public Class API
       For Each item In CacheItemList.OrderByDescending(Function(city) city.ExpiryDateTime)
         If item.IsMaxRows _
         AndAlso (
-          Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID)
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID)
           ) Then
           result = item
           Exit For
         Else
-          If Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then
+          If Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then
             result = item
             Exit For
           End If
@@ -71,9 +71,9 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         ' All three settings use the same key; change them together.
-        result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17946)
-        result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17946)
-        result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17946)
+        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17946)
+        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17946)
+        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17946)
 
         Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand
@@ -84,7 +84,7 @@ Public Class API
           result.Parameters = result.SQLParameters
 
           Try
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
               Throw New Exception(conn.ConnectionError)
             End If
@@ -137,13 +137,13 @@ Public Class API
       End If
 
       If result.IsMaxRows Then
-        Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+        Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
       End If
 
       Return result
     Finally
       ' Runs on every exit, including cache hits where the hourglass was never shown.
-      Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+      Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
     End Try
   End Function
 

@@ -36,7 +36,7 @@ Public Class API
     result.RootDisplayName = "Movement_LocationStock_DutyPaidList"
     Dim tempUserID As String = Nothing
 
-    Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+    Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
     Try
       ' Evict expired cache items.
@@ -51,30 +51,30 @@ Public Class API
         ' cap are absent and cannot be recovered by narrowing.
         If item.IsMaxRows _
         AndAlso (
-          Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.HasStock, HasStock) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsAgency, IsAgency) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsAgencyOrVindies, IsAgencyOrVindies) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsBiodynamic, IsBiodynamic) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsFineWine, IsFineWine) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsNotAgencyAndNotVindies, IsNotAgencyAndNotVindies) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsOrganic, IsOrganic) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsSparkling, IsSparkling) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsVegan, IsVegan) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsVegetarian, IsVegetarian) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.IsVindies, IsVindies) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProductVarietyID, ProductVarietyID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) AndAlso
-          Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID)
+          Common.Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.HasStock, HasStock) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsActive, IsActive) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsAgency, IsAgency) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsAgencyOrVindies, IsAgencyOrVindies) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsBiodynamic, IsBiodynamic) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsFineWine, IsFineWine) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsNotAgencyAndNotVindies, IsNotAgencyAndNotVindies) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsOrganic, IsOrganic) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsSparkling, IsSparkling) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsVegan, IsVegan) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsVegetarian, IsVegetarian) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.IsVindies, IsVindies) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProductVarietyID, ProductVarietyID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) AndAlso
+          Common.Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID)
           ) Then
           result = item
           Exit For
@@ -83,7 +83,7 @@ Public Class API
           ' filter set on the cached item must match the request. For example, cached LocationID
           ' Nothing and requested 5 is reused; cached 3 and requested 5 is skipped.
           If item.DBSearchText = DBSearchText Then
-            If item.ColourID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) Then
+            If item.ColourID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) Then
               Continue For
             End If
             ' A flag that is True on the cached item must also be True in the request; a False
@@ -124,36 +124,36 @@ Public Class API
             If item.IsVindies AndAlso Not item.IsVindies = IsVindies Then
               Continue For
             End If
-            If item.LocationID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then
+            If item.LocationID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.LocationID, LocationID) Then
               Continue For
             End If
-            If item.ProductCategoryID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) Then
+            If item.ProductCategoryID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) Then
               Continue For
             End If
-            If item.ProductID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then
+            If item.ProductID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then
               Continue For
             End If
-            If item.ProductSubCategoryID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) Then
+            If item.ProductSubCategoryID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) Then
               Continue For
             End If
             ' Tag, variety, region and supplier must match even when unset on the cached item,
             ' because they are not passed to ApplyLinq below and could not be narrowed afterwards.
-            If Not Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) Then
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) Then
               Continue For
             End If
-            If item.ProductTypeID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then
+            If item.ProductTypeID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then
               Continue For
             End If
-            If Not Helpers.GeneralHelpers.ExactMatch(item.ProductVarietyID, ProductVarietyID) Then
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductVarietyID, ProductVarietyID) Then
               Continue For
             End If
-            If Not Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) Then
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) Then
               Continue For
             End If
-            If Not Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
               Continue For
             End If
-            If item.ProducerID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) Then
+            If item.ProducerID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) Then
               Continue For
             End If
             result = item
@@ -169,9 +169,9 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         ' All three settings use the same key; change them together.
-        result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17945)
-        result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17945)
-        result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17945)
+        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17945)
+        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17945)
+        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17945)
 
         Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand
@@ -182,7 +182,7 @@ Public Class API
           result.Parameters = result.SQLParameters
 
           Try
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
               Throw New Exception(conn.ConnectionError)
             End If
@@ -236,7 +236,7 @@ Public Class API
 
       ' The handler receives the item as loaded or reused, before ApplyLinq.
       If result.IsMaxRows Then
-        Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+        Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
       End If
 
       ' These are exactly the filters the reuse test lets differ from a cached item. The search
@@ -244,7 +244,7 @@ Public Class API
       Return result.ApplyLinq(ColourID, HasStock, IsActive, IsAgency, IsAgencyOrVindies, IsBiodynamic, IsFineWine, IsNotAgencyAndNotVindies, IsOrganic, IsSparkling, IsVegan, IsVegetarian, IsVindies, LocationID, ProductCategoryID, ProductID, ProductSubCategoryID, ProductTypeID, ProducerID)
     Finally
       ' Runs on every exit, including cache hits where the hourglass was never shown.
-      Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+      Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
     End Try
   End Function
 

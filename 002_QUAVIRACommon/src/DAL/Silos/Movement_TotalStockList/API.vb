@@ -39,7 +39,7 @@ Public Class API
         'check cache
         Dim errorMessage As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
@@ -181,7 +181,7 @@ Public Class API
             End If
 
             ' This also runs when a truncated cache is reused.
-            If NewCache.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(NewCache)
+            If NewCache.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(NewCache)
             Return NewCache.ApplyLinq(HasDutyPaidStock, IsActive, IsBiodynamic, IsDutyPaidStockRequired, IsFineWine, IsOrganic, IsRecentLowDutyPaidStock, IsSparkling, IsStockItem, IsVegan, IsVegetarian, ProductCategoryID, ProductID, ProductSubCategoryID, ProductTypeID, Vintage, ProducerID, IsAgency, IsVindies)
 
         Finally

@@ -44,7 +44,7 @@ Public Class API
             ci.RootName = "Movement_WineSearcherReport"
             ci.RootDisplayName = "Movement_WineSearcherReport"
             Dim exceptionGUID As String = Nothing
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now()
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
             Try
                 'Loop through CacheItemList & remove any Expired entries.
                 Dim takeCount As Integer = CacheItemList.Count
@@ -134,9 +134,9 @@ Public Class API
                 'If no suitable items exist in the CacheItemList, then a new CacheItem should be added to the CacheItemList.
                 If ci.MasterData Is Nothing Then
                     ci.CacheItemID = Date.Now().Ticks
-                    ci.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.BI.Enums.SiloType.Movement_WineSearcherReport)
-                    ci.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DAL.BI.Enums.SiloType.Movement_WineSearcherReport)
-                    ci.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(DAL.BI.Enums.SiloType.Movement_WineSearcherReport)
+                    ci.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_WineSearcherReport)
+                    ci.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_WineSearcherReport)
+                    ci.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_WineSearcherReport)
                     'Create & open a database connection.
                     Dim conn = New Framework.Connection()
                     'Create the SQL Statement & Data Adapter.
@@ -150,7 +150,7 @@ Public Class API
                     Try
                         ' Shown only when querying, yet the outer Finally hides it on every call,
                         ' including cache hits.
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         ' Throwing here sends a failed open through the general Catch into
                         ' Finalise.
                         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
@@ -192,13 +192,13 @@ Public Class API
                     If Not ci.Success Then Return ci
                 End If
                 ' Also raised on cache hits, since a reused truncated item is still truncated.
-                If ci.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(ci)
+                If ci.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(ci)
                 ' Narrows the possibly broader cached rows to this request's filters, on cache
                 ' hits and fresh queries alike.
                 Return ci.ApplyLinq(HasNoSellingPrice, HasSellingPrice, IsBiodynamic, IsFineWine, IsOrganic, IsSparkling, LocationID, ProducerID, ProductCategoryID, ProductID, ProductSubCategoryID, ProductTypeID, StockTypeID, IsVegan, IsVegetarian)
             Finally
                 ' Runs on every exit, including the early Return on failure.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
     End Function
 #End Region

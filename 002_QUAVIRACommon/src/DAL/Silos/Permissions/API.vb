@@ -85,7 +85,7 @@ Public Class API
                 Dim startTicks As Long = DateTime.Now.Ticks
                 requestCacheItem.Parameters = requestCacheItem.SQLParameters
                 Try
-                    If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+                    If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
                     ' A failed open is turned into an exception so the general catch records
                     ' ConnectionError.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -149,7 +149,7 @@ Public Class API
             ' Returns a new item with its own table, separate from the cached one.
             Return requestCacheItem.ApplyLinq(UserRoleID)
         Finally
-            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
         End Try
     End Function
 

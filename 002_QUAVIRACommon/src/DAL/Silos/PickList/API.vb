@@ -143,9 +143,9 @@ Namespace DAL.Silos.PickList
                     Catch sex As SqlException
                         ' SqlException must be caught before Exception so it reaches Finalise as
                         ' sqlEx.
-                        itemCache.Finalise(MethodName, startTime, sqlEx:=sex)
+                        itemCache.Finalise(MethodName, startTime, sqlException:=sex)
                     Catch ex As Exception
-                        itemCache.Finalise(MethodName, startTime, ex:=ex)
+                        itemCache.Finalise(MethodName, startTime, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -187,14 +187,14 @@ Namespace DAL.Silos.PickList
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="FromLocationID", sdt:=SqlDbType.Int, pd:=ParameterDirection.Input, d:=FromLocationID))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="FromLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=FromLocationID))
                 ' InputOutput so the procedure can return the saved PickListID in the same
                 ' parameter.
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="PickListID", sdt:=SqlDbType.Int, pd:=ParameterDirection.InputOutput, d:=PickListID))
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="PopulateWithSuggestion", sdt:=SqlDbType.Bit, pd:=ParameterDirection.Input, d:=PopulateWithSuggestion))
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="StockTypeID", sdt:=SqlDbType.Int, pd:=ParameterDirection.Input, d:=StockTypeID))
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="ToLocationID", sdt:=SqlDbType.Int, pd:=ParameterDirection.Input, d:=ToLocationID))
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="Notes", sdt:=SqlDbType.VarChar, pd:=ParameterDirection.Input, d:=Notes))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.InputOutput, value:=PickListID))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PopulateWithSuggestion", sqlType:=SqlDbType.Bit, direction:=ParameterDirection.Input, value:=PopulateWithSuggestion))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="StockTypeID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=StockTypeID))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="ToLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=ToLocationID))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="Notes", sqlType:=SqlDbType.VarChar, direction:=ParameterDirection.Input, value:=Notes))
 
 
                 'Set the ProcResult
@@ -224,9 +224,9 @@ Namespace DAL.Silos.PickList
                     ProcResult.Finalise(MethodName, startTime)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlEx:=sex)
+                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, ex:=ex)
+                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
                 Finally
                     ' Runs in Finally, so the related caches are emptied whether the save
                     ' succeeded or failed.
@@ -260,7 +260,7 @@ Namespace DAL.Silos.PickList
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="PickListID", sdt:=SqlDbType.Int, pd:=ParameterDirection.Input, d:=PickListID))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
 
 
                 'Set the ProcResult
@@ -284,9 +284,9 @@ Namespace DAL.Silos.PickList
                     ProcResult.Finalise(MethodName, startTime)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlEx:=sex)
+                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, ex:=ex)
+                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
                 Finally
                     ' Like the save, this clears the related caches on success and failure alike.
                     CacheExpiry.ExpireDeleteRelatedCache()
@@ -358,7 +358,7 @@ Namespace DAL.Silos.PickList
         Public Overloads ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
                 Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter(ParamName:="PickListID", sdt:=SqlDbType.Int, pd:=ParameterDirection.Input, d:=PickListID))
+                params.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
                 Return params
             End Get
         End Property

@@ -115,9 +115,9 @@ Public Class API
 
         ' CacheExists looks entries up by this tick-based ID.
         NewItem.CacheItemID = DateTime.Now.Ticks
-        NewItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DB.Sproc.GetPickListItem)
-        NewItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DB.Sproc.GetPickListItem)
-        NewItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(DB.Sproc.GetPickListItem)
+        NewItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPickListItem)
+        NewItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPickListItem)
+        NewItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPickListItem)
 
         Dim w As New Connection
         Dim sqlCmd As SqlCommand
@@ -232,7 +232,7 @@ Public Class API
         sqlCmd = New SqlCommand With {
           .Connection = w.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DB.Sproc.SavePickListItem),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePickListItem),
           .CommandText = saveResult.ProcName
         }
         sqlCmd.Parameters.AddRange(procParameterNames.ToArray)

@@ -50,7 +50,7 @@ Namespace DAL.Silos.PickList_Confirm
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(ParamName:="PickListID", sdt:=SqlDbType.Int, pd:=ParameterDirection.Input, d:=PickListID))
+                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
 
                 'Set the ProcResult
                 '===================
@@ -85,9 +85,9 @@ Namespace DAL.Silos.PickList_Confirm
                     ProcResult.Finalise(MethodName, startTime)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlEx:=sex)
+                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, ex:=ex)
+                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
                 Finally
                     ' Set in Finally so messages printed before an error still reach the caller.
                     ProcResult.Information = _infoMessage

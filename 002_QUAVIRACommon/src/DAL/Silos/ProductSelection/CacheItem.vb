@@ -14,10 +14,10 @@ Namespace DAL.Silos.ProductSelection
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
 				Dim col As New List(Of SqlParameter)
-				col.Add(ParameterHelper.CreateParameter("DBSearchText", Data.SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
-				col.Add(ParameterHelper.CreateParameter("IsActive", Data.SqlDbType.Bit, ParameterDirection.Input, IsActive))
-				col.Add(ParameterHelper.CreateParameter("ProductID", Data.SqlDbType.Int, ParameterDirection.Input, ProductID))
-				col.Add(ParameterHelper.CreateParameter("ChildProductID", Data.SqlDbType.Int, ParameterDirection.Input, ChildProductID))
+				col.Add(ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
+				col.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+				col.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+				col.Add(ParameterHelper.CreateParameter("ChildProductID", SqlDbType.Int, ParameterDirection.Input, ChildProductID))
 				Return col
 			End Get
 		End Property

@@ -87,9 +87,9 @@ Namespace DAL.Silos.ProductSubCategory
 
                     ' This tick value becomes the item's identity for the CacheExists lookup.
                     cacheItem.CacheItemID = Date.Now.Ticks
-                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DataLayer.Constants.Enums.Events.GET_EVENT)
-                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DataLayer.Constants.Enums.Events.GET_EVENT)
-                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(DataLayer.Constants.Enums.Events.GET_EVENT)
+                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductSubCategory)
+                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductSubCategory)
+                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSubCategory)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim command As SqlClient.SqlCommand
@@ -206,7 +206,7 @@ Namespace DAL.Silos.ProductSubCategory
                         Throw New Exception(conn.ConnectionError)
                     Else
 
-                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DataLayer.Constants.Enums.Events.SAVE_EVENT), .CommandText = result.ProcName}
+                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSubCategory), .CommandText = result.ProcName}
                         command.Parameters.AddRange(params.ToArray)
 
                         command.ExecuteNonQuery()
@@ -276,7 +276,7 @@ Namespace DAL.Silos.ProductSubCategory
                         Throw New Exception(conn.ConnectionError)
                     Else
 
-                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DataLayer.Constants.Enums.Events.DELETE_EVENT), .CommandText = result.ProcName}
+                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductSubCategory), .CommandText = result.ProcName}
                         command.Parameters.AddRange(params.ToArray)
 
                         command.ExecuteNonQuery()

@@ -84,11 +84,11 @@ Namespace DAL.Silos.ProductTag
                     ' Cache result on new cache item in list
                     cacheItem.CacheItemID = Date.Now.Ticks
                     'Below parameters not preserved in cache list item.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.SiloType.ProductTag_Get)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductTag)
                     ' QueryTimeout, CacheExpiryMins and MaxRows are read fresh for each query.
                     ' Only the values stored on the listed item are reused on later hits.
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.SiloType.ProductTag_Get)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.SiloType.ProductTag_Get)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductTag)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductTag)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
@@ -230,7 +230,7 @@ Namespace DAL.Silos.ProductTag
                     ' Create command object for stored procedure
                     cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.SiloType.ProductTag_Save),
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductTag),
                                                .CommandText = procResult.ProcName}
 
                     ' Create sql parameters
@@ -317,7 +317,7 @@ Namespace DAL.Silos.ProductTag
                     ' Create command object for stored procedure
                     cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.SiloType.ProductTag_Delete),
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductTag),
                                                .CommandText = procResult.ProcName}
 
                     ' Create sql parameters

@@ -17,7 +17,7 @@ Public Class CacheItem
 	Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 		Get
 			Dim params As New List(Of SqlParameter)
-			params.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
+			params.Add(ParameterHelper.CreateParameter("ProductID",SqlDbType.Int,ParameterDirection.Input,ProductID))
 			Return params
 		End Get
 	End Property

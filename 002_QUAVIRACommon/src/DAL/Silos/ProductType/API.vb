@@ -192,7 +192,7 @@ Namespace DAL.Silos.ProductType
                     sqlComm = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DefaultQueryTimeout:=314),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductType),
                             .CommandText = procResult.ProcName
                         }
                     sqlComm.Parameters.AddRange(myParameters.ToArray)
@@ -262,7 +262,7 @@ Namespace DAL.Silos.ProductType
                     sqlComm = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DefaultQueryTimeout:=26),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductType),
                             .CommandText = procResult.ProcName
                         }
                     sqlComm.Parameters.AddRange(myParameters.ToArray)

@@ -37,14 +37,14 @@ Namespace DAL.Silos.Product_BySalesOrder
         'Find the best match from the cache (if any)
         For Each item In (From i In CacheItemList Order By i.ExpiryDateTime Descending)
           If item.IsMaxRows Then
-            If Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) AndAlso
-               Helpers.GeneralHelpers.ExactMatch(item.SalesOrderLineID, SalesOrderLineID) Then
+            If Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) AndAlso
+               Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderLineID, SalesOrderLineID) Then
               result = item
               Exit For
             End If
           Else
-            If Not Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then Continue For
-            If Not Helpers.GeneralHelpers.ExactMatch(item.SalesOrderLineID, SalesOrderLineID) Then Continue For
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderID, SalesOrderID) Then Continue For
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(item.SalesOrderLineID, SalesOrderLineID) Then Continue For
             result = item
             Exit For
           End If
@@ -103,9 +103,9 @@ Namespace DAL.Silos.Product_BySalesOrder
 
             result.Finalise(exception, startTicks)
           Catch sqlEx As SqlClient.SqlException
-            result.Finalise(exception, startTicks, sqlEx:=sqlEx)
+            result.Finalise(exception, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            result.Finalise(exception, startTicks, ex:=ex)
+            result.Finalise(exception, startTicks, exception:=ex)
           Finally
             If dbConn IsNot Nothing Then dbConn.CloseConn()
             dbConn.Dispose()

@@ -63,9 +63,9 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
           result.Finalise(exception, startTicks)
         Catch sqlEx As SqlClient.SqlException
-          result.Finalise(exception, startTicks, sqlEx:=sqlEx)
+          result.Finalise(exception, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          result.Finalise(exception, startTicks, ex:=ex)
+          result.Finalise(exception, startTicks, exception:=ex)
         Finally
           ' Assigned in Finally, so messages printed before an error still reach the caller.
           result.Information = _infoMessage

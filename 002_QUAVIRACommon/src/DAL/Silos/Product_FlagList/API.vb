@@ -233,12 +233,12 @@ Public Class API
           Catch e As SqlException
 
             ' A data exception occurred.
-            item.Finalise(ErrorSource, startTicks, dalEx:=e)
+            item.Finalise(ErrorSource, startTicks, exception:=e)
 
           Catch e As Exception
 
             ' A general exception occurred.
-            item.Finalise(ErrorSource, startTicks, genEx:=e)
+            item.Finalise(ErrorSource, startTicks, exception:=e)
 
           Finally
 

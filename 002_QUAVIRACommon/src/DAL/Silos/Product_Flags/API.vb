@@ -81,7 +81,7 @@ Namespace DAL.Silos.Product_Flags
                End If
 
                'Create a command object to run the stored proc
-               SQLComm = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.QTMID.SaveUSPAll), .CommandText = procR.ProcName}
+               SQLComm = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = procR.ProcName}
                SQLComm.Parameters.AddRange(paramList.ToArray)
 
                'Run the proc

@@ -80,7 +80,7 @@ Namespace DAL.Silos.Product_Search
             Dim UserName As String = Nothing
 
             ' This is set before the cache lookup, so a cache hit still counts as activity.
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 'remove expired cache items
                 For Each ExpiredItem As CacheItem In CacheItemList.Where(
@@ -94,26 +94,26 @@ Namespace DAL.Silos.Product_Search
                     ' A capped result holds only the first MaxRows rows. It can serve only an
                     ' identical search, so every argument must match exactly.
                     If CachedItem.IsMaxRows Then
-                        If Helpers.GeneralHelpers.ExactMatch(CachedItem.DBSearchText, DBSearchText) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsActive, IsActive) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductID, ProductID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.Vintage, Vintage) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ColourID, ColourID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsBiodynamic, IsBiodynamic) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsFineWine, IsFineWine) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsOrganic, IsOrganic) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsSparkling, IsSparkling) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProducerID, ProducerID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductCategoryID, ProductCategoryID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductSubCategoryID, ProductSubCategoryID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTypeID, ProductTypeID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.RegionID, RegionID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTagID, ProductTagID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductVarietyID, ProductVarietyID) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsVegan, IsVegan) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsVegetarian, IsVegetarian) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsAgency, IsAgency) AndAlso
-                           Helpers.GeneralHelpers.ExactMatch(CachedItem.IsVindies, IsVindies) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.DBSearchText, DBSearchText) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsActive, IsActive) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductID, ProductID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.Vintage, Vintage) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ColourID, ColourID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsBiodynamic, IsBiodynamic) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsFineWine, IsFineWine) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsOrganic, IsOrganic) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsSparkling, IsSparkling) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProducerID, ProducerID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductCategoryID, ProductCategoryID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductSubCategoryID, ProductSubCategoryID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTypeID, ProductTypeID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.RegionID, RegionID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTagID, ProductTagID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductVarietyID, ProductVarietyID) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsVegan, IsVegan) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsVegetarian, IsVegetarian) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsAgency, IsAgency) AndAlso
+                           Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.IsVindies, IsVindies) Then
                             NewCacheItem = CachedItem
                             Exit For
                         End If
@@ -126,29 +126,29 @@ Namespace DAL.Silos.Product_Search
                         If CachedItem.DBSearchText <> DBSearchText Then Continue For
                         If CachedItem.IsActive AndAlso CachedItem.IsActive <> IsActive Then Continue For
                         If CachedItem.ProductID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductID, ProductID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductID, ProductID) Then Continue For
                         If CachedItem.Vintage IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.Vintage, Vintage) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.Vintage, Vintage) Then Continue For
                         If CachedItem.ColourID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ColourID, ColourID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ColourID, ColourID) Then Continue For
                         If CachedItem.IsBiodynamic AndAlso CachedItem.IsBiodynamic <> IsBiodynamic Then Continue For
                         If CachedItem.IsFineWine AndAlso CachedItem.IsFineWine <> IsFineWine Then Continue For
                         If CachedItem.IsOrganic AndAlso CachedItem.IsOrganic <> IsOrganic Then Continue For
                         If CachedItem.IsSparkling AndAlso CachedItem.IsSparkling <> IsSparkling Then Continue For
                         If CachedItem.ProducerID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProducerID, ProducerID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProducerID, ProducerID) Then Continue For
                         If CachedItem.ProductCategoryID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductCategoryID, ProductCategoryID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductCategoryID, ProductCategoryID) Then Continue For
                         If CachedItem.ProductSubCategoryID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductSubCategoryID, ProductSubCategoryID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductSubCategoryID, ProductSubCategoryID) Then Continue For
                         If CachedItem.ProductTypeID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTypeID, ProductTypeID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTypeID, ProductTypeID) Then Continue For
                         If CachedItem.RegionID IsNot Nothing AndAlso
-                           Not Helpers.GeneralHelpers.ExactMatch(CachedItem.RegionID, RegionID) Then Continue For
+                           Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.RegionID, RegionID) Then Continue For
                         ' ApplyLinq is not given the tag or variety, so these two must match
                         ' exactly.
-                        If Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTagID, ProductTagID) Then Continue For
-                        If Not Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductVarietyID, ProductVarietyID) Then Continue For
+                        If Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductTagID, ProductTagID) Then Continue For
+                        If Not Common.Helpers.GeneralHelpers.ExactMatch(CachedItem.ProductVarietyID, ProductVarietyID) Then Continue For
                         If CachedItem.IsVegan AndAlso CachedItem.IsVegan <> IsVegan Then Continue For
                         If CachedItem.IsVegetarian AndAlso CachedItem.IsVegetarian <> IsVegetarian Then Continue For
                         If CachedItem.IsAgency AndAlso CachedItem.IsAgency <> IsAgency Then Continue For
@@ -168,9 +168,9 @@ Namespace DAL.Silos.Product_Search
 
                     ' These three settings are read only on a cache miss, and they are kept on the
                     ' item.
-                    NewCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(1892)
-                    NewCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(1892)
-                    NewCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(1892)
+                    NewCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(1892)
+                    NewCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(1892)
+                    NewCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(1892)
 
                     Dim Conn As New Framework.Connection
                     Dim Cmd As SqlClient.SqlCommand
@@ -179,7 +179,7 @@ Namespace DAL.Silos.Product_Search
                     Dim StartMs As Long = DateTime.Now.Ticks
                     NewCacheItem.Parameters = NewCacheItem.SQLParameters
                     Try
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         If Not Conn.OpenConn(_appDbCredentials.Server,
                                              _appDbCredentials.Database,
                                              _appDbCredentials.UserName,
@@ -237,7 +237,7 @@ Namespace DAL.Silos.Product_Search
                 End If
 
                 ' This runs on cache hits as well, each time a capped result is returned.
-                If NewCacheItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(NewCacheItem)
+                If NewCacheItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(NewCacheItem)
                 ' The filters are applied again here because a reused uncapped item may hold more
                 ' rows than this request asked for.
                 Return NewCacheItem.ApplyLinq(
@@ -262,7 +262,7 @@ Namespace DAL.Silos.Product_Search
             Finally
                 ' The hourglass is shown only on the database path, but it is hidden on every
                 ' exit, including cache hits and exceptions.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
 

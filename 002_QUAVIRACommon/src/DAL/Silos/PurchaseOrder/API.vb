@@ -132,10 +132,10 @@ Public Class API
           ci.Finalise(errMsg, sqlStartTime)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(errMsg, sqlStartTime, sqlEx:=sqlEx)
+          ci.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(errMsg, sqlStartTime, ex:=ex)
+          ci.Finalise(errMsg, sqlStartTime, exception:=ex)
 
         Finally
           cn?.CloseConn()
@@ -238,10 +238,10 @@ Public Class API
         pr.Finalise(errMsg, sqlStartTime)
 
       Catch sqlEx As Data.SqlClient.SqlException
-        pr.Finalise(errMsg, sqlStartTime, sqlEx:=sqlEx)
+        pr.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
 
       Catch ex As Exception
-        pr.Finalise(errMsg, sqlStartTime, ex:=ex)
+        pr.Finalise(errMsg, sqlStartTime, exception:=ex)
 
       Finally
         ' In Finally, so related caches are expired whether the save succeeded or failed.

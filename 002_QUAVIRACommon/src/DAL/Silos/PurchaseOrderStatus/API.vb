@@ -125,10 +125,10 @@ Public Class API
           ci.Finalise(errMsg, sqlStartTime)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(errMsg, sqlStartTime, sqlEx:=sqlEx)
+          ci.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(errMsg, sqlStartTime, ex:=ex)
+          ci.Finalise(errMsg, sqlStartTime, exception:=ex)
 
         Finally
           cn?.CloseConn()

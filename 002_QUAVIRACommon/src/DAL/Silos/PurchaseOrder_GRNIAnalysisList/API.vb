@@ -85,9 +85,9 @@ Public Class API
             ' No cached entry matched, so the fresh item built above still has no data.
             If r.MasterData Is Nothing Then
                 r.CacheItemID = DateTime.Now.Ticks
-                r.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(SqlProcedure.usp_GetPurchaseOrder_GRNIAnalysisList)
-                r.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(SqlProcedure.usp_GetPurchaseOrder_GRNIAnalysisList)
-                r.MaxRows = RENNONOR.DataLayer.GetMaxRows(SqlProcedure.usp_GetPurchaseOrder_GRNIAnalysisList)
+                r.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_GRNIAnalysisList)
+                r.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_GRNIAnalysisList)
+                r.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_GRNIAnalysisList)
 
                 'Using the DB
                 Dim conn As New Connection

@@ -36,23 +36,23 @@ Namespace DAL.Silos.PurchaseOrder_List
 
                 ' SqlDbType.Date holds no time of day, so any time part of the four date bounds is
                 ' dropped.
-                params.Add(ParameterHelper.CreateParameter("DeliveryFromDate", Data.SqlDbType.Date, Data.ParameterDirection.Input, DeliveryFromDate))
-                params.Add(ParameterHelper.CreateParameter("DeliveryToDate", Data.SqlDbType.Date, Data.ParameterDirection.Input, DeliveryToDate))
-                params.Add(ParameterHelper.CreateParameter("OrderFromDate", Data.SqlDbType.Date, Data.ParameterDirection.Input, OrderFromDate))
-                params.Add(ParameterHelper.CreateParameter("OrderToDate", Data.SqlDbType.Date, Data.ParameterDirection.Input, OrderToDate))
-                params.Add(ParameterHelper.CreateParameter("CurrencyID", Data.SqlDbType.Int, Data.ParameterDirection.Input, CurrencyID))
-                params.Add(ParameterHelper.CreateParameter("DeliveryLocationID", Data.SqlDbType.Int, Data.ParameterDirection.Input, DeliveryLocationID))
-                params.Add(ParameterHelper.CreateParameter("PurchaseByUID", Data.SqlDbType.Int, Data.ParameterDirection.Input, PurchaseByUID))
-                params.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", Data.SqlDbType.Int, Data.ParameterDirection.Input, PurchaseOrderNo))
-                params.Add(ParameterHelper.CreateParameter("SupplierID", Data.SqlDbType.Int, Data.ParameterDirection.Input, SupplierID))
-                params.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", Data.SqlDbType.Int, Data.ParameterDirection.Input, FilterOrderStatusID))
-                params.Add(ParameterHelper.CreateParameter("RelatedSalesOrderNo", Data.SqlDbType.Int, Data.ParameterDirection.Input, RelatedSalesOrderNo))
-                params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderNo", Data.SqlDbType.Int, Data.ParameterDirection.Input, RelatedPurchaseOrderNo))
-                params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", Data.SqlDbType.Int, Data.ParameterDirection.Input, RelatedPurchaseOrderLineID))
-                params.Add(ParameterHelper.CreateParameter("FilterStockTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, FilterStockTypeID))
+                params.Add(ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
+                params.Add(ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
+                params.Add(ParameterHelper.CreateParameter("OrderFromDate", SqlDbType.Date, ParameterDirection.Input, OrderFromDate))
+                params.Add(ParameterHelper.CreateParameter("OrderToDate", SqlDbType.Date, ParameterDirection.Input, OrderToDate))
+                params.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
+                params.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+                params.Add(ParameterHelper.CreateParameter("PurchaseByUID", SqlDbType.Int, ParameterDirection.Input, PurchaseByUID))
+                params.Add(ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
+                params.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                params.Add(ParameterHelper.CreateParameter("FilterOrderStatusID", SqlDbType.Int, ParameterDirection.Input, FilterOrderStatusID))
+                params.Add(ParameterHelper.CreateParameter("RelatedSalesOrderNo", SqlDbType.Int, ParameterDirection.Input, RelatedSalesOrderNo))
+                params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderNo))
+                params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderLineID))
+                params.Add(ParameterHelper.CreateParameter("FilterStockTypeID", SqlDbType.Int, ParameterDirection.Input, FilterStockTypeID))
                 ' IsDeliveryCheckIn is not nullable, so it is always sent, as 0 or 1. Its default
                 ' is False.
-                params.Add(ParameterHelper.CreateParameter("IsDeliveryCheckIn", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsDeliveryCheckIn))
+                params.Add(ParameterHelper.CreateParameter("IsDeliveryCheckIn", SqlDbType.Bit, ParameterDirection.Input, IsDeliveryCheckIn))
 
                 Return params
 

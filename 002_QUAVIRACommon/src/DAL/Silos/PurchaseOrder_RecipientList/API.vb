@@ -183,7 +183,7 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
                 Dim lSQLParameters As New List(Of SqlClient.SqlParameter)
-                lSQLParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", Data.SqlDbType.Int, Data.ParameterDirection.Input, PurchaseOrderID))
+                lSQLParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
                 Return lSQLParameters
             End Get
         End Property

@@ -77,9 +77,9 @@ Public Function Execute() As ProcResult
             result.Finalise(errorMsg, startTicks)
 
         Catch ex As SqlException
-            result.Finalise(errorMsg, startTicks, sqlEx:=ex)
+            result.Finalise(errorMsg, startTicks, sqlException:=ex)
         Catch ex As Exception
-            result.Finalise(errorMsg, startTicks, generalEx:=ex)
+            result.Finalise(errorMsg, startTicks, exception:=ex)
         Finally
 
             ' Assigned in Finally so messages gathered before a failure still reach the caller.

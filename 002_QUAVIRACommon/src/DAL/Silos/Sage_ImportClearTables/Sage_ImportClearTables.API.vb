@@ -63,7 +63,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
                 result = New ProcResult() With {.ProcName = "usp_ProcessSage_ImportClearTables", .RootName = "Sage_ImportClearTables", .Parameters = Parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
                 'Show the hour glass.
-                If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+                If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database operation *****************************************************************************
                 Dim con As New Framework.Connection
@@ -121,7 +121,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
             Finally
 
                 'Hide the hour glass.
-                If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+                If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
 
             End Try
         End Function

@@ -86,7 +86,7 @@ Namespace DAL.Silos.Sage_ImportCustomer
                 result = New ProcResult() With {.ProcName = "usp_SaveSage_ImportCustomer", .RootName = "Sage_ImportCustomer", .Parameters = Parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
                 'Show the hour glass.
-                If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+                If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database save operation ************************************************************************
                 Dim con As New Framework.Connection
@@ -139,7 +139,7 @@ Namespace DAL.Silos.Sage_ImportCustomer
             Finally
 
                 'Hide the hour glass.
-                If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+                If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
 
             End Try
         End Function

@@ -89,7 +89,7 @@ Namespace DAL.Silos.Sage_ImportSupplier
                 result = New ProcResult() With {.ProcName = "usp_SaveSage_ImportSupplier", .RootName = "Sage_ImportSupplier", .Parameters = Parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
                 'Show the hour glass.
-                If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+                If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database save operation ************************************************************************
                 Dim con As New Framework.Connection
@@ -142,7 +142,7 @@ Namespace DAL.Silos.Sage_ImportSupplier
             Finally
 
                 'Hide the hour glass.
-                If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+                If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
 
             End Try
         End Function

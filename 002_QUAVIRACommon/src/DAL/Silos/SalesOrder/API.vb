@@ -19,7 +19,7 @@ Public Class API
         Get
             ' True only when exactly one cached item has this ID; two items sharing an ID make
             ' this return False.
-            Return CacheItemList.Count(Function(c) c.CacheItemID = id) = 1
+            Return CacheItemList.AsEnumerable.Count(Function(c) c.CacheItemID = id) = 1
         End Get
     End Property
     '###----------------------------------------------------------###'

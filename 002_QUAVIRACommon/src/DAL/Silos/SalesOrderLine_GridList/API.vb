@@ -26,9 +26,8 @@ Public Class API
 
         Dim LastChangedRowVersion As String = Nothing
 
-        With QUAVIRA.Common.Helpers.RENNONOR
             ' Set on every call, whether the result comes from the cache or the database.
-            .LastActivityDateTime = DateTime.Now
+            QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Expire any old cache
                 For Each expiredItem In CacheItemList _
@@ -62,9 +61,9 @@ Public Class API
                     result.CacheItemID = DateTime.Now.Ticks
                     ' The timeout, the expiry and the row cap are all read with the same settings
                     ' key.
-                    result.QueryTimeout = .DataLayer.GetQueryTimeout(15278)
-                    result.CacheExpiryMins = .DataLayer.GetCacheExpiryMins(15278)
-                    result.MaxRows = .DataLayer.GetMaxRows(15278)
+                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15278)
+                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15278)
+                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15278)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim Command As SqlClient.SqlCommand
@@ -73,7 +72,7 @@ Public Class API
                     Dim StartDateTime As Long = DateTime.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
-                        If .ShowDALHourGlass IsNot Nothing Then .ShowDALHourGlass()
+                        If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
                         ' A failed open throws, so the general Catch records the error through
                         ' Finalise.
@@ -128,7 +127,7 @@ Public Class API
                 If result.IsMaxRows Then
                     ' This also runs on a cache hit of a capped item, so the handler fires on
                     ' every such Get.
-                    If .HandleDALIsMaxRows IsNot Nothing Then .HandleDALIsMaxRows(result)
+                    If QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows.Invoke(result)
                 End If
 
                 Return result
@@ -136,10 +135,9 @@ Public Class API
             Finally
                 ' Runs on every exit path, including cache hits where the hourglass was never
                 ' shown.
-                If .HideDALHourGlass IsNot Nothing Then .HideDALHourGlass()
+                If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
             End Try
 
-        End With
 
     End Function
 

@@ -96,46 +96,46 @@ Public Class API
                 ' drop matches. Only an identical request may reuse it.
                 If item.IsMaxRows Then
                     '  if ismaxrows - must match ALL parameters
-                    If Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ClientPriceGroupID, ClientPriceGroupID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsBiodynamic, IsBiodynamic) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsCredit, IsCredit) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsFineWine, IsFineWine) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsOrganic, IsOrganic) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsSparkling, IsSparkling) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.SaleByUID, SaleByUID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.VarietyID, VarietyID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.FilterSaleLocationID, FilterSaleLocationID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsAgency, IsAgency) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsVegan, IsVegan) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsVegetarian, IsVegetarian) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsVindies, IsVindies) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsAgencyOrVindies, IsAgencyOrVindies) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsNotAgencyAndNotVindies, IsNotAgencyAndNotVindies) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsDelivery, IsDelivery) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsNotDelivery, IsNotDelivery) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.DeliveryMethodID, DeliveryMethodID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.MaxProductStrength, MaxProductStrength) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.MinProductStrength, MinProductStrength) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.DispatchLocationID, DispatchLocationID) AndAlso
-                        Helpers.GeneralHelpers.ExactMatch(item.IsTilburyDispatch, IsTilburyDispatch) Then
+                    If Common.Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.DBSearchText, DBSearchText) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ClientPriceGroupID, ClientPriceGroupID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsBiodynamic, IsBiodynamic) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsCredit, IsCredit) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsFineWine, IsFineWine) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsOrganic, IsOrganic) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsSparkling, IsSparkling) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.SaleByUID, SaleByUID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.VarietyID, VarietyID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.FilterSaleLocationID, FilterSaleLocationID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsAgency, IsAgency) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsVegan, IsVegan) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsVegetarian, IsVegetarian) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsVindies, IsVindies) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsAgencyOrVindies, IsAgencyOrVindies) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsNotAgencyAndNotVindies, IsNotAgencyAndNotVindies) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsDelivery, IsDelivery) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsNotDelivery, IsNotDelivery) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.DeliveryMethodID, DeliveryMethodID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.MaxProductStrength, MaxProductStrength) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.MinProductStrength, MinProductStrength) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.DispatchLocationID, DispatchLocationID) AndAlso
+                        Common.Helpers.GeneralHelpers.ExactMatch(item.IsTilburyDispatch, IsTilburyDispatch) Then
 
                         ' The reused item replaces the new one, including its ProcName and timeout
                         ' settings.
@@ -144,21 +144,21 @@ Public Class API
                     End If
                 Else
                     '  if its cached then stop looking & use this one
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.DateFrom, DateFrom) Then Continue For
                     ' Dates, search text, tag, region, supplier, variety, order status, sale
                     ' location and strength limits must match exactly. ApplyLinq is never given
                     ' these values, so cached rows cannot be narrowed by them later.
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.DateTo, DateTo) Then Continue For
                     If item.DBSearchText <> DBSearchText Then Continue For
                     ' A filter left unset on the cached item covers any request value. For
                     ' example, cached ClientID Nothing with requested 42 is reused and ApplyLinq
                     ' narrows it to 42. Cached 42 with requested Nothing is skipped, because the
                     ' cached rows hold no other clients.
-                    If item.AccountManagerUID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) Then Continue For
-                    If item.ClientID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
-                    If item.ClientPriceGroupID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientPriceGroupID, ClientPriceGroupID) Then Continue For
-                    If item.ClientTypeID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) Then Continue For
-                    If item.ColourID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) Then Continue For
+                    If item.AccountManagerUID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) Then Continue For
+                    If item.ClientID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) Then Continue For
+                    If item.ClientPriceGroupID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientPriceGroupID, ClientPriceGroupID) Then Continue For
+                    If item.ClientTypeID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ClientTypeID, ClientTypeID) Then Continue For
+                    If item.ColourID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ColourID, ColourID) Then Continue For
                     ' A False flag on the cached item means the rows were not limited by it, so
                     ' any requested value fits. A True flag fits only a True request.
                     If item.IsBiodynamic AndAlso Not item.IsBiodynamic = IsBiodynamic Then Continue For
@@ -166,21 +166,21 @@ Public Class API
                     If item.IsFineWine AndAlso Not item.IsFineWine = IsFineWine Then Continue For
                     If item.IsOrganic AndAlso Not item.IsOrganic = IsOrganic Then Continue For
                     If item.IsSparkling AndAlso Not item.IsSparkling = IsSparkling Then Continue For
-                    If item.PaymentMethodID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) Then Continue For
-                    If item.ProducerID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) Then Continue For
-                    If item.ProductCategoryID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) Then Continue For
-                    If item.ProductID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then Continue For
-                    If item.ProductSubCategoryID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) Then Continue For
-                    If item.ProductTypeID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) Then Continue For
-                    If item.SaleByUID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.SaleByUID, SaleByUID) Then Continue For
-                    If item.StockTypeID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then Continue For
+                    If item.PaymentMethodID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.PaymentMethodID, PaymentMethodID) Then Continue For
+                    If item.ProducerID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) Then Continue For
+                    If item.ProductCategoryID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) Then Continue For
+                    If item.ProductID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) Then Continue For
+                    If item.ProductSubCategoryID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductSubCategoryID, ProductSubCategoryID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTagID, ProductTagID) Then Continue For
+                    If item.ProductTypeID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.RegionID, RegionID) Then Continue For
+                    If item.SaleByUID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.SaleByUID, SaleByUID) Then Continue For
+                    If item.StockTypeID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then Continue For
 
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.VarietyID, VarietyID) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.FilterSaleLocationID, FilterSaleLocationID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.VarietyID, VarietyID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.FilterSaleLocationID, FilterSaleLocationID) Then Continue For
                     If item.IsAgency AndAlso Not item.IsAgency = IsAgency Then Continue For
                     If item.IsVegan AndAlso Not item.IsVegan = IsVegan Then Continue For
                     If item.IsVegetarian AndAlso Not item.IsVegetarian = IsVegetarian Then Continue For
@@ -189,10 +189,10 @@ Public Class API
                     If item.IsNotAgencyAndNotVindies AndAlso Not item.IsNotAgencyAndNotVindies = IsNotAgencyAndNotVindies Then Continue For
                     If item.IsDelivery AndAlso Not item.IsDelivery = IsDelivery Then Continue For
                     If item.IsNotDelivery AndAlso Not item.IsNotDelivery = IsNotDelivery Then Continue For
-                    If item.DeliveryMethodID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.DeliveryMethodID, DeliveryMethodID) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.MaxProductStrength, MaxProductStrength) Then Continue For
-                    If Not Helpers.GeneralHelpers.ExactMatch(item.MinProductStrength, MinProductStrength) Then Continue For
-                    If item.DispatchLocationID.HasValue AndAlso Not Helpers.GeneralHelpers.ExactMatch(item.DispatchLocationID, DispatchLocationID) Then Continue For
+                    If item.DeliveryMethodID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.DeliveryMethodID, DeliveryMethodID) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.MaxProductStrength, MaxProductStrength) Then Continue For
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(item.MinProductStrength, MinProductStrength) Then Continue For
+                    If item.DispatchLocationID.HasValue AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(item.DispatchLocationID, DispatchLocationID) Then Continue For
                     If item.IsTilburyDispatch AndAlso Not item.IsTilburyDispatch = IsTilburyDispatch Then Continue For
 
                     ci = item

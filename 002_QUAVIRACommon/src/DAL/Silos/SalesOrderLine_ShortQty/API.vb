@@ -39,7 +39,7 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                 }
             Dim SQLCacheExists As String = Nothing
             ' Updated on every call, including cache hits.
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 'Invalidate cache items set to expire
@@ -53,19 +53,19 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                     ' A capped result is missing rows, so it can't be narrowed further; every
                     ' filter must match exactly.
                     If item.IsMaxRows Then
-                        If Helpers.GeneralHelpers.ExactMatch(item.OrderDateFrom, OrderDateFrom) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.OrderDateTo, OrderDateTo) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.DispatchDateFrom, DispatchDateFrom) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.DispatchDateTo, DispatchDateTo) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
-                                   Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(item.OrderDateFrom, OrderDateFrom) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.OrderDateTo, OrderDateTo) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.DispatchDateFrom, DispatchDateFrom) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.DispatchDateTo, DispatchDateTo) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) AndAlso
+                                   Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
 
                             match = True
                         End If
@@ -73,19 +73,19 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                         ' Uncapped result: a Nothing filter on the cached entry covers any value
                         ' of the seven filters that ApplyLinq re-applies below. Dates, order
                         ' status and supplier are not re-applied, so they must match exactly.
-                        If Helpers.GeneralHelpers.ExactMatch(item.OrderDateFrom, OrderDateFrom) AndAlso
-                                 Helpers.GeneralHelpers.ExactMatch(item.OrderDateTo, OrderDateTo) AndAlso
-            (If(item.AccountManagerUID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID))) AndAlso
-                                 (If(item.ClientID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID))) AndAlso
-                                 (If(item.ProductID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID))) AndAlso
-                                 (If(item.StockTypeID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID))) AndAlso
-                                 Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
-                                 Helpers.GeneralHelpers.ExactMatch(item.DispatchDateFrom, DispatchDateFrom) AndAlso
-                                 Helpers.GeneralHelpers.ExactMatch(item.DispatchDateTo, DispatchDateTo) AndAlso
-            (If(item.ProducerID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID))) AndAlso
-            (If(item.ProductCategoryID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID))) AndAlso
-            (If(item.ProductTypeID Is Nothing, True, Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID))) AndAlso
-                                 Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(item.OrderDateFrom, OrderDateFrom) AndAlso
+                                 Common.Helpers.GeneralHelpers.ExactMatch(item.OrderDateTo, OrderDateTo) AndAlso
+            (If(item.AccountManagerUID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.AccountManagerUID, AccountManagerUID))) AndAlso
+                                 (If(item.ClientID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.ClientID, ClientID))) AndAlso
+                                 (If(item.ProductID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.ProductID, ProductID))) AndAlso
+                                 (If(item.StockTypeID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.StockTypeID, StockTypeID))) AndAlso
+                                 Common.Helpers.GeneralHelpers.ExactMatch(item.FilterOrderStatusID, FilterOrderStatusID) AndAlso
+                                 Common.Helpers.GeneralHelpers.ExactMatch(item.DispatchDateFrom, DispatchDateFrom) AndAlso
+                                 Common.Helpers.GeneralHelpers.ExactMatch(item.DispatchDateTo, DispatchDateTo) AndAlso
+            (If(item.ProducerID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.ProducerID, ProducerID))) AndAlso
+            (If(item.ProductCategoryID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.ProductCategoryID, ProductCategoryID))) AndAlso
+            (If(item.ProductTypeID Is Nothing, True, Common.Helpers.GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID))) AndAlso
+                                 Common.Helpers.GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then
                             match = True
                         End If
                     End If
@@ -102,9 +102,9 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                     ' Tick-based id; not unique for calls within the same tick.
                     c.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read only on a cache miss.
-                    c.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15988)
-                    c.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15988)
-                    c.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(15988)
+                    c.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15988)
+                    c.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15988)
+                    c.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15988)
 
                     Dim dbc As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim SqlCmd As SqlClient.SqlCommand
@@ -116,7 +116,7 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
 
                     Try
                         'connect to db
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                         ' A failed open is raised so the catch below records it through Finalise.
                         If dbc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                             Throw New System.Exception(dbc.ConnectionError)
@@ -172,13 +172,13 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
 
                 ' Raised for cache hits too, since IsMaxRows stays set on the cached entry.
                 If c.IsMaxRows = True Then
-                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(c)
+                    Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(c)
                 End If
 
                 ' Narrows the possibly broader cached rows to the requested filters.
                 result = c.ApplyLinq(AccountManagerUID, ClientID, ProductID, StockTypeID, ProducerID, ProductCategoryID, ProductTypeID)
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
             Return result
         End Function

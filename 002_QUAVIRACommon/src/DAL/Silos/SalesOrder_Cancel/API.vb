@@ -95,11 +95,11 @@ Public Class API
 
             Catch ex As SqlClient.SqlException
 
-                proc.Finalise(paramAtty, started, sqlEx:=ex)
+                proc.Finalise(paramAtty, started, sqlException:=ex)
 
             Catch ex As Exception
 
-                proc.Finalise(paramAtty, started, ex:=ex)
+                proc.Finalise(paramAtty, started, exception:=ex)
 
             Finally
                 ' Set in Finally so messages gathered before a failure are still returned.

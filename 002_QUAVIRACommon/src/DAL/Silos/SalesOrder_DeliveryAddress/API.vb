@@ -65,7 +65,7 @@ Public Class API
                     .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
             }
 
-            If Not RENNONOR.ShowDALHourGlass Is Nothing Then RENNONOR.ShowDALHourGlass()
+            If Not RENNONOR.ShowDALHourGlass Is Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
             Dim conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
@@ -109,7 +109,7 @@ Public Class API
         Finally
             ' The outer Try keeps the hourglass from staying shown if anything throws, including
             ' parameter building.
-            If Not RENNONOR.HideDALHourGlass Is Nothing Then RENNONOR.HideDALHourGlass()
+            If Not RENNONOR.HideDALHourGlass Is Nothing Then RENNONOR.HideDALHourGlass.Invoke()
         End Try
 
     End Function

@@ -105,9 +105,9 @@ Public Function [Get]() As CacheItem
             cacheItem.Finalise(errorMsg, startTicks)
 
         Catch ex As SqlException
-            cacheItem.Finalise(errorMsg, startTicks, sqlEx:=ex)
+            cacheItem.Finalise(errorMsg, startTicks, sqlException:=ex)
         Catch ex As Exception
-            cacheItem.Finalise(errorMsg, startTicks, generalEx:=ex)
+            cacheItem.Finalise(errorMsg, startTicks, exception:=ex)
         Finally
             If conn IsNot Nothing Then
                 conn.CloseConn()

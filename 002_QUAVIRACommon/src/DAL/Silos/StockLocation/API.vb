@@ -92,9 +92,9 @@ Namespace DAL.Silos.StockLocation
         If ci.MasterData Is Nothing Then
           ' The ID is the creation time in ticks. CacheExists looks items up by this value.
           ci.CacheItemID = DateTime.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayerProc.usp_GetStockLocation)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DataLayerProc.usp_GetStockLocation)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(DataLayerProc.usp_GetStockLocation)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockLocation)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockLocation)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockLocation)
           Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand
           Dim sqlDA As New SqlClient.SqlDataAdapter
@@ -149,9 +149,9 @@ Namespace DAL.Silos.StockLocation
             Catch pSqlEx As SqlClient.SqlException
               ' Errors are recorded on the cache item rather than thrown. Callers must check
               ' Success. A failed fetch is never added to the cache.
-              ci.Finalise(ss, MillisecondsStart, SqlEx:=pSqlEx)
+              ci.Finalise(ss, MillisecondsStart, sqlException:=pSqlEx)
             Catch ex As Exception
-              ci.Finalise(ss, MillisecondsStart, Ex:=ex)
+              ci.Finalise(ss, MillisecondsStart, exception:=ex)
             End Try
           Finally
             ' Runs whether or not the connection opened, so close and dispose happen on every
@@ -229,7 +229,7 @@ Namespace DAL.Silos.StockLocation
             cmd = New SqlClient.SqlCommand()
             cmd.Connection = cn.Conn
             cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayerProc.usp_SaveStockLocation)
+            cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockLocation)
             cmd.CommandText = apcr.ProcName
             cmd.Parameters.AddRange(Params.ToArray())
 
@@ -246,9 +246,9 @@ Namespace DAL.Silos.StockLocation
             apcr.Finalise(ss, MillisecondsStart)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(ss, MillisecondsStart, sqlEx:=sqlEx)
+            apcr.Finalise(ss, MillisecondsStart, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(ss, MillisecondsStart, ex:=ex)
+            apcr.Finalise(ss, MillisecondsStart, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the save succeeded, and before the connection
@@ -310,7 +310,7 @@ Namespace DAL.Silos.StockLocation
             cmd = New SqlClient.SqlCommand()
             cmd.Connection = cn.Conn
             cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayerProc.usp_DeleteStockLocation)
+            cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockLocation)
             cmd.CommandText = apcr.ProcName
             cmd.Parameters.AddRange(Params.ToArray())
 
@@ -320,9 +320,9 @@ Namespace DAL.Silos.StockLocation
             apcr.Finalise(ss, MillisecondsStart)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(ss, MillisecondsStart, sqlEx:=sqlEx)
+            apcr.Finalise(ss, MillisecondsStart, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(ss, MillisecondsStart, ex:=ex)
+            apcr.Finalise(ss, MillisecondsStart, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the delete succeeded.

@@ -69,9 +69,9 @@ Public Class API
             If cacheItem.MasterData Is Nothing Then
                 ' Ticks at load time become the cache ID that CacheExists looks up.
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.Methods.GetStockTarget)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.Methods.GetStockTarget)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.Methods.GetStockTarget)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTarget)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTarget)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTarget)
 
             Dim conn As New Connection
             Dim cmd As SqlCommand
@@ -175,7 +175,7 @@ Public Class API
                 cmd = New SqlCommand
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.Methods.SaveStockTarget)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTarget)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
@@ -237,7 +237,7 @@ Public Class API
                 cmd = New SqlCommand
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.Methods.DeleteStockTarget)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTarget)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()

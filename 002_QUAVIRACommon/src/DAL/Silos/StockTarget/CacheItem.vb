@@ -17,7 +17,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
             Dim _r As New List(Of SqlParameter)
-            _r.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTargetID", Data.SqlDbType.Int, ParameterDirection.Input, StockTargetID))
+            _r.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
             Return _r
         End Get
     End Property

@@ -71,9 +71,9 @@ Namespace DAL.Silos.StocktakeItem
                 If iItemResult.MasterData Is Nothing Then
                     ' Retrieve from SQL Server
                     iItemResult.CacheItemID = Date.Now.Ticks
-                    iItemResult.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DataBase.QueryTypes.StocktakeItem)
-                    iItemResult.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DataBase.QueryTypes.StocktakeItem)
-                    iItemResult.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(DataBase.QueryTypes.StocktakeItem)
+                    iItemResult.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem)
+                    iItemResult.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem)
+                    iItemResult.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem)
                     Dim dbConn As New Framework.Connection
                     Dim sqlcmd As SqlClient.SqlCommand
                     Dim sqlAdapter As New SqlClient.SqlDataAdapter
@@ -169,7 +169,7 @@ Namespace DAL.Silos.StocktakeItem
                     If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbConn.ConnectionError)
                     End If
-                    sqlcmd = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DataBase.QueryTypes.StocktakeItem_Save), .CommandText = iResult.ProcName}
+                    sqlcmd = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = iResult.ProcName}
                     sqlcmd.Parameters.AddRange(iParams.ToArray)
                     sqlcmd.ExecuteNonQuery()
                     ' Read output params here.... specifically the Return Value if required

@@ -105,9 +105,9 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                     result.CacheItemID = Date.Now.Ticks
                     ' Timeout, cache expiry and row cap are read on each call from the data layer
                     ' settings for this stored procedure.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(RENNONOR.DataLayer.StoredProc.GetStocktakeItem_InvalidCorrectionList)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(RENNONOR.DataLayer.StoredProc.GetStocktakeItem_InvalidCorrectionList)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(RENNONOR.DataLayer.StoredProc.GetStocktakeItem_InvalidCorrectionList)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem_InvalidCorrectionList)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem_InvalidCorrectionList)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem_InvalidCorrectionList)
 
                     ' ----------------------------------------------------------------
                     ' execute direct SQL query to get the data rows

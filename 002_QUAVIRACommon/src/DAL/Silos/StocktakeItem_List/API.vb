@@ -130,9 +130,9 @@ Namespace DAL.Silos.StocktakeItem_List
                     result.CacheItemID = Date.Now.Ticks
                     ' Timeout, cache expiry and row cap are read on each call from the data layer
                     ' settings for this stored procedure.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(RENNONOR.DataLayer.StoredProc.GetStocktakeItem_List)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(RENNONOR.DataLayer.StoredProc.GetStocktakeItem_List)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(RENNONOR.DataLayer.StoredProc.GetStocktakeItem_List)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem_List)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem_List)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem_List)
 
                     ' ----------------------------------------------------------------
                     ' execute direct SQL query to get the data rows

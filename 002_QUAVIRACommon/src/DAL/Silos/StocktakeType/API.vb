@@ -55,9 +55,9 @@ Public Class API
 			' reused, so the procedure is queried.
 			If result.MasterData Is Nothing Then
 				result.CacheItemID = Date.Now.Ticks
-				result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout([Enum].DB_QUERY_DAL_Types.StocktakeType)
-				result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins([Enum].DB_QUERY_DAL_Types.StocktakeType)
-				result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows([Enum].DB_QUERY_DAL_Types.StocktakeType)
+				result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeType)
+				result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeType)
+				result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeType)
 
 				Dim dalConnection As New QUAVIRA.Common.DAL.Framework.Connection
 				Dim queryCommand As System.Data.SqlClient.SqlCommand

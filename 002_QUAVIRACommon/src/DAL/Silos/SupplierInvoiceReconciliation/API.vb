@@ -86,9 +86,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				If ci.MasterData Is Nothing Then
 
 					ci.CacheItemID = Date.Now.Ticks
-					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(QueryID.SupplierInvoiceReconciliation)
-					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(QueryID.SupplierInvoiceReconciliation)
-					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(QueryID.SupplierInvoiceReconciliation)
+					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoiceReconciliation)
+					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoiceReconciliation)
+					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoiceReconciliation)
 					Dim conn = New Connection()
 					Dim cmd As SqlCommand
 					Dim da As SqlDataAdapter = New SqlDataAdapter
@@ -121,9 +121,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						Me.CacheItemList.Add(ci)
 						ci.Finalise(errorMsg, connectionStarted)
 					Catch ex As SqlException
-						ci.Finalise(errorMsg, connectionStarted, SqlClientEx:=ex)
+						ci.Finalise(errorMsg, connectionStarted, sqlException:=ex)
 					Catch ex As Exception
-						ci.Finalise(errorMsg, connectionStarted, Ex:=ex)
+						ci.Finalise(errorMsg, connectionStarted, exception:=ex)
 					Finally
 						If Not conn Is Nothing Then conn.CloseConn()
 						conn.Dispose()
@@ -176,7 +176,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				Try
 
 					If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(QueryID.SaveSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 					If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderID")
@@ -184,9 +184,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					pr.Finalise(errorMsg, connectionStarted)
 
 				Catch ex As SqlException
-					pr.Finalise(errorMsg, connectionStarted, , sqlClientEx:=ex)
+					pr.Finalise(errorMsg, connectionStarted, , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(errorMsg, connectionStarted, ex:=ex)
+					pr.Finalise(errorMsg, connectionStarted, exception:=ex)
 				Finally
 					' Runs in Finally, so the caches are cleared even when the save fails.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -230,15 +230,15 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				Try
 
 					If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(QueryID.DeleteSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 					pr.Finalise(errorMsg, connectionStarted)
 
 				Catch ex As SqlException
-					pr.Finalise(errorMsg, connectionStarted, , , sqlClientEx:=ex)
+					pr.Finalise(errorMsg, connectionStarted, , , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(errorMsg, connectionStarted, , ex:=ex)
+					pr.Finalise(errorMsg, connectionStarted, , exception:=ex)
 				Finally
 					' Runs in Finally, so a failed delete also clears the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()

@@ -142,7 +142,7 @@ Public Class API
 
         Catch ex As Exception
           'Unhandled exception
-          ret.Finalise(spName, tickStart, generalException:=ex)
+          ret.Finalise(spName, tickStart, exception:=ex)
 
         Finally
           If cnt IsNot Nothing Then

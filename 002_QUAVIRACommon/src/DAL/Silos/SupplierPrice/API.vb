@@ -174,7 +174,7 @@ Namespace DAL.Silos.SupplierPrice
                 If _Result.IsMaxRows Then
                     ' This is raised on every Get that returns a truncated item, whether cached or
                     ' freshly loaded.
-                    If RENNONOR.HandleDALIsMaxRows IsNot Nothing Then RENNONOR.HandleDALIsMaxRows(_Result)
+                    If RENNONOR.HandleDALIsMaxRows IsNot Nothing Then RENNONOR.HandleDALIsMaxRows.Invoke(_Result)
                 End If
 
                 Return _Result

@@ -60,7 +60,7 @@ Partial Public Class API
 
             Catch ex As Exception
                 'Unhandled exception
-                ret.Finalise(spName, tickStart, generalException:=ex)
+                ret.Finalise(spName, tickStart, exception:=ex)
 
             Finally
                 'Expire related caches

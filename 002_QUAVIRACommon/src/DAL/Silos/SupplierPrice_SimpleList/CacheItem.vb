@@ -20,10 +20,10 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
                 Dim params As New List(Of SqlParameter)
-                params.Add(ParameterHelper.CreateParameter("IsActive", Data.SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
-                params.Add(ParameterHelper.CreateParameter("ProductID", Data.SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
-                params.Add(ParameterHelper.CreateParameter("StockTypeID", Data.SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
-                params.Add(ParameterHelper.CreateParameter("SupplierID", Data.SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
+                params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, Me.IsActive))
+                params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, Me.ProductID))
+                params.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, Me.StockTypeID))
+                params.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, Me.SupplierID))
 
                 Return params
             End Get

@@ -39,11 +39,11 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 ' Remove expired caches
-                For Each val In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
+                For Each val As CacheItem In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
                     CacheItemList.TryTake(val)
                 Next
                 ' Search for the first matching cache, if any
-                For Each val In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
+                For Each val As CacheItem In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
                     ' A capped cache holds only the first MaxRows rows, so filtering it for
                     ' another request could silently miss rows. It is reused only for identical
                     ' parameters.

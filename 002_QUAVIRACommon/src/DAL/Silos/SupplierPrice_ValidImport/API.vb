@@ -68,11 +68,11 @@ Public Class API
                 ci.CacheItemID = Date.Now.Ticks
 
                 ' Set the Query timeout
-                ci.QueryTimeout = DataLayer.GetQueryTimeout(ProcessKeys.GetSupplierPrice_ValidImport)
+                ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_ValidImport)
                 ' Set Sliding expiry
-                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(ProcessKeys.GetSupplierPrice_ValidImport)
+                ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_ValidImport)
                 ' Set max records
-                ci.MaxRows = DataLayer.GetMaxRows(ProcessKeys.GetSupplierPrice_ValidImport)
+                ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_ValidImport)
 
                 ' Get new data
                 Dim conn As Connection = New Connection

@@ -338,7 +338,7 @@ Namespace DAL.Silos.SupplierQuote
 
                     'Finalise this result
                     res.Finalise(ErrMsg,
-                            monitoringStartTimeTicks:=StartTimeTicks)
+                            startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
@@ -429,7 +429,7 @@ Namespace DAL.Silos.SupplierQuote
 
                     'Finalise this result
                     res.Finalise(ErrMsg,
-                                monitoringStartTimeTicks:=StartTimeTicks)
+                                startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a

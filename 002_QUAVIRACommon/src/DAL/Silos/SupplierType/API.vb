@@ -32,7 +32,7 @@ Public Class API
         Result.RootDisplayName = "SupplierType"
 
         Dim sLastCallingMethod As String = Nothing
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
 
             'Remove out of date cache items
@@ -48,9 +48,9 @@ Public Class API
             If Result.MasterData Is Nothing Then
                 ' Creation ticks serve as the cache item ID.
                 Result.CacheItemID = Date.Now.Ticks
-                Result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(164)
-                Result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(164)
-                Result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(164)
+                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(164)
+                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(164)
+                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(164)
 
                 Dim Conn As New Framework.Connection
 
@@ -63,7 +63,7 @@ Public Class API
                 ' arguments.
                 Result.Parameters = Result.SQLParameters()
                 Try
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
                     If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                     SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
@@ -104,13 +104,13 @@ Public Class API
             End If
 
             ' Fires on cache hits too, every time a truncated item is returned.
-            If Result.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(Result)
+            If Result.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(Result)
 
             Return Result
 
         Finally
             ' Runs on every exit, including cache hits where the hourglass was never shown.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke
         End Try
 
     End Function
@@ -122,7 +122,7 @@ Public Class API
                          SupplierTypeName As String) As Framework.ProcResult
         Dim Params As New List(Of SqlClient.SqlParameter)
         Dim sLastCallingMethod As String = Nothing
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try  'We need to show the HourGlass if called from a DAL Method
             Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierTypeID))
             Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeName", SqlDbType.VarChar, ParameterDirection.Input, SupplierTypeName))
@@ -131,7 +131,7 @@ Public Class API
             ' Errors from building the parameters above escape to the caller. Database errors are
             ' captured by Finalise instead.
             Dim  Result As New Framework.ProcResult With {.ProcName = "usp_SaveSupplierType", .RootName = "SupplierType", .Parameters = Params, .ProcType = Constants.Enums.ProcType.SAVE}
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
             Dim Conn As New Framework.Connection
 
             Dim SqlCommand As SqlClient.SqlCommand
@@ -140,7 +140,7 @@ Public Class API
                 If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                 SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
-                                         .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(339),
+                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(339),
                                          .CommandText = Result.ProcName}
                 SqlCommand.Parameters.AddRange(Params.ToArray)
                 SqlCommand.ExecuteNonQuery()
@@ -164,7 +164,7 @@ Public Class API
 
             Return Result
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke
         End Try
     End Function
 
@@ -174,14 +174,14 @@ Public Class API
     Public Function Delete(SupplierTypeID As Integer?) As Framework.ProcResult
         Dim Params As New List(Of SqlClient.SqlParameter)
         Dim sLastCallingMethod As String = Nothing
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try  'We need to show the HourGlass if called from a DAL Method
             Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
 
 
             Dim  Result As New Framework.ProcResult With {.ProcName = "usp_DeleteSupplierType", .RootName = "SupplierType", .Parameters = Params, .ProcType = Constants.Enums.ProcType.DELETE}
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
             Dim Conn As New Framework.Connection
 
             Dim SqlCommand As SqlClient.SqlCommand
@@ -190,7 +190,7 @@ Public Class API
                 If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                 SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
-                                         .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(42),
+                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(42),
                                          .CommandText = Result.ProcName}
                 SqlCommand.Parameters.AddRange(Params.ToArray)
                 SqlCommand.ExecuteNonQuery()
@@ -211,7 +211,7 @@ Public Class API
 
             Return Result
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke
         End Try
     End Function
 

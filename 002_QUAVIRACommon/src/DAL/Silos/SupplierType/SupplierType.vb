@@ -10,25 +10,25 @@ Public Class CacheExpiry
     Public Shared Sub ExpireSaveRelatedCache()
         'Clear cache item for all CacheItems that could be affected by this Save
 
-        Helpers.RENNONOR.DataLayer.Supplier.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.Supplier_List.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.Supplier_Search.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.Supplier_SimpleList.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier_List.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier_Search.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier_SimpleList.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear
 
-        Helpers.RENNONOR.DataLayer.SupplierType.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.SupplierType.CacheItemList.Clear
     End Sub
 
     Public Shared Sub ExpireDeleteRelatedCache()
         'Clear cache item for all CacheItems that could be affected by this Delete
 
-        Helpers.RENNONOR.DataLayer.Supplier.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.Supplier_List.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.Supplier_Search.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.Supplier_SimpleList.CacheItemList.Clear
-        Helpers.RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier_List.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier_Search.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.Supplier_SimpleList.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.SupplierInvoice_Balance.CacheItemList.Clear
 
-        Helpers.RENNONOR.DataLayer.SupplierType.CacheItemList.Clear
+        Common.Helpers.RENNONOR.DataLayer.SupplierType.CacheItemList.Clear
     End Sub
 
 End Class

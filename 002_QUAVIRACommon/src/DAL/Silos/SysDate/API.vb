@@ -37,7 +37,7 @@ Public Class API
         Dim ErrorMsg As String = Nothing
 
         ' Activity time is updated on every call, including calls served from the cache.
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
 
         Try
@@ -60,9 +60,9 @@ Public Class API
 
                 CacheData.CacheItemID = DateTime.Now.Ticks
                 ' Settings are read again on every cache miss, so changes apply to the next query.
-                CacheData.QueryTimeout = helpers.RENNONOR.DataLayer.GetQueryTimeout(809)
-                CacheData.CacheExpiryMins = helpers.RENNONOR.DataLayer.GetCacheExpiryMins(809)
-                CacheData.MaxRows = helpers.RENNONOR.DataLayer.GetMaxRows(809)
+                CacheData.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetSysDate)
+                CacheData.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetSysDate)
+                CacheData.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetSysDate)
 
 
                 Dim _Conn As New Connection
@@ -77,7 +77,7 @@ Public Class API
 
                 Try
 
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' A failed open becomes an ordinary Exception, which the general Catch
                     ' records.
@@ -148,14 +148,14 @@ Public Class API
             ' This also runs on cache hits, so the handler fires each time a truncated item is
             ' served.
             If CacheData.IsMaxRows Then
-                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(CacheData)
+                Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(CacheData)
             End If
 
 
             Return CacheData
 
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
 

@@ -57,9 +57,9 @@ Public Class API
 
                 CacheData.CacheItemID = DateTime.Now.Ticks
                 ' Settings are read again on every cache miss, so changes apply to the next query.
-                CacheData.QueryTimeout = helpers.RENNONOR.DataLayer.GetQueryTimeout(810)
-                CacheData.CacheExpiryMins = helpers.RENNONOR.DataLayer.GetCacheExpiryMins(810)
-                CacheData.MaxRows = helpers.RENNONOR.DataLayer.GetMaxRows(810)
+                CacheData.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetSysDateTime)
+                CacheData.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetSysDateTime)
+                CacheData.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetSysDateTime)
 
 
                 Dim _Conn As New Connection
@@ -74,7 +74,7 @@ Public Class API
 
                 Try
 
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' A failed open becomes an ordinary Exception, which the general Catch
                     ' records.
@@ -145,7 +145,7 @@ Public Class API
             ' This also runs on cache hits, so the handler fires each time a truncated item is
             ' served.
             If CacheData.IsMaxRows Then
-                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(CacheData)
+                Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(CacheData)
             End If
 
 
@@ -153,7 +153,7 @@ Public Class API
 
         Finally
             ' Runs on every path, including cache hits where the hourglass was never shown.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
 

@@ -36,9 +36,9 @@ Public Class CacheItem
         Get
             Dim parameters = New List(Of SqlParameter)
 
-            parameters.Add(ParameterHelper.CreateParameter("IsCurrent", Data.SqlDbType.Bit, Data.ParameterDirection.Input, Me.IsCurrent))
-            parameters.Add(ParameterHelper.CreateParameter("VATTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, Me.VATTypeID))
-            parameters.Add(ParameterHelper.CreateParameter("IsStandard", Data.SqlDbType.Bit, Data.ParameterDirection.Input, Me.IsStandard))
+            parameters.Add(ParameterHelper.CreateParameter("IsCurrent", SqlDbType.Bit, ParameterDirection.Input, Me.IsCurrent))
+            parameters.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, Me.VATTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("IsStandard", SqlDbType.Bit, ParameterDirection.Input, Me.IsStandard))
 
             Return parameters
         End Get

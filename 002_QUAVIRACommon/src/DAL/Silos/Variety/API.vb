@@ -85,7 +85,7 @@ Public Class API
 
                 Try
                     ' Shown only on the database path. The outer Finally hides it on every call.
-                    If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass()
+                    If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
                     If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(SqlConn.ConnectionError)
@@ -125,9 +125,9 @@ Public Class API
                     newCacheItem.Finalise(DBDateFormat, startDateTime)
 
                 Catch sqlEx As SqlException
-                    newCacheItem.Finalise(DBDateFormat, startDateTime, sqlEx:=sqlEx)
+                    newCacheItem.Finalise(DBDateFormat, startDateTime, sqlException:=sqlEx)
                 Catch ex As Exception
-                    newCacheItem.Finalise(DBDateFormat, startDateTime, ex:=ex)
+                    newCacheItem.Finalise(DBDateFormat, startDateTime, exception:=ex)
                 Finally
                     SqlConn.CloseConn()
                     SqlConn.Dispose()
@@ -145,13 +145,13 @@ Public Class API
             ' read.
             If newCacheItem.IsMaxRows Then
 
-                If QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows(newCacheItem)
+                If QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HandleDALIsMaxRows.Invoke(newCacheItem)
 
             End If
 
             Return newCacheItem
         Finally
-            If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass()
+            If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
         End Try
 
     End Function
@@ -180,7 +180,7 @@ Public Class API
                    .Parameters = parameters,
                    .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
-            If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass()
+            If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
             Dim SqlConn As New Framework.Connection
 
@@ -215,9 +215,9 @@ Public Class API
 
 
             Catch sqlEx As SqlException
-                item.Finalise(DBDateFormat, spStartTime, sqlEx:=sqlEx)
+                item.Finalise(DBDateFormat, spStartTime, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(DBDateFormat, spStartTime, ex:=ex)
+                item.Finalise(DBDateFormat, spStartTime, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared whether or not the save succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -229,7 +229,7 @@ Public Class API
             Return item
 
         Finally
-            If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass()
+            If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
         End Try
 
     End Function
@@ -252,7 +252,7 @@ Public Class API
                    .Parameters = parameters,
                    .ProcType = DAL.Constants.Enums.ProcType.DELETE}
 
-            If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass()
+            If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
             Dim SqlConn As New Framework.Connection
 
@@ -281,9 +281,9 @@ Public Class API
 
 
             Catch sqlEx As SqlException
-                item.Finalise(DBDateFormat, spStartTime, sqlEx:=sqlEx)
+                item.Finalise(DBDateFormat, spStartTime, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(DBDateFormat, spStartTime, ex:=ex)
+                item.Finalise(DBDateFormat, spStartTime, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
@@ -295,7 +295,7 @@ Public Class API
             Return item
 
         Finally
-            If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass()
+            If QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
         End Try
 
     End Function

@@ -14,7 +14,7 @@ Public Class CacheItem : Inherits Framework.CacheItem
 
             Dim parameters As New List(Of SqlParameter)
 
-            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", Data.SqlDbType.VarChar, Data.ParameterDirection.Input, DBSearchText))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBSearchText", SqlDbType.VarChar, ParameterDirection.Input, DBSearchText))
 
             Return parameters
         End Get

@@ -26,7 +26,7 @@ Namespace DAL.Silos.WooCommerceExport_Tag
 
       Dim errNumber As String = Nothing
 
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       ' The hourglass is shown only when querying, but the Finally hides it on every path,
       ' including cache hits.
@@ -48,9 +48,9 @@ Namespace DAL.Silos.WooCommerceExport_Tag
 
           ' The creation time in ticks also serves as the ID that CacheExists looks up.
           result.CacheItemID = DateTime.Now.Ticks
-          result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceExport_Tag_Sync)
-          result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(ProcQueryTimeout.WooCommerceExport_Tag_Sync)
-          result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(ProcQueryTimeout.WooCommerceExport_Tag_Sync)
+          result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Tag)
+          result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Tag)
+          result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Tag)
 
           Dim dbConn As New Connection
           Dim cmd As SqlCommand
@@ -60,7 +60,7 @@ Namespace DAL.Silos.WooCommerceExport_Tag
           result.Parameters = result.SQLParameters
           Try
 
-            RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                    _appDbCredentials.Password) Then _
@@ -95,9 +95,9 @@ Namespace DAL.Silos.WooCommerceExport_Tag
             result.Finalise(errNumber, queryStartTicks)
 
           Catch sqlEx As SqlException
-            result.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+            result.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            result.Finalise(errNumber, queryStartTicks, ex:=ex)
+            result.Finalise(errNumber, queryStartTicks, exception:=ex)
           Finally
             If dbConn IsNot Nothing Then dbConn.CloseConn
             dbConn.Dispose()
@@ -112,14 +112,14 @@ Namespace DAL.Silos.WooCommerceExport_Tag
         ' This also runs for cached results, so a capped list raises the handler every time it is
         ' served.
         If result.IsMaxRows Then
-          Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+          Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
         End If
 
         Return result
 
       Finally
 
-        RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

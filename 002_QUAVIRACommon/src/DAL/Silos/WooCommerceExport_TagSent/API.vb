@@ -23,7 +23,7 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
       Dim errNumber As String = Nothing
 
       ' Activity is stamped before any work, so a call that fails still counts as activity.
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       ' The outer Try makes sure the hourglass is hidden even if building parameters or opening
       ' the connection throws.
@@ -38,10 +38,10 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
           .ProcName = "usp_ProcessWooCommerceExport_TagSent",
           .RootName = "WooCommerceExport_TagSent",
           .Parameters = procParams,
-          .ProcType = Enums.ProcType.PROCESS
+          .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
-        RENNONOR.ShowDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim dbConn As New Connection
         Dim cmd As New SqlCommand
@@ -53,7 +53,7 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
 
           cmd.Connection = dbConn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceExport_TagSent_Sync)
+          cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_TagSent)
           cmd.CommandText = Execute.ProcName
           cmd.Parameters.AddRange(procParams.ToArray)
 
@@ -69,9 +69,9 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
           Execute.Finalise(errNumber, queryStartTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+          Execute.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(errNumber, queryStartTicks, ex:=ex)
+          Execute.Finalise(errNumber, queryStartTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output gathered before a failure is still returned.
           Execute.Information = _infoMessage
@@ -86,7 +86,7 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
 
       Finally
 
-        RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

@@ -6,8 +6,8 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
     ''' </summary>
     Public Shared Sub ExpireProcessRelatedCache()
 
-      Helpers.RENNONOR.DataLayer.WooCommerceExport_ProductTag.CacheItemList.Clear()
-      Helpers.RENNONOR.DataLayer.WooCommerceExport_Tag.CacheItemList.Clear()
+      Common.Helpers.RENNONOR.DataLayer.WooCommerceExport_ProductTag.CacheItemList.Clear()
+      Common.Helpers.RENNONOR.DataLayer.WooCommerceExport_Tag.CacheItemList.Clear()
 
     End Sub
 

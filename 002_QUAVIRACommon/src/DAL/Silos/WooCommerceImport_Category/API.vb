@@ -21,7 +21,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
       Dim procParams As New List(Of SqlParameter)
       Dim errNumber As String = Nothing
 
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       ' The outer Try makes sure the hourglass is hidden even if setting up the parameters throws.
       Try
@@ -36,10 +36,10 @@ Namespace DAL.Silos.WooCommerceImport_Category
           .ProcName = "usp_SaveWooCommerceImport_Category",
           .RootName = "WooCommerceImport_Category",
           .Parameters = procParams,
-          .ProcType = Enums.ProcType.SAVE
+          .ProcType = Constants.Enums.ProcType.SAVE
         }
 
-        RENNONOR.ShowDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim dbConn As New Connection
         Dim cmd As SqlCommand
@@ -52,7 +52,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
           cmd = New SqlCommand With {
             .Connection = dbConn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceImport_Category_Sync),
+            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWooCommerceImport_Category),
             .CommandText = Save.ProcName
           }
           cmd.Parameters.AddRange(procParams.ToArray)
@@ -71,9 +71,9 @@ Namespace DAL.Silos.WooCommerceImport_Category
           Save.Finalise(errNumber, queryStartTicks)
 
         Catch sqlEx As SqlException
-          Save.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+          Save.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Save.Finalise(errNumber, queryStartTicks, ex:=ex)
+          Save.Finalise(errNumber, queryStartTicks, exception:=ex)
         Finally
           ' This runs on success and failure alike, so the category export cache never outlives a
           ' save attempt.
@@ -84,7 +84,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
 
       Finally
 
-        RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

@@ -6,7 +6,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
     ''' </summary>
     Public Shared Sub ExpireSaveRelatedCache()
 
-      Helpers.RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear()
+      Common.Helpers.RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear()
 
     End Sub
 

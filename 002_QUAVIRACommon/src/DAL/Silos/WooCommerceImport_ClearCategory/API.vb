@@ -21,7 +21,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
       Dim procParams As New List(Of SqlParameter)
       Dim errNumber As String = Nothing
 
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
@@ -31,11 +31,11 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
           .ProcName = "usp_ProcessWooCommerceImport_ClearCategory",
           .RootName = "WooCommerceImport_ClearCategory",
           .Parameters = procParams,
-          .ProcType = Enums.ProcType.PROCESS
+          .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
         ' Shown inside the outer Try so the Finally below always hides it again.
-        RENNONOR.ShowDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim dbConn As New Connection
         Dim cmd As New SqlCommand
@@ -47,7 +47,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
 
           cmd.Connection = dbConn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcQueryTimeout.WooCommerceImport_ClearCategory_Sync)
+          cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_ClearCategory)
           cmd.CommandText = Execute.ProcName
           cmd.Parameters.AddRange(procParams.ToArray)
 
@@ -63,9 +63,9 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
           Execute.Finalise(errNumber, queryStartTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(errNumber, queryStartTicks, sqlEx:=sqlEx)
+          Execute.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(errNumber, queryStartTicks, ex:=ex)
+          Execute.Finalise(errNumber, queryStartTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output collected before a failure is still returned.
           Execute.Information = _infoMessage
@@ -81,7 +81,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
 
       Finally
 
-        RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

@@ -6,7 +6,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
     ''' </summary>
     Public Shared Sub ExpireProcessRelatedCache()
 
-      Helpers.RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear()
+      Common.Helpers.RENNONOR.DataLayer.WooCommerceExport_Category.CacheItemList.Clear()
 
     End Sub
 

@@ -91,9 +91,9 @@ Public Class API
             '//is cache item populated?
             If currentItem.MasterData Is Nothing Then
                 currentItem.CacheItemID = Now.Ticks
-                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(QUAVIRA.Common.Constants.Enums.User.EnterpriseUser)
-                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(QUAVIRA.Common.Constants.Enums.User.EnterpriseUser)
-                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(QUAVIRA.Common.Constants.Enums.User.EnterpriseUser)
+                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
+                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
+                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceImport_Log)
                 Dim cn As New Connection
                 Dim command As SqlClient.SqlCommand
                 Dim dataAdapter As New SqlClient.SqlDataAdapter
@@ -139,7 +139,7 @@ Public Class API
                 Catch sqlex As SqlClient.SqlException
                     currentItem.Finalise(sourceSection, sourceStartTicks, sqlException:=sqlex)
                 Catch ex As Exception
-                    currentItem.Finalise(sourceSection, sourceStartTicks, ex:=ex)
+                    currentItem.Finalise(sourceSection, sourceStartTicks, exception:=ex)
                 Finally
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()
@@ -221,7 +221,7 @@ Public Class API
 
                 command.Connection = cn.Conn
                 command.CommandType = CommandType.StoredProcedure
-                command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(CType(18145, QUAVIRA.Common.Constants.Enums.User))
+                command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_Log)
                 command.CommandText = result.ProcName
                 command.Parameters.AddRange(parameters.ToArray)
                 ' Reset on each call. Being an instance field, it is shared by all calls on this
@@ -242,7 +242,7 @@ Public Class API
             Catch sqlex As SqlClient.SqlException
                 result.Finalise(sourceSection, sourceStartTicks, sqlException:=sqlex)
             Catch ex As Exception
-                result.Finalise(sourceSection, sourceStartTicks, ex:=ex)
+                result.Finalise(sourceSection, sourceStartTicks, exception:=ex)
             Finally
                 ' Set even when the call failed, so messages printed before the error are still
                 ' returned.

@@ -43,7 +43,7 @@ Public Class API
         Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim errorMessage As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try
             parameters.Add(ParameterHelper.CreateParameter("IsRetry", SqlDbType.Bit, ParameterDirection.Input, IsRetry))
@@ -55,7 +55,7 @@ Public Class API
                 .ProcType = ProcType.PROCESS
             }
 
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
 
             Using conn As New Connection
                 Using cmd As New SqlClient.SqlCommand()
@@ -72,7 +72,7 @@ Public Class API
 
                         cmd.Connection = conn.Conn
                         cmd.CommandType = CommandType.StoredProcedure
-                        cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(ProcResultKey.WooCommerceImport_LogRetry_Execute)
+                        cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_LogRetry)
                         cmd.CommandText = procResult.ProcName
                         cmd.Parameters.AddRange(parameters.ToArray)
                         ' A new builder is made for each call before the handler is attached, so
@@ -93,9 +93,9 @@ Public Class API
                         procResult.Finalise(errorMessage, start)
 
                     Catch ex As SqlClient.SqlException
-                        procResult.Finalise(errorMessage, start, sqlEx:=ex)
+                        procResult.Finalise(errorMessage, start, sqlException:=ex)
                     Catch ex As Exception
-                        procResult.Finalise(errorMessage, start, ex:=ex)
+                        procResult.Finalise(errorMessage, start, exception:=ex)
                     Finally
                         procResult.Information = _infoMessage
                         ' Detaching here stops the connection from keeping a handler that writes
@@ -113,7 +113,7 @@ Public Class API
             Return procResult
         Finally
             ' The outer Finally hides the hourglass even when opening the connection throws.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
     Private Sub Proc_InfoMessage(

@@ -36,7 +36,7 @@ Public Class API
         inputCacheItem.RootDisplayName = "WooCommerceImport_LogRetryList"
         Dim errorMessage As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try
             'remove expired items
@@ -72,9 +72,9 @@ Public Class API
             'if not in cache then get data from SQL
             If inputCacheItem.MasterData Is Nothing Then
                 inputCacheItem.CacheItemID = Date.Now.Ticks
-                inputCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcResultKey.WooCommerceImport_LogRetryList_Get)
-                inputCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcResultKey.WooCommerceImport_LogRetryList_Get)
-                inputCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcResultKey.WooCommerceImport_LogRetryList_Get)
+                inputCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceImport_LogRetryList)
+                inputCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceImport_LogRetryList)
+                inputCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceImport_LogRetryList)
 
                Using conn As New Connection
                     Using da As New SqlClient.SqlDataAdapter
@@ -86,7 +86,7 @@ Public Class API
                         ' fails.
                         inputCacheItem.Parameters = inputCacheItem.SQLParameters
                         Try
-                            Helpers.RENNONOR.ShowDALHourGlass?.Invoke
+                            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
 
                             If Not conn.OpenConn(
                                 _appDbCredentials.Server,
@@ -122,9 +122,9 @@ Public Class API
                             inputCacheItem.Finalise(errorMessage, start)
 
                         Catch ex As SqlClient.SqlException
-                            inputCacheItem.Finalise(errorMessage, start, sqlEx:=ex)
+                            inputCacheItem.Finalise(errorMessage, start, sqlException:=ex)
                         Catch ex As Exception
-                            inputCacheItem.Finalise(errorMessage, start, ex:=ex)
+                            inputCacheItem.Finalise(errorMessage, start, exception:=ex)
                         Finally
                             conn.CloseConn()
                         End Try
@@ -147,7 +147,7 @@ Public Class API
 
             Return resultItem
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
    

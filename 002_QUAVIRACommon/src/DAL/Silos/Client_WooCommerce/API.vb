@@ -1,0 +1,110 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.GeneralHelpers
+
+Namespace DAL.Silos.Client_WooCommerce
+Public Class API
+#Region "Global Members"
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Client_WooCommerce"
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one cached item has this ID.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+#End Region
+
+#Region "Execute Functions"
+    ''' <summary>
+    ''' Runs usp_ProcessClient_WooCommerce. Errors are reported through the returned ProcResult rather than thrown, and
+    ''' related caches are expired whether or not it succeeded.
+    ''' </summary>
+    Public Function Execute(Optional ByVal ClientID As Integer? = Nothing, Optional ByVal FirstName As String = Nothing, Optional ByVal LastName As String = Nothing, Optional ByVal WooCommerceCustomerID As Integer? = Nothing, Optional ByVal EmailAddress As String = Nothing, Optional ByVal Address1 As String = Nothing, Optional ByVal Address2 As String = Nothing, Optional ByVal Country As String = Nothing, Optional ByVal County As String = Nothing, Optional ByVal Postcode As String = Nothing, Optional ByVal Town As String = Nothing) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCustomerID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCustomerID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+
+            Dim objResult As New ProcResult With {
+                .ProcName = "usp_ProcessClient_WooCommerce",
+                .RootName = "Client_WooCommerce",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.PROCESS
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand = Nothing
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_WooCommerce),
+                    .CommandText = objResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                ' Reset per call so Information holds only this run's messages.
+                _infoMessage = New StringBuilder
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                cmd.ExecuteNonQuery()
+                ' A DBNull output is treated as a failure.
+                If cmd.Parameters("@ClientID").Value Is System.DBNull.Value Then
+                    Throw New Exception("No value was returned for ClientID")
+                Else
+                    objResult.ReturnValue = CType(cmd.Parameters("@ClientID").Value, Integer?)
+                End If
+                objResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                objResult.Information = _infoMessage
+                If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                CacheExpiry.ExpireProcessRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Log ADO InfoMessage"
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,94 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.GeneralHelpers
+
+Namespace DAL.Silos.Config_IsSecurityRefresh
+Public Class API
+#Region "Global Members"
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Private _infoMessage As StringBuilder
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "Config_IsSecurityRefresh"
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one cached item has this ID.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+#End Region
+
+#Region "Execute Functions"
+    ''' <summary>
+    ''' Runs usp_ProcessConfig_IsSecurityRefresh. Errors are reported through the returned ProcResult rather than thrown, and
+    ''' related caches are expired whether or not it succeeded.
+    ''' </summary>
+    Public Function Execute() As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+
+
+            Dim objResult As New ProcResult With {
+                .ProcName = "usp_ProcessConfig_IsSecurityRefresh",
+                .RootName = "Config_IsSecurityRefresh",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.PROCESS
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand = Nothing
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsSecurityRefresh),
+                    .CommandText = objResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                ' Reset per call so Information holds only this run's messages.
+                _infoMessage = New StringBuilder
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                cmd.ExecuteNonQuery()
+                objResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                objResult.Information = _infoMessage
+                If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                CacheExpiry.ExpireProcessRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Log ADO InfoMessage"
+    Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)
+        _infoMessage.AppendLine(e.Message)
+    End Sub
+#End Region
+
+End Class
+End Namespace

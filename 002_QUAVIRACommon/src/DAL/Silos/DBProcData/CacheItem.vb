@@ -1,0 +1,40 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.DBProcData
+
+	''' <summary>
+	''' One cached DBProcData result, keyed by the parameters it was filled with.
+	''' </summary>
+	Public Class CacheItem
+		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
+		Public Property ProcID As Integer?
+
+		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
+			Get
+				Dim parameters As New List(Of SqlParameter)
+				parameters.Add(ParameterHelper.CreateParameter("ProcID", SqlDbType.Int, ParameterDirection.Input, Me.ProcID))
+				Return parameters
+			End Get
+		End Property
+
+		Public ReadOnly Property LinqParameters As List(Of SqlParameter)
+			Get
+				Dim parameters As New List(Of SqlParameter)
+				parameters.AddRange(SQLParameters)
+				Return parameters
+			End Get
+		End Property
+
+		Public Sub New()
+			MyBase.New()
+		End Sub
+
+		Public Sub New(ByVal ProcID As Integer?)
+			MyBase.New()
+			Me.ProcID = ProcID
+		End Sub
+
+	End Class
+
+End Namespace

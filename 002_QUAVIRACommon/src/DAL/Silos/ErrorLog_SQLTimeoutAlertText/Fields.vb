@@ -1,0 +1,15 @@
+Namespace DAL.Silos.ErrorLog_SQLTimeoutAlertText
+
+	''' <summary>
+	''' Field-name strings for this silo; each value equals its member name.
+	''' </summary>
+	Public Module Fields
+		Public FROMDATETIME As String = "FROMDATETIME"
+		Public ISALERT As String = "ISALERT"
+		Public ISELEVATE As String = "ISELEVATE"
+		Public TIMEOUTALERTTEXT As String = "TIMEOUTALERTTEXT"
+		Public TODATETIME As String = "TODATETIME"
+
+	End Module
+
+End Namespace

@@ -1,0 +1,89 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.GeneralHelpers
+
+Namespace DAL.Silos.EventLog_Notes
+Public Class API
+#Region "Global Members"
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "EventLog_Notes"
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one cached item has this ID.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+#End Region
+
+#Region "Save Functions"
+    ''' <summary>
+    ''' Runs usp_System_SaveEventLog_Notes. Errors are reported through the returned ProcResult rather than thrown, and
+    ''' related caches are expired whether or not it succeeded.
+    ''' </summary>
+    Public Function Save(Optional ByVal EventLogID As Integer? = Nothing, Optional ByVal Notes As String = Nothing) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+
+            Dim objResult As New ProcResult With {
+                .ProcName = "usp_System_SaveEventLog_Notes",
+                .RootName = "EventLog_Notes",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.SAVE
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand = Nothing
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveEventLog_Notes),
+                    .CommandText = objResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.ExecuteNonQuery()
+                ' A DBNull output is treated as a failure.
+                If cmd.Parameters("@EventLogID").Value Is System.DBNull.Value Then
+                    Throw New Exception("No value was returned for EventLogID")
+                Else
+                    objResult.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
+                End If
+                objResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+End Class
+End Namespace

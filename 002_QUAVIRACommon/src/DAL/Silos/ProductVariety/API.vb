@@ -1,0 +1,239 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.GeneralHelpers
+
+Namespace DAL.Silos.ProductVariety
+Public Class API
+#Region "Global Members"
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "ProductVariety"
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one cached item has this ID.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+#End Region
+
+#Region "Get Functions"
+    ''' <summary>
+    ''' Returns a cached item with the same parameters when one has not expired, otherwise fills a
+    ''' new one from usp_GetProductVariety. Expired items are purged first. Errors are recorded on the item
+    ''' through Finalise; the caller checks Success.
+    ''' </summary>
+    Public Function [Get](Optional ByVal ProductID As Integer? = Nothing) As CacheItem
+
+        Dim objCacheItem As New CacheItem(ProductID)
+        With objCacheItem
+            .ProcName = "usp_GetProductVariety"
+            .RootName = "ProductVariety"
+            .RootDisplayName = "ProductVariety"
+        End With
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+
+            'loop through cache items and remove originals > ExpiryMins
+            For Each objItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                CacheItemList.TryTake(objItem)
+            Next
+
+            'find if there is a cache item for this query
+            For Each objItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                If ExactMatch(objItem.ProductID, ProductID) Then
+                    objCacheItem = objItem
+                    Exit For
+                End If
+            Next
+
+            ' Cached items always hold MasterData, so Nothing here means the database is queried.
+            If objCacheItem.MasterData Is Nothing Then
+                objCacheItem.CacheItemID = DateTime.Now.Ticks
+                objCacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductVariety)
+                objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductVariety)
+                objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductVariety)
+
+                Dim objConn As New Connection
+                Dim cmd As SqlCommand
+                Dim Adapter As New SqlDataAdapter
+                Dim dt As New DataTable
+                Dim StartTicks As Long = DateTime.Now.Ticks
+
+                objCacheItem.Parameters = objCacheItem.SQLParameters
+
+                Try
+                    ShowDALHourGlass?.Invoke()
+                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(objConn.ConnectionError)
+                    End If
+                    cmd = New SqlCommand With {
+                        .Connection = objConn.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = objCacheItem.QueryTimeout,
+                        .CommandText = objCacheItem.ProcName
+                    }
+                    cmd.Parameters.AddRange(objCacheItem.Parameters.ToArray)
+
+                    Adapter.SelectCommand = cmd
+                    dt.BeginLoadData()
+                    Adapter.Fill(dt)
+                    dt.EndLoadData()
+                    If dt.Rows.Count > objCacheItem.MaxRows Then
+                        objCacheItem.IsMaxRows = True
+                        dt = dt.AsEnumerable.Take(objCacheItem.MaxRows.Value).CopyToDataTable
+                    End If
+                    objCacheItem.MasterData = dt
+                    CacheItemList.Add(objCacheItem)
+                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+
+                Catch ex As SqlException
+                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                Catch ex As Exception
+                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                Finally
+                    If objConn IsNot Nothing Then objConn.CloseConn()
+                    objConn.Dispose()
+                    Adapter.Dispose()
+                End Try
+
+                If objCacheItem.Success = False Then Return objCacheItem
+
+            End If
+
+            If objCacheItem.IsMaxRows = True Then HandleDALIsMaxRows?.Invoke(objCacheItem)
+
+            Return objCacheItem
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Save Functions"
+    ''' <summary>
+    ''' Runs usp_SaveProductVariety. Errors are reported through the returned ProcResult rather than thrown, and
+    ''' related caches are expired whether or not it succeeded.
+    ''' </summary>
+    Public Function Save(Optional ByVal ProductID As Integer? = Nothing, Optional ByVal SortOrder As Integer? = Nothing, Optional ByVal VarietyID As Integer? = Nothing) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
+
+            Dim objResult As New ProcResult With {
+                .ProcName = "usp_SaveProductVariety",
+                .RootName = "ProductVariety",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.SAVE
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand = Nothing
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductVariety),
+                    .CommandText = objResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.ExecuteNonQuery()
+                ' A DBNull output is treated as a failure.
+                If cmd.Parameters("@ProductID").Value Is System.DBNull.Value Then
+                    Throw New Exception("No value was returned for ProductID")
+                Else
+                    objResult.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
+                End If
+                objResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Delete Functions"
+    ''' <summary>
+    ''' Runs usp_DeleteProductVariety. Errors are reported through the returned ProcResult rather than thrown, and
+    ''' related caches are expired whether or not it succeeded.
+    ''' </summary>
+    Public Function Delete(Optional ByVal ProductID As Integer? = Nothing, Optional ByVal VarietyID As Integer? = Nothing) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
+
+            Dim objResult As New ProcResult With {
+                .ProcName = "usp_DeleteProductVariety",
+                .RootName = "ProductVariety",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.DELETE
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand = Nothing
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductVariety),
+                    .CommandText = objResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.ExecuteNonQuery()
+                objResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                CacheExpiry.ExpireDeleteRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,123 @@
+Imports System.Collections.Concurrent
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.GeneralHelpers
+
+Namespace DAL.Silos.RemoteServer
+Public Class API
+#Region "Global Members"
+    Private ReadOnly _appDbCredentials As AppDBCredentials
+    Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
+    Friend Property CacheName As String = "RemoteServer"
+
+    Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+        _appDbCredentials = appDbCredentials
+    End Sub
+
+    Public ReadOnly Property CacheExists(id As Long) As Boolean
+        Get
+            ' True only when exactly one cached item has this ID.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        End Get
+    End Property
+#End Region
+
+#Region "Get Functions"
+    ''' <summary>
+    ''' Returns a cached item with the same parameters when one has not expired, otherwise fills a
+    ''' new one from usp_System_GetRemoteServer. Expired items are purged first. Errors are recorded on the item
+    ''' through Finalise; the caller checks Success.
+    ''' </summary>
+    Public Function [Get](Optional ByVal RemoteServerID As Integer? = Nothing, Optional ByVal RemoteServerTypeID As Integer? = Nothing) As CacheItem
+
+        Dim objCacheItem As New CacheItem(RemoteServerID, RemoteServerTypeID)
+        With objCacheItem
+            .ProcName = "usp_System_GetRemoteServer"
+            .RootName = "RemoteServer"
+            .RootDisplayName = "RemoteServer"
+        End With
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+
+            'loop through cache items and remove originals > ExpiryMins
+            For Each objItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+                CacheItemList.TryTake(objItem)
+            Next
+
+            'find if there is a cache item for this query
+            For Each objItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+                If ExactMatch(objItem.RemoteServerID, RemoteServerID) AndAlso
+                    ExactMatch(objItem.RemoteServerTypeID, RemoteServerTypeID) Then
+                    objCacheItem = objItem
+                    Exit For
+                End If
+            Next
+
+            ' Cached items always hold MasterData, so Nothing here means the database is queried.
+            If objCacheItem.MasterData Is Nothing Then
+                objCacheItem.CacheItemID = DateTime.Now.Ticks
+                objCacheItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
+                objCacheItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
+                objCacheItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
+
+                Dim objConn As New Connection
+                Dim cmd As SqlCommand
+                Dim Adapter As New SqlDataAdapter
+                Dim dt As New DataTable
+                Dim StartTicks As Long = DateTime.Now.Ticks
+
+                objCacheItem.Parameters = objCacheItem.SQLParameters
+
+                Try
+                    ShowDALHourGlass?.Invoke()
+                    If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(objConn.ConnectionError)
+                    End If
+                    cmd = New SqlCommand With {
+                        .Connection = objConn.Conn,
+                        .CommandType = CommandType.StoredProcedure,
+                        .CommandTimeout = objCacheItem.QueryTimeout,
+                        .CommandText = objCacheItem.ProcName
+                    }
+                    cmd.Parameters.AddRange(objCacheItem.Parameters.ToArray)
+
+                    Adapter.SelectCommand = cmd
+                    dt.BeginLoadData()
+                    Adapter.Fill(dt)
+                    dt.EndLoadData()
+                    If dt.Rows.Count > objCacheItem.MaxRows Then
+                        objCacheItem.IsMaxRows = True
+                        dt = dt.AsEnumerable.Take(objCacheItem.MaxRows.Value).CopyToDataTable
+                    End If
+                    objCacheItem.MasterData = dt
+                    CacheItemList.Add(objCacheItem)
+                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+
+                Catch ex As SqlException
+                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                Catch ex As Exception
+                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                Finally
+                    If objConn IsNot Nothing Then objConn.CloseConn()
+                    objConn.Dispose()
+                    Adapter.Dispose()
+                End Try
+
+                If objCacheItem.Success = False Then Return objCacheItem
+
+            End If
+
+            If objCacheItem.IsMaxRows = True Then HandleDALIsMaxRows?.Invoke(objCacheItem)
+
+            Return objCacheItem
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,20 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.DAL.Helpers
+
+Namespace DAL.Silos.Sage_PopulateImportSupplier
+''' <summary>
+''' Clears the cached lists that Sage_PopulateImportSupplier changes, so the next read reloads them.
+''' </summary>
+Public Class CacheExpiry
+
+    Shared Sub ExpireProcessRelatedCache()
+        RENNONOR.DataLayer.Sage_ExportClientReceipt.CacheItemList.Clear()
+        RENNONOR.DataLayer.Sage_ExportCustomer.CacheItemList.Clear()
+        RENNONOR.DataLayer.Sage_ExportJournal.CacheItemList.Clear()
+        RENNONOR.DataLayer.Sage_ExportSalesInvoice.CacheItemList.Clear()
+        RENNONOR.DataLayer.Sage_ExportSupplier.CacheItemList.Clear()
+        RENNONOR.DataLayer.Sage_ExportSupplierInvoice.CacheItemList.Clear()
+    End Sub
+
+End Class
+End Namespace
