@@ -1,0 +1,47 @@
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+''' <summary>
+''' Jobs and screens read the same lists again and again (Config on every job run); a Get within
+''' the expiry must not go to the server, and an expired item must be dropped. The data layer
+''' here has no server name, so any call that reaches for the server fails.
+''' </summary>
+Public Class CacheTests
+
+    Private Shared Function DataLayerWithCachedConfig(expirySeconds As Integer) As AppDBService
+        Dim dataLayer As New AppDBService(New AppDBCredentials With {.Database = "QUAVIRA", .UserName = "QUAVIRA_test", .Password = "-"})
+        RENNONOR.DataLayer = dataLayer
+
+        Dim table As New DataTable
+        table.Columns.Add(Common.DAL.Silos.Config.Fields.ISLIVEDATABASE, GetType(Boolean))
+        table.Rows.Add(True)
+        ' CacheExpiryMins sets the expiry to now plus that many seconds.
+        Dim cached As New Common.DAL.Silos.Config.CacheItem With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = expirySeconds}
+        dataLayer.Config.CacheItemList.Add(cached)
+        Return dataLayer
+    End Function
+
+    <Fact>
+    Public Sub AGetWithinTheExpiryIsServedFromTheCache()
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+
+        Dim result = dataLayer.Config.Get(Nothing)
+
+        Assert.True(result.Success)
+        Assert.Equal(1L, result.CacheItemID)
+        Assert.Equal(True, result.Data.Rows(0)(Common.DAL.Silos.Config.Fields.ISLIVEDATABASE))
+    End Sub
+
+    <Fact>
+    Public Sub AnExpiredItemIsPurgedAndTheServerAskedAgain()
+        Dim dataLayer = DataLayerWithCachedConfig(0)
+
+        Dim result = dataLayer.Config.Get(Nothing)
+
+        Assert.False(result.Success)
+        Assert.Contains("Database Server cannot be NULL", result.ExtendedErrorMessage)
+        Assert.Empty(dataLayer.Config.CacheItemList)
+    End Sub
+
+End Class
