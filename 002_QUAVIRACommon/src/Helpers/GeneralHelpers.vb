@@ -188,21 +188,30 @@ Public Module GeneralHelpers
     End Function
 
     ''' <summary>
-    ''' The text before the first marker, or the whole text when the marker is absent.
+    ''' The text after the first marker (the marker dropped), or the whole text when it is absent.
     ''' </summary>
     Public Function TrimAfter(text As String, marker As String) As String
+        If text Is Nothing Then Return Nothing
+        Dim index As Integer = text.IndexOf(marker)
+        Return If(index < 0, text, text.Substring(index + marker.Length))
+    End Function
+
+    ''' <summary>
+    ''' The text before the first marker, or the whole text when it is absent.
+    ''' </summary>
+    Public Function TrimBeforeFirst(text As String, marker As String) As String
         If text Is Nothing Then Return Nothing
         Dim index As Integer = text.IndexOf(marker)
         Return If(index < 0, text, text.Substring(0, index))
     End Function
 
     ''' <summary>
-    ''' The text after the last marker, or the whole text when the marker is absent.
+    ''' The text before the last marker, or the whole text when it is absent.
     ''' </summary>
     Public Function TrimBeforeLast(text As String, marker As String) As String
         If text Is Nothing Then Return Nothing
         Dim index As Integer = text.LastIndexOf(marker)
-        Return If(index < 0, text, text.Substring(index + marker.Length))
+        Return If(index < 0, text, text.Substring(0, index))
     End Function
 
     ''' <summary>
