@@ -59,9 +59,9 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
         '-------------------------------------------------------------------------------
         If resultItem.MasterData Is Nothing Then
           resultItem.CacheItemID = Date.Now.Ticks
-          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcID:=20037)
-          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcID:=20037)
-          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcID:=20037)
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcID:=20023)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcID:=20023)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcID:=20023)
 
           Dim dbConn As New Connection
           Dim sqlCmd As SqlCommand
