@@ -5,8 +5,10 @@ Imports QUAVIRA.Common.Helpers
 ''' <summary>
 ''' Jobs and screens read the same lists again and again (Config on every job run); a Get within
 ''' the expiry must not go to the server, and an expired item must be dropped. The data layer
-''' here has no server name, so any call that reaches for the server fails.
+''' here has no server name, so any call that reaches for the server fails. Tests that set the
+''' shared RENNONOR.DataLayer run one at a time in the "RENNONOR.DataLayer" collection.
 ''' </summary>
+<Collection("RENNONOR.DataLayer")>
 Public Class CacheTests
 
     Private Shared Function DataLayerWithCachedConfig(expirySeconds As Integer) As AppDBService
