@@ -6,6 +6,7 @@ Imports Silos = QUAVIRA.Common.DAL.Silos
 ''' The data calls of MainForm.PerformLogin, in its order, as the seeded administrator, through the
 ''' SQL Server stand-in and the database (both started by ./start --services).
 ''' </summary>
+<Collection("RENNONOR.DataLayer")>
 Public Class LoginTests
 
     Private Const SERVER As String = "sqlserver.example"
