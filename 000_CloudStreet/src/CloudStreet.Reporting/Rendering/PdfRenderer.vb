@@ -63,7 +63,8 @@ Namespace CloudStreet.Reporting.Rendering
                 If space > 0 Then sec.AddParagraph().Format.SpaceAfter = Unit.FromPoint(space)
             Next
 
-            Dim renderer As New PdfDocumentRenderer(True) With {.Document = doc}
+            ' WinAnsi text (Western European, £ and €): the text stays readable in the file.
+            Dim renderer As New PdfDocumentRenderer(False) With {.Document = doc}
             renderer.RenderDocument()
             Using ms As New System.IO.MemoryStream()
                 renderer.PdfDocument.Save(ms, False)

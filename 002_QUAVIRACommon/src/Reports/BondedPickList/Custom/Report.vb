@@ -91,7 +91,7 @@ Public Class Report
 
     Public Function GenerateReport() As CloudStreetReport Implements IReport.GenerateReport
         ' A new report is built on each call. The item rows become the report's data source.
-        _report = New CloudStreetReport(Constants.PageTypes.A4_Landscape, _bondedPickListItemCacheItem.Data)
+        _report = New CloudStreetReport(CloudStreet.Reporting.Constants.PageTypes.A4_Landscape, _bondedPickListItemCacheItem.Data)
 
         ' add header/footer
         HeaderFooterSection()
@@ -125,7 +125,7 @@ Public Class Report
         leftColumn.AddItem("Client Contact Email:", Silos.BondedPickList.Fields.CLIENTCONTACTEMAILADDRESS, addBlankLineBefore:=True)
         leftColumn.AddItem("Client Contact Phone No:", Silos.BondedPickList.Fields.CLIENTCONTACTPHONE, addBlankLineBefore:=True)
 
-        _report.AddSection(clientSection, Constants.SpacerType.Narrow_1x)
+        _report.AddSection(clientSection, CloudStreet.Reporting.Constants.SpacerType.Narrow_1x)
     End Sub
 
     Private Sub FilterSection()
@@ -168,36 +168,36 @@ Public Class Report
 
         End With
 
-        _report.AddSection(filterSection, Constants.SpacerType.Narrow_1x)
+        _report.AddSection(filterSection, CloudStreet.Reporting.Constants.SpacerType.Narrow_1x)
     End Sub
 
     Private Sub BondedPickListItemGrid()
-        Dim bondedPickListGridSection = New GridSection(_report.PageType, _bondedPickListItemCacheItem.Data, Constants.BorderType.TopBottomInsideHorizontalLines, False, 8, False)
+        Dim bondedPickListGridSection = New GridSection(_report.PageType, _bondedPickListItemCacheItem.Data, CloudStreet.Reporting.Constants.BorderType.TopBottomInsideHorizontalLines, False, 8, False)
         With bondedPickListGridSection
             .AddColumn(Silos.BondedPickListItem_List.Fields.PRODUCTFULLNAME, , , , "Product")
             .AddColumn(Silos.BondedPickListItem_List.Fields.FROMROTATIONNO, , , , "From" & vbCrLf & "Rotation No", , , 110)
             .AddColumn(Silos.BondedPickListItem_List.Fields.SALESORDERLINENOTEXT, , , , "Sales" & vbCrLf & "Order No", , , 65)
             ' The "p" format multiplies by 100, so a stored strength of 0.4 prints as 40.0%.
-            .AddColumn(Silos.BondedPickListItem_List.Fields.PRODUCTSTRENGTH, Constants.ColumnType.Numeric, Constants.ColumnSummaryType.None, Constants.AlignmentH.Right, "Strength" & vbCrLf & "(%)", , , 55, , , "{0:p1}")
+            .AddColumn(Silos.BondedPickListItem_List.Fields.PRODUCTSTRENGTH, CloudStreet.Reporting.Constants.ColumnType.Numeric, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Right, "Strength" & vbCrLf & "(%)", , , 55, , , "{0:p1}")
             .AddColumn(Silos.BondedPickListItem_List.Fields.CLIENTPOREF, , , , "Client" & vbCrLf & "PO Ref", , , 110)
             .AddColumn(Silos.BondedPickListItem_List.Fields.NOTES, , , , "Notes", , , 120)
             ' Sum adds a grid total of item quantities.
-            .AddColumn(Silos.BondedPickListItem_List.Fields.ACTUALITEMQTY, Constants.ColumnType.Numeric, Constants.ColumnSummaryType.Sum, Constants.AlignmentH.Right, "Item" & vbCrLf & "Qty", , , 55, , , "{0:n0}")
+            .AddColumn(Silos.BondedPickListItem_List.Fields.ACTUALITEMQTY, CloudStreet.Reporting.Constants.ColumnType.Numeric, CloudStreet.Reporting.Constants.ColumnSummaryType.Sum, CloudStreet.Reporting.Constants.AlignmentH.Right, "Item" & vbCrLf & "Qty", , , 55, , , "{0:n0}")
 
             ' The case columns show only for redemption pick lists and sit between the quantity
             ' and location columns. Case size and number of cases are totalled, but case price is
             ' not.
             If _isCBSBondedRedemption Then
-                .AddColumn(Silos.BondedPickListItem_List.Fields.BATCHSIZE, Constants.ColumnType.Numeric, Constants.ColumnSummaryType.Sum, Constants.AlignmentH.Right, "Case" & vbCrLf & "Size", , , 55, , , "{0:n0}")
-                .AddColumn(Silos.BondedPickListItem_List.Fields.BATCHQTY, Constants.ColumnType.Numeric, Constants.ColumnSummaryType.Sum, Constants.AlignmentH.Right, "No of" & vbCrLf & "Cases", , , 55, , , "{0:n0}")
-                .AddColumn(Silos.BondedPickListItem_List.Fields.BATCHPRICE, Constants.ColumnType.Numeric, , Constants.AlignmentH.Right, "Case Sale" & vbCrLf & "Price", , , 70, , , "{0:c2}")
+                .AddColumn(Silos.BondedPickListItem_List.Fields.BATCHSIZE, CloudStreet.Reporting.Constants.ColumnType.Numeric, CloudStreet.Reporting.Constants.ColumnSummaryType.Sum, CloudStreet.Reporting.Constants.AlignmentH.Right, "Case" & vbCrLf & "Size", , , 55, , , "{0:n0}")
+                .AddColumn(Silos.BondedPickListItem_List.Fields.BATCHQTY, CloudStreet.Reporting.Constants.ColumnType.Numeric, CloudStreet.Reporting.Constants.ColumnSummaryType.Sum, CloudStreet.Reporting.Constants.AlignmentH.Right, "No of" & vbCrLf & "Cases", , , 55, , , "{0:n0}")
+                .AddColumn(Silos.BondedPickListItem_List.Fields.BATCHPRICE, CloudStreet.Reporting.Constants.ColumnType.Numeric, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Case Sale" & vbCrLf & "Price", , , 70, , , "{0:c2}")
             End If
 
 
             .AddColumn(Silos.BondedPickListItem_List.Fields.TOSTOCKLOCATIONNAME, , , , "To Stock" & vbCrLf & "Location", , , 120)
             .AddColumn(Silos.BondedPickListItem_List.Fields.TOROTATIONNO, , , , "To" & vbCrLf & "Rotation No", , , 110)
         End With
-        _report.AddSection(bondedPickListGridSection, Constants.SpacerType.Narrow_1x)
+        _report.AddSection(bondedPickListGridSection, CloudStreet.Reporting.Constants.SpacerType.Narrow_1x)
     End Sub
 
 End Class

@@ -31,7 +31,7 @@ Namespace Reports.BrokingBondedStock.Excel
 
 #Region "Properties"
 
-        Public ReadOnly Property DocumentFileName As String = "Bonded Stock Broking Report"
+        Public ReadOnly Property DocumentFileName As String = "Bonded Stock Broking Report" Implements IReport.DocumentFileName
 
 #End Region
 

@@ -41,7 +41,7 @@ Namespace Reports.BrokingClientPrice.Excel
 
 #Region "Properties"
 
-        Public ReadOnly Property DocumentFileName As String = "Broking Client Prices Report"
+        Public ReadOnly Property DocumentFileName As String = "Broking Client Prices Report" Implements IReport.DocumentFileName
 
 #End Region
 

@@ -24,7 +24,7 @@ Namespace Reports.ClientReceipt_Balance.Excel
         Private ReadOnly _isActive As Boolean
         Private ReadOnly _clientReceipt_BalanceListCacheItem As CacheItem
 
-        Public ReadOnly Property DocumentFileName As String = "Client Balances Report"
+        Public ReadOnly Property DocumentFileName As String = "Client Balances Report" Implements IReport.DocumentFileName
 
         Public Sub New(IsNotReconciled As Boolean, DBSearchText As String, ClientTypeID As Integer?, AccountManagerUID As Integer?, FilterDirectDebitScheduleTypeID As Integer?, LastUnallocatedInvoiceDateFrom As Date?, LastUnallocatedInvoiceDateTo As Date?, LastSaleLocationID As Integer?, IsWWAgency As Boolean, IsNotWWAgency As Boolean, IsActive As Boolean)
 

@@ -58,7 +58,7 @@ Namespace Reports.CombinedBroking.Excel
         ''' Each call builds a new report from the same cached data and replaces _report.
         ''' </summary>
         Public Function GenerateReport() As CloudStreetReport Implements IReport.GenerateReport
-            _report = New CloudStreetReport(Constants.PageTypes.A4_Landscape,
+            _report = New CloudStreetReport(CloudStreet.Reporting.Constants.PageTypes.A4_Landscape,
                                             _brokingStock_CombinedListCacheItem.Data)
 
             ' This must run after _report is assigned, because the grid reads _report.PageType.
@@ -72,7 +72,7 @@ Namespace Reports.CombinedBroking.Excel
             ' step if both reports should look alike.
             Dim _section = New GridSection(_report.PageType,
                                            _brokingStock_CombinedListCacheItem.Data,
-                                           Constants.AbstractBorderType.UL_DL_UR_IL_IR,
+                                           CloudStreet.Reporting.Constants.AbstractBorderType.UL_DL_UR_IL_IR,
                                            False,
                                            8,
                                            False,
@@ -89,33 +89,33 @@ Namespace Reports.CombinedBroking.Excel
             ' Columns are added in display order. Only Item Qty, Total Selling Value and Total
             ' Broking Client Value get a Sum summary.
             _section.AddColumn(BrokingStock_CombinedList.Fields.STOCKTYPENAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Stock Type",
                                "",
                                Nothing,
                                60)
             _section.AddColumn(BrokingStock_CombinedList.Fields.CLIENTNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Client",
                                "",
                                Nothing,
                                120)
             _section.AddColumn(BrokingStock_CombinedList.Fields.LOCATIONNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Depot",
                                "",
                                Nothing,
                                90)
             _section.AddColumn(BrokingStock_CombinedList.Fields.PRODUCTFULLNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Product",
                                "",
                                Nothing,
@@ -123,51 +123,51 @@ Namespace Reports.CombinedBroking.Excel
             ' The vintage is a decimal field shown with "f0", so 2015 prints as "2015". "n0" would
             ' insert a group separator and print "2,015".
             _section.AddColumn(BrokingStock_CombinedList.Fields.VINTAGE,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Vintage",
                                "",
                                Nothing,
                                60,
                                format:="{0:f0}")
             _section.AddColumn(BrokingStock_CombinedList.Fields.COUNTRYNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Country",
                                "",
                                Nothing,
                                90)
             _section.AddColumn(BrokingStock_CombinedList.Fields.PARENTREGIONNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Region",
                                "",
                                Nothing,
                                90)
             _section.AddColumn(BrokingStock_CombinedList.Fields.SALESORDERLINENOTEXT,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Line No",
                                "",
                                Nothing,
                                60)
             _section.AddColumn(BrokingStock_CombinedList.Fields.ROTATIONNO,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Rotation No",
                                "",
                                Nothing,
                                85)
             ' "n0" rounds to whole numbers and groups thousands, so 1234 shows as "1,234".
             _section.AddColumn(BrokingStock_CombinedList.Fields.STOCKQTY,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Sum,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Sum,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Item Qty",
                                "",
                                Nothing,
@@ -176,9 +176,9 @@ Namespace Reports.CombinedBroking.Excel
             ' This is left unsummed. Adding per-line prices across lines gives no meaningful
             ' figure; the line totals are summed instead. vbCrLf splits the header over two lines.
             _section.AddColumn(BrokingStock_CombinedList.Fields.ITEMPRICEEXCVAT,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Selling Price" & vbCrLf & "Exc VAT",
                                "",
                                Nothing,
@@ -187,9 +187,9 @@ Namespace Reports.CombinedBroking.Excel
             ' "c2" uses the current culture's currency format with two decimals, so 12.5 shows as
             ' "£12.50" under en-GB.
             _section.AddColumn(BrokingStock_CombinedList.Fields.TOTALSELLINGVALUE,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Sum,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Sum,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Total Selling" & vbCrLf & "Value",
                                "",
                                Nothing,
@@ -197,18 +197,18 @@ Namespace Reports.CombinedBroking.Excel
                                format:="{0:c2}")
             ' Commission is not summed, unlike the two total columns either side of it.
             _section.AddColumn(BrokingStock_CombinedList.Fields.COMMISSIONEXCVAT,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Commission" & vbCrLf & "Exc VAT",
                                "",
                                Nothing,
                                75,
                                format:="{0:c2}")
             _section.AddColumn(BrokingStock_CombinedList.Fields.TOTALBROKINGCLIENTVALUE,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Sum,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Sum,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Total Broking" & vbCrLf & "Client Value",
                                "",
                                Nothing,
@@ -216,15 +216,15 @@ Namespace Reports.CombinedBroking.Excel
                                format:="{0:c2}")
             ' Case size is descriptive, so it is not summed.
             _section.AddColumn(BrokingStock_CombinedList.Fields.BATCHSIZE,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Case Size",
                                "",
                                Nothing,
                                50,
                                format:="{0:n0}")
-            _report.AddSection(_section, Constants.SpacerType.Auto)
+            _report.AddSection(_section, CloudStreet.Reporting.Constants.SpacerType.Auto)
         End Sub
 
     End Class

@@ -98,7 +98,7 @@ Namespace Reports.CurrentStock.Excel
         Public Function GenerateReport() As CloudStreetReport Implements IReport.GenerateReport
             ' This replaces any earlier report on each call. It must be set before the grid is
             ' built, because the grid reads _report.PageType.
-            _report = New CloudStreetReport(Constants.PageTypes.A4_Landscape,
+            _report = New CloudStreetReport(CloudStreet.Reporting.Constants.PageTypes.A4_Landscape,
                                             _movement_CurrentStockCacheItem.Data)
 
             Movement_CurrentStockGrid()
@@ -113,7 +113,7 @@ Namespace Reports.CurrentStock.Excel
             ' These are the same positional arguments as the combined broking grid.
             Dim _section = New GridSection(_report.PageType,
                                            _movement_CurrentStockCacheItem.Data,
-                                           Constants.AbstractBorderType.UL_DL_UR_IL_IR,
+                                           CloudStreet.Reporting.Constants.AbstractBorderType.UL_DL_UR_IL_IR,
                                            False,
                                            8,
                                            False,
@@ -130,27 +130,27 @@ Namespace Reports.CurrentStock.Excel
             ' No width is passed for the first three columns, unlike Product No and the quantity
             ' column.
             _section.AddColumn(Movement_CurrentStock.Fields.LOCATIONNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Depot",
                                "")
             _section.AddColumn(Movement_CurrentStock.Fields.STOCKLOCATIONNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Stock Location",
                                "")
             _section.AddColumn(Movement_CurrentStock.Fields.PRODUCTFULLNAME,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Product",
                                "")
             _section.AddColumn(Movement_CurrentStock.Fields.PRODUCTNOTEXT,
-                               Constants.ColumnType.StringValue,
-                               Constants.ColumnSummaryType.Nothing,
-                               Constants.AlignmentH.Left,
+                               CloudStreet.Reporting.Constants.ColumnType.StringValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Nothing,
+                               CloudStreet.Reporting.Constants.AlignmentH.Left,
                                "Product No",
                                "",
                                Nothing,
@@ -158,15 +158,15 @@ Namespace Reports.CurrentStock.Excel
             ' This is the only summed column. "n0" shows whole numbers with grouping, so 1500
             ' shows as "1,500".
             _section.AddColumn(Movement_CurrentStock.Fields.STOCKQTY,
-                               Constants.ColumnType.DecimalValue,
-                               Constants.ColumnSummaryType.Sum,
-                               Constants.AlignmentH.Right,
+                               CloudStreet.Reporting.Constants.ColumnType.DecimalValue,
+                               CloudStreet.Reporting.Constants.ColumnSummaryType.Sum,
+                               CloudStreet.Reporting.Constants.AlignmentH.Right,
                                "Stock" & vbCrLf & "Item Qty",
                                "",
                                Nothing,
                                60,
                                format:="{0:n0}")
-            _report.AddSection(_section, Constants.SpacerType.Auto)
+            _report.AddSection(_section, CloudStreet.Reporting.Constants.SpacerType.Auto)
         End Sub
 
     End Class

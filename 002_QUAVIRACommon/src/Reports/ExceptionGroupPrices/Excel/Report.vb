@@ -83,7 +83,7 @@ Namespace Reports.ExceptionGroupPrices.Excel
             ' 12.50%. A value already in percent would show 100 times too large.
             clientPriceGroupPriceGrid.AddColumn(ClientPriceGroupPrice.Fields.PRODUCTSTRENGTH, ColumnType.Decimal, Nothing, AlignmentH.Right, "Strength" & vbCrLf & "(%)", , , 90, , , "{0:p2}")
 
-            _report.AddSection(clientPriceGroupPriceGrid, Constants.SpacerType.Full)
+            _report.AddSection(clientPriceGroupPriceGrid, CloudStreet.Reporting.Constants.SpacerType.Full)
 
         End Sub
 

@@ -69,7 +69,7 @@ Namespace Reports.GRNIAnalysis.Excel
             purchaseOrder_GRNIAnalysisListGrid.AddColumn(PurchaseOrder_GRNIAnalysisList.Fields.TOTALINCCREDITEXCVAT, ColumnType.Decimal, Nothing, AlignmentH.Right, "PO Total" & vbCrLf & "Inc Credit", , , 90, , , "{0:c2}")
             ' Summed over every order the supplier and currency filters return.
             purchaseOrder_GRNIAnalysisListGrid.AddColumn(PurchaseOrder_GRNIAnalysisList.Fields.GRNIVALUE, ColumnType.Decimal, ColumnSummaryType.Sum, AlignmentH.Right, "GRNI Value", , , 90, , , "{0:c2}")
-            _report.AddSection(purchaseOrder_GRNIAnalysisListGrid, Constants.SpacerType.Full)
+            _report.AddSection(purchaseOrder_GRNIAnalysisListGrid, CloudStreet.Reporting.Constants.SpacerType.Full)
         End Sub
 
 #End Region

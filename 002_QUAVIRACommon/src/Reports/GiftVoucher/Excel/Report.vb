@@ -79,7 +79,7 @@ Namespace Reports.GiftVoucher.Excel
             voucherNoListGrid.AddColumn(VoucherNo_List.Fields.VALUEREMAINING, ColumnType.Decimal, ColumnSummaryType.Sum, AlignmentH.Right, "Value" & vbCrLf & "Remaining", , , 90, , , "{0:c2}")
             ' A Bit column renders the flag as a yes/no cell rather than as text.
             voucherNoListGrid.AddColumn(VoucherNo_List.Fields.ISDISPATCHED, CloudStreet.Reporting.Constants.ColumnType.Bit, Nothing, CloudStreet.Reporting.Constants.AlignmentH.Center, "Dispatched?", , , 100)
-            _report.AddSection(voucherNoListGrid, Constants.SpacerType.Full)
+            _report.AddSection(voucherNoListGrid, CloudStreet.Reporting.Constants.SpacerType.Full)
 
         End Sub
 

@@ -51,7 +51,7 @@ Namespace Reports.Label.Excel
 
 			' Each call replaces _report. It must be set before the grid is built, because the
 			' grid reads its PageType.
-			_report = New CloudStreetReport(Constants.PageTypes.A4_Landscape, _product_LabelListCacheItem.Data)
+			_report = New CloudStreetReport(CloudStreet.Reporting.Constants.PageTypes.A4_Landscape, _product_LabelListCacheItem.Data)
 
 			Product_LabelListGrid()
 

@@ -65,7 +65,7 @@ Namespace Reports.PickList.Excel
 		Public Function GenerateReport() As CloudStreetReport Implements Interfaces.IReport.GenerateReport
 
 			' Must be assigned before PickList_ListGrid, which reads _report.PageType.
-			_report = New CloudStreetReport(Constants.PageTypes.A4_Landscape, _pickList_ListCacheItem.Data)
+			_report = New CloudStreetReport(CloudStreet.Reporting.Constants.PageTypes.A4_Landscape, _pickList_ListCacheItem.Data)
 
 			PickList_ListGrid()
 

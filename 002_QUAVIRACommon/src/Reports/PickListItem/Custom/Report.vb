@@ -129,7 +129,7 @@ Public Class Report
 
   Private Sub HeaderFooterSection()
     ' add header
-    _report.AddHeaderSection(Common.GenericHeader(REPORT_TITLE, subTitle:=_subTitle))
+    _report.AddHeaderSection(Common.GenericHeader(REPORT_TITLE, subTitleText:=_subTitle))
     ' add footer
     _report.AddFooterSection(Common.GenericFooter)
   End Sub

@@ -153,7 +153,7 @@ Public Class Report
         section.AddBlankCheckboxColumn(70)
         section.AddColumn(PurchaseOrderLine_List.Fields.BATCHPRICE, titleLine1:=$"Case{vbCrLf}Price", width:=80, format:="{0:###,0.00}")
         ' Summary_Total sums this column into the closing row titled "Total".
-        section.AddColumn(PurchaseOrderLine_List.Fields.LINEPRICE, Constants.ColumnSummaryType.Summary_Total, titleLine1:=$"Line Price{vbCrLf}Exc VAT", width:=90, format:="{0:###,0.00}")
+        section.AddColumn(PurchaseOrderLine_List.Fields.LINEPRICE, CloudStreet.Reporting.Constants.ColumnSummaryType.Summary_Total, titleLine1:=$"Line Price{vbCrLf}Exc VAT", width:=90, format:="{0:###,0.00}")
 
         _report.AddSection(section, SpacerType.DoubleLine)
 
@@ -206,7 +206,7 @@ Public Class Report
 
         section.AddColumn(PurchaseOrderCreditLine.Fields.CREDITITEMSUMMARYTEXT, titleLine1:="CREDIT ITEMS", wordWrap:=True)
         section.AddColumn(PurchaseOrderCreditLine.Fields.CREDITITEMQTY, titleLine1:="Qty", width:=90, format:="{0:n0}")
-        section.AddColumn(PurchaseOrderCreditLine.Fields.CREDITLINEPRICE, Constants.ColumnSummaryType.Summary_Total, titleLine1:="Credit Amount Exc VAT", width:=90, format:="{0:###,0.00}")
+        section.AddColumn(PurchaseOrderCreditLine.Fields.CREDITLINEPRICE, CloudStreet.Reporting.Constants.ColumnSummaryType.Summary_Total, titleLine1:="Credit Amount Exc VAT", width:=90, format:="{0:###,0.00}")
 
         _report.AddSection(section, SpacerType.DoubleLine)
 

@@ -197,13 +197,13 @@ Namespace Reports.RetailStock_Categorised.Excel
             grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.BONDEDPRICE, ColumnType.Number, , AlignmentH.Centre, "Bonded" & vbCrLf & "Price", , , 80, , , "{0:c2}")
             grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.ITEMCOSTPRICE, ColumnType.Number, , AlignmentH.Centre, "Item" & vbCrLf & "Cost", , , 80, , , "{0:c2}")
             ' Margin is also a fraction shown with p2. For example, 0.25 shows as 25.00%.
-            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.MARGINPERCENT, Constants.ColumnType.Number, , AlignmentH.Centre, "Margin", , , 80, , , "{0:p2}")
+            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.MARGINPERCENT, CloudStreet.Reporting.Constants.ColumnType.Number, , AlignmentH.Centre, "Margin", , , 80, , , "{0:p2}")
             ' Only the three stock columns are summed. The format groups thousands and shows up to
             ' three decimals with trailing zeros dropped. For example, 1234.5 shows as 1,234.5 and
             ' 12 shows as 12.
-            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.TOTALBONDEDSTOCKQTY, Constants.ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Centre, "Total Bonded" & vbCrLf & "Stock", , , 90, , , "{0:###,0.###}")
-            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.TOTALDUTYPAIDSTOCKQTY, Constants.ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Centre, "Total Duty" & vbCrLf & "Paid Stock", , , 90, , , "{0:###,0.###}")
-            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.TOTALNETSTOCKQTY, Constants.ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Centre, "Total" & vbCrLf & "Net Stock", , , 90, , , "{0:###,0.###}")
+            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.TOTALBONDEDSTOCKQTY, CloudStreet.Reporting.Constants.ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Centre, "Total Bonded" & vbCrLf & "Stock", , , 90, , , "{0:###,0.###}")
+            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.TOTALDUTYPAIDSTOCKQTY, CloudStreet.Reporting.Constants.ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Centre, "Total Duty" & vbCrLf & "Paid Stock", , , 90, , , "{0:###,0.###}")
+            grid.AddColumn(DAL.Silos.Movement_RetailStock.Fields.TOTALNETSTOCKQTY, CloudStreet.Reporting.Constants.ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Centre, "Total" & vbCrLf & "Net Stock", , , 90, , , "{0:###,0.###}")
             ' The section is added only after all columns are defined.
             _report.AddSection(grid, SpacerType.Medium)
 

@@ -18,7 +18,7 @@ Namespace Reports.SalesAnalysisEmailList.Excel
   Public Class Report
     Implements IReport
 
-    Public ReadOnly Property DocumentFileName As String = "Email List Report"
+    Public ReadOnly Property DocumentFileName As String = "Email List Report" Implements IReport.DocumentFileName
 
     Private _report As CloudStreetReport
 

@@ -19,7 +19,7 @@ Namespace Reports.SalesOrderLine_ShortQty.Excel
     Implements IReport
 
 
-    Public ReadOnly Property DocumentFileName As String = "Short Items Report"
+    Public ReadOnly Property DocumentFileName As String = "Short Items Report" Implements IReport.DocumentFileName
 
     Private _report As CloudStreetReport
 

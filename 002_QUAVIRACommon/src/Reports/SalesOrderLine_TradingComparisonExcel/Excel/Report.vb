@@ -110,7 +110,7 @@ Namespace Reports.SalesOrderLine_TradingComparisonExcel.Excel
         ''' Each call builds a new report over the data already loaded, so calling it again does not
         ''' add the grid a second time.
         ''' </summary>
-        Public Function GenerateReport() As CloudStreetReport
+        Public Function GenerateReport() As CloudStreetReport Implements IReport.GenerateReport
             'create report
             _report = New CloudStreetReport(PageTypes.A4_Landscape, _salesOrderLine_TradingComparisonCacheItem.Data)
 
