@@ -583,18 +583,18 @@ Namespace Global.QUAVIRA.Main
                 MessageBoxHelper.ShowOK($"A new version of the {WFSV.AppTitle} application is currently being deployed. You will receive an email confirmation when the new version is available.", False)
                 MainForm_ForceExit()
 
-            ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.Error Then
+            ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.Failed Then
 
                 MessageBoxHelper.ShowOK($"{"An error occurred while"} looking up the application version", False)
                 MainForm_ForceExit()
 
-            ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.NotReleased Then
+            ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.PreRelease Then
 
                 ' Prevent user logging into a version that doesn't exist.
                 MessageBoxHelper.ShowOK($"This {WFSV.AppTitle} application version has not been released yet.{vbNewLine}{vbNewLine}Please wait for the new Release to complete.", False)
                 MainForm_ForceExit()
 
-            ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.NewAvailable Then
+            ElseIf VersionHelper.GetVersionStatus() = VersionHelper.VersionStatus.PreviousRelease Then
 
                 ' SafeRows and ?. turn a missing Config row into an empty URL in the message
                 ' rather than an exception.
