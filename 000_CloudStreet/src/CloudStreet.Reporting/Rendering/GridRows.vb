@@ -10,7 +10,7 @@ Namespace CloudStreet.Reporting.Rendering
 
     Friend Module GridRows
 
-        ''' <summary>The rows in data order; with a group column a title row heads each run of equal group values.</summary>
+        ''' <summary>The rows in data order; with a group column a title row ("Header: value") heads each run of equal group values.</summary>
         Friend Function Layout(grid As GridSection) As List(Of GridRow)
             Dim rows As New List(Of GridRow)
             If grid.Data Is Nothing Then Return rows
@@ -21,6 +21,7 @@ Namespace CloudStreet.Reporting.Rendering
                 If r.RowState = DataRowState.Deleted Then Continue For
                 If hasGroup Then
                     Dim text = ReportValues.FormatValue(r(group.FieldName), group.Format)
+                    If Not String.IsNullOrEmpty(group.Header) Then text = group.Header & ": " & text
                     If rows.Count = 0 OrElse text <> last Then rows.Add(New GridRow With {.GroupText = text})
                     last = text
                 End If
