@@ -180,7 +180,7 @@ Namespace Helpers
 
 				' Download the files to the local file system
 				blob.DownloadTo(filePath)
-				Return New JobHelperResult(Nothing, filePath)
+				Return New JobHelperResult(Nothing, information:=filePath)
 			Catch ex As IOException
 				Dim errorMessage As String = $"An error occurred while downloading the file: Please ensure the file and its viewing application are closed."
 				GeneralHelpers.LogError("Blob File Download Error", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)

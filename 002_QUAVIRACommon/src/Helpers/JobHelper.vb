@@ -127,7 +127,7 @@ Namespace Helpers
                     Return New JobHelperResult(String.Format("{0} performing the BACPAC Export: File '{1}' does not exist", "An error occurred while", bacpacFile), Nothing)
                 End If
 
-                Return New JobHelperResult(Nothing)
+                Return New JobHelperResult()
             End If
 
         End Function
@@ -190,7 +190,7 @@ Namespace Helpers
                 End If
             End If
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 
         Public Shared Function ManageBackups(AddInfo As Action(Of String, Boolean), backupFileFolder As String, backupRetentionDays As Integer) As JobHelperResult
@@ -227,7 +227,7 @@ Namespace Helpers
                 Return New JobHelperResult($"{"An error occurred while"} managing backups:{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
             End Try
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 #End Region
 
@@ -258,7 +258,7 @@ Namespace Helpers
                 Else
                     AddInfo.Invoke($"{toDatabaseName} Azure Level has already been restored to {targetAzureLevelName}", True)
                 End If
-                Return New JobHelperResult(Nothing)
+                Return New JobHelperResult()
             End If
             ' Nothing passed for the Boolean argument is False.
             AddInfo.Invoke($"Setting Azure Level for {toDatabaseName} to {targetAzureLevelName} ...", Nothing)
@@ -300,7 +300,7 @@ Namespace Helpers
             ' verified.
             If isNotWaitForComplete Then
                 'If Running from AppMan Trigger, then this call will 'hang' unless we return immediately
-                Return New JobHelperResult(Nothing)
+                Return New JobHelperResult()
             End If
 
 
@@ -323,7 +323,7 @@ Namespace Helpers
                     totalTimeWaited += waitTime
                 End If
             End While
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 
         ''' <summary>
@@ -438,7 +438,7 @@ Namespace Helpers
                 cmdAppDBService.CloseConn()
             End Try
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 
         Friend Function DropAzureDatabase(AddInfo As Action(Of String, Boolean), Optional isSnapshot As Boolean = False) As JobHelperResult
@@ -476,7 +476,7 @@ Namespace Helpers
                 cmdAppDBService.CloseConn()
             End Try
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 #End Region
 
@@ -533,7 +533,7 @@ Namespace Helpers
                     End If
                 End Using
 
-                result = New JobHelperResult(Nothing)
+                result = New JobHelperResult()
             Catch ex As Exception
                 result = New JobHelperResult($"{"An error occurred while"} compressing file '{fi.FullName}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
             End Try
@@ -554,7 +554,7 @@ Namespace Helpers
                 Return result
             End Try
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 
         Friend Shared Function DeleteFile(filePath As String) As JobHelperResult
@@ -569,7 +569,7 @@ Namespace Helpers
                 Return result
             End Try
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 
         Private Function CopyFile(source As String, destination As String) As JobHelperResult
@@ -583,7 +583,7 @@ Namespace Helpers
                 Return result
             End Try
 
-            Return New JobHelperResult(Nothing)
+            Return New JobHelperResult()
         End Function
 
         ''' <summary>

@@ -51,7 +51,8 @@ Namespace Jobs
           Dim dot As Integer = fromServer.IndexOf("."c)
           fromServer = fromServerShortName & If(dot < 0, "", fromServer.Substring(dot))
         End If
-        _fromAppDBCredentials = New AppDBCredentials With {.Server = fromServer, .Database = fromDatabaseName, .UserName = current.UserName, .Password = current.Password}
+        _fromAppDBCredentials = New AppDBCredentials With {.APPNAMESPACE = current.APPNAMESPACE, .Server = fromServer, .ServerShortName = If(fromServerShortName, current.ServerShortName),
+          .Database = fromDatabaseName, .UserName = current.UserName, .Password = current.Password, .IsAzure = current.IsAzure}
       End If
     End Sub
 

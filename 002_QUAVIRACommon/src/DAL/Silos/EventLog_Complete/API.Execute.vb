@@ -1,0 +1,69 @@
+Imports System.Data.SqlClient
+Imports System.Text
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Helpers.GeneralHelpers
+
+Namespace DAL.Silos.EventLog_Complete
+Partial Public Class API
+
+#Region "Execute Functions"
+    ''' <summary>
+    ''' Runs usp_System_ProcessEventLog_Complete for one job run (JobExecution.CompleteJob): closes
+    ''' the EventLog record with its final status and notes. Errors are reported through the
+    ''' returned ProcResult rather than thrown, and related caches are expired whether or not it
+    ''' succeeded.
+    ''' </summary>
+    Public Function Execute(ByVal EventLogID As Integer?, ByVal EventStatusID As Integer?, ByVal Notes As String) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.Input, EventLogID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, EventStatusID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+
+            Dim objResult As New ProcResult With {
+                .ProcName = "usp_System_ProcessEventLog_Complete",
+                .RootName = "EventLog_Complete",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.PROCESS
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand = Nothing
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessEventLog_Complete),
+                    .CommandText = objResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.ExecuteNonQuery()
+                objResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                CacheExpiry.ExpireProcessRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+End Class
+End Namespace
