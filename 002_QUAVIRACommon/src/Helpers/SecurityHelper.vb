@@ -816,7 +816,7 @@ Namespace Helpers
             Dim genericErrorMessage As String = "Two Factor Authentication failed"
             ' A twoFactorTypeID of Nothing makes both comparisons Nothing, which If treats as
             ' False, so it lands in the Else branch.
-            If twoFactorTypeID = Silos.DBUser.Enums.TwoFactorType.Authenticator_TOTP Then
+            If twoFactorTypeID = DAL.Constants.Enums.TwoFactorType.AuthenticatorApp Then
                 Dim twoFactorSecretKey As String = GetTwoFactorSecretKey(dbUserID)
                 If twoFactorSecretKey Is Nothing Then Return Nothing
                 Dim twoFactorAuthenticator As New Google.Authenticator.TwoFactorAuthenticator()
@@ -824,7 +824,7 @@ Namespace Helpers
                 ' the secret key is not Base32.
                 Dim isValid As Boolean = twoFactorAuthenticator.ValidateTwoFactorPIN(twoFactorSecretKey, twoFactorAccessCode.Replace(" ", ""), False)
                 If Not isValid Then Return New JobHelperResult("The Authenticator Access Code is incorrect")
-            ElseIf twoFactorTypeID = Silos.DBUser.Enums.TwoFactorType.Email Then
+            ElseIf twoFactorTypeID = DAL.Constants.Enums.TwoFactorType.Email Then
                 Dim itemDBUser = RENNONOR.DataLayer.DBUser.Get(dbUserID)
                 If Not itemDBUser.Success Then Return New JobHelperResult(itemDBUser.UserErrorMessage(genericErrorMessage))
                 If Not itemDBUser.IsSingleRow Then Return New JobHelperResult(itemDBUser.SingleRowUserDataErrorMessage(genericErrorMessage))

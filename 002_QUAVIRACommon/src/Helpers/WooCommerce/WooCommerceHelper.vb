@@ -972,7 +972,7 @@ Namespace Helpers.WooCommerce
     ''' </summary>
     Private Function GetProduct(exportProductID As Integer?, wooCommerceProductID As Integer?, sku As String, name As String, description As String, shortDescription As String, regularPrice As Decimal?, stockQuantity As Integer?, status As String, taxStatus As String) As WooCommerceNET.WooCommerce.v3.Product
 
-      Dim ci = RENNONOR.DataLayer.WooCommerceExport_ProductAttribute.Get(exportProductID)
+      Dim ci As CacheItem = RENNONOR.DataLayer.WooCommerceExport_ProductAttribute.Get(exportProductID)
       Dim dt As DataTable = ci.Data
       Dim productAttributeLines As New List(Of WooCommerceNET.WooCommerce.v3.ProductAttributeLine)
       For Each dr As DataRow In dt.Rows
