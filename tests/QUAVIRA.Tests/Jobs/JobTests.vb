@@ -9,8 +9,8 @@ Imports Fields = QUAVIRA.Common.DAL.Silos.DBScheduleJob.Fields
 Namespace Jobs
 
     ''' <summary>
-    ''' Jobs run as JobManager runs them, from their DBScheduleJob row, with no database behind the
-    ''' data layer: every database step fails.
+    ''' Jobs run as JobManager runs them, from their DBScheduleJob row; none of these depends on a
+    ''' database answering.
     ''' </summary>
     Public Class JobTests
 
@@ -55,10 +55,10 @@ Namespace Jobs
 
         <Fact>
         Public Sub AFailedStepAbortsTheJobWithItsError()
-            Dim result = Run(Of Address_DeleteOrphans)(EventType.Flagged, Nothing)
+            Dim result = Run(Of BakBackup)(EventType.Flagged, Nothing)
 
             Assert.Equal(EventStatus.AbortedWithCriticalError, result.Result)
-            Assert.Contains("usp_ProcessAddress_DeleteOrphans", result.JobErrorMessage)
+            Assert.Contains("Backup File Folder has not been set", result.JobErrorMessage)
         End Sub
 
         <Fact>
