@@ -73,7 +73,7 @@ Namespace Reports.ClientPrice_Client.Excel
             ' filters it was built with. The arguments are positional and in a different order
             ' from the constructor parameters. Many share a type, so swapping two still compiles
             ' and silently applies the wrong filter.
-            _ClientPrice_ListCacheItem = DataLayer.ClientPrice_List.Get(_DBSearchText, _AccountManagerUID, _ClientID, _IsBiodynamic, _IsFineWine, _IsOrganic, _IsSparkling, _ProducerID, _ProductCategoryID, _ProductID, _ProductSubCategoryID, _ProductTypeID, _SupplierID, _IsAgency, _IsVegan, _IsVegetarian, _IsVindies, _IsAgencyOrVindies, _IsNotAgencyAndNotVindies, _ClientPriceGroupID, _MaxProductStrength, _MinProductStrength)
+            _ClientPrice_ListCacheItem = Helpers.RENNONOR.DataLayer.ClientPrice_List.Get(_DBSearchText, _AccountManagerUID, _ClientID, _IsBiodynamic, _IsFineWine, _IsOrganic, _IsSparkling, _ProducerID, _ProductCategoryID, _ProductID, _ProductSubCategoryID, _ProductTypeID, _SupplierID, _IsAgency, _IsVegan, _IsVegetarian, _IsVindies, _IsAgencyOrVindies, _IsNotAgencyAndNotVindies, _ClientPriceGroupID, _MaxProductStrength, _MinProductStrength)
             ' Throwing here means a report object never exists without data, so GenerateReport
             ' reads Data without a check.
             If Not (_ClientPrice_ListCacheItem.Success) Then Throw New CacheItemException(_ClientPrice_ListCacheItem, False, False)

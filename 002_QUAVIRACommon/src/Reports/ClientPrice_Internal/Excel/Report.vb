@@ -71,7 +71,7 @@ Namespace Reports.ClientPrice_Internal.Excel
 
             ' Same query and argument order as the client report. The arguments are positional and
             ' many share a type, so a swapped pair still compiles and filters on the wrong value.
-            _ClientPrice_ListCacheItem = DataLayer.ClientPrice_List.Get(_DBSearchText, _AccountManagerUID, _ClientID, _IsBiodynamic, _IsFineWine, _IsOrganic, _IsSparkling, _ProducerID, _ProductCategoryID, _ProductID, _ProductSubCategoryID, _ProductTypeID, _SupplierID, _IsAgency, _IsVegan, _IsVegetarian, _IsVindies, _IsAgencyOrVindies, _IsNotAgencyAndNotVindies, _ClientPriceGroupID, _MaxProductStrength, _MinProductStrength)
+            _ClientPrice_ListCacheItem = Helpers.RENNONOR.DataLayer.ClientPrice_List.Get(_DBSearchText, _AccountManagerUID, _ClientID, _IsBiodynamic, _IsFineWine, _IsOrganic, _IsSparkling, _ProducerID, _ProductCategoryID, _ProductID, _ProductSubCategoryID, _ProductTypeID, _SupplierID, _IsAgency, _IsVegan, _IsVegetarian, _IsVindies, _IsAgencyOrVindies, _IsNotAgencyAndNotVindies, _ClientPriceGroupID, _MaxProductStrength, _MinProductStrength)
             ' A failed load throws before any report object exists, so GenerateReport never sees
             ' missing data.
             If Not (_ClientPrice_ListCacheItem.Success) Then Throw New CacheItemException(_ClientPrice_ListCacheItem, False, False)

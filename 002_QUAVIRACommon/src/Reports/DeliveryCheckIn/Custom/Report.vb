@@ -34,14 +34,14 @@ Namespace Reports.DeliveryCheckIn.Custom
         ''' </summary>
         Sub New(purchaseOrderID As Integer)
 
-            _purchaseOrderCacheItem = PurchaseOrder.Get(purchaseOrderID)
+            _purchaseOrderCacheItem = DataLayer.PurchaseOrder.Get(purchaseOrderID)
             If Not _purchaseOrderCacheItem.Success Then Throw New CacheItemException(_purchaseOrderCacheItem)
             ' Rows(0) below and the details section both read this order's data as a single
             ' record, so zero or several rows are rejected here rather than when rendering.
             If Not _purchaseOrderCacheItem.IsSingleRow Then Throw New CacheItemException(_purchaseOrderCacheItem, True)
 
             ' Pull the table of Delivery Check In products
-            _purchaseOrderLine_DeliveryCheckInListCacheItem = PurchaseOrderLine_DeliveryCheckInList.Get(purchaseOrderID:=purchaseOrderID)
+            _purchaseOrderLine_DeliveryCheckInListCacheItem = DataLayer.PurchaseOrderLine_DeliveryCheckInList.Get(purchaseOrderID:=purchaseOrderID)
             ' Only a failed fetch is rejected; an order with no outstanding lines still produces a
             ' sheet.
             If Not _purchaseOrderLine_DeliveryCheckInListCacheItem.Success Then Throw New CacheItemException(_purchaseOrderLine_DeliveryCheckInListCacheItem)

@@ -88,7 +88,7 @@ Public Class Report
     ' The lookups below read Rows(0), which is only valid because this check guarantees exactly
     ' one row.
     If Not _pickListCacheItem.IsSingleRow Then
-      Throw New Structures.CacheItemException(_pickListCacheItem, singleRowNeeded:=True)
+      Throw New Structures.CacheItemException(_pickListCacheItem, isSingleRowDataError:=True)
     End If
 
     ' Field(Of Boolean) throws if the column holds DBNull, so these pick list flags must always be
@@ -143,7 +143,7 @@ Public Class Report
       If Not ProductCI.Success Then
         Throw New Structures.CacheItemException(ProductCI)
       ElseIf Not ProductCI.IsSingleRow Then
-        Throw New Structures.CacheItemException(ProductCI, singleRowNeeded:=True)
+        Throw New Structures.CacheItemException(ProductCI, isSingleRowDataError:=True)
       Else
         _report.AddFilterListSection("Product", _ProductID, ProductCI.Data.Rows(0).Field(Of String)(DAL.Silos.Product.Fields.ProductFullName))
       End If
@@ -154,7 +154,7 @@ Public Class Report
       If Not ProductTypeCI.Success Then
         Throw New Structures.CacheItemException(ProductTypeCI)
       ElseIf Not ProductTypeCI.IsSingleRow Then
-        Throw New Structures.CacheItemException(ProductTypeCI, singleRowNeeded:=True)
+        Throw New Structures.CacheItemException(ProductTypeCI, isSingleRowDataError:=True)
       Else
         _report.AddFilterListSection("Product Type", _ProductTypeID, ProductTypeCI.Data.Rows(0).Field(Of String)(DAL.Silos.ProductType.Fields.ProductTypeName))
       End If
@@ -165,7 +165,7 @@ Public Class Report
       If Not ProductCategoryCI.Success Then
         Throw New Structures.CacheItemException(ProductCategoryCI)
       ElseIf Not ProductCategoryCI.IsSingleRow Then
-        Throw New Structures.CacheItemException(ProductCategoryCI, singleRowNeeded:=True)
+        Throw New Structures.CacheItemException(ProductCategoryCI, isSingleRowDataError:=True)
       Else
         _report.AddFilterListSection("Product Category", _ProductCategoryID, ProductCategoryCI.Data.Rows(0).Field(Of String)(DAL.Silos.ProductCategory.Fields.ProductCategoryName))
       End If
@@ -177,7 +177,7 @@ Public Class Report
       If Not ProductSubCategoryCI.Success Then
         Throw New Structures.CacheItemException(ProductSubCategoryCI)
       ElseIf Not ProductSubCategoryCI.IsSingleRow Then
-        Throw New Structures.CacheItemException(ProductSubCategoryCI, singleRowNeeded:=True)
+        Throw New Structures.CacheItemException(ProductSubCategoryCI, isSingleRowDataError:=True)
       Else
         _report.AddFilterListSection("Product Sub Category", _ProductSubCategoryID, ProductSubCategoryCI.Data.Rows(0).Field(Of String)(DAL.Silos.ProductSubCategory.Fields.ProductSubCategoryName))
       End If

@@ -110,26 +110,26 @@ Namespace Reports.PurchaseOrder.Excel
         Private Sub PurchaseOrder_ListGrid()
 
             Dim section As New CloudStreet.Reporting.Sections.GridSection(_report.PageType, _purchaseOrder_ListCacheItem.Data, CloudStreet.Reporting.Constants.AbstractBorderType.RowSeparators, , 8)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.PURCHASEORDERNOTEXT, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Order No", , , 70)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.PURCHASEORDERNOTEXT, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Order No", , , 70)
             ' Scheduled delivery shows the date only. The order and confirmed dates below also
             ' show hours and minutes, which is why their columns are 140 wide rather than 90.
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.SCHEDULEDDELIVERYDATE, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Centre, "Scheduled" & vbNewLine & "Delivery", , , 90, , , "{0:dd MMM yyyy}")
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.ORDERDATETIME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Centre, "Order" & vbNewLine & "Date", , , 140, , , "{0:dd MMM yyyy HH:mm}")
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.CONFIRMEDDATETIME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Centre, "Confirmed" & vbNewLine & "Date", , , 140, , , "{0:dd MMM yyyy HH:mm}")
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.PURCHASEBYUSERINITIALS, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Purchase By", , , 70)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.STOCKTYPENAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Stock Type", , , 90)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.DELIVERYLOCATIONNAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Delivery Depot", , , 140)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.SUPPLIERNAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Supplier", , , 120)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.ORDERSTATUSNAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Status", , , 70)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.ISDELIVERYCHECKIN, CloudStreet.Reporting.Constants.ColumnType.YesNo, , CloudStreet.Reporting.Constants.AlignmentH.Centre, "Awaiting" & vbNewLine & "Delivery?", , , 60)
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.CURRENCYCODE, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Currency", , , 70)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.SCHEDULEDDELIVERYDATE, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Centre, "Scheduled" & vbNewLine & "Delivery", , , 90, , , "{0:dd MMM yyyy}")
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.ORDERDATETIME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Centre, "Order" & vbNewLine & "Date", , , 140, , , "{0:dd MMM yyyy HH:mm}")
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.CONFIRMEDDATETIME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, CloudStreet.Reporting.Constants.ColumnSummaryType.None, CloudStreet.Reporting.Constants.AlignmentH.Centre, "Confirmed" & vbNewLine & "Date", , , 140, , , "{0:dd MMM yyyy HH:mm}")
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.PURCHASEBYUSERINITIALS, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Purchase By", , , 70)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.STOCKTYPENAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Stock Type", , , 90)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.DELIVERYLOCATIONNAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Delivery Depot", , , 140)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.SUPPLIERNAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Supplier", , , 120)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.ORDERSTATUSNAME, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , , "Status", , , 70)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.ISDELIVERYCHECKIN, CloudStreet.Reporting.Constants.ColumnType.YesNo, , CloudStreet.Reporting.Constants.AlignmentH.Centre, "Awaiting" & vbNewLine & "Delivery?", , , 60)
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.CURRENCYCODE, CloudStreet.Reporting.Constants.ColumnType.TextNoWrap, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Currency", , , 70)
             ' This is the only column with a Sum summary; the unallocated amount below gets none.
             ' The format "###,0.00" shows 1234.5 as "1,234.50" and 0 as "0.00".
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.TOTALINCCREDITEXCVAT, CloudStreet.Reporting.Constants.ColumnType.Decimal, CloudStreet.Reporting.Constants.ColumnSummaryType.Sum, CloudStreet.Reporting.Constants.AlignmentH.Right, "Total" & vbNewLine & "Inc Credit", , , 90, , , "{0:###,0.00}")
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.TOTALUNALLOCATEDAMT, CloudStreet.Reporting.Constants.ColumnType.Decimal, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Unallocated" & vbNewLine & "Amt", , , 90, , , "{0:###,0.00}")
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.TOTALINCCREDITEXCVAT, CloudStreet.Reporting.Constants.ColumnType.Decimal, CloudStreet.Reporting.Constants.ColumnSummaryType.Sum, CloudStreet.Reporting.Constants.AlignmentH.Right, "Total" & vbNewLine & "Inc Credit", , , 90, , , "{0:###,0.00}")
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.TOTALUNALLOCATEDAMT, CloudStreet.Reporting.Constants.ColumnType.Decimal, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Unallocated" & vbNewLine & "Amt", , , 90, , , "{0:###,0.00}")
             ' A Decimal column formatted "f0" shows 1234 as "1234", with no decimals and no
             ' thousands separator.
-            section.AddColumn(RENNONOR.DataLayer.PurchaseOrder_List.Fields.RELATEDSALESORDERNO, CloudStreet.Reporting.Constants.ColumnType.Decimal, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Related Sales" & vbNewLine & "Order No", , , 90, , , "{0:f0}")
+            section.AddColumn(DAL.Silos.PurchaseOrder_List.Fields.RELATEDSALESORDERNO, CloudStreet.Reporting.Constants.ColumnType.Decimal, , CloudStreet.Reporting.Constants.AlignmentH.Right, "Related Sales" & vbNewLine & "Order No", , , 90, , , "{0:f0}")
 
             _report.AddSection(section, CloudStreet.Reporting.Constants.SpacerType.Bottom)
 

@@ -67,8 +67,8 @@ Public Class Report
 #End Region
 
     Private Sub HeaderFooterSection()
-        _report.AddHeaderSection(Global.Common.GenericHeader(_reportTitle, 13, Nothing, 10, Nothing, 9, 200, Nothing, 9, False))
-        _report.AddFooterSection(Global.Common.GenericFooter(Nothing))
+        _report.AddHeaderSection(Common.GenericHeader(_reportTitle, 13, Nothing, 10, Nothing, 9, 200, Nothing, 9, False))
+        _report.AddFooterSection(Common.GenericFooter(Nothing))
     End Sub
 
     Private Sub SummaryTextSection()

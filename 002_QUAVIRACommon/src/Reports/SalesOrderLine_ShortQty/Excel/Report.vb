@@ -86,25 +86,25 @@ Namespace Reports.SalesOrderLine_ShortQty.Excel
 
       Dim gs = New GridSection(_report.PageType, _salesOrderLine_ShortQtyCacheItem.Data, AbstractBorderType.Bottom, False, 8, False, , False, False, "Total")
 
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.SalesOrderLineNoText, ColumnType.Text, , , "Line No", , , 75)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.SalesOrderLineNoText, ColumnType.Text, , , "Line No", , , 75)
       ' Date columns are right-aligned with fixed formats. This one includes 24-hour time; the
       ' dispatch date below does not.
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.OrderDateTime, ColumnType.Text, , AlignmentH.Right, "Order Date/Time", , , 140, , , "{0:dd MMM yyyy HH:mm}")
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.OrderDateTime, ColumnType.Text, , AlignmentH.Right, "Order Date/Time", , , 140, , , "{0:dd MMM yyyy HH:mm}")
       ' vbCrLf puts the header on two lines. CompositeDispatchDate is shown as a date only.
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.CompositeDispatchDate, ColumnType.Text, , AlignmentH.Right, "Actual/Scheduled" & vbCrLf & "Dispatch Date", , , 140, , , "{0:dd MMM yyyy}")
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ClientName, ColumnType.Text, , , "Client", , , 250)
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.AccountManagerUserDisplayName, ColumnType.Text, , , "Account" & vbCrLf & "Manager", , , 150)
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.StockTypeName, ColumnType.Text, , , "Stock Type", , , 100)
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ProductTypeName, ColumnType.Text, , , "Product Type", , , 200)
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ProductCategoryName, ColumnType.Text, , , "Product Category", , , 200)
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ProductFullName, ColumnType.Text, , , "Product", , , 300)
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ProducerName, ColumnType.Text, , , "Producer", , , 200)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.CompositeDispatchDate, ColumnType.Text, , AlignmentH.Right, "Actual/Scheduled" & vbCrLf & "Dispatch Date", , , 140, , , "{0:dd MMM yyyy}")
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ClientName, ColumnType.Text, , , "Client", , , 250)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.AccountManagerUserDisplayName, ColumnType.Text, , , "Account" & vbCrLf & "Manager", , , 150)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.StockTypeName, ColumnType.Text, , , "Stock Type", , , 100)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ProductTypeName, ColumnType.Text, , , "Product Type", , , 200)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ProductCategoryName, ColumnType.Text, , , "Product Category", , , 200)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ProductFullName, ColumnType.Text, , , "Product", , , 300)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ProducerName, ColumnType.Text, , , "Producer", , , 200)
       ' Shows up to three decimals with a thousands separator and drops trailing zeros. For
       ' example, 1234.5 shows as 1,234.5, 12 as 12, 0 as 0, and 1.2345 as 1.235.
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ItemQty, ColumnType.Number, , AlignmentH.Center, "Order Qty", , , 90, , , "{0:###,0.###}")
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.RequestedQty, ColumnType.Number, , AlignmentH.Center, "Requested Qty", , , 90, , , "{0:###,0.###}")
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.ShortQty, ColumnType.Number, , AlignmentH.Center, "Short By Qty", , , 90, , , "{0:###,0.###}")
-      gs.AddColumn(SalesOrderLine_ShortQty.Fields.OrderStatusName, ColumnType.Text, , , "Order Status", , , 100)
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ItemQty, ColumnType.Number, , AlignmentH.Center, "Order Qty", , , 90, , , "{0:###,0.###}")
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.RequestedQty, ColumnType.Number, , AlignmentH.Center, "Requested Qty", , , 90, , , "{0:###,0.###}")
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.ShortQty, ColumnType.Number, , AlignmentH.Center, "Short By Qty", , , 90, , , "{0:###,0.###}")
+      gs.AddColumn(DAL.Silos.SalesOrderLine_ShortQty.Fields.OrderStatusName, ColumnType.Text, , , "Order Status", , , 100)
 
       _report.AddSection(gs)
 

@@ -131,22 +131,22 @@ Namespace Reports.SalesOrderLine_TradingComparisonExcel.Excel
             ' ColumnSummaryType.Total.
             Dim gridSection As New GridSection(_report.PageType, _salesOrderLine_TradingComparisonCacheItem.Data, AbstractBorderType.All, False, 8, False, Nothing, False, False, "Total")
 
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.PRODUCTFULLNAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Product", "", Nothing, 120)
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.CLIENTTYPENAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Client Type", "", Nothing, 90)
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.CLIENTNAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Buying Client", "", Nothing, 140)
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.SALELOCATIONNAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Sale Depot", "", Nothing, 120)
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.STOCKTYPENAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Stock Type", "", Nothing, 65)
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.PRODUCTFULLNAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Product", "", Nothing, 120)
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.CLIENTTYPENAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Client Type", "", Nothing, 90)
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.CLIENTNAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Buying Client", "", Nothing, 140)
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.SALELOCATIONNAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Sale Depot", "", Nothing, 120)
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.STOCKTYPENAME, ColumnType.String, ColumnSummaryType.None, AlignmentH.Left, "Stock Type", "", Nothing, 65)
 
             ' The format groups thousands and shows up to three decimals, dropping trailing zeros.
             ' For example, 12345.5 shows as 12,345.5 and 0 shows as 0.
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.DATE1TOTALQTY, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Qty 1", "", Nothing, 50, Nothing, Nothing, "{0:###,0.###}")
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.DATE2TOTALQTY, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Qty 2", "", Nothing, 50, Nothing, Nothing, "{0:###,0.###}")
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.DATE1TOTALQTY, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Qty 1", "", Nothing, 50, Nothing, Nothing, "{0:###,0.###}")
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.DATE2TOTALQTY, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Qty 2", "", Nothing, 50, Nothing, Nothing, "{0:###,0.###}")
             ' vbCrLf splits the header over two lines. The c2 format uses the current culture's
             ' currency symbol with two decimals, so 1234.5 shows as £1,234.50 under en-GB.
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.DATE1TOTALSALES, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Sales 1" & vbCrLf & "Exc VAT", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.DATE2TOTALSALES, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Sales 2" & vbCrLf & "Exc VAT", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.DATE1TOTALMARGIN, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Margin 1", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
-            gridSection.AddColumn(SalesOrderLine_TradingComparison.Fields.DATE2TOTALMARGIN, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Margin 2", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.DATE1TOTALSALES, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Sales 1" & vbCrLf & "Exc VAT", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.DATE2TOTALSALES, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Sales 2" & vbCrLf & "Exc VAT", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.DATE1TOTALMARGIN, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Margin 1", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
+            gridSection.AddColumn(DAL.Silos.SalesOrderLine_TradingComparison.Fields.DATE2TOTALMARGIN, ColumnType.Integer, ColumnSummaryType.Total, AlignmentH.Right, "Margin 2", "", Nothing, 75, Nothing, Nothing, "{0:c2}")
             _report.AddSection(gridSection, SpacerType.BelowItem)
         End Sub
 

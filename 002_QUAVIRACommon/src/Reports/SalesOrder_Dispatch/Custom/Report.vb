@@ -38,7 +38,7 @@ Public Class Report
     ''' <param name="salesOrderID">SalesOrderID</param>
     Public Sub New(salesOrderID As Integer)
         ' Failed lookups throw, so no report is ever produced from partial data.
-        _salesOrderCacheItem = SalesOrder_Report.Get(salesOrderID)
+        _salesOrderCacheItem = Helpers.RENNONOR.DataLayer.SalesOrder_Report.Get(salesOrderID)
         If Not _salesOrderCacheItem.Success Then Throw New Structures.CacheItemException(_salesOrderCacheItem, False, False)
         ' Every later read uses Rows(0), so the order query must return exactly one row; zero or
         ' several rows throw here rather than showing the wrong order.
@@ -46,7 +46,7 @@ Public Class Report
 
         ' Only success is checked, not the row count, so an order with no lines still builds a
         ' note.
-        _salesOrderLineCacheItem = SalesOrderLine.Get(salesOrderID, Nothing, True)
+        _salesOrderLineCacheItem = Helpers.RENNONOR.DataLayer.SalesOrderLine.Get(salesOrderID, Nothing, True)
         If Not _salesOrderLineCacheItem.Success Then Throw New Structures.CacheItemException(_salesOrderLineCacheItem, False, False)
 
         Dim salesOrderText As String = _salesOrderCacheItem.Data.Rows(0).Field(Of String)(DAL.Silos.SalesOrder_Report.Fields.SALESORDERNOTEXT)

@@ -104,10 +104,10 @@ Namespace Reports.SalesOrder_TastingNotes.Custom
                                        borderStyle:=AbstractBorderType.DottedLine,
                                        totalLabel:="TOTAL QUANTITY")
             ' The gift copy uses a differently formatted notes field over the same rows.
-            grid.AddColumn(If(_isGift, SalesOrder_TastingNotes.Fields.TASTINGNOTESGIFTFORMAT, SalesOrder_TastingNotes.Fields.TASTINGNOTETEXT), title:="TASTING NOTES", isWordWrap:=True)
+            grid.AddColumn(If(_isGift, DAL.Silos.SalesOrder_TastingNotes.Fields.TASTINGNOTESGIFTFORMAT, DAL.Silos.SalesOrder_TastingNotes.Fields.TASTINGNOTETEXT), title:="TASTING NOTES", isWordWrap:=True)
             ' The quantity sum appears on the row labelled "TOTAL QUANTITY", for example "1,234"
             ' for 1234 in an English culture.
-            grid.AddColumn(SalesOrder_TastingNotes.Fields.ITEMQTY, , ColumnSummaryType.Sum, , "QUANTITY", , , 90, , , "{0:n0}")
+            grid.AddColumn(DAL.Silos.SalesOrder_TastingNotes.Fields.ITEMQTY, , ColumnSummaryType.Sum, , "QUANTITY", , , 90, , , "{0:n0}")
 
             _report.AddSection(grid)
         End Sub
