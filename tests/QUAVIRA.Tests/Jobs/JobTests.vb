@@ -10,8 +10,9 @@ Namespace Jobs
 
     ''' <summary>
     ''' Jobs run as JobManager runs them, from their DBScheduleJob row; none of these depends on a
-    ''' database answering.
+    ''' database answering. They share RENNONOR.DataLayer, so they run in its collection.
     ''' </summary>
+    <Collection("RENNONOR.DataLayer")>
     Public Class JobTests
 
         Shared Sub New()
