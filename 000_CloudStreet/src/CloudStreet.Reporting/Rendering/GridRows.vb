@@ -67,11 +67,18 @@ Namespace CloudStreet.Reporting.Rendering
             Return If(col.Summary = SummaryKind.Count, CObj(count), CObj(sum))
         End Function
 
-        ''' <summary>The relative widths of the columns: given widths, the others the average of those given (100 if none).</summary>
-        Friend Function Weights(grid As GridSection) As Double()
-            Dim given = grid.Columns.Where(Function(c) c.Width.HasValue AndAlso c.Width.Value > 0).Select(Function(c) CDbl(c.Width.Value)).ToList()
-            Dim fallback = If(given.Count > 0, given.Average(), 100.0)
-            Return grid.Columns.Select(Function(c) If(c.Width.HasValue AndAlso c.Width.Value > 0, CDbl(c.Width.Value), fallback)).ToArray()
+        ''' <summary>
+        ''' Column widths in points across the page width: given widths are pixels (0.75 pt); columns without one
+        ''' share what is left; the whole is then scaled to the page width.
+        ''' </summary>
+        Friend Function Widths(grid As GridSection, pageWidth As Double) As Double()
+            Dim sized = grid.Columns.Where(Function(c) c.Width.HasValue AndAlso c.Width.Value > 0).ToList()
+            Dim fixedWidth = sized.Sum(Function(c) c.Width.Value * 0.75)
+            Dim free = grid.Columns.Count - sized.Count
+            Dim share = If(free > 0, Math.Max(40.0, (pageWidth - fixedWidth) / free), 0.0)
+            Dim points = grid.Columns.Select(Function(c) If(c.Width.HasValue AndAlso c.Width.Value > 0, c.Width.Value * 0.75, share)).ToArray()
+            Dim scale = pageWidth / points.Sum()
+            Return points.Select(Function(w) w * scale).ToArray()
         End Function
     End Module
 End Namespace

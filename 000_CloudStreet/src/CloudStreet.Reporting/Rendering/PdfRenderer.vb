@@ -233,16 +233,13 @@ Namespace CloudStreet.Reporting.Rendering
             Dim rowLines, colLines, outline As Boolean
             BorderKind(grid.BorderName, rowLines, colLines, outline)
 
-            Dim weights = GridRows.Weights(grid)
-            Dim scale = width / weights.Sum()
             Dim t = sec.AddTable()
             t.Format.Font.Size = Unit.FromPoint(grid.FontSize)
             t.LeftPadding = Unit.FromPoint(2)
             t.RightPadding = Unit.FromPoint(2)
-            For Each w In weights
-                t.AddColumn(Unit.FromPoint(w * scale))
+            For Each w In GridRows.Widths(grid, width)
+                t.AddColumn(Unit.FromPoint(w))
             Next
-            If outline Then t.Borders.Width = 0.5 : t.Borders.Top.Width = 0.5
             If colLines Then t.Borders.Left.Width = 0.5 : t.Borders.Right.Width = 0.5
 
             ' Heading row, repeated on every page.
@@ -299,6 +296,15 @@ Namespace CloudStreet.Reporting.Rendering
                         p.Format.Alignment = ParagraphAlignment.Left
                         p.AddText(grid.TotalsText)
                     End If
+                Next
+            End If
+
+            If outline Then
+                t.Rows(0).Borders.Top.Width = 0.5
+                t.Rows(t.Rows.Count - 1).Borders.Bottom.Width = 0.5
+                For r = 0 To t.Rows.Count - 1
+                    t.Rows(r).Cells(0).Borders.Left.Width = 0.5
+                    t.Rows(r).Cells(grid.Columns.Count - 1).Borders.Right.Width = 0.5
                 Next
             End If
         End Sub
