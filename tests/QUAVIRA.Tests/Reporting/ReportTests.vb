@@ -11,6 +11,7 @@ Imports QUAVIRA.Common.DAL.Framework
 Imports ag = QUAVIRA.Common.DAL.Silos.Product_AgedStockReport.Fields
 Imports so = QUAVIRA.Common.DAL.Silos.SalesOrder_Report.Fields
 Imports tn = QUAVIRA.Common.DAL.Silos.SalesOrder_TastingNotes.Fields
+Imports sq = QUAVIRA.Common.DAL.Silos.ErrorLog_SQLTimeoutList.Fields
 
 Namespace Reporting
 
@@ -142,6 +143,26 @@ Namespace Reporting
             Assert.DoesNotContain("Plain note", words)
             Assert.Contains("TOTAL QUANTITY 1,234", words)
             Assert.Contains("Ten percent off your next case", words)
+        End Sub
+
+        <Fact>
+        Public Sub SqlTimeoutAlertGroupsItsGridRowsUnderTimeSlotTitles()
+            Dim slot1 = New Date(2026, 3, 2, 9, 30, 0)
+            Dim slot2 = New Date(2026, 3, 2, 10, 0, 0)
+            Dim log = Table({(sq.FROMDATETIME, GetType(Date)), (sq.EVENTNAME, GetType(String)), (sq.QUERYTIMEOUT, GetType(Integer)), (sq.TIMEOUTCOUNT, GetType(Integer))},
+                            {slot1, "usp_SalesOrder_List", 30, 3}, {slot1, "usp_Client_List", 30, 2},
+                            {slot2, "usp_Movement_List", 60, 0}, {slot2, "usp_Stock_List", 60, 1})
+            Dim report = WithFields(Of QUAVIRA.Common.Reports.SQLTimeoutAlert.Template.Report)(
+                ("_errorLog_SQLTimeoutListCacheItem", New CacheItem(log)), ("_report", New CloudStreetReport(PageTypes.A4_Portrait, log)))
+            ' GenerateReport's chart and grid steps; its header and footer read the database.
+            For Each stepName In {"SQLTimeoutSummaryGrid", "SQLTimeoutGrid"}
+                report.GetType().GetMethod(stepName, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(report, Nothing)
+            Next
+            Dim layout = DirectCast(report.GetType().GetField("_report", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(report), CloudStreetReport)
+
+            Dim words = PdfWords(New ReportHelper(New Laid(layout)).GetPDFBytes())
+            Assert.Contains("Timeslot: 09:30 usp_SalesOrder_List 30 3 usp_Client_List 30 2 Timeslot: 10:00 usp_Stock_List 60 1", words)
+            Assert.DoesNotContain("usp_Movement_List", words)
         End Sub
 
     End Class

@@ -18,9 +18,6 @@ Namespace CloudStreet.Reporting.Helpers
 
         Public ReadOnly Property ErrorMessage As String
 
-        ''' <summary>The path of the last file written by OpenAsExcel/OpenAsPDF.</summary>
-        Public ReadOnly Property FilePath As String
-
         ''' <summary>Writes "DocumentFileName.xlsx" to the temp folder and opens it. The arguments are not used (callers pass Nothing).</summary>
         Public Function OpenAsExcel(Optional p1 As Object = Nothing, Optional p2 As Object = Nothing) As Boolean
             Return Open(".xlsx", AddressOf GetExcelBytes)
@@ -48,11 +45,12 @@ Namespace CloudStreet.Reporting.Helpers
 
         Private Function Open(extension As String, render As Func(Of Byte())) As Boolean
             _ErrorMessage = Nothing
+            Dim filePath As String
             Try
                 REPORTSV.ShowHourGlass?.Invoke()
                 Dim bytes = render()
-                _FilePath = IO.Path.Combine(IO.Path.GetTempPath(), FileName(extension))
-                IO.File.WriteAllBytes(_FilePath, bytes)
+                filePath = IO.Path.Combine(IO.Path.GetTempPath(), FileName(extension))
+                IO.File.WriteAllBytes(filePath, bytes)
             Catch ex As Exception
                 _ErrorMessage = "The report could not be produced: " & ex.Message
                 Return False
@@ -63,9 +61,9 @@ Namespace CloudStreet.Reporting.Helpers
             ' Open with the program the system associates with the file (Excel, a PDF viewer). Where there is
             ' none (e.g. a Linux machine without a desktop opener) the file stays in the temp folder.
             Try
-                Process.Start(New ProcessStartInfo(_FilePath) With {.UseShellExecute = True})
+                Process.Start(New ProcessStartInfo(filePath) With {.UseShellExecute = True})
             Catch ex As Exception
-                _ErrorMessage = $"The report was saved as {_FilePath} but could not be opened: {ex.Message}"
+                _ErrorMessage = $"The report was saved as {filePath} but could not be opened: {ex.Message}"
                 Return False
             End Try
             Return True
