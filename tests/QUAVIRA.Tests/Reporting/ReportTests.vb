@@ -12,6 +12,7 @@ Imports ag = QUAVIRA.Common.DAL.Silos.Product_AgedStockReport.Fields
 Imports so = QUAVIRA.Common.DAL.Silos.SalesOrder_Report.Fields
 Imports tn = QUAVIRA.Common.DAL.Silos.SalesOrder_TastingNotes.Fields
 Imports sq = QUAVIRA.Common.DAL.Silos.ErrorLog_SQLTimeoutList.Fields
+Imports po = QUAVIRA.Common.DAL.Silos.PurchaseOrderLine_List.Fields
 
 Namespace Reporting
 
@@ -163,6 +164,21 @@ Namespace Reporting
             Dim words = PdfWords(New ReportHelper(New Laid(layout)).GetPDFBytes())
             Assert.Contains("Timeslot: 09:30 usp_SalesOrder_List 30 3 usp_Client_List 30 2 Timeslot: 10:00 usp_Stock_List 60 1", words)
             Assert.DoesNotContain("usp_Movement_List", words)
+        End Sub
+
+        <Fact>
+        Public Sub PurchaseOrderLinesTotalTheColumnWhoseSummaryComesInTheTypeSlot()
+            CultureInfo.CurrentCulture = New CultureInfo("en-GB")
+            Dim lines = Table({(po.PRODUCTFULLNAME, GetType(String)), (po.BATCHSIZE, GetType(Integer)), (po.BATCHQTY, GetType(Integer)),
+                               (po.DISPLAYEXTRAQTY, GetType(Integer)), (po.BATCHPRICE, GetType(Decimal)), (po.LINEPRICE, GetType(Decimal))},
+                              {"Sancerre 2022", 6, 10, 0, 72D, 720D}, {"Pouilly Fume 2022", 12, 2, 3, 155.25D, 310.5D})
+            Dim report = WithFields(Of QUAVIRA.Common.Reports.PurchaseOrder.Custom.Report)(
+                ("_purchaseOrderLine_ListCacheItem", New CacheItem(lines)), ("_report", New CloudStreetReport(PageTypes.A4_Portrait, lines)))
+            report.GetType().GetMethod("PurchaseOrderLineGrid", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(report, Nothing)
+            Dim layout = DirectCast(report.GetType().GetField("_report", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(report), CloudStreetReport)
+
+            Dim words = PdfWords(New ReportHelper(New Laid(layout)).GetPDFBytes())
+            Assert.Contains("Pouilly Fume 2022 12 2 3 155.25 310.50 Total 1,030.50", words)
         End Sub
 
     End Class
