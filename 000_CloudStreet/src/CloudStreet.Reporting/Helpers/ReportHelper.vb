@@ -49,8 +49,16 @@ Namespace CloudStreet.Reporting.Helpers
             Try
                 REPORTSV.ShowHourGlass?.Invoke()
                 Dim bytes = render()
-                filePath = IO.Path.Combine(IO.Path.GetTempPath(), FileName(extension))
-                IO.File.WriteAllBytes(filePath, bytes)
+                ' A copy still open from an earlier run (locked by Excel) gets a numbered name beside it.
+                Dim name = ReportValues.SafeFileName(_report.DocumentFileName)
+                For n = 1 To 20
+                    filePath = IO.Path.Combine(IO.Path.GetTempPath(), If(n = 1, name, $"{name} ({n})") & extension)
+                    Try
+                        IO.File.WriteAllBytes(filePath, bytes)
+                        Exit For
+                    Catch ex As IO.IOException When n < 20
+                    End Try
+                Next
             Catch ex As Exception
                 _ErrorMessage = "The report could not be produced: " & ex.Message
                 Return False
