@@ -1,0 +1,2124 @@
+-- Get, Save and Delete procedures of the business entities S (Sage_*, SalesOrder*, Stock*, Supplier*): Gets read the entity table
+-- with its look-ups, Saves insert when the key is empty and update otherwise, Deletes refuse rows in use.
+-- The Process procedures and the Gets that compute their columns are in 33_functions_process_p_z.sql.
+
+CREATE FUNCTION usp_deletesalesordercreditline(p_salesordercreditlineid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM salesordercreditline WHERE salesordercreditlineid = p_salesordercreditlineid;
+END $$;
+
+CREATE FUNCTION usp_deletesalesorderline(p_salesorderlineid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE salesorderlineid = p_salesorderlineid) THEN
+    RAISE EXCEPTION '*This sales order line is used by bonded pick list item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE salesorderlineid = p_salesorderlineid) THEN
+    RAISE EXCEPTION '*This sales order line is used by bonded stock sale summary records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE salesorderlineid = p_salesorderlineid) THEN
+    RAISE EXCEPTION '*This sales order line is used by broking bonded stock records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM movement WHERE salesorderlineid = p_salesorderlineid) THEN
+    RAISE EXCEPTION '*This sales order line is used by movement records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesordercreditline WHERE salesorderlineid = p_salesorderlineid) THEN
+    RAISE EXCEPTION '*This sales order line is used by sales order credit line records and cannot be deleted';
+  END IF;
+  DELETE FROM salesorderline WHERE salesorderlineid = p_salesorderlineid;
+END $$;
+
+CREATE FUNCTION usp_deletestocklocation(p_stocklocationid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE fromstocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by bonded pick list item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE tostocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by bonded pick list item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM currentstock WHERE stocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by currentstock records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM location WHERE defaultstocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by location records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM movement WHERE stocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by movement records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE defaultdeliverystocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by purchase order line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesorderline WHERE defaultdispatchstocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by sales order line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE stocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by stocktake item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktarget WHERE defaultstocklocationid = p_stocklocationid) THEN
+    RAISE EXCEPTION '*This stock location is used by stock target records and cannot be deleted';
+  END IF;
+  DELETE FROM stocklocation WHERE stocklocationid = p_stocklocationid;
+END $$;
+
+CREATE FUNCTION usp_deletestocktake(p_stocktakeid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM movement WHERE stocktakeid = p_stocktakeid) THEN
+    RAISE EXCEPTION '*This stock take is used by movement records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE stocktakeid = p_stocktakeid) THEN
+    RAISE EXCEPTION '*This stock take is used by stocktake item records and cannot be deleted';
+  END IF;
+  DELETE FROM stocktake WHERE stocktakeid = p_stocktakeid;
+END $$;
+
+CREATE FUNCTION usp_deletestocktarget(p_stocktargetid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE stocktargetid = p_stocktargetid) THEN
+    RAISE EXCEPTION '*This stock target is used by purchase order line records and cannot be deleted';
+  END IF;
+  DELETE FROM stocktarget WHERE stocktargetid = p_stocktargetid;
+END $$;
+
+CREATE FUNCTION usp_deletesupplier(p_supplierid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM contact WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by contact records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM contactlog WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by contact log records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM location WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by location records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseorder WHERE dutyonlysupplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by purchase order records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseorder WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by purchase order records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseordercreditline WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by purchase order credit line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by purchase order line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierinvoice WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by supplier invoice records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierinvoicereconciliation WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by supplier invoice reconciliation records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierprice WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by supplier price records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierquote WHERE supplierid = p_supplierid) THEN
+    RAISE EXCEPTION '*This supplier is used by supplier quote records and cannot be deleted';
+  END IF;
+  DELETE FROM supplier WHERE supplierid = p_supplierid;
+END $$;
+
+CREATE FUNCTION usp_deletesupplierinvoice(p_invoiceid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid) THEN
+    RAISE EXCEPTION '*This supplier invoice is used by supplier invoice reconciliation records and cannot be deleted';
+  END IF;
+  DELETE FROM supplierinvoice WHERE invoiceid = p_invoiceid;
+END $$;
+
+CREATE FUNCTION usp_deletesupplierinvoicereconciliation(p_invoiceid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM supplierinvoice WHERE invoiceid = p_invoiceid) THEN
+    RAISE EXCEPTION '*This supplier invoice reconciliation is used by supplier invoice records and cannot be deleted';
+  END IF;
+  DELETE FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid;
+END $$;
+
+CREATE FUNCTION usp_deletesupplierprice(p_supplierpriceid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM product WHERE supplierpriceid = p_supplierpriceid) THEN
+    RAISE EXCEPTION '*This supplier price is used by product records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierpriceimport WHERE supplierpriceid = p_supplierpriceid) THEN
+    RAISE EXCEPTION '*This supplier price is used by supplier price import records and cannot be deleted';
+  END IF;
+  DELETE FROM supplierprice WHERE supplierpriceid = p_supplierpriceid;
+END $$;
+
+CREATE FUNCTION usp_deletesupplierquote(p_supplierquoteid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE supplierquoteid = p_supplierquoteid) THEN
+    RAISE EXCEPTION '*This supplier quote is used by purchase order line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierprice WHERE supplierquoteid = p_supplierquoteid) THEN
+    RAISE EXCEPTION '*This supplier quote is used by supplier price records and cannot be deleted';
+  END IF;
+  DELETE FROM supplierquote WHERE supplierquoteid = p_supplierquoteid;
+END $$;
+
+CREATE FUNCTION usp_deletesuppliertype(p_suppliertypeid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM supplier WHERE suppliertypeid = p_suppliertypeid) THEN
+    RAISE EXCEPTION '*This supplier type is used by supplier records and cannot be deleted';
+  END IF;
+  DELETE FROM suppliertype WHERE suppliertypeid = p_suppliertypeid;
+END $$;
+
+CREATE FUNCTION usp_getsage_exportclientreceipt()
+RETURNS TABLE ("ACCOUNT_REF" varchar, "BANK_CODE" varchar, "DEPT_NUMBER" varchar, "DETAILS" varchar, "ERRORTEXT" varchar, "ID" int, "INTERNAL_REF" varchar, "INV_REF" varchar, "ISFAILED" boolean, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "RECEIPTDATE" date, "TAX_CODE" varchar, "TYPE" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::varchar, false::boolean, NULL::numeric, NULL::varchar, NULL::date, NULL::varchar, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsage_exportcustomer()
+RETURNS TABLE ("ACCOUNT_REF" varchar, "ADDRESS_1" varchar, "ADDRESS_2" varchar, "ADDRESS_3" varchar, "ADDRESS_4" varchar, "ADDRESS_5" varchar, "CONTACT_NAME" varchar, "COUNTRY_CODE" varchar, "CREDIT_LIMIT" float8, "CURRENCY" smallint, "DEF_NOM_CODE" varchar, "DEF_TAX_CODE" varchar, "DEPT_NUMBER" smallint, "FAX" varchar, "ID" int, "NAME" varchar, "SAGEACTION" varchar, "TELEPHONE" varchar, "TELEPHONE_2" varchar, "TERMS_AGREED_FLAG" int, "VAT_REG_NUMBER" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::float8, coalesce(NULL, 0)::smallint, NULL::varchar, NULL::varchar, NULL::smallint, NULL::varchar, coalesce(NULL, 0)::int, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsage_exportjournal()
+RETURNS TABLE ("BANK_CODE" varchar, "DETAILS" varchar, "ERRORTEXT" varchar, "ID" int, "INV_REF" varchar, "ISFAILED" boolean, "JOURNALDATE" date, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "POSTED_DATE" date, "TAX_AMOUNT" numeric, "TAX_CODE" varchar, "TYPE" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, false::boolean, NULL::date, NULL::numeric, NULL::varchar, NULL::date, NULL::numeric, NULL::varchar, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsage_exportsalesinvoice()
+RETURNS TABLE ("ACCOUNT_REF" varchar, "DEPT_NUMBER" varchar, "DETAILS" varchar, "ID" int, "INV_REF" varchar, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "SALEDATE" date, "TAX_CODE" varchar, "TYPE" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::numeric, NULL::varchar, NULL::date, NULL::varchar, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsage_exportsupplier()
+RETURNS TABLE ("ACCOUNT_REF" varchar, "ADDRESS_1" varchar, "ADDRESS_2" varchar, "ADDRESS_3" varchar, "ADDRESS_4" varchar, "ADDRESS_5" varchar, "BANK_ACCOUNT_NUMBER" varchar, "BANK_ADDRESS_1" varchar, "BANK_NAME" varchar, "BANK_SORT_CODE" varchar, "CONTACT_NAME" varchar, "COUNTRY_CODE" varchar, "CREDIT_LIMIT" float8, "CURRENCY" int, "DEF_NOM_CODE" varchar, "DEF_TAX_CODE" varchar, "DEPT_NUMBER" smallint, "FAX" varchar, "ID" int, "NAME" varchar, "SAGEACTION" varchar, "TELEPHONE" varchar, "TELEPHONE_2" varchar, "TERMS" varchar, "TERMS_AGREED_FLAG" int, "VAT_REG_NUMBER" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::float8, coalesce(NULL, 0)::int, NULL::varchar, NULL::varchar, NULL::smallint, NULL::varchar, coalesce(NULL, 0)::int, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsage_exportsupplierinvoice()
+RETURNS TABLE ("ACCOUNT_REF" varchar, "CURRENCY" varchar, "DETAILS" varchar, "FOREIGN_NET_AMOUNT" numeric, "FOREIGN_RATE" numeric, "ID" int, "INVOICEDATE" date, "INV_REF" varchar, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "TAX_CODE" varchar, "TYPE" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::numeric, NULL::numeric, NULL::int, NULL::date, NULL::varchar, NULL::numeric, NULL::varchar, NULL::varchar, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsage_recordcount()
+RETURNS TABLE ("CLIENTRECEIPTCOUNT" int, "CUSTOMERCOUNT" int, "JOURNALCOUNT" int, "SALESINVOICECOUNT" int, "SUPPLIERCOUNT" int, "SUPPLIERINVOICECOUNT" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, NULL::int, NULL::int, NULL::int, NULL::int, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getsalesorder(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "ADDEDTEXT" varchar, "BONDEDPICKLISTREF" varchar, "CALCDELIVERYCOST" numeric, "CANCELLEDTEXT" varchar, "CLIENTBALANCE" numeric, "CLIENTBALANCETRAFFICLIGHTID" int, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTRECEIPTRECONCILIATIONCOUNT" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "CONFIRMEDTEXT" varchar, "CREDITEXCVAT" numeric, "CREDITINCVAT" numeric, "CREDITVAT" numeric, "DEFAULTDISCPERCENT" numeric, "DELIVERYADDRESSID" int, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTID" int, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYFIRSTNAME" varchar, "DELIVERYINCVAT" numeric, "DELIVERYLASTNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "GOODSEXCVAT" numeric, "GOODSINCVAT" numeric, "GOODSVAT" numeric, "HASDELIVERYPRICE" boolean, "HASDISPATCHNOTE" boolean, "HASGIFTVOUCHER" boolean, "HASLINEITEM" boolean, "HASNEGATIVEMARGINLINE" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "HASSTOCKRETURNCREDITLINEITEM" boolean, "INVOICEADDRESSID" int, "INVOICEDATE" timestamp, "INVOICEDUEDATE" date, "ISALLDISPATCHED" boolean, "ISBONDED" boolean, "ISBROKING" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISCONFIRMEDDUTYONLY" boolean, "ISDISPATCHED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYONLY" boolean, "ISDUTYONLYORBROKINGDUTYPAID" boolean, "ISDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISFULLYPAID" boolean, "ISINCOMPLETE" boolean, "ISNOTANONYMOUS" boolean, "ISNOTCONFIRMED" boolean, "ISNOTFULLYPAID" boolean, "ISNOTWWAGENCY" boolean, "ISPOSITIVETOTALRECEIPTAMT" boolean, "ISTILBURYDISPATCH" boolean, "ISWWAGENCY" boolean, "LASTDISPATCHDATETIME" timestamp, "LASTUPDATEDTEXT" varchar, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGININCLDELIVERYFLOORPERCENT" numeric, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "NETTOTALVAT" numeric, "ORDERCONTACTID" int, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "OUTSTANDINGRECEIPTAMT" numeric, "OVERRIDEDELIVERYCOST" numeric, "PARENTCLIENTTYPEID" int, "PAYMENTMETHODNAME" varchar, "PERSONALMSG" varchar, "PICKLISTMSG" varchar, "PREFERREDDELIVERYDAY" varchar, "PRICEHASVAT" boolean, "RELATEDPICKLISTID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALEBYUSERINITIALS" varchar, "SALELOCATIONID" int, "SALELOCATIONNAME" varchar, "SALESORDERCREDITLINECOUNT" int, "SALESORDERID" int, "SALESORDERLINECOUNT" int, "SALESORDERLINENONZEROCOUNT" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTID" int, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "TOTALBATCHQTY" numeric, "TOTALCASEEQUIVALENTS" numeric, "TOTALDISCAMT" numeric, "TOTALDISCPERCENT" numeric, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALITEMQTY" numeric, "TOTALRECEIPTAMT" numeric, "TOTALVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCEERRORMESSAGE" varchar, "WOOCOMMERCEID" int, "WOOCOMMERCENO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid_accountmanageruid.displayname::varchar,
+    NULL::timestamp,
+    NULL::varchar,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::int,
+    m.clientid::int,
+    m.clientinvoicesummaryid::int,
+    m_clientid.clientname::varchar,
+    m.clientporef::varchar,
+    NULL::int,
+    m.clienttypeid::int,
+    m_clientid_clienttypeid.clienttypename::varchar,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.defaultdiscpercent::numeric,
+    m.deliveryaddressid::int,
+    NULL::varchar,
+    m.deliverycontactid::int,
+    NULL::varchar,
+    NULL::varchar,
+    m.deliveryexcvat::numeric,
+    m.deliveryfirstname::varchar,
+    m.deliveryincvat::numeric,
+    m.deliverylastname::varchar,
+    m.deliverylocationid::int,
+    m_deliverylocationid.locationname::varchar,
+    m.deliverymethodid::int,
+    NULL::varchar,
+    NULL::numeric,
+    m.dispatchlocationid::int,
+    m_dispatchlocationid.locationname::varchar,
+    m.giftmsg::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    m.invoiceaddressid::int,
+    NULL::timestamp,
+    m.invoiceduedate::date,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m.isdispatchtilburydutypaid, false)::boolean,
+    false::boolean,
+    coalesce(m.isdutyonlyorbrokingdutypaid, false)::boolean,
+    coalesce(m.isdutypaid, false)::boolean,
+    false::boolean,
+    coalesce(m.isfullypaid, false)::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m.isnotfullypaid, false)::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m_clientid.iswwagency, false)::boolean,
+    NULL::timestamp,
+    NULL::varchar,
+    NULL::varchar,
+    m_clientid_clienttypeid.marginfloorpercent::numeric,
+    m_clientid_clienttypeid.marginincldeliveryfloorpercent::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.ordercontactid::int,
+    NULL::timestamp,
+    m.orderstatusid::int,
+    NULL::varchar,
+    NULL::numeric,
+    m.overridedeliverycost::numeric,
+    m.parentclienttypeid::int,
+    NULL::varchar,
+    m.personalmsg::varchar,
+    m.picklistmsg::varchar,
+    NULL::varchar,
+    false::boolean,
+    m.relatedpicklistid::int,
+    m.salebyuid::int,
+    m_salebyuid.displayname::varchar,
+    m_salebyuid.userinitials::varchar,
+    m.salelocationid::int,
+    m_salelocationid.locationname::varchar,
+    NULL::int,
+    m.salesorderid::int,
+    NULL::int,
+    NULL::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.scheduleddispatchdate::date,
+    m.sellingclientid::int,
+    m.stocktypeid::int,
+    m_stocktypeid.stocktypename::varchar,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::int,
+    NULL::varchar,
+    m.woocommerceid::int,
+    m.woocommerceno::int
+  FROM salesorder m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
+  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
+  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  LEFT JOIN dbuser m_salebyuid ON m_salebyuid.dbuserid = m.salebyuid
+  LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_clientinvoicesummarylist(p_clientid int DEFAULT NULL, p_clientinvoicesummaryid int DEFAULT NULL, p_hasinvoicesummary boolean DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salesorderno int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "HASINVOICESUMMARY" boolean, "INVOICEDATE" date, "ORDERSTATUSNAME" varchar, "SALEBYUID" int, "SALEBYUSERINITIALS" varchar, "SALELOCATIONNAME" varchar, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "STOCKTYPENAME" varchar, "TOTALEXCVAT" numeric, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientid::int,
+    m.clientinvoicesummaryid::int,
+    false::boolean,
+    NULL::date,
+    NULL::varchar,
+    m.salebyuid::int,
+    m_salebyuid.userinitials::varchar,
+    m_salelocationid.locationname::varchar,
+    m.salesorderid::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.scheduleddispatchdate::date,
+    m_stocktypeid.stocktypename::varchar,
+    NULL::numeric,
+    NULL::int
+  FROM salesorder m
+  LEFT JOIN dbuser m_salebyuid ON m_salebyuid.dbuserid = m.salebyuid
+  LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
+    AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_clientinvoicesummaryreport(p_clientinvoicesummaryid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTINVOICESUMMARYID" int, "EXCVAT" numeric, "INCVAT" numeric, "TOTALTYPE" varchar, "VAT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientinvoicesummaryid::int,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric
+  FROM salesorder m
+  WHERE (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_dispatchlist(p_scheduledfromdate timestamp DEFAULT NULL, p_scheduledtodate timestamp DEFAULT NULL, p_clientid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_isdispatchcheckout boolean DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_deliverymethodid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "DISPATCHLOCATIONID" int, "FILTERSALELOCATIONID" int, "ISDISPATCHCHECKOUT" boolean, "ORDERSTATUSNAME" varchar, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "STOCKTYPENAME" varchar, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientid::int,
+    m_clientid.clientname::varchar,
+    m.deliverylocationid::int,
+    m.deliverymethodid::int,
+    m_deliverymethodid.deliverymethodname::varchar,
+    m.dispatchlocationid::int,
+    m.salelocationid::int,
+    false::boolean,
+    NULL::varchar,
+    m.salesorderid::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.scheduleddispatchdate::date,
+    m_stocktypeid.stocktypename::varchar,
+    NULL::int
+  FROM salesorder m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
+    AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
+    AND (p_deliverymethodid IS NULL OR m.deliverymethodid = p_deliverymethodid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_editor(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTTYPEID" int, "COMPOSITEDELIVERYCOST" numeric, "DEFAULTDISCPERCENT" numeric, "DELIVERYEXCVAT" numeric, "DELIVERYINCVAT" numeric, "DELIVERYLOCATIONID" int, "DELIVERYMETHODNAME" varchar, "DISPATCHLOCATIONID" int, "HASCREDITLINEITEM" boolean, "HASGIFTVOUCHER" boolean, "HASLINEITEM" boolean, "HASSALESORDERLINEITEM" boolean, "INVOICEADDRESSID" int, "INVOICEDUEDATE" date, "ISCONFIRMED" boolean, "ISDUTYONLY" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISFULLYDISPATCHED" boolean, "ISFULLYPAID" boolean, "ISNOTWWAGENCY" boolean, "ISWEBSHOPSALELOCATION" boolean, "ISWWAGENCY" boolean, "ORDERCONTACTID" int, "OUTSTANDINGRECEIPTAMT" numeric, "PARENTCLIENTTYPEID" int, "REMOTESERVERID" int, "SALEBYUID" int, "SALELOCATIONID" int, "SALELOCATIONTYPEID" int, "SALESORDERID" int, "SALESORDERNOTEXT" varchar, "STOCKTYPEID" int, "TOTALRECEIPTAMT" numeric, "WOOCOMMERCEID" int, "WOOCOMMERCENO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientid::int,
+    m.clientinvoicesummaryid::int,
+    m_clientid.clientname::varchar,
+    m.clientporef::varchar,
+    m.clienttypeid::int,
+    NULL::numeric,
+    m.defaultdiscpercent::numeric,
+    m.deliveryexcvat::numeric,
+    m.deliveryincvat::numeric,
+    m.deliverylocationid::int,
+    m_deliverymethodid.deliverymethodname::varchar,
+    m.dispatchlocationid::int,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    m.invoiceaddressid::int,
+    m.invoiceduedate::date,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m.isfullypaid, false)::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m_clientid.iswwagency, false)::boolean,
+    m.ordercontactid::int,
+    NULL::numeric,
+    m.parentclienttypeid::int,
+    NULL::int,
+    m.salebyuid::int,
+    m.salelocationid::int,
+    m_salelocationid.locationtypeid::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.stocktypeid::int,
+    NULL::numeric,
+    m.woocommerceid::int,
+    m.woocommerceno::int
+  FROM salesorder m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
+  LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_invoicereport(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("EXCVAT" numeric, "INCVAT" numeric, "SALESORDERID" int, "TOTALTYPE" varchar, "VAT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    NULL::numeric,
+    m.salesorderid::int,
+    NULL::varchar,
+    NULL::numeric
+  FROM salesorder m
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_list(p_dispatchfromdate timestamp DEFAULT NULL, p_dispatchtodate timestamp DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isnotfullydispatched boolean DEFAULT NULL, p_isunpaid boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL, p_woocommerceno int DEFAULT NULL, p_clientporef varchar DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTTYPEID" int, "DELIVERYINCVAT" numeric, "DELIVERYMARGIN" numeric, "DELIVERYMARGINPERCENT" numeric, "DELIVERYMETHODNAME" varchar, "FILTERORDERSTATUSID" int, "FILTERSALELOCATIONID" int, "ISNOTFULLYDISPATCHED" boolean, "ISTILBURYDISPATCH" boolean, "ISUNPAID" boolean, "MAGICNO" int, "MARGINEXCLDELIVERY" varchar, "MARGINEXCLDELIVERYPERCENT" numeric, "MARGININCLDELIVERY" varchar, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "SALEBYUID" int, "SALEBYUSERINITIALS" varchar, "SALELOCATIONNAME" varchar, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "TOTALRECEIPTAMT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCENO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid.accountmanageruid::int,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
+    m.clientporef::varchar,
+    m.clienttypeid::int,
+    m.deliveryincvat::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m_deliverymethodid.deliverymethodname::varchar,
+    m.orderstatusid::int,
+    m.salelocationid::int,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    NULL::int,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::timestamp,
+    NULL::varchar,
+    NULL::int,
+    NULL::varchar,
+    m.salebyuid::int,
+    m_salebyuid.userinitials::varchar,
+    m_salelocationid.locationname::varchar,
+    m.salesorderid::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.scheduleddispatchdate::date,
+    m_sellingclientid.clientname::varchar,
+    m.stocktypeid::int,
+    m_stocktypeid.stocktypename::varchar,
+    NULL::numeric,
+    NULL::int,
+    m.woocommerceno::int
+  FROM salesorder m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
+  LEFT JOIN dbuser m_salebyuid ON m_salebyuid.dbuserid = m.salebyuid
+  LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
+  LEFT JOIN client m_sellingclientid ON m_sellingclientid.clientid = m.sellingclientid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  WHERE (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
+    AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
+    AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
+    AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
+    AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
+    AND (p_woocommerceno IS NULL OR m.woocommerceno = p_woocommerceno)
+    AND (p_clientporef IS NULL OR m.clientporef = p_clientporef)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_report(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("BROKINGGOODSINCVAT" numeric, "CLIENTFULLNAME" varchar, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYINCVAT" numeric, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "INVOICEADDRESSTEXT" varchar, "INVOICEDATE" date, "INVOICEDUEDATE" date, "ISBROKING" boolean, "ISWWAGENCY" boolean, "ISWWAGENCYSALELOCATION" boolean, "LASTDISPATCHDATETIME" timestamp, "NETTOTALINCVAT" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERCONTACTNAME" varchar, "ORDERCONTACTPHONE" varchar, "ORDERDATETIME" timestamp, "PERSONALMSG" varchar, "PICKLISTANDDISPATCHNOTES" varchar, "PICKLISTMSG" varchar, "PROMOTIONTEXT" varchar, "SALELOCATIONID" int, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTADDRESSTEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    NULL::varchar,
+    m_clientid.clientname::varchar,
+    m.clientporef::varchar,
+    NULL::varchar,
+    NULL::varchar,
+    NULL::varchar,
+    m.deliveryexcvat::numeric,
+    m.deliveryincvat::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    m_dispatchlocationid.locationname::varchar,
+    m.giftmsg::varchar,
+    NULL::varchar,
+    NULL::date,
+    m.invoiceduedate::date,
+    false::boolean,
+    coalesce(m_clientid.iswwagency, false)::boolean,
+    false::boolean,
+    NULL::timestamp,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::varchar,
+    NULL::varchar,
+    NULL::timestamp,
+    m.personalmsg::varchar,
+    m_clientid.picklistanddispatchnotes::varchar,
+    m.picklistmsg::varchar,
+    m_clientid_clienttypeid.promotiontext::varchar,
+    m.salelocationid::int,
+    m.salesorderid::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.scheduleddispatchdate::date,
+    NULL::varchar
+  FROM salesorder m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_tastingnotes(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("ITEMQTY" numeric, "SALESORDERID" int, "TASTINGNOTE" varchar, "TASTINGNOTESGIFTFORMAT" varchar, "TASTINGNOTETEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    m.salesorderid::int,
+    NULL::varchar,
+    NULL::varchar,
+    NULL::varchar
+  FROM salesorder m
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorder_unallocated(p_clientid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "INVOICEDATE" date, "ISSELECTED" boolean, "NETTOTALINCVAT" numeric, "SALESORDERID" int, "SALESORDERNO" int, "STOCKTYPENAME" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientid::int,
+    NULL::date,
+    false::boolean,
+    NULL::numeric,
+    m.salesorderid::int,
+    m.salesorderid::int,
+    m_stocktypeid.stocktypename::varchar,
+    NULL::numeric,
+    NULL::numeric
+  FROM salesorder m
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesordercreditline(p_clientinvoicesummaryid int DEFAULT NULL, p_credittypeid int DEFAULT NULL, p_salesordercreditlineid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CREDITITEMPRICE" numeric, "CREDITITEMQTY" numeric, "CREDITITEMSUMMARYTEXT" varchar, "CREDITLINEPRICEEXCVAT" numeric, "CREDITLINEPRICEINCVAT" numeric, "CREDITLINEPRICEVAT" numeric, "CREDITTYPEID" int, "DISPATCHLOCATIONID" int, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "NOTES" varchar, "ORDERDATETIME" timestamp, "PRICEHASVAT" boolean, "PRIVATENOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "ROTATIONNO" varchar, "SALESORDERCREDITLINEID" int, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPEID" int, "VATRATE" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientid::int,
+    m.clientinvoicesummaryid::int,
+    m_clientid.clientname::varchar,
+    m.credititemprice::numeric,
+    m.credititemqty::numeric,
+    NULL::varchar,
+    m.creditlinepriceexcvat::numeric,
+    m.creditlinepriceincvat::numeric,
+    m.creditlinepricevat::numeric,
+    m.credittypeid::int,
+    m.dispatchlocationid::int,
+    false::boolean,
+    false::boolean,
+    m.notes::varchar,
+    NULL::timestamp,
+    false::boolean,
+    m.privatenotes::varchar,
+    NULL::varchar,
+    m.productid::int,
+    m.rotationno::varchar,
+    m.salesordercreditlineid::int,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    m.salesorderid::int,
+    ('SO' || m.salesorderid)::varchar,
+    m.stocktypeid::int,
+    NULL::numeric
+  FROM salesordercreditline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  WHERE (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
+    AND (p_credittypeid IS NULL OR m.credittypeid = p_credittypeid)
+    AND (p_salesordercreditlineid IS NULL OR m.salesordercreditlineid = p_salesordercreditlineid)
+    AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesordercreditline_gridlist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("CREDITITEMPRICE" numeric, "CREDITITEMQTY" numeric, "CREDITLINEPRICEEXCVAT" numeric, "CREDITLINEPRICEINCVAT" numeric, "CREDITLINEPRICEVAT" numeric, "CREDITTYPENAME" varchar, "PRODUCTFULLNAME" varchar, "SALESORDERCREDITLINEID" int, "SALESORDERID" int, "SALESORDERLINENOTEXT" varchar, "SHORTNOTES" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.credititemprice::numeric,
+    m.credititemqty::numeric,
+    m.creditlinepriceexcvat::numeric,
+    m.creditlinepriceincvat::numeric,
+    m.creditlinepricevat::numeric,
+    m_credittypeid.credittypename::varchar,
+    NULL::varchar,
+    m.salesordercreditlineid::int,
+    m.salesorderid::int,
+    ('SA' || m.salesorderlineid)::varchar,
+    NULL::varchar
+  FROM salesordercreditline m
+  LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_hasrequestedoritemqty boolean DEFAULT NULL)
+RETURNS TABLE ("BATCHQTY" numeric, "BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "CASEPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEID" int, "CLIENTTYPEID" int, "DEFAULTDISPATCHSTOCKLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYROTATIONNO" varchar, "DISCPERCENT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "DISPATCHROTATIONNO" varchar, "EXTRAQTY" numeric, "HASREQUESTEDORITEMQTY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISWEBSHOPSALELOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "LINEPRICEEXCVAT" numeric, "LINEPRICEINCVAT" numeric, "LINEPRICEVAT" numeric, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGINPERCENT" numeric, "NOTES" varchar, "OUTSTANDINGQTY" numeric, "PRICEHASVAT" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTEXT" varchar, "PRODUCTTYPEID" int, "RELATEDPURCHASEORDERLINEID" int, "REQUESTEDQTY" numeric, "SALEBYUSERDISPLAYNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SUBTITLETEXT" varchar, "VATRATE" numeric, "VOUCHERNO" int, "WOOCOMMERCEID" int, "WOOCOMMERCEVOUCHERNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    m.batchsize::int,
+    m.brokingitemprice::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
+    m.clientpriceid::int,
+    m.clienttypeid::int,
+    m.defaultdispatchstocklocationid::int,
+    m_salesorderid_deliverylocationid.locationname::varchar,
+    m.deliveryrotationno::varchar,
+    m_clientid.discpercent::numeric,
+    m.dispatchlocationid::int,
+    m_dispatchlocationid.locationname::varchar,
+    m.dispatchrotationno::varchar,
+    NULL::numeric,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m.isdispatchtilburydutypaid, false)::boolean,
+    false::boolean,
+    false::boolean,
+    NULL::numeric,
+    m.itemlistprice::numeric,
+    m.itemprice::numeric,
+    m.itemqty::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    m_clientid_clienttypeid.marginfloorpercent::numeric,
+    NULL::numeric,
+    m.notes::varchar,
+    NULL::numeric,
+    false::boolean,
+    NULL::varchar,
+    m.productid::int,
+    NULL::varchar,
+    m.producttypeid::int,
+    m.relatedpurchaseorderlineid::int,
+    m.requestedqty::numeric,
+    m_salesorderid_salebyuid.displayname::varchar,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    m.salesorderid::int,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::int,
+    m.woocommerceid::int,
+    m.woocommercevoucherno::varchar
+  FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN location m_salesorderid_deliverylocationid ON m_salesorderid_deliverylocationid.locationid = m_salesorderid.deliverylocationid
+  LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+    AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_dispatchlist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("DELIVERYSTATUSNAME" varchar, "DISPATCHQTY" numeric, "ITEMQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "RETURNQTY" numeric, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar,
+    NULL::numeric,
+    m.itemqty::numeric,
+    NULL::numeric,
+    m_clientpriceid_productid.productcode::varchar,
+    NULL::varchar,
+    NULL::numeric,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    ('SA' || m.salesorderlineid)::varchar,
+    NULL::int
+  FROM salesorderline m
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_gridlist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "DISPATCHROTATIONNO" varchar, "HASGIFTVOUCHER" boolean, "ISBONDED" boolean, "ISBROKING" boolean, "ISDUTYPAIDANDHASNOGIFTVOUCHER" boolean, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "MAGICNO" int, "NOTES" varchar, "PRODUCTID" int, "RELATEDPURCHASEORDERLINEID" int, "REQUESTEDQTY" numeric, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENO" int, "SHORTNOTES" varchar, "SHORTQTY" numeric, "TRAFFICLIGHTID" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCEID" int, "WOOCOMMERCEVOUCHERNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchsize::int,
+    m.brokingitemprice::numeric,
+    NULL::numeric,
+    m.dispatchrotationno::varchar,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    m.itemlistprice::numeric,
+    m.itemprice::numeric,
+    m.itemqty::numeric,
+    NULL::numeric,
+    NULL::int,
+    m.notes::varchar,
+    m.productid::int,
+    m.relatedpurchaseorderlineid::int,
+    m.requestedqty::numeric,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    m.salesorderlineid::int,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::int,
+    NULL::varchar,
+    m.woocommerceid::int,
+    m.woocommercevoucherno::varchar
+  FROM salesorderline m
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_list(p_clientid int DEFAULT NULL, p_clientinvoicesummaryid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_hasitemqty boolean DEFAULT NULL, p_isdispatchcheckout boolean DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL)
+RETURNS TABLE ("BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "DEFAULTDISPATCHSTOCKLOCATIONNAME" varchar, "DELIVERYLOCATIONID" int, "DISPATCHLOCATIONID" int, "DISPATCHQTY" numeric, "FILTERSALELOCATIONID" int, "HASITEMQTY" boolean, "ISDISPATCHCHECKOUT" boolean, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "ORDERSTATUSNAME" varchar, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTINVOICENAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENO" int, "SALESORDERLINENOTEXT" varchar, "SALESORDERNO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.brokingitemprice::numeric,
+    NULL::numeric,
+    m.clientid::int,
+    m_salesorderid.clientinvoicesummaryid::int,
+    m_defaultdispatchstocklocationid.stocklocationname::varchar,
+    m_salesorderid.deliverylocationid::int,
+    m.dispatchlocationid::int,
+    NULL::numeric,
+    m_salesorderid.salelocationid::int,
+    false::boolean,
+    false::boolean,
+    m.itemprice::numeric,
+    m.itemqty::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::varchar,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    m.salesorderlineid::int,
+    ('SA' || m.salesorderlineid)::varchar,
+    m.salesorderid::int
+  FROM salesorderline m
+  LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_clientinvoicesummaryid IS NULL OR m_salesorderid.clientinvoicesummaryid = p_clientinvoicesummaryid)
+    AND (p_deliverylocationid IS NULL OR m_salesorderid.deliverylocationid = p_deliverylocationid)
+    AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+    AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchsize::int,
+    m.brokingitemprice::numeric,
+    m.clientpriceid::int,
+    m_salesorderid.defaultdiscpercent::numeric,
+    m.itemlistprice::numeric,
+    m.itemprice::numeric,
+    m.productid::int,
+    m.salesorderid::int,
+    NULL::int,
+    NULL::int,
+    NULL::int
+  FROM salesorderline m
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  WHERE (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_pendinglist(p_dispatchlocationid int DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTNAME" varchar, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "ORDERDATETIME" timestamp, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALELOCATIONID" int, "SALELOCATIONNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid.clientname::varchar,
+    m.dispatchlocationid::int,
+    m_dispatchlocationid.locationname::varchar,
+    NULL::timestamp,
+    NULL::numeric,
+    NULL::varchar,
+    m.productid::int,
+    m_salesorderid.salebyuid::int,
+    m_salesorderid_salebyuid.displayname::varchar,
+    m_salesorderid.salelocationid::int,
+    m_salesorderid_salelocationid.locationname::varchar,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    ('SA' || m.salesorderlineid)::varchar,
+    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid_stocktypeid.stocktypename::varchar
+  FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
+  LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
+  LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
+  WHERE (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
+    AND (p_salelocationid IS NULL OR m_salesorderid.salelocationid = p_salelocationid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_picklist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("DEFAULTDISPATCHSTOCKLOCATIONNAME" varchar, "ITEMQTY" numeric, "NOTES" varchar, "PARENTPRODUCTFULLNAME" varchar, "PARENTPRODUCTID" int, "PRODUCTFULLNAME" varchar, "SALESORDERID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m_defaultdispatchstocklocationid.stocklocationname::varchar,
+    m.itemqty::numeric,
+    m.notes::varchar,
+    NULL::varchar,
+    NULL::int,
+    NULL::varchar,
+    m.salesorderid::int
+  FROM salesorderline m
+  LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_salesanalysis(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_iscredit boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_varietyid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isdelivery boolean DEFAULT NULL, p_isnotdelivery boolean DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEGROUPID" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "COLOURID" int, "COLOURNAME" varchar, "DELIVERYMETHODID" int, "DELIVERYPOSTCODE" varchar, "DISCPERCENT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "FILTERORDERSTATUSID" int, "FILTERSALELOCATIONID" int, "ID" int, "INVOICEPOSTCODE" varchar, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISBONDED" boolean, "ISBROKING" boolean, "ISCREDIT" boolean, "ISDELIVERY" boolean, "ISDUTYPAID" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTDELIVERY" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISTILBURYDISPATCH" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISVOUCHER" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICEEXCVAT" numeric, "ITEMQTY" numeric, "LINECOSTPRICE" numeric, "LINEMARGIN" numeric, "LINEMARGINPERCENT" numeric, "LINEPRICEEXCVAT" numeric, "LINEPRICEINCVAT" numeric, "LINETYPENAME" varchar, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PAYMENTMETHODID" int, "PRODUCERID" int, "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int, "PRODUCTCATEGORYNAME" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTSUBCATEGORYNAME" varchar, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "REGIONID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALELOCATIONNAME" varchar, "SALESORDERCREDITLINEID" int, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int, "VARIETYID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid.accountmanageruid::int,
+    m_clientid_accountmanageruid.displayname::varchar,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
+    m_clientid.clientpricegroupid::int,
+    m.clienttypeid::int,
+    m_clientid_clienttypeid.clienttypename::varchar,
+    m_clientpriceid_productid.colourid::int,
+    m_productid_colourid.colourname::varchar,
+    m_salesorderid.deliverymethodid::int,
+    NULL::varchar,
+    m_clientid.discpercent::numeric,
+    m.dispatchlocationid::int,
+    m_dispatchlocationid.locationname::varchar,
+    m_salesorderid.orderstatusid::int,
+    m_salesorderid.salelocationid::int,
+    NULL::int,
+    NULL::varchar,
+    coalesce(m_clientpriceid_productid.isagency, false)::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m_salesorderid.isdutypaid, false)::boolean,
+    coalesce(m_clientpriceid_productid.isfinewine, false)::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isorganic, false)::boolean,
+    coalesce(m_clientpriceid_productid.issparkling, false)::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isvegan, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
+    false::boolean,
+    NULL::numeric,
+    NULL::numeric,
+    m.itemqty::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::timestamp,
+    NULL::varchar,
+    NULL::int,
+    m_clientpriceid_productid.producerid::int,
+    m_productid_producerid.producername::varchar,
+    m_clientpriceid_productid.productcategoryid::int,
+    m_productid_productcategoryid.productcategoryname::varchar,
+    NULL::varchar,
+    m.productid::int,
+    m_clientpriceid_productid.productstrength::numeric,
+    m_clientpriceid_productid.productsubcategoryid::int,
+    m_productid_productsubcategoryid.productsubcategoryname::varchar,
+    NULL::int,
+    m.producttypeid::int,
+    m_productid_producttypeid.producttypename::varchar,
+    m_clientpriceid_productid.regionid::int,
+    m_salesorderid.salebyuid::int,
+    m_salesorderid_salebyuid.displayname::varchar,
+    m_salesorderid_salelocationid.locationname::varchar,
+    NULL::int,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    m.salesorderid::int,
+    m_salesorderid_sellingclientid.clientname::varchar,
+    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid_stocktypeid.stocktypename::varchar,
+    m_productid_supplierpriceid.supplierid::int,
+    NULL::int,
+    NULL::int
+  FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
+  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN colour m_productid_colourid ON m_productid_colourid.colourid = m_productid.colourid
+  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
+  LEFT JOIN productcategory m_productid_productcategoryid ON m_productid_productcategoryid.productcategoryid = m_productid.productcategoryid
+  LEFT JOIN productsubcategory m_productid_productsubcategoryid ON m_productid_productsubcategoryid.productsubcategoryid = m_productid.productsubcategoryid
+  LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
+  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
+  LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
+  LEFT JOIN client m_salesorderid_sellingclientid ON m_salesorderid_sellingclientid.clientid = m_salesorderid.sellingclientid
+  LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
+    AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
+    AND (p_colourid IS NULL OR m_clientpriceid_productid.colourid = p_colourid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_clientpriceid_productid.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_clientpriceid_productid.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_clientpriceid_productid.issparkling, false))
+    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR m_clientpriceid_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
+    AND (p_regionid IS NULL OR m_clientpriceid_productid.regionid = p_regionid)
+    AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
+    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+    AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
+    AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
+    AND (NOT coalesce(p_isagency, false) OR coalesce(m_clientpriceid_productid.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_clientpriceid_productid.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_clientpriceid_productid.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_clientpriceid_productid.isvindies, false))
+    AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
+    AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_salesanalysis_emailaddress(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_varietyid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_iscredit boolean DEFAULT NULL, p_isdelivery boolean DEFAULT NULL, p_isnotdelivery boolean DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEGROUPID" int, "CLIENTTYPEID" int, "COLOURID" int, "DELIVERYMETHODID" int, "DISPATCHLOCATIONID" int, "FILTERORDERSTATUSID" int, "FILTERSALELOCATIONID" int, "INVOICEPOSTCODE" varchar, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISCREDIT" boolean, "ISDELIVERY" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTDELIVERY" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISTILBURYDISPATCH" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERCONTACTFIRSTNAME" varchar, "ORDERCONTACTID" int, "ORDERCONTACTLASTNAME" varchar, "PAYMENTMETHODID" int, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "REGIONID" int, "SALEBYUID" int, "STOCKTYPEID" int, "SUPPLIERID" int, "VARIETYID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid.accountmanageruid::int,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
+    m_clientid.clientpricegroupid::int,
+    m.clienttypeid::int,
+    m_clientpriceid_productid.colourid::int,
+    m_salesorderid.deliverymethodid::int,
+    m.dispatchlocationid::int,
+    m_salesorderid.orderstatusid::int,
+    m_salesorderid.salelocationid::int,
+    NULL::varchar,
+    coalesce(m_clientpriceid_productid.isagency, false)::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isfinewine, false)::boolean,
+    false::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isorganic, false)::boolean,
+    coalesce(m_clientpriceid_productid.issparkling, false)::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isvegan, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    m_salesorderid_ordercontactid.firstname::varchar,
+    m_salesorderid.ordercontactid::int,
+    m_salesorderid_ordercontactid.lastname::varchar,
+    NULL::int,
+    m_clientpriceid_productid.producerid::int,
+    m_clientpriceid_productid.productcategoryid::int,
+    m.productid::int,
+    m_clientpriceid_productid.productsubcategoryid::int,
+    NULL::int,
+    m.producttypeid::int,
+    m_clientpriceid_productid.regionid::int,
+    m_salesorderid.salebyuid::int,
+    m_productid_supplierpriceid.stocktypeid::int,
+    m_productid_supplierpriceid.supplierid::int,
+    NULL::int
+  FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN contact m_salesorderid_ordercontactid ON m_salesorderid_ordercontactid.contactid = m_salesorderid.ordercontactid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
+    AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
+    AND (p_colourid IS NULL OR m_clientpriceid_productid.colourid = p_colourid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_clientpriceid_productid.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_clientpriceid_productid.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_clientpriceid_productid.issparkling, false))
+    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR m_clientpriceid_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
+    AND (p_regionid IS NULL OR m_clientpriceid_productid.regionid = p_regionid)
+    AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
+    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+    AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
+    AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
+    AND (NOT coalesce(p_isagency, false) OR coalesce(m_clientpriceid_productid.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_clientpriceid_productid.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_clientpriceid_productid.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_clientpriceid_productid.isvindies, false))
+    AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
+    AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_search(p_dbsearchtext varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "PRODUCTCODE" varchar, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.clientid::int,
+    NULL::timestamp,
+    NULL::varchar,
+    m_clientpriceid_productid.productcode::varchar,
+    m.salesorderlineid::int,
+    ('SA' || m.salesorderlineid)::varchar,
+    m_productid_supplierpriceid.stocktypeid::int
+  FROM salesorderline m
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
+    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_shortqty(p_orderdatefrom timestamp DEFAULT NULL, p_orderdateto timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_dispatchdatefrom timestamp DEFAULT NULL, p_dispatchdateto timestamp DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTNAME" varchar, "COMPOSITEDISPATCHDATE" date, "FILTERORDERSTATUSID" int, "ITEMQTY" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PRODUCERID" int, "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int, "PRODUCTCATEGORYNAME" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "REQUESTEDQTY" numeric, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "SHORTQTY" numeric, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid.accountmanageruid::int,
+    m_clientid_accountmanageruid.displayname::varchar,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
+    NULL::date,
+    m_salesorderid.orderstatusid::int,
+    m.itemqty::numeric,
+    NULL::timestamp,
+    NULL::varchar,
+    m_clientpriceid_productid.producerid::int,
+    m_productid_producerid.producername::varchar,
+    m_clientpriceid_productid.productcategoryid::int,
+    m_productid_productcategoryid.productcategoryname::varchar,
+    NULL::varchar,
+    m.productid::int,
+    m.producttypeid::int,
+    m_productid_producttypeid.producttypename::varchar,
+    m.requestedqty::numeric,
+    m.salesorderid::int,
+    m.salesorderlineid::int,
+    ('SA' || m.salesorderlineid)::varchar,
+    NULL::numeric,
+    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid_stocktypeid.stocktypename::varchar,
+    m_productid_supplierpriceid.supplierid::int,
+    NULL::int
+  FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
+  LEFT JOIN productcategory m_productid_productcategoryid ON m_productid_productcategoryid.productcategoryid = m_productid.productcategoryid
+  LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
+  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
+  WHERE (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
+    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
+    AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_tradingcomparison(p_fromdate1 timestamp DEFAULT NULL, p_fromdate2 timestamp DEFAULT NULL, p_todate1 timestamp DEFAULT NULL, p_todate2 timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DATE1TOTALMARGIN" numeric, "DATE1TOTALQTY" numeric, "DATE1TOTALSALES" varchar, "DATE2TOTALMARGIN" numeric, "DATE2TOTALQTY" numeric, "DATE2TOTALSALES" varchar, "FILTERSALELOCATIONID" int, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "SALELOCATIONNAME" varchar, "STOCKTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m_clientid.accountmanageruid::int,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
+    m.clienttypeid::int,
+    m_clientid_clienttypeid.clienttypename::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    m_salesorderid.salelocationid::int,
+    coalesce(m_clientpriceid_productid.isagency, false)::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
+    coalesce(m_clientpriceid_productid.isfinewine, false)::boolean,
+    false::boolean,
+    coalesce(m_clientpriceid_productid.isorganic, false)::boolean,
+    coalesce(m_clientpriceid_productid.issparkling, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvegan, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
+    coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
+    m_clientpriceid_productid.producerid::int,
+    m_clientpriceid_productid.productcategoryid::int,
+    NULL::varchar,
+    m.productid::int,
+    m_clientpriceid_productid.productsubcategoryid::int,
+    NULL::int,
+    m.producttypeid::int,
+    m_salesorderid_salelocationid.locationname::varchar,
+    m_salesorderid_stocktypeid.stocktypename::varchar
+  FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
+  LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
+  WHERE (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_clientpriceid_productid.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_clientpriceid_productid.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_clientpriceid_productid.issparkling, false))
+    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR m_clientpriceid_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
+    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
+    AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
+    AND (NOT coalesce(p_isagency, false) OR coalesce(m_clientpriceid_productid.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_clientpriceid_productid.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_clientpriceid_productid.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_clientpriceid_productid.isvindies, false))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsalesorderline_vcislist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("CASEPRICEEXCVAT" numeric, "DISPATCHROTATIONNO" varchar, "ITEMQTY" numeric, "PRODUCTFULLNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    m.dispatchrotationno::varchar,
+    m.itemqty::numeric,
+    NULL::varchar,
+    m.salesorderid::int,
+    m.salesorderlineid::int
+  FROM salesorderline m
+  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocklocation(p_dispatchlocationid int DEFAULT NULL, p_locationid int DEFAULT NULL)
+RETURNS TABLE ("DISPATCHLOCATIONID" int, "LOCATIONID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.dispatchlocationid::int,
+    m.locationid::int,
+    m.stocklocationid::int,
+    m.stocklocationname::varchar
+  FROM stocklocation m
+  WHERE (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (p_locationid IS NULL OR m.locationid = p_locationid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktake(p_stocktakeid int DEFAULT NULL)
+RETURNS TABLE ("ADDEDDATETIME" timestamp, "HASINVALIDCORRECTION" boolean, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "STOCKTAKEID" int, "STOCKTAKEITEMCOUNT" int, "STOCKTAKEITEMTOTALCOUNT" int, "STOCKTAKEITEM_INVALIDCORRECTIONCOUNT" int, "STOCKTAKETYPEID" int, "SUBTITLETEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::timestamp,
+    false::boolean,
+    false::boolean,
+    m.locationid::int,
+    m.stocktakeid::int,
+    NULL::int,
+    NULL::int,
+    NULL::int,
+    m.stocktaketypeid::int,
+    NULL::varchar
+  FROM stocktake m
+  WHERE (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktake_list()
+RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "CONFIRMEDBYUSERDISPLAYNAME" varchar, "CONFIRMEDDATETIME" timestamp, "COSTPRICEDIFFERENCE" varchar, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKETYPENAME" varchar, "TOTALCOSTPRICE" numeric, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar,
+    NULL::timestamp,
+    NULL::varchar,
+    NULL::timestamp,
+    NULL::varchar,
+    false::boolean,
+    m.locationid::int,
+    m_locationid.locationname::varchar,
+    m.stocktakeid::int,
+    m_stocktaketypeid.stocktaketypename::varchar,
+    NULL::numeric,
+    NULL::int
+  FROM stocktake m
+  LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  LEFT JOIN stocktaketype m_stocktaketypeid ON m_stocktaketypeid.stocktaketypeid = m.stocktaketypeid
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktakeitem(p_stocktakeitemid int DEFAULT NULL)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "LOCATIONID" int, "PRODUCTID" int, "STOCKLOCATIONID" int, "STOCKTAKEID" int, "STOCKTAKEITEMID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.actualitemqty::numeric,
+    m.locationid::int,
+    m.productid::int,
+    m.stocklocationid::int,
+    m.stocktakeid::int,
+    m.stocktakeitemid::int
+  FROM stocktakeitem m
+  WHERE (p_stocktakeitemid IS NULL OR m.stocktakeitemid = p_stocktakeitemid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
+RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    m.productid::int,
+    m.stocktakeid::int,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar
+  FROM stocktakeitem m
+  WHERE (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktakeitem_list(p_dbsearchtext varchar DEFAULT NULL, p_countbyuid int DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" varchar, "COUNTBYINITIALS" varchar, "COUNTBYUID" int, "COUNTDATETIME" timestamp, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" varchar, "LINECOSTPRICE" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKEITEMID" int, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.actualitemqty::numeric,
+    NULL::varchar,
+    NULL::varchar,
+    NULL::int,
+    NULL::timestamp,
+    NULL::numeric,
+    false::boolean,
+    false::boolean,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    m.locationid::int,
+    NULL::varchar,
+    m.productid::int,
+    m.stocklocationid::int,
+    m_stocklocationid.stocklocationname::varchar,
+    m.stocktakeid::int,
+    m.stocktakeitemid::int,
+    NULL::int
+  FROM stocktakeitem m
+  LEFT JOIN stocklocation m_stocklocationid ON m_stocklocationid.stocklocationid = m.stocklocationid
+  WHERE (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_stocklocationid IS NULL OR m.stocklocationid = p_stocklocationid)
+    AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" varchar, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" varchar, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.actualitemqty::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    false::boolean,
+    false::boolean,
+    NULL::numeric,
+    NULL::varchar,
+    NULL::numeric,
+    NULL::varchar,
+    m.productid::int,
+    m.stocktakeid::int,
+    NULL::int
+  FROM stocktakeitem m
+  WHERE (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktarget(p_stocktargetid int DEFAULT NULL)
+RETURNS TABLE ("DAYSSINCELASTSALE" int, "DEFAULTSTOCKLOCATIONID" int, "LAST90DAYSALESQTY" numeric, "LOCATIONID" int, "MAXQTY" numeric, "MINQTY" numeric, "PRODUCTID" int, "ROWVERSIONID" bigint, "SALESDAYS" int, "STOCKQTY" numeric, "STOCKTARGETID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int,
+    m.defaultstocklocationid::int,
+    NULL::numeric,
+    m.locationid::int,
+    m.maxqty::numeric,
+    m.minqty::numeric,
+    m.productid::int,
+    m.rowversionid::bigint,
+    NULL::int,
+    NULL::numeric,
+    m.stocktargetid::int
+  FROM stocktarget m
+  WHERE (p_stocktargetid IS NULL OR m.stocktargetid = p_stocktargetid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getstocktarget_list(p_dbsearchtext varchar DEFAULT NULL, p_defaultstocklocationid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("DAYSSINCELASTSALE" varchar, "DEFAULTSTOCKLOCATIONID" int, "DEFAULTSTOCKLOCATIONNAME" varchar, "LAST90DAYSALESQTY" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar, "MAXQTY" numeric, "MINQTY" numeric, "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESDAYS" int, "STOCKQTY" numeric, "STOCKTARGETID" int, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar,
+    m.defaultstocklocationid::int,
+    m_defaultstocklocationid.stocklocationname::varchar,
+    NULL::numeric,
+    m.locationid::int,
+    m_locationid.locationname::varchar,
+    m.maxqty::numeric,
+    m.minqty::numeric,
+    m_productid.producerid::int,
+    NULL::varchar,
+    m.productid::int,
+    NULL::int,
+    NULL::numeric,
+    m.stocktargetid::int,
+    m_locationid.supplierid::int,
+    NULL::int
+  FROM stocktarget m
+  LEFT JOIN stocklocation m_defaultstocklocationid ON m_defaultstocklocationid.stocklocationid = m.defaultstocklocationid
+  LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  WHERE (p_defaultstocklocationid IS NULL OR m.defaultstocklocationid = p_defaultstocklocationid)
+    AND (p_locationid IS NULL OR m.locationid = p_locationid)
+    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_supplierid IS NULL OR m_locationid.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplier(p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "AWRSCODE" varchar, "BANKACCOUNTNO" varchar, "BANKADDRESS" varchar, "BANKNAME" varchar, "BANKSORTCODE" varchar, "CLIENTID" int, "CONTACTCOUNT" int, "CONTACTLOGCOUNT" int, "COUNTRY" varchar, "CURRENCYCODE" varchar, "CURRENCYID" int, "ISACTIVE" boolean, "MAINADDRESSID" int, "NOTES" varchar, "OPERATIONCOUNTRYID" int, "POSTCODE" varchar, "SAGEREF" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERSHORTNAME" varchar, "SUPPLIERTYPEID" int, "TOWN" varchar, "VATCOUNTRYID" int, "VATNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar,
+    NULL::varchar,
+    NULL::varchar,
+    m.awrscode::varchar,
+    m.bankaccountno::varchar,
+    m.bankaddress::varchar,
+    m.bankname::varchar,
+    m.banksortcode::varchar,
+    m.clientid::int,
+    NULL::int,
+    NULL::int,
+    NULL::varchar,
+    m_currencyid.currencycode::varchar,
+    m.currencyid::int,
+    coalesce(m.isactive, false)::boolean,
+    m.mainaddressid::int,
+    m.notes::varchar,
+    m.operationcountryid::int,
+    NULL::varchar,
+    NULL::varchar,
+    m.supplierid::int,
+    m.suppliername::varchar,
+    m.suppliershortname::varchar,
+    m.suppliertypeid::int,
+    NULL::varchar,
+    m.vatcountryid::int,
+    m.vatno::varchar
+  FROM supplier m
+  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
+  WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplier_list(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_suppliertypeid int DEFAULT NULL, p_currencyid int DEFAULT NULL)
+RETURNS TABLE ("AWRSCODE" varchar, "CURRENCYCODE" varchar, "CURRENCYID" int, "ISACTIVE" boolean, "SHORTADDRESSTEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERTYPEID" int, "SUPPLIERTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.awrscode::varchar,
+    m_currencyid.currencycode::varchar,
+    m.currencyid::int,
+    coalesce(m.isactive, false)::boolean,
+    NULL::varchar,
+    m.supplierid::int,
+    m.suppliername::varchar,
+    m.suppliertypeid::int,
+    m_suppliertypeid.suppliertypename::varchar
+  FROM supplier m
+  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
+  LEFT JOIN suppliertype m_suppliertypeid ON m_suppliertypeid.suppliertypeid = m.suppliertypeid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
+    AND (p_suppliertypeid IS NULL OR m.suppliertypeid = p_suppliertypeid)
+    AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplier_search()
+RETURNS TABLE ("ISACTIVE" boolean, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT coalesce(m.isactive, false)::boolean,
+    m.supplierid::int,
+    m.suppliername::varchar,
+    m_suppliertypeid.suppliertypename::varchar
+  FROM supplier m
+  LEFT JOIN suppliertype m_suppliertypeid ON m_suppliertypeid.suppliertypeid = m.suppliertypeid
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplier_simplelist()
+RETURNS TABLE ("SUPPLIERID" int, "SUPPLIERNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.supplierid::int,
+    m.suppliername::varchar
+  FROM supplier m
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierinvoice(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_currencyid int DEFAULT NULL, p_invoiceid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("CURRENCYCODE" varchar, "CURRENCYID" int, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "NOTES" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT m_currencyid.currencycode::varchar,
+    m.currencyid::int,
+    m.invoicedate::date,
+    m.invoiceid::int,
+    m.invoiceno::varchar,
+    m.notes::varchar,
+    m.supplierid::int,
+    m_supplierid.suppliername::varchar,
+    m.totalexcvat::numeric,
+    m.totalincvat::numeric,
+    m.totalvat::numeric
+  FROM supplierinvoice m
+  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  WHERE (p_datefrom IS NULL OR m.invoicedate >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m.invoicedate < p_dateto::date + 1)
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
+    AND (p_invoiceid IS NULL OR m.invoiceid = p_invoiceid)
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierinvoice_balance(p_dbsearchtext varchar DEFAULT NULL, p_isnotreconcilled boolean DEFAULT NULL, p_supplierid int DEFAULT NULL, p_suppliertypeid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_lastunallocatedpurchaseorderdatefrom timestamp DEFAULT NULL, p_lastunallocatedpurchaseorderdateto timestamp DEFAULT NULL)
+RETURNS TABLE ("CURRENCYCODE" varchar, "ISACTIVE" boolean, "ISNOTRECONCILLED" boolean, "LASTPURCHASEORDERDATE" date, "LASTUNALLOCATEDPURCHASEORDERDATE" date, "SUPPLIERBALANCE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERTYPEID" int, "SUPPLIERTYPENAME" varchar, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDORDERAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT m_currencyid.currencycode::varchar,
+    coalesce(m_supplierid.isactive, false)::boolean,
+    false::boolean,
+    NULL::date,
+    NULL::date,
+    NULL::numeric,
+    m.supplierid::int,
+    m_supplierid.suppliername::varchar,
+    m_supplierid.suppliertypeid::int,
+    m_supplierid_suppliertypeid.suppliertypename::varchar,
+    NULL::numeric,
+    NULL::numeric
+  FROM supplierinvoice m
+  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN suppliertype m_supplierid_suppliertypeid ON m_supplierid_suppliertypeid.suppliertypeid = m_supplierid.suppliertypeid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND (p_suppliertypeid IS NULL OR m_supplierid.suppliertypeid = p_suppliertypeid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(m_supplierid.isactive, false))
+    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR m.invoicedate >= p_lastunallocatedpurchaseorderdatefrom::date)
+    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR m.invoicedate < p_lastunallocatedpurchaseorderdateto::date + 1)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierinvoice_unallocated(p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "ISSELECTED" boolean, "SUPPLIERID" int, "TOTALALLOCATEDAMT" numeric, "TOTALEXCVAT" numeric, "TOTALUNALLOCATEDAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT m_currencyid.currencycode::varchar,
+    m.invoicedate::date,
+    m.invoiceid::int,
+    m.invoiceno::varchar,
+    false::boolean,
+    m.supplierid::int,
+    NULL::numeric,
+    m.totalexcvat::numeric,
+    NULL::numeric
+  FROM supplierinvoice m
+  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
+  WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierinvoicereconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" int, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::numeric,
+    m_purchaseorderid_currencyid.currencycode::varchar,
+    NULL::date,
+    m.invoiceid::int,
+    m.invoiceid::int,
+    NULL::timestamp,
+    m.purchaseorderid::int,
+    m.purchaseorderid::int,
+    m.supplierid::int,
+    m_purchaseorderid_supplierid.suppliername::varchar,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric
+  FROM supplierinvoicereconciliation m
+  LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
+  LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
+  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
+  WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierprice(p_supplierpriceid int DEFAULT NULL)
+RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTVOLUME" numeric, "STOCKTYPEID" int, "SUPPLIERID" int, "SUPPLIERPRICEID" int, "SUPPLIERQUOTEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchprice::numeric,
+    m.batchsize::int,
+    m_supplierid_currencyid.currencycode::varchar,
+    NULL::varchar,
+    m.productid::int,
+    m_productid.productvolume::numeric,
+    m.stocktypeid::int,
+    m.supplierid::int,
+    m.supplierpriceid::int,
+    m.supplierquoteid::int
+  FROM supplierprice m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
+  WHERE (p_supplierpriceid IS NULL OR m.supplierpriceid = p_supplierpriceid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierprice_invalidimport()
+RETURNS TABLE ("BATCHSIZE" int, "CURRENCYCODE" varchar, "ERRORMESSAGE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTVOLUME" numeric, "ROWNO" int, "STOCKTYPENAME" varchar, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchsize::int,
+    m_supplierid_currencyid.currencycode::varchar,
+    NULL::varchar,
+    NULL::varchar,
+    m_productid.productvolume::numeric,
+    NULL::int,
+    m_stocktypeid.stocktypename::varchar,
+    m_supplierid.suppliername::varchar,
+    m.supplierpriceid::int,
+    m_supplierquoteid.supplierquotename::varchar
+  FROM supplierprice m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
+  LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierprice_list(p_dbsearchtext varchar DEFAULT NULL, p_batchsize int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
+RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "ISACTIVE" boolean, "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTYPEID" int, "PRODUCTVOLUME" numeric, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTEID" int, "SUPPLIERQUOTENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchprice::numeric,
+    m.batchsize::int,
+    m_supplierid_currencyid.currencycode::varchar,
+    coalesce(m_productid.isactive, false)::boolean,
+    m_productid.producerid::int,
+    NULL::varchar,
+    m.productid::int,
+    m_productid.producttypeid::int,
+    m_productid.productvolume::numeric,
+    m.stocktypeid::int,
+    m_stocktypeid.stocktypename::varchar,
+    m.supplierid::int,
+    m_supplierid.suppliername::varchar,
+    m.supplierpriceid::int,
+    m.supplierquoteid::int,
+    m_supplierquoteid.supplierquotename::varchar
+  FROM supplierprice m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
+  LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
+  WHERE (p_batchsize IS NULL OR m.batchsize = p_batchsize)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(m_productid.isactive, false))
+    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_producttypeid IS NULL OR m_productid.producttypeid = p_producttypeid)
+    AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND (p_supplierquoteid IS NULL OR m.supplierquoteid = p_supplierquoteid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierprice_simplelist(p_isactive boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "ISACTIVE" boolean, "PRODUCTID" int, "STOCKTYPEID" int, "SUPPLIERID" int, "SUPPLIERPRICETEXT" varchar, "SUPPLIERQUOTEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchprice::numeric,
+    m.batchsize::int,
+    coalesce(m_productid.isactive, false)::boolean,
+    m.productid::int,
+    m.stocktypeid::int,
+    m.supplierid::int,
+    NULL::varchar,
+    m.supplierquoteid::int
+  FROM supplierprice m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  WHERE (NOT coalesce(p_isactive, false) OR coalesce(m_productid.isactive, false))
+    AND (p_productid IS NULL OR m.productid = p_productid)
+    AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierprice_validimport()
+RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "ERRORMESSAGE" varchar, "ISVALID" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTVOLUME" numeric, "ROWNO" int, "STOCKTYPENAME" varchar, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.batchprice::numeric,
+    m.batchsize::int,
+    m_supplierid_currencyid.currencycode::varchar,
+    NULL::varchar,
+    false::boolean,
+    NULL::varchar,
+    m_productid.productvolume::numeric,
+    NULL::int,
+    m_stocktypeid.stocktypename::varchar,
+    m_supplierid.suppliername::varchar,
+    m.supplierpriceid::int,
+    m_supplierquoteid.supplierquotename::varchar
+  FROM supplierprice m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
+  LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsupplierquote(p_currencyid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
+RETURNS TABLE ("CURRENCYCODE" varchar, "CURRENCYID" int, "ISACTIVE" boolean, "ISBONDED" boolean, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERPRICECOUNT" int, "SUPPLIERQUOTEID" int, "SUPPLIERQUOTENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m_currencyid.currencycode::varchar,
+    m.currencyid::int,
+    coalesce(m.isactive, false)::boolean,
+    false::boolean,
+    m.stocktypeid::int,
+    m_stocktypeid.stocktypename::varchar,
+    m.supplierid::int,
+    m_supplierid.suppliername::varchar,
+    NULL::int,
+    m.supplierquoteid::int,
+    m.supplierquotename::varchar
+  FROM supplierquote m
+  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  WHERE (p_currencyid IS NULL OR m.currencyid = p_currencyid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
+    AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND (p_supplierquoteid IS NULL OR m.supplierquoteid = p_supplierquoteid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getsuppliertype()
+RETURNS TABLE ("SUPPLIERTYPEID" int, "SUPPLIERTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT m.suppliertypeid::int,
+    m.suppliertypename::varchar
+  FROM suppliertype m
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_savesalesorder(p_clientid int DEFAULT NULL, p_defaultdiscpercent numeric DEFAULT NULL, p_deliveryexcvat numeric DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_invoiceduedate timestamp DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_sellingclientid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_woocommerceid int DEFAULT NULL, p_woocommerceno int DEFAULT NULL, p_deliveryincvat numeric DEFAULT NULL, p_clientporef varchar DEFAULT NULL, p_invoiceaddressid int DEFAULT NULL, p_ordercontactid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderid, 0) = 0 THEN
+    INSERT INTO salesorder (clientid, defaultdiscpercent, deliveryexcvat, deliverylocationid, dispatchlocationid, invoiceduedate, salebyuid, salelocationid, sellingclientid, stocktypeid, woocommerceid, woocommerceno, deliveryincvat, clientporef, invoiceaddressid, ordercontactid)
+    VALUES (p_clientid, p_defaultdiscpercent, p_deliveryexcvat, p_deliverylocationid, p_dispatchlocationid, p_invoiceduedate::date, p_salebyuid, p_salelocationid, p_sellingclientid, p_stocktypeid, p_woocommerceid, p_woocommerceno, p_deliveryincvat, p_clientporef, p_invoiceaddressid, p_ordercontactid) RETURNING salesorderid INTO p_salesorderid;
+  ELSE
+    UPDATE salesorder SET clientid = p_clientid, defaultdiscpercent = p_defaultdiscpercent, deliveryexcvat = p_deliveryexcvat, deliverylocationid = p_deliverylocationid, dispatchlocationid = p_dispatchlocationid, invoiceduedate = p_invoiceduedate::date, salebyuid = p_salebyuid, salelocationid = p_salelocationid, sellingclientid = p_sellingclientid, stocktypeid = p_stocktypeid, woocommerceid = p_woocommerceid, woocommerceno = p_woocommerceno, deliveryincvat = p_deliveryincvat, clientporef = p_clientporef, invoiceaddressid = p_invoiceaddressid, ordercontactid = p_ordercontactid
+    WHERE salesorderid = p_salesorderid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorder_delivery(p_deliverycontactid int DEFAULT NULL, p_giftmsg varchar DEFAULT NULL, p_personalmsg varchar DEFAULT NULL, p_picklistmsg varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_scheduleddispatchdate timestamp DEFAULT NULL, p_deliveryfirstname varchar DEFAULT NULL, p_deliverylastname varchar DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_overridedeliverycost numeric DEFAULT NULL, p_deliveryaddressid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderid, 0) = 0 THEN
+    INSERT INTO salesorder (deliverycontactid, giftmsg, personalmsg, picklistmsg, scheduleddispatchdate, deliveryfirstname, deliverylastname, deliverymethodid, overridedeliverycost, deliveryaddressid)
+    VALUES (p_deliverycontactid, p_giftmsg, p_personalmsg, p_picklistmsg, p_scheduleddispatchdate::date, p_deliveryfirstname, p_deliverylastname, p_deliverymethodid, p_overridedeliverycost, p_deliveryaddressid) RETURNING salesorderid INTO p_salesorderid;
+  ELSE
+    UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = p_deliveryaddressid
+    WHERE salesorderid = p_salesorderid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorder_deliveryaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL, p_postcode varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderid, 0) = 0 THEN
+    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town) RETURNING salesorderid INTO p_salesorderid;
+  ELSE
+    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town
+    WHERE salesorderid = p_salesorderid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorder_invoiceaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL, p_postcode varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderid, 0) = 0 THEN
+    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town) RETURNING salesorderid INTO p_salesorderid;
+  ELSE
+    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town
+    WHERE salesorderid = p_salesorderid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesordercreditline(p_credititemprice numeric DEFAULT NULL, p_credititemqty numeric DEFAULT NULL, p_creditlinepriceexcvat numeric DEFAULT NULL, p_creditlinepriceincvat numeric DEFAULT NULL, p_creditlinepricevat numeric DEFAULT NULL, p_credittypeid int DEFAULT NULL, p_notes varchar DEFAULT NULL, p_privatenotes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_rotationno varchar DEFAULT NULL, INOUT p_salesordercreditlineid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesordercreditlineid, 0) = 0 THEN
+    INSERT INTO salesordercreditline (credititemprice, credititemqty, creditlinepriceexcvat, creditlinepriceincvat, creditlinepricevat, credittypeid, notes, privatenotes, productid, rotationno, salesorderid, salesorderlineid)
+    VALUES (p_credititemprice, p_credititemqty, p_creditlinepriceexcvat, p_creditlinepriceincvat, p_creditlinepricevat, p_credittypeid, p_notes, p_privatenotes, p_productid, p_rotationno, p_salesorderid, p_salesorderlineid) RETURNING salesordercreditlineid INTO p_salesordercreditlineid;
+  ELSE
+    UPDATE salesordercreditline SET credititemprice = p_credititemprice, credititemqty = p_credititemqty, creditlinepriceexcvat = p_creditlinepriceexcvat, creditlinepriceincvat = p_creditlinepriceincvat, creditlinepricevat = p_creditlinepricevat, credittypeid = p_credittypeid, notes = p_notes, privatenotes = p_privatenotes, productid = p_productid, rotationno = p_rotationno, salesorderid = p_salesorderid, salesorderlineid = p_salesorderlineid
+    WHERE salesordercreditlineid = p_salesordercreditlineid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order credit line no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorderline_bonded(p_batchsize int DEFAULT NULL, p_deliveryrotationno varchar DEFAULT NULL, p_dispatchrotationno varchar DEFAULT NULL, p_itemlistprice numeric DEFAULT NULL, p_itemprice numeric DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_relatedpurchaseorderlineid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_requestedqty numeric DEFAULT NULL, p_woocommerceid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderlineid, 0) = 0 THEN
+    INSERT INTO salesorderline (batchsize, deliveryrotationno, dispatchrotationno, itemlistprice, itemprice, itemqty, notes, productid, relatedpurchaseorderlineid, salesorderid, requestedqty, woocommerceid)
+    VALUES (p_batchsize, p_deliveryrotationno, p_dispatchrotationno, p_itemlistprice, p_itemprice, p_itemqty, p_notes, p_productid, p_relatedpurchaseorderlineid, p_salesorderid, p_requestedqty, p_woocommerceid) RETURNING salesorderlineid INTO p_salesorderlineid;
+  ELSE
+    UPDATE salesorderline SET batchsize = p_batchsize, deliveryrotationno = p_deliveryrotationno, dispatchrotationno = p_dispatchrotationno, itemlistprice = p_itemlistprice, itemprice = p_itemprice, itemqty = p_itemqty, notes = p_notes, productid = p_productid, relatedpurchaseorderlineid = p_relatedpurchaseorderlineid, salesorderid = p_salesorderid, requestedqty = p_requestedqty, woocommerceid = p_woocommerceid
+    WHERE salesorderlineid = p_salesorderlineid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order line no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorderline_broking(p_batchsize int DEFAULT NULL, p_brokingitemprice numeric DEFAULT NULL, p_itemprice numeric DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderlineid, 0) = 0 THEN
+    INSERT INTO salesorderline (batchsize, brokingitemprice, itemprice, itemqty, notes, productid, salesorderid)
+    VALUES (p_batchsize, p_brokingitemprice, p_itemprice, p_itemqty, p_notes, p_productid, p_salesorderid) RETURNING salesorderlineid INTO p_salesorderlineid;
+  ELSE
+    UPDATE salesorderline SET batchsize = p_batchsize, brokingitemprice = p_brokingitemprice, itemprice = p_itemprice, itemqty = p_itemqty, notes = p_notes, productid = p_productid, salesorderid = p_salesorderid
+    WHERE salesorderlineid = p_salesorderlineid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order line no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorderline_dutypaid(p_batchsize int DEFAULT NULL, p_itemlistprice numeric DEFAULT NULL, p_itemprice numeric DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_requestedqty numeric DEFAULT NULL, p_woocommerceid int DEFAULT NULL, p_dispatchrotationno varchar DEFAULT NULL, p_relatedpurchaseorderlineid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderlineid, 0) = 0 THEN
+    INSERT INTO salesorderline (batchsize, itemlistprice, itemprice, itemqty, notes, productid, salesorderid, requestedqty, woocommerceid, dispatchrotationno, relatedpurchaseorderlineid)
+    VALUES (p_batchsize, p_itemlistprice, p_itemprice, p_itemqty, p_notes, p_productid, p_salesorderid, p_requestedqty, p_woocommerceid, p_dispatchrotationno, p_relatedpurchaseorderlineid) RETURNING salesorderlineid INTO p_salesorderlineid;
+  ELSE
+    UPDATE salesorderline SET batchsize = p_batchsize, itemlistprice = p_itemlistprice, itemprice = p_itemprice, itemqty = p_itemqty, notes = p_notes, productid = p_productid, salesorderid = p_salesorderid, requestedqty = p_requestedqty, woocommerceid = p_woocommerceid, dispatchrotationno = p_dispatchrotationno, relatedpurchaseorderlineid = p_relatedpurchaseorderlineid
+    WHERE salesorderlineid = p_salesorderlineid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order line no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorderline_giftvoucher(p_itemprice numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_woocommercevoucherno varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderlineid, 0) = 0 THEN
+    INSERT INTO salesorderline (itemprice, notes, salesorderid, woocommercevoucherno)
+    VALUES (p_itemprice, p_notes, p_salesorderid, p_woocommercevoucherno) RETURNING salesorderlineid INTO p_salesorderlineid;
+  ELSE
+    UPDATE salesorderline SET itemprice = p_itemprice, notes = p_notes, salesorderid = p_salesorderid, woocommercevoucherno = p_woocommercevoucherno
+    WHERE salesorderlineid = p_salesorderlineid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The sales order line no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savestocklocation(p_locationid int DEFAULT NULL, INOUT p_stocklocationid int DEFAULT NULL, p_stocklocationname varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_stocklocationid, 0) = 0 THEN
+    INSERT INTO stocklocation (locationid, stocklocationname)
+    VALUES (p_locationid, p_stocklocationname) RETURNING stocklocationid INTO p_stocklocationid;
+  ELSE
+    UPDATE stocklocation SET locationid = p_locationid, stocklocationname = p_stocklocationname
+    WHERE stocklocationid = p_stocklocationid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The stock location no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savestocktake(p_locationid int DEFAULT NULL, INOUT p_stocktakeid int DEFAULT NULL, p_stocktaketypeid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_stocktakeid, 0) = 0 THEN
+    INSERT INTO stocktake (locationid, stocktaketypeid)
+    VALUES (p_locationid, p_stocktaketypeid) RETURNING stocktakeid INTO p_stocktakeid;
+  ELSE
+    UPDATE stocktake SET locationid = p_locationid, stocktaketypeid = p_stocktaketypeid
+    WHERE stocktakeid = p_stocktakeid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The stock take no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savestocktakeitem(p_actualitemqty numeric DEFAULT NULL, p_productid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL, INOUT p_stocktakeitemid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_stocktakeitemid, 0) = 0 THEN
+    INSERT INTO stocktakeitem (actualitemqty, productid, stocklocationid, stocktakeid)
+    VALUES (p_actualitemqty, p_productid, p_stocklocationid, p_stocktakeid) RETURNING stocktakeitemid INTO p_stocktakeitemid;
+  ELSE
+    UPDATE stocktakeitem SET actualitemqty = p_actualitemqty, productid = p_productid, stocklocationid = p_stocklocationid, stocktakeid = p_stocktakeid
+    WHERE stocktakeitemid = p_stocktakeitemid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The stocktake item no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savestocktarget(p_defaultstocklocationid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_maxqty numeric DEFAULT NULL, p_minqty numeric DEFAULT NULL, p_productid int DEFAULT NULL, INOUT p_stocktargetid int DEFAULT NULL, p_ismovestock boolean DEFAULT NULL, p_rowversionid bigint DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_stocktargetid, 0) = 0 THEN
+    INSERT INTO stocktarget (defaultstocklocationid, locationid, maxqty, minqty, productid, rowversionid)
+    VALUES (p_defaultstocklocationid, p_locationid, p_maxqty, p_minqty, p_productid, p_rowversionid) RETURNING stocktargetid INTO p_stocktargetid;
+  ELSE
+    UPDATE stocktarget SET defaultstocklocationid = p_defaultstocklocationid, locationid = p_locationid, maxqty = p_maxqty, minqty = p_minqty, productid = p_productid, rowversionid = p_rowversionid
+    WHERE stocktargetid = p_stocktargetid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The stock target no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplier(p_bankaccountno varchar DEFAULT NULL, p_bankaddress varchar DEFAULT NULL, p_bankname varchar DEFAULT NULL, p_banksortcode varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_currencyid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_mainaddressid int DEFAULT NULL, p_notes varchar DEFAULT NULL, p_operationcountryid int DEFAULT NULL, INOUT p_supplierid int DEFAULT NULL, p_suppliername varchar DEFAULT NULL, p_suppliershortname varchar DEFAULT NULL, p_suppliertypeid int DEFAULT NULL, p_vatcountryid int DEFAULT NULL, p_vatno varchar DEFAULT NULL, p_awrscode varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_supplierid, 0) = 0 THEN
+    INSERT INTO supplier (bankaccountno, bankaddress, bankname, banksortcode, clientid, currencyid, isactive, mainaddressid, notes, operationcountryid, suppliername, suppliershortname, suppliertypeid, vatcountryid, vatno, awrscode)
+    VALUES (p_bankaccountno, p_bankaddress, p_bankname, p_banksortcode, p_clientid, p_currencyid, p_isactive, p_mainaddressid, p_notes, p_operationcountryid, p_suppliername, p_suppliershortname, p_suppliertypeid, p_vatcountryid, p_vatno, p_awrscode) RETURNING supplierid INTO p_supplierid;
+  ELSE
+    UPDATE supplier SET bankaccountno = p_bankaccountno, bankaddress = p_bankaddress, bankname = p_bankname, banksortcode = p_banksortcode, clientid = p_clientid, currencyid = p_currencyid, isactive = p_isactive, mainaddressid = p_mainaddressid, notes = p_notes, operationcountryid = p_operationcountryid, suppliername = p_suppliername, suppliershortname = p_suppliershortname, suppliertypeid = p_suppliertypeid, vatcountryid = p_vatcountryid, vatno = p_vatno, awrscode = p_awrscode
+    WHERE supplierid = p_supplierid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplierinvoice(p_currencyid int DEFAULT NULL, p_invoicedate timestamp DEFAULT NULL, INOUT p_invoiceid int DEFAULT NULL, p_invoiceno varchar DEFAULT NULL, p_notes varchar DEFAULT NULL, p_supplierid int DEFAULT NULL, p_totalexcvat numeric DEFAULT NULL, p_totalincvat numeric DEFAULT NULL, p_totalvat numeric DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_invoiceid, 0) = 0 THEN
+    INSERT INTO supplierinvoice (currencyid, invoicedate, invoiceno, notes, supplierid, totalexcvat, totalincvat, totalvat)
+    VALUES (p_currencyid, p_invoicedate::date, p_invoiceno, p_notes, p_supplierid, p_totalexcvat, p_totalincvat, p_totalvat) RETURNING supplierinvoiceid INTO p_invoiceid;
+  ELSE
+    UPDATE supplierinvoice SET currencyid = p_currencyid, invoicedate = p_invoicedate::date, invoiceno = p_invoiceno, notes = p_notes, supplierid = p_supplierid, totalexcvat = p_totalexcvat, totalincvat = p_totalincvat, totalvat = p_totalvat
+    WHERE supplierinvoiceid = p_invoiceid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier invoice no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplierinvoicereconciliation(p_invoiceid int DEFAULT NULL, INOUT p_purchaseorderid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_purchaseorderid, 0) = 0 THEN
+    INSERT INTO supplierinvoicereconciliation (invoiceid)
+    VALUES (p_invoiceid) RETURNING supplierinvoicereconciliationid INTO p_purchaseorderid;
+  ELSE
+    UPDATE supplierinvoicereconciliation SET invoiceid = p_invoiceid
+    WHERE supplierinvoicereconciliationid = p_purchaseorderid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier invoice reconciliation no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplierprice(p_batchprice numeric DEFAULT NULL, p_batchsize int DEFAULT NULL, p_productid int DEFAULT NULL, INOUT p_supplierpriceid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_supplierpriceid, 0) = 0 THEN
+    INSERT INTO supplierprice (batchprice, batchsize, productid, supplierquoteid)
+    VALUES (p_batchprice, p_batchsize, p_productid, p_supplierquoteid) RETURNING supplierpriceid INTO p_supplierpriceid;
+  ELSE
+    UPDATE supplierprice SET batchprice = p_batchprice, batchsize = p_batchsize, productid = p_productid, supplierquoteid = p_supplierquoteid
+    WHERE supplierpriceid = p_supplierpriceid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier price no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplierprice_update(p_batchprice numeric DEFAULT NULL, p_batchsize int DEFAULT NULL, p_productid int DEFAULT NULL, INOUT p_supplierpriceid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_supplierpriceid, 0) = 0 THEN
+    INSERT INTO supplierprice (batchprice, batchsize, productid, supplierquoteid)
+    VALUES (p_batchprice, p_batchsize, p_productid, p_supplierquoteid) RETURNING supplierpriceid INTO p_supplierpriceid;
+  ELSE
+    UPDATE supplierprice SET batchprice = p_batchprice, batchsize = p_batchsize, productid = p_productid, supplierquoteid = p_supplierquoteid
+    WHERE supplierpriceid = p_supplierpriceid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier price no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplierpriceimport(p_batchprice numeric DEFAULT NULL, p_isvalid boolean DEFAULT NULL, INOUT p_supplierpriceid int DEFAULT NULL, p_errormessage varchar DEFAULT NULL, p_rowno int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_supplierpriceid, 0) = 0 THEN
+    INSERT INTO supplierpriceimport (batchprice, isvalid, errormessage, rowno)
+    VALUES (p_batchprice, p_isvalid, p_errormessage, p_rowno) RETURNING supplierpriceimportid INTO p_supplierpriceid;
+  ELSE
+    UPDATE supplierpriceimport SET batchprice = p_batchprice, isvalid = p_isvalid, errormessage = p_errormessage, rowno = p_rowno
+    WHERE supplierpriceimportid = p_supplierpriceid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier price import no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesupplierquote(p_isactive boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, INOUT p_supplierquoteid int DEFAULT NULL, p_supplierquotename varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_supplierquoteid, 0) = 0 THEN
+    INSERT INTO supplierquote (isactive, stocktypeid, supplierid, supplierquotename)
+    VALUES (p_isactive, p_stocktypeid, p_supplierid, p_supplierquotename) RETURNING supplierquoteid INTO p_supplierquoteid;
+  ELSE
+    UPDATE supplierquote SET isactive = p_isactive, stocktypeid = p_stocktypeid, supplierid = p_supplierid, supplierquotename = p_supplierquotename
+    WHERE supplierquoteid = p_supplierquoteid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier quote no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesuppliertype(INOUT p_suppliertypeid int DEFAULT NULL, p_suppliertypename varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_suppliertypeid, 0) = 0 THEN
+    INSERT INTO suppliertype (suppliertypename)
+    VALUES (p_suppliertypename) RETURNING suppliertypeid INTO p_suppliertypeid;
+  ELSE
+    UPDATE suppliertype SET suppliertypename = p_suppliertypename
+    WHERE suppliertypeid = p_suppliertypeid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier type no longer exists';
+    END IF;
+  END IF;
+END $$;

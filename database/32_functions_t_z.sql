@@ -1,0 +1,361 @@
+-- Get, Save and Delete procedures of the business entities T to Z (TillReconciliation, Title, Variety, VAT*, VoucherNo, WooCommerce*): Gets read the entity table
+-- with its look-ups, Saves insert when the key is empty and update otherwise, Deletes refuse rows in use.
+-- The Process procedures and the Gets that compute their columns are in 33_functions_process_p_z.sql.
+
+CREATE FUNCTION usp_deletetillreconciliation(p_tillreconciliationid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid;
+END $$;
+
+CREATE FUNCTION usp_deletevariety(p_varietyid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM productvariety WHERE varietyid = p_varietyid) THEN
+    RAISE EXCEPTION '*This variety is used by product variety records and cannot be deleted';
+  END IF;
+  DELETE FROM variety WHERE varietyid = p_varietyid;
+END $$;
+
+CREATE FUNCTION usp_deletevatrate(p_vatrateid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM vatrate WHERE vatrateid = p_vatrateid;
+END $$;
+
+CREATE FUNCTION usp_deletevattype(p_vattypeid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM product WHERE vattypeid = p_vattypeid) THEN
+    RAISE EXCEPTION '*This vattype is used by product records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM vatrate WHERE vattypeid = p_vattypeid) THEN
+    RAISE EXCEPTION '*This vattype is used by vatrate records and cannot be deleted';
+  END IF;
+  DELETE FROM vattype WHERE vattypeid = p_vattypeid;
+END $$;
+
+CREATE FUNCTION usp_gettillreconciliation(p_tillreconciliationid int DEFAULT NULL)
+RETURNS TABLE ("ADDEDDATETIME" timestamp, "CARDEXPECTEDBALANCE" numeric, "CARDRECEIPTS" numeric, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" numeric, "CASHACTUALBALANCE" numeric, "CASHBANKED" numeric, "CASHEXPECTEDBALANCE" numeric, "CASHFLOATBALANCE" numeric, "CASHFROMSAFE" numeric, "CASHOPENINGBALANCE" numeric, "CASHRECEIPTS" numeric, "CASHSPENT" numeric, "CASHTOSAFE" numeric, "CASHWRITEOFF" numeric, "CHEQUERECEIPTS" numeric, "CHEQUESACTUALBALANCE" numeric, "CHEQUESBANKED" numeric, "CHEQUESEXPECTEDBALANCE" numeric, "CHEQUESFLOATBALANCE" numeric, "CHEQUESOPENINGBALANCE" numeric, "CHEQUESWRITEOFF" numeric, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONNAME" varchar, "NOTES" varchar, "PREVDATETIME" timestamp, "SAFEFLOATBALANCE" numeric, "SAFEOPENINGBALANCE" numeric, "SUBTITLETEXT" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" numeric, "TOTALSALES" numeric, "VOUCHERSREDEEMED" numeric, "VOUCHERSSOLD" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::timestamp,
+    NULL::numeric,
+    NULL::numeric,
+    m.cardsactualbalance::numeric,
+    NULL::numeric,
+    m.cashactualbalance::numeric,
+    m.cashbanked::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.cashfromsafe::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.cashspent::numeric,
+    m.cashtosafe::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.chequesactualbalance::numeric,
+    m.chequesbanked::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    m.confirmedbyuid::int,
+    NULL::timestamp,
+    NULL::varchar,
+    m.notes::varchar,
+    NULL::timestamp,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::varchar,
+    m.tillreconciliationid::int,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric,
+    NULL::numeric
+  FROM tillreconciliation m
+  WHERE (p_tillreconciliationid IS NULL OR m.tillreconciliationid = p_tillreconciliationid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_gettillreconciliation_list(p_reconciliationdatefrom timestamp DEFAULT NULL, p_reconciliationdateto timestamp DEFAULT NULL, p_locationid int DEFAULT NULL)
+RETURNS TABLE ("ADDEDBYINITIALS" varchar, "ADDEDDATETIME" timestamp, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" varchar, "CASHBANKED" numeric, "CASHWRITEOFF" varchar, "CHEQUESBANKED" numeric, "CHEQUESWRITEOFF" varchar, "CONFIRMEDBYINITIALS" varchar, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONID" int, "LOCATIONNAME" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" varchar, "TOTALSALES" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar,
+    NULL::timestamp,
+    m.cardsactualbalance::numeric,
+    NULL::varchar,
+    m.cashbanked::numeric,
+    NULL::varchar,
+    m.chequesbanked::numeric,
+    NULL::varchar,
+    NULL::varchar,
+    m.confirmedbyuid::int,
+    NULL::timestamp,
+    NULL::int,
+    NULL::varchar,
+    m.tillreconciliationid::int,
+    NULL::varchar,
+    NULL::varchar
+  FROM tillreconciliation m
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getvariety(p_dbsearchtext varchar DEFAULT NULL)
+RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "INACTIVEPRODUCTCOUNT" int, "PARENTVARIETYID" int, "VARIETYID" int, "VARIETYNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int,
+    NULL::int,
+    m.parentvarietyid::int,
+    m.varietyid::int,
+    m.varietyname::varchar
+  FROM variety m
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.varietyname) ILIKE '%' || p_dbsearchtext || '%')
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getvatrate(p_iscurrent boolean DEFAULT NULL, p_vattypeid int DEFAULT NULL, p_isstandard boolean DEFAULT NULL)
+RETURNS TABLE ("DATEFROM" date, "DATETO" date, "ISCURRENT" boolean, "ISSTANDARD" boolean, "VATRATE" numeric, "VATRATEID" int, "VATTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT m.datefrom::date,
+    m.dateto::date,
+    false::boolean,
+    false::boolean,
+    m.vatrate::numeric,
+    m.vatrateid::int,
+    m.vattypeid::int
+  FROM vatrate m
+  WHERE (p_vattypeid IS NULL OR m.vattypeid = p_vattypeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getvoucherno(p_voucherno int DEFAULT NULL)
+RETURNS TABLE ("CLIENTNAME" varchar, "VALUEREMAINING" numeric, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "VOUCHERVALUE" numeric, "WOOCOMMERCEVOUCHERNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::numeric, NULL::int, NULL::varchar, NULL::numeric, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getvoucherno_list(p_clientid int DEFAULT NULL, p_hasvalueremaining boolean DEFAULT NULL, p_isdispatched boolean DEFAULT NULL, p_voucherno int DEFAULT NULL, p_woocommercevoucherno varchar DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "HASVALUEREMAINING" boolean, "ISDISPATCHED" boolean, "ORDERDATETIME" timestamp, "SALESORDERID" int, "TRAFFICLIGHTID" int, "VALUEREMAINING" numeric, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "VOUCHERVALUE" numeric, "WOOCOMMERCEVOUCHERNO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, NULL::varchar, false::boolean, false::boolean, NULL::timestamp, NULL::int, NULL::int, NULL::numeric, NULL::int, NULL::varchar, NULL::numeric, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getvoucherno_search(p_dbsearchtext varchar DEFAULT NULL)
+RETURNS TABLE ("CLIENTNAME" varchar, "VALUEREMAINING" numeric, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "VOUCHERVALUE" numeric, "WOOCOMMERCEVOUCHERNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::numeric, NULL::int, NULL::varchar, NULL::numeric, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_category(p_levelno int DEFAULT NULL)
+RETURNS TABLE ("CATEGORYID" int, "CATEGORYNAME" varchar, "ISADD" boolean, "ISUPDATE" boolean, "LEVELNO" int, "PARENTWOOCOMMERCECATEGORYID" int, "PREVCATEGORYNAME" varchar, "PREVPARENTWOOCOMMERCECATEGORYID" int, "WOOCOMMERCECATEGORYID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, NULL::varchar, false::boolean, false::boolean, NULL::int, NULL::int, NULL::varchar, NULL::int, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_product()
+RETURNS TABLE ("DESCRIPTION" varchar, "EXPORTPRODUCTID" int, "ISADD" boolean, "ISBONDED" boolean, "ISREMOVE" boolean, "ISUPDATE" boolean, "NAME" varchar, "PREVNAME" varchar, "PRODUCTID" int, "REGULARPRICE" numeric, "SHORTDESCRIPTION" varchar, "SKU" varchar, "STATUS" varchar, "STOCKQUANTITY" int, "TAXSTATUS" varchar, "WOOCOMMERCEPRODUCTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::int, false::boolean, false::boolean, false::boolean, false::boolean, NULL::varchar, NULL::varchar, NULL::int, NULL::numeric, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_productattribute(p_exportproductid int DEFAULT NULL)
+RETURNS TABLE ("ATTRIBUTENAME" varchar, "ATTRIBUTEVALUE" varchar, "EXPORTPRODUCTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::varchar, NULL::varchar, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_productbysku(p_sku varchar DEFAULT NULL)
+RETURNS TABLE ("CASESIZE" int, "ISBONDED" boolean, "ISDUTYPAID" boolean, "PRODUCTID" int, "SKU" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, false::boolean, false::boolean, NULL::int, NULL::varchar
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_productcategory(p_exportproductid int DEFAULT NULL)
+RETURNS TABLE ("EXPORTPRODUCTID" int, "WOOCOMMERCECATEGORYID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_producttag(p_exportproductid int DEFAULT NULL)
+RETURNS TABLE ("EXPORTPRODUCTID" int, "WOOCOMMERCETAGID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceexport_tag()
+RETURNS TABLE ("ISADD" boolean, "ISUPDATE" boolean, "PREVTAGNAME" varchar, "TAGID" int, "TAGNAME" varchar, "WOOCOMMERCETAGID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT false::boolean,
+    false::boolean,
+    NULL::varchar,
+    NULL::int,
+    NULL::varchar,
+    NULL::int
+  FROM woocommerceexport_tag m
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getwoocommerceimport_log(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_iscurrenterror boolean DEFAULT NULL, p_salesorderwoocommerceno int DEFAULT NULL)
+RETURNS TABLE ("CANADDSALESORDER" boolean, "CANRETRY" boolean, "CLIENTID" int, "CLIENTNAME" varchar, "DISPATCHLOCATIONID" int, "ERRORMESSAGE" varchar, "HASCLIENT" boolean, "HASERROR" boolean, "HASSALESORDER" boolean, "IMPORTDATETIME" timestamp, "ISCLIENTRECEIPTSUCCESS" boolean, "ISCLIENTSUCCESS" boolean, "ISCURRENTERROR" boolean, "ISINVOICECONTACTSUCCESS" boolean, "ISRETRY" boolean, "ISSALESORDERSUCCESS" boolean, "LOGID" int, "ORDERSTATUSNAME" varchar, "SALELOCATIONID" int, "SALESORDERID" int, "SALESORDERLINETEXT" varchar, "SALESORDERNO" int, "SALESORDERWOOCOMMERCEID" int, "SALESORDERWOOCOMMERCENO" int, "STOCKTYPENAME" varchar, "TRAFFICLIGHTID" int, "WOOCOMMERCECREATEDDATETIME" timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT false::boolean,
+    false::boolean,
+    NULL::int,
+    NULL::varchar,
+    NULL::int,
+    NULL::varchar,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    NULL::timestamp,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    false::boolean,
+    NULL::int,
+    NULL::varchar,
+    NULL::int,
+    NULL::int,
+    NULL::varchar,
+    NULL::int,
+    NULL::int,
+    NULL::int,
+    NULL::varchar,
+    NULL::int,
+    NULL::timestamp
+  FROM woocommerceimport_log m
+  WHERE (p_datefrom IS NULL OR m.addeddatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m.addeddatetime < p_dateto::date + 1)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getwoocommerceimport_loglist()
+RETURNS TABLE ("SALESORDERWOOCOMMERCEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_getwoocommerceimport_logretrylist(p_salesorderwoocommerceid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "INVOICECONTACTID" int, "ISCLIENTRECEIPTSUCCESS" boolean, "ISCLIENTSUCCESS" boolean, "ISINVOICECONTACTSUCCESS" boolean, "ISSALESORDERLINESUCCESS" boolean, "ISSALESORDERSUCCESS" boolean, "SALESORDERID" int, "SALESORDERWOOCOMMERCEID" int, "WOOCOMMERCELINEITEMCOUNT" int)
+LANGUAGE sql STABLE AS $$
+  SELECT NULL::int, NULL::int, false::boolean, false::boolean, false::boolean, false::boolean, false::boolean, NULL::int, NULL::int, NULL::int
+  WHERE false
+$$;
+
+CREATE FUNCTION usp_savetillreconciliation(p_cardsactualbalance numeric DEFAULT NULL, p_cashactualbalance numeric DEFAULT NULL, p_cashbanked numeric DEFAULT NULL, p_cashfromsafe numeric DEFAULT NULL, p_cashspent numeric DEFAULT NULL, p_cashtosafe numeric DEFAULT NULL, p_chequesactualbalance numeric DEFAULT NULL, p_chequesbanked numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_tillreconciliationid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_tillreconciliationid, 0) = 0 THEN
+    INSERT INTO tillreconciliation (cardsactualbalance, cashactualbalance, cashbanked, cashfromsafe, cashspent, cashtosafe, chequesactualbalance, chequesbanked, notes)
+    VALUES (p_cardsactualbalance, p_cashactualbalance, p_cashbanked, p_cashfromsafe, p_cashspent, p_cashtosafe, p_chequesactualbalance, p_chequesbanked, p_notes) RETURNING tillreconciliationid INTO p_tillreconciliationid;
+  ELSE
+    UPDATE tillreconciliation SET cardsactualbalance = p_cardsactualbalance, cashactualbalance = p_cashactualbalance, cashbanked = p_cashbanked, cashfromsafe = p_cashfromsafe, cashspent = p_cashspent, cashtosafe = p_cashtosafe, chequesactualbalance = p_chequesactualbalance, chequesbanked = p_chequesbanked, notes = p_notes
+    WHERE tillreconciliationid = p_tillreconciliationid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The till reconciliation no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savevariety(p_parentvarietyid int DEFAULT NULL, INOUT p_varietyid int DEFAULT NULL, p_varietyname varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_varietyid, 0) = 0 THEN
+    INSERT INTO variety (parentvarietyid, varietyname)
+    VALUES (p_parentvarietyid, p_varietyname) RETURNING varietyid INTO p_varietyid;
+  ELSE
+    UPDATE variety SET parentvarietyid = p_parentvarietyid, varietyname = p_varietyname
+    WHERE varietyid = p_varietyid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The variety no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savevatrate(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_vatrate numeric DEFAULT NULL, INOUT p_vatrateid int DEFAULT NULL, p_vattypeid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_vatrateid, 0) = 0 THEN
+    INSERT INTO vatrate (datefrom, dateto, vatrate, vattypeid)
+    VALUES (p_datefrom::date, p_dateto::date, p_vatrate, p_vattypeid) RETURNING vatrateid INTO p_vatrateid;
+  ELSE
+    UPDATE vatrate SET datefrom = p_datefrom::date, dateto = p_dateto::date, vatrate = p_vatrate, vattypeid = p_vattypeid
+    WHERE vatrateid = p_vatrateid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The vatrate no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savevattype(p_sortorder int DEFAULT NULL, INOUT p_vattypeid int DEFAULT NULL, p_vattypename varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_vattypeid, 0) = 0 THEN
+    INSERT INTO vattype (sortorder, vattypename)
+    VALUES (p_sortorder, p_vattypename) RETURNING vattypeid INTO p_vattypeid;
+  ELSE
+    UPDATE vattype SET sortorder = p_sortorder, vattypename = p_vattypename
+    WHERE vattypeid = p_vattypeid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The vattype no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savewoocommerceimport_category(p_categoryname varchar DEFAULT NULL, p_parentwoocommercecategoryid int DEFAULT NULL, INOUT p_woocommercecategoryid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_woocommercecategoryid, 0) = 0 THEN
+    INSERT INTO woocommerceimport_category (categoryname, parentwoocommercecategoryid)
+    VALUES (p_categoryname, p_parentwoocommercecategoryid) RETURNING woocommerceimport_categoryid INTO p_woocommercecategoryid;
+  ELSE
+    UPDATE woocommerceimport_category SET categoryname = p_categoryname, parentwoocommercecategoryid = p_parentwoocommercecategoryid
+    WHERE woocommerceimport_categoryid = p_woocommercecategoryid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The woo commerce import no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savewoocommerceimport_product(p_name varchar DEFAULT NULL, p_producttext varchar DEFAULT NULL, p_sku varchar DEFAULT NULL, p_status varchar DEFAULT NULL, p_type varchar DEFAULT NULL, INOUT p_woocommerceproductid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_woocommerceproductid, 0) = 0 THEN
+    INSERT INTO woocommerceimport_product (name, producttext, sku, status, type)
+    VALUES (p_name, p_producttext, p_sku, p_status, p_type) RETURNING woocommerceimport_productid INTO p_woocommerceproductid;
+  ELSE
+    UPDATE woocommerceimport_product SET name = p_name, producttext = p_producttext, sku = p_sku, status = p_status, type = p_type
+    WHERE woocommerceimport_productid = p_woocommerceproductid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The woo commerce import no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savewoocommerceimport_tag(p_tagname varchar DEFAULT NULL, INOUT p_woocommercetagid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_woocommercetagid, 0) = 0 THEN
+    INSERT INTO woocommerceimport_tag (tagname)
+    VALUES (p_tagname) RETURNING woocommerceimport_tagid INTO p_woocommercetagid;
+  ELSE
+    UPDATE woocommerceimport_tag SET tagname = p_tagname
+    WHERE woocommerceimport_tagid = p_woocommercetagid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The woo commerce import no longer exists';
+    END IF;
+  END IF;
+END $$;
