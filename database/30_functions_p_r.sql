@@ -320,15 +320,15 @@ END $$;
 CREATE FUNCTION usp_getpicklist(p_picklistid int DEFAULT NULL)
 RETURNS TABLE ("CONFIRMEDDATETIME" timestamp, "FROMLOCATIONID" int, "ISFROMLOCATIONUNIT" boolean, "ISTOLOCATIONUNIT" boolean, "ISUNCONFIRMED" boolean, "NOTES" varchar, "PICKLISTID" int, "STOCKTYPEID" int, "SUBTITLETEXT" varchar, "TOLOCATIONID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::timestamp,
+  SELECT m.confirmeddatetime::timestamp,
     m.fromlocationid::int,
     false::boolean,
     false::boolean,
-    false::boolean,
+    coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.notes::varchar,
     m.picklistid::int,
     m.stocktypeid::int,
-    NULL::varchar,
+    ('PL' || m.picklistid)::varchar,
     m.tolocationid::int
   FROM picklist m
   WHERE (p_picklistid IS NULL OR m.picklistid = p_picklistid)
@@ -338,23 +338,27 @@ $$;
 CREATE FUNCTION usp_getpicklist_list(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_fromlocationid int DEFAULT NULL, p_isunconfirmed boolean DEFAULT NULL, p_picklistref varchar DEFAULT NULL, p_tolocationid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDDATETIME" timestamp, "CONFIRMEDBYUSERDISPLAYNAME" varchar, "CONFIRMEDDATETIME" timestamp, "FROMLOCATIONID" int, "FROMLOCATIONNAME" varchar, "ISUNCONFIRMED" boolean, "NOTES" varchar, "PICKLISTID" int, "PICKLISTREF" varchar, "SHORTNOTES" varchar, "TOLOCATIONID" int, "TOLOCATIONNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::timestamp,
-    NULL::varchar,
-    NULL::timestamp,
+  SELECT m.addeddatetime::timestamp,
+    ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
+    m.confirmeddatetime::timestamp,
     m.fromlocationid::int,
     m_fromlocationid.locationname::varchar,
-    false::boolean,
+    coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.notes::varchar,
     m.picklistid::int,
-    NULL::varchar,
-    NULL::varchar,
+    ('PL' || m.picklistid)::varchar,
+    (left(m.notes, 50))::varchar,
     m.tolocationid::int,
     m_tolocationid.locationname::varchar,
-    NULL::int
+    (CASE WHEN m.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
   FROM picklist m
   LEFT JOIN location m_fromlocationid ON m_fromlocationid.locationid = m.fromlocationid
   LEFT JOIN location m_tolocationid ON m_tolocationid.locationid = m.tolocationid
-  WHERE (p_fromlocationid IS NULL OR m.fromlocationid = p_fromlocationid)
+  WHERE (p_datefrom IS NULL OR m.addeddatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m.addeddatetime < p_dateto::date + 1)
+    AND (p_fromlocationid IS NULL OR m.fromlocationid = p_fromlocationid)
+    AND (NOT coalesce(p_isunconfirmed, false) OR coalesce((m.confirmeddatetime IS NULL), false))
+    AND (p_picklistref IS NULL OR ('PL' || m.picklistid) = p_picklistref)
     AND (p_tolocationid IS NULL OR m.tolocationid = p_tolocationid)
   ORDER BY 1
 $$;
@@ -367,7 +371,7 @@ LANGUAGE sql STABLE AS $$
     NULL::varchar,
     NULL::varchar,
     NULL::numeric,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m_productid.productid AND cs.stockqty > 0)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     false::boolean,
@@ -379,7 +383,7 @@ LANGUAGE sql STABLE AS $$
     m.picklistid::int,
     m.picklistitemid::int,
     m.productcategoryid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.productsubcategoryid::int,
     m.producttypeid::int,
@@ -391,7 +395,9 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN productcategory m_productcategoryid ON m_productcategoryid.productcategoryid = m.productcategoryid
   LEFT JOIN producttype m_productcategoryid_producttypeid ON m_productcategoryid_producttypeid.producttypeid = m_productcategoryid.producttypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  WHERE (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m_productid.productid AND cs.stockqty > 0)), false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
@@ -443,10 +449,10 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.allowsplitcasetransfer, false)::boolean,
     m.barcodecaseno::varchar,
     m.barcodeno::varchar,
-    NULL::numeric,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.bondedproductpriceid))::numeric,
     m.bondedproductpriceid::int,
     coalesce(m.canbebottled, false)::boolean,
-    NULL::int,
+    ((SELECT count(*) FROM clientprice cp WHERE cp.productid = m.productid))::int,
     m.colourid::int,
     m.deliveryleadtimedays::int,
     NULL::numeric,
@@ -469,7 +475,7 @@ LANGUAGE sql STABLE AS $$
     false::boolean,
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
-    NULL::numeric,
+    m.itemcostprice::numeric,
     NULL::numeric,
     NULL::varchar,
     m.longtastingnote::varchar,
@@ -477,11 +483,11 @@ LANGUAGE sql STABLE AS $$
     NULL::varchar,
     m.productcategoryid::int,
     m.productcode::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     NULL::int,
     m.productname::varchar,
-    ('' || m.productid)::varchar,
+    (m.productcode)::varchar,
     m.productstrength::numeric,
     m.productsubcategoryid::int,
     m.producttypeid::int,
@@ -489,14 +495,14 @@ LANGUAGE sql STABLE AS $$
     m.productvolume::numeric,
     m.productweight::numeric,
     m.regionid::int,
-    NULL::numeric,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
     m.retailproductpriceid::int,
     NULL::numeric,
     m.shorttastingnote::varchar,
     NULL::varchar,
     m.supplierpriceid::int,
-    NULL::numeric,
-    NULL::numeric,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid))::numeric,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.tradeproductpriceid))::numeric,
     m.tradeproductpriceid::int,
     m.vattypeid::int,
     m.vintage::int
@@ -521,10 +527,10 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.issparkling, false)::boolean,
     coalesce(m.isvegan, false)::boolean,
     coalesce(m.isvegetarian, false)::boolean,
-    NULL::numeric,
+    m.itemcostprice::numeric,
     m.producerid::int,
     m.productcategoryid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.productsubcategoryid::int,
     m.producttypeid::int,
@@ -550,7 +556,7 @@ RETURNS TABLE ("CLIENTID" int, "ISACTIVE" boolean, "PRODUCTFULLNAME" varchar, "P
 LANGUAGE sql STABLE AS $$
   SELECT m_supplierpriceid_supplierid.clientid::int,
     coalesce(m.isactive, false)::boolean,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
@@ -563,7 +569,7 @@ $$;
 CREATE FUNCTION usp_getproduct_bysalesorder(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
 RETURNS TABLE ("PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESORDERID" int, "SALESORDERLINEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
+  SELECT (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     NULL::int,
     NULL::int
@@ -576,7 +582,7 @@ RETURNS TABLE ("COLOURID" int, "EXCISECODEID" int, "HASSTOCK" boolean, "ISACTIVE
 LANGUAGE sql STABLE AS $$
   SELECT m.colourid::int,
     NULL::int,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
     false::boolean,
@@ -596,9 +602,9 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebifstock, false)::boolean,
     m.producerid::int,
     m.productcategoryid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    ('' || m.productid)::varchar,
+    (m.productcode)::varchar,
     m.productsubcategoryid::int,
     NULL::int,
     m.producttypeid::int,
@@ -608,8 +614,11 @@ LANGUAGE sql STABLE AS $$
     m.vintage::int
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
+    AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
@@ -675,7 +684,7 @@ LANGUAGE sql STABLE AS $$
     false::boolean,
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
-    NULL::numeric,
+    m.itemcostprice::numeric,
     NULL::numeric,
     NULL::numeric,
     m.producerid::int,
@@ -684,7 +693,7 @@ LANGUAGE sql STABLE AS $$
     m_productcategoryid.productcategoryname::varchar,
     m.productid::int,
     m.productname::varchar,
-    ('' || m.productid)::varchar,
+    (m.productcode)::varchar,
     m.productstrength::numeric,
     m.productsubcategoryid::int,
     m_productsubcategoryid.productsubcategoryname::varchar,
@@ -693,7 +702,7 @@ LANGUAGE sql STABLE AS $$
     m_productcategoryid_producttypeid.producttypename::varchar,
     NULL::int,
     m_regionid.regionname::varchar,
-    NULL::numeric,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
     NULL::int,
     m_supplierpriceid.supplierid::int,
     m.vintage::int
@@ -705,7 +714,9 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN productsubcategory m_productsubcategoryid ON m_productsubcategoryid.productsubcategoryid = m.productsubcategoryid
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
@@ -745,10 +756,10 @@ LANGUAGE sql STABLE AS $$
     m.producerid::int,
     m_producerid.producername::varchar,
     m.productcategoryid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.productname::varchar,
-    ('' || m.productid)::varchar,
+    (m.productcode)::varchar,
     m.productstrength::numeric,
     m.productsubcategoryid::int,
     NULL::int,
@@ -761,7 +772,9 @@ LANGUAGE sql STABLE AS $$
   FROM product m
   LEFT JOIN producer m_producerid ON m_producerid.producerid = m.producerid
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
+  LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_vintage IS NULL OR m.vintage = p_vintage)
@@ -788,7 +801,7 @@ LANGUAGE sql STABLE AS $$
   SELECT false::boolean,
     coalesce(m.isactive, false)::boolean,
     false::boolean,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.producttypeid::int,
     m_supplierpriceid.supplierid::int
@@ -827,13 +840,14 @@ LANGUAGE sql STABLE AS $$
   SELECT m.clienttypeid::int,
     m_clienttypeid.clienttypename::varchar,
     m.itemprice::numeric,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.productpriceid::int,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar
   FROM productprice m
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_productpriceid IS NULL OR m.productpriceid = p_productpriceid)
   ORDER BY 1
@@ -844,8 +858,8 @@ RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ITEMCOSTPRICE"
 LANGUAGE sql STABLE AS $$
   SELECT m_clienttypeid.clienttypename::varchar,
     NULL::varchar,
-    NULL::numeric,
-    NULL::varchar,
+    m_productid.itemcostprice::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productpriceid::int,
     m_productid_producttypeid.producttypename::varchar,
     NULL::int,
@@ -876,7 +890,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isvegan, false)::boolean,
     coalesce(m_productid.isvegetarian, false)::boolean,
     coalesce(m_productid.isvindies, false)::boolean,
-    NULL::numeric,
+    m_productid.itemcostprice::numeric,
     m.itemprice::numeric,
     NULL::numeric,
     NULL::numeric,
@@ -885,7 +899,7 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     m_productid.producerid::int,
     m_productid.productcategoryid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.productpriceid::int,
     m_productid.productstrength::numeric,
@@ -902,7 +916,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  WHERE (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
@@ -927,9 +942,9 @@ LANGUAGE sql STABLE AS $$
   SELECT m_clienttypeid.clienttypename::varchar,
     NULL::varchar,
     false::boolean,
-    NULL::numeric,
+    m_productid.itemcostprice::numeric,
     m.itemprice::numeric,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productpriceid::int,
     m_productid_producttypeid.producttypename::varchar,
     NULL::int,
@@ -1039,65 +1054,65 @@ CREATE FUNCTION usp_getpurchaseorder(p_purchaseorderid int DEFAULT NULL)
 RETURNS TABLE ("ADMINNOTE" varchar, "CONFIRMEDDATETIME" timestamp, "COUNTDELIVERYORDERLINE" int, "CREDITEXCVAT" numeric, "CURRENCYCODE" varchar, "CURRENCYID" int, "DELIVERYEXCVAT" numeric, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DUTYONLYPURCHASEORDERID" int, "DUTYONLYPURCHASEORDERNO" int, "DUTYONLYSUPPLIERID" int, "EXCHANGERATE" numeric, "GOODSEXCVAT" numeric, "HASLINEITEMS" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "INBONDDELIVERY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDELIVERED" boolean, "ISDRAFT" boolean, "ISNOTPENDING" boolean, "ISPENDING" boolean, "LASTDELIVERYDATETIME" timestamp, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "PURCHASEBYUID" int, "PURCHASEBYUSERDISPLAYNAME" varchar, "PURCHASEBYUSERINITIALS" varchar, "PURCHASEORDERCREDITLINECOUNT" int, "PURCHASEORDERDELIVERYADDRESSTEXT" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINECOUNT" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "PURCHASEORDERTOADDRESSTEXT" varchar, "REDSEXCVAT" numeric, "RELATEDBONDEDPICKLISTREF" varchar, "RELATEDPICKLISTID" int, "RELATEDSALESORDERID" int, "RELATEDSALESORDERNO" int, "SCHEDULEDDELIVERYDATE" date, "SENTDATETIME" timestamp, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "SUPPLIERCONTACTEMAIL" varchar, "SUPPLIERID" int, "SUPPLIERINVOICERECONCILIATIONCOUNT" int, "SUPPLIERNAME" varchar, "SUPPLIERNOTE" varchar, "TOTALCASEEQUIVALENTS" numeric, "TOTALCASES" numeric, "TOTALDELIVERYORDERLINE" varchar, "TOTALEXCVAT" numeric, "TOTALINCCREDITEXCVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.adminnote::varchar,
-    NULL::timestamp,
+    m.confirmeddatetime::timestamp,
     NULL::int,
-    NULL::numeric,
+    m.creditexcvat::numeric,
     m_currencyid.currencycode::varchar,
     m.currencyid::int,
-    NULL::numeric,
+    m.deliveryexcvat::numeric,
     m.deliverylocationid::int,
     m_deliverylocationid.locationname::varchar,
     m.dutyonlypurchaseorderid::int,
-    m.dutyonlypurchaseorderid::int,
+    (m.dutyonlypurchaseorderid)::int,
     m.dutyonlysupplierid::int,
     m.exchangerate::numeric,
-    NULL::numeric,
-    false::boolean,
+    m.goodsexcvat::numeric,
+    coalesce((EXISTS (SELECT 1 FROM purchaseorderline l WHERE l.purchaseorderid = m.purchaseorderid)), false)::boolean,
     false::boolean,
     coalesce(m.inbonddelivery, false)::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    NULL::timestamp,
-    NULL::timestamp,
+    coalesce((m.orderstatusid = 8), false)::boolean,
+    coalesce((m.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
+    coalesce((m.orderstatusid IN (6, 7, 10)), false)::boolean,
+    coalesce((m.orderstatusid = 1), false)::boolean,
+    coalesce((m.orderstatusid <> 11), false)::boolean,
+    coalesce((m.orderstatusid = 11), false)::boolean,
+    m.lastdeliverydatetime::timestamp,
+    m.orderdatetime::timestamp,
     m.orderstatusid::int,
-    NULL::varchar,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchasebyuid::int,
     m_purchasebyuid.displayname::varchar,
     m_purchasebyuid.userinitials::varchar,
     NULL::int,
     NULL::varchar,
     m.purchaseorderid::int,
-    NULL::int,
-    m.purchaseorderid::int,
+    m.purchaseorderlinecount::int,
+    (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
     NULL::varchar,
-    NULL::numeric,
+    m.redsexcvat::numeric,
     NULL::varchar,
     m.relatedpicklistid::int,
     m.relatedsalesorderid::int,
-    m.relatedsalesorderid::int,
+    (m.relatedsalesorderid)::int,
     m.scheduleddeliverydate::date,
-    NULL::timestamp,
+    m.sentdatetime::timestamp,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
-    NULL::varchar,
+    ('PO' || m.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m.supplierid), ''))::varchar,
     NULL::varchar,
     m.supplierid::int,
     NULL::int,
     m_supplierid.suppliername::varchar,
     m.suppliernote::varchar,
-    NULL::numeric,
-    NULL::numeric,
+    m.totalcaseequivalents::numeric,
+    m.totalcases::numeric,
     NULL::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::int
+    m.totalexcvat::numeric,
+    m.totalinccreditexcvat::numeric,
+    m.totalvolume::numeric,
+    m.totalweight::numeric,
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
@@ -1112,17 +1127,20 @@ CREATE FUNCTION usp_getpurchaseorder_deliverycheckinlist(p_deliveryfromdate time
 RETURNS TABLE ("DELIVERYLOCATIONID" int, "ORDERSTATUSNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "SCHEDULEDDELIVERYDATE" date, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.deliverylocationid::int,
-    NULL::varchar,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     coalesce(m.purchaseorderid, 0)::int,
-    m.purchaseorderid::int,
+    (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
     m.scheduleddeliverydate::date,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    NULL::int
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
+  WHERE (p_deliveryfromdate IS NULL OR m.orderdatetime >= p_deliveryfromdate::date)
+    AND (p_deliverytodate IS NULL OR m.orderdatetime < p_deliverytodate::date + 1)
+    AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
+    AND (p_purchaseorderno IS NULL OR (m.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
 $$;
@@ -1130,28 +1148,30 @@ $$;
 CREATE FUNCTION usp_getpurchaseorder_grnianalysislist(p_currencyid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL)
 RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CURRENCYID" int, "GRNIVALUE" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALINCCREDITEXCVAT" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
+  SELECT m_addedbyuid.displayname::varchar,
     m.currencyid::int,
     NULL::numeric,
-    NULL::timestamp,
-    NULL::varchar,
+    m.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
     ('PO' || m.purchaseorderid)::varchar,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    NULL::numeric,
-    NULL::int
+    m.totalinccreditexcvat::numeric,
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN dbuser m_addedbyuid ON m_addedbyuid.dbuserid = m.addedbyuid
   WHERE (p_currencyid IS NULL OR m.currencyid = p_currencyid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
   ORDER BY 1
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_list(p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_currencyid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_purchasebyuid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_relatedsalesorderno int DEFAULT NULL, p_relatedpurchaseorderno int DEFAULT NULL, p_relatedpurchaseorderlineid int DEFAULT NULL, p_filterstocktypeid int DEFAULT NULL, p_isdeliverycheckin boolean DEFAULT NULL)
 RETURNS TABLE ("CONFIRMEDDATETIME" timestamp, "CURRENCYCODE" varchar, "CURRENCYID" int, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "FILTERORDERSTATUSID" int, "FILTERSTOCKTYPEID" int, "ISDELIVERYCHECKIN" boolean, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PURCHASEBYUID" int, "PURCHASEBYUSERINITIALS" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "RELATEDPURCHASEORDERLINEID" int, "RELATEDPURCHASEORDERNO" int, "RELATEDSALESORDERNO" int, "SCHEDULEDDELIVERYDATE" date, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALINCCREDITEXCVAT" numeric, "TOTALUNALLOCATEDAMT" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::timestamp,
+  SELECT m.confirmeddatetime::timestamp,
     m_currencyid.currencycode::varchar,
     m.currencyid::int,
     m.deliverylocationid::int,
@@ -1159,35 +1179,41 @@ LANGUAGE sql STABLE AS $$
     m.orderstatusid::int,
     m.stocktypeid::int,
     false::boolean,
-    NULL::timestamp,
-    NULL::varchar,
+    m.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchasebyuid::int,
     m_purchasebyuid.userinitials::varchar,
     m.purchaseorderid::int,
-    m.purchaseorderid::int,
+    (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
     NULL::int,
     NULL::int,
-    m.relatedsalesorderid::int,
+    (m.relatedsalesorderid)::int,
     m.scheduleddeliverydate::date,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
+    m.totalinccreditexcvat::numeric,
     NULL::numeric,
-    NULL::numeric,
-    NULL::int
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
   LEFT JOIN dbuser m_purchasebyuid ON m_purchasebyuid.dbuserid = m.purchasebyuid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_currencyid IS NULL OR m.currencyid = p_currencyid)
+  WHERE (p_deliveryfromdate IS NULL OR m.orderdatetime >= p_deliveryfromdate::date)
+    AND (p_deliverytodate IS NULL OR m.orderdatetime < p_deliverytodate::date + 1)
+    AND (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
+    AND (p_ordertodate IS NULL OR m.orderdatetime < p_ordertodate::date + 1)
+    AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchasebyuid IS NULL OR m.purchasebyuid = p_purchasebyuid)
+    AND (p_purchaseorderno IS NULL OR (m.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
+    AND (p_relatedsalesorderno IS NULL OR (m.relatedsalesorderid) = p_relatedsalesorderno)
     AND (p_filterstocktypeid IS NULL OR m.stocktypeid = p_filterstocktypeid)
   ORDER BY 1
 $$;
@@ -1208,18 +1234,20 @@ CREATE FUNCTION usp_getpurchaseorder_search(p_dbsearchtext varchar DEFAULT NULL,
 RETURNS TABLE ("CURRENCYCODE" varchar, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
-    NULL::timestamp,
+    m.orderdatetime::timestamp,
     m.purchaseorderid::int,
     ('PO' || m.purchaseorderid)::varchar,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    NULL::numeric
+    m.totalexcvat::numeric
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
+  LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
 $$;
@@ -1228,19 +1256,22 @@ CREATE FUNCTION usp_getpurchaseorder_stockreturnlist(p_orderfromdate timestamp D
 RETURNS TABLE ("DELIVERYLOCATIONID" int, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.deliverylocationid::int,
-    NULL::timestamp,
-    NULL::varchar,
+    m.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
-    m.purchaseorderid::int,
+    (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    NULL::int
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
+  WHERE (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
+    AND (p_ordertodate IS NULL OR m.orderdatetime < p_ordertodate::date + 1)
+    AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
+    AND (p_purchaseorderno IS NULL OR (m.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
 $$;
@@ -1250,13 +1281,13 @@ RETURNS TABLE ("CURRENCYCODE" varchar, "ISSELECTED" boolean, "ORDERDATETIME" tim
 LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
     false::boolean,
-    NULL::timestamp,
-    NULL::varchar,
+    m.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
-    m.purchaseorderid::int,
+    (m.purchaseorderid)::int,
     m.supplierid::int,
     NULL::numeric,
-    NULL::numeric,
+    m.totalinccreditexcvat::numeric,
     NULL::numeric
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
@@ -1274,7 +1305,7 @@ LANGUAGE sql STABLE AS $$
     m.credittypeid::int,
     m_credittypeid.credittypename::varchar,
     m_purchaseorderid_currencyid.currencycode::varchar,
-    false::boolean,
+    coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
     coalesce(m_productid.ispending, false)::boolean,
     m.notes::varchar,
     NULL::timestamp,
@@ -1283,10 +1314,10 @@ LANGUAGE sql STABLE AS $$
     m.purchaseordercreditlineid::int,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
+    ('PO' || m_purchaseorderlineid.purchaseorderid || '/' || m_purchaseorderlineid.purchaseorderlineid)::varchar,
     NULL::varchar,
     m.stocktypeid::int,
-    NULL::varchar,
+    ('PO' || m_purchaseorderid.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m_purchaseorderid.supplierid), ''))::varchar,
     m.supplierid::int,
     m_purchaseorderid_supplierid.suppliername::varchar
   FROM purchaseordercreditline m
@@ -1295,6 +1326,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
+  LEFT JOIN purchaseorderline m_purchaseorderlineid ON m_purchaseorderlineid.purchaseorderlineid = m.purchaseorderlineid
   WHERE (p_purchaseordercreditlineid IS NULL OR m.purchaseordercreditlineid = p_purchaseordercreditlineid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
@@ -1304,43 +1336,43 @@ CREATE FUNCTION usp_getpurchaseorderline(p_purchaseorderlineid int DEFAULT NULL)
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int, "BONDEDSTOCKSUBTITLETEXT" varchar, "CURRENCYCODE" varchar, "DEFAULTDELIVERYSTOCKLOCATIONID" int, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYQTY" numeric, "DELIVERYROTATIONNO" varchar, "EXTRAQTY" numeric, "INBONDDELIVERY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDELIVERED" boolean, "ISDUTYPAID" boolean, "ISPENDING" boolean, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "NOTES" varchar, "ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "STOCKTARGETID" int, "STOCKTARGETMAXQTY" numeric, "STOCKTARGETMINQTY" numeric, "STOCKTARGETROWVERSIONID" bigint, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERQUOTEID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    NULL::numeric,
+    (m.itemqty / nullif(m.batchsize, 0))::numeric,
     m.batchsize::int,
     NULL::varchar,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m.defaultdeliverystocklocationid::int,
     m.deliverylocationid::int,
     m_deliverylocationid.locationname::varchar,
-    NULL::numeric,
+    m.deliveryqty::numeric,
     m.deliveryrotationno::varchar,
-    NULL::numeric,
+    (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
     coalesce(m_purchaseorderid.inbonddelivery, false)::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((m_purchaseorderid.orderstatusid = 8), false)::boolean,
+    coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
+    coalesce((m_purchaseorderid.orderstatusid IN (6, 7, 10)), false)::boolean,
     coalesce(m.isdutypaid, false)::boolean,
     coalesce(m_productid.ispending, false)::boolean,
-    NULL::numeric,
+    (m.batchprice / nullif(m.batchsize, 0))::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
+    (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     m.notes::varchar,
-    NULL::timestamp,
+    m_purchaseorderid.orderdatetime::timestamp,
     NULL::varchar,
-    NULL::numeric,
-    NULL::varchar,
+    (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
-    m.purchaseorderid::int,
-    ('PO' || m.purchaseorderid)::varchar,
+    ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
+    (m_purchaseorderid.purchaseorderid)::int,
+    ('PO' || m_purchaseorderid.purchaseorderid)::varchar,
     m.stocktargetid::int,
     m_stocktargetid.maxqty::numeric,
     m_stocktargetid.minqty::numeric,
     m.stocktargetrowversionid::bigint,
     m.stocktypeid::int,
     m_purchaseorderid_stocktypeid.stocktypename::varchar,
-    NULL::varchar,
+    ('PO' || m_purchaseorderid.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m_purchaseorderid.supplierid), ''))::varchar,
     m.supplierid::int,
     m_purchaseorderid_supplierid.suppliername::varchar,
     m.supplierquoteid::int
@@ -1360,27 +1392,27 @@ CREATE FUNCTION usp_getpurchaseorderline_analysislist(p_purchaseorderno int DEFA
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "DELIVERYLOCATIONNAME" varchar, "EXTRAQTY" numeric, "LINEPRICE" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERQUOTENAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    NULL::numeric,
+    (m.itemqty / nullif(m.batchsize, 0))::numeric,
     m.batchsize::int,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m_deliverylocationid.locationname::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::timestamp,
+    (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
+    (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
+    m_purchaseorderid.orderdatetime::timestamp,
     m_purchaseorderid.orderstatusid::int,
-    NULL::varchar,
+    ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m_purchaseorderid.orderstatusid))::varchar,
     m_productid.producerid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
-    m.purchaseorderid::int,
+    ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
+    (m_purchaseorderid.purchaseorderid)::int,
     m_purchaseorderid_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     m_purchaseorderid_supplierid.suppliername::varchar,
     m_supplierquoteid.supplierquotename::varchar,
-    NULL::int
+    (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -1389,7 +1421,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
   LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
   LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
+  WHERE (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
+    AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_orderstatusid IS NULL OR m_purchaseorderid.orderstatusid = p_orderstatusid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
   ORDER BY 1
@@ -1401,7 +1434,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchsize::int,
     NULL::varchar,
     m.deliverylocationid::int,
-    NULL::numeric,
+    m.deliveryqty::numeric,
     NULL::varchar,
     NULL::numeric,
     coalesce(m_productid.isorganic, false)::boolean,
@@ -1409,44 +1442,49 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     m.notes::varchar,
     NULL::numeric,
-    NULL::numeric,
-    NULL::varchar,
+    (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
-    m.purchaseorderid::int,
+    ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
+    (m_purchaseorderid.purchaseorderid)::int,
     NULL::numeric,
     NULL::varchar,
     m.supplierid::int,
-    NULL::int
+    (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
+    AND (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND (p_deliveryfromdate IS NULL OR m_purchaseorderid.orderdatetime >= p_deliveryfromdate::date)
+    AND (p_deliverytodate IS NULL OR m_purchaseorderid.orderdatetime < p_deliverytodate::date + 1)
   ORDER BY 1
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_deliverylist(p_deliverystatusid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYQTY" numeric, "DELIVERYSTATUSID" int, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "REJECTQTY" numeric, "RETURNQTY" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
+  SELECT m.deliveryqty::numeric,
     NULL::int,
     NULL::varchar,
     NULL::numeric,
     m.itemqty::numeric,
     NULL::numeric,
-    NULL::numeric,
+    (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     m_productid.productcode::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
+    ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     NULL::numeric,
     NULL::numeric,
-    NULL::int
+    (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
 $$;
@@ -1455,23 +1493,24 @@ CREATE FUNCTION usp_getpurchaseorderline_list(p_purchaseorderid int DEFAULT NULL
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "DELIVERYLOCATIONNAME" varchar, "DISPLAYEXTRAQTY" numeric, "EXTRAQTY" numeric, "LINEPRICE" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "SHORTNOTES" varchar, "STOCKTYPENAME" varchar, "SUPPLIERQUOTENAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    NULL::numeric,
+    (m.itemqty / nullif(m.batchsize, 0))::numeric,
     m.batchsize::int,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m_deliverylocationid.locationname::varchar,
     NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::varchar,
+    (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
+    (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
+    ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     NULL::varchar,
     m_purchaseorderid_stocktypeid.stocktypename::varchar,
     m_supplierquoteid.supplierquotename::varchar,
-    NULL::int
+    (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
@@ -1483,13 +1522,13 @@ $$;
 CREATE FUNCTION usp_getpurchaseorderline_search(p_dbsearchtext varchar DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "PRODUCERNAME" varchar, "PRODUCTCODE" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::timestamp,
+  SELECT m_purchaseorderid.orderdatetime::timestamp,
     NULL::varchar,
     m_productid_producerid.producername::varchar,
     m_productid.productcode::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
-    ('PU' || m.purchaseorderlineid)::varchar,
+    ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     m_purchaseorderid_stocktypeid.stocktypename::varchar,
     m.supplierid::int
   FROM purchaseorderline m
@@ -1497,7 +1536,10 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_purchaseorderid_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_purchaseorderlineid IS NULL OR m.purchaseorderlineid = p_purchaseorderlineid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
@@ -1507,21 +1549,25 @@ $$;
 CREATE FUNCTION usp_getpurchaseorderline_stockreturnlist(p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYQTY" numeric, "ITEMQTY" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" int, "PURCHASEORDERNO" int, "RETURNQTY" numeric, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
+  SELECT m.deliveryqty::numeric,
     m.itemqty::numeric,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     m.purchaseorderlineid::int,
-    m.purchaseorderid::int,
+    (m_purchaseorderid.purchaseorderid)::int,
     NULL::numeric,
     m_purchaseorderid_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
-    NULL::int
+    (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
-  WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+  WHERE (p_orderfromdate IS NULL OR m_purchaseorderid.orderdatetime >= p_orderfromdate::date)
+    AND (p_ordertodate IS NULL OR m_purchaseorderid.orderdatetime < p_ordertodate::date + 1)
+    AND (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
 $$;
 
@@ -1575,8 +1621,8 @@ CREATE FUNCTION usp_savepicklist(p_fromlocationid int DEFAULT NULL, INOUT p_pick
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_picklistid, 0) = 0 THEN
-    INSERT INTO picklist (fromlocationid, populatewithsuggestion, stocktypeid, tolocationid, notes)
-    VALUES (p_fromlocationid, p_populatewithsuggestion, p_stocktypeid, p_tolocationid, p_notes) RETURNING picklistid INTO p_picklistid;
+    INSERT INTO picklist (fromlocationid, populatewithsuggestion, stocktypeid, tolocationid, notes, addedbyuid)
+    VALUES (p_fromlocationid, p_populatewithsuggestion, p_stocktypeid, p_tolocationid, p_notes, fn_currentdbuserid()) RETURNING picklistid INTO p_picklistid;
   ELSE
     UPDATE picklist SET fromlocationid = p_fromlocationid, populatewithsuggestion = p_populatewithsuggestion, stocktypeid = p_stocktypeid, tolocationid = p_tolocationid, notes = p_notes
     WHERE picklistid = p_picklistid;
@@ -1623,7 +1669,7 @@ BEGIN
     INSERT INTO product (colourid, isactive, producerid, productcategoryid, productcode, productname, productstrength, productsubcategoryid, producttypeid, productvolume, productweight, regionid, vattypeid, vintage)
     VALUES (p_colourid, p_isactive, p_producerid, p_productcategoryid, p_productcode, p_productname, p_productstrength, p_productsubcategoryid, p_producttypeid, p_productvolume, p_productweight, p_regionid, p_vattypeid, p_vintage) RETURNING productid INTO p_productid;
   ELSE
-    UPDATE product SET colourid = p_colourid, isactive = p_isactive, producerid = p_producerid, productcategoryid = p_productcategoryid, productcode = p_productcode, productname = p_productname, productstrength = p_productstrength, productsubcategoryid = p_productsubcategoryid, producttypeid = p_producttypeid, productvolume = p_productvolume, productweight = p_productweight, regionid = p_regionid, vattypeid = p_vattypeid, vintage = p_vintage
+    UPDATE product SET colourid = p_colourid, isactive = p_isactive, producerid = p_producerid, productcategoryid = p_productcategoryid, productcode = p_productcode, productname = p_productname, productstrength = p_productstrength, productsubcategoryid = p_productsubcategoryid, producttypeid = p_producttypeid, productvolume = p_productvolume, productweight = p_productweight, regionid = p_regionid, vattypeid = p_vattypeid, vintage = p_vintage, updateddatetime = localtimestamp
     WHERE productid = p_productid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The product no longer exists';
@@ -1638,7 +1684,7 @@ BEGIN
     INSERT INTO product (allowsplitcasetransfer, barcodecaseno, barcodeno, deliveryleadtimedays, producturl, canbebottled)
     VALUES (p_allowsplitcasetransfer, p_barcodecaseno, p_barcodeno, p_deliveryleadtimedays, p_producturl, p_canbebottled) RETURNING productid INTO p_productid;
   ELSE
-    UPDATE product SET allowsplitcasetransfer = p_allowsplitcasetransfer, barcodecaseno = p_barcodecaseno, barcodeno = p_barcodeno, deliveryleadtimedays = p_deliveryleadtimedays, producturl = p_producturl, canbebottled = p_canbebottled
+    UPDATE product SET allowsplitcasetransfer = p_allowsplitcasetransfer, barcodecaseno = p_barcodecaseno, barcodeno = p_barcodeno, deliveryleadtimedays = p_deliveryleadtimedays, producturl = p_producturl, canbebottled = p_canbebottled, updateddatetime = localtimestamp
     WHERE productid = p_productid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The product no longer exists';
@@ -1653,7 +1699,7 @@ BEGIN
     INSERT INTO product (isagency, isbiodynamic, isfinewine, isorganic, issparkling, isvegan, isvegetarian, isvindies, ispending)
     VALUES (p_isagency, p_isbiodynamic, p_isfinewine, p_isorganic, p_issparkling, p_isvegan, p_isvegetarian, p_isvindies, p_ispending) RETURNING productid INTO p_productid;
   ELSE
-    UPDATE product SET isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, ispending = p_ispending
+    UPDATE product SET isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, ispending = p_ispending, updateddatetime = localtimestamp
     WHERE productid = p_productid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The product no longer exists';
@@ -1668,7 +1714,7 @@ BEGIN
     INSERT INTO product (longtastingnote, shorttastingnote, isagency, isbiodynamic, isfinewine, isorganic, ispending, issparkling, isvegan, isvegetarian, isvindies, iswebalways, iswebifstock)
     VALUES (p_longtastingnote, p_shorttastingnote, p_isagency, p_isbiodynamic, p_isfinewine, p_isorganic, p_ispending, p_issparkling, p_isvegan, p_isvegetarian, p_isvindies, p_iswebalways, p_iswebifstock) RETURNING productid INTO p_productid;
   ELSE
-    UPDATE product SET longtastingnote = p_longtastingnote, shorttastingnote = p_shorttastingnote, isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, ispending = p_ispending, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, iswebalways = p_iswebalways, iswebifstock = p_iswebifstock
+    UPDATE product SET longtastingnote = p_longtastingnote, shorttastingnote = p_shorttastingnote, isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, ispending = p_ispending, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, iswebalways = p_iswebalways, iswebifstock = p_iswebifstock, updateddatetime = localtimestamp
     WHERE productid = p_productid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The product no longer exists';
@@ -1800,8 +1846,8 @@ CREATE FUNCTION usp_savepurchaseorder(p_adminnote varchar DEFAULT NULL, p_curren
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_purchaseorderid, 0) = 0 THEN
-    INSERT INTO purchaseorder (adminnote, currencyid, deliverylocationid, exchangerate, inbonddelivery, purchasebyuid, scheduleddeliverydate, stocktypeid, supplierid, suppliernote)
-    VALUES (p_adminnote, p_currencyid, p_deliverylocationid, p_exchangerate, p_inbonddelivery, p_purchasebyuid, p_scheduleddeliverydate::date, p_stocktypeid, p_supplierid, p_suppliernote) RETURNING purchaseorderid INTO p_purchaseorderid;
+    INSERT INTO purchaseorder (adminnote, currencyid, deliverylocationid, exchangerate, inbonddelivery, purchasebyuid, scheduleddeliverydate, stocktypeid, supplierid, suppliernote, addedbyuid)
+    VALUES (p_adminnote, p_currencyid, p_deliverylocationid, p_exchangerate, p_inbonddelivery, p_purchasebyuid, p_scheduleddeliverydate::date, p_stocktypeid, p_supplierid, p_suppliernote, fn_currentdbuserid()) RETURNING purchaseorderid INTO p_purchaseorderid;
   ELSE
     UPDATE purchaseorder SET adminnote = p_adminnote, currencyid = p_currencyid, deliverylocationid = p_deliverylocationid, exchangerate = p_exchangerate, inbonddelivery = p_inbonddelivery, purchasebyuid = p_purchasebyuid, scheduleddeliverydate = p_scheduleddeliverydate::date, stocktypeid = p_stocktypeid, supplierid = p_supplierid, suppliernote = p_suppliernote
     WHERE purchaseorderid = p_purchaseorderid;

@@ -223,15 +223,15 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getsalesorder(p_salesorderid int DEFAULT NULL)
-RETURNS TABLE ("ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "ADDEDTEXT" varchar, "BONDEDPICKLISTREF" varchar, "CALCDELIVERYCOST" numeric, "CANCELLEDTEXT" varchar, "CLIENTBALANCE" numeric, "CLIENTBALANCETRAFFICLIGHTID" int, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTRECEIPTRECONCILIATIONCOUNT" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "CONFIRMEDTEXT" varchar, "CREDITEXCVAT" numeric, "CREDITINCVAT" numeric, "CREDITVAT" numeric, "DEFAULTDISCPERCENT" numeric, "DELIVERYADDRESSID" int, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTID" int, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYFIRSTNAME" varchar, "DELIVERYINCVAT" numeric, "DELIVERYLASTNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "GOODSEXCVAT" numeric, "GOODSINCVAT" numeric, "GOODSVAT" numeric, "HASDELIVERYPRICE" boolean, "HASDISPATCHNOTE" boolean, "HASGIFTVOUCHER" boolean, "HASLINEITEM" boolean, "HASNEGATIVEMARGINLINE" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "HASSTOCKRETURNCREDITLINEITEM" boolean, "INVOICEADDRESSID" int, "INVOICEDATE" timestamp, "INVOICEDUEDATE" date, "ISALLDISPATCHED" boolean, "ISBONDED" boolean, "ISBROKING" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISCONFIRMEDDUTYONLY" boolean, "ISDISPATCHED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYONLY" boolean, "ISDUTYONLYORBROKINGDUTYPAID" boolean, "ISDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISFULLYPAID" boolean, "ISINCOMPLETE" boolean, "ISNOTANONYMOUS" boolean, "ISNOTCONFIRMED" boolean, "ISNOTFULLYPAID" boolean, "ISNOTWWAGENCY" boolean, "ISPOSITIVETOTALRECEIPTAMT" boolean, "ISTILBURYDISPATCH" boolean, "ISWWAGENCY" boolean, "LASTDISPATCHDATETIME" timestamp, "LASTUPDATEDTEXT" varchar, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGININCLDELIVERYFLOORPERCENT" numeric, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "NETTOTALVAT" numeric, "ORDERCONTACTID" int, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "OUTSTANDINGRECEIPTAMT" numeric, "OVERRIDEDELIVERYCOST" numeric, "PARENTCLIENTTYPEID" int, "PAYMENTMETHODNAME" varchar, "PERSONALMSG" varchar, "PICKLISTMSG" varchar, "PREFERREDDELIVERYDAY" varchar, "PRICEHASVAT" boolean, "RELATEDPICKLISTID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALEBYUSERINITIALS" varchar, "SALELOCATIONID" int, "SALELOCATIONNAME" varchar, "SALESORDERCREDITLINECOUNT" int, "SALESORDERID" int, "SALESORDERLINECOUNT" int, "SALESORDERLINENONZEROCOUNT" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTID" int, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "TOTALBATCHQTY" numeric, "TOTALCASEEQUIVALENTS" numeric, "TOTALDISCAMT" numeric, "TOTALDISCPERCENT" numeric, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALITEMQTY" numeric, "TOTALRECEIPTAMT" numeric, "TOTALVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCEERRORMESSAGE" varchar, "WOOCOMMERCEID" int, "WOOCOMMERCENO" int)
+RETURNS TABLE ("ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "ADDEDTEXT" varchar, "BONDEDPICKLISTREF" varchar, "CALCDELIVERYCOST" numeric, "CANCELLEDTEXT" varchar, "CLIENTBALANCE" numeric, "CLIENTBALANCETRAFFICLIGHTID" int, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTRECEIPTRECONCILIATIONCOUNT" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "CONFIRMEDTEXT" varchar, "CREDITEXCVAT" numeric, "CREDITINCVAT" numeric, "CREDITVAT" numeric, "DEFAULTDISCPERCENT" numeric, "DELIVERYADDRESSID" int, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTID" int, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYFIRSTNAME" varchar, "DELIVERYINCVAT" numeric, "DELIVERYLASTNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "GOODSEXCVAT" numeric, "GOODSINCVAT" numeric, "GOODSVAT" numeric, "HASDELIVERYPRICE" boolean, "HASDISPATCHNOTE" boolean, "HASGIFTVOUCHER" boolean, "HASLINEITEM" boolean, "HASNEGATIVEMARGINLINE" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "HASSTOCKRETURNCREDITLINEITEM" boolean, "INVOICEADDRESSID" int, "INVOICEDATE" date, "INVOICEDUEDATE" date, "ISALLDISPATCHED" boolean, "ISBONDED" boolean, "ISBROKING" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISCONFIRMEDDUTYONLY" boolean, "ISDISPATCHED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYONLY" boolean, "ISDUTYONLYORBROKINGDUTYPAID" boolean, "ISDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISFULLYPAID" boolean, "ISINCOMPLETE" boolean, "ISNOTANONYMOUS" boolean, "ISNOTCONFIRMED" boolean, "ISNOTFULLYPAID" boolean, "ISNOTWWAGENCY" boolean, "ISPOSITIVETOTALRECEIPTAMT" boolean, "ISTILBURYDISPATCH" boolean, "ISWWAGENCY" boolean, "LASTDISPATCHDATETIME" timestamp, "LASTUPDATEDTEXT" varchar, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGININCLDELIVERYFLOORPERCENT" numeric, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "NETTOTALVAT" numeric, "ORDERCONTACTID" int, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "OUTSTANDINGRECEIPTAMT" numeric, "OVERRIDEDELIVERYCOST" numeric, "PARENTCLIENTTYPEID" int, "PAYMENTMETHODNAME" varchar, "PERSONALMSG" varchar, "PICKLISTMSG" varchar, "PREFERREDDELIVERYDAY" varchar, "PRICEHASVAT" boolean, "RELATEDPICKLISTID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALEBYUSERINITIALS" varchar, "SALELOCATIONID" int, "SALELOCATIONNAME" varchar, "SALESORDERCREDITLINECOUNT" int, "SALESORDERID" int, "SALESORDERLINECOUNT" int, "SALESORDERLINENONZEROCOUNT" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTID" int, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "TOTALBATCHQTY" numeric, "TOTALCASEEQUIVALENTS" numeric, "TOTALDISCAMT" numeric, "TOTALDISCPERCENT" numeric, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALITEMQTY" numeric, "TOTALRECEIPTAMT" numeric, "TOTALVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCEERRORMESSAGE" varchar, "WOOCOMMERCEID" int, "WOOCOMMERCENO" int)
 LANGUAGE sql STABLE AS $$
   SELECT m_clientid_accountmanageruid.displayname::varchar,
-    NULL::timestamp,
-    NULL::varchar,
-    NULL::varchar,
-    NULL::numeric,
+    (m.orderdatetime)::timestamp,
+    (CASE WHEN m.orderdatetime IS NOT NULL THEN 'Added ' || to_char(m.orderdatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.addedbyuid), '') END)::varchar,
     NULL::varchar,
     NULL::numeric,
+    (CASE WHEN m.cancelleddatetime IS NOT NULL THEN 'Cancelled ' || to_char(m.cancelleddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.cancelledbyuid), '') END)::varchar,
+    m_clientid.clientbalance::numeric,
     NULL::int,
     m.clientid::int,
     m.clientinvoicesummaryid::int,
@@ -240,10 +240,10 @@ LANGUAGE sql STABLE AS $$
     NULL::int,
     m.clienttypeid::int,
     m_clientid_clienttypeid.clienttypename::varchar,
-    NULL::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    (CASE WHEN m.confirmeddatetime IS NOT NULL THEN 'Confirmed ' || to_char(m.confirmeddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid), '') END)::varchar,
+    m.creditexcvat::numeric,
+    m.creditincvat::numeric,
+    m.creditvat::numeric,
     m.defaultdiscpercent::numeric,
     m.deliveryaddressid::int,
     NULL::varchar,
@@ -258,58 +258,58 @@ LANGUAGE sql STABLE AS $$
     m_deliverylocationid.locationname::varchar,
     m.deliverymethodid::int,
     NULL::varchar,
-    NULL::numeric,
+    m.deliveryvat::numeric,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m.giftmsg::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    m.goodsexcvat::numeric,
+    m.goodsincvat::numeric,
+    m.goodsvat::numeric,
+    coalesce((coalesce(m.deliveryexcvat, 0) <> 0), false)::boolean,
     false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND p.producttypeid = 3)), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
     false::boolean,
     false::boolean,
     false::boolean,
     m.invoiceaddressid::int,
-    NULL::timestamp,
+    m.invoicedate::date,
     m.invoiceduedate::date,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((m.orderstatusid IN (6, 7)), false)::boolean,
+    coalesce((m.stocktypeid = 3), false)::boolean,
+    coalesce((m.stocktypeid IN (2, 5)), false)::boolean,
+    coalesce((m.orderstatusid = 8), false)::boolean,
+    coalesce((m.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
+    coalesce((m.stocktypeid = 4 AND m.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
+    coalesce((m.orderstatusid IN (5, 6, 7)), false)::boolean,
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
-    false::boolean,
+    coalesce((m.stocktypeid = 4), false)::boolean,
     coalesce(m.isdutyonlyorbrokingdutypaid, false)::boolean,
     coalesce(m.isdutypaid, false)::boolean,
     false::boolean,
     coalesce(m.isfullypaid, false)::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((m.orderstatusid = 9), false)::boolean,
+    coalesce((m.clientid <> 1), false)::boolean,
+    coalesce((m.orderstatusid IN (1, 9)), false)::boolean,
     coalesce(m.isnotfullypaid, false)::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((NOT EXISTS (SELECT 1 FROM client c WHERE c.clientid = m.clientid AND c.iswwagency)), false)::boolean,
+    coalesce((coalesce(m.totalreceiptamt, 0) > 0), false)::boolean,
     false::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
-    NULL::timestamp,
-    NULL::varchar,
+    m.lastdispatchdatetime::timestamp,
+    (CASE WHEN m.updateddatetime IS NOT NULL THEN 'Last updated ' || to_char(m.updateddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.updatedbyuid), '') END)::varchar,
     NULL::varchar,
     m_clientid_clienttypeid.marginfloorpercent::numeric,
     m_clientid_clienttypeid.marginincldeliveryfloorpercent::numeric,
     NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    m.nettotalexcvat::numeric,
+    m.nettotalincvat::numeric,
+    m.nettotalvat::numeric,
     m.ordercontactid::int,
-    NULL::timestamp,
+    m.orderdatetime::timestamp,
     m.orderstatusid::int,
-    NULL::varchar,
-    NULL::numeric,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
+    m.outstandingreceiptamt::numeric,
     m.overridedeliverycost::numeric,
     m.parentclienttypeid::int,
     NULL::varchar,
@@ -323,30 +323,30 @@ LANGUAGE sql STABLE AS $$
     m_salebyuid.userinitials::varchar,
     m.salelocationid::int,
     m_salelocationid.locationname::varchar,
-    NULL::int,
+    m.salesordercreditlinecount::int,
     m.salesorderid::int,
-    NULL::int,
-    NULL::int,
-    m.salesorderid::int,
+    m.salesorderlinecount::int,
+    m.salesorderlinenonzerocount::int,
+    (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
     m.sellingclientid::int,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
-    NULL::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::int,
-    NULL::varchar,
+    ('SO' || m.salesorderid || coalesce(' - ' || (SELECT c.clientname FROM client c WHERE c.clientid = m.clientid), ''))::varchar,
+    m.totalbatchqty::numeric,
+    m.totalcaseequivalents::numeric,
+    m.totaldiscamt::numeric,
+    (CASE WHEN coalesce(m.goodsexcvat, 0) + coalesce(m.totaldiscamt, 0) <> 0 THEN round(100 * coalesce(m.totaldiscamt, 0) / (m.goodsexcvat + coalesce(m.totaldiscamt, 0)), 2) END)::numeric,
+    m.totalexcvat::numeric,
+    m.totalincvat::numeric,
+    m.totalitemqty::numeric,
+    m.totalreceiptamt::numeric,
+    m.totalvat::numeric,
+    m.totalvolume::numeric,
+    m.totalweight::numeric,
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
+    m.woocommerceerrormessage::varchar,
     m.woocommerceid::int,
     m.woocommerceno::int
   FROM salesorder m
@@ -368,18 +368,18 @@ LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
     m.clientinvoicesummaryid::int,
     false::boolean,
-    NULL::date,
-    NULL::varchar,
+    m.invoicedate::date,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.salebyuid::int,
     m_salebyuid.userinitials::varchar,
     m_salelocationid.locationname::varchar,
     m.salesorderid::int,
-    m.salesorderid::int,
+    (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
     m_stocktypeid.stocktypename::varchar,
-    NULL::numeric,
-    NULL::int
+    m.totalexcvat::numeric,
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int
   FROM salesorder m
   LEFT JOIN dbuser m_salebyuid ON m_salebyuid.dbuserid = m.salebyuid
   LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
@@ -387,6 +387,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
     AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
+    AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
   ORDER BY 1
 $$;
 
@@ -414,20 +415,23 @@ LANGUAGE sql STABLE AS $$
     m.dispatchlocationid::int,
     m.salelocationid::int,
     false::boolean,
-    NULL::varchar,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.salesorderid::int,
-    m.salesorderid::int,
+    (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
     m_stocktypeid.stocktypename::varchar,
-    NULL::int
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int
   FROM salesorder m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
+  WHERE (p_scheduledfromdate IS NULL OR m.orderdatetime >= p_scheduledfromdate::date)
+    AND (p_scheduledtodate IS NULL OR m.orderdatetime < p_scheduledtodate::date + 1)
+    AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
     AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
     AND (p_deliverymethodid IS NULL OR m.deliverymethodid = p_deliverymethodid)
   ORDER BY 1
@@ -449,21 +453,21 @@ LANGUAGE sql STABLE AS $$
     m_deliverymethodid.deliverymethodname::varchar,
     m.dispatchlocationid::int,
     false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND p.producttypeid = 3)), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
     false::boolean,
     m.invoiceaddressid::int,
     m.invoiceduedate::date,
-    false::boolean,
-    false::boolean,
+    coalesce((m.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
+    coalesce((m.stocktypeid = 4), false)::boolean,
     false::boolean,
     false::boolean,
     coalesce(m.isfullypaid, false)::boolean,
-    false::boolean,
+    coalesce((NOT EXISTS (SELECT 1 FROM client c WHERE c.clientid = m.clientid AND c.iswwagency)), false)::boolean,
     false::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
     m.ordercontactid::int,
-    NULL::numeric,
+    m.outstandingreceiptamt::numeric,
     m.parentclienttypeid::int,
     NULL::int,
     m.salebyuid::int,
@@ -472,7 +476,7 @@ LANGUAGE sql STABLE AS $$
     m.salesorderid::int,
     ('SO' || m.salesorderid)::varchar,
     m.stocktypeid::int,
-    NULL::numeric,
+    m.totalreceiptamt::numeric,
     m.woocommerceid::int,
     m.woocommerceno::int
   FROM salesorder m
@@ -510,7 +514,7 @@ LANGUAGE sql STABLE AS $$
     m_deliverymethodid.deliverymethodname::varchar,
     m.orderstatusid::int,
     m.salelocationid::int,
-    false::boolean,
+    coalesce((m.orderstatusid IN (4, 5)), false)::boolean,
     false::boolean,
     false::boolean,
     NULL::int,
@@ -518,24 +522,24 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     NULL::varchar,
     NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::timestamp,
-    NULL::varchar,
+    m.nettotalexcvat::numeric,
+    m.nettotalincvat::numeric,
+    m.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     NULL::int,
     NULL::varchar,
     m.salebyuid::int,
     m_salebyuid.userinitials::varchar,
     m_salelocationid.locationname::varchar,
     m.salesorderid::int,
-    m.salesorderid::int,
+    (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
     m_sellingclientid.clientname::varchar,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
-    NULL::numeric,
-    NULL::int,
+    m.totalreceiptamt::numeric,
+    (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
     m.woocommerceno::int
   FROM salesorder m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
@@ -544,10 +548,16 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
   LEFT JOIN client m_sellingclientid ON m_sellingclientid.clientid = m.sellingclientid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  WHERE (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+  WHERE (p_dispatchfromdate IS NULL OR m.orderdatetime >= p_dispatchfromdate::date)
+    AND (p_dispatchtodate IS NULL OR m.orderdatetime < p_dispatchtodate::date + 1)
+    AND (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
+    AND (p_ordertodate IS NULL OR m.orderdatetime < p_ordertodate::date + 1)
+    AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
+    AND (NOT coalesce(p_isnotfullydispatched, false) OR coalesce((m.orderstatusid IN (4, 5)), false))
     AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
+    AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
@@ -569,28 +579,28 @@ LANGUAGE sql STABLE AS $$
     m.deliveryexcvat::numeric,
     m.deliveryincvat::numeric,
     NULL::varchar,
-    NULL::numeric,
+    m.deliveryvat::numeric,
     m_dispatchlocationid.locationname::varchar,
     m.giftmsg::varchar,
     NULL::varchar,
-    NULL::date,
+    m.invoicedate::date,
     m.invoiceduedate::date,
-    false::boolean,
+    coalesce((m.stocktypeid IN (2, 5)), false)::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
     false::boolean,
-    NULL::timestamp,
-    NULL::numeric,
+    m.lastdispatchdatetime::timestamp,
+    m.nettotalincvat::numeric,
     NULL::varchar,
     NULL::varchar,
     NULL::varchar,
-    NULL::timestamp,
+    m.orderdatetime::timestamp,
     m.personalmsg::varchar,
     m_clientid.picklistanddispatchnotes::varchar,
     m.picklistmsg::varchar,
     m_clientid_clienttypeid.promotiontext::varchar,
     m.salelocationid::int,
     m.salesorderid::int,
-    m.salesorderid::int,
+    (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
     NULL::varchar
@@ -619,11 +629,11 @@ CREATE FUNCTION usp_getsalesorder_unallocated(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "INVOICEDATE" date, "ISSELECTED" boolean, "NETTOTALINCVAT" numeric, "SALESORDERID" int, "SALESORDERNO" int, "STOCKTYPENAME" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
-    NULL::date,
+    m.invoicedate::date,
     false::boolean,
-    NULL::numeric,
+    m.nettotalincvat::numeric,
     m.salesorderid::int,
-    m.salesorderid::int,
+    (m.salesorderid)::int,
     m_stocktypeid.stocktypename::varchar,
     NULL::numeric,
     NULL::numeric
@@ -647,24 +657,27 @@ LANGUAGE sql STABLE AS $$
     m.creditlinepricevat::numeric,
     m.credittypeid::int,
     m.dispatchlocationid::int,
-    false::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.orderstatusid = 8), false)::boolean,
+    coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     m.notes::varchar,
-    NULL::timestamp,
+    m_salesorderid.orderdatetime::timestamp,
     false::boolean,
     m.privatenotes::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.rotationno::varchar,
     m.salesordercreditlineid::int,
     m.salesorderid::int,
     m.salesorderlineid::int,
-    m.salesorderid::int,
-    ('SO' || m.salesorderid)::varchar,
+    (m_salesorderid.salesorderid)::int,
+    ('SO' || m_salesorderid.salesorderid)::varchar,
     m.stocktypeid::int,
-    NULL::numeric
+    m_salesorderlineid.vatrate::numeric
   FROM salesordercreditline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN salesorderline m_salesorderlineid ON m_salesorderlineid.salesorderlineid = m.salesorderlineid
   WHERE (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
     AND (p_credittypeid IS NULL OR m.credittypeid = p_credittypeid)
     AND (p_salesordercreditlineid IS NULL OR m.salesordercreditlineid = p_salesordercreditlineid)
@@ -681,13 +694,15 @@ LANGUAGE sql STABLE AS $$
     m.creditlinepriceincvat::numeric,
     m.creditlinepricevat::numeric,
     m_credittypeid.credittypename::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.salesordercreditlineid::int,
     m.salesorderid::int,
-    ('SA' || m.salesorderlineid)::varchar,
+    ('SO' || m_salesorderlineid.salesorderid || '/' || m_salesorderlineid.salesorderlineid)::varchar,
     NULL::varchar
   FROM salesordercreditline m
   LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN salesorderline m_salesorderlineid ON m_salesorderlineid.salesorderlineid = m.salesorderlineid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -695,11 +710,11 @@ $$;
 CREATE FUNCTION usp_getsalesorderline(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_hasrequestedoritemqty boolean DEFAULT NULL)
 RETURNS TABLE ("BATCHQTY" numeric, "BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "CASEPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEID" int, "CLIENTTYPEID" int, "DEFAULTDISPATCHSTOCKLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYROTATIONNO" varchar, "DISCPERCENT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "DISPATCHROTATIONNO" varchar, "EXTRAQTY" numeric, "HASREQUESTEDORITEMQTY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISWEBSHOPSALELOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "LINEPRICEEXCVAT" numeric, "LINEPRICEINCVAT" numeric, "LINEPRICEVAT" numeric, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGINPERCENT" numeric, "NOTES" varchar, "OUTSTANDINGQTY" numeric, "PRICEHASVAT" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTEXT" varchar, "PRODUCTTYPEID" int, "RELATEDPURCHASEORDERLINEID" int, "REQUESTEDQTY" numeric, "SALEBYUSERDISPLAYNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SUBTITLETEXT" varchar, "VATRATE" numeric, "VOUCHERNO" int, "WOOCOMMERCEID" int, "WOOCOMMERCEVOUCHERNO" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
+  SELECT (m.itemqty / nullif(m.batchsize, 0))::numeric,
     m.batchsize::int,
     m.brokingitemprice::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    (round(m.brokingitemprice * m.itemqty, 2))::numeric,
+    (m.itemprice * m.batchsize)::numeric,
     m.clientid::int,
     m_clientid.clientname::varchar,
     m.clientpriceid::int,
@@ -707,55 +722,58 @@ LANGUAGE sql STABLE AS $$
     m.defaultdispatchstocklocationid::int,
     m_salesorderid_deliverylocationid.locationname::varchar,
     m.deliveryrotationno::varchar,
-    m_clientid.discpercent::numeric,
+    m.discpercent::numeric,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m.dispatchrotationno::varchar,
-    NULL::numeric,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    (greatest(coalesce(m.itemqty, 0) - coalesce(m.requestedqty, m.itemqty, 0), 0))::numeric,
+    coalesce((coalesce(m.requestedqty, 0) <> 0 OR coalesce(m.itemqty, 0) <> 0), false)::boolean,
+    coalesce((m_salesorderid.orderstatusid = 8), false)::boolean,
+    coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
     false::boolean,
     false::boolean,
-    NULL::numeric,
+    m.itemcostprice::numeric,
     m.itemlistprice::numeric,
     m.itemprice::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    (round(m.itemprice * m.itemqty, 2))::numeric,
+    m.linepriceexcvat::numeric,
+    m.linepriceincvat::numeric,
+    m.linepricevat::numeric,
     NULL::varchar,
     m_clientid_clienttypeid.marginfloorpercent::numeric,
-    NULL::numeric,
+    (CASE WHEN coalesce(m.itemprice, 0) <> 0 THEN round(100 * (m.itemprice - coalesce(m.itemcostprice, 0)) / m.itemprice, 2) END)::numeric,
     m.notes::varchar,
-    NULL::numeric,
+    (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     false::boolean,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    NULL::varchar,
+    (concat_ws(' ', m_clientpriceid_productid.productcode, m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar))::varchar,
     m.producttypeid::int,
     m.relatedpurchaseorderlineid::int,
     m.requestedqty::numeric,
     m_salesorderid_salebyuid.displayname::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
-    m.salesorderid::int,
-    NULL::varchar,
-    NULL::numeric,
+    (m_salesorderid.salesorderid)::int,
+    ('SO' || m_salesorderid.salesorderid || coalesce(' - ' || (SELECT c.clientname FROM client c WHERE c.clientid = m_salesorderid.clientid), ''))::varchar,
+    m.vatrate::numeric,
     NULL::int,
     m.woocommerceid::int,
     m.woocommercevoucherno::varchar
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN location m_salesorderid_deliverylocationid ON m_salesorderid_deliverylocationid.locationid = m_salesorderid.deliverylocationid
   LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
     AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
+    AND (NOT coalesce(p_hasrequestedoritemqty, false) OR coalesce((coalesce(m.requestedqty, 0) <> 0 OR coalesce(m.itemqty, 0) <> 0), false))
   ORDER BY 1
 $$;
 
@@ -765,17 +783,18 @@ LANGUAGE sql STABLE AS $$
   SELECT NULL::varchar,
     NULL::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
+    (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     m_clientpriceid_productid.productcode::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     NULL::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
-    ('SA' || m.salesorderlineid)::varchar,
-    NULL::int
+    ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
+    (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int
   FROM salesorderline m
   LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
   LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -785,16 +804,16 @@ RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" n
 LANGUAGE sql STABLE AS $$
   SELECT m.batchsize::int,
     m.brokingitemprice::numeric,
-    NULL::numeric,
+    (round(m.brokingitemprice * m.itemqty, 2))::numeric,
     m.dispatchrotationno::varchar,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND p.producttypeid = 3)), false)::boolean,
+    coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
+    coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
     false::boolean,
     m.itemlistprice::numeric,
     m.itemprice::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
+    (round(m.itemprice * m.itemqty, 2))::numeric,
     NULL::int,
     m.notes::varchar,
     m.productid::int,
@@ -805,11 +824,12 @@ LANGUAGE sql STABLE AS $$
     m.salesorderlineid::int,
     NULL::varchar,
     NULL::numeric,
-    NULL::int,
+    (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
     NULL::varchar,
     m.woocommerceid::int,
     m.woocommercevoucherno::varchar
   FROM salesorderline m
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -818,7 +838,7 @@ CREATE FUNCTION usp_getsalesorderline_list(p_clientid int DEFAULT NULL, p_client
 RETURNS TABLE ("BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "DEFAULTDISPATCHSTOCKLOCATIONNAME" varchar, "DELIVERYLOCATIONID" int, "DISPATCHLOCATIONID" int, "DISPATCHQTY" numeric, "FILTERSALELOCATIONID" int, "HASITEMQTY" boolean, "ISDISPATCHCHECKOUT" boolean, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "ORDERSTATUSNAME" varchar, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTINVOICENAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENO" int, "SALESORDERLINENOTEXT" varchar, "SALESORDERNO" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.brokingitemprice::numeric,
-    NULL::numeric,
+    (round(m.brokingitemprice * m.itemqty, 2))::numeric,
     m.clientid::int,
     m_salesorderid.clientinvoicesummaryid::int,
     m_defaultdispatchstocklocationid.stocklocationname::varchar,
@@ -830,17 +850,19 @@ LANGUAGE sql STABLE AS $$
     false::boolean,
     m.itemprice::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::numeric,
-    NULL::varchar,
+    (round(m.itemprice * m.itemqty, 2))::numeric,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
+    (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     NULL::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
     m.salesorderlineid::int,
-    ('SA' || m.salesorderlineid)::varchar,
-    m.salesorderid::int
+    ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
+    (m_salesorderid.salesorderid)::int
   FROM salesorderline m
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
@@ -848,6 +870,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_deliverylocationid IS NULL OR m_salesorderid.deliverylocationid = p_deliverylocationid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
+    AND (p_salesorderno IS NULL OR (m_salesorderid.salesorderid) = p_salesorderno)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
   ORDER BY 1
 $$;
@@ -879,9 +902,9 @@ LANGUAGE sql STABLE AS $$
   SELECT m_clientid.clientname::varchar,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
-    NULL::timestamp,
-    NULL::numeric,
-    NULL::varchar,
+    m_salesorderid.orderdatetime::timestamp,
+    (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m_salesorderid.salebyuid::int,
     m_salesorderid_salebyuid.displayname::varchar,
@@ -889,11 +912,13 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid_salelocationid.locationname::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
-    ('SA' || m.salesorderlineid)::varchar,
+    ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     m_productid_supplierpriceid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
@@ -917,9 +942,11 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     NULL::varchar,
     NULL::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.salesorderid::int
   FROM salesorderline m
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
@@ -939,7 +966,7 @@ LANGUAGE sql STABLE AS $$
     m_productid_colourid.colourname::varchar,
     m_salesorderid.deliverymethodid::int,
     NULL::varchar,
-    m_clientid.discpercent::numeric,
+    m.discpercent::numeric,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderstatusid::int,
@@ -949,8 +976,8 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_clientpriceid_productid.isagency, false)::boolean,
     false::boolean,
     coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
+    coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
     false::boolean,
     false::boolean,
     coalesce(m_salesorderid.isdutypaid, false)::boolean,
@@ -964,26 +991,26 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
     coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
     false::boolean,
-    NULL::numeric,
+    m.itemcostprice::numeric,
     NULL::numeric,
     m.itemqty::numeric,
     NULL::numeric,
     NULL::numeric,
     NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    m.linepriceexcvat::numeric,
+    m.linepriceincvat::numeric,
     NULL::varchar,
     NULL::numeric,
     NULL::numeric,
     NULL::varchar,
-    NULL::timestamp,
-    NULL::varchar,
+    m_salesorderid.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     NULL::int,
     m_clientpriceid_productid.producerid::int,
     m_productid_producerid.producername::varchar,
     m_clientpriceid_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m_clientpriceid_productid.productstrength::numeric,
     m_clientpriceid_productid.productsubcategoryid::int,
@@ -998,12 +1025,12 @@ LANGUAGE sql STABLE AS $$
     NULL::int,
     m.salesorderid::int,
     m.salesorderlineid::int,
-    m.salesorderid::int,
+    (m_salesorderid.salesorderid)::int,
     m_salesorderid_sellingclientid.clientname::varchar,
     m_productid_supplierpriceid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
-    NULL::int,
+    (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
     NULL::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
@@ -1024,7 +1051,9 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
   LEFT JOIN client m_salesorderid_sellingclientid ON m_salesorderid_sellingclientid.clientid = m_salesorderid.sellingclientid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_datefrom IS NULL OR m_salesorderid.orderdatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m_salesorderid.orderdatetime < p_dateto::date + 1)
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
@@ -1108,7 +1137,9 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN contact m_salesorderid_ordercontactid ON m_salesorderid_ordercontactid.contactid = m_salesorderid.ordercontactid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_datefrom IS NULL OR m_salesorderid.orderdatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m_salesorderid.orderdatetime < p_dateto::date + 1)
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
@@ -1142,18 +1173,20 @@ CREATE FUNCTION usp_getsalesorderline_search(p_dbsearchtext varchar DEFAULT NULL
 RETURNS TABLE ("CLIENTID" int, "ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "PRODUCTCODE" varchar, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
-    NULL::timestamp,
+    m_salesorderid.orderdatetime::timestamp,
     NULL::varchar,
     m_clientpriceid_productid.productcode::varchar,
     m.salesorderlineid::int,
-    ('SA' || m.salesorderlineid)::varchar,
+    ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     m_productid_supplierpriceid.stocktypeid::int
   FROM salesorderline m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
   LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
     AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
@@ -1170,25 +1203,25 @@ LANGUAGE sql STABLE AS $$
     NULL::date,
     m_salesorderid.orderstatusid::int,
     m.itemqty::numeric,
-    NULL::timestamp,
-    NULL::varchar,
+    m_salesorderid.orderdatetime::timestamp,
+    ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     m_clientpriceid_productid.producerid::int,
     m_productid_producerid.producername::varchar,
     m_clientpriceid_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.producttypeid::int,
     m_productid_producttypeid.producttypename::varchar,
     m.requestedqty::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
-    ('SA' || m.salesorderlineid)::varchar,
+    ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     NULL::numeric,
     m_productid_supplierpriceid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
-    NULL::int
+    (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
@@ -1201,11 +1234,15 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
-  WHERE (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+  WHERE (p_orderdatefrom IS NULL OR m_salesorderid.orderdatetime >= p_orderdatefrom::date)
+    AND (p_orderdateto IS NULL OR m_salesorderid.orderdatetime < p_orderdateto::date + 1)
+    AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
+    AND (p_dispatchdatefrom IS NULL OR m_salesorderid.orderdatetime >= p_dispatchdatefrom::date)
+    AND (p_dispatchdateto IS NULL OR m_salesorderid.orderdatetime < p_dispatchdateto::date + 1)
     AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
@@ -1240,7 +1277,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
     m_clientpriceid_productid.producerid::int,
     m_clientpriceid_productid.productcategoryid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m_clientpriceid_productid.productsubcategoryid::int,
     NULL::int,
@@ -1255,7 +1292,11 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
-  WHERE (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
+  WHERE (p_fromdate1 IS NULL OR m_salesorderid.orderdatetime >= p_fromdate1::date)
+    AND (p_fromdate2 IS NULL OR m_salesorderid.orderdatetime >= p_fromdate2::date)
+    AND (p_todate1 IS NULL OR m_salesorderid.orderdatetime < p_todate1::date + 1)
+    AND (p_todate2 IS NULL OR m_salesorderid.orderdatetime < p_todate2::date + 1)
+    AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
@@ -1278,13 +1319,15 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_vcislist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("CASEPRICEEXCVAT" numeric, "DISPATCHROTATIONNO" varchar, "ITEMQTY" numeric, "PRODUCTFULLNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
+  SELECT (m.itemprice * m.batchsize)::numeric,
     m.dispatchrotationno::varchar,
     m.itemqty::numeric,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int
   FROM salesorderline m
+  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
+  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -1305,16 +1348,16 @@ $$;
 CREATE FUNCTION usp_getstocktake(p_stocktakeid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDDATETIME" timestamp, "HASINVALIDCORRECTION" boolean, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "STOCKTAKEID" int, "STOCKTAKEITEMCOUNT" int, "STOCKTAKEITEMTOTALCOUNT" int, "STOCKTAKEITEM_INVALIDCORRECTIONCOUNT" int, "STOCKTAKETYPEID" int, "SUBTITLETEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::timestamp,
+  SELECT m.addeddatetime::timestamp,
     false::boolean,
-    false::boolean,
+    coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m.stocktakeid::int,
-    NULL::int,
-    NULL::int,
+    ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid AND i.actualitemqty IS NOT NULL))::int,
+    ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::int,
     NULL::int,
     m.stocktaketypeid::int,
-    NULL::varchar
+    ('ST' || m.stocktakeid)::varchar
   FROM stocktake m
   WHERE (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
   ORDER BY 1
@@ -1323,12 +1366,12 @@ $$;
 CREATE FUNCTION usp_getstocktake_list()
 RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "CONFIRMEDBYUSERDISPLAYNAME" varchar, "CONFIRMEDDATETIME" timestamp, "COSTPRICEDIFFERENCE" varchar, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKETYPENAME" varchar, "TOTALCOSTPRICE" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
-    NULL::timestamp,
+  SELECT m_addedbyuid.displayname::varchar,
+    m.addeddatetime::timestamp,
+    m_confirmedbyuid.displayname::varchar,
+    m.confirmeddatetime::timestamp,
     NULL::varchar,
-    NULL::timestamp,
-    NULL::varchar,
-    false::boolean,
+    coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m_locationid.locationname::varchar,
     m.stocktakeid::int,
@@ -1338,6 +1381,8 @@ LANGUAGE sql STABLE AS $$
   FROM stocktake m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   LEFT JOIN stocktaketype m_stocktaketypeid ON m_stocktaketypeid.stocktaketypeid = m.stocktaketypeid
+  LEFT JOIN dbuser m_addedbyuid ON m_addedbyuid.dbuserid = m.addedbyuid
+  LEFT JOIN dbuser m_confirmedbyuid ON m_confirmedbyuid.dbuserid = m.confirmedbyuid
   ORDER BY 1
 $$;
 
@@ -1359,8 +1404,8 @@ CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAU
 RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT NULL::numeric,
-    NULL::numeric,
-    NULL::varchar,
+    m.itemcostprice::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.stocktakeid::int,
     NULL::numeric,
@@ -1368,6 +1413,7 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     NULL::varchar
   FROM stocktakeitem m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
   ORDER BY 1
@@ -1377,27 +1423,34 @@ CREATE FUNCTION usp_getstocktakeitem_list(p_dbsearchtext varchar DEFAULT NULL, p
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" varchar, "COUNTBYINITIALS" varchar, "COUNTBYUID" int, "COUNTDATETIME" timestamp, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" varchar, "LINECOSTPRICE" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKEITEMID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    NULL::varchar,
-    NULL::varchar,
-    NULL::int,
-    NULL::timestamp,
-    NULL::numeric,
-    false::boolean,
-    false::boolean,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::numeric,
+    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::varchar,
+    ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.countbyuid))::varchar,
+    m.countbyuid::int,
+    m.countdatetime::timestamp,
+    m.expecteditemqty::numeric,
+    coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
+    coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
+    m.itemcostprice::numeric,
+    (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::varchar,
+    (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
     m.locationid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.stocklocationid::int,
     m_stocklocationid.stocklocationname::varchar,
     m.stocktakeid::int,
     m.stocktakeitemid::int,
-    NULL::int
+    (CASE WHEN m.actualitemqty IS NULL THEN 2 WHEN m.actualitemqty <> coalesce(m.expecteditemqty, 0) THEN 3 ELSE 1 END)::int
   FROM stocktakeitem m
+  LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN stocklocation m_stocklocationid ON m_stocklocationid.stocklocationid = m.stocklocationid
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_locationid_supplierid.suppliername, m_stocklocationid.stocklocationname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_countbyuid IS NULL OR m.countbyuid = p_countbyuid)
+    AND (NOT coalesce(p_isnotasplanned, false) OR coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false))
+    AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
+    AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocklocationid IS NULL OR m.stocklocationid = p_stocklocationid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
   ORDER BY 1
@@ -1407,19 +1460,26 @@ CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL,
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" varchar, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" varchar, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    NULL::varchar,
-    NULL::numeric,
-    false::boolean,
-    false::boolean,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::numeric,
-    NULL::varchar,
+    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::varchar,
+    m.expecteditemqty::numeric,
+    coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
+    coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
+    m.itemcostprice::numeric,
+    (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::varchar,
+    (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.stocktakeid::int,
-    NULL::int
+    (CASE WHEN m.actualitemqty IS NULL THEN 2 WHEN m.actualitemqty <> coalesce(m.expecteditemqty, 0) THEN 3 ELSE 1 END)::int
   FROM stocktakeitem m
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
+  LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN stocklocation m_stocklocationid ON m_stocklocationid.stocklocationid = m.stocklocationid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_locationid_supplierid.suppliername, m_stocklocationid.stocklocationname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isnotasplanned, false) OR coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false))
+    AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
+    AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
   ORDER BY 1
 $$;
@@ -1455,7 +1515,7 @@ LANGUAGE sql STABLE AS $$
     m.maxqty::numeric,
     m.minqty::numeric,
     m_productid.producerid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     NULL::int,
     NULL::numeric,
@@ -1465,8 +1525,10 @@ LANGUAGE sql STABLE AS $$
   FROM stocktarget m
   LEFT JOIN stocklocation m_defaultstocklocationid ON m_defaultstocklocationid.stocklocationid = m.defaultstocklocationid
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  WHERE (p_defaultstocklocationid IS NULL OR m.defaultstocklocationid = p_defaultstocklocationid)
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_locationid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_defaultstocklocationid IS NULL OR m.defaultstocklocationid = p_defaultstocklocationid)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productid IS NULL OR m.productid = p_productid)
@@ -1496,7 +1558,7 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     m.operationcountryid::int,
     NULL::varchar,
-    NULL::varchar,
+    m_clientid.sageref::varchar,
     m.supplierid::int,
     m.suppliername::varchar,
     m.suppliershortname::varchar,
@@ -1505,6 +1567,7 @@ LANGUAGE sql STABLE AS $$
     m.vatcountryid::int,
     m.vatno::varchar
   FROM supplier m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
@@ -1523,9 +1586,10 @@ LANGUAGE sql STABLE AS $$
     m.suppliertypeid::int,
     m_suppliertypeid.suppliertypename::varchar
   FROM supplier m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN suppliertype m_suppliertypeid ON m_suppliertypeid.suppliertypeid = m.suppliertypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno, m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (p_suppliertypeid IS NULL OR m.suppliertypeid = p_suppliertypeid)
     AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
@@ -1570,9 +1634,10 @@ LANGUAGE sql STABLE AS $$
   FROM supplierinvoice m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_datefrom IS NULL OR m.invoicedate >= p_datefrom::date)
-    AND (p_dateto IS NULL OR m.invoicedate < p_dateto::date + 1)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
+  WHERE (p_datefrom IS NULL OR m_supplierid_clientid.addeddatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m_supplierid_clientid.addeddatetime < p_dateto::date + 1)
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno, m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
     AND (p_invoiceid IS NULL OR m.invoiceid = p_invoiceid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
@@ -1597,13 +1662,14 @@ LANGUAGE sql STABLE AS $$
   FROM supplierinvoice m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
   LEFT JOIN suppliertype m_supplierid_suppliertypeid ON m_supplierid_suppliertypeid.suppliertypeid = m_supplierid.suppliertypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno, m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_suppliertypeid IS NULL OR m_supplierid.suppliertypeid = p_suppliertypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m_supplierid.isactive, false))
-    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR m.invoicedate >= p_lastunallocatedpurchaseorderdatefrom::date)
-    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR m.invoicedate < p_lastunallocatedpurchaseorderdateto::date + 1)
+    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR m_supplierid_clientid.addeddatetime >= p_lastunallocatedpurchaseorderdatefrom::date)
+    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR m_supplierid_clientid.addeddatetime < p_lastunallocatedpurchaseorderdateto::date + 1)
   ORDER BY 1
 $$;
 
@@ -1633,19 +1699,21 @@ LANGUAGE sql STABLE AS $$
     NULL::date,
     m.invoiceid::int,
     m.invoiceid::int,
-    NULL::timestamp,
+    m_purchaseorderid.orderdatetime::timestamp,
     m.purchaseorderid::int,
-    m.purchaseorderid::int,
+    (m_purchaseorderid.purchaseorderid)::int,
     m.supplierid::int,
     m_purchaseorderid_supplierid.suppliername::varchar,
-    NULL::numeric,
+    m_purchaseorderid.totalexcvat::numeric,
     NULL::numeric,
     NULL::numeric
   FROM supplierinvoicereconciliation m
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
-  WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
+  WHERE (p_datefrom IS NULL OR m_purchaseorderid.orderdatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m_purchaseorderid.orderdatetime < p_dateto::date + 1)
+    AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
 $$;
@@ -1656,7 +1724,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
     m.batchsize::int,
     m_supplierid_currencyid.currencycode::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m_productid.productvolume::numeric,
     m.stocktypeid::int,
@@ -1677,7 +1745,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchsize::int,
     m_supplierid_currencyid.currencycode::varchar,
     NULL::varchar,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m_productid.productvolume::numeric,
     NULL::int,
     m_stocktypeid.stocktypename::varchar,
@@ -1701,7 +1769,7 @@ LANGUAGE sql STABLE AS $$
     m_supplierid_currencyid.currencycode::varchar,
     coalesce(m_productid.isactive, false)::boolean,
     m_productid.producerid::int,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m_productid.producttypeid::int,
     m_productid.productvolume::numeric,
@@ -1716,9 +1784,11 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
+  LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
   LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
   LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
-  WHERE (p_batchsize IS NULL OR m.batchsize = p_batchsize)
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_batchsize IS NULL OR m.batchsize = p_batchsize)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m_productid.isactive, false))
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productid IS NULL OR m.productid = p_productid)
@@ -1757,7 +1827,7 @@ LANGUAGE sql STABLE AS $$
     m_supplierid_currencyid.currencycode::varchar,
     NULL::varchar,
     false::boolean,
-    NULL::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m_productid.productvolume::numeric,
     NULL::int,
     m_stocktypeid.stocktypename::varchar,
@@ -1812,10 +1882,10 @@ CREATE FUNCTION usp_savesalesorder(p_clientid int DEFAULT NULL, p_defaultdiscper
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (clientid, defaultdiscpercent, deliveryexcvat, deliverylocationid, dispatchlocationid, invoiceduedate, salebyuid, salelocationid, sellingclientid, stocktypeid, woocommerceid, woocommerceno, deliveryincvat, clientporef, invoiceaddressid, ordercontactid)
-    VALUES (p_clientid, p_defaultdiscpercent, p_deliveryexcvat, p_deliverylocationid, p_dispatchlocationid, p_invoiceduedate::date, p_salebyuid, p_salelocationid, p_sellingclientid, p_stocktypeid, p_woocommerceid, p_woocommerceno, p_deliveryincvat, p_clientporef, p_invoiceaddressid, p_ordercontactid) RETURNING salesorderid INTO p_salesorderid;
+    INSERT INTO salesorder (clientid, defaultdiscpercent, deliveryexcvat, deliverylocationid, dispatchlocationid, invoiceduedate, salebyuid, salelocationid, sellingclientid, stocktypeid, woocommerceid, woocommerceno, deliveryincvat, clientporef, invoiceaddressid, ordercontactid, addedbyuid)
+    VALUES (p_clientid, p_defaultdiscpercent, p_deliveryexcvat, p_deliverylocationid, p_dispatchlocationid, p_invoiceduedate::date, p_salebyuid, p_salelocationid, p_sellingclientid, p_stocktypeid, p_woocommerceid, p_woocommerceno, p_deliveryincvat, p_clientporef, p_invoiceaddressid, p_ordercontactid, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
   ELSE
-    UPDATE salesorder SET clientid = p_clientid, defaultdiscpercent = p_defaultdiscpercent, deliveryexcvat = p_deliveryexcvat, deliverylocationid = p_deliverylocationid, dispatchlocationid = p_dispatchlocationid, invoiceduedate = p_invoiceduedate::date, salebyuid = p_salebyuid, salelocationid = p_salelocationid, sellingclientid = p_sellingclientid, stocktypeid = p_stocktypeid, woocommerceid = p_woocommerceid, woocommerceno = p_woocommerceno, deliveryincvat = p_deliveryincvat, clientporef = p_clientporef, invoiceaddressid = p_invoiceaddressid, ordercontactid = p_ordercontactid
+    UPDATE salesorder SET clientid = p_clientid, defaultdiscpercent = p_defaultdiscpercent, deliveryexcvat = p_deliveryexcvat, deliverylocationid = p_deliverylocationid, dispatchlocationid = p_dispatchlocationid, invoiceduedate = p_invoiceduedate::date, salebyuid = p_salebyuid, salelocationid = p_salelocationid, sellingclientid = p_sellingclientid, stocktypeid = p_stocktypeid, woocommerceid = p_woocommerceid, woocommerceno = p_woocommerceno, deliveryincvat = p_deliveryincvat, clientporef = p_clientporef, invoiceaddressid = p_invoiceaddressid, ordercontactid = p_ordercontactid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
     WHERE salesorderid = p_salesorderid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The sales order no longer exists';
@@ -1827,10 +1897,10 @@ CREATE FUNCTION usp_savesalesorder_delivery(p_deliverycontactid int DEFAULT NULL
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (deliverycontactid, giftmsg, personalmsg, picklistmsg, scheduleddispatchdate, deliveryfirstname, deliverylastname, deliverymethodid, overridedeliverycost, deliveryaddressid)
-    VALUES (p_deliverycontactid, p_giftmsg, p_personalmsg, p_picklistmsg, p_scheduleddispatchdate::date, p_deliveryfirstname, p_deliverylastname, p_deliverymethodid, p_overridedeliverycost, p_deliveryaddressid) RETURNING salesorderid INTO p_salesorderid;
+    INSERT INTO salesorder (deliverycontactid, giftmsg, personalmsg, picklistmsg, scheduleddispatchdate, deliveryfirstname, deliverylastname, deliverymethodid, overridedeliverycost, deliveryaddressid, addedbyuid)
+    VALUES (p_deliverycontactid, p_giftmsg, p_personalmsg, p_picklistmsg, p_scheduleddispatchdate::date, p_deliveryfirstname, p_deliverylastname, p_deliverymethodid, p_overridedeliverycost, p_deliveryaddressid, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
   ELSE
-    UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = p_deliveryaddressid
+    UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = p_deliveryaddressid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
     WHERE salesorderid = p_salesorderid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The sales order no longer exists';
@@ -1842,10 +1912,10 @@ CREATE FUNCTION usp_savesalesorder_deliveryaddress(p_address1 varchar DEFAULT NU
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town)
-    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town) RETURNING salesorderid INTO p_salesorderid;
+    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town, addedbyuid)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
   ELSE
-    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town
+    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
     WHERE salesorderid = p_salesorderid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The sales order no longer exists';
@@ -1857,10 +1927,10 @@ CREATE FUNCTION usp_savesalesorder_invoiceaddress(p_address1 varchar DEFAULT NUL
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town)
-    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town) RETURNING salesorderid INTO p_salesorderid;
+    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town, addedbyuid)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
   ELSE
-    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town
+    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
     WHERE salesorderid = p_salesorderid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The sales order no longer exists';
@@ -1962,8 +2032,8 @@ CREATE FUNCTION usp_savestocktake(p_locationid int DEFAULT NULL, INOUT p_stockta
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_stocktakeid, 0) = 0 THEN
-    INSERT INTO stocktake (locationid, stocktaketypeid)
-    VALUES (p_locationid, p_stocktaketypeid) RETURNING stocktakeid INTO p_stocktakeid;
+    INSERT INTO stocktake (locationid, stocktaketypeid, addedbyuid)
+    VALUES (p_locationid, p_stocktaketypeid, fn_currentdbuserid()) RETURNING stocktakeid INTO p_stocktakeid;
   ELSE
     UPDATE stocktake SET locationid = p_locationid, stocktaketypeid = p_stocktaketypeid
     WHERE stocktakeid = p_stocktakeid;

@@ -38,7 +38,7 @@ END $$;
 CREATE FUNCTION usp_gettillreconciliation(p_tillreconciliationid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDDATETIME" timestamp, "CARDEXPECTEDBALANCE" numeric, "CARDRECEIPTS" numeric, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" numeric, "CASHACTUALBALANCE" numeric, "CASHBANKED" numeric, "CASHEXPECTEDBALANCE" numeric, "CASHFLOATBALANCE" numeric, "CASHFROMSAFE" numeric, "CASHOPENINGBALANCE" numeric, "CASHRECEIPTS" numeric, "CASHSPENT" numeric, "CASHTOSAFE" numeric, "CASHWRITEOFF" numeric, "CHEQUERECEIPTS" numeric, "CHEQUESACTUALBALANCE" numeric, "CHEQUESBANKED" numeric, "CHEQUESEXPECTEDBALANCE" numeric, "CHEQUESFLOATBALANCE" numeric, "CHEQUESOPENINGBALANCE" numeric, "CHEQUESWRITEOFF" numeric, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONNAME" varchar, "NOTES" varchar, "PREVDATETIME" timestamp, "SAFEFLOATBALANCE" numeric, "SAFEOPENINGBALANCE" numeric, "SUBTITLETEXT" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" numeric, "TOTALSALES" numeric, "VOUCHERSREDEEMED" numeric, "VOUCHERSSOLD" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::timestamp,
+  SELECT m.addeddatetime::timestamp,
     NULL::numeric,
     NULL::numeric,
     m.cardsactualbalance::numeric,
@@ -61,8 +61,8 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     NULL::numeric,
     m.confirmedbyuid::int,
-    NULL::timestamp,
-    NULL::varchar,
+    m.confirmeddatetime::timestamp,
+    m_locationid.locationname::varchar,
     m.notes::varchar,
     NULL::timestamp,
     NULL::numeric,
@@ -74,6 +74,7 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     NULL::numeric
   FROM tillreconciliation m
+  LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   WHERE (p_tillreconciliationid IS NULL OR m.tillreconciliationid = p_tillreconciliationid)
   ORDER BY 1
 $$;
@@ -81,23 +82,27 @@ $$;
 CREATE FUNCTION usp_gettillreconciliation_list(p_reconciliationdatefrom timestamp DEFAULT NULL, p_reconciliationdateto timestamp DEFAULT NULL, p_locationid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDBYINITIALS" varchar, "ADDEDDATETIME" timestamp, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" varchar, "CASHBANKED" numeric, "CASHWRITEOFF" varchar, "CHEQUESBANKED" numeric, "CHEQUESWRITEOFF" varchar, "CONFIRMEDBYINITIALS" varchar, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONID" int, "LOCATIONNAME" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" varchar, "TOTALSALES" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
-    NULL::timestamp,
+  SELECT ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.addedbyuid))::varchar,
+    m.addeddatetime::timestamp,
     m.cardsactualbalance::numeric,
     NULL::varchar,
     m.cashbanked::numeric,
     NULL::varchar,
     m.chequesbanked::numeric,
     NULL::varchar,
-    NULL::varchar,
+    ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
     m.confirmedbyuid::int,
-    NULL::timestamp,
-    NULL::int,
-    NULL::varchar,
+    m.confirmeddatetime::timestamp,
+    m.locationid::int,
+    m_locationid.locationname::varchar,
     m.tillreconciliationid::int,
     NULL::varchar,
     NULL::varchar
   FROM tillreconciliation m
+  LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  WHERE (p_reconciliationdatefrom IS NULL OR m.addeddatetime >= p_reconciliationdatefrom::date)
+    AND (p_reconciliationdateto IS NULL OR m.addeddatetime < p_reconciliationdateto::date + 1)
+    AND (p_locationid IS NULL OR m.locationid = p_locationid)
   ORDER BY 1
 $$;
 
@@ -259,8 +264,8 @@ CREATE FUNCTION usp_savetillreconciliation(p_cardsactualbalance numeric DEFAULT 
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_tillreconciliationid, 0) = 0 THEN
-    INSERT INTO tillreconciliation (cardsactualbalance, cashactualbalance, cashbanked, cashfromsafe, cashspent, cashtosafe, chequesactualbalance, chequesbanked, notes)
-    VALUES (p_cardsactualbalance, p_cashactualbalance, p_cashbanked, p_cashfromsafe, p_cashspent, p_cashtosafe, p_chequesactualbalance, p_chequesbanked, p_notes) RETURNING tillreconciliationid INTO p_tillreconciliationid;
+    INSERT INTO tillreconciliation (cardsactualbalance, cashactualbalance, cashbanked, cashfromsafe, cashspent, cashtosafe, chequesactualbalance, chequesbanked, notes, addedbyuid)
+    VALUES (p_cardsactualbalance, p_cashactualbalance, p_cashbanked, p_cashfromsafe, p_cashspent, p_cashtosafe, p_chequesactualbalance, p_chequesbanked, p_notes, fn_currentdbuserid()) RETURNING tillreconciliationid INTO p_tillreconciliationid;
   ELSE
     UPDATE tillreconciliation SET cardsactualbalance = p_cardsactualbalance, cashactualbalance = p_cashactualbalance, cashbanked = p_cashbanked, cashfromsafe = p_cashfromsafe, cashspent = p_cashspent, cashtosafe = p_cashtosafe, chequesactualbalance = p_chequesactualbalance, chequesbanked = p_chequesbanked, notes = p_notes
     WHERE tillreconciliationid = p_tillreconciliationid;
