@@ -227,6 +227,12 @@ INSERT INTO vattype (vattypeid, vattypename) VALUES
   (2, 'Zero')
 ON CONFLICT DO NOTHING;
 
+-- The VAT rates in force per VAT type (VATType_*: the rate on a date is the row whose dates cover it).
+INSERT INTO vatrate (vatrateid, vattypeid, vatrate, datefrom, dateto) VALUES
+  (1, 1, 20, '2011-01-04', NULL),
+  (2, 2, 0, '2000-01-01', NULL)
+ON CONFLICT DO NOTHING;
+
 INSERT INTO contactlogstatus (contactlogstatusid, contactlogstatusname) VALUES
   (1, 'Info Only'),
   (2, 'Complete'),

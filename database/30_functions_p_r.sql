@@ -387,14 +387,13 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     m.productsubcategoryid::int,
     m.producttypeid::int,
-    m_productcategoryid_producttypeid.producttypename::varchar,
+    m_producttypeid.producttypename::varchar,
     NULL::numeric,
     NULL::numeric,
     NULL::numeric
   FROM picklistitem m
-  LEFT JOIN productcategory m_productcategoryid ON m_productcategoryid.productcategoryid = m.productcategoryid
-  LEFT JOIN producttype m_productcategoryid_producttypeid ON m_productcategoryid_producttypeid.producttypeid = m_productcategoryid.producttypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN producttype m_producttypeid ON m_producttypeid.producttypeid = m.producttypeid
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m_productid.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
@@ -472,7 +471,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isvindies, false)::boolean,
     false::boolean,
     coalesce(m.iswebalways, false)::boolean,
-    false::boolean,
+    coalesce(m.iswebbonded, false)::boolean,
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
@@ -597,7 +596,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isvegetarian, false)::boolean,
     coalesce(m.isvindies, false)::boolean,
     coalesce(m.iswebalways, false)::boolean,
-    false::boolean,
+    coalesce(m.iswebbonded, false)::boolean,
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.producerid::int,
@@ -630,6 +629,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m.isvindies, false))
     AND (NOT coalesce(p_iswebalways, false) OR coalesce(m.iswebalways, false))
+    AND (NOT coalesce(p_iswebbonded, false) OR coalesce(m.iswebbonded, false))
     AND (NOT coalesce(p_iswebdutypaid, false) OR coalesce(m.iswebdutypaid, false))
     AND (NOT coalesce(p_iswebifstock, false) OR coalesce(m.iswebifstock, false))
     AND (p_producerid IS NULL OR m.producerid = p_producerid)
@@ -681,7 +681,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isvegetarian, false)::boolean,
     coalesce(m.isvindies, false)::boolean,
     coalesce(m.iswebalways, false)::boolean,
-    false::boolean,
+    coalesce(m.iswebbonded, false)::boolean,
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
@@ -699,7 +699,7 @@ LANGUAGE sql STABLE AS $$
     m_productsubcategoryid.productsubcategoryname::varchar,
     NULL::int,
     m.producttypeid::int,
-    m_productcategoryid_producttypeid.producttypename::varchar,
+    m_producttypeid.producttypename::varchar,
     NULL::int,
     m_regionid.regionname::varchar,
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
@@ -710,8 +710,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN colour m_colourid ON m_colourid.colourid = m.colourid
   LEFT JOIN producer m_producerid ON m_producerid.producerid = m.producerid
   LEFT JOIN productcategory m_productcategoryid ON m_productcategoryid.productcategoryid = m.productcategoryid
-  LEFT JOIN producttype m_productcategoryid_producttypeid ON m_productcategoryid_producttypeid.producttypeid = m_productcategoryid.producttypeid
   LEFT JOIN productsubcategory m_productsubcategoryid ON m_productsubcategoryid.productsubcategoryid = m.productsubcategoryid
+  LEFT JOIN producttype m_producttypeid ON m_producttypeid.producttypeid = m.producttypeid
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
@@ -736,6 +736,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m.isvindies, false))
     AND (NOT coalesce(p_iswebalways, false) OR coalesce(m.iswebalways, false))
     AND (NOT coalesce(p_iswebifstock, false) OR coalesce(m.iswebifstock, false))
+    AND (NOT coalesce(p_iswebbonded, false) OR coalesce(m.iswebbonded, false))
     AND (NOT coalesce(p_iswebdutypaid, false) OR coalesce(m.iswebdutypaid, false))
   ORDER BY 1
 $$;
@@ -1319,14 +1320,14 @@ LANGUAGE sql STABLE AS $$
     m.stocktypeid::int,
     ('PO' || m_purchaseorderid.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m_purchaseorderid.supplierid), ''))::varchar,
     m.supplierid::int,
-    m_purchaseorderid_supplierid.suppliername::varchar
+    m_supplierid.suppliername::varchar
   FROM purchaseordercreditline m
   LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
-  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
   LEFT JOIN purchaseorderline m_purchaseorderlineid ON m_purchaseorderlineid.purchaseorderlineid = m.purchaseorderlineid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseordercreditlineid IS NULL OR m.purchaseordercreditlineid = p_purchaseordercreditlineid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
@@ -1371,19 +1372,19 @@ LANGUAGE sql STABLE AS $$
     m_stocktargetid.minqty::numeric,
     m.stocktargetrowversionid::bigint,
     m.stocktypeid::int,
-    m_purchaseorderid_stocktypeid.stocktypename::varchar,
+    m_stocktypeid.stocktypename::varchar,
     ('PO' || m_purchaseorderid.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m_purchaseorderid.supplierid), ''))::varchar,
     m.supplierid::int,
-    m_purchaseorderid_supplierid.suppliername::varchar,
+    m_supplierid.suppliername::varchar,
     m.supplierquoteid::int
   FROM purchaseorderline m
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
-  LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
-  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
   LEFT JOIN stocktarget m_stocktargetid ON m_stocktargetid.stocktargetid = m.stocktargetid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseorderlineid IS NULL OR m.purchaseorderlineid = p_purchaseorderlineid)
   ORDER BY 1
 $$;
@@ -1408,9 +1409,9 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     (m_purchaseorderid.purchaseorderid)::int,
-    m_purchaseorderid_stocktypeid.stocktypename::varchar,
+    m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
-    m_purchaseorderid_supplierid.suppliername::varchar,
+    m_supplierid.suppliername::varchar,
     m_supplierquoteid.supplierquotename::varchar,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
@@ -1418,8 +1419,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
-  LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
-  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
   WHERE (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
     AND (p_productid IS NULL OR m.productid = p_productid)
@@ -1505,7 +1506,7 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     NULL::varchar,
-    m_purchaseorderid_stocktypeid.stocktypename::varchar,
+    m_stocktypeid.stocktypename::varchar,
     m_supplierquoteid.supplierquotename::varchar,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
@@ -1513,7 +1514,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
-  LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
@@ -1529,17 +1530,16 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
-    m_purchaseorderid_stocktypeid.stocktypename::varchar,
+    m_stocktypeid.stocktypename::varchar,
     m.supplierid::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
-  LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
-  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_purchaseorderid_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_purchaseorderlineid IS NULL OR m.purchaseorderlineid = p_purchaseorderlineid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
@@ -1557,13 +1557,13 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderlineid::int,
     (m_purchaseorderid.purchaseorderid)::int,
     NULL::numeric,
-    m_purchaseorderid_stocktypeid.stocktypename::varchar,
+    m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
-  LEFT JOIN stocktype m_purchaseorderid_stocktypeid ON m_purchaseorderid_stocktypeid.stocktypeid = m_purchaseorderid.stocktypeid
+  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_orderfromdate IS NULL OR m_purchaseorderid.orderdatetime >= p_orderfromdate::date)
     AND (p_ordertodate IS NULL OR m_purchaseorderid.orderdatetime < p_ordertodate::date + 1)
     AND (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
@@ -1616,21 +1616,6 @@ LANGUAGE sql STABLE AS $$
     AND (p_regiontypeid IS NULL OR m.regiontypeid = p_regiontypeid)
   ORDER BY 1
 $$;
-
-CREATE FUNCTION usp_savepicklist(p_fromlocationid int DEFAULT NULL, INOUT p_picklistid int DEFAULT NULL, p_populatewithsuggestion boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_tolocationid int DEFAULT NULL, p_notes varchar DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_picklistid, 0) = 0 THEN
-    INSERT INTO picklist (fromlocationid, populatewithsuggestion, stocktypeid, tolocationid, notes, addedbyuid)
-    VALUES (p_fromlocationid, p_populatewithsuggestion, p_stocktypeid, p_tolocationid, p_notes, fn_currentdbuserid()) RETURNING picklistid INTO p_picklistid;
-  ELSE
-    UPDATE picklist SET fromlocationid = p_fromlocationid, populatewithsuggestion = p_populatewithsuggestion, stocktypeid = p_stocktypeid, tolocationid = p_tolocationid, notes = p_notes
-    WHERE picklistid = p_picklistid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The pick list no longer exists';
-    END IF;
-  END IF;
-END $$;
 
 CREATE FUNCTION usp_savepicklistitem(p_actualitemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_picklistitemid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$

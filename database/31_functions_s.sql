@@ -239,7 +239,7 @@ LANGUAGE sql STABLE AS $$
     m.clientporef::varchar,
     NULL::int,
     m.clienttypeid::int,
-    m_clientid_clienttypeid.clienttypename::varchar,
+    m_clienttypeid.clienttypename::varchar,
     (CASE WHEN m.confirmeddatetime IS NOT NULL THEN 'Confirmed ' || to_char(m.confirmeddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid), '') END)::varchar,
     m.creditexcvat::numeric,
     m.creditincvat::numeric,
@@ -299,8 +299,8 @@ LANGUAGE sql STABLE AS $$
     m.lastdispatchdatetime::timestamp,
     (CASE WHEN m.updateddatetime IS NOT NULL THEN 'Last updated ' || to_char(m.updateddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.updatedbyuid), '') END)::varchar,
     NULL::varchar,
-    m_clientid_clienttypeid.marginfloorpercent::numeric,
-    m_clientid_clienttypeid.marginincldeliveryfloorpercent::numeric,
+    m_clienttypeid.marginfloorpercent::numeric,
+    m_clienttypeid.marginincldeliveryfloorpercent::numeric,
     NULL::numeric,
     m.nettotalexcvat::numeric,
     m.nettotalincvat::numeric,
@@ -352,7 +352,7 @@ LANGUAGE sql STABLE AS $$
   FROM salesorder m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
-  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   LEFT JOIN dbuser m_salebyuid ON m_salebyuid.dbuserid = m.salebyuid
@@ -597,7 +597,7 @@ LANGUAGE sql STABLE AS $$
     m.personalmsg::varchar,
     m_clientid.picklistanddispatchnotes::varchar,
     m.picklistmsg::varchar,
-    m_clientid_clienttypeid.promotiontext::varchar,
+    m_clienttypeid.promotiontext::varchar,
     m.salelocationid::int,
     m.salesorderid::int,
     (m.salesorderid)::int,
@@ -606,7 +606,7 @@ LANGUAGE sql STABLE AS $$
     NULL::varchar
   FROM salesorder m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
+  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
@@ -742,14 +742,14 @@ LANGUAGE sql STABLE AS $$
     m.linepriceincvat::numeric,
     m.linepricevat::numeric,
     NULL::varchar,
-    m_clientid_clienttypeid.marginfloorpercent::numeric,
+    m_clienttypeid.marginfloorpercent::numeric,
     (CASE WHEN coalesce(m.itemprice, 0) <> 0 THEN round(100 * (m.itemprice - coalesce(m.itemcostprice, 0)) / m.itemprice, 2) END)::numeric,
     m.notes::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     false::boolean,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    (concat_ws(' ', m_clientpriceid_productid.productcode, m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar))::varchar,
+    (concat_ws(' ', m_productid.productcode, m_productid.productname, m_productid.vintage::varchar))::varchar,
     m.producttypeid::int,
     m.relatedpurchaseorderlineid::int,
     m.requestedqty::numeric,
@@ -764,10 +764,9 @@ LANGUAGE sql STABLE AS $$
     m.woocommercevoucherno::varchar
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN location m_salesorderid_deliverylocationid ON m_salesorderid_deliverylocationid.locationid = m_salesorderid.deliverylocationid
   LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
@@ -784,16 +783,15 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     m.itemqty::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
-    m_clientpriceid_productid.productcode::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    m_productid.productcode::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     NULL::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int
   FROM salesorderline m
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
@@ -853,7 +851,7 @@ LANGUAGE sql STABLE AS $$
     (round(m.itemprice * m.itemqty, 2))::numeric,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     NULL::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
@@ -861,9 +859,8 @@ LANGUAGE sql STABLE AS $$
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     (m_salesorderid.salesorderid)::int
   FROM salesorderline m
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientinvoicesummaryid IS NULL OR m_salesorderid.clientinvoicesummaryid = p_clientinvoicesummaryid)
@@ -904,7 +901,7 @@ LANGUAGE sql STABLE AS $$
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderdatetime::timestamp,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m_salesorderid.salebyuid::int,
     m_salesorderid_salebyuid.displayname::varchar,
@@ -913,22 +910,19 @@ LANGUAGE sql STABLE AS $$
     m.salesorderid::int,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
-    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
   LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
   WHERE (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
     AND (p_salelocationid IS NULL OR m_salesorderid.salelocationid = p_salelocationid)
   ORDER BY 1
@@ -942,12 +936,11 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     NULL::varchar,
     NULL::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.salesorderid::int
   FROM salesorderline m
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -961,8 +954,8 @@ LANGUAGE sql STABLE AS $$
     m_clientid.clientname::varchar,
     m_clientid.clientpricegroupid::int,
     m.clienttypeid::int,
-    m_clientid_clienttypeid.clienttypename::varchar,
-    m_clientpriceid_productid.colourid::int,
+    m_clienttypeid.clienttypename::varchar,
+    m_productid.colourid::int,
     m_productid_colourid.colourname::varchar,
     m_salesorderid.deliverymethodid::int,
     NULL::varchar,
@@ -973,23 +966,23 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.salelocationid::int,
     NULL::int,
     NULL::varchar,
-    coalesce(m_clientpriceid_productid.isagency, false)::boolean,
+    coalesce(m_productid.isagency, false)::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
+    coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
     false::boolean,
     false::boolean,
     coalesce(m_salesorderid.isdutypaid, false)::boolean,
-    coalesce(m_clientpriceid_productid.isfinewine, false)::boolean,
+    coalesce(m_productid.isfinewine, false)::boolean,
     false::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isorganic, false)::boolean,
-    coalesce(m_clientpriceid_productid.issparkling, false)::boolean,
+    coalesce(m_productid.isorganic, false)::boolean,
+    coalesce(m_productid.issparkling, false)::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isvegan, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
+    coalesce(m_productid.isvegan, false)::boolean,
+    coalesce(m_productid.isvegetarian, false)::boolean,
+    coalesce(m_productid.isvindies, false)::boolean,
     false::boolean,
     m.itemcostprice::numeric,
     NULL::numeric,
@@ -1006,19 +999,19 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     NULL::int,
-    m_clientpriceid_productid.producerid::int,
+    m_productid.producerid::int,
     m_productid_producerid.producername::varchar,
-    m_clientpriceid_productid.productcategoryid::int,
+    m_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    m_clientpriceid_productid.productstrength::numeric,
-    m_clientpriceid_productid.productsubcategoryid::int,
+    m_productid.productstrength::numeric,
+    m_productid.productsubcategoryid::int,
     m_productid_productsubcategoryid.productsubcategoryname::varchar,
     NULL::int,
     m.producttypeid::int,
-    m_productid_producttypeid.producttypename::varchar,
-    m_clientpriceid_productid.regionid::int,
+    m_producttypeid.producttypename::varchar,
+    m_productid.regionid::int,
     m_salesorderid.salebyuid::int,
     m_salesorderid_salebyuid.displayname::varchar,
     m_salesorderid_salelocationid.locationname::varchar,
@@ -1027,7 +1020,7 @@ LANGUAGE sql STABLE AS $$
     m.salesorderlineid::int,
     (m_salesorderid.salesorderid)::int,
     m_salesorderid_sellingclientid.clientname::varchar,
-    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
@@ -1035,17 +1028,15 @@ LANGUAGE sql STABLE AS $$
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
-  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN colour m_productid_colourid ON m_productid_colourid.colourid = m_productid.colourid
   LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN productcategory m_productid_productcategoryid ON m_productid_productcategoryid.productcategoryid = m_productid.productcategoryid
   LEFT JOIN productsubcategory m_productid_productsubcategoryid ON m_productid_productsubcategoryid.productsubcategoryid = m_productid.productsubcategoryid
-  LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN producttype m_producttypeid ON m_producttypeid.producttypeid = m.producttypeid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
   LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
@@ -1053,31 +1044,31 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
   WHERE (p_datefrom IS NULL OR m_salesorderid.orderdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m_salesorderid.orderdatetime < p_dateto::date + 1)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
-    AND (p_colourid IS NULL OR m_clientpriceid_productid.colourid = p_colourid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_clientpriceid_productid.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_clientpriceid_productid.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_clientpriceid_productid.issparkling, false))
-    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_colourid IS NULL OR m_productid.colourid = p_colourid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
+    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR m_clientpriceid_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
-    AND (p_regionid IS NULL OR m_clientpriceid_productid.regionid = p_regionid)
+    AND (p_regionid IS NULL OR m_productid.regionid = p_regionid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
-    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(m_clientpriceid_productid.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_clientpriceid_productid.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_clientpriceid_productid.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_clientpriceid_productid.isvindies, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
   ORDER BY 1
@@ -1091,26 +1082,26 @@ LANGUAGE sql STABLE AS $$
     m_clientid.clientname::varchar,
     m_clientid.clientpricegroupid::int,
     m.clienttypeid::int,
-    m_clientpriceid_productid.colourid::int,
+    m_productid.colourid::int,
     m_salesorderid.deliverymethodid::int,
     m.dispatchlocationid::int,
     m_salesorderid.orderstatusid::int,
     m_salesorderid.salelocationid::int,
     NULL::varchar,
-    coalesce(m_clientpriceid_productid.isagency, false)::boolean,
+    coalesce(m_productid.isagency, false)::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
-    false::boolean,
-    false::boolean,
-    coalesce(m_clientpriceid_productid.isfinewine, false)::boolean,
+    coalesce(m_productid.isbiodynamic, false)::boolean,
     false::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isorganic, false)::boolean,
-    coalesce(m_clientpriceid_productid.issparkling, false)::boolean,
+    coalesce(m_productid.isfinewine, false)::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isvegan, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
+    false::boolean,
+    coalesce(m_productid.isorganic, false)::boolean,
+    coalesce(m_productid.issparkling, false)::boolean,
+    false::boolean,
+    coalesce(m_productid.isvegan, false)::boolean,
+    coalesce(m_productid.isvegetarian, false)::boolean,
+    coalesce(m_productid.isvindies, false)::boolean,
     NULL::numeric,
     NULL::numeric,
     NULL::varchar,
@@ -1118,52 +1109,50 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.ordercontactid::int,
     m_salesorderid_ordercontactid.lastname::varchar,
     NULL::int,
-    m_clientpriceid_productid.producerid::int,
-    m_clientpriceid_productid.productcategoryid::int,
+    m_productid.producerid::int,
+    m_productid.productcategoryid::int,
     m.productid::int,
-    m_clientpriceid_productid.productsubcategoryid::int,
+    m_productid.productsubcategoryid::int,
     NULL::int,
     m.producttypeid::int,
-    m_clientpriceid_productid.regionid::int,
+    m_productid.regionid::int,
     m_salesorderid.salebyuid::int,
-    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid.stocktypeid::int,
     m_productid_supplierpriceid.supplierid::int,
     NULL::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN contact m_salesorderid_ordercontactid ON m_salesorderid_ordercontactid.contactid = m_salesorderid.ordercontactid
   WHERE (p_datefrom IS NULL OR m_salesorderid.orderdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m_salesorderid.orderdatetime < p_dateto::date + 1)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
-    AND (p_colourid IS NULL OR m_clientpriceid_productid.colourid = p_colourid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_clientpriceid_productid.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_clientpriceid_productid.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_clientpriceid_productid.issparkling, false))
-    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_colourid IS NULL OR m_productid.colourid = p_colourid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
+    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR m_clientpriceid_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
-    AND (p_regionid IS NULL OR m_clientpriceid_productid.regionid = p_regionid)
+    AND (p_regionid IS NULL OR m_productid.regionid = p_regionid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
-    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(m_clientpriceid_productid.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_clientpriceid_productid.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_clientpriceid_productid.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_clientpriceid_productid.isvindies, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
   ORDER BY 1
@@ -1175,21 +1164,18 @@ LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
     m_salesorderid.orderdatetime::timestamp,
     NULL::varchar,
-    m_clientpriceid_productid.productcode::varchar,
+    m_productid.productcode::varchar,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
-    m_productid_supplierpriceid.stocktypeid::int
+    m_salesorderid.stocktypeid::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
-    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
   ORDER BY 1
 $$;
 
@@ -1205,33 +1191,31 @@ LANGUAGE sql STABLE AS $$
     m.itemqty::numeric,
     m_salesorderid.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
-    m_clientpriceid_productid.producerid::int,
+    m_productid.producerid::int,
     m_productid_producerid.producername::varchar,
-    m_clientpriceid_productid.productcategoryid::int,
+    m_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.producttypeid::int,
-    m_productid_producttypeid.producttypename::varchar,
+    m_producttypeid.producttypename::varchar,
     m.requestedqty::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     NULL::numeric,
-    m_productid_supplierpriceid.stocktypeid::int,
+    m_salesorderid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN productcategory m_productid_productcategoryid ON m_productid_productcategoryid.productcategoryid = m_productid.productcategoryid
-  LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN producttype m_producttypeid ON m_producttypeid.producttypeid = m.producttypeid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
   WHERE (p_orderdatefrom IS NULL OR m_salesorderid.orderdatetime >= p_orderdatefrom::date)
@@ -1239,12 +1223,12 @@ LANGUAGE sql STABLE AS $$
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_stocktypeid IS NULL OR m_productid_supplierpriceid.stocktypeid = p_stocktypeid)
+    AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
     AND (p_dispatchdatefrom IS NULL OR m_salesorderid.orderdatetime >= p_dispatchdatefrom::date)
     AND (p_dispatchdateto IS NULL OR m_salesorderid.orderdatetime < p_dispatchdateto::date + 1)
-    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
   ORDER BY 1
@@ -1257,7 +1241,7 @@ LANGUAGE sql STABLE AS $$
     m.clientid::int,
     m_clientid.clientname::varchar,
     m.clienttypeid::int,
-    m_clientid_clienttypeid.clienttypename::varchar,
+    m_clienttypeid.clienttypename::varchar,
     NULL::numeric,
     NULL::numeric,
     NULL::varchar,
@@ -1265,30 +1249,29 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     NULL::varchar,
     m_salesorderid.salelocationid::int,
-    coalesce(m_clientpriceid_productid.isagency, false)::boolean,
+    coalesce(m_productid.isagency, false)::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isbiodynamic, false)::boolean,
-    coalesce(m_clientpriceid_productid.isfinewine, false)::boolean,
+    coalesce(m_productid.isbiodynamic, false)::boolean,
+    coalesce(m_productid.isfinewine, false)::boolean,
     false::boolean,
-    coalesce(m_clientpriceid_productid.isorganic, false)::boolean,
-    coalesce(m_clientpriceid_productid.issparkling, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvegan, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvegetarian, false)::boolean,
-    coalesce(m_clientpriceid_productid.isvindies, false)::boolean,
-    m_clientpriceid_productid.producerid::int,
-    m_clientpriceid_productid.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    coalesce(m_productid.isorganic, false)::boolean,
+    coalesce(m_productid.issparkling, false)::boolean,
+    coalesce(m_productid.isvegan, false)::boolean,
+    coalesce(m_productid.isvegetarian, false)::boolean,
+    coalesce(m_productid.isvindies, false)::boolean,
+    m_productid.producerid::int,
+    m_productid.productcategoryid::int,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    m_clientpriceid_productid.productsubcategoryid::int,
+    m_productid.productsubcategoryid::int,
     NULL::int,
     m.producttypeid::int,
     m_salesorderid_salelocationid.locationname::varchar,
     m_salesorderid_stocktypeid.stocktypename::varchar
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clienttype m_clientid_clienttypeid ON m_clientid_clienttypeid.clienttypeid = m_clientid.clienttypeid
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
@@ -1299,20 +1282,20 @@ LANGUAGE sql STABLE AS $$
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_clientpriceid_productid.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_clientpriceid_productid.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_clientpriceid_productid.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_clientpriceid_productid.issparkling, false))
-    AND (p_productcategoryid IS NULL OR m_clientpriceid_productid.productcategoryid = p_productcategoryid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
+    AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR m_clientpriceid_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
-    AND (p_producerid IS NULL OR m_clientpriceid_productid.producerid = p_producerid)
+    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(m_clientpriceid_productid.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_clientpriceid_productid.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_clientpriceid_productid.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_clientpriceid_productid.isvindies, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
   ORDER BY 1
 $$;
 
@@ -1322,12 +1305,11 @@ LANGUAGE sql STABLE AS $$
   SELECT (m.itemprice * m.batchsize)::numeric,
     m.dispatchrotationno::varchar,
     m.itemqty::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_clientpriceid_productid.producerid), m_clientpriceid_productid.productname, m_clientpriceid_productid.vintage::varchar, CASE WHEN m_clientpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_clientpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int
   FROM salesorderline m
-  LEFT JOIN clientprice m_clientpriceid ON m_clientpriceid.clientpriceid = m.clientpriceid
-  LEFT JOIN product m_clientpriceid_productid ON m_clientpriceid_productid.productid = m_clientpriceid.productid
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -1703,14 +1685,14 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     (m_purchaseorderid.purchaseorderid)::int,
     m.supplierid::int,
-    m_purchaseorderid_supplierid.suppliername::varchar,
+    m_supplierid.suppliername::varchar,
     m_purchaseorderid.totalexcvat::numeric,
     NULL::numeric,
     NULL::numeric
   FROM supplierinvoicereconciliation m
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
-  LEFT JOIN supplier m_purchaseorderid_supplierid ON m_purchaseorderid_supplierid.supplierid = m_purchaseorderid.supplierid
+  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_datefrom IS NULL OR m_purchaseorderid.orderdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m_purchaseorderid.orderdatetime < p_dateto::date + 1)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
@@ -2024,36 +2006,6 @@ BEGIN
     WHERE stocklocationid = p_stocklocationid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The stock location no longer exists';
-    END IF;
-  END IF;
-END $$;
-
-CREATE FUNCTION usp_savestocktake(p_locationid int DEFAULT NULL, INOUT p_stocktakeid int DEFAULT NULL, p_stocktaketypeid int DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_stocktakeid, 0) = 0 THEN
-    INSERT INTO stocktake (locationid, stocktaketypeid, addedbyuid)
-    VALUES (p_locationid, p_stocktaketypeid, fn_currentdbuserid()) RETURNING stocktakeid INTO p_stocktakeid;
-  ELSE
-    UPDATE stocktake SET locationid = p_locationid, stocktaketypeid = p_stocktaketypeid
-    WHERE stocktakeid = p_stocktakeid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The stock take no longer exists';
-    END IF;
-  END IF;
-END $$;
-
-CREATE FUNCTION usp_savestocktakeitem(p_actualitemqty numeric DEFAULT NULL, p_productid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL, INOUT p_stocktakeitemid int DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_stocktakeitemid, 0) = 0 THEN
-    INSERT INTO stocktakeitem (actualitemqty, productid, stocklocationid, stocktakeid)
-    VALUES (p_actualitemqty, p_productid, p_stocklocationid, p_stocktakeid) RETURNING stocktakeitemid INTO p_stocktakeitemid;
-  ELSE
-    UPDATE stocktakeitem SET actualitemqty = p_actualitemqty, productid = p_productid, stocklocationid = p_stocklocationid, stocktakeid = p_stocktakeid
-    WHERE stocktakeitemid = p_stocktakeitemid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The stocktake item no longer exists';
     END IF;
   END IF;
 END $$;

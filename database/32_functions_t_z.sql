@@ -158,15 +158,41 @@ $$;
 CREATE FUNCTION usp_getwoocommerceexport_category(p_levelno int DEFAULT NULL)
 RETURNS TABLE ("CATEGORYID" int, "CATEGORYNAME" varchar, "ISADD" boolean, "ISUPDATE" boolean, "LEVELNO" int, "PARENTWOOCOMMERCECATEGORYID" int, "PREVCATEGORYNAME" varchar, "PREVPARENTWOOCOMMERCECATEGORYID" int, "WOOCOMMERCECATEGORYID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, NULL::varchar, false::boolean, false::boolean, NULL::int, NULL::int, NULL::varchar, NULL::int, NULL::int
-  WHERE false
+  SELECT m.categoryid::int,
+    m.categoryname::varchar,
+    false::boolean,
+    false::boolean,
+    m.levelno::int,
+    NULL::int,
+    m.prevcategoryname::varchar,
+    m.prevparentwoocommercecategoryid::int,
+    m.woocommercecategoryid::int
+  FROM woocommerceexport_category m
+  WHERE (p_levelno IS NULL OR m.levelno = p_levelno)
+  ORDER BY 1
 $$;
 
 CREATE FUNCTION usp_getwoocommerceexport_product()
 RETURNS TABLE ("DESCRIPTION" varchar, "EXPORTPRODUCTID" int, "ISADD" boolean, "ISBONDED" boolean, "ISREMOVE" boolean, "ISUPDATE" boolean, "NAME" varchar, "PREVNAME" varchar, "PRODUCTID" int, "REGULARPRICE" numeric, "SHORTDESCRIPTION" varchar, "SKU" varchar, "STATUS" varchar, "STOCKQUANTITY" int, "TAXSTATUS" varchar, "WOOCOMMERCEPRODUCTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::int, false::boolean, false::boolean, false::boolean, false::boolean, NULL::varchar, NULL::varchar, NULL::int, NULL::numeric, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::int
-  WHERE false
+  SELECT m.description::varchar,
+    m.exportproductid::int,
+    coalesce(m.isadd, false)::boolean,
+    coalesce(m.isbonded, false)::boolean,
+    coalesce(m.isremove, false)::boolean,
+    coalesce(m.isupdate, false)::boolean,
+    m.name::varchar,
+    m.prevname::varchar,
+    m.productid::int,
+    m.regularprice::numeric,
+    m.shortdescription::varchar,
+    m.sku::varchar,
+    m.status::varchar,
+    m.stockquantity::int,
+    m.taxstatus::varchar,
+    m.woocommerceproductid::int
+  FROM woocommerceexport_product m
+  ORDER BY 1
 $$;
 
 CREATE FUNCTION usp_getwoocommerceexport_productattribute(p_exportproductid int DEFAULT NULL)
@@ -193,8 +219,10 @@ $$;
 CREATE FUNCTION usp_getwoocommerceexport_producttag(p_exportproductid int DEFAULT NULL)
 RETURNS TABLE ("EXPORTPRODUCTID" int, "WOOCOMMERCETAGID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, NULL::int
-  WHERE false
+  SELECT NULL::int,
+    m.woocommercetagid::int
+  FROM woocommerceexport_producttag m
+  ORDER BY 1
 $$;
 
 CREATE FUNCTION usp_getwoocommerceexport_tag()
@@ -215,34 +243,36 @@ RETURNS TABLE ("CANADDSALESORDER" boolean, "CANRETRY" boolean, "CLIENTID" int, "
 LANGUAGE sql STABLE AS $$
   SELECT false::boolean,
     false::boolean,
+    m.clientid::int,
+    m_clientid.clientname::varchar,
     NULL::int,
-    NULL::varchar,
-    NULL::int,
-    NULL::varchar,
+    m.errormessage::varchar,
     false::boolean,
     false::boolean,
     false::boolean,
     NULL::timestamp,
+    coalesce(m.isclientreceiptsuccess, false)::boolean,
+    coalesce(m.isclientsuccess, false)::boolean,
     false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce(m.isinvoicecontactsuccess, false)::boolean,
+    coalesce(m.isretry, false)::boolean,
+    coalesce(m.issalesordersuccess, false)::boolean,
     NULL::int,
     NULL::varchar,
     NULL::int,
     NULL::int,
     NULL::varchar,
     NULL::int,
-    NULL::int,
-    NULL::int,
+    m.salesorderwoocommerceid::int,
+    m.salesorderwoocommerceno::int,
     NULL::varchar,
     NULL::int,
-    NULL::timestamp
+    m.woocommercecreateddatetime::timestamp
   FROM woocommerceimport_log m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   WHERE (p_datefrom IS NULL OR m.addeddatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m.addeddatetime < p_dateto::date + 1)
+    AND (p_salesorderwoocommerceno IS NULL OR m.salesorderwoocommerceno = p_salesorderwoocommerceno)
   ORDER BY 1
 $$;
 

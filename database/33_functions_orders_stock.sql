@@ -1,0 +1,782 @@
+-- Process procedures of sales orders, purchase orders, products, pick lists, stock takes and till
+-- reconciliations (entities P to Z): totals, confirm/cancel/re-open, stock movements and current stock,
+-- average cost, product location stock, price imports.
+
+-- One stock movement: a movement row (ItemQty signed, positive into stock) and the matching change
+-- of current stock for that product, stock location, stock type, client and rotation.
+CREATE OR REPLACE FUNCTION fn_stock_move(p_movementtypeid int, p_productid int, p_stocklocationid int,
+  p_stocktypeid int, p_clientid int, p_rotationno varchar, p_itemqty numeric, p_salesorderid int DEFAULT NULL,
+  p_salesorderlineid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL,
+  p_picklistid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL, p_notes varchar DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_id int;
+BEGIN
+  IF coalesce(p_itemqty, 0) = 0 THEN
+    RETURN;
+  END IF;
+  INSERT INTO movement (movementtypeid, movementdatetime, productid, stocklocationid, locationid, stocktypeid, clientid,
+    itemqty, rotationno, iscurrent, salesorderid, salesorderlineid, purchaseorderid, purchaseorderlineid, picklistid,
+    stocktakeid, notes, addedbyuid, addeddatetime)
+  VALUES (p_movementtypeid, localtimestamp, p_productid, p_stocklocationid,
+    (SELECT locationid FROM stocklocation WHERE stocklocationid = p_stocklocationid), p_stocktypeid, p_clientid,
+    p_itemqty, p_rotationno, true, p_salesorderid, p_salesorderlineid, p_purchaseorderid, p_purchaseorderlineid,
+    p_picklistid, p_stocktakeid, p_notes, fn_currentdbuserid(), localtimestamp);
+  SELECT currentstockid INTO v_id FROM currentstock
+  WHERE productid = p_productid AND stocklocationid = p_stocklocationid AND stocktypeid IS NOT DISTINCT FROM p_stocktypeid
+    AND clientid IS NOT DISTINCT FROM p_clientid AND rotationno IS NOT DISTINCT FROM p_rotationno
+  LIMIT 1;
+  IF v_id IS NULL THEN
+    INSERT INTO currentstock (clientid, productid, rotationno, stocklocationid, stockqty, stocktypeid, updateddatetime)
+    VALUES (p_clientid, p_productid, p_rotationno, p_stocklocationid, p_itemqty, p_stocktypeid, localtimestamp);
+  ELSE
+    UPDATE currentstock SET stockqty = stockqty + p_itemqty, updateddatetime = localtimestamp WHERE currentstockid = v_id;
+  END IF;
+END $$;
+
+-- The current stock of a product at a stock location (all stock types when none is given).
+CREATE OR REPLACE FUNCTION fn_stock_qty(p_productid int, p_stocklocationid int, p_stocktypeid int DEFAULT NULL)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(stockqty), 0) FROM currentstock
+  WHERE productid = p_productid AND stocklocationid = p_stocklocationid
+    AND (p_stocktypeid IS NULL OR stocktypeid = p_stocktypeid)
+$$;
+
+-- The VAT rate (percent) of a VAT type on a date.
+CREATE OR REPLACE FUNCTION fn_vatrate(p_vattypeid int, p_date date DEFAULT current_date)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT vatrate FROM vatrate WHERE vattypeid = p_vattypeid AND coalesce(datefrom, '-infinity') <= p_date
+    AND coalesce(dateto, 'infinity') >= p_date ORDER BY datefrom DESC NULLS LAST LIMIT 1), 0)
+$$;
+
+-- Sales orders ------------------------------------------------------------------------------
+
+-- Each line's VAT rate, cost, discount and prices: VAT is charged on duty paid and duty only sales,
+-- not on bonded or broking ones.
+CREATE FUNCTION usp_processsalesorderline_calctotals(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  UPDATE salesorderline l SET
+    vatrate = CASE WHEN s.stocktypeid IN (1, 4) THEN fn_vatrate(p.vattypeid, coalesce(s.invoicedate, current_date)) ELSE 0 END,
+    itemcostprice = p.itemcostprice,
+    discpercent = CASE WHEN coalesce(l.itemlistprice, 0) <> 0
+                       THEN round(100 * (l.itemlistprice - coalesce(l.itemprice, 0)) / l.itemlistprice, 2) ELSE 0 END
+  FROM salesorder s, product p
+  WHERE s.salesorderid = l.salesorderid AND p.productid = l.productid AND l.salesorderid = p_salesorderid;
+  UPDATE salesorderline SET
+    linepriceexcvat = round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2),
+    linepricevat = round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2),
+    linepriceincvat = round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2)
+      + round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2),
+    dispatchedqty = coalesce((SELECT -sum(m.itemqty) FROM movement m
+                              WHERE m.salesorderlineid = salesorderline.salesorderlineid AND m.movementtypeid IN (22, 30)), 0)
+  WHERE salesorderid = p_salesorderid;
+END $$;
+
+-- The order's goods, credit, delivery and net totals, receipts, outstanding amount and counts, and its
+-- dispatch status once confirmed.
+CREATE FUNCTION usp_processsalesorder_calctotals(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE s salesorder; v_rate numeric; v_disp numeric; v_qty numeric;
+BEGIN
+  SELECT * INTO s FROM salesorder WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  END IF;
+  v_rate := CASE WHEN s.stocktypeid IN (1, 4) THEN fn_vatrate(1, coalesce(s.invoicedate, current_date)) ELSE 0 END;
+  UPDATE salesorder o SET
+    goodsexcvat = t.excvat, goodsvat = t.vat, goodsincvat = t.incvat, totalitemqty = t.qty, totalbatchqty = t.batches,
+    totaldiscamt = t.disc, totalweight = t.weight, totalvolume = t.volume, totalcaseequivalents = t.caseeq,
+    salesorderlinecount = t.cnt, salesorderlinenonzerocount = t.nonzero
+  FROM (SELECT coalesce(sum(l.linepriceexcvat), 0) AS excvat, coalesce(sum(l.linepricevat), 0) AS vat,
+          coalesce(sum(l.linepriceincvat), 0) AS incvat, coalesce(sum(l.itemqty), 0) AS qty,
+          coalesce(sum(l.itemqty / nullif(l.batchsize, 0)), 0) AS batches,
+          coalesce(sum(greatest(coalesce(l.itemlistprice, l.itemprice, 0) - coalesce(l.itemprice, 0), 0) * coalesce(l.itemqty, 0)), 0) AS disc,
+          coalesce(sum(l.itemqty * p.productweight), 0) AS weight,
+          coalesce(sum(l.itemqty * p.productvolume), 0) AS volume,
+          coalesce(sum(l.itemqty * coalesce(p.productvolume, 75) / 900), 0) AS caseeq,
+          count(l.salesorderlineid)::int AS cnt, count(l.salesorderlineid) FILTER (WHERE coalesce(l.itemqty, 0) <> 0)::int AS nonzero
+        FROM salesorderline l LEFT JOIN product p ON p.productid = l.productid
+        WHERE l.salesorderid = p_salesorderid) t
+  WHERE o.salesorderid = p_salesorderid;
+  UPDATE salesorder o SET
+    creditexcvat = t.excvat, creditvat = t.vat, creditincvat = t.incvat, salesordercreditlinecount = t.cnt
+  FROM (SELECT coalesce(sum(creditlinepriceexcvat), 0) AS excvat, coalesce(sum(creditlinepricevat), 0) AS vat,
+          coalesce(sum(creditlinepriceincvat), 0) AS incvat, count(*)::int AS cnt
+        FROM salesordercreditline WHERE salesorderid = p_salesorderid) t
+  WHERE o.salesorderid = p_salesorderid;
+  UPDATE salesorder SET
+    deliveryexcvat = coalesce(deliveryexcvat, round(coalesce(deliveryincvat, 0) * 100 / (100 + v_rate), 2)),
+    deliveryincvat = coalesce(deliveryincvat, round(coalesce(deliveryexcvat, 0) * (100 + v_rate) / 100, 2))
+  WHERE salesorderid = p_salesorderid;
+  UPDATE salesorder SET
+    deliveryvat = coalesce(deliveryincvat, 0) - coalesce(deliveryexcvat, 0),
+    totalexcvat = goodsexcvat + coalesce(deliveryexcvat, 0),
+    totalvat = goodsvat + coalesce(deliveryincvat, 0) - coalesce(deliveryexcvat, 0),
+    totalincvat = goodsincvat + coalesce(deliveryincvat, 0),
+    nettotalexcvat = goodsexcvat + coalesce(deliveryexcvat, 0) - creditexcvat,
+    nettotalvat = goodsvat + coalesce(deliveryincvat, 0) - coalesce(deliveryexcvat, 0) - creditvat,
+    nettotalincvat = goodsincvat + coalesce(deliveryincvat, 0) - creditincvat,
+    totalreceiptamt = coalesce((SELECT sum(r.allocatedamt) FROM clientreceiptreconciliation r WHERE r.salesorderid = p_salesorderid), 0)
+  WHERE salesorderid = p_salesorderid;
+  UPDATE salesorder SET
+    outstandingreceiptamt = nettotalincvat - totalreceiptamt,
+    isfullypaid = nettotalincvat - totalreceiptamt <= 0 AND orderstatusid <> 8,
+    isnotfullypaid = nettotalincvat - totalreceiptamt > 0 AND orderstatusid <> 8
+  WHERE salesorderid = p_salesorderid;
+  IF s.orderstatusid IN (4, 5, 6, 7) THEN
+    SELECT coalesce(sum(itemqty), 0), coalesce(sum(dispatchedqty), 0) INTO v_qty, v_disp
+    FROM salesorderline WHERE salesorderid = p_salesorderid;
+    UPDATE salesorder SET orderstatusid = CASE WHEN v_disp = 0 THEN 4 WHEN v_disp < v_qty THEN 5 WHEN v_disp = v_qty THEN 6 ELSE 7 END,
+      lastdispatchdatetime = (SELECT max(movementdatetime) FROM movement WHERE salesorderid = p_salesorderid AND movementtypeid IN (22, 30))
+    WHERE salesorderid = p_salesorderid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_processsalesorder_confirm(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE s salesorder;
+BEGIN
+  SELECT * INTO s FROM salesorder WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  ELSIF s.orderstatusid = 8 THEN
+    RAISE EXCEPTION '*A cancelled sales order cannot be confirmed';
+  ELSIF s.orderstatusid IN (4, 5, 6, 7) THEN
+    RAISE NOTICE 'Sales order SO% is already confirmed', p_salesorderid;
+    RETURN;
+  END IF;
+  UPDATE salesorder SET orderstatusid = 4, confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid(),
+    invoicedate = current_date,
+    invoiceduedate = coalesce(invoiceduedate, current_date + coalesce((SELECT creditdays FROM client WHERE clientid = s.clientid), 0))
+  WHERE salesorderid = p_salesorderid;
+  PERFORM usp_processsalesorderline_calctotals(p_salesorderid);
+  PERFORM usp_processsalesorder_calctotals(p_salesorderid);
+  RAISE NOTICE 'Sales order SO% confirmed', p_salesorderid;
+END $$;
+
+-- Cancels an order that has not been confirmed.
+CREATE FUNCTION usp_processsalesorder_cancel(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_status int;
+BEGIN
+  SELECT orderstatusid INTO v_status FROM salesorder WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  ELSIF v_status IN (4, 5, 6, 7) THEN
+    RAISE EXCEPTION '*The sales order has been confirmed and cannot be cancelled here';
+  ELSIF v_status = 8 THEN
+    RAISE EXCEPTION '*The sales order is already cancelled';
+  END IF;
+  UPDATE salesorder SET orderstatusid = 8, cancelleddatetime = localtimestamp, cancelledbyuid = fn_currentdbuserid(),
+    isfullypaid = false, isnotfullypaid = false
+  WHERE salesorderid = p_salesorderid;
+  RAISE NOTICE 'Sales order SO% cancelled', p_salesorderid;
+END $$;
+
+-- Cancels a confirmed order with nothing dispatched and no receipt allocated.
+CREATE FUNCTION usp_processsalesorder_cancelconfirmedsalesorder(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_status int;
+BEGIN
+  SELECT orderstatusid INTO v_status FROM salesorder WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  ELSIF v_status NOT IN (4, 5, 6, 7) THEN
+    RAISE EXCEPTION '*Only a confirmed sales order can be cancelled here';
+  ELSIF EXISTS (SELECT 1 FROM movement WHERE salesorderid = p_salesorderid AND movementtypeid IN (22, 30)) THEN
+    RAISE EXCEPTION '*The sales order has dispatched stock and cannot be cancelled';
+  ELSIF EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE salesorderid = p_salesorderid AND coalesce(allocatedamt, 0) <> 0) THEN
+    RAISE EXCEPTION '*The sales order has receipts allocated to it and cannot be cancelled';
+  END IF;
+  UPDATE salesorder SET orderstatusid = 8, cancelleddatetime = localtimestamp, cancelledbyuid = fn_currentdbuserid(),
+    isfullypaid = false, isnotfullypaid = false
+  WHERE salesorderid = p_salesorderid;
+  RAISE NOTICE 'Confirmed sales order SO% cancelled', p_salesorderid;
+END $$;
+
+-- Re-opens a cancelled or confirmed order that has nothing dispatched.
+CREATE FUNCTION usp_processsalesorder_reopen(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM salesorder WHERE salesorderid = p_salesorderid) THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  ELSIF EXISTS (SELECT 1 FROM movement WHERE salesorderid = p_salesorderid AND movementtypeid IN (22, 30)) THEN
+    RAISE EXCEPTION '*The sales order has dispatched stock and cannot be re-opened';
+  END IF;
+  UPDATE salesorder SET orderstatusid = 1, confirmeddatetime = NULL, confirmedbyuid = NULL, cancelleddatetime = NULL,
+    cancelledbyuid = NULL, invoicedate = NULL
+  WHERE salesorderid = p_salesorderid;
+  PERFORM usp_processsalesorder_calctotals(p_salesorderid);
+  RAISE NOTICE 'Sales order SO% re-opened', p_salesorderid;
+END $$;
+
+-- Puts the order on the client's open invoice summary (one not yet sent), starting one if there is none.
+CREATE FUNCTION usp_processsalesorder_addtoclientinvoicesummary(p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_clientid int; v_summaryid int;
+BEGIN
+  SELECT clientid INTO v_clientid FROM salesorder WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  END IF;
+  SELECT clientinvoicesummaryid INTO v_summaryid FROM clientinvoicesummary
+  WHERE clientid = v_clientid AND sentdatetime IS NULL ORDER BY clientinvoicesummaryid DESC LIMIT 1;
+  IF v_summaryid IS NULL THEN
+    INSERT INTO clientinvoicesummary (clientid, statementdatetime, iswwagency, addedbyuid)
+    VALUES (v_clientid, localtimestamp, coalesce((SELECT iswwagency FROM client WHERE clientid = v_clientid), false), fn_currentdbuserid())
+    RETURNING clientinvoicesummaryid INTO v_summaryid;
+  END IF;
+  UPDATE salesorder SET clientinvoicesummaryid = v_summaryid WHERE salesorderid = p_salesorderid;
+  UPDATE salesordercreditline SET clientinvoicesummaryid = v_summaryid WHERE salesorderid = p_salesorderid;
+  RAISE NOTICE 'Sales order SO% added to invoice summary %', p_salesorderid, v_summaryid;
+END $$;
+
+-- Starts an order for the client (when none is given) and adds a line for every product in the client's
+-- price list that the order does not have yet, at the client's price.
+CREATE FUNCTION usp_processsalesorder_addfromclientprice(p_clientid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL,
+  p_dispatchlocationid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL,
+  INOUT p_salesorderid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+DECLARE v_count int;
+BEGIN
+  IF p_clientid IS NULL THEN
+    RAISE EXCEPTION '*Please select a client';
+  END IF;
+  IF coalesce(p_salesorderid, 0) = 0 THEN
+    INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
+      salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent)
+    SELECT c.clientid, c.clientid, c.clienttypeid, p_deliverylocationid, p_dispatchlocationid,
+      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent
+    FROM client c WHERE c.clientid = p_clientid
+    RETURNING salesorderid INTO p_salesorderid;
+    IF p_salesorderid IS NULL THEN
+      RAISE EXCEPTION '*The client no longer exists';
+    END IF;
+  END IF;
+  INSERT INTO salesorderline (salesorderid, clientid, clientpriceid, productid, producttypeid, batchsize, itemlistprice,
+    itemprice, itemqty, requestedqty, dispatchlocationid)
+  SELECT p_salesorderid, p_clientid, cp.clientpriceid, cp.productid, p.producttypeid, 12,
+    coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = p.retailproductpriceid), cp.itemprice),
+    cp.itemprice, 0, 0, p_dispatchlocationid
+  FROM clientprice cp JOIN product p ON p.productid = cp.productid
+  WHERE cp.clientid = p_clientid AND coalesce(p.isactive, true)
+    AND NOT EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = p_salesorderid AND l.productid = cp.productid);
+  GET DIAGNOSTICS v_count = ROW_COUNT;
+  PERFORM usp_processsalesorderline_calctotals(p_salesorderid);
+  PERFORM usp_processsalesorder_calctotals(p_salesorderid);
+  RAISE NOTICE '% product(s) added from the client''s prices', v_count;
+END $$;
+
+-- Overnight: the line and order totals of every order that is not cancelled.
+CREATE FUNCTION usp_processsalesorderlinetotal_populate()
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE r record; n int := 0;
+BEGIN
+  FOR r IN SELECT salesorderid FROM salesorder WHERE coalesce(orderstatusid, 1) <> 8 LOOP
+    PERFORM usp_processsalesorderline_calctotals(r.salesorderid);
+    PERFORM usp_processsalesorder_calctotals(r.salesorderid);
+    n := n + 1;
+  END LOOP;
+  RAISE NOTICE 'Totals recalculated for % sales order(s)', n;
+END $$;
+
+-- Purchase orders ---------------------------------------------------------------------------
+
+-- The purchase orders of one order, or those related to a sales order (directly or through its lines).
+CREATE OR REPLACE FUNCTION fn_purchaseorders_of(p_purchaseorderid int, p_salesorderid int)
+RETURNS SETOF int LANGUAGE sql STABLE AS $$
+  SELECT p_purchaseorderid WHERE p_purchaseorderid IS NOT NULL
+  UNION SELECT purchaseorderid FROM purchaseorder WHERE relatedsalesorderid = p_salesorderid
+  UNION SELECT pl.purchaseorderid FROM purchaseorderline pl JOIN salesorderline sl ON sl.relatedpurchaseorderlineid = pl.purchaseorderlineid
+        WHERE sl.salesorderid = p_salesorderid
+$$;
+
+CREATE FUNCTION usp_processpurchaseorderline_calctotals(p_purchaseorderid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  UPDATE purchaseorderline SET
+    lineprice = round(coalesce(batchprice, 0) * coalesce(itemqty, 0) / nullif(batchsize, 0), 2),
+    deliveryqty = coalesce((SELECT sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = purchaseorderline.purchaseorderlineid
+                            AND m.movementtypeid IN (8, 15)), 0)
+  WHERE purchaseorderid IN (SELECT fn_purchaseorders_of(p_purchaseorderid, p_salesorderid));
+END $$;
+
+CREATE FUNCTION usp_processpurchaseorder_calctotals(p_purchaseorderid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  UPDATE purchaseorder o SET
+    goodsexcvat = t.goods, totalcases = t.cases, totalcaseequivalents = t.caseeq, totalweight = t.weight,
+    totalvolume = t.volume, purchaseorderlinecount = t.cnt,
+    deliveryexcvat = coalesce((SELECT sum(d.lineprice) FROM deliveryorderline d WHERE d.purchaseorderid = o.purchaseorderid), 0),
+    redsexcvat = coalesce((SELECT sum(d.redsexcvat) FROM deliveryorderline d WHERE d.purchaseorderid = o.purchaseorderid), 0),
+    creditexcvat = coalesce((SELECT sum(c.creditlineprice) FROM purchaseordercreditline c WHERE c.purchaseorderid = o.purchaseorderid), 0),
+    lastdeliverydatetime = (SELECT max(m.movementdatetime) FROM movement m WHERE m.purchaseorderid = o.purchaseorderid AND m.movementtypeid IN (8, 15)),
+    orderstatusid = CASE WHEN o.orderstatusid IN (4, 5, 6, 7) THEN
+                      CASE WHEN t.delivered = 0 THEN 4 WHEN t.delivered < t.qty THEN 5 WHEN t.delivered = t.qty THEN 6 ELSE 7 END
+                    ELSE o.orderstatusid END
+  FROM (SELECT pl.purchaseorderid, coalesce(sum(pl.lineprice), 0) AS goods, coalesce(sum(pl.itemqty / nullif(pl.batchsize, 0)), 0) AS cases,
+          coalesce(sum(pl.itemqty * coalesce(p.productvolume, 75) / 900), 0) AS caseeq,
+          coalesce(sum(pl.itemqty * p.productweight), 0) AS weight, coalesce(sum(pl.itemqty * p.productvolume), 0) AS volume,
+          count(*)::int AS cnt, coalesce(sum(pl.itemqty), 0) AS qty, coalesce(sum(pl.deliveryqty), 0) AS delivered
+        FROM purchaseorderline pl LEFT JOIN product p ON p.productid = pl.productid
+        WHERE pl.purchaseorderid IN (SELECT fn_purchaseorders_of(p_purchaseorderid, p_salesorderid))
+        GROUP BY pl.purchaseorderid
+        UNION ALL
+        SELECT po.purchaseorderid, 0, 0, 0, 0, 0, 0, 0, 0 FROM purchaseorder po
+        WHERE po.purchaseorderid IN (SELECT fn_purchaseorders_of(p_purchaseorderid, p_salesorderid))
+          AND NOT EXISTS (SELECT 1 FROM purchaseorderline pl WHERE pl.purchaseorderid = po.purchaseorderid)) t
+  WHERE o.purchaseorderid = t.purchaseorderid;
+  UPDATE purchaseorder SET totalexcvat = coalesce(goodsexcvat, 0) + coalesce(deliveryexcvat, 0) + coalesce(redsexcvat, 0),
+    totalinccreditexcvat = coalesce(goodsexcvat, 0) + coalesce(deliveryexcvat, 0) + coalesce(redsexcvat, 0) - coalesce(creditexcvat, 0)
+  WHERE purchaseorderid IN (SELECT fn_purchaseorders_of(p_purchaseorderid, p_salesorderid));
+END $$;
+
+CREATE FUNCTION usp_processpurchaseorder_confirm(p_purchaseorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_status int;
+BEGIN
+  SELECT orderstatusid INTO v_status FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The purchase order no longer exists';
+  ELSIF v_status = 8 THEN
+    RAISE EXCEPTION '*A cancelled purchase order cannot be confirmed';
+  ELSIF v_status NOT IN (1, 11) THEN
+    RAISE EXCEPTION '*The purchase order is already confirmed';
+  ELSIF NOT EXISTS (SELECT 1 FROM purchaseorderline WHERE purchaseorderid = p_purchaseorderid) THEN
+    RAISE EXCEPTION '*The purchase order has no lines';
+  END IF;
+  UPDATE purchaseorder SET orderstatusid = 4, confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid()
+  WHERE purchaseorderid = p_purchaseorderid;
+  PERFORM usp_processpurchaseorderline_calctotals(p_purchaseorderid, NULL);
+  PERFORM usp_processpurchaseorder_calctotals(p_purchaseorderid, NULL);
+  RAISE NOTICE 'Purchase order PO% confirmed', p_purchaseorderid;
+END $$;
+
+CREATE FUNCTION usp_processpurchaseorder_cancel(p_purchaseorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid) THEN
+    RAISE EXCEPTION '*The purchase order no longer exists';
+  ELSIF EXISTS (SELECT 1 FROM movement WHERE purchaseorderid = p_purchaseorderid) THEN
+    RAISE EXCEPTION '*Stock has been delivered against the purchase order, it cannot be cancelled';
+  ELSIF EXISTS (SELECT 1 FROM supplierinvoicereconciliation WHERE purchaseorderid = p_purchaseorderid) THEN
+    RAISE EXCEPTION '*The purchase order has been reconciled to a supplier invoice, it cannot be cancelled';
+  END IF;
+  UPDATE purchaseorder SET orderstatusid = 8, cancelleddatetime = localtimestamp WHERE purchaseorderid = p_purchaseorderid;
+  RAISE NOTICE 'Purchase order PO% cancelled', p_purchaseorderid;
+END $$;
+
+CREATE FUNCTION usp_processpurchaseorder_reopen(p_purchaseorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid) THEN
+    RAISE EXCEPTION '*The purchase order no longer exists';
+  ELSIF EXISTS (SELECT 1 FROM movement WHERE purchaseorderid = p_purchaseorderid) THEN
+    RAISE EXCEPTION '*Stock has been delivered against the purchase order, it cannot be re-opened';
+  END IF;
+  UPDATE purchaseorder SET orderstatusid = 1, confirmeddatetime = NULL, confirmedbyuid = NULL, cancelleddatetime = NULL,
+    sentdatetime = NULL
+  WHERE purchaseorderid = p_purchaseorderid;
+  RAISE NOTICE 'Purchase order PO% re-opened', p_purchaseorderid;
+END $$;
+
+CREATE FUNCTION usp_processpurchaseorder_setaspending(p_purchaseorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_status int;
+BEGIN
+  SELECT orderstatusid INTO v_status FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The purchase order no longer exists';
+  ELSIF v_status <> 1 THEN
+    RAISE EXCEPTION '*Only an open purchase order can be set as pending';
+  END IF;
+  UPDATE purchaseorder SET orderstatusid = 11 WHERE purchaseorderid = p_purchaseorderid;
+  RAISE NOTICE 'Purchase order PO% set as pending', p_purchaseorderid;
+END $$;
+
+CREATE FUNCTION usp_processpurchaseorder_markassent(p_purchaseorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  UPDATE purchaseorder SET sentdatetime = localtimestamp WHERE purchaseorderid = p_purchaseorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The purchase order no longer exists';
+  END IF;
+  RAISE NOTICE 'Purchase order PO% marked as sent', p_purchaseorderid;
+END $$;
+
+-- A new purchase order for the supplier quote's supplier, with a line for each quoted product whose stock
+-- at the delivery location (with what is on order) is below its stock target's minimum, ordered up to
+-- the maximum in whole cases.
+CREATE FUNCTION usp_processpurchaseorder_generate(p_deliverylocationid int DEFAULT NULL, p_purchasebyuid int DEFAULT NULL,
+  INOUT p_purchaseorderid int DEFAULT NULL, p_scheduleddeliverydate timestamp DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+DECLARE q supplierquote; v_count int;
+BEGIN
+  SELECT * INTO q FROM supplierquote WHERE supplierquoteid = p_supplierquoteid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*Please select a supplier quote';
+  ELSIF p_deliverylocationid IS NULL THEN
+    RAISE EXCEPTION '*Please select a delivery location';
+  END IF;
+  INSERT INTO purchaseorder (supplierid, currencyid, exchangerate, deliverylocationid, purchasebyuid, scheduleddeliverydate,
+    stocktypeid, orderstatusid, addedbyuid)
+  VALUES (q.supplierid, q.currencyid, coalesce((SELECT exchangerate FROM currency WHERE currencyid = q.currencyid), 1),
+    p_deliverylocationid, coalesce(p_purchasebyuid, fn_currentdbuserid()), p_scheduleddeliverydate::date,
+    coalesce(q.stocktypeid, 1), 1, fn_currentdbuserid())
+  RETURNING purchaseorderid INTO p_purchaseorderid;
+  INSERT INTO purchaseorderline (purchaseorderid, productid, supplierid, supplierquoteid, stocktypeid, batchsize, batchprice,
+    itemqty, deliverylocationid, defaultdeliverystocklocationid, stocktargetid, stocktargetrowversionid)
+  SELECT p_purchaseorderid, sp.productid, q.supplierid, q.supplierquoteid, coalesce(sp.stocktypeid, q.stocktypeid, 1),
+    coalesce(nullif(sp.batchsize, 0), 1), sp.batchprice,
+    ceil((t.maxqty - n.qty) / coalesce(nullif(sp.batchsize, 0), 1)) * coalesce(nullif(sp.batchsize, 0), 1),
+    p_deliverylocationid, coalesce(t.defaultstocklocationid, l.defaultstocklocationid), t.stocktargetid, t.rowversionid
+  FROM supplierprice sp
+  JOIN stocktarget t ON t.productid = sp.productid AND t.locationid = p_deliverylocationid
+  JOIN location l ON l.locationid = p_deliverylocationid
+  CROSS JOIN LATERAL (SELECT
+      coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation s ON s.stocklocationid = cs.stocklocationid
+                WHERE cs.productid = sp.productid AND s.locationid = p_deliverylocationid), 0)
+    + coalesce((SELECT sum(pl.itemqty - coalesce(pl.deliveryqty, 0)) FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+                WHERE pl.productid = sp.productid AND pl.deliverylocationid = p_deliverylocationid AND po.orderstatusid IN (1, 4, 5, 11)), 0) AS qty) n
+  WHERE sp.supplierquoteid = p_supplierquoteid AND n.qty < coalesce(t.minqty, 0) AND coalesce(t.maxqty, 0) > n.qty;
+  GET DIAGNOSTICS v_count = ROW_COUNT;
+  PERFORM usp_processpurchaseorderline_calctotals(p_purchaseorderid, NULL);
+  PERFORM usp_processpurchaseorder_calctotals(p_purchaseorderid, NULL);
+  RAISE NOTICE 'Purchase order PO% generated with % line(s)', p_purchaseorderid, v_count;
+END $$;
+
+-- Our own duty only purchase for a bonded purchase order: a duty only order to the duty supplier with the
+-- bonded order's lines, linked back to it.
+CREATE FUNCTION usp_processpurchaseorder_ourdutyonlypurchase(INOUT p_newpurchaseorderid int DEFAULT NULL,
+  p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+DECLARE o purchaseorder;
+BEGIN
+  SELECT * INTO o FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The purchase order no longer exists';
+  ELSIF o.dutyonlypurchaseorderid IS NOT NULL THEN
+    RAISE EXCEPTION '*The purchase order already has a duty only purchase order (PO%)', o.dutyonlypurchaseorderid;
+  ELSIF p_supplierid IS NULL THEN
+    RAISE EXCEPTION '*Please select the duty supplier';
+  END IF;
+  INSERT INTO purchaseorder (supplierid, currencyid, exchangerate, deliverylocationid, purchasebyuid, scheduleddeliverydate,
+    stocktypeid, orderstatusid, relatedsalesorderid, addedbyuid, adminnote)
+  VALUES (p_supplierid, o.currencyid, o.exchangerate, o.deliverylocationid, fn_currentdbuserid(), o.scheduleddeliverydate, 4, 1,
+    o.relatedsalesorderid, fn_currentdbuserid(), 'Duty only purchase for PO' || o.purchaseorderid)
+  RETURNING purchaseorderid INTO p_newpurchaseorderid;
+  INSERT INTO purchaseorderline (purchaseorderid, productid, supplierid, stocktypeid, batchsize, batchprice, itemqty,
+    deliverylocationid, defaultdeliverystocklocationid, notes)
+  SELECT p_newpurchaseorderid, productid, p_supplierid, 4, batchsize, 0, itemqty, deliverylocationid,
+    defaultdeliverystocklocationid, notes
+  FROM purchaseorderline WHERE purchaseorderid = p_purchaseorderid;
+  UPDATE purchaseorder SET dutyonlypurchaseorderid = p_newpurchaseorderid, dutyonlysupplierid = p_supplierid
+  WHERE purchaseorderid = p_purchaseorderid;
+  PERFORM usp_processpurchaseorderline_calctotals(p_newpurchaseorderid, NULL);
+  PERFORM usp_processpurchaseorder_calctotals(p_newpurchaseorderid, NULL);
+  RAISE NOTICE 'Duty only purchase order PO% added', p_newpurchaseorderid;
+END $$;
+
+-- Products ----------------------------------------------------------------------------------
+
+-- The average cost of a product (or of every product): the purchase price of the stock delivered, by
+-- quantity, or of the confirmed purchase lines when nothing was delivered yet.
+CREATE FUNCTION usp_processproduct_calcavgcostprice(p_productid int DEFAULT NULL, p_isovernight boolean DEFAULT false)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE n int;
+BEGIN
+  UPDATE product p SET itemcostprice = c.cost
+  FROM (SELECT pl.productid,
+          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * nullif(pl.deliveryqty, 0))
+                         / nullif(sum(nullif(pl.deliveryqty, 0)), 0),
+                         sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
+        FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+        WHERE po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
+          AND (p_productid IS NULL OR pl.productid = p_productid)
+        GROUP BY pl.productid) c
+  WHERE p.productid = c.productid AND c.cost IS NOT NULL;
+  GET DIAGNOSTICS n = ROW_COUNT;
+  RAISE NOTICE 'Average cost price calculated for % product(s)', n;
+END $$;
+
+-- A copy of a product (new code left empty) with its varieties, tags and prices.
+CREATE FUNCTION usp_processproduct_copy(INOUT p_newproductid int DEFAULT NULL, p_productid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+DECLARE p product;
+BEGIN
+  SELECT * INTO p FROM product WHERE productid = p_productid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The product no longer exists';
+  END IF;
+  p.productid := nextval(pg_get_serial_sequence('dbo.product', 'productid'));
+  p.productcode := NULL;
+  p.productname := left(p.productname || ' (Copy)', 200);
+  p.addeddatetime := localtimestamp;
+  p.ispending := true;
+  INSERT INTO product SELECT p.*;
+  p_newproductid := p.productid;
+  INSERT INTO productvariety (productid, varietyid, sortorder)
+  SELECT p_newproductid, varietyid, sortorder FROM productvariety WHERE productid = p_productid;
+  INSERT INTO producttagitem (productid, producttagid, sortorder)
+  SELECT p_newproductid, producttagid, sortorder FROM producttagitem WHERE productid = p_productid;
+  WITH src AS (SELECT pp.*, nextval(pg_get_serial_sequence('dbo.productprice', 'productpriceid')) AS newid
+               FROM productprice pp WHERE pp.productid = p_productid),
+       ins AS (INSERT INTO productprice (productpriceid, clienttypeid, itemprice, productid, stocktypeid)
+               SELECT newid, clienttypeid, itemprice, p_newproductid, stocktypeid FROM src RETURNING productpriceid)
+  UPDATE product n SET
+    retailproductpriceid = (SELECT newid FROM src WHERE src.productpriceid = p.retailproductpriceid),
+    tradeproductpriceid = (SELECT newid FROM src WHERE src.productpriceid = p.tradeproductpriceid),
+    bondedproductpriceid = (SELECT newid FROM src WHERE src.productpriceid = p.bondedproductpriceid),
+    supplierpriceid = NULL
+  WHERE n.productid = p_newproductid;
+  RAISE NOTICE 'Product copied';
+END $$;
+
+-- Stock, allocated and on order quantities and last sale per product, location and stock type, from the
+-- current stock, the confirmed sales lines not yet dispatched and the purchase lines not yet delivered.
+CREATE FUNCTION usp_processproductlocation_populate(p_productid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE n int;
+BEGIN
+  DELETE FROM productlocation WHERE p_productid IS NULL OR productid = p_productid;
+  INSERT INTO productlocation (productid, locationid, stocktypeid, stockqty, allocatedqty, onorderqty, lastsaledate)
+  SELECT productid, locationid, stocktypeid, sum(stockqty), sum(allocatedqty), sum(onorderqty),
+    (SELECT max(s.invoicedate) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
+     WHERE l.productid = x.productid AND s.dispatchlocationid = x.locationid AND s.orderstatusid IN (4, 5, 6, 7))
+  FROM (SELECT cs.productid, sl.locationid, cs.stocktypeid, cs.stockqty, 0 AS allocatedqty, 0 AS onorderqty
+        FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+        WHERE p_productid IS NULL OR cs.productid = p_productid
+        UNION ALL
+        SELECT l.productid, coalesce(l.dispatchlocationid, s.dispatchlocationid), s.stocktypeid, 0,
+          greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0), 0
+        FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
+        WHERE s.orderstatusid IN (4, 5) AND (p_productid IS NULL OR l.productid = p_productid)
+        UNION ALL
+        SELECT pl.productid, coalesce(pl.deliverylocationid, po.deliverylocationid), coalesce(pl.stocktypeid, po.stocktypeid), 0, 0,
+          greatest(coalesce(pl.itemqty, 0) - coalesce(pl.deliveryqty, 0), 0)
+        FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+        WHERE po.orderstatusid IN (4, 5) AND (p_productid IS NULL OR pl.productid = p_productid)) x
+  WHERE productid IS NOT NULL AND locationid IS NOT NULL
+  GROUP BY productid, locationid, stocktypeid;
+  GET DIAGNOSTICS n = ROW_COUNT;
+  RAISE NOTICE '% product location row(s) populated', n;
+END $$;
+
+-- The valid rows of the product price import replace the prices they name; the import is then emptied.
+CREATE FUNCTION usp_processproductprice_commit()
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE n int;
+BEGIN
+  UPDATE productprice p SET itemprice = i.itemprice
+  FROM productpriceimport i WHERE i.productpriceid = p.productpriceid AND i.isvalid;
+  GET DIAGNOSTICS n = ROW_COUNT;
+  DELETE FROM productpriceimport;
+  RAISE NOTICE '% product price(s) updated', n;
+END $$;
+
+CREATE FUNCTION usp_processproductpriceimport_delete()
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM productpriceimport;
+END $$;
+
+CREATE FUNCTION usp_processsupplierprice_commit()
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE n int;
+BEGIN
+  UPDATE supplierprice p SET batchprice = i.batchprice
+  FROM supplierpriceimport i WHERE i.supplierpriceid = p.supplierpriceid AND i.isvalid;
+  GET DIAGNOSTICS n = ROW_COUNT;
+  DELETE FROM supplierpriceimport;
+  RAISE NOTICE '% supplier price(s) updated', n;
+END $$;
+
+CREATE FUNCTION usp_processsupplierpriceimport_delete()
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM supplierpriceimport;
+END $$;
+
+-- Pick lists, stock takes, tills ------------------------------------------------------------
+
+-- Moves each item's actual quantity from the from location's default stock location to the to location's.
+CREATE FUNCTION usp_processpicklist_confirm(p_picklistid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE pl picklist; v_from int; v_to int; i record; n int := 0;
+BEGIN
+  SELECT * INTO pl FROM picklist WHERE picklistid = p_picklistid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The pick list no longer exists';
+  ELSIF pl.confirmeddatetime IS NOT NULL THEN
+    RAISE EXCEPTION '*The pick list is already confirmed';
+  ELSIF pl.fromlocationid = pl.tolocationid THEN
+    RAISE EXCEPTION '*The from and to locations must differ';
+  END IF;
+  SELECT defaultstocklocationid INTO v_from FROM location WHERE locationid = pl.fromlocationid;
+  SELECT defaultstocklocationid INTO v_to FROM location WHERE locationid = pl.tolocationid;
+  IF v_from IS NULL OR v_to IS NULL THEN
+    RAISE EXCEPTION '*Both locations need a default stock location';
+  END IF;
+  FOR i IN SELECT * FROM picklistitem WHERE picklistid = p_picklistid AND coalesce(actualitemqty, 0) > 0 LOOP
+    PERFORM fn_stock_move(13, i.productid, v_from, coalesce(pl.stocktypeid, 1), NULL, NULL, -i.actualitemqty,
+      p_picklistid => p_picklistid, p_notes => i.notes);
+    PERFORM fn_stock_move(12, i.productid, v_to, coalesce(pl.stocktypeid, 1), NULL, NULL, i.actualitemqty,
+      p_picklistid => p_picklistid, p_notes => i.notes);
+    n := n + 1;
+  END LOOP;
+  UPDATE picklist SET confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid() WHERE picklistid = p_picklistid;
+  RAISE NOTICE 'Pick list PL% confirmed: % item(s) moved', p_picklistid, n;
+END $$;
+
+-- Corrects current stock to each counted quantity (a Stock Take Correction movement for the difference)
+-- and keeps the expected quantity and cost on the item.
+CREATE FUNCTION usp_processstocktake_confirm(p_stocktakeid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE st stocktake; i record; v_expected numeric; v_type int; n int := 0;
+BEGIN
+  SELECT * INTO st FROM stocktake WHERE stocktakeid = p_stocktakeid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The stock take no longer exists';
+  ELSIF st.confirmeddatetime IS NOT NULL THEN
+    RAISE EXCEPTION '*The stock take is already confirmed';
+  END IF;
+  FOR i IN SELECT * FROM stocktakeitem WHERE stocktakeid = p_stocktakeid AND actualitemqty IS NOT NULL LOOP
+    SELECT coalesce((SELECT stocktypeid FROM currentstock WHERE productid = i.productid AND stocklocationid = i.stocklocationid
+                     AND clientid IS NULL ORDER BY stockqty DESC LIMIT 1), 1) INTO v_type;
+    v_expected := fn_stock_qty(i.productid, i.stocklocationid, v_type);
+    PERFORM fn_stock_move(10, i.productid, i.stocklocationid, v_type, NULL, NULL, i.actualitemqty - v_expected,
+      p_stocktakeid => p_stocktakeid, p_notes => 'Stock take ST' || p_stocktakeid);
+    UPDATE stocktakeitem SET expecteditemqty = v_expected, itemcostprice = (SELECT itemcostprice FROM product WHERE productid = i.productid)
+    WHERE stocktakeitemid = i.stocktakeitemid;
+    IF i.actualitemqty <> v_expected THEN
+      n := n + 1;
+    END IF;
+  END LOOP;
+  UPDATE stocktake SET confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid() WHERE stocktakeid = p_stocktakeid;
+  RAISE NOTICE 'Stock take ST% confirmed: % correction(s)', p_stocktakeid, n;
+END $$;
+
+-- A new till reconciliation for the location; the open one is returned when there is one already.
+CREATE FUNCTION usp_processtillreconciliation_add(p_locationid int DEFAULT NULL, INOUT p_tillreconciliationid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF p_locationid IS NULL THEN
+    RAISE EXCEPTION '*Please select a location';
+  END IF;
+  SELECT tillreconciliationid INTO p_tillreconciliationid FROM tillreconciliation
+  WHERE locationid = p_locationid AND confirmeddatetime IS NULL ORDER BY tillreconciliationid DESC LIMIT 1;
+  IF p_tillreconciliationid IS NULL THEN
+    INSERT INTO tillreconciliation (locationid, addedbyuid) VALUES (p_locationid, fn_currentdbuserid())
+    RETURNING tillreconciliationid INTO p_tillreconciliationid;
+  ELSE
+    RAISE NOTICE 'The location already has an open till reconciliation';
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_processtillreconciliation_confirm(INOUT p_tillreconciliationid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid) THEN
+    RAISE EXCEPTION '*The till reconciliation no longer exists';
+  ELSIF EXISTS (SELECT 1 FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid AND confirmeddatetime IS NOT NULL) THEN
+    RAISE EXCEPTION '*The till reconciliation is already confirmed';
+  END IF;
+  UPDATE tillreconciliation SET confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid()
+  WHERE tillreconciliationid = p_tillreconciliationid;
+  RAISE NOTICE 'Till reconciliation confirmed';
+END $$;
+
+-- A new pick list lists every product in stock (of its stock type) at the from location; with
+-- PopulateWithSuggestion each item's quantity is what the to location lacks of its stock target maximum,
+-- up to the stock there is.
+CREATE FUNCTION usp_savepicklist(p_fromlocationid int DEFAULT NULL, INOUT p_picklistid int DEFAULT NULL,
+  p_populatewithsuggestion boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_tolocationid int DEFAULT NULL,
+  p_notes varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF p_fromlocationid IS NULL OR p_tolocationid IS NULL THEN
+    RAISE EXCEPTION '*Please select the from and to locations';
+  ELSIF p_fromlocationid = p_tolocationid THEN
+    RAISE EXCEPTION '*The from and to locations must differ';
+  END IF;
+  IF coalesce(p_picklistid, 0) = 0 THEN
+    INSERT INTO picklist (fromlocationid, populatewithsuggestion, stocktypeid, tolocationid, notes, addedbyuid)
+    VALUES (p_fromlocationid, p_populatewithsuggestion, coalesce(p_stocktypeid, 1), p_tolocationid, p_notes, fn_currentdbuserid())
+    RETURNING picklistid INTO p_picklistid;
+    INSERT INTO picklistitem (picklistid, productid, producttypeid, productcategoryid, productsubcategoryid, actualitemqty)
+    SELECT p_picklistid, p.productid, p.producttypeid, p.productcategoryid, p.productsubcategoryid,
+      CASE WHEN coalesce(p_populatewithsuggestion, false) THEN
+        least(s.qty, greatest(coalesce((SELECT t.maxqty FROM stocktarget t WHERE t.productid = p.productid AND t.locationid = p_tolocationid LIMIT 1), 0)
+          - coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+                      WHERE cs.productid = p.productid AND sl.locationid = p_tolocationid AND cs.stocktypeid = coalesce(p_stocktypeid, 1)), 0), 0))
+      ELSE 0 END
+    FROM (SELECT cs.productid, sum(cs.stockqty) AS qty FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+          WHERE sl.locationid = p_fromlocationid AND cs.stocktypeid = coalesce(p_stocktypeid, 1) AND cs.clientid IS NULL
+          GROUP BY cs.productid HAVING sum(cs.stockqty) > 0) s
+    JOIN product p ON p.productid = s.productid;
+  ELSE
+    IF EXISTS (SELECT 1 FROM picklist WHERE picklistid = p_picklistid AND confirmeddatetime IS NOT NULL) THEN
+      RAISE EXCEPTION '*The pick list is confirmed and cannot be changed';
+    END IF;
+    UPDATE picklist SET fromlocationid = p_fromlocationid, populatewithsuggestion = p_populatewithsuggestion,
+      stocktypeid = coalesce(p_stocktypeid, 1), tolocationid = p_tolocationid, notes = p_notes
+    WHERE picklistid = p_picklistid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The pick list no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+-- A new stock take lists every product and stock location with stock at the location (its expected
+-- quantity), to be counted.
+CREATE FUNCTION usp_savestocktake(p_locationid int DEFAULT NULL, INOUT p_stocktakeid int DEFAULT NULL,
+  p_stocktaketypeid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF p_locationid IS NULL THEN
+    RAISE EXCEPTION '*Please select a location';
+  END IF;
+  IF coalesce(p_stocktakeid, 0) = 0 THEN
+    IF EXISTS (SELECT 1 FROM stocktake WHERE locationid = p_locationid AND confirmeddatetime IS NULL) THEN
+      RAISE EXCEPTION '*The location already has an unconfirmed stock take';
+    END IF;
+    INSERT INTO stocktake (locationid, stocktaketypeid, addedbyuid)
+    VALUES (p_locationid, coalesce(p_stocktaketypeid, 1), fn_currentdbuserid()) RETURNING stocktakeid INTO p_stocktakeid;
+    INSERT INTO stocktakeitem (stocktakeid, locationid, productid, stocklocationid, expecteditemqty, itemcostprice)
+    SELECT p_stocktakeid, p_locationid, cs.productid, cs.stocklocationid, sum(cs.stockqty),
+      (SELECT itemcostprice FROM product WHERE productid = cs.productid)
+    FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+    WHERE sl.locationid = p_locationid AND cs.clientid IS NULL
+    GROUP BY cs.productid, cs.stocklocationid HAVING sum(cs.stockqty) <> 0;
+  ELSE
+    UPDATE stocktake SET locationid = p_locationid, stocktaketypeid = p_stocktaketypeid WHERE stocktakeid = p_stocktakeid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The stock take no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+-- A counted quantity; an item the stock take did not list (stock found) is added.
+CREATE FUNCTION usp_savestocktakeitem(p_actualitemqty numeric DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_stocklocationid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL, INOUT p_stocktakeitemid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM stocktake s JOIN stocktakeitem i ON i.stocktakeid = s.stocktakeid
+             WHERE (i.stocktakeitemid = p_stocktakeitemid OR s.stocktakeid = p_stocktakeid) AND s.confirmeddatetime IS NOT NULL) THEN
+    RAISE EXCEPTION '*The stock take is confirmed and cannot be changed';
+  END IF;
+  IF coalesce(p_stocktakeitemid, 0) = 0 THEN
+    SELECT stocktakeitemid INTO p_stocktakeitemid FROM stocktakeitem
+    WHERE stocktakeid = p_stocktakeid AND productid = p_productid AND stocklocationid = p_stocklocationid LIMIT 1;
+  END IF;
+  IF p_stocktakeitemid IS NULL THEN
+    INSERT INTO stocktakeitem (stocktakeid, locationid, productid, stocklocationid, actualitemqty, expecteditemqty, countbyuid, countdatetime)
+    VALUES (p_stocktakeid, (SELECT locationid FROM stocklocation WHERE stocklocationid = p_stocklocationid), p_productid,
+      p_stocklocationid, p_actualitemqty, fn_stock_qty(p_productid, p_stocklocationid), fn_currentdbuserid(), localtimestamp)
+    RETURNING stocktakeitemid INTO p_stocktakeitemid;
+  ELSE
+    UPDATE stocktakeitem SET actualitemqty = p_actualitemqty, productid = coalesce(p_productid, productid),
+      stocklocationid = coalesce(p_stocklocationid, stocklocationid), countbyuid = fn_currentdbuserid(), countdatetime = localtimestamp
+    WHERE stocktakeitemid = p_stocktakeitemid;
+  END IF;
+END $$;
