@@ -1044,6 +1044,29 @@ CREATE TABLE IF NOT EXISTS woocommerceimport_log (
   woocommerceimportuid int REFERENCES dbuser
 );
 
+
+-- Columns the A-O business procedures (20_functions_a_o.sql) keep; added with ALTER so that a database built
+-- before them gains them when create runs again.
+ALTER TABLE bondedpicklist ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int, ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp;
+ALTER TABLE client ADD COLUMN IF NOT EXISTS woocommercecustomerid int, ADD COLUMN IF NOT EXISTS sageref varchar,
+  ADD COLUMN IF NOT EXISTS clientbalance numeric(19,4) NOT NULL DEFAULT 0,
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE clientreceipt ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE clientreceiptreconciliation ADD COLUMN IF NOT EXISTS allocatedamt numeric(19,4) NOT NULL DEFAULT 0;
+ALTER TABLE clientstatement ADD COLUMN IF NOT EXISTS statementdatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS sentdatetime timestamp, ADD COLUMN IF NOT EXISTS saletotal numeric(19,4),
+  ADD COLUMN IF NOT EXISTS receipttotal numeric(19,4), ADD COLUMN IF NOT EXISTS statementbalance numeric(19,4),
+  ADD COLUMN IF NOT EXISTS agecurrent numeric(19,4), ADD COLUMN IF NOT EXISTS age30days numeric(19,4),
+  ADD COLUMN IF NOT EXISTS age60days numeric(19,4), ADD COLUMN IF NOT EXISTS age90days numeric(19,4),
+  ADD COLUMN IF NOT EXISTS ageolderdays numeric(19,4), ADD COLUMN IF NOT EXISTS addedbyuid int;
+ALTER TABLE clientprice ADD COLUMN IF NOT EXISTS dayssincelastsale int;
+ALTER TABLE location ADD COLUMN IF NOT EXISTS isheadoffice boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS candutypaiddispatchfrombond boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS iswwagency boolean NOT NULL DEFAULT false;
+ALTER TABLE deliveryorderline ADD COLUMN IF NOT EXISTS deliverystatusid int;
+
 -- Columns the P-Z business procedures (3x_functions_*.sql) keep: order, pick list, stock take and till
 -- states, totals that the CalcTotals procedures store; added with ALTER so that an older database gains them.
 ALTER TABLE salesorder ADD COLUMN IF NOT EXISTS orderdatetime timestamp DEFAULT localtimestamp,

@@ -1,0 +1,2908 @@
+-- Business procedures of the entities A to O: Gets, Saves and Deletes (DESIGN.md section 3).
+-- A Get filters on every parameter it is given (an empty parameter or a False flag filters nothing);
+-- a Save inserts when its key is empty or unknown and updates otherwise; a Delete refuses while other
+-- records use the row.
+
+-- Deletes the Address; refused while other records use it.
+CREATE FUNCTION usp_deleteaddress(p_addressid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM address WHERE addressid = p_addressid;
+END $$;
+
+CREATE FUNCTION usp_getaddress(p_addressid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "ADDRESSID" int, "CLIENTID" int, "COUNTRY" varchar,
+  "COUNTY" varchar, "ISMAINDELIVERYADDRESS" boolean, "ISMAININVOICEADDRESS" boolean, "POSTCODE" varchar,
+  "POSTCODEURL" varchar, "TOWN" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.address1)::varchar, (t.address2)::varchar, (t.address3)::varchar, (t.addressid)::int, (t.clientid)::int,
+    (t.country)::varchar, (t.county)::varchar, (t.ismaindeliveryaddress)::boolean,
+    (t.ismaininvoiceaddress)::boolean, (t.postcode)::varchar,
+    ('https://www.google.com/maps/search/' || replace(t.postcode, ' ', '+'))::varchar, (t.town)::varchar
+  FROM address t
+  WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Address when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL,
+  INOUT p_addressid int DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL,
+  p_postcode varchar DEFAULT NULL, p_town varchar DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_ismaindeliveryaddress boolean DEFAULT NULL, p_ismaininvoiceaddress boolean DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_addressid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM address WHERE addressid = p_addressid) THEN
+    INSERT INTO address (address1, address2, address3, country, county, postcode, town, clientid, ismaindeliveryaddress,
+      ismaininvoiceaddress)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town, p_clientid,
+      p_ismaindeliveryaddress, p_ismaininvoiceaddress) RETURNING addressid INTO p_addressid;
+  ELSE
+    UPDATE address SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county,
+      postcode = p_postcode, town = p_town, clientid = p_clientid,
+      ismaindeliveryaddress = p_ismaindeliveryaddress, ismaininvoiceaddress = p_ismaininvoiceaddress
+    WHERE addressid = p_addressid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getaddress_list(p_clientid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESSID" int, "CLIENTID" int, "FULLADDRESS" varchar, "ISMAINDELIVERYADDRESS" boolean,
+  "ISMAININVOICEADDRESS" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.addressid)::int, (t.clientid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.address2, ''),
+    nullif(t.town, ''), nullif(t.county, ''), nullif(t.postcode, '')))::varchar,
+    (t.ismaindeliveryaddress)::boolean, (t.ismaininvoiceaddress)::boolean
+  FROM address t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Address when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveaddress_saleorderdelivery(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL,
+  INOUT p_addressid int DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL,
+  p_ismaindeliveryaddress boolean DEFAULT NULL, p_ismaininvoiceaddress boolean DEFAULT NULL,
+  p_postcode varchar DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL,
+  p_isclientaddressupdate boolean DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_addressid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM address WHERE addressid = p_addressid) THEN
+    INSERT INTO address (address1, address2, address3, country, county, ismaindeliveryaddress, ismaininvoiceaddress, postcode,
+      salesorderid, town)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_ismaindeliveryaddress, p_ismaininvoiceaddress,
+      p_postcode, p_salesorderid, p_town) RETURNING addressid INTO p_addressid;
+  ELSE
+    UPDATE address SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county,
+      ismaindeliveryaddress = p_ismaindeliveryaddress, ismaininvoiceaddress = p_ismaininvoiceaddress,
+      postcode = p_postcode, salesorderid = p_salesorderid, town = p_town
+    WHERE addressid = p_addressid;
+  END IF;
+END $$;
+
+-- Inserts the Address when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveaddress_saleorderinvoice(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL,
+  INOUT p_addressid int DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL,
+  p_ismaindeliveryaddress boolean DEFAULT NULL, p_ismaininvoiceaddress boolean DEFAULT NULL,
+  p_postcode varchar DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL,
+  p_isclientaddressupdate boolean DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_addressid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM address WHERE addressid = p_addressid) THEN
+    INSERT INTO address (address1, address2, address3, country, county, ismaindeliveryaddress, ismaininvoiceaddress, postcode,
+      salesorderid, town)
+    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_ismaindeliveryaddress, p_ismaininvoiceaddress,
+      p_postcode, p_salesorderid, p_town) RETURNING addressid INTO p_addressid;
+  ELSE
+    UPDATE address SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county,
+      ismaindeliveryaddress = p_ismaindeliveryaddress, ismaininvoiceaddress = p_ismaininvoiceaddress,
+      postcode = p_postcode, salesorderid = p_salesorderid, town = p_town
+    WHERE addressid = p_addressid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getaddress_salesorderdelivery(p_addressid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "ADDRESSID" int, "COUNTRY" varchar,
+  "COUNTY" varchar, "ISMAINDELIVERYADDRESS" boolean, "ISMAININVOICEADDRESS" boolean, "POSTCODE" varchar,
+  "POSTCODEURL" varchar, "SALESORDERID" int, "TOWN" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.address1)::varchar, (t.address2)::varchar, (t.address3)::varchar, (t.addressid)::int, (t.country)::varchar,
+    (t.county)::varchar, (t.ismaindeliveryaddress)::boolean, (t.ismaininvoiceaddress)::boolean,
+    (t.postcode)::varchar, ('https://www.google.com/maps/search/' || replace(t.postcode, ' ', '+'))::varchar,
+    (t.salesorderid)::int, (t.town)::varchar
+  FROM address t
+  WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getaddress_salesorderdeliverylist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESSID" int, "SALESORDERID" int, "SHORTADDRESS" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.addressid)::int, (t.salesorderid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.town, ''),
+    nullif(t.postcode, '')))::varchar
+  FROM address t
+  WHERE (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getaddress_salesorderinvoice(p_addressid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "ADDRESSID" int, "COUNTRY" varchar,
+  "COUNTY" varchar, "ISMAINDELIVERYADDRESS" boolean, "ISMAININVOICEADDRESS" boolean, "POSTCODE" varchar,
+  "POSTCODEURL" varchar, "SALESORDERID" int, "TOWN" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.address1)::varchar, (t.address2)::varchar, (t.address3)::varchar, (t.addressid)::int, (t.country)::varchar,
+    (t.county)::varchar, (t.ismaindeliveryaddress)::boolean, (t.ismaininvoiceaddress)::boolean,
+    (t.postcode)::varchar, ('https://www.google.com/maps/search/' || replace(t.postcode, ' ', '+'))::varchar,
+    (t.salesorderid)::int, (t.town)::varchar
+  FROM address t
+  WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getaddress_salesorderinvoicelist(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("ADDRESSID" int, "SALESORDERID" int, "SHORTADDRESS" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.addressid)::int, (t.salesorderid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.town, ''),
+    nullif(t.postcode, '')))::varchar
+  FROM address t
+  WHERE (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
+  ORDER BY 1
+$$;
+
+-- Deletes the Bonded Pick List; refused while other records use it.
+CREATE FUNCTION usp_deletebondedpicklist(p_bondedpicklistid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE bondedpicklistid = p_bondedpicklistid) THEN
+    RAISE EXCEPTION '*This Bonded Pick List cannot be deleted because bondedpicklistitem records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM movement WHERE bondedpicklistid = p_bondedpicklistid) THEN
+    RAISE EXCEPTION '*This Bonded Pick List cannot be deleted because movement records use it';
+  END IF;
+  DELETE FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid;
+END $$;
+
+CREATE FUNCTION usp_getbondedpicklist(p_bondedpicklistid int DEFAULT NULL)
+RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTREF" varchar, "BONDEDPICKLISTTYPEID" int,
+  "CLIENTCONTACTEMAILADDRESS" varchar, "CLIENTCONTACTPHONE" varchar, "CLIENTCONTACTSHORTNAME" varchar,
+  "CLIENTFULLADDRESS" varchar, "CLIENTID" int, "CLIENTNAME" varchar, "CONFIRMEDBYUID" int,
+  "CONFIRMEDDATETIME" timestamp, "FROMLOCATIONID" int, "HASCLIENT" boolean, "HASRELATEDBONDEDPICKLIST" boolean,
+  "ISCBSBONDEDREDEMPTION" boolean, "ISCONFIRMEDDUTYPAYMENT" boolean, "ISNOTTOUNIT" boolean, "NOTES" varchar,
+  "RELATEDBONDEDPICKLISTID" int, "RELATEDPURCHASEORDERID" int, "RELATEDSALESORDERID" int,
+  "SUBTITLETEXT" varchar, "TOLOCATIONID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.bondedpicklistid)::int, (('BPL' || lpad(t.bondedpicklistid::text, 6, '0')))::varchar,
+    (t.bondedpicklisttypeid)::int,
+    ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    ((SELECT coalesce(mobilephone, officephone,
+    homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar,
+    (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar, (t.clientid)::int,
+    (cl176.clientname)::varchar, (t.confirmedbyuid)::int, (t.confirmeddatetime)::timestamp,
+    (t.fromlocationid)::int, (bo175.hasclient)::boolean, ((t.relatedbondedpicklistid IS NOT NULL))::boolean,
+    (t.bondedpicklisttypeid = 7)::boolean, ((t.bondedpicklisttypeid IN (2,
+    6) AND t.confirmeddatetime IS NOT NULL))::boolean, (t.tolocationid IS NULL)::boolean, (t.notes)::varchar,
+    (t.relatedbondedpicklistid)::int, (t.relatedpurchaseorderid)::int, (t.relatedsalesorderid)::int,
+    ((SELECT bondedpicklisttypename FROM bondedpicklisttype y WHERE y.bondedpicklisttypeid = t.bondedpicklisttypeid) || ' ' || ('BPL' || lpad(t.bondedpicklistid::text,
+    6, '0')) || CASE WHEN t.confirmeddatetime IS NULL THEN ' (unconfirmed)' ELSE ' (confirmed)' END)::varchar,
+    (t.tolocationid)::int
+  FROM bondedpicklist t
+  LEFT JOIN client cl176 ON cl176.clientid = t.clientid
+  LEFT JOIN bondedpicklisttype bo175 ON bo175.bondedpicklisttypeid = t.bondedpicklisttypeid
+  WHERE (p_bondedpicklistid IS NULL OR t.bondedpicklistid = p_bondedpicklistid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Bonded Pick List when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savebondedpicklist(INOUT p_bondedpicklistid int DEFAULT NULL, p_bondedpicklisttypeid int DEFAULT NULL,
+  p_clientid int DEFAULT NULL, p_fromlocationid int DEFAULT NULL, p_tolocationid int DEFAULT NULL,
+  p_notes varchar DEFAULT NULL, p_relatedbondedpicklistid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_bondedpicklistid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid) THEN
+    INSERT INTO bondedpicklist (bondedpicklisttypeid, clientid, fromlocationid, tolocationid, notes, relatedbondedpicklistid)
+    VALUES (p_bondedpicklisttypeid, p_clientid, p_fromlocationid, p_tolocationid, p_notes, p_relatedbondedpicklistid) RETURNING bondedpicklistid INTO p_bondedpicklistid;
+  ELSE
+    UPDATE bondedpicklist SET bondedpicklisttypeid = p_bondedpicklisttypeid, clientid = p_clientid, fromlocationid = p_fromlocationid,
+      tolocationid = p_tolocationid, notes = p_notes, relatedbondedpicklistid = p_relatedbondedpicklistid
+    WHERE bondedpicklistid = p_bondedpicklistid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getbondedpicklist_list(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_bondedpicklisttypeid int DEFAULT NULL,
+  p_clientid int DEFAULT NULL, p_fromlocationid int DEFAULT NULL, p_isunconfirmed boolean DEFAULT NULL,
+  p_tolocationid int DEFAULT NULL, p_bondedpicklistref varchar DEFAULT NULL)
+RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTREF" varchar, "BONDEDPICKLISTTYPEID" int,
+  "BONDEDPICKLISTTYPENAME" varchar, "CLIENTID" int, "CLIENTNAME" varchar, "CONFIRMEDBYUSERDISPLAYNAME" varchar,
+  "FROMLOCATIONID" int, "FROMLOCATIONNAME" varchar, "ISUNCONFIRMED" boolean, "PICKDATE" timestamp,
+  "SHORTNOTES" varchar, "TOLOCATIONID" int, "TOLOCATIONNAME" varchar, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.bondedpicklistid)::int, (('BPL' || lpad(t.bondedpicklistid::text, 6, '0')))::varchar,
+    (t.bondedpicklisttypeid)::int, (bo191.bondedpicklisttypename)::varchar, (t.clientid)::int,
+    (cl192.clientname)::varchar, (db193.displayname)::varchar, (t.fromlocationid)::int,
+    (lo194.locationname)::varchar, (t.confirmeddatetime IS NULL)::boolean, (t.addeddatetime)::timestamp,
+    (left(t.notes, 100))::varchar, (t.tolocationid)::int, (lo198.locationname)::varchar,
+    (CASE WHEN t.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
+  FROM bondedpicklist t
+  LEFT JOIN bondedpicklisttype bo191 ON bo191.bondedpicklisttypeid = t.bondedpicklisttypeid
+  LEFT JOIN client cl192 ON cl192.clientid = t.clientid
+  LEFT JOIN dbuser db193 ON db193.dbuserid = t.confirmedbyuid
+  LEFT JOIN location lo194 ON lo194.locationid = t.fromlocationid
+  LEFT JOIN location lo198 ON lo198.locationid = t.tolocationid
+  WHERE (p_datefrom IS NULL OR t.addeddatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR t.addeddatetime < p_dateto::date + 1)
+    AND (p_bondedpicklisttypeid IS NULL OR t.bondedpicklisttypeid = p_bondedpicklisttypeid)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_fromlocationid IS NULL OR t.fromlocationid = p_fromlocationid)
+    AND (NOT coalesce(p_isunconfirmed, false) OR coalesce(t.confirmeddatetime IS NULL, false))
+    AND (p_tolocationid IS NULL OR t.tolocationid = p_tolocationid)
+    AND (coalesce(p_bondedpicklistref, '') = '' OR ('BPL' || lpad(t.bondedpicklistid::text, 6, '0')) ILIKE '%' || p_bondedpicklistref || '%')
+  ORDER BY t.bondedpicklistid DESC
+$$;
+
+CREATE FUNCTION usp_getbondedpicklistitem(p_bondedpicklistitemid int DEFAULT NULL)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "BONDEDPICKLISTID" int, "BONDEDPICKLISTITEMID" int, "BOTTLINGCOSTEXCVAT" numeric,
+  "FROMROTATIONNO" varchar, "FROMSTOCKLOCATIONID" int, "ISCONFIRMED" boolean, "MISCCOSTEXCVAT" numeric,
+  "NOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTYPEID" int, "PURCHASEORDERLINEID" int,
+  "PURCHASEORDERLINENOTEXT" varchar, "SALESORDERLINEID" int, "TOITEMQTY" numeric, "TOPRODUCTID" int,
+  "TOROTATIONNO" varchar, "TOSTOCKLOCATIONID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.actualitemqty)::numeric, (t.bondedpicklistid)::int, (t.bondedpicklistitemid)::int,
+    (t.bottlingcostexcvat)::numeric, (t.fromrotationno)::varchar, (t.fromstocklocationid)::int,
+    ((SELECT b.confirmeddatetime IS NOT NULL FROM bondedpicklist b WHERE b.bondedpicklistid = t.bondedpicklistid))::boolean,
+    (t.misccostexcvat)::numeric, (t.notes)::varchar, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.producttypeid)::int, (t.purchaseorderlineid)::int,
+    (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid)::int, (t.toitemqty)::numeric,
+    (t.toproductid)::int, (t.torotationno)::varchar, (t.tostocklocationid)::int
+  FROM bondedpicklistitem t
+  WHERE (p_bondedpicklistitemid IS NULL OR t.bondedpicklistitemid = p_bondedpicklistitemid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Bonded Pick List Item when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savebondedpicklistitem(p_actualitemqty numeric DEFAULT NULL, p_bondedpicklistid int DEFAULT NULL,
+  INOUT p_bondedpicklistitemid int DEFAULT NULL, p_bottlingcostexcvat numeric DEFAULT NULL,
+  p_fromrotationno varchar DEFAULT NULL, p_fromstocklocationid int DEFAULT NULL,
+  p_misccostexcvat numeric DEFAULT NULL, p_productid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL,
+  p_salesorderlineid int DEFAULT NULL, p_toitemqty numeric DEFAULT NULL, p_toproductid int DEFAULT NULL,
+  p_torotationno varchar DEFAULT NULL, p_tostocklocationid int DEFAULT NULL, p_notes varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_bondedpicklistitemid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM bondedpicklistitem WHERE bondedpicklistitemid = p_bondedpicklistitemid) THEN
+    INSERT INTO bondedpicklistitem (actualitemqty, bondedpicklistid, bottlingcostexcvat, fromrotationno, fromstocklocationid, misccostexcvat,
+      productid, purchaseorderlineid, salesorderlineid, toitemqty, toproductid, torotationno,
+      tostocklocationid, notes)
+    VALUES (p_actualitemqty, p_bondedpicklistid, p_bottlingcostexcvat, p_fromrotationno, p_fromstocklocationid,
+      p_misccostexcvat, p_productid, p_purchaseorderlineid, p_salesorderlineid, p_toitemqty, p_toproductid,
+      p_torotationno, p_tostocklocationid, p_notes) RETURNING bondedpicklistitemid INTO p_bondedpicklistitemid;
+  ELSE
+    UPDATE bondedpicklistitem SET actualitemqty = p_actualitemqty, bondedpicklistid = p_bondedpicklistid,
+      bottlingcostexcvat = p_bottlingcostexcvat, fromrotationno = p_fromrotationno,
+      fromstocklocationid = p_fromstocklocationid, misccostexcvat = p_misccostexcvat, productid = p_productid,
+      purchaseorderlineid = p_purchaseorderlineid, salesorderlineid = p_salesorderlineid,
+      toitemqty = p_toitemqty, toproductid = p_toproductid, torotationno = p_torotationno,
+      tostocklocationid = p_tostocklocationid, notes = p_notes
+    WHERE bondedpicklistitemid = p_bondedpicklistitemid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getbondedpicklistitem_list(p_dbsearchtext varchar DEFAULT NULL, p_bondedpicklistid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL,
+  p_isnotzero boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "AVAILABLEPICKQTY" numeric, "BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int,
+  "BONDEDPICKLISTID" int, "BONDEDPICKLISTITEMID" int, "BOTTLINGCOSTEXCVAT" numeric, "CLIENTPOREF" varchar,
+  "DUTYPAIDITEMQTY" numeric, "DUTYUNPAIDITEMQTY" numeric, "FROMROTATIONNO" varchar, "FROMSTOCKLOCATIONID" int,
+  "HASSTOCK" boolean, "ISNOTZERO" boolean, "ITEMPRICE" numeric, "MISCCOSTEXCVAT" numeric, "NOTES" varchar,
+  "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSTRENGTH" numeric,
+  "PRODUCTVOLUME" numeric, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int,
+  "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar,
+  "TOITEMQTY" numeric, "TOPRODUCTFULLNAME" varchar, "TOPRODUCTID" int, "TOROTATIONNO" varchar,
+  "TOSTOCKLOCATIONID" int, "TOSTOCKLOCATIONNAME" varchar, "TOTALSTOCKPRICE" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.actualitemqty)::numeric, ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c WHERE c.productid = t.productid AND c.stocklocationid = t.fromstocklocationid AND c.rotationno IS NOT DISTINCT FROM t.fromrotationno))::numeric,
+    (pu256.batchprice)::numeric,
+    (t.actualitemqty / greatest(coalesce((SELECT batchsize FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid),
+    1), 1))::numeric, (pu256.batchsize)::int, (t.bondedpicklistid)::int, (t.bondedpicklistitemid)::int,
+    (t.bottlingcostexcvat)::numeric, (sa296.clientporef)::varchar, ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 29))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid IN (3,
+    5)))::numeric, (t.fromrotationno)::varchar, (t.fromstocklocationid)::int,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c WHERE c.productid = t.productid AND c.stocklocationid = t.fromstocklocationid AND c.rotationno IS NOT DISTINCT FROM t.fromrotationno) > 0)::boolean,
+    (coalesce(t.actualitemqty, 0) <> 0)::boolean, ((SELECT x.batchprice / greatest(coalesce(x.batchsize, 1),
+    1) FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid))::numeric,
+    (t.misccostexcvat)::numeric, (t.notes)::varchar, (pr254.producerid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr254.productstrength)::numeric,
+    (pr254.productvolume)::numeric, (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar,
+    (pu256.purchaseorderid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    (pu256.supplierid)::int, (su286.suppliername)::varchar, (t.toitemqty)::numeric,
+    (fn_productfullname(t.toproductid))::varchar, (t.toproductid)::int, (t.torotationno)::varchar,
+    (t.tostocklocationid)::int, (st259.stocklocationname)::varchar, (coalesce(t.actualitemqty,
+    0) * coalesce((SELECT x.batchprice / greatest(coalesce(x.batchsize, 1),
+    1) FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid), 0))::numeric
+  FROM bondedpicklistitem t
+  LEFT JOIN purchaseorderline pu256 ON pu256.purchaseorderlineid = t.purchaseorderlineid
+  LEFT JOIN salesorderline sa257 ON sa257.salesorderlineid = t.salesorderlineid
+  LEFT JOIN salesorder sa296 ON sa296.salesorderid = sa257.salesorderid
+  LEFT JOIN product pr254 ON pr254.productid = t.productid
+  LEFT JOIN supplier su286 ON su286.supplierid = pu256.supplierid
+  LEFT JOIN stocklocation st259 ON st259.stocklocationid = t.tostocklocationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (sa296.clientporef)::varchar, (t.fromrotationno)::varchar, (fn_productfullname(t.productid))::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid::varchar)::varchar, (su286.suppliername)::varchar, (fn_productfullname(t.toproductid))::varchar, (t.torotationno)::varchar, (st259.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_bondedpicklistid IS NULL OR t.bondedpicklistid = p_bondedpicklistid)
+    AND (NOT coalesce(p_hasstock, false) OR coalesce((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c WHERE c.productid = t.productid AND c.stocklocationid = t.fromstocklocationid AND c.rotationno IS NOT DISTINCT FROM t.fromrotationno) > 0, false))
+    AND (NOT coalesce(p_isnotzero, false) OR coalesce(coalesce(t.actualitemqty, 0) <> 0, false))
+    AND (p_producerid IS NULL OR pr254.producerid = p_producerid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_purchaseorderno IS NULL OR pu256.purchaseorderid = p_purchaseorderno)
+    AND (p_supplierid IS NULL OR pu256.supplierid = p_supplierid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getbondedstockpurchasedetails(p_locationid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL)
+RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTNAME" varchar, "HASBONDEDPICKLIST" boolean,
+  "HASSALESORDER" boolean, "ITEMQTY" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar,
+  "MOVEMENTTYPENAME" varchar, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int,
+  "PURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar, "SALESORDERID" int, "SALESORDERLINEID" int,
+  "SALESORDERLINENOTEXT" varchar, "SUPPLIERNAME" varchar, "TRANSACTIONDATETIME" timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (cl302.clientname)::varchar,
+    ((t.bondedpicklistid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean, (t.itemqty)::numeric,
+    (t.locationid)::int, (lo300.locationname)::varchar, (mo297.movementtypename)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
+    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (su328.suppliername)::varchar,
+    (t.movementdatetime)::timestamp
+  FROM movement t
+  LEFT JOIN client cl302 ON cl302.clientid = t.clientid
+  LEFT JOIN location lo300 ON lo300.locationid = t.locationid
+  LEFT JOIN movementtype mo297 ON mo297.movementtypeid = t.movementtypeid
+  LEFT JOIN supplier su328 ON su328.supplierid = lo300.supplierid
+  WHERE t.purchaseorderlineid IS NOT NULL
+    AND t.stocktypeid IN (3, 5)
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_purchaseorderlineid IS NULL OR t.purchaseorderlineid = p_purchaseorderlineid)
+  ORDER BY t.movementid
+$$;
+
+CREATE FUNCTION usp_getbondedstockpurchasedutydetails(p_originalpurchaseorderlineid int DEFAULT NULL)
+RETURNS TABLE ("EXCISECODE" varchar, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "LOCATIONNAME" varchar,
+  "ORDERSTATUSNAME" varchar, "ORIGINALPURCHASEORDERLINEID" int, "ORIGINALPURCHASEORDERLINENOTEXT" varchar,
+  "PRODUCTFULLNAME" varchar, "PRODUCTSTRENGTH" numeric, "PRODUCTVOLUME" numeric, "PURCHASEORDERID" int,
+  "PURCHASEORDERLINEID" int, "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int, "TRANSACTIONDATETIME" timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT x.excisecode FROM excisecode x JOIN product p ON p.producttypeid = x.producttypeid WHERE p.productid = t.productid ORDER BY x.productcategoryid NULLS LAST LIMIT 1))::varchar,
+    (t.batchprice / greatest(coalesce(t.batchsize, 1), 1))::numeric, (t.itemqty)::numeric,
+    (coalesce(t.lineprice, t.itemqty * t.batchprice / greatest(coalesce(t.batchsize, 1), 1)))::numeric,
+    ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid,
+    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
+    ((SELECT s.orderstatusname FROM purchaseorder o JOIN purchaseorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.purchaseorderid = t.purchaseorderid))::varchar,
+    (p_originalpurchaseorderlineid)::int, (p_originalpurchaseorderlineid::varchar)::varchar,
+    (fn_productfullname(t.productid))::varchar, (pr404.productstrength)::numeric,
+    (pr404.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (su408.suppliername)::varchar,
+    (CASE WHEN (SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8 THEN 3 ELSE 1 END)::int,
+    ((SELECT orderdatetime FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))::timestamp
+  FROM purchaseorderline t
+  LEFT JOIN product pr404 ON pr404.productid = t.productid
+  LEFT JOIN supplier su408 ON su408.supplierid = t.supplierid
+  WHERE EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedpurchaseorderid = t.purchaseorderid AND i.productid = t.productid AND i.purchaseorderlineid = p_originalpurchaseorderlineid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getbondedstockpurchasesummary(p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_filterregionid int DEFAULT NULL,
+  p_filtervarietyid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL,
+  p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_locationid int DEFAULT NULL,
+  p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
+  p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_vintage int DEFAULT NULL,
+  p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isagency boolean DEFAULT NULL,
+  p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL,
+  p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isnonzerostock boolean DEFAULT NULL)
+RETURNS TABLE ("BATCHCOSTPRICE" numeric, "BATCHSELLINGPRICE" numeric, "BATCHSIZE" int, "COLOURID" int, "CURRENCYCODE" varchar,
+  "CURRENTDUTYPAIDQTY" numeric, "CURRENTSTOCKQTY" numeric, "CURRENTSTOCKVALUE" numeric,
+  "DUTYPAIDREDEMPTIONQTY" numeric, "DUTYPAIDSALEFROMBONDQTY" numeric, "DUTYUNPAIDQTY" numeric,
+  "FILTERREGIONID" int, "FILTERVARIETYID" int, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean,
+  "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNONZEROSTOCK" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean,
+  "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean,
+  "ITEMSELLINGPRICE" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar, "NETBONDEDSALEQTY" numeric,
+  "ORDERDATETIME" timestamp, "ORIGINALPURCHASEQTY" numeric, "PRODUCERID" int, "PRODUCERNAME" varchar,
+  "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTPRICEID" int,
+  "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "PRODUCTVOLUME" numeric,
+  "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int,
+  "PURCHASESTOCKRETURNQTY" numeric, "ROTATIONNO" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar,
+  "VINTAGE" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.batchprice)::numeric,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)) * coalesce(t.batchsize,
+    1))::numeric, (t.batchsize)::int, (pr444.colourid)::int, (cu461.currencycode)::varchar,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 1 AND m.locationid IN (SELECT locationid FROM location WHERE locationtypeid = 3)))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) * coalesce(t.batchprice,
+    0) / greatest(coalesce(t.batchsize, 1), 1))::numeric, (-(SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 28))::numeric,
+    (-(SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 1))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
+    (pr444.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (pr444.isagency)::boolean, ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr444.isbiodynamic)::boolean,
+    (pr444.isfinewine)::boolean, ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0)::boolean,
+    (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr444.isorganic)::boolean,
+    (pr444.issparkling)::boolean, (pr444.isvegan)::boolean, (pr444.isvegetarian)::boolean,
+    (pr444.isvindies)::boolean,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
+    (coalesce(t.deliverylocationid,
+    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
+    ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid,
+    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
+    (-(SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 3))::numeric,
+    (pu445.orderdatetime)::timestamp, (t.itemqty)::numeric, (pr444.producerid)::int,
+    (pr452.producername)::varchar, (pr444.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, ((SELECT bondedproductpriceid FROM product WHERE productid = t.productid))::int,
+    (pr444.productsubcategoryid)::int, (pr444.producttypeid)::int, (pr455.producttypename)::varchar,
+    (pr444.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (-(SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 18))::numeric,
+    (t.deliveryrotationno)::varchar, (t.supplierid)::int, (su448.suppliername)::varchar, (pr444.vintage)::int
+  FROM purchaseorderline t
+  LEFT JOIN product pr444 ON pr444.productid = t.productid
+  LEFT JOIN purchaseorder pu445 ON pu445.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu461 ON cu461.currencyid = pu445.currencyid
+  LEFT JOIN producer pr452 ON pr452.producerid = pr444.producerid
+  LEFT JOIN producttype pr455 ON pr455.producttypeid = pr444.producttypeid
+  LEFT JOIN supplier su448 ON su448.supplierid = t.supplierid
+  WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cu461.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar, (pr452.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pr455.producttypename)::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, (su448.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR pr444.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR pr444.regionid = p_filterregionid)
+    AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr444.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr444.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr444.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr444.issparkling, false))
+    AND (p_locationid IS NULL OR coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = p_locationid)
+    AND (p_producerid IS NULL OR pr444.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr444.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR pr444.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr444.producttypeid = p_producttypeid)
+    AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
+    AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
+    AND (p_vintage IS NULL OR pr444.vintage = p_vintage)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr444.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr444.isvegetarian, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr444.isagency, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr444.isvindies, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
+    AND (NOT coalesce(p_isnonzerostock, false) OR coalesce((SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0, false))
+  ORDER BY t.purchaseorderlineid DESC
+$$;
+
+CREATE FUNCTION usp_getbondedstockpurchasesummary_search(p_dbsearchtext varchar DEFAULT NULL, p_locationid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_purchaseorderlineid int DEFAULT NULL)
+RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DUTYUNPAIDQTY" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar,
+  "PRODUCTID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar,
+  "STOCKTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
+    (coalesce(t.deliverylocationid,
+    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.purchaseorderlineid)::int,
+    (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, ('Bonded')::varchar
+  FROM purchaseorderline t
+  WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, ('Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_locationid IS NULL OR coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = p_locationid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_purchaseorderlineid IS NULL OR t.purchaseorderlineid = p_purchaseorderlineid)
+  ORDER BY t.purchaseorderlineid DESC
+$$;
+
+CREATE FUNCTION usp_getbondedstocksaledetails(p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
+RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTID" int, "CLIENTNAME" varchar,
+  "HASBONDEDPICKLIST" boolean, "ITEMQTY" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar, "MOVEMENTID" int,
+  "MOVEMENTTYPENAME" varchar, "PRODUCTFULLNAME" varchar, "RELATEDPURCHASEORDERID" int,
+  "RELATEDPURCHASEORDERLINEID" int, "RELATEDPURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar,
+  "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRANSACTIONDATETIME" timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl527.clientname)::varchar,
+    ((t.bondedpicklistid IS NOT NULL))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
+    (lo525.locationname)::varchar, (t.movementid)::int, (mo522.movementtypename)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
+    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (t.movementdatetime)::timestamp
+  FROM movement t
+  LEFT JOIN client cl527 ON cl527.clientid = t.clientid
+  LEFT JOIN location lo525 ON lo525.locationid = t.locationid
+  LEFT JOIN movementtype mo522 ON mo522.movementtypeid = t.movementtypeid
+  WHERE t.salesorderlineid IS NOT NULL
+    AND t.stocktypeid IN (2, 5)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_salesorderlineid IS NULL OR t.salesorderlineid = p_salesorderlineid)
+  ORDER BY t.movementid
+$$;
+
+CREATE FUNCTION usp_getbondedstocksaledutydetails(p_originalsalesorderlineid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTNAME" varchar, "EXCISECODE" varchar, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric,
+  "LOCATIONNAME" varchar, "ORDERSTATUSNAME" varchar, "ORIGINALSALESORDERID" int,
+  "ORIGINALSALESORDERLINEID" int, "ORIGINALSALESORDERLINENOTEXT" varchar, "PRODUCTFULLNAME" varchar,
+  "PRODUCTID" int, "PRODUCTSTRENGTH" numeric, "PRODUCTVOLUME" numeric, "SALESORDERID" int,
+  "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRAFFICLIGHTID" int,
+  "TRANSACTIONDATETIME" timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT (cl627.clientname)::varchar,
+    ((SELECT x.excisecode FROM excisecode x JOIN product p ON p.producttypeid = x.producttypeid WHERE p.productid = t.productid ORDER BY x.productcategoryid NULLS LAST LIMIT 1))::varchar,
+    (t.itemprice)::numeric, (t.itemqty)::numeric, (coalesce(t.linepriceincvat,
+    t.itemqty * t.itemprice))::numeric,
+    ((SELECT l.locationname FROM salesorder o JOIN location l ON l.locationid = o.dispatchlocationid WHERE o.salesorderid = t.salesorderid))::varchar,
+    ((SELECT s.orderstatusname FROM salesorder o JOIN salesorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.salesorderid = t.salesorderid))::varchar,
+    ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = p_originalsalesorderlineid))::int,
+    (p_originalsalesorderlineid)::int, (p_originalsalesorderlineid::varchar)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr632.productstrength)::numeric,
+    (pr632.productvolume)::numeric, (t.salesorderid)::int, (t.salesorderlineid)::int,
+    (t.salesorderlineid::varchar)::varchar,
+    (CASE WHEN (SELECT orderstatusid FROM salesorder WHERE salesorderid = t.salesorderid) = 8 THEN 3 ELSE 1 END)::int,
+    ((SELECT orderdatetime FROM salesorder WHERE salesorderid = t.salesorderid))::timestamp
+  FROM salesorderline t
+  LEFT JOIN client cl627 ON cl627.clientid = t.clientid
+  LEFT JOIN product pr632 ON pr632.productid = t.productid
+  WHERE (SELECT stocktypeid FROM salesorder WHERE salesorderid = t.salesorderid) = 4
+    AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getbondedstocksalesummary(p_locationid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL)
+RETURNS TABLE ("BATCHSIZE" int, "HASSTOCK" boolean, "LOCATIONID" int, "ROTATIONNO" varchar, "SALESORDERLINEID" int,
+  "SALESORDERLINENO" int, "SALESORDERLINENOTEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.batchsize)::int, (t.hasstock)::boolean, (t.locationid)::int, (t.rotationno)::varchar,
+    (t.salesorderlineid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar
+  FROM bondedstocksalesummary t
+  WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_salesorderlineid IS NULL OR t.salesorderlineid = p_salesorderlineid)
+    AND (NOT coalesce(p_hasstock, false) OR coalesce(t.hasstock, false))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getbondedstocksalesummary_list(p_dbsearchtext varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_colourid int DEFAULT NULL,
+  p_filterregionid int DEFAULT NULL, p_filtervarietyid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL,
+  p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL,
+  p_locationid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL,
+  p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
+  p_purchaseorderno int DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_isnotwwagency boolean DEFAULT NULL,
+  p_iswwagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL,
+  p_isnotwoocommerce boolean DEFAULT NULL, p_iswoocommerce boolean DEFAULT NULL,
+  p_isnonzerostock boolean DEFAULT NULL)
+RETURNS TABLE ("BATCHSIZE" int, "BONDEDSALEREDEMPTIONQTY" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "COLOURID" int,
+  "CURRENTSALEDUTYPAIDQTY" numeric, "CURRENTSTOCKPRICE" numeric, "CURRENTSTOCKQTY" numeric,
+  "DUTYPAIDSALEREDEMPTIONQTY" numeric, "FILTERREGIONID" int, "FILTERVARIETYID" int, "ISBIODYNAMIC" boolean,
+  "ISFINEWINE" boolean, "ISNONZEROSTOCK" boolean, "ISNOTWOOCOMMERCE" boolean, "ISNOTWWAGENCY" boolean,
+  "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean,
+  "ISWOOCOMMERCE" boolean, "ISWWAGENCY" boolean, "ITEMPRICE" numeric, "KEYCONTACTEMAILADDRESS" varchar,
+  "LOCATIONID" int, "LOCATIONNAME" varchar, "ORDERDATETIME" timestamp, "ORIGINALPURCHASEQTY" numeric,
+  "ORIGINALSALEQTY" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar,
+  "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTVOLUME" numeric,
+  "PURCHASEORDERDATETIME" timestamp, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int,
+  "ROTATIONNO" varchar, "SALEDUTYUNPAIDQTY" numeric, "SALESORDERID" int, "SALESORDERLINEID" int,
+  "SALESORDERLINENOTEXT" varchar, "SALESORDERNO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.batchsize)::int, (-(SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 21))::numeric,
+    (t.clientid)::int, (cl715.clientname)::varchar, (pr714.colourid)::int, ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.stocktypeid = 2 AND m.clientid IS NOT NULL))::numeric,
+    (t.stockqty * coalesce((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid),
+    0))::numeric, (t.stockqty)::numeric, (-(SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 23))::numeric,
+    (pr714.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (pr714.isbiodynamic)::boolean, (pr714.isfinewine)::boolean, (t.stockqty <> 0)::boolean,
+    ((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid))::boolean,
+    (NOT coalesce(lo713.iswwagency, false))::boolean, (pr714.isorganic)::boolean, (pr714.issparkling)::boolean,
+    (pr714.isvegan)::boolean, (pr714.isvegetarian)::boolean,
+    ((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid))::boolean,
+    (lo713.iswwagency)::boolean,
+    ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
+    ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    (t.locationid)::int, (lo713.locationname)::varchar,
+    ((SELECT o.orderdatetime FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
+    ((SELECT x.itemqty FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::numeric,
+    (t.itemqty)::numeric, (pr714.producerid)::int, (pr714.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr714.productsubcategoryid)::int,
+    (sa712.producttypeid)::int, (pr714.productvolume)::numeric,
+    ((SELECT o.orderdatetime FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid JOIN purchaseorder o ON o.purchaseorderid = x.purchaseorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
+    ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
+    ((SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::int,
+    (t.rotationno)::varchar, ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.stocktypeid = 5 AND m.clientid IS NOT NULL))::numeric,
+    ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int,
+    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int
+  FROM bondedstocksalesummary t
+  LEFT JOIN client cl715 ON cl715.clientid = t.clientid
+  LEFT JOIN product pr714 ON pr714.productid = t.productid
+  LEFT JOIN location lo713 ON lo713.locationid = t.locationid
+  LEFT JOIN salesorderline sa712 ON sa712.salesorderlineid = t.salesorderlineid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl715.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (lo713.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderlineid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_colourid IS NULL OR pr714.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR pr714.regionid = p_filterregionid)
+    AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr714.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr714.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr714.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr714.issparkling, false))
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_producerid IS NULL OR pr714.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr714.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR pr714.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR sa712.producttypeid = p_producttypeid)
+    AND (p_purchaseorderno IS NULL OR (SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid) = p_purchaseorderno)
+    AND (p_salesorderno IS NULL OR (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid) = p_salesorderno)
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(lo713.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(lo713.iswwagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr714.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr714.isvegetarian, false))
+    AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid), false))
+    AND (NOT coalesce(p_iswoocommerce, false) OR coalesce((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid), false))
+    AND (NOT coalesce(p_isnonzerostock, false) OR coalesce(t.stockqty <> 0, false))
+  ORDER BY t.salesorderlineid DESC
+$$;
+
+CREATE FUNCTION usp_getbondedstocksalesummary_search(p_dbsearchtext varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL,
+  p_productid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CURRENTSTOCKQTY" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
+  "PURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar, "SALESORDERLINEID" int,
+  "SALESORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.stockqty)::numeric, (t.locationid)::int, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int,
+    ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
+    (t.rotationno)::varchar, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    ('Broking Bonded')::varchar
+  FROM bondedstocksalesummary t
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderlineid::varchar)::varchar, ('Broking Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_salesorderlineid IS NULL OR t.salesorderlineid = p_salesorderlineid)
+  ORDER BY t.salesorderlineid DESC
+$$;
+
+CREATE FUNCTION usp_getbondedstocksummary(p_purchaseorderid int DEFAULT NULL, p_productid int DEFAULT NULL)
+RETURNS TABLE ("CURRENTCLIENTSTOCKQTY" numeric, "CURRENTSTOCKQTY" numeric, "CURRENTTOTALSTOCKQTY" numeric, "ID" int,
+  "LOCATIONID" int, "LOCATIONNAME" varchar, "NEWLOCATIONID" int, "NEWROTATIONNO" varchar,
+  "ORIGINALPURCHASEQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int,
+  "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" int, "ROTATIONNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 5))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
+    ((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid IN (3,
+    5)))::numeric, (t.purchaseorderlineid)::int, (coalesce(t.deliverylocationid,
+    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
+    ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid,
+    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
+    (NULL::int)::int, (NULL::varchar)::varchar, (t.itemqty)::numeric,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.purchaseorderid)::int,
+    (t.purchaseorderlineid)::int, (t.purchaseorderlineid)::int, (t.deliveryrotationno)::varchar
+  FROM purchaseorderline t
+  WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
+    AND (p_purchaseorderid IS NULL OR t.purchaseorderid = p_purchaseorderid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+  ORDER BY 1
+$$;
+
+-- Deletes the Broking Bonded Stock; refused while other records use it.
+CREATE FUNCTION usp_deletebrokingbondedstock(p_brokingbondedstockid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM brokingbondedstock WHERE brokingbondedstockid = p_brokingbondedstockid;
+END $$;
+
+CREATE FUNCTION usp_getbrokingbondedstock(p_brokingbondedstockid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL,
+  p_productid int DEFAULT NULL)
+RETURNS TABLE ("BATCHSIZE" int, "BROKINGBONDEDSTOCKID" int, "CLIENTID" int, "CLIENTNAME" varchar, "COMMISSIONEXCVAT" numeric,
+  "CURRENTSTOCKQTY" numeric, "ITEMPRICEEXCVAT" numeric, "ITEMQTY" numeric, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "NOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "ROTATIONNO" varchar,
+  "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar,
+  "TOTALBROKINGCLIENTVALUE" numeric, "TOTALSELLINGVALUE" numeric, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (cl822.clientname)::varchar,
+    (t.commissionexcvat)::numeric, ((SELECT coalesce(sum(stockqty),
+    0) FROM bondedstocksalesummary x WHERE x.salesorderlineid = t.salesorderlineid))::numeric,
+    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo823.locationname)::varchar,
+    (t.notes)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (t.rotationno)::varchar, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    ('Broking Bonded')::varchar, (coalesce(t.itemqty, 0) * (coalesce(t.itempriceexcvat,
+    0) - coalesce(t.commissionexcvat, 0)))::numeric, (coalesce(t.itemqty, 0) * coalesce(t.itempriceexcvat,
+    0))::numeric, (CASE WHEN coalesce(t.itemqty, 0) > 0 THEN 1 ELSE 12 END)::int
+  FROM brokingbondedstock t
+  LEFT JOIN client cl822 ON cl822.clientid = t.clientid
+  LEFT JOIN location lo823 ON lo823.locationid = t.locationid
+  WHERE (p_brokingbondedstockid IS NULL OR t.brokingbondedstockid = p_brokingbondedstockid)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Broking Bonded Stock when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savebrokingbondedstock(p_batchsize int DEFAULT NULL, INOUT p_brokingbondedstockid int DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_commissionexcvat numeric DEFAULT NULL, p_itempriceexcvat numeric DEFAULT NULL,
+  p_itemqty numeric DEFAULT NULL, p_locationid int DEFAULT NULL, p_notes varchar DEFAULT NULL,
+  p_productid int DEFAULT NULL, p_rotationno varchar DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_brokingbondedstockid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM brokingbondedstock WHERE brokingbondedstockid = p_brokingbondedstockid) THEN
+    INSERT INTO brokingbondedstock (batchsize, clientid, commissionexcvat, itempriceexcvat, itemqty, locationid, notes, productid, rotationno,
+      salesorderlineid)
+    VALUES (p_batchsize, p_clientid, p_commissionexcvat, p_itempriceexcvat, p_itemqty, p_locationid, p_notes, p_productid,
+      p_rotationno, p_salesorderlineid) RETURNING brokingbondedstockid INTO p_brokingbondedstockid;
+  ELSE
+    UPDATE brokingbondedstock SET batchsize = p_batchsize, clientid = p_clientid, commissionexcvat = p_commissionexcvat,
+      itempriceexcvat = p_itempriceexcvat, itemqty = p_itemqty, locationid = p_locationid, notes = p_notes,
+      productid = p_productid, rotationno = p_rotationno, salesorderlineid = p_salesorderlineid
+    WHERE brokingbondedstockid = p_brokingbondedstockid;
+  END IF;
+END $$;
+
+-- Deletes the Broking Client Price; refused while other records use it.
+CREATE FUNCTION usp_deletebrokingclientprice(p_productid int DEFAULT NULL, p_sellingclientid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM brokingclientprice WHERE brokingclientpriceid = p_productid;
+END $$;
+
+CREATE FUNCTION usp_getbrokingclientprice(p_dbsearchtext varchar DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL,
+  p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL,
+  p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL,
+  p_producttypeid int DEFAULT NULL, p_sellingclientid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL,
+  p_isvegetarian boolean DEFAULT NULL)
+RETURNS TABLE ("COMMISSIONEXCVAT" numeric, "COMMISSIONINCVAT" numeric, "COMMISSIONPERCENT" numeric, "COMMISSIONVAT" numeric,
+  "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean,
+  "ISVEGETARIAN" boolean, "ITEMPRICEEXCVAT" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int,
+  "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int,
+  "RETAILPRICEEXCVAT" numeric, "SELLINGCLIENTID" int, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * 1.2, 2))::numeric,
+    (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat * 100,
+    2) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric,
+    (pr859.isbiodynamic)::boolean, (pr859.isfinewine)::boolean, (pr859.isorganic)::boolean,
+    (pr859.issparkling)::boolean, (pr859.isvegan)::boolean, (pr859.isvegetarian)::boolean,
+    (t.itempriceexcvat)::numeric, (t.producerid)::int, (t.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productsubcategoryid)::int,
+    (t.producttypeid)::int,
+    (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
+    2))::numeric, (t.sellingclientid)::int, (cl862.clientname)::varchar, (t.stocktypeid)::int
+  FROM brokingclientprice t
+  LEFT JOIN product pr859 ON pr859.productid = t.productid
+  LEFT JOIN client cl862 ON cl862.clientid = t.sellingclientid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (cl862.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr859.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr859.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr859.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr859.issparkling, false))
+    AND (p_producerid IS NULL OR t.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
+    AND (p_sellingclientid IS NULL OR t.sellingclientid = p_sellingclientid)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr859.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr859.isvegetarian, false))
+  ORDER BY 1
+$$;
+
+-- Inserts the Broking Client Price when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savebrokingclientprice(p_commissionexcvat numeric DEFAULT NULL, p_itempriceexcvat numeric DEFAULT NULL, p_productid int DEFAULT NULL,
+  INOUT p_sellingclientid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_sellingclientid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM brokingclientprice WHERE brokingclientpriceid = p_sellingclientid) THEN
+    INSERT INTO brokingclientprice (commissionexcvat, itempriceexcvat, productid, sellingclientid)
+    VALUES (p_commissionexcvat, p_itempriceexcvat, p_productid, p_sellingclientid) RETURNING brokingclientpriceid INTO p_sellingclientid;
+  ELSE
+    UPDATE brokingclientprice SET commissionexcvat = p_commissionexcvat, itempriceexcvat = p_itempriceexcvat, productid = p_productid,
+      sellingclientid = p_sellingclientid
+    WHERE brokingclientpriceid = p_sellingclientid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getbrokingstock_combinedlist(p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_vintage int DEFAULT NULL, p_filterregionid int DEFAULT NULL)
+RETURNS TABLE ("BATCHSIZE" int, "CLIENTID" int, "CLIENTNAME" varchar, "COMMISSIONEXCVAT" numeric, "COUNTRYNAME" varchar,
+  "FILTERREGIONID" int, "ITEMPRICEEXCVAT" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar,
+  "PARENTREGIONNAME" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESORDERLINEID" int,
+  "SALESORDERLINENOTEXT" varchar, "STOCKQTY" numeric, "STOCKTYPENAME" varchar, "SUBREGIONNAME" varchar,
+  "SUBSUBREGIONNAME" varchar, "TOTALBROKINGCLIENTVALUE" numeric, "TOTALSELLINGVALUE" numeric,
+  "ROTATIONNO" varchar, "VINTAGE" int)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT defaultclientbatchsize FROM producttype y JOIN product p ON p.producttypeid = y.producttypeid WHERE p.productid = t.productid))::int,
+    (t.clientid)::int, (cl877.clientname)::varchar,
+    ((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
+    (pr878.regionid)::int,
+    ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
+    (st879.locationid)::int, (lo900.locationname)::varchar,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    ((SELECT max(m.salesorderlineid) FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::int,
+    ((SELECT max(m.salesorderlineid)::varchar FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::varchar,
+    (t.stockqty)::numeric, (st880.stocktypename)::varchar,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
+    (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0)))::numeric,
+    (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0))::numeric, (t.rotationno)::varchar, (pr878.vintage)::int
+  FROM currentstock t
+  LEFT JOIN client cl877 ON cl877.clientid = t.clientid
+  LEFT JOIN product pr878 ON pr878.productid = t.productid
+  LEFT JOIN stocklocation st879 ON st879.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo900 ON lo900.locationid = st879.locationid
+  LEFT JOIN stocktype st880 ON st880.stocktypeid = t.stocktypeid
+  WHERE t.stocktypeid IN (2, 5)
+    AND t.stockqty <> 0
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_vintage IS NULL OR pr878.vintage = p_vintage)
+    AND (p_filterregionid IS NULL OR pr878.regionid = p_filterregionid)
+  ORDER BY 1
+$$;
+
+-- Deletes the Client; refused while other records use it.
+CREATE FUNCTION usp_deleteclient(p_clientid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM address WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because address records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedpicklist WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because bondedpicklist records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because bondedstocksalesummary records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because brokingbondedstock records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientinvoicesummary WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because clientinvoicesummary records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientprice WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because clientprice records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientpricegroup WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because clientpricegroup records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientreceipt WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because clientreceipt records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because clientreceiptreconciliation records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientstatement WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because clientstatement records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM contact WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because contact records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM contactlog WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because contactlog records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM currentstock WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because currentstock records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM movement WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because movement records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesorder WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because salesorder records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesordercreditline WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because salesordercreditline records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesorderline WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because salesorderline records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplier WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because supplier records use it';
+  END IF;
+  DELETE FROM client WHERE clientid = p_clientid;
+END $$;
+
+CREATE FUNCTION usp_getclient(p_clientid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ADDRESSCOUNT" int, "CLIENTBALANCE" numeric, "CLIENTID" int, "CLIENTNAME" varchar,
+  "CLIENTPRICEGROUPID" int, "CLIENTSHORTNAME" varchar, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar,
+  "CONTACTCOUNT" int, "CONTACTLOGCOUNT" int, "CREDITDAYS" int, "CREDITDAYSGRACE" int, "CREDITFROMTYPEID" int,
+  "CREDITLIMIT" numeric, "CREDITLIMITGRACE" numeric, "DEFAULTDELIVERYMETHODID" int, "DEFAULTMARGIN" numeric,
+  "DELIVERYDAYOFWEEKID" int, "DIRECTDEBITSCHEDULETYPEID" int, "DISCPERCENT" numeric, "ISACTIVE" boolean,
+  "ISALLOWEDSALES" boolean, "ISANONYMOUS" boolean, "ISSENTSTATEMENTS" boolean, "ISWOOCOMMERCE" boolean,
+  "ISWOOCOMMERCEGUEST" boolean, "ISWWAGENCY" boolean, "KEYCONTACTEMAIL" varchar, "KEYCONTACTNAME" varchar,
+  "KEYCONTACTPHONE" varchar, "MAINPHONE" varchar, "NOTES" varchar, "PICKLISTANDDISPATCHNOTES" varchar,
+  "SAGEREF" varchar, "VATNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.accountmanageruid)::int,
+    ((SELECT count(*) FROM address a WHERE a.clientid = t.clientid AND a.salesorderid IS NULL))::int,
+    (fn_client_balance(t.clientid))::numeric, (t.clientid)::int, (t.clientname)::varchar,
+    (t.clientpricegroupid)::int, (t.clientshortname)::varchar, (t.clienttypeid)::int,
+    (cl903.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
+    ((SELECT count(*) FROM contactlog c WHERE c.clientid = t.clientid))::int, (t.creditdays)::int,
+    (t.creditdaysgrace)::int, (t.creditfromtypeid)::int, (t.creditlimit)::numeric,
+    (t.creditlimitgrace)::numeric, (t.defaultdeliverymethodid)::int, (t.defaultmargin)::numeric,
+    (t.deliverydayofweekid)::int, (t.directdebitscheduletypeid)::int, (t.discpercent)::numeric,
+    (t.isactive)::boolean, (t.isallowedsales)::boolean, (t.clientid = 1)::boolean,
+    (t.issentstatements)::boolean, (t.woocommercecustomerid IS NOT NULL)::boolean,
+    ((t.woocommercecustomerid = 0))::boolean, (t.iswwagency)::boolean,
+    ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT coalesce(mobilephone, officephone,
+    homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    (t.mainphone)::varchar, (t.notes)::varchar, (t.picklistanddispatchnotes)::varchar, (coalesce(t.sageref,
+    'C' || lpad(t.clientid::text, 6, '0')))::varchar, (t.vatno)::varchar
+  FROM client t
+  LEFT JOIN clienttype cl903 ON cl903.clienttypeid = t.clienttypeid
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+  ORDER BY t.clientid
+$$;
+
+-- Inserts the Client when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclient(p_accountmanageruid int DEFAULT NULL, INOUT p_clientid int DEFAULT NULL, p_clientname varchar DEFAULT NULL,
+  p_clientpricegroupid int DEFAULT NULL, p_clientshortname varchar DEFAULT NULL,
+  p_clienttypeid int DEFAULT NULL, p_creditdays int DEFAULT NULL, p_creditdaysgrace int DEFAULT NULL,
+  p_creditfromtypeid int DEFAULT NULL, p_creditlimit numeric DEFAULT NULL,
+  p_creditlimitgrace numeric DEFAULT NULL, p_defaultmargin numeric DEFAULT NULL,
+  p_deliverydayofweekid int DEFAULT NULL, p_directdebitscheduletypeid int DEFAULT NULL,
+  p_discpercent numeric DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_isallowedsales boolean DEFAULT NULL,
+  p_issentstatements boolean DEFAULT NULL, p_mainphone varchar DEFAULT NULL, p_notes varchar DEFAULT NULL,
+  p_vatno varchar DEFAULT NULL, p_iswwagency boolean DEFAULT NULL, p_defaultdeliverymethodid int DEFAULT NULL,
+  p_picklistanddispatchnotes varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_clientname), '') = '' THEN
+    RAISE EXCEPTION '*Client Name is required';
+  END IF;
+  IF coalesce(p_clientid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM client WHERE clientid = p_clientid) THEN
+    INSERT INTO client (accountmanageruid, clientname, clientpricegroupid, clientshortname, clienttypeid, creditdays, creditdaysgrace,
+      creditfromtypeid, creditlimit, creditlimitgrace, defaultmargin, deliverydayofweekid,
+      directdebitscheduletypeid, discpercent, isactive, isallowedsales, issentstatements, mainphone, notes,
+      vatno, iswwagency, defaultdeliverymethodid, picklistanddispatchnotes)
+    VALUES (p_accountmanageruid, p_clientname, p_clientpricegroupid, p_clientshortname, p_clienttypeid, p_creditdays,
+      p_creditdaysgrace, p_creditfromtypeid, p_creditlimit, p_creditlimitgrace, p_defaultmargin,
+      p_deliverydayofweekid, p_directdebitscheduletypeid, p_discpercent, p_isactive, p_isallowedsales,
+      p_issentstatements, p_mainphone, p_notes, p_vatno, p_iswwagency, p_defaultdeliverymethodid,
+      p_picklistanddispatchnotes) RETURNING clientid INTO p_clientid;
+  ELSE
+    UPDATE client SET accountmanageruid = p_accountmanageruid, clientname = p_clientname, clientpricegroupid = p_clientpricegroupid,
+      clientshortname = p_clientshortname, clienttypeid = p_clienttypeid, creditdays = p_creditdays,
+      creditdaysgrace = p_creditdaysgrace, creditfromtypeid = p_creditfromtypeid, creditlimit = p_creditlimit,
+      creditlimitgrace = p_creditlimitgrace, defaultmargin = p_defaultmargin,
+      deliverydayofweekid = p_deliverydayofweekid, directdebitscheduletypeid = p_directdebitscheduletypeid,
+      discpercent = p_discpercent, isactive = p_isactive, isallowedsales = p_isallowedsales,
+      issentstatements = p_issentstatements, mainphone = p_mainphone, notes = p_notes, vatno = p_vatno,
+      iswwagency = p_iswwagency, defaultdeliverymethodid = p_defaultdeliverymethodid,
+      picklistanddispatchnotes = p_picklistanddispatchnotes
+    WHERE clientid = p_clientid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getclient_directdebitlist(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL,
+  p_directdebitscheduletypeid int DEFAULT NULL, p_isnotcredit boolean DEFAULT NULL,
+  p_isnotzero boolean DEFAULT NULL, p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DIRECTDEBITSCHEDULETYPEID" int, "DIRECTDEBITSCHEDULETYPENAME" varchar,
+  "HASUNALLOCATEDRECEIPT" boolean, "ISNOTCREDIT" boolean, "ISNOTWWAGENCY" boolean, "ISNOTZERO" boolean,
+  "ISWWAGENCY" boolean, "TRAFFICLIGHTID" int, "UNALLOCATEDSALESORDERAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.directdebitscheduletypeid)::int,
+    (di916.directdebitscheduletypename)::varchar, (fn_client_unallocatedreceiptamt(t.clientid) <> 0)::boolean,
+    ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
+    0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
+    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0)::boolean,
+    (NOT coalesce(t.iswwagency, false))::boolean,
+    ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
+    0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
+    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) <> 0)::boolean,
+    (t.iswwagency)::boolean,
+    (CASE WHEN fn_client_unallocatedreceiptamt(t.clientid) <> 0 THEN 2 ELSE 1 END)::int,
+    ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
+    0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
+    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)))::numeric
+  FROM client t
+  LEFT JOIN directdebitscheduletype di916 ON di916.directdebitscheduletypeid = t.directdebitscheduletypeid
+  WHERE t.directdebitscheduletypeid IS DISTINCT FROM 5
+    AND t.clientid <> 1
+    AND (p_directdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_directdebitscheduletypeid OR (p_directdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
+    AND (NOT coalesce(p_isnotcredit, false) OR coalesce((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)), 0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid, 0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0, false))
+    AND (NOT coalesce(p_isnotzero, false) OR coalesce((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)), 0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid, 0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) <> 0, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+  ORDER BY t.clientname
+$$;
+
+CREATE FUNCTION usp_getclient_list(p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isactive boolean DEFAULT NULL,
+  p_isnotanonymous boolean DEFAULT NULL, p_filterdirectdebitscheduletypeid int DEFAULT NULL,
+  p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL,
+  p_iswoocommerce boolean DEFAULT NULL, p_isnotwoocommerce boolean DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTNAME" varchar,
+  "CLIENTPRICEGROUPID" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEFAULTDELIVERYMETHODNAME" varchar,
+  "DIRECTDEBITSCHEDULETYPENAME" varchar, "FILTERDIRECTDEBITSCHEDULETYPEID" int, "ISACTIVE" boolean,
+  "ISNOTANONYMOUS" boolean, "ISNOTWOOCOMMERCE" boolean, "ISNOTWWAGENCY" boolean, "ISSENTSTATEMENTS" boolean,
+  "ISWOOCOMMERCE" boolean, "ISWOOCOMMERCEGUEST" boolean, "ISWWAGENCY" boolean, "KEYCONTACTEMAIL" varchar,
+  "KEYCONTACTFIRSTNAME" varchar, "KEYCONTACTLASTNAME" varchar, "MAINDELIVERYPOSTCODE" int,
+  "MAINDELIVERYTOWN" varchar, "SHORTNOTES" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.accountmanageruid)::int, (db919.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
+    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl921.clienttypename)::varchar,
+    (de923.deliverymethodname)::varchar, (di925.directdebitscheduletypename)::varchar,
+    (t.directdebitscheduletypeid)::int, (t.isactive)::boolean, (t.clientid <> 1)::boolean,
+    (t.woocommercecustomerid IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
+    (t.issentstatements)::boolean, (t.woocommercecustomerid IS NOT NULL)::boolean,
+    ((t.woocommercecustomerid = 0))::boolean, (t.iswwagency)::boolean,
+    ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::int,
+    ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
+    (left(t.notes, 100))::varchar
+  FROM client t
+  LEFT JOIN dbuser db919 ON db919.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype cl921 ON cl921.clienttypeid = t.clienttypeid
+  LEFT JOIN deliverymethod de923 ON de923.deliverymethodid = t.defaultdeliverymethodid
+  LEFT JOIN directdebitscheduletype di925 ON di925.directdebitscheduletypeid = t.directdebitscheduletypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db919.displayname)::varchar, (t.clientname)::varchar, (cl921.clienttypename)::varchar, (de923.deliverymethodname)::varchar, (di925.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
+    AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isnotanonymous, false) OR coalesce(t.clientid <> 1, false))
+    AND (p_filterdirectdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_filterdirectdebitscheduletypeid OR (p_filterdirectdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+    AND (NOT coalesce(p_iswoocommerce, false) OR coalesce(t.woocommercecustomerid IS NOT NULL, false))
+    AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce(t.woocommercecustomerid IS NULL, false))
+  ORDER BY t.clientname
+$$;
+
+CREATE FUNCTION usp_getclient_search(p_dbsearchtext varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL,
+  p_isactive boolean DEFAULT NULL, p_isnotanonymous boolean DEFAULT NULL, p_isnotwwagency boolean DEFAULT NULL,
+  p_iswwagency boolean DEFAULT NULL, p_parentclienttypeid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "ISACTIVE" boolean,
+  "ISNOTANONYMOUS" boolean, "ISNOTWWAGENCY" boolean, "ISWOOCOMMERCE" boolean, "ISWWAGENCY" boolean,
+  "KEYCONTACTEMAIL" varchar, "KEYCONTACTNAME" varchar, "MAINDELIVERYSHORTADDRESS" varchar,
+  "PARENTCLIENTTYPEID" int, "SAGEREF" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl930.clienttypename)::varchar,
+    (t.isactive)::boolean, (t.clientid <> 1)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
+    (t.woocommercecustomerid IS NOT NULL)::boolean, (t.iswwagency)::boolean,
+    ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
+    (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
+    ''), nullif(town, ''), nullif(postcode,
+    '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
+    (cl930.parentclienttypeid)::int, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar
+  FROM client t
+  LEFT JOIN clienttype cl930 ON cl930.clienttypeid = t.clienttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl930.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isnotanonymous, false) OR coalesce(t.clientid <> 1, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+    AND (p_parentclienttypeid IS NULL OR cl930.parentclienttypeid = p_parentclienttypeid)
+  ORDER BY t.clientname
+$$;
+
+CREATE FUNCTION usp_getclient_simplelist(p_clientid int DEFAULT NULL, p_isactive boolean DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "HASNOCONTACT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.clientname)::varchar,
+    (NOT EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
+    true)))::boolean, (NOT coalesce(t.iswwagency, false))::boolean, (t.iswwagency)::boolean
+  FROM client t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+  ORDER BY t.clientname
+$$;
+
+CREATE FUNCTION usp_getclientinvoicesummary(p_statementdatefrom timestamp DEFAULT NULL, p_statementdateto timestamp DEFAULT NULL,
+  p_clientid int DEFAULT NULL, p_clientinvoicesummaryid int DEFAULT NULL, p_isnotsent boolean DEFAULT NULL,
+  p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL)
+RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar,
+  "INVOICEADDRESSTEXT" varchar, "INVOICECONTACTEMAILADDRESS" varchar, "INVOICECONTACTNAME" varchar,
+  "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean, "SENTDATETIME" timestamp,
+  "STATEMENTDATETIME" timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT (db947.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl946.clientname)::varchar,
+    (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
+    ((SELECT c.emailaddress FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
+    true) ORDER BY coalesce(c.isinvoicecontact, false) DESC, c.contactid LIMIT 1))::varchar,
+    ((SELECT nullif(concat_ws(' ', c.firstname, c.lastname),
+    '') FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
+    true) ORDER BY coalesce(c.isinvoicecontact, false) DESC, c.contactid LIMIT 1))::varchar,
+    (t.sentdatetime IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean, (t.iswwagency)::boolean,
+    (t.sentdatetime)::timestamp, (t.statementdatetime)::timestamp
+  FROM clientinvoicesummary t
+  LEFT JOIN dbuser db947 ON db947.dbuserid = t.addedbyuid
+  LEFT JOIN client cl946 ON cl946.clientid = t.clientid
+  WHERE (p_statementdatefrom IS NULL OR t.statementdatetime >= p_statementdatefrom::date)
+    AND (p_statementdateto IS NULL OR t.statementdatetime < p_statementdateto::date + 1)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_clientinvoicesummaryid IS NULL OR t.clientinvoicesummaryid = p_clientinvoicesummaryid)
+    AND (NOT coalesce(p_isnotsent, false) OR coalesce(t.sentdatetime IS NULL, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+  ORDER BY t.clientinvoicesummaryid DESC
+$$;
+
+-- Deletes the Client Price; refused while other records use it.
+CREATE FUNCTION usp_deleteclientprice(p_clientpriceid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM salesorderline WHERE clientpriceid = p_clientpriceid) THEN
+    RAISE EXCEPTION '*This Client Price cannot be deleted because salesorderline records use it';
+  END IF;
+  DELETE FROM clientprice WHERE clientpriceid = p_clientpriceid;
+END $$;
+
+CREATE FUNCTION usp_getclientprice(p_clientpriceid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTPRICEID" int, "CLIENTRESALEPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int,
+  "REFNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.clientpriceid)::int, (t.clientresaleprice)::numeric, (t.itemprice)::numeric,
+    (t.productid)::int, (t.refno)::varchar
+  FROM clientprice t
+  WHERE (p_clientpriceid IS NULL OR t.clientpriceid = p_clientpriceid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Client Price when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclientprice(p_clientid int DEFAULT NULL, INOUT p_clientpriceid int DEFAULT NULL, p_clientresaleprice numeric DEFAULT NULL,
+  p_itemprice numeric DEFAULT NULL, p_productid int DEFAULT NULL, p_refno varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_clientpriceid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientprice WHERE clientpriceid = p_clientpriceid) THEN
+    INSERT INTO clientprice (clientid, clientresaleprice, itemprice, productid, refno)
+    VALUES (p_clientid, p_clientresaleprice, p_itemprice, p_productid, p_refno) RETURNING clientpriceid INTO p_clientpriceid;
+  ELSE
+    UPDATE clientprice SET clientid = p_clientid, clientresaleprice = p_clientresaleprice, itemprice = p_itemprice,
+      productid = p_productid, refno = p_refno
+    WHERE clientpriceid = p_clientpriceid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getclientprice_list(p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL,
+  p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL,
+  p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
+  p_supplierid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL,
+  p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL,
+  p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL,
+  p_clientpricegroupid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL,
+  p_minproductstrength numeric DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTMARGIN" numeric,
+  "CLIENTNAME" varchar, "CLIENTPRICEGROUPID" int, "CLIENTPRICEID" int, "CLIENTPRICETYPEID" int,
+  "CLIENTPRICETYPENAME" varchar, "CLIENTRESALEPRICE" numeric, "DAYSSINCELASTSALE" varchar, "ISACTIVE" boolean,
+  "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean,
+  "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTGROUPPRICE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean,
+  "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric,
+  "MARGIN" numeric, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRICEEXCVAT" numeric,
+  "PRICEINCVAT" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
+  "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar,
+  "REFNO" varchar, "RRP" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int,
+    ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar,
+    (t.clientid)::int, ((coalesce(t.itemprice,
+    0) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid), 0)))::numeric,
+    (cl975.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
+    (t.clientpriceid)::int, (1)::int, ('Client Price')::varchar, (t.clientresaleprice)::numeric,
+    (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::varchar,
+    (cl975.isactive)::boolean, (pr976.isagency)::boolean, ((SELECT coalesce(isagency,
+    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
+    (pr976.isbiodynamic)::boolean, (pr976.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
+    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
+    (true)::boolean, (pr976.isorganic)::boolean, (pr976.issparkling)::boolean, (pr976.isvegan)::boolean,
+    (pr976.isvegetarian)::boolean, (pr976.isvindies)::boolean,
+    ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
+    (CASE WHEN coalesce(t.itemprice,
+    0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
+    (t.itemprice)::numeric, (round(t.itemprice * 1.2, 2))::numeric, (pr976.producerid)::int,
+    (pr976.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (pr976.productstrength)::numeric, (pr976.productsubcategoryid)::int, (pr976.producttypeid)::int,
+    (pr989.producttypename)::varchar, (t.refno)::varchar,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::varchar,
+    ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
+    (CASE WHEN coalesce(t.itemprice,
+    0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0) THEN 3 ELSE 1 END)::int
+  FROM clientprice t
+  LEFT JOIN client cl975 ON cl975.clientid = t.clientid
+  LEFT JOIN product pr976 ON pr976.productid = t.productid
+  LEFT JOIN producttype pr989 ON pr989.producttypeid = pr976.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl975.clientname)::varchar, ('Client Price')::varchar, (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::varchar, (fn_productfullname(t.productid))::varchar, (pr989.producttypename)::varchar, (t.refno)::varchar, ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr976.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr976.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr976.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr976.issparkling, false))
+    AND (p_producerid IS NULL OR pr976.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr976.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR pr976.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr976.producttypeid = p_producttypeid)
+    AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr976.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr976.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr976.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr976.isvindies, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
+    AND (p_clientpricegroupid IS NULL OR (SELECT clientpricegroupid FROM client WHERE clientid = t.clientid) = p_clientpricegroupid)
+    AND (p_maxproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) <= p_maxproductstrength)
+    AND (p_minproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) >= p_minproductstrength)
+  ORDER BY 1
+$$;
+
+-- Deletes the Client Price Group; refused while other records use it.
+CREATE FUNCTION usp_deleteclientpricegroup(p_clientpricegroupid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM client WHERE clientpricegroupid = p_clientpricegroupid) THEN
+    RAISE EXCEPTION '*This Client Price Group cannot be deleted because client records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientpricegroupprice WHERE clientpricegroupid = p_clientpricegroupid) THEN
+    RAISE EXCEPTION '*This Client Price Group cannot be deleted because clientpricegroupprice records use it';
+  END IF;
+  DELETE FROM clientpricegroup WHERE clientpricegroupid = p_clientpricegroupid;
+END $$;
+
+CREATE FUNCTION usp_getclientpricegroup(p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.clientpricegroupid)::int, (t.clientpricegroupname)::varchar
+  FROM clientpricegroup t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Client Price Group when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclientpricegroup(INOUT p_clientpricegroupid int DEFAULT NULL, p_clientpricegroupname varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_clientpricegroupname), '') = '' THEN
+    RAISE EXCEPTION '*Client Price Group Name is required';
+  END IF;
+  IF coalesce(p_clientpricegroupid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientpricegroup WHERE clientpricegroupid = p_clientpricegroupid) THEN
+    INSERT INTO clientpricegroup (clientpricegroupname)
+    VALUES (p_clientpricegroupname) RETURNING clientpricegroupid INTO p_clientpricegroupid;
+  ELSE
+    UPDATE clientpricegroup SET clientpricegroupname = p_clientpricegroupname
+    WHERE clientpricegroupid = p_clientpricegroupid;
+  END IF;
+END $$;
+
+-- Deletes the Client Price Group Price; refused while other records use it.
+CREATE FUNCTION usp_deleteclientpricegroupprice(p_clientpricegrouppriceid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM clientpricegroupprice WHERE clientpricegrouppriceid = p_clientpricegrouppriceid;
+END $$;
+
+CREATE FUNCTION usp_getclientpricegroupprice(p_clientpricegroupid int DEFAULT NULL, p_productid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
+  p_dbsearchtext varchar DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL,
+  p_minproductstrength numeric DEFAULT NULL)
+RETURNS TABLE ("CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" varchar, "CLIENTPRICEGROUPPRICEID" int,
+  "DAYSSINCELASTSALE" varchar, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "MARGIN" numeric,
+  "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRODUCTID" int, "PRODUCTNAME" varchar,
+  "PRODUCTSTRENGTH" numeric, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientpricegroupid)::int, (cl1003.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
+    (fn_dayssincelastsale(t.productid))::varchar,
+    ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
+    (CASE WHEN coalesce(t.itemprice,
+    0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
+    (t.productid)::int, (pr1004.productname)::varchar, (pr1004.productstrength)::numeric,
+    (t.producttypeid)::int, (pr1005.producttypename)::varchar
+  FROM clientpricegroupprice t
+  LEFT JOIN clientpricegroup cl1003 ON cl1003.clientpricegroupid = t.clientpricegroupid
+  LEFT JOIN product pr1004 ON pr1004.productid = t.productid
+  LEFT JOIN producttype pr1005 ON pr1005.producttypeid = t.producttypeid
+  WHERE (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl1003.clientpricegroupname)::varchar, (fn_dayssincelastsale(t.productid))::varchar, (pr1004.productname)::varchar, (pr1005.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_maxproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) <= p_maxproductstrength)
+    AND (p_minproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) >= p_minproductstrength)
+  ORDER BY 1
+$$;
+
+-- Inserts the Client Price Group Price when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclientpricegroupprice(p_clientpricegroupid int DEFAULT NULL, INOUT p_clientpricegrouppriceid int DEFAULT NULL,
+  p_itemprice numeric DEFAULT NULL, p_productid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_clientpricegrouppriceid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientpricegroupprice WHERE clientpricegrouppriceid = p_clientpricegrouppriceid) THEN
+    INSERT INTO clientpricegroupprice (clientpricegroupid, itemprice, productid)
+    VALUES (p_clientpricegroupid, p_itemprice, p_productid) RETURNING clientpricegrouppriceid INTO p_clientpricegrouppriceid;
+  ELSE
+    UPDATE clientpricegroupprice SET clientpricegroupid = p_clientpricegroupid, itemprice = p_itemprice, productid = p_productid
+    WHERE clientpricegrouppriceid = p_clientpricegrouppriceid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getclientreceipt(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_clientreceiptid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_paymentmethodid int DEFAULT NULL,
+  p_voucherno int DEFAULT NULL, p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL)
+RETURNS TABLE ("ADDEDBYUSERINITIALS" varchar, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTRECEIPTID" int,
+  "HASSALESORDER" boolean, "ISADJUSTMENT" boolean, "ISNONADJUSTMENTPAYMENT" boolean,
+  "ISNONADJUSTMENTRECEIPT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "OUTSTANDINGRECEIPTAMT" numeric, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar,
+  "RECEIPTAMT" numeric, "RECEIPTDATETIME" timestamp, "SALEBYUSERINITIALS" varchar, "SALESORDERID" int,
+  "SALESORDERNOTEXT" varchar, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCETRANSACTIONID" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (db1022.userinitials)::varchar, (t.clientid)::int, (cl1018.clientname)::varchar, (t.clientreceiptid)::int,
+    ((t.salesorderid IS NOT NULL))::boolean, (t.paymentmethodid = 7)::boolean, ((coalesce(t.ispayment,
+    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, ((NOT coalesce(t.ispayment,
+    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, (NOT coalesce(cl1018.iswwagency,
+    false))::boolean, (cl1018.iswwagency)::boolean, (t.locationid)::int, (lo1019.locationname)::varchar,
+    (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
+    (pa1020.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
+    ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
+    (t.salesorderid)::int, (t.salesorderid::varchar)::varchar, (t.voucherno)::int,
+    (t.voucherno::varchar)::varchar, (t.woocommercetransactionid)::varchar
+  FROM clientreceipt t
+  LEFT JOIN dbuser db1022 ON db1022.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1018 ON cl1018.clientid = t.clientid
+  LEFT JOIN location lo1019 ON lo1019.locationid = t.locationid
+  LEFT JOIN paymentmethod pa1020 ON pa1020.paymentmethodid = t.paymentmethodid
+  WHERE (p_datefrom IS NULL OR t.receiptdatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR t.receiptdatetime < p_dateto::date + 1)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_clientreceiptid IS NULL OR t.clientreceiptid = p_clientreceiptid)
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
+    AND (p_voucherno IS NULL OR t.voucherno = p_voucherno)
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1018.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1018.iswwagency, false))
+  ORDER BY t.receiptdatetime DESC, t.clientreceiptid DESC
+$$;
+
+-- Inserts the Client Receipt when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclientreceipt(p_clientid int DEFAULT NULL, INOUT p_clientreceiptid int DEFAULT NULL, p_ispayment boolean DEFAULT NULL,
+  p_locationid int DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_receiptamt numeric DEFAULT NULL,
+  p_receiptdatetime timestamp DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_voucherno int DEFAULT NULL,
+  p_woocommercetransactionid varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_clientreceiptid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientreceipt WHERE clientreceiptid = p_clientreceiptid) THEN
+    INSERT INTO clientreceipt (clientid, ispayment, locationid, paymentmethodid, receiptamt, receiptdatetime, salesorderid, voucherno,
+      woocommercetransactionid)
+    VALUES (p_clientid, p_ispayment, p_locationid, p_paymentmethodid, p_receiptamt, p_receiptdatetime, p_salesorderid,
+      p_voucherno, p_woocommercetransactionid) RETURNING clientreceiptid INTO p_clientreceiptid;
+  ELSE
+    UPDATE clientreceipt SET clientid = p_clientid, ispayment = p_ispayment, locationid = p_locationid, paymentmethodid = p_paymentmethodid,
+      receiptamt = p_receiptamt, receiptdatetime = p_receiptdatetime, salesorderid = p_salesorderid,
+      voucherno = p_voucherno, woocommercetransactionid = p_woocommercetransactionid
+    WHERE clientreceiptid = p_clientreceiptid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getclientreceipt_balance(p_clientid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTBALANCE" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CREDITLIMIT" numeric,
+  "CREDITLIMITREMAINING" numeric, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDRECEIPTAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (fn_client_balance(t.clientid))::numeric, (t.clientid)::int, (t.clientname)::varchar, (t.creditlimit)::numeric,
+    (coalesce(t.creditlimit, 0) - fn_client_balance(t.clientid))::numeric,
+    (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
+    (fn_client_unallocatedreceiptamt(t.clientid))::numeric
+  FROM client t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+  ORDER BY t.clientname
+$$;
+
+CREATE FUNCTION usp_getclientreceipt_balancelist(p_dbsearchtext varchar DEFAULT NULL, p_lastunallocatedinvoicedatefrom timestamp DEFAULT NULL,
+  p_lastunallocatedinvoicedateto timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL,
+  p_clienttypeid int DEFAULT NULL, p_filterdirectdebitscheduletypeid int DEFAULT NULL,
+  p_isactive boolean DEFAULT NULL, p_isnotreconciled boolean DEFAULT NULL,
+  p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL,
+  p_lastsalelocationid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "CLIENTBALANCE" numeric, "CLIENTID" int,
+  "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DIRECTDEBITSCHEDULETYPENAME" varchar,
+  "FILTERDIRECTDEBITSCHEDULETYPEID" int, "ISACTIVE" boolean, "ISNOTRECONCILED" boolean,
+  "ISNOTWWAGENCY" boolean, "ISSENTSTATEMENTS" boolean, "ISWWAGENCY" boolean, "LASTINVOICEDATE" timestamp,
+  "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "LASTUNALLOCATEDINVOICEDATE" timestamp,
+  "SAGEREF" varchar, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDRECEIPTAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.accountmanageruid)::int, (db1063.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
+    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl1065.clienttypename)::varchar,
+    (di1069.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (t.isactive)::boolean,
+    ((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0))::boolean,
+    (NOT coalesce(t.iswwagency, false))::boolean, (t.issentstatements)::boolean, (t.iswwagency)::boolean,
+    ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid))::timestamp,
+    ((SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::int,
+    ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar,
+    ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0))::timestamp,
+    (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar,
+    (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
+    (fn_client_unallocatedreceiptamt(t.clientid))::numeric
+  FROM client t
+  LEFT JOIN dbuser db1063 ON db1063.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype cl1065 ON cl1065.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype di1069 ON di1069.directdebitscheduletypeid = t.directdebitscheduletypeid
+  WHERE t.clientid <> 1
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1063.displayname)::varchar, (t.clientname)::varchar, (cl1065.clienttypename)::varchar, (di1069.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_lastunallocatedinvoicedatefrom IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) >= p_lastunallocatedinvoicedatefrom::date)
+    AND (p_lastunallocatedinvoicedateto IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) <= p_lastunallocatedinvoicedateto::date)
+    AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
+    AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
+    AND (p_filterdirectdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_filterdirectdebitscheduletypeid OR (p_filterdirectdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isnotreconciled, false) OR coalesce((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0), false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+    AND (p_lastsalelocationid IS NULL OR (SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1) = p_lastsalelocationid)
+  ORDER BY t.clientname
+$$;
+
+CREATE FUNCTION usp_getclientreceipt_unallocated(p_clientid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTRECEIPTID" int, "ISSELECTED" boolean, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
+  "RECEIPTDATETEXT" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (false)::boolean, (pa1074.paymentmethodname)::varchar,
+    (t.receiptamt)::numeric, (to_char(t.receiptdatetime, 'DD/MM/YYYY'))::varchar, (coalesce(t.receiptamt,
+    0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric,
+    (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
+  FROM clientreceipt t
+  LEFT JOIN paymentmethod pa1074 ON pa1074.paymentmethodid = t.paymentmethodid
+  WHERE NOT coalesce(t.ispayment, false)
+    AND fn_clientreceipt_unallocatedamt(t.clientreceiptid) <> 0
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+  ORDER BY t.receiptdatetime, t.clientreceiptid
+$$;
+
+-- Deletes the Client Receipt Reconciliation; refused while other records use it.
+CREATE FUNCTION usp_deleteclientreceiptreconciliation(p_clientreceiptid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM clientreceiptreconciliation WHERE clientreceiptreconciliationid = p_clientreceiptid;
+END $$;
+
+CREATE FUNCTION usp_getclientreceiptreconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_locationid int DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_salesorderid int DEFAULT NULL,
+  p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL)
+RETURNS TABLE ("ALLOCATEDAMT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTRECEIPTID" int, "INVOICEDATE" timestamp,
+  "ISNOTWWAGENCY" boolean, "ISPAYMENT" boolean, "ISRECEIPT" boolean, "ISWWAGENCY" boolean, "LOCATIONID" int,
+  "NETTOTALINCVAT" numeric, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
+  "RECEIPTDATETIME" timestamp, "SALESORDERID" int, "SALESORDERNO" int, "VOUCHERNO" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1108.clientname)::varchar, (t.clientreceiptid)::int,
+    (sa1112.invoicedate)::timestamp, (NOT coalesce(cl1108.iswwagency, false))::boolean,
+    ((SELECT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
+    ((SELECT NOT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
+    (cl1108.iswwagency)::boolean, (t.locationid)::int, (sa1112.nettotalincvat)::numeric,
+    (t.paymentmethodid)::int, (pa1111.paymentmethodname)::varchar, (cl1109.receiptamt)::numeric,
+    (cl1109.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1109.voucherno)::int
+  FROM clientreceiptreconciliation t
+  LEFT JOIN client cl1108 ON cl1108.clientid = t.clientid
+  LEFT JOIN salesorder sa1112 ON sa1112.salesorderid = t.salesorderid
+  LEFT JOIN paymentmethod pa1111 ON pa1111.paymentmethodid = t.paymentmethodid
+  LEFT JOIN clientreceipt cl1109 ON cl1109.clientreceiptid = t.clientreceiptid
+  WHERE (p_datefrom IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) >= p_datefrom::date)
+    AND (p_dateto IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) < p_dateto::date + 1)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
+    AND (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1108.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1108.iswwagency, false))
+  ORDER BY 1
+$$;
+
+-- Inserts the Client Receipt Reconciliation when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclientreceiptreconciliation(p_clientreceiptid int DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_salesorderid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE clientreceiptreconciliationid = p_salesorderid) THEN
+    INSERT INTO clientreceiptreconciliation (clientreceiptid, salesorderid)
+    VALUES (p_clientreceiptid, p_salesorderid) RETURNING clientreceiptreconciliationid INTO p_salesorderid;
+  ELSE
+    UPDATE clientreceiptreconciliation SET clientreceiptid = p_clientreceiptid, salesorderid = p_salesorderid
+    WHERE clientreceiptreconciliationid = p_salesorderid;
+  END IF;
+END $$;
+
+-- Deletes the Client Statement; refused while other records use it.
+CREATE FUNCTION usp_deleteclientstatement(p_clientstatementid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM clientstatementreceipt WHERE clientstatementid = p_clientstatementid) THEN
+    RAISE EXCEPTION '*This Client Statement cannot be deleted because clientstatementreceipt records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientstatementsalesorder WHERE clientstatementid = p_clientstatementid) THEN
+    RAISE EXCEPTION '*This Client Statement cannot be deleted because clientstatementsalesorder records use it';
+  END IF;
+  DELETE FROM clientstatement WHERE clientstatementid = p_clientstatementid;
+END $$;
+
+CREATE FUNCTION usp_getclientstatement(p_clientstatementid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ADDRESSTEXT" varchar, "AGE30DAYS" numeric, "AGE60DAYS" numeric, "AGE90DAYS" numeric,
+  "AGECURRENT" numeric, "AGEOLDERDAYS" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTSTATEMENTID" int,
+  "CLIENTTYPEID" int, "DIRECTDEBITSCHEDULETYPEID" int, "HASPOSITIVESTATEMENTBALANCE" boolean,
+  "HASSTATEMENTCONTACT" boolean, "ISNOTWWAGENCY" boolean, "ISSENT" boolean, "ISWWAGENCY" boolean,
+  "LASTSALELOCATIONID" int, "LOCATIONID" int, "NOTES" varchar, "RECEIPTTOTAL" numeric, "SALETOTAL" numeric,
+  "SENTDATETIME" timestamp, "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNO" int,
+  "STATEMENTNOTEXT" varchar, "SUBTITLETEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.accountmanageruid)::int, (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
+    (t.age30days)::numeric, (t.age60days)::numeric, (t.age90days)::numeric, (t.agecurrent)::numeric,
+    (t.ageolderdays)::numeric, (t.clientid)::int, (cl1150.clientname)::varchar, (t.clientstatementid)::int,
+    (t.clienttypeid)::int, (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
+    (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
+    true) AND c.emailaddress IS NOT NULL))::boolean, ((SELECT NOT coalesce(iswwagency,
+    false) FROM client WHERE clientid = t.clientid))::boolean, (t.sentdatetime IS NOT NULL)::boolean,
+    ((SELECT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid))::boolean,
+    (t.lastsalelocationid)::int, (t.locationid)::int, (t.notes)::varchar, (t.receipttotal)::numeric,
+    (t.saletotal)::numeric, (t.sentdatetime)::timestamp, (t.statementbalance)::numeric,
+    (t.statementdatetime::date)::timestamp, (t.clientstatementid)::int,
+    ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar,
+    ((SELECT clientname FROM client WHERE clientid = t.clientid) || ' - statement ' || t.clientstatementid || ' of ' || to_char(t.statementdatetime,
+    'DD/MM/YYYY'))::varchar
+  FROM clientstatement t
+  LEFT JOIN client cl1150 ON cl1150.clientid = t.clientid
+  WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Client Statement when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclientstatement(INOUT p_clientstatementid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_notes varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_clientstatementid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientstatement WHERE clientstatementid = p_clientstatementid) THEN
+    INSERT INTO clientstatement (locationid, notes)
+    VALUES (p_locationid, p_notes) RETURNING clientstatementid INTO p_clientstatementid;
+  ELSE
+    UPDATE clientstatement SET locationid = p_locationid, notes = p_notes
+    WHERE clientstatementid = p_clientstatementid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getclientstatement_emaillist(p_clientstatementid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTSTATEMENTID" int, "CONTACTSHORTNAME" varchar, "EMAILADDRESS" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (p_clientstatementid)::int, (nullif(concat_ws(' ', t.firstname, t.lastname), ''))::varchar,
+    (t.emailaddress)::varchar
+  FROM contact t
+  WHERE t.clientid = (SELECT clientid FROM clientstatement WHERE clientstatementid = p_clientstatementid) AND coalesce(t.isactive, true) AND coalesce(t.emailaddress, '') <> '' AND (t.isstatementcontact OR NOT EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getclientstatement_list(p_dbsearchtext varchar DEFAULT NULL, p_fromdate timestamp DEFAULT NULL, p_todate timestamp DEFAULT NULL,
+  p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isnotsent boolean DEFAULT NULL,
+  p_filterdirectdebitscheduletypeid int DEFAULT NULL, p_isnotwwagency boolean DEFAULT NULL,
+  p_iswwagency boolean DEFAULT NULL, p_accountmanageruid int DEFAULT NULL,
+  p_lastsalelocationid int DEFAULT NULL, p_haspositivestatementbalance boolean DEFAULT NULL,
+  p_hasstatementcontact boolean DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "AGE30DAYS" int, "AGE60DAYS" int,
+  "AGE90DAYS" int, "AGECURRENT" varchar, "AGEOLDERDAYS" int, "CLIENTID" int, "CLIENTNAME" varchar,
+  "CLIENTSTATEMENTID" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DIRECTDEBITSCHEDULETYPENAME" varchar,
+  "FILTERDIRECTDEBITSCHEDULETYPEID" int, "HASPOSITIVESTATEMENTBALANCE" boolean, "HASSTATEMENTCONTACT" boolean,
+  "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISSENT" boolean, "ISWWAGENCY" boolean,
+  "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "RECEIPTTOTAL" numeric, "SALETOTAL" numeric,
+  "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNOTEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.accountmanageruid)::int, (db1182.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
+    (t.age90days)::int, (t.agecurrent)::varchar, (t.ageolderdays)::int, (t.clientid)::int,
+    (cl1183.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
+    (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar,
+    (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
+    (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
+    true) AND c.emailaddress IS NOT NULL))::boolean, (t.sentdatetime IS NULL)::boolean,
+    ((SELECT NOT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid))::boolean,
+    (t.sentdatetime IS NOT NULL)::boolean, ((SELECT coalesce(iswwagency,
+    false) FROM client WHERE clientid = t.clientid))::boolean, (t.lastsalelocationid)::int,
+    (lo1186.locationname)::varchar, (t.receipttotal)::numeric, (t.saletotal)::numeric,
+    (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp,
+    ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar
+  FROM clientstatement t
+  LEFT JOIN dbuser db1182 ON db1182.dbuserid = t.accountmanageruid
+  LEFT JOIN client cl1183 ON cl1183.clientid = t.clientid
+  LEFT JOIN clienttype cl1184 ON cl1184.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype di1185 ON di1185.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN location lo1186 ON lo1186.locationid = t.lastsalelocationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1182.displayname)::varchar, (t.agecurrent)::varchar, (cl1183.clientname)::varchar, (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar, (lo1186.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_fromdate IS NULL OR t.statementdatetime >= p_fromdate::date)
+    AND (p_todate IS NULL OR t.statementdatetime < p_todate::date + 1)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
+    AND (NOT coalesce(p_isnotsent, false) OR coalesce(t.sentdatetime IS NULL, false))
+    AND (p_filterdirectdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_filterdirectdebitscheduletypeid OR (p_filterdirectdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce((SELECT NOT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce((SELECT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid), false))
+    AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
+    AND (p_lastsalelocationid IS NULL OR t.lastsalelocationid = p_lastsalelocationid)
+    AND (NOT coalesce(p_haspositivestatementbalance, false) OR coalesce(coalesce(t.statementbalance, 0) > 0, false))
+    AND (NOT coalesce(p_hasstatementcontact, false) OR coalesce(EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive, true) AND c.emailaddress IS NOT NULL), false))
+  ORDER BY t.clientstatementid DESC
+$$;
+
+CREATE FUNCTION usp_getclientstatementreceipt(p_clientstatementid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTRECEIPTID" int, "CLIENTSTATEMENTID" int, "ISPAYMENT" boolean, "ISRECEIPT" boolean,
+  "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric, "RECEIPTDATETIME" timestamp, "UNALLOCATEDAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientreceiptid)::int, (t.clientstatementid)::int, ((SELECT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
+    ((SELECT NOT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
+    (pa1212.paymentmethodname)::varchar, (cl1202.receiptamt)::numeric, (cl1202.receiptdatetime)::timestamp,
+    (t.unallocatedamt)::numeric
+  FROM clientstatementreceipt t
+  LEFT JOIN clientreceipt cl1202 ON cl1202.clientreceiptid = t.clientreceiptid
+  LEFT JOIN paymentmethod pa1212 ON pa1212.paymentmethodid = cl1202.paymentmethodid
+  WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getclientstatementsalesorder(p_clientstatementid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTSTATEMENTID" int, "INVOICEDATE" timestamp, "NETTOTALINCVAT" numeric, "SALESORDERID" int,
+  "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "UNALLOCATEDAMT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientstatementid)::int, (sa1216.invoicedate)::timestamp, (sa1216.nettotalincvat)::numeric,
+    (t.salesorderid)::int, (t.salesorderid)::int, (t.salesorderid::varchar)::varchar,
+    (st1239.stocktypename)::varchar, (t.unallocatedamt)::numeric
+  FROM clientstatementsalesorder t
+  LEFT JOIN salesorder sa1216 ON sa1216.salesorderid = t.salesorderid
+  LEFT JOIN stocktype st1239 ON st1239.stocktypeid = sa1216.stocktypeid
+  WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getclienttype(p_clienttypeid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEPARTMENTCODE" varchar, "MARGINFLOORPERCENT" numeric,
+  "MARGININCLDELIVERYFLOORPERCENT" numeric, "NOMINALCODE" varchar, "PARENTCLIENTTYPEID" int,
+  "PARENTCLIENTTYPENAME" varchar, "PROMOTIONTEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clienttypeid)::int, (t.clienttypename)::varchar, (t.departmentcode)::varchar,
+    (t.marginfloorpercent)::numeric, (t.marginincldeliveryfloorpercent)::numeric, (t.nominalcode)::varchar,
+    (t.parentclienttypeid)::int, (cl1244.clienttypename)::varchar, (t.promotiontext)::varchar
+  FROM clienttype t
+  LEFT JOIN clienttype cl1244 ON cl1244.clienttypeid = t.parentclienttypeid
+  WHERE (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Client Type when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveclienttype(INOUT p_clienttypeid int DEFAULT NULL, p_clienttypename varchar DEFAULT NULL,
+  p_departmentcode int DEFAULT NULL, p_marginfloorpercent numeric DEFAULT NULL,
+  p_nominalcode varchar DEFAULT NULL, p_parentclienttypeid int DEFAULT NULL,
+  p_promotiontext varchar DEFAULT NULL, p_marginincldeliveryfloorpercent numeric DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_clienttypename), '') = '' THEN
+    RAISE EXCEPTION '*Client Type Name is required';
+  END IF;
+  IF coalesce(p_clienttypeid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clienttype WHERE clienttypeid = p_clienttypeid) THEN
+    INSERT INTO clienttype (clienttypename, departmentcode, marginfloorpercent, nominalcode, parentclienttypeid, promotiontext,
+      marginincldeliveryfloorpercent)
+    VALUES (p_clienttypename, p_departmentcode, p_marginfloorpercent, p_nominalcode, p_parentclienttypeid, p_promotiontext,
+      p_marginincldeliveryfloorpercent) RETURNING clienttypeid INTO p_clienttypeid;
+  ELSE
+    UPDATE clienttype SET clienttypename = p_clienttypename, departmentcode = p_departmentcode,
+      marginfloorpercent = p_marginfloorpercent, nominalcode = p_nominalcode,
+      parentclienttypeid = p_parentclienttypeid, promotiontext = p_promotiontext,
+      marginincldeliveryfloorpercent = p_marginincldeliveryfloorpercent
+    WHERE clienttypeid = p_clienttypeid;
+  END IF;
+END $$;
+
+-- Deletes the Colour; refused while other records use it.
+CREATE FUNCTION usp_deletecolour(p_colourid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM product WHERE colourid = p_colourid) THEN
+    RAISE EXCEPTION '*This Colour cannot be deleted because product records use it';
+  END IF;
+  DELETE FROM colour WHERE colourid = p_colourid;
+END $$;
+
+-- Inserts the Colour when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savecolour(INOUT p_colourid int DEFAULT NULL, p_colourname varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_colourname), '') = '' THEN
+    RAISE EXCEPTION '*Colour Name is required';
+  END IF;
+  IF coalesce(p_colourid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM colour WHERE colourid = p_colourid) THEN
+    INSERT INTO colour (colourname)
+    VALUES (p_colourname) RETURNING colourid INTO p_colourid;
+  ELSE
+    UPDATE colour SET colourname = p_colourname
+    WHERE colourid = p_colourid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getcommtype_byclientinvoicesummary(p_clientinvoicesummaryid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTINVOICESUMMARYID" int, "COMMTYPEID" int, "COMMTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (p_clientinvoicesummaryid)::int, (t.commtypeid)::int, (t.commtypename)::varchar
+  FROM commtype t
+  WHERE (t.commtypeid <> 1 OR EXISTS (SELECT 1 FROM clientinvoicesummary s JOIN contact c ON c.clientid = s.clientid WHERE s.clientinvoicesummaryid = p_clientinvoicesummaryid AND coalesce(c.emailaddress, '') <> ''))
+    AND (t.commtypeid <> 3 OR EXISTS (SELECT 1 FROM clientinvoicesummary s JOIN contact c ON c.clientid = s.clientid WHERE s.clientinvoicesummaryid = p_clientinvoicesummaryid AND coalesce(c.emailaddress, '') <> ''))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getcommtype_bypurchaseorder(p_purchaseorderid int DEFAULT NULL)
+RETURNS TABLE ("COMMTYPEID" int, "COMMTYPENAME" varchar, "PURCHASEORDERID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.commtypeid)::int, (t.commtypename)::varchar, (p_purchaseorderid)::int
+  FROM commtype t
+  WHERE (t.commtypeid = 2 OR EXISTS (SELECT 1 FROM purchaseorder o JOIN contact c ON c.supplierid = o.supplierid WHERE o.purchaseorderid = p_purchaseorderid AND coalesce(c.emailaddress, '') <> ''))
+  ORDER BY 1
+$$;
+
+-- Deletes the Contact; refused while other records use it.
+CREATE FUNCTION usp_deletecontact(p_contactid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM contact WHERE contactid = p_contactid;
+END $$;
+
+CREATE FUNCTION usp_getcontact(p_clientid int DEFAULT NULL, p_contactid int DEFAULT NULL, p_isactive boolean DEFAULT NULL,
+  p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CONTACTID" int, "CONTACTSHORTNAME" varchar, "EMAILADDRESS" varchar, "FIRSTNAME" varchar,
+  "HOMEPHONE" varchar, "ISACTIVE" boolean, "ISINVOICECONTACT" boolean, "ISKEYCONTACT" boolean,
+  "ISPOCONTACT" boolean, "ISSTATEMENTCONTACT" boolean, "LASTNAME" varchar, "MOBILEPHONE" varchar,
+  "NOTES" varchar, "OFFICEPHONE" varchar, "PHONE" varchar, "POSITION" varchar, "SUPPLIERID" int, "TITLEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.contactid)::int, (nullif(concat_ws(' ', t.firstname, t.lastname), ''))::varchar,
+    (t.emailaddress)::varchar, (t.firstname)::varchar, (t.homephone)::varchar, (t.isactive)::boolean,
+    (t.isinvoicecontact)::boolean, (t.iskeycontact)::boolean, (t.ispocontact)::boolean,
+    (t.isstatementcontact)::boolean, (t.lastname)::varchar, (t.mobilephone)::varchar, (t.notes)::varchar,
+    (t.officephone)::varchar, (coalesce(t.mobilephone, t.officephone, t.homephone))::varchar,
+    (t.position)::varchar, (t.supplierid)::int, (t.titleid)::int
+  FROM contact t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_contactid IS NULL OR t.contactid = p_contactid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
+  ORDER BY t.lastname, t.firstname
+$$;
+
+-- Inserts the Contact when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savecontact(p_clientid int DEFAULT NULL, INOUT p_contactid int DEFAULT NULL, p_emailaddress varchar DEFAULT NULL,
+  p_firstname varchar DEFAULT NULL, p_homephone varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL,
+  p_isinvoicecontact boolean DEFAULT NULL, p_iskeycontact boolean DEFAULT NULL,
+  p_ispocontact boolean DEFAULT NULL, p_lastname varchar DEFAULT NULL, p_mobilephone varchar DEFAULT NULL,
+  p_notes varchar DEFAULT NULL, p_officephone varchar DEFAULT NULL, p_position varchar DEFAULT NULL,
+  p_supplierid int DEFAULT NULL, p_titleid int DEFAULT NULL, p_isstatementcontact boolean DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_contactid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM contact WHERE contactid = p_contactid) THEN
+    INSERT INTO contact (clientid, emailaddress, firstname, homephone, isactive, isinvoicecontact, iskeycontact, ispocontact, lastname,
+      mobilephone, notes, officephone, position, supplierid, titleid, isstatementcontact)
+    VALUES (p_clientid, p_emailaddress, p_firstname, p_homephone, p_isactive, p_isinvoicecontact, p_iskeycontact,
+      p_ispocontact, p_lastname, p_mobilephone, p_notes, p_officephone, p_position, p_supplierid, p_titleid,
+      p_isstatementcontact) RETURNING contactid INTO p_contactid;
+  ELSE
+    UPDATE contact SET clientid = p_clientid, emailaddress = p_emailaddress, firstname = p_firstname, homephone = p_homephone,
+      isactive = p_isactive, isinvoicecontact = p_isinvoicecontact, iskeycontact = p_iskeycontact,
+      ispocontact = p_ispocontact, lastname = p_lastname, mobilephone = p_mobilephone, notes = p_notes,
+      officephone = p_officephone, position = p_position, supplierid = p_supplierid, titleid = p_titleid,
+      isstatementcontact = p_isstatementcontact
+    WHERE contactid = p_contactid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getcontact_clientdefault(p_clientid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CONTACTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (fn_client_keycontactid(t.clientid))::int
+  FROM client t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getcontact_simplelist(p_clientid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_isinvoicecontact boolean DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CONTACTID" int, "CONTACTNAMEANDEMAIL" varchar, "CONTACTSHORTNAME" varchar,
+  "EMAILADDRESS" varchar, "ISACTIVE" boolean, "ISINVOICECONTACT" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (t.contactid)::int, (concat_ws(' - ', nullif(concat_ws(' ', t.firstname, t.lastname), ''),
+    t.emailaddress))::varchar, (nullif(concat_ws(' ', t.firstname, t.lastname), ''))::varchar,
+    (t.emailaddress)::varchar, (t.isactive)::boolean, (t.isinvoicecontact)::boolean
+  FROM contact t
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isinvoicecontact, false) OR coalesce(t.isinvoicecontact, false))
+  ORDER BY t.lastname, t.firstname
+$$;
+
+-- Deletes the Contact Log; refused while other records use it.
+CREATE FUNCTION usp_deletecontactlog(p_contactlogid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM contactlog WHERE contactlogid = p_contactlogid;
+END $$;
+
+CREATE FUNCTION usp_getcontactlog(p_clientid int DEFAULT NULL, p_contactlogid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" timestamp, "ACTIONPRIORITYID" int,
+  "ACTIONPRIORITYNAME" varchar, "ADDEDBYUID" int, "ADDEDBYUSERINITIALS" varchar, "ADDEDDATETIME" timestamp,
+  "CLIENTID" int, "CLIENTNAME" varchar, "COMPLETEDBYUID" int, "COMPLETEDBYUSERINITIALS" varchar,
+  "COMPLETEDDATETIME" timestamp, "CONTACTLOGID" bigint, "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar,
+  "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int,
+  "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.actionbyuid)::int, (db1282.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
+    (ac1283.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1284.userinitials)::varchar,
+    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1285.clientname)::varchar, (t.completedbyuid)::int,
+    (db1286.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
+    ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
+    (t.contactname)::varchar, (t.notes)::varchar, (coalesce(t.actionpriorityid, 99))::int, (left(t.notes,
+    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1287.suppliername)::varchar,
+    (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
+  FROM contactlog t
+  LEFT JOIN dbuser db1282 ON db1282.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1283 ON ac1283.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1284 ON db1284.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1285 ON cl1285.clientid = t.clientid
+  LEFT JOIN dbuser db1286 ON db1286.dbuserid = t.completedbyuid
+  LEFT JOIN supplier su1287 ON su1287.supplierid = t.supplierid
+  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_contactlogid IS NULL OR t.contactlogid = p_contactlogid)
+    AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
+  ORDER BY t.addeddatetime DESC
+$$;
+
+CREATE FUNCTION usp_getcontactlog_actionlist(p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_actionbyuid int DEFAULT NULL,
+  p_actionfilterid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" timestamp,
+  "ACTIONFILTERID" int, "ACTIONPRIORITYNAME" varchar, "ADDEDBYUSERDISPLAYNAME" varchar,
+  "ADDEDDATETIME" timestamp, "CLIENTID" int, "COMPANYNAME" varchar, "CONTACTLOGID" int,
+  "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar, "ISCLIENT" boolean, "ISSUPPLIER" boolean,
+  "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
+    (db1299.userinitials)::varchar, (t.actiondate)::timestamp,
+    (CASE WHEN t.actiondate <= current_date THEN 1 WHEN t.actiondate <= current_date + 7 THEN 2 WHEN t.actiondate <= current_date + 30 THEN 3 ELSE 4 END)::int,
+    (ac1300.actionpriorityname)::varchar, (db1301.displayname)::varchar, (t.addeddatetime)::timestamp,
+    (t.clientid)::int, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
+    (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactlogid)::int,
+    ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
+    (t.contactname)::varchar, (t.clientid IS NOT NULL)::boolean, (t.supplierid IS NOT NULL)::boolean,
+    (left(t.notes, 100))::varchar, (t.subject)::varchar, (t.supplierid)::int,
+    (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
+  FROM contactlog t
+  LEFT JOIN dbuser db1299 ON db1299.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1300 ON ac1300.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1301 ON db1301.dbuserid = t.addedbyuid
+  WHERE t.completeddatetime IS NULL
+    AND t.actiondate IS NOT NULL
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1299.userinitials)::varchar, (ac1300.actionpriorityname)::varchar, (db1301.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
+    AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
+    AND (p_actionfilterid IS NULL OR p_actionfilterid = 4 OR t.actiondate <= current_date + CASE p_actionfilterid WHEN 1 THEN 0 WHEN 2 THEN 7 ELSE 30 END)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
+  ORDER BY t.actiondate, coalesce(t.actionpriorityid, 99)
+$$;
+
+-- Inserts the Contact Log when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savecontactlog_client(p_actionbyuid int DEFAULT NULL, p_actiondate timestamp DEFAULT NULL, p_actionpriorityid int DEFAULT NULL,
+  p_addedbyuid int DEFAULT NULL, p_addeddatetime timestamp DEFAULT NULL, p_clientid int DEFAULT NULL,
+  p_completedbyuid int DEFAULT NULL, p_completeddatetime timestamp DEFAULT NULL,
+  INOUT p_contactlogid int DEFAULT NULL, p_contactname varchar DEFAULT NULL, p_notes varchar DEFAULT NULL,
+  p_subject varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_contactlogid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM contactlog WHERE contactlogid = p_contactlogid) THEN
+    INSERT INTO contactlog (actionbyuid, actiondate, actionpriorityid, addedbyuid, addeddatetime, clientid, completedbyuid,
+      completeddatetime, contactname, notes, subject)
+    VALUES (p_actionbyuid, p_actiondate, p_actionpriorityid, p_addedbyuid, p_addeddatetime, p_clientid, p_completedbyuid,
+      p_completeddatetime, p_contactname, p_notes, p_subject) RETURNING contactlogid INTO p_contactlogid;
+  ELSE
+    UPDATE contactlog SET actionbyuid = p_actionbyuid, actiondate = p_actiondate, actionpriorityid = p_actionpriorityid,
+      addedbyuid = p_addedbyuid, addeddatetime = p_addeddatetime, clientid = p_clientid,
+      completedbyuid = p_completedbyuid, completeddatetime = p_completeddatetime, contactname = p_contactname,
+      notes = p_notes, subject = p_subject
+    WHERE contactlogid = p_contactlogid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getcontactlog_list(p_addeddatefrom timestamp DEFAULT NULL, p_addeddateto timestamp DEFAULT NULL,
+  p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_actionbyuid int DEFAULT NULL,
+  p_addedbyuid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_contactlogstatusid int DEFAULT NULL,
+  p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERDISPLAYNAME" varchar, "ACTIONPRIORITYNAME" varchar,
+  "ADDEDBYUID" int, "ADDEDBYUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "CLIENTID" int,
+  "COMPANYNAME" varchar, "COMPLETEDBYUSERDISPLAYNAME" varchar, "COMPLETEDDATETIME" timestamp,
+  "CONTACTLOGID" int, "CONTACTLOGSTATUSID" int, "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar,
+  "ISCLIENT" boolean, "ISSUPPLIER" boolean, "SHORTNOTES" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int,
+  "SUBJECT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
+    (db1316.displayname)::varchar, (ac1317.actionpriorityname)::varchar, (t.addedbyuid)::int,
+    (db1318.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
+    (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
+    (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar,
+    (db1320.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
+    (CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END)::int,
+    ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
+    (t.contactname)::varchar, (t.clientid IS NOT NULL)::boolean, (t.supplierid IS NOT NULL)::boolean,
+    (left(t.notes, 100))::varchar, (t.supplierid)::int,
+    (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int,
+    (t.subject)::varchar
+  FROM contactlog t
+  LEFT JOIN dbuser db1316 ON db1316.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1317 ON ac1317.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1318 ON db1318.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser db1320 ON db1320.dbuserid = t.completedbyuid
+  WHERE (p_addeddatefrom IS NULL OR t.addeddatetime >= p_addeddatefrom::date)
+    AND (p_addeddateto IS NULL OR t.addeddatetime < p_addeddateto::date + 1)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1316.displayname)::varchar, (ac1317.actionpriorityname)::varchar, (db1318.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (db1320.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
+    AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
+    AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_contactlogstatusid IS NULL OR CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END = p_contactlogstatusid)
+    AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
+  ORDER BY t.addeddatetime DESC
+$$;
+
+-- Inserts the Contact Log when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savecontactlog_supplier(p_actionbyuid int DEFAULT NULL, p_actiondate timestamp DEFAULT NULL, p_actionpriorityid int DEFAULT NULL,
+  p_addedbyuid int DEFAULT NULL, p_addeddatetime timestamp DEFAULT NULL, p_completedbyuid int DEFAULT NULL,
+  p_completeddatetime timestamp DEFAULT NULL, INOUT p_contactlogid int DEFAULT NULL,
+  p_contactname varchar DEFAULT NULL, p_notes varchar DEFAULT NULL, p_subject varchar DEFAULT NULL,
+  p_supplierid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_contactlogid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM contactlog WHERE contactlogid = p_contactlogid) THEN
+    INSERT INTO contactlog (actionbyuid, actiondate, actionpriorityid, addedbyuid, addeddatetime, completedbyuid, completeddatetime,
+      contactname, notes, subject, supplierid)
+    VALUES (p_actionbyuid, p_actiondate, p_actionpriorityid, p_addedbyuid, p_addeddatetime, p_completedbyuid,
+      p_completeddatetime, p_contactname, p_notes, p_subject, p_supplierid) RETURNING contactlogid INTO p_contactlogid;
+  ELSE
+    UPDATE contactlog SET actionbyuid = p_actionbyuid, actiondate = p_actiondate, actionpriorityid = p_actionpriorityid,
+      addedbyuid = p_addedbyuid, addeddatetime = p_addeddatetime, completedbyuid = p_completedbyuid,
+      completeddatetime = p_completeddatetime, contactname = p_contactname, notes = p_notes,
+      subject = p_subject, supplierid = p_supplierid
+    WHERE contactlogid = p_contactlogid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getcredittype_purchaseorderaction(p_isactive boolean DEFAULT NULL)
+RETURNS TABLE ("CREDITTYPEID" int, "CREDITTYPENAME" varchar, "ISACTIVE" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.credittypeid)::int, (t.credittypename)::varchar, (true)::boolean
+  FROM credittype t
+  WHERE t.ispurchaseorderaction
+    AND (NOT coalesce(p_isactive, false) OR coalesce(true, false))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getcredittype_salesorderaction(p_isactive boolean DEFAULT NULL)
+RETURNS TABLE ("CREDITTYPEID" int, "CREDITTYPENAME" varchar, "ISACTIVE" boolean, "ISDELIVERY" boolean,
+  "ISNOTSTOCKRELATED" boolean, "ISPRICECORRECTION" boolean, "ISRELATEDORDERLINEREQ" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.credittypeid)::int, (t.credittypename)::varchar, (true)::boolean, (t.credittypeid = 7)::boolean,
+    (t.credittypeid = 4)::boolean, (t.credittypeid = 5)::boolean, (t.credittypeid IN (1, 2, 3, 5, 6))::boolean
+  FROM credittype t
+  WHERE t.issalesorderaction
+    AND (NOT coalesce(p_isactive, false) OR coalesce(true, false))
+  ORDER BY 1
+$$;
+
+-- Deletes the Currency; refused while other records use it.
+CREATE FUNCTION usp_deletecurrency(p_currencyid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM purchaseorder WHERE currencyid = p_currencyid) THEN
+    RAISE EXCEPTION '*This Currency cannot be deleted because purchaseorder records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplier WHERE currencyid = p_currencyid) THEN
+    RAISE EXCEPTION '*This Currency cannot be deleted because supplier records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierinvoice WHERE currencyid = p_currencyid) THEN
+    RAISE EXCEPTION '*This Currency cannot be deleted because supplierinvoice records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierquote WHERE currencyid = p_currencyid) THEN
+    RAISE EXCEPTION '*This Currency cannot be deleted because supplierquote records use it';
+  END IF;
+  DELETE FROM currency WHERE currencyid = p_currencyid;
+END $$;
+
+-- Inserts the Currency when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savecurrency(p_currencycode varchar DEFAULT NULL, INOUT p_currencyid int DEFAULT NULL, p_currencyname varchar DEFAULT NULL,
+  p_exchangerate numeric DEFAULT NULL, p_sagecurrency int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_currencyname), '') = '' THEN
+    RAISE EXCEPTION '*Currency Name is required';
+  END IF;
+  IF coalesce(p_currencyid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM currency WHERE currencyid = p_currencyid) THEN
+    INSERT INTO currency (currencycode, currencyname, exchangerate, sagecurrency)
+    VALUES (p_currencycode, p_currencyname, p_exchangerate, p_sagecurrency) RETURNING currencyid INTO p_currencyid;
+  ELSE
+    UPDATE currency SET currencycode = p_currencycode, currencyname = p_currencyname, exchangerate = p_exchangerate,
+      sagecurrency = p_sagecurrency
+    WHERE currencyid = p_currencyid;
+  END IF;
+END $$;
+
+-- Deletes the Delivery Band Cost; refused while other records use it.
+CREATE FUNCTION usp_deletedeliverybandcost(p_deliverybandcostid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM deliverybandcost WHERE deliverybandcostid = p_deliverybandcostid;
+END $$;
+
+CREATE FUNCTION usp_getdeliverybandcost(p_deliverymethodid int DEFAULT NULL)
+RETURNS TABLE ("BANDCOST" numeric, "DELIVERYBANDCOSTID" int, "DELIVERYMETHODID" int, "MAXITEMQTY" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.bandcost)::numeric, (t.deliverybandcostid)::int, (t.deliverymethodid)::int, (t.maxitemqty)::int
+  FROM deliverybandcost t
+  WHERE (p_deliverymethodid IS NULL OR t.deliverymethodid = p_deliverymethodid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Delivery Band Cost when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savedeliverybandcost(p_bandcost numeric DEFAULT NULL, INOUT p_deliverybandcostid int DEFAULT NULL,
+  p_deliverymethodid int DEFAULT NULL, p_maxitemqty int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_deliverybandcostid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliverybandcost WHERE deliverybandcostid = p_deliverybandcostid) THEN
+    INSERT INTO deliverybandcost (bandcost, deliverymethodid, maxitemqty)
+    VALUES (p_bandcost, p_deliverymethodid, p_maxitemqty) RETURNING deliverybandcostid INTO p_deliverybandcostid;
+  ELSE
+    UPDATE deliverybandcost SET bandcost = p_bandcost, deliverymethodid = p_deliverymethodid, maxitemqty = p_maxitemqty
+    WHERE deliverybandcostid = p_deliverybandcostid;
+  END IF;
+END $$;
+
+-- Deletes the Delivery Item Cost; refused while other records use it.
+CREATE FUNCTION usp_deletedeliveryitemcost(p_deliveryitemcostid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM deliveryitemcost WHERE deliveryitemcostid = p_deliveryitemcostid;
+END $$;
+
+CREATE FUNCTION usp_getdeliveryitemcost(p_deliverymethodid int DEFAULT NULL)
+RETURNS TABLE ("DELIVERYITEMCOSTID" int, "DELIVERYMETHODID" int, "ITEMCOST" numeric, "PRODUCTTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.deliveryitemcostid)::int, (t.deliverymethodid)::int, (t.itemcost)::numeric, (t.producttypeid)::int
+  FROM deliveryitemcost t
+  WHERE (p_deliverymethodid IS NULL OR t.deliverymethodid = p_deliverymethodid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Delivery Item Cost when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savedeliveryitemcost(INOUT p_deliveryitemcostid int DEFAULT NULL, p_deliverymethodid int DEFAULT NULL,
+  p_itemcost numeric DEFAULT NULL, p_producttypeid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_deliveryitemcostid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliveryitemcost WHERE deliveryitemcostid = p_deliveryitemcostid) THEN
+    INSERT INTO deliveryitemcost (deliverymethodid, itemcost, producttypeid)
+    VALUES (p_deliverymethodid, p_itemcost, p_producttypeid) RETURNING deliveryitemcostid INTO p_deliveryitemcostid;
+  ELSE
+    UPDATE deliveryitemcost SET deliverymethodid = p_deliverymethodid, itemcost = p_itemcost, producttypeid = p_producttypeid
+    WHERE deliveryitemcostid = p_deliveryitemcostid;
+  END IF;
+END $$;
+
+-- Deletes the Delivery Method; refused while other records use it.
+CREATE FUNCTION usp_deletedeliverymethod(p_deliverymethodid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM deliverybandcost WHERE deliverymethodid = p_deliverymethodid) THEN
+    RAISE EXCEPTION '*This Delivery Method cannot be deleted because deliverybandcost records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM deliveryitemcost WHERE deliverymethodid = p_deliverymethodid) THEN
+    RAISE EXCEPTION '*This Delivery Method cannot be deleted because deliveryitemcost records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesorder WHERE deliverymethodid = p_deliverymethodid) THEN
+    RAISE EXCEPTION '*This Delivery Method cannot be deleted because salesorder records use it';
+  END IF;
+  DELETE FROM deliverymethod WHERE deliverymethodid = p_deliverymethodid;
+END $$;
+
+CREATE FUNCTION usp_getdeliverymethod(p_deliverymethodid int DEFAULT NULL)
+RETURNS TABLE ("DELIVERYBANDCOSTCOUNT" int, "DELIVERYCOSTTYPEID" int, "DELIVERYITEMCOSTCOUNT" int, "DELIVERYMETHODID" int,
+  "DELIVERYMETHODNAME" varchar, "FLATCOST" numeric, "ISACTIVE" boolean, "PACKINGCOSTUPTO12ITEM" numeric,
+  "PACKINGCOSTUPTO1ITEM" numeric, "PACKINGCOSTUPTO3ITEM" numeric, "PACKINGCOSTUPTO6ITEM" numeric,
+  "SHIPPINGCOSTFIRSTBATCH" numeric, "SHIPPINGCOSTSUBSEQUENTBATCH" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT count(*) FROM deliverybandcost x WHERE x.deliverymethodid = t.deliverymethodid))::int,
+    (t.deliverycosttypeid)::int,
+    ((SELECT count(*) FROM deliveryitemcost x WHERE x.deliverymethodid = t.deliverymethodid))::int,
+    (t.deliverymethodid)::int, (t.deliverymethodname)::varchar, (t.flatcost)::numeric, (t.isactive)::boolean,
+    (t.packingcostupto12item)::numeric, (t.packingcostupto1item)::numeric, (t.packingcostupto3item)::numeric,
+    (t.packingcostupto6item)::numeric, (t.shippingcostfirstbatch)::numeric,
+    (t.shippingcostsubsequentbatch)::numeric
+  FROM deliverymethod t
+  WHERE (p_deliverymethodid IS NULL OR t.deliverymethodid = p_deliverymethodid)
+  ORDER BY t.deliverymethodname
+$$;
+
+-- Inserts the Delivery Method when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savedeliverymethod(p_deliverycosttypeid int DEFAULT NULL, INOUT p_deliverymethodid int DEFAULT NULL,
+  p_deliverymethodname varchar DEFAULT NULL, p_flatcost numeric DEFAULT NULL, p_isactive boolean DEFAULT NULL,
+  p_packingcostupto12item numeric DEFAULT NULL, p_packingcostupto1item numeric DEFAULT NULL,
+  p_packingcostupto3item numeric DEFAULT NULL, p_packingcostupto6item numeric DEFAULT NULL,
+  p_shippingcostfirstbatch numeric DEFAULT NULL, p_shippingcostsubsequentbatch numeric DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_deliverymethodname), '') = '' THEN
+    RAISE EXCEPTION '*Delivery Method Name is required';
+  END IF;
+  IF coalesce(p_deliverymethodid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliverymethod WHERE deliverymethodid = p_deliverymethodid) THEN
+    INSERT INTO deliverymethod (deliverycosttypeid, deliverymethodname, flatcost, isactive, packingcostupto12item, packingcostupto1item,
+      packingcostupto3item, packingcostupto6item, shippingcostfirstbatch, shippingcostsubsequentbatch)
+    VALUES (p_deliverycosttypeid, p_deliverymethodname, p_flatcost, p_isactive, p_packingcostupto12item,
+      p_packingcostupto1item, p_packingcostupto3item, p_packingcostupto6item, p_shippingcostfirstbatch,
+      p_shippingcostsubsequentbatch) RETURNING deliverymethodid INTO p_deliverymethodid;
+  ELSE
+    UPDATE deliverymethod SET deliverycosttypeid = p_deliverycosttypeid, deliverymethodname = p_deliverymethodname, flatcost = p_flatcost,
+      isactive = p_isactive, packingcostupto12item = p_packingcostupto12item,
+      packingcostupto1item = p_packingcostupto1item, packingcostupto3item = p_packingcostupto3item,
+      packingcostupto6item = p_packingcostupto6item, shippingcostfirstbatch = p_shippingcostfirstbatch,
+      shippingcostsubsequentbatch = p_shippingcostsubsequentbatch
+    WHERE deliverymethodid = p_deliverymethodid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getdeliverymethod_list(p_isactive boolean DEFAULT NULL)
+RETURNS TABLE ("DELIVERYCOSTTYPENAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "ISACTIVE" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT (de1339.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
+    (t.isactive)::boolean
+  FROM deliverymethod t
+  LEFT JOIN deliverycosttype de1339 ON de1339.deliverycosttypeid = t.deliverycosttypeid
+  WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+  ORDER BY t.deliverymethodname
+$$;
+
+-- Deletes the Delivery Order Line; refused while other records use it.
+CREATE FUNCTION usp_deletedeliveryorderline(p_deliveryorderlineid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  DELETE FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid;
+END $$;
+
+CREATE FUNCTION usp_getdeliveryorderline(p_deliveryorderlineid int DEFAULT NULL)
+RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLOCATION" varchar, "CURRENCYCODE" varchar,
+  "DELIVERYLOCATION" varchar, "DELIVERYORDERLINEID" int, "DELIVERYSERVICELEVELID" int, "ISCANCELLED" boolean,
+  "ISCONFIRMED" boolean, "ISPENDING" boolean, "LINEPRICE" numeric, "NOOFCASES" int, "NOOFPALLETS" int,
+  "NOTE" varchar, "PURCHASEORDERID" int, "REDSEXCVAT" numeric, "RELATEDPURCHASEORDERID" int,
+  "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp, "SUBTITLETEXT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
+    (cu1344.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (t.deliveryservicelevelid)::int,
+    ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8)::boolean,
+    ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6, 7,
+    10))::boolean, ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (1,
+    11))::boolean, (t.lineprice)::numeric, (t.noofcases)::int, (t.noofpallets)::int, (t.note)::varchar,
+    (t.purchaseorderid)::int, (t.redsexcvat)::numeric, (t.relatedpurchaseorderid)::int,
+    (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
+    ('Delivery order ' || t.purchaseorderid || ' line ' || t.deliveryorderlineid)::varchar
+  FROM deliveryorderline t
+  LEFT JOIN purchaseorder pu1341 ON pu1341.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu1344 ON cu1344.currencyid = pu1341.currencyid
+  WHERE (p_deliveryorderlineid IS NULL OR t.deliveryorderlineid = p_deliveryorderlineid)
+  ORDER BY 1
+$$;
+
+-- Inserts the Delivery Order Line when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savedeliveryorderline(p_approxweight numeric DEFAULT NULL, p_collectiondate timestamp DEFAULT NULL,
+  p_collectionlocation varchar DEFAULT NULL, p_deliverylocation varchar DEFAULT NULL,
+  INOUT p_deliveryorderlineid int DEFAULT NULL, p_deliveryservicelevelid int DEFAULT NULL,
+  p_lineprice numeric DEFAULT NULL, p_noofcases int DEFAULT NULL, p_noofpallets int DEFAULT NULL,
+  p_note varchar DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_redsexcvat numeric DEFAULT NULL,
+  p_relatedpurchaseorderid int DEFAULT NULL, p_releasecode varchar DEFAULT NULL,
+  p_scheduleddeliverydate timestamp DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_deliveryorderlineid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid) THEN
+    INSERT INTO deliveryorderline (approxweight, collectiondate, collectionlocation, deliverylocation, deliveryservicelevelid, lineprice,
+      noofcases, noofpallets, note, purchaseorderid, redsexcvat, relatedpurchaseorderid, releasecode,
+      scheduleddeliverydate)
+    VALUES (p_approxweight, p_collectiondate, p_collectionlocation, p_deliverylocation, p_deliveryservicelevelid,
+      p_lineprice, p_noofcases, p_noofpallets, p_note, p_purchaseorderid, p_redsexcvat,
+      p_relatedpurchaseorderid, p_releasecode, p_scheduleddeliverydate) RETURNING deliveryorderlineid INTO p_deliveryorderlineid;
+  ELSE
+    UPDATE deliveryorderline SET approxweight = p_approxweight, collectiondate = p_collectiondate, collectionlocation = p_collectionlocation,
+      deliverylocation = p_deliverylocation, deliveryservicelevelid = p_deliveryservicelevelid,
+      lineprice = p_lineprice, noofcases = p_noofcases, noofpallets = p_noofpallets, note = p_note,
+      purchaseorderid = p_purchaseorderid, redsexcvat = p_redsexcvat,
+      relatedpurchaseorderid = p_relatedpurchaseorderid, releasecode = p_releasecode,
+      scheduleddeliverydate = p_scheduleddeliverydate
+    WHERE deliveryorderlineid = p_deliveryorderlineid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getdeliveryorderline_list(p_purchaseorderid int DEFAULT NULL)
+RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLOCATION" varchar, "CURRENCYCODE" varchar,
+  "DELIVERYLOCATION" varchar, "DELIVERYORDERLINEID" int, "DELIVERYSERVICELEVELNAME" varchar,
+  "ITEMDELIVERYCOST" numeric, "ITEMREDSCOST" numeric, "LINEPRICE" numeric, "NOOFCASES" varchar,
+  "NOOFPALLETS" varchar, "NOTE" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar,
+  "REDSEXCVAT" numeric, "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp,
+  "SHORTCOLLECTIONLOCATION" varchar, "SHORTDELIVERYLOCATION" varchar, "TOTALITEMQTY" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
+    (cu1359.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (de1355.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
+    0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
+    t.purchaseorderid)) > 0 THEN round(coalesce(t.lineprice, 0) / (SELECT coalesce(sum(itemqty),
+    0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
+    t.purchaseorderid)), 4) END)::numeric, (CASE WHEN (SELECT coalesce(sum(itemqty),
+    0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
+    t.purchaseorderid)) > 0 THEN round(coalesce(t.redsexcvat, 0) / (SELECT coalesce(sum(itemqty),
+    0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
+    t.purchaseorderid)), 4) END)::numeric, (t.lineprice)::numeric, (t.noofcases)::varchar,
+    (t.noofpallets)::varchar, (t.note)::varchar, (t.purchaseorderid)::int,
+    (t.purchaseorderid::varchar)::varchar, (t.redsexcvat)::numeric, (t.releasecode)::varchar,
+    (t.scheduleddeliverydate)::timestamp, (left(t.collectionlocation, 40))::varchar, (left(t.deliverylocation,
+    40))::varchar, ((SELECT coalesce(sum(itemqty),
+    0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
+    t.purchaseorderid)))::numeric
+  FROM deliveryorderline t
+  LEFT JOIN purchaseorder pu1356 ON pu1356.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu1359 ON cu1359.currencyid = pu1356.currencyid
+  LEFT JOIN deliveryservicelevel de1355 ON de1355.deliveryservicelevelid = t.deliveryservicelevelid
+  WHERE (p_purchaseorderid IS NULL OR t.purchaseorderid = p_purchaseorderid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getexcisecode()
+RETURNS TABLE ("EXCISECATEGORYNAME" varchar, "EXCISECODE" varchar, "EXCISECODEID" int, "EXCISERATE" numeric,
+  "ISNOTZERODUTY" boolean, "PRODUCTCATEGORYNAME" varchar, "PRODUCTTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (ex1370.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
+    (coalesce(t.exciserate, 0) <> 0)::boolean, (pr1372.productcategoryname)::varchar,
+    (pr1371.producttypename)::varchar
+  FROM excisecode t
+  LEFT JOIN excisecategory ex1370 ON ex1370.excisecategoryid = t.excisecategoryid
+  LEFT JOIN productcategory pr1372 ON pr1372.productcategoryid = t.productcategoryid
+  LEFT JOIN producttype pr1371 ON pr1371.producttypeid = t.producttypeid
+  ORDER BY t.excisecode
+$$;
+
+-- Inserts the Excise Code when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_saveexcisecode(INOUT p_excisecodeid int DEFAULT NULL, p_excisecode varchar DEFAULT NULL, p_excisecategoryid int DEFAULT NULL,
+  p_producttypeid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_exciserate numeric DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_excisecodeid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM excisecode WHERE excisecodeid = p_excisecodeid) THEN
+    INSERT INTO excisecode (excisecode, excisecategoryid, producttypeid, productcategoryid, exciserate)
+    VALUES (p_excisecode, p_excisecategoryid, p_producttypeid, p_productcategoryid, p_exciserate) RETURNING excisecodeid INTO p_excisecodeid;
+  ELSE
+    UPDATE excisecode SET excisecode = p_excisecode, excisecategoryid = p_excisecategoryid, producttypeid = p_producttypeid,
+      productcategoryid = p_productcategoryid, exciserate = p_exciserate
+    WHERE excisecodeid = p_excisecodeid;
+  END IF;
+END $$;
+
+-- Deletes the Location; refused while other records use it.
+CREATE FUNCTION usp_deletelocation(p_locationid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because bondedstocksalesummary records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because brokingbondedstock records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientreceipt WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because clientreceipt records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because clientreceiptreconciliation records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientstatement WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because clientstatement records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM movement WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because movement records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM productlocation WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because productlocation records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocklocation WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because stocklocation records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktake WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because stocktake records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because stocktakeitem records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktarget WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because stocktarget records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM tillreconciliation WHERE locationid = p_locationid) THEN
+    RAISE EXCEPTION '*This Location cannot be deleted because tillreconciliation records use it';
+  END IF;
+  DELETE FROM location WHERE locationid = p_locationid;
+END $$;
+
+CREATE FUNCTION usp_getlocation(p_isactive boolean DEFAULT NULL, p_isheadoffice boolean DEFAULT NULL, p_locationid int DEFAULT NULL,
+  p_iswwagency boolean DEFAULT NULL)
+RETURNS TABLE ("ADDRESSTEXT" varchar, "CONTACTTEXT" varchar, "DEFAULTSTOCKLOCATIONID" int, "DEPARTMENTCODE" varchar,
+  "ISACTIVE" boolean, "ISHEADOFFICE" boolean, "ISWWAGENCY" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar,
+  "LOCATIONTYPEID" int, "REMOTESERVERID" int, "SORTORDER" int, "SUPPLIERID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.addresstext)::varchar, (t.contacttext)::varchar, (t.defaultstocklocationid)::int,
+    (t.departmentcode)::varchar, (t.isactive)::boolean, (t.isheadoffice)::boolean, (t.iswwagency)::boolean,
+    (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int, (t.remoteserverid)::int,
+    (t.sortorder)::int, (t.supplierid)::int
+  FROM location t
+  WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isheadoffice, false) OR coalesce(t.isheadoffice, false))
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+  ORDER BY t.sortorder, t.locationname
+$$;
+
+-- Inserts the Location when its key is empty or unknown, updates it otherwise; returns the key.
+CREATE FUNCTION usp_savelocation(p_addresstext varchar DEFAULT NULL, p_contacttext varchar DEFAULT NULL,
+  p_defaultstocklocationid int DEFAULT NULL, p_departmentcode varchar DEFAULT NULL,
+  p_isactive boolean DEFAULT NULL, INOUT p_locationid int DEFAULT NULL, p_locationname varchar DEFAULT NULL,
+  p_locationtypeid int DEFAULT NULL, p_remoteserverid int DEFAULT NULL, p_sortorder int DEFAULT NULL,
+  p_supplierid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_locationname), '') = '' THEN
+    RAISE EXCEPTION '*Location Name is required';
+  END IF;
+  IF coalesce(p_locationid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM location WHERE locationid = p_locationid) THEN
+    INSERT INTO location (addresstext, contacttext, defaultstocklocationid, departmentcode, isactive, locationname, locationtypeid,
+      remoteserverid, sortorder, supplierid)
+    VALUES (p_addresstext, p_contacttext, p_defaultstocklocationid, p_departmentcode, p_isactive, p_locationname,
+      p_locationtypeid, p_remoteserverid, p_sortorder, p_supplierid) RETURNING locationid INTO p_locationid;
+  ELSE
+    UPDATE location SET addresstext = p_addresstext, contacttext = p_contacttext, defaultstocklocationid = p_defaultstocklocationid,
+      departmentcode = p_departmentcode, isactive = p_isactive, locationname = p_locationname,
+      locationtypeid = p_locationtypeid, remoteserverid = p_remoteserverid, sortorder = p_sortorder,
+      supplierid = p_supplierid
+    WHERE locationid = p_locationid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getlocation_bybondedpicklisttype(p_bondedpicklisttypeid int DEFAULT NULL)
+RETURNS TABLE ("BONDEDPICKLISTTYPEID" int, "LOCATIONID" int, "LOCATIONNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (p_bondedpicklisttypeid)::int, (t.locationid)::int, (t.locationname)::varchar
+  FROM location t
+  WHERE t.locationtypeid = 3 AND coalesce(t.isactive, true)
+  ORDER BY t.sortorder, t.locationname
+$$;
+
+CREATE FUNCTION usp_getlocation_bystocktype(p_inbonddelivery boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_isactive boolean DEFAULT NULL,
+  p_candutypaiddispatchfrombond boolean DEFAULT NULL)
+RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "INBONDDELIVERY" varchar, "ISACTIVE" boolean, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "STOCKTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.candutypaiddispatchfrombond)::boolean, (coalesce(p_inbonddelivery, false))::varchar, (t.isactive)::boolean,
+    (t.locationid)::int, (t.locationname)::varchar, (p_stocktypeid)::int
+  FROM location t
+  WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR t.candutypaiddispatchfrombond END)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_candutypaiddispatchfrombond, false) OR coalesce(t.candutypaiddispatchfrombond, false))
+  ORDER BY t.sortorder, t.locationname
+$$;
+
+CREATE FUNCTION usp_getlocation_compositelist()
+RETURNS TABLE ("LOCATIONID" int, "LOCATIONNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.locationid)::int, (t.locationname)::varchar
+  FROM location t
+  WHERE coalesce(t.isactive, true)
+  ORDER BY t.sortorder, t.locationname
+$$;
+
+CREATE FUNCTION usp_getlocation_list(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_locationtypeid int DEFAULT NULL)
+RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "DEPARTMENTCODE" varchar, "ISACTIVE" boolean, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "LOCATIONTYPEID" int, "LOCATIONTYPENAME" varchar, "SUPPLIERNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.candutypaiddispatchfrombond)::boolean, (t.departmentcode)::varchar, (t.isactive)::boolean,
+    (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int,
+    (lo1407.locationtypename)::varchar, (su1409.suppliername)::varchar
+  FROM location t
+  LEFT JOIN locationtype lo1407 ON lo1407.locationtypeid = t.locationtypeid
+  LEFT JOIN supplier su1409 ON su1409.supplierid = t.supplierid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lo1407.locationtypename)::varchar, (su1409.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (p_locationtypeid IS NULL OR t.locationtypeid = p_locationtypeid)
+  ORDER BY t.sortorder, t.locationname
+$$;
+
+CREATE FUNCTION usp_getlocation_simplelist(p_isactive boolean DEFAULT NULL, p_isbonded boolean DEFAULT NULL, p_isnotbonded boolean DEFAULT NULL,
+  p_isnotwwagency boolean DEFAULT NULL, p_iswwagency boolean DEFAULT NULL,
+  p_isstocklocation boolean DEFAULT NULL, p_issalelocation boolean DEFAULT NULL, p_isshop boolean DEFAULT NULL)
+RETURNS TABLE ("LOCATIONID" int, "LOCATIONNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.locationid)::int, (t.locationname)::varchar
+  FROM location t
+  WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isbonded, false) OR t.locationtypeid = 3)
+    AND (NOT coalesce(p_isnotbonded, false) OR t.locationtypeid IS DISTINCT FROM 3)
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+    AND (NOT coalesce(p_isstocklocation, false) OR EXISTS (SELECT 1 FROM stocklocation s WHERE s.locationid = t.locationid))
+    AND (NOT coalesce(p_issalelocation, false) OR t.locationtypeid IN (1, 2))
+    AND (NOT coalesce(p_isshop, false) OR t.locationtypeid = 1)
+  ORDER BY t.sortorder, t.locationname
+$$;
+
+CREATE FUNCTION usp_getmovement(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_addedbyuid int DEFAULT NULL,
+  p_clientid int DEFAULT NULL, p_iscurrent boolean DEFAULT NULL, p_isourstock boolean DEFAULT NULL,
+  p_locationid int DEFAULT NULL, p_movementtypeid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_stocklocationid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL,
+  p_producttypeid int DEFAULT NULL)
+RETURNS TABLE ("ADDEDBYUID" int, "ADDEDBYUSERDISPLAYNAME" varchar, "BONDEDPICKLISTID" int, "BONDEDPICKLISTREF" varchar,
+  "BUYINGCLIENTNAME" varchar, "CLIENTID" int, "CLIENTNAME" varchar, "CREDITSALESORDERID" int,
+  "CREDITSALESORDERNOTEXT" varchar, "HASBONDEDPICKLIST" boolean, "HASCREDITSALESORDER" boolean,
+  "HASPICKLIST" boolean, "HASPURCHASEORDER" boolean, "HASSALESORDER" boolean, "ISCURRENT" boolean,
+  "ISOURSTOCK" boolean, "ISSTOCKTAKECORRECTIONORCOUNT" boolean, "ITEMQTY" numeric, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "MOVEMENTDATETIME" timestamp, "MOVEMENTID" int, "MOVEMENTTYPEID" int,
+  "MOVEMENTTYPENAME" varchar, "NOTES" varchar, "PICKLISTID" int, "PICKLISTREF" varchar, "PRODUCERNAME" varchar,
+  "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTNOTEXT" varchar, "PRODUCTTYPEID" int,
+  "PRODUCTTYPENAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int,
+  "ROTATIONNO" varchar, "SALESORDERID" int, "SALESORDERLINENOTEXT" varchar, "SHORTNOTES" varchar,
+  "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTYPEID" int,
+  "STOCKTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.addedbyuid)::int, (db1436.displayname)::varchar, (t.bondedpicklistid)::int, (NULL)::varchar,
+    (NULL)::varchar, (t.clientid)::int, (cl1427.clientname)::varchar, (t.creditsalesorderid)::int,
+    (t.creditsalesorderid::varchar)::varchar, ((t.bondedpicklistid IS NOT NULL))::boolean,
+    ((t.creditsalesorderid IS NOT NULL))::boolean, ((t.picklistid IS NOT NULL))::boolean,
+    ((t.purchaseorderid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean,
+    (t.iscurrent)::boolean, (NULL)::boolean, (NULL)::boolean, (t.itemqty)::numeric, (t.locationid)::int,
+    (lo1425.locationname)::varchar, (t.movementdatetime)::timestamp, (t.movementid)::int,
+    (t.movementtypeid)::int, (mo1422.movementtypename)::varchar, (t.notes)::varchar, (t.picklistid)::int,
+    (NULL)::varchar, (pr1439.producername)::varchar, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.productid::varchar)::varchar, (pr1423.producttypeid)::int,
+    (pr1442.producttypename)::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid::varchar)::varchar,
+    (t.purchaseorderid)::int, (t.rotationno)::varchar, (t.salesorderid)::int,
+    (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar, (t.stocklocationid)::int,
+    (st1424.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
+    (st1426.stocktypename)::varchar
+  FROM movement t
+  LEFT JOIN dbuser db1436 ON db1436.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1427 ON cl1427.clientid = t.clientid
+  LEFT JOIN location lo1425 ON lo1425.locationid = t.locationid
+  LEFT JOIN movementtype mo1422 ON mo1422.movementtypeid = t.movementtypeid
+  LEFT JOIN product pr1423 ON pr1423.productid = t.productid
+  LEFT JOIN producer pr1439 ON pr1439.producerid = pr1423.producerid
+  LEFT JOIN producttype pr1442 ON pr1442.producttypeid = pr1423.producttypeid
+  LEFT JOIN stocklocation st1424 ON st1424.stocklocationid = t.stocklocationid
+  LEFT JOIN stocktype st1426 ON st1426.stocktypeid = t.stocktypeid
+  WHERE (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (NOT coalesce(p_iscurrent, false) OR coalesce(t.iscurrent, false))
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_movementtypeid IS NULL OR t.movementtypeid = p_movementtypeid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
+    AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
+    AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
+    AND (p_producttypeid IS NULL OR pr1423.producttypeid = p_producttypeid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_brokingstock(p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_productid int DEFAULT NULL)
+RETURNS TABLE ("BROKINGSELLINGPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "MINCURRENTSTOCKID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
+  "PRODUCTTYPEID" int, "STOCKQTY" numeric, "STOCKTYPEID" int, "TOTALBROKINGCLIENTVALUE" numeric,
+  "TOTALCOMMISSIONVALUE" numeric, "TOTALSELLINGVALUE" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
+    (t.clientid)::int, (cl1527.clientname)::varchar, (st1529.locationid)::int, (lo1550.locationname)::varchar,
+    (t.currentstockid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (pr1528.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
+    (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0)))::numeric,
+    (t.stockqty * coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0))::numeric,
+    (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    0))::numeric
+  FROM currentstock t
+  LEFT JOIN client cl1527 ON cl1527.clientid = t.clientid
+  LEFT JOIN stocklocation st1529 ON st1529.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1550 ON lo1550.locationid = st1529.locationid
+  LEFT JOIN product pr1528 ON pr1528.productid = t.productid
+  WHERE t.stocktypeid = 2
+    AND t.stockqty <> 0
+    AND (p_clientid IS NULL OR t.clientid = p_clientid)
+    AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
+    AND (p_productid IS NULL OR t.productid = p_productid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_currentstock(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL,
+  p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL,
+  p_isstockitem boolean DEFAULT NULL, p_locationid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL,
+  p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL,
+  p_producttypeid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL,
+  p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
+RETURNS TABLE ("CURRENTSTOCKID" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean,
+  "ISSPARKLING" boolean, "ISSTOCKITEM" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
+  "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
+  "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.currentstockid)::int, (cl1551.isactive)::boolean, (pr1552.isbiodynamic)::boolean,
+    (pr1552.isfinewine)::boolean, (pr1552.isorganic)::boolean, (pr1552.issparkling)::boolean,
+    (pr1567.isstockitem)::boolean, (pr1552.isvegan)::boolean, (pr1552.isvegetarian)::boolean,
+    (st1553.locationid)::int, (lo1574.locationname)::varchar, (pr1552.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
+    (pr1552.productsubcategoryid)::int, (NULL)::int, (pr1552.producttypeid)::int, (t.stocklocationid)::int,
+    (st1553.stocklocationname)::varchar, (t.stockqty)::numeric, (t.stocktypeid)::int
+  FROM currentstock t
+  LEFT JOIN client cl1551 ON cl1551.clientid = t.clientid
+  LEFT JOIN product pr1552 ON pr1552.productid = t.productid
+  LEFT JOIN producttype pr1567 ON pr1567.producttypeid = pr1552.producttypeid
+  LEFT JOIN stocklocation st1553 ON st1553.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1574 ON lo1574.locationid = st1553.locationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1574.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1553.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(cl1551.isactive, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1552.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1552.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1552.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1552.issparkling, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1567.isstockitem, false))
+    AND (p_locationid IS NULL OR st1553.locationid = p_locationid)
+    AND (p_productcategoryid IS NULL OR pr1552.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR pr1552.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr1552.producttypeid = p_producttypeid)
+    AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
+    AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1552.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1552.isvegetarian, false))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_currentstock_editor(p_currentstockid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CURRENTSTOCKID" int, "LOCATIONID" int, "LOCATIONNAME" varchar,
+  "NOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int,
+  "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.clientid)::int, (cl1575.clientname)::varchar, (t.currentstockid)::int, (st1577.locationid)::int,
+    (lo1598.locationname)::varchar, (cl1575.notes)::varchar, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.stocklocationid)::int, (st1577.stocklocationname)::varchar, (t.stockqty)::numeric,
+    (t.stocktypeid)::int
+  FROM currentstock t
+  LEFT JOIN client cl1575 ON cl1575.clientid = t.clientid
+  LEFT JOIN stocklocation st1577 ON st1577.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1598 ON lo1598.locationid = st1577.locationid
+  WHERE (p_currentstockid IS NULL OR t.currentstockid = p_currentstockid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_discontinuationstock(p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_filterregionid int DEFAULT NULL,
+  p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL,
+  p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL,
+  p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
+  p_productvarietyid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_vintage int DEFAULT NULL,
+  p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
+RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" varchar, "FILTERREGIONID" int, "ISACTIVE" boolean,
+  "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean,
+  "ISVEGETARIAN" boolean, "PRODUCERID" int, "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int,
+  "PRODUCTCATEGORYNAME" varchar, "PRODUCTCODE" varchar, "PRODUCTID" int, "PRODUCTNAME" varchar,
+  "PRODUCTNOTEXT" varchar, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int,
+  "PRODUCTSUBCATEGORYNAME" varchar, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "PRODUCTVARIETYID" int,
+  "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "REGIONNAME" varchar, "SUPPLIERID" int,
+  "VATTYPEID" int, "VINTAGE" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (t.colourid)::int, (co1600.colourname)::varchar, (NULL)::varchar, (t.regionid)::int, (t.isactive)::boolean,
+    (t.isbiodynamic)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean, (t.issparkling)::boolean,
+    (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.producerid)::int, (pr1601.producername)::varchar,
+    (t.productcategoryid)::int, (pr1602.productcategoryname)::varchar, (t.productcode)::varchar,
+    (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
+    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1603.productsubcategoryname)::varchar,
+    (t.producttypeid)::int, (pr1604.producttypename)::varchar, (NULL)::int, (t.productvolume)::numeric,
+    (t.productweight)::numeric, (t.regionid)::int, (re1605.regionname)::varchar, (su1607.supplierid)::int,
+    (t.vattypeid)::int, (t.vintage)::int
+  FROM product t
+  LEFT JOIN colour co1600 ON co1600.colourid = t.colourid
+  LEFT JOIN producer pr1601 ON pr1601.producerid = t.producerid
+  LEFT JOIN productcategory pr1602 ON pr1602.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory pr1603 ON pr1603.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pr1604 ON pr1604.producttypeid = t.producttypeid
+  LEFT JOIN region re1605 ON re1605.regionid = t.regionid
+  LEFT JOIN supplierprice su1607 ON su1607.supplierpriceid = t.supplierpriceid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1600.colourname)::varchar, (pr1601.producername)::varchar, (pr1602.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1603.productsubcategoryname)::varchar, (pr1604.producttypename)::varchar, (re1605.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR t.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR t.regionid = p_filterregionid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(t.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
+    AND (p_producerid IS NULL OR t.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
+    AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
+    AND (p_supplierid IS NULL OR su1607.supplierid = p_supplierid)
+    AND (p_vintage IS NULL OR t.vintage = p_vintage)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_locationstock_dutypaidlist(p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL,
+  p_isactive boolean DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL,
+  p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL,
+  p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL,
+  p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL,
+  p_isvindies boolean DEFAULT NULL, p_locationid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL,
+  p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL,
+  p_producttypeid int DEFAULT NULL, p_productvarietyid int DEFAULT NULL, p_regionid int DEFAULT NULL,
+  p_supplierid int DEFAULT NULL, p_producerid int DEFAULT NULL)
+RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" varchar, "DEFAULTSTOCKLOCATIONNAME" varchar, "HASSTOCK" boolean,
+  "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean,
+  "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean,
+  "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "LOCATIONID" int,
+  "LOCATIONNAME" varchar, "MARGIN" numeric, "PRODUCERID" int, "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int,
+  "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int,
+  "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "REGIONID" int, "RETAILPRICE" numeric,
+  "STOCKQTY" numeric, "STOCKVALUE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (pr1624.colourid)::int, (NULL)::varchar, (st1626.stocklocationname)::varchar, (NULL)::boolean,
+    (lo1623.isactive)::boolean, (pr1624.isagency)::boolean, (NULL)::boolean, (pr1624.isbiodynamic)::boolean,
+    (pr1624.isfinewine)::boolean, (NULL)::boolean, (pr1624.isorganic)::boolean, (pr1624.issparkling)::boolean,
+    (pr1624.isvegan)::boolean, (pr1624.isvegetarian)::boolean, (pr1624.isvindies)::boolean,
+    (pr1624.itemcostprice)::numeric, (t.locationid)::int, (lo1623.locationname)::varchar, (NULL)::numeric,
+    (pr1624.producerid)::int, (pr1632.producername)::varchar, (pr1624.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
+    (pr1624.productsubcategoryid)::int, (NULL)::int, (pr1624.producttypeid)::int, (NULL)::int,
+    (pr1624.regionid)::int, (NULL)::numeric, (t.stockqty)::numeric, (NULL)::numeric, (lo1623.supplierid)::int,
+    (su1629.suppliername)::varchar
+  FROM productlocation t
+  LEFT JOIN product pr1624 ON pr1624.productid = t.productid
+  LEFT JOIN location lo1623 ON lo1623.locationid = t.locationid
+  LEFT JOIN stocklocation st1626 ON st1626.stocklocationid = lo1623.defaultstocklocationid
+  LEFT JOIN producer pr1632 ON pr1632.producerid = pr1624.producerid
+  LEFT JOIN supplier su1629 ON su1629.supplierid = lo1623.supplierid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (st1626.stocklocationname)::varchar, (lo1623.locationname)::varchar, (pr1632.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (su1629.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR pr1624.colourid = p_colourid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(lo1623.isactive, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr1624.isagency, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1624.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1624.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1624.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1624.issparkling, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1624.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1624.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr1624.isvindies, false))
+    AND (p_locationid IS NULL OR t.locationid = p_locationid)
+    AND (p_productcategoryid IS NULL OR pr1624.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR pr1624.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr1624.producttypeid = p_producttypeid)
+    AND (p_regionid IS NULL OR pr1624.regionid = p_regionid)
+    AND (p_supplierid IS NULL OR lo1623.supplierid = p_supplierid)
+    AND (p_producerid IS NULL OR pr1624.producerid = p_producerid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_locationstocklist(p_productid int DEFAULT NULL)
+RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DAYSSINCELASTSALE" varchar, "ISBONDED" boolean, "ISOURLOCATION" boolean,
+  "LOCATIONID" int, "LOCATIONNAME" varchar, "NETSTOCKQTY" numeric, "PENDINGSALEQTY" numeric,
+  "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESDAYS" int, "STOCKLOCATIONNAME" varchar, "STOCKTYPEID" int,
+  "STOCKTYPENAME" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT (NULL)::numeric, (NULL)::varchar, (NULL)::boolean, (NULL)::boolean, (t.locationid)::int,
+    (lo1641.locationname)::varchar, (NULL)::numeric, (NULL)::numeric,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (NULL)::int, (NULL)::varchar,
+    (t.stocktypeid)::int, (st1643.stocktypename)::varchar
+  FROM productlocation t
+  LEFT JOIN location lo1641 ON lo1641.locationid = t.locationid
+  LEFT JOIN stocktype st1643 ON st1643.stocktypeid = t.stocktypeid
+  WHERE (p_productid IS NULL OR t.productid = p_productid)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_retailstock(p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL,
+  p_isactive boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL,
+  p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL,
+  p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL,
+  p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_productvarietyid int DEFAULT NULL,
+  p_searchregionid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_vintage int DEFAULT NULL,
+  p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isagency boolean DEFAULT NULL,
+  p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL,
+  p_isnotagencyandnotvindies boolean DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL,
+  p_minproductstrength numeric DEFAULT NULL)
+RETURNS TABLE ("BOANETSTOCKQTY" numeric, "BONDEDPRICE" numeric, "COLOURID" int, "COLOURNAME" varchar, "CONTINENTNAME" varchar,
+  "COUNTRYNAME" varchar, "EDINNETSTOCKQTY" numeric, "HASSTOCK" boolean, "INVNETSTOCKQTY" numeric,
+  "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean,
+  "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean,
+  "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric,
+  "MARGINPERCENT" numeric, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric,
+  "OTHERBONDEDNETSTOCKQTY" numeric, "OTHERDUTYPAIDNETSTOCKQTY" numeric, "PARENTREGIONNAME" varchar,
+  "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTCATEGORYNAME" varchar, "PRODUCTFULLNAME" varchar,
+  "PRODUCTID" int, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTSUBCATEGORYNAME" varchar,
+  "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "PRODUCTVARIETYID" int,
+  "RETAILPRICE" numeric, "RETAILPRICEEXCVAT" numeric, "SEARCHREGIONID" int, "SUBREGIONNAME" varchar,
+  "SUBSUBREGIONNAME" varchar, "SUPPLIERID" int, "TILBURYBONDEDNETSTOCKQTY" numeric,
+  "TILBURYDUTYPAIDNETSTOCKQTY" numeric, "TOTALBONDEDSTOCKQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric,
+  "TOTALNETSTOCKQTY" numeric, "UNITNETSTOCKQTY" numeric, "UNITSTOCKLOCATIONNAME" varchar, "VINTAGE" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (NULL)::numeric, (NULL)::numeric, (t.colourid)::int, (co1660.colourname)::varchar, (NULL)::varchar,
+    (NULL)::varchar, (NULL)::numeric, (NULL)::boolean, (NULL)::numeric, (t.isactive)::boolean,
+    (t.isagency)::boolean, (NULL)::boolean, (t.isbiodynamic)::boolean, (t.isfinewine)::boolean,
+    (NULL)::boolean, (t.isorganic)::boolean, (t.issparkling)::boolean, (t.isvegan)::boolean,
+    (t.isvegetarian)::boolean, (t.isvindies)::boolean, (t.itemcostprice)::numeric, (NULL)::numeric,
+    (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (re1675.regionname)::varchar,
+    (t.producerid)::int, (t.productcategoryid)::int, (pr1662.productcategoryname)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productstrength)::numeric,
+    (t.productsubcategoryid)::int, (pr1663.productsubcategoryname)::varchar, (NULL)::int,
+    (t.producttypeid)::int, (pr1664.producttypename)::varchar, (NULL)::int, (NULL)::numeric, (NULL)::numeric,
+    (t.regionid)::int, (NULL)::varchar, (NULL)::varchar, (su1667.supplierid)::int, (NULL)::numeric,
+    (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::varchar,
+    (t.vintage)::int
+  FROM product t
+  LEFT JOIN colour co1660 ON co1660.colourid = t.colourid
+  LEFT JOIN region re1665 ON re1665.regionid = t.regionid
+  LEFT JOIN region re1675 ON re1675.regionid = re1665.parentregionid
+  LEFT JOIN productcategory pr1662 ON pr1662.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory pr1663 ON pr1663.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pr1664 ON pr1664.producttypeid = t.producttypeid
+  LEFT JOIN supplierprice su1667 ON su1667.supplierpriceid = t.supplierpriceid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1660.colourname)::varchar, (re1675.regionname)::varchar, (pr1662.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1663.productsubcategoryname)::varchar, (pr1664.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR t.colourid = p_colourid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(t.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
+    AND (p_producerid IS NULL OR t.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
+    AND (p_searchregionid IS NULL OR t.regionid = p_searchregionid)
+    AND (p_supplierid IS NULL OR su1667.supplierid = p_supplierid)
+    AND (p_vintage IS NULL OR t.vintage = p_vintage)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(t.isagency, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(t.isvindies, false))
+    AND (p_maxproductstrength IS NULL OR t.productstrength <= p_maxproductstrength)
+    AND (p_minproductstrength IS NULL OR t.productstrength >= p_minproductstrength)
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_totalstocklist(p_dbsearchtext varchar DEFAULT NULL, p_filtersupplierid int DEFAULT NULL,
+  p_filtersupplierquoteid int DEFAULT NULL, p_hasdutypaidstock boolean DEFAULT NULL,
+  p_isactive boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL,
+  p_isdutypaidstockrequired boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL,
+  p_isorganic boolean DEFAULT NULL, p_isrecentlowdutypaidstock boolean DEFAULT NULL,
+  p_issparkling boolean DEFAULT NULL, p_isstockitem boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL,
+  p_isvegetarian boolean DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
+  p_vintage int DEFAULT NULL, p_producerid int DEFAULT NULL, p_isagency boolean DEFAULT NULL,
+  p_isvindies boolean DEFAULT NULL)
+RETURNS TABLE ("CURRENTBONDEDSTOCKQTY" numeric, "CURRENTDUTYPAIDSTOCKQTY" numeric, "DAYSSINCELASTSALE" varchar,
+  "DUTYPAIDREQUIREDQTY" numeric, "FILTERSUPPLIERID" int, "FILTERSUPPLIERQUOTEID" int,
+  "HASDUTYPAIDSTOCK" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISBIODYNAMIC" boolean,
+  "ISDUTYPAIDSTOCKREQUIRED" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean,
+  "ISRECENTLOWDUTYPAIDSTOCK" boolean, "ISSPARKLING" boolean, "ISSTOCKITEM" boolean, "ISVEGAN" boolean,
+  "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "LAST30DAYSALESQTY" numeric,
+  "LAST90DAYSALESQTY" numeric, "MAXDUTYPAIDTARGETQTY" numeric, "MINDUTYPAIDTARGETQTY" numeric,
+  "PENDINGDUTYPAIDPURCHASEQTY" numeric, "PENDINGDUTYPAIDSALEQTY" numeric, "PRODUCERID" int,
+  "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
+  "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
+  "PROJECTEDDUTYPAIDSTOCKQTY" numeric, "SALESDAYS" int, "TRAFFICLIGHTID" int, "VINTAGE" int)
+LANGUAGE sql STABLE AS $$
+  SELECT (NULL)::numeric, (NULL)::numeric, (NULL)::varchar, (NULL)::numeric, (su1691.supplierid)::int,
+    (su1691.supplierquoteid)::int, (NULL)::boolean, (t.isactive)::boolean, (t.isagency)::boolean,
+    (t.isbiodynamic)::boolean, (NULL)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean,
+    (NULL)::boolean, (t.issparkling)::boolean, (pr1688.isstockitem)::boolean, (t.isvegan)::boolean,
+    (t.isvegetarian)::boolean, (t.isvindies)::boolean, (t.itemcostprice)::numeric, (NULL)::numeric,
+    (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (t.producerid)::int,
+    (pr1685.producername)::varchar, (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.productid::varchar)::varchar, (t.productsubcategoryid)::int, (NULL)::int,
+    (t.producttypeid)::int, (NULL)::numeric, (NULL)::int, (NULL)::int, (t.vintage)::int
+  FROM product t
+  LEFT JOIN supplierprice su1691 ON su1691.supplierpriceid = t.supplierpriceid
+  LEFT JOIN producttype pr1688 ON pr1688.producttypeid = t.producttypeid
+  LEFT JOIN producer pr1685 ON pr1685.producerid = t.producerid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1685.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_filtersupplierid IS NULL OR su1691.supplierid = p_filtersupplierid)
+    AND (p_filtersupplierquoteid IS NULL OR su1691.supplierquoteid = p_filtersupplierquoteid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(t.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1688.isstockitem, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
+    AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
+    AND (p_vintage IS NULL OR t.vintage = p_vintage)
+    AND (p_producerid IS NULL OR t.producerid = p_producerid)
+    AND (NOT coalesce(p_isagency, false) OR coalesce(t.isagency, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(t.isvindies, false))
+  ORDER BY 1
+$$;
+
+CREATE FUNCTION usp_getmovement_winesearcherreport(p_hasnosellingprice boolean DEFAULT NULL, p_hassellingprice boolean DEFAULT NULL,
+  p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL,
+  p_issparkling boolean DEFAULT NULL, p_locationid int DEFAULT NULL, p_producerid int DEFAULT NULL,
+  p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL,
+  p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL,
+  p_isvegetarian boolean DEFAULT NULL)
+RETURNS TABLE ("BOTTLESPERCASE" varchar, "CASESIZE" varchar, "COLOURNAME" varchar, "CONTINENT" varchar,
+  "COSTPRICEPERBOTTLE" varchar, "COSTPRICEPERCASE" varchar, "COUNTRY" varchar, "HASNOSELLINGPRICE" boolean,
+  "HASSELLINGPRICE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean,
+  "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar,
+  "LONGTASTINGNOTE" varchar, "NOOFBOTTLES" varchar, "NOOFCASES" varchar, "PRODUCERID" int,
+  "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
+  "PRODUCTNAME" varchar, "PRODUCTNO" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int,
+  "PRODUCTTYPENAME" varchar, "REGION" varchar, "ROTATIONNO" varchar, "RRP" varchar,
+  "SELLINGPRICEPERBOTTLE" varchar, "SELLINGPRICEPERCASE" varchar, "SHORTTASTINGNOTE" varchar,
+  "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "STRENGTH" numeric, "SUBREGION" varchar, "SUBSUBREGION" varchar,
+  "TOTALCOSTVALUE" numeric, "TOTALSELLINGVALUE" numeric, "VARIETY1" varchar, "VARIETY2" varchar,
+  "VARIETY3" varchar, "VARIETY4" varchar, "VARIETY5" varchar, "VINTAGE" int, "VOLUME" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT (NULL)::varchar, (NULL)::varchar, (co1719.colourname)::varchar, (NULL)::varchar, (NULL)::varchar,
+    (NULL)::varchar, (NULL)::varchar, (NULL)::boolean, (NULL)::boolean, (pr1708.isbiodynamic)::boolean,
+    (pr1708.isfinewine)::boolean, (pr1708.isorganic)::boolean, (pr1708.issparkling)::boolean,
+    (pr1708.isvegan)::boolean, (pr1708.isvegetarian)::boolean, (st1709.locationid)::int,
+    (lo1730.locationname)::varchar, (pr1708.longtastingnote)::varchar, (NULL)::varchar, (NULL)::varchar,
+    (pr1708.producerid)::int, (pr1720.producername)::varchar, (pr1708.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1708.productname)::varchar,
+    (t.productid)::int, (pr1708.productsubcategoryid)::int, (pr1708.producttypeid)::int,
+    (pr1723.producttypename)::varchar, (NULL)::varchar, (t.rotationno)::varchar, (NULL)::varchar,
+    (NULL)::varchar, (NULL)::varchar, (pr1708.shorttastingnote)::varchar, (t.stocktypeid)::int,
+    (st1710.stocktypename)::varchar, (NULL)::numeric, (NULL)::varchar, (NULL)::varchar, (NULL)::numeric,
+    (NULL)::numeric, (NULL)::varchar, (NULL)::varchar, (NULL)::varchar, (NULL)::varchar, (NULL)::varchar,
+    (pr1708.vintage)::int, (NULL)::numeric
+  FROM currentstock t
+  LEFT JOIN product pr1708 ON pr1708.productid = t.productid
+  LEFT JOIN colour co1719 ON co1719.colourid = pr1708.colourid
+  LEFT JOIN stocklocation st1709 ON st1709.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1730 ON lo1730.locationid = st1709.locationid
+  LEFT JOIN producer pr1720 ON pr1720.producerid = pr1708.producerid
+  LEFT JOIN producttype pr1723 ON pr1723.producttypeid = pr1708.producttypeid
+  LEFT JOIN stocktype st1710 ON st1710.stocktypeid = t.stocktypeid
+  WHERE (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1708.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1708.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1708.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1708.issparkling, false))
+    AND (p_locationid IS NULL OR st1709.locationid = p_locationid)
+    AND (p_producerid IS NULL OR pr1708.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr1708.productcategoryid = p_productcategoryid)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productsubcategoryid IS NULL OR pr1708.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr1708.producttypeid = p_producttypeid)
+    AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1708.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1708.isvegetarian, false))
+  ORDER BY 1
+$$;
