@@ -284,6 +284,78 @@ BEGIN
   DELETE FROM producttype WHERE producttypeid = p_producttypeid;
 END $$;
 
+CREATE FUNCTION usp_deleteproductvariety(p_productid int DEFAULT NULL, p_varietyid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by bonded pick list item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by bonded stock sale summary records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by broking bonded stock records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM brokingclientprice WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by broking client price records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientprice WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by client price records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientpricegroupprice WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by client price group price records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM currentstock WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by currentstock records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM dbuserproduct WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by dbuser product records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM movement WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by movement records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM picklistitem WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by pick list item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM product WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by product records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM productlocation WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by product location records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM productprice WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by product price records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM productselectionitem WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by product selection item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM producttagitem WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by product tag item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseordercreditline WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by purchase order credit line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by purchase order line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesordercreditline WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by sales order credit line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM salesorderline WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by sales order line records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by stocktake item records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM stocktarget WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by stock target records and cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM supplierprice WHERE productid = p_productid) THEN
+    RAISE EXCEPTION '*This product variety is used by supplier price records and cannot be deleted';
+  END IF;
+  DELETE FROM productvariety WHERE productid = p_productid;
+END $$;
+
 CREATE FUNCTION usp_deletepurchaseordercreditline(p_purchaseordercreditlineid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -1041,13 +1113,14 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
-CREATE FUNCTION usp_getproductvariety()
+CREATE FUNCTION usp_getproductvariety(p_productid int DEFAULT NULL)
 RETURNS TABLE ("PRODUCTID" int, "SORTORDER" int, "VARIETYID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.productid::int,
     m.sortorder::int,
     m.varietyid::int
   FROM productvariety m
+  WHERE (p_productid IS NULL OR m.productid = p_productid)
   ORDER BY 1
 $$;
 
@@ -1823,6 +1896,21 @@ BEGIN
     WHERE producttypeid = p_producttypeid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The product type no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_saveproductvariety(INOUT p_productid int DEFAULT NULL, p_sortorder int DEFAULT NULL, p_varietyid int DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_productid, 0) = 0 THEN
+    INSERT INTO productvariety (sortorder, varietyid)
+    VALUES (p_sortorder, p_varietyid) RETURNING productvarietyid INTO p_productid;
+  ELSE
+    UPDATE productvariety SET sortorder = p_sortorder, varietyid = p_varietyid
+    WHERE productvarietyid = p_productid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The product variety no longer exists';
     END IF;
   END IF;
 END $$;

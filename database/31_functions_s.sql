@@ -173,55 +173,6 @@ BEGIN
   DELETE FROM suppliertype WHERE suppliertypeid = p_suppliertypeid;
 END $$;
 
-CREATE FUNCTION usp_getsage_exportclientreceipt()
-RETURNS TABLE ("ACCOUNT_REF" varchar, "BANK_CODE" varchar, "DEPT_NUMBER" varchar, "DETAILS" varchar, "ERRORTEXT" varchar, "ID" int, "INTERNAL_REF" varchar, "INV_REF" varchar, "ISFAILED" boolean, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "RECEIPTDATE" date, "TAX_CODE" varchar, "TYPE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::varchar, false::boolean, NULL::numeric, NULL::varchar, NULL::date, NULL::varchar, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getsage_exportcustomer()
-RETURNS TABLE ("ACCOUNT_REF" varchar, "ADDRESS_1" varchar, "ADDRESS_2" varchar, "ADDRESS_3" varchar, "ADDRESS_4" varchar, "ADDRESS_5" varchar, "CONTACT_NAME" varchar, "COUNTRY_CODE" varchar, "CREDIT_LIMIT" float8, "CURRENCY" smallint, "DEF_NOM_CODE" varchar, "DEF_TAX_CODE" varchar, "DEPT_NUMBER" smallint, "FAX" varchar, "ID" int, "NAME" varchar, "SAGEACTION" varchar, "TELEPHONE" varchar, "TELEPHONE_2" varchar, "TERMS_AGREED_FLAG" int, "VAT_REG_NUMBER" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::float8, coalesce(NULL, 0)::smallint, NULL::varchar, NULL::varchar, NULL::smallint, NULL::varchar, coalesce(NULL, 0)::int, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getsage_exportjournal()
-RETURNS TABLE ("BANK_CODE" varchar, "DETAILS" varchar, "ERRORTEXT" varchar, "ID" int, "INV_REF" varchar, "ISFAILED" boolean, "JOURNALDATE" date, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "POSTED_DATE" date, "TAX_AMOUNT" numeric, "TAX_CODE" varchar, "TYPE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, false::boolean, NULL::date, NULL::numeric, NULL::varchar, NULL::date, NULL::numeric, NULL::varchar, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getsage_exportsalesinvoice()
-RETURNS TABLE ("ACCOUNT_REF" varchar, "DEPT_NUMBER" varchar, "DETAILS" varchar, "ID" int, "INV_REF" varchar, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "SALEDATE" date, "TAX_CODE" varchar, "TYPE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar, NULL::numeric, NULL::varchar, NULL::date, NULL::varchar, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getsage_exportsupplier()
-RETURNS TABLE ("ACCOUNT_REF" varchar, "ADDRESS_1" varchar, "ADDRESS_2" varchar, "ADDRESS_3" varchar, "ADDRESS_4" varchar, "ADDRESS_5" varchar, "BANK_ACCOUNT_NUMBER" varchar, "BANK_ADDRESS_1" varchar, "BANK_NAME" varchar, "BANK_SORT_CODE" varchar, "CONTACT_NAME" varchar, "COUNTRY_CODE" varchar, "CREDIT_LIMIT" float8, "CURRENCY" int, "DEF_NOM_CODE" varchar, "DEF_TAX_CODE" varchar, "DEPT_NUMBER" smallint, "FAX" varchar, "ID" int, "NAME" varchar, "SAGEACTION" varchar, "TELEPHONE" varchar, "TELEPHONE_2" varchar, "TERMS" varchar, "TERMS_AGREED_FLAG" int, "VAT_REG_NUMBER" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::float8, coalesce(NULL, 0)::int, NULL::varchar, NULL::varchar, NULL::smallint, NULL::varchar, coalesce(NULL, 0)::int, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::varchar, NULL::int, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getsage_exportsupplierinvoice()
-RETURNS TABLE ("ACCOUNT_REF" varchar, "CURRENCY" varchar, "DETAILS" varchar, "FOREIGN_NET_AMOUNT" numeric, "FOREIGN_RATE" numeric, "ID" int, "INVOICEDATE" date, "INV_REF" varchar, "NET_AMOUNT" numeric, "NOMINAL_CODE" varchar, "TAX_CODE" varchar, "TYPE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::varchar, NULL::numeric, NULL::numeric, NULL::int, NULL::date, NULL::varchar, NULL::numeric, NULL::varchar, NULL::varchar, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getsage_recordcount()
-RETURNS TABLE ("CLIENTRECEIPTCOUNT" int, "CUSTOMERCOUNT" int, "JOURNALCOUNT" int, "SALESINVOICECOUNT" int, "SUPPLIERCOUNT" int, "SUPPLIERINVOICECOUNT" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, NULL::int, NULL::int, NULL::int, NULL::int, NULL::int
-  WHERE false
-$$;
-
 CREATE FUNCTION usp_getsalesorder(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "ADDEDTEXT" varchar, "BONDEDPICKLISTREF" varchar, "CALCDELIVERYCOST" numeric, "CANCELLEDTEXT" varchar, "CLIENTBALANCE" numeric, "CLIENTBALANCETRAFFICLIGHTID" int, "CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTRECEIPTRECONCILIATIONCOUNT" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "CONFIRMEDTEXT" varchar, "CREDITEXCVAT" numeric, "CREDITINCVAT" numeric, "CREDITVAT" numeric, "DEFAULTDISCPERCENT" numeric, "DELIVERYADDRESSID" int, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTID" int, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYFIRSTNAME" varchar, "DELIVERYINCVAT" numeric, "DELIVERYLASTNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "GOODSEXCVAT" numeric, "GOODSINCVAT" numeric, "GOODSVAT" numeric, "HASDELIVERYPRICE" boolean, "HASDISPATCHNOTE" boolean, "HASGIFTVOUCHER" boolean, "HASLINEITEM" boolean, "HASNEGATIVEMARGINLINE" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "HASSTOCKRETURNCREDITLINEITEM" boolean, "INVOICEADDRESSID" int, "INVOICEDATE" date, "INVOICEDUEDATE" date, "ISALLDISPATCHED" boolean, "ISBONDED" boolean, "ISBROKING" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISCONFIRMEDDUTYONLY" boolean, "ISDISPATCHED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYONLY" boolean, "ISDUTYONLYORBROKINGDUTYPAID" boolean, "ISDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISFULLYPAID" boolean, "ISINCOMPLETE" boolean, "ISNOTANONYMOUS" boolean, "ISNOTCONFIRMED" boolean, "ISNOTFULLYPAID" boolean, "ISNOTWWAGENCY" boolean, "ISPOSITIVETOTALRECEIPTAMT" boolean, "ISTILBURYDISPATCH" boolean, "ISWWAGENCY" boolean, "LASTDISPATCHDATETIME" timestamp, "LASTUPDATEDTEXT" varchar, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGININCLDELIVERYFLOORPERCENT" numeric, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "NETTOTALVAT" numeric, "ORDERCONTACTID" int, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "OUTSTANDINGRECEIPTAMT" numeric, "OVERRIDEDELIVERYCOST" numeric, "PARENTCLIENTTYPEID" int, "PAYMENTMETHODNAME" varchar, "PERSONALMSG" varchar, "PICKLISTMSG" varchar, "PREFERREDDELIVERYDAY" varchar, "PRICEHASVAT" boolean, "RELATEDPICKLISTID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALEBYUSERINITIALS" varchar, "SALELOCATIONID" int, "SALELOCATIONNAME" varchar, "SALESORDERCREDITLINECOUNT" int, "SALESORDERID" int, "SALESORDERLINECOUNT" int, "SALESORDERLINENONZEROCOUNT" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTID" int, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "TOTALBATCHQTY" numeric, "TOTALCASEEQUIVALENTS" numeric, "TOTALDISCAMT" numeric, "TOTALDISCPERCENT" numeric, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALITEMQTY" numeric, "TOTALRECEIPTAMT" numeric, "TOTALVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCEERRORMESSAGE" varchar, "WOOCOMMERCEID" int, "WOOCOMMERCENO" int)
 LANGUAGE sql STABLE AS $$
@@ -1578,7 +1529,7 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
-CREATE FUNCTION usp_getsupplier_search()
+CREATE FUNCTION usp_getsupplier_search(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("ISACTIVE" boolean, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT coalesce(m.isactive, false)::boolean,
@@ -1586,16 +1537,21 @@ LANGUAGE sql STABLE AS $$
     m.suppliername::varchar,
     m_suppliertypeid.suppliertypename::varchar
   FROM supplier m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN suppliertype m_suppliertypeid ON m_suppliertypeid.suppliertypeid = m.suppliertypeid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno, m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
+    AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY 1
 $$;
 
-CREATE FUNCTION usp_getsupplier_simplelist()
+CREATE FUNCTION usp_getsupplier_simplelist(p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("SUPPLIERID" int, "SUPPLIERNAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m.supplierid::int,
     m.suppliername::varchar
   FROM supplier m
+  WHERE (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
   ORDER BY 1
 $$;
 

@@ -8,6 +8,15 @@ BEGIN
   DELETE FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid;
 END $$;
 
+CREATE FUNCTION usp_deletetitle(p_titleid int DEFAULT NULL)
+RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+  IF EXISTS (SELECT 1 FROM contact WHERE titleid = p_titleid) THEN
+    RAISE EXCEPTION '*This title is used by contact records and cannot be deleted';
+  END IF;
+  DELETE FROM title WHERE titleid = p_titleid;
+END $$;
+
 CREATE FUNCTION usp_deletevariety(p_varietyid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -301,6 +310,21 @@ BEGIN
     WHERE tillreconciliationid = p_tillreconciliationid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The till reconciliation no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savetitle(INOUT p_titleid int DEFAULT NULL, p_titlename varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_titleid, 0) = 0 THEN
+    INSERT INTO title (titlename)
+    VALUES (p_titlename) RETURNING titleid INTO p_titleid;
+  ELSE
+    UPDATE title SET titlename = p_titlename
+    WHERE titleid = p_titleid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The title no longer exists';
     END IF;
   END IF;
 END $$;
