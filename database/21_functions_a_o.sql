@@ -31,6 +31,9 @@ CREATE FUNCTION usp_saveaddress(p_address1 varchar DEFAULT NULL, p_address2 varc
   p_ismaindeliveryaddress boolean DEFAULT NULL, p_ismaininvoiceaddress boolean DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(trim(p_address1), '') = '' AND coalesce(trim(p_postcode), '') = '' THEN
+    RAISE EXCEPTION '*Address 1 or Postcode is required';
+  END IF;
   IF coalesce(p_addressid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM address WHERE addressid = p_addressid) THEN
     INSERT INTO address (address1, address2, address3, country, county, postcode, town, clientid, ismaindeliveryaddress,
       ismaininvoiceaddress)
@@ -41,6 +44,12 @@ BEGIN
       postcode = p_postcode, town = p_town, clientid = p_clientid,
       ismaindeliveryaddress = p_ismaindeliveryaddress, ismaininvoiceaddress = p_ismaininvoiceaddress
     WHERE addressid = p_addressid;
+  END IF;
+  IF coalesce(p_ismaindeliveryaddress, false) THEN
+    UPDATE address SET ismaindeliveryaddress = false WHERE clientid = p_clientid AND addressid <> p_addressid AND salesorderid IS NULL;
+  END IF;
+  IF coalesce(p_ismaininvoiceaddress, false) THEN
+    UPDATE address SET ismaininvoiceaddress = false WHERE clientid = p_clientid AND addressid <> p_addressid AND salesorderid IS NULL;
   END IF;
 END $$;
 
@@ -56,7 +65,7 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
--- Inserts the Address when its key is empty or unknown, updates it otherwise; returns the key.
+-- A sales order's delivery address (the order points at it); with IsClientAddressUpdate the client's main delivery address takes the same values.
 CREATE FUNCTION usp_saveaddress_saleorderdelivery(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL,
   INOUT p_addressid int DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL,
   p_ismaindeliveryaddress boolean DEFAULT NULL, p_ismaininvoiceaddress boolean DEFAULT NULL,
@@ -75,9 +84,18 @@ BEGIN
       postcode = p_postcode, salesorderid = p_salesorderid, town = p_town
     WHERE addressid = p_addressid;
   END IF;
+  IF p_salesorderid IS NOT NULL THEN
+    UPDATE salesorder SET deliveryaddressid = p_addressid WHERE salesorderid = p_salesorderid;
+  END IF;
+  IF coalesce(p_isclientaddressupdate, false) THEN
+    UPDATE address a SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county,
+      postcode = p_postcode, town = p_town
+    WHERE a.addressid = fn_client_mainaddressid((SELECT clientid FROM salesorder WHERE salesorderid = p_salesorderid), true)
+      AND a.clientid IS NOT NULL;
+  END IF;
 END $$;
 
--- Inserts the Address when its key is empty or unknown, updates it otherwise; returns the key.
+-- A sales order's invoice address (the order points at it); with IsClientAddressUpdate the client's main invoice address takes the same values.
 CREATE FUNCTION usp_saveaddress_saleorderinvoice(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL,
   INOUT p_addressid int DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL,
   p_ismaindeliveryaddress boolean DEFAULT NULL, p_ismaininvoiceaddress boolean DEFAULT NULL,
@@ -95,6 +113,15 @@ BEGIN
       ismaindeliveryaddress = p_ismaindeliveryaddress, ismaininvoiceaddress = p_ismaininvoiceaddress,
       postcode = p_postcode, salesorderid = p_salesorderid, town = p_town
     WHERE addressid = p_addressid;
+  END IF;
+  IF p_salesorderid IS NOT NULL THEN
+    UPDATE salesorder SET invoiceaddressid = p_addressid WHERE salesorderid = p_salesorderid;
+  END IF;
+  IF coalesce(p_isclientaddressupdate, false) THEN
+    UPDATE address a SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county,
+      postcode = p_postcode, town = p_town
+    WHERE a.addressid = fn_client_mainaddressid((SELECT clientid FROM salesorder WHERE salesorderid = p_salesorderid), false)
+      AND a.clientid IS NOT NULL;
   END IF;
 END $$;
 
@@ -150,12 +177,13 @@ $$;
 CREATE FUNCTION usp_deletebondedpicklist(p_bondedpicklistid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE bondedpicklistid = p_bondedpicklistid) THEN
-    RAISE EXCEPTION '*This Bonded Pick List cannot be deleted because bondedpicklistitem records use it';
+  IF EXISTS (SELECT 1 FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid AND confirmeddatetime IS NOT NULL) THEN
+    RAISE EXCEPTION '*A confirmed Bonded Pick List cannot be deleted';
   END IF;
   IF EXISTS (SELECT 1 FROM movement WHERE bondedpicklistid = p_bondedpicklistid) THEN
-    RAISE EXCEPTION '*This Bonded Pick List cannot be deleted because movement records use it';
+    RAISE EXCEPTION '*This Bonded Pick List cannot be deleted because Stock Movement records use it';
   END IF;
+  DELETE FROM bondedpicklistitem WHERE bondedpicklistid = p_bondedpicklistid;
   DELETE FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid;
 END $$;
 
@@ -196,9 +224,22 @@ CREATE FUNCTION usp_savebondedpicklist(INOUT p_bondedpicklistid int DEFAULT NULL
   p_notes varchar DEFAULT NULL, p_relatedbondedpicklistid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_bondedpicklisttypeid IS NULL OR p_fromlocationid IS NULL THEN
+    RAISE EXCEPTION '*Bonded Pick List Type and From Location are required';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid AND confirmeddatetime IS NOT NULL) THEN
+    RAISE EXCEPTION '*A confirmed Bonded Pick List cannot be changed';
+  END IF;
+  IF coalesce((SELECT hasclient FROM bondedpicklisttype WHERE bondedpicklisttypeid = p_bondedpicklisttypeid), false) AND p_clientid IS NULL THEN
+    RAISE EXCEPTION '*Client is required for this type of pick list';
+  END IF;
+  IF coalesce((SELECT hastolocation FROM bondedpicklisttype WHERE bondedpicklisttypeid = p_bondedpicklisttypeid), false) AND p_tolocationid IS NULL THEN
+    RAISE EXCEPTION '*To Location is required for this type of pick list';
+  END IF;
   IF coalesce(p_bondedpicklistid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid) THEN
-    INSERT INTO bondedpicklist (bondedpicklisttypeid, clientid, fromlocationid, tolocationid, notes, relatedbondedpicklistid)
-    VALUES (p_bondedpicklisttypeid, p_clientid, p_fromlocationid, p_tolocationid, p_notes, p_relatedbondedpicklistid) RETURNING bondedpicklistid INTO p_bondedpicklistid;
+    INSERT INTO bondedpicklist (bondedpicklisttypeid, clientid, fromlocationid, tolocationid, notes, relatedbondedpicklistid, addedbyuid)
+    VALUES (p_bondedpicklisttypeid, p_clientid, p_fromlocationid, p_tolocationid, p_notes, p_relatedbondedpicklistid,
+      fn_currentdbuserid()) RETURNING bondedpicklistid INTO p_bondedpicklistid;
   ELSE
     UPDATE bondedpicklist SET bondedpicklisttypeid = p_bondedpicklisttypeid, clientid = p_clientid, fromlocationid = p_fromlocationid,
       tolocationid = p_tolocationid, notes = p_notes, relatedbondedpicklistid = p_relatedbondedpicklistid
@@ -265,20 +306,28 @@ CREATE FUNCTION usp_savebondedpicklistitem(p_actualitemqty numeric DEFAULT NULL,
   p_torotationno varchar DEFAULT NULL, p_tostocklocationid int DEFAULT NULL, p_notes varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_bondedpicklistid IS NULL OR p_productid IS NULL THEN
+    RAISE EXCEPTION '*Bonded Pick List and Product are required';
+  END IF;
+  IF EXISTS (SELECT 1 FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid AND confirmeddatetime IS NOT NULL) THEN
+    RAISE EXCEPTION '*A confirmed Bonded Pick List cannot be changed';
+  END IF;
   IF coalesce(p_bondedpicklistitemid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM bondedpicklistitem WHERE bondedpicklistitemid = p_bondedpicklistitemid) THEN
     INSERT INTO bondedpicklistitem (actualitemqty, bondedpicklistid, bottlingcostexcvat, fromrotationno, fromstocklocationid, misccostexcvat,
       productid, purchaseorderlineid, salesorderlineid, toitemqty, toproductid, torotationno,
-      tostocklocationid, notes)
+      tostocklocationid, notes, producttypeid)
     VALUES (p_actualitemqty, p_bondedpicklistid, p_bottlingcostexcvat, p_fromrotationno, p_fromstocklocationid,
       p_misccostexcvat, p_productid, p_purchaseorderlineid, p_salesorderlineid, p_toitemqty, p_toproductid,
-      p_torotationno, p_tostocklocationid, p_notes) RETURNING bondedpicklistitemid INTO p_bondedpicklistitemid;
+      p_torotationno, p_tostocklocationid, p_notes,
+      (SELECT producttypeid FROM product WHERE productid = p_productid)) RETURNING bondedpicklistitemid INTO p_bondedpicklistitemid;
   ELSE
     UPDATE bondedpicklistitem SET actualitemqty = p_actualitemqty, bondedpicklistid = p_bondedpicklistid,
       bottlingcostexcvat = p_bottlingcostexcvat, fromrotationno = p_fromrotationno,
       fromstocklocationid = p_fromstocklocationid, misccostexcvat = p_misccostexcvat, productid = p_productid,
       purchaseorderlineid = p_purchaseorderlineid, salesorderlineid = p_salesorderlineid,
       toitemqty = p_toitemqty, toproductid = p_toproductid, torotationno = p_torotationno,
-      tostocklocationid = p_tostocklocationid, notes = p_notes
+      tostocklocationid = p_tostocklocationid, notes = p_notes,
+      producttypeid = (SELECT producttypeid FROM product WHERE productid = p_productid)
     WHERE bondedpicklistitemid = p_bondedpicklistitemid;
   END IF;
 END $$;
@@ -746,6 +795,9 @@ CREATE FUNCTION usp_savebrokingbondedstock(p_batchsize int DEFAULT NULL, INOUT p
   p_productid int DEFAULT NULL, p_rotationno varchar DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_clientid IS NULL OR p_productid IS NULL OR p_locationid IS NULL THEN
+    RAISE EXCEPTION '*Client, Product and Location are required';
+  END IF;
   IF coalesce(p_brokingbondedstockid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM brokingbondedstock WHERE brokingbondedstockid = p_brokingbondedstockid) THEN
     INSERT INTO brokingbondedstock (batchsize, clientid, commissionexcvat, itempriceexcvat, itemqty, locationid, notes, productid, rotationno,
       salesorderlineid)
@@ -759,11 +811,12 @@ BEGIN
   END IF;
 END $$;
 
--- Deletes the Broking Client Price; refused while other records use it.
+-- Deletes a selling client's broking price for a product (and stock type, when given).
 CREATE FUNCTION usp_deletebrokingclientprice(p_productid int DEFAULT NULL, p_sellingclientid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  DELETE FROM brokingclientprice WHERE brokingclientpriceid = p_productid;
+  DELETE FROM brokingclientprice WHERE productid = p_productid AND sellingclientid = p_sellingclientid
+    AND (p_stocktypeid IS NULL OR stocktypeid IS NULL OR stocktypeid = p_stocktypeid);
 END $$;
 
 CREATE FUNCTION usp_getbrokingclientprice(p_dbsearchtext varchar DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL,
@@ -806,18 +859,22 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
--- Inserts the Broking Client Price when its key is empty or unknown, updates it otherwise; returns the key.
+-- A selling client's broking price (item price and commission) for a product; returns the selling client.
 CREATE FUNCTION usp_savebrokingclientprice(p_commissionexcvat numeric DEFAULT NULL, p_itempriceexcvat numeric DEFAULT NULL, p_productid int DEFAULT NULL,
   INOUT p_sellingclientid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_sellingclientid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM brokingclientprice WHERE brokingclientpriceid = p_sellingclientid) THEN
-    INSERT INTO brokingclientprice (commissionexcvat, itempriceexcvat, productid, sellingclientid)
-    VALUES (p_commissionexcvat, p_itempriceexcvat, p_productid, p_sellingclientid) RETURNING brokingclientpriceid INTO p_sellingclientid;
-  ELSE
-    UPDATE brokingclientprice SET commissionexcvat = p_commissionexcvat, itempriceexcvat = p_itempriceexcvat, productid = p_productid,
-      sellingclientid = p_sellingclientid
-    WHERE brokingclientpriceid = p_sellingclientid;
+  IF p_sellingclientid IS NULL OR p_productid IS NULL THEN
+    RAISE EXCEPTION '*Selling Client and Product are required';
+  END IF;
+  UPDATE brokingclientprice SET commissionexcvat = p_commissionexcvat, itempriceexcvat = p_itempriceexcvat
+  WHERE productid = p_productid AND sellingclientid = p_sellingclientid;
+  IF NOT FOUND THEN
+    INSERT INTO brokingclientprice (commissionexcvat, itempriceexcvat, productid, sellingclientid, producttypeid, producerid,
+      productcategoryid, productsubcategoryid, stocktypeid)
+    SELECT p_commissionexcvat, p_itempriceexcvat, p_productid, p_sellingclientid, p.producttypeid, p.producerid, p.productcategoryid,
+      p.productsubcategoryid, 2
+    FROM product p WHERE p.productid = p_productid;
   END IF;
 END $$;
 
@@ -869,60 +926,54 @@ $$;
 CREATE FUNCTION usp_deleteclient(p_clientid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM address WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because address records use it';
+  IF p_clientid = 1 THEN
+    RAISE EXCEPTION '*The Anonymous client cannot be deleted';
+  END IF;
+  IF EXISTS (SELECT 1 FROM currentstock WHERE clientid = p_clientid AND stockqty <> 0) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because it holds stock';
   END IF;
   IF EXISTS (SELECT 1 FROM bondedpicklist WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because bondedpicklist records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Bonded Pick List records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because bondedstocksalesummary records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Bonded Sale records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because brokingbondedstock records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Broking Bonded Stock records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientinvoicesummary WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because clientinvoicesummary records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientprice WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because clientprice records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientpricegroup WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because clientpricegroup records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Invoice Summary records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientreceipt WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because clientreceipt records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Client Receipt records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because clientreceiptreconciliation records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Receipt Reconciliation records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientstatement WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because clientstatement records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM contact WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because contact records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM contactlog WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because contactlog records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM currentstock WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because currentstock records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Client Statement records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM movement WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because movement records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Stock Movement records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM salesorder WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because salesorder records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Sales Order records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM salesordercreditline WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because salesordercreditline records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Sales Order Credit Line records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM salesorderline WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because salesorderline records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Sales Order Line records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM supplier WHERE clientid = p_clientid) THEN
-    RAISE EXCEPTION '*This Client cannot be deleted because supplier records use it';
+    RAISE EXCEPTION '*This Client cannot be deleted because Supplier records use it';
   END IF;
+  DELETE FROM address WHERE clientid = p_clientid;
+  DELETE FROM contact WHERE clientid = p_clientid;
+  DELETE FROM contactlog WHERE clientid = p_clientid;
+  DELETE FROM clientprice WHERE clientid = p_clientid;
+  DELETE FROM clientpricegroup WHERE clientid = p_clientid;
+  DELETE FROM currentstock WHERE clientid = p_clientid;
   DELETE FROM client WHERE clientid = p_clientid;
 END $$;
 
@@ -976,20 +1027,24 @@ BEGIN
   IF coalesce(trim(p_clientname), '') = '' THEN
     RAISE EXCEPTION '*Client Name is required';
   END IF;
+  IF p_clienttypeid IS NULL THEN
+    RAISE EXCEPTION '*Client Type is required';
+  END IF;
   IF coalesce(p_clientid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM client WHERE clientid = p_clientid) THEN
     INSERT INTO client (accountmanageruid, clientname, clientpricegroupid, clientshortname, clienttypeid, creditdays, creditdaysgrace,
       creditfromtypeid, creditlimit, creditlimitgrace, defaultmargin, deliverydayofweekid,
       directdebitscheduletypeid, discpercent, isactive, isallowedsales, issentstatements, mainphone, notes,
       vatno, iswwagency, defaultdeliverymethodid, picklistanddispatchnotes)
-    VALUES (p_accountmanageruid, p_clientname, p_clientpricegroupid, p_clientshortname, p_clienttypeid, p_creditdays,
-      p_creditdaysgrace, p_creditfromtypeid, p_creditlimit, p_creditlimitgrace, p_defaultmargin,
-      p_deliverydayofweekid, p_directdebitscheduletypeid, p_discpercent, p_isactive, p_isallowedsales,
-      p_issentstatements, p_mainphone, p_notes, p_vatno, p_iswwagency, p_defaultdeliverymethodid,
-      p_picklistanddispatchnotes) RETURNING clientid INTO p_clientid;
+    VALUES (p_accountmanageruid, p_clientname, p_clientpricegroupid, coalesce(nullif(trim(p_clientshortname), ''),
+      left(p_clientname, 30)), p_clienttypeid, p_creditdays, p_creditdaysgrace, p_creditfromtypeid,
+      p_creditlimit, p_creditlimitgrace, p_defaultmargin, p_deliverydayofweekid, p_directdebitscheduletypeid,
+      p_discpercent, p_isactive, p_isallowedsales, p_issentstatements, p_mainphone, p_notes, p_vatno,
+      p_iswwagency, p_defaultdeliverymethodid, p_picklistanddispatchnotes) RETURNING clientid INTO p_clientid;
   ELSE
     UPDATE client SET accountmanageruid = p_accountmanageruid, clientname = p_clientname, clientpricegroupid = p_clientpricegroupid,
-      clientshortname = p_clientshortname, clienttypeid = p_clienttypeid, creditdays = p_creditdays,
-      creditdaysgrace = p_creditdaysgrace, creditfromtypeid = p_creditfromtypeid, creditlimit = p_creditlimit,
+      clientshortname = coalesce(nullif(trim(p_clientshortname), ''), left(p_clientname, 30)),
+      clienttypeid = p_clienttypeid, creditdays = p_creditdays, creditdaysgrace = p_creditdaysgrace,
+      creditfromtypeid = p_creditfromtypeid, creditlimit = p_creditlimit,
       creditlimitgrace = p_creditlimitgrace, defaultmargin = p_defaultmargin,
       deliverydayofweekid = p_deliverydayofweekid, directdebitscheduletypeid = p_directdebitscheduletypeid,
       discpercent = p_discpercent, isactive = p_isactive, isallowedsales = p_isallowedsales,
@@ -1155,7 +1210,7 @@ CREATE FUNCTION usp_deleteclientprice(p_clientpriceid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   IF EXISTS (SELECT 1 FROM salesorderline WHERE clientpriceid = p_clientpriceid) THEN
-    RAISE EXCEPTION '*This Client Price cannot be deleted because salesorderline records use it';
+    RAISE EXCEPTION '*This Client Price cannot be deleted because Sales Order Line records use it';
   END IF;
   DELETE FROM clientprice WHERE clientpriceid = p_clientpriceid;
 END $$;
@@ -1176,6 +1231,12 @@ CREATE FUNCTION usp_saveclientprice(p_clientid int DEFAULT NULL, INOUT p_clientp
   p_itemprice numeric DEFAULT NULL, p_productid int DEFAULT NULL, p_refno varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_clientid IS NULL OR p_productid IS NULL THEN
+    RAISE EXCEPTION '*Client and Product are required';
+  END IF;
+  IF EXISTS (SELECT 1 FROM clientprice WHERE clientid = p_clientid AND productid = p_productid AND clientpriceid IS DISTINCT FROM p_clientpriceid) THEN
+    RAISE EXCEPTION '*The client already has a price for this product';
+  END IF;
   IF coalesce(p_clientpriceid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientprice WHERE clientpriceid = p_clientpriceid) THEN
     INSERT INTO clientprice (clientid, clientresaleprice, itemprice, productid, refno)
     VALUES (p_clientid, p_clientresaleprice, p_itemprice, p_productid, p_refno) RETURNING clientpriceid INTO p_clientpriceid;
@@ -1197,14 +1258,14 @@ CREATE FUNCTION usp_getclientprice_list(p_dbsearchtext varchar DEFAULT NULL, p_a
   p_minproductstrength numeric DEFAULT NULL)
 RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTMARGIN" numeric,
   "CLIENTNAME" varchar, "CLIENTPRICEGROUPID" int, "CLIENTPRICEID" int, "CLIENTPRICETYPEID" int,
-  "CLIENTPRICETYPENAME" varchar, "CLIENTRESALEPRICE" numeric, "DAYSSINCELASTSALE" varchar, "ISACTIVE" boolean,
+  "CLIENTPRICETYPENAME" varchar, "CLIENTRESALEPRICE" numeric, "DAYSSINCELASTSALE" int, "ISACTIVE" boolean,
   "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean,
   "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTGROUPPRICE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean,
   "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric,
   "MARGIN" numeric, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRICEEXCVAT" numeric,
   "PRICEINCVAT" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
   "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar,
-  "REFNO" varchar, "RRP" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
+  "REFNO" varchar, "RRP" numeric, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int,
     ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar,
@@ -1212,7 +1273,7 @@ LANGUAGE sql STABLE AS $$
     0) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid), 0)))::numeric,
     (cl975.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
     (t.clientpriceid)::int, (1)::int, ('Client Price')::varchar, (t.clientresaleprice)::numeric,
-    (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::varchar,
+    (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::int,
     (cl975.isactive)::boolean, (pr976.isagency)::boolean, ((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
     (pr976.isbiodynamic)::boolean, (pr976.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
@@ -1227,7 +1288,7 @@ LANGUAGE sql STABLE AS $$
     (pr976.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (pr976.productstrength)::numeric, (pr976.productsubcategoryid)::int, (pr976.producttypeid)::int,
     (pr989.producttypename)::varchar, (t.refno)::varchar,
-    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::varchar,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
     (CASE WHEN coalesce(t.itemprice,
     0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
@@ -1236,7 +1297,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client cl975 ON cl975.clientid = t.clientid
   LEFT JOIN product pr976 ON pr976.productid = t.productid
   LEFT JOIN producttype pr989 ON pr989.producttypeid = pr976.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl975.clientname)::varchar, ('Client Price')::varchar, (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::varchar, (fn_productfullname(t.productid))::varchar, (pr989.producttypename)::varchar, (t.refno)::varchar, ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl975.clientname)::varchar, ('Client Price')::varchar, (fn_productfullname(t.productid))::varchar, (pr989.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr976.isbiodynamic, false))
@@ -1266,11 +1327,9 @@ CREATE FUNCTION usp_deleteclientpricegroup(p_clientpricegroupid int DEFAULT NULL
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   IF EXISTS (SELECT 1 FROM client WHERE clientpricegroupid = p_clientpricegroupid) THEN
-    RAISE EXCEPTION '*This Client Price Group cannot be deleted because client records use it';
+    RAISE EXCEPTION '*This Client Price Group cannot be deleted because Client records use it';
   END IF;
-  IF EXISTS (SELECT 1 FROM clientpricegroupprice WHERE clientpricegroupid = p_clientpricegroupid) THEN
-    RAISE EXCEPTION '*This Client Price Group cannot be deleted because clientpricegroupprice records use it';
-  END IF;
+  DELETE FROM clientpricegroupprice WHERE clientpricegroupid = p_clientpricegroupid;
   DELETE FROM clientpricegroup WHERE clientpricegroupid = p_clientpricegroupid;
 END $$;
 
@@ -1311,12 +1370,12 @@ CREATE FUNCTION usp_getclientpricegroupprice(p_clientpricegroupid int DEFAULT NU
   p_dbsearchtext varchar DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL,
   p_minproductstrength numeric DEFAULT NULL)
 RETURNS TABLE ("CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" varchar, "CLIENTPRICEGROUPPRICEID" int,
-  "DAYSSINCELASTSALE" varchar, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "MARGIN" numeric,
+  "DAYSSINCELASTSALE" int, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "MARGIN" numeric,
   "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRODUCTID" int, "PRODUCTNAME" varchar,
   "PRODUCTSTRENGTH" numeric, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientpricegroupid)::int, (cl1003.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
-    (fn_dayssincelastsale(t.productid))::varchar,
+    (fn_dayssincelastsale(t.productid))::int,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
@@ -1330,7 +1389,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl1003.clientpricegroupname)::varchar, (fn_dayssincelastsale(t.productid))::varchar, (pr1004.productname)::varchar, (pr1005.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl1003.clientpricegroupname)::varchar, (pr1004.productname)::varchar, (pr1005.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_maxproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) <= p_maxproductstrength)
     AND (p_minproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) >= p_minproductstrength)
   ORDER BY 1
@@ -1341,11 +1400,16 @@ CREATE FUNCTION usp_saveclientpricegroupprice(p_clientpricegroupid int DEFAULT N
   p_itemprice numeric DEFAULT NULL, p_productid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_clientpricegroupid IS NULL OR p_productid IS NULL THEN
+    RAISE EXCEPTION '*Client Price Group and Product are required';
+  END IF;
   IF coalesce(p_clientpricegrouppriceid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientpricegroupprice WHERE clientpricegrouppriceid = p_clientpricegrouppriceid) THEN
-    INSERT INTO clientpricegroupprice (clientpricegroupid, itemprice, productid)
-    VALUES (p_clientpricegroupid, p_itemprice, p_productid) RETURNING clientpricegrouppriceid INTO p_clientpricegrouppriceid;
+    INSERT INTO clientpricegroupprice (clientpricegroupid, itemprice, productid, producttypeid)
+    VALUES (p_clientpricegroupid, p_itemprice, p_productid,
+      (SELECT producttypeid FROM product WHERE productid = p_productid)) RETURNING clientpricegrouppriceid INTO p_clientpricegrouppriceid;
   ELSE
-    UPDATE clientpricegroupprice SET clientpricegroupid = p_clientpricegroupid, itemprice = p_itemprice, productid = p_productid
+    UPDATE clientpricegroupprice SET clientpricegroupid = p_clientpricegroupid, itemprice = p_itemprice, productid = p_productid,
+      producttypeid = (SELECT producttypeid FROM product WHERE productid = p_productid)
     WHERE clientpricegrouppriceid = p_clientpricegrouppriceid;
   END IF;
 END $$;
@@ -1394,17 +1458,28 @@ CREATE FUNCTION usp_saveclientreceipt(p_clientid int DEFAULT NULL, INOUT p_clien
   p_woocommercetransactionid varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_clientid IS NULL THEN
+    RAISE EXCEPTION '*Client is required';
+  END IF;
+  IF coalesce(p_receiptamt, 0) = 0 THEN
+    RAISE EXCEPTION '*Receipt Amt is required';
+  END IF;
+  IF p_paymentmethodid IS NULL THEN
+    RAISE EXCEPTION '*Payment Method is required';
+  END IF;
   IF coalesce(p_clientreceiptid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientreceipt WHERE clientreceiptid = p_clientreceiptid) THEN
     INSERT INTO clientreceipt (clientid, ispayment, locationid, paymentmethodid, receiptamt, receiptdatetime, salesorderid, voucherno,
-      woocommercetransactionid)
-    VALUES (p_clientid, p_ispayment, p_locationid, p_paymentmethodid, p_receiptamt, p_receiptdatetime, p_salesorderid,
-      p_voucherno, p_woocommercetransactionid) RETURNING clientreceiptid INTO p_clientreceiptid;
+      woocommercetransactionid, addedbyuid)
+    VALUES (p_clientid, p_ispayment, p_locationid, p_paymentmethodid, p_receiptamt, coalesce(p_receiptdatetime,
+      localtimestamp), p_salesorderid, p_voucherno, p_woocommercetransactionid, fn_currentdbuserid()) RETURNING clientreceiptid INTO p_clientreceiptid;
   ELSE
     UPDATE clientreceipt SET clientid = p_clientid, ispayment = p_ispayment, locationid = p_locationid, paymentmethodid = p_paymentmethodid,
-      receiptamt = p_receiptamt, receiptdatetime = p_receiptdatetime, salesorderid = p_salesorderid,
-      voucherno = p_voucherno, woocommercetransactionid = p_woocommercetransactionid
+      receiptamt = p_receiptamt, receiptdatetime = coalesce(p_receiptdatetime, localtimestamp),
+      salesorderid = p_salesorderid, voucherno = p_voucherno,
+      woocommercetransactionid = p_woocommercetransactionid
     WHERE clientreceiptid = p_clientreceiptid;
   END IF;
+  UPDATE client SET clientbalance = fn_client_balance(clientid) WHERE clientid = p_clientid;
 END $$;
 
 CREATE FUNCTION usp_getclientreceipt_balance(p_clientid int DEFAULT NULL)
@@ -1480,11 +1555,11 @@ LANGUAGE sql STABLE AS $$
   ORDER BY t.receiptdatetime, t.clientreceiptid
 $$;
 
--- Deletes the Client Receipt Reconciliation; refused while other records use it.
+-- Removes the allocation of a receipt to a sales order.
 CREATE FUNCTION usp_deleteclientreceiptreconciliation(p_clientreceiptid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  DELETE FROM clientreceiptreconciliation WHERE clientreceiptreconciliationid = p_clientreceiptid;
+  DELETE FROM clientreceiptreconciliation WHERE clientreceiptid = p_clientreceiptid AND salesorderid = p_salesorderid;
 END $$;
 
 CREATE FUNCTION usp_getclientreceiptreconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_clientid int DEFAULT NULL,
@@ -1520,29 +1595,36 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
--- Inserts the Client Receipt Reconciliation when its key is empty or unknown, updates it otherwise; returns the key.
+-- Allocates a receipt to a sales order: as much as both still have unallocated; returns the sales order.
 CREATE FUNCTION usp_saveclientreceiptreconciliation(p_clientreceiptid int DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
+DECLARE v_amt numeric;
 BEGIN
-  IF coalesce(p_salesorderid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE clientreceiptreconciliationid = p_salesorderid) THEN
-    INSERT INTO clientreceiptreconciliation (clientreceiptid, salesorderid)
-    VALUES (p_clientreceiptid, p_salesorderid) RETURNING clientreceiptreconciliationid INTO p_salesorderid;
-  ELSE
-    UPDATE clientreceiptreconciliation SET clientreceiptid = p_clientreceiptid, salesorderid = p_salesorderid
-    WHERE clientreceiptreconciliationid = p_salesorderid;
+  IF p_clientreceiptid IS NULL OR p_salesorderid IS NULL THEN
+    RAISE EXCEPTION '*Receipt and Sales Order are required';
   END IF;
+  v_amt := least(fn_clientreceipt_unallocatedamt(p_clientreceiptid), fn_salesorder_unallocatedamt(p_salesorderid));
+  IF coalesce(v_amt, 0) <= 0 THEN
+    RAISE EXCEPTION '*There is nothing left to allocate on this receipt or sales order';
+  END IF;
+  UPDATE clientreceiptreconciliation SET allocatedamt = allocatedamt + v_amt WHERE clientreceiptid = p_clientreceiptid AND salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    INSERT INTO clientreceiptreconciliation (clientid, clientreceiptid, locationid, paymentmethodid, salesorderid, allocatedamt)
+    SELECT r.clientid, r.clientreceiptid, r.locationid, r.paymentmethodid, p_salesorderid, v_amt FROM clientreceipt r
+    WHERE r.clientreceiptid = p_clientreceiptid;
+  END IF;
+  UPDATE salesorder SET totalreceiptamt = coalesce(nettotalincvat, 0) - fn_salesorder_unallocatedamt(p_salesorderid),
+    outstandingreceiptamt = fn_salesorder_unallocatedamt(p_salesorderid),
+    isfullypaid = fn_salesorder_unallocatedamt(p_salesorderid) <= 0, isnotfullypaid = fn_salesorder_unallocatedamt(p_salesorderid) > 0
+  WHERE salesorderid = p_salesorderid;
 END $$;
 
 -- Deletes the Client Statement; refused while other records use it.
 CREATE FUNCTION usp_deleteclientstatement(p_clientstatementid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM clientstatementreceipt WHERE clientstatementid = p_clientstatementid) THEN
-    RAISE EXCEPTION '*This Client Statement cannot be deleted because clientstatementreceipt records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientstatementsalesorder WHERE clientstatementid = p_clientstatementid) THEN
-    RAISE EXCEPTION '*This Client Statement cannot be deleted because clientstatementsalesorder records use it';
-  END IF;
+  DELETE FROM clientstatementreceipt WHERE clientstatementid = p_clientstatementid;
+  DELETE FROM clientstatementsalesorder WHERE clientstatementid = p_clientstatementid;
   DELETE FROM clientstatement WHERE clientstatementid = p_clientstatementid;
 END $$;
 
@@ -1605,7 +1687,7 @@ CREATE FUNCTION usp_getclientstatement_list(p_dbsearchtext varchar DEFAULT NULL,
   p_lastsalelocationid int DEFAULT NULL, p_haspositivestatementbalance boolean DEFAULT NULL,
   p_hasstatementcontact boolean DEFAULT NULL)
 RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "AGE30DAYS" int, "AGE60DAYS" int,
-  "AGE90DAYS" int, "AGECURRENT" varchar, "AGEOLDERDAYS" int, "CLIENTID" int, "CLIENTNAME" varchar,
+  "AGE90DAYS" int, "AGECURRENT" numeric, "AGEOLDERDAYS" int, "CLIENTID" int, "CLIENTNAME" varchar,
   "CLIENTSTATEMENTID" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DIRECTDEBITSCHEDULETYPENAME" varchar,
   "FILTERDIRECTDEBITSCHEDULETYPEID" int, "HASPOSITIVESTATEMENTBALANCE" boolean, "HASSTATEMENTCONTACT" boolean,
   "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISSENT" boolean, "ISWWAGENCY" boolean,
@@ -1613,7 +1695,7 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (db1182.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
-    (t.age90days)::int, (t.agecurrent)::varchar, (t.ageolderdays)::int, (t.clientid)::int,
+    (t.age90days)::int, (t.agecurrent)::numeric, (t.ageolderdays)::int, (t.clientid)::int,
     (cl1183.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
     (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
@@ -1631,7 +1713,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN clienttype cl1184 ON cl1184.clienttypeid = t.clienttypeid
   LEFT JOIN directdebitscheduletype di1185 ON di1185.directdebitscheduletypeid = t.directdebitscheduletypeid
   LEFT JOIN location lo1186 ON lo1186.locationid = t.lastsalelocationid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1182.displayname)::varchar, (t.agecurrent)::varchar, (cl1183.clientname)::varchar, (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar, (lo1186.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1182.displayname)::varchar, (cl1183.clientname)::varchar, (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar, (lo1186.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_fromdate IS NULL OR t.statementdatetime >= p_fromdate::date)
     AND (p_todate IS NULL OR t.statementdatetime < p_todate::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1721,7 +1803,7 @@ CREATE FUNCTION usp_deletecolour(p_colourid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   IF EXISTS (SELECT 1 FROM product WHERE colourid = p_colourid) THEN
-    RAISE EXCEPTION '*This Colour cannot be deleted because product records use it';
+    RAISE EXCEPTION '*This Colour cannot be deleted because Product records use it';
   END IF;
   DELETE FROM colour WHERE colourid = p_colourid;
 END $$;
@@ -1798,6 +1880,12 @@ CREATE FUNCTION usp_savecontact(p_clientid int DEFAULT NULL, INOUT p_contactid i
   p_supplierid int DEFAULT NULL, p_titleid int DEFAULT NULL, p_isstatementcontact boolean DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(trim(p_firstname), '') = '' AND coalesce(trim(p_lastname), '') = '' THEN
+    RAISE EXCEPTION '*First Name or Last Name is required';
+  END IF;
+  IF p_clientid IS NULL AND p_supplierid IS NULL THEN
+    RAISE EXCEPTION '*The contact needs a client or a supplier';
+  END IF;
   IF coalesce(p_contactid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM contact WHERE contactid = p_contactid) THEN
     INSERT INTO contact (clientid, emailaddress, firstname, homephone, isactive, isinvoicecontact, iskeycontact, ispocontact, lastname,
       mobilephone, notes, officephone, position, supplierid, titleid, isstatementcontact)
@@ -1811,6 +1899,9 @@ BEGIN
       officephone = p_officephone, position = p_position, supplierid = p_supplierid, titleid = p_titleid,
       isstatementcontact = p_isstatementcontact
     WHERE contactid = p_contactid;
+  END IF;
+  IF coalesce(p_iskeycontact, false) THEN
+    UPDATE contact SET iskeycontact = false WHERE contactid <> p_contactid AND (clientid = p_clientid OR supplierid = p_supplierid);
   END IF;
 END $$;
 
@@ -1914,16 +2005,25 @@ CREATE FUNCTION usp_savecontactlog_client(p_actionbyuid int DEFAULT NULL, p_acti
   p_subject varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_clientid IS NULL THEN
+    RAISE EXCEPTION '*Client is required';
+  END IF;
+  IF coalesce(trim(p_subject), '') = '' AND coalesce(trim(p_notes), '') = '' THEN
+    RAISE EXCEPTION '*Subject or Notes is required';
+  END IF;
+  IF p_completeddatetime IS NOT NULL AND p_completedbyuid IS NULL THEN
+    p_completedbyuid := fn_currentdbuserid();
+  END IF;
   IF coalesce(p_contactlogid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM contactlog WHERE contactlogid = p_contactlogid) THEN
     INSERT INTO contactlog (actionbyuid, actiondate, actionpriorityid, addedbyuid, addeddatetime, clientid, completedbyuid,
       completeddatetime, contactname, notes, subject)
-    VALUES (p_actionbyuid, p_actiondate, p_actionpriorityid, p_addedbyuid, p_addeddatetime, p_clientid, p_completedbyuid,
-      p_completeddatetime, p_contactname, p_notes, p_subject) RETURNING contactlogid INTO p_contactlogid;
+    VALUES (p_actionbyuid, p_actiondate, p_actionpriorityid, coalesce(p_addedbyuid, fn_currentdbuserid()),
+      coalesce(p_addeddatetime, localtimestamp), p_clientid, p_completedbyuid, p_completeddatetime,
+      p_contactname, p_notes, p_subject) RETURNING contactlogid INTO p_contactlogid;
   ELSE
     UPDATE contactlog SET actionbyuid = p_actionbyuid, actiondate = p_actiondate, actionpriorityid = p_actionpriorityid,
-      addedbyuid = p_addedbyuid, addeddatetime = p_addeddatetime, clientid = p_clientid,
-      completedbyuid = p_completedbyuid, completeddatetime = p_completeddatetime, contactname = p_contactname,
-      notes = p_notes, subject = p_subject
+      clientid = p_clientid, completedbyuid = p_completedbyuid, completeddatetime = p_completeddatetime,
+      contactname = p_contactname, notes = p_notes, subject = p_subject
     WHERE contactlogid = p_contactlogid;
   END IF;
 END $$;
@@ -1976,16 +2076,25 @@ CREATE FUNCTION usp_savecontactlog_supplier(p_actionbyuid int DEFAULT NULL, p_ac
   p_supplierid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_supplierid IS NULL THEN
+    RAISE EXCEPTION '*Supplier is required';
+  END IF;
+  IF coalesce(trim(p_subject), '') = '' AND coalesce(trim(p_notes), '') = '' THEN
+    RAISE EXCEPTION '*Subject or Notes is required';
+  END IF;
+  IF p_completeddatetime IS NOT NULL AND p_completedbyuid IS NULL THEN
+    p_completedbyuid := fn_currentdbuserid();
+  END IF;
   IF coalesce(p_contactlogid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM contactlog WHERE contactlogid = p_contactlogid) THEN
     INSERT INTO contactlog (actionbyuid, actiondate, actionpriorityid, addedbyuid, addeddatetime, completedbyuid, completeddatetime,
       contactname, notes, subject, supplierid)
-    VALUES (p_actionbyuid, p_actiondate, p_actionpriorityid, p_addedbyuid, p_addeddatetime, p_completedbyuid,
-      p_completeddatetime, p_contactname, p_notes, p_subject, p_supplierid) RETURNING contactlogid INTO p_contactlogid;
+    VALUES (p_actionbyuid, p_actiondate, p_actionpriorityid, coalesce(p_addedbyuid, fn_currentdbuserid()),
+      coalesce(p_addeddatetime, localtimestamp), p_completedbyuid, p_completeddatetime, p_contactname, p_notes,
+      p_subject, p_supplierid) RETURNING contactlogid INTO p_contactlogid;
   ELSE
     UPDATE contactlog SET actionbyuid = p_actionbyuid, actiondate = p_actiondate, actionpriorityid = p_actionpriorityid,
-      addedbyuid = p_addedbyuid, addeddatetime = p_addeddatetime, completedbyuid = p_completedbyuid,
-      completeddatetime = p_completeddatetime, contactname = p_contactname, notes = p_notes,
-      subject = p_subject, supplierid = p_supplierid
+      completedbyuid = p_completedbyuid, completeddatetime = p_completeddatetime, contactname = p_contactname,
+      notes = p_notes, subject = p_subject, supplierid = p_supplierid
     WHERE contactlogid = p_contactlogid;
   END IF;
 END $$;
@@ -2017,16 +2126,16 @@ CREATE FUNCTION usp_deletecurrency(p_currencyid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   IF EXISTS (SELECT 1 FROM purchaseorder WHERE currencyid = p_currencyid) THEN
-    RAISE EXCEPTION '*This Currency cannot be deleted because purchaseorder records use it';
+    RAISE EXCEPTION '*This Currency cannot be deleted because Purchase Order records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM supplier WHERE currencyid = p_currencyid) THEN
-    RAISE EXCEPTION '*This Currency cannot be deleted because supplier records use it';
+    RAISE EXCEPTION '*This Currency cannot be deleted because Supplier records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM supplierinvoice WHERE currencyid = p_currencyid) THEN
-    RAISE EXCEPTION '*This Currency cannot be deleted because supplierinvoice records use it';
+    RAISE EXCEPTION '*This Currency cannot be deleted because Supplier Invoice records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM supplierquote WHERE currencyid = p_currencyid) THEN
-    RAISE EXCEPTION '*This Currency cannot be deleted because supplierquote records use it';
+    RAISE EXCEPTION '*This Currency cannot be deleted because Supplier Quote records use it';
   END IF;
   DELETE FROM currency WHERE currencyid = p_currencyid;
 END $$;
@@ -2038,6 +2147,12 @@ LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(trim(p_currencyname), '') = '' THEN
     RAISE EXCEPTION '*Currency Name is required';
+  END IF;
+  IF coalesce(trim(p_currencycode), '') = '' THEN
+    RAISE EXCEPTION '*Currency Code is required';
+  END IF;
+  IF coalesce(p_exchangerate, 0) <= 0 THEN
+    RAISE EXCEPTION '*Exchange Rate must be more than zero';
   END IF;
   IF coalesce(p_currencyid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM currency WHERE currencyid = p_currencyid) THEN
     INSERT INTO currency (currencycode, currencyname, exchangerate, sagecurrency)
@@ -2070,6 +2185,9 @@ CREATE FUNCTION usp_savedeliverybandcost(p_bandcost numeric DEFAULT NULL, INOUT 
   p_deliverymethodid int DEFAULT NULL, p_maxitemqty int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_deliverymethodid IS NULL OR p_maxitemqty IS NULL THEN
+    RAISE EXCEPTION '*Delivery Method and Max Item Qty are required';
+  END IF;
   IF coalesce(p_deliverybandcostid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliverybandcost WHERE deliverybandcostid = p_deliverybandcostid) THEN
     INSERT INTO deliverybandcost (bandcost, deliverymethodid, maxitemqty)
     VALUES (p_bandcost, p_deliverymethodid, p_maxitemqty) RETURNING deliverybandcostid INTO p_deliverybandcostid;
@@ -2100,6 +2218,9 @@ CREATE FUNCTION usp_savedeliveryitemcost(INOUT p_deliveryitemcostid int DEFAULT 
   p_itemcost numeric DEFAULT NULL, p_producttypeid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_deliverymethodid IS NULL OR p_producttypeid IS NULL THEN
+    RAISE EXCEPTION '*Delivery Method and Product Type are required';
+  END IF;
   IF coalesce(p_deliveryitemcostid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliveryitemcost WHERE deliveryitemcostid = p_deliveryitemcostid) THEN
     INSERT INTO deliveryitemcost (deliverymethodid, itemcost, producttypeid)
     VALUES (p_deliverymethodid, p_itemcost, p_producttypeid) RETURNING deliveryitemcostid INTO p_deliveryitemcostid;
@@ -2113,15 +2234,11 @@ END $$;
 CREATE FUNCTION usp_deletedeliverymethod(p_deliverymethodid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM deliverybandcost WHERE deliverymethodid = p_deliverymethodid) THEN
-    RAISE EXCEPTION '*This Delivery Method cannot be deleted because deliverybandcost records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM deliveryitemcost WHERE deliverymethodid = p_deliverymethodid) THEN
-    RAISE EXCEPTION '*This Delivery Method cannot be deleted because deliveryitemcost records use it';
-  END IF;
   IF EXISTS (SELECT 1 FROM salesorder WHERE deliverymethodid = p_deliverymethodid) THEN
-    RAISE EXCEPTION '*This Delivery Method cannot be deleted because salesorder records use it';
+    RAISE EXCEPTION '*This Delivery Method cannot be deleted because Sales Order records use it';
   END IF;
+  DELETE FROM deliverybandcost WHERE deliverymethodid = p_deliverymethodid;
+  DELETE FROM deliveryitemcost WHERE deliverymethodid = p_deliverymethodid;
   DELETE FROM deliverymethod WHERE deliverymethodid = p_deliverymethodid;
 END $$;
 
@@ -2222,6 +2339,9 @@ CREATE FUNCTION usp_savedeliveryorderline(p_approxweight numeric DEFAULT NULL, p
   p_scheduleddeliverydate timestamp DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_purchaseorderid IS NULL THEN
+    RAISE EXCEPTION '*Purchase Order is required';
+  END IF;
   IF coalesce(p_deliveryorderlineid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid) THEN
     INSERT INTO deliveryorderline (approxweight, collectiondate, collectionlocation, deliverylocation, deliveryservicelevelid, lineprice,
       noofcases, noofpallets, note, purchaseorderid, redsexcvat, relatedpurchaseorderid, releasecode,
@@ -2243,10 +2363,10 @@ END $$;
 CREATE FUNCTION usp_getdeliveryorderline_list(p_purchaseorderid int DEFAULT NULL)
 RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLOCATION" varchar, "CURRENCYCODE" varchar,
   "DELIVERYLOCATION" varchar, "DELIVERYORDERLINEID" int, "DELIVERYSERVICELEVELNAME" varchar,
-  "ITEMDELIVERYCOST" numeric, "ITEMREDSCOST" numeric, "LINEPRICE" numeric, "NOOFCASES" varchar,
-  "NOOFPALLETS" varchar, "NOTE" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar,
-  "REDSEXCVAT" numeric, "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp,
-  "SHORTCOLLECTIONLOCATION" varchar, "SHORTDELIVERYLOCATION" varchar, "TOTALITEMQTY" numeric)
+  "ITEMDELIVERYCOST" numeric, "ITEMREDSCOST" numeric, "LINEPRICE" numeric, "NOOFCASES" int, "NOOFPALLETS" int,
+  "NOTE" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar, "REDSEXCVAT" numeric,
+  "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp, "SHORTCOLLECTIONLOCATION" varchar,
+  "SHORTDELIVERYLOCATION" varchar, "TOTALITEMQTY" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
     (cu1359.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
@@ -2258,11 +2378,11 @@ LANGUAGE sql STABLE AS $$
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)) > 0 THEN round(coalesce(t.redsexcvat, 0) / (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
-    t.purchaseorderid)), 4) END)::numeric, (t.lineprice)::numeric, (t.noofcases)::varchar,
-    (t.noofpallets)::varchar, (t.note)::varchar, (t.purchaseorderid)::int,
-    (t.purchaseorderid::varchar)::varchar, (t.redsexcvat)::numeric, (t.releasecode)::varchar,
-    (t.scheduleddeliverydate)::timestamp, (left(t.collectionlocation, 40))::varchar, (left(t.deliverylocation,
-    40))::varchar, ((SELECT coalesce(sum(itemqty),
+    t.purchaseorderid)), 4) END)::numeric, (t.lineprice)::numeric, (t.noofcases)::int, (t.noofpallets)::int,
+    (t.note)::varchar, (t.purchaseorderid)::int, (t.purchaseorderid::varchar)::varchar,
+    (t.redsexcvat)::numeric, (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
+    (left(t.collectionlocation, 40))::varchar, (left(t.deliverylocation, 40))::varchar,
+    ((SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)))::numeric
   FROM deliveryorderline t
@@ -2292,6 +2412,9 @@ CREATE FUNCTION usp_saveexcisecode(INOUT p_excisecodeid int DEFAULT NULL, p_exci
   p_producttypeid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_exciserate numeric DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(trim(p_excisecode), '') = '' THEN
+    RAISE EXCEPTION '*Excise Code is required';
+  END IF;
   IF coalesce(p_excisecodeid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM excisecode WHERE excisecodeid = p_excisecodeid) THEN
     INSERT INTO excisecode (excisecode, excisecategoryid, producttypeid, productcategoryid, exciserate)
     VALUES (p_excisecode, p_excisecategoryid, p_producttypeid, p_productcategoryid, p_exciserate) RETURNING excisecodeid INTO p_excisecodeid;
@@ -2307,40 +2430,37 @@ CREATE FUNCTION usp_deletelocation(p_locationid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because bondedstocksalesummary records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Bonded Sale records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because brokingbondedstock records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Broking Bonded Stock records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientreceipt WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because clientreceipt records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Client Receipt records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientreceiptreconciliation WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because clientreceiptreconciliation records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Receipt Reconciliation records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM clientstatement WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because clientstatement records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Client Statement records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM movement WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because movement records use it';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productlocation WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because productlocation records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Stock Movement records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM stocklocation WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because stocklocation records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Stock Location records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM stocktake WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because stocktake records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Stock Take records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM stocktakeitem WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because stocktakeitem records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Stock Take Item records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM stocktarget WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because stocktarget records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Stock Target records use it';
   END IF;
   IF EXISTS (SELECT 1 FROM tillreconciliation WHERE locationid = p_locationid) THEN
-    RAISE EXCEPTION '*This Location cannot be deleted because tillreconciliation records use it';
+    RAISE EXCEPTION '*This Location cannot be deleted because Till Reconciliation records use it';
   END IF;
   DELETE FROM location WHERE locationid = p_locationid;
 END $$;
@@ -2399,10 +2519,10 @@ $$;
 
 CREATE FUNCTION usp_getlocation_bystocktype(p_inbonddelivery boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_isactive boolean DEFAULT NULL,
   p_candutypaiddispatchfrombond boolean DEFAULT NULL)
-RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "INBONDDELIVERY" varchar, "ISACTIVE" boolean, "LOCATIONID" int,
+RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "INBONDDELIVERY" boolean, "ISACTIVE" boolean, "LOCATIONID" int,
   "LOCATIONNAME" varchar, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.candutypaiddispatchfrombond)::boolean, (coalesce(p_inbonddelivery, false))::varchar, (t.isactive)::boolean,
+  SELECT (t.candutypaiddispatchfrombond)::boolean, (coalesce(p_inbonddelivery, false))::boolean, (t.isactive)::boolean,
     (t.locationid)::int, (t.locationname)::varchar, (p_stocktypeid)::int
   FROM location t
   WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR t.candutypaiddispatchfrombond END)
@@ -2472,20 +2592,22 @@ RETURNS TABLE ("ADDEDBYUID" int, "ADDEDBYUSERDISPLAYNAME" varchar, "BONDEDPICKLI
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTYPEID" int,
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.addedbyuid)::int, (db1436.displayname)::varchar, (t.bondedpicklistid)::int, (NULL)::varchar,
-    (NULL)::varchar, (t.clientid)::int, (cl1427.clientname)::varchar, (t.creditsalesorderid)::int,
+  SELECT (t.addedbyuid)::int, (db1436.displayname)::varchar, (t.bondedpicklistid)::int,
+    ('BPL' || lpad(t.bondedpicklistid::text, 6, '0'))::varchar,
+    ((SELECT c.clientname FROM salesorder s JOIN client c ON c.clientid = s.clientid WHERE s.salesorderid = t.salesorderid))::varchar,
+    (t.clientid)::int, (cl1427.clientname)::varchar, (t.creditsalesorderid)::int,
     (t.creditsalesorderid::varchar)::varchar, ((t.bondedpicklistid IS NOT NULL))::boolean,
     ((t.creditsalesorderid IS NOT NULL))::boolean, ((t.picklistid IS NOT NULL))::boolean,
     ((t.purchaseorderid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean,
-    (t.iscurrent)::boolean, (NULL)::boolean, (NULL)::boolean, (t.itemqty)::numeric, (t.locationid)::int,
-    (lo1425.locationname)::varchar, (t.movementdatetime)::timestamp, (t.movementid)::int,
-    (t.movementtypeid)::int, (mo1422.movementtypename)::varchar, (t.notes)::varchar, (t.picklistid)::int,
-    (NULL)::varchar, (pr1439.producername)::varchar, (fn_productfullname(t.productid))::varchar,
-    (t.productid)::int, (t.productid::varchar)::varchar, (pr1423.producttypeid)::int,
-    (pr1442.producttypename)::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid::varchar)::varchar,
-    (t.purchaseorderid)::int, (t.rotationno)::varchar, (t.salesorderid)::int,
-    (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar, (t.stocklocationid)::int,
-    (st1424.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
+    (t.iscurrent)::boolean, (t.clientid IS NULL)::boolean, (t.movementtypeid IN (9, 10))::boolean,
+    (t.itemqty)::numeric, (t.locationid)::int, (lo1425.locationname)::varchar, (t.movementdatetime)::timestamp,
+    (t.movementid)::int, (t.movementtypeid)::int, (mo1422.movementtypename)::varchar, (t.notes)::varchar,
+    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1439.producername)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
+    (pr1423.producttypeid)::int, (pr1442.producttypename)::varchar, (t.purchaseorderid)::int,
+    (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
+    (t.salesorderid)::int, (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar,
+    (t.stocklocationid)::int, (st1424.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
     (st1426.stocktypename)::varchar
   FROM movement t
   LEFT JOIN dbuser db1436 ON db1436.dbuserid = t.addedbyuid
@@ -2497,9 +2619,12 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producttype pr1442 ON pr1442.producttypeid = pr1423.producttypeid
   LEFT JOIN stocklocation st1424 ON st1424.stocklocationid = t.stocklocationid
   LEFT JOIN stocktype st1426 ON st1426.stocktypeid = t.stocktypeid
-  WHERE (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
+  WHERE (p_datefrom IS NULL OR t.movementdatetime >= p_datefrom::date)
+    AND (p_dateto IS NULL OR t.movementdatetime < p_dateto::date + 1)
+    AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (NOT coalesce(p_iscurrent, false) OR coalesce(t.iscurrent, false))
+    AND (NOT coalesce(p_isourstock, false) OR coalesce(t.clientid IS NULL, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_movementtypeid IS NULL OR t.movementtypeid = p_movementtypeid)
     AND (p_productid IS NULL OR t.productid = p_productid)
@@ -2507,7 +2632,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
     AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
     AND (p_producttypeid IS NULL OR pr1423.producttypeid = p_producttypeid)
-  ORDER BY 1
+  ORDER BY t.movementid DESC
 $$;
 
 CREATE FUNCTION usp_getmovement_brokingstock(p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_productid int DEFAULT NULL)
@@ -2557,31 +2682,35 @@ LANGUAGE sql STABLE AS $$
     (pr1567.isstockitem)::boolean, (pr1552.isvegan)::boolean, (pr1552.isvegetarian)::boolean,
     (st1553.locationid)::int, (lo1574.locationname)::varchar, (pr1552.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1552.productsubcategoryid)::int, (NULL)::int, (pr1552.producttypeid)::int, (t.stocklocationid)::int,
-    (st1553.stocklocationname)::varchar, (t.stockqty)::numeric, (t.stocktypeid)::int
+    (pr1552.productsubcategoryid)::int,
+    ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
+    (pr1552.producttypeid)::int, (t.stocklocationid)::int, (st1553.stocklocationname)::varchar,
+    (t.stockqty)::numeric, (t.stocktypeid)::int
   FROM currentstock t
   LEFT JOIN client cl1551 ON cl1551.clientid = t.clientid
   LEFT JOIN product pr1552 ON pr1552.productid = t.productid
   LEFT JOIN producttype pr1567 ON pr1567.producttypeid = pr1552.producttypeid
   LEFT JOIN stocklocation st1553 ON st1553.stocklocationid = t.stocklocationid
   LEFT JOIN location lo1574 ON lo1574.locationid = st1553.locationid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1574.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1553.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE t.stockqty <> 0
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1574.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1553.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(cl1551.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1552.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1552.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1552.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1552.issparkling, false))
     AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1567.isstockitem, false))
-    AND (p_locationid IS NULL OR st1553.locationid = p_locationid)
+    AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
     AND (p_productcategoryid IS NULL OR pr1552.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR pr1552.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR pr1552.producttypeid = p_producttypeid)
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
     AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1552.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1552.isvegetarian, false))
-  ORDER BY 1
+  ORDER BY 3, 1
 $$;
 
 CREATE FUNCTION usp_getmovement_currentstock_editor(p_currentstockid int DEFAULT NULL)
@@ -2590,7 +2719,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CURRENTSTOCKID" int, "LOCA
   "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (cl1575.clientname)::varchar, (t.currentstockid)::int, (st1577.locationid)::int,
-    (lo1598.locationname)::varchar, (cl1575.notes)::varchar, (fn_productfullname(t.productid))::varchar,
+    (lo1598.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
     (t.productid)::int, (t.stocklocationid)::int, (st1577.stocklocationname)::varchar, (t.stockqty)::numeric,
     (t.stocktypeid)::int
   FROM currentstock t
@@ -2607,7 +2736,7 @@ CREATE FUNCTION usp_getmovement_discontinuationstock(p_dbsearchtext varchar DEFA
   p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
   p_productvarietyid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_vintage int DEFAULT NULL,
   p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
-RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" varchar, "FILTERREGIONID" int, "ISACTIVE" boolean,
+RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" int, "FILTERREGIONID" int, "ISACTIVE" boolean,
   "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean,
   "ISVEGETARIAN" boolean, "PRODUCERID" int, "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int,
   "PRODUCTCATEGORYNAME" varchar, "PRODUCTCODE" varchar, "PRODUCTID" int, "PRODUCTNAME" varchar,
@@ -2616,14 +2745,16 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" varchar
   "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "REGIONNAME" varchar, "SUPPLIERID" int,
   "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.colourid)::int, (co1600.colourname)::varchar, (NULL)::varchar, (t.regionid)::int, (t.isactive)::boolean,
-    (t.isbiodynamic)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean, (t.issparkling)::boolean,
-    (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.producerid)::int, (pr1601.producername)::varchar,
-    (t.productcategoryid)::int, (pr1602.productcategoryname)::varchar, (t.productcode)::varchar,
-    (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
+  SELECT (t.colourid)::int, (co1600.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
+    (t.isactive)::boolean, (t.isbiodynamic)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean,
+    (t.issparkling)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.producerid)::int,
+    (pr1601.producername)::varchar, (t.productcategoryid)::int, (pr1602.productcategoryname)::varchar,
+    (t.productcode)::varchar, (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
     (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1603.productsubcategoryname)::varchar,
-    (t.producttypeid)::int, (pr1604.producttypename)::varchar, (NULL)::int, (t.productvolume)::numeric,
-    (t.productweight)::numeric, (t.regionid)::int, (re1605.regionname)::varchar, (su1607.supplierid)::int,
+    (t.producttypeid)::int, (pr1604.producttypename)::varchar,
+    ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (re1605.regionname)::varchar,
+    ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
     (t.vattypeid)::int, (t.vintage)::int
   FROM product t
   LEFT JOIN colour co1600 ON co1600.colourid = t.colourid
@@ -2632,10 +2763,11 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN productsubcategory pr1603 ON pr1603.productsubcategoryid = t.productsubcategoryid
   LEFT JOIN producttype pr1604 ON pr1604.producttypeid = t.producttypeid
   LEFT JOIN region re1605 ON re1605.regionid = t.regionid
-  LEFT JOIN supplierprice su1607 ON su1607.supplierpriceid = t.supplierpriceid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1600.colourname)::varchar, (pr1601.producername)::varchar, (pr1602.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1603.productsubcategoryname)::varchar, (pr1604.producttypename)::varchar, (re1605.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE NOT coalesce(t.isactive, true)
+    AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND true) > 0
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1600.colourname)::varchar, (pr1601.producername)::varchar, (pr1602.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1603.productsubcategoryname)::varchar, (pr1604.producttypename)::varchar, (re1605.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
-    AND (p_filterregionid IS NULL OR t.regionid = p_filterregionid)
+    AND (p_filterregionid IS NULL OR p_filterregionid IN (t.regionid, (SELECT continentregionid FROM region WHERE regionid = t.regionid), (SELECT countryregionid FROM region WHERE regionid = t.regionid), (SELECT regionregionid FROM region WHERE regionid = t.regionid), (SELECT subregionregionid FROM region WHERE regionid = t.regionid)))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(t.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
@@ -2644,11 +2776,12 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
     AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
-    AND (p_supplierid IS NULL OR su1607.supplierid = p_supplierid)
+    AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_productvarietyid))
+    AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_supplierid)
     AND (p_vintage IS NULL OR t.vintage = p_vintage)
     AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
-  ORDER BY 1
+  ORDER BY t.productname
 $$;
 
 CREATE FUNCTION usp_getmovement_locationstock_dutypaidlist(p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL,
@@ -2660,7 +2793,7 @@ CREATE FUNCTION usp_getmovement_locationstock_dutypaidlist(p_dbsearchtext varcha
   p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL,
   p_producttypeid int DEFAULT NULL, p_productvarietyid int DEFAULT NULL, p_regionid int DEFAULT NULL,
   p_supplierid int DEFAULT NULL, p_producerid int DEFAULT NULL)
-RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" varchar, "DEFAULTSTOCKLOCATIONNAME" varchar, "HASSTOCK" boolean,
+RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" int, "DEFAULTSTOCKLOCATIONNAME" varchar, "HASSTOCK" boolean,
   "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean,
   "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean,
   "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "LOCATIONID" int,
@@ -2669,28 +2802,44 @@ RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" varchar, "DEFAULTSTOCKLOCATIO
   "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "REGIONID" int, "RETAILPRICE" numeric,
   "STOCKQTY" numeric, "STOCKVALUE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (pr1624.colourid)::int, (NULL)::varchar, (st1626.stocklocationname)::varchar, (NULL)::boolean,
-    (lo1623.isactive)::boolean, (pr1624.isagency)::boolean, (NULL)::boolean, (pr1624.isbiodynamic)::boolean,
-    (pr1624.isfinewine)::boolean, (NULL)::boolean, (pr1624.isorganic)::boolean, (pr1624.issparkling)::boolean,
-    (pr1624.isvegan)::boolean, (pr1624.isvegetarian)::boolean, (pr1624.isvindies)::boolean,
-    (pr1624.itemcostprice)::numeric, (t.locationid)::int, (lo1623.locationname)::varchar, (NULL)::numeric,
+  SELECT (pr1624.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
+    fn_dayssincelastsale(t.productid)))::int,
+    ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
+    (t.stockqty > 0)::boolean, (lo1623.isactive)::boolean, (pr1624.isagency)::boolean,
+    ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr1624.isbiodynamic)::boolean,
+    (pr1624.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr1624.isorganic)::boolean,
+    (pr1624.issparkling)::boolean, (pr1624.isvegan)::boolean, (pr1624.isvegetarian)::boolean,
+    (pr1624.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    (t.locationid)::int, (lo1623.locationname)::varchar,
+    (((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) - (SELECT itemcostprice FROM product WHERE productid = t.productid)))::numeric,
     (pr1624.producerid)::int, (pr1632.producername)::varchar, (pr1624.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1624.productsubcategoryid)::int, (NULL)::int, (pr1624.producttypeid)::int, (NULL)::int,
-    (pr1624.regionid)::int, (NULL)::numeric, (t.stockqty)::numeric, (NULL)::numeric, (lo1623.supplierid)::int,
-    (su1629.suppliername)::varchar
+    (pr1624.productsubcategoryid)::int,
+    ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
+    (pr1624.producttypeid)::int,
+    ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    ((SELECT regionid FROM product WHERE productid = t.productid))::int,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
+    (t.stockqty)::numeric,
+    (t.stockqty * coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid), 0))::numeric,
+    ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
+    ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar
   FROM productlocation t
   LEFT JOIN product pr1624 ON pr1624.productid = t.productid
   LEFT JOIN location lo1623 ON lo1623.locationid = t.locationid
-  LEFT JOIN stocklocation st1626 ON st1626.stocklocationid = lo1623.defaultstocklocationid
   LEFT JOIN producer pr1632 ON pr1632.producerid = pr1624.producerid
-  LEFT JOIN supplier su1629 ON su1629.supplierid = lo1623.supplierid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (st1626.stocklocationname)::varchar, (lo1623.locationname)::varchar, (pr1632.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (su1629.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE coalesce(t.stocktypeid, 1) = 1
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1623.locationname)::varchar, (pr1632.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR pr1624.colourid = p_colourid)
+    AND (NOT coalesce(p_hasstock, false) OR coalesce(t.stockqty > 0, false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(lo1623.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(pr1624.isagency, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1624.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1624.isfinewine, false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1624.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1624.issparkling, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1624.isvegan, false))
@@ -2700,28 +2849,35 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR pr1624.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR pr1624.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR pr1624.producttypeid = p_producttypeid)
-    AND (p_regionid IS NULL OR pr1624.regionid = p_regionid)
-    AND (p_supplierid IS NULL OR lo1623.supplierid = p_supplierid)
+    AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_productvarietyid))
+    AND (p_regionid IS NULL OR (SELECT regionid FROM product WHERE productid = t.productid) = p_regionid)
+    AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
     AND (p_producerid IS NULL OR pr1624.producerid = p_producerid)
-  ORDER BY 1
+  ORDER BY t.locationid, 1
 $$;
 
 CREATE FUNCTION usp_getmovement_locationstocklist(p_productid int DEFAULT NULL)
-RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DAYSSINCELASTSALE" varchar, "ISBONDED" boolean, "ISOURLOCATION" boolean,
+RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DAYSSINCELASTSALE" int, "ISBONDED" boolean, "ISOURLOCATION" boolean,
   "LOCATIONID" int, "LOCATIONNAME" varchar, "NETSTOCKQTY" numeric, "PENDINGSALEQTY" numeric,
   "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESDAYS" int, "STOCKLOCATIONNAME" varchar, "STOCKTYPEID" int,
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (NULL)::numeric, (NULL)::varchar, (NULL)::boolean, (NULL)::boolean, (t.locationid)::int,
-    (lo1641.locationname)::varchar, (NULL)::numeric, (NULL)::numeric,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (NULL)::int, (NULL)::varchar,
+  SELECT (t.stockqty)::numeric, (coalesce((current_date - t.lastsaledate)::int,
+    fn_dayssincelastsale(t.productid)))::int, (coalesce(t.stocktypeid, 1) IN (3, 5))::boolean,
+    ((SELECT locationtypeid <> 4 FROM location WHERE locationid = t.locationid))::boolean, (t.locationid)::int,
+    (lo1641.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric, (t.allocatedqty)::numeric,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (CASE WHEN (SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') > 0 THEN (t.stockqty / ((SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') / 90))::int END)::int,
+    ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
     (t.stocktypeid)::int, (st1643.stocktypename)::varchar
   FROM productlocation t
   LEFT JOIN location lo1641 ON lo1641.locationid = t.locationid
   LEFT JOIN stocktype st1643 ON st1643.stocktypeid = t.stocktypeid
-  WHERE (p_productid IS NULL OR t.productid = p_productid)
-  ORDER BY 1
+  WHERE (t.stockqty <> 0 OR t.allocatedqty <> 0)
+    AND (p_productid IS NULL OR t.productid = p_productid)
+  ORDER BY t.locationid
 $$;
 
 CREATE FUNCTION usp_getmovement_retailstock(p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL,
@@ -2749,29 +2905,68 @@ RETURNS TABLE ("BOANETSTOCKQTY" numeric, "BONDEDPRICE" numeric, "COLOURID" int, 
   "TILBURYDUTYPAIDNETSTOCKQTY" numeric, "TOTALBONDEDSTOCKQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric,
   "TOTALNETSTOCKQTY" numeric, "UNITNETSTOCKQTY" numeric, "UNITSTOCKLOCATIONNAME" varchar, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (NULL)::numeric, (NULL)::numeric, (t.colourid)::int, (co1660.colourname)::varchar, (NULL)::varchar,
-    (NULL)::varchar, (NULL)::numeric, (NULL)::boolean, (NULL)::numeric, (t.isactive)::boolean,
-    (t.isagency)::boolean, (NULL)::boolean, (t.isbiodynamic)::boolean, (t.isfinewine)::boolean,
-    (NULL)::boolean, (t.isorganic)::boolean, (t.issparkling)::boolean, (t.isvegan)::boolean,
-    (t.isvegetarian)::boolean, (t.isvindies)::boolean, (t.itemcostprice)::numeric, (NULL)::numeric,
-    (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (re1675.regionname)::varchar,
+  SELECT ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%boa%%'))::numeric,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
+    (t.colourid)::int, (co1660.colourname)::varchar,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%edin%%'))::numeric,
+    (((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0)::boolean,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%inv%%'))::numeric,
+    (t.isactive)::boolean, (t.isagency)::boolean, ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (t.isbiodynamic)::boolean,
+    (t.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (t.isorganic)::boolean,
+    (t.issparkling)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.isvindies)::boolean,
+    ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    (CASE WHEN (SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) > 0 THEN round(((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2 - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0)) / ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2) * 100,
+    2) END)::numeric, (t.productstrength)::numeric, (t.productstrength)::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND l.locationname NOT ILIKE '%%tilbury%%'))::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname NOT ILIKE '%%tilbury%%' AND l.locationname NOT ILIKE '%%boa%%' AND l.locationname NOT ILIKE '%%edin%%' AND l.locationname NOT ILIKE '%%inv%%'))::numeric,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (t.producerid)::int, (t.productcategoryid)::int, (pr1662.productcategoryname)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productstrength)::numeric,
-    (t.productsubcategoryid)::int, (pr1663.productsubcategoryname)::varchar, (NULL)::int,
-    (t.producttypeid)::int, (pr1664.producttypename)::varchar, (NULL)::int, (NULL)::numeric, (NULL)::numeric,
-    (t.regionid)::int, (NULL)::varchar, (NULL)::varchar, (su1667.supplierid)::int, (NULL)::numeric,
-    (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::varchar,
+    (t.productsubcategoryid)::int, (pr1663.productsubcategoryname)::varchar,
+    ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
+    (t.producttypeid)::int, (pr1664.producttypename)::varchar,
+    ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
+    (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
+    2))::numeric, (t.regionid)::int,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
+    ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND l.locationname ILIKE '%%tilbury%%'))::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%tilbury%%'))::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true))::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true))::numeric,
+    (((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)))::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::numeric,
+    ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar,
     (t.vintage)::int
   FROM product t
   LEFT JOIN colour co1660 ON co1660.colourid = t.colourid
-  LEFT JOIN region re1665 ON re1665.regionid = t.regionid
-  LEFT JOIN region re1675 ON re1675.regionid = re1665.parentregionid
   LEFT JOIN productcategory pr1662 ON pr1662.productcategoryid = t.productcategoryid
   LEFT JOIN productsubcategory pr1663 ON pr1663.productsubcategoryid = t.productsubcategoryid
   LEFT JOIN producttype pr1664 ON pr1664.producttypeid = t.producttypeid
-  LEFT JOIN supplierprice su1667 ON su1667.supplierpriceid = t.supplierpriceid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1660.colourname)::varchar, (re1675.regionname)::varchar, (pr1662.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1663.productsubcategoryname)::varchar, (pr1664.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1660.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pr1662.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1663.productsubcategoryname)::varchar, (pr1664.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
+    AND (NOT coalesce(p_hasstock, false) OR coalesce(((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0, false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(t.isfinewine, false))
@@ -2781,17 +2976,21 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
-    AND (p_searchregionid IS NULL OR t.regionid = p_searchregionid)
-    AND (p_supplierid IS NULL OR su1667.supplierid = p_supplierid)
+    AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_productvarietyid))
+    AND (p_searchregionid IS NULL OR p_searchregionid IN (t.regionid, (SELECT continentregionid FROM region WHERE regionid = t.regionid), (SELECT countryregionid FROM region WHERE regionid = t.regionid), (SELECT regionregionid FROM region WHERE regionid = t.regionid), (SELECT subregionregionid FROM region WHERE regionid = t.regionid)))
+    AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_supplierid)
     AND (p_vintage IS NULL OR t.vintage = p_vintage)
     AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(t.isagency, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(t.isvindies, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (p_maxproductstrength IS NULL OR t.productstrength <= p_maxproductstrength)
     AND (p_minproductstrength IS NULL OR t.productstrength >= p_minproductstrength)
-  ORDER BY 1
+  ORDER BY t.productname
 $$;
 
 CREATE FUNCTION usp_getmovement_totalstocklist(p_dbsearchtext varchar DEFAULT NULL, p_filtersupplierid int DEFAULT NULL,
@@ -2804,7 +3003,7 @@ CREATE FUNCTION usp_getmovement_totalstocklist(p_dbsearchtext varchar DEFAULT NU
   p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL,
   p_vintage int DEFAULT NULL, p_producerid int DEFAULT NULL, p_isagency boolean DEFAULT NULL,
   p_isvindies boolean DEFAULT NULL)
-RETURNS TABLE ("CURRENTBONDEDSTOCKQTY" numeric, "CURRENTDUTYPAIDSTOCKQTY" numeric, "DAYSSINCELASTSALE" varchar,
+RETURNS TABLE ("CURRENTBONDEDSTOCKQTY" numeric, "CURRENTDUTYPAIDSTOCKQTY" numeric, "DAYSSINCELASTSALE" int,
   "DUTYPAIDREQUIREDQTY" numeric, "FILTERSUPPLIERID" int, "FILTERSUPPLIERQUOTEID" int,
   "HASDUTYPAIDSTOCK" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISBIODYNAMIC" boolean,
   "ISDUTYPAIDSTOCKREQUIRED" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean,
@@ -2816,26 +3015,91 @@ RETURNS TABLE ("CURRENTBONDEDSTOCKQTY" numeric, "CURRENTDUTYPAIDSTOCKQTY" numeri
   "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
   "PROJECTEDDUTYPAIDSTOCKQTY" numeric, "SALESDAYS" int, "TRAFFICLIGHTID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (NULL)::numeric, (NULL)::numeric, (NULL)::varchar, (NULL)::numeric, (su1691.supplierid)::int,
-    (su1691.supplierquoteid)::int, (NULL)::boolean, (t.isactive)::boolean, (t.isagency)::boolean,
-    (t.isbiodynamic)::boolean, (NULL)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean,
-    (NULL)::boolean, (t.issparkling)::boolean, (pr1688.isstockitem)::boolean, (t.isvegan)::boolean,
-    (t.isvegetarian)::boolean, (t.isvindies)::boolean, (t.itemcostprice)::numeric, (NULL)::numeric,
-    (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (NULL)::numeric, (t.producerid)::int,
-    (pr1685.producername)::varchar, (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
-    (t.productid)::int, (t.productid::varchar)::varchar, (t.productsubcategoryid)::int, (NULL)::int,
-    (t.producttypeid)::int, (NULL)::numeric, (NULL)::int, (NULL)::int, (t.vintage)::int
+  SELECT ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true))::numeric,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true))::numeric,
+    (fn_dayssincelastsale(t.productid))::int,
+    (greatest(coalesce((SELECT sum(maxqty) FROM stocktarget x WHERE x.productid = t.productid),
+    0) - ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(greatest(coalesce(l.itemqty,
+    0) - coalesce(l.deliveryqty, 0), 0)),
+    0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid,
+    o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5,
+    11)) - (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
+    0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9))), 0))::numeric,
+    ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
+    ((SELECT s.supplierquoteid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
+    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0)::boolean,
+    (t.isactive)::boolean, (t.isagency)::boolean, (t.isbiodynamic)::boolean,
+    (((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(greatest(coalesce(l.itemqty,
+    0) - coalesce(l.deliveryqty, 0), 0)),
+    0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid,
+    o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5,
+    11)) - (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
+    0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5,
+    9))) < coalesce((SELECT sum(minqty) FROM stocktarget x WHERE x.productid = t.productid), 0))::boolean,
+    (t.isfinewine)::boolean, (t.isorganic)::boolean, (((SELECT coalesce(sum(-m.itemqty),
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty),
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3))::boolean,
+    (t.issparkling)::boolean, (pr1688.isstockitem)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean,
+    (t.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    ((SELECT coalesce(sum(-m.itemqty),
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days'))::numeric,
+    ((SELECT coalesce(sum(-m.itemqty),
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days'))::numeric,
+    ((SELECT sum(maxqty) FROM stocktarget x WHERE x.productid = t.productid))::numeric,
+    ((SELECT sum(minqty) FROM stocktarget x WHERE x.productid = t.productid))::numeric,
+    ((SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.deliveryqty, 0), 0)),
+    0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid,
+    o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5, 11)))::numeric,
+    ((SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
+    0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr1685.producername)::varchar,
+    (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (t.productid::varchar)::varchar, (t.productsubcategoryid)::int,
+    ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
+    (t.producttypeid)::int, (((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(greatest(coalesce(l.itemqty,
+    0) - coalesce(l.deliveryqty, 0), 0)),
+    0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid,
+    o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5,
+    11)) - (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
+    0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9))))::numeric, (CASE WHEN (SELECT coalesce(sum(-m.itemqty),
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') > 0 THEN ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) / ((SELECT coalesce(sum(-m.itemqty),
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') / 90.0))::int END)::int,
+    (CASE WHEN ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(greatest(coalesce(l.itemqty,
+    0) - coalesce(l.deliveryqty, 0), 0)),
+    0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid,
+    o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5,
+    11)) - (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
+    0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5,
+    9))) < coalesce((SELECT sum(minqty) FROM stocktarget x WHERE x.productid = t.productid),
+    0) THEN 3 WHEN (SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) <= 0 THEN 2 ELSE 1 END)::int,
+    (t.vintage)::int
   FROM product t
-  LEFT JOIN supplierprice su1691 ON su1691.supplierpriceid = t.supplierpriceid
   LEFT JOIN producttype pr1688 ON pr1688.producttypeid = t.producttypeid
   LEFT JOIN producer pr1685 ON pr1685.producerid = t.producerid
   WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1685.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_filtersupplierid IS NULL OR su1691.supplierid = p_filtersupplierid)
-    AND (p_filtersupplierquoteid IS NULL OR su1691.supplierquoteid = p_filtersupplierquoteid)
+    AND (p_filtersupplierid IS NULL OR (SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierid)
+    AND (p_filtersupplierquoteid IS NULL OR (SELECT s.supplierquoteid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierquoteid)
+    AND (NOT coalesce(p_hasdutypaidstock, false) OR coalesce((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0, false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
+    AND (NOT coalesce(p_isdutypaidstockrequired, false) OR coalesce(((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.deliveryqty, 0), 0)), 0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid, o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5, 11)) - (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)), 0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5, 9))) < coalesce((SELECT sum(minqty) FROM stocktarget x WHERE x.productid = t.productid), 0), false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(t.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
+    AND (NOT coalesce(p_isrecentlowdutypaidstock, false) OR coalesce(((SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3), false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
     AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1688.isstockitem, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
@@ -2843,12 +3107,13 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
     AND (p_vintage IS NULL OR t.vintage = p_vintage)
     AND (p_producerid IS NULL OR t.producerid = p_producerid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(t.isagency, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(t.isvindies, false))
-  ORDER BY 1
+  ORDER BY t.productname
 $$;
 
 CREATE FUNCTION usp_getmovement_winesearcherreport(p_hasnosellingprice boolean DEFAULT NULL, p_hassellingprice boolean DEFAULT NULL,
@@ -2857,32 +3122,64 @@ CREATE FUNCTION usp_getmovement_winesearcherreport(p_hasnosellingprice boolean D
   p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL,
   p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL,
   p_isvegetarian boolean DEFAULT NULL)
-RETURNS TABLE ("BOTTLESPERCASE" varchar, "CASESIZE" varchar, "COLOURNAME" varchar, "CONTINENT" varchar,
-  "COSTPRICEPERBOTTLE" varchar, "COSTPRICEPERCASE" varchar, "COUNTRY" varchar, "HASNOSELLINGPRICE" boolean,
-  "HASSELLINGPRICE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean,
-  "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar,
-  "LONGTASTINGNOTE" varchar, "NOOFBOTTLES" varchar, "NOOFCASES" varchar, "PRODUCERID" int,
-  "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int,
-  "PRODUCTNAME" varchar, "PRODUCTNO" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int,
-  "PRODUCTTYPENAME" varchar, "REGION" varchar, "ROTATIONNO" varchar, "RRP" varchar,
-  "SELLINGPRICEPERBOTTLE" varchar, "SELLINGPRICEPERCASE" varchar, "SHORTTASTINGNOTE" varchar,
-  "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "STRENGTH" numeric, "SUBREGION" varchar, "SUBSUBREGION" varchar,
-  "TOTALCOSTVALUE" numeric, "TOTALSELLINGVALUE" numeric, "VARIETY1" varchar, "VARIETY2" varchar,
-  "VARIETY3" varchar, "VARIETY4" varchar, "VARIETY5" varchar, "VINTAGE" int, "VOLUME" numeric)
+RETURNS TABLE ("BOTTLESPERCASE" int, "CASESIZE" int, "COLOURNAME" varchar, "CONTINENT" varchar, "COSTPRICEPERBOTTLE" numeric,
+  "COSTPRICEPERCASE" numeric, "COUNTRY" varchar, "HASNOSELLINGPRICE" boolean, "HASSELLINGPRICE" boolean,
+  "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean,
+  "ISVEGETARIAN" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar, "LONGTASTINGNOTE" varchar,
+  "NOOFBOTTLES" numeric, "NOOFCASES" int, "PRODUCERID" int, "PRODUCERNAME" varchar, "PRODUCTCATEGORYID" int,
+  "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTNAME" varchar, "PRODUCTNO" int,
+  "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "REGION" varchar,
+  "ROTATIONNO" varchar, "RRP" numeric, "SELLINGPRICEPERBOTTLE" numeric, "SELLINGPRICEPERCASE" numeric,
+  "SHORTTASTINGNOTE" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "STRENGTH" numeric,
+  "SUBREGION" varchar, "SUBSUBREGION" varchar, "TOTALCOSTVALUE" numeric, "TOTALSELLINGVALUE" numeric,
+  "VARIETY1" varchar, "VARIETY2" varchar, "VARIETY3" varchar, "VARIETY4" varchar, "VARIETY5" varchar,
+  "VINTAGE" int, "VOLUME" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (NULL)::varchar, (NULL)::varchar, (co1719.colourname)::varchar, (NULL)::varchar, (NULL)::varchar,
-    (NULL)::varchar, (NULL)::varchar, (NULL)::boolean, (NULL)::boolean, (pr1708.isbiodynamic)::boolean,
-    (pr1708.isfinewine)::boolean, (pr1708.isorganic)::boolean, (pr1708.issparkling)::boolean,
-    (pr1708.isvegan)::boolean, (pr1708.isvegetarian)::boolean, (st1709.locationid)::int,
-    (lo1730.locationname)::varchar, (pr1708.longtastingnote)::varchar, (NULL)::varchar, (NULL)::varchar,
-    (pr1708.producerid)::int, (pr1720.producername)::varchar, (pr1708.productcategoryid)::int,
+  SELECT ((SELECT coalesce(y.defaultclientbatchsize,
+    12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
+    ((SELECT coalesce(y.defaultclientbatchsize,
+    12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
+    (co1719.colourname)::varchar,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    ((SELECT itemcostprice FROM product WHERE productid = t.productid) * (SELECT coalesce(y.defaultclientbatchsize,
+    12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::numeric,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL)::boolean,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL)::boolean,
+    (pr1708.isbiodynamic)::boolean, (pr1708.isfinewine)::boolean, (pr1708.isorganic)::boolean,
+    (pr1708.issparkling)::boolean, (pr1708.isvegan)::boolean, (pr1708.isvegetarian)::boolean,
+    (st1709.locationid)::int, (lo1730.locationname)::varchar, (pr1708.longtastingnote)::varchar,
+    (t.stockqty)::numeric, (floor(t.stockqty / greatest((SELECT coalesce(y.defaultclientbatchsize,
+    12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid),
+    1)))::int, (pr1708.producerid)::int, (pr1720.producername)::varchar, (pr1708.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1708.productname)::varchar,
     (t.productid)::int, (pr1708.productsubcategoryid)::int, (pr1708.producttypeid)::int,
-    (pr1723.producttypename)::varchar, (NULL)::varchar, (t.rotationno)::varchar, (NULL)::varchar,
-    (NULL)::varchar, (NULL)::varchar, (pr1708.shorttastingnote)::varchar, (t.stocktypeid)::int,
-    (st1710.stocktypename)::varchar, (NULL)::numeric, (NULL)::varchar, (NULL)::varchar, (NULL)::numeric,
-    (NULL)::numeric, (NULL)::varchar, (NULL)::varchar, (NULL)::varchar, (NULL)::varchar, (NULL)::varchar,
-    (pr1708.vintage)::int, (NULL)::numeric
+    (pr1723.producttypename)::varchar,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
+    (t.rotationno)::varchar,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)))::numeric,
+    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) * (SELECT coalesce(y.defaultclientbatchsize,
+    12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::numeric,
+    (pr1708.shorttastingnote)::varchar, (t.stocktypeid)::int, (st1710.stocktypename)::varchar,
+    ((SELECT productstrength FROM product WHERE productid = t.productid))::numeric,
+    ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
+    ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
+    (t.stockqty * coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid), 0))::numeric,
+    (t.stockqty * coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)),
+    0))::numeric,
+    ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
+    pv.productvarietyid OFFSET 0 LIMIT 1))::varchar,
+    ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
+    pv.productvarietyid OFFSET 1 LIMIT 1))::varchar,
+    ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
+    pv.productvarietyid OFFSET 2 LIMIT 1))::varchar,
+    ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
+    pv.productvarietyid OFFSET 3 LIMIT 1))::varchar,
+    ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
+    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (pr1708.vintage)::int,
+    ((SELECT productvolume FROM product WHERE productid = t.productid))::numeric
   FROM currentstock t
   LEFT JOIN product pr1708 ON pr1708.productid = t.productid
   LEFT JOIN colour co1719 ON co1719.colourid = pr1708.colourid
@@ -2891,11 +3188,15 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producer pr1720 ON pr1720.producerid = pr1708.producerid
   LEFT JOIN producttype pr1723 ON pr1723.producttypeid = pr1708.producttypeid
   LEFT JOIN stocktype st1710 ON st1710.stocktypeid = t.stocktypeid
-  WHERE (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1708.isbiodynamic, false))
+  WHERE t.stockqty > 0
+    AND t.clientid IS NULL
+    AND (NOT coalesce(p_hasnosellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL, false))
+    AND (NOT coalesce(p_hassellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1708.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1708.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1708.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1708.issparkling, false))
-    AND (p_locationid IS NULL OR st1709.locationid = p_locationid)
+    AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
     AND (p_producerid IS NULL OR pr1708.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR pr1708.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
@@ -2904,5 +3205,5 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
     AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1708.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1708.isvegetarian, false))
-  ORDER BY 1
+  ORDER BY t.productid
 $$;
