@@ -1098,7 +1098,7 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "DIRECTDEBITSCHEDULETYPENAME" varchar, "FILTERDIRECTDEBITSCHEDULETYPEID" int, "ISACTIVE" boolean,
   "ISNOTANONYMOUS" boolean, "ISNOTWOOCOMMERCE" boolean, "ISNOTWWAGENCY" boolean, "ISSENTSTATEMENTS" boolean,
   "ISWOOCOMMERCE" boolean, "ISWOOCOMMERCEGUEST" boolean, "ISWWAGENCY" boolean, "KEYCONTACTEMAIL" varchar,
-  "KEYCONTACTFIRSTNAME" varchar, "KEYCONTACTLASTNAME" varchar, "MAINDELIVERYPOSTCODE" int,
+  "KEYCONTACTFIRSTNAME" varchar, "KEYCONTACTLASTNAME" varchar, "MAINDELIVERYPOSTCODE" varchar,
   "MAINDELIVERYTOWN" varchar, "SHORTNOTES" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (db919.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
@@ -1111,7 +1111,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
-    ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::int,
+    ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
     ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
     (left(t.notes, 100))::varchar
   FROM client t
@@ -1119,7 +1119,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN clienttype cl921 ON cl921.clienttypeid = t.clienttypeid
   LEFT JOIN deliverymethod de923 ON de923.deliverymethodid = t.defaultdeliverymethodid
   LEFT JOIN directdebitscheduletype di925 ON di925.directdebitscheduletypeid = t.directdebitscheduletypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db919.displayname)::varchar, (t.clientname)::varchar, (cl921.clienttypename)::varchar, (de923.deliverymethodname)::varchar, (di925.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db919.displayname)::varchar, (t.clientname)::varchar, (cl921.clienttypename)::varchar, (de923.deliverymethodname)::varchar, (di925.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
