@@ -152,7 +152,7 @@ END $$;
 CREATE FUNCTION usp_deleteproductselectionitem(p_parentproductid int DEFAULT NULL, p_productid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  DELETE FROM productselectionitem WHERE parentproductid = p_parentproductid;
+  DELETE FROM productselectionitem WHERE parentproductid = p_parentproductid AND productid = p_productid;
 END $$;
 
 CREATE FUNCTION usp_deleteproductsubcategory(p_productsubcategoryid int DEFAULT NULL)
@@ -182,73 +182,7 @@ END $$;
 CREATE FUNCTION usp_deleteproducttagitem(p_productid int DEFAULT NULL, p_producttagid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by bonded pick list item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by bonded stock sale summary records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by broking bonded stock records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM brokingclientprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by broking client price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by client price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientpricegroupprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by client price group price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM currentstock WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by currentstock records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM dbuserproduct WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by dbuser product records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM movement WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by movement records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM picklistitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by pick list item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM product WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by product records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productlocation WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by product location records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by product price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productselectionitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by product selection item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productvariety WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by product variety records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM purchaseordercreditline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by purchase order credit line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by purchase order line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM salesordercreditline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by sales order credit line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM salesorderline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by sales order line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by stocktake item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM stocktarget WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by stock target records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM supplierprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product tag item is used by supplier price records and cannot be deleted';
-  END IF;
-  DELETE FROM producttagitem WHERE productid = p_productid;
+  DELETE FROM producttagitem WHERE productid = p_productid AND producttagid = p_producttagid;
 END $$;
 
 CREATE FUNCTION usp_deleteproducttype(p_producttypeid int DEFAULT NULL)
@@ -287,73 +221,7 @@ END $$;
 CREATE FUNCTION usp_deleteproductvariety(p_productid int DEFAULT NULL, p_varietyid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM bondedpicklistitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by bonded pick list item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM bondedstocksalesummary WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by bonded stock sale summary records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM brokingbondedstock WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by broking bonded stock records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM brokingclientprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by broking client price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by client price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM clientpricegroupprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by client price group price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM currentstock WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by currentstock records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM dbuserproduct WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by dbuser product records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM movement WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by movement records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM picklistitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by pick list item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM product WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by product records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productlocation WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by product location records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by product price records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM productselectionitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by product selection item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM producttagitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by product tag item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM purchaseordercreditline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by purchase order credit line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM purchaseorderline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by purchase order line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM salesordercreditline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by sales order credit line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM salesorderline WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by sales order line records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by stocktake item records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM stocktarget WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by stock target records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM supplierprice WHERE productid = p_productid) THEN
-    RAISE EXCEPTION '*This product variety is used by supplier price records and cannot be deleted';
-  END IF;
-  DELETE FROM productvariety WHERE productid = p_productid;
+  DELETE FROM productvariety WHERE productid = p_productid AND varietyid = p_varietyid;
 END $$;
 
 CREATE FUNCTION usp_deletepurchaseordercreditline(p_purchaseordercreditlineid int DEFAULT NULL)
@@ -1813,30 +1681,24 @@ END $$;
 CREATE FUNCTION usp_saveproductpriceimport(p_isvalid boolean DEFAULT NULL, p_errormessage varchar DEFAULT NULL, p_rowno int DEFAULT NULL, p_itemprice numeric DEFAULT NULL, INOUT p_productpriceid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_productpriceid, 0) = 0 THEN
-    INSERT INTO productpriceimport (isvalid, errormessage, rowno, itemprice)
-    VALUES (p_isvalid, p_errormessage, p_rowno, p_itemprice) RETURNING productpriceimportid INTO p_productpriceid;
-  ELSE
-    UPDATE productpriceimport SET isvalid = p_isvalid, errormessage = p_errormessage, rowno = p_rowno, itemprice = p_itemprice
-    WHERE productpriceimportid = p_productpriceid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product price import no longer exists';
-    END IF;
+  IF p_productpriceid IS NULL THEN
+    RAISE EXCEPTION '*Please select the product price';
+  END IF;
+  UPDATE productpriceimport SET isvalid = p_isvalid, errormessage = p_errormessage, rowno = p_rowno, itemprice = p_itemprice WHERE productpriceid = p_productpriceid;
+  IF NOT FOUND THEN
+    INSERT INTO productpriceimport (isvalid, errormessage, rowno, itemprice, productpriceid) VALUES (p_isvalid, p_errormessage, p_rowno, p_itemprice, p_productpriceid);
   END IF;
 END $$;
 
 CREATE FUNCTION usp_saveproductselectionitem(p_parentproductid int DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_quantity int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_productid, 0) = 0 THEN
-    INSERT INTO productselectionitem (parentproductid, quantity)
-    VALUES (p_parentproductid, p_quantity) RETURNING productselectionitemid INTO p_productid;
-  ELSE
-    UPDATE productselectionitem SET parentproductid = p_parentproductid, quantity = p_quantity
-    WHERE productselectionitemid = p_productid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product selection item no longer exists';
-    END IF;
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Please select the product';
+  END IF;
+  UPDATE productselectionitem SET quantity = p_quantity WHERE parentproductid = p_parentproductid AND productid = p_productid;
+  IF NOT FOUND THEN
+    INSERT INTO productselectionitem (parentproductid, productid, quantity) VALUES (p_parentproductid, p_productid, p_quantity);
   END IF;
 END $$;
 
@@ -1873,15 +1735,12 @@ END $$;
 CREATE FUNCTION usp_saveproducttagitem(p_productid int DEFAULT NULL, INOUT p_producttagid int DEFAULT NULL, p_sortorder int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_producttagid, 0) = 0 THEN
-    INSERT INTO producttagitem (productid, sortorder)
-    VALUES (p_productid, p_sortorder) RETURNING producttagitemid INTO p_producttagid;
-  ELSE
-    UPDATE producttagitem SET productid = p_productid, sortorder = p_sortorder
-    WHERE producttagitemid = p_producttagid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product tag item no longer exists';
-    END IF;
+  IF p_producttagid IS NULL THEN
+    RAISE EXCEPTION '*Please select the product tag';
+  END IF;
+  UPDATE producttagitem SET sortorder = p_sortorder WHERE productid = p_productid AND producttagid = p_producttagid;
+  IF NOT FOUND THEN
+    INSERT INTO producttagitem (productid, producttagid, sortorder) VALUES (p_productid, p_producttagid, p_sortorder);
   END IF;
 END $$;
 
@@ -1903,15 +1762,12 @@ END $$;
 CREATE FUNCTION usp_saveproductvariety(INOUT p_productid int DEFAULT NULL, p_sortorder int DEFAULT NULL, p_varietyid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_productid, 0) = 0 THEN
-    INSERT INTO productvariety (sortorder, varietyid)
-    VALUES (p_sortorder, p_varietyid) RETURNING productvarietyid INTO p_productid;
-  ELSE
-    UPDATE productvariety SET sortorder = p_sortorder, varietyid = p_varietyid
-    WHERE productvarietyid = p_productid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product variety no longer exists';
-    END IF;
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Please select the product';
+  END IF;
+  UPDATE productvariety SET sortorder = p_sortorder WHERE productid = p_productid AND varietyid = p_varietyid;
+  IF NOT FOUND THEN
+    INSERT INTO productvariety (productid, sortorder, varietyid) VALUES (p_productid, p_sortorder, p_varietyid);
   END IF;
 END $$;
 

@@ -125,19 +125,13 @@ END $$;
 CREATE FUNCTION usp_deletesupplierinvoice(p_invoiceid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid) THEN
-    RAISE EXCEPTION '*This supplier invoice is used by supplier invoice reconciliation records and cannot be deleted';
-  END IF;
   DELETE FROM supplierinvoice WHERE invoiceid = p_invoiceid;
 END $$;
 
 CREATE FUNCTION usp_deletesupplierinvoicereconciliation(p_invoiceid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM supplierinvoice WHERE invoiceid = p_invoiceid) THEN
-    RAISE EXCEPTION '*This supplier invoice reconciliation is used by supplier invoice records and cannot be deleted';
-  END IF;
-  DELETE FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid;
+  DELETE FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
 END $$;
 
 CREATE FUNCTION usp_deletesupplierprice(p_supplierpriceid int DEFAULT NULL)
@@ -1996,33 +1990,15 @@ BEGIN
   END IF;
 END $$;
 
-CREATE FUNCTION usp_savesupplierinvoice(p_currencyid int DEFAULT NULL, p_invoicedate timestamp DEFAULT NULL, INOUT p_invoiceid int DEFAULT NULL, p_invoiceno varchar DEFAULT NULL, p_notes varchar DEFAULT NULL, p_supplierid int DEFAULT NULL, p_totalexcvat numeric DEFAULT NULL, p_totalincvat numeric DEFAULT NULL, p_totalvat numeric DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_invoiceid, 0) = 0 THEN
-    INSERT INTO supplierinvoice (currencyid, invoicedate, invoiceno, notes, supplierid, totalexcvat, totalincvat, totalvat)
-    VALUES (p_currencyid, p_invoicedate::date, p_invoiceno, p_notes, p_supplierid, p_totalexcvat, p_totalincvat, p_totalvat) RETURNING supplierinvoiceid INTO p_invoiceid;
-  ELSE
-    UPDATE supplierinvoice SET currencyid = p_currencyid, invoicedate = p_invoicedate::date, invoiceno = p_invoiceno, notes = p_notes, supplierid = p_supplierid, totalexcvat = p_totalexcvat, totalincvat = p_totalincvat, totalvat = p_totalvat
-    WHERE supplierinvoiceid = p_invoiceid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The supplier invoice no longer exists';
-    END IF;
-  END IF;
-END $$;
-
 CREATE FUNCTION usp_savesupplierinvoicereconciliation(p_invoiceid int DEFAULT NULL, INOUT p_purchaseorderid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_purchaseorderid, 0) = 0 THEN
-    INSERT INTO supplierinvoicereconciliation (invoiceid)
-    VALUES (p_invoiceid) RETURNING supplierinvoicereconciliationid INTO p_purchaseorderid;
-  ELSE
-    UPDATE supplierinvoicereconciliation SET invoiceid = p_invoiceid
-    WHERE supplierinvoicereconciliationid = p_purchaseorderid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The supplier invoice reconciliation no longer exists';
-    END IF;
+  IF p_purchaseorderid IS NULL THEN
+    RAISE EXCEPTION '*Please select the purchase order';
+  END IF;
+  PERFORM 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
+  IF NOT FOUND THEN
+    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid) VALUES (p_invoiceid, p_purchaseorderid);
   END IF;
 END $$;
 
@@ -2059,15 +2035,12 @@ END $$;
 CREATE FUNCTION usp_savesupplierpriceimport(p_batchprice numeric DEFAULT NULL, p_isvalid boolean DEFAULT NULL, INOUT p_supplierpriceid int DEFAULT NULL, p_errormessage varchar DEFAULT NULL, p_rowno int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_supplierpriceid, 0) = 0 THEN
-    INSERT INTO supplierpriceimport (batchprice, isvalid, errormessage, rowno)
-    VALUES (p_batchprice, p_isvalid, p_errormessage, p_rowno) RETURNING supplierpriceimportid INTO p_supplierpriceid;
-  ELSE
-    UPDATE supplierpriceimport SET batchprice = p_batchprice, isvalid = p_isvalid, errormessage = p_errormessage, rowno = p_rowno
-    WHERE supplierpriceimportid = p_supplierpriceid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The supplier price import no longer exists';
-    END IF;
+  IF p_supplierpriceid IS NULL THEN
+    RAISE EXCEPTION '*Please select the supplier price';
+  END IF;
+  UPDATE supplierpriceimport SET batchprice = p_batchprice, isvalid = p_isvalid, errormessage = p_errormessage, rowno = p_rowno WHERE supplierpriceid = p_supplierpriceid;
+  IF NOT FOUND THEN
+    INSERT INTO supplierpriceimport (batchprice, isvalid, supplierpriceid, errormessage, rowno) VALUES (p_batchprice, p_isvalid, p_supplierpriceid, p_errormessage, p_rowno);
   END IF;
 END $$;
 

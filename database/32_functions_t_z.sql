@@ -164,141 +164,6 @@ LANGUAGE sql STABLE AS $$
   WHERE false
 $$;
 
-CREATE FUNCTION usp_getwoocommerceexport_category(p_levelno int DEFAULT NULL)
-RETURNS TABLE ("CATEGORYID" int, "CATEGORYNAME" varchar, "ISADD" boolean, "ISUPDATE" boolean, "LEVELNO" int, "PARENTWOOCOMMERCECATEGORYID" int, "PREVCATEGORYNAME" varchar, "PREVPARENTWOOCOMMERCECATEGORYID" int, "WOOCOMMERCECATEGORYID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT m.categoryid::int,
-    m.categoryname::varchar,
-    false::boolean,
-    false::boolean,
-    m.levelno::int,
-    NULL::int,
-    m.prevcategoryname::varchar,
-    m.prevparentwoocommercecategoryid::int,
-    m.woocommercecategoryid::int
-  FROM woocommerceexport_category m
-  WHERE (p_levelno IS NULL OR m.levelno = p_levelno)
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getwoocommerceexport_product()
-RETURNS TABLE ("DESCRIPTION" varchar, "EXPORTPRODUCTID" int, "ISADD" boolean, "ISBONDED" boolean, "ISREMOVE" boolean, "ISUPDATE" boolean, "NAME" varchar, "PREVNAME" varchar, "PRODUCTID" int, "REGULARPRICE" numeric, "SHORTDESCRIPTION" varchar, "SKU" varchar, "STATUS" varchar, "STOCKQUANTITY" int, "TAXSTATUS" varchar, "WOOCOMMERCEPRODUCTID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT m.description::varchar,
-    m.exportproductid::int,
-    coalesce(m.isadd, false)::boolean,
-    coalesce(m.isbonded, false)::boolean,
-    coalesce(m.isremove, false)::boolean,
-    coalesce(m.isupdate, false)::boolean,
-    m.name::varchar,
-    m.prevname::varchar,
-    m.productid::int,
-    m.regularprice::numeric,
-    m.shortdescription::varchar,
-    m.sku::varchar,
-    m.status::varchar,
-    m.stockquantity::int,
-    m.taxstatus::varchar,
-    m.woocommerceproductid::int
-  FROM woocommerceexport_product m
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getwoocommerceexport_productattribute(p_exportproductid int DEFAULT NULL)
-RETURNS TABLE ("ATTRIBUTENAME" varchar, "ATTRIBUTEVALUE" varchar, "EXPORTPRODUCTID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::varchar, NULL::int
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getwoocommerceexport_productbysku(p_sku varchar DEFAULT NULL)
-RETURNS TABLE ("CASESIZE" int, "ISBONDED" boolean, "ISDUTYPAID" boolean, "PRODUCTID" int, "SKU" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, false::boolean, false::boolean, NULL::int, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getwoocommerceexport_productcategory(p_exportproductid int DEFAULT NULL)
-RETURNS TABLE ("EXPORTPRODUCTID" int, "WOOCOMMERCECATEGORYID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, NULL::int
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getwoocommerceexport_producttag(p_exportproductid int DEFAULT NULL)
-RETURNS TABLE ("EXPORTPRODUCTID" int, "WOOCOMMERCETAGID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
-    m.woocommercetagid::int
-  FROM woocommerceexport_producttag m
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getwoocommerceexport_tag()
-RETURNS TABLE ("ISADD" boolean, "ISUPDATE" boolean, "PREVTAGNAME" varchar, "TAGID" int, "TAGNAME" varchar, "WOOCOMMERCETAGID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT false::boolean,
-    false::boolean,
-    NULL::varchar,
-    NULL::int,
-    NULL::varchar,
-    NULL::int
-  FROM woocommerceexport_tag m
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getwoocommerceimport_log(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_iscurrenterror boolean DEFAULT NULL, p_salesorderwoocommerceno int DEFAULT NULL)
-RETURNS TABLE ("CANADDSALESORDER" boolean, "CANRETRY" boolean, "CLIENTID" int, "CLIENTNAME" varchar, "DISPATCHLOCATIONID" int, "ERRORMESSAGE" varchar, "HASCLIENT" boolean, "HASERROR" boolean, "HASSALESORDER" boolean, "IMPORTDATETIME" timestamp, "ISCLIENTRECEIPTSUCCESS" boolean, "ISCLIENTSUCCESS" boolean, "ISCURRENTERROR" boolean, "ISINVOICECONTACTSUCCESS" boolean, "ISRETRY" boolean, "ISSALESORDERSUCCESS" boolean, "LOGID" int, "ORDERSTATUSNAME" varchar, "SALELOCATIONID" int, "SALESORDERID" int, "SALESORDERLINETEXT" varchar, "SALESORDERNO" int, "SALESORDERWOOCOMMERCEID" int, "SALESORDERWOOCOMMERCENO" int, "STOCKTYPENAME" varchar, "TRAFFICLIGHTID" int, "WOOCOMMERCECREATEDDATETIME" timestamp)
-LANGUAGE sql STABLE AS $$
-  SELECT false::boolean,
-    false::boolean,
-    m.clientid::int,
-    m_clientid.clientname::varchar,
-    NULL::int,
-    m.errormessage::varchar,
-    false::boolean,
-    false::boolean,
-    false::boolean,
-    NULL::timestamp,
-    coalesce(m.isclientreceiptsuccess, false)::boolean,
-    coalesce(m.isclientsuccess, false)::boolean,
-    false::boolean,
-    coalesce(m.isinvoicecontactsuccess, false)::boolean,
-    coalesce(m.isretry, false)::boolean,
-    coalesce(m.issalesordersuccess, false)::boolean,
-    NULL::int,
-    NULL::varchar,
-    NULL::int,
-    NULL::int,
-    NULL::varchar,
-    NULL::int,
-    m.salesorderwoocommerceid::int,
-    m.salesorderwoocommerceno::int,
-    NULL::varchar,
-    NULL::int,
-    m.woocommercecreateddatetime::timestamp
-  FROM woocommerceimport_log m
-  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  WHERE (p_datefrom IS NULL OR m.addeddatetime >= p_datefrom::date)
-    AND (p_dateto IS NULL OR m.addeddatetime < p_dateto::date + 1)
-    AND (p_salesorderwoocommerceno IS NULL OR m.salesorderwoocommerceno = p_salesorderwoocommerceno)
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getwoocommerceimport_loglist()
-RETURNS TABLE ("SALESORDERWOOCOMMERCEID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getwoocommerceimport_logretrylist(p_salesorderwoocommerceid int DEFAULT NULL)
-RETURNS TABLE ("CLIENTID" int, "INVOICECONTACTID" int, "ISCLIENTRECEIPTSUCCESS" boolean, "ISCLIENTSUCCESS" boolean, "ISINVOICECONTACTSUCCESS" boolean, "ISSALESORDERLINESUCCESS" boolean, "ISSALESORDERSUCCESS" boolean, "SALESORDERID" int, "SALESORDERWOOCOMMERCEID" int, "WOOCOMMERCELINEITEMCOUNT" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, NULL::int, false::boolean, false::boolean, false::boolean, false::boolean, false::boolean, NULL::int, NULL::int, NULL::int
-  WHERE false
-$$;
-
 CREATE FUNCTION usp_savetillreconciliation(p_cardsactualbalance numeric DEFAULT NULL, p_cashactualbalance numeric DEFAULT NULL, p_cashbanked numeric DEFAULT NULL, p_cashfromsafe numeric DEFAULT NULL, p_cashspent numeric DEFAULT NULL, p_cashtosafe numeric DEFAULT NULL, p_chequesactualbalance numeric DEFAULT NULL, p_chequesbanked numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_tillreconciliationid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
@@ -377,44 +242,35 @@ END $$;
 CREATE FUNCTION usp_savewoocommerceimport_category(p_categoryname varchar DEFAULT NULL, p_parentwoocommercecategoryid int DEFAULT NULL, INOUT p_woocommercecategoryid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_woocommercecategoryid, 0) = 0 THEN
-    INSERT INTO woocommerceimport_category (categoryname, parentwoocommercecategoryid)
-    VALUES (p_categoryname, p_parentwoocommercecategoryid) RETURNING woocommerceimport_categoryid INTO p_woocommercecategoryid;
-  ELSE
-    UPDATE woocommerceimport_category SET categoryname = p_categoryname, parentwoocommercecategoryid = p_parentwoocommercecategoryid
-    WHERE woocommerceimport_categoryid = p_woocommercecategoryid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The woo commerce import no longer exists';
-    END IF;
+  IF p_woocommercecategoryid IS NULL THEN
+    RAISE EXCEPTION '*Please select the woo commerce category';
+  END IF;
+  UPDATE woocommerceimport_category SET categoryname = p_categoryname, parentwoocommercecategoryid = p_parentwoocommercecategoryid WHERE woocommercecategoryid = p_woocommercecategoryid;
+  IF NOT FOUND THEN
+    INSERT INTO woocommerceimport_category (categoryname, parentwoocommercecategoryid, woocommercecategoryid) VALUES (p_categoryname, p_parentwoocommercecategoryid, p_woocommercecategoryid);
   END IF;
 END $$;
 
 CREATE FUNCTION usp_savewoocommerceimport_product(p_name varchar DEFAULT NULL, p_producttext varchar DEFAULT NULL, p_sku varchar DEFAULT NULL, p_status varchar DEFAULT NULL, p_type varchar DEFAULT NULL, INOUT p_woocommerceproductid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_woocommerceproductid, 0) = 0 THEN
-    INSERT INTO woocommerceimport_product (name, producttext, sku, status, type)
-    VALUES (p_name, p_producttext, p_sku, p_status, p_type) RETURNING woocommerceimport_productid INTO p_woocommerceproductid;
-  ELSE
-    UPDATE woocommerceimport_product SET name = p_name, producttext = p_producttext, sku = p_sku, status = p_status, type = p_type
-    WHERE woocommerceimport_productid = p_woocommerceproductid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The woo commerce import no longer exists';
-    END IF;
+  IF p_woocommerceproductid IS NULL THEN
+    RAISE EXCEPTION '*Please select the woo commerce product';
+  END IF;
+  UPDATE woocommerceimport_product SET name = p_name, producttext = p_producttext, sku = p_sku, status = p_status, type = p_type WHERE woocommerceproductid = p_woocommerceproductid;
+  IF NOT FOUND THEN
+    INSERT INTO woocommerceimport_product (name, producttext, sku, status, type, woocommerceproductid) VALUES (p_name, p_producttext, p_sku, p_status, p_type, p_woocommerceproductid);
   END IF;
 END $$;
 
 CREATE FUNCTION usp_savewoocommerceimport_tag(p_tagname varchar DEFAULT NULL, INOUT p_woocommercetagid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_woocommercetagid, 0) = 0 THEN
-    INSERT INTO woocommerceimport_tag (tagname)
-    VALUES (p_tagname) RETURNING woocommerceimport_tagid INTO p_woocommercetagid;
-  ELSE
-    UPDATE woocommerceimport_tag SET tagname = p_tagname
-    WHERE woocommerceimport_tagid = p_woocommercetagid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The woo commerce import no longer exists';
-    END IF;
+  IF p_woocommercetagid IS NULL THEN
+    RAISE EXCEPTION '*Please select the woo commerce tag';
+  END IF;
+  UPDATE woocommerceimport_tag SET tagname = p_tagname WHERE woocommercetagid = p_woocommercetagid;
+  IF NOT FOUND THEN
+    INSERT INTO woocommerceimport_tag (tagname, woocommercetagid) VALUES (p_tagname, p_woocommercetagid);
   END IF;
 END $$;

@@ -780,3 +780,31 @@ BEGIN
     WHERE stocktakeitemid = p_stocktakeitemid;
   END IF;
 END $$;
+
+-- A supplier invoice is known by its InvoiceID (the row's own key).
+CREATE FUNCTION usp_savesupplierinvoice(p_currencyid int DEFAULT NULL, p_invoicedate timestamp DEFAULT NULL,
+  INOUT p_invoiceid int DEFAULT NULL, p_invoiceno varchar DEFAULT NULL, p_notes varchar DEFAULT NULL,
+  p_supplierid int DEFAULT NULL, p_totalexcvat numeric DEFAULT NULL, p_totalincvat numeric DEFAULT NULL,
+  p_totalvat numeric DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF p_supplierid IS NULL THEN
+    RAISE EXCEPTION '*Please select a supplier';
+  ELSIF EXISTS (SELECT 1 FROM supplierinvoice WHERE supplierid = p_supplierid AND invoiceno = p_invoiceno
+                AND invoiceid IS DISTINCT FROM p_invoiceid) THEN
+    RAISE EXCEPTION '*The supplier already has an invoice %', p_invoiceno;
+  END IF;
+  IF coalesce(p_invoiceid, 0) = 0 THEN
+    INSERT INTO supplierinvoice (currencyid, invoicedate, invoiceno, notes, supplierid, totalexcvat, totalincvat, totalvat)
+    VALUES (p_currencyid, p_invoicedate::date, p_invoiceno, p_notes, p_supplierid, p_totalexcvat, p_totalincvat, p_totalvat)
+    RETURNING supplierinvoiceid INTO p_invoiceid;
+    UPDATE supplierinvoice SET invoiceid = p_invoiceid WHERE supplierinvoiceid = p_invoiceid;
+  ELSE
+    UPDATE supplierinvoice SET currencyid = p_currencyid, invoicedate = p_invoicedate::date, invoiceno = p_invoiceno,
+      notes = p_notes, supplierid = p_supplierid, totalexcvat = p_totalexcvat, totalincvat = p_totalincvat, totalvat = p_totalvat
+    WHERE invoiceid = p_invoiceid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The supplier invoice no longer exists';
+    END IF;
+  END IF;
+END $$;
