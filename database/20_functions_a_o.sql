@@ -413,23 +413,50 @@ BEGIN
   RAISE NOTICE '% bonded sale line(s) summarised', n;
 END $$;
 
--- Recalculates the stock a client holds from one broking bonded sale line.
+-- Recalculates the stock a client holds from one broking bonded sale line (every such line when none is
+-- given).
 CREATE FUNCTION usp_processbrokingbondedstock_calcstockqty(p_salesorderlineid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
-DECLARE v_qty numeric;
+DECLARE r record; v_qty numeric; n int := 0;
 BEGIN
-  SELECT coalesce(sum(itemqty), 0) INTO v_qty FROM movement WHERE salesorderlineid = p_salesorderlineid AND clientid IS NOT NULL
-    AND stocktypeid IN (2, 5);
-  UPDATE bondedstocksalesummary SET stockqty = v_qty, hasstock = v_qty > 0 WHERE salesorderlineid = p_salesorderlineid;
-  IF NOT FOUND THEN
-    INSERT INTO bondedstocksalesummary (salesorderlineid, locationid, productid, clientid, rotationno, batchsize, itemqty, stockqty, hasstock)
-    SELECT l.salesorderlineid, coalesce(l.dispatchlocationid, s.dispatchlocationid), l.productid, s.clientid,
-      coalesce(l.dispatchrotationno, l.deliveryrotationno), l.batchsize, l.itemqty, v_qty, v_qty > 0
-    FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.salesorderlineid = p_salesorderlineid;
-  END IF;
-  UPDATE brokingbondedstock SET itemqty = v_qty WHERE salesorderlineid = p_salesorderlineid;
-  RAISE NOTICE 'Stock of sale line %: %', p_salesorderlineid, v_qty::numeric(19,2);
+  FOR r IN SELECT l.salesorderlineid FROM salesorderline l
+           WHERE l.salesorderlineid = p_salesorderlineid
+              OR (p_salesorderlineid IS NULL AND (l.salesorderlineid IN (SELECT salesorderlineid FROM brokingbondedstock)
+                  OR l.salesorderlineid IN (SELECT salesorderlineid FROM bondedstocksalesummary))) LOOP
+    SELECT coalesce(sum(itemqty), 0) INTO v_qty FROM movement WHERE salesorderlineid = r.salesorderlineid AND clientid IS NOT NULL
+      AND stocktypeid IN (2, 5);
+    UPDATE bondedstocksalesummary SET stockqty = v_qty, hasstock = v_qty > 0 WHERE salesorderlineid = r.salesorderlineid;
+    IF NOT FOUND THEN
+      INSERT INTO bondedstocksalesummary (salesorderlineid, locationid, productid, clientid, rotationno, batchsize, itemqty, stockqty, hasstock)
+      SELECT l.salesorderlineid, coalesce(l.dispatchlocationid, s.dispatchlocationid), l.productid, s.clientid,
+        coalesce(l.dispatchrotationno, l.deliveryrotationno), l.batchsize, l.itemqty, v_qty, v_qty > 0
+      FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.salesorderlineid = r.salesorderlineid;
+    END IF;
+    n := n + 1;
+  END LOOP;
+  RAISE NOTICE 'Stock recalculated for % sale line(s)', n;
 END $$;
+
+-- Bonded stock of purchase order lines as it lies now: one row per line, location and rotation number,
+-- with our stock and the clients' stock (the transfer screen sets a new location or rotation number).
+CREATE FUNCTION usp_getbondedstocksummary(p_purchaseorderid int DEFAULT NULL, p_productid int DEFAULT NULL)
+RETURNS TABLE ("CURRENTCLIENTSTOCKQTY" numeric, "CURRENTSTOCKQTY" numeric, "CURRENTTOTALSTOCKQTY" numeric, "ID" int,
+  "LOCATIONID" int, "LOCATIONNAME" varchar, "NEWLOCATIONID" int, "NEWROTATIONNO" varchar,
+  "ORIGINALPURCHASEQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int,
+  "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" int, "ROTATIONNO" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT sum(m.itemqty) FILTER (WHERE m.stocktypeid = 5), coalesce(sum(m.itemqty) FILTER (WHERE m.stocktypeid = 3), 0),
+    sum(m.itemqty), (row_number() OVER (ORDER BY m.purchaseorderlineid, m.locationid, m.rotationno))::int, m.locationid,
+    l.locationname, NULL::int, NULL::varchar, pl.itemqty, fn_productfullname(m.productid), m.productid, pl.purchaseorderid,
+    m.purchaseorderlineid, m.purchaseorderlineid, m.rotationno
+  FROM movement m JOIN purchaseorderline pl ON pl.purchaseorderlineid = m.purchaseorderlineid
+  LEFT JOIN location l ON l.locationid = m.locationid
+  WHERE m.stocktypeid IN (3, 5) AND (p_purchaseorderid IS NULL OR pl.purchaseorderid = p_purchaseorderid)
+    AND (p_productid IS NULL OR m.productid = p_productid)
+  GROUP BY m.purchaseorderlineid, m.locationid, l.locationname, m.rotationno, m.productid, pl.itemqty, pl.purchaseorderid
+  HAVING sum(m.itemqty) <> 0
+  ORDER BY m.purchaseorderlineid, l.locationname, m.rotationno
+$$;
 
 -- Fills each region's continent, country, region and subregion from its chain of parents.
 CREATE FUNCTION usp_processchildregion_refresh()
@@ -739,6 +766,9 @@ END $$;
 CREATE FUNCTION usp_processdbuserproduct_add(p_productid int DEFAULT NULL, p_isuserproduct boolean DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Product is required';
+  END IF;
   IF coalesce(p_isuserproduct, true) THEN
     INSERT INTO dbuserproduct (dbuserid, productid) VALUES (fn_currentdbuserid(), p_productid) ON CONFLICT DO NOTHING;
   ELSE
@@ -992,11 +1022,11 @@ BEGIN
       END IF;
       PERFORM fn_movement_add(22, l.productid, v_sl, l.st, -v_qty, CASE WHEN l.st IN (2, 5) THEN l.sellingclientid END,
         l.dispatchrotationno, p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
-        p_allownegative => NOT coalesce(p_issaleprocess, false));
+        p_purchaseorderlineid => l.relatedpurchaseorderlineid, p_allownegative => NOT coalesce(p_issaleprocess, false));
       IF l.st IN (3, 5) THEN
         -- bonded stock sold in bond stays in bond as the buying client's stock
         PERFORM fn_movement_add(25, l.productid, v_sl, 5, v_qty, l.soclientid, l.dispatchrotationno, p_notes,
-          p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid);
+          p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid, p_purchaseorderlineid => l.relatedpurchaseorderlineid);
       END IF;
     END IF;
     UPDATE salesorderline SET dispatchedqty = coalesce(dispatchedqty, 0) + v_qty WHERE salesorderlineid = l.salesorderlineid;

@@ -728,32 +728,6 @@ LANGUAGE sql STABLE AS $$
   ORDER BY t.salesorderlineid DESC
 $$;
 
-CREATE FUNCTION usp_getbondedstocksummary(p_purchaseorderid int DEFAULT NULL, p_productid int DEFAULT NULL)
-RETURNS TABLE ("CURRENTCLIENTSTOCKQTY" numeric, "CURRENTSTOCKQTY" numeric, "CURRENTTOTALSTOCKQTY" numeric, "ID" int,
-  "LOCATIONID" int, "LOCATIONNAME" varchar, "NEWLOCATIONID" int, "NEWROTATIONNO" varchar,
-  "ORIGINALPURCHASEQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int,
-  "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" int, "ROTATIONNO" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 5))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid IN (3,
-    5)))::numeric, (t.purchaseorderlineid)::int, (coalesce(t.deliverylocationid,
-    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
-    ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid,
-    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
-    (NULL::int)::int, (NULL::varchar)::varchar, (t.itemqty)::numeric,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.purchaseorderid)::int,
-    (t.purchaseorderlineid)::int, (t.purchaseorderlineid)::int, (t.deliveryrotationno)::varchar
-  FROM purchaseorderline t
-  WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
-    AND (p_purchaseorderid IS NULL OR t.purchaseorderid = p_purchaseorderid)
-    AND (p_productid IS NULL OR t.productid = p_productid)
-  ORDER BY 1
-$$;
-
 -- Deletes the Broking Bonded Stock; refused while other records use it.
 CREATE FUNCTION usp_deletebrokingbondedstock(p_brokingbondedstockid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
@@ -769,18 +743,18 @@ RETURNS TABLE ("BATCHSIZE" int, "BROKINGBONDEDSTOCKID" int, "CLIENTID" int, "CLI
   "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar,
   "TOTALBROKINGCLIENTVALUE" numeric, "TOTALSELLINGVALUE" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (cl822.clientname)::varchar,
+  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (cl782.clientname)::varchar,
     (t.commissionexcvat)::numeric, ((SELECT coalesce(sum(stockqty),
     0) FROM bondedstocksalesummary x WHERE x.salesorderlineid = t.salesorderlineid))::numeric,
-    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo823.locationname)::varchar,
+    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo783.locationname)::varchar,
     (t.notes)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.rotationno)::varchar, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
     ('Broking Bonded')::varchar, (coalesce(t.itemqty, 0) * (coalesce(t.itempriceexcvat,
     0) - coalesce(t.commissionexcvat, 0)))::numeric, (coalesce(t.itemqty, 0) * coalesce(t.itempriceexcvat,
     0))::numeric, (CASE WHEN coalesce(t.itemqty, 0) > 0 THEN 1 ELSE 12 END)::int
   FROM brokingbondedstock t
-  LEFT JOIN client cl822 ON cl822.clientid = t.clientid
-  LEFT JOIN location lo823 ON lo823.locationid = t.locationid
+  LEFT JOIN client cl782 ON cl782.clientid = t.clientid
+  LEFT JOIN location lo783 ON lo783.locationid = t.locationid
   WHERE (p_brokingbondedstockid IS NULL OR t.brokingbondedstockid = p_brokingbondedstockid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -833,29 +807,29 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * 1.2, 2))::numeric,
     (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat * 100,
     2) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric,
-    (pr859.isbiodynamic)::boolean, (pr859.isfinewine)::boolean, (pr859.isorganic)::boolean,
-    (pr859.issparkling)::boolean, (pr859.isvegan)::boolean, (pr859.isvegetarian)::boolean,
+    (pr819.isbiodynamic)::boolean, (pr819.isfinewine)::boolean, (pr819.isorganic)::boolean,
+    (pr819.issparkling)::boolean, (pr819.isvegan)::boolean, (pr819.isvegetarian)::boolean,
     (t.itempriceexcvat)::numeric, (t.producerid)::int, (t.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productsubcategoryid)::int,
     (t.producttypeid)::int,
     (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
-    2))::numeric, (t.sellingclientid)::int, (cl862.clientname)::varchar, (t.stocktypeid)::int
+    2))::numeric, (t.sellingclientid)::int, (cl822.clientname)::varchar, (t.stocktypeid)::int
   FROM brokingclientprice t
-  LEFT JOIN product pr859 ON pr859.productid = t.productid
-  LEFT JOIN client cl862 ON cl862.clientid = t.sellingclientid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (cl862.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr859.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr859.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr859.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr859.issparkling, false))
+  LEFT JOIN product pr819 ON pr819.productid = t.productid
+  LEFT JOIN client cl822 ON cl822.clientid = t.sellingclientid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (cl822.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr819.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr819.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr819.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr819.issparkling, false))
     AND (p_producerid IS NULL OR t.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
     AND (p_sellingclientid IS NULL OR t.sellingclientid = p_sellingclientid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr859.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr859.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr819.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr819.isvegetarian, false))
   ORDER BY 1
 $$;
 
@@ -888,37 +862,37 @@ RETURNS TABLE ("BATCHSIZE" int, "CLIENTID" int, "CLIENTNAME" varchar, "COMMISSIO
   "ROTATIONNO" varchar, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT defaultclientbatchsize FROM producttype y JOIN product p ON p.producttypeid = y.producttypeid WHERE p.productid = t.productid))::int,
-    (t.clientid)::int, (cl877.clientname)::varchar,
+    (t.clientid)::int, (cl837.clientname)::varchar,
     ((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
-    (pr878.regionid)::int,
+    (pr838.regionid)::int,
     ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
-    (st879.locationid)::int, (lo900.locationname)::varchar,
+    (st839.locationid)::int, (lo860.locationname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     ((SELECT max(m.salesorderlineid) FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::int,
     ((SELECT max(m.salesorderlineid)::varchar FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::varchar,
-    (t.stockqty)::numeric, (st880.stocktypename)::varchar,
+    (t.stockqty)::numeric, (st840.stocktypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
     (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0)))::numeric,
     (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
-    0))::numeric, (t.rotationno)::varchar, (pr878.vintage)::int
+    0))::numeric, (t.rotationno)::varchar, (pr838.vintage)::int
   FROM currentstock t
-  LEFT JOIN client cl877 ON cl877.clientid = t.clientid
-  LEFT JOIN product pr878 ON pr878.productid = t.productid
-  LEFT JOIN stocklocation st879 ON st879.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo900 ON lo900.locationid = st879.locationid
-  LEFT JOIN stocktype st880 ON st880.stocktypeid = t.stocktypeid
+  LEFT JOIN client cl837 ON cl837.clientid = t.clientid
+  LEFT JOIN product pr838 ON pr838.productid = t.productid
+  LEFT JOIN stocklocation st839 ON st839.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo860 ON lo860.locationid = st839.locationid
+  LEFT JOIN stocktype st840 ON st840.stocktypeid = t.stocktypeid
   WHERE t.stocktypeid IN (2, 5)
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_vintage IS NULL OR pr878.vintage = p_vintage)
-    AND (p_filterregionid IS NULL OR pr878.regionid = p_filterregionid)
+    AND (p_vintage IS NULL OR pr838.vintage = p_vintage)
+    AND (p_filterregionid IS NULL OR pr838.regionid = p_filterregionid)
   ORDER BY 1
 $$;
 
@@ -992,7 +966,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM address a WHERE a.clientid = t.clientid AND a.salesorderid IS NULL))::int,
     (fn_client_balance(t.clientid))::numeric, (t.clientid)::int, (t.clientname)::varchar,
     (t.clientpricegroupid)::int, (t.clientshortname)::varchar, (t.clienttypeid)::int,
-    (cl903.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
+    (cl863.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
     ((SELECT count(*) FROM contactlog c WHERE c.clientid = t.clientid))::int, (t.creditdays)::int,
     (t.creditdaysgrace)::int, (t.creditfromtypeid)::int, (t.creditlimit)::numeric,
     (t.creditlimitgrace)::numeric, (t.defaultdeliverymethodid)::int, (t.defaultmargin)::numeric,
@@ -1006,7 +980,7 @@ LANGUAGE sql STABLE AS $$
     (t.mainphone)::varchar, (t.notes)::varchar, (t.picklistanddispatchnotes)::varchar, (coalesce(t.sageref,
     'C' || lpad(t.clientid::text, 6, '0')))::varchar, (t.vatno)::varchar
   FROM client t
-  LEFT JOIN clienttype cl903 ON cl903.clienttypeid = t.clienttypeid
+  LEFT JOIN clienttype cl863 ON cl863.clienttypeid = t.clienttypeid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
   ORDER BY t.clientid
 $$;
@@ -1063,7 +1037,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DIRECTDEBITSCHEDULETYPEID"
   "ISWWAGENCY" boolean, "TRAFFICLIGHTID" int, "UNALLOCATEDSALESORDERAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar, (t.directdebitscheduletypeid)::int,
-    (di916.directdebitscheduletypename)::varchar, (fn_client_unallocatedreceiptamt(t.clientid) <> 0)::boolean,
+    (di876.directdebitscheduletypename)::varchar, (fn_client_unallocatedreceiptamt(t.clientid) <> 0)::boolean,
     ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
     0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0)::boolean,
@@ -1077,7 +1051,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
     0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)))::numeric
   FROM client t
-  LEFT JOIN directdebitscheduletype di916 ON di916.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN directdebitscheduletype di876 ON di876.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.directdebitscheduletypeid IS DISTINCT FROM 5
     AND t.clientid <> 1
     AND (p_directdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_directdebitscheduletypeid OR (p_directdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
@@ -1101,9 +1075,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "KEYCONTACTFIRSTNAME" varchar, "KEYCONTACTLASTNAME" varchar, "MAINDELIVERYPOSTCODE" varchar,
   "MAINDELIVERYTOWN" varchar, "SHORTNOTES" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db919.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
-    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl921.clienttypename)::varchar,
-    (de923.deliverymethodname)::varchar, (di925.directdebitscheduletypename)::varchar,
+  SELECT (t.accountmanageruid)::int, (db879.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
+    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl881.clienttypename)::varchar,
+    (de883.deliverymethodname)::varchar, (di885.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (t.isactive)::boolean, (t.clientid <> 1)::boolean,
     (t.woocommercecustomerid IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
     (t.issentstatements)::boolean, (t.woocommercecustomerid IS NOT NULL)::boolean,
@@ -1115,11 +1089,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
     (left(t.notes, 100))::varchar
   FROM client t
-  LEFT JOIN dbuser db919 ON db919.dbuserid = t.accountmanageruid
-  LEFT JOIN clienttype cl921 ON cl921.clienttypeid = t.clienttypeid
-  LEFT JOIN deliverymethod de923 ON de923.deliverymethodid = t.defaultdeliverymethodid
-  LEFT JOIN directdebitscheduletype di925 ON di925.directdebitscheduletypeid = t.directdebitscheduletypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db919.displayname)::varchar, (t.clientname)::varchar, (cl921.clienttypename)::varchar, (de923.deliverymethodname)::varchar, (di925.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN dbuser db879 ON db879.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype cl881 ON cl881.clienttypeid = t.clienttypeid
+  LEFT JOIN deliverymethod de883 ON de883.deliverymethodid = t.defaultdeliverymethodid
+  LEFT JOIN directdebitscheduletype di885 ON di885.directdebitscheduletypeid = t.directdebitscheduletypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db879.displayname)::varchar, (t.clientname)::varchar, (cl881.clienttypename)::varchar, (de883.deliverymethodname)::varchar, (di885.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
@@ -1142,24 +1116,24 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENT
   "KEYCONTACTEMAIL" varchar, "KEYCONTACTNAME" varchar, "MAINDELIVERYSHORTADDRESS" varchar,
   "PARENTCLIENTTYPEID" int, "SAGEREF" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl930.clienttypename)::varchar,
+  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl890.clienttypename)::varchar,
     (t.isactive)::boolean, (t.clientid <> 1)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
     (t.woocommercecustomerid IS NOT NULL)::boolean, (t.iswwagency)::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
     ''), nullif(town, ''), nullif(postcode,
     '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
-    (cl930.parentclienttypeid)::int, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar
+    (cl890.parentclienttypeid)::int, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar
   FROM client t
-  LEFT JOIN clienttype cl930 ON cl930.clienttypeid = t.clienttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl930.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN clienttype cl890 ON cl890.clienttypeid = t.clienttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl890.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (NOT coalesce(p_isnotanonymous, false) OR coalesce(t.clientid <> 1, false))
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (p_parentclienttypeid IS NULL OR cl930.parentclienttypeid = p_parentclienttypeid)
+    AND (p_parentclienttypeid IS NULL OR cl890.parentclienttypeid = p_parentclienttypeid)
   ORDER BY t.clientname
 $$;
 
@@ -1183,7 +1157,7 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTINVOICES
   "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean, "SENTDATETIME" timestamp,
   "STATEMENTDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (db947.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl946.clientname)::varchar,
+  SELECT (db907.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl906.clientname)::varchar,
     (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     ((SELECT c.emailaddress FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
     true) ORDER BY coalesce(c.isinvoicecontact, false) DESC, c.contactid LIMIT 1))::varchar,
@@ -1193,8 +1167,8 @@ LANGUAGE sql STABLE AS $$
     (t.sentdatetime IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean, (t.iswwagency)::boolean,
     (t.sentdatetime)::timestamp, (t.statementdatetime)::timestamp
   FROM clientinvoicesummary t
-  LEFT JOIN dbuser db947 ON db947.dbuserid = t.addedbyuid
-  LEFT JOIN client cl946 ON cl946.clientid = t.clientid
+  LEFT JOIN dbuser db907 ON db907.dbuserid = t.addedbyuid
+  LEFT JOIN client cl906 ON cl906.clientid = t.clientid
   WHERE (p_statementdatefrom IS NULL OR t.statementdatetime >= p_statementdatefrom::date)
     AND (p_statementdateto IS NULL OR t.statementdatetime < p_statementdateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1271,49 +1245,49 @@ LANGUAGE sql STABLE AS $$
     ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar,
     (t.clientid)::int, ((coalesce(t.itemprice,
     0) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid), 0)))::numeric,
-    (cl975.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
+    (cl935.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
     (t.clientpriceid)::int, (1)::int, ('Client Price')::varchar, (t.clientresaleprice)::numeric,
     (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::int,
-    (cl975.isactive)::boolean, (pr976.isagency)::boolean, ((SELECT coalesce(isagency,
+    (cl935.isactive)::boolean, (pr936.isagency)::boolean, ((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
-    (pr976.isbiodynamic)::boolean, (pr976.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
+    (pr936.isbiodynamic)::boolean, (pr936.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
-    (true)::boolean, (pr976.isorganic)::boolean, (pr976.issparkling)::boolean, (pr976.isvegan)::boolean,
-    (pr976.isvegetarian)::boolean, (pr976.isvindies)::boolean,
+    (true)::boolean, (pr936.isorganic)::boolean, (pr936.issparkling)::boolean, (pr936.isvegan)::boolean,
+    (pr936.isvegetarian)::boolean, (pr936.isvindies)::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
-    (t.itemprice)::numeric, (round(t.itemprice * 1.2, 2))::numeric, (pr976.producerid)::int,
-    (pr976.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (pr976.productstrength)::numeric, (pr976.productsubcategoryid)::int, (pr976.producttypeid)::int,
-    (pr989.producttypename)::varchar, (t.refno)::varchar,
+    (t.itemprice)::numeric, (round(t.itemprice * 1.2, 2))::numeric, (pr936.producerid)::int,
+    (pr936.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (pr936.productstrength)::numeric, (pr936.productsubcategoryid)::int, (pr936.producttypeid)::int,
+    (pr949.producttypename)::varchar, (t.refno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
     (CASE WHEN coalesce(t.itemprice,
     0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0) THEN 3 ELSE 1 END)::int
   FROM clientprice t
-  LEFT JOIN client cl975 ON cl975.clientid = t.clientid
-  LEFT JOIN product pr976 ON pr976.productid = t.productid
-  LEFT JOIN producttype pr989 ON pr989.producttypeid = pr976.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl975.clientname)::varchar, ('Client Price')::varchar, (fn_productfullname(t.productid))::varchar, (pr989.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN client cl935 ON cl935.clientid = t.clientid
+  LEFT JOIN product pr936 ON pr936.productid = t.productid
+  LEFT JOIN producttype pr949 ON pr949.producttypeid = pr936.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl935.clientname)::varchar, ('Client Price')::varchar, (fn_productfullname(t.productid))::varchar, (pr949.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr976.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr976.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr976.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr976.issparkling, false))
-    AND (p_producerid IS NULL OR pr976.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr976.productcategoryid = p_productcategoryid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr936.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr936.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr936.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr936.issparkling, false))
+    AND (p_producerid IS NULL OR pr936.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr936.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr976.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr976.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR pr936.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr936.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr976.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr976.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr976.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr976.isvindies, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr936.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr936.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr936.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr936.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (p_clientpricegroupid IS NULL OR (SELECT clientpricegroupid FROM client WHERE clientid = t.clientid) = p_clientpricegroupid)
@@ -1374,22 +1348,22 @@ RETURNS TABLE ("CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" varchar, "CLIENT
   "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRODUCTID" int, "PRODUCTNAME" varchar,
   "PRODUCTSTRENGTH" numeric, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientpricegroupid)::int, (cl1003.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
+  SELECT (t.clientpricegroupid)::int, (cl963.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
     (fn_dayssincelastsale(t.productid))::int,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
-    (t.productid)::int, (pr1004.productname)::varchar, (pr1004.productstrength)::numeric,
-    (t.producttypeid)::int, (pr1005.producttypename)::varchar
+    (t.productid)::int, (pr964.productname)::varchar, (pr964.productstrength)::numeric, (t.producttypeid)::int,
+    (pr965.producttypename)::varchar
   FROM clientpricegroupprice t
-  LEFT JOIN clientpricegroup cl1003 ON cl1003.clientpricegroupid = t.clientpricegroupid
-  LEFT JOIN product pr1004 ON pr1004.productid = t.productid
-  LEFT JOIN producttype pr1005 ON pr1005.producttypeid = t.producttypeid
+  LEFT JOIN clientpricegroup cl963 ON cl963.clientpricegroupid = t.clientpricegroupid
+  LEFT JOIN product pr964 ON pr964.productid = t.productid
+  LEFT JOIN producttype pr965 ON pr965.producttypeid = t.producttypeid
   WHERE (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl1003.clientpricegroupname)::varchar, (pr1004.productname)::varchar, (pr1005.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl963.clientpricegroupname)::varchar, (pr964.productname)::varchar, (pr965.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_maxproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) <= p_maxproductstrength)
     AND (p_minproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) >= p_minproductstrength)
   ORDER BY 1
@@ -1424,21 +1398,21 @@ RETURNS TABLE ("ADDEDBYUSERINITIALS" varchar, "CLIENTID" int, "CLIENTNAME" varch
   "RECEIPTAMT" numeric, "RECEIPTDATETIME" timestamp, "SALEBYUSERINITIALS" varchar, "SALESORDERID" int,
   "SALESORDERNOTEXT" varchar, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCETRANSACTIONID" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (db1022.userinitials)::varchar, (t.clientid)::int, (cl1018.clientname)::varchar, (t.clientreceiptid)::int,
+  SELECT (db982.userinitials)::varchar, (t.clientid)::int, (cl978.clientname)::varchar, (t.clientreceiptid)::int,
     ((t.salesorderid IS NOT NULL))::boolean, (t.paymentmethodid = 7)::boolean, ((coalesce(t.ispayment,
     false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, ((NOT coalesce(t.ispayment,
-    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, (NOT coalesce(cl1018.iswwagency,
-    false))::boolean, (cl1018.iswwagency)::boolean, (t.locationid)::int, (lo1019.locationname)::varchar,
+    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, (NOT coalesce(cl978.iswwagency,
+    false))::boolean, (cl978.iswwagency)::boolean, (t.locationid)::int, (lo979.locationname)::varchar,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
-    (pa1020.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
+    (pa980.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
     (t.salesorderid)::int, (t.salesorderid::varchar)::varchar, (t.voucherno)::int,
     (t.voucherno::varchar)::varchar, (t.woocommercetransactionid)::varchar
   FROM clientreceipt t
-  LEFT JOIN dbuser db1022 ON db1022.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1018 ON cl1018.clientid = t.clientid
-  LEFT JOIN location lo1019 ON lo1019.locationid = t.locationid
-  LEFT JOIN paymentmethod pa1020 ON pa1020.paymentmethodid = t.paymentmethodid
+  LEFT JOIN dbuser db982 ON db982.dbuserid = t.addedbyuid
+  LEFT JOIN client cl978 ON cl978.clientid = t.clientid
+  LEFT JOIN location lo979 ON lo979.locationid = t.locationid
+  LEFT JOIN paymentmethod pa980 ON pa980.paymentmethodid = t.paymentmethodid
   WHERE (p_datefrom IS NULL OR t.receiptdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.receiptdatetime < p_dateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1446,8 +1420,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
     AND (p_voucherno IS NULL OR t.voucherno = p_voucherno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1018.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1018.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl978.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl978.iswwagency, false))
   ORDER BY t.receiptdatetime DESC, t.clientreceiptid DESC
 $$;
 
@@ -1508,9 +1482,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "LASTUNALLOCATEDINVOICEDATE" timestamp,
   "SAGEREF" varchar, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDRECEIPTAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db1063.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
-    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl1065.clienttypename)::varchar,
-    (di1069.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (t.isactive)::boolean,
+  SELECT (t.accountmanageruid)::int, (db1023.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
+    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl1025.clienttypename)::varchar,
+    (di1029.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (t.isactive)::boolean,
     ((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0))::boolean,
     (NOT coalesce(t.iswwagency, false))::boolean, (t.issentstatements)::boolean, (t.iswwagency)::boolean,
     ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid))::timestamp,
@@ -1521,11 +1495,11 @@ LANGUAGE sql STABLE AS $$
     (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
     (fn_client_unallocatedreceiptamt(t.clientid))::numeric
   FROM client t
-  LEFT JOIN dbuser db1063 ON db1063.dbuserid = t.accountmanageruid
-  LEFT JOIN clienttype cl1065 ON cl1065.clienttypeid = t.clienttypeid
-  LEFT JOIN directdebitscheduletype di1069 ON di1069.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN dbuser db1023 ON db1023.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype cl1025 ON cl1025.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype di1029 ON di1029.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.clientid <> 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1063.displayname)::varchar, (t.clientname)::varchar, (cl1065.clienttypename)::varchar, (di1069.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1023.displayname)::varchar, (t.clientname)::varchar, (cl1025.clienttypename)::varchar, (di1029.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_lastunallocatedinvoicedatefrom IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) >= p_lastunallocatedinvoicedatefrom::date)
     AND (p_lastunallocatedinvoicedateto IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) <= p_lastunallocatedinvoicedateto::date)
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
@@ -1543,12 +1517,12 @@ CREATE FUNCTION usp_getclientreceipt_unallocated(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "CLIENTRECEIPTID" int, "ISSELECTED" boolean, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETEXT" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (false)::boolean, (pa1074.paymentmethodname)::varchar,
+  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (false)::boolean, (pa1034.paymentmethodname)::varchar,
     (t.receiptamt)::numeric, (to_char(t.receiptdatetime, 'DD/MM/YYYY'))::varchar, (coalesce(t.receiptamt,
     0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
   FROM clientreceipt t
-  LEFT JOIN paymentmethod pa1074 ON pa1074.paymentmethodid = t.paymentmethodid
+  LEFT JOIN paymentmethod pa1034 ON pa1034.paymentmethodid = t.paymentmethodid
   WHERE NOT coalesce(t.ispayment, false)
     AND fn_clientreceipt_unallocatedamt(t.clientreceiptid) <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1570,28 +1544,28 @@ RETURNS TABLE ("ALLOCATEDAMT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CL
   "NETTOTALINCVAT" numeric, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETIME" timestamp, "SALESORDERID" int, "SALESORDERNO" int, "VOUCHERNO" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1108.clientname)::varchar, (t.clientreceiptid)::int,
-    (sa1112.invoicedate)::timestamp, (NOT coalesce(cl1108.iswwagency, false))::boolean,
+  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1068.clientname)::varchar, (t.clientreceiptid)::int,
+    (sa1072.invoicedate)::timestamp, (NOT coalesce(cl1068.iswwagency, false))::boolean,
     ((SELECT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
     ((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    (cl1108.iswwagency)::boolean, (t.locationid)::int, (sa1112.nettotalincvat)::numeric,
-    (t.paymentmethodid)::int, (pa1111.paymentmethodname)::varchar, (cl1109.receiptamt)::numeric,
-    (cl1109.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1109.voucherno)::int
+    (cl1068.iswwagency)::boolean, (t.locationid)::int, (sa1072.nettotalincvat)::numeric,
+    (t.paymentmethodid)::int, (pa1071.paymentmethodname)::varchar, (cl1069.receiptamt)::numeric,
+    (cl1069.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1069.voucherno)::int
   FROM clientreceiptreconciliation t
-  LEFT JOIN client cl1108 ON cl1108.clientid = t.clientid
-  LEFT JOIN salesorder sa1112 ON sa1112.salesorderid = t.salesorderid
-  LEFT JOIN paymentmethod pa1111 ON pa1111.paymentmethodid = t.paymentmethodid
-  LEFT JOIN clientreceipt cl1109 ON cl1109.clientreceiptid = t.clientreceiptid
+  LEFT JOIN client cl1068 ON cl1068.clientid = t.clientid
+  LEFT JOIN salesorder sa1072 ON sa1072.salesorderid = t.salesorderid
+  LEFT JOIN paymentmethod pa1071 ON pa1071.paymentmethodid = t.paymentmethodid
+  LEFT JOIN clientreceipt cl1069 ON cl1069.clientreceiptid = t.clientreceiptid
   WHERE (p_datefrom IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) >= p_datefrom::date)
     AND (p_dateto IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) < p_dateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
     AND (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1108.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1108.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1068.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1068.iswwagency, false))
   ORDER BY 1
 $$;
 
@@ -1639,7 +1613,7 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ADDRESSTEXT" varchar, "AGE30DAYS" numer
 LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     (t.age30days)::numeric, (t.age60days)::numeric, (t.age90days)::numeric, (t.agecurrent)::numeric,
-    (t.ageolderdays)::numeric, (t.clientid)::int, (cl1150.clientname)::varchar, (t.clientstatementid)::int,
+    (t.ageolderdays)::numeric, (t.clientid)::int, (cl1110.clientname)::varchar, (t.clientstatementid)::int,
     (t.clienttypeid)::int, (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
     (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
     true) AND c.emailaddress IS NOT NULL))::boolean, ((SELECT NOT coalesce(iswwagency,
@@ -1652,7 +1626,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT clientname FROM client WHERE clientid = t.clientid) || ' - statement ' || t.clientstatementid || ' of ' || to_char(t.statementdatetime,
     'DD/MM/YYYY'))::varchar
   FROM clientstatement t
-  LEFT JOIN client cl1150 ON cl1150.clientid = t.clientid
+  LEFT JOIN client cl1110 ON cl1110.clientid = t.clientid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1694,26 +1668,26 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "RECEIPTTOTAL" numeric, "SALETOTAL" numeric,
   "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db1182.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
+  SELECT (t.accountmanageruid)::int, (db1142.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
     (t.age90days)::int, (t.agecurrent)::numeric, (t.ageolderdays)::int, (t.clientid)::int,
-    (cl1183.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
-    (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar,
+    (cl1143.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
+    (cl1144.clienttypename)::varchar, (di1145.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
     (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
     true) AND c.emailaddress IS NOT NULL))::boolean, (t.sentdatetime IS NULL)::boolean,
     ((SELECT NOT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid))::boolean,
     (t.sentdatetime IS NOT NULL)::boolean, ((SELECT coalesce(iswwagency,
     false) FROM client WHERE clientid = t.clientid))::boolean, (t.lastsalelocationid)::int,
-    (lo1186.locationname)::varchar, (t.receipttotal)::numeric, (t.saletotal)::numeric,
+    (lo1146.locationname)::varchar, (t.receipttotal)::numeric, (t.saletotal)::numeric,
     (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp,
     ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar
   FROM clientstatement t
-  LEFT JOIN dbuser db1182 ON db1182.dbuserid = t.accountmanageruid
-  LEFT JOIN client cl1183 ON cl1183.clientid = t.clientid
-  LEFT JOIN clienttype cl1184 ON cl1184.clienttypeid = t.clienttypeid
-  LEFT JOIN directdebitscheduletype di1185 ON di1185.directdebitscheduletypeid = t.directdebitscheduletypeid
-  LEFT JOIN location lo1186 ON lo1186.locationid = t.lastsalelocationid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1182.displayname)::varchar, (cl1183.clientname)::varchar, (cl1184.clienttypename)::varchar, (di1185.directdebitscheduletypename)::varchar, (lo1186.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN dbuser db1142 ON db1142.dbuserid = t.accountmanageruid
+  LEFT JOIN client cl1143 ON cl1143.clientid = t.clientid
+  LEFT JOIN clienttype cl1144 ON cl1144.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype di1145 ON di1145.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN location lo1146 ON lo1146.locationid = t.lastsalelocationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1142.displayname)::varchar, (cl1143.clientname)::varchar, (cl1144.clienttypename)::varchar, (di1145.directdebitscheduletypename)::varchar, (lo1146.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_fromdate IS NULL OR t.statementdatetime >= p_fromdate::date)
     AND (p_todate IS NULL OR t.statementdatetime < p_todate::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1737,11 +1711,11 @@ LANGUAGE sql STABLE AS $$
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
     ((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    (pa1212.paymentmethodname)::varchar, (cl1202.receiptamt)::numeric, (cl1202.receiptdatetime)::timestamp,
+    (pa1172.paymentmethodname)::varchar, (cl1162.receiptamt)::numeric, (cl1162.receiptdatetime)::timestamp,
     (t.unallocatedamt)::numeric
   FROM clientstatementreceipt t
-  LEFT JOIN clientreceipt cl1202 ON cl1202.clientreceiptid = t.clientreceiptid
-  LEFT JOIN paymentmethod pa1212 ON pa1212.paymentmethodid = cl1202.paymentmethodid
+  LEFT JOIN clientreceipt cl1162 ON cl1162.clientreceiptid = t.clientreceiptid
+  LEFT JOIN paymentmethod pa1172 ON pa1172.paymentmethodid = cl1162.paymentmethodid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1750,12 +1724,12 @@ CREATE FUNCTION usp_getclientstatementsalesorder(p_clientstatementid int DEFAULT
 RETURNS TABLE ("CLIENTSTATEMENTID" int, "INVOICEDATE" timestamp, "NETTOTALINCVAT" numeric, "SALESORDERID" int,
   "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "UNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientstatementid)::int, (sa1216.invoicedate)::timestamp, (sa1216.nettotalincvat)::numeric,
+  SELECT (t.clientstatementid)::int, (sa1176.invoicedate)::timestamp, (sa1176.nettotalincvat)::numeric,
     (t.salesorderid)::int, (t.salesorderid)::int, (t.salesorderid::varchar)::varchar,
-    (st1239.stocktypename)::varchar, (t.unallocatedamt)::numeric
+    (st1199.stocktypename)::varchar, (t.unallocatedamt)::numeric
   FROM clientstatementsalesorder t
-  LEFT JOIN salesorder sa1216 ON sa1216.salesorderid = t.salesorderid
-  LEFT JOIN stocktype st1239 ON st1239.stocktypeid = sa1216.stocktypeid
+  LEFT JOIN salesorder sa1176 ON sa1176.salesorderid = t.salesorderid
+  LEFT JOIN stocktype st1199 ON st1199.stocktypeid = sa1176.stocktypeid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1767,9 +1741,9 @@ RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEPARTMENTCODE" va
 LANGUAGE sql STABLE AS $$
   SELECT (t.clienttypeid)::int, (t.clienttypename)::varchar, (t.departmentcode)::varchar,
     (t.marginfloorpercent)::numeric, (t.marginincldeliveryfloorpercent)::numeric, (t.nominalcode)::varchar,
-    (t.parentclienttypeid)::int, (cl1244.clienttypename)::varchar, (t.promotiontext)::varchar
+    (t.parentclienttypeid)::int, (cl1204.clienttypename)::varchar, (t.promotiontext)::varchar
   FROM clienttype t
-  LEFT JOIN clienttype cl1244 ON cl1244.clienttypeid = t.parentclienttypeid
+  LEFT JOIN clienttype cl1204 ON cl1204.clienttypeid = t.parentclienttypeid
   WHERE (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
   ORDER BY 1
 $$;
@@ -1943,21 +1917,21 @@ RETURNS TABLE ("ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" t
   "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int,
   "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.actionbyuid)::int, (db1282.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
-    (ac1283.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1284.userinitials)::varchar,
-    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1285.clientname)::varchar, (t.completedbyuid)::int,
-    (db1286.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
+  SELECT (t.actionbyuid)::int, (db1242.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
+    (ac1243.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1244.userinitials)::varchar,
+    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1245.clientname)::varchar, (t.completedbyuid)::int,
+    (db1246.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.notes)::varchar, (coalesce(t.actionpriorityid, 99))::int, (left(t.notes,
-    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1287.suppliername)::varchar,
+    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1247.suppliername)::varchar,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
-  LEFT JOIN dbuser db1282 ON db1282.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1283 ON ac1283.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1284 ON db1284.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1285 ON cl1285.clientid = t.clientid
-  LEFT JOIN dbuser db1286 ON db1286.dbuserid = t.completedbyuid
-  LEFT JOIN supplier su1287 ON su1287.supplierid = t.supplierid
+  LEFT JOIN dbuser db1242 ON db1242.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1243 ON ac1243.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1244 ON db1244.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1245 ON cl1245.clientid = t.clientid
+  LEFT JOIN dbuser db1246 ON db1246.dbuserid = t.completedbyuid
+  LEFT JOIN supplier su1247 ON su1247.supplierid = t.supplierid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_contactlogid IS NULL OR t.contactlogid = p_contactlogid)
     AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
@@ -1973,9 +1947,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERINITIALS
   "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
-    (db1299.userinitials)::varchar, (t.actiondate)::timestamp,
+    (db1259.userinitials)::varchar, (t.actiondate)::timestamp,
     (CASE WHEN t.actiondate <= current_date THEN 1 WHEN t.actiondate <= current_date + 7 THEN 2 WHEN t.actiondate <= current_date + 30 THEN 3 ELSE 4 END)::int,
-    (ac1300.actionpriorityname)::varchar, (db1301.displayname)::varchar, (t.addeddatetime)::timestamp,
+    (ac1260.actionpriorityname)::varchar, (db1261.displayname)::varchar, (t.addeddatetime)::timestamp,
     (t.clientid)::int, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
@@ -1983,12 +1957,12 @@ LANGUAGE sql STABLE AS $$
     (left(t.notes, 100))::varchar, (t.subject)::varchar, (t.supplierid)::int,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
-  LEFT JOIN dbuser db1299 ON db1299.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1300 ON ac1300.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1301 ON db1301.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser db1259 ON db1259.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1260 ON ac1260.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1261 ON db1261.dbuserid = t.addedbyuid
   WHERE t.completeddatetime IS NULL
     AND t.actiondate IS NOT NULL
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1299.userinitials)::varchar, (ac1300.actionpriorityname)::varchar, (db1301.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1259.userinitials)::varchar, (ac1260.actionpriorityname)::varchar, (db1261.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
     AND (p_actionfilterid IS NULL OR p_actionfilterid = 4 OR t.actiondate <= current_date + CASE p_actionfilterid WHEN 1 THEN 0 WHEN 2 THEN 7 ELSE 30 END)
@@ -2040,11 +2014,11 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERDISPLAYN
   "SUBJECT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
-    (db1316.displayname)::varchar, (ac1317.actionpriorityname)::varchar, (t.addedbyuid)::int,
-    (db1318.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
+    (db1276.displayname)::varchar, (ac1277.actionpriorityname)::varchar, (t.addedbyuid)::int,
+    (db1278.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
     (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar,
-    (db1320.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
+    (db1280.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     (CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.clientid IS NOT NULL)::boolean, (t.supplierid IS NOT NULL)::boolean,
@@ -2052,13 +2026,13 @@ LANGUAGE sql STABLE AS $$
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int,
     (t.subject)::varchar
   FROM contactlog t
-  LEFT JOIN dbuser db1316 ON db1316.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1317 ON ac1317.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1318 ON db1318.dbuserid = t.addedbyuid
-  LEFT JOIN dbuser db1320 ON db1320.dbuserid = t.completedbyuid
+  LEFT JOIN dbuser db1276 ON db1276.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1277 ON ac1277.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1278 ON db1278.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser db1280 ON db1280.dbuserid = t.completedbyuid
   WHERE (p_addeddatefrom IS NULL OR t.addeddatetime >= p_addeddatefrom::date)
     AND (p_addeddateto IS NULL OR t.addeddatetime < p_addeddateto::date + 1)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1316.displayname)::varchar, (ac1317.actionpriorityname)::varchar, (db1318.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (db1320.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1276.displayname)::varchar, (ac1277.actionpriorityname)::varchar, (db1278.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (db1280.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
     AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
@@ -2290,10 +2264,10 @@ END $$;
 CREATE FUNCTION usp_getdeliverymethod_list(p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("DELIVERYCOSTTYPENAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "ISACTIVE" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (de1339.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
+  SELECT (de1299.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
     (t.isactive)::boolean
   FROM deliverymethod t
-  LEFT JOIN deliverycosttype de1339 ON de1339.deliverycosttypeid = t.deliverycosttypeid
+  LEFT JOIN deliverycosttype de1299 ON de1299.deliverycosttypeid = t.deliverycosttypeid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
   ORDER BY t.deliverymethodname
 $$;
@@ -2313,7 +2287,7 @@ RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLO
   "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp, "SUBTITLETEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
-    (cu1344.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (cu1304.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
     (t.deliveryservicelevelid)::int,
     ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8)::boolean,
     ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6, 7,
@@ -2323,8 +2297,8 @@ LANGUAGE sql STABLE AS $$
     (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
     ('Delivery order ' || t.purchaseorderid || ' line ' || t.deliveryorderlineid)::varchar
   FROM deliveryorderline t
-  LEFT JOIN purchaseorder pu1341 ON pu1341.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu1344 ON cu1344.currencyid = pu1341.currencyid
+  LEFT JOIN purchaseorder pu1301 ON pu1301.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu1304 ON cu1304.currencyid = pu1301.currencyid
   WHERE (p_deliveryorderlineid IS NULL OR t.deliveryorderlineid = p_deliveryorderlineid)
   ORDER BY 1
 $$;
@@ -2369,8 +2343,8 @@ RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLO
   "SHORTDELIVERYLOCATION" varchar, "TOTALITEMQTY" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
-    (cu1359.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
-    (de1355.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
+    (cu1319.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (de1315.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)) > 0 THEN round(coalesce(t.lineprice, 0) / (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
@@ -2386,9 +2360,9 @@ LANGUAGE sql STABLE AS $$
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)))::numeric
   FROM deliveryorderline t
-  LEFT JOIN purchaseorder pu1356 ON pu1356.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu1359 ON cu1359.currencyid = pu1356.currencyid
-  LEFT JOIN deliveryservicelevel de1355 ON de1355.deliveryservicelevelid = t.deliveryservicelevelid
+  LEFT JOIN purchaseorder pu1316 ON pu1316.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu1319 ON cu1319.currencyid = pu1316.currencyid
+  LEFT JOIN deliveryservicelevel de1315 ON de1315.deliveryservicelevelid = t.deliveryservicelevelid
   WHERE (p_purchaseorderid IS NULL OR t.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
 $$;
@@ -2397,13 +2371,13 @@ CREATE FUNCTION usp_getexcisecode()
 RETURNS TABLE ("EXCISECATEGORYNAME" varchar, "EXCISECODE" varchar, "EXCISECODEID" int, "EXCISERATE" numeric,
   "ISNOTZERODUTY" boolean, "PRODUCTCATEGORYNAME" varchar, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (ex1370.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
-    (coalesce(t.exciserate, 0) <> 0)::boolean, (pr1372.productcategoryname)::varchar,
-    (pr1371.producttypename)::varchar
+  SELECT (ex1330.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
+    (coalesce(t.exciserate, 0) <> 0)::boolean, (pr1332.productcategoryname)::varchar,
+    (pr1331.producttypename)::varchar
   FROM excisecode t
-  LEFT JOIN excisecategory ex1370 ON ex1370.excisecategoryid = t.excisecategoryid
-  LEFT JOIN productcategory pr1372 ON pr1372.productcategoryid = t.productcategoryid
-  LEFT JOIN producttype pr1371 ON pr1371.producttypeid = t.producttypeid
+  LEFT JOIN excisecategory ex1330 ON ex1330.excisecategoryid = t.excisecategoryid
+  LEFT JOIN productcategory pr1332 ON pr1332.productcategoryid = t.productcategoryid
+  LEFT JOIN producttype pr1331 ON pr1331.producttypeid = t.producttypeid
   ORDER BY t.excisecode
 $$;
 
@@ -2546,11 +2520,11 @@ RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "DEPARTMENTCODE" varchar, 
 LANGUAGE sql STABLE AS $$
   SELECT (t.candutypaiddispatchfrombond)::boolean, (t.departmentcode)::varchar, (t.isactive)::boolean,
     (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int,
-    (lo1407.locationtypename)::varchar, (su1409.suppliername)::varchar
+    (lo1367.locationtypename)::varchar, (su1369.suppliername)::varchar
   FROM location t
-  LEFT JOIN locationtype lo1407 ON lo1407.locationtypeid = t.locationtypeid
-  LEFT JOIN supplier su1409 ON su1409.supplierid = t.supplierid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lo1407.locationtypename)::varchar, (su1409.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN locationtype lo1367 ON lo1367.locationtypeid = t.locationtypeid
+  LEFT JOIN supplier su1369 ON su1369.supplierid = t.supplierid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lo1367.locationtypename)::varchar, (su1369.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (p_locationtypeid IS NULL OR t.locationtypeid = p_locationtypeid)
   ORDER BY t.sortorder, t.locationname
@@ -2592,33 +2566,33 @@ RETURNS TABLE ("ADDEDBYUID" int, "ADDEDBYUSERDISPLAYNAME" varchar, "BONDEDPICKLI
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTYPEID" int,
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.addedbyuid)::int, (db1436.displayname)::varchar, (t.bondedpicklistid)::int,
+  SELECT (t.addedbyuid)::int, (db1396.displayname)::varchar, (t.bondedpicklistid)::int,
     ('BPL' || lpad(t.bondedpicklistid::text, 6, '0'))::varchar,
     ((SELECT c.clientname FROM salesorder s JOIN client c ON c.clientid = s.clientid WHERE s.salesorderid = t.salesorderid))::varchar,
-    (t.clientid)::int, (cl1427.clientname)::varchar, (t.creditsalesorderid)::int,
+    (t.clientid)::int, (cl1387.clientname)::varchar, (t.creditsalesorderid)::int,
     (t.creditsalesorderid::varchar)::varchar, ((t.bondedpicklistid IS NOT NULL))::boolean,
     ((t.creditsalesorderid IS NOT NULL))::boolean, ((t.picklistid IS NOT NULL))::boolean,
     ((t.purchaseorderid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean,
     (t.iscurrent)::boolean, (t.clientid IS NULL)::boolean, (t.movementtypeid IN (9, 10))::boolean,
-    (t.itemqty)::numeric, (t.locationid)::int, (lo1425.locationname)::varchar, (t.movementdatetime)::timestamp,
-    (t.movementid)::int, (t.movementtypeid)::int, (mo1422.movementtypename)::varchar, (t.notes)::varchar,
-    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1439.producername)::varchar,
+    (t.itemqty)::numeric, (t.locationid)::int, (lo1385.locationname)::varchar, (t.movementdatetime)::timestamp,
+    (t.movementid)::int, (t.movementtypeid)::int, (mo1382.movementtypename)::varchar, (t.notes)::varchar,
+    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1399.producername)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1423.producttypeid)::int, (pr1442.producttypename)::varchar, (t.purchaseorderid)::int,
+    (pr1383.producttypeid)::int, (pr1402.producttypename)::varchar, (t.purchaseorderid)::int,
     (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
     (t.salesorderid)::int, (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar,
-    (t.stocklocationid)::int, (st1424.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
-    (st1426.stocktypename)::varchar
+    (t.stocklocationid)::int, (st1384.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
+    (st1386.stocktypename)::varchar
   FROM movement t
-  LEFT JOIN dbuser db1436 ON db1436.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1427 ON cl1427.clientid = t.clientid
-  LEFT JOIN location lo1425 ON lo1425.locationid = t.locationid
-  LEFT JOIN movementtype mo1422 ON mo1422.movementtypeid = t.movementtypeid
-  LEFT JOIN product pr1423 ON pr1423.productid = t.productid
-  LEFT JOIN producer pr1439 ON pr1439.producerid = pr1423.producerid
-  LEFT JOIN producttype pr1442 ON pr1442.producttypeid = pr1423.producttypeid
-  LEFT JOIN stocklocation st1424 ON st1424.stocklocationid = t.stocklocationid
-  LEFT JOIN stocktype st1426 ON st1426.stocktypeid = t.stocktypeid
+  LEFT JOIN dbuser db1396 ON db1396.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1387 ON cl1387.clientid = t.clientid
+  LEFT JOIN location lo1385 ON lo1385.locationid = t.locationid
+  LEFT JOIN movementtype mo1382 ON mo1382.movementtypeid = t.movementtypeid
+  LEFT JOIN product pr1383 ON pr1383.productid = t.productid
+  LEFT JOIN producer pr1399 ON pr1399.producerid = pr1383.producerid
+  LEFT JOIN producttype pr1402 ON pr1402.producttypeid = pr1383.producttypeid
+  LEFT JOIN stocklocation st1384 ON st1384.stocklocationid = t.stocklocationid
+  LEFT JOIN stocktype st1386 ON st1386.stocktypeid = t.stocktypeid
   WHERE (p_datefrom IS NULL OR t.movementdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.movementdatetime < p_dateto::date + 1)
     AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
@@ -2631,7 +2605,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
     AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
-    AND (p_producttypeid IS NULL OR pr1423.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR pr1383.producttypeid = p_producttypeid)
   ORDER BY t.movementid DESC
 $$;
 
@@ -2642,9 +2616,9 @@ RETURNS TABLE ("BROKINGSELLINGPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME"
   "TOTALCOMMISSIONVALUE" numeric, "TOTALSELLINGVALUE" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
-    (t.clientid)::int, (cl1527.clientname)::varchar, (st1529.locationid)::int, (lo1550.locationname)::varchar,
+    (t.clientid)::int, (cl1487.clientname)::varchar, (st1489.locationid)::int, (lo1510.locationname)::varchar,
     (t.currentstockid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (pr1528.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
+    (pr1488.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
     (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0)))::numeric,
@@ -2653,10 +2627,10 @@ LANGUAGE sql STABLE AS $$
     (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0))::numeric
   FROM currentstock t
-  LEFT JOIN client cl1527 ON cl1527.clientid = t.clientid
-  LEFT JOIN stocklocation st1529 ON st1529.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1550 ON lo1550.locationid = st1529.locationid
-  LEFT JOIN product pr1528 ON pr1528.productid = t.productid
+  LEFT JOIN client cl1487 ON cl1487.clientid = t.clientid
+  LEFT JOIN stocklocation st1489 ON st1489.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1510 ON lo1510.locationid = st1489.locationid
+  LEFT JOIN product pr1488 ON pr1488.productid = t.productid
   WHERE t.stocktypeid = 2
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -2677,39 +2651,39 @@ RETURNS TABLE ("CURRENTSTOCKID" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean,
   "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.currentstockid)::int, (cl1551.isactive)::boolean, (pr1552.isbiodynamic)::boolean,
-    (pr1552.isfinewine)::boolean, (pr1552.isorganic)::boolean, (pr1552.issparkling)::boolean,
-    (pr1567.isstockitem)::boolean, (pr1552.isvegan)::boolean, (pr1552.isvegetarian)::boolean,
-    (st1553.locationid)::int, (lo1574.locationname)::varchar, (pr1552.productcategoryid)::int,
+  SELECT (t.currentstockid)::int, (cl1511.isactive)::boolean, (pr1512.isbiodynamic)::boolean,
+    (pr1512.isfinewine)::boolean, (pr1512.isorganic)::boolean, (pr1512.issparkling)::boolean,
+    (pr1527.isstockitem)::boolean, (pr1512.isvegan)::boolean, (pr1512.isvegetarian)::boolean,
+    (st1513.locationid)::int, (lo1534.locationname)::varchar, (pr1512.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1552.productsubcategoryid)::int,
+    (pr1512.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (pr1552.producttypeid)::int, (t.stocklocationid)::int, (st1553.stocklocationname)::varchar,
+    (pr1512.producttypeid)::int, (t.stocklocationid)::int, (st1513.stocklocationname)::varchar,
     (t.stockqty)::numeric, (t.stocktypeid)::int
   FROM currentstock t
-  LEFT JOIN client cl1551 ON cl1551.clientid = t.clientid
-  LEFT JOIN product pr1552 ON pr1552.productid = t.productid
-  LEFT JOIN producttype pr1567 ON pr1567.producttypeid = pr1552.producttypeid
-  LEFT JOIN stocklocation st1553 ON st1553.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1574 ON lo1574.locationid = st1553.locationid
+  LEFT JOIN client cl1511 ON cl1511.clientid = t.clientid
+  LEFT JOIN product pr1512 ON pr1512.productid = t.productid
+  LEFT JOIN producttype pr1527 ON pr1527.producttypeid = pr1512.producttypeid
+  LEFT JOIN stocklocation st1513 ON st1513.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1534 ON lo1534.locationid = st1513.locationid
   WHERE t.stockqty <> 0
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1574.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1553.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isactive, false) OR coalesce(cl1551.isactive, false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1552.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1552.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1552.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1552.issparkling, false))
-    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1567.isstockitem, false))
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1534.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1513.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(cl1511.isactive, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1512.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1512.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1512.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1512.issparkling, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1527.isstockitem, false))
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
-    AND (p_productcategoryid IS NULL OR pr1552.productcategoryid = p_productcategoryid)
+    AND (p_productcategoryid IS NULL OR pr1512.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1552.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR pr1512.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR pr1552.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR pr1512.producttypeid = p_producttypeid)
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1552.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1552.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1512.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1512.isvegetarian, false))
   ORDER BY 3, 1
 $$;
 
@@ -2718,14 +2692,14 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CURRENTSTOCKID" int, "LOCA
   "NOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int,
   "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (cl1575.clientname)::varchar, (t.currentstockid)::int, (st1577.locationid)::int,
-    (lo1598.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
-    (t.productid)::int, (t.stocklocationid)::int, (st1577.stocklocationname)::varchar, (t.stockqty)::numeric,
+  SELECT (t.clientid)::int, (cl1535.clientname)::varchar, (t.currentstockid)::int, (st1537.locationid)::int,
+    (lo1558.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.stocklocationid)::int, (st1537.stocklocationname)::varchar, (t.stockqty)::numeric,
     (t.stocktypeid)::int
   FROM currentstock t
-  LEFT JOIN client cl1575 ON cl1575.clientid = t.clientid
-  LEFT JOIN stocklocation st1577 ON st1577.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1598 ON lo1598.locationid = st1577.locationid
+  LEFT JOIN client cl1535 ON cl1535.clientid = t.clientid
+  LEFT JOIN stocklocation st1537 ON st1537.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1558 ON lo1558.locationid = st1537.locationid
   WHERE (p_currentstockid IS NULL OR t.currentstockid = p_currentstockid)
   ORDER BY 1
 $$;
@@ -2745,27 +2719,27 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" int, "F
   "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "REGIONNAME" varchar, "SUPPLIERID" int,
   "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.colourid)::int, (co1600.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
+  SELECT (t.colourid)::int, (co1560.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
     (t.isactive)::boolean, (t.isbiodynamic)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean,
     (t.issparkling)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.producerid)::int,
-    (pr1601.producername)::varchar, (t.productcategoryid)::int, (pr1602.productcategoryname)::varchar,
+    (pr1561.producername)::varchar, (t.productcategoryid)::int, (pr1562.productcategoryname)::varchar,
     (t.productcode)::varchar, (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
-    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1603.productsubcategoryname)::varchar,
-    (t.producttypeid)::int, (pr1604.producttypename)::varchar,
+    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1563.productsubcategoryname)::varchar,
+    (t.producttypeid)::int, (pr1564.producttypename)::varchar,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (re1605.regionname)::varchar,
+    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (re1565.regionname)::varchar,
     ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
     (t.vattypeid)::int, (t.vintage)::int
   FROM product t
-  LEFT JOIN colour co1600 ON co1600.colourid = t.colourid
-  LEFT JOIN producer pr1601 ON pr1601.producerid = t.producerid
-  LEFT JOIN productcategory pr1602 ON pr1602.productcategoryid = t.productcategoryid
-  LEFT JOIN productsubcategory pr1603 ON pr1603.productsubcategoryid = t.productsubcategoryid
-  LEFT JOIN producttype pr1604 ON pr1604.producttypeid = t.producttypeid
-  LEFT JOIN region re1605 ON re1605.regionid = t.regionid
+  LEFT JOIN colour co1560 ON co1560.colourid = t.colourid
+  LEFT JOIN producer pr1561 ON pr1561.producerid = t.producerid
+  LEFT JOIN productcategory pr1562 ON pr1562.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory pr1563 ON pr1563.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pr1564 ON pr1564.producttypeid = t.producttypeid
+  LEFT JOIN region re1565 ON re1565.regionid = t.regionid
   WHERE NOT coalesce(t.isactive, true)
     AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND true) > 0
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1600.colourname)::varchar, (pr1601.producername)::varchar, (pr1602.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1603.productsubcategoryname)::varchar, (pr1604.producttypename)::varchar, (re1605.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1560.colourname)::varchar, (pr1561.producername)::varchar, (pr1562.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1563.productsubcategoryname)::varchar, (pr1564.producttypename)::varchar, (re1565.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
     AND (p_filterregionid IS NULL OR p_filterregionid IN (t.regionid, (SELECT continentregionid FROM region WHERE regionid = t.regionid), (SELECT countryregionid FROM region WHERE regionid = t.regionid), (SELECT regionregionid FROM region WHERE regionid = t.regionid), (SELECT subregionregionid FROM region WHERE regionid = t.regionid)))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
@@ -2802,23 +2776,23 @@ RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" int, "DEFAULTSTOCKLOCATIONNAM
   "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "REGIONID" int, "RETAILPRICE" numeric,
   "STOCKQTY" numeric, "STOCKVALUE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (pr1624.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
+  SELECT (pr1584.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (t.stockqty > 0)::boolean, (lo1623.isactive)::boolean, (pr1624.isagency)::boolean,
+    (t.stockqty > 0)::boolean, (lo1583.isactive)::boolean, (pr1584.isagency)::boolean,
     ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr1624.isbiodynamic)::boolean,
-    (pr1624.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr1624.isorganic)::boolean,
-    (pr1624.issparkling)::boolean, (pr1624.isvegan)::boolean, (pr1624.isvegetarian)::boolean,
-    (pr1624.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
-    (t.locationid)::int, (lo1623.locationname)::varchar,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr1584.isbiodynamic)::boolean,
+    (pr1584.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr1584.isorganic)::boolean,
+    (pr1584.issparkling)::boolean, (pr1584.isvegan)::boolean, (pr1584.isvegetarian)::boolean,
+    (pr1584.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    (t.locationid)::int, (lo1583.locationname)::varchar,
     (((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) - (SELECT itemcostprice FROM product WHERE productid = t.productid)))::numeric,
-    (pr1624.producerid)::int, (pr1632.producername)::varchar, (pr1624.productcategoryid)::int,
+    (pr1584.producerid)::int, (pr1592.producername)::varchar, (pr1584.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1624.productsubcategoryid)::int,
+    (pr1584.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (pr1624.producttypeid)::int,
+    (pr1584.producttypeid)::int,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     ((SELECT regionid FROM product WHERE productid = t.productid))::int,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
@@ -2827,34 +2801,34 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
     ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar
   FROM productlocation t
-  LEFT JOIN product pr1624 ON pr1624.productid = t.productid
-  LEFT JOIN location lo1623 ON lo1623.locationid = t.locationid
-  LEFT JOIN producer pr1632 ON pr1632.producerid = pr1624.producerid
+  LEFT JOIN product pr1584 ON pr1584.productid = t.productid
+  LEFT JOIN location lo1583 ON lo1583.locationid = t.locationid
+  LEFT JOIN producer pr1592 ON pr1592.producerid = pr1584.producerid
   WHERE coalesce(t.stocktypeid, 1) = 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1623.locationname)::varchar, (pr1632.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_colourid IS NULL OR pr1624.colourid = p_colourid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1583.locationname)::varchar, (pr1592.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR pr1584.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(t.stockqty > 0, false))
-    AND (NOT coalesce(p_isactive, false) OR coalesce(lo1623.isactive, false))
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr1624.isagency, false))
+    AND (NOT coalesce(p_isactive, false) OR coalesce(lo1583.isactive, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr1584.isagency, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1624.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1624.isfinewine, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1584.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1584.isfinewine, false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1624.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1624.issparkling, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1624.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1624.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr1624.isvindies, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1584.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1584.issparkling, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1584.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1584.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr1584.isvindies, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
-    AND (p_productcategoryid IS NULL OR pr1624.productcategoryid = p_productcategoryid)
+    AND (p_productcategoryid IS NULL OR pr1584.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1624.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR pr1584.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR pr1624.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR pr1584.producttypeid = p_producttypeid)
     AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_productvarietyid))
     AND (p_regionid IS NULL OR (SELECT regionid FROM product WHERE productid = t.productid) = p_regionid)
     AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
-    AND (p_producerid IS NULL OR pr1624.producerid = p_producerid)
+    AND (p_producerid IS NULL OR pr1584.producerid = p_producerid)
   ORDER BY t.locationid, 1
 $$;
 
@@ -2867,14 +2841,14 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.stockqty)::numeric, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int, (coalesce(t.stocktypeid, 1) IN (3, 5))::boolean,
     ((SELECT locationtypeid <> 4 FROM location WHERE locationid = t.locationid))::boolean, (t.locationid)::int,
-    (lo1641.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric, (t.allocatedqty)::numeric,
+    (lo1601.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric, (t.allocatedqty)::numeric,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (CASE WHEN (SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') > 0 THEN (t.stockqty / ((SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') / 90))::int END)::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (t.stocktypeid)::int, (st1643.stocktypename)::varchar
+    (t.stocktypeid)::int, (st1603.stocktypename)::varchar
   FROM productlocation t
-  LEFT JOIN location lo1641 ON lo1641.locationid = t.locationid
-  LEFT JOIN stocktype st1643 ON st1643.stocktypeid = t.stocktypeid
+  LEFT JOIN location lo1601 ON lo1601.locationid = t.locationid
+  LEFT JOIN stocktype st1603 ON st1603.stocktypeid = t.stocktypeid
   WHERE (t.stockqty <> 0 OR t.allocatedqty <> 0)
     AND (p_productid IS NULL OR t.productid = p_productid)
   ORDER BY t.locationid
@@ -2908,7 +2882,7 @@ LANGUAGE sql STABLE AS $$
   SELECT ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%boa%%'))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
-    (t.colourid)::int, (co1660.colourname)::varchar,
+    (t.colourid)::int, (co1620.colourname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT coalesce(sum(c.stockqty),
@@ -2932,11 +2906,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname NOT ILIKE '%%tilbury%%' AND l.locationname NOT ILIKE '%%boa%%' AND l.locationname NOT ILIKE '%%edin%%' AND l.locationname NOT ILIKE '%%inv%%'))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
-    (t.producerid)::int, (t.productcategoryid)::int, (pr1662.productcategoryname)::varchar,
+    (t.producerid)::int, (t.productcategoryid)::int, (pr1622.productcategoryname)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productstrength)::numeric,
-    (t.productsubcategoryid)::int, (pr1663.productsubcategoryname)::varchar,
+    (t.productsubcategoryid)::int, (pr1623.productsubcategoryname)::varchar,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (t.producttypeid)::int, (pr1664.producttypename)::varchar,
+    (t.producttypeid)::int, (pr1624.producttypename)::varchar,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
@@ -2960,11 +2934,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar,
     (t.vintage)::int
   FROM product t
-  LEFT JOIN colour co1660 ON co1660.colourid = t.colourid
-  LEFT JOIN productcategory pr1662 ON pr1662.productcategoryid = t.productcategoryid
-  LEFT JOIN productsubcategory pr1663 ON pr1663.productsubcategoryid = t.productsubcategoryid
-  LEFT JOIN producttype pr1664 ON pr1664.producttypeid = t.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1660.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pr1662.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1663.productsubcategoryname)::varchar, (pr1664.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN colour co1620 ON co1620.colourid = t.colourid
+  LEFT JOIN productcategory pr1622 ON pr1622.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory pr1623 ON pr1623.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pr1624 ON pr1624.producttypeid = t.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1620.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pr1622.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1623.productsubcategoryname)::varchar, (pr1624.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0, false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -3047,7 +3021,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3))::boolean,
-    (t.issparkling)::boolean, (pr1688.isstockitem)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean,
+    (t.issparkling)::boolean, (pr1648.isstockitem)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean,
     (t.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     ((SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days'))::numeric,
@@ -3060,7 +3034,7 @@ LANGUAGE sql STABLE AS $$
     o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5, 11)))::numeric,
     ((SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
     0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
-    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr1685.producername)::varchar,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr1645.producername)::varchar,
     (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.productid::varchar)::varchar, (t.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
@@ -3088,9 +3062,9 @@ LANGUAGE sql STABLE AS $$
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) <= 0 THEN 2 ELSE 1 END)::int,
     (t.vintage)::int
   FROM product t
-  LEFT JOIN producttype pr1688 ON pr1688.producttypeid = t.producttypeid
-  LEFT JOIN producer pr1685 ON pr1685.producerid = t.producerid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1685.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN producttype pr1648 ON pr1648.producttypeid = t.producttypeid
+  LEFT JOIN producer pr1645 ON pr1645.producerid = t.producerid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1645.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_filtersupplierid IS NULL OR (SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierid)
     AND (p_filtersupplierquoteid IS NULL OR (SELECT s.supplierquoteid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierquoteid)
     AND (NOT coalesce(p_hasdutypaidstock, false) OR coalesce((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0, false))
@@ -3101,7 +3075,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
     AND (NOT coalesce(p_isrecentlowdutypaidstock, false) OR coalesce(((SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3), false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
-    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1688.isstockitem, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1648.isstockitem, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
@@ -3139,7 +3113,7 @@ LANGUAGE sql STABLE AS $$
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
     ((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
-    (co1719.colourname)::varchar,
+    (co1679.colourname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid) * (SELECT coalesce(y.defaultclientbatchsize,
@@ -3147,22 +3121,22 @@ LANGUAGE sql STABLE AS $$
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL)::boolean,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL)::boolean,
-    (pr1708.isbiodynamic)::boolean, (pr1708.isfinewine)::boolean, (pr1708.isorganic)::boolean,
-    (pr1708.issparkling)::boolean, (pr1708.isvegan)::boolean, (pr1708.isvegetarian)::boolean,
-    (st1709.locationid)::int, (lo1730.locationname)::varchar, (pr1708.longtastingnote)::varchar,
+    (pr1668.isbiodynamic)::boolean, (pr1668.isfinewine)::boolean, (pr1668.isorganic)::boolean,
+    (pr1668.issparkling)::boolean, (pr1668.isvegan)::boolean, (pr1668.isvegetarian)::boolean,
+    (st1669.locationid)::int, (lo1690.locationname)::varchar, (pr1668.longtastingnote)::varchar,
     (t.stockqty)::numeric, (floor(t.stockqty / greatest((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid),
-    1)))::int, (pr1708.producerid)::int, (pr1720.producername)::varchar, (pr1708.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1708.productname)::varchar,
-    (t.productid)::int, (pr1708.productsubcategoryid)::int, (pr1708.producttypeid)::int,
-    (pr1723.producttypename)::varchar,
+    1)))::int, (pr1668.producerid)::int, (pr1680.producername)::varchar, (pr1668.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1668.productname)::varchar,
+    (t.productid)::int, (pr1668.productsubcategoryid)::int, (pr1668.producttypeid)::int,
+    (pr1683.producttypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (t.rotationno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) * (SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::numeric,
-    (pr1708.shorttastingnote)::varchar, (t.stocktypeid)::int, (st1710.stocktypename)::varchar,
+    (pr1668.shorttastingnote)::varchar, (t.stocktypeid)::int, (st1670.stocktypename)::varchar,
     ((SELECT productstrength FROM product WHERE productid = t.productid))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
@@ -3178,32 +3152,32 @@ LANGUAGE sql STABLE AS $$
     ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
     pv.productvarietyid OFFSET 3 LIMIT 1))::varchar,
     ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
-    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (pr1708.vintage)::int,
+    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (pr1668.vintage)::int,
     ((SELECT productvolume FROM product WHERE productid = t.productid))::numeric
   FROM currentstock t
-  LEFT JOIN product pr1708 ON pr1708.productid = t.productid
-  LEFT JOIN colour co1719 ON co1719.colourid = pr1708.colourid
-  LEFT JOIN stocklocation st1709 ON st1709.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1730 ON lo1730.locationid = st1709.locationid
-  LEFT JOIN producer pr1720 ON pr1720.producerid = pr1708.producerid
-  LEFT JOIN producttype pr1723 ON pr1723.producttypeid = pr1708.producttypeid
-  LEFT JOIN stocktype st1710 ON st1710.stocktypeid = t.stocktypeid
+  LEFT JOIN product pr1668 ON pr1668.productid = t.productid
+  LEFT JOIN colour co1679 ON co1679.colourid = pr1668.colourid
+  LEFT JOIN stocklocation st1669 ON st1669.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1690 ON lo1690.locationid = st1669.locationid
+  LEFT JOIN producer pr1680 ON pr1680.producerid = pr1668.producerid
+  LEFT JOIN producttype pr1683 ON pr1683.producttypeid = pr1668.producttypeid
+  LEFT JOIN stocktype st1670 ON st1670.stocktypeid = t.stocktypeid
   WHERE t.stockqty > 0
     AND t.clientid IS NULL
     AND (NOT coalesce(p_hasnosellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL, false))
     AND (NOT coalesce(p_hassellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL, false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1708.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1708.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1708.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1708.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1668.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1668.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1668.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1668.issparkling, false))
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
-    AND (p_producerid IS NULL OR pr1708.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr1708.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR pr1668.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr1668.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1708.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr1708.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR pr1668.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr1668.producttypeid = p_producttypeid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1708.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1708.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1668.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1668.isvegetarian, false))
   ORDER BY t.productid
 $$;
