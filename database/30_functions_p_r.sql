@@ -338,6 +338,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m_productid.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
+    AND (NOT coalesce(p_isnotzero, false) OR coalesce(m.actualitemqty, 0) <> 0)
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
     AND (p_picklistid IS NULL OR m.picklistid = p_picklistid)
@@ -513,6 +514,8 @@ LANGUAGE sql STABLE AS $$
     NULL::int,
     NULL::int
   FROM product m
+  WHERE (p_salesorderid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderid = p_salesorderid))
+    AND (p_salesorderlineid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderlineid = p_salesorderlineid))
   ORDER BY 1
 $$;
 
@@ -560,8 +563,11 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
+    AND (NOT coalesce(p_isnotselection, false) OR NOT EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.producttypeid = 3))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m.isorganic, false))
     AND (NOT coalesce(p_ispending, false) OR coalesce(m.ispending, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m.issparkling, false))
@@ -575,7 +581,10 @@ LANGUAGE sql STABLE AS $$
     AND (p_producerid IS NULL OR m.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m.productcategoryid = p_productcategoryid)
     AND (p_productsubcategoryid IS NULL OR m.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
+    AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = m.productid AND x.varietyid = p_productvarietyid))
+    AND (p_searchregionid IS NULL OR EXISTS (SELECT 1 FROM product x JOIN region r ON r.regionid = x.regionid WHERE x.productid = m.productid AND p_searchregionid IN (r.regionid, r.parentregionid, r.countryregionid, r.continentregionid, r.regionregionid, r.subregionregionid)))
     AND (p_supplierid IS NULL OR m_supplierpriceid.supplierid = p_supplierid)
     AND (p_vintage IS NULL OR m.vintage = p_vintage)
   ORDER BY 1
@@ -666,7 +675,10 @@ LANGUAGE sql STABLE AS $$
     AND (p_producerid IS NULL OR m.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m.productcategoryid = p_productcategoryid)
     AND (p_productsubcategoryid IS NULL OR m.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
+    AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = m.productid AND x.varietyid = p_productvarietyid))
+    AND (p_searchregionid IS NULL OR EXISTS (SELECT 1 FROM product x JOIN region r ON r.regionid = x.regionid WHERE x.productid = m.productid AND p_searchregionid IN (r.regionid, r.parentregionid, r.countryregionid, r.continentregionid, r.regionregionid, r.subregionregionid)))
     AND (p_supplierid IS NULL OR m_supplierpriceid.supplierid = p_supplierid)
     AND (p_vintage IS NULL OR m.vintage = p_vintage)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
@@ -676,8 +688,13 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m.isvindies, false))
     AND (NOT coalesce(p_iswebalways, false) OR coalesce(m.iswebalways, false))
     AND (NOT coalesce(p_iswebifstock, false) OR coalesce(m.iswebifstock, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
     AND (NOT coalesce(p_iswebbonded, false) OR coalesce(m.iswebbonded, false))
     AND (NOT coalesce(p_iswebdutypaid, false) OR coalesce(m.iswebdutypaid, false))
+    AND (NOT coalesce(p_isuserproduct, false) OR EXISTS (SELECT 1 FROM dbuserproduct x WHERE x.productid = m.productid AND x.dbuserid = fn_currentdbuserid()))
+    AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
+    AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
   ORDER BY 1
 $$;
 
@@ -729,6 +746,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_productsubcategoryid IS NULL OR m.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_regionid IS NULL OR m.regionid = p_regionid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
+    AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = m.productid AND x.varietyid = p_productvarietyid))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m.isvegetarian, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
@@ -749,6 +768,7 @@ LANGUAGE sql STABLE AS $$
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
+    AND (NOT coalesce(p_isnotselection, false) OR NOT EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.producttypeid = 3))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_supplierpriceid.supplierid = p_supplierid)
   ORDER BY 1
@@ -766,13 +786,6 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_productcategoryid IS NULL OR m.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
   ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getproductitemcost_list(p_productid int DEFAULT NULL)
-RETURNS TABLE ("BOTTLINGITEMCOST" numeric, "BOTTLINGMISCITEMCOST" numeric, "BOTTLINGMULTIPLIER" varchar, "CALCQTY" numeric, "CURRENCYCODE" varchar, "EXCHANGERATE" numeric, "HASDELIVERYCOST" boolean, "HASDUTYCOST" boolean, "ITEMCOSTWEIGHTING" varchar, "ITEMDELIVERYCOST" numeric, "ITEMDELIVERYCOSTWEIGHTING" varchar, "ITEMDUTYCOST" numeric, "ITEMDUTYPRICECORRECTION" varchar, "ITEMFULLCOST" numeric, "ITEMFULLDELIVERYCOST" numeric, "ITEMMOVEMENTQTY" numeric, "ITEMNETQTY" numeric, "ITEMPRICECORRECTION" varchar, "ITEMPURCHASEPRICE" numeric, "ITEMPURCHASEQTY" numeric, "ITEMREDSCOST" numeric, "ITEMRETURNQTY" numeric, "MAXDELIVERYORDERDATE" date, "MAXDUTYONLYORDERDATE" date, "MINDELIVERYORDERDATE" date, "MINDUTYONLYORDERDATE" date, "MOVEMENTDATETIME" timestamp, "PRODUCTID" int, "PRODUCTITEMCOSTID" int, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric, NULL::numeric, NULL::varchar, NULL::numeric, NULL::varchar, NULL::numeric, false::boolean, false::boolean, NULL::varchar, NULL::numeric, NULL::varchar, NULL::numeric, NULL::varchar, NULL::numeric, NULL::numeric, NULL::numeric, NULL::numeric, NULL::varchar, NULL::numeric, NULL::numeric, NULL::numeric, NULL::numeric, NULL::date, NULL::date, NULL::date, NULL::date, NULL::timestamp, NULL::int, NULL::int, NULL::int, NULL::int, NULL::varchar, NULL::int
-  WHERE false
 $$;
 
 CREATE FUNCTION usp_getproductprice(p_productpriceid int DEFAULT NULL)
@@ -860,8 +873,10 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
@@ -874,6 +889,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_producttypeid IS NULL OR m_productid.producttypeid = p_producttypeid)
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_filtersupplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_filtersupplierid)
+    AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
+    AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
   ORDER BY 1
 $$;
 
@@ -897,13 +914,6 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getproductselection(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_childproductid int DEFAULT NULL)
-RETURNS TABLE ("CHILDPRODUCTID" int, "ISACTIVE" boolean, "ITEMCOSTPRICE" numeric, "LONGTASTINGNOTE" varchar, "PRODUCTID" int, "PRODUCTNAME" varchar, "SHORTTASTINGNOTE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, false::boolean, NULL::numeric, NULL::varchar, NULL::int, NULL::varchar, NULL::varchar
-  WHERE false
 $$;
 
 CREATE FUNCTION usp_getproductselectionitem(p_parentproductid int DEFAULT NULL)
@@ -978,6 +988,7 @@ LANGUAGE sql STABLE AS $$
     m.producttypeid::int,
     m.producttypename::varchar
   FROM producttype m
+  WHERE (NOT coalesce(p_isnotselection, false) OR m.producttypeid <> 3)
   ORDER BY 1
 $$;
 
@@ -1156,7 +1167,9 @@ LANGUAGE sql STABLE AS $$
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
     AND (p_relatedsalesorderno IS NULL OR (m.relatedsalesorderid) = p_relatedsalesorderno)
+    AND (p_relatedpurchaseorderlineid IS NULL OR EXISTS (SELECT 1 FROM purchaseorderline x WHERE x.purchaseorderid = m.purchaseorderid AND x.purchaseorderlineid = p_relatedpurchaseorderlineid))
     AND (p_filterstocktypeid IS NULL OR m.stocktypeid = p_filterstocktypeid)
+    AND (NOT coalesce(p_isdeliverycheckin, false) OR m.orderstatusid IN (4, 5))
   ORDER BY 1
 $$;
 

@@ -212,7 +212,7 @@ LANGUAGE sql STABLE AS $$
     m.goodsvat::numeric,
     coalesce((coalesce(m.deliveryexcvat, 0) <> 0), false)::boolean,
     false::boolean,
-    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND p.producttypeid = 3)), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
     false::boolean,
     false::boolean,
@@ -331,6 +331,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
+    AND (NOT coalesce(p_hasinvoicesummary, false) OR EXISTS (SELECT 1 FROM salesorder x WHERE x.salesorderid = m.salesorderid AND x.clientinvoicesummaryid IS NOT NULL))
     AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
     AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
   ORDER BY 1
@@ -376,6 +377,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (NOT coalesce(p_isdispatchcheckout, false) OR EXISTS (SELECT 1 FROM salesorder x WHERE x.salesorderid = m.salesorderid AND x.orderstatusid IN (4, 5)))
     AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
     AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
     AND (p_deliverymethodid IS NULL OR m.deliverymethodid = p_deliverymethodid)
@@ -398,7 +400,7 @@ LANGUAGE sql STABLE AS $$
     m_deliverymethodid.deliverymethodname::varchar,
     m.dispatchlocationid::int,
     false::boolean,
-    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND p.producttypeid = 3)), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
     false::boolean,
     m.invoiceaddressid::int,
@@ -501,11 +503,14 @@ LANGUAGE sql STABLE AS $$
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isnotfullydispatched, false) OR coalesce((m.orderstatusid IN (4, 5)), false))
+    AND (NOT coalesce(p_isunpaid, false) OR EXISTS (SELECT 1 FROM salesorder x WHERE x.salesorderid = m.salesorderid AND x.isnotfullypaid))
+    AND (p_paymentmethodid IS NULL OR EXISTS (SELECT 1 FROM clientreceipt x WHERE x.salesorderid = m.salesorderid AND x.paymentmethodid = p_paymentmethodid))
     AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
     AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
+    AND (NOT coalesce(p_istilburydispatch, false) OR coalesce(m.isdispatchtilburydutypaid, false))
     AND (p_woocommerceno IS NULL OR m.woocommerceno = p_woocommerceno)
     AND (p_clientporef IS NULL OR m.clientporef = p_clientporef)
   ORDER BY 1
@@ -749,7 +754,7 @@ LANGUAGE sql STABLE AS $$
     m.brokingitemprice::numeric,
     (round(m.brokingitemprice * m.itemqty, 2))::numeric,
     m.dispatchrotationno::varchar,
-    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND p.producttypeid = 3)), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
     false::boolean,
@@ -811,6 +816,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_clientinvoicesummaryid IS NULL OR m_salesorderid.clientinvoicesummaryid = p_clientinvoicesummaryid)
     AND (p_deliverylocationid IS NULL OR m_salesorderid.deliverylocationid = p_deliverylocationid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (NOT coalesce(p_hasitemqty, false) OR coalesce(m.itemqty, 0) <> 0)
+    AND (NOT coalesce(p_isdispatchcheckout, false) OR EXISTS (SELECT 1 FROM salesorder x WHERE x.salesorderid = m.salesorderid AND x.orderstatusid IN (4, 5)))
     AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
     AND (p_salesorderno IS NULL OR (m_salesorderid.salesorderid) = p_salesorderno)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
@@ -999,22 +1006,29 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
+    AND (p_paymentmethodid IS NULL OR EXISTS (SELECT 1 FROM clientreceipt x WHERE x.salesorderid = m.salesorderid AND x.paymentmethodid = p_paymentmethodid))
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_regionid IS NULL OR m_productid.regionid = p_regionid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+    AND (p_varietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = m.productid AND x.varietyid = p_varietyid))
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
+    AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
+    AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
   ORDER BY 1
 $$;
@@ -1083,22 +1097,29 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
+    AND (p_paymentmethodid IS NULL OR EXISTS (SELECT 1 FROM clientreceipt x WHERE x.salesorderid = m.salesorderid AND x.paymentmethodid = p_paymentmethodid))
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_regionid IS NULL OR m_productid.regionid = p_regionid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+    AND (p_varietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = m.productid AND x.varietyid = p_varietyid))
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
+    AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
+    AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
   ORDER BY 1
 $$;
@@ -1234,6 +1255,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
@@ -1241,6 +1263,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
   ORDER BY 1
 $$;
 
@@ -1597,6 +1621,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
   LEFT JOIN suppliertype m_supplierid_suppliertypeid ON m_supplierid_suppliertypeid.suppliertypeid = m_supplierid.suppliertypeid
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno, m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isnotreconcilled, false) OR NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation x WHERE x.invoiceid = m.invoiceid))
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_suppliertypeid IS NULL OR m_supplierid.suppliertypeid = p_suppliertypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m_supplierid.isactive, false))
@@ -1923,21 +1948,6 @@ BEGIN
     VALUES (p_batchsize, p_itemlistprice, p_itemprice, p_itemqty, p_notes, p_productid, p_salesorderid, p_requestedqty, p_woocommerceid, p_dispatchrotationno, p_relatedpurchaseorderlineid) RETURNING salesorderlineid INTO p_salesorderlineid;
   ELSE
     UPDATE salesorderline SET batchsize = p_batchsize, itemlistprice = p_itemlistprice, itemprice = p_itemprice, itemqty = p_itemqty, notes = p_notes, productid = p_productid, salesorderid = p_salesorderid, requestedqty = p_requestedqty, woocommerceid = p_woocommerceid, dispatchrotationno = p_dispatchrotationno, relatedpurchaseorderlineid = p_relatedpurchaseorderlineid
-    WHERE salesorderlineid = p_salesorderlineid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The sales order line no longer exists';
-    END IF;
-  END IF;
-END $$;
-
-CREATE FUNCTION usp_savesalesorderline_giftvoucher(p_itemprice numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_woocommercevoucherno varchar DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_salesorderlineid, 0) = 0 THEN
-    INSERT INTO salesorderline (itemprice, notes, salesorderid, woocommercevoucherno)
-    VALUES (p_itemprice, p_notes, p_salesorderid, p_woocommercevoucherno) RETURNING salesorderlineid INTO p_salesorderlineid;
-  ELSE
-    UPDATE salesorderline SET itemprice = p_itemprice, notes = p_notes, salesorderid = p_salesorderid, woocommercevoucherno = p_woocommercevoucherno
     WHERE salesorderlineid = p_salesorderlineid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The sales order line no longer exists';

@@ -139,29 +139,10 @@ LANGUAGE sql STABLE AS $$
     m.vatrateid::int,
     m.vattypeid::int
   FROM vatrate m
-  WHERE (p_vattypeid IS NULL OR m.vattypeid = p_vattypeid)
+  WHERE (NOT coalesce(p_iscurrent, false) OR (coalesce(m.datefrom, '-infinity') <= current_date AND coalesce(m.dateto, 'infinity') >= current_date))
+    AND (p_vattypeid IS NULL OR m.vattypeid = p_vattypeid)
+    AND (NOT coalesce(p_isstandard, false) OR m.vattypeid = 1)
   ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getvoucherno(p_voucherno int DEFAULT NULL)
-RETURNS TABLE ("CLIENTNAME" varchar, "VALUEREMAINING" numeric, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "VOUCHERVALUE" numeric, "WOOCOMMERCEVOUCHERNO" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::numeric, NULL::int, NULL::varchar, NULL::numeric, NULL::varchar
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getvoucherno_list(p_clientid int DEFAULT NULL, p_hasvalueremaining boolean DEFAULT NULL, p_isdispatched boolean DEFAULT NULL, p_voucherno int DEFAULT NULL, p_woocommercevoucherno varchar DEFAULT NULL)
-RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "HASVALUEREMAINING" boolean, "ISDISPATCHED" boolean, "ORDERDATETIME" timestamp, "SALESORDERID" int, "TRAFFICLIGHTID" int, "VALUEREMAINING" numeric, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "VOUCHERVALUE" numeric, "WOOCOMMERCEVOUCHERNO" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::int, NULL::varchar, false::boolean, false::boolean, NULL::timestamp, NULL::int, NULL::int, NULL::numeric, NULL::int, NULL::varchar, NULL::numeric, NULL::int
-  WHERE false
-$$;
-
-CREATE FUNCTION usp_getvoucherno_search(p_dbsearchtext varchar DEFAULT NULL)
-RETURNS TABLE ("CLIENTNAME" varchar, "VALUEREMAINING" numeric, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "VOUCHERVALUE" numeric, "WOOCOMMERCEVOUCHERNO" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar, NULL::numeric, NULL::int, NULL::varchar, NULL::numeric, NULL::varchar
-  WHERE false
 $$;
 
 CREATE FUNCTION usp_savetillreconciliation(p_cardsactualbalance numeric DEFAULT NULL, p_cashactualbalance numeric DEFAULT NULL, p_cashbanked numeric DEFAULT NULL, p_cashfromsafe numeric DEFAULT NULL, p_cashspent numeric DEFAULT NULL, p_cashtosafe numeric DEFAULT NULL, p_chequesactualbalance numeric DEFAULT NULL, p_chequesbanked numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_tillreconciliationid int DEFAULT NULL)

@@ -808,3 +808,154 @@ BEGIN
     END IF;
   END IF;
 END $$;
+
+-- Gift vouchers and selections --------------------------------------------------------------
+
+-- A gift voucher line (product type 4): one voucher of the given value; its voucher number is the line's ID.
+CREATE FUNCTION usp_savesalesorderline_giftvoucher(p_itemprice numeric DEFAULT NULL, p_notes varchar DEFAULT NULL,
+  p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_woocommercevoucherno varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(p_itemprice, 0) <= 0 THEN
+    RAISE EXCEPTION '*Please enter the voucher value';
+  END IF;
+  IF coalesce(p_salesorderlineid, 0) = 0 THEN
+    INSERT INTO salesorderline (salesorderid, clientid, productid, producttypeid, itemprice, itemlistprice, itemqty, requestedqty,
+      batchsize, notes, woocommercevoucherno)
+    SELECT p_salesorderid, s.clientid, (SELECT productid FROM product WHERE producttypeid = 4 ORDER BY isactive DESC NULLS LAST, productid LIMIT 1),
+      4, p_itemprice, p_itemprice, 1, 1, 1, p_notes, p_woocommercevoucherno
+    FROM salesorder s WHERE s.salesorderid = p_salesorderid
+    RETURNING salesorderlineid INTO p_salesorderlineid;
+    IF p_salesorderlineid IS NULL THEN
+      RAISE EXCEPTION '*The sales order no longer exists';
+    END IF;
+  ELSE
+    UPDATE salesorderline SET itemprice = p_itemprice, itemlistprice = p_itemprice, notes = p_notes,
+      woocommercevoucherno = p_woocommercevoucherno
+    WHERE salesorderlineid = p_salesorderlineid;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The gift voucher no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+-- Gift vouchers sold (lines of product type 4 on orders not cancelled) with what has been redeemed
+-- (receipts paid by gift voucher, payment method 5, naming the voucher).
+CREATE OR REPLACE VIEW vw_giftvoucher AS
+  SELECT l.salesorderlineid AS voucherno, ('GV' || l.salesorderlineid)::varchar AS vouchernotext, l.woocommercevoucherno,
+    s.salesorderid, s.clientid, c.clientname, s.orderdatetime, s.orderstatusid IN (5, 6, 7) AS isdispatched,
+    round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 1), 2) AS vouchervalue,
+    round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 1), 2)
+      - coalesce((SELECT sum(r.receiptamt) FROM clientreceipt r WHERE r.voucherno = l.salesorderlineid AND r.paymentmethodid = 5), 0) AS valueremaining
+  FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid LEFT JOIN client c ON c.clientid = s.clientid
+  WHERE l.producttypeid = 4 AND coalesce(s.orderstatusid, 1) <> 8;
+
+CREATE FUNCTION usp_getvoucherno(p_voucherno int DEFAULT NULL)
+RETURNS TABLE ("VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCEVOUCHERNO" varchar, "CLIENTNAME" varchar,
+  "VOUCHERVALUE" numeric, "VALUEREMAINING" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT voucherno, vouchernotext, woocommercevoucherno, clientname, vouchervalue, valueremaining
+  FROM vw_giftvoucher WHERE voucherno = p_voucherno
+$$;
+
+CREATE FUNCTION usp_getvoucherno_list(p_clientid int DEFAULT NULL, p_hasvalueremaining boolean DEFAULT false,
+  p_isdispatched boolean DEFAULT false, p_voucherno int DEFAULT NULL, p_woocommercevoucherno varchar DEFAULT NULL)
+RETURNS TABLE ("VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCEVOUCHERNO" varchar, "CLIENTID" int, "CLIENTNAME" varchar,
+  "SALESORDERID" int, "ORDERDATETIME" timestamp, "VOUCHERVALUE" numeric, "VALUEREMAINING" numeric, "HASVALUEREMAINING" boolean,
+  "ISDISPATCHED" boolean, "TRAFFICLIGHTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT voucherno, vouchernotext, woocommercevoucherno, clientid, clientname, salesorderid, orderdatetime, vouchervalue,
+    valueremaining, valueremaining > 0, isdispatched, CASE WHEN valueremaining > 0 THEN 1 ELSE 3 END
+  FROM vw_giftvoucher
+  WHERE (p_clientid IS NULL OR clientid = p_clientid) AND (NOT coalesce(p_hasvalueremaining, false) OR valueremaining > 0)
+    AND (NOT coalesce(p_isdispatched, false) OR isdispatched) AND (p_voucherno IS NULL OR voucherno = p_voucherno)
+    AND (p_woocommercevoucherno IS NULL OR woocommercevoucherno = p_woocommercevoucherno)
+  ORDER BY voucherno DESC
+$$;
+
+CREATE FUNCTION usp_getvoucherno_search(p_dbsearchtext varchar DEFAULT NULL)
+RETURNS TABLE ("VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCEVOUCHERNO" varchar, "CLIENTNAME" varchar,
+  "VOUCHERVALUE" numeric, "VALUEREMAINING" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT voucherno, vouchernotext, woocommercevoucherno, clientname, vouchervalue, valueremaining
+  FROM vw_giftvoucher
+  WHERE isdispatched AND valueremaining > 0
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', vouchernotext, voucherno::varchar, woocommercevoucherno, clientname) ILIKE '%' || p_dbsearchtext || '%')
+  ORDER BY voucherno DESC
+$$;
+
+-- A selection (mixed case) is a product of type 3 made of other products (ProductSelectionItem).
+CREATE FUNCTION usp_saveproductselection(p_isactive boolean DEFAULT NULL, p_longtastingnote varchar DEFAULT NULL,
+  INOUT p_productid int DEFAULT NULL, p_productname varchar DEFAULT NULL, p_shorttastingnote varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  IF coalesce(trim(p_productname), '') = '' THEN
+    RAISE EXCEPTION '*Please enter the selection''s name';
+  END IF;
+  IF coalesce(p_productid, 0) = 0 THEN
+    INSERT INTO product (productname, isactive, longtastingnote, shorttastingnote, producttypeid, vattypeid)
+    VALUES (p_productname, coalesce(p_isactive, true), p_longtastingnote, p_shorttastingnote, 3, 1)
+    RETURNING productid INTO p_productid;
+  ELSE
+    UPDATE product SET productname = p_productname, isactive = p_isactive, longtastingnote = p_longtastingnote,
+      shorttastingnote = p_shorttastingnote, updateddatetime = localtimestamp
+    WHERE productid = p_productid AND producttypeid = 3;
+    IF NOT FOUND THEN
+      RAISE EXCEPTION '*The selection no longer exists';
+    END IF;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_getproductselection(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT false,
+  p_productid int DEFAULT NULL, p_childproductid int DEFAULT NULL)
+RETURNS TABLE ("PRODUCTID" int, "PRODUCTNAME" varchar, "ISACTIVE" boolean, "SHORTTASTINGNOTE" varchar, "LONGTASTINGNOTE" varchar,
+  "ITEMCOSTPRICE" numeric, "CHILDPRODUCTID" int)
+LANGUAGE sql STABLE AS $$
+  SELECT p.productid, p.productname, coalesce(p.isactive, false), p.shorttastingnote, p.longtastingnote,
+    (SELECT sum(i.quantity * c.itemcostprice) FROM productselectionitem i JOIN product c ON c.productid = i.productid
+     WHERE i.parentproductid = p.productid),
+    p_childproductid
+  FROM product p
+  WHERE p.producttypeid = 3 AND (p_productid IS NULL OR p.productid = p_productid)
+    AND (NOT coalesce(p_isactive, false) OR p.isactive)
+    AND (p_childproductid IS NULL OR EXISTS (SELECT 1 FROM productselectionitem i WHERE i.parentproductid = p.productid AND i.productid = p_childproductid))
+    AND (p_dbsearchtext IS NULL OR p.productname ILIKE '%' || p_dbsearchtext || '%')
+  ORDER BY p.productname
+$$;
+
+-- How each purchase line delivered of a product builds up its cost: purchase price at the order's rate,
+-- its share of the order's delivery and REDS charges and of its duty only order's price.
+CREATE FUNCTION usp_getproductitemcost_list(p_productid int DEFAULT NULL)
+RETURNS TABLE ("PRODUCTITEMCOSTID" int, "PRODUCTID" int, "PURCHASEORDERID" int, "PURCHASEORDERNO" int,
+  "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "MOVEMENTDATETIME" timestamp, "CURRENCYCODE" varchar,
+  "EXCHANGERATE" numeric, "ITEMPURCHASEQTY" numeric, "ITEMMOVEMENTQTY" numeric, "ITEMRETURNQTY" numeric, "ITEMNETQTY" numeric,
+  "CALCQTY" numeric, "ITEMPURCHASEPRICE" numeric, "ITEMPRICECORRECTION" numeric, "ITEMDELIVERYCOST" numeric,
+  "ITEMREDSCOST" numeric, "ITEMFULLDELIVERYCOST" numeric, "ITEMDUTYCOST" numeric, "ITEMDUTYPRICECORRECTION" numeric,
+  "BOTTLINGITEMCOST" numeric, "BOTTLINGMISCITEMCOST" numeric, "BOTTLINGMULTIPLIER" numeric, "ITEMFULLCOST" numeric,
+  "ITEMCOSTWEIGHTING" numeric, "ITEMDELIVERYCOSTWEIGHTING" numeric, "HASDELIVERYCOST" boolean, "HASDUTYCOST" boolean,
+  "MINDELIVERYORDERDATE" date, "MAXDELIVERYORDERDATE" date, "MINDUTYONLYORDERDATE" date, "MAXDUTYONLYORDERDATE" date)
+LANGUAGE sql STABLE AS $$
+  SELECT x.purchaseorderlineid, x.productid, x.purchaseorderid, x.purchaseorderid, x.purchaseorderlineid,
+    ('PO' || x.purchaseorderid || '/' || x.purchaseorderlineid)::varchar, x.lastdelivery, x.currencycode, x.rate, x.itemqty,
+    x.delivered, x.returned, x.delivered - x.returned, x.delivered - x.returned, x.price, 0::numeric,
+    round(x.delivery, 4), round(x.reds, 4), round(x.delivery + x.reds, 4), round(x.duty, 4), 0::numeric, 0::numeric, 0::numeric,
+    1::numeric, round(x.price * x.rate + x.delivery + x.reds + x.duty, 4),
+    x.delivered - x.returned, x.delivered - x.returned, x.delivery + x.reds <> 0, x.duty <> 0,
+    x.orderdate, x.orderdate, x.dutydate, x.dutydate
+  FROM (SELECT pl.purchaseorderlineid, pl.productid, po.purchaseorderid, cu.currencycode, coalesce(nullif(po.exchangerate, 0), 1) AS rate,
+          pl.itemqty, coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0) AS price,
+          coalesce((SELECT sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15)), 0) AS delivered,
+          coalesce((SELECT -sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid = 18), 0) AS returned,
+          (SELECT max(m.movementdatetime) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid) AS lastdelivery,
+          coalesce(po.deliveryexcvat, 0) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0) AS delivery,
+          coalesce(po.redsexcvat, 0) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0) AS reds,
+          coalesce((SELECT sum(d.batchprice / nullif(d.batchsize, 0) * d.itemqty) / nullif(sum(d.itemqty), 0) FROM purchaseorderline d
+                    WHERE d.purchaseorderid = po.dutyonlypurchaseorderid AND d.productid = pl.productid), 0) AS duty,
+          po.orderdatetime::date AS orderdate,
+          (SELECT d.orderdatetime::date FROM purchaseorder d WHERE d.purchaseorderid = po.dutyonlypurchaseorderid) AS dutydate
+        FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+        LEFT JOIN currency cu ON cu.currencyid = po.currencyid
+        WHERE pl.productid = p_productid AND po.orderstatusid IN (4, 5, 6, 7, 10)
+          AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4) x
+  ORDER BY x.purchaseorderid DESC, x.purchaseorderlineid
+$$;
