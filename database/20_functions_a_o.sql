@@ -966,9 +966,10 @@ END $$;
 CREATE FUNCTION usp_processmovement_purchasestockreturn_warning(p_purchaseorderlineid int DEFAULT NULL,
   p_returnqty numeric DEFAULT NULL, p_rotationno varchar DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
-DECLARE v_delivered numeric; v_returned numeric; v_stock numeric; v_productid int;
+DECLARE v_delivered numeric; v_returned numeric; v_stock numeric;
 BEGIN
-  SELECT coalesce(deliveryqty, 0), productid INTO v_delivered, v_productid FROM purchaseorderline WHERE purchaseorderlineid = p_purchaseorderlineid;
+  SELECT coalesce(sum(itemqty), 0) INTO v_delivered FROM movement WHERE purchaseorderlineid = p_purchaseorderlineid
+    AND movementtypeid IN (8, 15);
   SELECT coalesce(-sum(itemqty), 0) INTO v_returned FROM movement WHERE purchaseorderlineid = p_purchaseorderlineid AND movementtypeid = 18;
   SELECT coalesce(sum(itemqty), 0) INTO v_stock FROM movement WHERE purchaseorderlineid = p_purchaseorderlineid
     AND (coalesce(p_rotationno, '') = '' OR rotationno = p_rotationno);
@@ -1124,3 +1125,72 @@ BEGIN
   PERFORM fn_movement_add(6, p_productid, p_stocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, NULL, p_notes);
   RAISE NOTICE '% scrapped', p_stockqty::numeric(19,2);
 END $$;
+
+-- The pick grid of a bonded pick list: its items, and beside them every holding at the list's from
+-- location that could be picked (our bonded stock by purchase order line and rotation number; for the
+-- client pick lists, the client's stock by sale line), so that typing an Actual Qty adds an item.
+CREATE FUNCTION usp_getbondedpicklistitem_list(p_dbsearchtext varchar DEFAULT NULL, p_bondedpicklistid int DEFAULT NULL,
+  p_hasstock boolean DEFAULT NULL, p_isnotzero boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL,
+  p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "AVAILABLEPICKQTY" numeric, "BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int,
+  "BONDEDPICKLISTID" int, "BONDEDPICKLISTITEMID" int, "BOTTLINGCOSTEXCVAT" numeric, "CLIENTPOREF" varchar,
+  "DUTYPAIDITEMQTY" numeric, "DUTYUNPAIDITEMQTY" numeric, "FROMROTATIONNO" varchar, "FROMSTOCKLOCATIONID" int,
+  "HASSTOCK" boolean, "ISNOTZERO" boolean, "ITEMPRICE" numeric, "MISCCOSTEXCVAT" numeric, "NOTES" varchar,
+  "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSTRENGTH" numeric,
+  "PRODUCTVOLUME" numeric, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int,
+  "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar,
+  "TOITEMQTY" numeric, "TOPRODUCTFULLNAME" varchar, "TOPRODUCTID" int, "TOROTATIONNO" varchar,
+  "TOSTOCKLOCATIONID" int, "TOSTOCKLOCATIONNAME" varchar, "TOTALSTOCKPRICE" numeric)
+LANGUAGE sql STABLE AS $$
+  WITH b AS (
+    SELECT bl.*, CASE WHEN bl.bondedpicklisttypeid IN (5, 6, 7) THEN 5 WHEN bl.bondedpicklisttypeid = 8 THEN 2
+                      WHEN bl.bondedpicklisttypeid = 4 THEN 1 ELSE 3 END AS st,
+      bl.bondedpicklisttypeid IN (5, 6, 7, 8) AS isclient
+    FROM bondedpicklist bl WHERE bl.bondedpicklistid = p_bondedpicklistid),
+  h AS (
+    SELECT m.productid, m.stocklocationid, m.rotationno, m.purchaseorderlineid,
+      CASE WHEN b.isclient THEN m.salesorderlineid END AS salesorderlineid, sum(m.itemqty) AS qty
+    FROM movement m JOIN b ON m.locationid = b.fromlocationid AND m.stocktypeid = b.st
+      AND m.clientid IS NOT DISTINCT FROM CASE WHEN b.isclient THEN b.clientid END
+    WHERE b.confirmeddatetime IS NULL
+    GROUP BY m.productid, m.stocklocationid, m.rotationno, m.purchaseorderlineid, CASE WHEN b.isclient THEN m.salesorderlineid END
+    HAVING sum(m.itemqty) > 0),
+  r AS (
+    SELECT i.bondedpicklistitemid, coalesce(i.productid, h.productid) AS productid,
+      coalesce(i.fromstocklocationid, h.stocklocationid) AS fromstocklocationid, coalesce(i.fromrotationno, h.rotationno) AS fromrotationno,
+      coalesce(i.purchaseorderlineid, h.purchaseorderlineid) AS purchaseorderlineid, coalesce(i.salesorderlineid, h.salesorderlineid) AS salesorderlineid,
+      i.actualitemqty, i.bottlingcostexcvat, i.misccostexcvat, i.notes, i.toitemqty, i.toproductid, i.torotationno, i.tostocklocationid,
+      coalesce(h.qty, 0) AS available
+    FROM (SELECT * FROM bondedpicklistitem WHERE bondedpicklistid = p_bondedpicklistid) i
+    FULL JOIN h ON h.productid = i.productid AND h.stocklocationid = i.fromstocklocationid
+      AND h.rotationno IS NOT DISTINCT FROM i.fromrotationno AND h.purchaseorderlineid IS NOT DISTINCT FROM i.purchaseorderlineid
+      AND h.salesorderlineid IS NOT DISTINCT FROM i.salesorderlineid)
+  SELECT r.actualitemqty, r.available, pl.batchprice,
+    r.actualitemqty / greatest(coalesce(pl.batchsize, 1), 1), pl.batchsize, p_bondedpicklistid, r.bondedpicklistitemid,
+    r.bottlingcostexcvat, so.clientporef,
+    (SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = r.purchaseorderlineid AND m.movementtypeid = 29),
+    (SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = r.purchaseorderlineid AND m.stocktypeid IN (3, 5)),
+    r.fromrotationno, r.fromstocklocationid, r.available > 0, coalesce(r.actualitemqty, 0) <> 0,
+    coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1)), r.misccostexcvat, r.notes,
+    p.producerid, fn_productfullname(r.productid), r.productid, p.productstrength, p.productvolume, r.purchaseorderlineid,
+    r.purchaseorderlineid::varchar, pl.purchaseorderid, r.salesorderlineid, r.salesorderlineid::varchar,
+    coalesce(pl.supplierid, po.supplierid), s.suppliername, r.toitemqty, fn_productfullname(r.toproductid), r.toproductid,
+    r.torotationno, r.tostocklocationid, tsl.stocklocationname,
+    coalesce(r.actualitemqty, 0) * coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1), 0)
+  FROM r
+  JOIN product p ON p.productid = r.productid
+  LEFT JOIN purchaseorderline pl ON pl.purchaseorderlineid = r.purchaseorderlineid
+  LEFT JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+  LEFT JOIN supplier s ON s.supplierid = coalesce(pl.supplierid, po.supplierid)
+  LEFT JOIN salesorderline sl ON sl.salesorderlineid = r.salesorderlineid
+  LEFT JOIN salesorder so ON so.salesorderid = sl.salesorderid
+  LEFT JOIN stocklocation tsl ON tsl.stocklocationid = r.tostocklocationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', fn_productfullname(r.productid), s.suppliername, r.fromrotationno)
+           ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_hasstock, false) OR r.available > 0)
+    AND (NOT coalesce(p_isnotzero, false) OR coalesce(r.actualitemqty, 0) <> 0)
+    AND (p_producerid IS NULL OR p.producerid = p_producerid) AND (p_productid IS NULL OR r.productid = p_productid)
+    AND (p_purchaseorderno IS NULL OR pl.purchaseorderid = p_purchaseorderno)
+    AND (p_supplierid IS NULL OR coalesce(pl.supplierid, po.supplierid) = p_supplierid)
+  ORDER BY fn_productfullname(r.productid), r.purchaseorderlineid, r.fromrotationno
+$$;

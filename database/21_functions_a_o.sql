@@ -332,60 +332,6 @@ BEGIN
   END IF;
 END $$;
 
-CREATE FUNCTION usp_getbondedpicklistitem_list(p_dbsearchtext varchar DEFAULT NULL, p_bondedpicklistid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL,
-  p_isnotzero boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL,
-  p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
-RETURNS TABLE ("ACTUALITEMQTY" numeric, "AVAILABLEPICKQTY" numeric, "BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int,
-  "BONDEDPICKLISTID" int, "BONDEDPICKLISTITEMID" int, "BOTTLINGCOSTEXCVAT" numeric, "CLIENTPOREF" varchar,
-  "DUTYPAIDITEMQTY" numeric, "DUTYUNPAIDITEMQTY" numeric, "FROMROTATIONNO" varchar, "FROMSTOCKLOCATIONID" int,
-  "HASSTOCK" boolean, "ISNOTZERO" boolean, "ITEMPRICE" numeric, "MISCCOSTEXCVAT" numeric, "NOTES" varchar,
-  "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSTRENGTH" numeric,
-  "PRODUCTVOLUME" numeric, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int,
-  "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar,
-  "TOITEMQTY" numeric, "TOPRODUCTFULLNAME" varchar, "TOPRODUCTID" int, "TOROTATIONNO" varchar,
-  "TOSTOCKLOCATIONID" int, "TOSTOCKLOCATIONNAME" varchar, "TOTALSTOCKPRICE" numeric)
-LANGUAGE sql STABLE AS $$
-  SELECT (t.actualitemqty)::numeric, ((SELECT coalesce(sum(c.stockqty),
-    0) FROM currentstock c WHERE c.productid = t.productid AND c.stocklocationid = t.fromstocklocationid AND c.rotationno IS NOT DISTINCT FROM t.fromrotationno))::numeric,
-    (pu256.batchprice)::numeric,
-    (t.actualitemqty / greatest(coalesce((SELECT batchsize FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid),
-    1), 1))::numeric, (pu256.batchsize)::int, (t.bondedpicklistid)::int, (t.bondedpicklistitemid)::int,
-    (t.bottlingcostexcvat)::numeric, (sa296.clientporef)::varchar, ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 29))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid IN (3,
-    5)))::numeric, (t.fromrotationno)::varchar, (t.fromstocklocationid)::int,
-    ((SELECT coalesce(sum(c.stockqty),
-    0) FROM currentstock c WHERE c.productid = t.productid AND c.stocklocationid = t.fromstocklocationid AND c.rotationno IS NOT DISTINCT FROM t.fromrotationno) > 0)::boolean,
-    (coalesce(t.actualitemqty, 0) <> 0)::boolean, ((SELECT x.batchprice / greatest(coalesce(x.batchsize, 1),
-    1) FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid))::numeric,
-    (t.misccostexcvat)::numeric, (t.notes)::varchar, (pr254.producerid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr254.productstrength)::numeric,
-    (pr254.productvolume)::numeric, (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar,
-    (pu256.purchaseorderid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
-    (pu256.supplierid)::int, (su286.suppliername)::varchar, (t.toitemqty)::numeric,
-    (fn_productfullname(t.toproductid))::varchar, (t.toproductid)::int, (t.torotationno)::varchar,
-    (t.tostocklocationid)::int, (st259.stocklocationname)::varchar, (coalesce(t.actualitemqty,
-    0) * coalesce((SELECT x.batchprice / greatest(coalesce(x.batchsize, 1),
-    1) FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid), 0))::numeric
-  FROM bondedpicklistitem t
-  LEFT JOIN purchaseorderline pu256 ON pu256.purchaseorderlineid = t.purchaseorderlineid
-  LEFT JOIN salesorderline sa257 ON sa257.salesorderlineid = t.salesorderlineid
-  LEFT JOIN salesorder sa296 ON sa296.salesorderid = sa257.salesorderid
-  LEFT JOIN product pr254 ON pr254.productid = t.productid
-  LEFT JOIN supplier su286 ON su286.supplierid = pu256.supplierid
-  LEFT JOIN stocklocation st259 ON st259.stocklocationid = t.tostocklocationid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (sa296.clientporef)::varchar, (t.fromrotationno)::varchar, (fn_productfullname(t.productid))::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid::varchar)::varchar, (su286.suppliername)::varchar, (fn_productfullname(t.toproductid))::varchar, (t.torotationno)::varchar, (st259.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_bondedpicklistid IS NULL OR t.bondedpicklistid = p_bondedpicklistid)
-    AND (NOT coalesce(p_hasstock, false) OR coalesce((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c WHERE c.productid = t.productid AND c.stocklocationid = t.fromstocklocationid AND c.rotationno IS NOT DISTINCT FROM t.fromrotationno) > 0, false))
-    AND (NOT coalesce(p_isnotzero, false) OR coalesce(coalesce(t.actualitemqty, 0) <> 0, false))
-    AND (p_producerid IS NULL OR pr254.producerid = p_producerid)
-    AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_purchaseorderno IS NULL OR pu256.purchaseorderid = p_purchaseorderno)
-    AND (p_supplierid IS NULL OR pu256.supplierid = p_supplierid)
-  ORDER BY 1
-$$;
-
 CREATE FUNCTION usp_getbondedstockpurchasedetails(p_locationid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL)
 RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTNAME" varchar, "HASBONDEDPICKLIST" boolean,
   "HASSALESORDER" boolean, "ITEMQTY" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar,
@@ -393,18 +339,18 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTNAME" varc
   "PURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar, "SALESORDERID" int, "SALESORDERLINEID" int,
   "SALESORDERLINENOTEXT" varchar, "SUPPLIERNAME" varchar, "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (cl302.clientname)::varchar,
+  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (cl257.clientname)::varchar,
     ((t.bondedpicklistid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean, (t.itemqty)::numeric,
-    (t.locationid)::int, (lo300.locationname)::varchar, (mo297.movementtypename)::varchar,
+    (t.locationid)::int, (lo255.locationname)::varchar, (mo252.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
-    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (su328.suppliername)::varchar,
+    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (su283.suppliername)::varchar,
     (t.movementdatetime)::timestamp
   FROM movement t
-  LEFT JOIN client cl302 ON cl302.clientid = t.clientid
-  LEFT JOIN location lo300 ON lo300.locationid = t.locationid
-  LEFT JOIN movementtype mo297 ON mo297.movementtypeid = t.movementtypeid
-  LEFT JOIN supplier su328 ON su328.supplierid = lo300.supplierid
+  LEFT JOIN client cl257 ON cl257.clientid = t.clientid
+  LEFT JOIN location lo255 ON lo255.locationid = t.locationid
+  LEFT JOIN movementtype mo252 ON mo252.movementtypeid = t.movementtypeid
+  LEFT JOIN supplier su283 ON su283.supplierid = lo255.supplierid
   WHERE t.purchaseorderlineid IS NOT NULL
     AND t.stocktypeid IN (3, 5)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -425,14 +371,14 @@ LANGUAGE sql STABLE AS $$
     (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
     ((SELECT s.orderstatusname FROM purchaseorder o JOIN purchaseorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.purchaseorderid = t.purchaseorderid))::varchar,
     (p_originalpurchaseorderlineid)::int, (p_originalpurchaseorderlineid::varchar)::varchar,
-    (fn_productfullname(t.productid))::varchar, (pr404.productstrength)::numeric,
-    (pr404.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    (su408.suppliername)::varchar,
+    (fn_productfullname(t.productid))::varchar, (pr359.productstrength)::numeric,
+    (pr359.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (su363.suppliername)::varchar,
     (CASE WHEN (SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8 THEN 3 ELSE 1 END)::int,
     ((SELECT orderdatetime FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))::timestamp
   FROM purchaseorderline t
-  LEFT JOIN product pr404 ON pr404.productid = t.productid
-  LEFT JOIN supplier su408 ON su408.supplierid = t.supplierid
+  LEFT JOIN product pr359 ON pr359.productid = t.productid
+  LEFT JOIN supplier su363 ON su363.supplierid = t.supplierid
   WHERE EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedpurchaseorderid = t.purchaseorderid AND i.productid = t.productid AND i.purchaseorderlineid = p_originalpurchaseorderlineid)
   ORDER BY 1
 $$;
@@ -462,7 +408,7 @@ RETURNS TABLE ("BATCHCOSTPRICE" numeric, "BATCHSELLINGPRICE" numeric, "BATCHSIZE
 LANGUAGE sql STABLE AS $$
   SELECT (t.batchprice)::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)) * coalesce(t.batchsize,
-    1))::numeric, (t.batchsize)::int, (pr444.colourid)::int, (cu461.currencycode)::varchar,
+    1))::numeric, (t.batchsize)::int, (pr399.colourid)::int, (cu416.currencycode)::varchar,
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 1 AND m.locationid IN (SELECT locationid FROM location WHERE locationtypeid = 3)))::numeric,
     ((SELECT coalesce(sum(m.itemqty),
@@ -475,15 +421,15 @@ LANGUAGE sql STABLE AS $$
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 1))::numeric,
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
-    (pr444.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (pr444.isagency)::boolean, ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr444.isbiodynamic)::boolean,
-    (pr444.isfinewine)::boolean, ((SELECT coalesce(sum(m.itemqty),
+    (pr399.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (pr399.isagency)::boolean, ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr399.isbiodynamic)::boolean,
+    (pr399.isfinewine)::boolean, ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0)::boolean,
     (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr444.isorganic)::boolean,
-    (pr444.issparkling)::boolean, (pr444.isvegan)::boolean, (pr444.isvegetarian)::boolean,
-    (pr444.isvindies)::boolean,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr399.isorganic)::boolean,
+    (pr399.issparkling)::boolean, (pr399.isvegan)::boolean, (pr399.isvegetarian)::boolean,
+    (pr399.isvindies)::boolean,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     (coalesce(t.deliverylocationid,
     (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
@@ -491,43 +437,43 @@ LANGUAGE sql STABLE AS $$
     (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 3))::numeric,
-    (pu445.orderdatetime)::timestamp, (t.itemqty)::numeric, (pr444.producerid)::int,
-    (pr452.producername)::varchar, (pr444.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
+    (pu400.orderdatetime)::timestamp, (t.itemqty)::numeric, (pr399.producerid)::int,
+    (pr407.producername)::varchar, (pr399.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
     (t.productid)::int, ((SELECT bondedproductpriceid FROM product WHERE productid = t.productid))::int,
-    (pr444.productsubcategoryid)::int, (pr444.producttypeid)::int, (pr455.producttypename)::varchar,
-    (pr444.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (pr399.productsubcategoryid)::int, (pr399.producttypeid)::int, (pr410.producttypename)::varchar,
+    (pr399.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 18))::numeric,
-    (t.deliveryrotationno)::varchar, (t.supplierid)::int, (su448.suppliername)::varchar, (pr444.vintage)::int
+    (t.deliveryrotationno)::varchar, (t.supplierid)::int, (su403.suppliername)::varchar, (pr399.vintage)::int
   FROM purchaseorderline t
-  LEFT JOIN product pr444 ON pr444.productid = t.productid
-  LEFT JOIN purchaseorder pu445 ON pu445.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu461 ON cu461.currencyid = pu445.currencyid
-  LEFT JOIN producer pr452 ON pr452.producerid = pr444.producerid
-  LEFT JOIN producttype pr455 ON pr455.producttypeid = pr444.producttypeid
-  LEFT JOIN supplier su448 ON su448.supplierid = t.supplierid
+  LEFT JOIN product pr399 ON pr399.productid = t.productid
+  LEFT JOIN purchaseorder pu400 ON pu400.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu416 ON cu416.currencyid = pu400.currencyid
+  LEFT JOIN producer pr407 ON pr407.producerid = pr399.producerid
+  LEFT JOIN producttype pr410 ON pr410.producttypeid = pr399.producttypeid
+  LEFT JOIN supplier su403 ON su403.supplierid = t.supplierid
   WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cu461.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar, (pr452.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pr455.producttypename)::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, (su448.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_colourid IS NULL OR pr444.colourid = p_colourid)
-    AND (p_filterregionid IS NULL OR pr444.regionid = p_filterregionid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cu416.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar, (pr407.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pr410.producttypename)::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, (su403.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR pr399.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR pr399.regionid = p_filterregionid)
     AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr444.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr444.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr444.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr444.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr399.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr399.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr399.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr399.issparkling, false))
     AND (p_locationid IS NULL OR coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = p_locationid)
-    AND (p_producerid IS NULL OR pr444.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr444.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR pr399.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr399.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr444.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr444.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR pr399.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr399.producttypeid = p_producttypeid)
     AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
     AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
-    AND (p_vintage IS NULL OR pr444.vintage = p_vintage)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr444.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr444.isvegetarian, false))
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr444.isagency, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr444.isvindies, false))
+    AND (p_vintage IS NULL OR pr399.vintage = p_vintage)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr399.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr399.isvegetarian, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr399.isagency, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr399.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnonzerostock, false) OR coalesce((SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0, false))
@@ -564,16 +510,16 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTID" int, "
   "RELATEDPURCHASEORDERLINEID" int, "RELATEDPURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar,
   "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl527.clientname)::varchar,
+  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl482.clientname)::varchar,
     ((t.bondedpicklistid IS NOT NULL))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
-    (lo525.locationname)::varchar, (t.movementid)::int, (mo522.movementtypename)::varchar,
+    (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
     (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
-  LEFT JOIN client cl527 ON cl527.clientid = t.clientid
-  LEFT JOIN location lo525 ON lo525.locationid = t.locationid
-  LEFT JOIN movementtype mo522 ON mo522.movementtypeid = t.movementtypeid
+  LEFT JOIN client cl482 ON cl482.clientid = t.clientid
+  LEFT JOIN location lo480 ON lo480.locationid = t.locationid
+  LEFT JOIN movementtype mo477 ON mo477.movementtypeid = t.movementtypeid
   WHERE t.salesorderlineid IS NOT NULL
     AND t.stocktypeid IN (2, 5)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -590,7 +536,7 @@ RETURNS TABLE ("CLIENTNAME" varchar, "EXCISECODE" varchar, "ITEMPRICE" numeric, 
   "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRAFFICLIGHTID" int,
   "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (cl627.clientname)::varchar,
+  SELECT (cl582.clientname)::varchar,
     ((SELECT x.excisecode FROM excisecode x JOIN product p ON p.producttypeid = x.producttypeid WHERE p.productid = t.productid ORDER BY x.productcategoryid NULLS LAST LIMIT 1))::varchar,
     (t.itemprice)::numeric, (t.itemqty)::numeric, (coalesce(t.linepriceincvat,
     t.itemqty * t.itemprice))::numeric,
@@ -598,14 +544,14 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.orderstatusname FROM salesorder o JOIN salesorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.salesorderid = t.salesorderid))::varchar,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = p_originalsalesorderlineid))::int,
     (p_originalsalesorderlineid)::int, (p_originalsalesorderlineid::varchar)::varchar,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr632.productstrength)::numeric,
-    (pr632.productvolume)::numeric, (t.salesorderid)::int, (t.salesorderlineid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr587.productstrength)::numeric,
+    (pr587.productvolume)::numeric, (t.salesorderid)::int, (t.salesorderlineid)::int,
     (t.salesorderlineid::varchar)::varchar,
     (CASE WHEN (SELECT orderstatusid FROM salesorder WHERE salesorderid = t.salesorderid) = 8 THEN 3 ELSE 1 END)::int,
     ((SELECT orderdatetime FROM salesorder WHERE salesorderid = t.salesorderid))::timestamp
   FROM salesorderline t
-  LEFT JOIN client cl627 ON cl627.clientid = t.clientid
-  LEFT JOIN product pr632 ON pr632.productid = t.productid
+  LEFT JOIN client cl582 ON cl582.clientid = t.clientid
+  LEFT JOIN product pr587 ON pr587.productid = t.productid
   WHERE (SELECT stocktypeid FROM salesorder WHERE salesorderid = t.salesorderid) = 4
     AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
   ORDER BY 1
@@ -648,26 +594,26 @@ RETURNS TABLE ("BATCHSIZE" int, "BONDEDSALEREDEMPTIONQTY" numeric, "CLIENTID" in
 LANGUAGE sql STABLE AS $$
   SELECT (t.batchsize)::int, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 21))::numeric,
-    (t.clientid)::int, (cl715.clientname)::varchar, (pr714.colourid)::int, ((SELECT coalesce(sum(m.itemqty),
+    (t.clientid)::int, (cl670.clientname)::varchar, (pr669.colourid)::int, ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.stocktypeid = 2 AND m.clientid IS NOT NULL))::numeric,
     (t.stockqty * coalesce((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid),
     0))::numeric, (t.stockqty)::numeric, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 23))::numeric,
-    (pr714.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (pr714.isbiodynamic)::boolean, (pr714.isfinewine)::boolean, (t.stockqty <> 0)::boolean,
+    (pr669.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (pr669.isbiodynamic)::boolean, (pr669.isfinewine)::boolean, (t.stockqty <> 0)::boolean,
     ((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid))::boolean,
-    (NOT coalesce(lo713.iswwagency, false))::boolean, (pr714.isorganic)::boolean, (pr714.issparkling)::boolean,
-    (pr714.isvegan)::boolean, (pr714.isvegetarian)::boolean,
+    (NOT coalesce(lo668.iswwagency, false))::boolean, (pr669.isorganic)::boolean, (pr669.issparkling)::boolean,
+    (pr669.isvegan)::boolean, (pr669.isvegetarian)::boolean,
     ((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid))::boolean,
-    (lo713.iswwagency)::boolean,
+    (lo668.iswwagency)::boolean,
     ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
-    (t.locationid)::int, (lo713.locationname)::varchar,
+    (t.locationid)::int, (lo668.locationname)::varchar,
     ((SELECT o.orderdatetime FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
     ((SELECT x.itemqty FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::numeric,
-    (t.itemqty)::numeric, (pr714.producerid)::int, (pr714.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr714.productsubcategoryid)::int,
-    (sa712.producttypeid)::int, (pr714.productvolume)::numeric,
+    (t.itemqty)::numeric, (pr669.producerid)::int, (pr669.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr669.productsubcategoryid)::int,
+    (sa667.producttypeid)::int, (pr669.productvolume)::numeric,
     ((SELECT o.orderdatetime FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid JOIN purchaseorder o ON o.purchaseorderid = x.purchaseorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
     ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
     ((SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::int,
@@ -677,31 +623,31 @@ LANGUAGE sql STABLE AS $$
     (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int
   FROM bondedstocksalesummary t
-  LEFT JOIN client cl715 ON cl715.clientid = t.clientid
-  LEFT JOIN product pr714 ON pr714.productid = t.productid
-  LEFT JOIN location lo713 ON lo713.locationid = t.locationid
-  LEFT JOIN salesorderline sa712 ON sa712.salesorderlineid = t.salesorderlineid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl715.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (lo713.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderlineid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN client cl670 ON cl670.clientid = t.clientid
+  LEFT JOIN product pr669 ON pr669.productid = t.productid
+  LEFT JOIN location lo668 ON lo668.locationid = t.locationid
+  LEFT JOIN salesorderline sa667 ON sa667.salesorderlineid = t.salesorderlineid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl670.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (lo668.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderlineid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    AND (p_colourid IS NULL OR pr714.colourid = p_colourid)
-    AND (p_filterregionid IS NULL OR pr714.regionid = p_filterregionid)
+    AND (p_colourid IS NULL OR pr669.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR pr669.regionid = p_filterregionid)
     AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr714.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr714.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr714.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr714.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr669.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr669.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr669.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr669.issparkling, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
-    AND (p_producerid IS NULL OR pr714.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr714.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR pr669.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr669.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr714.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR sa712.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR pr669.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR sa667.producttypeid = p_producttypeid)
     AND (p_purchaseorderno IS NULL OR (SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid) = p_purchaseorderno)
     AND (p_salesorderno IS NULL OR (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid) = p_salesorderno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(lo713.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(lo713.iswwagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr714.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr714.isvegetarian, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(lo668.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(lo668.iswwagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr669.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr669.isvegetarian, false))
     AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid), false))
     AND (NOT coalesce(p_iswoocommerce, false) OR coalesce((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid), false))
     AND (NOT coalesce(p_isnonzerostock, false) OR coalesce(t.stockqty <> 0, false))
@@ -743,18 +689,18 @@ RETURNS TABLE ("BATCHSIZE" int, "BROKINGBONDEDSTOCKID" int, "CLIENTID" int, "CLI
   "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar,
   "TOTALBROKINGCLIENTVALUE" numeric, "TOTALSELLINGVALUE" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (cl782.clientname)::varchar,
+  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (cl737.clientname)::varchar,
     (t.commissionexcvat)::numeric, ((SELECT coalesce(sum(stockqty),
     0) FROM bondedstocksalesummary x WHERE x.salesorderlineid = t.salesorderlineid))::numeric,
-    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo783.locationname)::varchar,
+    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo738.locationname)::varchar,
     (t.notes)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.rotationno)::varchar, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
     ('Broking Bonded')::varchar, (coalesce(t.itemqty, 0) * (coalesce(t.itempriceexcvat,
     0) - coalesce(t.commissionexcvat, 0)))::numeric, (coalesce(t.itemqty, 0) * coalesce(t.itempriceexcvat,
     0))::numeric, (CASE WHEN coalesce(t.itemqty, 0) > 0 THEN 1 ELSE 12 END)::int
   FROM brokingbondedstock t
-  LEFT JOIN client cl782 ON cl782.clientid = t.clientid
-  LEFT JOIN location lo783 ON lo783.locationid = t.locationid
+  LEFT JOIN client cl737 ON cl737.clientid = t.clientid
+  LEFT JOIN location lo738 ON lo738.locationid = t.locationid
   WHERE (p_brokingbondedstockid IS NULL OR t.brokingbondedstockid = p_brokingbondedstockid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -807,29 +753,29 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * 1.2, 2))::numeric,
     (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat * 100,
     2) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric,
-    (pr819.isbiodynamic)::boolean, (pr819.isfinewine)::boolean, (pr819.isorganic)::boolean,
-    (pr819.issparkling)::boolean, (pr819.isvegan)::boolean, (pr819.isvegetarian)::boolean,
+    (pr774.isbiodynamic)::boolean, (pr774.isfinewine)::boolean, (pr774.isorganic)::boolean,
+    (pr774.issparkling)::boolean, (pr774.isvegan)::boolean, (pr774.isvegetarian)::boolean,
     (t.itempriceexcvat)::numeric, (t.producerid)::int, (t.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productsubcategoryid)::int,
     (t.producttypeid)::int,
     (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
-    2))::numeric, (t.sellingclientid)::int, (cl822.clientname)::varchar, (t.stocktypeid)::int
+    2))::numeric, (t.sellingclientid)::int, (cl777.clientname)::varchar, (t.stocktypeid)::int
   FROM brokingclientprice t
-  LEFT JOIN product pr819 ON pr819.productid = t.productid
-  LEFT JOIN client cl822 ON cl822.clientid = t.sellingclientid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (cl822.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr819.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr819.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr819.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr819.issparkling, false))
+  LEFT JOIN product pr774 ON pr774.productid = t.productid
+  LEFT JOIN client cl777 ON cl777.clientid = t.sellingclientid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (cl777.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr774.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr774.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr774.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr774.issparkling, false))
     AND (p_producerid IS NULL OR t.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
     AND (p_sellingclientid IS NULL OR t.sellingclientid = p_sellingclientid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr819.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr819.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr774.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr774.isvegetarian, false))
   ORDER BY 1
 $$;
 
@@ -862,37 +808,37 @@ RETURNS TABLE ("BATCHSIZE" int, "CLIENTID" int, "CLIENTNAME" varchar, "COMMISSIO
   "ROTATIONNO" varchar, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT defaultclientbatchsize FROM producttype y JOIN product p ON p.producttypeid = y.producttypeid WHERE p.productid = t.productid))::int,
-    (t.clientid)::int, (cl837.clientname)::varchar,
+    (t.clientid)::int, (cl792.clientname)::varchar,
     ((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
-    (pr838.regionid)::int,
+    (pr793.regionid)::int,
     ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
-    (st839.locationid)::int, (lo860.locationname)::varchar,
+    (st794.locationid)::int, (lo815.locationname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     ((SELECT max(m.salesorderlineid) FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::int,
     ((SELECT max(m.salesorderlineid)::varchar FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::varchar,
-    (t.stockqty)::numeric, (st840.stocktypename)::varchar,
+    (t.stockqty)::numeric, (st795.stocktypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
     (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0)))::numeric,
     (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
-    0))::numeric, (t.rotationno)::varchar, (pr838.vintage)::int
+    0))::numeric, (t.rotationno)::varchar, (pr793.vintage)::int
   FROM currentstock t
-  LEFT JOIN client cl837 ON cl837.clientid = t.clientid
-  LEFT JOIN product pr838 ON pr838.productid = t.productid
-  LEFT JOIN stocklocation st839 ON st839.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo860 ON lo860.locationid = st839.locationid
-  LEFT JOIN stocktype st840 ON st840.stocktypeid = t.stocktypeid
+  LEFT JOIN client cl792 ON cl792.clientid = t.clientid
+  LEFT JOIN product pr793 ON pr793.productid = t.productid
+  LEFT JOIN stocklocation st794 ON st794.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo815 ON lo815.locationid = st794.locationid
+  LEFT JOIN stocktype st795 ON st795.stocktypeid = t.stocktypeid
   WHERE t.stocktypeid IN (2, 5)
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_vintage IS NULL OR pr838.vintage = p_vintage)
-    AND (p_filterregionid IS NULL OR pr838.regionid = p_filterregionid)
+    AND (p_vintage IS NULL OR pr793.vintage = p_vintage)
+    AND (p_filterregionid IS NULL OR pr793.regionid = p_filterregionid)
   ORDER BY 1
 $$;
 
@@ -966,7 +912,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM address a WHERE a.clientid = t.clientid AND a.salesorderid IS NULL))::int,
     (fn_client_balance(t.clientid))::numeric, (t.clientid)::int, (t.clientname)::varchar,
     (t.clientpricegroupid)::int, (t.clientshortname)::varchar, (t.clienttypeid)::int,
-    (cl863.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
+    (cl818.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
     ((SELECT count(*) FROM contactlog c WHERE c.clientid = t.clientid))::int, (t.creditdays)::int,
     (t.creditdaysgrace)::int, (t.creditfromtypeid)::int, (t.creditlimit)::numeric,
     (t.creditlimitgrace)::numeric, (t.defaultdeliverymethodid)::int, (t.defaultmargin)::numeric,
@@ -980,7 +926,7 @@ LANGUAGE sql STABLE AS $$
     (t.mainphone)::varchar, (t.notes)::varchar, (t.picklistanddispatchnotes)::varchar, (coalesce(t.sageref,
     'C' || lpad(t.clientid::text, 6, '0')))::varchar, (t.vatno)::varchar
   FROM client t
-  LEFT JOIN clienttype cl863 ON cl863.clienttypeid = t.clienttypeid
+  LEFT JOIN clienttype cl818 ON cl818.clienttypeid = t.clienttypeid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
   ORDER BY t.clientid
 $$;
@@ -1037,7 +983,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DIRECTDEBITSCHEDULETYPEID"
   "ISWWAGENCY" boolean, "TRAFFICLIGHTID" int, "UNALLOCATEDSALESORDERAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar, (t.directdebitscheduletypeid)::int,
-    (di876.directdebitscheduletypename)::varchar, (fn_client_unallocatedreceiptamt(t.clientid) <> 0)::boolean,
+    (di831.directdebitscheduletypename)::varchar, (fn_client_unallocatedreceiptamt(t.clientid) <> 0)::boolean,
     ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
     0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0)::boolean,
@@ -1051,7 +997,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
     0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)))::numeric
   FROM client t
-  LEFT JOIN directdebitscheduletype di876 ON di876.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN directdebitscheduletype di831 ON di831.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.directdebitscheduletypeid IS DISTINCT FROM 5
     AND t.clientid <> 1
     AND (p_directdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_directdebitscheduletypeid OR (p_directdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
@@ -1075,9 +1021,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "KEYCONTACTFIRSTNAME" varchar, "KEYCONTACTLASTNAME" varchar, "MAINDELIVERYPOSTCODE" varchar,
   "MAINDELIVERYTOWN" varchar, "SHORTNOTES" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db879.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
-    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl881.clienttypename)::varchar,
-    (de883.deliverymethodname)::varchar, (di885.directdebitscheduletypename)::varchar,
+  SELECT (t.accountmanageruid)::int, (db834.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
+    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl836.clienttypename)::varchar,
+    (de838.deliverymethodname)::varchar, (di840.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (t.isactive)::boolean, (t.clientid <> 1)::boolean,
     (t.woocommercecustomerid IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
     (t.issentstatements)::boolean, (t.woocommercecustomerid IS NOT NULL)::boolean,
@@ -1089,11 +1035,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
     (left(t.notes, 100))::varchar
   FROM client t
-  LEFT JOIN dbuser db879 ON db879.dbuserid = t.accountmanageruid
-  LEFT JOIN clienttype cl881 ON cl881.clienttypeid = t.clienttypeid
-  LEFT JOIN deliverymethod de883 ON de883.deliverymethodid = t.defaultdeliverymethodid
-  LEFT JOIN directdebitscheduletype di885 ON di885.directdebitscheduletypeid = t.directdebitscheduletypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db879.displayname)::varchar, (t.clientname)::varchar, (cl881.clienttypename)::varchar, (de883.deliverymethodname)::varchar, (di885.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN dbuser db834 ON db834.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype cl836 ON cl836.clienttypeid = t.clienttypeid
+  LEFT JOIN deliverymethod de838 ON de838.deliverymethodid = t.defaultdeliverymethodid
+  LEFT JOIN directdebitscheduletype di840 ON di840.directdebitscheduletypeid = t.directdebitscheduletypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db834.displayname)::varchar, (t.clientname)::varchar, (cl836.clienttypename)::varchar, (de838.deliverymethodname)::varchar, (di840.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
@@ -1116,24 +1062,24 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENT
   "KEYCONTACTEMAIL" varchar, "KEYCONTACTNAME" varchar, "MAINDELIVERYSHORTADDRESS" varchar,
   "PARENTCLIENTTYPEID" int, "SAGEREF" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl890.clienttypename)::varchar,
+  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl845.clienttypename)::varchar,
     (t.isactive)::boolean, (t.clientid <> 1)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
     (t.woocommercecustomerid IS NOT NULL)::boolean, (t.iswwagency)::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
     ''), nullif(town, ''), nullif(postcode,
     '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
-    (cl890.parentclienttypeid)::int, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar
+    (cl845.parentclienttypeid)::int, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar
   FROM client t
-  LEFT JOIN clienttype cl890 ON cl890.clienttypeid = t.clienttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl890.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN clienttype cl845 ON cl845.clienttypeid = t.clienttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl845.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (NOT coalesce(p_isnotanonymous, false) OR coalesce(t.clientid <> 1, false))
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (p_parentclienttypeid IS NULL OR cl890.parentclienttypeid = p_parentclienttypeid)
+    AND (p_parentclienttypeid IS NULL OR cl845.parentclienttypeid = p_parentclienttypeid)
   ORDER BY t.clientname
 $$;
 
@@ -1157,7 +1103,7 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTINVOICES
   "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean, "SENTDATETIME" timestamp,
   "STATEMENTDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (db907.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl906.clientname)::varchar,
+  SELECT (db862.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl861.clientname)::varchar,
     (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     ((SELECT c.emailaddress FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
     true) ORDER BY coalesce(c.isinvoicecontact, false) DESC, c.contactid LIMIT 1))::varchar,
@@ -1167,8 +1113,8 @@ LANGUAGE sql STABLE AS $$
     (t.sentdatetime IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean, (t.iswwagency)::boolean,
     (t.sentdatetime)::timestamp, (t.statementdatetime)::timestamp
   FROM clientinvoicesummary t
-  LEFT JOIN dbuser db907 ON db907.dbuserid = t.addedbyuid
-  LEFT JOIN client cl906 ON cl906.clientid = t.clientid
+  LEFT JOIN dbuser db862 ON db862.dbuserid = t.addedbyuid
+  LEFT JOIN client cl861 ON cl861.clientid = t.clientid
   WHERE (p_statementdatefrom IS NULL OR t.statementdatetime >= p_statementdatefrom::date)
     AND (p_statementdateto IS NULL OR t.statementdatetime < p_statementdateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1245,49 +1191,49 @@ LANGUAGE sql STABLE AS $$
     ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar,
     (t.clientid)::int, ((coalesce(t.itemprice,
     0) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid), 0)))::numeric,
-    (cl935.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
+    (cl890.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
     (t.clientpriceid)::int, (1)::int, ('Client Price')::varchar, (t.clientresaleprice)::numeric,
     (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::int,
-    (cl935.isactive)::boolean, (pr936.isagency)::boolean, ((SELECT coalesce(isagency,
+    (cl890.isactive)::boolean, (pr891.isagency)::boolean, ((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
-    (pr936.isbiodynamic)::boolean, (pr936.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
+    (pr891.isbiodynamic)::boolean, (pr891.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
-    (true)::boolean, (pr936.isorganic)::boolean, (pr936.issparkling)::boolean, (pr936.isvegan)::boolean,
-    (pr936.isvegetarian)::boolean, (pr936.isvindies)::boolean,
+    (true)::boolean, (pr891.isorganic)::boolean, (pr891.issparkling)::boolean, (pr891.isvegan)::boolean,
+    (pr891.isvegetarian)::boolean, (pr891.isvindies)::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
-    (t.itemprice)::numeric, (round(t.itemprice * 1.2, 2))::numeric, (pr936.producerid)::int,
-    (pr936.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (pr936.productstrength)::numeric, (pr936.productsubcategoryid)::int, (pr936.producttypeid)::int,
-    (pr949.producttypename)::varchar, (t.refno)::varchar,
+    (t.itemprice)::numeric, (round(t.itemprice * 1.2, 2))::numeric, (pr891.producerid)::int,
+    (pr891.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (pr891.productstrength)::numeric, (pr891.productsubcategoryid)::int, (pr891.producttypeid)::int,
+    (pr904.producttypename)::varchar, (t.refno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
     (CASE WHEN coalesce(t.itemprice,
     0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0) THEN 3 ELSE 1 END)::int
   FROM clientprice t
-  LEFT JOIN client cl935 ON cl935.clientid = t.clientid
-  LEFT JOIN product pr936 ON pr936.productid = t.productid
-  LEFT JOIN producttype pr949 ON pr949.producttypeid = pr936.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl935.clientname)::varchar, ('Client Price')::varchar, (fn_productfullname(t.productid))::varchar, (pr949.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN client cl890 ON cl890.clientid = t.clientid
+  LEFT JOIN product pr891 ON pr891.productid = t.productid
+  LEFT JOIN producttype pr904 ON pr904.producttypeid = pr891.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl890.clientname)::varchar, ('Client Price')::varchar, (fn_productfullname(t.productid))::varchar, (pr904.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr936.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr936.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr936.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr936.issparkling, false))
-    AND (p_producerid IS NULL OR pr936.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr936.productcategoryid = p_productcategoryid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr891.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr891.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr891.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr891.issparkling, false))
+    AND (p_producerid IS NULL OR pr891.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr891.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr936.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr936.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR pr891.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr891.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr936.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr936.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr936.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr936.isvindies, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr891.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr891.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr891.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr891.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (p_clientpricegroupid IS NULL OR (SELECT clientpricegroupid FROM client WHERE clientid = t.clientid) = p_clientpricegroupid)
@@ -1348,22 +1294,22 @@ RETURNS TABLE ("CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" varchar, "CLIENT
   "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRODUCTID" int, "PRODUCTNAME" varchar,
   "PRODUCTSTRENGTH" numeric, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientpricegroupid)::int, (cl963.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
+  SELECT (t.clientpricegroupid)::int, (cl918.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
     (fn_dayssincelastsale(t.productid))::int,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
-    (t.productid)::int, (pr964.productname)::varchar, (pr964.productstrength)::numeric, (t.producttypeid)::int,
-    (pr965.producttypename)::varchar
+    (t.productid)::int, (pr919.productname)::varchar, (pr919.productstrength)::numeric, (t.producttypeid)::int,
+    (pr920.producttypename)::varchar
   FROM clientpricegroupprice t
-  LEFT JOIN clientpricegroup cl963 ON cl963.clientpricegroupid = t.clientpricegroupid
-  LEFT JOIN product pr964 ON pr964.productid = t.productid
-  LEFT JOIN producttype pr965 ON pr965.producttypeid = t.producttypeid
+  LEFT JOIN clientpricegroup cl918 ON cl918.clientpricegroupid = t.clientpricegroupid
+  LEFT JOIN product pr919 ON pr919.productid = t.productid
+  LEFT JOIN producttype pr920 ON pr920.producttypeid = t.producttypeid
   WHERE (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl963.clientpricegroupname)::varchar, (pr964.productname)::varchar, (pr965.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl918.clientpricegroupname)::varchar, (pr919.productname)::varchar, (pr920.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_maxproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) <= p_maxproductstrength)
     AND (p_minproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) >= p_minproductstrength)
   ORDER BY 1
@@ -1398,21 +1344,21 @@ RETURNS TABLE ("ADDEDBYUSERINITIALS" varchar, "CLIENTID" int, "CLIENTNAME" varch
   "RECEIPTAMT" numeric, "RECEIPTDATETIME" timestamp, "SALEBYUSERINITIALS" varchar, "SALESORDERID" int,
   "SALESORDERNOTEXT" varchar, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCETRANSACTIONID" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (db982.userinitials)::varchar, (t.clientid)::int, (cl978.clientname)::varchar, (t.clientreceiptid)::int,
+  SELECT (db937.userinitials)::varchar, (t.clientid)::int, (cl933.clientname)::varchar, (t.clientreceiptid)::int,
     ((t.salesorderid IS NOT NULL))::boolean, (t.paymentmethodid = 7)::boolean, ((coalesce(t.ispayment,
     false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, ((NOT coalesce(t.ispayment,
-    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, (NOT coalesce(cl978.iswwagency,
-    false))::boolean, (cl978.iswwagency)::boolean, (t.locationid)::int, (lo979.locationname)::varchar,
+    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, (NOT coalesce(cl933.iswwagency,
+    false))::boolean, (cl933.iswwagency)::boolean, (t.locationid)::int, (lo934.locationname)::varchar,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
-    (pa980.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
+    (pa935.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
     (t.salesorderid)::int, (t.salesorderid::varchar)::varchar, (t.voucherno)::int,
     (t.voucherno::varchar)::varchar, (t.woocommercetransactionid)::varchar
   FROM clientreceipt t
-  LEFT JOIN dbuser db982 ON db982.dbuserid = t.addedbyuid
-  LEFT JOIN client cl978 ON cl978.clientid = t.clientid
-  LEFT JOIN location lo979 ON lo979.locationid = t.locationid
-  LEFT JOIN paymentmethod pa980 ON pa980.paymentmethodid = t.paymentmethodid
+  LEFT JOIN dbuser db937 ON db937.dbuserid = t.addedbyuid
+  LEFT JOIN client cl933 ON cl933.clientid = t.clientid
+  LEFT JOIN location lo934 ON lo934.locationid = t.locationid
+  LEFT JOIN paymentmethod pa935 ON pa935.paymentmethodid = t.paymentmethodid
   WHERE (p_datefrom IS NULL OR t.receiptdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.receiptdatetime < p_dateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1420,8 +1366,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
     AND (p_voucherno IS NULL OR t.voucherno = p_voucherno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl978.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl978.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl933.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl933.iswwagency, false))
   ORDER BY t.receiptdatetime DESC, t.clientreceiptid DESC
 $$;
 
@@ -1482,9 +1428,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "LASTUNALLOCATEDINVOICEDATE" timestamp,
   "SAGEREF" varchar, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDRECEIPTAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db1023.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
-    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl1025.clienttypename)::varchar,
-    (di1029.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (t.isactive)::boolean,
+  SELECT (t.accountmanageruid)::int, (db978.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
+    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl980.clienttypename)::varchar,
+    (di984.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (t.isactive)::boolean,
     ((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0))::boolean,
     (NOT coalesce(t.iswwagency, false))::boolean, (t.issentstatements)::boolean, (t.iswwagency)::boolean,
     ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid))::timestamp,
@@ -1495,11 +1441,11 @@ LANGUAGE sql STABLE AS $$
     (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
     (fn_client_unallocatedreceiptamt(t.clientid))::numeric
   FROM client t
-  LEFT JOIN dbuser db1023 ON db1023.dbuserid = t.accountmanageruid
-  LEFT JOIN clienttype cl1025 ON cl1025.clienttypeid = t.clienttypeid
-  LEFT JOIN directdebitscheduletype di1029 ON di1029.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN dbuser db978 ON db978.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype cl980 ON cl980.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype di984 ON di984.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.clientid <> 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1023.displayname)::varchar, (t.clientname)::varchar, (cl1025.clienttypename)::varchar, (di1029.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db978.displayname)::varchar, (t.clientname)::varchar, (cl980.clienttypename)::varchar, (di984.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_lastunallocatedinvoicedatefrom IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) >= p_lastunallocatedinvoicedatefrom::date)
     AND (p_lastunallocatedinvoicedateto IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) <= p_lastunallocatedinvoicedateto::date)
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
@@ -1517,12 +1463,12 @@ CREATE FUNCTION usp_getclientreceipt_unallocated(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "CLIENTRECEIPTID" int, "ISSELECTED" boolean, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETEXT" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (false)::boolean, (pa1034.paymentmethodname)::varchar,
+  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (false)::boolean, (pa989.paymentmethodname)::varchar,
     (t.receiptamt)::numeric, (to_char(t.receiptdatetime, 'DD/MM/YYYY'))::varchar, (coalesce(t.receiptamt,
     0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
   FROM clientreceipt t
-  LEFT JOIN paymentmethod pa1034 ON pa1034.paymentmethodid = t.paymentmethodid
+  LEFT JOIN paymentmethod pa989 ON pa989.paymentmethodid = t.paymentmethodid
   WHERE NOT coalesce(t.ispayment, false)
     AND fn_clientreceipt_unallocatedamt(t.clientreceiptid) <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1544,28 +1490,28 @@ RETURNS TABLE ("ALLOCATEDAMT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CL
   "NETTOTALINCVAT" numeric, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETIME" timestamp, "SALESORDERID" int, "SALESORDERNO" int, "VOUCHERNO" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1068.clientname)::varchar, (t.clientreceiptid)::int,
-    (sa1072.invoicedate)::timestamp, (NOT coalesce(cl1068.iswwagency, false))::boolean,
+  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1023.clientname)::varchar, (t.clientreceiptid)::int,
+    (sa1027.invoicedate)::timestamp, (NOT coalesce(cl1023.iswwagency, false))::boolean,
     ((SELECT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
     ((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    (cl1068.iswwagency)::boolean, (t.locationid)::int, (sa1072.nettotalincvat)::numeric,
-    (t.paymentmethodid)::int, (pa1071.paymentmethodname)::varchar, (cl1069.receiptamt)::numeric,
-    (cl1069.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1069.voucherno)::int
+    (cl1023.iswwagency)::boolean, (t.locationid)::int, (sa1027.nettotalincvat)::numeric,
+    (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar, (cl1024.receiptamt)::numeric,
+    (cl1024.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1024.voucherno)::int
   FROM clientreceiptreconciliation t
-  LEFT JOIN client cl1068 ON cl1068.clientid = t.clientid
-  LEFT JOIN salesorder sa1072 ON sa1072.salesorderid = t.salesorderid
-  LEFT JOIN paymentmethod pa1071 ON pa1071.paymentmethodid = t.paymentmethodid
-  LEFT JOIN clientreceipt cl1069 ON cl1069.clientreceiptid = t.clientreceiptid
+  LEFT JOIN client cl1023 ON cl1023.clientid = t.clientid
+  LEFT JOIN salesorder sa1027 ON sa1027.salesorderid = t.salesorderid
+  LEFT JOIN paymentmethod pa1026 ON pa1026.paymentmethodid = t.paymentmethodid
+  LEFT JOIN clientreceipt cl1024 ON cl1024.clientreceiptid = t.clientreceiptid
   WHERE (p_datefrom IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) >= p_datefrom::date)
     AND (p_dateto IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) < p_dateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
     AND (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1068.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1068.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1023.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1023.iswwagency, false))
   ORDER BY 1
 $$;
 
@@ -1613,7 +1559,7 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ADDRESSTEXT" varchar, "AGE30DAYS" numer
 LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     (t.age30days)::numeric, (t.age60days)::numeric, (t.age90days)::numeric, (t.agecurrent)::numeric,
-    (t.ageolderdays)::numeric, (t.clientid)::int, (cl1110.clientname)::varchar, (t.clientstatementid)::int,
+    (t.ageolderdays)::numeric, (t.clientid)::int, (cl1065.clientname)::varchar, (t.clientstatementid)::int,
     (t.clienttypeid)::int, (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
     (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
     true) AND c.emailaddress IS NOT NULL))::boolean, ((SELECT NOT coalesce(iswwagency,
@@ -1626,7 +1572,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT clientname FROM client WHERE clientid = t.clientid) || ' - statement ' || t.clientstatementid || ' of ' || to_char(t.statementdatetime,
     'DD/MM/YYYY'))::varchar
   FROM clientstatement t
-  LEFT JOIN client cl1110 ON cl1110.clientid = t.clientid
+  LEFT JOIN client cl1065 ON cl1065.clientid = t.clientid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1668,26 +1614,26 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "RECEIPTTOTAL" numeric, "SALETOTAL" numeric,
   "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db1142.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
+  SELECT (t.accountmanageruid)::int, (db1097.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
     (t.age90days)::int, (t.agecurrent)::numeric, (t.ageolderdays)::int, (t.clientid)::int,
-    (cl1143.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
-    (cl1144.clienttypename)::varchar, (di1145.directdebitscheduletypename)::varchar,
+    (cl1098.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
+    (cl1099.clienttypename)::varchar, (di1100.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
     (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
     true) AND c.emailaddress IS NOT NULL))::boolean, (t.sentdatetime IS NULL)::boolean,
     ((SELECT NOT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid))::boolean,
     (t.sentdatetime IS NOT NULL)::boolean, ((SELECT coalesce(iswwagency,
     false) FROM client WHERE clientid = t.clientid))::boolean, (t.lastsalelocationid)::int,
-    (lo1146.locationname)::varchar, (t.receipttotal)::numeric, (t.saletotal)::numeric,
+    (lo1101.locationname)::varchar, (t.receipttotal)::numeric, (t.saletotal)::numeric,
     (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp,
     ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar
   FROM clientstatement t
-  LEFT JOIN dbuser db1142 ON db1142.dbuserid = t.accountmanageruid
-  LEFT JOIN client cl1143 ON cl1143.clientid = t.clientid
-  LEFT JOIN clienttype cl1144 ON cl1144.clienttypeid = t.clienttypeid
-  LEFT JOIN directdebitscheduletype di1145 ON di1145.directdebitscheduletypeid = t.directdebitscheduletypeid
-  LEFT JOIN location lo1146 ON lo1146.locationid = t.lastsalelocationid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1142.displayname)::varchar, (cl1143.clientname)::varchar, (cl1144.clienttypename)::varchar, (di1145.directdebitscheduletypename)::varchar, (lo1146.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN dbuser db1097 ON db1097.dbuserid = t.accountmanageruid
+  LEFT JOIN client cl1098 ON cl1098.clientid = t.clientid
+  LEFT JOIN clienttype cl1099 ON cl1099.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype di1100 ON di1100.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN location lo1101 ON lo1101.locationid = t.lastsalelocationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1097.displayname)::varchar, (cl1098.clientname)::varchar, (cl1099.clienttypename)::varchar, (di1100.directdebitscheduletypename)::varchar, (lo1101.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_fromdate IS NULL OR t.statementdatetime >= p_fromdate::date)
     AND (p_todate IS NULL OR t.statementdatetime < p_todate::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1711,11 +1657,11 @@ LANGUAGE sql STABLE AS $$
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
     ((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    (pa1172.paymentmethodname)::varchar, (cl1162.receiptamt)::numeric, (cl1162.receiptdatetime)::timestamp,
+    (pa1127.paymentmethodname)::varchar, (cl1117.receiptamt)::numeric, (cl1117.receiptdatetime)::timestamp,
     (t.unallocatedamt)::numeric
   FROM clientstatementreceipt t
-  LEFT JOIN clientreceipt cl1162 ON cl1162.clientreceiptid = t.clientreceiptid
-  LEFT JOIN paymentmethod pa1172 ON pa1172.paymentmethodid = cl1162.paymentmethodid
+  LEFT JOIN clientreceipt cl1117 ON cl1117.clientreceiptid = t.clientreceiptid
+  LEFT JOIN paymentmethod pa1127 ON pa1127.paymentmethodid = cl1117.paymentmethodid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1724,12 +1670,12 @@ CREATE FUNCTION usp_getclientstatementsalesorder(p_clientstatementid int DEFAULT
 RETURNS TABLE ("CLIENTSTATEMENTID" int, "INVOICEDATE" timestamp, "NETTOTALINCVAT" numeric, "SALESORDERID" int,
   "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "UNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientstatementid)::int, (sa1176.invoicedate)::timestamp, (sa1176.nettotalincvat)::numeric,
+  SELECT (t.clientstatementid)::int, (sa1131.invoicedate)::timestamp, (sa1131.nettotalincvat)::numeric,
     (t.salesorderid)::int, (t.salesorderid)::int, (t.salesorderid::varchar)::varchar,
-    (st1199.stocktypename)::varchar, (t.unallocatedamt)::numeric
+    (st1154.stocktypename)::varchar, (t.unallocatedamt)::numeric
   FROM clientstatementsalesorder t
-  LEFT JOIN salesorder sa1176 ON sa1176.salesorderid = t.salesorderid
-  LEFT JOIN stocktype st1199 ON st1199.stocktypeid = sa1176.stocktypeid
+  LEFT JOIN salesorder sa1131 ON sa1131.salesorderid = t.salesorderid
+  LEFT JOIN stocktype st1154 ON st1154.stocktypeid = sa1131.stocktypeid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1741,9 +1687,9 @@ RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEPARTMENTCODE" va
 LANGUAGE sql STABLE AS $$
   SELECT (t.clienttypeid)::int, (t.clienttypename)::varchar, (t.departmentcode)::varchar,
     (t.marginfloorpercent)::numeric, (t.marginincldeliveryfloorpercent)::numeric, (t.nominalcode)::varchar,
-    (t.parentclienttypeid)::int, (cl1204.clienttypename)::varchar, (t.promotiontext)::varchar
+    (t.parentclienttypeid)::int, (cl1159.clienttypename)::varchar, (t.promotiontext)::varchar
   FROM clienttype t
-  LEFT JOIN clienttype cl1204 ON cl1204.clienttypeid = t.parentclienttypeid
+  LEFT JOIN clienttype cl1159 ON cl1159.clienttypeid = t.parentclienttypeid
   WHERE (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
   ORDER BY 1
 $$;
@@ -1917,21 +1863,21 @@ RETURNS TABLE ("ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" t
   "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int,
   "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.actionbyuid)::int, (db1242.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
-    (ac1243.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1244.userinitials)::varchar,
-    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1245.clientname)::varchar, (t.completedbyuid)::int,
-    (db1246.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
+  SELECT (t.actionbyuid)::int, (db1197.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
+    (ac1198.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1199.userinitials)::varchar,
+    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1200.clientname)::varchar, (t.completedbyuid)::int,
+    (db1201.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.notes)::varchar, (coalesce(t.actionpriorityid, 99))::int, (left(t.notes,
-    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1247.suppliername)::varchar,
+    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1202.suppliername)::varchar,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
-  LEFT JOIN dbuser db1242 ON db1242.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1243 ON ac1243.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1244 ON db1244.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1245 ON cl1245.clientid = t.clientid
-  LEFT JOIN dbuser db1246 ON db1246.dbuserid = t.completedbyuid
-  LEFT JOIN supplier su1247 ON su1247.supplierid = t.supplierid
+  LEFT JOIN dbuser db1197 ON db1197.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1198 ON ac1198.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1199 ON db1199.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1200 ON cl1200.clientid = t.clientid
+  LEFT JOIN dbuser db1201 ON db1201.dbuserid = t.completedbyuid
+  LEFT JOIN supplier su1202 ON su1202.supplierid = t.supplierid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_contactlogid IS NULL OR t.contactlogid = p_contactlogid)
     AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
@@ -1947,9 +1893,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERINITIALS
   "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
-    (db1259.userinitials)::varchar, (t.actiondate)::timestamp,
+    (db1214.userinitials)::varchar, (t.actiondate)::timestamp,
     (CASE WHEN t.actiondate <= current_date THEN 1 WHEN t.actiondate <= current_date + 7 THEN 2 WHEN t.actiondate <= current_date + 30 THEN 3 ELSE 4 END)::int,
-    (ac1260.actionpriorityname)::varchar, (db1261.displayname)::varchar, (t.addeddatetime)::timestamp,
+    (ac1215.actionpriorityname)::varchar, (db1216.displayname)::varchar, (t.addeddatetime)::timestamp,
     (t.clientid)::int, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
@@ -1957,12 +1903,12 @@ LANGUAGE sql STABLE AS $$
     (left(t.notes, 100))::varchar, (t.subject)::varchar, (t.supplierid)::int,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
-  LEFT JOIN dbuser db1259 ON db1259.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1260 ON ac1260.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1261 ON db1261.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser db1214 ON db1214.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1215 ON ac1215.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1216 ON db1216.dbuserid = t.addedbyuid
   WHERE t.completeddatetime IS NULL
     AND t.actiondate IS NOT NULL
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1259.userinitials)::varchar, (ac1260.actionpriorityname)::varchar, (db1261.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1214.userinitials)::varchar, (ac1215.actionpriorityname)::varchar, (db1216.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
     AND (p_actionfilterid IS NULL OR p_actionfilterid = 4 OR t.actiondate <= current_date + CASE p_actionfilterid WHEN 1 THEN 0 WHEN 2 THEN 7 ELSE 30 END)
@@ -2014,11 +1960,11 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERDISPLAYN
   "SUBJECT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
-    (db1276.displayname)::varchar, (ac1277.actionpriorityname)::varchar, (t.addedbyuid)::int,
-    (db1278.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
+    (db1231.displayname)::varchar, (ac1232.actionpriorityname)::varchar, (t.addedbyuid)::int,
+    (db1233.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
     (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar,
-    (db1280.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
+    (db1235.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     (CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.clientid IS NOT NULL)::boolean, (t.supplierid IS NOT NULL)::boolean,
@@ -2026,13 +1972,13 @@ LANGUAGE sql STABLE AS $$
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int,
     (t.subject)::varchar
   FROM contactlog t
-  LEFT JOIN dbuser db1276 ON db1276.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1277 ON ac1277.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1278 ON db1278.dbuserid = t.addedbyuid
-  LEFT JOIN dbuser db1280 ON db1280.dbuserid = t.completedbyuid
+  LEFT JOIN dbuser db1231 ON db1231.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ac1232 ON ac1232.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser db1233 ON db1233.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser db1235 ON db1235.dbuserid = t.completedbyuid
   WHERE (p_addeddatefrom IS NULL OR t.addeddatetime >= p_addeddatefrom::date)
     AND (p_addeddateto IS NULL OR t.addeddatetime < p_addeddateto::date + 1)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1276.displayname)::varchar, (ac1277.actionpriorityname)::varchar, (db1278.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (db1280.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1231.displayname)::varchar, (ac1232.actionpriorityname)::varchar, (db1233.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (db1235.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
     AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
@@ -2264,10 +2210,10 @@ END $$;
 CREATE FUNCTION usp_getdeliverymethod_list(p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("DELIVERYCOSTTYPENAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "ISACTIVE" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (de1299.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
+  SELECT (de1254.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
     (t.isactive)::boolean
   FROM deliverymethod t
-  LEFT JOIN deliverycosttype de1299 ON de1299.deliverycosttypeid = t.deliverycosttypeid
+  LEFT JOIN deliverycosttype de1254 ON de1254.deliverycosttypeid = t.deliverycosttypeid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
   ORDER BY t.deliverymethodname
 $$;
@@ -2287,7 +2233,7 @@ RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLO
   "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp, "SUBTITLETEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
-    (cu1304.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (cu1259.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
     (t.deliveryservicelevelid)::int,
     ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8)::boolean,
     ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6, 7,
@@ -2297,8 +2243,8 @@ LANGUAGE sql STABLE AS $$
     (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
     ('Delivery order ' || t.purchaseorderid || ' line ' || t.deliveryorderlineid)::varchar
   FROM deliveryorderline t
-  LEFT JOIN purchaseorder pu1301 ON pu1301.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu1304 ON cu1304.currencyid = pu1301.currencyid
+  LEFT JOIN purchaseorder pu1256 ON pu1256.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu1259 ON cu1259.currencyid = pu1256.currencyid
   WHERE (p_deliveryorderlineid IS NULL OR t.deliveryorderlineid = p_deliveryorderlineid)
   ORDER BY 1
 $$;
@@ -2343,8 +2289,8 @@ RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLO
   "SHORTDELIVERYLOCATION" varchar, "TOTALITEMQTY" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
-    (cu1319.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
-    (de1315.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
+    (cu1274.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (de1270.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)) > 0 THEN round(coalesce(t.lineprice, 0) / (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
@@ -2360,9 +2306,9 @@ LANGUAGE sql STABLE AS $$
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)))::numeric
   FROM deliveryorderline t
-  LEFT JOIN purchaseorder pu1316 ON pu1316.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu1319 ON cu1319.currencyid = pu1316.currencyid
-  LEFT JOIN deliveryservicelevel de1315 ON de1315.deliveryservicelevelid = t.deliveryservicelevelid
+  LEFT JOIN purchaseorder pu1271 ON pu1271.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cu1274 ON cu1274.currencyid = pu1271.currencyid
+  LEFT JOIN deliveryservicelevel de1270 ON de1270.deliveryservicelevelid = t.deliveryservicelevelid
   WHERE (p_purchaseorderid IS NULL OR t.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
 $$;
@@ -2371,13 +2317,13 @@ CREATE FUNCTION usp_getexcisecode()
 RETURNS TABLE ("EXCISECATEGORYNAME" varchar, "EXCISECODE" varchar, "EXCISECODEID" int, "EXCISERATE" numeric,
   "ISNOTZERODUTY" boolean, "PRODUCTCATEGORYNAME" varchar, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (ex1330.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
-    (coalesce(t.exciserate, 0) <> 0)::boolean, (pr1332.productcategoryname)::varchar,
-    (pr1331.producttypename)::varchar
+  SELECT (ex1285.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
+    (coalesce(t.exciserate, 0) <> 0)::boolean, (pr1287.productcategoryname)::varchar,
+    (pr1286.producttypename)::varchar
   FROM excisecode t
-  LEFT JOIN excisecategory ex1330 ON ex1330.excisecategoryid = t.excisecategoryid
-  LEFT JOIN productcategory pr1332 ON pr1332.productcategoryid = t.productcategoryid
-  LEFT JOIN producttype pr1331 ON pr1331.producttypeid = t.producttypeid
+  LEFT JOIN excisecategory ex1285 ON ex1285.excisecategoryid = t.excisecategoryid
+  LEFT JOIN productcategory pr1287 ON pr1287.productcategoryid = t.productcategoryid
+  LEFT JOIN producttype pr1286 ON pr1286.producttypeid = t.producttypeid
   ORDER BY t.excisecode
 $$;
 
@@ -2520,11 +2466,11 @@ RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "DEPARTMENTCODE" varchar, 
 LANGUAGE sql STABLE AS $$
   SELECT (t.candutypaiddispatchfrombond)::boolean, (t.departmentcode)::varchar, (t.isactive)::boolean,
     (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int,
-    (lo1367.locationtypename)::varchar, (su1369.suppliername)::varchar
+    (lo1322.locationtypename)::varchar, (su1324.suppliername)::varchar
   FROM location t
-  LEFT JOIN locationtype lo1367 ON lo1367.locationtypeid = t.locationtypeid
-  LEFT JOIN supplier su1369 ON su1369.supplierid = t.supplierid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lo1367.locationtypename)::varchar, (su1369.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN locationtype lo1322 ON lo1322.locationtypeid = t.locationtypeid
+  LEFT JOIN supplier su1324 ON su1324.supplierid = t.supplierid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lo1322.locationtypename)::varchar, (su1324.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (p_locationtypeid IS NULL OR t.locationtypeid = p_locationtypeid)
   ORDER BY t.sortorder, t.locationname
@@ -2566,33 +2512,33 @@ RETURNS TABLE ("ADDEDBYUID" int, "ADDEDBYUSERDISPLAYNAME" varchar, "BONDEDPICKLI
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTYPEID" int,
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.addedbyuid)::int, (db1396.displayname)::varchar, (t.bondedpicklistid)::int,
+  SELECT (t.addedbyuid)::int, (db1351.displayname)::varchar, (t.bondedpicklistid)::int,
     ('BPL' || lpad(t.bondedpicklistid::text, 6, '0'))::varchar,
     ((SELECT c.clientname FROM salesorder s JOIN client c ON c.clientid = s.clientid WHERE s.salesorderid = t.salesorderid))::varchar,
-    (t.clientid)::int, (cl1387.clientname)::varchar, (t.creditsalesorderid)::int,
+    (t.clientid)::int, (cl1342.clientname)::varchar, (t.creditsalesorderid)::int,
     (t.creditsalesorderid::varchar)::varchar, ((t.bondedpicklistid IS NOT NULL))::boolean,
     ((t.creditsalesorderid IS NOT NULL))::boolean, ((t.picklistid IS NOT NULL))::boolean,
     ((t.purchaseorderid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean,
     (t.iscurrent)::boolean, (t.clientid IS NULL)::boolean, (t.movementtypeid IN (9, 10))::boolean,
-    (t.itemqty)::numeric, (t.locationid)::int, (lo1385.locationname)::varchar, (t.movementdatetime)::timestamp,
-    (t.movementid)::int, (t.movementtypeid)::int, (mo1382.movementtypename)::varchar, (t.notes)::varchar,
-    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1399.producername)::varchar,
+    (t.itemqty)::numeric, (t.locationid)::int, (lo1340.locationname)::varchar, (t.movementdatetime)::timestamp,
+    (t.movementid)::int, (t.movementtypeid)::int, (mo1337.movementtypename)::varchar, (t.notes)::varchar,
+    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1354.producername)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1383.producttypeid)::int, (pr1402.producttypename)::varchar, (t.purchaseorderid)::int,
+    (pr1338.producttypeid)::int, (pr1357.producttypename)::varchar, (t.purchaseorderid)::int,
     (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
     (t.salesorderid)::int, (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar,
-    (t.stocklocationid)::int, (st1384.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
-    (st1386.stocktypename)::varchar
+    (t.stocklocationid)::int, (st1339.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
+    (st1341.stocktypename)::varchar
   FROM movement t
-  LEFT JOIN dbuser db1396 ON db1396.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1387 ON cl1387.clientid = t.clientid
-  LEFT JOIN location lo1385 ON lo1385.locationid = t.locationid
-  LEFT JOIN movementtype mo1382 ON mo1382.movementtypeid = t.movementtypeid
-  LEFT JOIN product pr1383 ON pr1383.productid = t.productid
-  LEFT JOIN producer pr1399 ON pr1399.producerid = pr1383.producerid
-  LEFT JOIN producttype pr1402 ON pr1402.producttypeid = pr1383.producttypeid
-  LEFT JOIN stocklocation st1384 ON st1384.stocklocationid = t.stocklocationid
-  LEFT JOIN stocktype st1386 ON st1386.stocktypeid = t.stocktypeid
+  LEFT JOIN dbuser db1351 ON db1351.dbuserid = t.addedbyuid
+  LEFT JOIN client cl1342 ON cl1342.clientid = t.clientid
+  LEFT JOIN location lo1340 ON lo1340.locationid = t.locationid
+  LEFT JOIN movementtype mo1337 ON mo1337.movementtypeid = t.movementtypeid
+  LEFT JOIN product pr1338 ON pr1338.productid = t.productid
+  LEFT JOIN producer pr1354 ON pr1354.producerid = pr1338.producerid
+  LEFT JOIN producttype pr1357 ON pr1357.producttypeid = pr1338.producttypeid
+  LEFT JOIN stocklocation st1339 ON st1339.stocklocationid = t.stocklocationid
+  LEFT JOIN stocktype st1341 ON st1341.stocktypeid = t.stocktypeid
   WHERE (p_datefrom IS NULL OR t.movementdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.movementdatetime < p_dateto::date + 1)
     AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
@@ -2605,7 +2551,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
     AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
-    AND (p_producttypeid IS NULL OR pr1383.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR pr1338.producttypeid = p_producttypeid)
   ORDER BY t.movementid DESC
 $$;
 
@@ -2616,9 +2562,9 @@ RETURNS TABLE ("BROKINGSELLINGPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME"
   "TOTALCOMMISSIONVALUE" numeric, "TOTALSELLINGVALUE" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
-    (t.clientid)::int, (cl1487.clientname)::varchar, (st1489.locationid)::int, (lo1510.locationname)::varchar,
+    (t.clientid)::int, (cl1442.clientname)::varchar, (st1444.locationid)::int, (lo1465.locationname)::varchar,
     (t.currentstockid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (pr1488.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
+    (pr1443.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
     (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0)))::numeric,
@@ -2627,10 +2573,10 @@ LANGUAGE sql STABLE AS $$
     (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0))::numeric
   FROM currentstock t
-  LEFT JOIN client cl1487 ON cl1487.clientid = t.clientid
-  LEFT JOIN stocklocation st1489 ON st1489.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1510 ON lo1510.locationid = st1489.locationid
-  LEFT JOIN product pr1488 ON pr1488.productid = t.productid
+  LEFT JOIN client cl1442 ON cl1442.clientid = t.clientid
+  LEFT JOIN stocklocation st1444 ON st1444.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1465 ON lo1465.locationid = st1444.locationid
+  LEFT JOIN product pr1443 ON pr1443.productid = t.productid
   WHERE t.stocktypeid = 2
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -2651,39 +2597,39 @@ RETURNS TABLE ("CURRENTSTOCKID" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean,
   "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.currentstockid)::int, (cl1511.isactive)::boolean, (pr1512.isbiodynamic)::boolean,
-    (pr1512.isfinewine)::boolean, (pr1512.isorganic)::boolean, (pr1512.issparkling)::boolean,
-    (pr1527.isstockitem)::boolean, (pr1512.isvegan)::boolean, (pr1512.isvegetarian)::boolean,
-    (st1513.locationid)::int, (lo1534.locationname)::varchar, (pr1512.productcategoryid)::int,
+  SELECT (t.currentstockid)::int, (cl1466.isactive)::boolean, (pr1467.isbiodynamic)::boolean,
+    (pr1467.isfinewine)::boolean, (pr1467.isorganic)::boolean, (pr1467.issparkling)::boolean,
+    (pr1482.isstockitem)::boolean, (pr1467.isvegan)::boolean, (pr1467.isvegetarian)::boolean,
+    (st1468.locationid)::int, (lo1489.locationname)::varchar, (pr1467.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1512.productsubcategoryid)::int,
+    (pr1467.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (pr1512.producttypeid)::int, (t.stocklocationid)::int, (st1513.stocklocationname)::varchar,
+    (pr1467.producttypeid)::int, (t.stocklocationid)::int, (st1468.stocklocationname)::varchar,
     (t.stockqty)::numeric, (t.stocktypeid)::int
   FROM currentstock t
-  LEFT JOIN client cl1511 ON cl1511.clientid = t.clientid
-  LEFT JOIN product pr1512 ON pr1512.productid = t.productid
-  LEFT JOIN producttype pr1527 ON pr1527.producttypeid = pr1512.producttypeid
-  LEFT JOIN stocklocation st1513 ON st1513.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1534 ON lo1534.locationid = st1513.locationid
+  LEFT JOIN client cl1466 ON cl1466.clientid = t.clientid
+  LEFT JOIN product pr1467 ON pr1467.productid = t.productid
+  LEFT JOIN producttype pr1482 ON pr1482.producttypeid = pr1467.producttypeid
+  LEFT JOIN stocklocation st1468 ON st1468.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1489 ON lo1489.locationid = st1468.locationid
   WHERE t.stockqty <> 0
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1534.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1513.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isactive, false) OR coalesce(cl1511.isactive, false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1512.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1512.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1512.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1512.issparkling, false))
-    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1527.isstockitem, false))
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1489.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1468.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(cl1466.isactive, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1467.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1467.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1467.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1467.issparkling, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1482.isstockitem, false))
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
-    AND (p_productcategoryid IS NULL OR pr1512.productcategoryid = p_productcategoryid)
+    AND (p_productcategoryid IS NULL OR pr1467.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1512.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR pr1467.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR pr1512.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR pr1467.producttypeid = p_producttypeid)
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1512.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1512.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1467.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1467.isvegetarian, false))
   ORDER BY 3, 1
 $$;
 
@@ -2692,14 +2638,14 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CURRENTSTOCKID" int, "LOCA
   "NOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int,
   "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (cl1535.clientname)::varchar, (t.currentstockid)::int, (st1537.locationid)::int,
-    (lo1558.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
-    (t.productid)::int, (t.stocklocationid)::int, (st1537.stocklocationname)::varchar, (t.stockqty)::numeric,
+  SELECT (t.clientid)::int, (cl1490.clientname)::varchar, (t.currentstockid)::int, (st1492.locationid)::int,
+    (lo1513.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.stocklocationid)::int, (st1492.stocklocationname)::varchar, (t.stockqty)::numeric,
     (t.stocktypeid)::int
   FROM currentstock t
-  LEFT JOIN client cl1535 ON cl1535.clientid = t.clientid
-  LEFT JOIN stocklocation st1537 ON st1537.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1558 ON lo1558.locationid = st1537.locationid
+  LEFT JOIN client cl1490 ON cl1490.clientid = t.clientid
+  LEFT JOIN stocklocation st1492 ON st1492.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1513 ON lo1513.locationid = st1492.locationid
   WHERE (p_currentstockid IS NULL OR t.currentstockid = p_currentstockid)
   ORDER BY 1
 $$;
@@ -2719,27 +2665,27 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" int, "F
   "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "REGIONNAME" varchar, "SUPPLIERID" int,
   "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.colourid)::int, (co1560.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
+  SELECT (t.colourid)::int, (co1515.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
     (t.isactive)::boolean, (t.isbiodynamic)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean,
     (t.issparkling)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.producerid)::int,
-    (pr1561.producername)::varchar, (t.productcategoryid)::int, (pr1562.productcategoryname)::varchar,
+    (pr1516.producername)::varchar, (t.productcategoryid)::int, (pr1517.productcategoryname)::varchar,
     (t.productcode)::varchar, (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
-    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1563.productsubcategoryname)::varchar,
-    (t.producttypeid)::int, (pr1564.producttypename)::varchar,
+    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1518.productsubcategoryname)::varchar,
+    (t.producttypeid)::int, (pr1519.producttypename)::varchar,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (re1565.regionname)::varchar,
+    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (re1520.regionname)::varchar,
     ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
     (t.vattypeid)::int, (t.vintage)::int
   FROM product t
-  LEFT JOIN colour co1560 ON co1560.colourid = t.colourid
-  LEFT JOIN producer pr1561 ON pr1561.producerid = t.producerid
-  LEFT JOIN productcategory pr1562 ON pr1562.productcategoryid = t.productcategoryid
-  LEFT JOIN productsubcategory pr1563 ON pr1563.productsubcategoryid = t.productsubcategoryid
-  LEFT JOIN producttype pr1564 ON pr1564.producttypeid = t.producttypeid
-  LEFT JOIN region re1565 ON re1565.regionid = t.regionid
+  LEFT JOIN colour co1515 ON co1515.colourid = t.colourid
+  LEFT JOIN producer pr1516 ON pr1516.producerid = t.producerid
+  LEFT JOIN productcategory pr1517 ON pr1517.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory pr1518 ON pr1518.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pr1519 ON pr1519.producttypeid = t.producttypeid
+  LEFT JOIN region re1520 ON re1520.regionid = t.regionid
   WHERE NOT coalesce(t.isactive, true)
     AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND true) > 0
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1560.colourname)::varchar, (pr1561.producername)::varchar, (pr1562.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1563.productsubcategoryname)::varchar, (pr1564.producttypename)::varchar, (re1565.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1515.colourname)::varchar, (pr1516.producername)::varchar, (pr1517.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1518.productsubcategoryname)::varchar, (pr1519.producttypename)::varchar, (re1520.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
     AND (p_filterregionid IS NULL OR p_filterregionid IN (t.regionid, (SELECT continentregionid FROM region WHERE regionid = t.regionid), (SELECT countryregionid FROM region WHERE regionid = t.regionid), (SELECT regionregionid FROM region WHERE regionid = t.regionid), (SELECT subregionregionid FROM region WHERE regionid = t.regionid)))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
@@ -2776,23 +2722,23 @@ RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" int, "DEFAULTSTOCKLOCATIONNAM
   "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "REGIONID" int, "RETAILPRICE" numeric,
   "STOCKQTY" numeric, "STOCKVALUE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (pr1584.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
+  SELECT (pr1539.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (t.stockqty > 0)::boolean, (lo1583.isactive)::boolean, (pr1584.isagency)::boolean,
+    (t.stockqty > 0)::boolean, (lo1538.isactive)::boolean, (pr1539.isagency)::boolean,
     ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr1584.isbiodynamic)::boolean,
-    (pr1584.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr1584.isorganic)::boolean,
-    (pr1584.issparkling)::boolean, (pr1584.isvegan)::boolean, (pr1584.isvegetarian)::boolean,
-    (pr1584.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
-    (t.locationid)::int, (lo1583.locationname)::varchar,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr1539.isbiodynamic)::boolean,
+    (pr1539.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid))::boolean, (pr1539.isorganic)::boolean,
+    (pr1539.issparkling)::boolean, (pr1539.isvegan)::boolean, (pr1539.isvegetarian)::boolean,
+    (pr1539.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    (t.locationid)::int, (lo1538.locationname)::varchar,
     (((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) - (SELECT itemcostprice FROM product WHERE productid = t.productid)))::numeric,
-    (pr1584.producerid)::int, (pr1592.producername)::varchar, (pr1584.productcategoryid)::int,
+    (pr1539.producerid)::int, (pr1547.producername)::varchar, (pr1539.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1584.productsubcategoryid)::int,
+    (pr1539.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (pr1584.producttypeid)::int,
+    (pr1539.producttypeid)::int,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     ((SELECT regionid FROM product WHERE productid = t.productid))::int,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
@@ -2801,34 +2747,34 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
     ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar
   FROM productlocation t
-  LEFT JOIN product pr1584 ON pr1584.productid = t.productid
-  LEFT JOIN location lo1583 ON lo1583.locationid = t.locationid
-  LEFT JOIN producer pr1592 ON pr1592.producerid = pr1584.producerid
+  LEFT JOIN product pr1539 ON pr1539.productid = t.productid
+  LEFT JOIN location lo1538 ON lo1538.locationid = t.locationid
+  LEFT JOIN producer pr1547 ON pr1547.producerid = pr1539.producerid
   WHERE coalesce(t.stocktypeid, 1) = 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1583.locationname)::varchar, (pr1592.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_colourid IS NULL OR pr1584.colourid = p_colourid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1538.locationname)::varchar, (pr1547.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR pr1539.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(t.stockqty > 0, false))
-    AND (NOT coalesce(p_isactive, false) OR coalesce(lo1583.isactive, false))
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr1584.isagency, false))
+    AND (NOT coalesce(p_isactive, false) OR coalesce(lo1538.isactive, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(pr1539.isagency, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1584.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1584.isfinewine, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1539.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1539.isfinewine, false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1584.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1584.issparkling, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1584.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1584.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr1584.isvindies, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1539.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1539.issparkling, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1539.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1539.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr1539.isvindies, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
-    AND (p_productcategoryid IS NULL OR pr1584.productcategoryid = p_productcategoryid)
+    AND (p_productcategoryid IS NULL OR pr1539.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1584.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR pr1539.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR pr1584.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR pr1539.producttypeid = p_producttypeid)
     AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_productvarietyid))
     AND (p_regionid IS NULL OR (SELECT regionid FROM product WHERE productid = t.productid) = p_regionid)
     AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
-    AND (p_producerid IS NULL OR pr1584.producerid = p_producerid)
+    AND (p_producerid IS NULL OR pr1539.producerid = p_producerid)
   ORDER BY t.locationid, 1
 $$;
 
@@ -2841,14 +2787,14 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.stockqty)::numeric, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int, (coalesce(t.stocktypeid, 1) IN (3, 5))::boolean,
     ((SELECT locationtypeid <> 4 FROM location WHERE locationid = t.locationid))::boolean, (t.locationid)::int,
-    (lo1601.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric, (t.allocatedqty)::numeric,
+    (lo1556.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric, (t.allocatedqty)::numeric,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (CASE WHEN (SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') > 0 THEN (t.stockqty / ((SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') / 90))::int END)::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (t.stocktypeid)::int, (st1603.stocktypename)::varchar
+    (t.stocktypeid)::int, (st1558.stocktypename)::varchar
   FROM productlocation t
-  LEFT JOIN location lo1601 ON lo1601.locationid = t.locationid
-  LEFT JOIN stocktype st1603 ON st1603.stocktypeid = t.stocktypeid
+  LEFT JOIN location lo1556 ON lo1556.locationid = t.locationid
+  LEFT JOIN stocktype st1558 ON st1558.stocktypeid = t.stocktypeid
   WHERE (t.stockqty <> 0 OR t.allocatedqty <> 0)
     AND (p_productid IS NULL OR t.productid = p_productid)
   ORDER BY t.locationid
@@ -2882,7 +2828,7 @@ LANGUAGE sql STABLE AS $$
   SELECT ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%boa%%'))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
-    (t.colourid)::int, (co1620.colourname)::varchar,
+    (t.colourid)::int, (co1575.colourname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT coalesce(sum(c.stockqty),
@@ -2906,11 +2852,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname NOT ILIKE '%%tilbury%%' AND l.locationname NOT ILIKE '%%boa%%' AND l.locationname NOT ILIKE '%%edin%%' AND l.locationname NOT ILIKE '%%inv%%'))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
-    (t.producerid)::int, (t.productcategoryid)::int, (pr1622.productcategoryname)::varchar,
+    (t.producerid)::int, (t.productcategoryid)::int, (pr1577.productcategoryname)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productstrength)::numeric,
-    (t.productsubcategoryid)::int, (pr1623.productsubcategoryname)::varchar,
+    (t.productsubcategoryid)::int, (pr1578.productsubcategoryname)::varchar,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (t.producttypeid)::int, (pr1624.producttypename)::varchar,
+    (t.producttypeid)::int, (pr1579.producttypename)::varchar,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
@@ -2934,11 +2880,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar,
     (t.vintage)::int
   FROM product t
-  LEFT JOIN colour co1620 ON co1620.colourid = t.colourid
-  LEFT JOIN productcategory pr1622 ON pr1622.productcategoryid = t.productcategoryid
-  LEFT JOIN productsubcategory pr1623 ON pr1623.productsubcategoryid = t.productsubcategoryid
-  LEFT JOIN producttype pr1624 ON pr1624.producttypeid = t.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1620.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pr1622.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1623.productsubcategoryname)::varchar, (pr1624.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN colour co1575 ON co1575.colourid = t.colourid
+  LEFT JOIN productcategory pr1577 ON pr1577.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory pr1578 ON pr1578.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pr1579 ON pr1579.producttypeid = t.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1575.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pr1577.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1578.productsubcategoryname)::varchar, (pr1579.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0, false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -3021,7 +2967,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3))::boolean,
-    (t.issparkling)::boolean, (pr1648.isstockitem)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean,
+    (t.issparkling)::boolean, (pr1603.isstockitem)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean,
     (t.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     ((SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days'))::numeric,
@@ -3034,7 +2980,7 @@ LANGUAGE sql STABLE AS $$
     o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5, 11)))::numeric,
     ((SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
     0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
-    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr1645.producername)::varchar,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr1600.producername)::varchar,
     (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.productid::varchar)::varchar, (t.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
@@ -3062,9 +3008,9 @@ LANGUAGE sql STABLE AS $$
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) <= 0 THEN 2 ELSE 1 END)::int,
     (t.vintage)::int
   FROM product t
-  LEFT JOIN producttype pr1648 ON pr1648.producttypeid = t.producttypeid
-  LEFT JOIN producer pr1645 ON pr1645.producerid = t.producerid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1645.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN producttype pr1603 ON pr1603.producttypeid = t.producttypeid
+  LEFT JOIN producer pr1600 ON pr1600.producerid = t.producerid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1600.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_filtersupplierid IS NULL OR (SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierid)
     AND (p_filtersupplierquoteid IS NULL OR (SELECT s.supplierquoteid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierquoteid)
     AND (NOT coalesce(p_hasdutypaidstock, false) OR coalesce((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0, false))
@@ -3075,7 +3021,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
     AND (NOT coalesce(p_isrecentlowdutypaidstock, false) OR coalesce(((SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3), false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
-    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1648.isstockitem, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1603.isstockitem, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
@@ -3113,7 +3059,7 @@ LANGUAGE sql STABLE AS $$
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
     ((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
-    (co1679.colourname)::varchar,
+    (co1634.colourname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid) * (SELECT coalesce(y.defaultclientbatchsize,
@@ -3121,22 +3067,22 @@ LANGUAGE sql STABLE AS $$
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL)::boolean,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL)::boolean,
-    (pr1668.isbiodynamic)::boolean, (pr1668.isfinewine)::boolean, (pr1668.isorganic)::boolean,
-    (pr1668.issparkling)::boolean, (pr1668.isvegan)::boolean, (pr1668.isvegetarian)::boolean,
-    (st1669.locationid)::int, (lo1690.locationname)::varchar, (pr1668.longtastingnote)::varchar,
+    (pr1623.isbiodynamic)::boolean, (pr1623.isfinewine)::boolean, (pr1623.isorganic)::boolean,
+    (pr1623.issparkling)::boolean, (pr1623.isvegan)::boolean, (pr1623.isvegetarian)::boolean,
+    (st1624.locationid)::int, (lo1645.locationname)::varchar, (pr1623.longtastingnote)::varchar,
     (t.stockqty)::numeric, (floor(t.stockqty / greatest((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid),
-    1)))::int, (pr1668.producerid)::int, (pr1680.producername)::varchar, (pr1668.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1668.productname)::varchar,
-    (t.productid)::int, (pr1668.productsubcategoryid)::int, (pr1668.producttypeid)::int,
-    (pr1683.producttypename)::varchar,
+    1)))::int, (pr1623.producerid)::int, (pr1635.producername)::varchar, (pr1623.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1623.productname)::varchar,
+    (t.productid)::int, (pr1623.productsubcategoryid)::int, (pr1623.producttypeid)::int,
+    (pr1638.producttypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (t.rotationno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) * (SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::numeric,
-    (pr1668.shorttastingnote)::varchar, (t.stocktypeid)::int, (st1670.stocktypename)::varchar,
+    (pr1623.shorttastingnote)::varchar, (t.stocktypeid)::int, (st1625.stocktypename)::varchar,
     ((SELECT productstrength FROM product WHERE productid = t.productid))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
@@ -3152,32 +3098,32 @@ LANGUAGE sql STABLE AS $$
     ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
     pv.productvarietyid OFFSET 3 LIMIT 1))::varchar,
     ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
-    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (pr1668.vintage)::int,
+    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (pr1623.vintage)::int,
     ((SELECT productvolume FROM product WHERE productid = t.productid))::numeric
   FROM currentstock t
-  LEFT JOIN product pr1668 ON pr1668.productid = t.productid
-  LEFT JOIN colour co1679 ON co1679.colourid = pr1668.colourid
-  LEFT JOIN stocklocation st1669 ON st1669.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1690 ON lo1690.locationid = st1669.locationid
-  LEFT JOIN producer pr1680 ON pr1680.producerid = pr1668.producerid
-  LEFT JOIN producttype pr1683 ON pr1683.producttypeid = pr1668.producttypeid
-  LEFT JOIN stocktype st1670 ON st1670.stocktypeid = t.stocktypeid
+  LEFT JOIN product pr1623 ON pr1623.productid = t.productid
+  LEFT JOIN colour co1634 ON co1634.colourid = pr1623.colourid
+  LEFT JOIN stocklocation st1624 ON st1624.stocklocationid = t.stocklocationid
+  LEFT JOIN location lo1645 ON lo1645.locationid = st1624.locationid
+  LEFT JOIN producer pr1635 ON pr1635.producerid = pr1623.producerid
+  LEFT JOIN producttype pr1638 ON pr1638.producttypeid = pr1623.producttypeid
+  LEFT JOIN stocktype st1625 ON st1625.stocktypeid = t.stocktypeid
   WHERE t.stockqty > 0
     AND t.clientid IS NULL
     AND (NOT coalesce(p_hasnosellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL, false))
     AND (NOT coalesce(p_hassellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL, false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1668.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1668.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1668.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1668.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1623.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1623.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1623.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1623.issparkling, false))
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
-    AND (p_producerid IS NULL OR pr1668.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr1668.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR pr1623.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR pr1623.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1668.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr1668.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR pr1623.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR pr1623.producttypeid = p_producttypeid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1668.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1668.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1623.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1623.isvegetarian, false))
   ORDER BY t.productid
 $$;
