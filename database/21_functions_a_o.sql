@@ -16,8 +16,8 @@ RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "ADDR
   "POSTCODEURL" varchar, "TOWN" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.address1)::varchar, (t.address2)::varchar, (t.address3)::varchar, (t.addressid)::int, (t.clientid)::int,
-    (t.country)::varchar, (t.county)::varchar, (t.ismaindeliveryaddress)::boolean,
-    (t.ismaininvoiceaddress)::boolean, (t.postcode)::varchar,
+    (t.country)::varchar, (t.county)::varchar, (coalesce(t.ismaindeliveryaddress, false))::boolean,
+    (coalesce(t.ismaininvoiceaddress, false))::boolean, (t.postcode)::varchar,
     ('https://www.google.com/maps/search/' || replace(t.postcode, ' ', '+'))::varchar, (t.town)::varchar
   FROM address t
   WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
@@ -59,7 +59,7 @@ RETURNS TABLE ("ADDRESSID" int, "CLIENTID" int, "FULLADDRESS" varchar, "ISMAINDE
 LANGUAGE sql STABLE AS $$
   SELECT (t.addressid)::int, (t.clientid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.address2, ''),
     nullif(t.town, ''), nullif(t.county, ''), nullif(t.postcode, '')))::varchar,
-    (t.ismaindeliveryaddress)::boolean, (t.ismaininvoiceaddress)::boolean
+    (coalesce(t.ismaindeliveryaddress, false))::boolean, (coalesce(t.ismaininvoiceaddress, false))::boolean
   FROM address t
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
   ORDER BY 1
@@ -131,9 +131,9 @@ RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "ADDR
   "POSTCODEURL" varchar, "SALESORDERID" int, "TOWN" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.address1)::varchar, (t.address2)::varchar, (t.address3)::varchar, (t.addressid)::int, (t.country)::varchar,
-    (t.county)::varchar, (t.ismaindeliveryaddress)::boolean, (t.ismaininvoiceaddress)::boolean,
-    (t.postcode)::varchar, ('https://www.google.com/maps/search/' || replace(t.postcode, ' ', '+'))::varchar,
-    (t.salesorderid)::int, (t.town)::varchar
+    (t.county)::varchar, (coalesce(t.ismaindeliveryaddress, false))::boolean, (coalesce(t.ismaininvoiceaddress,
+    false))::boolean, (t.postcode)::varchar, ('https://www.google.com/maps/search/' || replace(t.postcode, ' ',
+    '+'))::varchar, (t.salesorderid)::int, (t.town)::varchar
   FROM address t
   WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
   ORDER BY 1
@@ -155,9 +155,9 @@ RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "ADDR
   "POSTCODEURL" varchar, "SALESORDERID" int, "TOWN" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.address1)::varchar, (t.address2)::varchar, (t.address3)::varchar, (t.addressid)::int, (t.country)::varchar,
-    (t.county)::varchar, (t.ismaindeliveryaddress)::boolean, (t.ismaininvoiceaddress)::boolean,
-    (t.postcode)::varchar, ('https://www.google.com/maps/search/' || replace(t.postcode, ' ', '+'))::varchar,
-    (t.salesorderid)::int, (t.town)::varchar
+    (t.county)::varchar, (coalesce(t.ismaindeliveryaddress, false))::boolean, (coalesce(t.ismaininvoiceaddress,
+    false))::boolean, (t.postcode)::varchar, ('https://www.google.com/maps/search/' || replace(t.postcode, ' ',
+    '+'))::varchar, (t.salesorderid)::int, (t.town)::varchar
   FROM address t
   WHERE (p_addressid IS NULL OR t.addressid = p_addressid)
   ORDER BY 1
@@ -204,9 +204,10 @@ LANGUAGE sql STABLE AS $$
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar,
     (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar, (t.clientid)::int,
     (cl176.clientname)::varchar, (t.confirmedbyuid)::int, (t.confirmeddatetime)::timestamp,
-    (t.fromlocationid)::int, (bo175.hasclient)::boolean, ((t.relatedbondedpicklistid IS NOT NULL))::boolean,
-    (t.bondedpicklisttypeid = 7)::boolean, ((t.bondedpicklisttypeid IN (2,
-    6) AND t.confirmeddatetime IS NOT NULL))::boolean, (t.tolocationid IS NULL)::boolean, (t.notes)::varchar,
+    (t.fromlocationid)::int, (coalesce(bo175.hasclient, false))::boolean,
+    (coalesce((t.relatedbondedpicklistid IS NOT NULL), false))::boolean, (coalesce(t.bondedpicklisttypeid = 7,
+    false))::boolean, (coalesce((t.bondedpicklisttypeid IN (2, 6) AND t.confirmeddatetime IS NOT NULL),
+    false))::boolean, (coalesce(t.tolocationid IS NULL, false))::boolean, (t.notes)::varchar,
     (t.relatedbondedpicklistid)::int, (t.relatedpurchaseorderid)::int, (t.relatedsalesorderid)::int,
     ((SELECT bondedpicklisttypename FROM bondedpicklisttype y WHERE y.bondedpicklisttypeid = t.bondedpicklisttypeid) || ' ' || ('BPL' || lpad(t.bondedpicklistid::text,
     6, '0')) || CASE WHEN t.confirmeddatetime IS NULL THEN ' (unconfirmed)' ELSE ' (confirmed)' END)::varchar,
@@ -258,9 +259,9 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (('BPL' || lpad(t.bondedpicklistid::text, 6, '0')))::varchar,
     (t.bondedpicklisttypeid)::int, (bo191.bondedpicklisttypename)::varchar, (t.clientid)::int,
     (cl192.clientname)::varchar, (db193.displayname)::varchar, (t.fromlocationid)::int,
-    (lo194.locationname)::varchar, (t.confirmeddatetime IS NULL)::boolean, (t.addeddatetime)::timestamp,
-    (left(t.notes, 100))::varchar, (t.tolocationid)::int, (lo198.locationname)::varchar,
-    (CASE WHEN t.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
+    (lo194.locationname)::varchar, (coalesce(t.confirmeddatetime IS NULL, false))::boolean,
+    (t.addeddatetime)::timestamp, (left(t.notes, 100))::varchar, (t.tolocationid)::int,
+    (lo198.locationname)::varchar, (CASE WHEN t.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
   FROM bondedpicklist t
   LEFT JOIN bondedpicklisttype bo191 ON bo191.bondedpicklisttypeid = t.bondedpicklisttypeid
   LEFT JOIN client cl192 ON cl192.clientid = t.clientid
@@ -287,11 +288,11 @@ RETURNS TABLE ("ACTUALITEMQTY" numeric, "BONDEDPICKLISTID" int, "BONDEDPICKLISTI
 LANGUAGE sql STABLE AS $$
   SELECT (t.actualitemqty)::numeric, (t.bondedpicklistid)::int, (t.bondedpicklistitemid)::int,
     (t.bottlingcostexcvat)::numeric, (t.fromrotationno)::varchar, (t.fromstocklocationid)::int,
-    ((SELECT b.confirmeddatetime IS NOT NULL FROM bondedpicklist b WHERE b.bondedpicklistid = t.bondedpicklistid))::boolean,
-    (t.misccostexcvat)::numeric, (t.notes)::varchar, (fn_productfullname(t.productid))::varchar,
-    (t.productid)::int, (t.producttypeid)::int, (t.purchaseorderlineid)::int,
-    (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid)::int, (t.toitemqty)::numeric,
-    (t.toproductid)::int, (t.torotationno)::varchar, (t.tostocklocationid)::int
+    (coalesce((SELECT b.confirmeddatetime IS NOT NULL FROM bondedpicklist b WHERE b.bondedpicklistid = t.bondedpicklistid),
+    false))::boolean, (t.misccostexcvat)::numeric, (t.notes)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.producttypeid)::int,
+    (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid)::int,
+    (t.toitemqty)::numeric, (t.toproductid)::int, (t.torotationno)::varchar, (t.tostocklocationid)::int
   FROM bondedpicklistitem t
   WHERE (p_bondedpicklistitemid IS NULL OR t.bondedpicklistitemid = p_bondedpicklistitemid)
   ORDER BY 1
@@ -340,12 +341,12 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTNAME" varc
   "SALESORDERLINENOTEXT" varchar, "SUPPLIERNAME" varchar, "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (cl257.clientname)::varchar,
-    ((t.bondedpicklistid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean, (t.itemqty)::numeric,
-    (t.locationid)::int, (lo255.locationname)::varchar, (mo252.movementtypename)::varchar,
-    (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
-    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (su283.suppliername)::varchar,
-    (t.movementdatetime)::timestamp
+    (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (coalesce((t.salesorderid IS NOT NULL),
+    false))::boolean, (t.itemqty)::numeric, (t.locationid)::int, (lo255.locationname)::varchar,
+    (mo252.movementtypename)::varchar, (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int,
+    (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar,
+    (t.salesorderid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    (su283.suppliername)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
   LEFT JOIN client cl257 ON cl257.clientid = t.clientid
   LEFT JOIN location lo255 ON lo255.locationid = t.locationid
@@ -422,14 +423,15 @@ LANGUAGE sql STABLE AS $$
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
     (pr399.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (pr399.isagency)::boolean, ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr399.isbiodynamic)::boolean,
-    (pr399.isfinewine)::boolean, ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0)::boolean,
-    (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr399.isorganic)::boolean,
-    (pr399.issparkling)::boolean, (pr399.isvegan)::boolean, (pr399.isvegetarian)::boolean,
-    (pr399.isvindies)::boolean,
+    (coalesce(pr399.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
+    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
+    (coalesce(pr399.isbiodynamic, false))::boolean, (coalesce(pr399.isfinewine, false))::boolean,
+    (coalesce((SELECT coalesce(sum(m.itemqty),
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0,
+    false))::boolean, (coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr399.isorganic,
+    false))::boolean, (coalesce(pr399.issparkling, false))::boolean, (coalesce(pr399.isvegan, false))::boolean,
+    (coalesce(pr399.isvegetarian, false))::boolean, (coalesce(pr399.isvindies, false))::boolean,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     (coalesce(t.deliverylocationid,
     (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
@@ -511,7 +513,7 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTID" int, "
   "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl482.clientname)::varchar,
-    ((t.bondedpicklistid IS NOT NULL))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
+    (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
     (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
@@ -561,7 +563,7 @@ CREATE FUNCTION usp_getbondedstocksalesummary(p_locationid int DEFAULT NULL, p_s
 RETURNS TABLE ("BATCHSIZE" int, "HASSTOCK" boolean, "LOCATIONID" int, "ROTATIONNO" varchar, "SALESORDERLINEID" int,
   "SALESORDERLINENO" int, "SALESORDERLINENOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.batchsize)::int, (t.hasstock)::boolean, (t.locationid)::int, (t.rotationno)::varchar,
+  SELECT (t.batchsize)::int, (coalesce(t.hasstock, false))::boolean, (t.locationid)::int, (t.rotationno)::varchar,
     (t.salesorderlineid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar
   FROM bondedstocksalesummary t
   WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -600,12 +602,14 @@ LANGUAGE sql STABLE AS $$
     0))::numeric, (t.stockqty)::numeric, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 23))::numeric,
     (pr669.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (pr669.isbiodynamic)::boolean, (pr669.isfinewine)::boolean, (t.stockqty <> 0)::boolean,
-    ((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid))::boolean,
-    (NOT coalesce(lo668.iswwagency, false))::boolean, (pr669.isorganic)::boolean, (pr669.issparkling)::boolean,
-    (pr669.isvegan)::boolean, (pr669.isvegetarian)::boolean,
-    ((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid))::boolean,
-    (lo668.iswwagency)::boolean,
+    (coalesce(pr669.isbiodynamic, false))::boolean, (coalesce(pr669.isfinewine, false))::boolean,
+    (coalesce(t.stockqty <> 0, false))::boolean,
+    (coalesce((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid), false))::boolean,
+    (coalesce(NOT coalesce(lo668.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
+    false))::boolean, (coalesce(pr669.issparkling, false))::boolean, (coalesce(pr669.isvegan, false))::boolean,
+    (coalesce(pr669.isvegetarian, false))::boolean,
+    (coalesce((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid),
+    false))::boolean, (coalesce(lo668.iswwagency, false))::boolean,
     ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (t.locationid)::int, (lo668.locationname)::varchar,
@@ -752,12 +756,12 @@ RETURNS TABLE ("COMMISSIONEXCVAT" numeric, "COMMISSIONINCVAT" numeric, "COMMISSI
 LANGUAGE sql STABLE AS $$
   SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * 1.2, 2))::numeric,
     (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat * 100,
-    2) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric,
-    (pr774.isbiodynamic)::boolean, (pr774.isfinewine)::boolean, (pr774.isorganic)::boolean,
-    (pr774.issparkling)::boolean, (pr774.isvegan)::boolean, (pr774.isvegetarian)::boolean,
-    (t.itempriceexcvat)::numeric, (t.producerid)::int, (t.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productsubcategoryid)::int,
-    (t.producttypeid)::int,
+    2) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric, (coalesce(pr774.isbiodynamic,
+    false))::boolean, (coalesce(pr774.isfinewine, false))::boolean, (coalesce(pr774.isorganic,
+    false))::boolean, (coalesce(pr774.issparkling, false))::boolean, (coalesce(pr774.isvegan, false))::boolean,
+    (coalesce(pr774.isvegetarian, false))::boolean, (t.itempriceexcvat)::numeric, (t.producerid)::int,
+    (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (t.productsubcategoryid)::int, (t.producttypeid)::int,
     (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2,
     2))::numeric, (t.sellingclientid)::int, (cl777.clientname)::varchar, (t.stocktypeid)::int
   FROM brokingclientprice t
@@ -917,9 +921,10 @@ LANGUAGE sql STABLE AS $$
     (t.creditdaysgrace)::int, (t.creditfromtypeid)::int, (t.creditlimit)::numeric,
     (t.creditlimitgrace)::numeric, (t.defaultdeliverymethodid)::int, (t.defaultmargin)::numeric,
     (t.deliverydayofweekid)::int, (t.directdebitscheduletypeid)::int, (t.discpercent)::numeric,
-    (t.isactive)::boolean, (t.isallowedsales)::boolean, (t.clientid = 1)::boolean,
-    (t.issentstatements)::boolean, (t.woocommercecustomerid IS NOT NULL)::boolean,
-    ((t.woocommercecustomerid = 0))::boolean, (t.iswwagency)::boolean,
+    (coalesce(t.isactive, false))::boolean, (coalesce(t.isallowedsales, false))::boolean,
+    (coalesce(t.clientid = 1, false))::boolean, (coalesce(t.issentstatements, false))::boolean,
+    (coalesce(t.woocommercecustomerid IS NOT NULL, false))::boolean, (coalesce((t.woocommercecustomerid = 0),
+    false))::boolean, (coalesce(t.iswwagency, false))::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT coalesce(mobilephone, officephone,
     homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
@@ -983,15 +988,15 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DIRECTDEBITSCHEDULETYPEID"
   "ISWWAGENCY" boolean, "TRAFFICLIGHTID" int, "UNALLOCATEDSALESORDERAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar, (t.directdebitscheduletypeid)::int,
-    (di831.directdebitscheduletypename)::varchar, (fn_client_unallocatedreceiptamt(t.clientid) <> 0)::boolean,
-    ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
+    (di831.directdebitscheduletypename)::varchar, (coalesce(fn_client_unallocatedreceiptamt(t.clientid) <> 0,
+    false))::boolean, (coalesce((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
-    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0)::boolean,
-    (NOT coalesce(t.iswwagency, false))::boolean,
-    ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
+    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0,
+    false))::boolean, (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
+    (coalesce((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
-    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) <> 0)::boolean,
-    (t.iswwagency)::boolean,
+    0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) <> 0,
+    false))::boolean, (coalesce(t.iswwagency, false))::boolean,
     (CASE WHEN fn_client_unallocatedreceiptamt(t.clientid) <> 0 THEN 2 ELSE 1 END)::int,
     ((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
@@ -1024,10 +1029,11 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (db834.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
     (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl836.clienttypename)::varchar,
     (de838.deliverymethodname)::varchar, (di840.directdebitscheduletypename)::varchar,
-    (t.directdebitscheduletypeid)::int, (t.isactive)::boolean, (t.clientid <> 1)::boolean,
-    (t.woocommercecustomerid IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
-    (t.issentstatements)::boolean, (t.woocommercecustomerid IS NOT NULL)::boolean,
-    ((t.woocommercecustomerid = 0))::boolean, (t.iswwagency)::boolean,
+    (t.directdebitscheduletypeid)::int, (coalesce(t.isactive, false))::boolean, (coalesce(t.clientid <> 1,
+    false))::boolean, (coalesce(t.woocommercecustomerid IS NULL, false))::boolean,
+    (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean, (coalesce(t.issentstatements,
+    false))::boolean, (coalesce(t.woocommercecustomerid IS NOT NULL, false))::boolean,
+    (coalesce((t.woocommercecustomerid = 0), false))::boolean, (coalesce(t.iswwagency, false))::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
@@ -1063,8 +1069,9 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENT
   "PARENTCLIENTTYPEID" int, "SAGEREF" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl845.clienttypename)::varchar,
-    (t.isactive)::boolean, (t.clientid <> 1)::boolean, (NOT coalesce(t.iswwagency, false))::boolean,
-    (t.woocommercecustomerid IS NOT NULL)::boolean, (t.iswwagency)::boolean,
+    (coalesce(t.isactive, false))::boolean, (coalesce(t.clientid <> 1, false))::boolean,
+    (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
+    (coalesce(t.woocommercecustomerid IS NOT NULL, false))::boolean, (coalesce(t.iswwagency, false))::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
     ''), nullif(town, ''), nullif(postcode,
@@ -1087,8 +1094,9 @@ CREATE FUNCTION usp_getclient_simplelist(p_clientid int DEFAULT NULL, p_isactive
 RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "HASNOCONTACT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar,
-    (NOT EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
-    true)))::boolean, (NOT coalesce(t.iswwagency, false))::boolean, (t.iswwagency)::boolean
+    (coalesce(NOT EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
+    true)), false))::boolean, (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
+    (coalesce(t.iswwagency, false))::boolean
   FROM client t
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -1110,8 +1118,9 @@ LANGUAGE sql STABLE AS $$
     ((SELECT nullif(concat_ws(' ', c.firstname, c.lastname),
     '') FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
     true) ORDER BY coalesce(c.isinvoicecontact, false) DESC, c.contactid LIMIT 1))::varchar,
-    (t.sentdatetime IS NULL)::boolean, (NOT coalesce(t.iswwagency, false))::boolean, (t.iswwagency)::boolean,
-    (t.sentdatetime)::timestamp, (t.statementdatetime)::timestamp
+    (coalesce(t.sentdatetime IS NULL, false))::boolean, (coalesce(NOT coalesce(t.iswwagency, false),
+    false))::boolean, (coalesce(t.iswwagency, false))::boolean, (t.sentdatetime)::timestamp,
+    (t.statementdatetime)::timestamp
   FROM clientinvoicesummary t
   LEFT JOIN dbuser db862 ON db862.dbuserid = t.addedbyuid
   LEFT JOIN client cl861 ON cl861.clientid = t.clientid
@@ -1194,12 +1203,14 @@ LANGUAGE sql STABLE AS $$
     (cl890.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
     (t.clientpriceid)::int, (1)::int, ('Client Price')::varchar, (t.clientresaleprice)::numeric,
     (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::int,
-    (cl890.isactive)::boolean, (pr891.isagency)::boolean, ((SELECT coalesce(isagency,
-    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
-    (pr891.isbiodynamic)::boolean, (pr891.isfinewine)::boolean, (NOT (SELECT coalesce(isagency,
-    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid))::boolean,
-    (true)::boolean, (pr891.isorganic)::boolean, (pr891.issparkling)::boolean, (pr891.isvegan)::boolean,
-    (pr891.isvegetarian)::boolean, (pr891.isvindies)::boolean,
+    (coalesce(cl890.isactive, false))::boolean, (coalesce(pr891.isagency, false))::boolean,
+    (coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr891.isbiodynamic,
+    false))::boolean, (coalesce(pr891.isfinewine, false))::boolean, (coalesce(NOT (SELECT coalesce(isagency,
+    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
+    (coalesce(true, false))::boolean, (coalesce(pr891.isorganic, false))::boolean, (coalesce(pr891.issparkling,
+    false))::boolean, (coalesce(pr891.isvegan, false))::boolean, (coalesce(pr891.isvegetarian,
+    false))::boolean, (coalesce(pr891.isvindies, false))::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
@@ -1345,10 +1356,11 @@ RETURNS TABLE ("ADDEDBYUSERINITIALS" varchar, "CLIENTID" int, "CLIENTNAME" varch
   "SALESORDERNOTEXT" varchar, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCETRANSACTIONID" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (db937.userinitials)::varchar, (t.clientid)::int, (cl933.clientname)::varchar, (t.clientreceiptid)::int,
-    ((t.salesorderid IS NOT NULL))::boolean, (t.paymentmethodid = 7)::boolean, ((coalesce(t.ispayment,
-    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, ((NOT coalesce(t.ispayment,
-    false) AND t.paymentmethodid IS DISTINCT FROM 7))::boolean, (NOT coalesce(cl933.iswwagency,
-    false))::boolean, (cl933.iswwagency)::boolean, (t.locationid)::int, (lo934.locationname)::varchar,
+    (coalesce((t.salesorderid IS NOT NULL), false))::boolean, (coalesce(t.paymentmethodid = 7,
+    false))::boolean, (coalesce((coalesce(t.ispayment, false) AND t.paymentmethodid IS DISTINCT FROM 7),
+    false))::boolean, (coalesce((NOT coalesce(t.ispayment, false) AND t.paymentmethodid IS DISTINCT FROM 7),
+    false))::boolean, (coalesce(NOT coalesce(cl933.iswwagency, false), false))::boolean,
+    (coalesce(cl933.iswwagency, false))::boolean, (t.locationid)::int, (lo934.locationname)::varchar,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
     (pa935.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
@@ -1430,9 +1442,11 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
 LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (db978.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
     (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl980.clienttypename)::varchar,
-    (di984.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (t.isactive)::boolean,
-    ((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0))::boolean,
-    (NOT coalesce(t.iswwagency, false))::boolean, (t.issentstatements)::boolean, (t.iswwagency)::boolean,
+    (di984.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (coalesce(t.isactive,
+    false))::boolean,
+    (coalesce((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0),
+    false))::boolean, (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
+    (coalesce(t.issentstatements, false))::boolean, (coalesce(t.iswwagency, false))::boolean,
     ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid))::timestamp,
     ((SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::int,
     ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar,
@@ -1463,8 +1477,9 @@ CREATE FUNCTION usp_getclientreceipt_unallocated(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "CLIENTRECEIPTID" int, "ISSELECTED" boolean, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETEXT" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (false)::boolean, (pa989.paymentmethodname)::varchar,
-    (t.receiptamt)::numeric, (to_char(t.receiptdatetime, 'DD/MM/YYYY'))::varchar, (coalesce(t.receiptamt,
+  SELECT (t.clientid)::int, (t.clientreceiptid)::int, (coalesce(false, false))::boolean,
+    (pa989.paymentmethodname)::varchar, (t.receiptamt)::numeric, (to_char(t.receiptdatetime,
+    'DD/MM/YYYY'))::varchar, (coalesce(t.receiptamt,
     0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
   FROM clientreceipt t
@@ -1491,12 +1506,12 @@ RETURNS TABLE ("ALLOCATEDAMT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CL
   "RECEIPTDATETIME" timestamp, "SALESORDERID" int, "SALESORDERNO" int, "VOUCHERNO" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1023.clientname)::varchar, (t.clientreceiptid)::int,
-    (sa1027.invoicedate)::timestamp, (NOT coalesce(cl1023.iswwagency, false))::boolean,
-    ((SELECT coalesce(ispayment,
-    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    ((SELECT NOT coalesce(ispayment,
-    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    (cl1023.iswwagency)::boolean, (t.locationid)::int, (sa1027.nettotalincvat)::numeric,
+    (sa1027.invoicedate)::timestamp, (coalesce(NOT coalesce(cl1023.iswwagency, false), false))::boolean,
+    (coalesce((SELECT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
+    (coalesce((SELECT NOT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
+    (coalesce(cl1023.iswwagency, false))::boolean, (t.locationid)::int, (sa1027.nettotalincvat)::numeric,
     (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar, (cl1024.receiptamt)::numeric,
     (cl1024.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1024.voucherno)::int
   FROM clientreceiptreconciliation t
@@ -1560,14 +1575,15 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     (t.age30days)::numeric, (t.age60days)::numeric, (t.age90days)::numeric, (t.agecurrent)::numeric,
     (t.ageolderdays)::numeric, (t.clientid)::int, (cl1065.clientname)::varchar, (t.clientstatementid)::int,
-    (t.clienttypeid)::int, (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
-    (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
-    true) AND c.emailaddress IS NOT NULL))::boolean, ((SELECT NOT coalesce(iswwagency,
-    false) FROM client WHERE clientid = t.clientid))::boolean, (t.sentdatetime IS NOT NULL)::boolean,
-    ((SELECT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid))::boolean,
-    (t.lastsalelocationid)::int, (t.locationid)::int, (t.notes)::varchar, (t.receipttotal)::numeric,
-    (t.saletotal)::numeric, (t.sentdatetime)::timestamp, (t.statementbalance)::numeric,
-    (t.statementdatetime::date)::timestamp, (t.clientstatementid)::int,
+    (t.clienttypeid)::int, (t.directdebitscheduletypeid)::int, (coalesce(coalesce(t.statementbalance, 0) > 0,
+    false))::boolean,
+    (coalesce(EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
+    true) AND c.emailaddress IS NOT NULL), false))::boolean, (coalesce((SELECT NOT coalesce(iswwagency,
+    false) FROM client WHERE clientid = t.clientid), false))::boolean, (coalesce(t.sentdatetime IS NOT NULL,
+    false))::boolean, (coalesce((SELECT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid),
+    false))::boolean, (t.lastsalelocationid)::int, (t.locationid)::int, (t.notes)::varchar,
+    (t.receipttotal)::numeric, (t.saletotal)::numeric, (t.sentdatetime)::timestamp,
+    (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp, (t.clientstatementid)::int,
     ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar,
     ((SELECT clientname FROM client WHERE clientid = t.clientid) || ' - statement ' || t.clientstatementid || ' of ' || to_char(t.statementdatetime,
     'DD/MM/YYYY'))::varchar
@@ -1618,14 +1634,14 @@ LANGUAGE sql STABLE AS $$
     (t.age90days)::int, (t.agecurrent)::numeric, (t.ageolderdays)::int, (t.clientid)::int,
     (cl1098.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
     (cl1099.clienttypename)::varchar, (di1100.directdebitscheduletypename)::varchar,
-    (t.directdebitscheduletypeid)::int, (coalesce(t.statementbalance, 0) > 0)::boolean,
-    (EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
-    true) AND c.emailaddress IS NOT NULL))::boolean, (t.sentdatetime IS NULL)::boolean,
-    ((SELECT NOT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid))::boolean,
-    (t.sentdatetime IS NOT NULL)::boolean, ((SELECT coalesce(iswwagency,
-    false) FROM client WHERE clientid = t.clientid))::boolean, (t.lastsalelocationid)::int,
-    (lo1101.locationname)::varchar, (t.receipttotal)::numeric, (t.saletotal)::numeric,
-    (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp,
+    (t.directdebitscheduletypeid)::int, (coalesce(coalesce(t.statementbalance, 0) > 0, false))::boolean,
+    (coalesce(EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
+    true) AND c.emailaddress IS NOT NULL), false))::boolean, (coalesce(t.sentdatetime IS NULL,
+    false))::boolean, (coalesce((SELECT NOT coalesce(iswwagency,
+    false) FROM client WHERE clientid = t.clientid), false))::boolean, (coalesce(t.sentdatetime IS NOT NULL,
+    false))::boolean, (coalesce((SELECT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid),
+    false))::boolean, (t.lastsalelocationid)::int, (lo1101.locationname)::varchar, (t.receipttotal)::numeric,
+    (t.saletotal)::numeric, (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp,
     ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar
   FROM clientstatement t
   LEFT JOIN dbuser db1097 ON db1097.dbuserid = t.accountmanageruid
@@ -1653,10 +1669,10 @@ CREATE FUNCTION usp_getclientstatementreceipt(p_clientstatementid int DEFAULT NU
 RETURNS TABLE ("CLIENTRECEIPTID" int, "CLIENTSTATEMENTID" int, "ISPAYMENT" boolean, "ISRECEIPT" boolean,
   "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric, "RECEIPTDATETIME" timestamp, "UNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientreceiptid)::int, (t.clientstatementid)::int, ((SELECT coalesce(ispayment,
-    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
-    ((SELECT NOT coalesce(ispayment,
-    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid))::boolean,
+  SELECT (t.clientreceiptid)::int, (t.clientstatementid)::int, (coalesce((SELECT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
+    (coalesce((SELECT NOT coalesce(ispayment,
+    false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (pa1127.paymentmethodname)::varchar, (cl1117.receiptamt)::numeric, (cl1117.receiptdatetime)::timestamp,
     (t.unallocatedamt)::numeric
   FROM clientstatementreceipt t
@@ -1778,9 +1794,10 @@ RETURNS TABLE ("CLIENTID" int, "CONTACTID" int, "CONTACTSHORTNAME" varchar, "EMA
   "NOTES" varchar, "OFFICEPHONE" varchar, "PHONE" varchar, "POSITION" varchar, "SUPPLIERID" int, "TITLEID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.contactid)::int, (nullif(concat_ws(' ', t.firstname, t.lastname), ''))::varchar,
-    (t.emailaddress)::varchar, (t.firstname)::varchar, (t.homephone)::varchar, (t.isactive)::boolean,
-    (t.isinvoicecontact)::boolean, (t.iskeycontact)::boolean, (t.ispocontact)::boolean,
-    (t.isstatementcontact)::boolean, (t.lastname)::varchar, (t.mobilephone)::varchar, (t.notes)::varchar,
+    (t.emailaddress)::varchar, (t.firstname)::varchar, (t.homephone)::varchar, (coalesce(t.isactive,
+    false))::boolean, (coalesce(t.isinvoicecontact, false))::boolean, (coalesce(t.iskeycontact,
+    false))::boolean, (coalesce(t.ispocontact, false))::boolean, (coalesce(t.isstatementcontact,
+    false))::boolean, (t.lastname)::varchar, (t.mobilephone)::varchar, (t.notes)::varchar,
     (t.officephone)::varchar, (coalesce(t.mobilephone, t.officephone, t.homephone))::varchar,
     (t.position)::varchar, (t.supplierid)::int, (t.titleid)::int
   FROM contact t
@@ -1840,7 +1857,8 @@ RETURNS TABLE ("CLIENTID" int, "CONTACTID" int, "CONTACTNAMEANDEMAIL" varchar, "
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.contactid)::int, (concat_ws(' - ', nullif(concat_ws(' ', t.firstname, t.lastname), ''),
     t.emailaddress))::varchar, (nullif(concat_ws(' ', t.firstname, t.lastname), ''))::varchar,
-    (t.emailaddress)::varchar, (t.isactive)::boolean, (t.isinvoicecontact)::boolean
+    (t.emailaddress)::varchar, (coalesce(t.isactive, false))::boolean, (coalesce(t.isinvoicecontact,
+    false))::boolean
   FROM contact t
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -1899,8 +1917,9 @@ LANGUAGE sql STABLE AS $$
     (t.clientid)::int, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
-    (t.contactname)::varchar, (t.clientid IS NOT NULL)::boolean, (t.supplierid IS NOT NULL)::boolean,
-    (left(t.notes, 100))::varchar, (t.subject)::varchar, (t.supplierid)::int,
+    (t.contactname)::varchar, (coalesce(t.clientid IS NOT NULL, false))::boolean,
+    (coalesce(t.supplierid IS NOT NULL, false))::boolean, (left(t.notes, 100))::varchar, (t.subject)::varchar,
+    (t.supplierid)::int,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
   LEFT JOIN dbuser db1214 ON db1214.dbuserid = t.actionbyuid
@@ -1967,8 +1986,8 @@ LANGUAGE sql STABLE AS $$
     (db1235.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     (CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
-    (t.contactname)::varchar, (t.clientid IS NOT NULL)::boolean, (t.supplierid IS NOT NULL)::boolean,
-    (left(t.notes, 100))::varchar, (t.supplierid)::int,
+    (t.contactname)::varchar, (coalesce(t.clientid IS NOT NULL, false))::boolean,
+    (coalesce(t.supplierid IS NOT NULL, false))::boolean, (left(t.notes, 100))::varchar, (t.supplierid)::int,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int,
     (t.subject)::varchar
   FROM contactlog t
@@ -2022,7 +2041,7 @@ END $$;
 CREATE FUNCTION usp_getcredittype_purchaseorderaction(p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("CREDITTYPEID" int, "CREDITTYPENAME" varchar, "ISACTIVE" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.credittypeid)::int, (t.credittypename)::varchar, (true)::boolean
+  SELECT (t.credittypeid)::int, (t.credittypename)::varchar, (coalesce(true, false))::boolean
   FROM credittype t
   WHERE t.ispurchaseorderaction
     AND (NOT coalesce(p_isactive, false) OR coalesce(true, false))
@@ -2033,8 +2052,10 @@ CREATE FUNCTION usp_getcredittype_salesorderaction(p_isactive boolean DEFAULT NU
 RETURNS TABLE ("CREDITTYPEID" int, "CREDITTYPENAME" varchar, "ISACTIVE" boolean, "ISDELIVERY" boolean,
   "ISNOTSTOCKRELATED" boolean, "ISPRICECORRECTION" boolean, "ISRELATEDORDERLINEREQ" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.credittypeid)::int, (t.credittypename)::varchar, (true)::boolean, (t.credittypeid = 7)::boolean,
-    (t.credittypeid = 4)::boolean, (t.credittypeid = 5)::boolean, (t.credittypeid IN (1, 2, 3, 5, 6))::boolean
+  SELECT (t.credittypeid)::int, (t.credittypename)::varchar, (coalesce(true, false))::boolean,
+    (coalesce(t.credittypeid = 7, false))::boolean, (coalesce(t.credittypeid = 4, false))::boolean,
+    (coalesce(t.credittypeid = 5, false))::boolean, (coalesce(t.credittypeid IN (1, 2, 3, 5, 6),
+    false))::boolean
   FROM credittype t
   WHERE t.issalesorderaction
     AND (NOT coalesce(p_isactive, false) OR coalesce(true, false))
@@ -2171,9 +2192,9 @@ LANGUAGE sql STABLE AS $$
   SELECT ((SELECT count(*) FROM deliverybandcost x WHERE x.deliverymethodid = t.deliverymethodid))::int,
     (t.deliverycosttypeid)::int,
     ((SELECT count(*) FROM deliveryitemcost x WHERE x.deliverymethodid = t.deliverymethodid))::int,
-    (t.deliverymethodid)::int, (t.deliverymethodname)::varchar, (t.flatcost)::numeric, (t.isactive)::boolean,
-    (t.packingcostupto12item)::numeric, (t.packingcostupto1item)::numeric, (t.packingcostupto3item)::numeric,
-    (t.packingcostupto6item)::numeric, (t.shippingcostfirstbatch)::numeric,
+    (t.deliverymethodid)::int, (t.deliverymethodname)::varchar, (t.flatcost)::numeric, (coalesce(t.isactive,
+    false))::boolean, (t.packingcostupto12item)::numeric, (t.packingcostupto1item)::numeric,
+    (t.packingcostupto3item)::numeric, (t.packingcostupto6item)::numeric, (t.shippingcostfirstbatch)::numeric,
     (t.shippingcostsubsequentbatch)::numeric
   FROM deliverymethod t
   WHERE (p_deliverymethodid IS NULL OR t.deliverymethodid = p_deliverymethodid)
@@ -2211,7 +2232,7 @@ CREATE FUNCTION usp_getdeliverymethod_list(p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("DELIVERYCOSTTYPENAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "ISACTIVE" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT (de1254.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
-    (t.isactive)::boolean
+    (coalesce(t.isactive, false))::boolean
   FROM deliverymethod t
   LEFT JOIN deliverycosttype de1254 ON de1254.deliverycosttypeid = t.deliverycosttypeid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -2235,10 +2256,12 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
     (cu1259.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
     (t.deliveryservicelevelid)::int,
-    ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8)::boolean,
-    ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6, 7,
-    10))::boolean, ((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (1,
-    11))::boolean, (t.lineprice)::numeric, (t.noofcases)::int, (t.noofpallets)::int, (t.note)::varchar,
+    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8,
+    false))::boolean,
+    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6,
+    7, 10), false))::boolean,
+    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (1, 11),
+    false))::boolean, (t.lineprice)::numeric, (t.noofcases)::int, (t.noofpallets)::int, (t.note)::varchar,
     (t.purchaseorderid)::int, (t.redsexcvat)::numeric, (t.relatedpurchaseorderid)::int,
     (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
     ('Delivery order ' || t.purchaseorderid || ' line ' || t.deliveryorderlineid)::varchar
@@ -2318,7 +2341,7 @@ RETURNS TABLE ("EXCISECATEGORYNAME" varchar, "EXCISECODE" varchar, "EXCISECODEID
   "ISNOTZERODUTY" boolean, "PRODUCTCATEGORYNAME" varchar, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (ex1285.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
-    (coalesce(t.exciserate, 0) <> 0)::boolean, (pr1287.productcategoryname)::varchar,
+    (coalesce(coalesce(t.exciserate, 0) <> 0, false))::boolean, (pr1287.productcategoryname)::varchar,
     (pr1286.producttypename)::varchar
   FROM excisecode t
   LEFT JOIN excisecategory ex1285 ON ex1285.excisecategoryid = t.excisecategoryid
@@ -2392,9 +2415,9 @@ RETURNS TABLE ("ADDRESSTEXT" varchar, "CONTACTTEXT" varchar, "DEFAULTSTOCKLOCATI
   "LOCATIONTYPEID" int, "REMOTESERVERID" int, "SORTORDER" int, "SUPPLIERID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.addresstext)::varchar, (t.contacttext)::varchar, (t.defaultstocklocationid)::int,
-    (t.departmentcode)::varchar, (t.isactive)::boolean, (t.isheadoffice)::boolean, (t.iswwagency)::boolean,
-    (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int, (t.remoteserverid)::int,
-    (t.sortorder)::int, (t.supplierid)::int
+    (t.departmentcode)::varchar, (coalesce(t.isactive, false))::boolean, (coalesce(t.isheadoffice,
+    false))::boolean, (coalesce(t.iswwagency, false))::boolean, (t.locationid)::int, (t.locationname)::varchar,
+    (t.locationtypeid)::int, (t.remoteserverid)::int, (t.sortorder)::int, (t.supplierid)::int
   FROM location t
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (NOT coalesce(p_isheadoffice, false) OR coalesce(t.isheadoffice, false))
@@ -2442,8 +2465,9 @@ CREATE FUNCTION usp_getlocation_bystocktype(p_inbonddelivery boolean DEFAULT NUL
 RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "INBONDDELIVERY" boolean, "ISACTIVE" boolean, "LOCATIONID" int,
   "LOCATIONNAME" varchar, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.candutypaiddispatchfrombond)::boolean, (coalesce(p_inbonddelivery, false))::boolean, (t.isactive)::boolean,
-    (t.locationid)::int, (t.locationname)::varchar, (p_stocktypeid)::int
+  SELECT (coalesce(t.candutypaiddispatchfrombond, false))::boolean, (coalesce(coalesce(p_inbonddelivery, false),
+    false))::boolean, (coalesce(t.isactive, false))::boolean, (t.locationid)::int, (t.locationname)::varchar,
+    (p_stocktypeid)::int
   FROM location t
   WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR t.candutypaiddispatchfrombond END)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -2464,8 +2488,8 @@ CREATE FUNCTION usp_getlocation_list(p_dbsearchtext varchar DEFAULT NULL, p_isac
 RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "DEPARTMENTCODE" varchar, "ISACTIVE" boolean, "LOCATIONID" int,
   "LOCATIONNAME" varchar, "LOCATIONTYPEID" int, "LOCATIONTYPENAME" varchar, "SUPPLIERNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.candutypaiddispatchfrombond)::boolean, (t.departmentcode)::varchar, (t.isactive)::boolean,
-    (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int,
+  SELECT (coalesce(t.candutypaiddispatchfrombond, false))::boolean, (t.departmentcode)::varchar, (coalesce(t.isactive,
+    false))::boolean, (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int,
     (lo1322.locationtypename)::varchar, (su1324.suppliername)::varchar
   FROM location t
   LEFT JOIN locationtype lo1322 ON lo1322.locationtypeid = t.locationtypeid
@@ -2516,10 +2540,11 @@ LANGUAGE sql STABLE AS $$
     ('BPL' || lpad(t.bondedpicklistid::text, 6, '0'))::varchar,
     ((SELECT c.clientname FROM salesorder s JOIN client c ON c.clientid = s.clientid WHERE s.salesorderid = t.salesorderid))::varchar,
     (t.clientid)::int, (cl1342.clientname)::varchar, (t.creditsalesorderid)::int,
-    (t.creditsalesorderid::varchar)::varchar, ((t.bondedpicklistid IS NOT NULL))::boolean,
-    ((t.creditsalesorderid IS NOT NULL))::boolean, ((t.picklistid IS NOT NULL))::boolean,
-    ((t.purchaseorderid IS NOT NULL))::boolean, ((t.salesorderid IS NOT NULL))::boolean,
-    (t.iscurrent)::boolean, (t.clientid IS NULL)::boolean, (t.movementtypeid IN (9, 10))::boolean,
+    (t.creditsalesorderid::varchar)::varchar, (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean,
+    (coalesce((t.creditsalesorderid IS NOT NULL), false))::boolean, (coalesce((t.picklistid IS NOT NULL),
+    false))::boolean, (coalesce((t.purchaseorderid IS NOT NULL), false))::boolean,
+    (coalesce((t.salesorderid IS NOT NULL), false))::boolean, (coalesce(t.iscurrent, false))::boolean,
+    (coalesce(t.clientid IS NULL, false))::boolean, (coalesce(t.movementtypeid IN (9, 10), false))::boolean,
     (t.itemqty)::numeric, (t.locationid)::int, (lo1340.locationname)::varchar, (t.movementdatetime)::timestamp,
     (t.movementid)::int, (t.movementtypeid)::int, (mo1337.movementtypename)::varchar, (t.notes)::varchar,
     (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1354.producername)::varchar,
@@ -2597,12 +2622,13 @@ RETURNS TABLE ("CURRENTSTOCKID" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean,
   "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.currentstockid)::int, (cl1466.isactive)::boolean, (pr1467.isbiodynamic)::boolean,
-    (pr1467.isfinewine)::boolean, (pr1467.isorganic)::boolean, (pr1467.issparkling)::boolean,
-    (pr1482.isstockitem)::boolean, (pr1467.isvegan)::boolean, (pr1467.isvegetarian)::boolean,
-    (st1468.locationid)::int, (lo1489.locationname)::varchar, (pr1467.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1467.productsubcategoryid)::int,
+  SELECT (t.currentstockid)::int, (coalesce(cl1466.isactive, false))::boolean, (coalesce(pr1467.isbiodynamic,
+    false))::boolean, (coalesce(pr1467.isfinewine, false))::boolean, (coalesce(pr1467.isorganic,
+    false))::boolean, (coalesce(pr1467.issparkling, false))::boolean, (coalesce(pr1482.isstockitem,
+    false))::boolean, (coalesce(pr1467.isvegan, false))::boolean, (coalesce(pr1467.isvegetarian,
+    false))::boolean, (st1468.locationid)::int, (lo1489.locationname)::varchar,
+    (pr1467.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (t.productid::varchar)::varchar, (pr1467.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
     (pr1467.producttypeid)::int, (t.stocklocationid)::int, (st1468.stocklocationname)::varchar,
     (t.stockqty)::numeric, (t.stocktypeid)::int
@@ -2666,8 +2692,9 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" int, "F
   "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.colourid)::int, (co1515.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
-    (t.isactive)::boolean, (t.isbiodynamic)::boolean, (t.isfinewine)::boolean, (t.isorganic)::boolean,
-    (t.issparkling)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.producerid)::int,
+    (coalesce(t.isactive, false))::boolean, (coalesce(t.isbiodynamic, false))::boolean, (coalesce(t.isfinewine,
+    false))::boolean, (coalesce(t.isorganic, false))::boolean, (coalesce(t.issparkling, false))::boolean,
+    (coalesce(t.isvegan, false))::boolean, (coalesce(t.isvegetarian, false))::boolean, (t.producerid)::int,
     (pr1516.producername)::varchar, (t.productcategoryid)::int, (pr1517.productcategoryname)::varchar,
     (t.productcode)::varchar, (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
     (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1518.productsubcategoryname)::varchar,
@@ -2725,13 +2752,15 @@ LANGUAGE sql STABLE AS $$
   SELECT (pr1539.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (t.stockqty > 0)::boolean, (lo1538.isactive)::boolean, (pr1539.isagency)::boolean,
-    ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr1539.isbiodynamic)::boolean,
-    (pr1539.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (pr1539.isorganic)::boolean,
-    (pr1539.issparkling)::boolean, (pr1539.isvegan)::boolean, (pr1539.isvegetarian)::boolean,
-    (pr1539.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    (coalesce(t.stockqty > 0, false))::boolean, (coalesce(lo1538.isactive, false))::boolean,
+    (coalesce(pr1539.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
+    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
+    (coalesce(pr1539.isbiodynamic, false))::boolean, (coalesce(pr1539.isfinewine, false))::boolean,
+    (coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr1539.isorganic,
+    false))::boolean, (coalesce(pr1539.issparkling, false))::boolean, (coalesce(pr1539.isvegan,
+    false))::boolean, (coalesce(pr1539.isvegetarian, false))::boolean, (coalesce(pr1539.isvindies,
+    false))::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     (t.locationid)::int, (lo1538.locationname)::varchar,
     (((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) - (SELECT itemcostprice FROM product WHERE productid = t.productid)))::numeric,
     (pr1539.producerid)::int, (pr1547.producername)::varchar, (pr1539.productcategoryid)::int,
@@ -2785,10 +2814,10 @@ RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DAYSSINCELASTSALE" int, "ISBONDED" bo
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.stockqty)::numeric, (coalesce((current_date - t.lastsaledate)::int,
-    fn_dayssincelastsale(t.productid)))::int, (coalesce(t.stocktypeid, 1) IN (3, 5))::boolean,
-    ((SELECT locationtypeid <> 4 FROM location WHERE locationid = t.locationid))::boolean, (t.locationid)::int,
-    (lo1556.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric, (t.allocatedqty)::numeric,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    fn_dayssincelastsale(t.productid)))::int, (coalesce(coalesce(t.stocktypeid, 1) IN (3, 5), false))::boolean,
+    (coalesce((SELECT locationtypeid <> 4 FROM location WHERE locationid = t.locationid), false))::boolean,
+    (t.locationid)::int, (lo1556.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric,
+    (t.allocatedqty)::numeric, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (CASE WHEN (SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') > 0 THEN (t.stockqty / ((SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') / 90))::int END)::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
     (t.stocktypeid)::int, (st1558.stocktypename)::varchar
@@ -2833,16 +2862,18 @@ LANGUAGE sql STABLE AS $$
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%edin%%'))::numeric,
-    (((SELECT coalesce(sum(c.stockqty),
+    (coalesce(((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty),
-    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0)::boolean,
-    ((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0,
+    false))::boolean, ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%inv%%'))::numeric,
-    (t.isactive)::boolean, (t.isagency)::boolean, ((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (t.isbiodynamic)::boolean,
-    (t.isfinewine)::boolean, (NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid))::boolean, (t.isorganic)::boolean,
-    (t.issparkling)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean, (t.isvindies)::boolean,
+    (coalesce(t.isactive, false))::boolean, (coalesce(t.isagency, false))::boolean,
+    (coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(t.isbiodynamic,
+    false))::boolean, (coalesce(t.isfinewine, false))::boolean, (coalesce(NOT (SELECT coalesce(isagency,
+    false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
+    (coalesce(t.isorganic, false))::boolean, (coalesce(t.issparkling, false))::boolean, (coalesce(t.isvegan,
+    false))::boolean, (coalesce(t.isvegetarian, false))::boolean, (coalesce(t.isvindies, false))::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     (CASE WHEN (SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) > 0 THEN round(((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2 - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0)) / ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / 1.2) * 100,
@@ -2951,10 +2982,10 @@ LANGUAGE sql STABLE AS $$
     1) = 1 AND o.orderstatusid IN (1, 4, 5, 9))), 0))::numeric,
     ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
     ((SELECT s.supplierquoteid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
-    ((SELECT coalesce(sum(c.stockqty),
-    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0)::boolean,
-    (t.isactive)::boolean, (t.isagency)::boolean, (t.isbiodynamic)::boolean,
-    (((SELECT coalesce(sum(c.stockqty),
+    (coalesce((SELECT coalesce(sum(c.stockqty),
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0,
+    false))::boolean, (coalesce(t.isactive, false))::boolean, (coalesce(t.isagency, false))::boolean,
+    (coalesce(t.isbiodynamic, false))::boolean, (coalesce(((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(greatest(coalesce(l.itemqty,
     0) - coalesce(l.deliveryqty, 0), 0)),
     0) FROM purchaseorderline l JOIN purchaseorder o ON o.purchaseorderid = l.purchaseorderid WHERE l.productid = t.productid AND coalesce(l.stocktypeid,
@@ -2962,13 +2993,16 @@ LANGUAGE sql STABLE AS $$
     11)) - (SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
     0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
     1) = 1 AND o.orderstatusid IN (1, 4, 5,
-    9))) < coalesce((SELECT sum(minqty) FROM stocktarget x WHERE x.productid = t.productid), 0))::boolean,
-    (t.isfinewine)::boolean, (t.isorganic)::boolean, (((SELECT coalesce(sum(-m.itemqty),
+    9))) < coalesce((SELECT sum(minqty) FROM stocktarget x WHERE x.productid = t.productid), 0),
+    false))::boolean, (coalesce(t.isfinewine, false))::boolean, (coalesce(t.isorganic, false))::boolean,
+    (coalesce(((SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty),
-    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3))::boolean,
-    (t.issparkling)::boolean, (pr1603.isstockitem)::boolean, (t.isvegan)::boolean, (t.isvegetarian)::boolean,
-    (t.isvindies)::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
+    0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3),
+    false))::boolean, (coalesce(t.issparkling, false))::boolean, (coalesce(pr1603.isstockitem,
+    false))::boolean, (coalesce(t.isvegan, false))::boolean, (coalesce(t.isvegetarian, false))::boolean,
+    (coalesce(t.isvindies, false))::boolean,
+    ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     ((SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days'))::numeric,
     ((SELECT coalesce(sum(-m.itemqty),
@@ -3065,12 +3099,15 @@ LANGUAGE sql STABLE AS $$
     ((SELECT itemcostprice FROM product WHERE productid = t.productid) * (SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
-    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL)::boolean,
-    ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL)::boolean,
-    (pr1623.isbiodynamic)::boolean, (pr1623.isfinewine)::boolean, (pr1623.isorganic)::boolean,
-    (pr1623.issparkling)::boolean, (pr1623.isvegan)::boolean, (pr1623.isvegetarian)::boolean,
-    (st1624.locationid)::int, (lo1645.locationname)::varchar, (pr1623.longtastingnote)::varchar,
-    (t.stockqty)::numeric, (floor(t.stockqty / greatest((SELECT coalesce(y.defaultclientbatchsize,
+    (coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL,
+    false))::boolean,
+    (coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL,
+    false))::boolean, (coalesce(pr1623.isbiodynamic, false))::boolean, (coalesce(pr1623.isfinewine,
+    false))::boolean, (coalesce(pr1623.isorganic, false))::boolean, (coalesce(pr1623.issparkling,
+    false))::boolean, (coalesce(pr1623.isvegan, false))::boolean, (coalesce(pr1623.isvegetarian,
+    false))::boolean, (st1624.locationid)::int, (lo1645.locationname)::varchar,
+    (pr1623.longtastingnote)::varchar, (t.stockqty)::numeric,
+    (floor(t.stockqty / greatest((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid),
     1)))::int, (pr1623.producerid)::int, (pr1635.producername)::varchar, (pr1623.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1623.productname)::varchar,
