@@ -1619,45 +1619,30 @@ END $$;
 CREATE FUNCTION usp_saveproduct_additional(p_allowsplitcasetransfer boolean DEFAULT NULL, p_barcodecaseno varchar DEFAULT NULL, p_barcodeno varchar DEFAULT NULL, p_deliveryleadtimedays int DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_producturl varchar DEFAULT NULL, p_canbebottled boolean DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_productid, 0) = 0 THEN
-    INSERT INTO product (allowsplitcasetransfer, barcodecaseno, barcodeno, deliveryleadtimedays, producturl, canbebottled)
-    VALUES (p_allowsplitcasetransfer, p_barcodecaseno, p_barcodeno, p_deliveryleadtimedays, p_producturl, p_canbebottled) RETURNING productid INTO p_productid;
-  ELSE
-    UPDATE product SET allowsplitcasetransfer = p_allowsplitcasetransfer, barcodecaseno = p_barcodecaseno, barcodeno = p_barcodeno, deliveryleadtimedays = p_deliveryleadtimedays, producturl = p_producturl, canbebottled = p_canbebottled, updateddatetime = localtimestamp
-    WHERE productid = p_productid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product no longer exists';
-    END IF;
+  UPDATE product SET allowsplitcasetransfer = p_allowsplitcasetransfer, barcodecaseno = p_barcodecaseno, barcodeno = p_barcodeno, deliveryleadtimedays = p_deliveryleadtimedays, producturl = p_producturl, canbebottled = p_canbebottled, updateddatetime = localtimestamp
+  WHERE productid = p_productid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The product no longer exists';
   END IF;
 END $$;
 
 CREATE FUNCTION usp_saveproduct_flags(p_isagency boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_ispending boolean DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_productid, 0) = 0 THEN
-    INSERT INTO product (isagency, isbiodynamic, isfinewine, isorganic, issparkling, isvegan, isvegetarian, isvindies, ispending)
-    VALUES (p_isagency, p_isbiodynamic, p_isfinewine, p_isorganic, p_issparkling, p_isvegan, p_isvegetarian, p_isvindies, p_ispending) RETURNING productid INTO p_productid;
-  ELSE
-    UPDATE product SET isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, ispending = p_ispending, updateddatetime = localtimestamp
-    WHERE productid = p_productid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product no longer exists';
-    END IF;
+  UPDATE product SET isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, ispending = p_ispending, updateddatetime = localtimestamp
+  WHERE productid = p_productid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The product no longer exists';
   END IF;
 END $$;
 
 CREATE FUNCTION usp_saveproduct_tastingnotes(p_longtastingnote varchar DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_shorttastingnote varchar DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_ispending boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_iswebalways boolean DEFAULT NULL, p_iswebifstock boolean DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_productid, 0) = 0 THEN
-    INSERT INTO product (longtastingnote, shorttastingnote, isagency, isbiodynamic, isfinewine, isorganic, ispending, issparkling, isvegan, isvegetarian, isvindies, iswebalways, iswebifstock)
-    VALUES (p_longtastingnote, p_shorttastingnote, p_isagency, p_isbiodynamic, p_isfinewine, p_isorganic, p_ispending, p_issparkling, p_isvegan, p_isvegetarian, p_isvindies, p_iswebalways, p_iswebifstock) RETURNING productid INTO p_productid;
-  ELSE
-    UPDATE product SET longtastingnote = p_longtastingnote, shorttastingnote = p_shorttastingnote, isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, ispending = p_ispending, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, iswebalways = p_iswebalways, iswebifstock = p_iswebifstock, updateddatetime = localtimestamp
-    WHERE productid = p_productid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The product no longer exists';
-    END IF;
+  UPDATE product SET longtastingnote = p_longtastingnote, shorttastingnote = p_shorttastingnote, isagency = p_isagency, isbiodynamic = p_isbiodynamic, isfinewine = p_isfinewine, isorganic = p_isorganic, ispending = p_ispending, issparkling = p_issparkling, isvegan = p_isvegan, isvegetarian = p_isvegetarian, isvindies = p_isvindies, iswebalways = p_iswebalways, iswebifstock = p_iswebifstock, updateddatetime = localtimestamp
+  WHERE productid = p_productid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The product no longer exists';
   END IF;
 END $$;
 

@@ -1853,45 +1853,10 @@ END $$;
 CREATE FUNCTION usp_savesalesorder_delivery(p_deliverycontactid int DEFAULT NULL, p_giftmsg varchar DEFAULT NULL, p_personalmsg varchar DEFAULT NULL, p_picklistmsg varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_scheduleddispatchdate timestamp DEFAULT NULL, p_deliveryfirstname varchar DEFAULT NULL, p_deliverylastname varchar DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_overridedeliverycost numeric DEFAULT NULL, p_deliveryaddressid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (deliverycontactid, giftmsg, personalmsg, picklistmsg, scheduleddispatchdate, deliveryfirstname, deliverylastname, deliverymethodid, overridedeliverycost, deliveryaddressid, addedbyuid)
-    VALUES (p_deliverycontactid, p_giftmsg, p_personalmsg, p_picklistmsg, p_scheduleddispatchdate::date, p_deliveryfirstname, p_deliverylastname, p_deliverymethodid, p_overridedeliverycost, p_deliveryaddressid, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
-  ELSE
-    UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = p_deliveryaddressid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
-    WHERE salesorderid = p_salesorderid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The sales order no longer exists';
-    END IF;
-  END IF;
-END $$;
-
-CREATE FUNCTION usp_savesalesorder_deliveryaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL, p_postcode varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town, addedbyuid)
-    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
-  ELSE
-    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
-    WHERE salesorderid = p_salesorderid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The sales order no longer exists';
-    END IF;
-  END IF;
-END $$;
-
-CREATE FUNCTION usp_savesalesorder_invoiceaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL, p_address3 varchar DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL, p_postcode varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL)
-LANGUAGE plpgsql AS $$
-BEGIN
-  IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (address1, address2, address3, country, county, postcode, town, addedbyuid)
-    VALUES (p_address1, p_address2, p_address3, p_country, p_county, p_postcode, p_town, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
-  ELSE
-    UPDATE salesorder SET address1 = p_address1, address2 = p_address2, address3 = p_address3, country = p_country, county = p_county, postcode = p_postcode, town = p_town, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
-    WHERE salesorderid = p_salesorderid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The sales order no longer exists';
-    END IF;
+  UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = p_deliveryaddressid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
+  WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
   END IF;
 END $$;
 

@@ -959,3 +959,49 @@ LANGUAGE sql STABLE AS $$
           AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4) x
   ORDER BY x.purchaseorderid DESC, x.purchaseorderlineid
 $$;
+
+-- The order's own delivery or invoice address: an address row of the order (a client's address it pointed
+-- at is left as it is), linked as the order's delivery or invoice address.
+CREATE OR REPLACE FUNCTION fn_salesorder_saveaddress(p_salesorderid int, p_isdelivery boolean, p_address1 varchar,
+  p_address2 varchar, p_address3 varchar, p_town varchar, p_county varchar, p_postcode varchar, p_country varchar)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_addressid int;
+BEGIN
+  SELECT CASE WHEN p_isdelivery THEN deliveryaddressid ELSE invoiceaddressid END INTO v_addressid
+  FROM salesorder WHERE salesorderid = p_salesorderid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*The sales order no longer exists';
+  END IF;
+  IF v_addressid IS NULL OR NOT EXISTS (SELECT 1 FROM address WHERE addressid = v_addressid AND salesorderid = p_salesorderid) THEN
+    INSERT INTO address (salesorderid, address1, address2, address3, town, county, postcode, country)
+    VALUES (p_salesorderid, p_address1, p_address2, p_address3, p_town, p_county, p_postcode, p_country)
+    RETURNING addressid INTO v_addressid;
+  ELSE
+    UPDATE address SET address1 = p_address1, address2 = p_address2, address3 = p_address3, town = p_town, county = p_county,
+      postcode = p_postcode, country = p_country
+    WHERE addressid = v_addressid;
+  END IF;
+  IF p_isdelivery THEN
+    UPDATE salesorder SET deliveryaddressid = v_addressid, address1 = p_address1, address2 = p_address2, address3 = p_address3,
+      town = p_town, county = p_county, postcode = p_postcode, country = p_country
+    WHERE salesorderid = p_salesorderid;
+  ELSE
+    UPDATE salesorder SET invoiceaddressid = v_addressid WHERE salesorderid = p_salesorderid;
+  END IF;
+END $$;
+
+CREATE FUNCTION usp_savesalesorder_deliveryaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL,
+  p_address3 varchar DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL, p_postcode varchar DEFAULT NULL,
+  INOUT p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  PERFORM fn_salesorder_saveaddress(p_salesorderid, true, p_address1, p_address2, p_address3, p_town, p_county, p_postcode, p_country);
+END $$;
+
+CREATE FUNCTION usp_savesalesorder_invoiceaddress(p_address1 varchar DEFAULT NULL, p_address2 varchar DEFAULT NULL,
+  p_address3 varchar DEFAULT NULL, p_country varchar DEFAULT NULL, p_county varchar DEFAULT NULL, p_postcode varchar DEFAULT NULL,
+  INOUT p_salesorderid int DEFAULT NULL, p_town varchar DEFAULT NULL)
+LANGUAGE plpgsql AS $$
+BEGIN
+  PERFORM fn_salesorder_saveaddress(p_salesorderid, false, p_address1, p_address2, p_address3, p_town, p_county, p_postcode, p_country);
+END $$;
