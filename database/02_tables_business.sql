@@ -1050,6 +1050,7 @@ CREATE TABLE IF NOT EXISTS woocommerceimport_log (
 ALTER TABLE bondedpicklist ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
   ADD COLUMN IF NOT EXISTS addedbyuid int, ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp;
 ALTER TABLE client ADD COLUMN IF NOT EXISTS woocommercecustomerid int, ADD COLUMN IF NOT EXISTS sageref varchar,
+  ADD COLUMN IF NOT EXISTS iswoocommerce boolean NOT NULL DEFAULT false,
   ADD COLUMN IF NOT EXISTS clientbalance numeric(19,4) NOT NULL DEFAULT 0,
   ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
 ALTER TABLE clientreceipt ADD COLUMN IF NOT EXISTS addedbyuid int,

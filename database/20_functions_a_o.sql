@@ -554,15 +554,16 @@ BEGIN
   v_name := coalesce(nullif(trim(concat_ws(' ', p_firstname, p_lastname)), ''), p_emailaddress, 'WooCommerce customer');
   IF coalesce(p_clientid, 0) = 0 THEN
     INSERT INTO client (clientname, clientshortname, clienttypeid, isactive, isallowedsales, issentstatements, iswwagency,
-      woocommercecustomerid, creditfromtypeid, directdebitscheduletypeid, creditdays)
+      woocommercecustomerid, iswoocommerce, creditfromtypeid, directdebitscheduletypeid, creditdays)
     VALUES (v_name, left(v_name, 30), (SELECT min(clienttypeid) FROM clienttype), true, true, false, false,
-      nullif(p_woocommercecustomerid, 0), 1, 5, 0)
+      nullif(p_woocommercecustomerid, 0), true, 1, 5, 0)
     RETURNING clientid INTO p_clientid;
     INSERT INTO contact (clientid, emailaddress, firstname, lastname, isactive, isinvoicecontact, iskeycontact, isstatementcontact)
     VALUES (p_clientid, p_emailaddress, p_firstname, p_lastname, true, true, true, true);
     RAISE NOTICE 'Client % added from WooCommerce', v_name;
   ELSE
-    UPDATE client SET woocommercecustomerid = coalesce(woocommercecustomerid, nullif(p_woocommercecustomerid, 0)) WHERE clientid = p_clientid;
+    UPDATE client SET woocommercecustomerid = coalesce(woocommercecustomerid, nullif(p_woocommercecustomerid, 0)), iswoocommerce = true
+    WHERE clientid = p_clientid;
   END IF;
   IF coalesce(p_address1, p_postcode) IS NOT NULL THEN
     SELECT addressid INTO v_addressid FROM address WHERE clientid = p_clientid AND salesorderid IS NULL

@@ -604,12 +604,12 @@ LANGUAGE sql STABLE AS $$
     (pr669.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     (coalesce(pr669.isbiodynamic, false))::boolean, (coalesce(pr669.isfinewine, false))::boolean,
     (coalesce(t.stockqty <> 0, false))::boolean,
-    (coalesce((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid), false))::boolean,
+    (coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
     (coalesce(NOT coalesce(lo668.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
     false))::boolean, (coalesce(pr669.issparkling, false))::boolean, (coalesce(pr669.isvegan, false))::boolean,
     (coalesce(pr669.isvegetarian, false))::boolean,
-    (coalesce((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid),
-    false))::boolean, (coalesce(lo668.iswwagency, false))::boolean,
+    (coalesce((SELECT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
+    (coalesce(lo668.iswwagency, false))::boolean,
     ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (t.locationid)::int, (lo668.locationname)::varchar,
@@ -652,8 +652,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(lo668.iswwagency, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(pr669.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr669.isvegetarian, false))
-    AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT woocommercecustomerid IS NULL FROM client WHERE clientid = t.clientid), false))
-    AND (NOT coalesce(p_iswoocommerce, false) OR coalesce((SELECT woocommercecustomerid IS NOT NULL FROM client WHERE clientid = t.clientid), false))
+    AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))
+    AND (NOT coalesce(p_iswoocommerce, false) OR coalesce((SELECT iswoocommerce FROM client WHERE clientid = t.clientid), false))
     AND (NOT coalesce(p_isnonzerostock, false) OR coalesce(t.stockqty <> 0, false))
   ORDER BY t.salesorderlineid DESC
 $$;
@@ -880,6 +880,9 @@ BEGIN
   IF EXISTS (SELECT 1 FROM movement WHERE clientid = p_clientid) THEN
     RAISE EXCEPTION '*This Client cannot be deleted because Stock Movement records use it';
   END IF;
+  IF EXISTS (SELECT 1 FROM sage_exportaccount WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because sage_exportaccount records use it';
+  END IF;
   IF EXISTS (SELECT 1 FROM salesorder WHERE clientid = p_clientid) THEN
     RAISE EXCEPTION '*This Client cannot be deleted because Sales Order records use it';
   END IF;
@@ -891,6 +894,15 @@ BEGIN
   END IF;
   IF EXISTS (SELECT 1 FROM supplier WHERE clientid = p_clientid) THEN
     RAISE EXCEPTION '*This Client cannot be deleted because Supplier records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM vw_giftvoucher WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because vw_giftvoucher records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM vw_woocommerceimport_lastlog WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because vw_woocommerceimport_lastlog records use it';
+  END IF;
+  IF EXISTS (SELECT 1 FROM woocommerceimport_log WHERE clientid = p_clientid) THEN
+    RAISE EXCEPTION '*This Client cannot be deleted because woocommerceimport_log records use it';
   END IF;
   DELETE FROM address WHERE clientid = p_clientid;
   DELETE FROM contact WHERE clientid = p_clientid;
@@ -923,8 +935,9 @@ LANGUAGE sql STABLE AS $$
     (t.deliverydayofweekid)::int, (t.directdebitscheduletypeid)::int, (t.discpercent)::numeric,
     (coalesce(t.isactive, false))::boolean, (coalesce(t.isallowedsales, false))::boolean,
     (coalesce(t.clientid = 1, false))::boolean, (coalesce(t.issentstatements, false))::boolean,
-    (coalesce(t.woocommercecustomerid IS NOT NULL, false))::boolean, (coalesce((t.woocommercecustomerid = 0),
-    false))::boolean, (coalesce(t.iswwagency, false))::boolean,
+    (coalesce(t.iswoocommerce, false))::boolean,
+    (coalesce((t.iswoocommerce AND t.woocommercecustomerid IS NULL), false))::boolean, (coalesce(t.iswwagency,
+    false))::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT coalesce(mobilephone, officephone,
     homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
@@ -1030,10 +1043,10 @@ LANGUAGE sql STABLE AS $$
     (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl836.clienttypename)::varchar,
     (de838.deliverymethodname)::varchar, (di840.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(t.isactive, false))::boolean, (coalesce(t.clientid <> 1,
-    false))::boolean, (coalesce(t.woocommercecustomerid IS NULL, false))::boolean,
-    (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean, (coalesce(t.issentstatements,
-    false))::boolean, (coalesce(t.woocommercecustomerid IS NOT NULL, false))::boolean,
-    (coalesce((t.woocommercecustomerid = 0), false))::boolean, (coalesce(t.iswwagency, false))::boolean,
+    false))::boolean, (coalesce(NOT t.iswoocommerce, false))::boolean, (coalesce(NOT coalesce(t.iswwagency,
+    false), false))::boolean, (coalesce(t.issentstatements, false))::boolean, (coalesce(t.iswoocommerce,
+    false))::boolean, (coalesce((t.iswoocommerce AND t.woocommercecustomerid IS NULL), false))::boolean,
+    (coalesce(t.iswwagency, false))::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
@@ -1055,8 +1068,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_filterdirectdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_filterdirectdebitscheduletypeid OR (p_filterdirectdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (NOT coalesce(p_iswoocommerce, false) OR coalesce(t.woocommercecustomerid IS NOT NULL, false))
-    AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce(t.woocommercecustomerid IS NULL, false))
+    AND (NOT coalesce(p_iswoocommerce, false) OR coalesce(t.iswoocommerce, false))
+    AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce(NOT t.iswoocommerce, false))
   ORDER BY t.clientname
 $$;
 
@@ -1070,8 +1083,8 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENT
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl845.clienttypename)::varchar,
     (coalesce(t.isactive, false))::boolean, (coalesce(t.clientid <> 1, false))::boolean,
-    (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
-    (coalesce(t.woocommercecustomerid IS NOT NULL, false))::boolean, (coalesce(t.iswwagency, false))::boolean,
+    (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean, (coalesce(t.iswoocommerce, false))::boolean,
+    (coalesce(t.iswwagency, false))::boolean,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
     ''), nullif(town, ''), nullif(postcode,
