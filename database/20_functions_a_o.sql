@@ -1,6 +1,7 @@
 -- Business procedures of the entities A to O, part 1: shared helpers and the Process procedures (stock
 -- movements and current stock, bonded pick lists, client balances and statements, WooCommerce client
--- staging). The Gets, Saves and Deletes follow in 21_functions_a_o.sql.
+-- staging), and the two bonded stock Gets that aggregate movements. The other Gets, the Saves and the
+-- Deletes follow in 21_functions_a_o.sql.
 
 -- Helpers (fn_, kept across runs: CREATE OR REPLACE) -----------------------------------------------------
 
