@@ -380,12 +380,12 @@ $$;
 CREATE FUNCTION usp_getproduct(p_productid int DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ALLOWSPLITCASETRANSFER" boolean, "BARCODECASENO" varchar, "BARCODENO" varchar, "BONDEDPRICE" numeric, "BONDEDPRODUCTPRICEID" int, "CANBEBOTTLED" boolean, "CLIENTPRICECOUNT" int, "COLOURID" int, "DELIVERYLEADTIMEDAYS" int, "DUTYITEMPRICE" numeric, "EXCISECODE" varchar, "HASMULTIPLESUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISPENDING" boolean, "ISPRODUCTCATEGORYREQ" boolean, "ISSPARKLING" boolean, "ISSTRENGTHREQ" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISVOLUMEREQ" boolean, "ISWEBALWAYS" boolean, "ISWEBBONDED" boolean, "ISWEBDUTYPAID" boolean, "ISWEBIFSTOCK" boolean, "ITEMCOSTPRICE" numeric, "ITEMDELIVERYCOST" numeric, "LASTUPDATEDTEXT" varchar, "LONGTASTINGNOTE" varchar, "PRODUCERID" int, "PRODUCERSHORTNOTES" varchar, "PRODUCTCATEGORYID" int, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTITEMCOSTCOUNT" int, "PRODUCTNAME" varchar, "PRODUCTNOTEXT" varchar, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTURL" varchar, "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "RETAILPRICE" numeric, "RETAILPRODUCTPRICEID" int, "RRP" numeric, "SHORTTASTINGNOTE" varchar, "SUPPLIERITEMPRICETEXT" varchar, "SUPPLIERPRICEID" int, "TOTALSTOCKQTY" numeric, "TRADEPRICE" numeric, "TRADEPRODUCTPRICEID" int, "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
-    NULL::int,
-    NULL::int,
-    NULL::int,
-    NULL::int,
-    NULL::int,
+  SELECT ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '120 days' AND m.movementdatetime < localtimestamp - interval '90 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '365 days' AND m.movementdatetime < localtimestamp - interval '120 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '60 days' AND m.movementdatetime < localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '90 days' AND m.movementdatetime < localtimestamp - interval '60 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime < localtimestamp - interval '365 days'))::int,
     coalesce(m.allowsplitcasetransfer, false)::boolean,
     m.barcodecaseno::varchar,
     m.barcodeno::varchar,
@@ -397,7 +397,7 @@ LANGUAGE sql STABLE AS $$
     m.deliveryleadtimedays::int,
     NULL::numeric,
     NULL::varchar,
-    false::boolean,
+    coalesce(((SELECT count(*) > 1 FROM supplierprice sp WHERE sp.productid = m.productid)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
@@ -417,15 +417,15 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
     NULL::numeric,
-    NULL::varchar,
+    ('Last updated ' || to_char(coalesce(m.updateddatetime, m.addeddatetime), 'DD/MM/YYYY HH24:MI'))::varchar,
     m.longtastingnote::varchar,
     m.producerid::int,
-    NULL::varchar,
+    ((SELECT left(pr.notes, 100) FROM producer pr WHERE pr.producerid = m.producerid))::varchar,
     m.productcategoryid::int,
     m.productcode::varchar,
     (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    NULL::int,
+    ((SELECT count(*) FROM purchaseorderline pl WHERE pl.productid = m.productid AND coalesce(pl.deliveryqty, 0) > 0))::int,
     m.productname::varchar,
     (m.productcode)::varchar,
     m.productstrength::numeric,
@@ -437,9 +437,9 @@ LANGUAGE sql STABLE AS $$
     m.regionid::int,
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
     m.retailproductpriceid::int,
-    NULL::numeric,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
     m.shorttastingnote::varchar,
-    NULL::varchar,
+    ((SELECT to_char(sp.batchprice / nullif(sp.batchsize, 0), 'FM999999990.00') || ' (' || sp.batchsize || ' x ' || to_char(sp.batchprice, 'FM999999990.00') || ')' FROM supplierprice sp WHERE sp.supplierpriceid = m.supplierpriceid))::varchar,
     m.supplierpriceid::int,
     ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid))::numeric,
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.tradeproductpriceid))::numeric,
@@ -454,12 +454,12 @@ $$;
 CREATE FUNCTION usp_getproduct_agedstockreport(p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ITEMCOSTPRICE" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "STOCKQTY" numeric, "TOTALVALUE" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
-    NULL::int,
-    NULL::int,
-    NULL::int,
-    NULL::int,
-    NULL::int,
+  SELECT ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '120 days' AND m.movementdatetime < localtimestamp - interval '90 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '365 days' AND m.movementdatetime < localtimestamp - interval '120 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '60 days' AND m.movementdatetime < localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '90 days' AND m.movementdatetime < localtimestamp - interval '60 days'))::int,
+    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime < localtimestamp - interval '365 days'))::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
     coalesce(m.isfinewine, false)::boolean,
@@ -474,8 +474,8 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     m.productsubcategoryid::int,
     m.producttypeid::int,
-    NULL::numeric,
-    NULL::numeric
+    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid))::numeric,
+    (round((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid) * m.itemcostprice, 2))::numeric
   FROM product m
   WHERE (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
@@ -527,11 +527,11 @@ LANGUAGE sql STABLE AS $$
     coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.isagency, false) OR coalesce(m.isvindies, false)), false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
     coalesce(m.isfinewine, false)::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((NOT coalesce(m.isagency, false) AND NOT coalesce(m.isvindies, false)), false)::boolean,
+    coalesce((m.producttypeid IS DISTINCT FROM 3), false)::boolean,
     coalesce(m.isorganic, false)::boolean,
     coalesce(m.ispending, false)::boolean,
     coalesce(m.issparkling, false)::boolean,
@@ -563,11 +563,11 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m.isagency, false) OR coalesce(m.isvindies, false)), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
-    AND (NOT coalesce(p_isnotselection, false) OR NOT EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.producttypeid = 3))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m.isagency, false) AND NOT coalesce(m.isvindies, false)), false))
+    AND (NOT coalesce(p_isnotselection, false) OR coalesce((m.producttypeid IS DISTINCT FROM 3), false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m.isorganic, false))
     AND (NOT coalesce(p_ispending, false) OR coalesce(m.ispending, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m.issparkling, false))
@@ -616,14 +616,14 @@ LANGUAGE sql STABLE AS $$
     NULL::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.isagency, false) OR coalesce(m.isvindies, false)), false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
     coalesce(m.isfinewine, false)::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((NOT coalesce(m.isagency, false) AND NOT coalesce(m.isvindies, false)), false)::boolean,
+    coalesce((m.producttypeid IS DISTINCT FROM 3), false)::boolean,
     coalesce(m.isorganic, false)::boolean,
     coalesce(m.ispending, false)::boolean,
-    false::boolean,
+    coalesce((m.producttypeid = 3), false)::boolean,
     coalesce(m.issparkling, false)::boolean,
     false::boolean,
     coalesce(m.isvegan, false)::boolean,
@@ -688,8 +688,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m.isvindies, false))
     AND (NOT coalesce(p_iswebalways, false) OR coalesce(m.iswebalways, false))
     AND (NOT coalesce(p_iswebifstock, false) OR coalesce(m.iswebifstock, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m.isagency, false) OR coalesce(m.isvindies, false)), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m.isagency, false) AND NOT coalesce(m.isvindies, false)), false))
     AND (NOT coalesce(p_iswebbonded, false) OR coalesce(m.iswebbonded, false))
     AND (NOT coalesce(p_iswebdutypaid, false) OR coalesce(m.iswebdutypaid, false))
     AND (NOT coalesce(p_isuserproduct, false) OR EXISTS (SELECT 1 FROM dbuserproduct x WHERE x.productid = m.productid AND x.dbuserid = fn_currentdbuserid()))
@@ -760,7 +760,7 @@ RETURNS TABLE ("HASSUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISNOTSELECTION" 
 LANGUAGE sql STABLE AS $$
   SELECT false::boolean,
     coalesce(m.isactive, false)::boolean,
-    false::boolean,
+    coalesce((m.producttypeid IS DISTINCT FROM 3), false)::boolean,
     (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     m.producttypeid::int,
@@ -768,7 +768,7 @@ LANGUAGE sql STABLE AS $$
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
-    AND (NOT coalesce(p_isnotselection, false) OR NOT EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.producttypeid = 3))
+    AND (NOT coalesce(p_isnotselection, false) OR coalesce((m.producttypeid IS DISTINCT FROM 3), false))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_supplierpriceid.supplierid = p_supplierid)
   ORDER BY 1
@@ -817,7 +817,7 @@ LANGUAGE sql STABLE AS $$
     m.productpriceid::int,
     m_productid_producttypeid.producttypename::varchar,
     NULL::int,
-    NULL::varchar,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
     m_stocktypeid.stocktypename::varchar
   FROM productprice m
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
@@ -835,10 +835,10 @@ LANGUAGE sql STABLE AS $$
     m_productid_supplierpriceid.supplierid::int,
     coalesce(m_productid.isactive, false)::boolean,
     coalesce(m_productid.isagency, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
-    false::boolean,
+    coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
@@ -860,7 +860,7 @@ LANGUAGE sql STABLE AS $$
     m_productid.productsubcategoryid::int,
     m_productid.producttypeid::int,
     m_productid_producttypeid.producttypename::varchar,
-    NULL::varchar,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
     NULL::numeric
@@ -873,10 +873,10 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
@@ -906,7 +906,7 @@ LANGUAGE sql STABLE AS $$
     m.productpriceid::int,
     m_productid_producttypeid.producttypename::varchar,
     NULL::int,
-    NULL::varchar,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
     m_stocktypeid.stocktypename::varchar
   FROM productprice m
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
@@ -1008,7 +1008,7 @@ RETURNS TABLE ("ADMINNOTE" varchar, "CONFIRMEDDATETIME" timestamp, "COUNTDELIVER
 LANGUAGE sql STABLE AS $$
   SELECT m.adminnote::varchar,
     m.confirmeddatetime::timestamp,
-    NULL::int,
+    ((SELECT count(*) FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid))::int,
     m.creditexcvat::numeric,
     m_currencyid.currencycode::varchar,
     m.currencyid::int,
@@ -1036,13 +1036,13 @@ LANGUAGE sql STABLE AS $$
     m.purchasebyuid::int,
     m_purchasebyuid.displayname::varchar,
     m_purchasebyuid.userinitials::varchar,
-    NULL::int,
-    NULL::varchar,
+    ((SELECT count(*) FROM purchaseordercreditline c WHERE c.purchaseorderid = m.purchaseorderid))::int,
+    ((SELECT concat_ws(chr(10), l.locationname, l.addresstext) FROM location l WHERE l.locationid = m.deliverylocationid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlinecount::int,
     (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
-    NULL::varchar,
+    ((SELECT concat_ws(', ', s.suppliername, a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM supplier s LEFT JOIN address a ON a.addressid = s.mainaddressid WHERE s.supplierid = m.supplierid))::varchar,
     m.redsexcvat::numeric,
     NULL::varchar,
     m.relatedpicklistid::int,
@@ -1053,14 +1053,14 @@ LANGUAGE sql STABLE AS $$
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
     ('PO' || m.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m.supplierid), ''))::varchar,
-    NULL::varchar,
+    ((SELECT k.emailaddress FROM contact k WHERE k.supplierid = m.supplierid AND k.emailaddress IS NOT NULL ORDER BY k.ispocontact DESC NULLS LAST, k.contactid LIMIT 1))::varchar,
     m.supplierid::int,
-    NULL::int,
+    ((SELECT count(*) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid))::int,
     m_supplierid.suppliername::varchar,
     m.suppliernote::varchar,
     m.totalcaseequivalents::numeric,
     m.totalcases::numeric,
-    NULL::varchar,
+    ((SELECT sum(d.lineprice) FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid))::varchar,
     m.totalexcvat::numeric,
     m.totalinccreditexcvat::numeric,
     m.totalvolume::numeric,
@@ -1148,7 +1148,7 @@ LANGUAGE sql STABLE AS $$
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
     m.totalinccreditexcvat::numeric,
-    NULL::numeric,
+    (coalesce(m.totalinccreditexcvat, 0) - coalesce((SELECT sum(si.totalexcvat) FROM supplierinvoicereconciliation r JOIN supplierinvoice si ON si.invoiceid = r.invoiceid WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric,
     (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
@@ -1243,7 +1243,7 @@ LANGUAGE sql STABLE AS $$
     m.supplierid::int,
     NULL::numeric,
     m.totalinccreditexcvat::numeric,
-    NULL::numeric
+    (coalesce(m.totalinccreditexcvat, 0) - coalesce((SELECT sum(si.totalexcvat) FROM supplierinvoicereconciliation r JOIN supplierinvoice si ON si.invoiceid = r.invoiceid WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)

@@ -174,15 +174,15 @@ LANGUAGE sql STABLE AS $$
     (m.orderdatetime)::timestamp,
     (CASE WHEN m.orderdatetime IS NOT NULL THEN 'Added ' || to_char(m.orderdatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.addedbyuid), '') END)::varchar,
     NULL::varchar,
-    NULL::numeric,
+    (coalesce(m.overridedeliverycost, m.deliveryexcvat))::numeric,
     (CASE WHEN m.cancelleddatetime IS NOT NULL THEN 'Cancelled ' || to_char(m.cancelleddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.cancelledbyuid), '') END)::varchar,
     m_clientid.clientbalance::numeric,
-    NULL::int,
+    ((SELECT CASE WHEN coalesce(c.clientbalance, 0) <= 0 THEN 1 WHEN c.clientbalance <= coalesce(c.creditlimit, 0) THEN 2 ELSE 3 END FROM client c WHERE c.clientid = m.clientid))::int,
     m.clientid::int,
     m.clientinvoicesummaryid::int,
     m_clientid.clientname::varchar,
     m.clientporef::varchar,
-    NULL::int,
+    ((SELECT count(*) FROM clientreceiptreconciliation r WHERE r.salesorderid = m.salesorderid))::int,
     m.clienttypeid::int,
     m_clienttypeid.clienttypename::varchar,
     (CASE WHEN m.confirmeddatetime IS NOT NULL THEN 'Confirmed ' || to_char(m.confirmeddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid), '') END)::varchar,
@@ -191,10 +191,10 @@ LANGUAGE sql STABLE AS $$
     m.creditvat::numeric,
     m.defaultdiscpercent::numeric,
     m.deliveryaddressid::int,
-    NULL::varchar,
+    ((SELECT concat_ws(', ', a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM address a WHERE a.addressid = m.deliveryaddressid))::varchar,
     m.deliverycontactid::int,
-    NULL::varchar,
-    NULL::varchar,
+    ((SELECT concat_ws(' ', k.firstname, k.lastname) FROM contact k WHERE k.contactid = m.deliverycontactid))::varchar,
+    ((SELECT coalesce(k.mobilephone, k.officephone, k.homephone) FROM contact k WHERE k.contactid = m.deliverycontactid))::varchar,
     m.deliveryexcvat::numeric,
     m.deliveryfirstname::varchar,
     m.deliveryincvat::numeric,
@@ -202,7 +202,7 @@ LANGUAGE sql STABLE AS $$
     m.deliverylocationid::int,
     m_deliverylocationid.locationname::varchar,
     m.deliverymethodid::int,
-    NULL::varchar,
+    ((SELECT d.deliverymethodname FROM deliverymethod d WHERE d.deliverymethodid = m.deliverymethodid))::varchar,
     m.deliveryvat::numeric,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
@@ -211,12 +211,12 @@ LANGUAGE sql STABLE AS $$
     m.goodsincvat::numeric,
     m.goodsvat::numeric,
     coalesce((coalesce(m.deliveryexcvat, 0) <> 0), false)::boolean,
-    false::boolean,
+    coalesce((m.orderstatusid IN (5, 6, 7)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid AND l.itemprice < l.itemcostprice)), false)::boolean,
     false::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesordercreditline c WHERE c.salesorderid = m.salesorderid AND c.credittypeid = 2)), false)::boolean,
     m.invoiceaddressid::int,
     m.invoicedate::date,
     m.invoiceduedate::date,
@@ -239,14 +239,14 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isnotfullypaid, false)::boolean,
     coalesce((NOT EXISTS (SELECT 1 FROM client c WHERE c.clientid = m.clientid AND c.iswwagency)), false)::boolean,
     coalesce((coalesce(m.totalreceiptamt, 0) > 0), false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.isdispatchtilburydutypaid, false)), false)::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
     m.lastdispatchdatetime::timestamp,
     (CASE WHEN m.updateddatetime IS NOT NULL THEN 'Last updated ' || to_char(m.updateddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.updatedbyuid), '') END)::varchar,
     NULL::varchar,
     m_clienttypeid.marginfloorpercent::numeric,
     m_clienttypeid.marginincldeliveryfloorpercent::numeric,
-    NULL::numeric,
+    (round(100 * (coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0), 0), 2))::numeric,
     m.nettotalexcvat::numeric,
     m.nettotalincvat::numeric,
     m.nettotalvat::numeric,
@@ -257,7 +257,7 @@ LANGUAGE sql STABLE AS $$
     m.outstandingreceiptamt::numeric,
     m.overridedeliverycost::numeric,
     m.parentclienttypeid::int,
-    NULL::varchar,
+    ((SELECT pm.paymentmethodname FROM clientreceipt r JOIN paymentmethod pm ON pm.paymentmethodid = r.paymentmethodid WHERE r.salesorderid = m.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1))::varchar,
     m.personalmsg::varchar,
     m.picklistmsg::varchar,
     NULL::varchar,
@@ -392,26 +392,26 @@ LANGUAGE sql STABLE AS $$
     m_clientid.clientname::varchar,
     m.clientporef::varchar,
     m.clienttypeid::int,
-    NULL::numeric,
+    (coalesce(m.overridedeliverycost, m.deliveryexcvat))::numeric,
     m.defaultdiscpercent::numeric,
     m.deliveryexcvat::numeric,
     m.deliveryincvat::numeric,
     m.deliverylocationid::int,
     m_deliverymethodid.deliverymethodname::varchar,
     m.dispatchlocationid::int,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesordercreditline c WHERE c.salesorderid = m.salesorderid)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
-    false::boolean,
+    coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
     m.invoiceaddressid::int,
     m.invoiceduedate::date,
     coalesce((m.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     coalesce((m.stocktypeid = 4), false)::boolean,
     false::boolean,
-    false::boolean,
+    coalesce((m.orderstatusid IN (6, 7)), false)::boolean,
     coalesce(m.isfullypaid, false)::boolean,
     coalesce((NOT EXISTS (SELECT 1 FROM client c WHERE c.clientid = m.clientid AND c.iswwagency)), false)::boolean,
-    false::boolean,
+    coalesce((m.salelocationid = (SELECT c.woocommercesalelocationid FROM config c ORDER BY c.configid LIMIT 1)), false)::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
     m.ordercontactid::int,
     m.outstandingreceiptamt::numeric,
@@ -456,25 +456,25 @@ LANGUAGE sql STABLE AS $$
     m.clientporef::varchar,
     m.clienttypeid::int,
     m.deliveryincvat::numeric,
-    NULL::numeric,
+    (coalesce(m.deliveryexcvat, 0))::numeric,
     NULL::numeric,
     m_deliverymethodid.deliverymethodname::varchar,
     m.orderstatusid::int,
     m.salelocationid::int,
     coalesce((m.orderstatusid IN (4, 5)), false)::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((coalesce(m.isdispatchtilburydutypaid, false)), false)::boolean,
+    coalesce((coalesce(m.isnotfullypaid, false)), false)::boolean,
     NULL::int,
+    (coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::varchar,
+    (round(100 * (coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(m.goodsexcvat, 0), 2))::numeric,
     NULL::varchar,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::numeric,
+    (round(100 * (coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0), 0), 2))::numeric,
     m.nettotalexcvat::numeric,
     m.nettotalincvat::numeric,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
-    NULL::int,
-    NULL::varchar,
+    ((SELECT r.paymentmethodid FROM clientreceipt r WHERE r.salesorderid = m.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1))::int,
+    ((SELECT pm.paymentmethodname FROM clientreceipt r JOIN paymentmethod pm ON pm.paymentmethodid = r.paymentmethodid WHERE r.salesorderid = m.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1))::varchar,
     m.salebyuid::int,
     m_salebyuid.userinitials::varchar,
     m_salelocationid.locationname::varchar,
@@ -503,14 +503,14 @@ LANGUAGE sql STABLE AS $$
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isnotfullydispatched, false) OR coalesce((m.orderstatusid IN (4, 5)), false))
-    AND (NOT coalesce(p_isunpaid, false) OR EXISTS (SELECT 1 FROM salesorder x WHERE x.salesorderid = m.salesorderid AND x.isnotfullypaid))
-    AND (p_paymentmethodid IS NULL OR EXISTS (SELECT 1 FROM clientreceipt x WHERE x.salesorderid = m.salesorderid AND x.paymentmethodid = p_paymentmethodid))
+    AND (NOT coalesce(p_isunpaid, false) OR coalesce((coalesce(m.isnotfullypaid, false)), false))
+    AND (p_paymentmethodid IS NULL OR ((SELECT r.paymentmethodid FROM clientreceipt r WHERE r.salesorderid = m.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1)) = p_paymentmethodid)
     AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
     AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
     AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
-    AND (NOT coalesce(p_istilburydispatch, false) OR coalesce(m.isdispatchtilburydutypaid, false))
+    AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m.isdispatchtilburydutypaid, false)), false))
     AND (p_woocommerceno IS NULL OR m.woocommerceno = p_woocommerceno)
     AND (p_clientporef IS NULL OR m.clientporef = p_clientporef)
   ORDER BY 1
@@ -520,19 +520,19 @@ CREATE FUNCTION usp_getsalesorder_report(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("BROKINGGOODSINCVAT" numeric, "CLIENTFULLNAME" varchar, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYINCVAT" numeric, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "INVOICEADDRESSTEXT" varchar, "INVOICEDATE" date, "INVOICEDUEDATE" date, "ISBROKING" boolean, "ISWWAGENCY" boolean, "ISWWAGENCYSALELOCATION" boolean, "LASTDISPATCHDATETIME" timestamp, "NETTOTALINCVAT" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERCONTACTNAME" varchar, "ORDERCONTACTPHONE" varchar, "ORDERDATETIME" timestamp, "PERSONALMSG" varchar, "PICKLISTANDDISPATCHNOTES" varchar, "PICKLISTMSG" varchar, "PROMOTIONTEXT" varchar, "SALELOCATIONID" int, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTADDRESSTEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT NULL::numeric,
-    NULL::varchar,
+    ((SELECT c.clientname FROM client c WHERE c.clientid = m.clientid))::varchar,
     m_clientid.clientname::varchar,
     m.clientporef::varchar,
-    NULL::varchar,
-    NULL::varchar,
-    NULL::varchar,
+    ((SELECT concat_ws(', ', a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM address a WHERE a.addressid = m.deliveryaddressid))::varchar,
+    ((SELECT concat_ws(' ', k.firstname, k.lastname) FROM contact k WHERE k.contactid = m.deliverycontactid))::varchar,
+    ((SELECT coalesce(k.mobilephone, k.officephone, k.homephone) FROM contact k WHERE k.contactid = m.deliverycontactid))::varchar,
     m.deliveryexcvat::numeric,
     m.deliveryincvat::numeric,
-    NULL::varchar,
+    ((SELECT d.deliverymethodname FROM deliverymethod d WHERE d.deliverymethodid = m.deliverymethodid))::varchar,
     m.deliveryvat::numeric,
     m_dispatchlocationid.locationname::varchar,
     m.giftmsg::varchar,
-    NULL::varchar,
+    ((SELECT concat_ws(', ', a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM address a WHERE a.addressid = m.invoiceaddressid))::varchar,
     m.invoicedate::date,
     m.invoiceduedate::date,
     coalesce((m.stocktypeid IN (2, 5)), false)::boolean,
@@ -540,9 +540,9 @@ LANGUAGE sql STABLE AS $$
     false::boolean,
     m.lastdispatchdatetime::timestamp,
     m.nettotalincvat::numeric,
-    NULL::varchar,
-    NULL::varchar,
-    NULL::varchar,
+    ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m.ordercontactid))::varchar,
+    ((SELECT concat_ws(' ', k.firstname, k.lastname) FROM contact k WHERE k.contactid = m.ordercontactid))::varchar,
+    ((SELECT coalesce(k.mobilephone, k.officephone, k.homephone) FROM contact k WHERE k.contactid = m.ordercontactid))::varchar,
     m.orderdatetime::timestamp,
     m.personalmsg::varchar,
     m_clientid.picklistanddispatchnotes::varchar,
@@ -682,7 +682,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
     false::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.salelocationid = (SELECT c.woocommercesalelocationid FROM config c ORDER BY c.configid LIMIT 1)), false)::boolean,
     m.itemcostprice::numeric,
     m.itemlistprice::numeric,
     m.itemprice::numeric,
@@ -835,10 +835,11 @@ LANGUAGE sql STABLE AS $$
     m.itemprice::numeric,
     m.productid::int,
     m.salesorderid::int,
-    NULL::int,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::int,
     NULL::int,
     NULL::int
   FROM salesorderline m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_productid IS NULL OR m.productid = p_productid)
     AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
@@ -919,7 +920,7 @@ LANGUAGE sql STABLE AS $$
     NULL::int,
     NULL::varchar,
     coalesce(m_productid.isagency, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
@@ -927,11 +928,11 @@ LANGUAGE sql STABLE AS $$
     false::boolean,
     coalesce(m_salesorderid.isdutypaid, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
-    false::boolean,
+    coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
     false::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
     coalesce(m_productid.isvegetarian, false)::boolean,
     coalesce(m_productid.isvindies, false)::boolean,
@@ -947,10 +948,10 @@ LANGUAGE sql STABLE AS $$
     NULL::varchar,
     NULL::numeric,
     NULL::numeric,
-    NULL::varchar,
+    ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
     m_salesorderid.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
-    NULL::int,
+    ((SELECT r.paymentmethodid FROM clientreceipt r WHERE r.salesorderid = m_salesorderid.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1))::int,
     m_productid.producerid::int,
     m_productid_producerid.producername::varchar,
     m_productid.productcategoryid::int,
@@ -1006,7 +1007,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
-    AND (p_paymentmethodid IS NULL OR EXISTS (SELECT 1 FROM clientreceipt x WHERE x.salesorderid = m.salesorderid AND x.paymentmethodid = p_paymentmethodid))
+    AND (p_paymentmethodid IS NULL OR ((SELECT r.paymentmethodid FROM clientreceipt r WHERE r.salesorderid = m_salesorderid.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1)) = p_paymentmethodid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
@@ -1024,12 +1025,13 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false))
   ORDER BY 1
 $$;
 
@@ -1048,26 +1050,26 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.salelocationid::int,
     NULL::varchar,
     coalesce(m_productid.isagency, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     false::boolean,
     false::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
-    false::boolean,
+    coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
     false::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
     coalesce(m_productid.isvegetarian, false)::boolean,
     coalesce(m_productid.isvindies, false)::boolean,
     NULL::numeric,
     NULL::numeric,
-    NULL::varchar,
+    ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
     m_salesorderid_ordercontactid.firstname::varchar,
     m_salesorderid.ordercontactid::int,
     m_salesorderid_ordercontactid.lastname::varchar,
-    NULL::int,
+    ((SELECT r.paymentmethodid FROM clientreceipt r WHERE r.salesorderid = m_salesorderid.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1))::int,
     m_productid.producerid::int,
     m_productid.productcategoryid::int,
     m.productid::int,
@@ -1097,7 +1099,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
-    AND (p_paymentmethodid IS NULL OR EXISTS (SELECT 1 FROM clientreceipt x WHERE x.salesorderid = m.salesorderid AND x.paymentmethodid = p_paymentmethodid))
+    AND (p_paymentmethodid IS NULL OR ((SELECT r.paymentmethodid FROM clientreceipt r WHERE r.salesorderid = m_salesorderid.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1)) = p_paymentmethodid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR m.productid = p_productid)
@@ -1115,12 +1117,13 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+    AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false))
   ORDER BY 1
 $$;
 
@@ -1216,10 +1219,10 @@ LANGUAGE sql STABLE AS $$
     NULL::varchar,
     m_salesorderid.salelocationid::int,
     coalesce(m_productid.isagency, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
-    false::boolean,
+    coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
@@ -1263,8 +1266,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND (x.isagency OR x.isvindies)))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND NOT coalesce(x.isagency, false) AND NOT coalesce(x.isvindies, false)))
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
   ORDER BY 1
 $$;
 
@@ -1447,9 +1450,10 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     m.rowversionid::bigint,
     NULL::int,
-    NULL::numeric,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::numeric,
     m.stocktargetid::int
   FROM stocktarget m
+  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_stocktargetid IS NULL OR m.stocktargetid = p_stocktargetid)
   ORDER BY 1
 $$;
@@ -1469,7 +1473,7 @@ LANGUAGE sql STABLE AS $$
     (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
     NULL::int,
-    NULL::numeric,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::numeric,
     m.stocktargetid::int,
     m_locationid.supplierid::int,
     NULL::int
@@ -1490,31 +1494,31 @@ $$;
 CREATE FUNCTION usp_getsupplier(p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("ADDRESS1" varchar, "ADDRESS2" varchar, "ADDRESS3" varchar, "AWRSCODE" varchar, "BANKACCOUNTNO" varchar, "BANKADDRESS" varchar, "BANKNAME" varchar, "BANKSORTCODE" varchar, "CLIENTID" int, "CONTACTCOUNT" int, "CONTACTLOGCOUNT" int, "COUNTRY" varchar, "CURRENCYCODE" varchar, "CURRENCYID" int, "ISACTIVE" boolean, "MAINADDRESSID" int, "NOTES" varchar, "OPERATIONCOUNTRYID" int, "POSTCODE" varchar, "SAGEREF" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERSHORTNAME" varchar, "SUPPLIERTYPEID" int, "TOWN" varchar, "VATCOUNTRYID" int, "VATNO" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
-    NULL::varchar,
-    NULL::varchar,
+  SELECT ((SELECT a.address1 FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
+    ((SELECT a.address2 FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
+    ((SELECT a.address3 FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
     m.awrscode::varchar,
     m.bankaccountno::varchar,
     m.bankaddress::varchar,
     m.bankname::varchar,
     m.banksortcode::varchar,
     m.clientid::int,
-    NULL::int,
-    NULL::int,
-    NULL::varchar,
+    ((SELECT count(*) FROM contact k WHERE k.supplierid = m.supplierid))::int,
+    ((SELECT count(*) FROM contactlog k WHERE k.supplierid = m.supplierid))::int,
+    ((SELECT a.country FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
     m_currencyid.currencycode::varchar,
     m.currencyid::int,
     coalesce(m.isactive, false)::boolean,
     m.mainaddressid::int,
     m.notes::varchar,
     m.operationcountryid::int,
-    NULL::varchar,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
     m_clientid.sageref::varchar,
     m.supplierid::int,
     m.suppliername::varchar,
     m.suppliershortname::varchar,
     m.suppliertypeid::int,
-    NULL::varchar,
+    ((SELECT a.town FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
     m.vatcountryid::int,
     m.vatno::varchar
   FROM supplier m
