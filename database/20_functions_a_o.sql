@@ -277,6 +277,10 @@ BEGIN
                      ORDER BY x.productcategoryid NULLS LAST LIMIT 1) e ON true
   WHERE i.bondedpicklistid = b.bondedpicklistid AND coalesce(i.actualitemqty, 0) <> 0;
   UPDATE bondedpicklist SET relatedsalesorderid = p_salesorderid WHERE bondedpicklistid = b.bondedpicklistid;
+  IF to_regprocedure('usp_processsalesorder_calctotals(integer)') IS NOT NULL THEN
+    PERFORM usp_processsalesorderline_calctotals(p_salesorderid => p_salesorderid);
+    PERFORM usp_processsalesorder_calctotals(p_salesorderid => p_salesorderid);
+  END IF;
   n := fn_bondedpicklist_move(b, 28, 5, 29, 2, true);
   RAISE NOTICE 'Bonded pick list % confirmed: % item(s) duty paid on sales order %', p_bondedpicklistid, n, p_salesorderid;
 END $$;
@@ -340,6 +344,10 @@ BEGIN
                      ORDER BY x.productcategoryid NULLS LAST LIMIT 1) e ON true
   WHERE i.bondedpicklistid = b.bondedpicklistid AND coalesce(i.actualitemqty, 0) <> 0;
   UPDATE bondedpicklist SET relatedpurchaseorderid = p_purchaseorderid WHERE bondedpicklistid = b.bondedpicklistid;
+  IF to_regprocedure('usp_processpurchaseorder_calctotals(integer, integer)') IS NOT NULL THEN
+    PERFORM usp_processpurchaseorderline_calctotals(p_purchaseorderid => p_purchaseorderid);
+    PERFORM usp_processpurchaseorder_calctotals(p_purchaseorderid => p_purchaseorderid);
+  END IF;
   n := fn_bondedpicklist_move(b, 28, 3, 29, 1, false);
   RAISE NOTICE 'Bonded pick list % confirmed: % item(s) duty paid on purchase order %', p_bondedpicklistid, n, p_purchaseorderid;
 END $$;
