@@ -1604,6 +1604,12 @@ END $$;
 CREATE FUNCTION usp_saveproduct(p_colourid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productcode varchar DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_productname varchar DEFAULT NULL, p_productstrength numeric DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_productvolume numeric DEFAULT NULL, p_productweight numeric DEFAULT NULL, p_regionid int DEFAULT NULL, p_vattypeid int DEFAULT NULL, p_vintage int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(trim(p_productname), '') = '' THEN
+    RAISE EXCEPTION '*Please enter the product name';
+  END IF;
+  IF EXISTS (SELECT 1 FROM product WHERE productcode = p_productcode AND productid IS DISTINCT FROM p_productid) THEN
+    RAISE EXCEPTION '*The product code is already used by another product';
+  END IF;
   IF coalesce(p_productid, 0) = 0 THEN
     INSERT INTO product (colourid, isactive, producerid, productcategoryid, productcode, productname, productstrength, productsubcategoryid, producttypeid, productvolume, productweight, regionid, vattypeid, vintage)
     VALUES (p_colourid, p_isactive, p_producerid, p_productcategoryid, p_productcode, p_productname, p_productstrength, p_productsubcategoryid, p_producttypeid, p_productvolume, p_productweight, p_regionid, p_vattypeid, p_vintage) RETURNING productid INTO p_productid;
@@ -1772,6 +1778,9 @@ END $$;
 CREATE FUNCTION usp_savepurchaseorder(p_adminnote varchar DEFAULT NULL, p_currencyid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_exchangerate numeric DEFAULT NULL, p_inbonddelivery boolean DEFAULT NULL, p_purchasebyuid int DEFAULT NULL, INOUT p_purchaseorderid int DEFAULT NULL, p_scheduleddeliverydate timestamp DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_suppliernote varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_supplierid IS NULL THEN
+    RAISE EXCEPTION '*Please select a supplier';
+  END IF;
   IF coalesce(p_purchaseorderid, 0) = 0 THEN
     INSERT INTO purchaseorder (adminnote, currencyid, deliverylocationid, exchangerate, inbonddelivery, purchasebyuid, scheduleddeliverydate, stocktypeid, supplierid, suppliernote, addedbyuid)
     VALUES (p_adminnote, p_currencyid, p_deliverylocationid, p_exchangerate, p_inbonddelivery, p_purchasebyuid, p_scheduleddeliverydate::date, p_stocktypeid, p_supplierid, p_suppliernote, fn_currentdbuserid()) RETURNING purchaseorderid INTO p_purchaseorderid;
@@ -1802,6 +1811,12 @@ END $$;
 CREATE FUNCTION usp_savepurchaseorderline(p_batchprice numeric DEFAULT NULL, p_batchsize int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_deliveryrotationno varchar DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, INOUT p_purchaseorderlineid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Please select a product';
+  END IF;
+  IF EXISTS (SELECT 1 FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid AND orderstatusid = 8) THEN
+    RAISE EXCEPTION '*The purchase order is cancelled';
+  END IF;
   IF coalesce(p_purchaseorderlineid, 0) = 0 THEN
     INSERT INTO purchaseorderline (batchprice, batchsize, deliverylocationid, deliveryrotationno, itemqty, notes, productid, purchaseorderid, stocktypeid, supplierquoteid)
     VALUES (p_batchprice, p_batchsize, p_deliverylocationid, p_deliveryrotationno, p_itemqty, p_notes, p_productid, p_purchaseorderid, p_stocktypeid, p_supplierquoteid) RETURNING purchaseorderlineid INTO p_purchaseorderlineid;
@@ -1812,6 +1827,9 @@ BEGIN
       RAISE EXCEPTION '*The purchase order line no longer exists';
     END IF;
   END IF;
+  UPDATE purchaseorderline l SET supplierid = coalesce(l.supplierid, o.supplierid), stocktypeid = coalesce(l.stocktypeid, o.stocktypeid),
+    deliverylocationid = coalesce(l.deliverylocationid, o.deliverylocationid)
+  FROM purchaseorder o WHERE l.purchaseorderlineid = p_purchaseorderlineid AND o.purchaseorderid = l.purchaseorderid;
 END $$;
 
 CREATE FUNCTION usp_saveregion(p_parentregionid int DEFAULT NULL, p_regioncode varchar DEFAULT NULL, INOUT p_regionid int DEFAULT NULL, p_regionname varchar DEFAULT NULL, p_regiontypeid int DEFAULT NULL)

@@ -1842,6 +1842,9 @@ $$;
 CREATE FUNCTION usp_savesalesorder(p_clientid int DEFAULT NULL, p_defaultdiscpercent numeric DEFAULT NULL, p_deliveryexcvat numeric DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_invoiceduedate timestamp DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_sellingclientid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_woocommerceid int DEFAULT NULL, p_woocommerceno int DEFAULT NULL, p_deliveryincvat numeric DEFAULT NULL, p_clientporef varchar DEFAULT NULL, p_invoiceaddressid int DEFAULT NULL, p_ordercontactid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_clientid IS NULL THEN
+    RAISE EXCEPTION '*Please select a client';
+  END IF;
   IF coalesce(p_salesorderid, 0) = 0 THEN
     INSERT INTO salesorder (clientid, defaultdiscpercent, deliveryexcvat, deliverylocationid, dispatchlocationid, invoiceduedate, salebyuid, salelocationid, sellingclientid, stocktypeid, woocommerceid, woocommerceno, deliveryincvat, clientporef, invoiceaddressid, ordercontactid, addedbyuid)
     VALUES (p_clientid, p_defaultdiscpercent, p_deliveryexcvat, p_deliverylocationid, p_dispatchlocationid, p_invoiceduedate::date, p_salebyuid, p_salelocationid, p_sellingclientid, p_stocktypeid, p_woocommerceid, p_woocommerceno, p_deliveryincvat, p_clientporef, p_invoiceaddressid, p_ordercontactid, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
@@ -1882,6 +1885,9 @@ END $$;
 CREATE FUNCTION usp_savesalesorderline_bonded(p_batchsize int DEFAULT NULL, p_deliveryrotationno varchar DEFAULT NULL, p_dispatchrotationno varchar DEFAULT NULL, p_itemlistprice numeric DEFAULT NULL, p_itemprice numeric DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_relatedpurchaseorderlineid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_requestedqty numeric DEFAULT NULL, p_woocommerceid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Please select a product';
+  END IF;
   IF coalesce(p_salesorderlineid, 0) = 0 THEN
     INSERT INTO salesorderline (batchsize, deliveryrotationno, dispatchrotationno, itemlistprice, itemprice, itemqty, notes, productid, relatedpurchaseorderlineid, salesorderid, requestedqty, woocommerceid)
     VALUES (p_batchsize, p_deliveryrotationno, p_dispatchrotationno, p_itemlistprice, p_itemprice, p_itemqty, p_notes, p_productid, p_relatedpurchaseorderlineid, p_salesorderid, p_requestedqty, p_woocommerceid) RETURNING salesorderlineid INTO p_salesorderlineid;
@@ -1892,11 +1898,18 @@ BEGIN
       RAISE EXCEPTION '*The sales order line no longer exists';
     END IF;
   END IF;
+  UPDATE salesorderline l SET clientid = s.clientid, clienttypeid = s.clienttypeid,
+    producttypeid = coalesce((SELECT p.producttypeid FROM product p WHERE p.productid = l.productid), l.producttypeid),
+    dispatchlocationid = coalesce(l.dispatchlocationid, s.dispatchlocationid)
+  FROM salesorder s WHERE l.salesorderlineid = p_salesorderlineid AND s.salesorderid = l.salesorderid;
 END $$;
 
 CREATE FUNCTION usp_savesalesorderline_broking(p_batchsize int DEFAULT NULL, p_brokingitemprice numeric DEFAULT NULL, p_itemprice numeric DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Please select a product';
+  END IF;
   IF coalesce(p_salesorderlineid, 0) = 0 THEN
     INSERT INTO salesorderline (batchsize, brokingitemprice, itemprice, itemqty, notes, productid, salesorderid)
     VALUES (p_batchsize, p_brokingitemprice, p_itemprice, p_itemqty, p_notes, p_productid, p_salesorderid) RETURNING salesorderlineid INTO p_salesorderlineid;
@@ -1907,11 +1920,18 @@ BEGIN
       RAISE EXCEPTION '*The sales order line no longer exists';
     END IF;
   END IF;
+  UPDATE salesorderline l SET clientid = s.clientid, clienttypeid = s.clienttypeid,
+    producttypeid = coalesce((SELECT p.producttypeid FROM product p WHERE p.productid = l.productid), l.producttypeid),
+    dispatchlocationid = coalesce(l.dispatchlocationid, s.dispatchlocationid)
+  FROM salesorder s WHERE l.salesorderlineid = p_salesorderlineid AND s.salesorderid = l.salesorderid;
 END $$;
 
 CREATE FUNCTION usp_savesalesorderline_dutypaid(p_batchsize int DEFAULT NULL, p_itemlistprice numeric DEFAULT NULL, p_itemprice numeric DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL, INOUT p_salesorderlineid int DEFAULT NULL, p_requestedqty numeric DEFAULT NULL, p_woocommerceid int DEFAULT NULL, p_dispatchrotationno varchar DEFAULT NULL, p_relatedpurchaseorderlineid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_productid IS NULL THEN
+    RAISE EXCEPTION '*Please select a product';
+  END IF;
   IF coalesce(p_salesorderlineid, 0) = 0 THEN
     INSERT INTO salesorderline (batchsize, itemlistprice, itemprice, itemqty, notes, productid, salesorderid, requestedqty, woocommerceid, dispatchrotationno, relatedpurchaseorderlineid)
     VALUES (p_batchsize, p_itemlistprice, p_itemprice, p_itemqty, p_notes, p_productid, p_salesorderid, p_requestedqty, p_woocommerceid, p_dispatchrotationno, p_relatedpurchaseorderlineid) RETURNING salesorderlineid INTO p_salesorderlineid;
@@ -1922,11 +1942,18 @@ BEGIN
       RAISE EXCEPTION '*The sales order line no longer exists';
     END IF;
   END IF;
+  UPDATE salesorderline l SET clientid = s.clientid, clienttypeid = s.clienttypeid,
+    producttypeid = coalesce((SELECT p.producttypeid FROM product p WHERE p.productid = l.productid), l.producttypeid),
+    dispatchlocationid = coalesce(l.dispatchlocationid, s.dispatchlocationid)
+  FROM salesorder s WHERE l.salesorderlineid = p_salesorderlineid AND s.salesorderid = l.salesorderid;
 END $$;
 
 CREATE FUNCTION usp_savestocklocation(p_locationid int DEFAULT NULL, INOUT p_stocklocationid int DEFAULT NULL, p_stocklocationname varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(trim(p_stocklocationname), '') = '' THEN
+    RAISE EXCEPTION '*Please enter the stock location name';
+  END IF;
   IF coalesce(p_stocklocationid, 0) = 0 THEN
     INSERT INTO stocklocation (locationid, stocklocationname)
     VALUES (p_locationid, p_stocklocationname) RETURNING stocklocationid INTO p_stocklocationid;
@@ -1942,21 +1969,33 @@ END $$;
 CREATE FUNCTION usp_savestocktarget(p_defaultstocklocationid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_maxqty numeric DEFAULT NULL, p_minqty numeric DEFAULT NULL, p_productid int DEFAULT NULL, INOUT p_stocktargetid int DEFAULT NULL, p_ismovestock boolean DEFAULT NULL, p_rowversionid bigint DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(p_minqty, 0) > coalesce(p_maxqty, p_minqty, 0) THEN
+    RAISE EXCEPTION '*The minimum quantity cannot be more than the maximum';
+  END IF;
+  IF coalesce(p_stocktargetid, 0) <> 0 AND p_rowversionid IS NOT NULL AND EXISTS (SELECT 1 FROM stocktarget WHERE stocktargetid = p_stocktargetid AND rowversionid IS DISTINCT FROM p_rowversionid) THEN
+    RAISE EXCEPTION '*The stock target has been changed by someone else, please refresh it';
+  END IF;
   IF coalesce(p_stocktargetid, 0) = 0 THEN
     INSERT INTO stocktarget (defaultstocklocationid, locationid, maxqty, minqty, productid, rowversionid)
-    VALUES (p_defaultstocklocationid, p_locationid, p_maxqty, p_minqty, p_productid, p_rowversionid) RETURNING stocktargetid INTO p_stocktargetid;
+    VALUES (p_defaultstocklocationid, p_locationid, p_maxqty, p_minqty, p_productid, 1) RETURNING stocktargetid INTO p_stocktargetid;
   ELSE
-    UPDATE stocktarget SET defaultstocklocationid = p_defaultstocklocationid, locationid = p_locationid, maxqty = p_maxqty, minqty = p_minqty, productid = p_productid, rowversionid = p_rowversionid
+    UPDATE stocktarget SET defaultstocklocationid = p_defaultstocklocationid, locationid = p_locationid, maxqty = p_maxqty, minqty = p_minqty, productid = p_productid, rowversionid = coalesce(rowversionid, 0) + 1
     WHERE stocktargetid = p_stocktargetid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The stock target no longer exists';
     END IF;
+  END IF;
+  IF coalesce(p_ismovestock, false) AND p_defaultstocklocationid IS NOT NULL THEN
+    PERFORM fn_stock_movetodefault(p_productid, p_locationid, p_defaultstocklocationid);
   END IF;
 END $$;
 
 CREATE FUNCTION usp_savesupplier(p_bankaccountno varchar DEFAULT NULL, p_bankaddress varchar DEFAULT NULL, p_bankname varchar DEFAULT NULL, p_banksortcode varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_currencyid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_mainaddressid int DEFAULT NULL, p_notes varchar DEFAULT NULL, p_operationcountryid int DEFAULT NULL, INOUT p_supplierid int DEFAULT NULL, p_suppliername varchar DEFAULT NULL, p_suppliershortname varchar DEFAULT NULL, p_suppliertypeid int DEFAULT NULL, p_vatcountryid int DEFAULT NULL, p_vatno varchar DEFAULT NULL, p_awrscode varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF coalesce(trim(p_suppliername), '') = '' THEN
+    RAISE EXCEPTION '*Please enter the supplier name';
+  END IF;
   IF coalesce(p_supplierid, 0) = 0 THEN
     INSERT INTO supplier (bankaccountno, bankaddress, bankname, banksortcode, clientid, currencyid, isactive, mainaddressid, notes, operationcountryid, suppliername, suppliershortname, suppliertypeid, vatcountryid, vatno, awrscode)
     VALUES (p_bankaccountno, p_bankaddress, p_bankname, p_banksortcode, p_clientid, p_currencyid, p_isactive, p_mainaddressid, p_notes, p_operationcountryid, p_suppliername, p_suppliershortname, p_suppliertypeid, p_vatcountryid, p_vatno, p_awrscode) RETURNING supplierid INTO p_supplierid;
@@ -2026,6 +2065,9 @@ END $$;
 CREATE FUNCTION usp_savesupplierquote(p_isactive boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, INOUT p_supplierquoteid int DEFAULT NULL, p_supplierquotename varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
+  IF p_supplierid IS NULL THEN
+    RAISE EXCEPTION '*Please select a supplier';
+  END IF;
   IF coalesce(p_supplierquoteid, 0) = 0 THEN
     INSERT INTO supplierquote (isactive, stocktypeid, supplierid, supplierquotename)
     VALUES (p_isactive, p_stocktypeid, p_supplierid, p_supplierquotename) RETURNING supplierquoteid INTO p_supplierquoteid;

@@ -1005,3 +1005,20 @@ LANGUAGE plpgsql AS $$
 BEGIN
   PERFORM fn_salesorder_saveaddress(p_salesorderid, false, p_address1, p_address2, p_address3, p_town, p_county, p_postcode, p_country);
 END $$;
+
+-- Moves all of a product's stock at a location's other stock locations into the given (default) one.
+CREATE OR REPLACE FUNCTION fn_stock_movetodefault(p_productid int, p_locationid int, p_stocklocationid int)
+RETURNS void LANGUAGE plpgsql AS $$
+DECLARE r record; n int := 0;
+BEGIN
+  FOR r IN SELECT cs.* FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+           WHERE cs.productid = p_productid AND sl.locationid = p_locationid AND cs.stocklocationid <> p_stocklocationid
+             AND cs.stockqty <> 0 LOOP
+    PERFORM fn_stock_move(2, r.productid, r.stocklocationid, r.stocktypeid, r.clientid, r.rotationno, -r.stockqty,
+      p_notes => 'Moved to the default stock location');
+    PERFORM fn_stock_move(1, r.productid, p_stocklocationid, r.stocktypeid, r.clientid, r.rotationno, r.stockqty,
+      p_notes => 'Moved to the default stock location');
+    n := n + 1;
+  END LOOP;
+  RAISE NOTICE '% stock row(s) moved to the default stock location', n;
+END $$;
