@@ -648,7 +648,7 @@ LANGUAGE sql STABLE AS $$
     m.salesordercreditlineid::int,
     m.salesorderid::int,
     ('SO' || m_salesorderlineid.salesorderid || '/' || m_salesorderlineid.salesorderlineid)::varchar,
-    NULL::varchar
+    (left(m_salesorderlineid.notes, 50))::varchar
   FROM salesordercreditline m
   LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -709,7 +709,7 @@ LANGUAGE sql STABLE AS $$
     (m_salesorderid.salesorderid)::int,
     ('SO' || m_salesorderid.salesorderid || coalesce(' - ' || (SELECT c.clientname FROM client c WHERE c.clientid = m_salesorderid.clientid), ''))::varchar,
     m.vatrate::numeric,
-    NULL::int,
+    (CASE WHEN m.producttypeid = 4 THEN m.salesorderlineid END)::int,
     m.woocommerceid::int,
     m.woocommercevoucherno::varchar
   FROM salesorderline m
@@ -770,10 +770,10 @@ LANGUAGE sql STABLE AS $$
     m.salesorderid::int,
     m.salesorderlineid::int,
     m.salesorderlineid::int,
-    NULL::varchar,
-    NULL::numeric,
+    (left(m.notes, 50))::varchar,
+    (greatest(coalesce(m.requestedqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
-    NULL::varchar,
+    (CASE WHEN m.producttypeid = 4 THEN 'GV' || m.salesorderlineid END)::varchar,
     m.woocommerceid::int,
     m.woocommercevoucherno::varchar
   FROM salesorderline m
@@ -924,7 +924,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
-    false::boolean,
+    coalesce((false), false)::boolean,
     false::boolean,
     coalesce(m_salesorderid.isdutypaid, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
@@ -936,16 +936,16 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isvegan, false)::boolean,
     coalesce(m_productid.isvegetarian, false)::boolean,
     coalesce(m_productid.isvindies, false)::boolean,
-    false::boolean,
+    coalesce((m.producttypeid = 4), false)::boolean,
     m.itemcostprice::numeric,
-    NULL::numeric,
+    (m.itemprice)::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    (round(coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0), 2))::numeric,
+    (coalesce(m.linepriceexcvat, round(m.itemprice * m.itemqty, 2)) - round(coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0), 2))::numeric,
+    (round(100 * (coalesce(m.linepriceexcvat, 0) - coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0)) / nullif(m.linepriceexcvat, 0), 2))::numeric,
     m.linepriceexcvat::numeric,
     m.linepriceincvat::numeric,
-    NULL::varchar,
+    (CASE WHEN m.producttypeid = 4 THEN 'Gift Voucher' ELSE 'Sale' END)::varchar,
     NULL::numeric,
     NULL::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
@@ -1004,6 +1004,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (p_colourid IS NULL OR m_productid.colourid = p_colourid)
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
+    AND (NOT coalesce(p_iscredit, false) OR coalesce((false), false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
@@ -1052,7 +1053,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isagency, false)::boolean,
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
-    false::boolean,
+    coalesce((false), false)::boolean,
     false::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
@@ -1119,6 +1120,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
+    AND (NOT coalesce(p_iscredit, false) OR coalesce((false), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
@@ -1172,7 +1174,7 @@ LANGUAGE sql STABLE AS $$
     m.salesorderid::int,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
-    NULL::numeric,
+    (greatest(coalesce(m.requestedqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
     m_salesorderid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
@@ -1200,74 +1202,6 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getsalesorderline_tradingcomparison(p_fromdate1 timestamp DEFAULT NULL, p_fromdate2 timestamp DEFAULT NULL, p_todate1 timestamp DEFAULT NULL, p_todate2 timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL)
-RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DATE1TOTALMARGIN" numeric, "DATE1TOTALQTY" numeric, "DATE1TOTALSALES" varchar, "DATE2TOTALMARGIN" numeric, "DATE2TOTALQTY" numeric, "DATE2TOTALSALES" varchar, "FILTERSALELOCATIONID" int, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "SALELOCATIONNAME" varchar, "STOCKTYPENAME" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT m_clientid.accountmanageruid::int,
-    m.clientid::int,
-    m_clientid.clientname::varchar,
-    m.clienttypeid::int,
-    m_clienttypeid.clienttypename::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::varchar,
-    m_salesorderid.salelocationid::int,
-    coalesce(m_productid.isagency, false)::boolean,
-    coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
-    coalesce(m_productid.isbiodynamic, false)::boolean,
-    coalesce(m_productid.isfinewine, false)::boolean,
-    coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    coalesce(m_productid.isorganic, false)::boolean,
-    coalesce(m_productid.issparkling, false)::boolean,
-    coalesce(m_productid.isvegan, false)::boolean,
-    coalesce(m_productid.isvegetarian, false)::boolean,
-    coalesce(m_productid.isvindies, false)::boolean,
-    m_productid.producerid::int,
-    m_productid.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
-    m.productid::int,
-    m_productid.productsubcategoryid::int,
-    NULL::int,
-    m.producttypeid::int,
-    m_salesorderid_salelocationid.locationname::varchar,
-    m_salesorderid_stocktypeid.stocktypename::varchar
-  FROM salesorderline m
-  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
-  LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
-  LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
-  WHERE (p_fromdate1 IS NULL OR m_salesorderid.orderdatetime >= p_fromdate1::date)
-    AND (p_fromdate2 IS NULL OR m_salesorderid.orderdatetime >= p_fromdate2::date)
-    AND (p_todate1 IS NULL OR m_salesorderid.orderdatetime < p_todate1::date + 1)
-    AND (p_todate2 IS NULL OR m_salesorderid.orderdatetime < p_todate2::date + 1)
-    AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
-    AND (p_clientid IS NULL OR m.clientid = p_clientid)
-    AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
-    AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
-    AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR m_productid.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = m.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
-    AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
-    AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
-    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
-    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
   ORDER BY 1
 $$;
 

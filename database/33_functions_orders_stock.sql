@@ -1022,3 +1022,61 @@ BEGIN
   END LOOP;
   RAISE NOTICE '% stock row(s) moved to the default stock location', n;
 END $$;
+
+-- Sales (confirmed orders by invoice date) per client and product in two periods side by side.
+CREATE FUNCTION usp_getsalesorderline_tradingcomparison(p_fromdate1 timestamp DEFAULT NULL, p_fromdate2 timestamp DEFAULT NULL,
+  p_todate1 timestamp DEFAULT NULL, p_todate2 timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL,
+  p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL,
+  p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL,
+  p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL,
+  p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_producerid int DEFAULT NULL,
+  p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL,
+  p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL,
+  p_isnotagencyandnotvindies boolean DEFAULT NULL)
+RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "ACCOUNTMANAGERUID" int,
+  "PRODUCTID" int, "PRODUCTFULLNAME" varchar, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTSUBCATEGORYID" int,
+  "PRODUCTTYPEID" int, "PRODUCTTAGID" int, "FILTERSALELOCATIONID" int, "SALELOCATIONNAME" varchar, "STOCKTYPENAME" varchar,
+  "ISAGENCY" boolean, "ISVINDIES" boolean, "ISAGENCYORVINDIES" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean,
+  "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean,
+  "ISVEGETARIAN" boolean, "DATE1TOTALQTY" numeric, "DATE1TOTALSALES" numeric, "DATE1TOTALMARGIN" numeric,
+  "DATE2TOTALQTY" numeric, "DATE2TOTALSALES" numeric, "DATE2TOTALMARGIN" numeric)
+LANGUAGE sql STABLE AS $$
+  WITH l AS (
+    SELECT s.clientid, s.salelocationid, s.stocktypeid, l.productid, s.invoicedate, l.itemqty,
+      coalesce(l.linepriceexcvat, round(l.itemprice * l.itemqty, 2)) AS sales,
+      coalesce(l.linepriceexcvat, round(l.itemprice * l.itemqty, 2)) - coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0) AS margin,
+      s.invoicedate >= p_fromdate1::date AND s.invoicedate <= p_todate1::date AS in1,
+      s.invoicedate >= p_fromdate2::date AND s.invoicedate <= p_todate2::date AS in2
+    FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
+    WHERE s.orderstatusid IN (4, 5, 6, 7)
+      AND (p_clientid IS NULL OR s.clientid = p_clientid) AND (p_productid IS NULL OR l.productid = p_productid)
+      AND (p_filtersalelocationid IS NULL OR s.salelocationid = p_filtersalelocationid))
+  SELECT c.clientid, c.clientname, c.clienttypeid, ct.clienttypename, c.accountmanageruid, p.productid,
+    concat_ws(' ', pr.producername, p.productname, p.vintage::varchar)::varchar, p.producerid, p.productcategoryid,
+    p.productsubcategoryid, p.producttypeid, p_producttagid, min(l.salelocationid), min(lo.locationname),
+    min(st.stocktypename), coalesce(p.isagency, false), coalesce(p.isvindies, false),
+    coalesce(p.isagency, false) OR coalesce(p.isvindies, false), NOT coalesce(p.isagency, false) AND NOT coalesce(p.isvindies, false),
+    coalesce(p.isbiodynamic, false), coalesce(p.isfinewine, false), coalesce(p.isorganic, false), coalesce(p.issparkling, false),
+    coalesce(p.isvegan, false), coalesce(p.isvegetarian, false),
+    coalesce(sum(l.itemqty) FILTER (WHERE l.in1), 0), coalesce(sum(l.sales) FILTER (WHERE l.in1), 0),
+    coalesce(sum(l.margin) FILTER (WHERE l.in1), 0), coalesce(sum(l.itemqty) FILTER (WHERE l.in2), 0),
+    coalesce(sum(l.sales) FILTER (WHERE l.in2), 0), coalesce(sum(l.margin) FILTER (WHERE l.in2), 0)
+  FROM l JOIN client c ON c.clientid = l.clientid JOIN product p ON p.productid = l.productid
+  LEFT JOIN clienttype ct ON ct.clienttypeid = c.clienttypeid LEFT JOIN producer pr ON pr.producerid = p.producerid
+  LEFT JOIN location lo ON lo.locationid = l.salelocationid LEFT JOIN stocktype st ON st.stocktypeid = l.stocktypeid
+  WHERE (l.in1 OR l.in2)
+    AND (p_accountmanageruid IS NULL OR c.accountmanageruid = p_accountmanageruid)
+    AND (p_clienttypeid IS NULL OR c.clienttypeid = p_clienttypeid)
+    AND (p_productcategoryid IS NULL OR p.productcategoryid = p_productcategoryid)
+    AND (p_productsubcategoryid IS NULL OR p.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR p.producttypeid = p_producttypeid) AND (p_producerid IS NULL OR p.producerid = p_producerid)
+    AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem t WHERE t.productid = p.productid AND t.producttagid = p_producttagid))
+    AND (NOT coalesce(p_isbiodynamic, false) OR p.isbiodynamic) AND (NOT coalesce(p_isfinewine, false) OR p.isfinewine)
+    AND (NOT coalesce(p_isorganic, false) OR p.isorganic) AND (NOT coalesce(p_issparkling, false) OR p.issparkling)
+    AND (NOT coalesce(p_isagency, false) OR p.isagency) AND (NOT coalesce(p_isvindies, false) OR p.isvindies)
+    AND (NOT coalesce(p_isvegan, false) OR p.isvegan) AND (NOT coalesce(p_isvegetarian, false) OR p.isvegetarian)
+    AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce(p.isagency, false) OR coalesce(p.isvindies, false))
+    AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR (NOT coalesce(p.isagency, false) AND NOT coalesce(p.isvindies, false)))
+  GROUP BY c.clientid, c.clientname, c.clienttypeid, ct.clienttypename, c.accountmanageruid, p.productid, pr.producername
+  ORDER BY c.clientname, 7
+$$;
