@@ -307,14 +307,14 @@ CREATE FUNCTION usp_getpicklistitem(p_dbsearchtext varchar DEFAULT NULL, p_hasst
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "AVAILABLEPICKINGQTY" numeric, "COMPOSITETOSTOCKLOCATIONNAME" varchar, "FROMSTOCKLOCATIONNAME" varchar, "FROMSTOCKQTY" numeric, "HASSTOCK" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTZERO" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "NOTES" varchar, "PICKLISTID" int, "PICKLISTITEMID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "SUGGESTEDQTY" numeric, "TOMINTARGETQTY" numeric, "TOSTOCKQTY" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::varchar,
-    NULL::numeric,
-    coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m_productid.productid AND cs.stockqty > 0)), false)::boolean,
+    (greatest(coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.fromlocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0), 0))::numeric,
+    ((SELECT concat_ws(' - ', l.locationname, sl.stocklocationname) FROM picklist pl JOIN location l ON l.locationid = pl.tolocationid LEFT JOIN stocklocation sl ON sl.stocklocationid = l.defaultstocklocationid WHERE pl.picklistid = m.picklistid))::varchar,
+    ((SELECT sl.stocklocationname FROM picklist pl JOIN location l ON l.locationid = pl.fromlocationid JOIN stocklocation sl ON sl.stocklocationid = l.defaultstocklocationid WHERE pl.picklistid = m.picklistid))::varchar,
+    (coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.fromlocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0))::numeric,
+    coalesce((coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.fromlocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0) > 0), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
@@ -328,17 +328,17 @@ LANGUAGE sql STABLE AS $$
     m.productsubcategoryid::int,
     m.producttypeid::int,
     m_producttypeid.producttypename::varchar,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric
+    (least(greatest(coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.fromlocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0), 0), greatest(coalesce((SELECT t.maxqty FROM picklist pl JOIN stocktarget t ON t.locationid = pl.tolocationid WHERE pl.picklistid = m.picklistid AND t.productid = m.productid LIMIT 1), 0) - coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.tolocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0), 0)))::numeric,
+    ((SELECT t.minqty FROM picklist pl JOIN stocktarget t ON t.locationid = pl.tolocationid WHERE pl.picklistid = m.picklistid AND t.productid = m.productid LIMIT 1))::numeric,
+    (coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.tolocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0))::numeric
   FROM picklistitem m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN producttype m_producttypeid ON m_producttypeid.producttypeid = m.producttypeid
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m_productid.productid AND cs.stockqty > 0)), false))
+    AND (NOT coalesce(p_hasstock, false) OR coalesce((coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.fromlocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0) > 0), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
-    AND (NOT coalesce(p_isnotzero, false) OR coalesce(m.actualitemqty, 0) <> 0)
+    AND (NOT coalesce(p_isnotzero, false) OR coalesce((coalesce(m.actualitemqty, 0) <> 0), false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
     AND (p_picklistid IS NULL OR m.picklistid = p_picklistid)
@@ -366,11 +366,11 @@ $$;
 CREATE FUNCTION usp_getproducer_list(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "ISACTIVE" boolean, "PRODUCERID" int, "PRODUCERNAME" varchar, "SHORTNOTES" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
+  SELECT ((SELECT count(*) FROM product p WHERE p.producerid = m.producerid AND p.isactive))::int,
     coalesce(m.isactive, false)::boolean,
     m.producerid::int,
     m.producername::varchar,
-    NULL::varchar
+    (left(m.notes, 50))::varchar
   FROM producer m
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.producername) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
@@ -404,13 +404,13 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isfinewine, false)::boolean,
     coalesce(m.isorganic, false)::boolean,
     coalesce(m.ispending, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.producttypeid, 1) NOT IN (3, 4)), false)::boolean,
     coalesce(m.issparkling, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.producttypeid, 1) NOT IN (3, 4)), false)::boolean,
     coalesce(m.isvegan, false)::boolean,
     coalesce(m.isvegetarian, false)::boolean,
     coalesce(m.isvindies, false)::boolean,
-    false::boolean,
+    coalesce((coalesce(m.producttypeid, 1) NOT IN (3, 4)), false)::boolean,
     coalesce(m.iswebalways, false)::boolean,
     coalesce(m.iswebbonded, false)::boolean,
     coalesce(m.iswebdutypaid, false)::boolean,
@@ -777,8 +777,8 @@ $$;
 CREATE FUNCTION usp_getproductcategory(p_productcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL)
 RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "INACTIVEPRODUCTCOUNT" int, "PRODUCTCATEGORYID" int, "PRODUCTCATEGORYNAME" varchar, "PRODUCTTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
-    NULL::int,
+  SELECT ((SELECT count(*) FROM product p WHERE p.productcategoryid = m.productcategoryid AND p.isactive))::int,
+    ((SELECT count(*) FROM product p WHERE p.productcategoryid = m.productcategoryid AND NOT coalesce(p.isactive, false)))::int,
     m.productcategoryid::int,
     m.productcategoryname::varchar,
     m.producttypeid::int
@@ -810,20 +810,21 @@ $$;
 CREATE FUNCTION usp_getproductprice_invalidimport()
 RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTPRICEID" int, "PRODUCTTYPENAME" varchar, "ROWNO" int, "RRP" varchar, "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT m_clienttypeid.clienttypename::varchar,
-    NULL::varchar,
-    m_productid.itemcostprice::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+  SELECT m_productpriceid_clienttypeid.clienttypename::varchar,
+    m.errormessage::varchar,
+    ((SELECT p.itemcostprice FROM productprice pp JOIN product p ON p.productid = pp.productid WHERE pp.productpriceid = m.productpriceid))::numeric,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productpriceid_productid.producerid), m_productpriceid_productid.productname, m_productpriceid_productid.vintage::varchar, CASE WHEN m_productpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_productpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productpriceid::int,
-    m_productid_producttypeid.producttypename::varchar,
-    NULL::int,
-    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
-    m_stocktypeid.stocktypename::varchar
-  FROM productprice m
-  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
-  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+    NULL::varchar,
+    m.rowno::int,
+    ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
+    m_productpriceid_stocktypeid.stocktypename::varchar
+  FROM productpriceimport m
+  LEFT JOIN productprice m_productpriceid ON m_productpriceid.productpriceid = m.productpriceid
+  LEFT JOIN clienttype m_productpriceid_clienttypeid ON m_productpriceid_clienttypeid.clienttypeid = m_productpriceid.clienttypeid
+  LEFT JOIN product m_productpriceid_productid ON m_productpriceid_productid.productid = m_productpriceid.productid
+  LEFT JOIN stocktype m_productpriceid_stocktypeid ON m_productpriceid_stocktypeid.stocktypeid = m_productpriceid.stocktypeid
+  WHERE NOT coalesce(m.isvalid, false)
   ORDER BY 1
 $$;
 
@@ -846,11 +847,11 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isvindies, false)::boolean,
     m_productid.itemcostprice::numeric,
     m.itemprice::numeric,
+    (m.itemprice - (SELECT p.itemcostprice FROM product p WHERE p.productid = m.productid))::numeric,
     NULL::numeric,
     NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    (m.itemprice)::numeric,
+    (m.itemprice + round(m.itemprice * fn_vatrate((SELECT p.vattypeid FROM product p WHERE p.productid = m.productid)) / 100, 2))::numeric,
     m_productid.producerid::int,
     m_productid.productcategoryid::int,
     (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
@@ -863,7 +864,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
-    NULL::numeric
+    (round(m.itemprice * fn_vatrate((SELECT p.vattypeid FROM product p WHERE p.productid = m.productid)) / 100, 2))::numeric
   FROM productprice m
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -897,22 +898,23 @@ $$;
 CREATE FUNCTION usp_getproductprice_validimport()
 RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ISVALID" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTPRICEID" int, "PRODUCTTYPENAME" varchar, "ROWNO" int, "RRP" varchar, "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT m_clienttypeid.clienttypename::varchar,
-    NULL::varchar,
-    false::boolean,
-    m_productid.itemcostprice::numeric,
+  SELECT m_productpriceid_clienttypeid.clienttypename::varchar,
+    m.errormessage::varchar,
+    coalesce(m.isvalid, false)::boolean,
+    ((SELECT p.itemcostprice FROM productprice pp JOIN product p ON p.productid = pp.productid WHERE pp.productpriceid = m.productpriceid))::numeric,
     m.itemprice::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productpriceid_productid.producerid), m_productpriceid_productid.productname, m_productpriceid_productid.vintage::varchar, CASE WHEN m_productpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_productpriceid_productid.productvolume) || 'cl' END))::varchar,
     m.productpriceid::int,
-    m_productid_producttypeid.producttypename::varchar,
-    NULL::int,
-    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
-    m_stocktypeid.stocktypename::varchar
-  FROM productprice m
-  LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
-  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
+    NULL::varchar,
+    m.rowno::int,
+    ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
+    m_productpriceid_stocktypeid.stocktypename::varchar
+  FROM productpriceimport m
+  LEFT JOIN productprice m_productpriceid ON m_productpriceid.productpriceid = m.productpriceid
+  LEFT JOIN clienttype m_productpriceid_clienttypeid ON m_productpriceid_clienttypeid.clienttypeid = m_productpriceid.clienttypeid
+  LEFT JOIN product m_productpriceid_productid ON m_productpriceid_productid.productid = m_productpriceid.productid
+  LEFT JOIN stocktype m_productpriceid_stocktypeid ON m_productpriceid_stocktypeid.stocktypeid = m_productpriceid.stocktypeid
+  WHERE m.isvalid
   ORDER BY 1
 $$;
 
@@ -930,12 +932,13 @@ $$;
 CREATE FUNCTION usp_getproductsubcategory(p_productcategoryid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL)
 RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "INACTIVEPRODUCTCOUNT" int, "PRODUCTCATEGORYID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTSUBCATEGORYNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
-    NULL::int,
+  SELECT ((SELECT count(*) FROM product p WHERE p.productcategoryid = m_productcategoryid.productcategoryid AND p.isactive))::int,
+    ((SELECT count(*) FROM product p WHERE p.productcategoryid = m_productcategoryid.productcategoryid AND NOT coalesce(p.isactive, false)))::int,
     m.productcategoryid::int,
     m.productsubcategoryid::int,
     m.productsubcategoryname::varchar
   FROM productsubcategory m
+  LEFT JOIN productcategory m_productcategoryid ON m_productcategoryid.productcategoryid = m.productcategoryid
   WHERE (p_productcategoryid IS NULL OR m.productcategoryid = p_productcategoryid)
     AND (p_productsubcategoryid IS NULL OR m.productsubcategoryid = p_productsubcategoryid)
   ORDER BY 1
@@ -964,15 +967,15 @@ $$;
 CREATE FUNCTION usp_getproducttype(p_producttypeid int DEFAULT NULL)
 RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "DEFAULTCLIENTBATCHSIZE" int, "DEFAULTDELIVERYLEADTIME" int, "DEFAULTSUPPLIERBATCHSIZE" int, "INACTIVEPRODUCTCOUNT" int, "ISPRODUCTCATEGORYREQ" boolean, "ISSTOCKITEM" boolean, "ISSTRENGTHREQ" boolean, "ISVOLUMEREQ" boolean, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "SORTORDER" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
+  SELECT ((SELECT count(*) FROM product p WHERE p.producttypeid = m.producttypeid AND p.isactive))::int,
     m.defaultclientbatchsize::int,
     m.defaultdeliveryleadtime::int,
     m.defaultsupplierbatchsize::int,
-    NULL::int,
-    false::boolean,
+    ((SELECT count(*) FROM product p WHERE p.producttypeid = m.producttypeid AND NOT coalesce(p.isactive, false)))::int,
+    coalesce((m.producttypeid NOT IN (3, 4)), false)::boolean,
     coalesce(m.isstockitem, false)::boolean,
-    false::boolean,
-    false::boolean,
+    coalesce((m.producttypeid NOT IN (3, 4)), false)::boolean,
+    coalesce((m.producttypeid NOT IN (3, 4)), false)::boolean,
     m.producttypeid::int,
     m.producttypename::varchar,
     m.sortorder::int
@@ -1173,18 +1176,6 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
-CREATE FUNCTION usp_getpurchaseorder_recipientlist(p_purchaseorderid int DEFAULT NULL)
-RETURNS TABLE ("DISPLAYNAME" varchar, "EMAILADDRESS" varchar, "ISCC" boolean, "PURCHASEORDERID" int)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
-    NULL::varchar,
-    false::boolean,
-    m.purchaseorderid::int
-  FROM purchaseorder m
-  WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
-  ORDER BY 1
-$$;
-
 CREATE FUNCTION usp_getpurchaseorder_search(p_dbsearchtext varchar DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("CURRENCYCODE" varchar, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric)
 LANGUAGE sql STABLE AS $$
@@ -1270,7 +1261,7 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m_purchaseorderlineid.purchaseorderid || '/' || m_purchaseorderlineid.purchaseorderlineid)::varchar,
-    NULL::varchar,
+    (left(m_productid_producerid.notes, 50))::varchar,
     m.stocktypeid::int,
     ('PO' || m_purchaseorderid.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m_purchaseorderid.supplierid), ''))::varchar,
     m.supplierid::int,
@@ -1278,6 +1269,7 @@ LANGUAGE sql STABLE AS $$
   FROM purchaseordercreditline m
   LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN purchaseorderline m_purchaseorderlineid ON m_purchaseorderlineid.purchaseorderlineid = m.purchaseorderlineid
@@ -1404,11 +1396,12 @@ LANGUAGE sql STABLE AS $$
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     (m_purchaseorderid.purchaseorderid)::int,
     NULL::numeric,
-    NULL::varchar,
+    (left(m_productid_producerid.notes, 50))::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
@@ -1459,13 +1452,14 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
-    NULL::varchar,
+    (left(m_productid_producerid.notes, 50))::varchar,
     m_stocktypeid.stocktypename::varchar,
     m_supplierquoteid.supplierquotename::varchar,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
@@ -1528,16 +1522,16 @@ $$;
 CREATE FUNCTION usp_getregion(p_dbsearchtext varchar DEFAULT NULL, p_parentregionid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_continentregionid int DEFAULT NULL, p_countryregionid int DEFAULT NULL, p_regionregionid int DEFAULT NULL, p_subregionregionid int DEFAULT NULL)
 RETURNS TABLE ("CANADDCHILDREGION" boolean, "CANNAVBACK" boolean, "CANNAVTOCHILDREGION" boolean, "CHILDREGIONTYPEID" int, "CHILDREGIONTYPENAME" varchar, "CONTINENTREGIONID" int, "COUNTCHILDREGION" varchar, "COUNTRYREGIONID" int, "PARENTREGIONID" int, "PARENTREGIONNAME" varchar, "REGIONCODE" varchar, "REGIONID" int, "REGIONNAME" varchar, "REGIONREGIONID" int, "REGIONTYPEID" int, "REGIONTYPENAME" varchar, "SUBREGIONREGIONID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT false::boolean,
-    false::boolean,
-    false::boolean,
+  SELECT coalesce((true), false)::boolean,
+    coalesce((m.parentregionid IS NOT NULL), false)::boolean,
+    coalesce((EXISTS (SELECT 1 FROM region r WHERE r.parentregionid = m.regionid)), false)::boolean,
     m.childregiontypeid::int,
     m_childregiontypeid.regiontypename::varchar,
     m.continentregionid::int,
-    NULL::varchar,
+    ((SELECT count(*) FROM region r WHERE r.parentregionid = m.regionid))::varchar,
     m.countryregionid::int,
     m.parentregionid::int,
-    NULL::varchar,
+    ((SELECT r.regionname FROM region r WHERE r.regionid = m.parentregionid))::varchar,
     m.regioncode::varchar,
     m.regionid::int,
     m.regionname::varchar,

@@ -337,19 +337,6 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
-CREATE FUNCTION usp_getsalesorder_clientinvoicesummaryreport(p_clientinvoicesummaryid int DEFAULT NULL)
-RETURNS TABLE ("CLIENTINVOICESUMMARYID" int, "EXCVAT" numeric, "INCVAT" numeric, "TOTALTYPE" varchar, "VAT" numeric)
-LANGUAGE sql STABLE AS $$
-  SELECT m.clientinvoicesummaryid::int,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::varchar,
-    NULL::numeric
-  FROM salesorder m
-  WHERE (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
-  ORDER BY 1
-$$;
-
 CREATE FUNCTION usp_getsalesorder_dispatchlist(p_scheduledfromdate timestamp DEFAULT NULL, p_scheduledtodate timestamp DEFAULT NULL, p_clientid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_isdispatchcheckout boolean DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_deliverymethodid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "DISPATCHLOCATIONID" int, "FILTERSALELOCATIONID" int, "ISDISPATCHCHECKOUT" boolean, "ORDERSTATUSNAME" varchar, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "STOCKTYPENAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
@@ -430,19 +417,6 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
   LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
-  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getsalesorder_invoicereport(p_salesorderid int DEFAULT NULL)
-RETURNS TABLE ("EXCVAT" numeric, "INCVAT" numeric, "SALESORDERID" int, "TOTALTYPE" varchar, "VAT" numeric)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
-    NULL::numeric,
-    m.salesorderid::int,
-    NULL::varchar,
-    NULL::numeric
-  FROM salesorder m
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -558,19 +532,6 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
-  WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
-$$;
-
-CREATE FUNCTION usp_getsalesorder_tastingnotes(p_salesorderid int DEFAULT NULL)
-RETURNS TABLE ("ITEMQTY" numeric, "SALESORDERID" int, "TASTINGNOTE" varchar, "TASTINGNOTESGIFTFORMAT" varchar, "TASTINGNOTETEXT" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
-    m.salesorderid::int,
-    NULL::varchar,
-    NULL::varchar,
-    NULL::varchar
-  FROM salesorder m
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY 1
 $$;
@@ -1254,23 +1215,21 @@ $$;
 CREATE FUNCTION usp_getstocktake_list()
 RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "CONFIRMEDBYUSERDISPLAYNAME" varchar, "CONFIRMEDDATETIME" timestamp, "COSTPRICEDIFFERENCE" varchar, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKETYPENAME" varchar, "TOTALCOSTPRICE" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m_addedbyuid.displayname::varchar,
+  SELECT ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.addedbyuid))::varchar,
     m.addeddatetime::timestamp,
-    m_confirmedbyuid.displayname::varchar,
+    ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
     m.confirmeddatetime::timestamp,
-    NULL::varchar,
+    ((SELECT sum((coalesce(i.actualitemqty, 0) - coalesce(i.expecteditemqty, 0)) * i.itemcostprice) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::varchar,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m_locationid.locationname::varchar,
     m.stocktakeid::int,
     m_stocktaketypeid.stocktaketypename::varchar,
-    NULL::numeric,
-    NULL::int
+    ((SELECT sum(coalesce(i.actualitemqty, 0) * i.itemcostprice) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::numeric,
+    (CASE WHEN m.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
   FROM stocktake m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   LEFT JOIN stocktaketype m_stocktaketypeid ON m_stocktaketypeid.stocktaketypeid = m.stocktaketypeid
-  LEFT JOIN dbuser m_addedbyuid ON m_addedbyuid.dbuserid = m.addedbyuid
-  LEFT JOIN dbuser m_confirmedbyuid ON m_confirmedbyuid.dbuserid = m.confirmedbyuid
   ORDER BY 1
 $$;
 
@@ -1375,19 +1334,18 @@ $$;
 CREATE FUNCTION usp_getstocktarget(p_stocktargetid int DEFAULT NULL)
 RETURNS TABLE ("DAYSSINCELASTSALE" int, "DEFAULTSTOCKLOCATIONID" int, "LAST90DAYSALESQTY" numeric, "LOCATIONID" int, "MAXQTY" numeric, "MINQTY" numeric, "PRODUCTID" int, "ROWVERSIONID" bigint, "SALESDAYS" int, "STOCKQTY" numeric, "STOCKTARGETID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
+  SELECT ((SELECT current_date - max(s.invoicedate) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.productid = m.productid AND s.dispatchlocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7)))::int,
     m.defaultstocklocationid::int,
-    NULL::numeric,
+    ((SELECT sum(l.itemqty) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.productid = m.productid AND s.dispatchlocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.invoicedate >= current_date - 90))::numeric,
     m.locationid::int,
     m.maxqty::numeric,
     m.minqty::numeric,
     m.productid::int,
     m.rowversionid::bigint,
-    NULL::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::numeric,
+    (90)::int,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid))::numeric,
     m.stocktargetid::int
   FROM stocktarget m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_stocktargetid IS NULL OR m.stocktargetid = p_stocktargetid)
   ORDER BY 1
 $$;
@@ -1395,10 +1353,10 @@ $$;
 CREATE FUNCTION usp_getstocktarget_list(p_dbsearchtext varchar DEFAULT NULL, p_defaultstocklocationid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("DAYSSINCELASTSALE" varchar, "DEFAULTSTOCKLOCATIONID" int, "DEFAULTSTOCKLOCATIONNAME" varchar, "LAST90DAYSALESQTY" numeric, "LOCATIONID" int, "LOCATIONNAME" varchar, "MAXQTY" numeric, "MINQTY" numeric, "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESDAYS" int, "STOCKQTY" numeric, "STOCKTARGETID" int, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
+  SELECT ((SELECT current_date - max(s.invoicedate) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.productid = m.productid AND s.dispatchlocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7)))::varchar,
     m.defaultstocklocationid::int,
     m_defaultstocklocationid.stocklocationname::varchar,
-    NULL::numeric,
+    ((SELECT sum(l.itemqty) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.productid = m.productid AND s.dispatchlocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.invoicedate >= current_date - 90))::numeric,
     m.locationid::int,
     m_locationid.locationname::varchar,
     m.maxqty::numeric,
@@ -1406,11 +1364,11 @@ LANGUAGE sql STABLE AS $$
     m_productid.producerid::int,
     (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
     m.productid::int,
-    NULL::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::numeric,
+    (90)::int,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid))::numeric,
     m.stocktargetid::int,
     m_locationid.supplierid::int,
-    NULL::int
+    (CASE WHEN coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid), 0) < coalesce(m.minqty, 0) THEN 3 ELSE 1 END)::int
   FROM stocktarget m
   LEFT JOIN stocklocation m_defaultstocklocationid ON m_defaultstocklocationid.stocklocationid = m.defaultstocklocationid
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
@@ -1637,22 +1595,23 @@ $$;
 CREATE FUNCTION usp_getsupplierprice_invalidimport()
 RETURNS TABLE ("BATCHSIZE" int, "CURRENCYCODE" varchar, "ERRORMESSAGE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTVOLUME" numeric, "ROWNO" int, "STOCKTYPENAME" varchar, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT m.batchsize::int,
-    m_supplierid_currencyid.currencycode::varchar,
+  SELECT m_supplierpriceid.batchsize::int,
     NULL::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
-    m_productid.productvolume::numeric,
-    NULL::int,
-    m_stocktypeid.stocktypename::varchar,
-    m_supplierid.suppliername::varchar,
+    m.errormessage::varchar,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_supplierpriceid_productid.producerid), m_supplierpriceid_productid.productname, m_supplierpriceid_productid.vintage::varchar, CASE WHEN m_supplierpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_supplierpriceid_productid.productvolume) || 'cl' END))::varchar,
+    m_supplierpriceid_productid.productvolume::numeric,
+    m.rowno::int,
+    m_supplierpriceid_stocktypeid.stocktypename::varchar,
+    m_supplierpriceid_supplierid.suppliername::varchar,
     m.supplierpriceid::int,
-    m_supplierquoteid.supplierquotename::varchar
-  FROM supplierprice m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
-  LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
+    m_supplierpriceid_supplierquoteid.supplierquotename::varchar
+  FROM supplierpriceimport m
+  LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
+  LEFT JOIN product m_supplierpriceid_productid ON m_supplierpriceid_productid.productid = m_supplierpriceid.productid
+  LEFT JOIN stocktype m_supplierpriceid_stocktypeid ON m_supplierpriceid_stocktypeid.stocktypeid = m_supplierpriceid.stocktypeid
+  LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  LEFT JOIN supplierquote m_supplierpriceid_supplierquoteid ON m_supplierpriceid_supplierquoteid.supplierquoteid = m_supplierpriceid.supplierquoteid
+  WHERE NOT coalesce(m.isvalid, false)
   ORDER BY 1
 $$;
 
@@ -1718,23 +1677,24 @@ CREATE FUNCTION usp_getsupplierprice_validimport()
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "ERRORMESSAGE" varchar, "ISVALID" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTVOLUME" numeric, "ROWNO" int, "STOCKTYPENAME" varchar, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    m.batchsize::int,
-    m_supplierid_currencyid.currencycode::varchar,
+    m_supplierpriceid.batchsize::int,
     NULL::varchar,
-    false::boolean,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
-    m_productid.productvolume::numeric,
-    NULL::int,
-    m_stocktypeid.stocktypename::varchar,
-    m_supplierid.suppliername::varchar,
+    m.errormessage::varchar,
+    coalesce(m.isvalid, false)::boolean,
+    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_supplierpriceid_productid.producerid), m_supplierpriceid_productid.productname, m_supplierpriceid_productid.vintage::varchar, CASE WHEN m_supplierpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_supplierpriceid_productid.productvolume) || 'cl' END))::varchar,
+    m_supplierpriceid_productid.productvolume::numeric,
+    m.rowno::int,
+    m_supplierpriceid_stocktypeid.stocktypename::varchar,
+    m_supplierpriceid_supplierid.suppliername::varchar,
     m.supplierpriceid::int,
-    m_supplierquoteid.supplierquotename::varchar
-  FROM supplierprice m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
-  LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
+    m_supplierpriceid_supplierquoteid.supplierquotename::varchar
+  FROM supplierpriceimport m
+  LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
+  LEFT JOIN product m_supplierpriceid_productid ON m_supplierpriceid_productid.productid = m_supplierpriceid.productid
+  LEFT JOIN stocktype m_supplierpriceid_stocktypeid ON m_supplierpriceid_stocktypeid.stocktypeid = m_supplierpriceid.stocktypeid
+  LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  LEFT JOIN supplierquote m_supplierpriceid_supplierquoteid ON m_supplierpriceid_supplierquoteid.supplierquoteid = m_supplierpriceid.supplierquoteid
+  WHERE m.isvalid
   ORDER BY 1
 $$;
 

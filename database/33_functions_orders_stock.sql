@@ -1080,3 +1080,64 @@ LANGUAGE sql STABLE AS $$
   GROUP BY c.clientid, c.clientname, c.clienttypeid, ct.clienttypename, c.accountmanageruid, p.productid, pr.producername
   ORDER BY c.clientname, 7
 $$;
+
+-- Invoice reports ---------------------------------------------------------------------------
+
+-- The invoice's totals block: goods, delivery, credit and net total, each excluding VAT, VAT and including VAT.
+CREATE FUNCTION usp_getsalesorder_invoicereport(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("SALESORDERID" int, "TOTALTYPE" varchar, "EXCVAT" numeric, "VAT" numeric, "INCVAT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT s.salesorderid, t.totaltype, t.excvat, t.vat, t.incvat
+  FROM salesorder s CROSS JOIN LATERAL (VALUES
+    (1, 'Goods'::varchar, coalesce(s.goodsexcvat, 0), coalesce(s.goodsvat, 0), coalesce(s.goodsincvat, 0)),
+    (2, 'Delivery', coalesce(s.deliveryexcvat, 0), coalesce(s.deliveryvat, 0), coalesce(s.deliveryincvat, 0)),
+    (3, 'Credit', -coalesce(s.creditexcvat, 0), -coalesce(s.creditvat, 0), -coalesce(s.creditincvat, 0)),
+    (4, 'Total', coalesce(s.nettotalexcvat, 0), coalesce(s.nettotalvat, 0), coalesce(s.nettotalincvat, 0))) t (sortorder, totaltype, excvat, vat, incvat)
+  WHERE s.salesorderid = p_salesorderid AND (t.sortorder IN (1, 4) OR t.excvat <> 0 OR t.incvat <> 0)
+  ORDER BY t.sortorder
+$$;
+
+-- The same totals summed over the orders and credit lines of a client invoice summary.
+CREATE FUNCTION usp_getsalesorder_clientinvoicesummaryreport(p_clientinvoicesummaryid int DEFAULT NULL)
+RETURNS TABLE ("CLIENTINVOICESUMMARYID" int, "TOTALTYPE" varchar, "EXCVAT" numeric, "VAT" numeric, "INCVAT" numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT p_clientinvoicesummaryid, t.totaltype, t.excvat, t.vat, t.incvat
+  FROM (SELECT coalesce(sum(goodsexcvat), 0) AS gx, coalesce(sum(goodsvat), 0) AS gv, coalesce(sum(goodsincvat), 0) AS gi,
+          coalesce(sum(deliveryexcvat), 0) AS dx, coalesce(sum(deliveryvat), 0) AS dv, coalesce(sum(deliveryincvat), 0) AS di,
+          coalesce(sum(creditexcvat), 0) AS cx, coalesce(sum(creditvat), 0) AS cv, coalesce(sum(creditincvat), 0) AS ci,
+          coalesce(sum(nettotalexcvat), 0) AS nx, coalesce(sum(nettotalvat), 0) AS nv, coalesce(sum(nettotalincvat), 0) AS ni
+        FROM salesorder WHERE clientinvoicesummaryid = p_clientinvoicesummaryid AND coalesce(orderstatusid, 1) <> 8) s
+  CROSS JOIN LATERAL (VALUES (1, 'Goods'::varchar, s.gx, s.gv, s.gi), (2, 'Delivery', s.dx, s.dv, s.di),
+    (3, 'Credit', -s.cx, -s.cv, -s.ci), (4, 'Total', s.nx, s.nv, s.ni)) t (sortorder, totaltype, excvat, vat, incvat)
+  WHERE p_clientinvoicesummaryid IS NOT NULL AND (t.sortorder IN (1, 4) OR t.excvat <> 0 OR t.incvat <> 0)
+  ORDER BY t.sortorder
+$$;
+
+-- The tasting notes of the wines on an order, for the notes sheet sent with it.
+CREATE FUNCTION usp_getsalesorder_tastingnotes(p_salesorderid int DEFAULT NULL)
+RETURNS TABLE ("SALESORDERID" int, "ITEMQTY" numeric, "TASTINGNOTE" varchar, "TASTINGNOTETEXT" varchar, "TASTINGNOTESGIFTFORMAT" varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT l.salesorderid, sum(l.itemqty),
+    concat_ws(' ', pr.producername, p.productname, p.vintage::varchar)::varchar,
+    coalesce(nullif(p.longtastingnote, ''), p.shorttastingnote),
+    (concat_ws(' ', pr.producername, p.productname, p.vintage::varchar) || chr(10) || coalesce(nullif(p.longtastingnote, ''), p.shorttastingnote, ''))::varchar
+  FROM salesorderline l JOIN product p ON p.productid = l.productid LEFT JOIN producer pr ON pr.producerid = p.producerid
+  WHERE l.salesorderid = p_salesorderid AND coalesce(l.itemqty, 0) <> 0
+    AND coalesce(nullif(p.longtastingnote, ''), p.shorttastingnote) IS NOT NULL
+  GROUP BY l.salesorderid, p.productid, pr.producername
+  ORDER BY 3
+$$;
+
+-- Who a purchase order is e-mailed to: the supplier's order contacts (or any contact with an address), with
+-- the configured copy address.
+CREATE FUNCTION usp_getpurchaseorder_recipientlist(p_purchaseorderid int DEFAULT NULL)
+RETURNS TABLE ("PURCHASEORDERID" int, "DISPLAYNAME" varchar, "EMAILADDRESS" varchar, "ISCC" boolean)
+LANGUAGE sql STABLE AS $$
+  SELECT o.purchaseorderid, concat_ws(' ', k.firstname, k.lastname)::varchar, k.emailaddress, false
+  FROM purchaseorder o JOIN contact k ON k.supplierid = o.supplierid
+  WHERE o.purchaseorderid = p_purchaseorderid AND coalesce(k.emailaddress, '') <> '' AND coalesce(k.isactive, true)
+    AND (coalesce(k.ispocontact, false) OR NOT EXISTS (SELECT 1 FROM contact c2 WHERE c2.supplierid = o.supplierid AND c2.ispocontact))
+  UNION ALL
+  SELECT p_purchaseorderid, c.purchaseorderemailcc, c.purchaseorderemailcc, true
+  FROM config c WHERE coalesce(c.purchaseorderemailcc, '') <> '' AND p_purchaseorderid IS NOT NULL
+$$;
