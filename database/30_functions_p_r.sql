@@ -272,7 +272,7 @@ LANGUAGE sql STABLE AS $$
     m.tolocationid::int
   FROM picklist m
   WHERE (p_picklistid IS NULL OR m.picklistid = p_picklistid)
-  ORDER BY 1
+  ORDER BY m.picklistid DESC
 $$;
 
 CREATE FUNCTION usp_getpicklist_list(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_fromlocationid int DEFAULT NULL, p_isunconfirmed boolean DEFAULT NULL, p_picklistref varchar DEFAULT NULL, p_tolocationid int DEFAULT NULL)
@@ -300,7 +300,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isunconfirmed, false) OR coalesce((m.confirmeddatetime IS NULL), false))
     AND (p_picklistref IS NULL OR ('PL' || m.picklistid) = p_picklistref)
     AND (p_tolocationid IS NULL OR m.tolocationid = p_tolocationid)
-  ORDER BY 1
+  ORDER BY m.picklistid DESC
 $$;
 
 CREATE FUNCTION usp_getpicklistitem(p_dbsearchtext varchar DEFAULT NULL, p_hasstock boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isnotzero boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_picklistid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
@@ -348,7 +348,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m_productid.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m_productid.isvegetarian, false))
-  ORDER BY 1
+  ORDER BY m.picklistitemid DESC
 $$;
 
 CREATE FUNCTION usp_getproducer(p_producerid int DEFAULT NULL)
@@ -360,7 +360,7 @@ LANGUAGE sql STABLE AS $$
     m.producername::varchar
   FROM producer m
   WHERE (p_producerid IS NULL OR m.producerid = p_producerid)
-  ORDER BY 1
+  ORDER BY m.producername
 $$;
 
 CREATE FUNCTION usp_getproducer_list(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL)
@@ -374,7 +374,7 @@ LANGUAGE sql STABLE AS $$
   FROM producer m
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.producername) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
-  ORDER BY 1
+  ORDER BY m.producername
 $$;
 
 CREATE FUNCTION usp_getproduct(p_productid int DEFAULT NULL)
@@ -448,7 +448,7 @@ LANGUAGE sql STABLE AS $$
     m.vintage::int
   FROM product m
   WHERE (p_productid IS NULL OR m.productid = p_productid)
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_agedstockreport(p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
@@ -488,7 +488,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (NOT coalesce(p_isvegan, false) OR coalesce(m.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m.isvegetarian, false))
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_byclientid(p_isactive boolean DEFAULT NULL, p_clientid int DEFAULT NULL)
@@ -503,7 +503,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (p_clientid IS NULL OR m_supplierpriceid_supplierid.clientid = p_clientid)
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_bysalesorder(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
@@ -516,7 +516,7 @@ LANGUAGE sql STABLE AS $$
   FROM product m
   WHERE (p_salesorderid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderid = p_salesorderid))
     AND (p_salesorderlineid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderlineid = p_salesorderlineid))
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_flaglist(p_addeddatefrom timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_excisecodeid int DEFAULT NULL, p_hasstock boolean DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isnotselection boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_ispending boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_iswebalways boolean DEFAULT NULL, p_iswebbonded boolean DEFAULT NULL, p_iswebdutypaid boolean DEFAULT NULL, p_iswebifstock boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_productvarietyid int DEFAULT NULL, p_searchregionid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_vintage int DEFAULT NULL)
@@ -587,7 +587,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_searchregionid IS NULL OR EXISTS (SELECT 1 FROM product x JOIN region r ON r.regionid = x.regionid WHERE x.productid = m.productid AND p_searchregionid IN (r.regionid, r.parentregionid, r.countryregionid, r.continentregionid, r.regionregionid, r.subregionregionid)))
     AND (p_supplierid IS NULL OR m_supplierpriceid.supplierid = p_supplierid)
     AND (p_vintage IS NULL OR m.vintage = p_vintage)
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_labellist()
@@ -604,7 +604,7 @@ LANGUAGE sql STABLE AS $$
   FROM product m
   LEFT JOIN producer m_producerid ON m_producerid.producerid = m.producerid
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_list(p_addeddatefrom timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_colourid int DEFAULT NULL, p_excisecodeid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_productvarietyid int DEFAULT NULL, p_searchregionid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_vintage int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_ispending boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_iswebalways boolean DEFAULT NULL, p_iswebifstock boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_iswebbonded boolean DEFAULT NULL, p_iswebdutypaid boolean DEFAULT NULL, p_isuserproduct boolean DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL)
@@ -695,7 +695,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isuserproduct, false) OR EXISTS (SELECT 1 FROM dbuserproduct x WHERE x.productid = m.productid AND x.dbuserid = fn_currentdbuserid()))
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_search(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_vintage int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_productvarietyid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL)
@@ -752,7 +752,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(m.isvegetarian, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m.isvindies, false))
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproduct_simplelist(p_isactive boolean DEFAULT NULL, p_isnotselection boolean DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -771,7 +771,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotselection, false) OR coalesce((m.producttypeid IS DISTINCT FROM 3), false))
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_supplierpriceid.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.productname
 $$;
 
 CREATE FUNCTION usp_getproductcategory(p_productcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL)
@@ -785,7 +785,7 @@ LANGUAGE sql STABLE AS $$
   FROM productcategory m
   WHERE (p_productcategoryid IS NULL OR m.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
-  ORDER BY 1
+  ORDER BY m.productcategoryname
 $$;
 
 CREATE FUNCTION usp_getproductprice(p_productpriceid int DEFAULT NULL)
@@ -804,7 +804,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_productpriceid IS NULL OR m.productpriceid = p_productpriceid)
-  ORDER BY 1
+  ORDER BY m.productpriceid DESC
 $$;
 
 CREATE FUNCTION usp_getproductprice_invalidimport()
@@ -825,7 +825,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productpriceid_productid ON m_productpriceid_productid.productid = m_productpriceid.productid
   LEFT JOIN stocktype m_productpriceid_stocktypeid ON m_productpriceid_stocktypeid.stocktypeid = m_productpriceid.stocktypeid
   WHERE NOT coalesce(m.isvalid, false)
-  ORDER BY 1
+  ORDER BY m.productpriceimportid DESC
 $$;
 
 CREATE FUNCTION usp_getproductprice_list(p_dbsearchtext varchar DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filtersupplierid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL)
@@ -892,7 +892,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_filtersupplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_filtersupplierid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
-  ORDER BY 1
+  ORDER BY m.productpriceid DESC
 $$;
 
 CREATE FUNCTION usp_getproductprice_validimport()
@@ -915,7 +915,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productpriceid_productid ON m_productpriceid_productid.productid = m_productpriceid.productid
   LEFT JOIN stocktype m_productpriceid_stocktypeid ON m_productpriceid_stocktypeid.stocktypeid = m_productpriceid.stocktypeid
   WHERE m.isvalid
-  ORDER BY 1
+  ORDER BY m.productpriceimportid DESC
 $$;
 
 CREATE FUNCTION usp_getproductselectionitem(p_parentproductid int DEFAULT NULL)
@@ -926,7 +926,7 @@ LANGUAGE sql STABLE AS $$
     m.quantity::int
   FROM productselectionitem m
   WHERE (p_parentproductid IS NULL OR m.parentproductid = p_parentproductid)
-  ORDER BY 1
+  ORDER BY m.productselectionitemid DESC
 $$;
 
 CREATE FUNCTION usp_getproductsubcategory(p_productcategoryid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL)
@@ -941,7 +941,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN productcategory m_productcategoryid ON m_productcategoryid.productcategoryid = m.productcategoryid
   WHERE (p_productcategoryid IS NULL OR m.productcategoryid = p_productcategoryid)
     AND (p_productsubcategoryid IS NULL OR m.productsubcategoryid = p_productsubcategoryid)
-  ORDER BY 1
+  ORDER BY m.productsubcategoryname
 $$;
 
 CREATE FUNCTION usp_getproducttag()
@@ -950,7 +950,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.producttagid::int,
     m.producttagname::varchar
   FROM producttag m
-  ORDER BY 1
+  ORDER BY m.producttagname
 $$;
 
 CREATE FUNCTION usp_getproducttagitem(p_productid int DEFAULT NULL)
@@ -961,7 +961,7 @@ LANGUAGE sql STABLE AS $$
     m.sortorder::int
   FROM producttagitem m
   WHERE (p_productid IS NULL OR m.productid = p_productid)
-  ORDER BY 1
+  ORDER BY m.producttagitemid DESC
 $$;
 
 CREATE FUNCTION usp_getproducttype(p_producttypeid int DEFAULT NULL)
@@ -981,7 +981,7 @@ LANGUAGE sql STABLE AS $$
     m.sortorder::int
   FROM producttype m
   WHERE (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
-  ORDER BY 1
+  ORDER BY m.producttypename
 $$;
 
 CREATE FUNCTION usp_getproducttype_simplelist(p_isnotselection boolean DEFAULT NULL)
@@ -992,7 +992,7 @@ LANGUAGE sql STABLE AS $$
     m.producttypename::varchar
   FROM producttype m
   WHERE (NOT coalesce(p_isnotselection, false) OR m.producttypeid <> 3)
-  ORDER BY 1
+  ORDER BY m.producttypename
 $$;
 
 CREATE FUNCTION usp_getproductvariety(p_productid int DEFAULT NULL)
@@ -1003,7 +1003,7 @@ LANGUAGE sql STABLE AS $$
     m.varietyid::int
   FROM productvariety m
   WHERE (p_productid IS NULL OR m.productid = p_productid)
-  ORDER BY 1
+  ORDER BY m.productvarietyid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder(p_purchaseorderid int DEFAULT NULL)
@@ -1076,7 +1076,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_deliverycheckinlist(p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1093,12 +1093,12 @@ LANGUAGE sql STABLE AS $$
     (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_deliveryfromdate IS NULL OR m.orderdatetime >= p_deliveryfromdate::date)
-    AND (p_deliverytodate IS NULL OR m.orderdatetime < p_deliverytodate::date + 1)
+  WHERE (p_deliveryfromdate IS NULL OR m.scheduleddeliverydate >= p_deliveryfromdate::date)
+    AND (p_deliverytodate IS NULL OR m.scheduleddeliverydate < p_deliverytodate::date + 1)
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchaseorderno IS NULL OR (m.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_grnianalysislist(p_currencyid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL)
@@ -1121,7 +1121,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_currencyid IS NULL OR m.currencyid = p_currencyid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_list(p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_currencyid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_purchasebyuid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_relatedsalesorderno int DEFAULT NULL, p_relatedpurchaseorderno int DEFAULT NULL, p_relatedpurchaseorderlineid int DEFAULT NULL, p_filterstocktypeid int DEFAULT NULL, p_isdeliverycheckin boolean DEFAULT NULL)
@@ -1159,8 +1159,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN dbuser m_purchasebyuid ON m_purchasebyuid.dbuserid = m.purchasebyuid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  WHERE (p_deliveryfromdate IS NULL OR m.orderdatetime >= p_deliveryfromdate::date)
-    AND (p_deliverytodate IS NULL OR m.orderdatetime < p_deliverytodate::date + 1)
+  WHERE (p_deliveryfromdate IS NULL OR m.scheduleddeliverydate >= p_deliveryfromdate::date)
+    AND (p_deliverytodate IS NULL OR m.scheduleddeliverydate < p_deliverytodate::date + 1)
     AND (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
     AND (p_ordertodate IS NULL OR m.orderdatetime < p_ordertodate::date + 1)
     AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
@@ -1173,7 +1173,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_relatedpurchaseorderlineid IS NULL OR EXISTS (SELECT 1 FROM purchaseorderline x WHERE x.purchaseorderid = m.purchaseorderid AND x.purchaseorderlineid = p_relatedpurchaseorderlineid))
     AND (p_filterstocktypeid IS NULL OR m.stocktypeid = p_filterstocktypeid)
     AND (NOT coalesce(p_isdeliverycheckin, false) OR m.orderstatusid IN (4, 5))
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_search(p_dbsearchtext varchar DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1195,7 +1195,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_stockreturnlist(p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1219,7 +1219,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchaseorderno IS NULL OR (m.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder_unallocated(p_supplierid int DEFAULT NULL)
@@ -1238,7 +1238,7 @@ LANGUAGE sql STABLE AS $$
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseordercreditline(p_purchaseordercreditlineid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL)
@@ -1276,7 +1276,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseordercreditlineid IS NULL OR m.purchaseordercreditlineid = p_purchaseordercreditlineid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
-  ORDER BY 1
+  ORDER BY m.purchaseordercreditlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline(p_purchaseorderlineid int DEFAULT NULL)
@@ -1332,7 +1332,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseorderlineid IS NULL OR m.purchaseorderlineid = p_purchaseorderlineid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_analysislist(p_purchaseorderno int DEFAULT NULL, p_productid int DEFAULT NULL, p_orderstatusid int DEFAULT NULL, p_producerid int DEFAULT NULL)
@@ -1372,7 +1372,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_orderstatusid IS NULL OR m_purchaseorderid.orderstatusid = p_orderstatusid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_deliverycheckinlist(p_deliverylocationid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL)
@@ -1409,7 +1409,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_deliveryfromdate IS NULL OR m_purchaseorderid.orderdatetime >= p_deliveryfromdate::date)
     AND (p_deliverytodate IS NULL OR m_purchaseorderid.orderdatetime < p_deliverytodate::date + 1)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_deliverylist(p_deliverystatusid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL)
@@ -1434,7 +1434,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_list(p_purchaseorderid int DEFAULT NULL)
@@ -1465,7 +1465,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_search(p_dbsearchtext varchar DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1491,7 +1491,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_purchaseorderlineid IS NULL OR m.purchaseorderlineid = p_purchaseorderlineid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getpurchaseorderline_stockreturnlist(p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1516,7 +1516,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_ordertodate IS NULL OR m_purchaseorderid.orderdatetime < p_ordertodate::date + 1)
     AND (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.purchaseorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getregion(p_dbsearchtext varchar DEFAULT NULL, p_parentregionid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_continentregionid int DEFAULT NULL, p_countryregionid int DEFAULT NULL, p_regionregionid int DEFAULT NULL, p_subregionregionid int DEFAULT NULL)
@@ -1549,7 +1549,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_countryregionid IS NULL OR m.countryregionid = p_countryregionid)
     AND (p_regionregionid IS NULL OR m.regionregionid = p_regionregionid)
     AND (p_subregionregionid IS NULL OR m.subregionregionid = p_subregionregionid)
-  ORDER BY 1
+  ORDER BY m.regionname
 $$;
 
 CREATE FUNCTION usp_getregion_simplelist(p_parentregionid int DEFAULT NULL, p_regiontypeid int DEFAULT NULL)
@@ -1562,7 +1562,7 @@ LANGUAGE sql STABLE AS $$
   FROM region m
   WHERE (p_parentregionid IS NULL OR m.parentregionid = p_parentregionid)
     AND (p_regiontypeid IS NULL OR m.regiontypeid = p_regiontypeid)
-  ORDER BY 1
+  ORDER BY m.regionname
 $$;
 
 CREATE FUNCTION usp_savepicklistitem(p_actualitemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_picklistitemid int DEFAULT NULL)

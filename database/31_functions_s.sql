@@ -304,7 +304,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorder_clientinvoicesummarylist(p_clientid int DEFAULT NULL, p_clientinvoicesummaryid int DEFAULT NULL, p_hasinvoicesummary boolean DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salesorderno int DEFAULT NULL)
@@ -334,7 +334,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_hasinvoicesummary, false) OR EXISTS (SELECT 1 FROM salesorder x WHERE x.salesorderid = m.salesorderid AND x.clientinvoicesummaryid IS NOT NULL))
     AND (p_salebyuid IS NULL OR m.salebyuid = p_salebyuid)
     AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorder_dispatchlist(p_scheduledfromdate timestamp DEFAULT NULL, p_scheduledtodate timestamp DEFAULT NULL, p_clientid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_isdispatchcheckout boolean DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_deliverymethodid int DEFAULT NULL)
@@ -359,8 +359,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  WHERE (p_scheduledfromdate IS NULL OR m.orderdatetime >= p_scheduledfromdate::date)
-    AND (p_scheduledtodate IS NULL OR m.orderdatetime < p_scheduledtodate::date + 1)
+  WHERE (p_scheduledfromdate IS NULL OR m.scheduleddispatchdate >= p_scheduledfromdate::date)
+    AND (p_scheduledtodate IS NULL OR m.scheduleddispatchdate < p_scheduledtodate::date + 1)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
@@ -368,7 +368,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_salesorderno IS NULL OR (m.salesorderid) = p_salesorderno)
     AND (p_filtersalelocationid IS NULL OR m.salelocationid = p_filtersalelocationid)
     AND (p_deliverymethodid IS NULL OR m.deliverymethodid = p_deliverymethodid)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorder_editor(p_salesorderid int DEFAULT NULL)
@@ -418,7 +418,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN deliverymethod m_deliverymethodid ON m_deliverymethodid.deliverymethodid = m.deliverymethodid
   LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorder_list(p_dispatchfromdate timestamp DEFAULT NULL, p_dispatchtodate timestamp DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isnotfullydispatched boolean DEFAULT NULL, p_isunpaid boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL, p_woocommerceno int DEFAULT NULL, p_clientporef varchar DEFAULT NULL)
@@ -469,8 +469,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN location m_salelocationid ON m_salelocationid.locationid = m.salelocationid
   LEFT JOIN client m_sellingclientid ON m_sellingclientid.clientid = m.sellingclientid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  WHERE (p_dispatchfromdate IS NULL OR m.orderdatetime >= p_dispatchfromdate::date)
-    AND (p_dispatchtodate IS NULL OR m.orderdatetime < p_dispatchtodate::date + 1)
+  WHERE (p_dispatchfromdate IS NULL OR m.scheduleddispatchdate >= p_dispatchfromdate::date)
+    AND (p_dispatchtodate IS NULL OR m.scheduleddispatchdate < p_dispatchtodate::date + 1)
     AND (p_orderfromdate IS NULL OR m.orderdatetime >= p_orderfromdate::date)
     AND (p_ordertodate IS NULL OR m.orderdatetime < p_ordertodate::date + 1)
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
@@ -487,7 +487,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m.isdispatchtilburydutypaid, false)), false))
     AND (p_woocommerceno IS NULL OR m.woocommerceno = p_woocommerceno)
     AND (p_clientporef IS NULL OR m.clientporef = p_clientporef)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorder_report(p_salesorderid int DEFAULT NULL)
@@ -533,7 +533,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorder_unallocated(p_clientid int DEFAULT NULL)
@@ -551,7 +551,7 @@ LANGUAGE sql STABLE AS $$
   FROM salesorder m
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
-  ORDER BY 1
+  ORDER BY m.salesorderid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesordercreditline(p_clientinvoicesummaryid int DEFAULT NULL, p_credittypeid int DEFAULT NULL, p_salesordercreditlineid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
@@ -593,7 +593,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_credittypeid IS NULL OR m.credittypeid = p_credittypeid)
     AND (p_salesordercreditlineid IS NULL OR m.salesordercreditlineid = p_salesordercreditlineid)
     AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesordercreditlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesordercreditline_gridlist(p_salesorderid int DEFAULT NULL)
@@ -615,7 +615,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorderline m_salesorderlineid ON m_salesorderlineid.salesorderlineid = m.salesorderlineid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesordercreditlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_hasrequestedoritemqty boolean DEFAULT NULL)
@@ -684,7 +684,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
     AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
     AND (NOT coalesce(p_hasrequestedoritemqty, false) OR coalesce((coalesce(m.requestedqty, 0) <> 0 OR coalesce(m.itemqty, 0) <> 0), false))
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_dispatchlist(p_salesorderid int DEFAULT NULL)
@@ -705,7 +705,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_gridlist(p_salesorderid int DEFAULT NULL)
@@ -740,7 +740,7 @@ LANGUAGE sql STABLE AS $$
   FROM salesorderline m
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_list(p_clientid int DEFAULT NULL, p_clientinvoicesummaryid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_hasitemqty boolean DEFAULT NULL, p_isdispatchcheckout boolean DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL)
@@ -782,7 +782,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
     AND (p_salesorderno IS NULL OR (m_salesorderid.salesorderid) = p_salesorderno)
     AND (p_filtersalelocationid IS NULL OR m_salesorderid.salelocationid = p_filtersalelocationid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
@@ -804,7 +804,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_productid IS NULL OR m.productid = p_productid)
     AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_pendinglist(p_dispatchlocationid int DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL)
@@ -839,7 +839,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
     AND (p_salelocationid IS NULL OR m_salesorderid.salelocationid = p_salelocationid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_picklist(p_salesorderid int DEFAULT NULL)
@@ -856,7 +856,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_salesanalysis(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_iscredit boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_varietyid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isdelivery boolean DEFAULT NULL, p_isnotdelivery boolean DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL)
@@ -994,7 +994,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false))
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_salesanalysis_emailaddress(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_varietyid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_iscredit boolean DEFAULT NULL, p_isdelivery boolean DEFAULT NULL, p_isnotdelivery boolean DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL)
@@ -1087,7 +1087,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false))
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_search(p_dbsearchtext varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL)
@@ -1108,7 +1108,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_shortqty(p_orderdatefrom timestamp DEFAULT NULL, p_orderdateto timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_dispatchdatefrom timestamp DEFAULT NULL, p_dispatchdateto timestamp DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1163,7 +1163,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_vcislist(p_salesorderid int DEFAULT NULL)
@@ -1178,7 +1178,7 @@ LANGUAGE sql STABLE AS $$
   FROM salesorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY 1
+  ORDER BY m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getstocklocation(p_dispatchlocationid int DEFAULT NULL, p_locationid int DEFAULT NULL)
@@ -1191,7 +1191,7 @@ LANGUAGE sql STABLE AS $$
   FROM stocklocation m
   WHERE (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)
-  ORDER BY 1
+  ORDER BY m.stocklocationname
 $$;
 
 CREATE FUNCTION usp_getstocktake(p_stocktakeid int DEFAULT NULL)
@@ -1209,7 +1209,7 @@ LANGUAGE sql STABLE AS $$
     ('ST' || m.stocktakeid)::varchar
   FROM stocktake m
   WHERE (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
-  ORDER BY 1
+  ORDER BY m.stocktakeid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktake_list()
@@ -1230,7 +1230,7 @@ LANGUAGE sql STABLE AS $$
   FROM stocktake m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   LEFT JOIN stocktaketype m_stocktaketypeid ON m_stocktaketypeid.stocktaketypeid = m.stocktaketypeid
-  ORDER BY 1
+  ORDER BY m.stocktakeid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem(p_stocktakeitemid int DEFAULT NULL)
@@ -1244,7 +1244,7 @@ LANGUAGE sql STABLE AS $$
     m.stocktakeitemid::int
   FROM stocktakeitem m
   WHERE (p_stocktakeitemid IS NULL OR m.stocktakeitemid = p_stocktakeitemid)
-  ORDER BY 1
+  ORDER BY m.stocktakeitemid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
@@ -1263,7 +1263,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   WHERE (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
-  ORDER BY 1
+  ORDER BY m.stocktakeitemid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem_list(p_dbsearchtext varchar DEFAULT NULL, p_countbyuid int DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
@@ -1300,7 +1300,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocklocationid IS NULL OR m.stocklocationid = p_stocklocationid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
-  ORDER BY 1
+  ORDER BY m.stocktakeitemid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
@@ -1328,7 +1328,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
-  ORDER BY 1
+  ORDER BY m.stocktakeitemid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktarget(p_stocktargetid int DEFAULT NULL)
@@ -1347,7 +1347,7 @@ LANGUAGE sql STABLE AS $$
     m.stocktargetid::int
   FROM stocktarget m
   WHERE (p_stocktargetid IS NULL OR m.stocktargetid = p_stocktargetid)
-  ORDER BY 1
+  ORDER BY m.stocktargetid DESC
 $$;
 
 CREATE FUNCTION usp_getstocktarget_list(p_dbsearchtext varchar DEFAULT NULL, p_defaultstocklocationid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1380,7 +1380,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_supplierid IS NULL OR m_locationid.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.stocktargetid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplier(p_supplierid int DEFAULT NULL)
@@ -1417,7 +1417,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.suppliername
 $$;
 
 CREATE FUNCTION usp_getsupplier_list(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_suppliertypeid int DEFAULT NULL, p_currencyid int DEFAULT NULL)
@@ -1440,7 +1440,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (p_suppliertypeid IS NULL OR m.suppliertypeid = p_suppliertypeid)
     AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
-  ORDER BY 1
+  ORDER BY m.suppliername
 $$;
 
 CREATE FUNCTION usp_getsupplier_search(p_dbsearchtext varchar DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1456,7 +1456,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno, m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.suppliername
 $$;
 
 CREATE FUNCTION usp_getsupplier_simplelist(p_isactive boolean DEFAULT NULL)
@@ -1466,7 +1466,7 @@ LANGUAGE sql STABLE AS $$
     m.suppliername::varchar
   FROM supplier m
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
-  ORDER BY 1
+  ORDER BY m.suppliername
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoice(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_currencyid int DEFAULT NULL, p_invoiceid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1493,7 +1493,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
     AND (p_invoiceid IS NULL OR m.invoiceid = p_invoiceid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.supplierinvoiceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoice_balance(p_dbsearchtext varchar DEFAULT NULL, p_isnotreconcilled boolean DEFAULT NULL, p_supplierid int DEFAULT NULL, p_suppliertypeid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_lastunallocatedpurchaseorderdatefrom timestamp DEFAULT NULL, p_lastunallocatedpurchaseorderdateto timestamp DEFAULT NULL)
@@ -1523,7 +1523,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isactive, false) OR coalesce(m_supplierid.isactive, false))
     AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR m_supplierid_clientid.addeddatetime >= p_lastunallocatedpurchaseorderdatefrom::date)
     AND (p_lastunallocatedpurchaseorderdateto IS NULL OR m_supplierid_clientid.addeddatetime < p_lastunallocatedpurchaseorderdateto::date + 1)
-  ORDER BY 1
+  ORDER BY m.supplierinvoiceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoice_unallocated(p_supplierid int DEFAULT NULL)
@@ -1541,7 +1541,7 @@ LANGUAGE sql STABLE AS $$
   FROM supplierinvoice m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.supplierinvoiceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoicereconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1568,7 +1568,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_dateto IS NULL OR m_purchaseorderid.orderdatetime < p_dateto::date + 1)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.supplierinvoicereconciliationid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierprice(p_supplierpriceid int DEFAULT NULL)
@@ -1589,7 +1589,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
   WHERE (p_supplierpriceid IS NULL OR m.supplierpriceid = p_supplierpriceid)
-  ORDER BY 1
+  ORDER BY m.supplierpriceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierprice_invalidimport()
@@ -1612,7 +1612,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
   LEFT JOIN supplierquote m_supplierpriceid_supplierquoteid ON m_supplierpriceid_supplierquoteid.supplierquoteid = m_supplierpriceid.supplierquoteid
   WHERE NOT coalesce(m.isvalid, false)
-  ORDER BY 1
+  ORDER BY m.supplierpriceimportid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierprice_list(p_dbsearchtext varchar DEFAULT NULL, p_batchsize int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
@@ -1650,7 +1650,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_supplierquoteid IS NULL OR m.supplierquoteid = p_supplierquoteid)
-  ORDER BY 1
+  ORDER BY m.supplierpriceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierprice_simplelist(p_isactive boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
@@ -1670,7 +1670,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-  ORDER BY 1
+  ORDER BY m.supplierpriceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierprice_validimport()
@@ -1695,7 +1695,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
   LEFT JOIN supplierquote m_supplierpriceid_supplierquoteid ON m_supplierpriceid_supplierquoteid.supplierquoteid = m_supplierpriceid.supplierquoteid
   WHERE m.isvalid
-  ORDER BY 1
+  ORDER BY m.supplierpriceimportid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierquote(p_currencyid int DEFAULT NULL, p_isactive boolean DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
@@ -1721,7 +1721,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocktypeid IS NULL OR m.stocktypeid = p_stocktypeid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_supplierquoteid IS NULL OR m.supplierquoteid = p_supplierquoteid)
-  ORDER BY 1
+  ORDER BY m.supplierquotename
 $$;
 
 CREATE FUNCTION usp_getsuppliertype()
@@ -1730,7 +1730,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.suppliertypeid::int,
     m.suppliertypename::varchar
   FROM suppliertype m
-  ORDER BY 1
+  ORDER BY m.suppliertypename
 $$;
 
 CREATE FUNCTION usp_savesalesorder(p_clientid int DEFAULT NULL, p_defaultdiscpercent numeric DEFAULT NULL, p_deliveryexcvat numeric DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_invoiceduedate timestamp DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_sellingclientid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_woocommerceid int DEFAULT NULL, p_woocommerceno int DEFAULT NULL, p_deliveryincvat numeric DEFAULT NULL, p_clientporef varchar DEFAULT NULL, p_invoiceaddressid int DEFAULT NULL, p_ordercontactid int DEFAULT NULL)

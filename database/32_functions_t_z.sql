@@ -85,7 +85,7 @@ LANGUAGE sql STABLE AS $$
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   WHERE (p_tillreconciliationid IS NULL OR m.tillreconciliationid = p_tillreconciliationid)
-  ORDER BY 1
+  ORDER BY m.tillreconciliationid DESC
 $$;
 
 CREATE FUNCTION usp_gettillreconciliation_list(p_reconciliationdatefrom timestamp DEFAULT NULL, p_reconciliationdateto timestamp DEFAULT NULL, p_locationid int DEFAULT NULL)
@@ -112,7 +112,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (p_reconciliationdatefrom IS NULL OR m.addeddatetime >= p_reconciliationdatefrom::date)
     AND (p_reconciliationdateto IS NULL OR m.addeddatetime < p_reconciliationdateto::date + 1)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)
-  ORDER BY 1
+  ORDER BY m.tillreconciliationid DESC
 $$;
 
 CREATE FUNCTION usp_getvariety(p_dbsearchtext varchar DEFAULT NULL)
@@ -125,7 +125,7 @@ LANGUAGE sql STABLE AS $$
     m.varietyname::varchar
   FROM variety m
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.varietyname) ILIKE '%' || p_dbsearchtext || '%')
-  ORDER BY 1
+  ORDER BY m.varietyname
 $$;
 
 CREATE FUNCTION usp_getvatrate(p_iscurrent boolean DEFAULT NULL, p_vattypeid int DEFAULT NULL, p_isstandard boolean DEFAULT NULL)
@@ -142,7 +142,7 @@ LANGUAGE sql STABLE AS $$
   WHERE (NOT coalesce(p_iscurrent, false) OR (coalesce(m.datefrom, '-infinity') <= current_date AND coalesce(m.dateto, 'infinity') >= current_date))
     AND (p_vattypeid IS NULL OR m.vattypeid = p_vattypeid)
     AND (NOT coalesce(p_isstandard, false) OR m.vattypeid = 1)
-  ORDER BY 1
+  ORDER BY m.vatrateid DESC
 $$;
 
 CREATE FUNCTION usp_savetillreconciliation(p_cardsactualbalance numeric DEFAULT NULL, p_cashactualbalance numeric DEFAULT NULL, p_cashbanked numeric DEFAULT NULL, p_cashfromsafe numeric DEFAULT NULL, p_cashspent numeric DEFAULT NULL, p_cashtosafe numeric DEFAULT NULL, p_chequesactualbalance numeric DEFAULT NULL, p_chequesbanked numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_tillreconciliationid int DEFAULT NULL)
