@@ -1151,7 +1151,7 @@ LANGUAGE sql STABLE AS $$
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
     m.totalinccreditexcvat::numeric,
-    (coalesce(m.totalinccreditexcvat, 0) - coalesce((SELECT sum(si.totalexcvat) FROM supplierinvoicereconciliation r JOIN supplierinvoice si ON si.invoiceid = r.invoiceid WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric,
+    (coalesce(m.totalinccreditexcvat, 0) - (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN coalesce(m.totalinccreditexcvat, 0) ELSE 0 END))::numeric,
     (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
@@ -1226,18 +1226,19 @@ CREATE FUNCTION usp_getpurchaseorder_unallocated(p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("CURRENCYCODE" varchar, "ISSELECTED" boolean, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "TOTALALLOCATEDAMT" numeric, "TOTALINCCREDITEXCVAT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
-    false::boolean,
+    coalesce((false), false)::boolean,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
     (m.purchaseorderid)::int,
     m.supplierid::int,
-    NULL::numeric,
+    ((CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN coalesce(m.totalinccreditexcvat, 0) ELSE 0 END))::numeric,
     m.totalinccreditexcvat::numeric,
-    (coalesce(m.totalinccreditexcvat, 0) - coalesce((SELECT sum(si.totalexcvat) FROM supplierinvoicereconciliation r JOIN supplierinvoice si ON si.invoiceid = r.invoiceid WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric
+    (coalesce(m.totalinccreditexcvat, 0) - (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN coalesce(m.totalinccreditexcvat, 0) ELSE 0 END))::numeric
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND m.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid)
   ORDER BY m.purchaseorderid DESC
 $$;
 

@@ -541,16 +541,17 @@ RETURNS TABLE ("CLIENTID" int, "INVOICEDATE" date, "ISSELECTED" boolean, "NETTOT
 LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
     m.invoicedate::date,
-    false::boolean,
+    coalesce((false), false)::boolean,
     m.nettotalincvat::numeric,
     m.salesorderid::int,
     (m.salesorderid)::int,
     m_stocktypeid.stocktypename::varchar,
-    NULL::numeric,
-    NULL::numeric
+    (coalesce((SELECT sum(r.allocatedamt) FROM clientreceiptreconciliation r WHERE r.salesorderid = m.salesorderid), 0))::numeric,
+    (coalesce(m.nettotalincvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM clientreceiptreconciliation r WHERE r.salesorderid = m.salesorderid), 0))::numeric
   FROM salesorder m
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
+    AND m.orderstatusid IN (4, 5, 6, 7) AND coalesce(m.nettotalincvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM clientreceiptreconciliation r WHERE r.salesorderid = m.salesorderid), 0)
   ORDER BY m.salesorderid DESC
 $$;
 
@@ -1427,7 +1428,7 @@ LANGUAGE sql STABLE AS $$
     m_currencyid.currencycode::varchar,
     m.currencyid::int,
     coalesce(m.isactive, false)::boolean,
-    NULL::varchar,
+    ((SELECT concat_ws(', ', a.address1, a.town, a.postcode) FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
     m.supplierid::int,
     m.suppliername::varchar,
     m.suppliertypeid::int,
@@ -1472,7 +1473,7 @@ $$;
 CREATE FUNCTION usp_getsupplierinvoice(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_currencyid int DEFAULT NULL, p_invoiceid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("CURRENCYCODE" varchar, "CURRENCYID" int, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "NOTES" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT m_currencyid.currencycode::varchar,
+  SELECT ((SELECT c.currencycode FROM currency c WHERE c.currencyid = m.currencyid))::varchar,
     m.currencyid::int,
     m.invoicedate::date,
     m.invoiceid::int,
@@ -1484,7 +1485,6 @@ LANGUAGE sql STABLE AS $$
     m.totalincvat::numeric,
     m.totalvat::numeric
   FROM supplierinvoice m
-  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
   WHERE (p_datefrom IS NULL OR m_supplierid_clientid.addeddatetime >= p_datefrom::date)
@@ -1500,69 +1500,67 @@ CREATE FUNCTION usp_getsupplierinvoice_balance(p_dbsearchtext varchar DEFAULT NU
 RETURNS TABLE ("CURRENCYCODE" varchar, "ISACTIVE" boolean, "ISNOTRECONCILLED" boolean, "LASTPURCHASEORDERDATE" date, "LASTUNALLOCATEDPURCHASEORDERDATE" date, "SUPPLIERBALANCE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERTYPEID" int, "SUPPLIERTYPENAME" varchar, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDORDERAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
-    coalesce(m_supplierid.isactive, false)::boolean,
-    false::boolean,
-    NULL::date,
-    NULL::date,
-    NULL::numeric,
+    coalesce(m.isactive, false)::boolean,
+    coalesce(((coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0)) <> 0 OR (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0)) <> 0), false)::boolean,
+    ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid <> 8))::date,
+    ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)))::date,
+    (coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0) - coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0))::numeric,
     m.supplierid::int,
-    m_supplierid.suppliername::varchar,
-    m_supplierid.suppliertypeid::int,
-    m_supplierid_suppliertypeid.suppliertypename::varchar,
-    NULL::numeric,
-    NULL::numeric
-  FROM supplierinvoice m
+    m.suppliername::varchar,
+    m.suppliertypeid::int,
+    m_suppliertypeid.suppliertypename::varchar,
+    (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0))::numeric,
+    (coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0))::numeric
+  FROM supplier m
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
-  LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
-  LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
-  LEFT JOIN suppliertype m_supplierid_suppliertypeid ON m_supplierid_suppliertypeid.suppliertypeid = m_supplierid.suppliertypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno, m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isnotreconcilled, false) OR NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation x WHERE x.invoiceid = m.invoiceid))
+  LEFT JOIN suppliertype m_suppliertypeid ON m_suppliertypeid.suppliertypeid = m.suppliertypeid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno, m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isnotreconcilled, false) OR coalesce(((coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0)) <> 0 OR (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0)) <> 0), false))
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-    AND (p_suppliertypeid IS NULL OR m_supplierid.suppliertypeid = p_suppliertypeid)
-    AND (NOT coalesce(p_isactive, false) OR coalesce(m_supplierid.isactive, false))
-    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR m_supplierid_clientid.addeddatetime >= p_lastunallocatedpurchaseorderdatefrom::date)
-    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR m_supplierid_clientid.addeddatetime < p_lastunallocatedpurchaseorderdateto::date + 1)
-  ORDER BY m.supplierinvoiceid DESC
+    AND (p_suppliertypeid IS NULL OR m.suppliertypeid = p_suppliertypeid)
+    AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
+    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid))) >= p_lastunallocatedpurchaseorderdatefrom::date)
+    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid))) < p_lastunallocatedpurchaseorderdateto::date + 1)
+  ORDER BY m.suppliername
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoice_unallocated(p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "ISSELECTED" boolean, "SUPPLIERID" int, "TOTALALLOCATEDAMT" numeric, "TOTALEXCVAT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT m_currencyid.currencycode::varchar,
+  SELECT ((SELECT c.currencycode FROM currency c WHERE c.currencyid = m.currencyid))::varchar,
     m.invoicedate::date,
     m.invoiceid::int,
     m.invoiceno::varchar,
-    false::boolean,
+    coalesce((false), false)::boolean,
     m.supplierid::int,
-    NULL::numeric,
+    (coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = m.invoiceid), 0))::numeric,
     m.totalexcvat::numeric,
-    NULL::numeric
+    (coalesce(m.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = m.invoiceid), 0))::numeric
   FROM supplierinvoice m
-  LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND coalesce(m.totalexcvat, 0) <> coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = m.invoiceid), 0)
   ORDER BY m.supplierinvoiceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoicereconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" int, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
-    m_purchaseorderid_currencyid.currencycode::varchar,
-    NULL::date,
+  SELECT ((SELECT o.totalinccreditexcvat FROM purchaseorder o WHERE o.purchaseorderid = m.purchaseorderid))::numeric,
+    ((SELECT c.currencycode FROM supplierinvoice si JOIN currency c ON c.currencyid = si.currencyid WHERE si.invoiceid = m.invoiceid))::varchar,
+    ((SELECT si.invoicedate FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::date,
     m.invoiceid::int,
-    m.invoiceid::int,
+    ((SELECT si.invoiceno FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::int,
     m_purchaseorderid.orderdatetime::timestamp,
     m.purchaseorderid::int,
     (m_purchaseorderid.purchaseorderid)::int,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    m_purchaseorderid.totalexcvat::numeric,
-    NULL::numeric,
-    NULL::numeric
+    ((SELECT si.totalexcvat FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::numeric,
+    ((SELECT si.totalincvat FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::numeric,
+    ((SELECT si.totalvat FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::numeric
   FROM supplierinvoicereconciliation m
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
-  LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_datefrom IS NULL OR m_purchaseorderid.orderdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m_purchaseorderid.orderdatetime < p_dateto::date + 1)
