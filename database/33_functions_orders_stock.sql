@@ -2,8 +2,9 @@
 -- reconciliations (entities P to Z): totals, confirm/cancel/re-open, stock movements and current stock,
 -- average cost, product location stock, price imports.
 
--- One stock movement: a movement row (ItemQty signed, positive into stock) and the matching change
--- of current stock for that product, stock location, stock type, client and rotation.
+-- One stock movement (ItemQty signed, positive into stock) through fn_movement_add (20_functions_a_o.sql),
+-- which keeps current stock and product location stock in step and refuses to take stock below zero; the
+-- pick list or stock take it belongs to is kept on the movement.
 CREATE OR REPLACE FUNCTION fn_stock_move(p_movementtypeid int, p_productid int, p_stocklocationid int,
   p_stocktypeid int, p_clientid int, p_rotationno varchar, p_itemqty numeric, p_salesorderid int DEFAULT NULL,
   p_salesorderlineid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_purchaseorderlineid int DEFAULT NULL,
@@ -14,23 +15,9 @@ BEGIN
   IF coalesce(p_itemqty, 0) = 0 THEN
     RETURN;
   END IF;
-  INSERT INTO movement (movementtypeid, movementdatetime, productid, stocklocationid, locationid, stocktypeid, clientid,
-    itemqty, rotationno, iscurrent, salesorderid, salesorderlineid, purchaseorderid, purchaseorderlineid, picklistid,
-    stocktakeid, notes, addedbyuid, addeddatetime)
-  VALUES (p_movementtypeid, localtimestamp, p_productid, p_stocklocationid,
-    (SELECT locationid FROM stocklocation WHERE stocklocationid = p_stocklocationid), p_stocktypeid, p_clientid,
-    p_itemqty, p_rotationno, true, p_salesorderid, p_salesorderlineid, p_purchaseorderid, p_purchaseorderlineid,
-    p_picklistid, p_stocktakeid, p_notes, fn_currentdbuserid(), localtimestamp);
-  SELECT currentstockid INTO v_id FROM currentstock
-  WHERE productid = p_productid AND stocklocationid = p_stocklocationid AND stocktypeid IS NOT DISTINCT FROM p_stocktypeid
-    AND clientid IS NOT DISTINCT FROM p_clientid AND rotationno IS NOT DISTINCT FROM p_rotationno
-  LIMIT 1;
-  IF v_id IS NULL THEN
-    INSERT INTO currentstock (clientid, productid, rotationno, stocklocationid, stockqty, stocktypeid, updateddatetime)
-    VALUES (p_clientid, p_productid, p_rotationno, p_stocklocationid, p_itemqty, p_stocktypeid, localtimestamp);
-  ELSE
-    UPDATE currentstock SET stockqty = stockqty + p_itemqty, updateddatetime = localtimestamp WHERE currentstockid = v_id;
-  END IF;
+  v_id := fn_movement_add(p_movementtypeid, p_productid, p_stocklocationid, p_stocktypeid, p_itemqty, p_clientid, p_rotationno,
+    p_notes, p_salesorderid, p_salesorderlineid, p_purchaseorderid, p_purchaseorderlineid, NULL, NULL, p_stocktakeid IS NOT NULL);
+  UPDATE movement SET picklistid = p_picklistid, stocktakeid = p_stocktakeid, iscurrent = true WHERE movementid = v_id;
 END $$;
 
 -- The current stock of a product at a stock location (all stock types when none is given).
@@ -51,7 +38,7 @@ $$;
 -- Sales orders ------------------------------------------------------------------------------
 
 -- Each line's VAT rate, cost, discount and prices: VAT is charged on duty paid and duty only sales,
--- not on bonded or broking ones.
+-- not on bonded or broking ones. (The dispatched quantity is kept by the Movement dispatch procedures.)
 CREATE FUNCTION usp_processsalesorderline_calctotals(p_salesorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -66,9 +53,7 @@ BEGIN
     linepriceexcvat = round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2),
     linepricevat = round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2),
     linepriceincvat = round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2)
-      + round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2),
-    dispatchedqty = coalesce((SELECT -sum(m.itemqty) FROM movement m
-                              WHERE m.salesorderlineid = salesorderline.salesorderlineid AND m.movementtypeid IN (22, 30)), 0)
+      + round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2)
   WHERE salesorderid = p_salesorderid;
 END $$;
 
@@ -295,9 +280,7 @@ CREATE FUNCTION usp_processpurchaseorderline_calctotals(p_purchaseorderid int DE
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   UPDATE purchaseorderline SET
-    lineprice = round(coalesce(batchprice, 0) * coalesce(itemqty, 0) / nullif(batchsize, 0), 2),
-    deliveryqty = coalesce((SELECT sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = purchaseorderline.purchaseorderlineid
-                            AND m.movementtypeid IN (8, 15)), 0)
+    lineprice = round(coalesce(batchprice, 0) * coalesce(itemqty, 0) / nullif(batchsize, 0), 2)
   WHERE purchaseorderid IN (SELECT fn_purchaseorders_of(p_purchaseorderid, p_salesorderid));
 END $$;
 
