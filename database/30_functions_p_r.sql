@@ -323,7 +323,7 @@ LANGUAGE sql STABLE AS $$
     m.picklistid::int,
     m.picklistitemid::int,
     m.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.productsubcategoryid::int,
     m.producttypeid::int,
@@ -334,7 +334,7 @@ LANGUAGE sql STABLE AS $$
   FROM picklistitem m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN producttype m_producttypeid ON m_producttypeid.producttypeid = m.producttypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid))) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_hasstock, false) OR coalesce((coalesce((SELECT sum(cs.stockqty) FROM picklist pl JOIN stocklocation sl ON sl.locationid = pl.fromlocationid JOIN currentstock cs ON cs.stocklocationid = sl.stocklocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1) AND cs.clientid IS NULL WHERE pl.picklistid = m.picklistid AND cs.productid = m.productid), 0) > 0), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
@@ -423,7 +423,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT left(pr.notes, 100) FROM producer pr WHERE pr.producerid = m.producerid))::varchar,
     m.productcategoryid::int,
     m.productcode::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     ((SELECT count(*) FROM purchaseorderline pl WHERE pl.productid = m.productid AND coalesce(pl.deliveryqty, 0) > 0))::int,
     m.productname::varchar,
@@ -470,7 +470,7 @@ LANGUAGE sql STABLE AS $$
     m.itemcostprice::numeric,
     m.producerid::int,
     m.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     m.productsubcategoryid::int,
     m.producttypeid::int,
@@ -496,7 +496,7 @@ RETURNS TABLE ("CLIENTID" int, "ISACTIVE" boolean, "PRODUCTFULLNAME" varchar, "P
 LANGUAGE sql STABLE AS $$
   SELECT m_supplierpriceid_supplierid.clientid::int,
     coalesce(m.isactive, false)::boolean,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
@@ -509,7 +509,7 @@ $$;
 CREATE FUNCTION usp_getproduct_bysalesorder(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
 RETURNS TABLE ("PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESORDERID" int, "SALESORDERLINEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+  SELECT (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     NULL::int,
     NULL::int
@@ -544,7 +544,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebifstock, false)::boolean,
     m.producerid::int,
     m.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     (m.productcode)::varchar,
     m.productsubcategoryid::int,
@@ -558,7 +558,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
   WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
@@ -665,7 +665,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
   WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
@@ -714,7 +714,7 @@ LANGUAGE sql STABLE AS $$
     m.producerid::int,
     m_producerid.producername::varchar,
     m.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     m.productname::varchar,
     (m.productcode)::varchar,
@@ -732,7 +732,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_vintage IS NULL OR m.vintage = p_vintage)
@@ -761,7 +761,7 @@ LANGUAGE sql STABLE AS $$
   SELECT false::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce((m.producttypeid IS DISTINCT FROM 3), false)::boolean,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m.producerid), m.productname, m.vintage::varchar, CASE WHEN m.productvolume IS NOT NULL THEN trim_scale(m.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     m.producttypeid::int,
     m_supplierpriceid.supplierid::int
@@ -794,7 +794,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.clienttypeid::int,
     m_clienttypeid.clienttypename::varchar,
     m.itemprice::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.productpriceid::int,
     m.stocktypeid::int,
@@ -813,7 +813,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m_productpriceid_clienttypeid.clienttypename::varchar,
     m.errormessage::varchar,
     ((SELECT p.itemcostprice FROM productprice pp JOIN product p ON p.productid = pp.productid WHERE pp.productpriceid = m.productpriceid))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productpriceid_productid.producerid), m_productpriceid_productid.productname, m_productpriceid_productid.vintage::varchar, CASE WHEN m_productpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_productpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productpriceid_productid.productid))::varchar,
     m.productpriceid::int,
     NULL::varchar,
     m.rowno::int,
@@ -854,7 +854,7 @@ LANGUAGE sql STABLE AS $$
     (m.itemprice + round(m.itemprice * fn_vatrate((SELECT p.vattypeid FROM product p WHERE p.productid = m.productid)) / 100, 2))::numeric,
     m_productid.producerid::int,
     m_productid.productcategoryid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.productpriceid::int,
     m_productid.productstrength::numeric,
@@ -871,7 +871,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producttype m_productid_producttypeid ON m_productid_producttypeid.producttypeid = m_productid.producttypeid
   LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid))) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isagency, false) OR coalesce(m_productid.isagency, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
@@ -903,7 +903,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isvalid, false)::boolean,
     ((SELECT p.itemcostprice FROM productprice pp JOIN product p ON p.productid = pp.productid WHERE pp.productpriceid = m.productpriceid))::numeric,
     m.itemprice::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productpriceid_productid.producerid), m_productpriceid_productid.productname, m_productpriceid_productid.vintage::varchar, CASE WHEN m_productpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_productpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productpriceid_productid.productid))::varchar,
     m.productpriceid::int,
     NULL::varchar,
     m.rowno::int,
@@ -1307,7 +1307,7 @@ LANGUAGE sql STABLE AS $$
     m_purchaseorderid.orderdatetime::timestamp,
     NULL::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
@@ -1350,7 +1350,7 @@ LANGUAGE sql STABLE AS $$
     m_purchaseorderid.orderstatusid::int,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m_purchaseorderid.orderstatusid))::varchar,
     m_productid.producerid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
@@ -1391,7 +1391,7 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     NULL::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
@@ -1424,7 +1424,7 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     m_productid.productcode::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
@@ -1449,7 +1449,7 @@ LANGUAGE sql STABLE AS $$
     NULL::numeric,
     (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
@@ -1488,7 +1488,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, (fn_productfullname(m_productid.productid)), m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_purchaseorderlineid IS NULL OR m.purchaseorderlineid = p_purchaseorderlineid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
@@ -1500,7 +1500,7 @@ RETURNS TABLE ("DELIVERYQTY" numeric, "ITEMQTY" numeric, "PRODUCTFULLNAME" varch
 LANGUAGE sql STABLE AS $$
   SELECT m.deliveryqty::numeric,
     m.itemqty::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     m.purchaseorderlineid::int,

@@ -575,7 +575,7 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.orderdatetime::timestamp,
     false::boolean,
     m.privatenotes::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.rotationno::varchar,
     m.salesordercreditlineid::int,
@@ -606,7 +606,7 @@ LANGUAGE sql STABLE AS $$
     m.creditlinepriceincvat::numeric,
     m.creditlinepricevat::numeric,
     m_credittypeid.credittypename::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.salesordercreditlineid::int,
     m.salesorderid::int,
     ('SO' || m_salesorderlineid.salesorderid || '/' || m_salesorderlineid.salesorderlineid)::varchar,
@@ -659,7 +659,7 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     false::boolean,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     (concat_ws(' ', m_productid.productcode, m_productid.productname, m_productid.vintage::varchar))::varchar,
     m.producttypeid::int,
@@ -696,7 +696,7 @@ LANGUAGE sql STABLE AS $$
     m.itemqty::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     m_productid.productcode::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     NULL::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
@@ -763,7 +763,7 @@ LANGUAGE sql STABLE AS $$
     (round(m.itemprice * m.itemqty, 2))::numeric,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     NULL::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
@@ -816,7 +816,7 @@ LANGUAGE sql STABLE AS $$
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderdatetime::timestamp,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m_salesorderid.salebyuid::int,
     m_salesorderid_salebyuid.displayname::varchar,
@@ -851,7 +851,7 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     NULL::varchar,
     NULL::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.salesorderid::int
   FROM salesorderline m
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
@@ -918,7 +918,7 @@ LANGUAGE sql STABLE AS $$
     m_productid_producerid.producername::varchar,
     m_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m_productid.productstrength::numeric,
     m_productid.productsubcategoryid::int,
@@ -959,7 +959,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
   WHERE (p_datefrom IS NULL OR m_salesorderid.orderdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m_salesorderid.orderdatetime < p_dateto::date + 1)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (fn_productfullname(m_productid.productid)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
@@ -1052,7 +1052,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN contact m_salesorderid_ordercontactid ON m_salesorderid_ordercontactid.contactid = m_salesorderid.ordercontactid
   WHERE (p_datefrom IS NULL OR m_salesorderid.orderdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR m_salesorderid.orderdatetime < p_dateto::date + 1)
-    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (fn_productfullname(m_productid.productid)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR m_clientid.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR m_clientid.clientpricegroupid = p_clientpricegroupid)
@@ -1105,7 +1105,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.deliveryrotationno, m.dispatchrotationno, m.woocommercevoucherno, (fn_productfullname(m_productid.productid)), m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR m.clientid = p_clientid)
     AND (p_salesorderlineid IS NULL OR m.salesorderlineid = p_salesorderlineid)
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
@@ -1128,7 +1128,7 @@ LANGUAGE sql STABLE AS $$
     m_productid_producerid.producername::varchar,
     m_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.producttypeid::int,
     m_producttypeid.producttypename::varchar,
@@ -1173,7 +1173,7 @@ LANGUAGE sql STABLE AS $$
   SELECT (m.itemprice * m.batchsize)::numeric,
     m.dispatchrotationno::varchar,
     m.itemqty::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int
   FROM salesorderline m
@@ -1253,7 +1253,7 @@ RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" 
 LANGUAGE sql STABLE AS $$
   SELECT NULL::numeric,
     m.itemcostprice::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.stocktakeid::int,
     NULL::numeric,
@@ -1282,7 +1282,7 @@ LANGUAGE sql STABLE AS $$
     (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::varchar,
     (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
     m.locationid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.stocklocationid::int,
     m_stocklocationid.stocklocationname::varchar,
@@ -1294,7 +1294,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN stocklocation m_stocklocationid ON m_stocklocationid.stocklocationid = m.stocklocationid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_locationid_supplierid.suppliername, m_stocklocationid.stocklocationname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid)), m_locationid_supplierid.suppliername, m_stocklocationid.stocklocationname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_countbyuid IS NULL OR m.countbyuid = p_countbyuid)
     AND (NOT coalesce(p_isnotasplanned, false) OR coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false))
     AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
@@ -1315,7 +1315,7 @@ LANGUAGE sql STABLE AS $$
     m.itemcostprice::numeric,
     (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::varchar,
     (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m.stocktakeid::int,
     (CASE WHEN m.actualitemqty IS NULL THEN 2 WHEN m.actualitemqty <> coalesce(m.expecteditemqty, 0) THEN 3 ELSE 1 END)::int
@@ -1324,7 +1324,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN stocklocation m_stocklocationid ON m_stocklocationid.stocklocationid = m.stocklocationid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_locationid_supplierid.suppliername, m_stocklocationid.stocklocationname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid)), m_locationid_supplierid.suppliername, m_stocklocationid.stocklocationname) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isnotasplanned, false) OR coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false))
     AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
     AND (p_productid IS NULL OR m.productid = p_productid)
@@ -1363,7 +1363,7 @@ LANGUAGE sql STABLE AS $$
     m.maxqty::numeric,
     m.minqty::numeric,
     m_productid.producerid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     (90)::int,
     ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid))::numeric,
@@ -1375,7 +1375,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_locationid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid)), m_locationid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_defaultstocklocationid IS NULL OR m.defaultstocklocationid = p_defaultstocklocationid)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
@@ -1575,7 +1575,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
     m.batchsize::int,
     m_supplierid_currencyid.currencycode::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m_productid.productvolume::numeric,
     m.stocktypeid::int,
@@ -1596,7 +1596,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m_supplierpriceid.batchsize::int,
     NULL::varchar,
     m.errormessage::varchar,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_supplierpriceid_productid.producerid), m_supplierpriceid_productid.productname, m_supplierpriceid_productid.vintage::varchar, CASE WHEN m_supplierpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_supplierpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_supplierpriceid_productid.productid))::varchar,
     m_supplierpriceid_productid.productvolume::numeric,
     m.rowno::int,
     m_supplierpriceid_stocktypeid.stocktypename::varchar,
@@ -1621,7 +1621,7 @@ LANGUAGE sql STABLE AS $$
     m_supplierid_currencyid.currencycode::varchar,
     coalesce(m_productid.isactive, false)::boolean,
     m_productid.producerid::int,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     m_productid.producttypeid::int,
     m_productid.productvolume::numeric,
@@ -1639,7 +1639,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
   LEFT JOIN currency m_supplierid_currencyid ON m_supplierid_currencyid.currencyid = m_supplierid.currencyid
   LEFT JOIN supplierquote m_supplierquoteid ON m_supplierquoteid.supplierquoteid = m.supplierquoteid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_productid.producerid), m_productid.productname, m_productid.vintage::varchar, CASE WHEN m_productid.productvolume IS NOT NULL THEN trim_scale(m_productid.productvolume) || 'cl' END)), m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid)), m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_batchsize IS NULL OR m.batchsize = p_batchsize)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m_productid.isactive, false))
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
@@ -1679,7 +1679,7 @@ LANGUAGE sql STABLE AS $$
     NULL::varchar,
     m.errormessage::varchar,
     coalesce(m.isvalid, false)::boolean,
-    (concat_ws(' ', (SELECT pr.producername FROM producer pr WHERE pr.producerid = m_supplierpriceid_productid.producerid), m_supplierpriceid_productid.productname, m_supplierpriceid_productid.vintage::varchar, CASE WHEN m_supplierpriceid_productid.productvolume IS NOT NULL THEN trim_scale(m_supplierpriceid_productid.productvolume) || 'cl' END))::varchar,
+    (fn_productfullname(m_supplierpriceid_productid.productid))::varchar,
     m_supplierpriceid_productid.productvolume::numeric,
     m.rowno::int,
     m_supplierpriceid_stocktypeid.stocktypename::varchar,

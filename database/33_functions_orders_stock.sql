@@ -1035,7 +1035,7 @@ LANGUAGE sql STABLE AS $$
       AND (p_clientid IS NULL OR s.clientid = p_clientid) AND (p_productid IS NULL OR l.productid = p_productid)
       AND (p_filtersalelocationid IS NULL OR s.salelocationid = p_filtersalelocationid))
   SELECT c.clientid, c.clientname, c.clienttypeid, ct.clienttypename, c.accountmanageruid, p.productid,
-    concat_ws(' ', pr.producername, p.productname, p.vintage::varchar)::varchar, p.producerid, p.productcategoryid,
+    fn_productfullname(p.productid), p.producerid, p.productcategoryid,
     p.productsubcategoryid, p.producttypeid, p_producttagid, min(l.salelocationid), min(lo.locationname),
     min(st.stocktypename), coalesce(p.isagency, false), coalesce(p.isvindies, false),
     coalesce(p.isagency, false) OR coalesce(p.isvindies, false), NOT coalesce(p.isagency, false) AND NOT coalesce(p.isvindies, false),
