@@ -1044,3 +1044,234 @@ CREATE TABLE IF NOT EXISTS woocommerceimport_log (
   woocommerceimportuid int REFERENCES dbuser
 );
 
+
+-- Columns the A-O business procedures (20_functions_a_o.sql) keep; added with ALTER so that a database built
+-- before them gains them when create runs again.
+ALTER TABLE bondedpicklist ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int, ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp;
+ALTER TABLE client ADD COLUMN IF NOT EXISTS woocommercecustomerid int, ADD COLUMN IF NOT EXISTS sageref varchar,
+  ADD COLUMN IF NOT EXISTS iswoocommerce boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS clientbalance numeric(19,4) NOT NULL DEFAULT 0,
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE clientreceipt ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE clientreceiptreconciliation ADD COLUMN IF NOT EXISTS allocatedamt numeric(19,4) NOT NULL DEFAULT 0;
+ALTER TABLE clientstatement ADD COLUMN IF NOT EXISTS statementdatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS sentdatetime timestamp, ADD COLUMN IF NOT EXISTS saletotal numeric(19,4),
+  ADD COLUMN IF NOT EXISTS receipttotal numeric(19,4), ADD COLUMN IF NOT EXISTS statementbalance numeric(19,4),
+  ADD COLUMN IF NOT EXISTS agecurrent numeric(19,4), ADD COLUMN IF NOT EXISTS age30days numeric(19,4),
+  ADD COLUMN IF NOT EXISTS age60days numeric(19,4), ADD COLUMN IF NOT EXISTS age90days numeric(19,4),
+  ADD COLUMN IF NOT EXISTS ageolderdays numeric(19,4), ADD COLUMN IF NOT EXISTS addedbyuid int;
+ALTER TABLE clientprice ADD COLUMN IF NOT EXISTS dayssincelastsale int;
+ALTER TABLE location ADD COLUMN IF NOT EXISTS isheadoffice boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS candutypaiddispatchfrombond boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS iswwagency boolean NOT NULL DEFAULT false;
+ALTER TABLE deliveryorderline ADD COLUMN IF NOT EXISTS deliverystatusid int;
+
+-- Columns the P-Z business procedures (3x_functions_*.sql) keep: order, pick list, stock take and till
+-- states, totals that the CalcTotals procedures store; added with ALTER so that an older database gains them.
+ALTER TABLE salesorder ADD COLUMN IF NOT EXISTS orderdatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS confirmedbyuid int,
+  ADD COLUMN IF NOT EXISTS cancelleddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS cancelledbyuid int,
+  ADD COLUMN IF NOT EXISTS invoicedate date,
+  ADD COLUMN IF NOT EXISTS lastdispatchdatetime timestamp,
+  ADD COLUMN IF NOT EXISTS updateddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS updatedbyuid int,
+  ADD COLUMN IF NOT EXISTS goodsexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS goodsvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS goodsincvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS creditexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS creditvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS creditincvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS deliveryvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS nettotalexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS nettotalvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS nettotalincvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalincvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totaldiscamt numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalreceiptamt numeric(19,4),
+  ADD COLUMN IF NOT EXISTS outstandingreceiptamt numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalitemqty numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalbatchqty numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalcaseequivalents numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalweight numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalvolume numeric(19,6),
+  ADD COLUMN IF NOT EXISTS salesorderlinecount int,
+  ADD COLUMN IF NOT EXISTS salesorderlinenonzerocount int,
+  ADD COLUMN IF NOT EXISTS salesordercreditlinecount int,
+  ADD COLUMN IF NOT EXISTS woocommerceerrormessage varchar;
+ALTER TABLE salesorderline ADD COLUMN IF NOT EXISTS discpercent numeric(19,4),
+  ADD COLUMN IF NOT EXISTS vatrate numeric(19,4),
+  ADD COLUMN IF NOT EXISTS itemcostprice numeric(19,4),
+  ADD COLUMN IF NOT EXISTS linepriceexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS linepricevat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS linepriceincvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS dispatchedqty numeric(19,6),
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE purchaseorder ADD COLUMN IF NOT EXISTS orderdatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS confirmedbyuid int,
+  ADD COLUMN IF NOT EXISTS sentdatetime timestamp,
+  ADD COLUMN IF NOT EXISTS cancelleddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS lastdeliverydatetime timestamp,
+  ADD COLUMN IF NOT EXISTS goodsexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS deliveryexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS redsexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS creditexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalinccreditexcvat numeric(19,4),
+  ADD COLUMN IF NOT EXISTS totalcases numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalcaseequivalents numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalweight numeric(19,6),
+  ADD COLUMN IF NOT EXISTS totalvolume numeric(19,6),
+  ADD COLUMN IF NOT EXISTS purchaseorderlinecount int;
+ALTER TABLE purchaseorderline ADD COLUMN IF NOT EXISTS lineprice numeric(19,4),
+  ADD COLUMN IF NOT EXISTS deliveryqty numeric(19,6),
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE picklist ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS confirmedbyuid int;
+ALTER TABLE stocktake ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS confirmedbyuid int;
+ALTER TABLE stocktakeitem ADD COLUMN IF NOT EXISTS expecteditemqty numeric(19,6),
+  ADD COLUMN IF NOT EXISTS itemcostprice numeric(19,4),
+  ADD COLUMN IF NOT EXISTS countbyuid int,
+  ADD COLUMN IF NOT EXISTS countdatetime timestamp;
+ALTER TABLE tillreconciliation ADD COLUMN IF NOT EXISTS locationid int,
+  ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS addedbyuid int,
+  ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp;
+ALTER TABLE product ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
+  ADD COLUMN IF NOT EXISTS itemcostprice numeric(19,4),
+  ADD COLUMN IF NOT EXISTS updateddatetime timestamp;
+ALTER TABLE salesorder ALTER COLUMN orderstatusid SET DEFAULT 1;
+ALTER TABLE purchaseorder ALTER COLUMN orderstatusid SET DEFAULT 1;
+ALTER TABLE product ADD COLUMN IF NOT EXISTS iswebbonded boolean;
+ALTER TABLE woocommerceimport_log ADD COLUMN IF NOT EXISTS clientid int,
+  ADD COLUMN IF NOT EXISTS errormessage varchar,
+  ADD COLUMN IF NOT EXISTS isclientreceiptsuccess boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS isclientsuccess boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS isinvoicecontactsuccess boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS issalesorderlinesuccess boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS issalesordersuccess boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS isretry boolean NOT NULL DEFAULT false,
+  ADD COLUMN IF NOT EXISTS salesorderwoocommerceid int,
+  ADD COLUMN IF NOT EXISTS salesorderwoocommerceno int,
+  ADD COLUMN IF NOT EXISTS woocommercecreateddatetime timestamp,
+  ADD COLUMN IF NOT EXISTS woocommercelineitemcount int;
+
+-- Sage 50 export staging: the accounts and transactions waiting to be sent (Sage_PopulateExport*), with
+-- the error Sage gave for a row that failed (Sage_ExportError*).
+CREATE TABLE IF NOT EXISTS sage_exportaccount (
+  id int GENERATED BY DEFAULT AS IDENTITY PRIMARY KEY,
+  issupplier boolean NOT NULL,
+  clientid int,
+  supplierid int,
+  sageaction varchar,
+  account_ref varchar,
+  name varchar,
+  address_1 varchar,
+  address_2 varchar,
+  address_3 varchar,
+  address_4 varchar,
+  address_5 varchar,
+  contact_name varchar,
+  telephone varchar,
+  telephone_2 varchar,
+  fax varchar,
+  terms varchar,
+  dept_number smallint,
+  def_tax_code varchar,
+  def_nom_code varchar,
+  vat_reg_number varchar,
+  currency smallint,
+  country_code varchar,
+  credit_limit double precision,
+  terms_agreed_flag int,
+  bank_name varchar,
+  bank_account_number varchar,
+  bank_sort_code varchar,
+  bank_address_1 varchar,
+  errortext varchar
+);
+
+CREATE TABLE IF NOT EXISTS sage_exporttransaction (
+  id int GENERATED BY DEFAULT AS IDENTITY PRIMARY KEY,
+  category varchar NOT NULL,
+  salesorderid int,
+  clientreceiptid int,
+  supplierinvoiceid int,
+  tillreconciliationid int,
+  type int,
+  account_ref varchar,
+  transactiondate date,
+  posted_date date,
+  bank_code varchar,
+  inv_ref varchar,
+  internal_ref varchar,
+  details varchar,
+  net_amount numeric(19,2),
+  tax_amount numeric(19,2),
+  nominal_code varchar,
+  dept_number smallint,
+  tax_code varchar,
+  currency smallint,
+  foreign_net_amount numeric(19,2),
+  foreign_rate numeric(19,6),
+  errortext varchar
+);
+
+-- WooCommerce export staging: what the shop should hold (WooCommerceExport_Refresh) against what was last
+-- sent (the *Sent procedures), from which WooCommerceExport_Calc sets the add, update and remove flags.
+CREATE TABLE IF NOT EXISTS woocommerceexport_product (
+  exportproductid int GENERATED BY DEFAULT AS IDENTITY PRIMARY KEY,
+  productid int NOT NULL,
+  isbonded boolean NOT NULL DEFAULT false,
+  sku varchar,
+  name varchar,
+  description varchar,
+  shortdescription varchar,
+  regularprice numeric(19,2),
+  stockquantity int,
+  status varchar,
+  taxstatus varchar,
+  isweb boolean NOT NULL DEFAULT false,
+  woocommerceproductid int,
+  prevname varchar,
+  senthash varchar,
+  isadd boolean NOT NULL DEFAULT false,
+  isupdate boolean NOT NULL DEFAULT false,
+  isremove boolean NOT NULL DEFAULT false,
+  UNIQUE (productid, isbonded)
+);
+
+CREATE TABLE IF NOT EXISTS woocommerceexport_category (
+  categoryid int GENERATED BY DEFAULT AS IDENTITY PRIMARY KEY,
+  levelno int NOT NULL,
+  productcategoryid int,
+  productsubcategoryid int,
+  parentcategoryid int,
+  categoryname varchar,
+  woocommercecategoryid int,
+  prevcategoryname varchar,
+  prevparentwoocommercecategoryid int,
+  issent boolean NOT NULL DEFAULT false
+);
+
+CREATE TABLE IF NOT EXISTS woocommerceexport_producttag (
+  tagid int GENERATED BY DEFAULT AS IDENTITY PRIMARY KEY,
+  producttagid int UNIQUE,
+  tagname varchar,
+  woocommercetagid int,
+  prevtagname varchar,
+  issent boolean NOT NULL DEFAULT false
+);
