@@ -31,8 +31,12 @@ ON CONFLICT DO NOTHING;
 
 INSERT INTO remoteserver (remoteserverid, servertypeid, remoteservername, servername, displayname, username, loginpassword, port, issecure, emailsignature)
 VALUES (1, 3, 'Main Email', '127.0.0.1', 'QUAVIRA', 'quavira@quavira.example', NULL, 25, false, 'QUAVIRA Wine Merchants'),
-       (6, 5, 'Security Web Service', 'securityservice.example', 'QUAVIRA Security', NULL, NULL, 443, true, NULL)
+       (6, 5, 'Security Web Service', 'securityservice.example', 'QUAVIRA Security', NULL, NULL, 443, true, NULL),
+       (7, 4, 'WooCommerce Shop', 'http://localhost:8089/wp-json/wc/v3/', 'QUAVIRA Shop', 'ck_quavira', 'cs_quavira', 8089, false, NULL)
 ON CONFLICT DO NOTHING;
+
+-- The shop that WooCommerceHelper talks to (the WooCommerce shop stand-in).
+UPDATE config SET woocommerceremoteserverid = 7 WHERE configid = 1 AND woocommerceremoteserverid IS NULL;
 
 INSERT INTO dbscheduler (schedulerid, schedulername, schedulerservername, databaseid)
 VALUES (1, 'Job Manager Service', 'localhost', 6) ON CONFLICT DO NOTHING;
