@@ -9,10 +9,11 @@ Public MustInherit Class RecordSet
     Private _position As Integer
     Friend Buffer As DataRow
 
-    Friend Sub New(company As CompanyData, tableName As String, Optional filter As Func(Of DataRow, Boolean) = Nothing)
+    ''' <summary>A cursor over the rows given of the table, or over all of its rows.</summary>
+    Friend Sub New(company As CompanyData, table As DataTable, Optional rows As IEnumerable(Of DataRow) = Nothing)
         Me.Company = company
-        Table = company.Load(tableName)
-        _rows = Table.Rows.Cast(Of DataRow).Where(If(filter, Function(r) True)).ToList()
+        Me.Table = table
+        _rows = If(rows, table.Rows.Cast(Of DataRow)).ToList()
         Buffer = Table.NewRow()
         If _rows.Count > 0 Then Position = 0
     End Sub
@@ -82,7 +83,7 @@ Public MustInherit Class AccountRecord
     Private _mode As String
 
     Friend Sub New(company As CompanyData, tableName As String)
-        MyBase.New(company, tableName)
+        MyBase.New(company, company.Load(tableName))
     End Sub
 
     Public Sub AddNew()
@@ -145,8 +146,11 @@ End Class
 Public Class HeaderData
     Inherits RecordSet
 
+    Private _splits As DataTable
+    Private _splitsOfHeader As ILookup(Of Integer, DataRow)
+
     Friend Sub New(company As CompanyData)
-        MyBase.New(company, "HEADER")
+        MyBase.New(company, company.Load("HEADER"))
     End Sub
 
     Public ReadOnly Property RecordNumber As Integer
@@ -155,11 +159,14 @@ Public Class HeaderData
         End Get
     End Property
 
-    ''' <summary>The splits of the current header.</summary>
+    ''' <summary>The splits of the current header (the split file is read once per HeaderData).</summary>
     Public ReadOnly Property Link As Object
         Get
-            Dim header = RecordNumber
-            Return New SplitData(Company, Function(r) r.Field(Of Integer)("HEADER_NUMBER") = header)
+            If _splits Is Nothing Then
+                _splits = Company.Load("SPLIT")
+                _splitsOfHeader = _splits.Rows.Cast(Of DataRow).ToLookup(Function(r) r.Field(Of Integer)("HEADER_NUMBER"))
+            End If
+            Return New SplitData(Company, _splits, _splitsOfHeader(RecordNumber))
         End Get
     End Property
 
@@ -168,8 +175,8 @@ End Class
 Public Class SplitData
     Inherits RecordSet
 
-    Friend Sub New(company As CompanyData, Optional filter As Func(Of DataRow, Boolean) = Nothing)
-        MyBase.New(company, "SPLIT", filter)
+    Friend Sub New(company As CompanyData, table As DataTable, Optional rows As IEnumerable(Of DataRow) = Nothing)
+        MyBase.New(company, table, rows)
     End Sub
 
 End Class

@@ -52,7 +52,7 @@ Public Class WorkSpace
             Case "SalesRecord" : Return New SalesRecord(_company)
             Case "PurchaseRecord" : Return New PurchaseRecord(_company)
             Case "HeaderData" : Return New HeaderData(_company)
-            Case "SplitData" : Return New SplitData(_company)
+            Case "SplitData" : Return New SplitData(_company, _company.Load("SPLIT"))
             Case "TransactionPost" : Return New TransactionPost(_company)
         End Select
         Throw New ArgumentException($"Unknown object {name}")

@@ -8,7 +8,7 @@ Public Class TransactionPost
     Private ReadOnly _splits As New List(Of SplitData)
 
     Friend Sub New(company As CompanyData)
-        MyBase.New(company, "HEADER", Function(r) False)
+        MyBase.New(company, company.Load("HEADER"), {})
         Items = New TransactionItems(Me)
     End Sub
 
@@ -65,7 +65,7 @@ Public Class TransactionPost
 
         ''' <summary>A new, empty split of the transaction.</summary>
         Public Function Add() As SplitData
-            Dim item As New SplitData(_post.Company, Function(r) False)
+            Dim item As New SplitData(_post.Company, _post.Company.Load("SPLIT"), {})
             _post._splits.Add(item)
             Return item
         End Function
