@@ -1,6 +1,8 @@
 ' Stand-in for a Sage 50 company's data files: customers (SALES), suppliers (PURCHASE), transaction
 ' headers (HEADER) and splits (SPLIT), and the users allowed to log in (USERS), each an XML file
 ' with its schema (DataTable.WriteXml) in the company folder. A missing file is an empty table.
+' seed/QUAVIRA is such a folder (SETUP.DTA, user MANAGER with no password, two customers, a supplier,
+' one invoice), to be copied to where Config's SAGEAPPLICATIONPATH and SAGECOMPANYNAME point.
 Friend Class CompanyData
 
     Private ReadOnly _folder As String
