@@ -38,6 +38,11 @@ ON CONFLICT DO NOTHING;
 -- The shop that WooCommerceHelper talks to (the WooCommerce shop stand-in).
 UPDATE config SET woocommerceremoteserverid = 7 WHERE configid = 1 AND woocommerceremoteserverid IS NULL;
 
+-- The Sage 50 company that the Sage jobs open (the Sage Data Objects stand-in; ./start copies it there).
+-- SAGESERVERNAME, the PC that may run the Sage jobs, is set to this machine by ./start.
+UPDATE config SET sageapplicationpath = '/var/lib/quavira/sage', sagecompanyname = 'QUAVIRA', sageloginusername = 'MANAGER'
+WHERE configid = 1 AND sageapplicationpath IS NULL;
+
 INSERT INTO dbscheduler (schedulerid, schedulername, schedulerservername, databaseid)
 VALUES (1, 'Job Manager Service', 'localhost', 6) ON CONFLICT DO NOTHING;
 

@@ -38,8 +38,8 @@ Public Class Sage50APIHelper
             ' The workspace was added from the engine's Workspaces, so it is disconnected and
             ' released before the engine. Setting both to Nothing lets OpenConnection build fresh
             ' ones.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_sageWorkSpace)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(_sageDataObject)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_sageWorkSpace) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_sageWorkSpace)
+            If System.Runtime.InteropServices.Marshal.IsComObject(_sageDataObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(_sageDataObject)
 
             _sageWorkSpace = Nothing
             _sageDataObject = Nothing
@@ -722,8 +722,8 @@ Public Class Sage50APIHelper
             Finally
                 ' Finally runs on every exit from this Try, including the early returns. It does
                 ' not run when the amount check above skips the Try.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(transactionDocument)
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(splitRecord)
+                If System.Runtime.InteropServices.Marshal.IsComObject(transactionDocument) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(transactionDocument)
+                If System.Runtime.InteropServices.Marshal.IsComObject(splitRecord) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(splitRecord)
 
             End Try
 
