@@ -30,9 +30,9 @@ Public Class API
     ''' new one from usp_System_GetDBScheduleJob_IsBlackOutTime. Expired items are purged first. Errors are recorded on the item
     ''' through Finalise; the caller checks Success.
     ''' </summary>
-    Public Function [Get]() As CacheItem
+    Public Function [Get](Optional ByVal JobID As Integer? = Nothing) As CacheItem
 
-        Dim objCacheItem As New CacheItem
+        Dim objCacheItem As New CacheItem(JobID)
         With objCacheItem
             .ProcName = "usp_System_GetDBScheduleJob_IsBlackOutTime"
             .RootName = "DBScheduleJob_IsBlackOutTime"
@@ -49,8 +49,10 @@ Public Class API
 
             'find if there is a cache item for this query
             For Each objItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
-                objCacheItem = objItem
-                Exit For
+                If ExactMatch(objItem.JobID, JobID) Then
+                    objCacheItem = objItem
+                    Exit For
+                End If
             Next
 
             ' Cached items always hold MasterData, so Nothing here means the database is queried.

@@ -8,12 +8,12 @@ Namespace DAL.Silos.DBScheduleJob_IsBlackOutTime
 	''' </summary>
 	Public Class CacheItem
 		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
-
+		Public Property JobID As Integer?
 
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
 				Dim parameters As New List(Of SqlParameter)
-
+				parameters.Add(ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, Me.JobID))
 				Return parameters
 			End Get
 		End Property
@@ -28,6 +28,11 @@ Namespace DAL.Silos.DBScheduleJob_IsBlackOutTime
 
 		Public Sub New()
 			MyBase.New()
+		End Sub
+
+		Public Sub New(ByVal JobID As Integer?)
+			MyBase.New()
+			Me.JobID = JobID
 		End Sub
 
 	End Class

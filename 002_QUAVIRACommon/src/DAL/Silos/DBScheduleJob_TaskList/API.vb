@@ -30,9 +30,9 @@ Public Class API
     ''' new one from usp_System_GetDBScheduleJob_TaskList. Expired items are purged first. Errors are recorded on the item
     ''' through Finalise; the caller checks Success.
     ''' </summary>
-    Public Function [Get]() As CacheItem
+    Public Function [Get](Optional ByVal SchedulerID As Integer? = Nothing) As CacheItem
 
-        Dim objCacheItem As New CacheItem
+        Dim objCacheItem As New CacheItem(SchedulerID)
         With objCacheItem
             .ProcName = "usp_System_GetDBScheduleJob_TaskList"
             .RootName = "DBScheduleJob_TaskList"
@@ -49,8 +49,10 @@ Public Class API
 
             'find if there is a cache item for this query
             For Each objItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
-                objCacheItem = objItem
-                Exit For
+                If ExactMatch(objItem.SchedulerID, SchedulerID) Then
+                    objCacheItem = objItem
+                    Exit For
+                End If
             Next
 
             ' Cached items always hold MasterData, so Nothing here means the database is queried.

@@ -8,12 +8,12 @@ Namespace DAL.Silos.DBScheduleJob_TaskList
 	''' </summary>
 	Public Class CacheItem
 		Inherits QUAVIRA.Common.DAL.Framework.CacheItem
-
+		Public Property SchedulerID As Integer?
 
 		Public ReadOnly Property SQLParameters As List(Of SqlParameter)
 			Get
 				Dim parameters As New List(Of SqlParameter)
-
+				parameters.Add(ParameterHelper.CreateParameter("SchedulerID", SqlDbType.Int, ParameterDirection.Input, Me.SchedulerID))
 				Return parameters
 			End Get
 		End Property
@@ -28,6 +28,11 @@ Namespace DAL.Silos.DBScheduleJob_TaskList
 
 		Public Sub New()
 			MyBase.New()
+		End Sub
+
+		Public Sub New(ByVal SchedulerID As Integer?)
+			MyBase.New()
+			Me.SchedulerID = SchedulerID
 		End Sub
 
 	End Class
