@@ -149,7 +149,7 @@ LANGUAGE sql STABLE AS $$
   FROM remoteservertype ORDER BY servertypeid
 $$;
 
-CREATE FUNCTION usp_system_getremoteserver(p_remoteserverid int DEFAULT NULL, p_servertypeid int DEFAULT NULL)
+CREATE FUNCTION usp_system_getremoteserver(p_remoteserverid int DEFAULT NULL, p_remoteservertypeid int DEFAULT NULL)
 RETURNS TABLE ("REMOTESERVERID" int, "SERVERTYPEID" int, "SERVERTYPENAME" varchar, "REMOTESERVERNAME" varchar,
   "SERVERNAME" varchar, "DISPLAYNAME" varchar, "USERNAME" varchar, "LOGINPASSWORD" varchar, "PORT" int,
   "ISSECURE" boolean, "EMAILSIGNATURE" varchar, "ISACTIVE" boolean)
@@ -158,7 +158,7 @@ LANGUAGE sql STABLE AS $$
     r.loginpassword, r.port, r.issecure, r.emailsignature, r.isactive
   FROM remoteserver r JOIN remoteservertype t ON t.servertypeid = r.servertypeid
   WHERE (p_remoteserverid IS NULL OR r.remoteserverid = p_remoteserverid)
-    AND (p_servertypeid IS NULL OR r.servertypeid = p_servertypeid)
+    AND (p_remoteservertypeid IS NULL OR r.servertypeid = p_remoteservertypeid)
   ORDER BY r.remoteserverid
 $$;
 
