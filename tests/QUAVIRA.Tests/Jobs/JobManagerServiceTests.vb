@@ -1,0 +1,48 @@
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.JobManagerService
+Imports EventStatus = QUAVIRA.Common.DAL.Constants.Enums.EventStatus
+Imports Fields = QUAVIRA.Common.DAL.Silos.EventLog_List.Fields
+
+Namespace Jobs
+
+    ''' <summary>
+    ''' The Job Manager Service against the database, through the SQL Server stand-in (both started by
+    ''' ./start --services), as the seeded administrator.
+    ''' </summary>
+    <Collection("RENNONOR.DataLayer")>
+    Public Class JobManagerServiceTests
+
+        <Fact>
+        Public Sub AJobQueuedAsImmediateIsRunByOnePoll()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                ' Login Session Overnight (JobDefID 278, JobID 1616), cleared of a request left by an earlier run.
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                Dim queued = RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing)
+                Assert.True(queued.Success, queued.ExtendedErrorMessage)
+
+                Dim before As DataRow = LastRun()
+                Dim service As New JobManagerService.JobManagerService("Job Manager Service")
+                Assert.True(service.Poll() >= 1)
+
+                Dim run As DataRow = LastRun()
+                Assert.True(before Is Nothing OrElse run.Field(Of Integer)(Fields.EVENTLOGID) > before.Field(Of Integer)(Fields.EVENTLOGID))
+                Assert.True(run.Field(Of Integer?)(Fields.FILTEREVENTSTATUSID) = EventStatus.Completed, run.Field(Of String)(Fields.COMPOSITEEVENTSTATUSNAME))
+                Assert.Equal("Immediate", run.Field(Of String)(Fields.EVENTTYPENAME))
+                Assert.Equal(0, service.Poll())
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        Private Shared Function LastRun() As DataRow
+            Dim eventLog = RENNONOR.DataLayer.EventLog_List.Get()
+            Assert.True(eventLog.Success, eventLog.ExtendedErrorMessage)
+            Return eventLog.Data.AsEnumerable().FirstOrDefault(Function(r) r.Field(Of Integer?)(Fields.JOBID) = 1616)
+        End Function
+
+    End Class
+
+End Namespace
