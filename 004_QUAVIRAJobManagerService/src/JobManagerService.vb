@@ -6,7 +6,7 @@ Imports TaskList = QUAVIRA.Common.DAL.Silos.DBScheduleJob_TaskList
 ''' One scheduler of the open data layer (RENNONOR.DataLayer): each poll reads what its task list
 ''' says is due (jobs flagged IsImmediate, and schedules whose time has come) and runs each job
 ''' through JobManager.Execute by its JobID, as JobManager expects of a Schedule Manager. A job in
-''' its black-out time is left for a later poll.
+''' its black-out time is not run: a queued run waits for a later poll, a schedule for its next time.
 ''' </summary>
 Public Class JobManagerService
 
