@@ -1,0 +1,101 @@
+Namespace CloudStreet.WinForms.Security
+
+  ''' <summary>
+  ''' The permission of one control (or tab, grid column, menu). Its current permission is the most limiting
+  ''' of the user's grant for SecurityGroup and the Design, Modal, State, Dependency, Runtime and
+  ''' SuperFilterLock layers; a layer that is NotSet limits nothing. ApplyPermissionType pushes the current
+  ''' permission onto the owner.
+  ''' </summary>
+  Public Class ControlPermissions
+
+    Private ReadOnly _owner As Control
+
+    ''' <summary>
+    ''' Called by ApplyPermissionType with the current permission; an owner that shows permissions in its
+    ''' own way (read-only text, a grid column, a tab) sets it. Without it a Control owner is shown or
+    ''' hidden, enabled or disabled.
+    ''' </summary>
+    Public Property ApplyAction As Action(Of PermissionType)
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(owner As Control)
+      _owner = owner
+    End Sub
+
+    Public Property SecurityGroup As String
+    Public Property DesignPermissionType As PermissionType
+    Public Property ModalPermissionType As PermissionType
+    Public Property StatePermissionType As PermissionType
+    Public Property DependencyPermissionType As PermissionType
+    Public Property RuntimePermissionType As PermissionType
+    Public Property SuperFilterLockPermissionType As PermissionType
+
+    ''' <summary>
+    ''' True while the modal layer is what holds the control back from Enabled.
+    ''' </summary>
+    Public ReadOnly Property IsModal As Boolean
+      Get
+        Return Level(ModalPermissionType) <> PermissionType.NotSet AndAlso Level(ModalPermissionType) < PermissionType.Enabled
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' The user's grant for SecurityGroup: a group the user is not granted hides the control. No group, or no
+    ''' user signed in yet, limits nothing.
+    ''' </summary>
+    Public ReadOnly Property SecurityPermissionType As PermissionType
+      Get
+        If String.IsNullOrEmpty(SecurityGroup) Then Return PermissionType.NotSet
+        Dim user = Settings.WFSV.CurrentUser
+        If user Is Nothing OrElse user.SecurityContext Is Nothing Then Return PermissionType.NotSet
+        Dim granted = user.SecurityContext.GetPermissionType(SecurityGroup, False)
+        If granted = PermissionType.None Then Return PermissionType.Hidden
+        Return granted
+      End Get
+    End Property
+
+    Public ReadOnly Property CurrentPermissionType As PermissionType
+      Get
+        Dim current = PermissionType.Enabled
+        For Each layer In {SecurityPermissionType, DesignPermissionType, RuntimePermissionType, DependencyPermissionType,
+                           StatePermissionType, ModalPermissionType, SuperFilterLockPermissionType}
+          Dim l = Level(layer)
+          If l <> PermissionType.NotSet AndAlso l < current Then current = l
+        Next
+        Return current
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' Clears the layers that the screen sets again on every refresh of its state.
+    ''' </summary>
+    Public Sub ResetState()
+      StatePermissionType = PermissionType.NotSet
+      DependencyPermissionType = PermissionType.NotSet
+    End Sub
+
+    Public Sub ApplyPermissionType()
+      Dim current = CurrentPermissionType
+      If ApplyAction IsNot Nothing Then
+        ApplyAction.Invoke(current)
+      ElseIf _owner IsNot Nothing Then
+        _owner.Visible = (current <> PermissionType.Hidden)
+        _owner.Enabled = (current = PermissionType.Enabled)
+      End If
+    End Sub
+
+    ''' <summary>
+    ''' Values added together (FullAccess + Disabled + ...) land outside the five levels: they count as the
+    ''' most limiting level below them.
+    ''' </summary>
+    Private Shared Function Level(value As PermissionType) As PermissionType
+      If value > PermissionType.Enabled Then Return PermissionType.Enabled
+      If value < PermissionType.NotSet Then Return PermissionType.NotSet
+      Return value
+    End Function
+
+  End Class
+
+End Namespace
