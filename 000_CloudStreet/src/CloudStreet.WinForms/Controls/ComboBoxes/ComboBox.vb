@@ -1,0 +1,146 @@
+Imports CloudStreet.WinForms.Controls.Base
+
+Namespace CloudStreet.WinForms.Controls.ComboBoxes
+
+  ''' <summary>
+  ''' A drop-down list over the rows of a DataTable: it shows the display member and its value is the value
+  ''' member of the chosen row (an Integer key), Nothing when no row is chosen. Typing completes from the list.
+  ''' </summary>
+  Public Class ComboBox
+    Inherits BaseControl
+
+    Private ReadOnly _combo As New System.Windows.Forms.ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDown,
+                                                                         .AutoCompleteMode = AutoCompleteMode.SuggestAppend,
+                                                                         .AutoCompleteSource = AutoCompleteSource.ListItems}
+    Private _isAutoComplete As Boolean = True
+
+    Public Event SelectedValueChanged(sender As Object, e As EventArgs)
+
+    ''' <summary>Raised when the user presses Enter in the box.</summary>
+    Public Event EnterKeyPressed(sender As Object, e As EventArgs)
+
+    Public Sub New()
+      Controls.Add(_combo)
+      _combo.BindingContext = New BindingContext()
+      AddHandler _combo.SelectedIndexChanged, Sub(s, e) RaiseEvent SelectedValueChanged(Me, e)
+      AddHandler _combo.KeyDown, AddressOf Combo_KeyDown
+      AddHandler _combo.Leave, AddressOf Combo_Leave
+    End Sub
+
+    ''' <summary>The control belongs to a filter panel.</summary>
+    Public Property IsFilter As Boolean
+
+    ''' <summary>A value must be chosen before its screen saves (the screens check it).</summary>
+    Public Property IsRequired As Boolean
+
+    ''' <summary>Whether typing completes from the list.</summary>
+    Public Property IsAutoComplete As Boolean
+      Get
+        Return _isAutoComplete
+      End Get
+      Set(value As Boolean)
+        _isAutoComplete = value
+        _combo.AutoCompleteMode = If(value, AutoCompleteMode.SuggestAppend, AutoCompleteMode.None)
+      End Set
+    End Property
+
+    ''' <summary>Fills the list from the rows of data: valueMember is the key column, displayMember the shown one.</summary>
+    Public Sub Initialize(data As DataTable, valueMember As String, displayMember As String)
+      Dim selected = SelectedValue
+      _combo.DataSource = Nothing
+      _combo.Items.Clear()
+      If data IsNot Nothing Then
+        _combo.DisplayMember = displayMember
+        _combo.ValueMember = valueMember
+        _combo.DataSource = data.DefaultView
+      End If
+      SelectedValue = selected
+    End Sub
+
+    Public Sub Initialize(Of TValue)(data As DataTable, valueMember As String, displayMember As String)
+      Initialize(data, valueMember, displayMember)
+    End Sub
+
+    Public Sub Initialize(Of TValue, TDisplay)(data As DataTable, valueMember As String, displayMember As String)
+      Initialize(data, valueMember, displayMember)
+    End Sub
+
+    Public Property SelectedValue As Integer?
+      Get
+        If _combo.SelectedIndex < 0 Then Return Nothing
+        Dim value = _combo.SelectedValue
+        If value Is Nothing OrElse TypeOf value Is DBNull Then Return Nothing
+        Return CInt(value)
+      End Get
+      Set(value As Integer?)
+        If Not value.HasValue OrElse _combo.DataSource Is Nothing Then
+          _combo.SelectedIndex = -1
+          _combo.Text = ""
+          Return
+        End If
+        _combo.SelectedValue = value.Value
+        If _combo.SelectedValue Is Nothing OrElse Not _combo.SelectedValue.Equals(value.Value) Then
+          ' A value not in the list selects nothing.
+          _combo.SelectedIndex = -1
+          _combo.Text = ""
+        End If
+      End Set
+    End Property
+
+    ''' <summary>The row of the data behind the chosen item, Nothing when none is chosen.</summary>
+    Public ReadOnly Property SelectedDataRow As DataRow
+      Get
+        Dim view = TryCast(_combo.SelectedItem, DataRowView)
+        Return If(view Is Nothing, Nothing, view.Row)
+      End Get
+    End Property
+
+    ''' <summary>The text of the chosen item; setting it chooses the item with that text.</summary>
+    Public Property SelectedText As String
+      Get
+        If _combo.SelectedIndex < 0 Then Return Nothing
+        Return _combo.GetItemText(_combo.SelectedItem)
+      End Get
+      Set(value As String)
+        _combo.SelectedIndex = If(value Is Nothing, -1, _combo.FindStringExact(value))
+      End Set
+    End Property
+
+    ''' <summary>Chooses nothing.</summary>
+    Public Sub Clear()
+      _combo.SelectedIndex = -1
+      _combo.Text = ""
+    End Sub
+
+    Public Sub SelectFirstItem()
+      If _combo.Items.Count > 0 Then _combo.SelectedIndex = 0
+    End Sub
+
+    Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
+      ' A WinForms combo box cannot be read-only: it is disabled instead, keeping its text.
+      If isReadOnly Then Enabled = False
+    End Sub
+
+    Protected Overrides Sub OnEnter(e As EventArgs)
+      MyBase.OnEnter(e)
+      _combo.Focus()
+    End Sub
+
+    Private Sub Combo_KeyDown(sender As Object, e As KeyEventArgs)
+      If e.KeyCode = Keys.Enter AndAlso Not _combo.DroppedDown Then
+        e.SuppressKeyPress = True
+        RaiseEvent EnterKeyPressed(Me, EventArgs.Empty)
+      End If
+    End Sub
+
+    ''' <summary>Text typed that matches no item leaves nothing chosen.</summary>
+    Private Sub Combo_Leave(sender As Object, e As EventArgs)
+      If _combo.SelectedIndex < 0 AndAlso _combo.Text <> "" Then
+        Dim index = _combo.FindStringExact(_combo.Text)
+        If index >= 0 Then _combo.SelectedIndex = index Else _combo.Text = ""
+      End If
+    End Sub
+
+  End Class
+
+End Namespace

@@ -1,0 +1,801 @@
+Imports System.Globalization
+Imports System.Reflection
+Imports CloudStreet.WinForms.Controls.Base
+Imports CloudStreet.WinForms.Security
+Imports Telerik.WinControls.UI
+
+Namespace CloudStreet.WinForms.Controls.Grids
+
+  ''' <summary>
+  ''' A grid over a DataTable (a DataGridView). Its columns are the GridColumns held in the Shared members of
+  ''' the structure the screen passes (a nested Child structure gives the columns of the child rows of a
+  ''' hierarchical grid). Each column shows the data column of its name, without regard to case. The grid marks
+  ''' the rows the user changes (COLUMN_HASCHANGED) and itself dirty, checks the columns' rules while typing,
+  ''' shows each row's error text (COLUMN_ERRORFLAG / COLUMN_ERRORTEXT), totals the summary columns in its
+  ''' footer, and raises its events with the row and column.
+  ''' </summary>
+  Public Class Grid
+    Inherits BaseControl
+
+    Private Const COLUMN_HASCHANGED As String = "COLUMN_HASCHANGED"
+    Private Const COLUMN_ISDELETED As String = "COLUMN_ISDELETED"
+    Private Const COLUMN_ERRORFLAG As String = "COLUMN_ERRORFLAG"
+    Private Const COLUMN_ERRORTEXT As String = "COLUMN_ERRORTEXT"
+    Private Const COLUMN_ERRORBUTTON As String = "COLUMN_ERRORBUTTON"
+
+    ''' <summary>The nine kinds that the ColumnType names come to (the values of ColumnType).</summary>
+    Private Enum ColumnKind
+      Text = 0
+      Number = 1
+      CheckBox = 2
+      Button = 3
+      DropDownButton = 4
+      Combo = 5
+      Image = 6
+      Separator = 7
+      Hidden = 8
+    End Enum
+
+    Public Event ButtonClick(sender As Object, buttonName As String, row As GridRow)
+    Public Event RowDoubleClick(sender As Object, row As GridRow)
+    Public Event RowClick(sender As Object, column As GridColumn, row As GridRow)
+    Public Event CellValueChanged(sender As Object, column As GridColumn, row As GridRow)
+    Public Event CellEditorInitialised(sender As Object, column As GridColumn, row As GridRow)
+    Public Event GridChanged(sender As Object, row As GridRow)
+    Public Event ChildRowDoubleClick(sender As Object, row As GridRow)
+
+    Private ReadOnly _columnsType As Type
+    Private ReadOnly _keyField As String
+    Private ReadOnly _parentRelationField As String
+    Private ReadOnly _childRelationField As String
+    Private _columns As New List(Of GridColumn)
+    Private _childColumns As New List(Of GridColumn)
+    Private ReadOnly _comboData As New Dictionary(Of GridColumn, DataTable)
+    Private ReadOnly _footer As New System.Windows.Forms.Label With {.Dock = DockStyle.Bottom, .Height = 22, .Visible = False,
+                                                                      .TextAlign = ContentAlignment.MiddleRight}
+    Private _childView As DataGridView
+    Private _data As DataTable
+    Private _childData As DataTable
+    Private _isReadOnly As Boolean
+    Private _isBinding As Boolean
+
+    Friend ReadOnly View As DataGridView = NewView()
+
+    ''' <param name="gridName">The control's name.</param>
+    ''' <param name="gridColumnsEnumType">The structure whose Shared GridColumn members are the columns.</param>
+    ''' <param name="gridKeyField">The data column that identifies a row (SelectRow).</param>
+    ''' <param name="isInsertable">Whether the user may add rows (the first value of IsInsertable).</param>
+    ''' <param name="childKeyField">The data column that identifies a child row.</param>
+    ''' <param name="parentRelationField">The parent's data column that the child rows refer to.</param>
+    ''' <param name="childRelationField">The child rows' data column that refers to the parent.</param>
+    Public Sub New(gridName As String,
+                   gridColumnsEnumType As Type,
+                   gridKeyField As String,
+                   Optional designPermissionType As PermissionType = PermissionType.NotSet,
+                   Optional allowDeleting As Boolean = False,
+                   Optional allowEditing As Boolean = False,
+                   Optional allowInGridEditing As Boolean = False,
+                   Optional allowAdding As Boolean = False,
+                   Optional allowCloning As Boolean = False,
+                   Optional enableFilteringRow As Boolean = False,
+                   Optional securityGroup As String = Nothing,
+                   Optional isInsertable As Boolean = False,
+                   Optional childKeyField As String = Nothing,
+                   Optional parentRelationField As String = Nothing,
+                   Optional childRelationField As String = Nothing,
+                   Optional autoHideSelector As Boolean = False,
+                   Optional useStatusColumn As Boolean = False)
+      Name = gridName
+      _columnsType = gridColumnsEnumType
+      _keyField = gridKeyField
+      _parentRelationField = parentRelationField
+      _childRelationField = childRelationField
+      ControlPermissions.DesignPermissionType = designPermissionType
+      ControlPermissions.SecurityGroup = securityGroup
+      Me.IsInsertable = isInsertable
+      ReadColumns()
+      Controls.Add(View)
+      Controls.Add(_footer)
+      If _childColumns.Count > 0 Then
+        _childView = NewView()
+        _childView.Dock = DockStyle.Bottom
+        _childView.Height = 160
+        _childView.ReadOnly = True
+        _childView.AllowUserToAddRows = False
+        Controls.Add(New Splitter With {.Dock = DockStyle.Bottom})
+        Controls.Add(_childView)
+        AddHandler _childView.CellDoubleClick, AddressOf ChildView_CellDoubleClick
+        AddHandler View.CurrentCellChanged, Sub(s, e) FilterChildRows()
+      End If
+      View.BringToFront()
+      AddHandler View.CellClick, AddressOf View_CellClick
+      AddHandler View.CellDoubleClick, AddressOf View_CellDoubleClick
+      AddHandler View.CellValueChanged, AddressOf View_CellValueChanged
+      AddHandler View.CurrentCellDirtyStateChanged, AddressOf View_CurrentCellDirtyStateChanged
+      AddHandler View.EditingControlShowing, AddressOf View_EditingControlShowing
+      AddHandler View.CellParsing, AddressOf View_CellParsing
+      AddHandler View.CellValidating, AddressOf View_CellValidating
+      AddHandler View.CellEndEdit, AddressOf View_CellEndEdit
+      AddHandler View.DefaultValuesNeeded, AddressOf View_DefaultValuesNeeded
+      AddHandler View.UserAddedRow, AddressOf View_UserAddedRow
+      AddHandler View.DataBindingComplete, Sub(s, e) ShowRowErrors()
+    End Sub
+
+    ''' <summary>The same grid written with the argument names of some screens (name, gridColumns, idField, ...).</summary>
+    Public Sub New(name As Object,
+                   Optional gridColumns As Type = Nothing,
+                   Optional idField As String = Nothing,
+                   Optional gridColumnsClass As Type = Nothing,
+                   Optional gridColumnStruct As Type = Nothing,
+                   Optional primaryKey As String = Nothing,
+                   Optional permissionLevel As PermissionType? = Nothing,
+                   Optional permissionType As PermissionType? = Nothing,
+                   Optional columnBindingPermissionType As PermissionType? = Nothing,
+                   Optional securityGroup As Object = Nothing,
+                   Optional displayGroup As String = Nothing,
+                   Optional category As String = Nothing,
+                   Optional allowDeleting As Boolean = False,
+                   Optional allowEditing As Boolean = False,
+                   Optional allowIngridEditing As Boolean = False,
+                   Optional allowAdding As Boolean = False,
+                   Optional allowCloning As Boolean = False,
+                   Optional enableFilteringRow As Boolean = False,
+                   Optional autoHideSelector As Boolean = False,
+                   Optional useStatusColumn As Boolean = False)
+      Me.New(CStr(name), If(gridColumns, If(gridColumnsClass, gridColumnStruct)), If(idField, primaryKey),
+             If(permissionLevel, If(permissionType, If(columnBindingPermissionType,
+                If(TypeOf securityGroup Is PermissionType, CType(securityGroup, PermissionType), Global.CloudStreet.WinForms.Security.PermissionType.NotSet)))),
+             allowDeleting, allowEditing, allowIngridEditing, allowAdding, allowCloning, enableFilteringRow,
+             If(TryCast(securityGroup, String), If(displayGroup, category)))
+    End Sub
+
+#Region " State "
+
+    ''' <summary>The rows the grid shows (the table given to RefreshGrid).</summary>
+    Public ReadOnly Property Data As DataTable
+      Get
+        Return _data
+      End Get
+    End Property
+
+    ''' <summary>The rows that failed to save, kept by the screen for the next RefreshGrid.</summary>
+    Public Property ErrorData As DataTable
+
+    ''' <summary>Whether the user has changed the grid since its data was last loaded.</summary>
+    Public Property IsDirty As Boolean
+
+    Public Property IsInsertable As Boolean
+      Get
+        Return View.AllowUserToAddRows
+      End Get
+      Set(value As Boolean)
+        View.AllowUserToAddRows = value
+      End Set
+    End Property
+
+    Public ReadOnly Property IsInitialised As Boolean
+
+    Public Property SaveErrorMessage As String
+    Public Property ErrorCount As Integer
+    Public Property SuccessCount As Integer
+
+    Public ReadOnly Property HasError As Boolean
+      Get
+        Return ErrorCount > 0
+      End Get
+    End Property
+
+    Public ReadOnly Property IsSuccess As Boolean
+      Get
+        Return ErrorCount = 0
+      End Get
+    End Property
+
+    Public ReadOnly Property IsPartialSuccess As Boolean
+      Get
+        Return ErrorCount > 0 AndAlso SuccessCount > 0
+      End Get
+    End Property
+
+    Public Sub ResetCounts()
+      ErrorCount = 0
+      SuccessCount = 0
+    End Sub
+
+#End Region
+
+#Region " Data "
+
+    ''' <summary>Reads the columns again (the screen may have made new ones) and builds them.</summary>
+    Public Sub Initialise()
+      ReadColumns()
+      BuildColumns(View, _columns, _data)
+      _IsInitialised = True
+    End Sub
+
+    ''' <summary>Shows the rows of data_MAIN (and, in a hierarchical grid, the child rows of childData).</summary>
+    Public Sub RefreshGrid(data_MAIN As DataTable, Optional childData As DataTable = Nothing)
+      If Not IsInitialised Then Initialise()
+      _isBinding = True
+      Try
+        If View.IsCurrentCellInEditMode Then View.CancelEdit()
+        View.DataSource = Nothing
+        _data = data_MAIN
+        If _data IsNot Nothing Then _data.AcceptChanges()
+        BuildColumns(View, _columns, _data)
+        If _data IsNot Nothing Then View.DataSource = _data
+        If _childView IsNot Nothing Then
+          _childData = childData
+          _childView.DataSource = Nothing
+          BuildColumns(_childView, _childColumns, _childData)
+          If _childData IsNot Nothing Then _childView.DataSource = New DataView(_childData)
+        End If
+      Finally
+        _isBinding = False
+      End Try
+      ShowRowErrors()
+      FilterChildRows()
+      ApplyPermissionType()
+      ShowSummaries()
+    End Sub
+
+    ''' <summary>Empties the grid.</summary>
+    Public Sub Clear()
+      RefreshGrid(Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' The row with the current cell. The empty row for adding counts only when OKToAddRows is True; Nothing
+    ''' when there is no such row.
+    ''' </summary>
+    Public Function CurrentRow(Optional OKToAddRows As Boolean = False) As GridRow
+      Dim row = View.CurrentRow
+      If row Is Nothing OrElse row.Index < 0 Then Return Nothing
+      If row.IsNewRow AndAlso Not OKToAddRows Then Return Nothing
+      Return New GridRow(row)
+    End Function
+
+    ''' <summary>Removes the current row from the grid and its data.</summary>
+    Public Sub DeleteCurrentRow()
+      Dim row = View.CurrentRow
+      If row Is Nothing OrElse row.Index < 0 Then Return
+      Dim rowView = TryCast(row.DataBoundItem, DataRowView)
+      If row.IsNewRow OrElse (rowView IsNot Nothing AndAlso rowView.IsNew) Then
+        View.CancelEdit()
+        If rowView IsNot Nothing AndAlso rowView.IsNew Then rowView.CancelEdit()
+      ElseIf rowView IsNot Nothing Then
+        If View.IsCurrentCellInEditMode Then View.CancelEdit()
+        _data.Rows.Remove(rowView.Row)
+      End If
+      ShowSummaries()
+      RaiseEvent GridChanged(Me, Nothing)
+    End Sub
+
+    ''' <summary>Moves to the empty row for adding and starts typing in it.</summary>
+    Public Sub InsertRow()
+      If Not IsInsertable OrElse View.Rows.Count = 0 Then Return
+      Dim newRow = View.Rows(View.Rows.Count - 1)
+      Dim firstCell = newRow.Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible AndAlso Not c.ReadOnly)
+      If firstCell Is Nothing Then Return
+      View.CurrentCell = firstCell
+      View.Focus()
+      View.BeginEdit(True)
+    End Sub
+
+    ''' <summary>Makes the row whose key field holds key the current row.</summary>
+    Public Sub SelectRow(key As Object)
+      If _data Is Nothing OrElse key Is Nothing OrElse Not _data.Columns.Contains(_keyField) Then Return
+      For Each row As DataGridViewRow In View.Rows
+        Dim rowView = TryCast(row.DataBoundItem, DataRowView)
+        If rowView IsNot Nothing AndAlso key.Equals(rowView.Row(_keyField)) Then
+          Dim cell = row.Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible)
+          If cell IsNot Nothing Then View.CurrentCell = cell
+          Return
+        End If
+      Next
+    End Sub
+
+    ''' <summary>Draws the current row again (after the screen changed its values).</summary>
+    Public Sub RepaintCurrentRow()
+      If View.CurrentRow IsNot Nothing AndAlso View.CurrentRow.Index >= 0 Then View.InvalidateRow(View.CurrentRow.Index)
+      ShowRowErrors()
+      ShowSummaries()
+    End Sub
+
+    ''' <summary>The rows of the look-up column's list: data's key column is stored, its shown column displayed.</summary>
+    Public Sub SetComboData(column As GridColumn, data As DataTable)
+      If column Is Nothing Then Return
+      _comboData(column) = data
+      Dim comboColumn = TryCast(View.Columns.Cast(Of DataGridViewColumn).FirstOrDefault(Function(c) c.Tag Is column), DataGridViewComboBoxColumn)
+      If comboColumn IsNot Nothing AndAlso data IsNot Nothing Then comboColumn.DataSource = data
+    End Sub
+
+    ''' <summary>Gives the look-up cell being edited the rows of data as its list.</summary>
+    Public Sub RebindCombo(data As DataTable)
+      Dim cell = TryCast(View.CurrentCell, DataGridViewComboBoxCell)
+      If cell Is Nothing OrElse data Is Nothing Then Return
+      Dim column = TryCast(View.Columns(cell.ColumnIndex).Tag, GridColumn)
+      cell.DisplayMember = column.TextMember
+      cell.ValueMember = column.KeyMember
+      cell.DataSource = data
+      Dim editor = TryCast(View.EditingControl, DataGridViewComboBoxEditingControl)
+      If editor IsNot Nothing Then
+        editor.DataSource = data
+        editor.DisplayMember = column.TextMember
+        editor.ValueMember = column.KeyMember
+        If cell.Value IsNot Nothing AndAlso Not TypeOf cell.Value Is DBNull Then editor.SelectedValue = cell.Value
+      End If
+    End Sub
+
+#End Region
+
+#Region " Permissions "
+
+    ''' <summary>Shows the grid's and every column's current permission.</summary>
+    Public Sub ApplyPermissionType()
+      ControlPermissions.ApplyPermissionType()
+      ApplyColumnPermissions()
+    End Sub
+
+    Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
+      _isReadOnly = isReadOnly
+      ApplyColumnPermissions()
+    End Sub
+
+    Private Sub ApplyColumnPermissions()
+      For Each dgvColumn As DataGridViewColumn In View.Columns
+        Dim column = TryCast(dgvColumn.Tag, GridColumn)
+        If column IsNot Nothing Then ShowColumnPermission(dgvColumn, column)
+      Next
+      View.Invalidate()
+    End Sub
+
+    Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
+      Dim permission = column.ControlPermissions.CurrentPermissionType
+      Dim kind = KindOf(column)
+      dgvColumn.Visible = permission <> PermissionType.Hidden AndAlso kind <> ColumnKind.Hidden AndAlso Not IsBookkeeping(column)
+      If kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton Then
+        dgvColumn.ReadOnly = True
+      Else
+        dgvColumn.ReadOnly = _isReadOnly OrElse permission <> PermissionType.Enabled OrElse String.IsNullOrEmpty(dgvColumn.DataPropertyName) OrElse
+                             kind = ColumnKind.Separator OrElse kind = ColumnKind.Image
+      End If
+    End Sub
+
+    ''' <summary>
+    ''' Whether a button works: Enabled, or ReadOnly on a button that is neither a data action nor modal (the
+    ''' rule the screens follow too); the grid itself must not be read-only for a data action, and the column's
+    ''' rule column, when it has one, must be True in the row.
+    ''' </summary>
+    Private Function IsClickable(permissions As ControlPermissions, isDataAction As Boolean, ruleColumn As GridColumn, row As GridRow) As Boolean
+      Dim permission = permissions.CurrentPermissionType
+      Dim allowed = permission = PermissionType.Enabled OrElse
+                    (permission = PermissionType.ReadOnly AndAlso Not isDataAction AndAlso Not permissions.IsModal)
+      If isDataAction AndAlso _isReadOnly Then allowed = False
+      If allowed AndAlso ruleColumn IsNot Nothing AndAlso row IsNot Nothing Then
+        Dim rule = row.Value(ruleColumn)
+        If rule IsNot Nothing AndAlso Not CBool(rule) Then allowed = False
+      End If
+      Return allowed
+    End Function
+
+#End Region
+
+#Region " Columns "
+
+    ''' <summary>The Shared GridColumn properties and fields of the columns structure (and of its nested Child).</summary>
+    Private Sub ReadColumns()
+      If _columnsType Is Nothing Then Return
+      _columns = ColumnsOf(_columnsType)
+      Dim child = _columnsType.GetNestedType("Child", BindingFlags.Public Or BindingFlags.NonPublic)
+      If child IsNot Nothing Then _childColumns = ColumnsOf(child)
+    End Sub
+
+    Private Shared Function ColumnsOf(type As Type) As List(Of GridColumn)
+      Const flags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.DeclaredOnly
+      Dim found As New List(Of GridColumn)
+      For Each p In type.GetProperties(flags).Where(Function(x) x.PropertyType Is GetType(GridColumn) AndAlso x.GetIndexParameters().Length = 0)
+        found.Add(CType(p.GetValue(Nothing), GridColumn))
+      Next
+      For Each f In type.GetFields(flags).Where(Function(x) x.FieldType Is GetType(GridColumn) AndAlso Not x.Name.EndsWith("k__BackingField") AndAlso Not x.Name.StartsWith("_"))
+        found.Add(CType(f.GetValue(Nothing), GridColumn))
+      Next
+      Return found.Where(Function(c) c IsNot Nothing).Distinct().ToList()
+    End Function
+
+    ''' <summary>Makes the view's columns: left-pinned first (frozen), then the others, then right-pinned.</summary>
+    Private Sub BuildColumns(target As DataGridView, columns As List(Of GridColumn), data As DataTable)
+      target.Columns.Clear()
+      Dim ordered = columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Left).
+                    Concat(columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.None)).
+                    Concat(columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right))
+      For Each column In ordered
+        Dim dgvColumn = NewColumn(column, data)
+        target.Columns.Add(dgvColumn)
+        dgvColumn.Frozen = (column.PinnedColumnPosition = PinnedColumnPosition.Left)
+        ShowColumnPermission(dgvColumn, column)
+        If target Is View Then column.ControlPermissions.ApplyAction = Sub(p) ShowColumnPermission(dgvColumn, column)
+      Next
+    End Sub
+
+    Private Function NewColumn(column As GridColumn, data As DataTable) As DataGridViewColumn
+      Dim kind = KindOf(column)
+      Dim dataColumn = If(data Is Nothing, Nothing, DataColumnOf(data, column.ColumnName))
+      Dim comboData As DataTable = Nothing
+      _comboData.TryGetValue(column, comboData)
+      Dim result As DataGridViewColumn
+      Select Case kind
+        Case ColumnKind.CheckBox
+          result = New DataGridViewCheckBoxColumn()
+        Case ColumnKind.Button, ColumnKind.DropDownButton
+          result = New DataGridViewButtonColumn With {.Text = If(column.HeaderText, "") & If(kind = ColumnKind.DropDownButton, " ▾", ""),
+                                                      .UseColumnTextForButtonValue = True, .FlatStyle = FlatStyle.Popup}
+          dataColumn = Nothing
+        Case ColumnKind.Combo
+          If comboData IsNot Nothing AndAlso column.KeyMember IsNot Nothing Then
+            result = New DataGridViewComboBoxColumn With {.DataSource = comboData, .ValueMember = column.KeyMember,
+                                                          .DisplayMember = column.TextMember, .FlatStyle = FlatStyle.Flat,
+                                                          .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
+          Else
+            result = New DataGridViewTextBoxColumn()
+          End If
+        Case ColumnKind.Separator
+          result = New DataGridViewTextBoxColumn()
+          result.DefaultCellStyle.BackColor = SystemColors.ControlDark
+          dataColumn = Nothing
+        Case Else
+          result = New DataGridViewTextBoxColumn()
+          If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 Then
+            DirectCast(result, DataGridViewTextBoxColumn).MaxInputLength = column.MaxLength.Value
+          End If
+      End Select
+      result.Name = column.ColumnName
+      result.Tag = column
+      result.HeaderText = If(kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton, "", If(column.HeaderText, ""))
+      result.SortMode = If(kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton, DataGridViewColumnSortMode.NotSortable, DataGridViewColumnSortMode.Automatic)
+      result.DataPropertyName = If(dataColumn Is Nothing, "", dataColumn.ColumnName)
+      result.Width = If(column.ColumnWidth, If(kind = ColumnKind.CheckBox, 60, 100))
+      If column.ColumnName = COLUMN_ERRORBUTTON Then
+        result.DefaultCellStyle.ForeColor = Color.Red
+        result.DefaultCellStyle.Font = New Font(View.Font, FontStyle.Bold)
+      End If
+      result.DefaultCellStyle.Alignment = CellAlignment(column.HorizontalAlignment)
+      result.DefaultCellStyle.Format = column.FormatString
+      Return result
+    End Function
+
+    Private Shared Function KindOf(column As GridColumn) As ColumnKind
+      Return CType(CInt(column.ColumnType), ColumnKind)
+    End Function
+
+    ''' <summary>The bookkeeping columns that the data binders add for themselves are never shown.</summary>
+    Private Shared Function IsBookkeeping(column As GridColumn) As Boolean
+      Select Case column.ColumnName.ToUpperInvariant()
+        Case "COLUMN_ISVALID", COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
+          Return True
+      End Select
+      Return False
+    End Function
+
+    Private Shared Function CellAlignment(alignment As ContentAlignment) As DataGridViewContentAlignment
+      Select Case alignment
+        Case ContentAlignment.TopLeft : Return DataGridViewContentAlignment.TopLeft
+        Case ContentAlignment.TopCenter : Return DataGridViewContentAlignment.TopCenter
+        Case ContentAlignment.TopRight : Return DataGridViewContentAlignment.TopRight
+        Case ContentAlignment.MiddleCenter : Return DataGridViewContentAlignment.MiddleCenter
+        Case ContentAlignment.MiddleRight : Return DataGridViewContentAlignment.MiddleRight
+        Case ContentAlignment.BottomLeft : Return DataGridViewContentAlignment.BottomLeft
+        Case ContentAlignment.BottomCenter : Return DataGridViewContentAlignment.BottomCenter
+        Case ContentAlignment.BottomRight : Return DataGridViewContentAlignment.BottomRight
+        Case Else : Return DataGridViewContentAlignment.MiddleLeft
+      End Select
+    End Function
+
+    ''' <summary>The data column of the given name, found without regard to case; Nothing if there is none.</summary>
+    Friend Shared Function DataColumnOf(table As DataTable, columnName As String) As DataColumn
+      If table Is Nothing OrElse columnName Is Nothing Then Return Nothing
+      For Each dataColumn As DataColumn In table.Columns
+        If String.Equals(dataColumn.ColumnName, columnName, StringComparison.OrdinalIgnoreCase) Then Return dataColumn
+      Next
+      Return Nothing
+    End Function
+
+    Friend Shared Function DataColumnOf(row As DataRow, column As GridColumn) As DataColumn
+      If row Is Nothing OrElse column Is Nothing Then Return Nothing
+      Return DataColumnOf(row.Table, column.ColumnName)
+    End Function
+
+    ''' <summary>The cell of the column in the row, Nothing when the grid does not show that column.</summary>
+    Friend Shared Function CellOf(row As DataGridViewRow, column As GridColumn) As DataGridViewCell
+      If row Is Nothing OrElse row.DataGridView Is Nothing Then Return Nothing
+      For Each dgvColumn As DataGridViewColumn In row.DataGridView.Columns
+        If dgvColumn.Tag Is column Then Return row.Cells(dgvColumn.Index)
+      Next
+      Return Nothing
+    End Function
+
+#End Region
+
+#Region " Rules "
+
+    ''' <summary>
+    ''' Checks the text typed for a column against its rules; the message to show, or Nothing when it passes.
+    ''' A required column must not be empty, a text no longer than its length, a number a number within the
+    ''' column's minimum and maximum.
+    ''' </summary>
+    Friend Shared Function CheckValue(column As GridColumn, text As String) As String
+      Dim caption = If(String.IsNullOrEmpty(column.HeaderText), column.ColumnName, column.HeaderText.Replace(vbCrLf, " "))
+      Dim s = If(text, "").Trim()
+      If s = "" Then Return If(column.IsRequired, caption & " is required.", Nothing)
+      If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 AndAlso s.Length > column.MaxLength.Value Then
+        Return String.Format("{0} may be at most {1} characters long.", caption, column.MaxLength.Value)
+      End If
+      If KindOf(column) = ColumnKind.Number Then
+        Dim number = ParseNumber(s)
+        If Not number.HasValue Then Return caption & " must be a number."
+        If column.MinValue IsNot Nothing AndAlso number.Value < Convert.ToDecimal(column.MinValue) Then
+          Return String.Format("{0} must be at least {1}.", caption, column.MinValue)
+        End If
+        If column.MaxValue IsNot Nothing AndAlso number.Value > Convert.ToDecimal(column.MaxValue) Then
+          Return String.Format("{0} must be at most {1}.", caption, column.MaxValue)
+        End If
+      End If
+      Return Nothing
+    End Function
+
+    ''' <summary>A number as typed or formatted (group separators, currency symbol, trailing "%"); Nothing if none.</summary>
+    Private Shared Function ParseNumber(text As String) As Decimal?
+      Dim culture = CultureInfo.CurrentCulture
+      Dim s = text.Trim()
+      Dim isPercent = s.EndsWith("%")
+      If isPercent Then s = s.TrimEnd("%"c).Trim()
+      Dim number As Decimal
+      If Not Decimal.TryParse(s, NumberStyles.Number Or NumberStyles.AllowCurrencySymbol Or NumberStyles.AllowParentheses, culture, number) Then Return Nothing
+      Return If(isPercent, number / 100D, number)
+    End Function
+
+    ''' <summary>The total of a summary column over the rows not flagged deleted; Nothing for other columns.</summary>
+    Friend Function SummaryValue(column As GridColumn) As Decimal?
+      If column.SummaryType = ColumnSummaryType.None OrElse _data Is Nothing Then Return Nothing
+      Dim dataColumn = DataColumnOf(_data, column.ColumnName)
+      If dataColumn Is Nothing Then Return Nothing
+      Dim deleted = DataColumnOf(_data, COLUMN_ISDELETED)
+      Dim total = 0D
+      For Each row As DataRow In _data.Rows
+        If row.RowState = DataRowState.Deleted OrElse row.RowState = DataRowState.Detached Then Continue For
+        If deleted IsNot Nothing AndAlso TypeOf row(deleted) Is Boolean AndAlso CBool(row(deleted)) Then Continue For
+        If Not TypeOf row(dataColumn) Is DBNull Then total += Convert.ToDecimal(row(dataColumn), CultureInfo.InvariantCulture)
+      Next
+      Return total
+    End Function
+
+    ''' <summary>The footer: "caption: total" for each summary column, formatted by its summary format.</summary>
+    Friend Function SummaryText() As String
+      Dim parts As New List(Of String)
+      For Each column In _columns.Where(Function(c) c.SummaryType <> ColumnSummaryType.None)
+        Dim total = SummaryValue(column)
+        If Not total.HasValue Then Continue For
+        Dim format = If(column.SummaryFormat, column.FormatString)
+        Dim caption = If(String.IsNullOrEmpty(column.HeaderText), column.ColumnName, column.HeaderText.Replace(vbCrLf, " "))
+        parts.Add(caption & ": " & total.Value.ToString(format, CultureInfo.CurrentCulture))
+      Next
+      Return String.Join("    ", parts)
+    End Function
+
+    Private Sub ShowSummaries()
+      Dim text = SummaryText()
+      _footer.Text = text
+      _footer.Visible = text <> ""
+    End Sub
+
+    ''' <summary>Shows each row's error text (from COLUMN_ERRORTEXT where COLUMN_ERRORFLAG is set).</summary>
+    Private Sub ShowRowErrors()
+      If _data Is Nothing Then Return
+      Dim flag = DataColumnOf(_data, COLUMN_ERRORFLAG)
+      Dim text = DataColumnOf(_data, COLUMN_ERRORTEXT)
+      If flag Is Nothing Then Return
+      For Each row As DataGridViewRow In View.Rows
+        Dim rowView = TryCast(row.DataBoundItem, DataRowView)
+        If rowView Is Nothing Then Continue For
+        Dim hasError = TypeOf rowView.Row(flag) Is Boolean AndAlso CBool(rowView.Row(flag))
+        row.ErrorText = If(hasError, If(text Is Nothing, "", Convert.ToString(rowView.Row(text))), "")
+      Next
+    End Sub
+
+#End Region
+
+#Region " Events of the view "
+
+    Private Function NewView() As DataGridView
+      Dim result As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToDeleteRows = False,
+                                           .AllowUserToResizeRows = False, .SelectionMode = DataGridViewSelectionMode.RowHeaderSelect,
+                                           .MultiSelect = False, .BackgroundColor = SystemColors.Window, .RowHeadersWidth = 24,
+                                           .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize,
+                                           .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2, .BindingContext = New BindingContext()}
+      result.ColumnHeadersDefaultCellStyle.WrapMode = DataGridViewTriState.True
+      AddHandler result.DataError, Sub(s, e) e.ThrowException = False
+      AddHandler result.CellFormatting, AddressOf View_CellFormatting
+      Return result
+    End Function
+
+    Private Function ColumnAt(target As DataGridView, index As Integer) As GridColumn
+      If index < 0 OrElse index >= target.Columns.Count Then Return Nothing
+      Return TryCast(target.Columns(index).Tag, GridColumn)
+    End Function
+
+    Private Sub View_CellClick(sender As Object, e As DataGridViewCellEventArgs)
+      If e.RowIndex < 0 Then Return
+      Dim column = ColumnAt(View, e.ColumnIndex)
+      If column Is Nothing Then Return
+      Dim row As New GridRow(View.Rows(e.RowIndex))
+      Select Case KindOf(column)
+        Case ColumnKind.Button
+          If Not View.Rows(e.RowIndex).IsNewRow AndAlso IsClickable(column.ControlPermissions, column.IsDataAction, column.RuleColumn, row) Then
+            RaiseEvent ButtonClick(Me, column.ColumnName, row)
+          End If
+        Case ColumnKind.DropDownButton
+          If Not View.Rows(e.RowIndex).IsNewRow Then ShowDropDownMenu(column, row, e)
+      End Select
+      RaiseEvent RowClick(Me, column, row)
+    End Sub
+
+    ''' <summary>Shows the menu of a drop-down button column; the items that do not work in the row are greyed.</summary>
+    Private Sub ShowDropDownMenu(column As GridColumn, row As GridRow, e As DataGridViewCellEventArgs)
+      If Not IsClickable(column.ControlPermissions, False, column.RuleColumn, row) Then Return
+      Dim menu As New ContextMenuStrip()
+      For Each item In column.DropDownButtonMenuItems
+        If item.ControlPermissions.CurrentPermissionType = PermissionType.Hidden Then Continue For
+        Dim menuItem As New ToolStripMenuItem(item.Caption) With {.Enabled = IsClickable(item.ControlPermissions, item.IsDataAction, item.RuleColumn, row)}
+        Dim name = item.Name
+        AddHandler menuItem.Click, Sub(s, a) RaiseEvent ButtonClick(Me, name, row)
+        menu.Items.Add(menuItem)
+      Next
+      If menu.Items.Count = 0 Then Return
+      Dim bounds = View.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)
+      menu.Show(View, New Point(bounds.Left, bounds.Bottom))
+    End Sub
+
+    Private Sub View_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs)
+      If e.RowIndex < 0 OrElse View.Rows(e.RowIndex).IsNewRow Then Return
+      Dim column = ColumnAt(View, e.ColumnIndex)
+      If column IsNot Nothing AndAlso (KindOf(column) = ColumnKind.Button OrElse KindOf(column) = ColumnKind.DropDownButton) Then Return
+      RaiseEvent RowDoubleClick(Me, New GridRow(View.Rows(e.RowIndex)))
+    End Sub
+
+    Private Sub ChildView_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs)
+      If e.RowIndex < 0 Then Return
+      RaiseEvent ChildRowDoubleClick(Me, New GridRow(_childView.Rows(e.RowIndex)))
+    End Sub
+
+    ''' <summary>A value the user changed: the row is marked changed, the grid dirty, and the events raised.</summary>
+    Private Sub View_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
+      If _isBinding OrElse e.RowIndex < 0 Then Return
+      Dim column = ColumnAt(View, e.ColumnIndex)
+      If column Is Nothing Then Return
+      Dim row As New GridRow(View.Rows(e.RowIndex))
+      Dim dataRow = row.DataRow
+      Dim changed = If(dataRow Is Nothing, Nothing, DataColumnOf(dataRow.Table, COLUMN_HASCHANGED))
+      If changed IsNot Nothing Then dataRow(changed) = True
+      IsDirty = True
+      RaiseEvent CellValueChanged(Me, column, row)
+      RaiseEvent GridChanged(Me, row)
+      ShowSummaries()
+    End Sub
+
+    ''' <summary>A tick or a choice from a list counts at once, not only when the cell is left.</summary>
+    Private Sub View_CurrentCellDirtyStateChanged(sender As Object, e As EventArgs)
+      If View.IsCurrentCellDirty AndAlso (TypeOf View.CurrentCell Is DataGridViewCheckBoxCell OrElse TypeOf View.CurrentCell Is DataGridViewComboBoxCell) Then
+        View.CommitEdit(DataGridViewDataErrorContexts.Commit)
+      End If
+    End Sub
+
+    Private Sub View_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+      Dim column = ColumnAt(View, View.CurrentCell.ColumnIndex)
+      If column Is Nothing Then Return
+      RaiseEvent CellEditorInitialised(Me, column, New GridRow(View.CurrentRow))
+    End Sub
+
+    ''' <summary>Typed numbers are read with group separators, currency symbol and "%" allowed.</summary>
+    Private Sub View_CellParsing(sender As Object, e As DataGridViewCellParsingEventArgs)
+      Dim column = ColumnAt(View, e.ColumnIndex)
+      If column Is Nothing OrElse KindOf(column) <> ColumnKind.Number OrElse e.DesiredType Is Nothing Then Return
+      Dim s = If(TryCast(e.Value, String), "").Trim()
+      If s = "" Then
+        e.Value = DBNull.Value
+        e.ParsingApplied = True
+        Return
+      End If
+      Dim number = ParseNumber(s)
+      If Not number.HasValue Then Return
+      Dim target = If(Nullable.GetUnderlyingType(e.DesiredType), e.DesiredType)
+      Try
+        e.Value = Convert.ChangeType(number.Value, target, CultureInfo.CurrentCulture)
+        e.ParsingApplied = True
+      Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+      End Try
+    End Sub
+
+    ''' <summary>
+    ''' Checks the typed value against the column's rules: a number out of range, too long a text or no number
+    ''' at all keeps the user in the cell with the message shown; an empty required cell shows the message.
+    ''' </summary>
+    Private Sub View_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs)
+      If _isBinding OrElse e.RowIndex < 0 Then Return
+      Dim column = ColumnAt(View, e.ColumnIndex)
+      Dim cell = View.Rows(e.RowIndex).Cells(e.ColumnIndex)
+      If column Is Nothing OrElse cell.ReadOnly OrElse Not TypeOf e.FormattedValue Is String OrElse View.Rows(e.RowIndex).IsNewRow Then Return
+      Dim message = CheckValue(column, CStr(e.FormattedValue))
+      cell.ErrorText = If(message, "")
+      If message IsNot Nothing AndAlso CStr(e.FormattedValue).Trim() <> "" Then e.Cancel = True
+    End Sub
+
+    Private Sub View_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
+      Dim column = ColumnAt(View, e.ColumnIndex)
+      Dim cell = View.Rows(e.RowIndex).Cells(e.ColumnIndex)
+      If column IsNot Nothing AndAlso Not column.IsRequired Then cell.ErrorText = ""
+    End Sub
+
+    Private Sub View_DefaultValuesNeeded(sender As Object, e As DataGridViewRowEventArgs)
+      For Each dgvColumn As DataGridViewColumn In View.Columns
+        Dim column = TryCast(dgvColumn.Tag, GridColumn)
+        If column IsNot Nothing AndAlso column.DefaultValue IsNot Nothing AndAlso dgvColumn.DataPropertyName <> "" Then
+          e.Row.Cells(dgvColumn.Index).Value = column.DefaultValue
+        End If
+      Next
+    End Sub
+
+    Private Sub View_UserAddedRow(sender As Object, e As DataGridViewRowEventArgs)
+      IsDirty = True
+    End Sub
+
+    ''' <summary>
+    ''' Buttons whose rule column is False are greyed, rows flagged deleted are struck through, and the error
+    ''' button column shows "!" on a row with an error.
+    ''' </summary>
+    Private Sub View_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
+      Dim target = DirectCast(sender, DataGridView)
+      If e.RowIndex < 0 Then Return
+      Dim column = ColumnAt(target, e.ColumnIndex)
+      If column Is Nothing Then Return
+      Dim row As New GridRow(target.Rows(e.RowIndex))
+      If row.DataRow Is Nothing Then Return
+      If column.ColumnName = COLUMN_ERRORBUTTON Then
+        Dim flag = row.DataRow.Table.Columns.Contains(COLUMN_ERRORFLAG) AndAlso TypeOf row.DataRow(COLUMN_ERRORFLAG) Is Boolean AndAlso CBool(row.DataRow(COLUMN_ERRORFLAG))
+        e.Value = If(flag, "!", "")
+        e.FormattingApplied = True
+      End If
+      Dim kind = KindOf(column)
+      If (kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton) AndAlso
+         Not IsClickable(column.ControlPermissions, If(kind = ColumnKind.Button, column.IsDataAction, False), column.RuleColumn, row) Then
+        e.CellStyle.ForeColor = SystemColors.GrayText
+      End If
+      Dim deleted = DataColumnOf(row.DataRow.Table, COLUMN_ISDELETED)
+      If deleted IsNot Nothing AndAlso TypeOf row.DataRow(deleted) Is Boolean AndAlso CBool(row.DataRow(deleted)) Then
+        e.CellStyle.ForeColor = SystemColors.GrayText
+        e.CellStyle.Font = New Font(If(e.CellStyle.Font, target.Font), FontStyle.Strikeout)
+      End If
+    End Sub
+
+    ''' <summary>Shows, in a hierarchical grid, the child rows of the current row.</summary>
+    Private Sub FilterChildRows()
+      If _childView Is Nothing OrElse _childData Is Nothing Then Return
+      Dim childView = TryCast(_childView.DataSource, DataView)
+      If childView Is Nothing Then Return
+      Dim parent = CurrentRow()
+      Dim parentRow = If(parent Is Nothing, Nothing, parent.DataRow)
+      Dim parentColumn = If(parentRow Is Nothing, Nothing, DataColumnOf(parentRow.Table, _parentRelationField))
+      Dim childColumn = DataColumnOf(_childData, _childRelationField)
+      If parentColumn Is Nothing OrElse childColumn Is Nothing OrElse TypeOf parentRow(parentColumn) Is DBNull Then
+        childView.RowFilter = "1 = 0"
+      Else
+        childView.RowFilter = String.Format(CultureInfo.InvariantCulture, "[{0}] = {1}", childColumn.ColumnName,
+                                            If(TypeOf parentRow(parentColumn) Is String, "'" & CStr(parentRow(parentColumn)).Replace("'", "''") & "'",
+                                               Convert.ToString(parentRow(parentColumn), CultureInfo.InvariantCulture)))
+      End If
+    End Sub
+
+#End Region
+
+  End Class
+
+End Namespace

@@ -1,0 +1,85 @@
+Imports System.Globalization
+
+Namespace CloudStreet.WinForms.Controls.TextBoxes
+
+  ''' <summary>A box for a number of type T (Integer or Decimal); an empty box has the value Nothing.</summary>
+  Public Class MaskedNumericTextBox(Of T As Structure)
+    Inherits MaskedTextBox(Of T)
+
+    Private _value As T?
+    Private _minValue As T?
+    Private _maxValue As T?
+
+    Public Sub New()
+      TextAlignment = HorizontalAlignment.Right
+    End Sub
+
+    Public Property Value As T?
+      Get
+        Return _value
+      End Get
+      Set(value As T?)
+        _value = value
+        ShowValue(ContainsFocus)
+      End Set
+    End Property
+
+    ''' <summary>The lowest value the screen accepts (the screens compare Value with it); T's own lowest if not set.</summary>
+    Public Property MinValue As T
+      Get
+        Return If(_minValue, CType(GetType(T).GetField("MinValue").GetValue(Nothing), T))
+      End Get
+      Set(value As T)
+        _minValue = value
+      End Set
+    End Property
+
+    ''' <summary>The highest value the screen accepts; T's own highest if not set.</summary>
+    Public Property MaxValue As T
+      Get
+        Return If(_maxValue, CType(GetType(T).GetField("MaxValue").GetValue(Nothing), T))
+      End Get
+      Set(value As T)
+        _maxValue = value
+      End Set
+    End Property
+
+    Protected Overrides Function FormatValue(forEditing As Boolean) As String
+      If Not _value.HasValue Then Return ""
+      Dim number = DirectCast(_value.Value, IFormattable)
+      If forEditing OrElse String.IsNullOrEmpty(FormatString) Then Return number.ToString(Nothing, CultureInfo.CurrentCulture)
+      Try
+        Return number.ToString(FormatString, CultureInfo.CurrentCulture)
+      Catch ex As FormatException
+        ' A format for another kind of number ("d0" on a Decimal): show it plain.
+        Return number.ToString(Nothing, CultureInfo.CurrentCulture)
+      End Try
+    End Function
+
+    Protected Overrides Sub ReadText(text As String)
+      _value = ParseText(text)
+    End Sub
+
+    ''' <summary>
+    ''' Reads typed or formatted text: group separators and the currency symbol are allowed, a trailing "%"
+    ''' divides by a hundred, and a number that T cannot hold (or no number) gives Nothing.
+    ''' </summary>
+    Friend Shared Function ParseText(text As String) As T?
+      Dim culture = CultureInfo.CurrentCulture
+      Dim s = If(text, "").Trim()
+      If s = "" Then Return Nothing
+      Dim isPercent = s.EndsWith("%") OrElse s.EndsWith(culture.NumberFormat.PercentSymbol)
+      If isPercent Then s = s.TrimEnd("%"c, culture.NumberFormat.PercentSymbol(0)).Trim()
+      Dim number As Decimal
+      If Not Decimal.TryParse(s, NumberStyles.Number Or NumberStyles.AllowCurrencySymbol Or NumberStyles.AllowParentheses, culture, number) Then Return Nothing
+      If isPercent Then number /= 100D
+      Try
+        Return CType(Convert.ChangeType(number, GetType(T), culture), T)
+      Catch ex As OverflowException
+        Return Nothing
+      End Try
+    End Function
+
+  End Class
+
+End Namespace
