@@ -1,0 +1,41 @@
+Imports CloudStreet.WinForms.Controls.ComboBoxes
+
+''' <summary>The value of a look-up combo box: the key of the chosen row, Nothing when none is chosen.</summary>
+Public Class ComboBoxTests
+
+  Private Shared Function NewCombo() As ComboBox
+    Dim dt As New DataTable()
+    dt.Columns.Add("COLOURID", GetType(Integer))
+    dt.Columns.Add("COLOURNAME", GetType(String))
+    dt.Rows.Add(1, "Red")
+    dt.Rows.Add(2, "White")
+    Dim combo As New ComboBox()
+    combo.Initialize(dt, "COLOURID", "COLOURNAME")
+    Return combo
+  End Function
+
+  <Fact>
+  Public Sub TheSelectedValueIsTheKeyOfTheChosenRow()
+    Dim combo = NewCombo()
+    Assert.Null(combo.SelectedValue)
+
+    combo.SelectedValue = 2
+
+    Assert.Equal(2, combo.SelectedValue)
+    Assert.Equal("White", combo.SelectedText)
+    Assert.Equal("White", combo.SelectedDataRow.Field(Of String)("COLOURNAME"))
+  End Sub
+
+  <Fact>
+  Public Sub AValueNotInTheListOrAClearChoosesNothing()
+    Dim combo = NewCombo()
+    combo.SelectedValue = 1
+    combo.SelectedValue = 99
+    Assert.Null(combo.SelectedValue)
+    combo.SelectedValue = 1
+    combo.Clear()
+    Assert.Null(combo.SelectedValue)
+    Assert.Null(combo.SelectedDataRow)
+  End Sub
+
+End Class

@@ -1,0 +1,112 @@
+Imports System.Globalization
+Imports System.Threading
+Imports CloudStreet.WinForms.Controls.Grids
+Imports CloudStreet.WinForms.Security
+Imports Telerik.WinControls.UI
+
+''' <summary>
+''' The grid of an editable list screen (Product_Flag/List, ProductPrice/List): which rows it marks changed,
+''' the error text it shows, the rules it checks while typing and the totals in its footer.
+''' </summary>
+Public Class GridTests
+
+  Friend Structure Grid_Columns
+    Public Shared Property COLUMN_HASCHANGED As GridColumn
+    Public Shared Property COLUMN_ISDELETED As GridColumn
+    Public Shared Property COLUMN_ERRORFLAG As GridColumn
+    Public Shared Property COLUMN_ERRORTEXT As GridColumn
+    Public Shared Property ProductName As GridColumn
+    Public Shared Property Qty As GridColumn
+  End Structure
+
+  Public Sub New()
+    Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo("en-GB")
+    Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Hidden)
+    Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Hidden)
+    Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Hidden)
+    Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Hidden)
+    Grid_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.Left, PermissionType.ReadOnly, False, False, False, True, 10)
+    ' Lower case on purpose: the grid finds the data column QTY without regard to case.
+    Grid_Columns.Qty = New GridColumn("qty", ColumnType.Numeric, "Qty", 60, PinnedColumnPosition.None, PermissionType.Full, False, False, False, True, Nothing, 0, 100, Nothing,
+                                      ColumnSummaryType.Sum, "n0", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
+  End Sub
+
+  Private Shared Function NewData() As DataTable
+    Dim dt As New DataTable()
+    dt.Columns.Add("PRODUCTNAME", GetType(String))
+    dt.Columns.Add("QTY", GetType(Integer))
+    dt.Columns.Add("COLUMN_HASCHANGED", GetType(Boolean)).DefaultValue = False
+    dt.Columns.Add("COLUMN_ISDELETED", GetType(Boolean)).DefaultValue = False
+    dt.Columns.Add("COLUMN_ERRORFLAG", GetType(Boolean)).DefaultValue = False
+    dt.Columns.Add("COLUMN_ERRORTEXT", GetType(String)).DefaultValue = ""
+    dt.Rows.Add("Claret", 12)
+    dt.Rows.Add("Rioja", 6)
+    dt.Rows.Add("Chablis", 3)
+    Return dt
+  End Function
+
+  Private Shared Function NewGrid(data As DataTable) As Grid
+    Dim grid As New Grid("Grid", GetType(Grid_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+    grid.Initialise()
+    grid.RefreshGrid(data, Nothing)
+    Return grid
+  End Function
+
+  <Fact>
+  Public Sub AnEditMarksOnlyItsRowChangedAndTheGridDirty()
+    Dim data = NewData()
+    Dim grid = NewGrid(data)
+    Dim changedRow As GridRow = Nothing
+    AddHandler grid.GridChanged, Sub(sender, row) changedRow = row
+    Assert.False(grid.IsDirty)
+
+    grid.View.Rows(1).Cells("qty").Value = 8
+
+    Assert.True(grid.IsDirty)
+    Assert.Equal(8, CInt(changedRow.Value(Grid_Columns.Qty)))
+    Assert.Equal({False, True, False}, data.AsEnumerable.Select(Function(r) r.Field(Of Boolean)("COLUMN_HASCHANGED")).ToArray())
+  End Sub
+
+  <Fact>
+  Public Sub ARowThatFailedToSaveShowsItsErrorText()
+    Dim data = NewData()
+    data.Rows(2)("COLUMN_ERRORFLAG") = True
+    data.Rows(2)("COLUMN_ERRORTEXT") = "*Stock is allocated"
+    Dim grid = NewGrid(data)
+
+    Assert.Equal("", grid.View.Rows(0).ErrorText)
+    Assert.Equal("*Stock is allocated", grid.View.Rows(2).ErrorText)
+  End Sub
+
+  <Fact>
+  Public Sub SaveCountsGiveTheOutcome()
+    Dim grid = NewGrid(NewData())
+    grid.SuccessCount += 1
+    grid.ErrorCount += 1
+    Assert.True(grid.HasError AndAlso grid.IsPartialSuccess AndAlso Not grid.IsSuccess)
+    grid.ResetCounts()
+    Assert.True(grid.IsSuccess AndAlso Not grid.HasError AndAlso Not grid.IsPartialSuccess)
+  End Sub
+
+  <Fact>
+  Public Sub TypedValuesAreCheckedAgainstRequiredLengthAndRange()
+    Assert.Equal("Qty is required.", Grid.CheckValue(Grid_Columns.Qty, " "))
+    Assert.Equal("Qty must be at most 100.", Grid.CheckValue(Grid_Columns.Qty, "150"))
+    Assert.Equal("Qty must be at least 0.", Grid.CheckValue(Grid_Columns.Qty, "-1"))
+    Assert.Equal("Qty must be a number.", Grid.CheckValue(Grid_Columns.Qty, "lots"))
+    Assert.Null(Grid.CheckValue(Grid_Columns.Qty, "100"))
+    Assert.Equal("Product may be at most 10 characters long.", Grid.CheckValue(Grid_Columns.ProductName, "Chateauneuf"))
+  End Sub
+
+  <Fact>
+  Public Sub TheFooterTotalsTheRowsNotFlaggedDeleted()
+    Dim data = NewData()
+    data.Rows(0)("COLUMN_ISDELETED") = True
+    Dim grid = NewGrid(data)
+
+    Assert.Equal(9D, grid.SummaryValue(Grid_Columns.Qty))
+    Assert.Null(grid.SummaryValue(Grid_Columns.ProductName))
+    Assert.Equal("Qty: 9", grid.SummaryText())
+  End Sub
+
+End Class
