@@ -1,0 +1,75 @@
+Imports CloudStreet.WinForms.Layout.Panels
+Imports CloudStreet.WinForms.Layout.Views
+
+Namespace CloudStreet.WinForms.Base
+
+  ''' <summary>
+  ''' The part of the main form that holds the open screens, one tab each; the selected one is the
+  ''' active screen. While the other windows are locked (a screen with unsaved changes) the user cannot
+  ''' leave the active one.
+  ''' </summary>
+  Public Class ScreenWindowDock
+    Inherits UserControl
+
+    Private ReadOnly _tabs As New TabControl With {.Dock = DockStyle.Fill}
+
+    Public Sub New()
+      Controls.Add(_tabs)
+      AddHandler _tabs.Selecting, Sub(s, e) e.Cancel = IsNonActiveWindowsLocked
+      AddHandler _tabs.SelectedIndexChanged, Sub(s, e) RaiseEvent ActiveWindowChanged(Me, EventArgs.Empty)
+    End Sub
+
+    Friend Event ActiveWindowChanged As EventHandler
+
+    Friend Property IsNonActiveWindowsLocked As Boolean
+
+    Friend ReadOnly Property ActiveWindow As BaseScreenWindow
+      Get
+        Return If(_tabs.SelectedTab Is Nothing, Nothing, DirectCast(_tabs.SelectedTab.Controls(0), BaseScreenWindow))
+      End Get
+    End Property
+
+    Friend ReadOnly Property Windows As List(Of BaseScreenWindow)
+      Get
+        Return _tabs.TabPages.Cast(Of TabPage).Select(Function(p) DirectCast(p.Controls(0), BaseScreenWindow)).ToList()
+      End Get
+    End Property
+
+    ''' <summary>Adds a window and makes it the active one.</summary>
+    Friend Sub AddWindow(window As BaseScreenWindow)
+      Dim page As New TabPage(window.Caption)
+      page.Controls.Add(window)
+      _tabs.TabPages.Add(page)
+      Dim isLocked = IsNonActiveWindowsLocked
+      IsNonActiveWindowsLocked = False
+      _tabs.SelectedTab = page
+      IsNonActiveWindowsLocked = isLocked
+    End Sub
+
+    Friend Sub RemoveWindow(window As BaseScreenWindow)
+      Dim page = TryCast(window.Parent, TabPage)
+      If page Is Nothing Then Exit Sub
+      Dim isLocked = IsNonActiveWindowsLocked
+      IsNonActiveWindowsLocked = False
+      _tabs.TabPages.Remove(page)
+      IsNonActiveWindowsLocked = isLocked
+    End Sub
+
+    Friend Sub SetCaption(window As BaseScreenWindow)
+      Dim page = TryCast(window.Parent, TabPage)
+      If page IsNot Nothing Then page.Text = window.Caption
+    End Sub
+
+    ''' <summary>The active screen's panel (column, row or layout) with this Id.</summary>
+    Public Function GetLayoutPanel(id As String) As LayoutPanel
+      Return ActiveWindow?.ScreenPanel.FindPanelById(id)
+    End Function
+
+    ''' <summary>The ViewColumn of the active screen whose panel has this Id.</summary>
+    Public Function GetColumnByLayoutPanel(id As String) As ViewColumn
+      Return GetLayoutPanel(id)?.ViewColumn
+    End Function
+
+  End Class
+
+End Namespace

@@ -1,0 +1,73 @@
+Imports CloudStreet.WinForms.Layout.Views
+
+Namespace CloudStreet.WinForms.Layout.Panels
+
+  ''' <summary>Turns ViewSections, ViewColumns, ViewRows and ViewCells into nested tables.</summary>
+  Friend Module LayoutBuilder
+
+    Friend Sub Build(target As LayoutPanel, sections As List(Of ViewSection))
+      target.SuspendLayout()
+      target.ColumnCount = 1
+      target.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+      target.RowCount = sections.Count
+      For s = 0 To sections.Count - 1
+        Dim section = sections(s)
+        target.RowStyles.Add(New RowStyle(section.HeightSizeType, section.Height))
+        Dim sectionPanel As New LayoutPanel With {.Padding = section.Padding, .RowCount = 1, .ColumnCount = section.ViewColumns.Count}
+        sectionPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+        For c = 0 To section.ViewColumns.Count - 1
+          Dim column = section.ViewColumns(c)
+          sectionPanel.ColumnStyles.Add(New ColumnStyle(column.WidthSizeType, column.Width))
+          Dim columnPanel = BuildColumn(column)
+          column.SectionPanel = sectionPanel
+          column.ColumnIndex = c
+          column.LaidOutWidth = column.Width
+          columnPanel.Visible = (column.Width > 0)
+          sectionPanel.Controls.Add(columnPanel, c, 0)
+        Next
+        target.Controls.Add(sectionPanel, 0, s)
+      Next
+      target.ResumeLayout()
+    End Sub
+
+    Private Function BuildColumn(column As ViewColumn) As LayoutPanel
+      Dim columnPanel As New LayoutPanel With {.Id = column.Id, .ViewColumn = column, .Padding = column.Padding,
+                                               .ColumnCount = 1, .RowCount = column.ViewRows.Count}
+      If Not column.BackColor.IsEmpty Then columnPanel.BackColor = column.BackColor
+      If Not column.ForeColor.IsEmpty Then columnPanel.ForeColor = column.ForeColor
+      columnPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+      For r = 0 To column.ViewRows.Count - 1
+        Dim row = column.ViewRows(r)
+        columnPanel.RowStyles.Add(New RowStyle(row.HeightSizeType, row.Height))
+        Dim rowPanel As New LayoutPanel With {.Id = row.Id, .Padding = row.Padding, .RowCount = 1, .ColumnCount = Math.Max(1, row.ViewCells.Count)}
+        rowPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+        For i = 0 To row.ViewCells.Count - 1
+          Dim cell = row.ViewCells(i)
+          rowPanel.ColumnStyles.Add(New ColumnStyle(cell.WidthSizeType, cell.Width))
+          Dim control = If(cell.Control, TryCast(cell.Report, Control))
+          If control Is Nothing Then Continue For
+          control.Margin = cell.Padding
+          control.Dock = DockStyle.Fill
+          rowPanel.Controls.Add(control, i, 0)
+          ApplyNested(control)
+        Next
+        columnPanel.Controls.Add(rowPanel, 0, r)
+      Next
+      Return columnPanel
+    End Function
+
+    ''' <summary>Lays out the panels a cell holds, also those inside a control such as a tab dock.</summary>
+    Friend Sub ApplyNested(control As Control)
+      If TypeOf control Is Panel Then
+        DirectCast(control, Panel).ApplySectionColumnsRowsCells()
+      ElseIf TypeOf control Is LayoutPanel Then
+        DirectCast(control, LayoutPanel).ApplySectionColumnsRowsCells()
+      End If
+      For Each child As Control In control.Controls
+        ApplyNested(child)
+      Next
+    End Sub
+
+  End Module
+
+End Namespace

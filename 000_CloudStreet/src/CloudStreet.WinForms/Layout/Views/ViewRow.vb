@@ -1,0 +1,16 @@
+Namespace CloudStreet.WinForms.Layout.Views
+
+  ''' <summary>A row of a column: its cells sit side by side. A row with no height set takes the room left.</summary>
+  Public Class ViewRow
+    Public Property Id As String
+    Public Property HeightSizeType As SizeType = SizeType.Percent
+    Public Property Height As Single = 100
+    Public Property Padding As Padding
+    Public Property ViewCells As New List(Of ViewCell)
+
+    Public Sub AddViewCell(cell As ViewCell)
+      ViewCells.Add(cell)
+    End Sub
+  End Class
+
+End Namespace
