@@ -113,7 +113,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
       AddHandler View.CellValueChanged, AddressOf View_CellValueChanged
       AddHandler View.CurrentCellDirtyStateChanged, AddressOf View_CurrentCellDirtyStateChanged
       AddHandler View.EditingControlShowing, AddressOf View_EditingControlShowing
-      AddHandler View.CellParsing, AddressOf View_CellParsing
       AddHandler View.CellValidating, AddressOf View_CellValidating
       AddHandler View.CellEndEdit, AddressOf View_CellEndEdit
       AddHandler View.DefaultValuesNeeded, AddressOf View_DefaultValuesNeeded
@@ -416,6 +415,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
         ShowColumnPermission(dgvColumn, column)
         If target Is View Then column.ControlPermissions.ApplyAction = Sub(p) ShowColumnPermission(dgvColumn, column)
       Next
+      Dim lines = 1 + columns.Select(Function(c) If(c.HeaderText, "").Split(ControlChars.Lf).Length - 1).DefaultIfEmpty(0).Max()
+      target.ColumnHeadersHeight = lines * target.Font.Height + 10
     End Sub
 
     Private Function NewColumn(column As GridColumn, data As DataTable) As DataGridViewColumn
@@ -443,6 +444,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
           result = New DataGridViewTextBoxColumn()
           result.DefaultCellStyle.BackColor = SystemColors.ControlDark
           dataColumn = Nothing
+        Case ColumnKind.Number
+          result = New DataGridViewTextBoxColumn With {.CellTemplate = New NumberCell()}
         Case Else
           result = New DataGridViewTextBoxColumn()
           If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 Then
@@ -610,13 +613,24 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim result As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToDeleteRows = False,
                                            .AllowUserToResizeRows = False, .SelectionMode = DataGridViewSelectionMode.RowHeaderSelect,
                                            .MultiSelect = False, .BackgroundColor = SystemColors.Window, .RowHeadersWidth = 24,
-                                           .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize,
+                                           .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing,
                                            .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2, .BindingContext = New BindingContext()}
       result.ColumnHeadersDefaultCellStyle.WrapMode = DataGridViewTriState.True
-      AddHandler result.DataError, Sub(s, e) e.ThrowException = False
+      AddHandler result.DataError, AddressOf View_DataError
       AddHandler result.CellFormatting, AddressOf View_CellFormatting
       Return result
     End Function
+
+    ''' <summary>A value that cannot be read (text in a number column): the user stays in the cell with the message shown.</summary>
+    Private Sub View_DataError(sender As Object, e As DataGridViewDataErrorEventArgs)
+      e.ThrowException = False
+      If (e.Context And DataGridViewDataErrorContexts.Commit) = 0 Then Return
+      Dim target = DirectCast(sender, DataGridView)
+      Dim column = ColumnAt(target, e.ColumnIndex)
+      If column Is Nothing OrElse e.RowIndex < 0 OrElse e.RowIndex >= target.Rows.Count Then Return
+      Dim cell = target.Rows(e.RowIndex).Cells(e.ColumnIndex)
+      cell.ErrorText = If(CheckValue(column, Convert.ToString(cell.EditedFormattedValue, CultureInfo.CurrentCulture)), e.Exception.Message)
+    End Sub
 
     Private Function ColumnAt(target As DataGridView, index As Integer) As GridColumn
       If index < 0 OrElse index >= target.Columns.Count Then Return Nothing
@@ -695,26 +709,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
       RaiseEvent CellEditorInitialised(Me, column, New GridRow(View.CurrentRow))
     End Sub
 
-    ''' <summary>Typed numbers are read with group separators, currency symbol and "%" allowed.</summary>
-    Private Sub View_CellParsing(sender As Object, e As DataGridViewCellParsingEventArgs)
-      Dim column = ColumnAt(View, e.ColumnIndex)
-      If column Is Nothing OrElse KindOf(column) <> ColumnKind.Number OrElse e.DesiredType Is Nothing Then Return
-      Dim s = If(TryCast(e.Value, String), "").Trim()
-      If s = "" Then
-        e.Value = DBNull.Value
-        e.ParsingApplied = True
-        Return
-      End If
-      Dim number = ParseNumber(s)
-      If Not number.HasValue Then Return
-      Dim target = If(Nullable.GetUnderlyingType(e.DesiredType), e.DesiredType)
-      Try
-        e.Value = Convert.ChangeType(number.Value, target, CultureInfo.CurrentCulture)
-        e.ParsingApplied = True
-      Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
-      End Try
-    End Sub
-
     ''' <summary>
     ''' Checks the typed value against the column's rules: a number out of range, too long a text or no number
     ''' at all keeps the user in the cell with the message shown; an empty required cell shows the message.
@@ -723,10 +717,12 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If _isBinding OrElse e.RowIndex < 0 Then Return
       Dim column = ColumnAt(View, e.ColumnIndex)
       Dim cell = View.Rows(e.RowIndex).Cells(e.ColumnIndex)
-      If column Is Nothing OrElse cell.ReadOnly OrElse Not TypeOf e.FormattedValue Is String OrElse View.Rows(e.RowIndex).IsNewRow Then Return
-      Dim message = CheckValue(column, CStr(e.FormattedValue))
+      If column Is Nothing OrElse cell.ReadOnly OrElse View.Rows(e.RowIndex).IsNewRow Then Return
+      ' The value typed (Mono passes it already read into the cell's type).
+      Dim text = If(TypeOf e.FormattedValue Is DBNull, "", Convert.ToString(e.FormattedValue, CultureInfo.CurrentCulture))
+      Dim message = CheckValue(column, text)
       cell.ErrorText = If(message, "")
-      If message IsNot Nothing AndAlso CStr(e.FormattedValue).Trim() <> "" Then e.Cancel = True
+      If message IsNot Nothing AndAlso text.Trim() <> "" Then e.Cancel = True
     End Sub
 
     Private Sub View_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
@@ -795,6 +791,25 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
 #End Region
+
+    ''' <summary>The cell of a number column: it reads numbers typed with group separators, currency symbol or "%".</summary>
+    Private Class NumberCell
+      Inherits DataGridViewTextBoxCell
+
+      Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
+                                                    formattedValueTypeConverter As ComponentModel.TypeConverter,
+                                                    valueTypeConverter As ComponentModel.TypeConverter) As Object
+        Dim text = TryCast(formattedValue, String)
+        If text Is Nothing OrElse ValueType Is Nothing Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        If text.Trim() = "" Then Return DBNull.Value
+        Dim number = ParseNumber(text)
+        If Not number.HasValue Then Throw New FormatException(String.Format("{0} is not a number.", text))
+        Dim target = If(Nullable.GetUnderlyingType(ValueType), ValueType)
+        If target Is GetType(Object) OrElse target Is GetType(String) Then Return number.Value
+        Return Convert.ChangeType(number.Value, target, CultureInfo.CurrentCulture)
+      End Function
+
+    End Class
 
   End Class
 
