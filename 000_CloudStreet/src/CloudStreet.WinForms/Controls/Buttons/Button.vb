@@ -42,6 +42,11 @@ Namespace CloudStreet.WinForms.Controls.Buttons
       If _button.CanFocus Then _button.Focus()
     End Sub
 
+    ''' <summary>A read-only button still works when it neither changes data nor is held back by a modal state.</summary>
+    Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
+      If isReadOnly AndAlso (IsDataAction OrElse ControlPermissions.IsModal) Then Enabled = False
+    End Sub
+
     ''' <summary>Puts back the caption the button was given first.</summary>
     Public Sub ResetCaption()
       If _defaultCaption IsNot Nothing Then _button.Text = _defaultCaption

@@ -59,6 +59,10 @@ Namespace CloudStreet.WinForms.Controls.Labels
       End Set
     End Property
 
+    ''' <summary>A caption only shows: read-only changes nothing.</summary>
+    Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
+    End Sub
+
     Public Overrides Function GetPreferredSize(proposedSize As Size) As Size
       Dim measured = TextRenderer.MeasureText(If(_caption = "", " ", _caption), Font)
       If _textOrientation = Orientation.Vertical Then Return New Size(measured.Height + 2, measured.Width + 2)
