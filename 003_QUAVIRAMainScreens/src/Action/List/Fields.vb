@@ -36,27 +36,27 @@ Partial Public Class Fields
 
 #Region " Button Panel Fields "
 
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
+    Public Property FilterPanelClearButton As Button
 
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+    Public Property FilterPanelFilterButton As Button
 
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+    Public Property FilterPanelExpandedFilterLabel As Label
 
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+    Public Property FilterPanelCollapsedFilterLabel As Label
 
 #End Region
 
 #Region " Filter Panel Fields "
 
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
+    Public Property FilterPanelCollapseButton As Button
 
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelExpandButton As Button
 
 #End Region
 
 #Region " Validation Fields "
 
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -66,9 +66,9 @@ Partial Public Class Fields
     ''' The inline initializer means this already holds 286 when the constructor body starts. The
     ''' value is kept as given.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 286 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 286
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
 #End Region
 

@@ -12,7 +12,7 @@ Partial Public Class Fields
     ''' Nothing until the constructor in Fields.vb assigns it, which happens after every
     ''' Grid_Columns property is set.
     ''' </summary>
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
 
     ''' <summary>

@@ -114,58 +114,58 @@ Public Class Fields : Implements IFields
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Int32? = 142 Implements IFields.AppScreenID
+    Public Property AppScreenID As Int32? = 142
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As Button
 
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainDeleteButton As Button
 
-    Public Property Main_ExtPostcodeMapButton As Button Implements IFields.Main_ExtPostcodeMapButton
+    Public Property Main_ExtPostcodeMapButton As Button
 
     ''' <summary>
     ''' AddressID and ClientID start as Nothing, and this constructor never sets them.
     ''' </summary>
-    Public Property AddressID As Int32? = Nothing Implements IFields.AddressID
-    Public Property ClientID As Int32? = Nothing Implements IFields.ClientID
-    Public Property PostcodeUrl As String = Nothing Implements IFields.PostcodeUrl
+    Public Property AddressID As Int32? = Nothing
+    Public Property ClientID As Int32? = Nothing
+    Public Property PostcodeUrl As String = Nothing
 
-    Public Property Address1TextBox_Label As Label Implements IFields.Address1TextBox_Label
+    Public Property Address1TextBox_Label As Label
 
-    Public Property Address1TextBox As NonMaskedTextBox Implements IFields.Address1TextBox
+    Public Property Address1TextBox As NonMaskedTextBox
 
-    Public Property Address2TextBox_Label As Label Implements IFields.Address2TextBox_Label
+    Public Property Address2TextBox_Label As Label
 
-    Public Property Address2TextBox As NonMaskedTextBox Implements IFields.Address2TextBox
+    Public Property Address2TextBox As NonMaskedTextBox
 
-    Public Property Address3TextBox_Label As Label Implements IFields.Address3TextBox_Label
+    Public Property Address3TextBox_Label As Label
 
-    Public Property Address3TextBox As NonMaskedTextBox Implements IFields.Address3TextBox
+    Public Property Address3TextBox As NonMaskedTextBox
 
-    Public Property CountryTextBox_Label As Label Implements IFields.CountryTextBox_Label
+    Public Property CountryTextBox_Label As Label
 
-    Public Property CountryTextBox As NonMaskedTextBox Implements IFields.CountryTextBox
+    Public Property CountryTextBox As NonMaskedTextBox
 
-    Public Property CountyTextBox_Label As Label Implements IFields.CountyTextBox_Label
+    Public Property CountyTextBox_Label As Label
 
-    Public Property CountyTextBox As NonMaskedTextBox Implements IFields.CountyTextBox
+    Public Property CountyTextBox As NonMaskedTextBox
 
-    Public Property IsMainDeliveryAddressCheckBox_Label As Label Implements IFields.IsMainDeliveryAddressCheckBox_Label
+    Public Property IsMainDeliveryAddressCheckBox_Label As Label
 
-    Public Property IsMainDeliveryAddressCheckBox As CheckBox Implements IFields.IsMainDeliveryAddressCheckBox
+    Public Property IsMainDeliveryAddressCheckBox As CheckBox
 
-    Public Property IsMainInvoiceAddressCheckBox_Label As Label Implements IFields.IsMainInvoiceAddressCheckBox_Label
+    Public Property IsMainInvoiceAddressCheckBox_Label As Label
 
-    Public Property IsMainInvoiceAddressCheckBox As CheckBox Implements IFields.IsMainInvoiceAddressCheckBox
+    Public Property IsMainInvoiceAddressCheckBox As CheckBox
 
-    Public Property PostcodeTextBox_Label As Label Implements IFields.PostcodeTextBox_Label
+    Public Property PostcodeTextBox_Label As Label
 
-    Public Property PostcodeTextBox As NonMaskedTextBox Implements IFields.PostcodeTextBox
+    Public Property PostcodeTextBox As NonMaskedTextBox
 
-    Public Property TownTextBox_Label As Label Implements IFields.TownTextBox_Label
+    Public Property TownTextBox_Label As Label
 
-    Public Property TownTextBox As NonMaskedTextBox Implements IFields.TownTextBox
+    Public Property TownTextBox As NonMaskedTextBox
 
 End Class
 

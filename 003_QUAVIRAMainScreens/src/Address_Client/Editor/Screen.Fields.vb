@@ -130,9 +130,9 @@ Namespace Address_Client.Editor
     ''' Never created in the constructor, so it stays Nothing until something assigns it.
     ''' </summary>
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button
     ''' <summary>
     ''' Not part of IFields, unlike the three main buttons above.
     ''' </summary>

@@ -123,11 +123,11 @@ Namespace Address_SalesOrderDelivery.Editor
 		''' <summary>
 		''' This is the screen ID this class reports through IFields.
 		''' </summary>
-		Public Property AppScreenID As Integer? = 5525 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 5525
 		
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-		Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
+		Public Property MainDeleteButton As Button
     ''' <summary>
     ''' The members from here through SalesOrderID are not part of IFields. Code that only sees the
     ''' interface cannot reach them.

@@ -172,7 +172,7 @@ Namespace Address_SalesOrderInvoice.Editor
 		''' body, so it is already in place when the controls are built. It is nullable to match
 		''' IFields.
 		''' </summary>
-		Public Property AppScreenID As Integer? = CType(5524, Global.System.Nullable(Of Global.System.Int32)) Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = CType(5524, Global.System.Nullable(Of Global.System.Int32))
 #End Region
 
 #Region "Field: MainSaveButton"

@@ -106,9 +106,9 @@ Namespace BondedPickList.Editor
 		Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 245 Implements IFields.AppScreenID
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+		Public Property AppScreenID As Integer? = 245
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
 
 		''' <summary>
 		''' Both IDs start as Nothing and are only given values by code outside this constructor.

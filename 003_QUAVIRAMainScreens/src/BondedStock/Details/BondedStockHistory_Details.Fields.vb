@@ -38,17 +38,17 @@ Public Class Fields
     ''' <summary>
     ''' UI controls for 'Header Panel'.
     ''' </summary>
-    Public Property HeaderPanelTitleLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 
     ''' <summary>
     ''' UI controls for 'Header Panel'.
     ''' </summary>
-    Public Property HeaderPanelSubTitleLabel As Label
+    Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
     ''' <summary>
     ''' UI controls for 'Header Panel'.
     ''' </summary>
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 #End Region
 

@@ -36,20 +36,20 @@ Namespace BondedStock.List
         ''' through this class.
         ''' </summary>
         Public Property HeaderPanelTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel As Label
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 #End Region
 
 #Region "Filter Components"
 
-        Public Property FilterPanelClearButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -60,7 +60,7 @@ Namespace BondedStock.List
         ''' </summary>
         Public Property AppScreenID As Integer? = 208
 
-        Public Property Tabs As TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+        Public Property Tabs As TabStrip
         Public Property GridTab As Tab
         Public Property ExportReportButton As Button
 

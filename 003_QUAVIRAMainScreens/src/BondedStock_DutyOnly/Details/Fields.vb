@@ -24,11 +24,11 @@ Public Class Fields
    Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
    Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
    Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-   Public Property AppScreenID As Integer? = 340 Implements IFields.AppScreenID
+   Public Property AppScreenID As Integer? = 340
 
 
 #Region " Layout.Tabs "
-   Public Property Tabs As Layout.Tabs.TabStrip Implements IFields.Tabs
+   Public Property Tabs As Layout.Tabs.TabStrip
    
    Public Property MainTab As Layout.Tabs.Tab
 

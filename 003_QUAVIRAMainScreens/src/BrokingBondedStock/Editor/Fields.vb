@@ -177,11 +177,11 @@ Public Class Fields
 
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 871 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 871
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As Button
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
 
     ''' <summary>
     ''' Unlike Save and Cancel, Delete is not part of IFields, so code working only through the

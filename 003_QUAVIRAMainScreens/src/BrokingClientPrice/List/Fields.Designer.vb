@@ -380,26 +380,26 @@ Public Class Fields
 
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
+    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
+    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-    Public Property AppScreenID As Nullable(Of Integer) Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Nullable(Of Integer)
 
-    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
-    Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab Implements CloudStreet.WinForms.Interfaces.IFields.GridTab
+    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
+    Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab
 
-    Public Property GridSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.GridSaveButton
+    Public Property GridSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-    Public Property GridCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.GridCancelButton
+    Public Property GridCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
     Public Property ExportReportButton As CloudStreet.WinForms.Controls.Buttons.Button
 
@@ -446,7 +446,7 @@ Public Class Fields
     Public Property ProductIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property ProductIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label
 
-    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
     Friend Structure Grid_Columns
 
         Public Shared Property COLUMN_ISVALID As CloudStreet.WinForms.Controls.Grids.GridColumn

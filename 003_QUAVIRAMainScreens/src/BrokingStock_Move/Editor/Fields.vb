@@ -113,7 +113,7 @@ Public Class Fields
     ''' Gets the App Screen ID
     ''' </summary>
     ''' <value>The screen identifier.</value>
-    Public Property AppScreenID As Integer? = 319 Implements WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 319
 
 #End Region
 
@@ -127,13 +127,13 @@ Public Class Fields
     ''' Gets or sets the save button.
     ''' </summary>
     ''' <value>The main save button.</value>
-    Public Property MainSaveButton As WinForms.Controls.Buttons.Button Implements WinForms.Interfaces.IFields.MainSaveButton
+    Public Property MainSaveButton As WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' Gets or sets the cancel button.
     ''' </summary>
     ''' <value>The main cancel button.</value>
-    Public Property MainCancelButton As WinForms.Controls.Buttons.Button Implements WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainCancelButton As WinForms.Controls.Buttons.Button
 
 #End Region
 

@@ -17,7 +17,7 @@ Namespace BrokingStock_Remove.Editor
     Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 320 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 320
 
     Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button

@@ -32,9 +32,9 @@ Partial Public Class Fields : Implements IFields
 	''' All three header labels are created in the constructor. Only the title and user info get
 	''' captions there.
 	''' </summary>
-	Public Property HeaderPanelTitleLabel As Label
-	Public Property HeaderPanelSubTitleLabel As Label
-	Public Property HeaderPanelUserInfoLabel As Label
+	Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+	Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+	Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 	' Current Screen ID
 	Public Property AppScreenID As Nullable(Of Integer) = 139

@@ -29,9 +29,9 @@ Namespace Client.Editor
     ''' <summary>
     ''' Defaults to 338 for this screen. The property is writable, so a caller can replace it.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 338 Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 338
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
 
 #End Region 'Screen Properties
 

@@ -35,23 +35,23 @@ Namespace Client.List
     Public Property HeaderPanelUserInfoLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     ' Filter
-    Public Property FilterPanelClearButton() As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton() As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton() As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton() As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
+    Public Property FilterPanelClearButton() As Button
+    Public Property FilterPanelFilterButton() As Button
+    Public Property FilterPanelExpandedFilterLabel() As Label
+    Public Property FilterPanelCollapsedFilterLabel() As Label
+    Public Property FilterPanelCollapseButton() As Button
+    Public Property FilterPanelExpandButton() As Button
 
     ' TabStrip
-    Public Property Filter_ValidationLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel() As Label
     ''' <summary>
     ''' Set by its initialiser when the object is created, before the constructor body runs.
     ''' </summary>
-    Public Property AppScreenID() As Integer? = 132 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-    Public Property Tabs() As TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+    Public Property AppScreenID() As Integer? = 132
+    Public Property Tabs() As TabStrip
 
     ' TabPage
-    Public Property GridTab() As Tab Implements CloudStreet.WinForms.Interfaces.IFields.GridTab
+    Public Property GridTab() As Tab
 
     'Grid Button
     Public Property AddClientButton() As Button
@@ -92,7 +92,7 @@ Namespace Client.List
     Public Property IsNotAnonymousFilter As Boolean
 
     'Grid
-    Public Property Grid() As Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property Grid() As Grid
 
     ''' <summary>
     ''' Initialise the Screen Fields object and populate in default values which need to be ready

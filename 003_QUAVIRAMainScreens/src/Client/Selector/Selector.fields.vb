@@ -86,21 +86,22 @@ Public Class Fields
 #Region "Header Fields"
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 #End Region
 
 #Region "Bottom Panel"
-    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainClearButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 #End Region
 
     ''' <summary>
     ''' Not set in the constructor, so it starts as False.
     ''' </summary>
-    Public Property HasFiltersChanged As Boolean Implements CloudStreet.WinForms.Interfaces.IFields.HasFiltersChanged
+    Public Property HasFiltersChanged As Boolean
 
 #Region "Search TextBox Fields"
-    Public Property SearchTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.SearchTextBox_Label
-    Public Property SearchTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements CloudStreet.WinForms.Interfaces.IFields.SearchTextBox
+    Public Property SearchTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property SearchTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
 #End Region
 
 #Region "Form Variables"
@@ -121,11 +122,11 @@ Public Class Fields
 #End Region
 
 #Region "Grid Fields"
-    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
     ''' <summary>
     ''' Not assigned in the constructor, so it holds Nothing until set elsewhere.
     ''' </summary>
-    Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Grid_Label
+    Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label
 #End Region
 
     ''' <summary>

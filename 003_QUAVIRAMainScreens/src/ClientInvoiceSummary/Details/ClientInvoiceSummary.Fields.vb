@@ -276,14 +276,14 @@ Namespace ClientInvoiceSummary.Details
 
 #Region " Filter Panel Controls "
 
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
 
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -291,7 +291,7 @@ Namespace ClientInvoiceSummary.Details
     ''' <summary>
     ''' This is set by the property initialiser, so it holds 298 before the constructor body runs.
     ''' </summary>
-    Public Property AppScreenID As Int32? = 298 Implements IFields.AppScreenID
+    Public Property AppScreenID As Int32? = 298
 
     Public Property Tabs As TabStrip
     Public Property MainTab As Tab

@@ -36,50 +36,50 @@ Namespace ClientInvoiceSummary_Process.Editor
 		''' Defaults to 299 rather than Nothing, so the screen has an ID before anything assigns
 		''' one.
 		''' </summary>
-		Property AppScreenID As Integer? = 299 Implements IFields.AppScreenID
+		Property AppScreenID As Integer? = 299
 
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+		Public Property MainSaveButton As Button
 
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+		Public Property MainCancelButton As Button
 
 		''' <summary>
 		''' These header values start as Nothing and nothing in this class sets them.
 		''' </summary>
-		Property ClientInvoiceSummaryID As Integer? = Nothing Implements IFields.ClientInvoiceSummaryID
+		Property ClientInvoiceSummaryID As Integer? = Nothing
 
-		Property ClientName As String = Nothing Implements IFields.ClientName
+		Property ClientName As String = Nothing
 
-		Property InvoiceContactName As String = Nothing Implements IFields.InvoiceContactName
+		Property InvoiceContactName As String = Nothing
 
-		Property SentDateTime As Date? = Nothing Implements IFields.SentDateTime
+		Property SentDateTime As Date? = Nothing
 
 #End Region
 
 #Region "Template Instance Declarations"
 
-		Property InvoiceContactEmailAddressTextBox_Label as CSLabel Implements IFields.InvoiceContactEmailAddressTextBox_Label
+		Property InvoiceContactEmailAddressTextBox_Label as CSLabel
 
-		Property InvoiceContactEmailAddressTextBox As NonMaskedTextBox Implements IFields.InvoiceContactEmailAddressTextBox
+		Property InvoiceContactEmailAddressTextBox As NonMaskedTextBox
 
-		Property IsMarkAsSentCheckBox_Label as CSLabel Implements IFields.IsMarkAsSentCheckBox_Label
+		Property IsMarkAsSentCheckBox_Label as CSLabel
 
-		Property IsMarkAsSentCheckBox As CheckBox Implements IFields.IsMarkAsSentCheckBox
+		Property IsMarkAsSentCheckBox As CheckBox
 
-		Property IsPrintEmailIndividualInvoicesCheckBox_Label as CSLabel Implements IFields.IsPrintEmailIndividualInvoicesCheckBox_Label
+		Property IsPrintEmailIndividualInvoicesCheckBox_Label as CSLabel
 
-		Property IsPrintEmailIndividualInvoicesCheckBox As CheckBox Implements IFields.IsPrintEmailIndividualInvoicesCheckBox
+		Property IsPrintEmailIndividualInvoicesCheckBox As CheckBox
 
-		Property IsPrintEmailInvoiceSummaryCheckBox_Label as CSLabel Implements IFields.IsPrintEmailInvoiceSummaryCheckBox_Label
+		Property IsPrintEmailInvoiceSummaryCheckBox_Label as CSLabel
 
-		Property IsPrintEmailInvoiceSummaryCheckBox As CheckBox Implements IFields.IsPrintEmailInvoiceSummaryCheckBox
+		Property IsPrintEmailInvoiceSummaryCheckBox As CheckBox
 
-		Property ProcessingTextBox_Label as CSLabel Implements IFields.ProcessingTextBox_Label
+		Property ProcessingTextBox_Label as CSLabel
 
-		Property ProcessingTextBox As NonMaskedTextBox Implements IFields.ProcessingTextBox
+		Property ProcessingTextBox As NonMaskedTextBox
 
-		Property CommTypeIDComboBox_Label as CSLabel Implements IFields.CommTypeIDComboBox_Label
+		Property CommTypeIDComboBox_Label as CSLabel
 
-		Property CommTypeIDComboBox As ComboBox Implements IFields.CommTypeIDComboBox
+		Property CommTypeIDComboBox As ComboBox
 
 #End Region
 

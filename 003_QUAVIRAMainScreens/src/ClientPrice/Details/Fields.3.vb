@@ -5,7 +5,7 @@ Imports QUAVIRA.ORM
 
 Namespace ClientPrice.Details
 Partial Public Class Fields
-    Inherits CloudStreet.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
 
 #Region " Members "

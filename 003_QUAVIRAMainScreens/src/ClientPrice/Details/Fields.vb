@@ -28,111 +28,111 @@ Namespace ClientPrice.Details
         ''' are separate properties. Nothing in this class keeps the expanded and collapsed states
         ''' consistent.
         ''' </summary>
-        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
         ''' <summary>
         ''' This is one shared label for the whole filter panel, not a label per control. Messages
         ''' written to it replace each other.
         ''' </summary>
-        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
         ''' <summary>
         ''' This is nullable, so code reading it must handle Nothing as well as a number.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer?
         ''' <summary>
         ''' The tab strip and the client price tab are set independently. Assigning a tab here does
         ''' not add it to the strip.
         ''' </summary>
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property ClientPriceTab As Tab Implements IFields.ClientPriceTab
-        Public Property ClientPriceSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.ClientPriceSaveButton
-        Public Property ClientPriceCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.ClientPriceCancelButton
-        Public Property AddClientPriceButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.AddClientPriceButton
-        Public Property AddSalesOrder_GenerateButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.AddSalesOrder_GenerateButton
-        Public Property ExportClientPrice_ClientReportButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.ExportClientPrice_ClientReportButton
-        Public Property ExportClientPrice_InternalReportButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.ExportClientPrice_InternalReportButton
-        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox Implements IFields.DBSearchTextFilterTextBox
-        Public Property DBSearchTextFilterTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.DBSearchTextFilterTextBox_Label
+        Public Property Tabs As TabStrip
+        Public Property ClientPriceTab As Tab
+        Public Property ClientPriceSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property ClientPriceCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property AddClientPriceButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property AddSalesOrder_GenerateButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property ExportClientPrice_ClientReportButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property ExportClientPrice_InternalReportButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox
+        Public Property DBSearchTextFilterTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' Each selector comes as a text box, a nullable ID, a button and a label. The text and the
         ''' ID are separate properties, so setting one does not update the other. Callers that
         ''' filter by ID must keep them in step and treat Nothing as no value.
         ''' </summary>
-        Public Property ClientIDFilterSelector As NonMaskedTextBox Implements IFields.ClientIDFilterSelector
-        Public Property ClientID As Integer? Implements IFields.ClientID
-        Public Property ClientIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.ClientIDFilterSelector_Button
-        Public Property ClientIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ClientIDFilterSelector_Label
-        Public Property ClientPriceGroupIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ClientPriceGroupIDFilterComboBox
-        Public Property ClientPriceGroupIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ClientPriceGroupIDFilterComboBox_Label
-        Public Property SupplierIDFilterSelector As NonMaskedTextBox Implements IFields.SupplierIDFilterSelector
-        Public Property SupplierID As Integer? Implements IFields.SupplierID
-        Public Property SupplierIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.SupplierIDFilterSelector_Button
-        Public Property SupplierIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.SupplierIDFilterSelector_Label
+        Public Property ClientIDFilterSelector As NonMaskedTextBox
+        Public Property ClientID As Integer?
+        Public Property ClientIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property ClientIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ClientPriceGroupIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ClientPriceGroupIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property SupplierIDFilterSelector As NonMaskedTextBox
+        Public Property SupplierID As Integer?
+        Public Property SupplierIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property SupplierIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' The agency and Vindies filters use four independent check boxes. Nothing in this class
         ''' stops "or" and "not and not" from being ticked together with the single ones.
         ''' </summary>
-        Public Property IsAgencyFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsAgencyFilterCheckBox
-        Public Property IsAgencyFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsAgencyFilterCheckBox_Label
-        Public Property IsVindiesFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsVindiesFilterCheckBox
-        Public Property IsVindiesFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsVindiesFilterCheckBox_Label
-        Public Property IsAgencyOrVindiesFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsAgencyOrVindiesFilterCheckBox
-        Public Property IsAgencyOrVindiesFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsAgencyOrVindiesFilterCheckBox_Label
-        Public Property IsNotAgencyAndNotVindiesFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsNotAgencyAndNotVindiesFilterCheckBox
-        Public Property IsNotAgencyAndNotVindiesFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsNotAgencyAndNotVindiesFilterCheckBox_Label
-        Public Property ProductTypeIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProductTypeIDFilterComboBox
-        Public Property ProductTypeIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductTypeIDFilterComboBox_Label
-        Public Property ProductCategoryIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProductCategoryIDFilterComboBox
-        Public Property ProductCategoryIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductCategoryIDFilterComboBox_Label
+        Public Property IsAgencyFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsAgencyFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsVindiesFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsVindiesFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsAgencyOrVindiesFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsAgencyOrVindiesFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsNotAgencyAndNotVindiesFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsNotAgencyAndNotVindiesFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductTypeIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProductTypeIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductCategoryIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProductCategoryIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' The type, category and subcategory boxes are independent properties. Any narrowing of
         ''' one list by another has to be done by the code that fills them.
         ''' </summary>
-        Public Property ProductSubCategoryIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProductSubCategoryIDFilterComboBox
-        Public Property ProductSubCategoryIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductSubCategoryIDFilterComboBox_Label
-        Public Property IsOrganicFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsOrganicFilterCheckBox
-        Public Property IsOrganicFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsOrganicFilterCheckBox_Label
-        Public Property IsBiodynamicFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsBiodynamicFilterCheckBox
-        Public Property IsBiodynamicFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsBiodynamicFilterCheckBox_Label
-        Public Property IsFineWineFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsFineWineFilterCheckBox
-        Public Property IsFineWineFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsFineWineFilterCheckBox_Label
-        Public Property IsSparklingFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsSparklingFilterCheckBox
-        Public Property IsSparklingFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsSparklingFilterCheckBox_Label
-        Public Property IsVegetarianFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsVegetarianFilterCheckBox
-        Public Property IsVegetarianFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsVegetarianFilterCheckBox_Label
-        Public Property IsVeganFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsVeganFilterCheckBox
-        Public Property IsVeganFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsVeganFilterCheckBox_Label
-        Public Property ProducerIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProducerIDFilterComboBox
-        Public Property ProducerIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProducerIDFilterComboBox_Label
-        Public Property ProductIDFilterSelector As NonMaskedTextBox Implements IFields.ProductIDFilterSelector
-        Public Property ProductID As Integer? Implements IFields.ProductID
-        Public Property ProductIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.ProductIDFilterSelector_Button
-        Public Property ProductIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductIDFilterSelector_Label
+        Public Property ProductSubCategoryIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProductSubCategoryIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsOrganicFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsOrganicFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsBiodynamicFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsBiodynamicFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsFineWineFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsFineWineFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsSparklingFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsSparklingFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsVegetarianFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsVegetarianFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsVeganFilterCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsVeganFilterCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProducerIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProducerIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductIDFilterSelector As NonMaskedTextBox
+        Public Property ProductID As Integer?
+        Public Property ProductIDFilterSelector_Button As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property ProductIDFilterSelector_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' Strength bounds are typed as Decimal, so a value such as 12.5 keeps its exact decimal
         ''' digits rather than a binary approximation. Nothing here checks that the minimum is not
         ''' above the maximum.
         ''' </summary>
-        Public Property MinProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.MinProductStrengthFilterTextBox
-        Public Property MinProductStrengthFilterTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.MinProductStrengthFilterTextBox_Label
-        Public Property MaxProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.MaxProductStrengthFilterTextBox
-        Public Property MaxProductStrengthFilterTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.MaxProductStrengthFilterTextBox_Label
+        Public Property MinProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property MinProductStrengthFilterTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property MaxProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property MaxProductStrengthFilterTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' This filter is keyed by UID, unlike the Integer ID filters above, so its values should
         ''' not be compared with them.
         ''' </summary>
-        Public Property AccountManagerUIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.AccountManagerUIDFilterComboBox
-        Public Property AccountManagerUIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.AccountManagerUIDFilterComboBox_Label
+        Public Property AccountManagerUIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property AccountManagerUIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' The client grid and the internal grid are separate properties, and callers pick one
         ''' explicitly. Data bound to one is not reflected in the other.
         ''' </summary>
-        Public Property ClientPriceGrid As Grid Implements IFields.ClientPriceGrid
-        Public Property ClientPrice_InternalGrid As Grid Implements IFields.ClientPrice_InternalGrid
+        Public Property ClientPriceGrid As Grid
+        Public Property ClientPrice_InternalGrid As Grid
     End Class
 End Namespace

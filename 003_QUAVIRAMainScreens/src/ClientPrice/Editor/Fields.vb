@@ -31,11 +31,11 @@ Namespace ClientPrice.Editor
 
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID() As Integer? = 3892 Implements IFields.AppScreenID
+    Public Property AppScreenID() As Integer? = 3892
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+    Public Property MainSaveButton As Button
 
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainCancelButton As Button
 
 #End Region
 

@@ -11,10 +11,10 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 282 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 282
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
 
     Private ReadOnly _cfg As Configuration
 

@@ -27,13 +27,13 @@ Public Class Fields
 #Region "Generated Controls"
 
 #Region "Header Panel"
-    Public Property HeaderPanelTitleLabel As Label = New Label With {.Font = StyleHelper.GetFont(14), .ForeColor = Color.White, .Caption = "Exception Groups"}
-    Public Property HeaderPanelSubTitleLabel As Label = New Label With {.Font = StyleHelper.GetFont(12), .ForeColor = Color.Yellow}
+    Public Property HeaderPanelTitleLabel As Label = New Label With {.Font = StyleHelper.GetFont(14), .ForeColor = Color.White, .Caption = "Exception Groups"} Implements IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label = New Label With {.Font = StyleHelper.GetFont(12), .ForeColor = Color.Yellow} Implements IFields.HeaderPanelSubTitleLabel
     ''' <summary>
     ''' The caption is built once, when this instance is created. It will not follow a later change
     ''' to the current user.
     ''' </summary>
-    Public Property HeaderPanelUserInfoLabel As Label = New Label With {.Caption = WFSV.CurrentUser.DisplayName & " - " & WFSV.CurrentUser.UserRole, .AutoSize = False, .Font = StyleHelper.GetFont(8.25), .ForeColor = Color.White, .TextAlignment = ContentAlignment.TopRight}
+    Public Property HeaderPanelUserInfoLabel As Label = New Label With {.Caption = WFSV.CurrentUser.DisplayName & " - " & WFSV.CurrentUser.UserRole, .AutoSize = False, .Font = StyleHelper.GetFont(8.25), .ForeColor = Color.White, .TextAlignment = ContentAlignment.TopRight} Implements IFields.HeaderPanelUserInfoLabel
 #End Region
 
 #Region "Filter Panel"

@@ -4,8 +4,8 @@ Namespace ClientPriceGroup.List
 Public Class SpawnParameters
     Implements ISpawnParameters
 
-    Public Property HasSpawnCallValue As Boolean
-    Public Property HasVisibleFilterSpawnCallValue As Boolean
+    Public Property HasSpawnCallValue As Boolean Implements ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     ''' <summary>
     ''' Both flags start False until the caller sets them.

@@ -233,52 +233,52 @@ Namespace ClientPriceGroupPrice.Details
 #End Region
 
 #Region "Filter Panel"
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
         ''' <summary>
         ''' The constructor always sets this to 2397, but the setter stays public.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property AppScreenID As Integer?
+        Public Property Tabs As TabStrip
         ''' <summary>
         ''' This is the only property here without an Implements clause, so it is reachable through
         ''' this class and through Tabs, but not through IFields.
         ''' </summary>
         Public Property GridTab As Tab
         ' Grid Tab Controls
-        Public Property GridSaveButton As Button Implements IFields.GridSaveButton
-        Public Property GridCancelButton As Button Implements IFields.GridCancelButton
-        Public Property ExportReportButton As Button Implements IFields.ExportReportButton
+        Public Property GridSaveButton As Button
+        Public Property GridCancelButton As Button
+        Public Property ExportReportButton As Button
         ' Grid Tab Filter Controls
-        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox Implements IFields.DBSearchTextFilterTextBox
-        Public Property DBSearchTextFilterTextBox_Label As Label Implements IFields.DBSearchTextFilterTextBox_Label
-        Public Property ClientPriceGroupIDFilterComboBox As ComboBox Implements IFields.ClientPriceGroupIDFilterComboBox
-        Public Property ClientPriceGroupIDFilterComboBox_Label As Label Implements IFields.ClientPriceGroupIDFilterComboBox_Label
-        Public Property ProductTypeIDFilterComboBox As ComboBox Implements IFields.ProductTypeIDFilterComboBox
-        Public Property ProductTypeIDFilterComboBox_Label As Label Implements IFields.ProductTypeIDFilterComboBox_Label
+        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox
+        Public Property DBSearchTextFilterTextBox_Label As Label
+        Public Property ClientPriceGroupIDFilterComboBox As ComboBox
+        Public Property ClientPriceGroupIDFilterComboBox_Label As Label
+        Public Property ProductTypeIDFilterComboBox As ComboBox
+        Public Property ProductTypeIDFilterComboBox_Label As Label
 
-        Public Property ProductIDFilterSelector As NonMaskedTextBox Implements IFields.ProductIDFilterSelector
-        Public Property ProductID As Integer? Implements IFields.ProductID
-        Public Property ProductIDFilterSelector_Button As Button Implements IFields.ProductIDFilterSelector_Button
-        Public Property ProductIDFilterSelector_Label As Label Implements IFields.ProductIDFilterSelector_Label
+        Public Property ProductIDFilterSelector As NonMaskedTextBox
+        Public Property ProductID As Integer?
+        Public Property ProductIDFilterSelector_Button As Button
+        Public Property ProductIDFilterSelector_Label As Label
 
-        Public Property MinProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.MinProductStrengthFilterTextBox
-        Public Property MinProductStrengthFilterTextBox_Label As Label Implements IFields.MinProductStrengthFilterTextBox_Label
+        Public Property MinProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property MinProductStrengthFilterTextBox_Label As Label
 
-        Public Property MaxProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.MaxProductStrengthFilterTextBox
-        Public Property MaxProductStrengthFilterTextBox_Label As Label Implements IFields.MaxProductStrengthFilterTextBox_Label
+        Public Property MaxProductStrengthFilterTextBox As MaskedNumericTextBox(Of Decimal)
+        Public Property MaxProductStrengthFilterTextBox_Label As Label
 
 #End Region
 
 #Region "Grid"
 
         ' Grid Tab Control
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
 
         ''' <summary>
         ''' The grid receives this type through GetType and takes its column definitions from these

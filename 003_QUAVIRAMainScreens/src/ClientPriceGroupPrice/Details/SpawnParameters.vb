@@ -6,8 +6,8 @@ Namespace ClientPriceGroupPrice.Details
 
         Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
-        Public Property HasSpawnCallValue() As Boolean
-        Public Property HasVisibleFilterSpawnCallValue() As Boolean
+        Public Property HasSpawnCallValue() As Boolean Implements ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue() As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
         ''' <summary>
         ''' Both flags start False, so default parameters carry no spawn-call value and no
         ''' visible-filter value.

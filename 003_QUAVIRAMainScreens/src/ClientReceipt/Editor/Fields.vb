@@ -184,10 +184,10 @@ Public Class Fields
 	''' </summary>
 	Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-	Public Property AppScreenID As Integer? = 728 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+	Public Property AppScreenID As Integer? = 728
 
-    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property Main_EditVoucherNoButton As CloudStreet.WinForms.Controls.Buttons.Button
 
     ''' <summary>

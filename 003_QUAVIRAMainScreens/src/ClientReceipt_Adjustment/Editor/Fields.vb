@@ -28,30 +28,30 @@ Namespace ClientReceipt_Adjustment.Editor
 		Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID() As Integer? = 1040 Implements IFields.AppScreenID
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+		Public Property AppScreenID() As Integer? = 1040
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
 
-		Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
-		Public Property ClientReceiptID As Integer? = Nothing Implements IFields.ClientReceiptID
-		Public Property LocationID As Integer? = Nothing Implements IFields.LocationID
-        Public Property PaymentMethodID As Integer? = Nothing Implements IFields.PaymentMethodID
-		Public Property VoucherNo As Integer? = Nothing Implements IFields.VoucherNo
-        Public Property WooCommerceTransactionID As String = Nothing Implements IFields.WooCommerceTransactionID
-        Public Property IsPayment As Boolean? = Nothing Implements IFields.IsPayment
-		Public Property SalesOrderID As Integer? = Nothing Implements IFields.SalesOrderID
+		Public Property ClientID As Integer? = Nothing
+		Public Property ClientReceiptID As Integer? = Nothing
+		Public Property LocationID As Integer? = Nothing
+        Public Property PaymentMethodID As Integer? = Nothing
+		Public Property VoucherNo As Integer? = Nothing
+        Public Property WooCommerceTransactionID As String = Nothing
+        Public Property IsPayment As Boolean? = Nothing
+		Public Property SalesOrderID As Integer? = Nothing
 
-		Public Property ReceiptAmtTextBox_Label As Label Implements IFields.ReceiptAmtTextBox_Label
-		Public Property ReceiptAmtTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.ReceiptAmtTextBox
+		Public Property ReceiptAmtTextBox_Label As Label
+		Public Property ReceiptAmtTextBox As MaskedNumericTextBox(Of Decimal)
 
-		Public Property ReceiptDateTimeDateTimePicker_Label As Label Implements IFields.ReceiptDateTimeDateTimePicker_Label
-		Public Property ReceiptDateTimeDateTimePicker As DateTimePicker Implements IFields.ReceiptDateTimeDateTimePicker
+		Public Property ReceiptDateTimeDateTimePicker_Label As Label
+		Public Property ReceiptDateTimeDateTimePicker As DateTimePicker
 
-		Public Property ClientNameTextBox_Label As Label Implements IFields.ClientNameTextBox_Label
-		Public Property ClientNameTextBox As NonMaskedTextBox Implements IFields.ClientNameTextBox
+		Public Property ClientNameTextBox_Label As Label
+		Public Property ClientNameTextBox As NonMaskedTextBox
 
-		Public Property LocationNameTextBox_Label As Label Implements IFields.LocationNameTextBox_Label
-		Public Property LocationNameTextBox As NonMaskedTextBox Implements IFields.LocationNameTextBox
+		Public Property LocationNameTextBox_Label As Label
+		Public Property LocationNameTextBox As NonMaskedTextBox
 
 		#End Region 'Public Properties
 

@@ -23,7 +23,7 @@ Namespace ClientReceipt_Balance.Details
         Implements IFields
 
         ' Used Ints
-        Public Property AppScreenID As Integer? = 336 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 336
         ''' <summary>
         ''' Nothing until it is assigned from outside; the constructor never sets it.
         ''' </summary>
@@ -33,7 +33,7 @@ Namespace ClientReceipt_Balance.Details
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 
 
         ' Tabs

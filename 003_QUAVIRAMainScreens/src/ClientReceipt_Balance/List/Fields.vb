@@ -267,20 +267,20 @@ Namespace ClientReceipt_Balance.List
         ''' <summary>
         ''' These members implement IFields, so their names and types must match the interface.
         ''' </summary>
-        Public Property FilterPanelClearButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel 'T4201
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel 'T4201
-        Public Property FilterPanelCollapseButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label 'T4201
+        Public Property FilterPanelCollapsedFilterLabel As Label 'T4201
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
 
 
         ''' <summary>
         ''' The value comes from the property initializer, so it is already set before the
         ''' constructor body runs.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 213 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 213
 
         ''' <summary>
         ''' The properties from here on are not part of IFields. They are reachable only through the

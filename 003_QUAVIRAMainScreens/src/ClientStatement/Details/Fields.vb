@@ -286,10 +286,10 @@ Namespace ClientStatement.Details
         ''' This value is set by the initialiser, which runs before the constructor body, so it is
         ''' already in place while the controls are built.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 297 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 297
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property MainTab As Tab Implements IFields.MainTab
+        Public Property Tabs As TabStrip
+        Public Property MainTab As Tab
         Public Property OrdersTab As Tab
         Public Property ClientStatementReportTab As Tab
 
@@ -297,7 +297,7 @@ Namespace ClientStatement.Details
 
 #Region "Buttons"
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Button
         Public Property MainCancelButton As Button
 
         ''' <summary>

@@ -4,9 +4,9 @@ Namespace ClientStatement.Details
 Public Class SpawnParameters
   Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
-  Public Property HasSpawnCallValue As Boolean = False
+  Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
 
-  Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+  Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
   Private _ClientStatementID As Integer? = Nothing
   Public Property ClientStatementID As Integer?

@@ -63,11 +63,11 @@ Public Class Fields
 
 #Region "Properties"
 
-    Public Property HeaderPanelTitleLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 
-    Public Property HeaderPanelSubTitleLabel As Label
+    Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
     Public Property AppScreenID As Integer? = 296
 

@@ -49,11 +49,11 @@ Public Property HeaderPanelUserInfoLabel As Label Implements CloudStreet.WinForm
 ''' Fixed screen ID exposed through IFields. Change it only together with anything that looks the
 ''' screen up by this ID.
 ''' </summary>
-Public Property AppScreenID As Integer? = 2632 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+Public Property AppScreenID As Integer? = 2632
 
 #Region "Main..."
-Public Property MainSaveButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-Public Property MainCancelButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+Public Property MainSaveButton As Button
+Public Property MainCancelButton As Button
 #End Region
 
 Public Property AccountManagerUID As Integer? = Nothing

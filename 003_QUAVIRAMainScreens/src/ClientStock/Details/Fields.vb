@@ -22,9 +22,9 @@ Namespace ClientStock.Details
     Public Class Fields
         Implements IFields
         ' ReSharper disable MemberCanBePrivate.Global
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
         Public Property FilterPanelClearButton As Button
         Public Property FilterPanelFilterButton As Button
         Public Property FilterPanelExpandedFilterLabel As Label

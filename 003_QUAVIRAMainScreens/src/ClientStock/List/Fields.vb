@@ -379,20 +379,20 @@ Namespace ClientStock.List
 		' ========================================================================================================
 		' STANDARD FILTERS
 		' ========================================================================================================
-		Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-		Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
-		Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-		Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-		Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-		Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
-		Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+		Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+		Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+		Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+		Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+		Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+		Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+		Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
 		''' <summary>
 		''' This is Integer? in the interface, but the constructor always assigns it, so it is never
 		''' Nothing once a Fields has been built.
 		''' </summary>
-		Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-		Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
+		Public Property AppScreenID As Integer?
+		Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
 		''' <summary>
 		''' GridTab and every property below it are not part of IFields. Code that holds only an
 		''' IFields reference cannot reach them and must go through Fields.

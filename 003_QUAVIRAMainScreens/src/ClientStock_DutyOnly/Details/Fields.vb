@@ -19,13 +19,13 @@ Public Class Fields : Implements IFields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 332 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 332
 
 
 #Region " Tabs "
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
-    Public Property MainTab As Tab Implements IFields.MainTab
+    Public Property Tabs As TabStrip
+    Public Property MainTab As Tab
 
 #End Region
 
@@ -33,7 +33,7 @@ Public Class Fields : Implements IFields
 
 
     ' When passed in on opening a screen, filter by this Sales Order
-    Public Property SalesOrderLineID As Integer? = Nothing Implements IFields.SalesOrderLineID
+    Public Property SalesOrderLineID As Integer? = Nothing
 
 #End Region
 
@@ -42,14 +42,14 @@ Public Class Fields : Implements IFields
     ''' <summary>
     ''' Stays Nothing until a caller supplies a subtitle.
     ''' </summary>
-    Public Property SubtitleText As String = Nothing Implements IFields.SubtitleText
+    Public Property SubtitleText As String = Nothing
 
 #End Region
 
 #Region " Grids "
 
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
     ''' <summary>
     ''' These columns are Shared, so they belong to the type, not to one Fields instance.

@@ -92,13 +92,13 @@ Namespace ClientType.List
 		Public Property HeaderPanelTitleLabel As Label Implements Interfaces.IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 264 Implements Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 264
 
 
 #End Region
 #Region " Tab Strip "
 
-		Public Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+		Public Property Tabs As TabStrip
 
 		Public Property GridTab As Tab
 

@@ -84,13 +84,14 @@ Public Class Fields
 #Region "Header"
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 #End Region
 #Region "Footer"
-    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainClearButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 #End Region
 #Region "General"
-    Public Property HasFiltersChanged As Boolean Implements CloudStreet.WinForms.Interfaces.IFields.HasFiltersChanged
+    Public Property HasFiltersChanged As Boolean
 #End Region
 #End Region
 
@@ -124,8 +125,8 @@ Public Class Fields
     Public Property Main_ClientTypeIDFilter As Integer?
     Public Property Main_ParentClientTypeIDFilter As Integer?
     Public Property Main_AddClientButton As CloudStreet.WinForms.Controls.Buttons.Button
-    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
-    Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Grid_Label
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
+    Public Property Grid_Label As CloudStreet.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' All members are Shared, so one set of columns serves every Fields instance. Each new Fields

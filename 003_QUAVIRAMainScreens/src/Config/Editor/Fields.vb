@@ -110,9 +110,9 @@ Namespace Config.Editor
         Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? = 307 Implements IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property AppScreenID As Integer? = 307
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
         Public Property CompanyName As String = Nothing
 
         Public Property ConfigID As Integer? = Nothing

@@ -33,10 +33,10 @@ Public Class Fields
     ''' <summary>
     ''' Each instance starts at 140, and the public setter lets callers replace it.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 140 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property AppScreenID As Integer? = 140
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button
 
 
     ''' <summary>

@@ -8,7 +8,7 @@ Namespace ContactLog.List
         ''' <summary>
         ''' Not part of ISpawnParameters; both flags stay False unless a caller sets them.
         ''' </summary>
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     End Class
 

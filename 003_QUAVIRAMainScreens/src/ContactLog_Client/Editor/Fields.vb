@@ -18,14 +18,14 @@ Namespace ContactLog_Client.Editor
         Private ReadOnly _cfg As Configuration
 
 #Region "Base Screen Properties"
-        Public Property AppScreenID As Integer? = 3933 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 3933
         Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Buttons.Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Buttons.Button
+        Public Property MainCancelButton As Buttons.Button
+        Public Property MainDeleteButton As Buttons.Button
 #End Region
 
         Public Sub New(configuration As Configuration)

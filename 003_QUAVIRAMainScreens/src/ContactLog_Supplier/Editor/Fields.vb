@@ -34,13 +34,13 @@ Namespace ContactLog_Supplier.Editor
         ''' Fixed screen identifier reported through IFields. Every instance starts with 3934 unless
         ''' a caller reassigns it.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 3934 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 3934
 
         ' Screen Fields
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
-        Public Property Main_CompleteContactLogButton As Button Implements IFields.Main_CompleteContactLogButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
+        Public Property Main_CompleteContactLogButton As Button
 
         ''' <summary>
         ''' These two IDs are not part of IFields, so only code holding the concrete Fields type can
@@ -49,28 +49,28 @@ Namespace ContactLog_Supplier.Editor
         Public Property ContactLogID As Integer? = Nothing
         Public Property SupplierID As Integer? = Nothing
 
-        Public Property ActionByUIDComboBox_Label As Label Implements IFields.ActionByUIDComboBox_Label
-        Public Property ActionByUIDComboBox As ComboBox Implements IFields.ActionByUIDComboBox
-        Public Property ActionDateDatePicker_Label As Label Implements IFields.ActionDateDatePicker_Label
-        Public Property ActionDateDatePicker As DatePicker Implements IFields.ActionDateDatePicker
-        Public Property ActionPriorityIDComboBox_Label As Label Implements IFields.ActionPriorityIDComboBox_Label
-        Public Property ActionPriorityIDComboBox As ComboBox Implements IFields.ActionPriorityIDComboBox
-        Public Property AddedByUIDComboBox_Label As Label Implements IFields.AddedByUIDComboBox_Label
-        Public Property AddedByUIDComboBox As ComboBox Implements IFields.AddedByUIDComboBox
-        Public Property AddedDateTimeDateTimePicker_Label As Label Implements IFields.AddedDateTimeDateTimePicker_Label
-        Public Property AddedDateTimeDateTimePicker As DateTimePicker Implements IFields.AddedDateTimeDateTimePicker
-        Public Property CompletedByUIDComboBox_Label As Label Implements IFields.CompletedByUIDComboBox_Label
-        Public Property CompletedByUIDComboBox As ComboBox Implements IFields.CompletedByUIDComboBox
-        Public Property CompletedDateTimeDateTimePicker_Label As Label Implements IFields.CompletedDateTimeDateTimePicker_Label
-        Public Property CompletedDateTimeDateTimePicker As DateTimePicker Implements IFields.CompletedDateTimeDateTimePicker
-        Public Property ContactNameTextBox_Label As Label Implements IFields.ContactNameTextBox_Label
-        Public Property ContactNameTextBox As NonMaskedTextBox Implements IFields.ContactNameTextBox
-        Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
-        Public Property NotesTextBox As NonMaskedTextBox Implements IFields.NotesTextBox
-        Public Property SubjectTextBox_Label As Label Implements IFields.SubjectTextBox_Label
-        Public Property SubjectTextBox As NonMaskedTextBox Implements IFields.SubjectTextBox
-        Public Property SupplierNameTextBox_Label As Label Implements IFields.SupplierNameTextBox_Label
-        Public Property SupplierNameTextBox As NonMaskedTextBox Implements IFields.SupplierNameTextBox
+        Public Property ActionByUIDComboBox_Label As Label
+        Public Property ActionByUIDComboBox As ComboBox
+        Public Property ActionDateDatePicker_Label As Label
+        Public Property ActionDateDatePicker As DatePicker
+        Public Property ActionPriorityIDComboBox_Label As Label
+        Public Property ActionPriorityIDComboBox As ComboBox
+        Public Property AddedByUIDComboBox_Label As Label
+        Public Property AddedByUIDComboBox As ComboBox
+        Public Property AddedDateTimeDateTimePicker_Label As Label
+        Public Property AddedDateTimeDateTimePicker As DateTimePicker
+        Public Property CompletedByUIDComboBox_Label As Label
+        Public Property CompletedByUIDComboBox As ComboBox
+        Public Property CompletedDateTimeDateTimePicker_Label As Label
+        Public Property CompletedDateTimeDateTimePicker As DateTimePicker
+        Public Property ContactNameTextBox_Label As Label
+        Public Property ContactNameTextBox As NonMaskedTextBox
+        Public Property NotesTextBox_Label As Label
+        Public Property NotesTextBox As NonMaskedTextBox
+        Public Property SubjectTextBox_Label As Label
+        Public Property SubjectTextBox As NonMaskedTextBox
+        Public Property SupplierNameTextBox_Label As Label
+        Public Property SupplierNameTextBox As NonMaskedTextBox
 
         ''' <summary>
         ''' The configuration is only stored here. Constructing Fields creates the controls but does

@@ -224,7 +224,7 @@ Namespace Contact_Supplier.Editor
         ''' may share or look up the same number, so changing it can affect how the framework treats
         ''' this screen.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 365 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 365
         Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
         Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
         Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button

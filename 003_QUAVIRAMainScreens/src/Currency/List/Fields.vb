@@ -78,9 +78,9 @@ Public Class Fields
         Tabs.UseCustomKeyHandlers(_cfg)
     End Sub
 
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
     Public Property GridTab As Tab
 

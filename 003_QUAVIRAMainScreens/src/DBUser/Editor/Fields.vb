@@ -109,7 +109,7 @@ Public Class Fields
     ''' Every new instance starts with 385, but the property stays settable through the interface,
     ''' so a caller can override it.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 385 Implements Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 385
 
     Public Property HeaderPanelTitleLabel() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
@@ -120,15 +120,15 @@ Public Class Fields
     Public Property HeaderPanelUserInfoLabel() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
 
 
-    Public Property MainSaveButton() As WinForms.Controls.Buttons.Button Implements Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton() As WinForms.Controls.Buttons.Button Implements Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton() As WinForms.Controls.Buttons.Button Implements Interfaces.IFields.MainDeleteButton
+    Public Property MainSaveButton() As WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton() As WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton() As WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' These values are nullable so that "not set" stays distinct from 0 or False. All of them
     ''' start as Nothing until the editor fills them in.
     ''' </summary>
-    Public Property DBUserID() As Integer? = Nothing Implements Interfaces.IFields.DBUserID
+    Public Property DBUserID() As Integer? = Nothing
     ''' <summary>
     ''' HasTwoFactor and IsSingleSignOn are not part of Interfaces.IFields, so code that holds only
     ''' the interface cannot read or set them.
@@ -139,36 +139,36 @@ Public Class Fields
     ''' The Prev* values are held alongside the live fields so the earlier ID and email remain
     ''' available after the inputs change.
     ''' </summary>
-    Public Property PrevDBUserID() As Integer? = Nothing Implements Interfaces.IFields.PrevDBUserID
-    Public Property PrevEmailAddress() As String = Nothing Implements Interfaces.IFields.PrevEmailAddress
-    Public Property IsWebUser() As Boolean? = Nothing Implements Interfaces.IFields.IsWebUser
+    Public Property PrevDBUserID() As Integer? = Nothing
+    Public Property PrevEmailAddress() As String = Nothing
+    Public Property IsWebUser() As Boolean? = Nothing
 
-    Public Property CurrentLocationIDComboBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.CurrentLocationIDComboBox_Label
-    Public Property CurrentLocationIDComboBox() As WinForms.Controls.ComboBoxes.ComboBox Implements Interfaces.IFields.CurrentLocationIDComboBox
+    Public Property CurrentLocationIDComboBox_Label() As WinForms.Controls.Labels.Label
+    Public Property CurrentLocationIDComboBox() As WinForms.Controls.ComboBoxes.ComboBox
 
-    Public Property DisplayNameTextBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.DisplayNameTextBox_Label
-    Public Property DisplayNameTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.DisplayNameTextBox
+    Public Property DisplayNameTextBox_Label() As WinForms.Controls.Labels.Label
+    Public Property DisplayNameTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox
 
-    Public Property EmailAddressTextBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.EmailAddressTextBox_Label
-    Public Property EmailAddressTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.EmailAddressTextBox
+    Public Property EmailAddressTextBox_Label() As WinForms.Controls.Labels.Label
+    Public Property EmailAddressTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox
 
-    Public Property IsAccountManagerCheckBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.IsAccountManagerCheckBox_Label
-    Public Property IsAccountManagerCheckBox() As WinForms.Controls.CheckBoxes.CheckBox Implements Interfaces.IFields.IsAccountManagerCheckBox
+    Public Property IsAccountManagerCheckBox_Label() As WinForms.Controls.Labels.Label
+    Public Property IsAccountManagerCheckBox() As WinForms.Controls.CheckBoxes.CheckBox
 
-    Public Property IsActiveCheckBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.IsActiveCheckBox_Label
-    Public Property IsActiveCheckBox() As WinForms.Controls.CheckBoxes.CheckBox Implements Interfaces.IFields.IsActiveCheckBox
+    Public Property IsActiveCheckBox_Label() As WinForms.Controls.Labels.Label
+    Public Property IsActiveCheckBox() As WinForms.Controls.CheckBoxes.CheckBox
 
-    Public Property OfficePhoneTextBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.OfficePhoneTextBox_Label
-    Public Property OfficePhoneTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.OfficePhoneTextBox
+    Public Property OfficePhoneTextBox_Label() As WinForms.Controls.Labels.Label
+    Public Property OfficePhoneTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox
 
-    Public Property UserInitialsTextBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.UserInitialsTextBox_Label
-    Public Property UserInitialsTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.UserInitialsTextBox
+    Public Property UserInitialsTextBox_Label() As WinForms.Controls.Labels.Label
+    Public Property UserInitialsTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox
 
-    Public Property UserNameTextBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.UserNameTextBox_Label
-    Public Property UserNameTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.UserNameTextBox
+    Public Property UserNameTextBox_Label() As WinForms.Controls.Labels.Label
+    Public Property UserNameTextBox() As WinForms.Controls.TextBoxes.NonMaskedTextBox
 
-    Public Property UserRoleIDComboBox_Label() As WinForms.Controls.Labels.Label Implements Interfaces.IFields.UserRoleIDComboBox_Label
-    Public Property UserRoleIDComboBox() As WinForms.Controls.ComboBoxes.ComboBox Implements Interfaces.IFields.UserRoleIDComboBox
+    Public Property UserRoleIDComboBox_Label() As WinForms.Controls.Labels.Label
+    Public Property UserRoleIDComboBox() As WinForms.Controls.ComboBoxes.ComboBox
 
 End Class
 

@@ -179,25 +179,25 @@ Public Class Fields
 
     #Region " Filter Panel "
 
-    Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelClearButton As Buttons.Button
+    Public Property FilterPanelFilterButton As Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As Labels.Label
+    Public Property FilterPanelCollapseButton As Buttons.Button
+    Public Property FilterPanelExpandButton As Buttons.Button
 
-    Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As Labels.Label
 
     ''' <summary>
     ''' Filled in the constructor; see the note there.
     ''' </summary>
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
     #End Region
 
     #Region " Tabs "
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
     Public Property GridTab As Tab 
 

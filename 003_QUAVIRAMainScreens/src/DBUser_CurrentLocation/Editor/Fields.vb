@@ -48,8 +48,8 @@ Namespace DBUser_CurrentLocation.Editor
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
         Public Property AppScreenID As Integer? = 425
-        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
 #End Region
 

@@ -2,7 +2,7 @@ Namespace DBUser_CurrentLocation.Editor
     Public Class SpawnParameters
         Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
-        Public Property HasSpawnCallValue As Boolean 'Use this as a flag for editors only
+        Public Property HasSpawnCallValue As Boolean Implements ISpawnParameters.HasSpawnCallValue 'Use this as a flag for editors only
             Get
                 Return _HasSpawnCallValue
             End Get
@@ -12,7 +12,7 @@ Namespace DBUser_CurrentLocation.Editor
         End Property
         Private _HasSpawnCallValue As Boolean = False
 
-        Public Property HasVisibleFilterSpawnCallValue As Boolean 'Use this as a flag for Lookup screens only.
+        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue 'Use this as a flag for Lookup screens only.
             Get
                 Return _HasVisibleFilterSpawnCallValue
             End Get

@@ -27,7 +27,7 @@ Namespace DeliveryMethod.Details
 
         Public Property HeaderPanelUserInfoLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 4556 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 4556
 
 #Region "Form-Level Properties, including any lookup list variables, error flag and messages, etc"
         ' Form-level variables

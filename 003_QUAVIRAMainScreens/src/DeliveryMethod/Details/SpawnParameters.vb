@@ -10,12 +10,12 @@ Namespace DeliveryMethod.Details
 
 		Public Property HasSpawnCallValue() _
 		As _
-			Boolean = False
+			Boolean = False Implements ISpawnParameters.HasSpawnCallValue
 
 		Public Property _
 			HasVisibleFilterSpawnCallValue() _
 			As _
-				Boolean = False
+				Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 #Region " Bound SpawnCall Params "
 

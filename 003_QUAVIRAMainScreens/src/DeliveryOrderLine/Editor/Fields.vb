@@ -276,11 +276,11 @@ Public Class Fields
 	Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 	Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 	Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-	Public Property AppScreenID As Integer? = 1039 Implements IFields.AppScreenID
+	Public Property AppScreenID As Integer? = 1039
 
-	Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-	Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+	Public Property MainSaveButton As Button
+	Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
 
 #Region "Bound Fields"
 

@@ -83,8 +83,8 @@ Public Class Fields
   Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
   Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-  Public Property AppScreenID As Integer? = 949 Implements IFields.AppScreenID
-  Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+  Public Property AppScreenID As Integer? = 949
+  Public Property MainCancelButton As Buttons.Button
   ''' <summary>
   ''' These are state, not controls: DataBinder sets them from the spawn parameters and the cached
   ''' row.

@@ -22,23 +22,23 @@ Namespace EventLog.List
 
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-        Public Property AppScreenID As Integer? = 938 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 938
 
-        Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+        Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
 
         Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab
 

@@ -69,7 +69,7 @@ Public Class Fields
 		Implements Interfaces.IFields.HeaderPanelUserInfoLabel
 
 	Public Property AppScreenID As Integer? = 3967 _
-		Implements Interfaces.IFields.AppScreenID
+
 
 #End Region
 

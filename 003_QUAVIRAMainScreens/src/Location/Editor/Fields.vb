@@ -26,11 +26,11 @@ Implements IFields
   ''' <summary>
   ''' Screen identifier, fixed for this editor and exposed through IFields.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 279 Implements IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 279
 
-  Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-  Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-  Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+  Public Property MainSaveButton As Button
+  Public Property MainCancelButton As Button
+  Public Property MainDeleteButton As Button
 
   ''' <summary>
   ''' Starts as Nothing; no code here assigns it.

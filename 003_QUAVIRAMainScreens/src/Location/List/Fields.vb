@@ -18,19 +18,19 @@ Namespace Location.List
         Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' Nullable, and defaults to 276 for this screen.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 276 Implements Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 276
 
-        Public Property Tabs As Layout.Tabs.TabStrip Implements Interfaces.IFields.Tabs
+        Public Property Tabs As Layout.Tabs.TabStrip
         ''' <summary>
         ''' Not part of IFields. It exists so the tab strip can be built from it.
         ''' </summary>

@@ -21,21 +21,21 @@ Namespace Movement_RetailStock.Details
         Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-        Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Property FilterPanelClearButton As Button
+        Property FilterPanelFilterButton As Button
+        Property FilterPanelExpandedFilterLabel As Label
+        Property FilterPanelCollapsedFilterLabel As Label
+        Property FilterPanelCollapseButton As Button
+        Property FilterPanelExpandButton As Button
+        Property Filter_ValidationLabel As Label
 
         ' Variables
-        Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Property AppScreenID As Integer?
 
         ' Dynamic Components
-        Property Tabs As TabStrip Implements IFields.Tabs
-        Property GridTab As Tab Implements IFields.GridTab
-        Property CategorisedTab As Tab Implements IFields.CategorisedTab
+        Property Tabs As TabStrip
+        Property GridTab As Tab
+        Property CategorisedTab As Tab
         ''' <summary>
         ''' From here down, members are not part of IFields, so code that holds only an IFields
         ''' reference cannot reach them.

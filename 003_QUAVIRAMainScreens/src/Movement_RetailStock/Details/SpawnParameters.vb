@@ -6,8 +6,8 @@ Public Class SpawnParameters
 	''' <summary>
 	''' Both flags stay False unless a caller sets them.
 	''' </summary>
-	Public Property HasSpawnCallValue As Boolean = False
-	Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+	Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+	Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 End Class
 
 End Namespace

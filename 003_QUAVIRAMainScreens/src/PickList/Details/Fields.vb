@@ -239,85 +239,85 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
     ''' <summary>
     ''' AppScreenID is not part of IFields, and it is fixed for this screen.
     ''' </summary>
     Public Property AppScreenID() As System.Nullable(Of Integer) = 234
-    Public Property Tabs As TabStrip Implements IFields.Tabs
-    Public Property MainTab As Tab Implements IFields.MainTab
-    Public Property NotesTab As Tab Implements IFields.NotesTab
-    Public Property PickListItemReportTab As Tab Implements IFields.PickListItemReportTab
+    Public Property Tabs As TabStrip
+    Public Property MainTab As Tab
+    Public Property NotesTab As Tab
+    Public Property PickListItemReportTab As Tab
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property NotesSaveButton As Button Implements IFields.NotesSaveButton
-    Public Property NotesCancelButton As Button Implements IFields.NotesCancelButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property NotesSaveButton As Button
+    Public Property NotesCancelButton As Button
 
-    Public Property PickListItemReport_TabReport As Report Implements IFields.PickListItemReport_TabReport
-    Public Property ConfirmPickListButton As Button Implements IFields.ConfirmPickListButton
-    Public Property DiscardPickListButton As Button Implements IFields.DiscardPickListButton
-    Public Property ViewStock_MovementButton As Button Implements IFields.ViewStock_MovementButton
+    Public Property PickListItemReport_TabReport As Report
+    Public Property ConfirmPickListButton As Button
+    Public Property DiscardPickListButton As Button
+    Public Property ViewStock_MovementButton As Button
 
     'Filter Fields
-    Public Property DBSearchTextFilterTextBox As NonMaskedTextBox Implements IFields.DBSearchTextFilterTextBox
-    Public Property DBSearchTextFilterTextBox_Label As Label Implements IFields.DBSearchTextFilterTextBox_Label
-    Public Property ProductIDFilterSelector As NonMaskedTextBox Implements IFields.ProductIDFilterSelector
+    Public Property DBSearchTextFilterTextBox As NonMaskedTextBox
+    Public Property DBSearchTextFilterTextBox_Label As Label
+    Public Property ProductIDFilterSelector As NonMaskedTextBox
     ''' <summary>
     ''' Nothing when no product has been set.
     ''' </summary>
-    Public Property ProductID() As System.Nullable(Of Integer) Implements IFields.ProductID
-    Public Property ProductIDFilterSelector_Button As Button Implements IFields.ProductIDFilterSelector_Button
-    Public Property ProductIDFilterSelector_Label As Label Implements IFields.ProductIDFilterSelector_Label
-    Public Property ProductTypeIDFilterComboBox As ComboBox Implements IFields.ProductTypeIDFilterComboBox
-    Public Property ProductTypeIDFilterComboBox_Label As Label Implements IFields.ProductTypeIDFilterComboBox_Label
-    Public Property ProductCategoryIDFilterComboBox As ComboBox Implements IFields.ProductCategoryIDFilterComboBox
-    Public Property ProductCategoryIDFilterComboBox_Label As Label Implements IFields.ProductCategoryIDFilterComboBox_Label
-    Public Property ProductSubCategoryIDFilterComboBox As ComboBox Implements IFields.ProductSubCategoryIDFilterComboBox
-    Public Property ProductSubCategoryIDFilterComboBox_Label As Label Implements IFields.ProductSubCategoryIDFilterComboBox_Label
-    Public Property IsOrganicFilterCheckBox As CheckBox Implements IFields.IsOrganicFilterCheckBox
-    Public Property IsOrganicFilterCheckBox_Label As Label Implements IFields.IsOrganicFilterCheckBox_Label
-    Public Property IsBiodynamicFilterCheckBox As CheckBox Implements IFields.IsBiodynamicFilterCheckBox
-    Public Property IsBiodynamicFilterCheckBox_Label As Label Implements IFields.IsBiodynamicFilterCheckBox_Label
-    Public Property IsFineWineFilterCheckBox As CheckBox Implements IFields.IsFineWineFilterCheckBox
-    Public Property IsFineWineFilterCheckBox_Label As Label Implements IFields.IsFineWineFilterCheckBox_Label
-    Public Property IsSparklingFilterCheckBox As CheckBox Implements IFields.IsSparklingFilterCheckBox
-    Public Property IsSparklingFilterCheckBox_Label As Label Implements IFields.IsSparklingFilterCheckBox_Label
-    Public Property IsVegetarianFilterCheckBox As CheckBox Implements IFields.IsVegetarianFilterCheckBox
-    Public Property IsVegetarianFilterCheckBox_Label As Label Implements IFields.IsVegetarianFilterCheckBox_Label
-    Public Property IsVeganFilterCheckBox As CheckBox Implements IFields.IsVeganFilterCheckBox
-    Public Property IsVeganFilterCheckBox_Label As Label Implements IFields.IsVeganFilterCheckBox_Label
-    Public Property HasStockFilterCheckBox As CheckBox Implements IFields.HasStockFilterCheckBox
-    Public Property HasStockFilterCheckBox_Label As Label Implements IFields.HasStockFilterCheckBox_Label
-    Public Property IsNotZeroFilterCheckBox As CheckBox Implements IFields.IsNotZeroFilterCheckBox
-    Public Property IsNotZeroFilterCheckBox_Label As Label Implements IFields.IsNotZeroFilterCheckBox_Label
+    Public Property ProductID() As System.Nullable(Of Integer)
+    Public Property ProductIDFilterSelector_Button As Button
+    Public Property ProductIDFilterSelector_Label As Label
+    Public Property ProductTypeIDFilterComboBox As ComboBox
+    Public Property ProductTypeIDFilterComboBox_Label As Label
+    Public Property ProductCategoryIDFilterComboBox As ComboBox
+    Public Property ProductCategoryIDFilterComboBox_Label As Label
+    Public Property ProductSubCategoryIDFilterComboBox As ComboBox
+    Public Property ProductSubCategoryIDFilterComboBox_Label As Label
+    Public Property IsOrganicFilterCheckBox As CheckBox
+    Public Property IsOrganicFilterCheckBox_Label As Label
+    Public Property IsBiodynamicFilterCheckBox As CheckBox
+    Public Property IsBiodynamicFilterCheckBox_Label As Label
+    Public Property IsFineWineFilterCheckBox As CheckBox
+    Public Property IsFineWineFilterCheckBox_Label As Label
+    Public Property IsSparklingFilterCheckBox As CheckBox
+    Public Property IsSparklingFilterCheckBox_Label As Label
+    Public Property IsVegetarianFilterCheckBox As CheckBox
+    Public Property IsVegetarianFilterCheckBox_Label As Label
+    Public Property IsVeganFilterCheckBox As CheckBox
+    Public Property IsVeganFilterCheckBox_Label As Label
+    Public Property HasStockFilterCheckBox As CheckBox
+    Public Property HasStockFilterCheckBox_Label As Label
+    Public Property IsNotZeroFilterCheckBox As CheckBox
+    Public Property IsNotZeroFilterCheckBox_Label As Label
     ''' <summary>
     ''' These state properties all start as Nothing, so readers must check HasValue before using
     ''' them.
     ''' </summary>
-    Public Property ConfirmedDateTime() As System.Nullable(Of DateTime) = Nothing Implements IFields.ConfirmedDateTime
-    Public Property FromLocationID() As System.Nullable(Of Integer) = Nothing Implements IFields.FromLocationID
-    Public Property IsUnconfirmed() As Boolean? = Nothing Implements IFields.IsUnconfirmed
-    Public Property PickListID() As System.Nullable(Of Integer) = Nothing Implements IFields.PickListID
-    Public Property StockTypeID() As System.Nullable(Of Integer) = Nothing Implements IFields.StockTypeID
-    Public Property SubtitleText As String = Nothing Implements IFields.SubtitleText
-    Public Property ToLocationID() As System.Nullable(Of Integer) = Nothing Implements IFields.ToLocationID
+    Public Property ConfirmedDateTime() As System.Nullable(Of DateTime) = Nothing
+    Public Property FromLocationID() As System.Nullable(Of Integer) = Nothing
+    Public Property IsUnconfirmed() As Boolean? = Nothing
+    Public Property PickListID() As System.Nullable(Of Integer) = Nothing
+    Public Property StockTypeID() As System.Nullable(Of Integer) = Nothing
+    Public Property SubtitleText As String = Nothing
+    Public Property ToLocationID() As System.Nullable(Of Integer) = Nothing
 
     ''' <summary>
     ''' A nullable Boolean has three states: True, False and Nothing. Nothing must be handled apart
     ''' from False.
     ''' </summary>
-    Public Property PopulateWithSuggestion() As System.Nullable(Of Boolean) = Nothing Implements IFields.PopulateWithSuggestion
-    Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
+    Public Property PopulateWithSuggestion() As System.Nullable(Of Boolean) = Nothing
+    Public Property NotesTextBox_Label As Label
 
-    Public Property NotesTextBox As NonMaskedTextBox Implements IFields.NotesTextBox
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property NotesTextBox As NonMaskedTextBox
+    Public Property Grid As Grid
 
     ''' <summary>
     ''' These are Shared properties on a structure, so there is one set of GridColumn objects per

@@ -9,7 +9,7 @@ Namespace PickList.Editor
         Private ReadOnly _cfg As Main.Screens.PickList.Editor.Configuration
 
         ''' <summary>For inserts/updates to Control Security, be sure to update ID etc on the AppScreen table in the DB</summary>
-        Public Property AppScreenID As Integer? = 229 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 229
 
         Public Sub New(configuration As Main.Screens.PickList.Editor.Configuration)
             MyBase.New
@@ -78,9 +78,9 @@ Namespace PickList.Editor
 
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
+        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
 
-        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
         ''' <summary>
         ''' Nothing means a new record. Main_Save sets it from the save's return value.

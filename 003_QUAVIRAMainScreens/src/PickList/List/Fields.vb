@@ -159,42 +159,42 @@ Public Class Fields
 #End Region
 
 #Region "IFields"
-    Public Property AppScreenID As Integer? = 228 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 228
 
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
 
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
-
-
-    Public Property Tabs As TabStrip Implements IFields.Tabs
-    Public Property GridTab As Tab Implements IFields.GridTab
-    Public Property AddPickListButton As Button Implements IFields.AddPickListButton
-    Public Property ExportReportButton As Button Implements IFields.ExportReportButton
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
+    Public Property Filter_ValidationLabel As Label
 
 
-    Public Property PickListRefFilterTextBox As NonMaskedTextBox Implements IFields.PickListRefFilterTextBox
-    Public Property PickListRefFilterTextBox_Label As Label Implements IFields.PickListRefFilterTextBox_Label
-    Public Property FromLocationIDFilterComboBox As ComboBox Implements IFields.FromLocationIDFilterComboBox
-    Public Property FromLocationIDFilterComboBox_Label As Label Implements IFields.FromLocationIDFilterComboBox_Label
-    Public Property ToLocationIDFilterComboBox As ComboBox Implements IFields.ToLocationIDFilterComboBox
-    Public Property ToLocationIDFilterComboBox_Label As Label Implements IFields.ToLocationIDFilterComboBox_Label
+    Public Property Tabs As TabStrip
+    Public Property GridTab As Tab
+    Public Property AddPickListButton As Button
+    Public Property ExportReportButton As Button
 
-    Public Property DateFromFilterDatePicker As DatePicker Implements IFields.DateFromFilterDatePicker
-    Public Property DateFromFilterDatePicker_Label As Label Implements IFields.DateFromFilterDatePicker_Label
-    Public Property DateToFilterDatePicker As DatePicker Implements IFields.DateToFilterDatePicker
-    Public Property DateToFilterDatePicker_Label As Label Implements IFields.DateToFilterDatePicker_Label
-    Public Property IsUnconfirmedFilterCheckBox As CheckBox Implements IFields.IsUnconfirmedFilterCheckBox
-    Public Property IsUnconfirmedFilterCheckBox_Label As Label Implements IFields.IsUnconfirmedFilterCheckBox_Label
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property PickListRefFilterTextBox As NonMaskedTextBox
+    Public Property PickListRefFilterTextBox_Label As Label
+    Public Property FromLocationIDFilterComboBox As ComboBox
+    Public Property FromLocationIDFilterComboBox_Label As Label
+    Public Property ToLocationIDFilterComboBox As ComboBox
+    Public Property ToLocationIDFilterComboBox_Label As Label
+
+    Public Property DateFromFilterDatePicker As DatePicker
+    Public Property DateFromFilterDatePicker_Label As Label
+    Public Property DateToFilterDatePicker As DatePicker
+    Public Property DateToFilterDatePicker_Label As Label
+    Public Property IsUnconfirmedFilterCheckBox As CheckBox
+    Public Property IsUnconfirmedFilterCheckBox_Label As Label
+
+    Public Property Grid As Grid
 
 #End Region
 

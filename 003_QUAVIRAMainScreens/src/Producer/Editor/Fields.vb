@@ -22,11 +22,11 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4089 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 4089
 
-    Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Buttons.Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton As Buttons.Button
+    Public Property MainCancelButton As Buttons.Button
+    Public Property MainDeleteButton As Buttons.Button
 
 #End Region
 

@@ -188,15 +188,15 @@ Namespace Producer.List
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 #Region " Filter Panel "
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
 
 
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Label
 
 
 #End Region
@@ -205,13 +205,13 @@ Namespace Producer.List
 
         Public Property AppScreenID As Integer? = 236
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property GridTab As Tab Implements IFields.GridTab
-        Public Property GridSaveButton As Button Implements IFields.GridSaveButton
-        Public Property GridCancelButton As Button Implements IFields.GridCancelButton
-        Public Property AddProducerButton As Button Implements IFields.AddProducerButton
-        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox Implements IFields.DBSearchTextFilterTextBox
-        Public Property DBSearchTextFilterTextBox_Label As Label Implements IFields.DBSearchTextFilterTextBox_Label
+        Public Property Tabs As TabStrip
+        Public Property GridTab As Tab
+        Public Property GridSaveButton As Button
+        Public Property GridCancelButton As Button
+        Public Property AddProducerButton As Button
+        Public Property DBSearchTextFilterTextBox As NonMaskedTextBox
+        Public Property DBSearchTextFilterTextBox_Label As Label
 
 
 #End Region
@@ -221,7 +221,7 @@ Namespace Producer.List
 #Region " Grid Declarations "
 
 
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
 
 #End Region
         Friend Structure Grid_Columns

@@ -42,7 +42,7 @@ Namespace Product.Details
         Public Property AdditionalDetails_OpenButton() As CloudStreet.WinForms.Controls.Buttons.Button
         Public Property BondedProductPriceID() As System.Nullable(Of Integer)
         Public Property HasMultipleSupplierPrice() As System.Nullable(Of Boolean)
-        Public Property ProductFullName() As String Implements IFields.ProductFullName
+        Public Property ProductFullName() As String
 
         Public Property ProductID() As System.Nullable(Of Integer)
         Public Property RetailProductPriceID() As System.Nullable(Of Integer)

@@ -27,7 +27,7 @@ Namespace Product.Details
         ''' Nullable, so Nothing is a valid state distinct from any screen number. Test HasValue
         ''' before reading Value.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer?
 
 #End Region
 
@@ -99,46 +99,46 @@ Namespace Product.Details
         ''' Each of the three price IDs is nullable on its own, so one can be Nothing while the
         ''' others hold values.
         ''' </summary>
-        Public Property BondedProductPriceID As Integer? Implements IFields.BondedProductPriceID
+        Public Property BondedProductPriceID As Integer?
 
 
         ''' <summary>
         ''' Used to show the Supplier Price Dropdown
         ''' </summary>
         ''' <remarks></remarks>
-        Public Property HasMultipleSupplierPrice As Boolean? Implements IFields.HasMultipleSupplierPrice
+        Public Property HasMultipleSupplierPrice As Boolean?
 
 
-        Public Property ProductFullName As String Implements IFields.ProductFullName
+        Public Property ProductFullName As String
 
         ''' <summary>
         ''' ProductID and NewProductID are separate properties, and setting one does not change the
         ''' other.
         ''' </summary>
-        Public Property ProductID As Integer? Implements IFields.ProductID
+        Public Property ProductID As Integer?
 
 
-        Public Property RetailProductPriceID As Integer? Implements IFields.RetailProductPriceID
+        Public Property RetailProductPriceID As Integer?
 
 
         ''' <summary>
         ''' Used to show the Supplier Price Dropdown
         ''' </summary>
         ''' <remarks></remarks>
-        Public Property SupplierPriceID As Integer? Implements IFields.SupplierPriceID
+        Public Property SupplierPriceID As Integer?
 
 
         ''' <summary>
         ''' Decimal rather than Integer, so a stock quantity can be fractional. Nothing here is
         ''' distinct from zero.
         ''' </summary>
-        Public Property TotalStockQty As Decimal? Implements IFields.TotalStockQty
+        Public Property TotalStockQty As Decimal?
 
 
-        Public Property TradeProductPriceID As Integer? Implements IFields.TradeProductPriceID
+        Public Property TradeProductPriceID As Integer?
 
 
-        Public Property NewProductID As Integer? Implements IFields.NewProductID
+        Public Property NewProductID As Integer?
 
         ''' <summary>
         ''' These flags are Boolean?, so they have three states. In a VB If statement Nothing counts
@@ -146,10 +146,10 @@ Namespace Product.Details
         ''' both "If flag" and "If Not flag". Compare with True or False, or test HasValue, when the
         ''' unset case matters.
         ''' </summary>
-        Public Property IsProductCategoryReq As Boolean? Implements IFields.IsProductCategoryReq
+        Public Property IsProductCategoryReq As Boolean?
 
-        Public Property IsStrengthReq As Boolean? Implements IFields.IsStrengthReq
-        Public Property IsVolumeReq As Boolean? Implements IFields.IsVolumeReq
+        Public Property IsStrengthReq As Boolean?
+        Public Property IsVolumeReq As Boolean?
 
 
 #End Region
@@ -160,71 +160,71 @@ Namespace Product.Details
         ''' Changing a control type here means changing IFields as well. Each input control has a
         ''' matching _Label property implemented the same way.
         ''' </summary>
-        Public Property BondedPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.BondedPriceTextBox_Label
-        Public Property BondedPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.BondedPriceTextBox
-        Public Property ClientPriceCountTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ClientPriceCountTextBox_Label
+        Public Property BondedPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property BondedPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property ClientPriceCountTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' Of Integer here and for VintageTextBox, so these two hold whole numbers only. The
         ''' prices, duty, strength, volume and weight boxes use Of Decimal.
         ''' </summary>
-        Public Property ClientPriceCountTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) Implements IFields.ClientPriceCountTextBox
-        Public Property ColourIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ColourIDComboBox_Label
-        Public Property ColourIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ColourIDComboBox
-        Public Property DutyItemPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.DutyItemPriceTextBox_Label
-        Public Property DutyItemPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.DutyItemPriceTextBox
-        Public Property ExciseCodeTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ExciseCodeTextBox_Label
-        Public Property ExciseCodeTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ExciseCodeTextBox
-        Public Property IsActiveCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsActiveCheckBox_Label
-        Public Property IsActiveCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsActiveCheckBox
-        Public Property ItemCostPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ItemCostPriceTextBox_Label
-        Public Property ItemCostPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.ItemCostPriceTextBox
-        Public Property ItemDeliveryCostTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ItemDeliveryCostTextBox_Label
-        Public Property ItemDeliveryCostTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.ItemDeliveryCostTextBox
-        Public Property ProducerIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProducerIDComboBox_Label
-        Public Property ProducerIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProducerIDComboBox
-        Public Property ProductCodeTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductCodeTextBox_Label
-        Public Property ProductCodeTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ProductCodeTextBox
-        Public Property ProductNameTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductNameTextBox_Label
-        Public Property ProductNameTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ProductNameTextBox
-        Public Property ProductNoTextTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductNoTextTextBox_Label
-        Public Property ProductNoTextTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ProductNoTextTextBox
-        Public Property ProductStrengthTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductStrengthTextBox_Label
-        Public Property ProductStrengthTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.ProductStrengthTextBox
-        Public Property ProductTypeIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductTypeIDComboBox_Label
-        Public Property ProductTypeIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProductTypeIDComboBox
-        Public Property ProductVolumeTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductVolumeTextBox_Label
-        Public Property ProductVolumeTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.ProductVolumeTextBox
-        Public Property ProductWeightTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductWeightTextBox_Label
-        Public Property ProductWeightTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.ProductWeightTextBox
-        Public Property RegionIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.RegionIDComboBox_Label
-        Public Property RegionIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.RegionIDComboBox
-        Public Property RetailPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.RetailPriceTextBox_Label
-        Public Property RetailPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.RetailPriceTextBox
-        Public Property RRPTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.RRPTextBox_Label
-        Public Property RRPTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.RRPTextBox
-        Public Property SupplierItemPriceTextTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.SupplierItemPriceTextTextBox_Label
+        Public Property ClientPriceCountTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer)
+        Public Property ColourIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ColourIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property DutyItemPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property DutyItemPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property ExciseCodeTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ExciseCodeTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
+        Public Property IsActiveCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsActiveCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property ItemCostPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ItemCostPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property ItemDeliveryCostTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ItemDeliveryCostTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property ProducerIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProducerIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProductCodeTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductCodeTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
+        Public Property ProductNameTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductNameTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
+        Public Property ProductNoTextTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductNoTextTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
+        Public Property ProductStrengthTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductStrengthTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property ProductTypeIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductTypeIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProductVolumeTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductVolumeTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property ProductWeightTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductWeightTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property RegionIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property RegionIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property RetailPriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property RetailPriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property RRPTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property RRPTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property SupplierItemPriceTextTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' Unlike the other price fields this is a NonMaskedTextBox, so its content is plain text
         ''' rather than a typed numeric value.
         ''' </summary>
-        Public Property SupplierItemPriceTextTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.SupplierItemPriceTextTextBox
-        Public Property TradePriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.TradePriceTextBox_Label
-        Public Property TradePriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) Implements IFields.TradePriceTextBox
-        Public Property VATTypeIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.VATTypeIDComboBox_Label
-        Public Property VATTypeIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.VATTypeIDComboBox
-        Public Property VintageTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.VintageTextBox_Label
-        Public Property VintageTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) Implements IFields.VintageTextBox
-        Public Property ProductCategoryIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductCategoryIDComboBox_Label
-        Public Property ProductCategoryIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProductCategoryIDComboBox
-        Public Property ProductSubCategoryIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.ProductSubCategoryIDComboBox_Label
-        Public Property ProductSubCategoryIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ProductSubCategoryIDComboBox
-        Public Property IsAgencyCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsAgencyCheckBox_Label
-        Public Property IsAgencyCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsAgencyCheckBox
-        Public Property IsBiodynamicCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsBiodynamicCheckBox_Label
-        Public Property IsBiodynamicCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsBiodynamicCheckBox
-        Public Property IsFineWineCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsFineWineCheckBox_Label
-        Public Property IsFineWineCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsFineWineCheckBox
-        Public Property IsOrganicCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.IsOrganicCheckBox_Label
+        Public Property SupplierItemPriceTextTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox
+        Public Property TradePriceTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property TradePriceTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal)
+        Public Property VATTypeIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property VATTypeIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property VintageTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property VintageTextBox As CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer)
+        Public Property ProductCategoryIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductCategoryIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property ProductSubCategoryIDComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property ProductSubCategoryIDComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
+        Public Property IsAgencyCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsAgencyCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsBiodynamicCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsBiodynamicCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsFineWineCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property IsFineWineCheckBox As CloudStreet.WinForms.Controls.CheckBoxes.CheckBox
+        Public Property IsOrganicCheckBox_Label As CloudStreet.WinForms.Controls.Labels.Label
 
 
     End Class

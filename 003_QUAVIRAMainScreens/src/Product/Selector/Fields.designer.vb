@@ -3,8 +3,9 @@ Public Class Fields
   Implements CloudStreet.WinForms.Interfaces.IFields
 #Region " Public Properties "
 #Region " CONTROLS "
-  Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-  Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+  Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
   Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button
   Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button

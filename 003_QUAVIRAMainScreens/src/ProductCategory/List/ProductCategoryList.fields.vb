@@ -14,25 +14,25 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
     ''' <summary>
     ''' The initializer runs for every instance before New; the value stays unless something sets
     ''' the property later.
     ''' </summary>
-    Public Property AppScreenID As System.Nullable(Of Integer) = 545 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As System.Nullable(Of Integer) = 545
 
-    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
 
-    Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab Implements CloudStreet.WinForms.Interfaces.IFields.GridTab
-    Public Property GridSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.GridSaveButton
-    Public Property GridCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.GridCancelButton
+    Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab
+    Public Property GridSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property GridCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
     Public Property ProductTypeIDFilterComboBox As CloudStreet.WinForms.Controls.ComboBoxes.ComboBox
     Public Property ProductTypeIDFilterComboBox_Label As CloudStreet.WinForms.Controls.Labels.Label
@@ -59,7 +59,7 @@ Public Class Fields
 
     End Structure
 
-    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
 
     Public Sub New(configuration As Base.Configuration)
         _cfg = configuration

@@ -32,24 +32,24 @@ Namespace ProductList.Details
 
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As Button
 
-        Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As Button
 
-        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As Label
 
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Label
 
-        Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As Button
 
-        Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As Button
 
-        Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Label
 
         ''' <summary>
         ''' Integer? can hold Nothing, so readers must check HasValue before using the ID.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer?
 
         ''' <summary>
         ''' Tabs and GridTab are not members of IFields, so code holding only an IFields reference
@@ -61,9 +61,9 @@ Namespace ProductList.Details
         ' Product_LabelTab
         Public Property Product_LabelTab As Tab
 
-        Public Property GridSaveButton As Button Implements IFields.GridSaveButton
+        Public Property GridSaveButton As Button
 
-        Public Property GridCancelButton As Button Implements IFields.GridCancelButton
+        Public Property GridCancelButton As Button
 
         ''' <summary>
         ''' These buttons and the search box below are also outside IFields, so they are reachable
@@ -75,7 +75,7 @@ Namespace ProductList.Details
 
         Public Property ExportLabelReportButton As Button
 
-        Public Property DBUserProduct_ClearButton As Button Implements IFields.DBUserProduct_ClearButton
+        Public Property DBUserProduct_ClearButton As Button
 
         Public Property DBSearchTextFilterTextBox As NonMaskedTextBox
 

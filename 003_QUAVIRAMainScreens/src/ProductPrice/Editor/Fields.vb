@@ -27,10 +27,10 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 4767 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID 'QUAVIRA PRODUCTPRICE EDITOR
-    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property AppScreenID As Integer? = 4767 'QUAVIRA PRODUCTPRICE EDITOR
+    Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainDeleteButton As CloudStreet.WinForms.Controls.Buttons.Button
 
     ''' <summary>
     ''' THE IDS LIVE HERE RATHER THAN IN CONTROLS AND ARE PASSED TO SAVE ALONG WITH THE PRICE.

@@ -576,19 +576,19 @@ Public Class Fields
 #End Region
 
 #Region "Filter Panel Fields"
-  Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
+  Public Property FilterPanelClearButton As Button
 
-  Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
+  Public Property FilterPanelFilterButton As Button
 
-  Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
+  Public Property FilterPanelExpandedFilterLabel As Label
 
-  Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
+  Public Property FilterPanelCollapsedFilterLabel As Label
 
-  Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
+  Public Property FilterPanelCollapseButton As Button
 
-  Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+  Public Property FilterPanelExpandButton As Button
 
-  Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+  Public Property Filter_ValidationLabel As Label
 #End Region
 
 #Region "Tabs"
@@ -596,9 +596,9 @@ Public Class Fields
   ''' An Integer? with a fixed initial value. Its initializer runs before the constructor body
   ''' assigns any control.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 259 Implements IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 259
 
-  Public Property Tabs As TabStrip Implements IFields.Tabs
+  Public Property Tabs As TabStrip
 
   ''' <summary>
   ''' From here on, members are not part of IFields. Callers that hold only the interface cannot

@@ -33,7 +33,7 @@ Public Class Fields
     Public Property HeaderPanelUserInfoLabel() As Label Implements IFields.HeaderPanelUserInfoLabel
     Public Property AppScreenID As Integer? = 327
 
-    Public Property Tabs() As TabStrip Implements IFields.Tabs
+    Public Property Tabs() As TabStrip
     Public Property ProductPrice_ValidImportTab() As Tab
     Public Property ProductPrice_InvalidImportTab() As Tab
     Public Property EditExcelImport_ProductPriceButton() As Button

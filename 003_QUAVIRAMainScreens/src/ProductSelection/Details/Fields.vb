@@ -31,15 +31,15 @@ Namespace ProductSelection.Details
 
 #Region "Main Tab Fields"
 
-        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property MainTab As Tab Implements IFields.MainTab
+        Public Property AppScreenID As Integer?
+        Public Property Tabs As TabStrip
+        Public Property MainTab As Tab
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
 
-        Public Property AddProductSelectionButton As Button Implements IFields.AddProductSelectionButton
-        Public Property DeleteButton As Button Implements IFields.DeleteButton
+        Public Property AddProductSelectionButton As Button
+        Public Property DeleteButton As Button
 
         Public Property ProductID As Integer?
 

@@ -23,8 +23,8 @@ Namespace ProductTag.List
 		Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label  Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label  Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label  Implements IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As System.Nullable(Of Integer) = 267 Implements IFields.AppScreenID
-		Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip  Implements IFields.Tabs
+		Public Property AppScreenID As System.Nullable(Of Integer) = 267
+		Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
 #End Region
 
 #Region " Properties - Generated "

@@ -6,8 +6,8 @@ Namespace Product_Flag.List
     ''' <summary>
     ''' Both flags stay False unless a caller sets them.
     ''' </summary>
-    Public Property HasSpawnCallValue As Boolean = False
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
   End Class
 

@@ -11,13 +11,13 @@ Namespace PurchaseOrder.Details
 
 #Region "Fields"
         ' Fields for tabs
-        Public Overloads Property Tabs As Layout.Tabs.TabStrip Implements IFields.Tabs
+        Public Overloads Property Tabs As Layout.Tabs.TabStrip
         ''' <summary>
         ''' Only Tabs, MainTab, MainSaveButton and MainCancelButton implement IFields. Code holding
         ''' this object as an IFields cannot reach the other tabs or buttons without the concrete
         ''' Fields type.
         ''' </summary>
-        Public Overloads Property MainTab As Layout.Tabs.Tab Implements IFields.MainTab
+        Public Overloads Property MainTab As Layout.Tabs.Tab
         ''' <summary>
         ''' These tab properties are not part of IFields. Adding one to the interface means adding
         ''' an Implements clause here as well.
@@ -30,8 +30,8 @@ Namespace PurchaseOrder.Details
         Public Overloads Property PurchaseOrderReportTab As Layout.Tabs.Tab
 
         ' Fields for buttons
-        Public Overloads Property MainSaveButton As Controls.Buttons.Button Implements IFields.MainSaveButton
-        Public Overloads Property MainCancelButton As Controls.Buttons.Button Implements IFields.MainCancelButton
+        Public Overloads Property MainSaveButton As Controls.Buttons.Button
+        Public Overloads Property MainCancelButton As Controls.Buttons.Button
         ''' <summary>
         ''' Line-level save and cancel buttons sit outside IFields, unlike the main pair above.
         ''' </summary>

@@ -39,7 +39,7 @@ Partial Public Class Fields
     ''' <summary>
     ''' Nullable, so a screen with no ID assigned reads as Nothing rather than 0.
     ''' </summary>
-    Public Property AppScreenID As Integer? Implements Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
     #End Region
 

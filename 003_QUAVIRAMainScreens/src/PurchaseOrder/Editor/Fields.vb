@@ -10,12 +10,12 @@ Public Class Fields
   Private ReadOnly _cfg As Configuration
 
   '######### USER INTERFACE CONTROLS ########
-  Public Property HeaderPanelTitleLabel() As CloudStreet.WinForms.Controls.Labels.Label
-  Public Property HeaderPanelSubTitleLabel() As CloudStreet.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelTitleLabel() As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel() As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
   ''' <summary>
   ''' This label is not created in the constructor, so it is Nothing until something assigns it.
   ''' </summary>
-  Public Property HeaderPanelUserInfoLabel() As CloudStreet.WinForms.Controls.Labels.Label
+  Public Property HeaderPanelUserInfoLabel() As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
   Public Property AppScreenID As Integer? = 718
   Public Property MainSaveButton() As CloudStreet.WinForms.Controls.Buttons.Button
   Public Property MainCancelButton() As CloudStreet.WinForms.Controls.Buttons.Button

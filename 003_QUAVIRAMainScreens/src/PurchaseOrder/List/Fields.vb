@@ -34,18 +34,18 @@ Namespace PurchaseOrder.List
         Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
         Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-        Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-        Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-        Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-        Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-        Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-        Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+        Property FilterPanelClearButton As Button
+        Property FilterPanelFilterButton As Button
+        Property FilterPanelExpandedFilterLabel As Label
+        Property FilterPanelCollapsedFilterLabel As Label
+        Property FilterPanelCollapseButton As Button
+        Property FilterPanelExpandButton As Button
         Property Filter_ValidationLabel As Label
-        Public Property AppScreenID As Integer? = 253 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 253
 #End Region
 
 #Region " Screen Tabs "
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
         Property GridTab As Tab
 #End Region
 
@@ -115,7 +115,7 @@ Namespace PurchaseOrder.List
 
 #End Region
 
-        Public Property Grid As Grid Implements IFields.Grid
+        Public Property Grid As Grid
 
 
         Public Sub New(configuration As Configuration)

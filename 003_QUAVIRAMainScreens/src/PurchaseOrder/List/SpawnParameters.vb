@@ -10,8 +10,8 @@ Namespace PurchaseOrder.List
 	Public Class SpawnParameters
 		Implements ISpawnParameters
 
-		Public Property HasSpawnCallValue As Boolean = False
-		Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+		Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+		Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
 		Private _OrderFromDate As Date? = Nothing
 		Public Property OrderFromDate As Date?

@@ -93,14 +93,15 @@ Public Class Fields
 
   Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+  Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-  Public Property MainClearButton As Buttons.Button Implements IFields.MainClearButton
-  Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+  Public Property MainClearButton As Buttons.Button
+  Public Property MainCancelButton As Buttons.Button
 
-  Public Property HasFiltersChanged As Boolean Implements IFields.HasFiltersChanged
+  Public Property HasFiltersChanged As Boolean
 
-  Public Property SearchTextBox_Label As Labels.Label Implements IFields.SearchTextBox_Label
-  Public Property SearchTextBox As TextBoxes.NonMaskedTextBox Implements IFields.SearchTextBox
+  Public Property SearchTextBox_Label As Labels.Label
+  Public Property SearchTextBox As TextBoxes.NonMaskedTextBox
 
   Public Property PurchaseOrderID As Integer?
   Public Property PurchaseOrderNoText As String
@@ -108,8 +109,8 @@ Public Class Fields
   ' Filters for spawning.
   Public Property Main_SupplierIDFilter As Integer?
 
-  Public Property Grid As Grid Implements IFields.Grid
-  Public Property Grid_Label As Labels.Label Implements IFields.Grid_Label
+  Public Property Grid As Grid
+  Public Property Grid_Label As Labels.Label
 
 End Class
 

@@ -138,13 +138,13 @@ Public Class Fields
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
     ''This Screen Header Info
-    Public Property AppScreenID As Integer? = New Integer?(1015) Implements IFields.AppScreenID
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property AppScreenID As Integer? = New Integer?(1015)
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
 
     ''This Screen Record Info
-    Public Property IsPending As Boolean? = Nothing Implements IFields.IsPending
+    Public Property IsPending As Boolean? = Nothing
     Public Property PurchaseOrderCreditLineID As Integer? = Nothing
     Public Property PurchaseOrderID As Integer? = Nothing
     Public Property SubtitleText As String = Nothing

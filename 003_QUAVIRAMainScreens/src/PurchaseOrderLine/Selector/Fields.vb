@@ -27,9 +27,10 @@ Namespace PurchaseOrderLine.Selector
 
 #Region " Form Controls "
 
-        Public Property HeaderPanelTitleLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel As Label
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
         Public Property MainClearButton As Button
 

@@ -23,12 +23,12 @@ Namespace PurchaseOrderLine.Selector
         ''' Only ever set to True. Assigning Nothing later does not clear it, so it records that
         ''' some value was supplied.
         ''' </summary>
-        Public Property HasSpawnCallValue As Boolean = False
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
 
         ''' <summary>
         ''' Nothing in this class sets this flag, so it stays False unless set from outside.
         ''' </summary>
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
         Private _Main_PurchaseOrderID As Integer? = Nothing
         Public Property Main_PurchaseOrderID As Integer?

@@ -40,13 +40,13 @@ Namespace PurchaseOrderLine_Analysis.List
 
 #Region "Filter Fields"
 
-        Public Property FilterPanelClearButton As Button Implements Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Button Implements Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Label Implements Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Button Implements Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Button Implements Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Label Implements Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Button
+        Public Property FilterPanelFilterButton As Button
+        Public Property FilterPanelExpandedFilterLabel As Label
+        Public Property FilterPanelCollapsedFilterLabel As Label
+        Public Property FilterPanelCollapseButton As Button
+        Public Property FilterPanelExpandButton As Button
+        Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -61,29 +61,29 @@ Namespace PurchaseOrderLine_Analysis.List
 
 #Region "Tabs"
 
-        Public Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+        Public Property Tabs As TabStrip
 
 #End Region
 
 #Region "Grid Tab Fields"
 
-        Public Property GridTab As Tab Implements Interfaces.IFields.GridTab
-        Public Property ExportReportButton As Button Implements Interfaces.IFields.ExportReportButton
-        Public Property PurchaseOrderNoFilterTextBox As MaskedNumericTextBox(Of Integer) Implements Interfaces.IFields.PurchaseOrderNoFilterTextBox
-        Public Property PurchaseOrderNoFilterTextBox_Label As Label Implements Interfaces.IFields.PurchaseOrderNoFilterTextBox_Label
-        Public Property ProductIDFilterSelector As NonMaskedTextBox Implements Interfaces.IFields.ProductIDFilterSelector
+        Public Property GridTab As Tab
+        Public Property ExportReportButton As Button
+        Public Property PurchaseOrderNoFilterTextBox As MaskedNumericTextBox(Of Integer)
+        Public Property PurchaseOrderNoFilterTextBox_Label As Label
+        Public Property ProductIDFilterSelector As NonMaskedTextBox
         ''' <summary>
         ''' Kept apart from ProductIDFilterSelector. The text box only shows text, and this nullable
         ''' value holds the chosen product, so whatever sets one has to keep the other in step.
         ''' </summary>
-        Public Property ProductID As Integer? Implements Interfaces.IFields.ProductID
-        Public Property ProductIDFilterSelector_Button As Button Implements Interfaces.IFields.ProductIDFilterSelector_Button
-        Public Property ProductIDFilterSelector_Label As Label Implements Interfaces.IFields.ProductIDFilterSelector_Label
-        Public Property ProducerIDFilterComboBox As ComboBox Implements Interfaces.IFields.ProducerIDFilterComboBox
-        Public Property ProducerIDFilterComboBox_Label As Label Implements Interfaces.IFields.ProducerIDFilterComboBox_Label
-        Public Property OrderStatusIDFilterComboBox As ComboBox Implements Interfaces.IFields.OrderStatusIDFilterComboBox
-        Public Property OrderStatusIDFilterComboBox_Label As Label Implements Interfaces.IFields.OrderStatusIDFilterComboBox_Label
-        Public Property Grid As Grid Implements Interfaces.IFields.Grid
+        Public Property ProductID As Integer?
+        Public Property ProductIDFilterSelector_Button As Button
+        Public Property ProductIDFilterSelector_Label As Label
+        Public Property ProducerIDFilterComboBox As ComboBox
+        Public Property ProducerIDFilterComboBox_Label As Label
+        Public Property OrderStatusIDFilterComboBox As ComboBox
+        Public Property OrderStatusIDFilterComboBox_Label As Label
+        Public Property Grid As Grid
 
 #End Region
 

@@ -133,9 +133,9 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
       ''' </summary>
       Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-      Public Property AppScreenID As Integer? = 302 Implements IFields.AppScreenID
-      Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-      Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+      Public Property AppScreenID As Integer? = 302
+      Public Property MainSaveButton As Button
+      Public Property MainCancelButton As Button
 
       ''' <summary>
       ''' These context values are nullable and stay Nothing until the screen loads an order line.

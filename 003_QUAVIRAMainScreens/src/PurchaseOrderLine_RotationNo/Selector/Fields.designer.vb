@@ -4,7 +4,7 @@ Public Class Fields
 
 #Region "Fields"
     Private _HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
         Get
             Return _HeaderPanelTitleLabel
         End Get
@@ -15,7 +15,7 @@ Public Class Fields
 
 
     Private _HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
         Get
             Return _HeaderPanelSubTitleLabel
         End Get
@@ -23,6 +23,8 @@ Public Class Fields
             _HeaderPanelSubTitleLabel = value
         End Set
     End Property
+
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
     Private _MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button

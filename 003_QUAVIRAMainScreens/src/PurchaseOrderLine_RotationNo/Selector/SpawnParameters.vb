@@ -11,8 +11,8 @@ Namespace PurchaseOrderLine_RotationNo.Selector
         ''' Turns True once any of the three IDs below gets a non-null value, and assigning Nothing
         ''' afterwards never turns it back.
         ''' </summary>
-        Public Property HasSpawnCallValue As Boolean = False
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
         ''' <summary>
         ''' Nullable, so an unset ID stays apart from an ID of 0, and 0 still sets

@@ -17,19 +17,19 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
     ''' <summary>
     ''' This is a property initializer, so it is already assigned before the constructor body runs.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 301 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
-    Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab Implements CloudStreet.WinForms.Interfaces.IFields.GridTab
+    Public Property AppScreenID As Integer? = 301
+    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
+    Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab
     ''' <summary>
     ''' From here on, properties without an Implements clause belong to this screen alone, apart
     ''' from Grid.
@@ -54,7 +54,7 @@ Public Class Fields
     Public Property DeliveryToDateFilterDatePicker As CloudStreet.WinForms.Controls.DateTimePickers.DatePicker
     Public Property DeliveryToDateFilterDatePicker_Label As CloudStreet.WinForms.Controls.Labels.Label
     Public Property DeliveryCheckInReport_PurchaseOrderIDFilter As Integer?
-    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
     ''' <summary>
     ''' Every column is a Shared property, so there is one set per process rather than one per
     ''' Fields instance. Each new Fields overwrites the columns of any earlier instance.

@@ -100,7 +100,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
          End Set
       End Property
 
-      Public Property HasVisibleFilterSpawnCallValue As Boolean
+      Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
          Get
             Return _HasVisibleFilterSpawnCallValue
          End Get

@@ -18,9 +18,9 @@ Public Class Fields
   Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
   Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-  Public Overloads Property AppScreenID As Integer? = 304  Implements IFields.AppScreenID
-  Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
-  Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+  Public Overloads Property AppScreenID As Integer? = 304
+  Public Property MainSaveButton As Buttons.Button
+  Public Property MainCancelButton As Buttons.Button
 
   ''' <summary>
   ''' These IDs drive the depot and supplier lookups; the text boxes show only names, and the IDs

@@ -21,9 +21,9 @@ Namespace PurchaseOrder_Process.Editor
 		Public Property HeaderPanelTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 1052 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-		Public Property MainSaveButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+		Public Property AppScreenID As Integer? = 1052
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
 
 		Public Sub New(ByVal configuration As Configuration)
 			_cfg = configuration

@@ -29,17 +29,17 @@ Namespace PurchaseOrder_StockReturn.List
 		Property HeaderPanelTitleLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 		Property HeaderPanelSubTitleLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 		Property HeaderPanelUserInfoLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
-		Property FilterPanelClearButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-		Property FilterPanelFilterButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
-		Property FilterPanelExpandedFilterLabel As WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-		Property FilterPanelCollapsedFilterLabel As WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-		Property FilterPanelCollapseButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-		Property FilterPanelExpandButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
-		Property Filter_ValidationLabel As WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+		Property FilterPanelClearButton As WinForms.Controls.Buttons.Button
+		Property FilterPanelFilterButton As WinForms.Controls.Buttons.Button
+		Property FilterPanelExpandedFilterLabel As WinForms.Controls.Labels.Label
+		Property FilterPanelCollapsedFilterLabel As WinForms.Controls.Labels.Label
+		Property FilterPanelCollapseButton As WinForms.Controls.Buttons.Button
+		Property FilterPanelExpandButton As WinForms.Controls.Buttons.Button
+		Property Filter_ValidationLabel As WinForms.Controls.Labels.Label
 
-		Property AppScreenID As Integer? = 250 Implements IFields.AppScreenID
+		Property AppScreenID As Integer? = 250
 
-		Property Tabs As WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
+		Property Tabs As WinForms.Layout.Tabs.TabStrip
 
 		Property GridTab As WinForms.Layout.Tabs.Tab
 

@@ -98,8 +98,8 @@ Public Class SpawnParameters
     ''' Every ID setter raises this flag and HasVisibleFilterSpawnCallValue together. Only direct
     ''' assignment can make them differ.
     ''' </summary>
-    Public Property HasSpawnCallValue As Boolean = False
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _ContinentRegionID As Integer? = Nothing
     Public Property ContinentRegionID As Integer?

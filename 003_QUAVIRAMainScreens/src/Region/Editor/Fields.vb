@@ -122,7 +122,7 @@ Namespace Region.Editor
     End Sub
 
     Public Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-    Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _ParentRegionID As Integer? = Nothing
     Public Property ParentRegionID As Integer?

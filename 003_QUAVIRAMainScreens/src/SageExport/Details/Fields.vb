@@ -19,32 +19,32 @@ Partial Public Class Fields
     ''' AppScreenID is Integer? and may be Nothing. Check HasValue before reading Value, which
     ''' throws InvalidOperationException when no value is set.
     ''' </summary>
-    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer?
 
 #Region "Tabs"
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
 
-    Public Property Sage_ExportCustomerTab As Tab Implements IFields.Sage_ExportCustomerTab
-    Public Property Sage_ExportSupplierTab As Tab Implements IFields.Sage_ExportSupplierTab
-    Public Property Sage_ExportSalesInvoiceTab As Tab Implements IFields.Sage_ExportSalesInvoiceTab
-    Public Property Sage_ExportClientReceiptTab As Tab Implements IFields.Sage_ExportClientReceiptTab
-    Public Property Sage_ExportSupplierInvoiceTab As Tab Implements IFields.Sage_ExportSupplierInvoiceTab
-    Public Property Sage_ExportJournalTab As Tab Implements IFields.Sage_ExportJournalTab
+    Public Property Sage_ExportCustomerTab As Tab
+    Public Property Sage_ExportSupplierTab As Tab
+    Public Property Sage_ExportSalesInvoiceTab As Tab
+    Public Property Sage_ExportClientReceiptTab As Tab
+    Public Property Sage_ExportSupplierInvoiceTab As Tab
+    Public Property Sage_ExportJournalTab As Tab
 
     ''' <summary>
     ''' The event log tab sits apart from the six export tabs and is shown with EventLog_SageGrid,
     ''' not with one of the export grids.
     ''' </summary>
-    Public Property EventLogTab As Tab Implements IFields.EventLogTab
+    Public Property EventLogTab As Tab
 
 #End Region
 
 #Region "Buttons"
 
-    Public Property QuickSyncButton As Button Implements IFields.QuickSyncButton
-    Public Property FullSyncButton As Button Implements IFields.FullSyncButton
-    Public Property ExportToSageButton As Button Implements IFields.ExportToSageButton
+    Public Property QuickSyncButton As Button
+    Public Property FullSyncButton As Button
+    Public Property ExportToSageButton As Button
 
 #End Region
 
@@ -54,27 +54,27 @@ Partial Public Class Fields
     ''' Each flag is Boolean?, so it has three states. Nothing means unset and is distinct from
     ''' False, so a test that treats Nothing as False loses that difference.
     ''' </summary>
-    Public Property HasPendingTaskList As Boolean? Implements IFields.HasPendingTaskList
-    Public Property IsAllPending As Boolean? Implements IFields.IsAllPending
-    Public Property IsCriticalError As Boolean? Implements IFields.IsCriticalError
+    Public Property HasPendingTaskList As Boolean?
+    Public Property IsAllPending As Boolean?
+    Public Property IsCriticalError As Boolean?
 
 #End Region
 
 #Region "Data grids"
 
     ' AUTOMATICALLY exported datagrid
-    Public Property Sage_ExportCustomerGrid As Grid Implements IFields.Sage_ExportCustomerGrid
+    Public Property Sage_ExportCustomerGrid As Grid
     ''' <summary>
     ''' These grids are listed in the same order as the export tabs.
     ''' </summary>
-    Public Property Sage_ExportSupplierGrid As Grid Implements IFields.Sage_ExportSupplierGrid
-    Public Property Sage_ExportSalesInvoiceGrid As Grid Implements IFields.Sage_ExportSalesInvoiceGrid
-    Public Property Sage_ExportClientReceiptGrid As Grid Implements IFields.Sage_ExportClientReceiptGrid
-    Public Property Sage_ExportSupplierInvoiceGrid As Grid Implements IFields.Sage_ExportSupplierInvoiceGrid
-    Public Property Sage_ExportJournalGrid As Grid Implements IFields.Sage_ExportJournalGrid
+    Public Property Sage_ExportSupplierGrid As Grid
+    Public Property Sage_ExportSalesInvoiceGrid As Grid
+    Public Property Sage_ExportClientReceiptGrid As Grid
+    Public Property Sage_ExportSupplierInvoiceGrid As Grid
+    Public Property Sage_ExportJournalGrid As Grid
 
     ' AUTOMATICALLY exported datagrid
-    Public Property EventLog_SageGrid As Grid Implements IFields.EventLog_SageGrid
+    Public Property EventLog_SageGrid As Grid
 
 #End Region
 

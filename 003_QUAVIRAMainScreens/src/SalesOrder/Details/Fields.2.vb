@@ -11,8 +11,8 @@ Namespace SalesOrder.Details
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As System.Nullable(Of Integer) Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+    Public Property AppScreenID As System.Nullable(Of Integer)
+    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
     ''' <summary>
     ''' Tabs, buttons and reports are Nothing until something assigns them. Using one before then
     ''' throws a NullReferenceException.

@@ -220,7 +220,7 @@ Namespace SalesOrder.Editor
         ''' This screen ID is reported through IFields as a fixed default. Changing it changes which
         ''' screen this editor identifies as.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 350 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 350
 
 #End Region
 

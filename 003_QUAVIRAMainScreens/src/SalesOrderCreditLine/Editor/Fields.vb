@@ -42,23 +42,23 @@ Namespace SalesOrderCreditLine.Editor
 		''' <summary>
 		''' AppScreenID that will be used to retrieve the AppScreen specific preferences
 		''' </summary>
-		Public Property AppScreenID As Integer? = 555 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 555
 
 
 		''' <summary>
 		''' Save Main Button
 		''' </summary>
-		Public Property MainSaveButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
+		Public Property MainSaveButton As Button
 
 		''' <summary>
 		''' Cancel / Close Main Button
 		''' </summary>
-		Public Property MainCancelButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+		Public Property MainCancelButton As Button
 
 		''' <summary>
 		''' Delete Main Button
 		''' </summary>
-		Public Property MainDeleteButton As Button Implements CloudStreet.WinForms.Interfaces.IFields.MainDeleteButton
+		Public Property MainDeleteButton As Button
 
 
 		''' <summary>

@@ -22,9 +22,10 @@ Public Class Fields
 
     Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
-    Public Property MainClearButton As Buttons.Button Implements IFields.MainClearButton
-    Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
-    Public Property HasFiltersChanged As Boolean Implements IFields.HasFiltersChanged
+    Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+    Public Property MainClearButton As Buttons.Button
+    Public Property MainCancelButton As Buttons.Button
+    Public Property HasFiltersChanged As Boolean
 
 #Region "Search"
     Public Property SearchTextBox_Label As Labels.Label

@@ -210,7 +210,7 @@ Public Class Fields
     ''' <summary>
     ''' Fixed screen ID reported through IFields. It defaults to 725 for every instance.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 725 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 725
 
     Public Property MainSaveButton As Button
 

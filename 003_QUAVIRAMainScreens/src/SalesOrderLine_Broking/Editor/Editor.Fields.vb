@@ -23,10 +23,10 @@ Namespace SalesOrderLine_Broking.Editor
         ''' <summary>
         ''' This is the only screen-level value set here; it is exposed through IFields.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 726 Implements IFields.AppScreenID
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property AppScreenID As Integer? = 726
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 
         ''' <summary>
         ''' The record-state values start as Nothing, not False or 0, so "not loaded yet" can be

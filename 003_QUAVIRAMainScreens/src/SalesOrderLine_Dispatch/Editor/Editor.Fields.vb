@@ -23,79 +23,79 @@ Namespace SalesOrderLine_Dispatch.Editor
             Implements IFields.HeaderPanelUserInfoLabel
 
         Public Property AppScreenID As Integer? = 313 _
-            Implements IFields.AppScreenID
+
 
         Public Property MainSaveButton As Controls.Buttons.Button _
-            Implements IFields.MainSaveButton
+
 
         Public Property MainCancelButton As Controls.Buttons.Button _
-            Implements IFields.MainCancelButton
+
 
         ' PARAMETER FIELDS
         Public Property ClientID As Integer? = Nothing _
-            Implements IFields.ClientID
+
 
         Public Property DispatchLocationID As Integer? = Nothing _
-            Implements IFields.DispatchLocationID
+
 
         Public Property SalesOrderID As Integer? = Nothing _
-            Implements IFields.SalesOrderID
+
 
         Public Property SalesOrderLineID As Integer? = Nothing _
-            Implements IFields.SalesOrderLineID
+
 
         Public Property IsSaleProcess As Boolean? = Nothing _
-            Implements IFields.IsSaleProcess
+
 
 
         ' INPUTS
         Public Property ClientNameTextBox_Label As Controls.Labels.Label _
-            Implements IFields.ClientNameTextBox_Label
+
 
         Public Property ClientNameTextBox As Controls.TextBoxes.NonMaskedTextBox _
-            Implements IFields.ClientNameTextBox
+
 
 
         Public Property DispatchQtyTextBox_Label As Controls.Labels.Label _
-            Implements IFields.DispatchQtyTextBox_Label
+
 
         Public Property DispatchQtyTextBox As Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) _
-            Implements IFields.DispatchQtyTextBox
+
 
 
         Public Property ItemQtyTextBox_Label As Controls.Labels.Label _
-            Implements IFields.ItemQtyTextBox_Label
+
 
         Public Property ItemQtyTextBox As Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) _
-            Implements IFields.ItemQtyTextBox
+
 
 
         Public Property NotesTextBox_Label As Controls.Labels.Label _
-            Implements IFields.NotesTextBox_Label
+
 
         Public Property NotesTextBox As Controls.TextBoxes.NonMaskedTextBox _
-            Implements IFields.NotesTextBox
+
 
 
         Public Property OutstandingQtyTextBox_Label As Controls.Labels.Label _
-            Implements IFields.OutstandingQtyTextBox_Label
+
 
         Public Property OutstandingQtyTextBox As Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) _
-            Implements IFields.OutstandingQtyTextBox
+
 
 
         Public Property ProductFullNameTextBox_Label As Controls.Labels.Label _
-            Implements IFields.ProductFullNameTextBox_Label
+
 
         Public Property ProductFullNameTextBox As Controls.TextBoxes.NonMaskedTextBox _
-            Implements IFields.ProductFullNameTextBox
+
 
 
         Public Property SalesOrderNoTextBox_Label As Controls.Labels.Label _
-            Implements IFields.SalesOrderNoTextBox_Label
+
 
         Public Property SalesOrderNoTextBox As Controls.TextBoxes.MaskedNumericTextBox(Of Integer) _
-            Implements IFields.SalesOrderNoTextBox
+
 
         Public Sub New(configuration As Configuration)
             _cfg = configuration
@@ -266,9 +266,9 @@ Namespace SalesOrderLine_Dispatch.Editor
         ''' These properties are declared after the constructor, but VB member order has no effect.
         ''' They are still assigned in New.
         ''' </summary>
-        Public Property DefaultDispatchStockLocationIDComboBox_Label As Controls.Labels.Label Implements IFields.DefaultDispatchStockLocationIDComboBox_Label
+        Public Property DefaultDispatchStockLocationIDComboBox_Label As Controls.Labels.Label
 
-        Public Property DefaultDispatchStockLocationIDComboBox As Controls.ComboBoxes.ComboBox Implements IFields.DefaultDispatchStockLocationIDComboBox
+        Public Property DefaultDispatchStockLocationIDComboBox As Controls.ComboBoxes.ComboBox
     End Class
 
 End Namespace

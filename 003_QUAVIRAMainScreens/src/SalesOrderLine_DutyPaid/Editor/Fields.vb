@@ -23,11 +23,11 @@ Namespace SalesOrderLine_DutyPaid.Editor
         ''' This is the screen identifier reported through IFields. It is the only state property
         ''' that does not start as Nothing.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 724 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 724
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 
         Public Property Main_EditPurchaseOrderLine_RotationNoButton As Button
 

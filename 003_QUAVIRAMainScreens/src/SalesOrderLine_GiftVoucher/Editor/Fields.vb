@@ -89,11 +89,11 @@ Public Class Fields
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID As Integer? = 723 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 723
 
-    Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-    Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+    Public Property MainSaveButton As Button
+    Public Property MainCancelButton As Button
+    Public Property MainDeleteButton As Button
 
     ''' <summary>
     ''' These nullable values start as Nothing, so "not yet set" stays distinct from False or zero.

@@ -88,9 +88,10 @@ Public Class Fields
 
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainClearButton
-    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property HasFiltersChanged As Boolean Implements CloudStreet.WinForms.Interfaces.IFields.HasFiltersChanged
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property MainClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property HasFiltersChanged As Boolean
 
     Public Property SearchTextBox_Label As CloudStreet.WinForms.Controls.Labels.Label
     Public Property SearchTextBox As CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox

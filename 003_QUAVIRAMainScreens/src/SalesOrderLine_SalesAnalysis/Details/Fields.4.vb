@@ -1,7 +1,7 @@
 Imports CloudStreet.WinForms.Controls.Grids
 Namespace SalesOrderLine_SalesAnalysis.Details
 Partial Public Class Fields
-    Inherits CloudStreet.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields
 
     Partial Friend Structure Grid_Columns
         ''' <summary>

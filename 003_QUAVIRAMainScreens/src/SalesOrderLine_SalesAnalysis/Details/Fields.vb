@@ -30,9 +30,9 @@ Partial Public Class Fields
     ''' Auto-properties start as Nothing, so code that reads these controls before they are assigned
     ''' gets Nothing.
     ''' </summary>
-    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
-    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
     Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
     Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label

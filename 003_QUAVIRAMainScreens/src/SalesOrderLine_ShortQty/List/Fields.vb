@@ -33,9 +33,9 @@ Public Class Fields
 
 #Region "Header Panel Controls"
 
-  Public Property HeaderPanelTitleLabel As Label
-  Public Property HeaderPanelSubTitleLabel As Label
-  Public Property HeaderPanelUserInfoLabel As Label
+  Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+  Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 #End Region
 

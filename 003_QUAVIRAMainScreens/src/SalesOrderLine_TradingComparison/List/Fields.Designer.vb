@@ -36,25 +36,25 @@ Namespace SalesOrderLine_TradingComparison.List
 
 #Region "Filter Panel"
 
-		Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-		Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-		Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-		Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-		Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-		Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
-		Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+		Public Property FilterPanelClearButton As Button
+		Public Property FilterPanelFilterButton As Button
+		Public Property FilterPanelExpandedFilterLabel As Label
+		Public Property FilterPanelCollapsedFilterLabel As Label
+		Public Property FilterPanelCollapseButton As Button
+		Public Property FilterPanelExpandButton As Button
+		Public Property Filter_ValidationLabel As Label
 
 #End Region
 
 #Region "General Controls"
 
-		Public Property AppScreenID As Integer? = 315 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 315
 
 #End Region
 
 #Region "Tabs"
 
-		Public Property Tabs As TabStrip Implements IFields.Tabs
+		Public Property Tabs As TabStrip
 		Public Property MainTab As Tab
 
 #End Region

@@ -10,13 +10,13 @@ Public Class Fields
 
 #Region "Membership"
     'Hides the CloudStreet.WinForms.Interfaces.Fields.HeaderPanelTitleLabel functionality, to enable your own customization
-    Public Shadows Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Shadows Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
 
     'Hides the CloudStreet.WinForms.Interfaces.Fields.HeaderPanelSubTitleLabel functionality, to enable your own customization
-    Public Shadows Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Shadows Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
 
     'Hides the CloudStreet.WinForms.Interfaces.Fields.HeaderPanelUserInfoLabel functionality, to enable your own customization
-    Public Shadows Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Shadows Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
     'Hides the CloudStreet.WinForms.Interfaces.Fields.AppScreenID functionality, to enable your own customization
     Public Shadows Property AppScreenID As Integer? = 314

@@ -3,10 +3,10 @@ Public Class SpawnParameters
     Implements CloudStreet.WinForms.Interfaces.ISpawnParameters
 
     'Hides the CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue functionality, to enable your own customization
-    Public Shadows Property HasSpawnCallValue As Boolean = False
+    Public Shadows Property HasSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
     'Hides the CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue functionality, to enable your own customization
-    Public Shadows Property HasVisibleFilterSpawnCallValue As Boolean = False
+    Public Shadows Property HasVisibleFilterSpawnCallValue As Boolean = False Implements CloudStreet.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     Private _SalesOrderID As Integer? = Nothing
     Public Property SalesOrderID As Integer?

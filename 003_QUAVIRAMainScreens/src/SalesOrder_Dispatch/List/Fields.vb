@@ -10,11 +10,10 @@ Namespace SalesOrder_Dispatch.List
 
     ''' <summary>
     ''' Holds the header, filter, tab and grid definitions for the sales dispatch list and builds
-    ''' all of them in the constructor. Tabs and GridTab implement ITabbedFields members while only
-    ''' IFields is named. The language allows that only when IFields inherits ITabbedFields.
+    ''' all of them in the constructor. Tabs and GridTab implement ITabbedFields members.
     ''' </summary>
     Public Class Fields
-        Implements CloudStreet.WinForms.Interfaces.IFields
+        Implements CloudStreet.WinForms.Interfaces.IFields, CloudStreet.WinForms.Interfaces.ITabbedFields
 
 #Region " Properties "
 
@@ -23,7 +22,7 @@ Namespace SalesOrder_Dispatch.List
         ''' </summary>
         Private ReadOnly _cfg As Configuration
 
-        Public Property AppScreenID As Integer? = 308 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 308
 
 #Region " Control Objects "
 
@@ -31,13 +30,13 @@ Namespace SalesOrder_Dispatch.List
         Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As Controls.Buttons.Button
+        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
         Public Property Tabs As Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.ITabbedFields.Tabs
 

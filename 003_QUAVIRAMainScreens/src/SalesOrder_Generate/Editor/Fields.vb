@@ -75,11 +75,11 @@ Namespace SalesOrder_Generate.Editor
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 348 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 348
 
 
-        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
 
         Public Property SalesOrderID As Integer? = Nothing

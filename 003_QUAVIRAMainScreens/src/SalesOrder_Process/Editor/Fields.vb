@@ -6,7 +6,7 @@ Namespace SalesOrder_Process.Editor
 ''' every control, so each control property is set once a Fields instance exists.
 ''' </summary>
 Public Class Fields
-    Implements CloudStreet.WinForms.Interfaces.IFields
+    Implements CloudStreet.WinForms.Interfaces.IFields, CloudStreet.WinForms.Interfaces.ICommonActionFields
 
     Private ReadOnly _cfg As Configuration
 

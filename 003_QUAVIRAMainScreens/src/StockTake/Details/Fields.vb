@@ -20,23 +20,23 @@ Public Class Fields
   Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
   Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-  Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-  Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-  Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-  Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-  Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-  Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-  Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+  Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+  Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+  Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+  Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+  Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+  Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+  Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
   ''' <summary>
   ''' The one property given a non-Nothing value at declaration. The initializer runs before the
   ''' constructor body.
   ''' </summary>
-  Public Property AppScreenID As Integer? = 230 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 230
   ''' <summary>
   ''' Implements IFields.Tabs. The three Tab properties below are not part of IFields and reach it
   ''' only inside this TabStrip.
   ''' </summary>
-  Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
+  Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
   Public Property MainTab As CloudStreet.WinForms.Layout.Tabs.Tab
   Public Property StocktakeItem_TotalsTab As CloudStreet.WinForms.Layout.Tabs.Tab
   Public Property StocktakeItem_InvalidCorrectionTab As CloudStreet.WinForms.Layout.Tabs.Tab

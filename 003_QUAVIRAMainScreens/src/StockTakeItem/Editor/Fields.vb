@@ -23,7 +23,7 @@ Namespace StockTakeItem.Editor
         Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 256 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 256
 
         Public Property MainSaveButton As Button
         Public Property MainCancelButton As Button

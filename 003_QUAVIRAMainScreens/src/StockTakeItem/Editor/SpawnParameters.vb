@@ -12,7 +12,7 @@ Namespace StockTakeItem.Editor
 #Region "Properties"
 
         Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
         Private _LocationID As Integer?
         Public Property LocationID As Integer?

@@ -23,38 +23,38 @@ Namespace Stock_Add.Editor
 
         Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 290 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 290
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
+        Public Property MainSaveButton As Button
 
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+        Public Property MainCancelButton As Button
 
-        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property ClientID As Integer? = Nothing
 
-        Public Property CurrentStockID As Integer? = Nothing Implements IFields.CurrentStockID
+        Public Property CurrentStockID As Integer? = Nothing
 
-        Public Property StockTypeID As Integer? = Nothing Implements IFields.StockTypeID
+        Public Property StockTypeID As Integer? = Nothing
 
-        Public Property LocationIDComboBox_Label As Label Implements IFields.LocationIDComboBox_Label
+        Public Property LocationIDComboBox_Label As Label
 
-        Public Property LocationIDComboBox As ComboBox Implements IFields.LocationIDComboBox
+        Public Property LocationIDComboBox As ComboBox
 
-        Public Property ProductIDComboBox_Label As Label Implements IFields.ProductIDComboBox_Label
+        Public Property ProductIDComboBox_Label As Label
 
-        Public Property ProductIDComboBox As ComboBox Implements IFields.ProductIDComboBox
+        Public Property ProductIDComboBox As ComboBox
 
 
-        Public Property StockQtyTextBox_Label As Label Implements IFields.StockQtyTextBox_Label
+        Public Property StockQtyTextBox_Label As Label
 
-        Public Property StockQtyTextBox As MaskedNumericTextBox(Of Decimal) Implements IFields.StockQtyTextBox
+        Public Property StockQtyTextBox As MaskedNumericTextBox(Of Decimal)
 
-        Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
+        Public Property NotesTextBox_Label As Label
 
-        Public Property NotesTextBox As NonMaskedTextBox Implements IFields.NotesTextBox
+        Public Property NotesTextBox As NonMaskedTextBox
 
-        Public Property StockLocationIDComboBox_Label As Label Implements IFields.StockLocationIDComboBox_Label
+        Public Property StockLocationIDComboBox_Label As Label
 
-        Public Property StockLocationIDComboBox As ComboBox Implements IFields.StockLocationIDComboBox
+        Public Property StockLocationIDComboBox As ComboBox
 
 
         Public Sub New(configuration As Configuration)

@@ -29,24 +29,24 @@ Namespace Stock_AgedReport.List
         Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property FilterPanelClearButton As Controls.Buttons.Button Implements IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelClearButton As Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As Controls.Buttons.Button
 
-        Public Property FilterPanelExpandedFilterLabel As Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As Controls.Labels.Label
 
-        Public Property FilterPanelCollapseButton As Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property FilterPanelCollapseButton As Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As Controls.Buttons.Button
 
-        Public Property Filter_ValidationLabel As Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As Controls.Labels.Label
 
         ''' <summary>
         ''' Each instance starts with this screen ID. Because the property is nullable and writable,
         ''' it can be changed after construction.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 309 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 309
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
 		Public Property GridTab As Tab
         Public Property ExportReportButton As Controls.Buttons.Button
         Public Property ProductTypeIDFilterComboBox As Controls.ComboBoxes.ComboBox

@@ -16,8 +16,8 @@ Namespace Stock_Correction.Editor
 
         Public Property AppScreenID As Integer? = 291  'Default
 
-        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.MainCancelButton
+        Public Property MainSaveButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property MainCancelButton As CloudStreet.WinForms.Controls.Buttons.Button
 
         ''' <summary>
         ''' Row keys that are not shown on screen. DataBinder fills them from the cache and passes

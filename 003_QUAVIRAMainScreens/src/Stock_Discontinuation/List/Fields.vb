@@ -535,12 +535,12 @@ Public Class Fields
 
 #Region "Filter Panel"
 
-  Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-  Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-  Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-  Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-  Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-  Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+  Public Property FilterPanelClearButton As Button
+  Public Property FilterPanelFilterButton As Button
+  Public Property FilterPanelExpandedFilterLabel As Label
+  Public Property FilterPanelCollapsedFilterLabel As Label
+  Public Property FilterPanelCollapseButton As Button
+  Public Property FilterPanelExpandButton As Button
   ''' <summary>
   ''' This label is not part of IFields, unlike the other filter-panel members above it.
   ''' </summary>

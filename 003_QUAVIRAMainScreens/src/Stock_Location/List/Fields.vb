@@ -23,19 +23,19 @@ Public Class Fields
   Property HeaderPanelTitleLabel As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
   Property HeaderPanelSubTitleLabel As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
   Property HeaderPanelUserInfoLabel As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-  Property FilterPanelClearButton As Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-  Property FilterPanelFilterButton As Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-  Property FilterPanelExpandedFilterLabel As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-  Property FilterPanelCollapsedFilterLabel As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-  Property FilterPanelCollapseButton As Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-  Property FilterPanelExpandButton As Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-  Property Filter_ValidationLabel As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+  Property FilterPanelClearButton As Buttons.Button
+  Property FilterPanelFilterButton As Buttons.Button
+  Property FilterPanelExpandedFilterLabel As Labels.Label
+  Property FilterPanelCollapsedFilterLabel As Labels.Label
+  Property FilterPanelCollapseButton As Buttons.Button
+  Property FilterPanelExpandButton As Buttons.Button
+  Property Filter_ValidationLabel As Labels.Label
 
   ''' <summary>
   ''' The type is nullable, but it is given a value here, so it is Nothing only if something
   ''' reassigns it. It is exposed through IFields.
   ''' </summary>
-  Property AppScreenID As Integer? = 215 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+  Property AppScreenID As Integer? = 215
 
   Property Tabs As TabStrip
   Property GridTab As Tab

@@ -13,18 +13,18 @@ Namespace Stock_Manage.List
         Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
         Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
         Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+        Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
         ''' <summary>
         ''' Each new instance starts with screen ID 289. The value is nullable and has a public
         ''' setter through the interface, so it can be replaced or cleared.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 289 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 289
         Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
 
         Public Property GridTab As CloudStreet.WinForms.Layout.Tabs.Tab

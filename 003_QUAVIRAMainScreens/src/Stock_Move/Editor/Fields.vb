@@ -26,9 +26,9 @@ Public Class Fields
     Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-	Property AppScreenID As Integer? = 292 Implements IFields.AppScreenID
-    Property MainSaveButton As Button Implements IFields.MainSaveButton
-    Property MainCancelButton As Button Implements IFields.MainCancelButton
+	Property AppScreenID As Integer? = 292
+    Property MainSaveButton As Button
+    Property MainCancelButton As Button
 #End Region
 
     ''' <summary>

@@ -31,9 +31,9 @@ Namespace Stock_Movement.List
         ''' </summary>
         Private ReadOnly _cfg As Configuration
 
-        Public Property HeaderPanelTitleLabel As Label
-        Public Property HeaderPanelSubTitleLabel As Label
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
         Public Property FilterPanelClearButton As Button
         Public Property FilterPanelFilterButton As Button

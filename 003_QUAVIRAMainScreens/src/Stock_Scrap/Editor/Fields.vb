@@ -13,10 +13,10 @@ Namespace Stock_Scrap.Editor
 		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 293 Implements Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 293
 
-		Public Property MainSaveButton As Controls.Buttons.Button Implements Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As Controls.Buttons.Button Implements Interfaces.IFields.MainCancelButton
+		Public Property MainSaveButton As Controls.Buttons.Button
+		Public Property MainCancelButton As Controls.Buttons.Button
 
 		''' <summary>
 		''' These keys are not shown on screen. They are filled from the loaded record and passed to

@@ -51,13 +51,13 @@ Public Class Fields
 
 #Region "FilterPanel" 'controls
 
-  Public Property FilterPanelClearButton() As Button Implements IFields.FilterPanelClearButton
-  Public Property FilterPanelFilterButton() As Button Implements IFields.FilterPanelFilterButton
-  Public Property FilterPanelExpandedFilterLabel() As Label Implements IFields.FilterPanelExpandedFilterLabel
-  Public Property FilterPanelCollapsedFilterLabel() As Label Implements IFields.FilterPanelCollapsedFilterLabel
-  Public Property FilterPanelCollapseButton() As Button Implements IFields.FilterPanelCollapseButton
-  Public Property FilterPanelExpandButton() As Button Implements IFields.FilterPanelExpandButton
-  Public Property Filter_ValidationLabel() As Label Implements IFields.Filter_ValidationLabel
+  Public Property FilterPanelClearButton() As Button
+  Public Property FilterPanelFilterButton() As Button
+  Public Property FilterPanelExpandedFilterLabel() As Label
+  Public Property FilterPanelCollapsedFilterLabel() As Label
+  Public Property FilterPanelCollapseButton() As Button
+  Public Property FilterPanelExpandButton() As Button
+  Public Property Filter_ValidationLabel() As Label
 
 #End Region
 
@@ -66,12 +66,12 @@ Public Class Fields
   ''' and the property stays settable and Nullable.
   ''' </summary>
   Public Property AppScreenID() As Integer? = 220
-  Public Property Tabs() As TabStrip Implements IFields.Tabs
-  Public Property GridTab() As Tab Implements IFields.GridTab
+  Public Property Tabs() As TabStrip
+  Public Property GridTab() As Tab
 
-  Public Property AddPurchaseOrderButton() As Button Implements IFields.AddPurchaseOrderButton
-  Public Property RefreshCurrentStockButton() As Button Implements IFields.RefreshCurrentStockButton
-  Public Property ExportReportButton() As Button Implements IFields.ExportReportButton
+  Public Property AddPurchaseOrderButton() As Button
+  Public Property RefreshCurrentStockButton() As Button
+  Public Property ExportReportButton() As Button
 
 
 #Region "Filter Controls" 'controls

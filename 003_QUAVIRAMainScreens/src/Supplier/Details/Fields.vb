@@ -474,14 +474,14 @@ Namespace Supplier.Details
         ''' Set by the property initializer, which runs before the constructor body. It therefore
         ''' holds 263 from the start and is not changed anywhere in this class.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 263 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 263
 
 
         ''' <summary>
         ''' One of the few members on IFields; the individual tabs below are reachable only through
         ''' this class.
         ''' </summary>
-        Public Property Tabs As TabStrip Implements IFields.Tabs
+        Public Property Tabs As TabStrip
         Public Property MainTab As CloudStreet.WinForms.Layout.Tabs.Tab
         Public Property ContactTab As CloudStreet.WinForms.Layout.Tabs.Tab
         Public Property ContactLogTab As CloudStreet.WinForms.Layout.Tabs.Tab

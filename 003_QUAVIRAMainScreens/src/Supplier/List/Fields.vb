@@ -37,19 +37,19 @@ Public Class Fields
 
 #Region " Filter Panel "
 
-    Public Property FilterPanelClearButton As Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Button Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelClearButton As Button
+    Public Property FilterPanelFilterButton As Button
+    Public Property FilterPanelExpandedFilterLabel As Label
+    Public Property FilterPanelCollapsedFilterLabel As Label
+    Public Property FilterPanelCollapseButton As Button
+    Public Property FilterPanelExpandButton As Button
 
 
 #End Region
 
 #Region " Filter_Validation "
 
-    Public Property Filter_ValidationLabel As Label Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As Label
 
 #End Region
 
@@ -58,8 +58,8 @@ Public Class Fields
     ''' <summary>
     ''' Nullable and set by default here; the value is not derived from anything in this file.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 262 Implements IFields.AppScreenID
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property AppScreenID As Integer? = 262
+    Public Property Tabs As TabStrip
 
     Public Property GridTab As Tab
 
@@ -71,8 +71,8 @@ Public Class Fields
 #End Region
 
 #Region " Grid Tab Buttons "
-    Public Property AddSupplierButton As Button Implements IFields.AddSupplierButton
-    Public Property ExportToExcelButton As Button Implements IFields.ExportToExcelButton
+    Public Property AddSupplierButton As Button
+    Public Property ExportToExcelButton As Button
 #End Region
 
 #Region " Filters "
@@ -90,7 +90,7 @@ Public Class Fields
 
 #Region " Grid "
 
-    Public Property Grid As Grid Implements IFields.Grid
+    Public Property Grid As Grid
 
     ''' <summary>
     ''' The columns are Shared, so every new Fields instance overwrites them. Two instances alive at

@@ -14,8 +14,8 @@ Namespace Supplier.List
 
 
 
-        Public Property HasSpawnCallValue As Boolean
-        Public Property HasVisibleFilterSpawnCallValue As Boolean
+        Public Property HasSpawnCallValue As Boolean Implements ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
     End Class
 

@@ -26,22 +26,23 @@ Public Class Fields
 
 	Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 	Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
-	Public Property MainClearButton As Button Implements IFields.MainClearButton
-	Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+	Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+	Public Property MainClearButton As Button
+	Public Property MainCancelButton As Button
 
 #End Region
 
 #Region "GENERIC FIELDS"
 
-	Public Property HasFiltersChanged As Boolean Implements IFields.HasFiltersChanged
+	Public Property HasFiltersChanged As Boolean
 
 #End Region
 
 #Region "MAIN GRID FILTER FIELDS"
 	'Controls on the filters
 
-	Public Property SearchTextBox_Label As Label Implements IFields.SearchTextBox_Label
-	Public Property SearchTextBox As NonMaskedTextBox Implements IFields.SearchTextBox
+	Public Property SearchTextBox_Label As Label
+	Public Property SearchTextBox As NonMaskedTextBox
 
 	'Filter Variables
 	Public Property SupplierID As Integer? = Nothing
@@ -50,14 +51,14 @@ Public Class Fields
 	''' Main_IsActiveFilter is exposed through the interface.
 	''' </summary>
 	Public Property SupplierName As String = Nothing
-	Public Property Main_IsActiveFilter As Boolean Implements IFields.Main_IsActiveFilter
+	Public Property Main_IsActiveFilter As Boolean
 
 #End Region
 
 #Region "GRID"
 
-	Public Property Grid As Grid Implements IFields.Grid
-	Public Property Grid_Label As Label Implements IFields.Grid_Label
+	Public Property Grid As Grid
+	Public Property Grid_Label As Label
 
 	'Grid Columns
 	Friend Structure Grid_Columns

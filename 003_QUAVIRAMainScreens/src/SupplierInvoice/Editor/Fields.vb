@@ -121,9 +121,9 @@ Namespace SupplierInvoice.Editor
         Public Property AppScreenID As Integer? = 717
 
 
-        Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-        Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-        Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+        Public Property MainSaveButton As Button
+        Public Property MainCancelButton As Button
+        Public Property MainDeleteButton As Button
 
         ''' <summary>
         ''' Both stay Nothing until assigned after construction.

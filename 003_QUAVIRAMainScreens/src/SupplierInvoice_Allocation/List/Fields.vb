@@ -15,11 +15,11 @@ Namespace SupplierInvoice_Allocation.List
 
 #Region " Filter Panel Fields "
 
-        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
         Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
 

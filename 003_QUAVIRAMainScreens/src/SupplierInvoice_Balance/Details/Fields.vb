@@ -34,10 +34,10 @@ Namespace SupplierInvoice_Balance.Details
     ''' <summary>
     ''' Every instance starts with 337 unless the property is reassigned.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 337 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 337
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
-    Public Property MainTab As Tab Implements IFields.MainTab
+    Public Property Tabs As TabStrip
+    Public Property MainTab As Tab
     Public Property MainSaveButton As Button
     Public Property MainCancelButton As Button
 

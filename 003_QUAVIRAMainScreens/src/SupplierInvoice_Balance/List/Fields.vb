@@ -222,22 +222,22 @@ Public Class Fields
     Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
-    Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
-    Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+    Public Property FilterPanelClearButton As Buttons.Button
+    Public Property FilterPanelFilterButton As Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As Labels.Label
+    Public Property FilterPanelCollapseButton As Buttons.Button
+    Public Property FilterPanelExpandButton As Buttons.Button
 
-    Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As Labels.Label
 
     ''' <summary>
     ''' The screen ID defaults here and is exposed through IFields. Changing it changes which screen
     ''' this class is identified as.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 335 Implements IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 335
 
-    Public Property Tabs As TabStrip Implements IFields.Tabs
+    Public Property Tabs As TabStrip
     Public Property GridTab As Tab
 
     'Generated for Filters
@@ -253,7 +253,7 @@ Public Class Fields
     Public Property IsActiveFilterCheckBox_Label As Labels.Label
     Public Property IsNotReconcilledFilter As Boolean
 
-    Public Property Grid As Grids.Grid Implements IFields.Grid
+    Public Property Grid As Grids.Grid
     ''' <summary>
     ''' These properties are Shared, so they belong to the type rather than to one Fields. Each new
     ''' Fields overwrites all of them for every instance, including any grid built earlier that

@@ -29,9 +29,9 @@ Public Class Fields
 #End Region
 
 #Region " Standard Fields "
-  Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-  Public Property MainCancelButton As Button Implements IFields.MainCancelButton
-  Public Property MainDeleteButton As Button Implements IFields.MainDeleteButton
+  Public Property MainSaveButton As Button
+  Public Property MainCancelButton As Button
+  Public Property MainDeleteButton As Button
   ''' <summary>
   ''' These three start as Nothing and are not set by the constructor.
   ''' </summary>

@@ -24,11 +24,11 @@ Namespace SupplierPrice.List
 
 #Region "Header Panel"
 
-        Public Property HeaderPanelTitleLabel As Label
+        Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel As Label
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As Label
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
 #End Region
 

@@ -31,7 +31,7 @@ Namespace SupplierPriceImport.Details
         ''' The initializer runs before the constructor body, so this already holds 316 when New
         ''' starts.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 316 Implements IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 316
 
         Public Sub New(configuration As Configuration)
             _cfg = configuration
@@ -175,20 +175,20 @@ Namespace SupplierPriceImport.Details
 
         End Sub
 
-        Public Property Tabs As TabStrip Implements IFields.Tabs
-        Public Property ValidTab As Tab Implements IFields.ValidTab
-        Public Property GridTab As Tab Implements IFields.GridTab
-        Public Property EditExcelImport_SupplierPriceButton As Button Implements IFields.EditExcelImport_SupplierPriceButton
-        Public Property CommitImportedRecordsButton As Button Implements IFields.CommitImportedRecordsButton
+        Public Property Tabs As TabStrip
+        Public Property ValidTab As Tab
+        Public Property GridTab As Tab
+        Public Property EditExcelImport_SupplierPriceButton As Button
+        Public Property CommitImportedRecordsButton As Button
 
         ''' <summary>
         ''' Both counts start as Nothing rather than 0, so code that reads them must handle Nothing.
         ''' GetValueOrDefault(), for example, gives 0.
         ''' </summary>
-        Public Property INVALIDROWSCOUNT As Integer? = Nothing Implements IFields.INVALIDROWSCOUNT
-        Public Property VALIDROWSCOUNT As Integer? = Nothing Implements IFields.VALIDROWSCOUNT
+        Public Property INVALIDROWSCOUNT As Integer? = Nothing
+        Public Property VALIDROWSCOUNT As Integer? = Nothing
 
-        Public Property SupplierPrice_ValidImportGrid As Grid Implements IFields.SupplierPrice_ValidImportGrid
+        Public Property SupplierPrice_ValidImportGrid As Grid
         ''' <summary>
         ''' This structure has only Shared properties, so it is never instanced to hold data. It
         ''' serves as a column list that is passed to the grid below by type. Because the properties
@@ -219,7 +219,7 @@ Namespace SupplierPriceImport.Details
             Public Shared Property CurrencyCode As GridColumn
         End Structure
 
-        Public Property SupplierPrice_InvalidImportGrid As Grid Implements IFields.SupplierPrice_InvalidImportGrid
+        Public Property SupplierPrice_InvalidImportGrid As Grid
         ''' <summary>
         ''' This follows the same pattern as the valid grid's structure and is likewise reassigned
         ''' by every new Fields. It has ErrorMessage and ViewErrorDetailsButton, which the valid

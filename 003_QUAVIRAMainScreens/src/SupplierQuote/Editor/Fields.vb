@@ -139,7 +139,7 @@ Public Class Fields
     'removal of this property procedure will cause the package to fail
     Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
     'removal of this property procedure will cause the package to fail
-    Public Property AppScreenID As System.Nullable(Of Integer) = 261 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As System.Nullable(Of Integer) = 261
 
 #End Region
 

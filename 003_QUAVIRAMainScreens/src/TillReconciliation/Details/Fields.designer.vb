@@ -652,14 +652,14 @@ Public Class Fields
 
 
 
-    Public Property ConfirmedByUID() As Integer? Implements CloudStreet.WinForms.Interfaces.IFields.ConfirmedByUID
+    Public Property ConfirmedByUID() As Integer?
     Public Property SubtitleText() As String
-    Public Property TillReconciliationID() As Integer? Implements CloudStreet.WinForms.Interfaces.IFields.PrimaryID
+    Public Property TillReconciliationID() As Integer?
 
     Public Property HeaderPanelTitleLabel() As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel() As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel() As Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID() As Integer? = 311 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID() As Integer? = 311
 
     '--------------------------- TAb Strip -------------------------''
     Public Property Tabs As TabStrip

@@ -102,12 +102,12 @@ Namespace Title.List
     Public Property HeaderPanelTitleLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel() As Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-    Public Property AppScreenID() As Integer? Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
-    Public Property Tabs() As TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.Tabs
-    Public Property GridTab() As Tab Implements CloudStreet.WinForms.Interfaces.IFields.GridTab
-    Public Property GridSaveButton() As Button Implements CloudStreet.WinForms.Interfaces.IFields.GridSaveButton
-    Public Property GridCancelButton() As Button Implements CloudStreet.WinForms.Interfaces.IFields.GridCancelButton
-    Public Property Grid() As Grid Implements CloudStreet.WinForms.Interfaces.IFields.Grid
+    Public Property AppScreenID() As Integer?
+    Public Property Tabs() As TabStrip
+    Public Property GridTab() As Tab
+    Public Property GridSaveButton() As Button
+    Public Property GridCancelButton() As Button
+    Public Property Grid() As Grid
 
 #End Region
 

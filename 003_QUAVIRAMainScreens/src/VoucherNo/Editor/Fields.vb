@@ -77,13 +77,13 @@ Namespace VoucherNo.Editor
 
 		End Sub
 
-		Public Property AppScreenID As Integer? = 347 Implements IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 347
 
 		Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 		Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 		Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-		Public Property MainSaveButton As Button Implements IFields.MainSaveButton
-		Public Property MainCancelButton As Button Implements IFields.MainCancelButton
+		Public Property MainSaveButton As Button
+		Public Property MainCancelButton As Button
 
 		''' <summary>
 		''' Nothing means no voucher is loaded. DataBinder then skips the data fetch and leaves the

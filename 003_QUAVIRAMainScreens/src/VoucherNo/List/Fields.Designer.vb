@@ -21,11 +21,11 @@ Namespace VoucherNo.List
 
         Private ReadOnly _cfg As Configuration
 
-        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label
+        Public Property HeaderPanelUserInfoLabel As CloudStreet.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
         Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
 

@@ -24,19 +24,19 @@ Public Class Fields
     '
     'Filter Panel Fields
     '
-    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.Filter_PanelClearButton
-    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.Filter_PanelFilterButton
-    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_PanelExpandedFilterLabel
-    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_PanelCollapsedFilterLabel
-    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.Filter_PanelCollapseButton
-    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button Implements CloudStreet.WinForms.Interfaces.IFields.Filter_PanelExpandButton
-    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property FilterPanelClearButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelFilterButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapsedFilterLabel As CloudStreet.WinForms.Controls.Labels.Label
+    Public Property FilterPanelCollapseButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property FilterPanelExpandButton As CloudStreet.WinForms.Controls.Buttons.Button
+    Public Property Filter_ValidationLabel As CloudStreet.WinForms.Controls.Labels.Label
 
-    Public Property AppScreenID As Integer? = 310 Implements CloudStreet.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 310
     '
     ' Main Search Tabs
     '
-    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip Implements CloudStreet.WinForms.Interfaces.IFields.MainTabs
+    Public Property Tabs As CloudStreet.WinForms.Layout.Tabs.TabStrip
     '
     ' Main Tab
     '

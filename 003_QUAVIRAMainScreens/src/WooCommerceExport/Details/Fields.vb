@@ -23,9 +23,9 @@ Public Class Fields
   Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
   Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
-  Public Property AppScreenID As Integer? = 4093 Implements IFields.AppScreenID
+  Public Property AppScreenID As Integer? = 4093
 
-  Public Property Tabs As TabStrip Implements IFields.Tabs
+  Public Property Tabs As TabStrip
   Public Property EventLog_WooCommerceTab As Tab
   Public Property ExportToWebButton As Button
   Public Property SyncPreviewButton As Button

@@ -23,9 +23,9 @@ Public Class Fields
 
     Private ReadOnly _cfg As Configuration
 
-    Public Property HeaderPanelTitleLabel As Label
-    Public Property HeaderPanelSubTitleLabel As Label
-    Public Property HeaderPanelUserInfoLabel As Label
+    Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
     Public Property FilterPanelClearButton As Button
     Public Property FilterPanelFilterButton As Button
