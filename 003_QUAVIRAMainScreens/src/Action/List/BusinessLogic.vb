@@ -100,7 +100,7 @@ Public Class BusinessLogic
                     ' A zero-width expanded filter column means the panel is collapsed, so F4
                     ' points to the expand button; otherwise it points to the collapse button.
                     If App.MainForm.ScreenDock.
-                        GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).
+                        GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).
                         Width = 0 Then
 
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
@@ -317,7 +317,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' After collapsing, focus moves into the content panel and does not stay in the collapsed
         ' filters.
-        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
     End Sub
 

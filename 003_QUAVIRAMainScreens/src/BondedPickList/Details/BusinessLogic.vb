@@ -189,7 +189,7 @@ Namespace BondedPickList.Details
           ' A zero-width expanded panel means the filters are collapsed, so F4 points at the
           ' expand button. Otherwise it points at the collapse button. It only highlights and does
           ' not toggle.
-          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0F Then
+          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0F Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -494,7 +494,7 @@ Namespace BondedPickList.Details
     ' Stamp the row's validity into the hidden column that Grid_IsValid scans, then recompute save
     ' and cancel permissions.
     If row IsNot Nothing Then row(Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
-    Main_RefreshControlPermissions(Constants.UserInteractionType.Grid, _cfg.Fields.Grid.Name)
+    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Grid, _cfg.Fields.Grid.Name)
   End Sub
 
   Public Sub Grid_ButtonClick(ByVal sender As System.Object, ByVal buttonName As String, ByVal row As Controls.Grids.GridRow)
@@ -587,7 +587,7 @@ Namespace BondedPickList.Details
     App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
     'Select the previous control from the top content panel
-    _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+    _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
   End Sub
 
   Public Sub ExpandFilterButton_Click(sender As System.Object, e As System.EventArgs)
@@ -828,7 +828,7 @@ Namespace BondedPickList.Details
       ' Notes changes share DataBinder.IsDirty with the Main tab. Typing here enables the notes
       ' save and locks the other tabs and windows.
       _cfg.DataBinder.IsDirty = True
-      Notes_RefreshControlPermissions(Constants.UserInteractionType.ControlChanged)
+      Notes_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ControlChanged)
     Catch ex As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
@@ -838,7 +838,7 @@ Namespace BondedPickList.Details
     End Try
   End Sub
 
-  Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+  Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
     Dim editPermission, viewPermission As Security.PermissionType
     ' Static locals in an instance method are kept per instance and start as False. The large
     ' block below runs only when canSave flips, so the first call on a clean screen skips it. Lock
@@ -900,10 +900,10 @@ Namespace BondedPickList.Details
 
 
         'Grid cells and non-data bound controls on the grid row (the row has changed)
-        If userInteractionType = Constants.UserInteractionType.Grid Then
-        ElseIf userInteractionType = Constants.UserInteractionType.ControlChanged Then
+        If userInteractionType = CloudStreet.WinForms.Constants.UserInteractionType.Grid Then
+        ElseIf userInteractionType = CloudStreet.WinForms.Constants.UserInteractionType.ControlChanged Then
           .Grid.ControlPermissions.ModalPermissionType = editPermission
-        ElseIf userInteractionType = Constants.UserInteractionType.PartialSave Then
+        ElseIf userInteractionType = CloudStreet.WinForms.Constants.UserInteractionType.PartialSave Then
           .Grid.ControlPermissions.ModalPermissionType = editPermission
         End If
 
@@ -931,7 +931,7 @@ Namespace BondedPickList.Details
     End With
   End Sub
 
-  Public Sub Notes_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+  Public Sub Notes_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
     Dim editPermission, viewPermission As Security.PermissionType
     Static lastNotesCanSaveValue As Boolean
 
@@ -1425,7 +1425,7 @@ Namespace BondedPickList.Details
         ' which releases the main form's modal lock and the other windows. Otherwise they would
         ' stay locked after this screen has gone.
         _cfg.DataBinder.IsDirty = False
-        Main_RefreshControlPermissions(Constants.UserInteractionType.PartialSave)
+        Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.PartialSave)
         App.MainForm.CloseScreen(_cfg)
       Else
         ' A saved list discards edits by reloading everything from the database.

@@ -112,7 +112,7 @@ Namespace BondedStock.List
                     If e.KeyCode = Keys.F4 Then
                         ' A column width of 0 means the expanded filter panel is collapsed, so F4
                         ' highlights whichever of expand or collapse applies.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -279,7 +279,7 @@ Namespace BondedStock.List
             ' Focus moves to the first control of the content panel. This assumes the panel is a
             ' TableLayoutPanel with at least one control; otherwise the cast or Controls(0)
             ' throws.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

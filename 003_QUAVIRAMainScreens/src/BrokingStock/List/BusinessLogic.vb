@@ -99,7 +99,7 @@ Public Class BusinessLogic
 
         ElseIf e.KeyCode = Keys.F4 Then
           ' Select the filter panel expand/collapse button
-          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0F Then
+          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0F Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -284,7 +284,7 @@ Public Class BusinessLogic
     ' Expand the content panel
     App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
     ' Focus on the content panel.
-    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
   End Sub
 
   Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

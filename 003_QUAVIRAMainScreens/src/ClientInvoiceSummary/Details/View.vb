@@ -45,7 +45,7 @@ Namespace ClientInvoiceSummary.Details
                 .Height = 118})
 
             sections(0).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.HEADER_PANEL,
+                .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(10, 10, 10, 10)})
@@ -83,7 +83,7 @@ Namespace ClientInvoiceSummary.Details
 
             sections.Add(New ViewSection)
             sections(1).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.EXPANDED_FILTER_PANEL,
+                .Id = CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .WidthSizeType = SizeType.Absolute,
@@ -109,7 +109,7 @@ Namespace ClientInvoiceSummary.Details
             ' left between the 41-pixel top row and the 22- and 39-pixel rows below. A new filter
             ' panel is built here each time CreateScreen runs.
             sections(1).ViewColumns(0).AddViewRow(New ViewRow With {
-                .Id = Constants.View.FILTER_PANEL,
+                .Id = CloudStreet.WinForms.Constants.View.FILTER_PANEL,
                 .ViewCells = New List(Of ViewCell) From {
                     New ViewCell With {
                         .Control = GetFilterPanel
@@ -149,7 +149,7 @@ Namespace ClientInvoiceSummary.Details
             ' The collapsed column starts at width 0, so the screen opens with only the 215-wide
             ' expanded filter column showing.
             sections(1).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.COLLAPSED_FILTER_PANEL,
+                .Id = CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(5, 0, 2, 10),
@@ -187,7 +187,7 @@ Namespace ClientInvoiceSummary.Details
             ' Columns are later addressed by position (0 expanded, 1 collapsed, 2 content), so the
             ' order of these AddViewColumn calls must not change.
             sections(1).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.CONTENT_PANEL
+                .Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL
             })
             ' The "Main" tab is added before the tab dock is placed in the content row. Its name
             ' must stay in step with the SelectTab("Main") call in Initialise.
@@ -200,7 +200,7 @@ Namespace ClientInvoiceSummary.Details
                 }
             })
 
-            Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ''' <summary>

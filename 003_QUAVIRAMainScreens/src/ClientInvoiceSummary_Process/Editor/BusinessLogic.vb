@@ -99,7 +99,7 @@ Namespace ClientInvoiceSummary_Process.Editor
                     ' Any change to this box marks the screen dirty, which enables Save on the
                     ' refresh that follows.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
@@ -116,7 +116,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
@@ -137,7 +137,7 @@ Namespace ClientInvoiceSummary_Process.Editor
                     ' then hides that box.
                     If Not .IsPrintEmailInvoiceSummaryCheckBox.IsChecked Then .IsPrintEmailIndividualInvoicesCheckBox.IsChecked = False
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                     RefreshState()
                 End With
 
@@ -155,7 +155,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
@@ -171,7 +171,7 @@ Namespace ClientInvoiceSummary_Process.Editor
 
 #Region "Control Permissions"
 
-        Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
             With _cfg.Fields
                 ' Static keeps its value between calls on this instance, so the block below runs
                 ' only when the dirty flag has flipped since the previous refresh.

@@ -62,7 +62,7 @@ Namespace ClientPriceGroup.List
           ' F4 highlights whichever panel button is currently usable. A zero-width expanded filter
           ' column means the panel is collapsed, so Expand is highlighted.
           If e.KeyCode = Keys.F4 Then
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel (Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel (CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight ()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight ()
@@ -190,7 +190,7 @@ Namespace ClientPriceGroup.List
       App.MainForm.CollapseFilterPanel (isContentShowing:=_cfg.IsContentShowing)
       ' After collapsing, focus moves to the next tab stop after the content panel's first
       ' control.
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById (Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0))
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById (CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0))
     End Sub
 
     Public Sub ExpandFilterButton_Click (sender As Object, e As EventArgs)

@@ -43,7 +43,7 @@ Public Class Configuration
   'This should be used to navigate the form and so should be used before Fields
   Friend ReadOnly Property Screen () As Object
     Get
-      Return Me.ScreenWindow.ScreenPanel.FindPanelById (Constants.View.CONTENT_PANEL)
+      Return Me.ScreenWindow.ScreenPanel.FindPanelById (CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
     End Get
   End Property
 
@@ -166,7 +166,7 @@ Public Class Configuration
       End Select
 
       Me.ScreenWindow.ScreenPanel.FindPanelById (
-          Constants.View.FILTER_PANEL).ResetScrollbars ()
+          CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars ()
 
       Me.SelectInitialControl ()
 
@@ -232,7 +232,7 @@ Public Class Configuration
     ' Search starts at the collapse button and wraps, so focus lands on the first tab stop after
     ' it in the expanded panel.
     CType (Me.ScreenWindow.ScreenPanel.FindPanelById (
-        Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl (
+        CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl (
             ctl:=Me.Fields.FilterPanelCollapseButton, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
   End Sub
 
@@ -240,7 +240,7 @@ Public Class Configuration
 
     With Me.Fields
       Dim contentPanel = CType (App.MainForm.ScreenDock.GetLayoutPanel (
-          Constants.View.CONTENT_PANEL), LayoutPanel)
+          CloudStreet.WinForms.Constants.View.CONTENT_PANEL), LayoutPanel)
       ' With no content panel docked, nothing changes, including the collapse button permission.
       If contentPanel Is Nothing Then Exit Sub
       CType (contentPanel, Control).Visible = isVisible

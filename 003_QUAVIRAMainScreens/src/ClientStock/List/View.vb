@@ -48,7 +48,7 @@ Namespace ClientStock.List
 
             ' The Id constants are how these columns and rows can be found by name. Renaming or
             ' reusing one changes which part of the layout it reaches.
-            sections(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+            sections(0).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 
             sections(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32})
             ' The title is set to 100 percent beside a fixed 300 px user label, so the title gets
@@ -73,14 +73,14 @@ Namespace ClientStock.List
             ' The expanded filter column is 215 px wide. It and the collapsed column at index 1
             ' are separate columns with their own Ids, so changing one panel's width leaves the
             ' other alone.
-            sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
+            sections(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
             sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.Padding = New Padding(0, 0, 2, 0), .HeightSizeType = SizeType.Absolute, .Height = 41,
                                                   .ViewCells = New List(Of ViewCell) From {
                                                       New ViewCell With {.Control = _cfg.Fields.FilterPanelExpandedFilterLabel},
                                                       New ViewCell With {.Control = _cfg.Fields.FilterPanelCollapseButton, .WidthSizeType = SizeType.Absolute, .Width = 30}}})
             ' The filter row has no fixed height. It sits between the fixed 41 px title row and
             ' the fixed 22 px and 39 px rows below it.
-            sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.Id = Constants.View.FILTER_PANEL,
+            sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.Id = CloudStreet.WinForms.Constants.View.FILTER_PANEL,
                                                   .ViewCells = New List(Of ViewCell) From {
                                                       New ViewCell With {.Control = GetFilterPanel()}}})
             sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 22,
@@ -95,7 +95,7 @@ Namespace ClientStock.List
 
             ' The collapsed column starts at width 0, so only the expanded filter panel shows when
             ' the screen first opens.
-            sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor,
+            sections(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor,
                                                            .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0})
             sections(1).ViewColumns(1).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 41,
                                                   .ViewCells = New List(Of ViewCell) From {
@@ -107,7 +107,7 @@ Namespace ClientStock.List
 
             ' The content column has no width set, unlike the fixed 215 px and 0 px filter columns
             ' beside it.
-            sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+            sections(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 
             _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
 
@@ -116,7 +116,7 @@ Namespace ClientStock.List
                                                       New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
             ' The second argument is left as Nothing.
-            Return New LayoutPanel(sections, Nothing) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(sections, Nothing) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
         End Function
 

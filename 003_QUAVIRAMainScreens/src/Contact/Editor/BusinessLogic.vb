@@ -145,7 +145,7 @@ Public Class BusinessLogic
                 ' caption follow the change.
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -163,7 +163,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -181,7 +181,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -199,7 +199,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -217,7 +217,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -235,7 +235,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -253,7 +253,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -271,7 +271,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -289,7 +289,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -307,7 +307,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -325,7 +325,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -343,7 +343,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -361,7 +361,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
 
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Changed)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
             End With
         Catch scrEx As ScreenDataException
             _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
@@ -377,7 +377,7 @@ Public Class BusinessLogic
 
 
     Public Sub Main_RefreshControlPermissions( _
-            ByVal userInteractionType As Constants.UserInteractionType, _
+            ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, _
             Optional ByVal gridName As String = Nothing)
 
         With _cfg.Fields

@@ -33,7 +33,7 @@ Namespace DeliveryOrderLine.Editor
             }
 
             sections(0).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.HEADER_PANEL,
+                .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(10, 10, 10, 10)})
@@ -45,13 +45,13 @@ Namespace DeliveryOrderLine.Editor
             sections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
 
             sections.Add(New ViewSection())
-            sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+            sections(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
             ' GetMainPanel runs on every CreateScreen call, so the field controls are placed into
             ' a new panel each time.
             sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {
                 New ViewCell With {.Control = GetMainPanel(), .Padding = New Padding(5, 0, 5, 0)}}})
 
-            Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ''' <summary>

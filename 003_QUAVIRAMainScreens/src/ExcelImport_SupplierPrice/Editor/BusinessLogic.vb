@@ -99,7 +99,7 @@ Namespace ExcelImport_SupplierPrice.Editor
 
 #Region " Refresh Control Permissions "
 
-    Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
       With Me._cfg.Fields
 

@@ -76,7 +76,7 @@ Public Class BusinessLogic
 
                         ' A zero width expanded filter column means the panel is collapsed, so the
                         ' expand button is highlighted. Otherwise the collapse button is.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -242,7 +242,7 @@ Public Class BusinessLogic
 
         ' Moves focus to the next tab stop after the content panel's first child. The content
         ' panel must be a TableLayoutPanel with at least one control.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
 
     End Sub
 

@@ -38,7 +38,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen As Object
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+            Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
 
@@ -172,7 +172,7 @@ Public Class Configuration
             End Select
 
             '-- PAGE/CONTENT PANEL --'
-            ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
             SelectInitialControl()
 
             If RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
@@ -248,7 +248,7 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' Starting from the collapse button with wrap on, focus goes to the next tab stop in the
         ' expanded filter panel.
-        ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+        ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
 
@@ -256,7 +256,7 @@ Public Class Configuration
 
         With Fields
 
-            Dim panel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+            Dim panel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 
             ' Nothing to do when the content panel is not docked.
             If panel Is Nothing Then

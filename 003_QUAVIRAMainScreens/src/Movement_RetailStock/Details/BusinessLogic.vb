@@ -177,7 +177,7 @@ Namespace Movement_RetailStock.Details
                         ' A filter column width of 0 means the panel is collapsed. F4 only
                         ' highlights the matching expand or collapse button and does not toggle
                         ' the panel.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then 'ie is collapsed
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then 'ie is collapsed
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -451,7 +451,7 @@ Namespace Movement_RetailStock.Details
         Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

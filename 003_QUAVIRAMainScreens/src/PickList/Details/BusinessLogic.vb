@@ -208,7 +208,7 @@ Namespace PickList.Details
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' EXPAND/COLLAPSE FILTER PANEL
                         ' ----------------------------
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             ' Expand Filter Panel.
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
@@ -424,7 +424,7 @@ Namespace PickList.Details
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
             ' Select the first control of the content panel.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
         End Sub
 
         ''' <summary>

@@ -60,7 +60,7 @@ Namespace Product.Details
             ' The header rows take 32 + 32 + 29 = 93 pixels and the column padding takes 10 + 10 =
             ' 20, so 113 of the section's 118 fixed pixels are used.
             sections(0).AddViewColumn(New Layout.Views.ViewColumn With {
-                .Id = Constants.View.HEADER_PANEL,
+                .Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Padding(10, 10, 10, 10)
@@ -126,7 +126,7 @@ Namespace Product.Details
             ' "Movement_LocationStock", "ProductItemCost") are the names that SelectTab looks up.
             ' The tabs are added in call order.
             sections(1).AddViewColumn(New Layout.Views.ViewColumn With {
-                .Id = Constants.View.CONTENT_PANEL
+                .Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL
             })
 
             '***
@@ -164,7 +164,7 @@ Namespace Product.Details
 
             ' Every tab panel has already been built by this point, because each Get...Panel call
             ' runs while CreateScreen is building the tab dock.
-            Return New Layout.Panels.LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New Layout.Panels.LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
         End Function
 

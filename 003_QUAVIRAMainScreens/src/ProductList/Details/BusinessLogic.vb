@@ -129,7 +129,7 @@ Namespace ProductList.Details
           ElseIf e.KeyCode = Keys.F4 Then
             ' A filter panel column of zero width means the panel is collapsed. F4 then highlights
             ' the expand button, otherwise the collapse button.
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -342,7 +342,7 @@ Namespace ProductList.Details
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' After collapsing, focus moves to the first control of the content panel. Otherwise it
       ' would be left on a hidden filter.
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
     End Sub
     Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)

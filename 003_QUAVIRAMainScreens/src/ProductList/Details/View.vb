@@ -46,7 +46,7 @@ Namespace ProductList.Details
             ' The header rows take 32 + 32 + 29 = 93 px, and this column's 10 px top and bottom
             ' padding take another 20. That leaves 5 px of the 118 px section unused, so taller
             ' rows or more padding need a taller section.
-            screen(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+            screen(0).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
             screen(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32})
             ' The title cell is set to 100 percent and the user info cell to an absolute 300 px.
             ' The user info label keeps its width, and the title gets what is left of the row.
@@ -73,7 +73,7 @@ Namespace ProductList.Details
             screen.Add(New ViewSection)
 
             '  Filter Panel
-            screen(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
+            screen(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
 
             '  Expanded Filter Panel
             screen(1).ViewColumns(0).AddViewRow(New ViewRow With {.Padding = New Padding(0, 0, 2, 0), .HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells = New List(Of ViewCell) From {
@@ -82,7 +82,7 @@ Namespace ProductList.Details
             ' This is the only row in the expanded column without a height. The other three rows
             ' take 41 + 22 + 39 = 102 px, and the filter list built by GetFilterPanel goes in this
             ' one.
-            screen(1).ViewColumns(0).AddViewRow(New ViewRow With {.Id = Constants.View.FILTER_PANEL, .ViewCells = New List(Of ViewCell) From {
+            screen(1).ViewColumns(0).AddViewRow(New ViewRow With {.Id = CloudStreet.WinForms.Constants.View.FILTER_PANEL, .ViewCells = New List(Of ViewCell) From {
                 New ViewCell With {.Control = GetFilterPanel()}}})
             '  Validation Panel
             screen(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 22, .ViewCells = New List(Of ViewCell) From {
@@ -94,7 +94,7 @@ Namespace ProductList.Details
                 New ViewCell With {.Control = _cfg.Fields.FilterPanelFilterButton}}})
 
             '  Collapsed Filter Panel
-            screen(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0}) 'Refer to FilterPanel.Display to view dynamic sizing of this section based on user interaction
+            screen(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0}) 'Refer to FilterPanel.Display to view dynamic sizing of this section based on user interaction
             ' The collapsed column is built at width 0, so only the expanded 215 px filter column
             ' shows when the screen first appears. Its rows are built here anyway, so the expand
             ' button and collapsed label already exist in the layout before the first toggle.
@@ -109,7 +109,7 @@ Namespace ProductList.Details
             }})
 
             '  Content Panel
-            screen(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+            screen(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 
             'Tabs
             _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
@@ -127,7 +127,7 @@ Namespace ProductList.Details
 
             ' The returned LayoutPanel carries the SCREEN_PANEL Id. Within this class, the
             ' Constants.View Ids set above are the only names given to parts of the layout.
-            Return New LayoutPanel(screen) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(screen) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ''' <summary>

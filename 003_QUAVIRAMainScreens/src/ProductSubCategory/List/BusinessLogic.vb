@@ -56,7 +56,7 @@ Namespace ProductSubCategory.List
 						Case (e.KeyCode = Keys.F4)
 							' A filter column width of 0 means the panel is collapsed, so F4
 							' highlights the expand button.
-							If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+							If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 								Me._cfg.Fields.FilterPanelExpandButton.Highlight()
 							Else
 								Me._cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -110,7 +110,7 @@ Namespace ProductSubCategory.List
 				row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Me.Grid_RowIsValid(row)
 			End If
 
-			Me.Grid_RefreshControlPermissions(Constants.UserInteractionType.Interaction, Me._cfg.Fields.Grid.Name)
+			Me.Grid_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Interaction, Me._cfg.Fields.Grid.Name)
 		End Sub
 
 		Public Sub Grid_CellEditorInitialised(ByVal sender As Object, ByVal column As CloudStreet.WinForms.Controls.Grids.GridColumn, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
@@ -220,7 +220,7 @@ Namespace ProductSubCategory.List
 			End Try
 		End Sub
 
-		Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+		Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
 			With Me._cfg.Fields
 				' The grid counts as dirty if either the binder or the grid reports changes.
 				Dim isGridDirty As Boolean = Me._cfg.DataBinder.IsDirty

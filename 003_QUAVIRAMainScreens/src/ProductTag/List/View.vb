@@ -38,7 +38,7 @@ Namespace ProductTag.List
 
 			viewSections(0).AddViewColumn(
 				New ViewColumn() With {
-					.Id = Constants.View.HEADER_PANEL,
+					.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
 					.BackColor = MAINFORMSV.ApplicationColor,
 					.ForeColor = MAINFORMSV.ForeColor,
 					.Padding = New Padding(10, 10, 10, 10)
@@ -78,7 +78,7 @@ Namespace ProductTag.List
 			viewSections.Add(New ViewSection())
 			viewSections(1).AddViewColumn(
 				New ViewColumn() With {
-					.Id = Constants.View.CONTENT_PANEL
+					.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL
 				}
 			)
 
@@ -91,7 +91,7 @@ Namespace ProductTag.List
 													  }
 													 })
 
-			Return New LayoutPanel(viewSections) With {.Id = Constants.View.SCREEN_PANEL}
+			Return New LayoutPanel(viewSections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 		End Function
 #End Region
 

@@ -338,7 +338,7 @@ Namespace PurchaseOrder.Editor
         ''''''''''''''''''''''''''''''
 
         _businessLogic.Main_RefreshControlPermissions( _
-            Constants.UserInteractionType.ScreenLoading, Nothing)
+            CloudStreet.WinForms.Constants.UserInteractionType.ScreenLoading, Nothing)
 
 
         ''''''''''''''''''''''

@@ -177,7 +177,7 @@ Namespace PurchaseOrderCreditLine.Editor
           ' IsDirty is set first because Main_RefreshControlPermissions reads it. RefreshState
           ' runs last because the state depends on the new credit type.
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(Constants.UserInteractionType.ModalityChange)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ModalityChange)
           RefreshState()
         End With
       Catch ex As Common.Structures.ScreenDataException
@@ -194,7 +194,7 @@ Namespace PurchaseOrderCreditLine.Editor
       Try
         With _cfg.Fields
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(Constants.UserInteractionType.ModalityChange)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ModalityChange)
         End With
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -250,7 +250,7 @@ Namespace PurchaseOrderCreditLine.Editor
           CreditLinePriceTextBox_TextChanged(sender, e)
           If .PurchaseOrderLineID IsNot Nothing Then .OrderLineSummaryTextBox.Value = RENNONOR.DataLayer.PurchaseOrderLine.Get(.PurchaseOrderLineID).GetSingleValue(Of String)(Common.DAL.Silos.PurchaseOrderLine.Fields.ORDERLINESUMMARY) Else .OrderLineSummaryTextBox.Value = Nothing
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(Constants.UserInteractionType.ModalityChange)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ModalityChange)
         End With
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -266,7 +266,7 @@ Namespace PurchaseOrderCreditLine.Editor
       Try
         With _cfg.Fields
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(Constants.UserInteractionType.ModalityChange)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ModalityChange)
         End With
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -282,7 +282,7 @@ Namespace PurchaseOrderCreditLine.Editor
       Try
         With _cfg.Fields
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(Constants.UserInteractionType.ModalityChange)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ModalityChange)
         End With
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -298,7 +298,7 @@ Namespace PurchaseOrderCreditLine.Editor
       Try
         With _cfg.Fields
           _cfg.DataBinder.IsDirty = True
-          Main_RefreshControlPermissions(Constants.UserInteractionType.ModalityChange)
+          Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.ModalityChange)
         End With
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -376,7 +376,7 @@ Namespace PurchaseOrderCreditLine.Editor
         End If
       End Try
     End Sub
-    Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
       ' The Static value keeps its value between calls, so the branch below runs only when the
       ' dirty flag changes.
       Static lastIsDirty As Boolean

@@ -175,7 +175,7 @@ Public Class BusinessLogic
     ''' isDraft and isWorkOrderSelected are fixed at True, so Save always ends up Enabled and Cancel
     ''' is always captioned "&amp;Cancel".
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
         With _cfg.Fields
 

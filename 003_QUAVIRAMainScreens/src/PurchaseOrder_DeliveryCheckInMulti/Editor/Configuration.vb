@@ -215,7 +215,7 @@ Public Class Configuration
             End If
             ' Permissions are worked out before the state refresh, which resets and applies the
             ' save button permission last.
-            _businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.System)
+            _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.System)
             _businessLogic.RefreshState()
 
             SelectInitialControl()

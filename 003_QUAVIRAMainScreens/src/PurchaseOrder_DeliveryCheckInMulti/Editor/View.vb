@@ -23,7 +23,7 @@ Namespace PurchaseOrder_DeliveryCheckInMulti.Editor
 				.add(New ViewSection With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 88})
 				' Header section
 				With .Item(0)
-					.AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+					.AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 					' Rows and sections are read back by index, so each index must match the order
 					' of the Add calls above it.
 					With .ViewColumns(0)
@@ -37,14 +37,14 @@ Namespace PurchaseOrder_DeliveryCheckInMulti.Editor
 				.add(New ViewSection)
 				' Content section
 				With .Item(1)
-					.AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+					.AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 					With .ViewColumns(0)
 						.AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = GetMainPanel(), .Padding = New Padding(5, 0, 5, 0)}}})
 					End With
 				End With
 			End With
 
-			Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+			Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 		End Function
 
 		Private Function GetMainPanel() As Panel

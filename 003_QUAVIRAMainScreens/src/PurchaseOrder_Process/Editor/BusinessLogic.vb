@@ -141,7 +141,7 @@ Namespace PurchaseOrder_Process.Editor
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+					Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
 
 				End With
 
@@ -163,7 +163,7 @@ Namespace PurchaseOrder_Process.Editor
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+					Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
 					' Only the confirm toggle recomputes state, because confirmation decides which
 					' fields lock.
 					RefreshState()
@@ -188,7 +188,7 @@ Namespace PurchaseOrder_Process.Editor
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+					Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
 
 				End With
 
@@ -210,7 +210,7 @@ Namespace PurchaseOrder_Process.Editor
 				With _cfg.Fields
 
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+					Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
 
 				End With
 
@@ -227,7 +227,7 @@ Namespace PurchaseOrder_Process.Editor
 
 		End Sub
 
-		Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+		Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 			With _cfg.Fields
 
 				Dim modalChange As Boolean = _cfg.DataBinder.IsDirty

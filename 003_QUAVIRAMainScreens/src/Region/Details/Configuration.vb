@@ -43,7 +43,7 @@ Namespace Region.Details
             Get
                 ' Typed Object, so calls made through Screen are late-bound and need Option Strict
                 ' Off.
-                Return Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+                Return Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -208,7 +208,7 @@ Namespace Region.Details
 
                 End Select
 
-                Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+                Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 Me.CustomMethodResult = Me._customMethods.PostRefresh()
                 ' Errors from PostRefresh are rethrown so they take the same abort path as other
@@ -281,12 +281,12 @@ Namespace Region.Details
         Friend Sub SelectFirstFilter()
             ' Moves focus to the next tab stop after the collapse button within the expanded
             ' filter panel, wrapping if needed.
-            CType(Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(DirectCast(Me.Fields.FilterPanelCollapseButton, Control), True, True, True, True)
+            CType(Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(DirectCast(Me.Fields.FilterPanelCollapseButton, Control), True, True, True, True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Me.Fields
-                Dim layoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+                Dim layoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
                 ' If the content panel is not docked, neither its visibility nor the collapse
                 ' button changes.
                 If layoutPanel Is Nothing Then Exit Sub

@@ -193,12 +193,12 @@ Namespace SageExport.Details
         ''' </summary>
         Private Sub LockScreen()
             MainForm.IsLocked = True
-            _cfg.BusinessLogic.EventLog_RefreshControlPermissions(Constants.UserInteractionType.View)
+            _cfg.BusinessLogic.EventLog_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.View)
         End Sub
 
         Private Sub UnlockScreen()
             MainForm.IsLocked = False
-            _cfg.BusinessLogic.EventLog_RefreshControlPermissions(Constants.UserInteractionType.View)
+            _cfg.BusinessLogic.EventLog_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.View)
         End Sub
 
 #End Region

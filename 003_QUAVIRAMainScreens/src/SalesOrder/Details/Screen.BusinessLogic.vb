@@ -312,7 +312,7 @@ Partial Public Class BusinessLogic
       row.Value(Fields.SalesOrderLineGrid_Columns.COLUMN_ISVALID) = SalesOrderLineGrid_RowIsValid(row)
     End If
 
-    SalesOrderLine_RefreshControlPermissions(Constants.UserInteractionType.Changed, _cfg.Fields.SalesOrderLineGrid.Name)
+    SalesOrderLine_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed, _cfg.Fields.SalesOrderLineGrid.Name)
 
   End Sub
 

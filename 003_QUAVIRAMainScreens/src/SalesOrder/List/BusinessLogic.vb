@@ -198,7 +198,7 @@ Public Class BusinessLogic
                     ' F4 does not toggle the panel itself. It highlights the expand button when
                     ' the expanded filter column has zero width, and otherwise the collapse
                     ' button.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then _cfg.Fields.FilterPanelExpandButton.Highlight() Else _cfg.Fields.FilterPanelCollapseButton.Highlight()
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then _cfg.Fields.FilterPanelExpandButton.Highlight() Else _cfg.Fields.FilterPanelCollapseButton.Highlight()
                     Return
                 End If
 
@@ -387,7 +387,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' After collapsing, focus moves to the first control of the content panel. The panel must
         ' hold at least one control for Controls(0) to work.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As System.Object, e As System.EventArgs)

@@ -168,7 +168,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                         ' A zero-width column for the expanded filter panel means the panel is
                         ' collapsed, so F4 highlights the expand button. Any other width
                         ' highlights the collapse button.
-                        If app.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If app.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -447,7 +447,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             ' The CType requires that panel to be a TableLayoutPanel, and Item(0) requires it to
             ' hold at least one control.
             app.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
         End Sub
 
         '''<summary>

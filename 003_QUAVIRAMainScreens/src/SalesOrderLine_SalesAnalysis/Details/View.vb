@@ -45,7 +45,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 			' The header uses the same MAINFORMSV colours as both filter columns, so the header
 			' and the filter panel share one background.
 			sections(0).AddViewColumn(
-					New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)}
+					New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)}
 				)
 
 			sections(0).ViewColumns(0).AddViewRow(
@@ -80,7 +80,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 			' collapsed filters (1) and content (2). Later code reaches them by these indexes.
 			' Unlike the header, this section is given no height of its own.
 			sections(1).AddViewColumn(
-					New ViewColumn() With {.Id = Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)}
+					New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)}
 				)
 
 			' Top row of the expanded filter panel. The label cell has no width set, and the
@@ -97,7 +97,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 			' This is the only row in the expanded column with no fixed height. The rows around it
 			' take 41 + 22 + 39 = 102 pixels.
 			sections(1).ViewColumns(0).AddViewRow(
-					New ViewRow() With {.Id = Constants.View.FILTER_PANEL,
+					New ViewRow() With {.Id = CloudStreet.WinForms.Constants.View.FILTER_PANEL,
 										.ViewCells = New List(Of Views.ViewCell) From {
 													 New ViewCell() With {.Control = GetFilterPanel()}
 											 }
@@ -128,7 +128,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
 			' Collapsed Filter section
 			sections(1).AddViewColumn(
-					New ViewColumn() With {.Id = Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 0}
+					New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 0}
 				)
 
 			' The collapsed column above starts at a fixed width of 0, while the expanded one is
@@ -154,7 +154,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
 			' Content section
 			sections(1).AddViewColumn(
-					New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL}
+					New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL}
 				)
 
 			' These tab names are the keys SelectTab uses in Initialise, so renaming one here
@@ -172,7 +172,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 					})
 
 
-			Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+			Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
 		End Function
 

@@ -139,7 +139,7 @@ Public Class BusinessLogic
                     ' F4 does not toggle the panel; it only highlights the button that would. A
                     ' filter column width of 0 means the panel is collapsed, so the expand button
                     ' is highlighted.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         .Fields.FilterPanelExpandButton.Highlight()
                     Else
                         .Fields.FilterPanelCollapseButton.Highlight()
@@ -298,7 +298,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' Focus moves to the first control of the content panel. That panel must be a
         ' TableLayoutPanel with at least one control, or the cast or Item(0) throws.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
 
     End Sub
 

@@ -37,7 +37,7 @@ Public Class View
 		' Adding, removing or reordering a row means renumbering every later index, or a control
 		' lands in the wrong row.
 		sections(0).AddViewColumn(New ViewColumn With {
-			.Id = Constants.View.HEADER_PANEL,
+			.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
 			.BackColor = MAINFORMSV.ApplicationColor,
 			.ForeColor = MAINFORMSV.ForeColor,
 			.Padding = New Padding(10, 10, 10, 10)
@@ -62,7 +62,7 @@ Public Class View
 		})
 		' No height is set for this section, unlike the header's absolute 88.
 		sections.Add(New ViewSection)
-		sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+		sections(1).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 		sections(1).ViewColumns(0).AddViewRow(New ViewRow With {
 			.ViewCells = New List(Of ViewCell) From {
 				New ViewCell With {
@@ -72,7 +72,7 @@ Public Class View
 			}
 		})
 
-		Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+		Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 	End Function
 
 	''' <summary>

@@ -115,7 +115,7 @@ Public Class BusinessLogic
 
                 'Set dirty
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Action)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Action)
             End With
 
         Catch ex As ScreenDataException
@@ -138,7 +138,7 @@ Public Class BusinessLogic
 
                 'Set dirty
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Action)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Action)
             End With
 
         Catch ex As ScreenDataException
@@ -161,7 +161,7 @@ Public Class BusinessLogic
 
                 'Set dirty
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Action)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Action)
             End With
 
         Catch ex As ScreenDataException
@@ -184,7 +184,7 @@ Public Class BusinessLogic
 
                 'Set dirty
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Action)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Action)
             End With
 
         Catch ex As ScreenDataException
@@ -207,7 +207,7 @@ Public Class BusinessLogic
 
                 'Set dirty
                 _cfg.DataBinder.IsDirty = True
-                Main_RefreshControlPermissions(Constants.UserInteractionType.Action)
+                Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Action)
             End With
 
         Catch ex As ScreenDataException
@@ -228,7 +228,7 @@ Public Class BusinessLogic
 
     Private _mainIsDirty As Boolean
 
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
 
         Dim newMainSavePermissionType As Security.PermissionType
         Dim newMainCancelPermissionType As Security.PermissionType

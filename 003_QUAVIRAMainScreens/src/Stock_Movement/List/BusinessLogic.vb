@@ -99,7 +99,7 @@ Public Class BusinessLogic
 
                 If e.KeyCode = Keys.F4 Then
                     ' Toggles the expand/collapse button of the filter panel
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0! Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0! Then
                         ' A width of zero on the expanded filter column means the panel is
                         ' collapsed, so F4 highlights the expand button; otherwise it highlights
                         ' the collapse button.
@@ -310,7 +310,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' Focus moves to the first control of the content panel so it does not stay inside the
         ' collapsed filter panel.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -117,7 +117,7 @@ Public Class BusinessLogic
                     Exit Sub
                 ElseIf e.KeyCode = Keys.F4 Then
                     '-
-                    If APP.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If APP.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         ' A zero-width expanded-filter column means the panel is collapsed, so F4
                         ' highlights the expand button. Otherwise it highlights the collapse
                         ' button.
@@ -364,7 +364,7 @@ Public Class BusinessLogic
 
         ' The content panel must be a TableLayoutPanel holding at least one control, because focus
         ' moves on from Controls(0) after the filter panel collapses.
-        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
     End Sub
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -38,7 +38,7 @@ Public Class View
     ' The header colours come from MAINFORMSV so the header matches the rest of the application.
     ' The 10 px padding on every side counts against the 118 px section height.
     layout(0).AddViewColumn(New ViewColumn With {
-                            .Id=Constants.View.HEADER_PANEL,
+                            .Id=CloudStreet.WinForms.Constants.View.HEADER_PANEL,
                             .BackColor = MAINFORMSV.ApplicationColor,
                             .ForeColor = MAINFORMSV.ForeColor,
                             .Padding = New Windows.Forms.Padding(10, 10, 10, 10)
@@ -116,7 +116,7 @@ Public Class View
     ' frame around the content.
     layout(1).AddViewColumn(
         New ViewColumn With {
-        .Id=Constants.View.EXPANDED_FILTER_PANEL,
+        .Id=CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL,
         .BackColor = MAINFORMSV.ApplicationColor,
         .ForeColor = MAINFORMSV.ForeColor,
         .WidthSizeType=Windows.Forms.SizeType.Absolute,
@@ -142,7 +142,7 @@ Public Class View
     ' fixed 41 px header and the 22 px and 39 px rows below, 102 px of fixed rows in all.
     layout(1).ViewColumns(0).AddViewRow(
         New ViewRow With {
-         .Id = Constants.View.FILTER_PANEL,
+         .Id = CloudStreet.WinForms.Constants.View.FILTER_PANEL,
          .ViewCells = New List(Of ViewCell) From {
                   New ViewCell With {.Control = GetFilterPanel()}
          }})
@@ -173,7 +173,7 @@ Public Class View
     ' expanded sidebar takes space at first. Both are built up front with separate Ids.
     layout(1).AddViewColumn(
       New ViewColumn With {
-        .Id=Constants.View.COLLAPSED_FILTER_PANEL,
+        .Id=CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL,
         .BackColor = MAINFORMSV.ApplicationColor,
         .ForeColor = MAINFORMSV.ForeColor,
         .Padding = New Windows.Forms.Padding(5, 0, 2, 10),
@@ -208,7 +208,7 @@ Public Class View
     ' dock.
     layout(1).AddViewColumn(
       New ViewColumn With {
-        .Id =Constants.View.CONTENT_PANEL
+        .Id =CloudStreet.WinForms.Constants.View.CONTENT_PANEL
                 })
     ' The tab name here is the one Initialise selects. Renaming it in one place and not the other
     ' leaves nothing under that name to select.
@@ -220,7 +220,7 @@ Public Class View
                   New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}
           } _
       })
-    Return New LayoutPanel(layout, Nothing) With {.Id = Constants.View.SCREEN_PANEL}
+    Return New LayoutPanel(layout, Nothing) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
   End Function
 
   ''' <summary>

@@ -310,7 +310,7 @@ Namespace Supplier.Details
         ''' </summary>
         Friend ReadOnly Property Screen() As Object
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+                Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing)
             End Get
         End Property
         Friend ReadOnly Property BusinessLogic() As BusinessLogic

@@ -35,7 +35,7 @@ Namespace Supplier.Details
             ' the top and 10 at the bottom, giving 113. The section is 118, so the rows fit with 5
             ' to spare. If you add a row or change a row height, raise this value too.
             sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 118})
-            sections(0).AddViewColumn(New ViewColumn() With {.Id = Constants.View.HEADER_PANEL,
+            sections(0).AddViewColumn(New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL,
                                                             .BackColor = MAINFORMSV.ApplicationColor,
                                                             .ForeColor = MAINFORMSV.ForeColor,
                                                             .Padding = New Padding(10, 10, 10, 10)})
@@ -55,7 +55,7 @@ Namespace Supplier.Details
             sections(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell())
 
             sections.Add(New ViewSection())
-            sections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+            sections(1).AddViewColumn(New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
 
             ' These keys are the names used to select tabs, as Initialise does with "Main". Keep
             ' them in step with any caller that selects a tab.
@@ -66,7 +66,7 @@ Namespace Supplier.Details
             ' placed once with its full set of tabs.
             sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
-            Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ''' <summary>

@@ -129,7 +129,7 @@ Namespace SupplierInvoice_Allocation.List
 				row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
 			End If
 
-			Grid_RefreshControlPermissions(Constants.UserInteractionType.Modify, _cfg.Fields.Grid.Name)
+			Grid_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Modify, _cfg.Fields.Grid.Name)
 		End Sub
 
 		Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As GridRow)

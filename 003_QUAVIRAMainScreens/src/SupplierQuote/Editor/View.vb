@@ -33,7 +33,7 @@ Public Class View
         allSections(0).Height = 88
         allSections(0).HeightSizeType = SizeType.Absolute
         'BACKGROUND HEADER PANEL
-        allSections(0).AddViewColumn(New ViewColumn() With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+        allSections(0).AddViewColumn(New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
         'TITLES
         allSections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.Height = 32, .HeightSizeType = SizeType.Absolute})
         allSections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelTitleLabel, .Width = 100, .WidthSizeType = SizeType.Percent})
@@ -41,11 +41,11 @@ Public Class View
         allSections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel, .Width = 100, .WidthSizeType = SizeType.Percent})
         'CONTENT PANEL
         allSections.Add(New ViewSection())
-        allSections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+        allSections(1).AddViewColumn(New ViewColumn() With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
         allSections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.ViewCells = New List(Of ViewCell) From {
                             New ViewCell() With {.Control = GetMainPanel(), .Padding = New Padding(5, 0, 5, 0)}
                         }})
-        Return New LayoutPanel(allSections) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(allSections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
 #End Region

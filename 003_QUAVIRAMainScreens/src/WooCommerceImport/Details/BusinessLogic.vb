@@ -79,7 +79,7 @@ Namespace WooCommerceImport.Details
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' A filter panel column width of 0 means the panel is collapsed, so F4
                         ' highlights the button that expands it.
-                        If MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -141,7 +141,7 @@ Namespace WooCommerceImport.Details
             ' refreshed.
             If row IsNot Nothing Then row.Value(Fields.WooCommerceImport_LogGrid_Columns.COLUMN_ISVALID) = WooCommerceImport_LogGrid_RowIsValid(row)
 
-            Main_RefreshControlPermissions(Constants.UserInteractionType.GridChanged, _cfg.Fields.WooCommerceImport_LogGrid.Name)
+            Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.GridChanged, _cfg.Fields.WooCommerceImport_LogGrid.Name)
         End Sub
 
         Public Sub WooCommerceImport_LogGrid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As WinForms.Controls.Grids.GridRow)
@@ -304,7 +304,7 @@ Namespace WooCommerceImport.Details
 
             ' After collapsing, focus moves to the first control of the content panel. This
             ' expects that panel to be a TableLayoutPanel with at least one control.
-            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), Control), True)
+            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), Control), True)
 
         End Sub
 
@@ -518,7 +518,7 @@ Namespace WooCommerceImport.Details
         ''' it is linked to the control permission dependency for these buttons
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, _
+        Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, _
                 Optional ByVal gridName As String = Nothing)
 
             Dim permissionType As Security.PermissionType
