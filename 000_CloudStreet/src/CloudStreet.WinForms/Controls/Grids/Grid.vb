@@ -761,6 +761,19 @@ Namespace CloudStreet.WinForms.Controls.Grids
         e.FormattingApplied = True
       End If
       Dim kind = KindOf(column)
+      Dim comboData As DataTable = Nothing
+      If kind = ColumnKind.Combo AndAlso e.Value IsNot Nothing AndAlso Not TypeOf e.Value Is DBNull AndAlso _comboData.TryGetValue(column, comboData) AndAlso comboData IsNot Nothing Then
+        ' A look-up cell shows the text of its key (Mono's combo cell shows the key itself).
+        Dim keyColumn = DataColumnOf(comboData, column.KeyMember)
+        Dim textColumn = DataColumnOf(comboData, column.TextMember)
+        If keyColumn IsNot Nothing AndAlso textColumn IsNot Nothing Then
+          Dim match = comboData.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) e.Value.Equals(r(keyColumn)))
+          If match IsNot Nothing Then
+            e.Value = Convert.ToString(match(textColumn))
+            e.FormattingApplied = True
+          End If
+        End If
+      End If
       If (kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton) AndAlso
          Not IsClickable(column.ControlPermissions, If(kind = ColumnKind.Button, column.IsDataAction, False), column.RuleColumn, row) Then
         e.CellStyle.ForeColor = SystemColors.GrayText
