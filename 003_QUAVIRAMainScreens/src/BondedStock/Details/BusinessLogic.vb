@@ -73,7 +73,7 @@ Public Class BusinessLogic
 		Catch sde As ScreenDataException
 			_cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Constants.FatalErrorType.Unknown, Nothing, ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.FatalErrorType.Unknown, Nothing, ex)
 		Finally
 			' Runs after either catch, so any error from a shortcut ends in the critical error
 			' path.
@@ -219,7 +219,7 @@ Public Class BusinessLogic
 		Catch sde As ScreenDataException
 			_cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Constants.FatalErrorType.Unknown, Nothing, ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.FatalErrorType.Unknown, Nothing, ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try

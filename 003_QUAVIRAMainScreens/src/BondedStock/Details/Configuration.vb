@@ -75,7 +75,7 @@ Public Class Configuration
         Catch sde As ScreenDataException
 			SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(Constants.FatalErrorType.Unknown, Nothing, ex)
+			SetAbortAndClose(CloudStreet.WinForms.Constants.FatalErrorType.Unknown, Nothing, ex)
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
 		End Try
@@ -179,7 +179,7 @@ Public Class Configuration
         Catch sde As ScreenDataException
             SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Constants.FatalErrorType.Unknown, Nothing, ex)
+            SetAbortAndClose(CloudStreet.WinForms.Constants.FatalErrorType.Unknown, Nothing, ex)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

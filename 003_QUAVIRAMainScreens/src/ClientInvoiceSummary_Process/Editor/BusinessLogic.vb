@@ -51,7 +51,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 ' Any error caught above sets the abort flag, and the screen then reports a
                 ' critical error.
@@ -86,7 +86,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -105,7 +105,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -122,7 +122,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -144,7 +144,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -161,7 +161,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -253,7 +253,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -156,7 +156,7 @@ Public Class BusinessLogic
         ElseIf e.KeyCode = Keys.F4 Then
           ' A zero-width filter panel column means the panel is collapsed, so the Expand button is
           ' highlighted. Otherwise the Collapse button is.
-          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(VIEW.EXPANDED_FILTER_PANEL).Width = 0 Then
+          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -331,7 +331,7 @@ Public Class BusinessLogic
     App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
     ' After collapsing, focus moves to the first content control so it does not stay on a hidden
     ' filter.
-    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(VIEW.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
   End Sub
 
   Public Sub ExpandFilterButton_Click(sender As Object, e As System.EventArgs)

@@ -110,7 +110,7 @@ Namespace DeliveryOrderLine.Editor
         ' and this one keeps the user-facing message.
         Me.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        Me.SetAbortAndClose(CloudStreet.WinForms.SETTINGS.ErrorType.CodeError, Nothing, ex)
+        Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.CodeError, Nothing, ex)
       Finally
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , "Initialise")
       End Try
@@ -192,7 +192,7 @@ Namespace DeliveryOrderLine.Editor
       Catch ex As Common.Structures.ScreenDataException
         Me.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        Me.SetAbortAndClose(CloudStreet.WinForms.SETTINGS.ErrorType.CodeError, Nothing, ex)
+        Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.CodeError, Nothing, ex)
       Finally
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , "Refresh")
       End Try

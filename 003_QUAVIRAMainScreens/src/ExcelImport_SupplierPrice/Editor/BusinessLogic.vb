@@ -84,7 +84,7 @@ Namespace ExcelImport_SupplierPrice.Editor
         Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.Ex, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        Me._cfg.SetAbortAndClose(Constants.Errors.CUSTOM_SCREEN_CODE_EXCEPTION, ex:=ex)
+        Me._cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.Errors.CUSTOM_SCREEN_CODE_EXCEPTION, ex:=ex)
 
       Finally
         ' This runs whenever either catch, or earlier code, has set the abort flag.

@@ -215,7 +215,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 ' The screen closes only when one of the catches above marked it for abort.
                 If _cfg.IsAbortAndClose Then
@@ -533,7 +533,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -600,7 +600,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -661,7 +661,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -701,7 +701,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -736,7 +736,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -776,7 +776,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -812,7 +812,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -848,7 +848,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -884,7 +884,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -920,7 +920,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -956,7 +956,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -992,7 +992,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1028,7 +1028,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1064,7 +1064,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1101,7 +1101,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1136,7 +1136,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1171,7 +1171,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1209,7 +1209,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1244,7 +1244,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1275,7 +1275,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1306,7 +1306,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1337,7 +1337,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1477,7 +1477,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

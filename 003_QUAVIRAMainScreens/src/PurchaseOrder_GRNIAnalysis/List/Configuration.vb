@@ -123,7 +123,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 				' critical error.
 				SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(Constants.ErrorType.UnResolvable, , ex)
+				SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.UnResolvable, , ex)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
 			End Try
@@ -230,7 +230,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			Catch ex As QUAVIRA.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(Constants.ErrorType.UnResolvable, , ex)
+				SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.UnResolvable, , ex)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
 			End Try

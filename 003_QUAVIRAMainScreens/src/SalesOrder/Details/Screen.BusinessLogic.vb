@@ -91,7 +91,7 @@ Partial Public Class BusinessLogic
       ' reported as OtherError. Either way the screen is flagged to abort and close.
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Constants.ErrorType.OtherError, , ex)
+      _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.OtherError, , ex)
     Finally
       ' This runs on every exit, so a critical-error report is raised whenever the abort flag is
       ' set, even if no exception occurred here.
@@ -289,7 +289,7 @@ Partial Public Class BusinessLogic
     Catch ex As Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Constants.ErrorType.OtherError, , ex)
+      _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.OtherError, , ex)
     Finally
       If _cfg.IsAbortAndClose Then _
         MainForm.ScreenCriticalError(_cfg)

@@ -62,7 +62,7 @@ Namespace SalesOrder_Generate.Editor
       Catch se As ScreenDataException
         SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(Constants.ErrorType.Unhandled, Nothing, ex)
+        SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.Unhandled, Nothing, ex)
       Finally
         ' Runs after either catch, so any failure during setup is reported as a critical screen
         ' error.
@@ -122,7 +122,7 @@ Namespace SalesOrder_Generate.Editor
       Catch se As ScreenDataException
         SetAbortAndClose(se.ErrorType, se.Message, Nothing, se.ParameterText, se.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(Constants.ErrorType.Unhandled, Nothing, ex)
+        SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.Unhandled, Nothing, ex)
       Finally
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
       End Try

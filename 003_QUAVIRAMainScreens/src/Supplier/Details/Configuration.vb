@@ -84,7 +84,7 @@ Namespace Supplier.Details
 
             Catch ex As Exception
 
-                SetAbortAndClose(Constants.AbortReason.UnhandledError, Nothing, ex, Nothing, Nothing)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.AbortReason.UnhandledError, Nothing, ex, Nothing, Nothing)
 
             Finally
                 ' Runs after either catch, so any failure while building the screen is reported to
@@ -201,7 +201,7 @@ Namespace Supplier.Details
             Catch ex As Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(Constants.AbortReason.UnhandledError, Nothing, ex, Nothing, Nothing)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.AbortReason.UnhandledError, Nothing, ex, Nothing, Nothing)
             Finally
 
                 ' On abort the dirty flag is cleared, so the screen is not left marked as holding

@@ -12,6 +12,12 @@ Namespace CloudStreet.WinForms.Layout.Views
 
     ''' <summary>A report shown in the cell; placed like Control when it is a control.</summary>
     Public Property Report As Object
+
+    ''' <summary>Puts a control in the cell and gives the cell back, for cells built in one expression.</summary>
+    Public Function SetControl(control As Control) As ViewCell
+      Me.Control = control
+      Return Me
+    End Function
   End Class
 
 End Namespace

@@ -48,8 +48,15 @@ Namespace CloudStreet.WinForms.Layout.Views
       End Set
     End Property
 
-    Public Sub AddViewRow(row As ViewRow)
+    ''' <summary>Adds a row and gives the column back, for layouts built in one expression.</summary>
+    Public Function AddViewRow(row As ViewRow) As ViewColumn
       ViewRows.Add(row)
+      Return Me
+    End Function
+
+    ''' <summary>Adds an empty row that takes the room left below the others.</summary>
+    Public Sub AddRow()
+      ViewRows.Add(New ViewRow)
     End Sub
   End Class
 

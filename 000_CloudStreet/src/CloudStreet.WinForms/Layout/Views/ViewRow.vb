@@ -8,9 +8,11 @@ Namespace CloudStreet.WinForms.Layout.Views
     Public Property Padding As Padding
     Public Property ViewCells As New List(Of ViewCell)
 
-    Public Sub AddViewCell(cell As ViewCell)
+    ''' <summary>Adds a cell and gives the row back, for layouts built in one expression.</summary>
+    Public Function AddViewCell(cell As ViewCell) As ViewRow
       ViewCells.Add(cell)
-    End Sub
+      Return Me
+    End Function
   End Class
 
 End Namespace

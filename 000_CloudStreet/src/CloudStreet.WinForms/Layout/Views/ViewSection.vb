@@ -10,9 +10,11 @@ Namespace CloudStreet.WinForms.Layout.Views
     Public Property Padding As Padding
     Public Property ViewColumns As New List(Of ViewColumn)
 
-    Public Sub AddViewColumn(column As ViewColumn)
+    ''' <summary>Adds a column and gives the section back, for layouts built in one expression.</summary>
+    Public Function AddViewColumn(column As ViewColumn) As ViewSection
       ViewColumns.Add(column)
-    End Sub
+      Return Me
+    End Function
   End Class
 
 End Namespace
