@@ -21,8 +21,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       End Get
     End Property
 
-    ''' <summary>The value of the column in this row; setting it writes the row's data.</summary>
-    Public Property Value(column As GridColumn) As Object
+    ''' <summary>The value of the column in this row (also row(column)); setting it writes the row's data.</summary>
+    Default Public Property Value(column As GridColumn) As Object
       Get
         Dim row = DataRow
         Dim dataColumn = Grid.DataColumnOf(row, column)
