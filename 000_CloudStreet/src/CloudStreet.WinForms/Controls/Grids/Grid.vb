@@ -402,12 +402,17 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Return found.Where(Function(c) c IsNot Nothing).Distinct().ToList()
     End Function
 
-    ''' <summary>Makes the view's columns: left-pinned first (frozen), then the others, then right-pinned.</summary>
+    ''' <summary>
+    ''' Makes the view's columns: left-pinned first (frozen), then the others, then right-pinned, and the columns
+    ''' that are never shown last (Mono counts hidden columns' widths when it scrolls a cell into view).
+    ''' </summary>
     Private Sub BuildColumns(target As DataGridView, columns As List(Of GridColumn), data As DataTable)
       target.Columns.Clear()
-      Dim ordered = columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Left).
-                    Concat(columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.None)).
-                    Concat(columns.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right))
+      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso c.ControlPermissions.DesignPermissionType <> PermissionType.Hidden).ToList()
+      Dim ordered = shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Left).
+                    Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.None)).
+                    Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)).
+                    Concat(columns.Except(shown))
       For Each column In ordered
         Dim dgvColumn = NewColumn(column, data)
         target.Columns.Add(dgvColumn)
