@@ -1,7 +1,7 @@
 Imports CloudStreet.WinForms.Security
 Imports CloudStreet.WinForms.Settings
 
-''' <summary>Which permission wins: the most limiting layer that is set, with the user's grant for the control's group.</summary>
+''' <summary>Which permission wins: the most limiting layer that is set, with the user's grant for the control's group resolved through its design permission.</summary>
 Public Class PermissionTests
 
   Private Shared Function Grants(ParamArray groups() As Object) As SecurityContext
@@ -37,11 +37,15 @@ Public Class PermissionTests
     Try
       WFSV.CurrentUser = New DBUser With {.SecurityContext = Grants("Sales", 2, "Clients", 1, "Stock", 3)}
       Dim sales As New ControlPermissions() With {.SecurityGroup = "Sales", .DesignPermissionType = PermissionType.Enabled}
+      Dim salesHidden As New ControlPermissions() With {.SecurityGroup = "Sales", .DesignPermissionType = PermissionType.Hidden}
+      Dim clientsHidden As New ControlPermissions() With {.SecurityGroup = "Clients", .DesignPermissionType = PermissionType.Hidden}
       Dim clients As New ControlPermissions() With {.SecurityGroup = "Clients", .SuperFilterLockPermissionType = PermissionType.ReadOnly}
       Dim stock As New ControlPermissions() With {.SecurityGroup = "Stock"}
       Dim other As New ControlPermissions() With {.SecurityGroup = "Purchasing"}
 
       Assert.Equal(PermissionType.ReadOnly, sales.CurrentPermissionType)
+      Assert.Equal(PermissionType.Hidden, salesHidden.CurrentPermissionType)
+      Assert.Equal(PermissionType.Enabled, clientsHidden.CurrentPermissionType)
       Assert.Equal(PermissionType.ReadOnly, clients.CurrentPermissionType)
       Assert.Equal(PermissionType.Hidden, stock.CurrentPermissionType)
       Assert.Equal(PermissionType.Hidden, other.CurrentPermissionType)

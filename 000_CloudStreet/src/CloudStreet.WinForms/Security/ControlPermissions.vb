@@ -1,10 +1,12 @@
 Namespace CloudStreet.WinForms.Security
 
   ''' <summary>
-  ''' The permission of one control (or tab, grid column, menu). Its current permission is the most limiting
-  ''' of the user's grant for SecurityGroup and the Design, Modal, State, Dependency, Runtime and
-  ''' SuperFilterLock layers; a layer that is NotSet limits nothing. ApplyPermissionType pushes the current
-  ''' permission onto the owner.
+  ''' The permission of one control (or tab, grid column, menu). The user's grant for SecurityGroup is
+  ''' resolved through the design permission, which says how the control shows when the grant limits it
+  ''' (a read-only grant on a control designed Hidden hides it; a full grant leaves it as designed for
+  ''' use). The current permission is the most limiting of that and the Runtime, Dependency, State, Modal
+  ''' and SuperFilterLock layers; a layer that is NotSet limits nothing. ApplyPermissionType pushes the
+  ''' current permission onto the owner.
   ''' </summary>
   Public Class ControlPermissions
 
@@ -42,24 +44,27 @@ Namespace CloudStreet.WinForms.Security
     End Property
 
     ''' <summary>
-    ''' The user's grant for SecurityGroup: a group the user is not granted hides the control. No group, or no
-    ''' user signed in yet, limits nothing.
+    ''' The user's grant for SecurityGroup through the design permission: a group the user is not granted
+    ''' hides the control; a read-only grant gives the design permission, at most ReadOnly; a full grant, no
+    ''' group, or no user signed in yet limits nothing.
     ''' </summary>
     Public ReadOnly Property SecurityPermissionType As PermissionType
       Get
         If String.IsNullOrEmpty(SecurityGroup) Then Return PermissionType.NotSet
         Dim user = Settings.WFSV.CurrentUser
         If user Is Nothing OrElse user.SecurityContext Is Nothing Then Return PermissionType.NotSet
-        Dim granted = user.SecurityContext.GetPermissionType(SecurityGroup, False)
+        Dim granted = Level(user.SecurityContext.GetPermissionType(SecurityGroup, False))
         If granted = PermissionType.None Then Return PermissionType.Hidden
-        Return granted
+        If granted = PermissionType.Enabled Then Return PermissionType.NotSet
+        Dim design = Level(DesignPermissionType)
+        Return If(design <> PermissionType.NotSet AndAlso design < granted, design, granted)
       End Get
     End Property
 
     Public ReadOnly Property CurrentPermissionType As PermissionType
       Get
         Dim current = PermissionType.Enabled
-        For Each layer In {SecurityPermissionType, DesignPermissionType, RuntimePermissionType, DependencyPermissionType,
+        For Each layer In {SecurityPermissionType, RuntimePermissionType, DependencyPermissionType,
                            StatePermissionType, ModalPermissionType, SuperFilterLockPermissionType}
           Dim l = Level(layer)
           If l <> PermissionType.NotSet AndAlso l < current Then current = l

@@ -16,6 +16,7 @@ Namespace CloudStreet.WinForms.Layout.Tabs
     Private ReadOnly _panels As New Dictionary(Of String, Panel)(StringComparer.OrdinalIgnoreCase)
     Private _selectedTab As String
     Private _configuration As Base.Configuration
+    Private _isDrawingSuspended As Boolean
 
     Public Event TabChanged As EventHandler
 
@@ -87,11 +88,16 @@ Namespace CloudStreet.WinForms.Layout.Tabs
       _header.Visible = True
     End Sub
 
+    ''' <summary>Holds the tabs' layout while a screen refreshes; a second call before ResumeDrawing changes nothing.</summary>
     Public Sub SuspendDrawing()
+      If _isDrawingSuspended Then Exit Sub
+      _isDrawingSuspended = True
       TabDock.SuspendLayout()
     End Sub
 
     Public Sub ResumeDrawing()
+      If Not _isDrawingSuspended Then Exit Sub
+      _isDrawingSuspended = False
       TabDock.ResumeLayout(True)
     End Sub
 
