@@ -7,8 +7,8 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
     Inherits MaskedTextBox(Of T)
 
     Private _value As T?
-    Private _minValue As T?
-    Private _maxValue As T?
+    Private _minValue As Decimal?
+    Private _maxValue As Decimal?
 
     Public Sub New()
       TextAlignment = HorizontalAlignment.Right
@@ -24,22 +24,25 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       End Set
     End Property
 
-    ''' <summary>The lowest value the screen accepts (the screens compare Value with it); T's own lowest if not set.</summary>
-    Public Property MinValue As T
+    ''' <summary>
+    ''' The lowest value the screen accepts (the screens compare Value with it); T's own lowest if not set. A Decimal
+    ''' whatever T is: the screens give Integer boxes Decimal limits (0D), also under Option Strict On.
+    ''' </summary>
+    Public Property MinValue As Decimal
       Get
-        Return If(_minValue, CType(GetType(T).GetField("MinValue").GetValue(Nothing), T))
+        Return If(_minValue, Convert.ToDecimal(GetType(T).GetField("MinValue").GetValue(Nothing)))
       End Get
-      Set(value As T)
+      Set(value As Decimal)
         _minValue = value
       End Set
     End Property
 
     ''' <summary>The highest value the screen accepts; T's own highest if not set.</summary>
-    Public Property MaxValue As T
+    Public Property MaxValue As Decimal
       Get
-        Return If(_maxValue, CType(GetType(T).GetField("MaxValue").GetValue(Nothing), T))
+        Return If(_maxValue, Convert.ToDecimal(GetType(T).GetField("MaxValue").GetValue(Nothing)))
       End Get
-      Set(value As T)
+      Set(value As Decimal)
         _maxValue = value
       End Set
     End Property
