@@ -78,12 +78,16 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
           _combo.Text = ""
           Return
         End If
-        _combo.SelectedValue = value.Value
-        If _combo.SelectedValue Is Nothing OrElse Not _combo.SelectedValue.Equals(value.Value) Then
-          ' A value not in the list selects nothing.
-          _combo.SelectedIndex = -1
-          _combo.Text = ""
-        End If
+        ' The key column may be of any whole-number type: compare as numbers. A value not in the list
+        ' selects nothing.
+        Dim index = -1
+        For i = 0 To _combo.Items.Count - 1
+          Dim item = TryCast(_combo.Items(i), DataRowView)
+          Dim key = If(item Is Nothing, Nothing, item(_combo.ValueMember))
+          If key IsNot Nothing AndAlso Not TypeOf key Is DBNull AndAlso Convert.ToInt64(key) = value.Value Then index = i : Exit For
+        Next
+        _combo.SelectedIndex = index
+        If index < 0 Then _combo.Text = ""
       End Set
     End Property
 
