@@ -15,6 +15,7 @@ Public Class GridTests
     Public Shared Property COLUMN_ISDELETED As GridColumn
     Public Shared Property COLUMN_ERRORFLAG As GridColumn
     Public Shared Property COLUMN_ERRORTEXT As GridColumn
+    Public Shared Property ProductID As GridColumn
     Public Shared Property ProductName As GridColumn
     Public Shared Property Qty As GridColumn
   End Structure
@@ -25,6 +26,7 @@ Public Class GridTests
     Grid_Columns.COLUMN_ISDELETED = New GridColumn("COLUMN_ISDELETED", ColumnType.Hidden)
     Grid_Columns.COLUMN_ERRORFLAG = New GridColumn("COLUMN_ERRORFLAG", ColumnType.Hidden)
     Grid_Columns.COLUMN_ERRORTEXT = New GridColumn("COLUMN_ERRORTEXT", ColumnType.Hidden)
+    Grid_Columns.ProductID = New GridColumn("PRODUCTID", ColumnType.DBKey_NotReassiged, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Invisible)
     Grid_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.Left, PermissionType.ReadOnly, False, False, False, True, 10)
     ' Lower case on purpose: the grid finds the data column QTY without regard to case.
     Grid_Columns.Qty = New GridColumn("qty", ColumnType.Numeric, "Qty", 60, PinnedColumnPosition.None, PermissionType.Full, False, False, False, True, Nothing, 0, 100, Nothing,
@@ -33,15 +35,16 @@ Public Class GridTests
 
   Private Shared Function NewData() As DataTable
     Dim dt As New DataTable()
+    dt.Columns.Add("PRODUCTID", GetType(Integer))
     dt.Columns.Add("PRODUCTNAME", GetType(String))
     dt.Columns.Add("QTY", GetType(Integer))
     dt.Columns.Add("COLUMN_HASCHANGED", GetType(Boolean)).DefaultValue = False
     dt.Columns.Add("COLUMN_ISDELETED", GetType(Boolean)).DefaultValue = False
     dt.Columns.Add("COLUMN_ERRORFLAG", GetType(Boolean)).DefaultValue = False
     dt.Columns.Add("COLUMN_ERRORTEXT", GetType(String)).DefaultValue = ""
-    dt.Rows.Add("Claret", 12)
-    dt.Rows.Add("Rioja", 6)
-    dt.Rows.Add("Chablis", 3)
+    dt.Rows.Add(1, "Claret", 12)
+    dt.Rows.Add(2, "Rioja", 6)
+    dt.Rows.Add(3, "Chablis", 3)
     Return dt
   End Function
 
@@ -65,6 +68,20 @@ Public Class GridTests
     Assert.True(grid.IsDirty)
     Assert.Equal(8, CInt(changedRow.Value(Grid_Columns.Qty)))
     Assert.Equal({False, True, False}, data.AsEnumerable.Select(Function(r) r.Field(Of Boolean)("COLUMN_HASCHANGED")).ToArray())
+  End Sub
+
+  <Fact>
+  Public Sub AColumnShowsNoMoreThanItsDesignAllows()
+    Dim grid = NewGrid(NewData())
+    grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+    grid.ApplyPermissionType()
+
+    Assert.False(grid.View.Columns("PRODUCTID").Visible)
+    Assert.True(grid.View.Columns("PRODUCTNAME").ReadOnly)
+    Assert.False(grid.View.Columns("qty").ReadOnly)
+    Grid_Columns.Qty.ControlPermissions.ModalPermissionType = PermissionType.ReadOnly
+    Grid_Columns.Qty.ControlPermissions.ApplyPermissionType()
+    Assert.True(grid.View.Columns("qty").ReadOnly)
   End Sub
 
   <Fact>

@@ -349,8 +349,21 @@ Namespace CloudStreet.WinForms.Controls.Grids
       View.Invalidate()
     End Sub
 
+    ''' <summary>
+    ''' The permission a column or menu item shows: its current permission, limited by its design permission
+    ''' (a key column designed Invisible stays hidden, a column designed ReadOnly stays read-only, whatever the
+    ''' user's grant; the data binders switch the error button between ReadOnly and Save this way).
+    ''' </summary>
+    Private Shared Function PermissionOf(permissions As ControlPermissions) As PermissionType
+      Dim current = permissions.CurrentPermissionType
+      Dim design = permissions.DesignPermissionType
+      If design > PermissionType.Enabled Then design = PermissionType.Enabled
+      If design > PermissionType.NotSet AndAlso design < current Then Return design
+      Return current
+    End Function
+
     Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
-      Dim permission = column.ControlPermissions.CurrentPermissionType
+      Dim permission = PermissionOf(column.ControlPermissions)
       Dim kind = KindOf(column)
       dgvColumn.Visible = permission <> PermissionType.Hidden AndAlso kind <> ColumnKind.Hidden AndAlso Not IsBookkeeping(column)
       If kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton Then
@@ -367,7 +380,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' rule column, when it has one, must be True in the row.
     ''' </summary>
     Private Function IsClickable(permissions As ControlPermissions, isDataAction As Boolean, ruleColumn As GridColumn, row As GridRow) As Boolean
-      Dim permission = permissions.CurrentPermissionType
+      Dim permission = PermissionOf(permissions)
       Dim allowed = permission = PermissionType.Enabled OrElse
                     (permission = PermissionType.ReadOnly AndAlso Not isDataAction AndAlso Not permissions.IsModal)
       If isDataAction AndAlso _isReadOnly Then allowed = False
@@ -408,7 +421,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' </summary>
     Private Sub BuildColumns(target As DataGridView, columns As List(Of GridColumn), data As DataTable)
       target.Columns.Clear()
-      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso c.ControlPermissions.DesignPermissionType <> PermissionType.Hidden).ToList()
+      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso PermissionOf(c.ControlPermissions) <> PermissionType.Hidden).ToList()
       Dim ordered = shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Left).
                     Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.None)).
                     Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)).
@@ -663,7 +676,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If Not IsClickable(column.ControlPermissions, False, column.RuleColumn, row) Then Return
       Dim menu As New ContextMenuStrip()
       For Each item In column.DropDownButtonMenuItems
-        If item.ControlPermissions.CurrentPermissionType = PermissionType.Hidden Then Continue For
+        If PermissionOf(item.ControlPermissions) = PermissionType.Hidden Then Continue For
         Dim menuItem As New ToolStripMenuItem(item.Caption) With {.Enabled = IsClickable(item.ControlPermissions, item.IsDataAction, item.RuleColumn, row)}
         Dim name = item.Name
         AddHandler menuItem.Click, Sub(s, a) RaiseEvent ButtonClick(Me, name, row)
