@@ -97,6 +97,16 @@ Namespace CloudStreet.WinForms.Base
       SetAbortAndClose(ToErrorType(If(TypeOf errorType Is Exception, Nothing, errorType)), Nothing, ex, Nothing, Nothing, Nothing)
     End Sub
 
+    ''' <summary>Records a ScreenDataException with its error type, messages and parameters; any other exception as it is.</summary>
+    Public Sub SetAbortAndCloseScreenDataException(ex As Exception)
+      Dim dataEx = TryCast(ex, QUAVIRA.Common.Structures.ScreenDataException)
+      If dataEx Is Nothing Then
+        SetAbortAndClose(0, Nothing, ex, Nothing, Nothing, Nothing)
+      Else
+        SetAbortAndClose(CInt(dataEx.ErrorType), dataEx.Message, Nothing, dataEx.ParameterText, dataEx.UserErrorMessage, Nothing)
+      End If
+    End Sub
+
     Public Sub ClearAbortAndClose()
       _isAbortAndClose = False
       AbortErrorType = 0

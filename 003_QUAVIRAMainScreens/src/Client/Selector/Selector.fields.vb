@@ -11,7 +11,7 @@ Public Class Fields
     ''' Grid_Columns properties, so the last instance built determines the column definitions seen
     ''' by all.
     ''' </summary>
-    Public Sub New(ByVal configuration As CloudStreet.WinForms.Config.Configuration)
+    Public Sub New(ByVal configuration As CloudStreet.WinForms.Base.Configuration)
 
         'Reset Variables
         ClientID = Nothing

@@ -1,0 +1,37 @@
+Namespace Global.QUAVIRA.Main
+
+  ''' <summary>The main form's helpers for screens: opening a web page or a file, and the file dialogs.</summary>
+  Public Module MainFormHelpers
+
+    ''' <summary>Opens a web address (a postcode map) in the user's browser.</summary>
+    Public Sub ViewItem(url As String)
+      If String.IsNullOrEmpty(url) Then Exit Sub
+      Process.Start(New ProcessStartInfo(url) With {.UseShellExecute = True})
+    End Sub
+
+    ''' <summary>Opens a file (an exported workbook) with its program.</summary>
+    Public Sub ViewFile(fileName As String)
+      If String.IsNullOrEmpty(fileName) Then Exit Sub
+      Process.Start(New ProcessStartInfo(fileName) With {.UseShellExecute = True})
+    End Sub
+
+    ''' <summary>Asks where to save a file; Nothing when the user cancels.</summary>
+    Public Function ShowSaveFileDialog(title As String, initialDirectory As String, filter As String, defaultExt As String) As String
+      Using dialog As New SaveFileDialog With {.Title = title, .Filter = filter, .DefaultExt = defaultExt, .AddExtension = True, .OverwritePrompt = True}
+        If Not String.IsNullOrEmpty(initialDirectory) Then dialog.InitialDirectory = initialDirectory
+        Return If(dialog.ShowDialog() = DialogResult.OK, dialog.FileName, Nothing)
+      End Using
+    End Function
+
+    ''' <summary>Asks for a file to open; Nothing when the user cancels.</summary>
+    Public Function ShowOpenFileDialog(title As String, initialDirectory As String, filter As String, Optional defaultExt As String = Nothing) As String
+      Using dialog As New OpenFileDialog With {.Title = title, .Filter = filter, .CheckFileExists = True}
+        If Not String.IsNullOrEmpty(initialDirectory) Then dialog.InitialDirectory = initialDirectory
+        If Not String.IsNullOrEmpty(defaultExt) Then dialog.DefaultExt = defaultExt
+        Return If(dialog.ShowDialog() = DialogResult.OK, dialog.FileName, Nothing)
+      End Using
+    End Function
+
+  End Module
+
+End Namespace
