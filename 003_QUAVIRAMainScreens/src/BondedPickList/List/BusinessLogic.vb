@@ -100,7 +100,7 @@ Public Class BusinessLogic
 
         ' A column width of 0 means the filter panel is collapsed. F4 highlights the expand button
         ' then, and the collapse button otherwise; it highlights rather than clicks.
-        Dim FilterPanelColumn As Column = App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL)
+        Dim FilterPanelColumn As Column = App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
 
         If FilterPanelColumn.Width = 0 Then
           _cfg.Fields.FilterPanelExpandButton.Highlight()
@@ -269,7 +269,7 @@ Public Class BusinessLogic
 
     App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
     ' After collapsing, focus moves on from the first control of the content panel.
-    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
   End Sub
 

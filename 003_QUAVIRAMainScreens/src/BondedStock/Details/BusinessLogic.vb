@@ -43,7 +43,7 @@ Public Class BusinessLogic
 				If (e.KeyCode = Keys.F4) Then
 					' A zero-width expanded filter column means the panel is collapsed, so the
 					' expand button is highlighted instead of the collapse button.
-					If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+					If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 						.Fields.FilterPanelExpandButton.Highlight()
 					Else
 						.Fields.FilterPanelCollapseButton.Highlight()
@@ -184,7 +184,7 @@ Public Class BusinessLogic
 	Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
 		App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 		' Moves focus to the next tab stop after the first control in the content panel.
-		_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+		_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 	End Sub
 	Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
 		App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)

@@ -156,7 +156,7 @@ Public Class Configuration
 
             ' Reset scrollbars 
             ' -  Note this only works when called from .Refresh() due to (I assume) the resume updating of windows API.
-            ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
             ' Select the first control.
             SelectInitialControl()
@@ -227,14 +227,14 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' Starts the search from the collapse button, so focus lands on the first tab stop after
         ' it in the expanded filter panel.
-        CType(ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+        CType(ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     Friend Sub SetContentPanelVisibility(isVisible As Boolean)
         With Fields
 
             ' Get content panel
-            Dim panel As Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+            Dim panel As Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             ' Nothing to set when the content panel is not in the dock.
             If panel Is Nothing Then Exit Sub
 
@@ -270,7 +270,7 @@ Public Class Configuration
     ''' </summary>
     Friend ReadOnly Property Screen
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+            Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
 

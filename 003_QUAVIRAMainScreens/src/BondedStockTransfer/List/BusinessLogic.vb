@@ -60,7 +60,7 @@ Public Class BusinessLogic
                 ElseIf e.KeyCode = Keys.F4 Then
                     ' A filter column width of 0 means the panel is collapsed, so the expand
                     ' button is highlighted.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0.0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0.0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -164,7 +164,7 @@ Public Class BusinessLogic
     Public Sub CollapseFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' After collapsing, focus moves to the first control in the content panel.
-        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), Windows.Forms.TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), Windows.Forms.TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -145,7 +145,7 @@ Public Class BusinessLogic
 				If e.KeyCode = Keys.F4 Then
 					' A filter panel column of width zero means the panel is collapsed, so F4
 					' highlights Expand; otherwise it highlights Collapse.
-					If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+					If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 						_cfg.Fields.FilterPanelExpandButton.Highlight()
 					Else
 						_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -321,7 +321,7 @@ Public Class BusinessLogic
 		App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
 		' Select first control
-		_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+		_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 	End Sub
 
 	''' <summary>

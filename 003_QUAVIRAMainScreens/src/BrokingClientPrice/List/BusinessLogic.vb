@@ -106,7 +106,7 @@ Public Class BusinessLogic
             ElseIf e.KeyCode = Keys.F4 Then
                 ' A filter panel column of width 0 means the panel is collapsed, so F4 points at
                 ' Expand. Otherwise it points at Collapse.
-                If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                     _cfg.Fields.FilterPanelExpandButton.Highlight()
                 Else
                     _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -354,7 +354,7 @@ Public Class BusinessLogic
 
         ' After collapsing, focus moves past the first control of the content panel. This needs
         ' that panel to hold at least one control.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls.Item(0), True)
     End Sub
 
     Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -93,7 +93,7 @@ Namespace ClientPriceGroupPrice.Details
 
 					ElseIf e.KeyCode = Keys.F4 Then
 						'Expand/Collapse  Button
-						If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+						If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 							_cfg.Fields.FilterPanelExpandButton.Highlight()
 						Else
 							_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -281,7 +281,7 @@ Namespace ClientPriceGroupPrice.Details
 		Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
 			App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 			'Select the first control in the content tab
-			_cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+			_cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 		End Sub
 
 		Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

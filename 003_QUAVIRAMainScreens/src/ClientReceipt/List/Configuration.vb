@@ -24,7 +24,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+            Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
 
@@ -169,7 +169,7 @@ Public Class Configuration
 
             End Select
 
-            ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
             _businessLogic.RefreshState()
 
@@ -234,14 +234,14 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' The search starts after the collapse button and wraps, so focus lands on the first
         ' tab-stop filter.
-        ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+        ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     Friend Sub SetContentPanelVisibility(isVisible As Boolean)
 
         With Fields
 
-            Dim layoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+            Dim layoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             ' No-op when the content panel is not docked.
             If layoutPanel Is Nothing Then Exit Sub
 

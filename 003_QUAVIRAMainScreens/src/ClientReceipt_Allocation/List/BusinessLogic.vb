@@ -98,7 +98,7 @@ Public Class BusinessLogic
                     Case Keys.F4
                         ' A width of 0 means the filter panel is collapsed, so F4 points at the
                         ' expand button. Otherwise it points at the collapse button.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -297,7 +297,7 @@ Public Class BusinessLogic
 
         ' Focus moves to the first control of the content panel so it does not stay in the
         ' collapsed filter panel. The content panel must contain at least one control.
-        _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL).Controls.Item(0), True)
+        _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL).Controls.Item(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -82,7 +82,7 @@ Namespace DBUserRoleSecurity.List
                     'Toggle the Filter Panel...
                     If e.KeyCode = Keys.F4 Then
                         'The filter panel is collapsed, so expand it...
-                        If (App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0) Then
+                        If (App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0) Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             'The filter panel is expanded, so collapse it...
@@ -219,7 +219,7 @@ Namespace DBUserRoleSecurity.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing, focus moves to the first tab stop inside the content panel. The
             ' panel must be a TableLayoutPanel for this cast.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -266,13 +266,13 @@ Namespace DBUserRoleSecurity.List
         Friend Sub SelectFirstFilter()
             ' The search starts from the collapse button, so focus lands on the first control
             ' after it.
-            ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL, Nothing).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+            ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Fields
 
-                Dim oLayoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim oLayoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
                 ' Without a content panel nothing changes, including the collapse button's
                 ' permission.
                 If oLayoutPanel Is Nothing Then Exit Sub
@@ -298,7 +298,7 @@ Namespace DBUserRoleSecurity.List
         End Property
         Friend ReadOnly Property Screen() As Object
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing)
+                Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing)
             End Get
         End Property
 

@@ -49,7 +49,7 @@ Namespace ErrorLog.List
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' A filter column width of 0 means the panel is collapsed, so F4
                         ' highlights the button that would change its state.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -216,7 +216,7 @@ Namespace ErrorLog.List
             ' Collapse the Filter panel
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' We want ENTER to activate New button
-            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

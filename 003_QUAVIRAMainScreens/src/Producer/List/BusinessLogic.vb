@@ -99,7 +99,7 @@ Public Class BusinessLogic
                 If e.KeyCode = Keys.F4 Then
                     ' A filter panel column of width 0 means the panel is collapsed, so the expand
                     ' button is highlighted instead of the collapse button.
-                    If WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -334,7 +334,7 @@ Public Class BusinessLogic
         WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' Focus moves to the first control in the content panel. The cast requires that panel to
         ' be a TableLayoutPanel.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
     End Sub
 #End Region
 

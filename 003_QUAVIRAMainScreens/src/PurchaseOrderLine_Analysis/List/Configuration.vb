@@ -33,7 +33,7 @@ Public Class Configuration
 
 	Friend ReadOnly Property Screen() As Object
 		Get
-			Return Me.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+			Return Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 		End Get
 	End Property
 	Friend ReadOnly Property BusinessLogic() As BusinessLogic
@@ -169,7 +169,7 @@ Public Class Configuration
 
 			End Select
 
-			Me.ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+			Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
 			_businessLogic.RefreshState()
 
@@ -228,7 +228,7 @@ Public Class Configuration
 	End Sub
 	Friend Sub SelectFirstFilter()
 		Dim filterPanel As LayoutPanel
-		filterPanel = Me.ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL)
+		filterPanel = Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
 		' Moves focus to the first control after the collapse button, wrapping if needed.
 		filterPanel.SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
 	End Sub
@@ -237,7 +237,7 @@ Public Class Configuration
 		With Me.Fields
 			Dim panel As LayoutPanel
 
-			panel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+			panel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 
 			' If the dock has no content panel, neither its visibility nor the collapse button is
 			' changed.

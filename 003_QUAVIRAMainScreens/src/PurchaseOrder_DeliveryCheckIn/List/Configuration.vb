@@ -44,7 +44,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
 
 		Friend ReadOnly Property Screen()
 			Get
-				Screen = ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+				Screen = ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 			End Get
 		End Property
 
@@ -191,7 +191,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
 						DeliveryCheckInReportTab_IsInitialised = True
 				End Select
 
-				ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+				ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 				_businessLogic.RefreshState()
 				SelectInitialControl()
 				If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
@@ -248,12 +248,12 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
 		Friend Sub SelectFirstFilter()
 			' The search starts from the collapse button, so focus goes to the next tab stop after
 			' it and wraps if needed.
-			ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+			ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
 		End Sub
 
 		Friend Sub SetContentPanelVisibility(isVisible As Boolean)
 			With Fields
-				Dim layoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+				Dim layoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 				' Does nothing when the content panel is not in the dock.
 				If layoutPanel Is Nothing Then Exit Sub
 

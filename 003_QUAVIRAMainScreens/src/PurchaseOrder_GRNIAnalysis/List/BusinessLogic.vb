@@ -83,7 +83,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 						Case e.KeyCode = Keys.F4
 							' A filter panel column of zero width means the panel is collapsed, so
 							' F4 highlights Expand; otherwise it highlights Collapse.
-							If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+							If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 								_cfg.Fields.FilterPanelExpandButton.Highlight()
 							Else
 								_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -215,7 +215,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
 			' After collapsing, focus moves to the first control in the content panel.
-			_cfg.SelectNextControl(DirectCast(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), Control), True)
+			_cfg.SelectNextControl(DirectCast(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), Control), True)
 
 		End Sub
 

@@ -42,7 +42,7 @@ Namespace SalesOrder_Dispatch.List
         Public Property SpawnParameters As SpawnParameters
         Friend ReadOnly Property Screen
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+                Return ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
         Friend ReadOnly Property BusinessLogic As BusinessLogic
@@ -212,7 +212,7 @@ Namespace SalesOrder_Dispatch.List
 
                 End Select
 
-                ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
                 SelectInitialControl()
 
                 If RENNONOR.IsRefreshMenuCount Then
@@ -308,7 +308,7 @@ Namespace SalesOrder_Dispatch.List
 
             ' The search starts from the collapse button, so focus goes to the next tab stop after
             ' it in the expanded filter panel.
-            DirectCast(ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control) _
+            DirectCast(ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control) _
                 .SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
 
         End Sub
@@ -316,7 +316,7 @@ Namespace SalesOrder_Dispatch.List
         Friend Sub SetContentPanelVisibility(isVisible As Boolean)
             With Fields
 
-                Dim contentPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim contentPanel = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
 
                 ' When the content panel is not docked, nothing changes, including the collapse
                 ' button permission.

@@ -199,7 +199,7 @@ Namespace StockTake.Details
           ElseIf e.KeyCode = Keys.F4 Then
             ' A filter panel column of width 0 means the panel is collapsed, so F4 highlights
             ' Expand. Otherwise it highlights Collapse.
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then  'Filter panel is not expanded
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then  'Filter panel is not expanded
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
               _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -535,7 +535,7 @@ Namespace StockTake.Details
     Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' After collapsing, focus moves into the content panel, starting from its first control.
-      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing).Controls(0), True)
+      _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing).Controls(0), True)
     End Sub
     Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
       App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)

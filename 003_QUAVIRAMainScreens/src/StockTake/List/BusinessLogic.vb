@@ -56,7 +56,7 @@ Public Class BusinessLogic
                ' A zero-width expanded filter column means the panel is collapsed, so F4
                ' highlights the expand button; otherwise it highlights the collapse button. It
                ' only highlights and never clicks.
-               If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+               If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                   _cfg.Fields.FilterPanelExpandButton.Highlight()
                Else
                   _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -191,7 +191,7 @@ Public Class BusinessLogic
       ' the cast or index throws.
       _cfg.SelectNextControl(
             DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(
-               View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+               CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
    End Sub
 
    Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

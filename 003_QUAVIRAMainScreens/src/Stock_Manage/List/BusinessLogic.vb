@@ -149,7 +149,7 @@ Public Class BusinessLogic
                 If (e.Alt And e.KeyCode = Keys.C) Then Exit Sub
 
                 If e.KeyCode = Keys.F4 Then
-                    If (App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0) Then
+                    If (App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0) Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -334,7 +334,7 @@ Public Class BusinessLogic
 
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
-        Dim TLP As TableLayoutPanel = _cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing)
+        Dim TLP As TableLayoutPanel = _cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing)
         _cfg.SelectNextControl(TLP.Controls(0), True)
 
     End Sub

@@ -87,7 +87,7 @@ Public Class BusinessLogic
         If e.KeyCode = Keys.F4 Then
           ' A zero-width filter column means the panel is collapsed, so F4 points at the expand
           ' button, otherwise at the collapse button.
-          If App.MainForm.ScreenDock.GetColumnByLayoutPanel( View.EXPANDED_FILTER_PANEL).Width = 0 Then
+          If App.MainForm.ScreenDock.GetColumnByLayoutPanel( CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -256,7 +256,7 @@ Public Class BusinessLogic
     App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
     ' Moves focus to the first control of the content panel, which must be a TableLayoutPanel with
     ' at least one control.
-    _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+    _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
 
   End Sub
   Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -109,7 +109,7 @@ Namespace SupplierInvoice.List
           ElseIf e.KeyCode = Keys.F4 Then
             ' A zero-width expanded filter column means the panel is collapsed, so F4 points at
             ' whichever button would toggle it.
-            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+            If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 
               _cfg.Fields.FilterPanelExpandButton.Highlight()
             Else
@@ -298,7 +298,7 @@ Namespace SupplierInvoice.List
 
       ' Focus moves into the content panel so it does not stay on a control in the collapsed
       ' filter panel.
-      Me._cfg.SelectNextControl(CType(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+      Me._cfg.SelectNextControl(CType(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -34,7 +34,7 @@ Namespace SupplierInvoice_Balance.List
                     If e.KeyCode = Keys.F4 Then
                         ' A zero-width filter column means the panel is collapsed, so F4 points at
                         ' the expand button; otherwise it points at the collapse button.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -168,7 +168,7 @@ Namespace SupplierInvoice_Balance.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' Focus moves to the first control of the content panel. That panel must be a
             ' TableLayoutPanel with at least one child, or the cast or the index throws.
-            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)

@@ -151,7 +151,7 @@ Namespace SupplierPrice.List
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' A zero-width expanded filter column means the filter panel is collapsed,
                         ' so F4 points the user at whichever button changes the current state.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -432,7 +432,7 @@ Namespace SupplierPrice.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
             ' Sets focus on the first field in the screen
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 
         End Sub
 

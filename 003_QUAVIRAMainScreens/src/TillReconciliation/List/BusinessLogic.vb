@@ -156,7 +156,7 @@ Public Class BusinessLogic
                 If e.KeyCode = Keys.F11 Then Exit Sub Else If e.Alt And e.KeyCode = Keys.C Then Exit Sub
                 If e.KeyCode = Keys.F4 Then
                     ' Decides which of the FilterPanel buttons should be highlighted when F4 is pressed.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -278,7 +278,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' Controls(0) expects the content panel to hold at least one control. Focus moves there
         ' once the filters are out of view.
-        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), Windows.Forms.TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), Windows.Forms.TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -108,7 +108,7 @@ Namespace WineSearcherReport.List
 
                         ' A width of 0 means the expanded filter panel is collapsed, so F4 points
                         ' the user to whichever button is usable.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             .Fields.FilterPanelExpandButton.Highlight()
                         Else
                             .Fields.FilterPanelCollapseButton.Highlight()
