@@ -25,8 +25,10 @@ Namespace CloudStreet.WinForms.Layout.Panels
           columnPanel.Visible = (column.Width > 0)
           sectionPanel.Controls.Add(columnPanel, c, 0)
         Next
+        FillColumns(sectionPanel)
         target.Controls.Add(sectionPanel, 0, s)
       Next
+      FillRows(target)
       target.ResumeLayout()
     End Sub
 
@@ -51,10 +53,29 @@ Namespace CloudStreet.WinForms.Layout.Panels
           rowPanel.Controls.Add(control, i, 0)
           ApplyNested(control)
         Next
+        FillColumns(rowPanel)
         columnPanel.Controls.Add(rowPanel, 0, r)
       Next
+      FillRows(columnPanel)
       Return columnPanel
     End Function
+
+    ''' <summary>
+    ''' A table whose rows all have fixed heights would stretch its last row over the room left; an empty
+    ''' row that takes that room keeps the fixed rows as they were laid out.
+    ''' </summary>
+    Private Sub FillRows(table As TableLayoutPanel)
+      If table.RowStyles.Count = 0 OrElse table.RowStyles.Cast(Of RowStyle).Any(Function(r) r.SizeType = SizeType.Percent) Then Exit Sub
+      table.RowCount += 1
+      table.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+    End Sub
+
+    ''' <summary>The same for a table whose columns all have fixed widths.</summary>
+    Private Sub FillColumns(table As TableLayoutPanel)
+      If table.ColumnStyles.Count = 0 OrElse table.ColumnStyles.Cast(Of ColumnStyle).Any(Function(c) c.SizeType = SizeType.Percent) Then Exit Sub
+      table.ColumnCount += 1
+      table.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+    End Sub
 
     ''' <summary>Lays out the panels a cell holds, also those inside a control such as a tab dock.</summary>
     Friend Sub ApplyNested(control As Control)
