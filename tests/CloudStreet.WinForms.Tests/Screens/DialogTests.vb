@@ -13,7 +13,25 @@ Public Class DialogTests
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
     Public Property ChosenID As Integer?
-  End Class
+    <Fact>
+  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
+    Using form As New TestMainForm()
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
+      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
+      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
+
+      form.CollapseFilterPanel(False)
+      Assert.Equal(215, expanded.Width)
+      form.CollapseFilterPanel(True)
+      Assert.Equal(0, expanded.Width)
+      Assert.Equal(37, collapsed.Width)
+      form.ExpandFilterPanel(True)
+      Assert.Equal(215, expanded.Width)
+      Assert.Equal(0, collapsed.Width)
+    End Using
+  End Sub
+
+End Class
 
   Public Class TestParameters
     Implements ISpawnParameters
@@ -21,7 +39,25 @@ Public Class DialogTests
     Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
     Public Property ChosenID As Integer?
     Public Property IsFailing As Boolean
-  End Class
+    <Fact>
+  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
+    Using form As New TestMainForm()
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
+      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
+      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
+
+      form.CollapseFilterPanel(False)
+      Assert.Equal(215, expanded.Width)
+      form.CollapseFilterPanel(True)
+      Assert.Equal(0, expanded.Width)
+      Assert.Equal(37, collapsed.Width)
+      form.ExpandFilterPanel(True)
+      Assert.Equal(215, expanded.Width)
+      Assert.Equal(0, collapsed.Width)
+    End Using
+  End Sub
+
+End Class
 
   ''' <summary>A screen that "chooses" its spawn id and closes with OK once shown, as a selector does.</summary>
   Public Class TestConfiguration
@@ -52,8 +88,12 @@ Public Class DialogTests
 
     Public Overrides Function GetScreenView() As LayoutPanel
       Dim sections As New List(Of ViewSection) From {New ViewSection}
+      sections(0).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 215})
+      sections(0).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 0,
+                                                     .Padding = New System.Windows.Forms.Padding(5, 0, 2, 10)})
+      sections(0).ViewColumns(1).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.WidthSizeType = System.Windows.Forms.SizeType.Absolute, .Width = 30}}})
       sections(0).AddViewColumn(New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL})
-      sections(0).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = Fields.HeaderPanelTitleLabel}}})
+      sections(0).ViewColumns(2).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = Fields.HeaderPanelTitleLabel}}})
       Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
@@ -63,7 +103,25 @@ Public Class DialogTests
     Public Overrides Sub SelectInitialControl()
       If DialogForm IsNot Nothing Then DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
-  End Class
+    <Fact>
+  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
+    Using form As New TestMainForm()
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
+      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
+      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
+
+      form.CollapseFilterPanel(False)
+      Assert.Equal(215, expanded.Width)
+      form.CollapseFilterPanel(True)
+      Assert.Equal(0, expanded.Width)
+      Assert.Equal(37, collapsed.Width)
+      form.ExpandFilterPanel(True)
+      Assert.Equal(215, expanded.Width)
+      Assert.Equal(0, collapsed.Width)
+    End Using
+  End Sub
+
+End Class
 
   Private Class TestMainForm
     Inherits MainForm
@@ -81,7 +139,25 @@ Public Class DialogTests
       CloseScreen(configuration)
       configuration.ClearAbortAndClose()
     End Sub
-  End Class
+    <Fact>
+  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
+    Using form As New TestMainForm()
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
+      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
+      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
+
+      form.CollapseFilterPanel(False)
+      Assert.Equal(215, expanded.Width)
+      form.CollapseFilterPanel(True)
+      Assert.Equal(0, expanded.Width)
+      Assert.Equal(37, collapsed.Width)
+      form.ExpandFilterPanel(True)
+      Assert.Equal(215, expanded.Width)
+      Assert.Equal(0, collapsed.Width)
+    End Using
+  End Sub
+
+End Class
 
   <Fact>
   Public Sub ADialogGivesBackItsResultAndItsFields()
@@ -105,6 +181,24 @@ Public Class DialogTests
       form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 2}, True)
       Assert.Single(form.ScreenDock.Windows)
       Assert.NotNull(form.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL))
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
+    Using form As New TestMainForm()
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
+      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
+      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
+
+      form.CollapseFilterPanel(False)
+      Assert.Equal(215, expanded.Width)
+      form.CollapseFilterPanel(True)
+      Assert.Equal(0, expanded.Width)
+      Assert.Equal(37, collapsed.Width)
+      form.ExpandFilterPanel(True)
+      Assert.Equal(215, expanded.Width)
+      Assert.Equal(0, collapsed.Width)
     End Using
   End Sub
 
