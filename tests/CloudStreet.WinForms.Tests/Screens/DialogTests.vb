@@ -4,7 +4,10 @@ Imports CloudStreet.WinForms.Interfaces
 Imports CloudStreet.WinForms.Layout.Panels
 Imports CloudStreet.WinForms.Layout.Views
 
-''' <summary>What OpenDialog and OpenScreen give back: the dialog's result and fields, or nothing for a screen that failed to start.</summary>
+''' <summary>
+''' What OpenDialog and OpenScreen give back: the dialog's result and fields, or nothing for a screen that failed
+''' to start; and what the main form does to the open screens (filter panel, refresh of the active one).
+''' </summary>
 Public Class DialogTests
 
   Public Class TestFields
@@ -13,25 +16,7 @@ Public Class DialogTests
     Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
     Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
     Public Property ChosenID As Integer?
-    <Fact>
-  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
-    Using form As New TestMainForm()
-      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
-      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
-      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
-
-      form.CollapseFilterPanel(False)
-      Assert.Equal(215, expanded.Width)
-      form.CollapseFilterPanel(True)
-      Assert.Equal(0, expanded.Width)
-      Assert.Equal(37, collapsed.Width)
-      form.ExpandFilterPanel(True)
-      Assert.Equal(215, expanded.Width)
-      Assert.Equal(0, collapsed.Width)
-    End Using
-  End Sub
-
-End Class
+  End Class
 
   Public Class TestParameters
     Implements ISpawnParameters
@@ -39,30 +24,15 @@ End Class
     Public Property HasVisibleFilterSpawnCallValue As Boolean Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
     Public Property ChosenID As Integer?
     Public Property IsFailing As Boolean
-    <Fact>
-  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
-    Using form As New TestMainForm()
-      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
-      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
-      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
-
-      form.CollapseFilterPanel(False)
-      Assert.Equal(215, expanded.Width)
-      form.CollapseFilterPanel(True)
-      Assert.Equal(0, expanded.Width)
-      Assert.Equal(37, collapsed.Width)
-      form.ExpandFilterPanel(True)
-      Assert.Equal(215, expanded.Width)
-      Assert.Equal(0, collapsed.Width)
-    End Using
-  End Sub
-
-End Class
+  End Class
 
   ''' <summary>A screen that "chooses" its spawn id and closes with OK once shown, as a selector does.</summary>
   Public Class TestConfiguration
     Inherits Configuration
     Private _parameters As TestParameters
+
+    Public Shared ReadOnly Refreshed As New List(Of Integer?)
+    Public Shared ReadOnly Opened As New List(Of TestConfiguration)
 
     Public Overrides Sub Initialise(spawnParameters As ISpawnParameters)
       _parameters = DirectCast(spawnParameters, TestParameters)
@@ -74,6 +44,7 @@ End Class
         Exit Sub
       End If
       _fields = New TestFields()
+      Opened.Add(Me)
     End Sub
 
     Public Overrides Sub ApplyInitialPermissions()
@@ -84,6 +55,7 @@ End Class
     End Sub
 
     Public Overrides Sub Refresh()
+      Refreshed.Add(_parameters.ChosenID)
     End Sub
 
     Public Overrides Function GetScreenView() As LayoutPanel
@@ -103,25 +75,7 @@ End Class
     Public Overrides Sub SelectInitialControl()
       If DialogForm IsNot Nothing Then DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
-    <Fact>
-  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
-    Using form As New TestMainForm()
-      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
-      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
-      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
-
-      form.CollapseFilterPanel(False)
-      Assert.Equal(215, expanded.Width)
-      form.CollapseFilterPanel(True)
-      Assert.Equal(0, expanded.Width)
-      Assert.Equal(37, collapsed.Width)
-      form.ExpandFilterPanel(True)
-      Assert.Equal(215, expanded.Width)
-      Assert.Equal(0, collapsed.Width)
-    End Using
-  End Sub
-
-End Class
+  End Class
 
   Private Class TestMainForm
     Inherits MainForm
@@ -139,25 +93,7 @@ End Class
       CloseScreen(configuration)
       configuration.ClearAbortAndClose()
     End Sub
-    <Fact>
-  Public Sub TheFilterPanelCollapsesOnlyWhileContentShowsAndExpandsToItsWidth()
-    Using form As New TestMainForm()
-      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, True)
-      Dim expanded = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
-      Dim collapsed = form.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL)
-
-      form.CollapseFilterPanel(False)
-      Assert.Equal(215, expanded.Width)
-      form.CollapseFilterPanel(True)
-      Assert.Equal(0, expanded.Width)
-      Assert.Equal(37, collapsed.Width)
-      form.ExpandFilterPanel(True)
-      Assert.Equal(215, expanded.Width)
-      Assert.Equal(0, collapsed.Width)
-    End Using
-  End Sub
-
-End Class
+  End Class
 
   <Fact>
   Public Sub ADialogGivesBackItsResultAndItsFields()
@@ -199,6 +135,21 @@ End Class
       form.ExpandFilterPanel(True)
       Assert.Equal(215, expanded.Width)
       Assert.Equal(0, collapsed.Width)
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub OnlyTheScreenThatBecomesActiveAgainIsRefreshed()
+    Using form As New TestMainForm()
+      form.Show()
+      TestConfiguration.Refreshed.Clear()
+      TestConfiguration.Opened.Clear()
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 1}, False)
+      form.OpenScreen(GetType(TestConfiguration), New TestParameters With {.ChosenID = 2}, False)
+      Assert.Empty(TestConfiguration.Refreshed)
+
+      form.CloseScreen(TestConfiguration.Opened(1))
+      Assert.Equal(New Integer?() {1}, TestConfiguration.Refreshed)
     End Using
   End Sub
 

@@ -220,9 +220,14 @@ Namespace CloudStreet.WinForms.Base
     End Sub
 
     Public Sub CloseAllScreens()
-      For Each window In ScreenDock.Windows
-        CloseScreen(window.Configuration)
-      Next
+      ScreenDock.IsQuiet = True
+      Try
+        For Each window In ScreenDock.Windows
+          CloseScreen(window.Configuration)
+        Next
+      Finally
+        ScreenDock.IsQuiet = False
+      End Try
     End Sub
 
     ''' <summary>Releases the windows of closed screens that are still waiting to be disposed of.</summary>

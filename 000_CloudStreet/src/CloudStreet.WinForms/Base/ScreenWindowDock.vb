@@ -16,10 +16,14 @@ Namespace CloudStreet.WinForms.Base
     Public Sub New()
       Controls.Add(_tabs)
       AddHandler _tabs.Selecting, Sub(s, e) e.Cancel = IsNonActiveWindowsLocked
-      AddHandler _tabs.SelectedIndexChanged, Sub(s, e) RaiseEvent ActiveWindowChanged(Me, EventArgs.Empty)
+      AddHandler _tabs.SelectedIndexChanged, Sub(s, e) If Not IsQuiet Then RaiseEvent ActiveWindowChanged(Me, EventArgs.Empty)
     End Sub
 
+    ''' <summary>Raised when the user (or a closed screen) makes another window the active one; not for a window just added.</summary>
     Friend Event ActiveWindowChanged As EventHandler
+
+    ''' <summary>While True, a change of the active window raises no ActiveWindowChanged (windows being added or all closed).</summary>
+    Friend Property IsQuiet As Boolean
 
     Friend Property IsNonActiveWindowsLocked As Boolean
 
@@ -39,11 +43,17 @@ Namespace CloudStreet.WinForms.Base
     Friend Sub AddWindow(window As BaseScreenWindow)
       Dim page As New TabPage(window.Caption)
       page.Controls.Add(window)
-      _tabs.TabPages.Add(page)
       Dim isLocked = IsNonActiveWindowsLocked
       IsNonActiveWindowsLocked = False
-      _tabs.SelectedTab = page
-      IsNonActiveWindowsLocked = isLocked
+      Dim isQuiet = Me.IsQuiet
+      Me.IsQuiet = True
+      Try
+        _tabs.TabPages.Add(page)
+        _tabs.SelectedTab = page
+      Finally
+        Me.IsQuiet = isQuiet
+        IsNonActiveWindowsLocked = isLocked
+      End Try
     End Sub
 
     Friend Sub RemoveWindow(window As BaseScreenWindow)
