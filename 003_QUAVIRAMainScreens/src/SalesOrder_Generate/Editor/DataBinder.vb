@@ -121,7 +121,7 @@ Namespace SalesOrder_Generate.Editor
           If .SaleByUIDComboBox.SelectedValue IsNot Nothing Then
             ' Dispatch location defaults to the salesperson's current location, so the salesperson
             ' must be set before this point.
-            .DispatchLocationIDComboBox.SelectedValue = RENNONOR.DataLayer.DBUser.Get(.SaleByUIDComboBox.SelectedValue, False).GetSingleValue(Of Integer?)(DBUser.Fields.CurrentLocationID, True)
+            .DispatchLocationIDComboBox.SelectedValue = RENNONOR.DataLayer.DBUser.Get(.SaleByUIDComboBox.SelectedValue, False).GetSingleValue(Of Integer?)(Silos.DBUser.Fields.CurrentLocationID, True)
           End If
         End If
 
@@ -143,7 +143,7 @@ Namespace SalesOrder_Generate.Editor
           If .SaleByUIDComboBox.SelectedValue IsNot Nothing Then
             ' Sale location uses the same default as dispatch location: the salesperson's current
             ' location.
-            .SaleLocationIDComboBox.SelectedValue = RENNONOR.DataLayer.DBUser.Get(.SaleByUIDComboBox.SelectedValue, False).GetSingleValue(Of Integer?)(DBUser.Fields.CurrentLocationID, True)
+            .SaleLocationIDComboBox.SelectedValue = RENNONOR.DataLayer.DBUser.Get(.SaleByUIDComboBox.SelectedValue, False).GetSingleValue(Of Integer?)(Silos.DBUser.Fields.CurrentLocationID, True)
           End If
         End If
 
