@@ -51,7 +51,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 ' Any error caught above sets the abort flag, and the screen then reports a
                 ' critical error.
@@ -86,7 +86,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -99,13 +99,13 @@ Namespace ClientInvoiceSummary_Process.Editor
                     ' Any change to this box marks the screen dirty, which enables Save on the
                     ' refresh that follows.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -116,13 +116,13 @@ Namespace ClientInvoiceSummary_Process.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -137,14 +137,14 @@ Namespace ClientInvoiceSummary_Process.Editor
                     ' then hides that box.
                     If Not .IsPrintEmailInvoiceSummaryCheckBox.IsChecked Then .IsPrintEmailIndividualInvoicesCheckBox.IsChecked = False
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                     RefreshState()
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -155,13 +155,13 @@ Namespace ClientInvoiceSummary_Process.Editor
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions(Constants.UserInteractionType.None)
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.None)
                 End With
 
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -171,7 +171,7 @@ Namespace ClientInvoiceSummary_Process.Editor
 
 #Region "Control Permissions"
 
-        Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
             With _cfg.Fields
                 ' Static keeps its value between calls on this instance, so the block below runs
                 ' only when the dirty flag has flipped since the previous refresh.
@@ -253,7 +253,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorType.ExceptionStop, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorType.ExceptionStop, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -84,7 +84,7 @@ Namespace ExcelImport_SupplierPrice.Editor
         Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.Ex, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        Me._cfg.SetAbortAndClose(Constants.Errors.CUSTOM_SCREEN_CODE_EXCEPTION, ex:=ex)
+        Me._cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.Errors.CUSTOM_SCREEN_CODE_EXCEPTION, ex:=ex)
 
       Finally
         ' This runs whenever either catch, or earlier code, has set the abort flag.
@@ -99,7 +99,7 @@ Namespace ExcelImport_SupplierPrice.Editor
 
 #Region " Refresh Control Permissions "
 
-    Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Sub Main_RefreshControlPermissions(userInteractionType As CloudStreet.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
       With Me._cfg.Fields
 

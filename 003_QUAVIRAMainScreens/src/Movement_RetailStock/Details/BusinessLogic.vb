@@ -177,7 +177,7 @@ Namespace Movement_RetailStock.Details
                         ' A filter column width of 0 means the panel is collapsed. F4 only
                         ' highlights the matching expand or collapse button and does not toggle
                         ' the panel.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then 'ie is collapsed
+                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then 'ie is collapsed
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -215,7 +215,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 ' The screen closes only when one of the catches above marked it for abort.
                 If _cfg.IsAbortAndClose Then
@@ -451,7 +451,7 @@ Namespace Movement_RetailStock.Details
         Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)
@@ -533,7 +533,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -600,7 +600,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -661,7 +661,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -701,7 +701,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -736,7 +736,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -776,7 +776,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -812,7 +812,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -848,7 +848,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -884,7 +884,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -920,7 +920,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -956,7 +956,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -992,7 +992,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1028,7 +1028,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1064,7 +1064,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1101,7 +1101,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1136,7 +1136,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1171,7 +1171,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1209,7 +1209,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1244,7 +1244,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1275,7 +1275,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1306,7 +1306,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1337,7 +1337,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -1477,7 +1477,7 @@ Namespace Movement_RetailStock.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.AbortAndCloseMessageType.UnexpectedCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
