@@ -24,24 +24,37 @@ Namespace Global.Sage50API
             End Get
         End Property
 
+        ''' <summary>
+        ''' Makes a call and puts back the ambient transaction: Mono's WCF client leaves one of its own
+        ''' as Transaction.Current, which the program's next SqlConnection would enlist in.
+        ''' </summary>
+        Private Shared Function Called(Of T)(serviceCall As Func(Of T)) As T
+            Dim ambient = Transactions.Transaction.Current
+            Try
+                Return serviceCall()
+            Finally
+                Transactions.Transaction.Current = ambient
+            End Try
+        End Function
+
         Public Function OpenConnection(applicationInstallPath As String, companyName As String, sageLoginUserName As String, sageLoginPassword As String) As SageAPIResult Implements IService.OpenConnection
-            Return Channel.OpenConnection(applicationInstallPath, companyName, sageLoginUserName, sageLoginPassword)
+            Return Called(Function() Channel.OpenConnection(applicationInstallPath, companyName, sageLoginUserName, sageLoginPassword))
         End Function
 
         Public Function CloseConnection() As SageAPIResult Implements IService.CloseConnection
-            Return Channel.CloseConnection()
+            Return Called(Function() Channel.CloseConnection())
         End Function
 
         Public Function GetCustomers(key As String) As SageAPIResult Implements IService.GetCustomers
-            Return Channel.GetCustomers(key)
+            Return Called(Function() Channel.GetCustomers(key))
         End Function
 
         Public Function GetSuppliers(key As String) As SageAPIResult Implements IService.GetSuppliers
-            Return Channel.GetSuppliers(key)
+            Return Called(Function() Channel.GetSuppliers(key))
         End Function
 
         Public Function GetTransactions(key As String) As SageAPIResult Implements IService.GetTransactions
-            Return Channel.GetTransactions(key)
+            Return Called(Function() Channel.GetTransactions(key))
         End Function
 
         Public Function PostCustomer(key As String, isInsert As Boolean, accountRef As String, name As String,
@@ -49,9 +62,9 @@ Namespace Global.Sage50API
                                      contactName As String, telephone As String, telephone2 As String, fax As String, deptNumber As Short?,
                                      defTaxCode As String, defNomCode As String, vatRegNumber As String, currency As Short,
                                      countryCode As String, creditLimit As Double?, termsAgreedFlag As Integer?) As SageAPIResult Implements IService.PostCustomer
-            Return Channel.PostCustomer(key, isInsert, accountRef, name, address1, address2, address3, address4, address5, contactName,
+            Return Called(Function() Channel.PostCustomer(key, isInsert, accountRef, name, address1, address2, address3, address4, address5, contactName,
                                         telephone, telephone2, fax, deptNumber, defTaxCode, defNomCode, vatRegNumber, currency,
-                                        countryCode, creditLimit, termsAgreedFlag)
+                                        countryCode, creditLimit, termsAgreedFlag))
         End Function
 
         Public Function PostSupplier(key As String, isInsert As Boolean, accountRef As String, name As String,
@@ -59,14 +72,14 @@ Namespace Global.Sage50API
                                      contactName As String, telephone As String, telephone2 As String, terms As String, fax As String,
                                      deptNumber As Integer?, defTaxCode As String, defNomCode As String, vatRegNumber As String,
                                      currency As Integer, countryCode As String, creditLimit As Double?, termsAgreedFlag As Integer?) As SageAPIResult Implements IService.PostSupplier
-            Return Channel.PostSupplier(key, isInsert, accountRef, name, address1, address2, address3, address4, address5, contactName,
+            Return Called(Function() Channel.PostSupplier(key, isInsert, accountRef, name, address1, address2, address3, address4, address5, contactName,
                                         telephone, telephone2, terms, fax, deptNumber, defTaxCode, defNomCode, vatRegNumber, currency,
-                                        countryCode, creditLimit, termsAgreedFlag)
+                                        countryCode, creditLimit, termsAgreedFlag))
         End Function
 
         Public Function PostTransaction(key As String, headerColumns As List(Of String), itemArray As List(Of String),
                                         transactionCategory As SageConstants.TransactionCategory, logTransaction As Boolean) As SageAPIResult Implements IService.PostTransaction
-            Return Channel.PostTransaction(key, headerColumns, itemArray, transactionCategory, logTransaction)
+            Return Called(Function() Channel.PostTransaction(key, headerColumns, itemArray, transactionCategory, logTransaction))
         End Function
 
     End Class

@@ -25,6 +25,8 @@ Friend Class Session
     Private _command As NpgsqlCommand
     Private _reply As TdsWriter
     Private _bulkTable As String
+    Private _transaction As Long
+    Private _inTransaction As Boolean
 
     Public Sub New(client As TcpClient)
         _client = client
@@ -188,7 +190,9 @@ Friend Class Session
         If Trace Then Log($"session {_spid}: request {msg.Type} status {msg.Status} {msg.Data.Length} bytes")
         Try
             ' A pooled connection handed out again: start the session afresh.
-            If (msg.Status And &H18) <> 0 Then Run("DISCARD ALL").Dispose()
+            ' RESETCONNECTIONSKIPTRAN (&H10) keeps an open transaction; RESETCONNECTION (&H08) ends it.
+            If (msg.Status And &H8) <> 0 AndAlso _inTransaction Then Run("ROLLBACK").Dispose() : _inTransaction = False
+            If (msg.Status And &H18) <> 0 AndAlso Not _inTransaction Then Run("DISCARD ALL").Dispose()
             Select Case msg.Type
                 Case PT_BATCH
                     Dim r As New TdsReader(msg.Data)
@@ -198,6 +202,8 @@ Friend Class Session
                     Rpc(w, msg.Data)
                 Case PT_BULK
                     Bulk(w, msg.Data)
+                Case PT_TRANSACTION
+                    Transaction(w, msg.Data)
                 Case Else
                     Throw New TSqlError(40000, 16, $"Requests of type {msg.Type} are not supported by the stand-in.")
             End Select
@@ -224,6 +230,27 @@ Friend Class Session
         ' A PostgreSQL connection that has broken (server restarted) ends the session, so that the
         ' client's pool lets it go.
         If _pg.FullState.HasFlag(Data.ConnectionState.Broken) OrElse _pg.State = Data.ConnectionState.Closed Then _client.Close()
+    End Sub
+
+    ''' <summary>A transaction manager request (SqlConnection.BeginTransaction, Commit, Rollback) on the PostgreSQL connection.</summary>
+    Private Sub Transaction(w As TdsWriter, data As Byte())
+        Dim r As New TdsReader(data)
+        r.SkipAllHeaders()
+        Dim request = r.U16()
+        Select Case request
+            Case 5 ' TM_BEGIN_XACT
+                Run("BEGIN").Dispose()
+                _inTransaction = True
+                _transaction += 1
+                w.EnvTransaction(8, _transaction)
+            Case 7, 8 ' TM_COMMIT_XACT, TM_ROLLBACK_XACT
+                Run(If(request = 7, "COMMIT", "ROLLBACK")).Dispose()
+                _inTransaction = False
+                w.EnvTransaction(If(request = 7, CByte(9), CByte(10)), _transaction)
+            Case Else
+                Throw New TSqlError(40000, 16, $"Transaction requests of type {request} are not supported by the stand-in.")
+        End Select
+        w.Done(TK_DONE, 0, 0)
     End Sub
 
     ''' <summary>Runs one PostgreSQL statement unless an attention has come; the reader is the caller's.</summary>
@@ -549,12 +576,13 @@ Friend Class Session
             End If
         Loop
         Dim sql = $"INSERT INTO {_bulkTable} ({String.Join(", ", names.Select(Function(n) TSql.Q(n.ToLowerInvariant())))}) VALUES ({String.Join(", ", names.Select(Function(n, i) "$" & (i + 1)))})"
-        Using tx = _pg.BeginTransaction()
+        ' Inside the client's own transaction the rows go into it; otherwise into one of their own.
+        Using tx = If(_inTransaction, Nothing, _pg.BeginTransaction())
             For Each row In rows
                 Dim ps = row.Select(Function(v, i) ToPostgres(New Param With {.Type = types(i), .Value = v})).ToList()
                 Run(sql, ps).Dispose()
             Next
-            tx.Commit()
+            tx?.Commit()
         End Using
         _bulkTable = Nothing
         w.Done(TK_DONE, DONE_COUNT, rows.Count)

@@ -414,6 +414,14 @@ Friend Class TdsWriter
                     End Sub)
     End Sub
 
+    ''' <summary>ENVCHANGE of a transaction (8 begin, 9 commit, 10 rollback): the descriptor as new or old value.</summary>
+    Public Sub EnvTransaction(type As Byte, descriptor As Long)
+        Sized(&HE3, Sub(w)
+                        w.U8(type)
+                        If type = 8 Then w.U8(8) : w.Raw(BitConverter.GetBytes(descriptor)) : w.U8(0) Else w.U8(0) : w.U8(8) : w.Raw(BitConverter.GetBytes(descriptor))
+                    End Sub)
+    End Sub
+
     Public Sub EnvCollation()
         Sized(&HE3, Sub(w)
                         w.U8(7)

@@ -175,4 +175,23 @@ Public Class StandInTests
         Assert.True((DateTime.Now - started).TotalSeconds < 3.5)
     End Sub
 
+    <Fact>
+    Public Sub ATransactionCommitsOrRollsBack()
+        Using conn As New SqlConnection(StandInFixture.ConnectionString())
+            conn.Open()
+            Dim ids As New List(Of Integer)
+            For Each commit In {False, True}
+                Using tx = conn.BeginTransaction()
+                    Dim cmd = Save(conn, If(commit, "Kept", "Rolled back"))
+                    cmd.Transaction = tx
+                    cmd.ExecuteNonQuery()
+                    ids.Add(CInt(cmd.Parameters("@ItemID").Value))
+                    If commit Then tx.Commit() Else tx.Rollback()
+                End Using
+            Next
+            Assert.Equal(0, Fill(Proc(conn, "usp_GetStandInItem", Param("ItemID", SqlDbType.Int, ParameterDirection.Input, ids(0)))).Rows.Count)
+            Assert.Equal(1, Fill(Proc(conn, "usp_GetStandInItem", Param("ItemID", SqlDbType.Int, ParameterDirection.Input, ids(1)))).Rows.Count)
+        End Using
+    End Sub
+
 End Class
