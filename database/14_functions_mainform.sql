@@ -49,10 +49,11 @@ RETURNS TABLE ("EVENTLOGID" int, "JOBDISPLAYNAME" varchar, "COMPOSITEEVENTSTATUS
   "ISALLPENDING" boolean, "ISNOTQUEUED" boolean)
 LANGUAGE sql STABLE AS $$ SELECT * FROM fn_eventlog_jobs(ARRAY[139, 172, 173, 175]) $$;
 
--- The last finished WooCommerce full sync; none (or a failed one) means a full sync is required.
+-- The last WooCommerce full sync that has run, the one running now included (the export checks it after a
+-- full sync's own imports); none, or a failed one, means a full sync is required.
 CREATE FUNCTION usp_geteventlog_woocommercefullsync()
 RETURNS TABLE ("EVENTLOGID" int, "ENDLOCALDATETIME" timestamp, "ISCRITICALERROR" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT "EVENTLOGID", "ENDLOCALDATETIME", "ISCRITICALERROR" FROM fn_eventlog_jobs(ARRAY[173])
-  WHERE NOT "ISALLPENDING" LIMIT 1
+  WHERE "ISNOTQUEUED" LIMIT 1
 $$;
