@@ -577,7 +577,8 @@ Namespace Helpers
         Next
 
         smtpClient.EnableSsl = isSecure
-        smtpClient.ServicePoint.MaxIdleTime = 1 'the server failed to mail the second email after a sleep of 60s if allowed to reuse an open connection
+        ' Mono has no SmtpClient.ServicePoint (it throws), and its SmtpClient opens a new connection for every message anyway.
+        If Type.GetType("Mono.Runtime") Is Nothing Then smtpClient.ServicePoint.MaxIdleTime = 1 'the server failed to mail the second email after a sleep of 60s if allowed to reuse an open connection
         ' Port 25 is used when the server record has no port.
         smtpClient.Port = If(port, 25)
         smtpClient.Credentials = New Net.NetworkCredential(from.Address, loginPassword)
