@@ -36,6 +36,13 @@ Namespace CloudStreet.WinForms.Controls.Base
       ShowReadOnly(permission = PermissionType.ReadOnly)
     End Sub
 
+    ''' <summary>While the screens load their controls (WFSV.IsSuppressEvents) the controls raise no value events.</summary>
+    Protected Shared ReadOnly Property AreEventsSuppressed As Boolean
+      Get
+        Return Settings.WFSV.IsSuppressEvents
+      End Get
+    End Property
+
     ''' <summary>A control whose value can be changed shows read-only here; others are disabled instead.</summary>
     Protected Overridable Sub ShowReadOnly(isReadOnly As Boolean)
       If isReadOnly Then Enabled = False

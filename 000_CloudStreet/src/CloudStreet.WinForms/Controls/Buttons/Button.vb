@@ -6,7 +6,9 @@ Namespace CloudStreet.WinForms.Controls.Buttons
   Public Class Button
     Inherits BaseControl
 
-    Private ReadOnly _button As New System.Windows.Forms.Button With {.Dock = DockStyle.Fill, .UseVisualStyleBackColor = True}
+    ''' <summary>A button keeps the button colours inside the dark panels (it does not take their colours).</summary>
+    Private ReadOnly _button As New System.Windows.Forms.Button With {.Dock = DockStyle.Fill, .UseVisualStyleBackColor = True,
+                                                                     .BackColor = SystemColors.Control, .ForeColor = SystemColors.ControlText}
     Private _defaultCaption As String
 
     Public Shadows Event Click(sender As Object, e As EventArgs)

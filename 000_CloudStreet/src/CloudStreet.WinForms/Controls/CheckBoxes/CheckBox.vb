@@ -33,7 +33,7 @@ Namespace CloudStreet.WinForms.Controls.CheckBoxes
         Finally
           _isSetting = False
         End Try
-        If changed Then RaiseEvent ToggleStateChanged(Me, EventArgs.Empty)
+        If changed AndAlso Not AreEventsSuppressed Then RaiseEvent ToggleStateChanged(Me, EventArgs.Empty)
       End Set
     End Property
 
@@ -47,7 +47,7 @@ Namespace CloudStreet.WinForms.Controls.CheckBoxes
     End Sub
 
     Private Sub Check_CheckStateChanged(sender As Object, e As EventArgs)
-      If _isSetting Then Return
+      If _isSetting OrElse AreEventsSuppressed Then Return
       ' Once the user clicks, the box toggles between ticked and not.
       If _check.CheckState <> CheckState.Indeterminate Then _check.ThreeState = False
       RaiseEvent ToggleStateChanged(Me, e)

@@ -22,7 +22,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
     Public Sub New()
       Controls.Add(_combo)
       _combo.BindingContext = New BindingContext()
-      AddHandler _combo.SelectedIndexChanged, Sub(s, e) RaiseEvent SelectedValueChanged(Me, e)
+      AddHandler _combo.SelectedIndexChanged, Sub(s, e) If Not AreEventsSuppressed Then RaiseEvent SelectedValueChanged(Me, e)
       AddHandler _combo.KeyDown, AddressOf Combo_KeyDown
       AddHandler _combo.Leave, AddressOf Combo_Leave
     End Sub

@@ -87,7 +87,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
         Finally
           _isSetting = False
         End Try
-        If changed Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
+        If changed AndAlso Not AreEventsSuppressed Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
       End Set
     End Property
 
@@ -114,7 +114,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
     End Sub
 
     Private Sub Picker_ValueChanged(sender As Object, e As EventArgs)
-      If Not _isSetting Then RaiseEvent ValueChanged(Me, e)
+      If Not _isSetting AndAlso Not AreEventsSuppressed Then RaiseEvent ValueChanged(Me, e)
     End Sub
 
     Private Sub Picker_KeyDown(sender As Object, e As KeyEventArgs)

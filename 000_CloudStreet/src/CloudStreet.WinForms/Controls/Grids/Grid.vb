@@ -475,7 +475,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
       result.HeaderText = If(kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton, "", If(column.HeaderText, ""))
       result.SortMode = If(kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton, DataGridViewColumnSortMode.NotSortable, DataGridViewColumnSortMode.Automatic)
       result.DataPropertyName = If(dataColumn Is Nothing, "", dataColumn.ColumnName)
-      result.Width = If(column.ColumnWidth, If(kind = ColumnKind.CheckBox, 60, 100))
+      ' Without a width, a text column is as wide as its longest value may be, within bounds.
+      result.Width = If(column.ColumnWidth, If(kind = ColumnKind.CheckBox, 60,
+                        If(column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0, Math.Max(50, Math.Min(300, column.MaxLength.Value * 7 + 10)), 100)))
       If column.ColumnName = COLUMN_ERRORBUTTON Then
         result.DefaultCellStyle.ForeColor = Color.Red
         result.DefaultCellStyle.Font = New Font(View.Font, FontStyle.Bold)
@@ -701,7 +703,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>A value the user changed: the row is marked changed, the grid dirty, and the events raised.</summary>
     Private Sub View_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
-      If _isBinding OrElse e.RowIndex < 0 Then Return
+      If _isBinding OrElse e.RowIndex < 0 OrElse AreEventsSuppressed Then Return
       Dim column = ColumnAt(View, e.ColumnIndex)
       If column Is Nothing Then Return
       Dim row As New GridRow(View.Rows(e.RowIndex))

@@ -68,6 +68,10 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       Box.BackColor = If(isReadOnly, If(_readOnlyBackColor.IsEmpty, SystemColors.Control, _readOnlyBackColor), SystemColors.Window)
     End Sub
 
+    Protected Overrides Sub OnTextChanged(e As EventArgs)
+      If Not AreEventsSuppressed Then MyBase.OnTextChanged(e)
+    End Sub
+
     Protected Overrides Sub OnEnter(e As EventArgs)
       MyBase.OnEnter(e)
       Box.Focus()
