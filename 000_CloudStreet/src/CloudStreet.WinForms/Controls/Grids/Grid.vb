@@ -630,7 +630,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
 #Region " Events of the view "
 
     Private Function NewView() As DataGridView
-      Dim result As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToDeleteRows = False,
+      Dim result As New GridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToDeleteRows = False,
                                            .AllowUserToResizeRows = False, .SelectionMode = DataGridViewSelectionMode.RowHeaderSelect,
                                            .MultiSelect = False, .BackgroundColor = SystemColors.Window, .RowHeadersWidth = 24,
                                            .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing,
@@ -824,6 +824,36 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' The DataGridView of the grid. Under Mono, committing the row being added moves the current cell onto the
+    ''' fresh empty row, which at once starts adding another row and fails; that second start is skipped.
+    ''' </summary>
+    Private Class GridView
+      Inherits DataGridView
+
+      Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+      Private _isCommittingNewRow As Boolean
+
+      Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
+        _isCommittingNewRow = IsMono AndAlso e.RowIndex >= 0 AndAlso e.RowIndex = NewRowIndex
+        MyBase.OnCellEndEdit(e)
+      End Sub
+
+      Protected Overrides Sub OnCurrentCellChanged(e As EventArgs)
+        If CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex <> NewRowIndex Then _isCommittingNewRow = False
+        MyBase.OnCurrentCellChanged(e)
+      End Sub
+
+      Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
+        If _isCommittingNewRow Then
+          _isCommittingNewRow = False
+          Return
+        End If
+        MyBase.OnUserAddedRow(e)
+      End Sub
+
+    End Class
 
     ''' <summary>The cell of a number column: it reads numbers typed with group separators, currency symbol or "%".</summary>
     Private Class NumberCell
