@@ -71,6 +71,33 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub ARowTypedIntoTheEmptyRowIsAddedToTheDataAsChanged()
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Grid_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      view.CurrentCell = view.Rows(view.Rows.Count - 1).Cells("qty")
+      Assert.Null(grid.CurrentRow(False))
+
+      view.BeginEdit(True)
+      view.EditingControl.Text = "4"
+      view.NotifyCurrentCellDirty(True)
+      view.EndEdit()
+      view.CurrentCell = view.Rows(0).Cells("qty")
+
+      Assert.Equal(4, data.Rows.Count)
+      Assert.Equal(4, data.Rows(3).Field(Of Integer)("QTY"))
+      Assert.True(data.Rows(3).Field(Of Boolean)("COLUMN_HASCHANGED"))
+      Assert.True(grid.IsDirty)
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub AColumnShowsNoMoreThanItsDesignAllows()
     Dim grid = NewGrid(NewData())
     grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
