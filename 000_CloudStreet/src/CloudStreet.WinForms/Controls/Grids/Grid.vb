@@ -86,6 +86,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
                    Optional autoHideSelector As Boolean = False,
                    Optional useStatusColumn As Boolean = False)
       Name = gridName
+      ' Until it is laid out: Mono fails to scroll a current row into a grid that shows no row.
+      Size = New Size(600, 300)
       _columnsType = gridColumnsEnumType
       _keyField = gridKeyField
       _parentRelationField = parentRelationField
