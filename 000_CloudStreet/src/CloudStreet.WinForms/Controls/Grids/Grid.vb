@@ -86,6 +86,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
                    Optional autoHideSelector As Boolean = False,
                    Optional useStatusColumn As Boolean = False)
       Name = gridName
+      ' Until it is laid out: Mono fails to scroll a current row into a grid that shows no row.
+      Size = New Size(600, 300)
       _columnsType = gridColumnsEnumType
       _keyField = gridKeyField
       _parentRelationField = parentRelationField
@@ -475,7 +477,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
       result.HeaderText = If(kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton, "", If(column.HeaderText, ""))
       result.SortMode = If(kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton, DataGridViewColumnSortMode.NotSortable, DataGridViewColumnSortMode.Automatic)
       result.DataPropertyName = If(dataColumn Is Nothing, "", dataColumn.ColumnName)
-      result.Width = If(column.ColumnWidth, If(kind = ColumnKind.CheckBox, 60, 100))
+      ' Without a width, a text column is as wide as its longest value may be, within bounds.
+      result.Width = If(column.ColumnWidth, If(kind = ColumnKind.CheckBox, 60,
+                        If(column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0, Math.Max(50, Math.Min(300, column.MaxLength.Value * 7 + 10)), 100)))
       If column.ColumnName = COLUMN_ERRORBUTTON Then
         result.DefaultCellStyle.ForeColor = Color.Red
         result.DefaultCellStyle.Font = New Font(View.Font, FontStyle.Bold)
@@ -628,7 +632,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
 #Region " Events of the view "
 
     Private Function NewView() As DataGridView
-      Dim result As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToDeleteRows = False,
+      Dim result As New GridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToDeleteRows = False,
                                            .AllowUserToResizeRows = False, .SelectionMode = DataGridViewSelectionMode.RowHeaderSelect,
                                            .MultiSelect = False, .BackgroundColor = SystemColors.Window, .RowHeadersWidth = 24,
                                            .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing,
@@ -701,7 +705,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>A value the user changed: the row is marked changed, the grid dirty, and the events raised.</summary>
     Private Sub View_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
-      If _isBinding OrElse e.RowIndex < 0 Then Return
+      If _isBinding OrElse e.RowIndex < 0 OrElse AreEventsSuppressed Then Return
       Dim column = ColumnAt(View, e.ColumnIndex)
       If column Is Nothing Then Return
       Dim row As New GridRow(View.Rows(e.RowIndex))
@@ -822,6 +826,36 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' The DataGridView of the grid. Under Mono, committing the row being added moves the current cell onto the
+    ''' fresh empty row, which at once starts adding another row and fails; that second start is skipped.
+    ''' </summary>
+    Private Class GridView
+      Inherits DataGridView
+
+      Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+      Private _isCommittingNewRow As Boolean
+
+      Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
+        _isCommittingNewRow = IsMono AndAlso e.RowIndex >= 0 AndAlso e.RowIndex = NewRowIndex
+        MyBase.OnCellEndEdit(e)
+      End Sub
+
+      Protected Overrides Sub OnCurrentCellChanged(e As EventArgs)
+        If CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex <> NewRowIndex Then _isCommittingNewRow = False
+        MyBase.OnCurrentCellChanged(e)
+      End Sub
+
+      Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
+        If _isCommittingNewRow Then
+          _isCommittingNewRow = False
+          Return
+        End If
+        MyBase.OnUserAddedRow(e)
+      End Sub
+
+    End Class
 
     ''' <summary>The cell of a number column: it reads numbers typed with group separators, currency symbol or "%".</summary>
     Private Class NumberCell
