@@ -987,7 +987,7 @@ $$;
 CREATE FUNCTION usp_getproducttype_simplelist(p_isnotselection boolean DEFAULT NULL)
 RETURNS TABLE ("ISNOTSELECTION" boolean, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT false::boolean,
+  SELECT (m.producttypeid <> 3)::boolean,
     m.producttypeid::int,
     m.producttypename::varchar
   FROM producttype m
