@@ -42,7 +42,7 @@ Namespace ExcelImport_SupplierPrice.Editor
           Return New Structures.CustomMethodCancel()
         End If
 
-        Dim importFileModel = New Helpers.FileImportHelper.Model.ImportFileModel(
+        Dim importFileModel = New Common.Helpers.FileImportHelper.Model.ImportFileModel(
           fileName,
           Nothing,
           False,
@@ -68,28 +68,28 @@ Namespace ExcelImport_SupplierPrice.Editor
 
         ' The staging table is emptied before any row is saved, so the counts read afterwards
         ' cover only this file. If the delete fails, no row is imported.
-        Dim result As DAL.Framework.ProcResult = Helpers.RENNONOR.DataLayer.SupplierPriceImport_Delete.Execute()
+        Dim result As DAL.Framework.ProcResult = Common.Helpers.RENNONOR.DataLayer.SupplierPriceImport_Delete.Execute()
 
         If result.Success = False Then
           Return New Structures.CustomMethodError(result)
         End If
 
-        Dim excelHelper = New Helpers.FileImportHelper.ExcelImportHelper(importFileModel)
-        Dim importResult As Helpers.FileImportHelper.Model.FileImportResult =
-          excelHelper.Import(New Helpers.FileImportHelper.Base.FileImportHelper.SaveRowDelegate(AddressOf SaveRow))
+        Dim excelHelper = New Common.Helpers.FileImportHelper.ExcelImportHelper(importFileModel)
+        Dim importResult As Common.Helpers.FileImportHelper.Model.FileImportResult =
+          excelHelper.Import(New Common.Helpers.FileImportHelper.Base.FileImportHelper.SaveRowDelegate(AddressOf SaveRow))
 
         ' Rows saved before a failing row are not removed here.
         If importResult.IsSuccess = False Then
           Return New Structures.CustomMethodError(importResult.ErrorMessage)
         End If
 
-        Dim validImport As DAL.Framework.CacheItem = Helpers.RENNONOR.DataLayer.SupplierPrice_ValidImport.Get()
+        Dim validImport As DAL.Framework.CacheItem = Common.Helpers.RENNONOR.DataLayer.SupplierPrice_ValidImport.Get()
 
         If validImport.Success = False Then
           Return New Structures.CustomMethodError(validImport)
         End If
 
-        Dim invalidImport As DAL.Framework.CacheItem = Helpers.RENNONOR.DataLayer.SupplierPrice_InvalidImport.Get()
+        Dim invalidImport As DAL.Framework.CacheItem = Common.Helpers.RENNONOR.DataLayer.SupplierPrice_InvalidImport.Get()
         If invalidImport.Success = False Then
           Return New Structures.CustomMethodError(invalidImport)
         End If
@@ -126,11 +126,11 @@ Namespace ExcelImport_SupplierPrice.Editor
     ''' Called once per workbook row by the import helper. Only price, validity, price id, error
     ''' message and row number reach the staging table. The Save outcome goes back to the helper.
     ''' </summary>
-    Private Function SaveRow(current As Integer, importRow As DataRow) As Helpers.FileImportHelper.Model.SaveRowResult
+    Private Function SaveRow(current As Integer, importRow As DataRow) As Common.Helpers.FileImportHelper.Model.SaveRowResult
 
       With Me._cfg.Fields
 
-        Dim result As DAL.Framework.ProcResult = Helpers.RENNONOR.DataLayer.SupplierPriceImport.Save(
+        Dim result As DAL.Framework.ProcResult = Common.Helpers.RENNONOR.DataLayer.SupplierPriceImport.Save(
           importRow.Field(Of Decimal?)(DAL.Silos.SupplierPrice_ValidImport.Fields.BATCHPRICE),
           importRow.Field(Of Boolean)(DAL.Silos.SupplierPrice_ValidImport.Fields.ISVALID),
           importRow.Field(Of Integer?)(DAL.Silos.SupplierPrice_ValidImport.Fields.SUPPLIERPRICEID),
@@ -142,7 +142,7 @@ Namespace ExcelImport_SupplierPrice.Editor
         'yield control to UI so that importProgressTextBox can be updated and also to allow user to turn off the hourglass mouse pointer
         Application.DoEvents()
 
-        Return New Helpers.FileImportHelper.Model.SaveRowResult(result.ErrorMessage, result.Success)
+        Return New Common.Helpers.FileImportHelper.Model.SaveRowResult(result.ErrorMessage, result.Success)
 
       End With
 

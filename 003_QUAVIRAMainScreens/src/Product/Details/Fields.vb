@@ -12,6 +12,8 @@ Namespace Product.Details
     Partial Public Class Fields
         Implements IFields
 
+        Private ReadOnly _cfg As Configuration
+
 #Region "Header"
 
         ''' <summary>
