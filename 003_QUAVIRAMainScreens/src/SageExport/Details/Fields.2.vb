@@ -362,16 +362,19 @@ Partial Public Class Fields
 
 #End Region
 
+#If False Then ' repeat: Tabs is declared in Fields.vb; [Shared].Fields names no type and nothing uses it
     Public SharedFields As [Shared].Fields
 
     ''' <summary>
     ''' Assigned only at the end of New, after every tab exists, so it is Nothing until then.
     ''' </summary>
     Public Tabs As TabStrip
+#End If
 
 End Class
 
 #Region "Grid Columns"
+#If False Then ' repeat: the column sets are the Friend Structures of Fields.3.vb, Fields.4.vb and SageExport_Fields.vb (BusinessLogic reads them), the grids the properties of Fields.vb
 Partial Public Class Fields
 
     ' Sage_ExportCustomerGrid_Columns
@@ -597,6 +600,7 @@ Partial Public Class Fields
     Public Shared EventLog_SageGrid As Grid
 
 End Class
+#End If
 #End Region
 
 End Namespace

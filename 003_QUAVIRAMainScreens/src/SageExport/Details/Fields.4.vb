@@ -3,6 +3,7 @@ Partial Public Class Fields
     Implements CloudStreet.WinForms.Interfaces.IFields
 
 
+#If False Then ' repeat of Sage_ExportSalesInvoiceGrid_Columns in Fields.3.vb
     Partial Friend Structure Sage_ExportSalesInvoiceGrid_Columns
 
         ''' <summary>
@@ -29,6 +30,7 @@ Partial Public Class Fields
         Public Shared Property NOMINAL_CODE As CloudStreet.WinForms.Controls.Grids.GridColumn
 
     End Structure
+#End If
 
     ''' <summary>
     ''' These properties are separate from the same-named ones in the other structures. Assigning
