@@ -8,7 +8,7 @@ Namespace ProductCategory.List
 Public Class Fields
     Implements CloudStreet.WinForms.Interfaces.IFields
 
-    Private ReadOnly _cfg As Base.Configuration
+    Private ReadOnly _cfg As CloudStreet.WinForms.Base.Configuration
 
     Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
     Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
@@ -61,7 +61,7 @@ Public Class Fields
 
     Public Property Grid As CloudStreet.WinForms.Controls.Grids.Grid
 
-    Public Sub New(configuration As Base.Configuration)
+    Public Sub New(configuration As CloudStreet.WinForms.Base.Configuration)
         _cfg = configuration
 
         '-- Header --

@@ -25,7 +25,7 @@ Namespace ProductList.Details
 		''' the blocks matters. The configuration passed in is kept in _cfg and used again only in
 		''' the last statement.
 		''' </summary>
-		Public Sub New(configuration As Base.Configuration)
+		Public Sub New(configuration As CloudStreet.WinForms.Base.Configuration)
 			AppScreenID = 231
 			_cfg = configuration
 
