@@ -1,0 +1,24 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace PurchaseOrder.Details
+
+    Public Class SpawnParameters
+        Implements ISpawnParameters
+
+        ''' <summary>
+        ''' Gets or sets whether the screen has been called from another screen.
+        ''' </summary>
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+        ''' <summary>
+        ''' Gets or sets whether the screen is called from another screen with the option "Show Filters".
+        ''' </summary>
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+        ''' <summary>
+        ''' The purchase order the screen shows.
+        ''' </summary>
+        Public Property PurchaseOrderID As Integer?
+    End Class
+
+End Namespace
