@@ -6,7 +6,6 @@ Imports QUAVIRA.Common.Composition
 
 Namespace SalesOrder.Details
 Partial Public Class View
-    Inherits DetailsView(Of Model.SalesOrder.Record)
 
     ''' <summary>
     ''' Builds the order-lines tab: a fixed-height block of delivery fields above a grid that takes
