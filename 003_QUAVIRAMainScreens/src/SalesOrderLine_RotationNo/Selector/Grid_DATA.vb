@@ -7,7 +7,7 @@ Imports QUAVIRA.Common.SecuritySessionProvider
 Namespace SalesOrderLine_RotationNo.Selector
 Friend Module Grid_DATA
 
-    Public Property CacheItem As CacheItem
+    Public Property CacheItem As QUAVIRA.Common.DAL.Framework.CacheItem
 
     Public Function IsValid() As Boolean
         If IsNothing(CacheItem) Then

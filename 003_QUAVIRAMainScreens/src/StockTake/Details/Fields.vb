@@ -15,7 +15,7 @@ Public Class Fields
   ''' Kept only for Tabs.UseCustomKeyHandlers at the end of the constructor. ReadOnly, so it cannot
   ''' be replaced after construction.
   ''' </summary>
-  Private ReadOnly _cfg As QUAVIRA.Main.Configuration
+  Private ReadOnly _cfg As Configuration
 
   Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
@@ -85,7 +85,7 @@ Public Class Fields
   ''' Order inside the constructor: labels and buttons first, then each grid's columns before that
   ''' grid, then the TabStrip once all three tabs exist, then the key handlers on it.
   ''' </summary>
-  Public Sub New(configuration As QUAVIRA.Main.Configuration)
+  Public Sub New(configuration As Configuration)
     _cfg = configuration
     'HEADER PANEL
     HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {
