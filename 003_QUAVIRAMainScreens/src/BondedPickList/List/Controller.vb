@@ -1,0 +1,35 @@
+Namespace BondedPickList.List
+  Public Class Controller
+
+    Public Sub New(config As Configuration)
+      With config
+        AddHandler .Fields.AddBondedPickListButton.Click, AddressOf .BusinessLogic.ADDBONDEDPICKLISTBUTTON_Click
+        AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick
+        AddHandler .Fields.Grid.RowDoubleClick, AddressOf .BusinessLogic.Grid_RowDoubleClick
+        AddHandler .Fields.FilterPanelFilterButton.Click, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.FilterPanelClearButton.Click, AddressOf .BusinessLogic.ClearFilterButton_Click
+        AddHandler .Fields.FilterPanelCollapseButton.Click, AddressOf .BusinessLogic.CollapseFilterButton_Click
+        AddHandler .Fields.FilterPanelExpandButton.Click, AddressOf .BusinessLogic.ExpandFilterButton_Click
+        AddHandler .Fields.ClientIDFilterSelector_Button.Click, AddressOf .BusinessLogic.ClientIDFilterSelector_Button_Click
+        AddHandler .Fields.BondedPickListRefFilterTextBox.TextChanged, AddressOf .BusinessLogic.BondedPickListRefFilterTextBox_TextChanged
+        AddHandler .Fields.BondedPickListRefFilterTextBox.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.BondedPickListTypeIDFilterComboBox.SelectedValueChanged, AddressOf .BusinessLogic.BondedPickListTypeIDFilterComboBox_SelectedValueChanged
+        AddHandler .Fields.BondedPickListTypeIDFilterComboBox.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.ClientIDFilterSelector.TextChanged, AddressOf .BusinessLogic.ClientIDFilterSelector_TextChanged
+        AddHandler .Fields.ClientIDFilterSelector.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.FromLocationIDFilterComboBox.SelectedValueChanged, AddressOf .BusinessLogic.FromLocationIDFilterComboBox_SelectedValueChanged
+        AddHandler .Fields.FromLocationIDFilterComboBox.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.ToLocationIDFilterComboBox.SelectedValueChanged, AddressOf .BusinessLogic.ToLocationIDFilterComboBox_SelectedValueChanged
+        AddHandler .Fields.ToLocationIDFilterComboBox.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.DateFromFilterDatePicker.ValueChanged, AddressOf .BusinessLogic.DateFromFilterDatePicker_ValueChanged
+        AddHandler .Fields.DateFromFilterDatePicker.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.DateToFilterDatePicker.ValueChanged, AddressOf .BusinessLogic.DateToFilterDatePicker_ValueChanged
+        AddHandler .Fields.DateToFilterDatePicker.EnterKeyPressed, AddressOf .BusinessLogic.FilterButton_Click
+        AddHandler .Fields.IsUnconfirmedFilterCheckBox.ToggleStateChanged, AddressOf .BusinessLogic.IsUnconfirmedFilterCheckBox_ToggleStateChanged
+        AddHandler .Fields.DateFromFilterDatePicker.Leave, AddressOf .BusinessLogic.DateFromFilterDatePicker_Leave
+        AddHandler .Fields.DateToFilterDatePicker.Leave, AddressOf .BusinessLogic.DateToFilterDatePicker_Leave
+      End With
+    End Sub
+
+  End Class
+End Namespace
