@@ -1,0 +1,46 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace SalesOrderLine.Selector
+    Public Class SpawnParameters
+        Implements ISpawnParameters
+
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+        Private _Main_ClientID As Integer? = Nothing
+        Public Property Main_ClientID As Integer?
+            Get
+                Return Me._Main_ClientID
+            End Get
+            Set(value As Integer?)
+                Me._Main_ClientID = value
+                If value.HasValue Then HasSpawnCallValue = True
+            End Set
+        End Property
+
+        Private _Main_StockTypeID As Integer? = Nothing
+        Public Property Main_StockTypeID As Integer?
+            Get
+                Return Me._Main_StockTypeID
+            End Get
+            Set(value As Integer?)
+                Me._Main_StockTypeID = value
+                If value.HasValue Then HasSpawnCallValue = True
+            End Set
+        End Property
+
+        Private _SalesOrderLineID As Integer? = Nothing
+        Public Property SalesOrderLineID As Integer?
+            Get
+                Return Me._SalesOrderLineID
+            End Get
+            Set(value As Integer?)
+                Me._SalesOrderLineID = value
+                If value.HasValue Then HasSpawnCallValue = True
+            End Set
+        End Property
+
+    End Class
+
+End Namespace
