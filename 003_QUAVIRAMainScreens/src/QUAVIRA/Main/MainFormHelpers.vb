@@ -1,7 +1,19 @@
 Namespace Global.QUAVIRA.Main
 
-  ''' <summary>The main form's helpers for screens: opening a web page or a file, and the file dialogs.</summary>
+  ''' <summary>The main form's helpers for screens: running a local job, opening a web page or a file, and the file dialogs.</summary>
   Public Module MainFormHelpers
+
+    ''' <summary>
+    ''' Runs a job in this program for the signed-in user (event type Local) and waits for it; a job that
+    ''' fails shows its error. True when it completed.
+    ''' </summary>
+    Public Function ExecuteLocalJob(jobDefID As Integer, parameterText As String) As Boolean
+      Dim jobExecutionResult = Global.QUAVIRA.Common.Jobs.JobManager.Execute(jobDefID:=jobDefID, parameterText:=parameterText, localUserID:=Global.CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserID)
+      If jobExecutionResult.IsSuccess Then Return True
+      Dim customMethodResult As Global.QUAVIRA.Common.Structures.ICustomMethodResult = New Global.QUAVIRA.Common.Structures.CustomMethodError(jobExecutionResult)
+      Global.CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(customMethodResult.UserMessage, True)
+      Return False
+    End Function
 
     ''' <summary>Opens a web address (a postcode map) in the user's browser.</summary>
     Public Sub ViewItem(url As String)

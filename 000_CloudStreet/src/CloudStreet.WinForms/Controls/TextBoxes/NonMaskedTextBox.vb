@@ -28,6 +28,16 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       End Set
     End Property
 
+    ''' <summary>Shows the typed characters masked, as for a password.</summary>
+    Public Property IsPassword As Boolean
+      Get
+        Return Box.UseSystemPasswordChar
+      End Get
+      Set(value As Boolean)
+        Box.UseSystemPasswordChar = value
+      End Set
+    End Property
+
     ''' <summary>Leaves the caret at the end of the text with nothing selected.</summary>
     Public Sub ResetSelection()
       Box.SelectionStart = Box.TextLength

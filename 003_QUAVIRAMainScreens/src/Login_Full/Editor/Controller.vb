@@ -1,0 +1,23 @@
+Namespace Login_Full.Editor
+
+''' <summary>
+''' Wires control events to BusinessLogic; built once per Configuration.
+''' </summary>
+Public Class Controller
+
+    Public Sub New(config As Configuration)
+
+        With config
+            AddHandler .Fields.MainSaveButton.Click, AddressOf .BusinessLogic.MainSaveButton_Click
+            AddHandler .Fields.MainCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+            AddHandler .Fields.ServerNameTextBox.TextChanged, AddressOf .BusinessLogic.TextBox_TextChanged
+            AddHandler .Fields.DatabaseNameTextBox.TextChanged, AddressOf .BusinessLogic.TextBox_TextChanged
+            AddHandler .Fields.UserNameTextBox.TextChanged, AddressOf .BusinessLogic.TextBox_TextChanged
+            AddHandler .Fields.PasswordNameTextBox.TextChanged, AddressOf .BusinessLogic.TextBox_TextChanged
+        End With
+
+    End Sub
+
+End Class
+
+End Namespace

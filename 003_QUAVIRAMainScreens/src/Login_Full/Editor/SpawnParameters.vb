@@ -1,0 +1,28 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace Login_Full.Editor
+Public Class SpawnParameters
+    Implements ISpawnParameters
+
+#Region "Constructor"
+    Public Sub New()
+        _HasSpawnCallValue = False
+        _HasVisibleFilterSpawnCallValue = False
+    End Sub
+#End Region
+
+#Region "Properties"
+    Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+    Public Property ServerName As String
+
+    Public Property DatabaseName As String
+
+    Public Property UserName As String
+
+#End Region
+
+End Class
+End Namespace

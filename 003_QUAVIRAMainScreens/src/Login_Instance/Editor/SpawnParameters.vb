@@ -1,0 +1,27 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace Login_Instance.Editor
+Public Class SpawnParameters
+    Implements ISpawnParameters
+
+#Region "Constructor"
+    Public Sub New()
+        _HasSpawnCallValue = False
+        _HasVisibleFilterSpawnCallValue = False
+    End Sub
+#End Region
+
+#Region "Properties"
+    Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+    Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+    ' The last user name and app instance, offered again.
+    Public Property UserName As String
+
+    Public Property AppInstance As Integer?
+
+#End Region
+
+End Class
+End Namespace
