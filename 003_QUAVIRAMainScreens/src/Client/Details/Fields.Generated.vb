@@ -27,7 +27,7 @@ Partial Public Class Fields
 
 #Region "Constructors"
 
-	Public Sub New(ByVal configuration As QUAVIRA.Common.Base.Configuration)
+	Public Sub New(ByVal configuration As Configuration)
 		' This must be assigned first because the tab strip built at the end of this constructor
 		' passes it to UseCustomKeyHandlers. If the assignment moved below that call, the strip
 		' would receive Nothing.

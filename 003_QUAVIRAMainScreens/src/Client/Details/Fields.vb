@@ -26,7 +26,7 @@ Partial Public Class Fields : Implements IFields
 	''' Set only in the constructor and handed to the tab strip's key handlers. ReadOnly keeps it
 	''' fixed for the life of the instance.
 	''' </summary>
-	Private ReadOnly _cfg As QUAVIRA.Common.Base.Configuration
+	Private ReadOnly _cfg As Configuration
 
 	''' <summary>
 	''' All three header labels are created in the constructor. Only the title and user info get

@@ -200,7 +200,7 @@ Namespace ClientPriceGroupPrice.Details
 		Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As GridRow)
 			With _cfg.Fields
 				Select Case buttonName
-					Case Fields.GridData.BUTTON_DELETE
+					Case GRID_DELETEBUTTON
 						' CurrentRow(False) is used rather than the row argument. A row that was
 						' not added and has no ClientPriceGroupPriceID only gets a message and is
 						' left unchanged.

@@ -1,0 +1,159 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Structures
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Layout.Panels
+
+Namespace BrokingStock_Remove.Editor
+  Public Class Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
+
+    Public Sub New()
+      IsCloseOnSave = True
+      IsResetOnSave = False
+    End Sub
+
+    Private _view As View
+    Private _dataBinder As DataBinder
+    Private _businessLogic As BusinessLogic
+    Private _controller As Controller
+
+    Public Property IsInitialised As Boolean = False
+    Public Property SpawnParameters As SpawnParameters
+    Friend Property IsCloseOnSave As Boolean
+    Friend Property IsResetOnSave As Boolean
+
+    Friend ReadOnly Property Screen As Object
+      Get
+        Return Me.DialogForm
+      End Get
+    End Property
+
+    Friend ReadOnly Property BusinessLogic As BusinessLogic
+      Get
+        Return _businessLogic
+      End Get
+    End Property
+
+    Friend ReadOnly Property DataBinder As DataBinder
+      Get
+        Return _dataBinder
+      End Get
+    End Property
+
+    Friend Shadows ReadOnly Property Fields As Fields
+      Get
+        Return CType(_fields, Fields)
+      End Get
+    End Property
+
+    Friend ReadOnly Property IsCancelButtonActive As Boolean
+      Get
+        Return Screen.ActiveControl.Name = "CancelButton"
+      End Get
+    End Property
+
+    Public Overrides Sub Initialise(ByVal spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
+      Me.SpawnParameters = DirectCast(spawnParameters, SpawnParameters)
+      IsInitialised = False
+      ClearAbortAndClose()
+
+      DialogWidth = 520
+      DialogHeight = 340
+      ScreenName = "BrokingStock_Remove.Editor"
+      ScreenTitle = "Remove Broking Stock"
+
+      Try
+        If _fields Is Nothing Then _fields = New Fields(Me)
+        If _dataBinder Is Nothing Then _dataBinder = New DataBinder(Me)
+        If _businessLogic Is Nothing Then _businessLogic = New BusinessLogic(Me)
+        If _controller Is Nothing Then _controller = New Controller(Me)
+        If _view Is Nothing Then _view = New View(Me)
+      Catch ex As ScreenDataException
+        SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+      Catch ex As Exception
+        SetAbortAndClose(, , ex)
+      Finally
+        If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
+      End Try
+    End Sub
+
+    Public Overrides Sub ApplyInitialPermissions()
+      With Fields
+        .MainCancelButton.ControlPermissions.ApplyPermissionType()
+        .MainSaveButton.ControlPermissions.ApplyPermissionType()
+        .ClientNameTextBox.ControlPermissions.ApplyPermissionType()
+        .ClientNameTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .LocationNameTextBox.ControlPermissions.ApplyPermissionType()
+        .LocationNameTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .NotesTextBox.ControlPermissions.ApplyPermissionType()
+        .NotesTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .ProductFullNameTextBox.ControlPermissions.ApplyPermissionType()
+        .ProductFullNameTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .StockLocationNameTextBox.ControlPermissions.ApplyPermissionType()
+        .StockLocationNameTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .StockQtyTextBox.ControlPermissions.ApplyPermissionType()
+        .StockQtyTextBox_Label.ControlPermissions.ApplyPermissionType()
+      End With
+    End Sub
+
+    Public Overrides Sub ShowScreen()
+      WFSV.IsSuppressEvents = True
+      SCREENDATA.CacheItem = Nothing
+      WFSV.IsSuppressEvents = False
+
+      Refresh()
+
+      DialogForm.AcceptButton = Fields.MainSaveButton.ButtonControl
+      DialogForm.CancelButton = Fields.MainCancelButton.ButtonControl
+      DataBinder.SetControlInitialValues()
+      IsInitialised = True
+    End Sub
+
+    Public Overrides Sub Refresh()
+      Try
+        If Not (IsInitialised AndAlso Not DataBinder.IsDirty) OrElse Not SCREENDATA.IsValid() Then
+          DataBinder.RefreshControls()
+        End If
+        IsContentShowing = True
+        BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
+        BusinessLogic.RefreshState()
+        SelectInitialControl()
+        If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
+      Catch ex As ScreenDataException
+        SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+      Catch ex As Exception
+        SetAbortAndClose(, , ex)
+      Finally
+        If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
+      End Try
+    End Sub
+
+    Public Overrides Function GetScreenView() As LayoutPanel
+      Return _view.CreateScreen()
+    End Function
+
+    Public Overrides Sub KeyDown(ByVal key As System.Windows.Forms.KeyEventArgs)
+      _businessLogic.KeyDown(key)
+    End Sub
+
+    Public Overrides Sub SelectInitialControl()
+      If InitialControl IsNot Nothing Then
+        InitialControl.Focus()
+        InitialControl.Select()
+      Else
+        SelectFirstControl()
+      End If
+    End Sub
+
+    Friend Sub SelectNextControl(currentControl As System.Windows.Forms.Control, isForward As Boolean)
+      Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
+    End Sub
+
+    Friend Sub SelectFirstControl()
+      Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
+    End Sub
+
+  End Class
+End Namespace

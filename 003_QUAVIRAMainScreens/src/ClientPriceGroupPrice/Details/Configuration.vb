@@ -1,0 +1,205 @@
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Structures
+Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Security
+Imports CloudStreet.WinForms.Constants
+Imports CloudStreet.WinForms.Layout.Panels
+
+Namespace ClientPriceGroupPrice.Details
+  Public Class Configuration
+    Inherits CloudStreet.WinForms.Base.Configuration
+
+    Private _view As View
+    Private _dataBinder As DataBinder
+    Private _businessLogic As BusinessLogic
+    Private _controller As Controller
+
+    Public Property IsInitialised As Boolean = False
+    Public Property SpawnParameters As SpawnParameters
+    Public Property IsFilterButtonClicked As Boolean = True
+
+    Friend ReadOnly Property Screen As Object
+      Get
+        Return Me.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
+      End Get
+    End Property
+
+    Friend ReadOnly Property BusinessLogic As BusinessLogic
+      Get
+        Return _businessLogic
+      End Get
+    End Property
+
+    Friend ReadOnly Property DataBinder As DataBinder
+      Get
+        Return _dataBinder
+      End Get
+    End Property
+
+    Friend Shadows ReadOnly Property Fields As Fields
+      Get
+        Return CType(_fields, Fields)
+      End Get
+    End Property
+
+    Friend ReadOnly Property IsCancelButtonActive As Boolean
+      Get
+        Return Screen.ActiveControl.Name = "CancelButton"
+      End Get
+    End Property
+
+    Public Overrides Sub Initialise(ByVal spawnParameters As CloudStreet.WinForms.Interfaces.ISpawnParameters)
+      Me.SpawnParameters = DirectCast(spawnParameters, SpawnParameters)
+      IsInitialised = False
+      ClearAbortAndClose()
+
+      ScreenName = "ClientPriceGroupPrice.Details"
+      ScreenTitle = "Exception Group Prices"
+
+      Try
+        If _fields Is Nothing Then _fields = New Fields(Me)
+        If _dataBinder Is Nothing Then _dataBinder = New DataBinder(Me)
+        If _businessLogic Is Nothing Then _businessLogic = New BusinessLogic(Me)
+        If _controller Is Nothing Then _controller = New Controller(Me)
+        If _view Is Nothing Then _view = New View(Me)
+        Fields.Tabs.SelectDefaultTab()
+        _view.Initialise()
+      Catch ex As ScreenDataException
+        SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+      Catch ex As Exception
+        SetAbortAndClose(, , ex)
+      Finally
+        If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
+      End Try
+    End Sub
+
+    Public Overrides Sub ApplyInitialPermissions()
+      With Fields
+        .FilterPanelExpandedFilterLabel.ControlPermissions.ApplyPermissionType()
+        .FilterPanelCollapsedFilterLabel.ControlPermissions.ApplyPermissionType()
+        .FilterPanelCollapseButton.ControlPermissions.ApplyPermissionType()
+        .FilterPanelExpandButton.ControlPermissions.ApplyPermissionType()
+        .FilterPanelFilterButton.ControlPermissions.ApplyPermissionType()
+        .FilterPanelClearButton.ControlPermissions.ApplyPermissionType()
+        .Filter_ValidationLabel.ControlPermissions.ApplyPermissionType()
+        .GridTab.ControlPermissions.ApplyPermissionType()
+        .GridCancelButton.ControlPermissions.ApplyPermissionType()
+        .GridSaveButton.ControlPermissions.ApplyPermissionType()
+        .ExportReportButton.ControlPermissions.ApplyPermissionType()
+        .DBSearchTextFilterTextBox.ControlPermissions.ApplyPermissionType()
+        .DBSearchTextFilterTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .ClientPriceGroupIDFilterComboBox.ControlPermissions.ApplyPermissionType()
+        .ClientPriceGroupIDFilterComboBox_Label.ControlPermissions.ApplyPermissionType()
+        .ProductTypeIDFilterComboBox.ControlPermissions.ApplyPermissionType()
+        .ProductTypeIDFilterComboBox_Label.ControlPermissions.ApplyPermissionType()
+        .ProductIDFilterSelector.ControlPermissions.ApplyPermissionType()
+        .ProductIDFilterSelector_Label.ControlPermissions.ApplyPermissionType()
+        .ProductIDFilterSelector_Button.ControlPermissions.ApplyPermissionType()
+        .MinProductStrengthFilterTextBox.ControlPermissions.ApplyPermissionType()
+        .MinProductStrengthFilterTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .MaxProductStrengthFilterTextBox.ControlPermissions.ApplyPermissionType()
+        .MaxProductStrengthFilterTextBox_Label.ControlPermissions.ApplyPermissionType()
+        .Grid.ControlPermissions.ApplyPermissionType()
+      End With
+    End Sub
+
+    Public Overrides Sub ShowScreen()
+      Fields.Tabs.SuspendDrawing()
+      WFSV.IsSuppressEvents = True
+      FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM = Nothing
+      FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = Nothing
+      Grid_DATA.CacheItem = Nothing
+      Grid_DATA.ClientPriceGroupID_CACHEITEM = Nothing
+      Grid_DATA.ProductID_CACHEITEM = Nothing
+      Grid_DATA.ProductTypeID_CACHEITEM = Nothing
+      Fields.Grid.Clear()
+      WFSV.IsSuppressEvents = False
+
+      Refresh()
+
+      IsInitialised = True
+    End Sub
+
+    Public Overrides Sub Refresh()
+      Try
+        Fields.Tabs.SuspendDrawing()
+        If Not (IsInitialised AndAlso Not DataBinder.IsDirty) OrElse Not FILTER_PANEL_DATA.IsValid(Fields) Then
+          DataBinder.RefreshMainFilters()
+        End If
+        If Not DataBinder.Filters_IsValid() Then
+          IsContentShowing = False
+          Fields.Tabs.SelectDefaultTab(False)
+        ElseIf Not IsContentShowing Then
+          IsContentShowing = IsFilterButtonClicked
+        End If
+        SetContentPanelVisibility(IsContentShowing)
+        Select Case Fields.Tabs.SelectedTab
+          Case "Grid"
+            If IsContentShowing Then BusinessLogic.RefreshGrids_GridTab(Nothing, Nothing)
+            BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.NotSet)
+        End Select
+        ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
+        BusinessLogic.RefreshState()
+        SelectInitialControl()
+        If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
+        If IsContentShowing AndAlso WFSV.IsAutoCollapseFilterPanel Then
+          App.MainForm.CollapseFilterPanel(IsContentShowing)
+        Else
+          App.MainForm.ExpandFilterPanel(IsContentShowing)
+        End If
+        Fields.Tabs.ResumeDrawing()
+      Catch ex As ScreenDataException
+        SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+      Catch ex As Exception
+        SetAbortAndClose(, , ex)
+      Finally
+        If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
+      End Try
+    End Sub
+
+    Public Overrides Function GetScreenView() As LayoutPanel
+      Return _view.CreateScreen()
+    End Function
+
+    Public Overrides Sub KeyDown(ByVal key As System.Windows.Forms.KeyEventArgs)
+      _businessLogic.KeyDown(key)
+    End Sub
+
+    Public Overrides Sub SelectNext()
+      If Fields IsNot Nothing AndAlso Fields.Tabs IsNot Nothing Then Fields.Tabs.SelectNext()
+    End Sub
+
+    Public Overrides Sub SelectPrevious()
+      If Fields IsNot Nothing AndAlso Fields.Tabs IsNot Nothing Then Fields.Tabs.SelectPrevious()
+    End Sub
+
+    Public Overrides Sub SelectInitialControl()
+      If InitialControl IsNot Nothing Then
+        InitialControl.Focus()
+        InitialControl.Select()
+      Else
+        SelectFirstFilter()
+      End If
+    End Sub
+
+    Friend Sub SelectNextControl(currentControl As System.Windows.Forms.Control, isForward As Boolean)
+      Screen.SelectNextControl(ctl:=currentControl, forward:=isForward, tabStopOnly:=True, nested:=True, wrap:=True)
+    End Sub
+
+    Friend Sub SelectFirstControl()
+      Screen.SelectNextControl(ctl:=Screen, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
+    End Sub
+
+    Friend Sub SelectFirstFilter()
+      ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+    End Sub
+
+    Friend Sub SetContentPanelVisibility(isVisible As Boolean)
+      Dim pnl = App.MainForm.ScreenDock.GetLayoutPanel(CloudStreet.WinForms.Constants.View.CONTENT_PANEL)
+      If pnl Is Nothing Then Exit Sub
+      pnl.Visible = isVisible
+      Fields.FilterPanelCollapseButton.ControlPermissions.ModalPermissionType = If(isVisible, PermissionType.Edit, PermissionType.Hidden)
+    End Sub
+
+  End Class
+End Namespace
