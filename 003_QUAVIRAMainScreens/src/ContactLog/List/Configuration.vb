@@ -10,7 +10,7 @@ Imports QUAVIRA.Common.Structures
 
 Namespace ContactLog.List
 
-    Partial Class Configuration
+    Partial Public Class Configuration
         Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region "Class Variables"
