@@ -524,6 +524,114 @@ Namespace BondedStock.List
             End Try
         End Sub
 
+        Public Sub IsAgencyFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+            Try
+                With _cfg.Fields
+                    If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+                    ' Attribute check boxes narrow the product list, so the chosen product is
+                    ' cleared, as with the type filter.
+                    .ProductID = Nothing
+                    .ProductIDFilterSelector.Value = Nothing
+                    .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+                    Grid_DATA.CacheItem = Nothing
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+                    RefreshState()
+                End With
+            Catch exScreenData As QUAVIRA.Common.Structures.ScreenDataException
+                _cfg.SetAbortAndClose(exScreenData.ErrorType, exScreenData.Message, Nothing, exScreenData.ParameterText, exScreenData.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ErrorType.Unknown, Nothing, ex)
+            Finally
+                If _cfg.IsAbortAndClose Then
+                    MainForm.ScreenCriticalError(_cfg)
+                End If
+            End Try
+        End Sub
+
+        Public Sub IsVindiesFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+            Try
+                With _cfg.Fields
+                    If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+                    ' Attribute check boxes narrow the product list, so the chosen product is
+                    ' cleared, as with the type filter.
+                    .ProductID = Nothing
+                    .ProductIDFilterSelector.Value = Nothing
+                    .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+                    Grid_DATA.CacheItem = Nothing
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+                    RefreshState()
+                End With
+            Catch exScreenData As QUAVIRA.Common.Structures.ScreenDataException
+                _cfg.SetAbortAndClose(exScreenData.ErrorType, exScreenData.Message, Nothing, exScreenData.ParameterText, exScreenData.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ErrorType.Unknown, Nothing, ex)
+            Finally
+                If _cfg.IsAbortAndClose Then
+                    MainForm.ScreenCriticalError(_cfg)
+                End If
+            End Try
+        End Sub
+
+        Public Sub IsAgencyOrVindiesFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+            Try
+                With _cfg.Fields
+                    If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+                    ' Attribute check boxes narrow the product list, so the chosen product is
+                    ' cleared, as with the type filter.
+                    .ProductID = Nothing
+                    .ProductIDFilterSelector.Value = Nothing
+                    .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+                    Grid_DATA.CacheItem = Nothing
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+                    RefreshState()
+                End With
+            Catch exScreenData As QUAVIRA.Common.Structures.ScreenDataException
+                _cfg.SetAbortAndClose(exScreenData.ErrorType, exScreenData.Message, Nothing, exScreenData.ParameterText, exScreenData.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ErrorType.Unknown, Nothing, ex)
+            Finally
+                If _cfg.IsAbortAndClose Then
+                    MainForm.ScreenCriticalError(_cfg)
+                End If
+            End Try
+        End Sub
+
+        Public Sub IsNotAgencyAndNotVindiesFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+            Try
+                With _cfg.Fields
+                    If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+                    ' Attribute check boxes narrow the product list, so the chosen product is
+                    ' cleared, as with the type filter.
+                    .ProductID = Nothing
+                    .ProductIDFilterSelector.Value = Nothing
+                    .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+                    Grid_DATA.CacheItem = Nothing
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+                    RefreshState()
+                End With
+            Catch exScreenData As QUAVIRA.Common.Structures.ScreenDataException
+                _cfg.SetAbortAndClose(exScreenData.ErrorType, exScreenData.Message, Nothing, exScreenData.ParameterText, exScreenData.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ErrorType.Unknown, Nothing, ex)
+            Finally
+                If _cfg.IsAbortAndClose Then
+                    MainForm.ScreenCriticalError(_cfg)
+                End If
+            End Try
+        End Sub
+
         Public Sub IsBiodynamicFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
             Try
                 With _cfg.Fields

@@ -698,6 +698,84 @@ Namespace ClientInvoiceSummary.Details
 
         End Sub
 
+        Public Sub IsWWAgencyFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+
+            Try
+
+                With _cfg.Fields
+
+                    If (_cfg.DataBinder.Filters_IsValid) Then
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+                    Else
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+                    End If
+
+                    Grid_DATA.CacheItem = Nothing
+
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+
+                End With
+
+            Catch ex As ScreenDataException
+
+                _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+
+            Catch ex As Exception
+
+                _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+
+            Finally
+
+                If _cfg.IsAbortAndClose Then
+                    My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
+                End If
+
+            End Try
+
+        End Sub
+
+        Public Sub IsNotWWAgencyFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+
+            Try
+
+                With _cfg.Fields
+
+                    If (_cfg.DataBinder.Filters_IsValid) Then
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+                    Else
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
+                    End If
+
+                    Grid_DATA.CacheItem = Nothing
+
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+
+                End With
+
+            Catch ex As ScreenDataException
+
+                _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+
+            Catch ex As Exception
+
+                _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+
+            Finally
+
+                If _cfg.IsAbortAndClose Then
+                    My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
+                End If
+
+            End Try
+
+        End Sub
+
 #End Region
 
 #Region "Leave"

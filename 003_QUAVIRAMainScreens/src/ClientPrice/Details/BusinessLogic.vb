@@ -671,6 +671,138 @@ Public Class BusinessLogic
     End Try
   End Sub
 
+  Public Sub IsAgencyFilterCheckBox_ToggleStateChanged(sender As Object, e As System.EventArgs)
+    Try
+      With _cfg.Fields
+        If _cfg.DataBinder.Filters_IsValid() Then
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+        Else
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+        End If
+
+        .ProductID = Nothing
+        .ProductIDFilterSelector.Value = Nothing
+        .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+
+        ClientPriceGrid_DATA.CacheItem = Nothing
+        ClientPrice_InternalGrid_DATA.CacheItem = Nothing
+
+        If _cfg.IsInitialised() Then
+          _cfg.IsFilterButtonClicked = False
+          _cfg.SetContentPanelVisibility(False)
+        End If
+
+
+        RefreshState()
+      End With
+    Catch datAex As ScreenDataException
+      _cfg.SetAbortAndClose(datAex.ErrorType, datAex.Message, Nothing, datAex.ParameterText, datAex.UserErrorMessage)
+    Catch ex As Exception
+      _cfg.SetAbortAndClose(ERROR_TYPE.Unexpected, Nothing, ex)
+    Finally
+      If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+    End Try
+  End Sub
+
+  Public Sub IsVindiesFilterCheckBox_ToggleStateChanged(sender As Object, e As System.EventArgs)
+    Try
+      With _cfg.Fields
+        If _cfg.DataBinder.Filters_IsValid() Then
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+        Else
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+        End If
+
+        .ProductID = Nothing
+        .ProductIDFilterSelector.Value = Nothing
+        .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+
+        ClientPriceGrid_DATA.CacheItem = Nothing
+        ClientPrice_InternalGrid_DATA.CacheItem = Nothing
+
+        If _cfg.IsInitialised() Then
+          _cfg.IsFilterButtonClicked = False
+          _cfg.SetContentPanelVisibility(False)
+        End If
+
+
+        RefreshState()
+      End With
+    Catch datAex As ScreenDataException
+      _cfg.SetAbortAndClose(datAex.ErrorType, datAex.Message, Nothing, datAex.ParameterText, datAex.UserErrorMessage)
+    Catch ex As Exception
+      _cfg.SetAbortAndClose(ERROR_TYPE.Unexpected, Nothing, ex)
+    Finally
+      If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+    End Try
+  End Sub
+
+  Public Sub IsAgencyOrVindiesFilterCheckBox_ToggleStateChanged(sender As Object, e As System.EventArgs)
+    Try
+      With _cfg.Fields
+        If _cfg.DataBinder.Filters_IsValid() Then
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+        Else
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+        End If
+
+        .ProductID = Nothing
+        .ProductIDFilterSelector.Value = Nothing
+        .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+
+        ClientPriceGrid_DATA.CacheItem = Nothing
+        ClientPrice_InternalGrid_DATA.CacheItem = Nothing
+
+        If _cfg.IsInitialised() Then
+          _cfg.IsFilterButtonClicked = False
+          _cfg.SetContentPanelVisibility(False)
+        End If
+
+
+        RefreshState()
+      End With
+    Catch datAex As ScreenDataException
+      _cfg.SetAbortAndClose(datAex.ErrorType, datAex.Message, Nothing, datAex.ParameterText, datAex.UserErrorMessage)
+    Catch ex As Exception
+      _cfg.SetAbortAndClose(ERROR_TYPE.Unexpected, Nothing, ex)
+    Finally
+      If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+    End Try
+  End Sub
+
+  Public Sub IsNotAgencyAndNotVindiesFilterCheckBox_ToggleStateChanged(sender As Object, e As System.EventArgs)
+    Try
+      With _cfg.Fields
+        If _cfg.DataBinder.Filters_IsValid() Then
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+        Else
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+        End If
+
+        .ProductID = Nothing
+        .ProductIDFilterSelector.Value = Nothing
+        .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
+
+        ClientPriceGrid_DATA.CacheItem = Nothing
+        ClientPrice_InternalGrid_DATA.CacheItem = Nothing
+
+        If _cfg.IsInitialised() Then
+          _cfg.IsFilterButtonClicked = False
+          _cfg.SetContentPanelVisibility(False)
+        End If
+
+
+        RefreshState()
+      End With
+    Catch datAex As ScreenDataException
+      _cfg.SetAbortAndClose(datAex.ErrorType, datAex.Message, Nothing, datAex.ParameterText, datAex.UserErrorMessage)
+    Catch ex As Exception
+      _cfg.SetAbortAndClose(ERROR_TYPE.Unexpected, Nothing, ex)
+    Finally
+      If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+    End Try
+  End Sub
+
   Public Sub IsBiodynamicFilterCheckBox_ToggleStateChanged(sender As Object, e As System.EventArgs)
     Try
       With _cfg.Fields

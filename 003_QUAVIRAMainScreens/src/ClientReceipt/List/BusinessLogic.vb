@@ -539,6 +539,78 @@ Namespace ClientReceipt.List
 
         End Sub
 
+        Public Sub IsWWAgencyFilterCheckBox_ToggleStateChanged(ByVal sender As Object, ByVal e As EventArgs)
+
+            Try
+
+                With _cfg.Fields
+                    If _cfg.DataBinder.Filters_IsValid Then
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
+                    Else
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
+                    End If
+                End With
+
+                'clear db row
+                Grid_DATA.CacheItem = Nothing
+
+                'clear filter changed flag
+                If _cfg.IsInitialised Then
+                    _cfg.IsFilterButtonClicked = False
+                    _cfg.SetContentPanelVisibility(False)
+                End If
+
+                'refresh state
+                RefreshState()
+
+            Catch ce As Common.Structures.ScreenDataException
+                _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ControlErrorType.UnExpectedException, , ex)
+            Finally
+                If _cfg.IsAbortAndClose Then
+                    MainForm.ScreenCriticalError(_cfg)
+                End If
+            End Try
+
+        End Sub
+
+        Public Sub IsNotWWAgencyFilterCheckBox_ToggleStateChanged(ByVal sender As Object, ByVal e As EventArgs)
+
+            Try
+
+                With _cfg.Fields
+                    If _cfg.DataBinder.Filters_IsValid Then
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
+                    Else
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
+                    End If
+                End With
+
+                'clear db row
+                Grid_DATA.CacheItem = Nothing
+
+                'clear filter changed flag
+                If _cfg.IsInitialised Then
+                    _cfg.IsFilterButtonClicked = False
+                    _cfg.SetContentPanelVisibility(False)
+                End If
+
+                'refresh state
+                RefreshState()
+
+            Catch ce As Common.Structures.ScreenDataException
+                _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ControlErrorType.UnExpectedException, , ex)
+            Finally
+                If _cfg.IsAbortAndClose Then
+                    MainForm.ScreenCriticalError(_cfg)
+                End If
+            End Try
+
+        End Sub
+
         '-----------------------------------------------------------------------------------------------------------------------------------------------------------------------------
         '
         'Purpose:	Event fired when the gift voucher no text box on the filter is changed
