@@ -1,0 +1,11 @@
+Namespace ClientDirectDebit.List
+  Public Structure State
+
+    Public ReadOnly Property HasNoGridData As Boolean
+
+    Public Sub New(ByVal HasNoGridData As Boolean)
+      _HasNoGridData = HasNoGridData
+    End Sub
+
+  End Structure
+End Namespace
