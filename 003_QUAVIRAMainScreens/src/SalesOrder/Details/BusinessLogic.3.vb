@@ -68,7 +68,7 @@ Namespace SalesOrder.Details
             Catch ex As ScreenDataException
                 ' The typed error, parameter text and user message from the data layer are passed
                 ' through unchanged.
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 ' Any other exception aborts with the exception itself and no typed error.
                 _cfg.SetAbortAndClose(, , ex)
@@ -86,10 +86,10 @@ Namespace SalesOrder.Details
                     ' The dirty flag is set before the refresh so the refreshed permissions see
                     ' the edited state.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -102,10 +102,10 @@ Namespace SalesOrder.Details
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -117,10 +117,10 @@ Namespace SalesOrder.Details
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -132,10 +132,10 @@ Namespace SalesOrder.Details
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -147,10 +147,10 @@ Namespace SalesOrder.Details
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -164,7 +164,7 @@ Namespace SalesOrder.Details
 
                     _cfg.DataBinder.IsDirty = True
 
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                     RefreshState()
 
                     ' The custom hook runs after the standard dirty flag, permission and state
@@ -178,7 +178,7 @@ Namespace SalesOrder.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -230,7 +230,7 @@ Namespace SalesOrder.Details
                     ' Dirty state and permissions are refreshed only after every dependent
                     ' selection has been reset or defaulted.
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                     RefreshState()
 
                     _cfg.CustomMethodResult = _cfg.CustomMethods.ClientIDSelector_TextChanged(sender, e)
@@ -239,7 +239,7 @@ Namespace SalesOrder.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -251,10 +251,10 @@ Namespace SalesOrder.Details
             Try
                 With _cfg.Fields
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -271,12 +271,12 @@ Namespace SalesOrder.Details
                 With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                     RefreshState()
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -292,12 +292,12 @@ Namespace SalesOrder.Details
                 With _cfg.Fields
 
                     _cfg.DataBinder.IsDirty = True
-                    Main_RefreshControlPermissions()
+                    Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                     RefreshState()
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -330,7 +330,7 @@ Namespace SalesOrder.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally
@@ -345,10 +345,10 @@ Namespace SalesOrder.Details
                     _cfg.DataBinder.IsDirty = True
                     ' Delivery detail edits refresh only the delivery details permissions, not the
                     ' main ones.
-                    DeliveryDetails_RefreshControlPermissions()
+                    DeliveryDetails_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Changed)
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ExceptionType), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(, , ex)
             Finally

@@ -45,7 +45,7 @@ Partial Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
             ' Any other exception is reported as UnknownError, with the exception attached.
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             ' Checked in Finally so the main form is told whichever catch ran. Nothing is
             ' escalated while the abort flag is clear.
@@ -74,7 +74,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -93,7 +93,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -112,7 +112,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -131,7 +131,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -150,7 +150,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -169,7 +169,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -191,7 +191,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -211,7 +211,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -248,7 +248,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -276,7 +276,7 @@ Partial Public Class BusinessLogic
         Catch ex1 As ScreenDataException
             _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, , ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.ApplicationError.UnknownError, , ex2)
+            _cfg.SetAbortAndClose(, , ex2)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

@@ -218,7 +218,7 @@ Namespace SalesOrder.Details
                              Not cfg.ClientID.HasValue, Not cfg.ClientInvoiceSummaryID.HasValue,
                              Not cfg.DeliveryAddressIDComboBox.SelectedValue.HasValue, Not cfg.DeliveryContactIDComboBox.SelectedValue.HasValue,
                              cfg.HasDispatchNote.ExactMatch(False), cfg.HasGiftVoucher.ExactMatch(False), Not cfg.InvoiceAddressIDComboBox.SelectedValue.HasValue,
-                             cfg.HasLineItem.ExactMatch(False), cfg.HasLineItem.ExactMatch(False) AndAlso cfg.HasDeliveryPrice.ExactMatch(False), cfg.TotalItemQtyTextBox.Value.GreaterThan(0) AndAlso Not cfg.HasGiftVoucher,
+                             cfg.HasLineItem.ExactMatch(False), cfg.HasLineItem.ExactMatch(False) AndAlso cfg.HasDeliveryPrice.ExactMatch(False), GreaterThan(cfg.TotalItemQtyTextBox.Value, 0) AndAlso Not cfg.HasGiftVoucher,
                              Not cfg.OrderContactIDComboBox.SelectedValue.HasValue, cfg.HasRelatedBondedPickList.ExactMatch(False),
                              cfg.WooCommerceErrorMessageTextBox.Value Is Nothing, Not cfg.WooCommerceID.HasValue,
                              cfg.HasStockReturnCreditLineItem.ExactMatch(True),

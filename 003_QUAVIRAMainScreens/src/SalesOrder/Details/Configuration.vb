@@ -466,7 +466,7 @@ Namespace SalesOrder.Details
                         ' Main and DeliveryDetails get no tab-specific data load here. Only their
                         ' control permissions are reapplied, and their fields come from the binder
                         ' refresh above.
-                        _businessLogic.Main_RefreshControlPermissions()
+                        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
 
                     Case "WooCommerceError"
                         'Nothing to Do
@@ -475,7 +475,7 @@ Namespace SalesOrder.Details
                         If IsContentShowing Then
                             _businessLogic.RefreshGrids_SalesOrderLineTab(Nothing, Nothing)
                         End If
-                        _businessLogic.SalesOrderLine_RefreshControlPermissions()
+                        _businessLogic.SalesOrderLine_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
 
                     Case "SalesOrderCreditLine"
                         If IsContentShowing Then
@@ -483,7 +483,7 @@ Namespace SalesOrder.Details
                         End If
 
                     Case "DeliveryDetails"
-                        _businessLogic.DeliveryDetails_RefreshControlPermissions()
+                        _businessLogic.DeliveryDetails_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
 
                     Case "SalesOrderLine_VCIS"
                         If IsContentShowing Then
@@ -580,7 +580,7 @@ Namespace SalesOrder.Details
                 ' the critical error is reported.
                 If IsAbortAndClose Then
                     DataBinder.IsDirty = False
-                    BusinessLogic.Main_RefreshControlPermissions()
+                    BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
                     MainForm.ScreenCriticalError(Me, Nothing)
                 End If
 

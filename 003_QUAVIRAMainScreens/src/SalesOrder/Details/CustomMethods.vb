@@ -27,7 +27,7 @@ Namespace SalesOrder.Details
     ''' </summary>
     Friend Function PostInitialise() As ICustomMethodResult
       With _cfg.Fields
-        If .StockTypeID = CInt(StockTypeIDs.Commission) Then
+        If .StockTypeID = CInt(Global.QUAVIRA.Common.DAL.Constants.StockType.Broking) Then
           .SalesOrderReportTab.Caption = "Commission Invoice"
         Else
           .SalesOrderReportTab.Caption = "Invoice"
@@ -35,7 +35,7 @@ Namespace SalesOrder.Details
 
         ' Private clients see discounts including VAT, and all other client types see them
         ' excluding VAT.
-        If .ClientTypeID = CInt(ClientTypeIDs.Private) Then
+        If .ClientTypeID = CInt(Global.QUAVIRA.Common.DAL.Constants.ClientType.Private) Then
           .TotalDiscAmtTextBox_Label.Caption = "Discount Inc VAT"
         Else
           .TotalDiscAmtTextBox_Label.Caption = "Discount Exc VAT"
@@ -49,7 +49,7 @@ Namespace SalesOrder.Details
       With _cfg.Fields
         ' New lines can be typed into the grid only for normal stock without a gift voucher and
         ' not a duty-paid dispatch from bond.
-        If .StockTypeID <> StockTypeIDs.Normal OrElse .HasGiftVoucher = True OrElse .IsDutyPaidDispatchFromBond = True Then
+        If .StockTypeID <> Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid OrElse .HasGiftVoucher = True OrElse .IsDutyPaidDispatchFromBond = True Then
           Return False
         Else
           Return True
@@ -159,8 +159,8 @@ Namespace SalesOrder.Details
           ' The anonymous default applies only to private clients on normal stock. The client list
           ' lookup must still succeed with a single row before this runs, otherwise the error is
           ' returned and nothing is defaulted.
-          If .ClientTypeID = ClientTypeIDs.Private AndAlso _
-             .StockTypeID = StockTypeIDs.Normal Then
+          If .ClientTypeID = Global.QUAVIRA.Common.DAL.Constants.ClientType.Private AndAlso _
+             .StockTypeID = Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid Then
             .ClientID = 1
             .ClientIDSelector.Value = "ANONYMOUS"
           End If
@@ -248,7 +248,7 @@ Namespace SalesOrder.Details
               ' This checks the duty-paid add button's permission for both the grid insert and the
               ' duty-paid add.
               If .SalesOrderLine_AddSalesOrderLine_DutyPaidButton.ControlPermissions.CurrentPermissionType = PermissionType.Write Then
-                If .StockTypeID = StockTypeIDs.Normal Then
+                If .StockTypeID = Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid Then
                   .SalesOrderLineGrid.Focus()
                   .SalesOrderLineGrid.InsertRow()
                 Else

@@ -1298,7 +1298,7 @@ Namespace SalesOrder.Details
 				' With no client the previous product list is kept, not cleared.
 				If .ClientID IsNot Nothing Then
 
-					SalesOrderLineGrid_DATA.ProductID_CACHEITEM = RENNONOR.DATALAYER.Product_ByClientID.Get(Fiscal:=False, ClientID:=.ClientID)
+					SalesOrderLineGrid_DATA.ProductID_CACHEITEM = RENNONOR.DATALAYER.Product_ByClientID.Get(IsActive:=False, ClientID:=.ClientID)
 					If Not SalesOrderLineGrid_DATA.ProductID_CACHEITEM.Success Then
 						Throw New ScreenDataException(SalesOrderLineGrid_DATA.ProductID_CACHEITEM)
 					End If

@@ -23,6 +23,7 @@ Namespace SalesOrder.Details
       Me.HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label With {.Font = StyleHelper.GetFont(12, False, False), .ForeColor = Color.Yellow}
       Me.HeaderPanelUserInfoLabel = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = WFSV.CurrentUser.DisplayName & " - " & WFSV.CurrentUser.UserRole, .AutoSize = False, .Font = StyleHelper.GetFont(8.25F, False, False), .ForeColor = Color.White, .TextAlignment = ContentAlignment.TopRight}
 
+
       Me.MainTab = New Tab() With {.Name = "Main", .Caption = "Main Details"}
       Me.MainTab.ControlPermissions.SecurityGroup = "Sales"
       Me.WooCommerceErrorTab = New Tab() With {.Name = "WooCommerceError", .Caption = "WooCommerce Error"}
@@ -117,343 +118,343 @@ Namespace SalesOrder.Details
       Me.ClientIDSelector_Button = New Button With {.Name = "ClientIDSelector_", .Caption = ">>", .Height = 29, .IsDataAction = True}
       Me.ClientIDSelector_Button.ControlPermissions.SecurityGroup = "Sales"
 
-      Me.CalcDeliveryCostTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CalcDeliveryCostTextBox", .FormatString = "c2", .Height = 23}
+      Me.CalcDeliveryCostTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CalcDeliveryCostTextBox", .FormatString = "c2", .Height = 23}
       Me.CalcDeliveryCostTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.CalcDeliveryCostTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.CalcDeliveryCostTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Calc Delivery Cost:"}
       Me.CalcDeliveryCostTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryFirstNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryFirstNameTextBox", .Height = 23}
+      Me.DeliveryFirstNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryFirstNameTextBox", .Height = 23}
       Me.DeliveryFirstNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryFirstNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryFirstNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery First Name:"}
       Me.DeliveryFirstNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryLastNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryLastNameTextBox", .Height = 23}
+      Me.DeliveryLastNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryLastNameTextBox", .Height = 23}
       Me.DeliveryLastNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryLastNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryLastNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Last Name:"}
       Me.DeliveryLastNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryMethodIDComboBox = New Controls.ComboBoxes.ComboBox With {.Name = "DeliveryMethodIDComboBox", .Height = 23}
+      Me.DeliveryMethodIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "DeliveryMethodIDComboBox", .Height = 23}
       Me.DeliveryMethodIDComboBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryMethodIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryMethodIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Method:"}
       Me.DeliveryMethodIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.GiftMsgTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "GiftMsgTextBox", .IsMultiLine = True, .Height = 23}
+      Me.GiftMsgTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "GiftMsgTextBox", .IsMultiLine = True, .Height = 23}
       Me.GiftMsgTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.GiftMsgTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.GiftMsgTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Gift Msg:"}
       Me.GiftMsgTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.LastDispatchDateTimeTextBox = New Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "LastDispatchDateTimeTextBox", .FormatString = "dd MMM yyyy HH:mm", .Height = 23}
+      Me.LastDispatchDateTimeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "LastDispatchDateTimeTextBox", .FormatString = "dd MMM yyyy HH:mm", .Height = 23}
       Me.LastDispatchDateTimeTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.LastDispatchDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.LastDispatchDateTimeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Last Dispatch Date Time:"}
       Me.LastDispatchDateTimeTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.OverrideDeliveryCostTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "OverrideDeliveryCostTextBox", .FormatString = "c2", .Height = 23}
+      Me.OverrideDeliveryCostTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "OverrideDeliveryCostTextBox", .FormatString = "c2", .Height = 23}
       Me.OverrideDeliveryCostTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.OverrideDeliveryCostTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.OverrideDeliveryCostTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Override Delivery Cost:"}
       Me.OverrideDeliveryCostTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.PersonalMsgTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "PersonalMsgTextBox", .IsMultiLine = True, .Height = 23}
+      Me.PersonalMsgTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PersonalMsgTextBox", .IsMultiLine = True, .Height = 23}
       Me.PersonalMsgTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.PersonalMsgTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.PersonalMsgTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Personal Msg:"}
       Me.PersonalMsgTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.PickListMsgTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "PickListMsgTextBox", .IsMultiLine = True, .Height = 23}
+      Me.PickListMsgTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PickListMsgTextBox", .IsMultiLine = True, .Height = 23}
       Me.PickListMsgTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.PickListMsgTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.PickListMsgTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Pick List Msg:"}
       Me.PickListMsgTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.PreferredDeliveryDayTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "PreferredDeliveryDayTextBox", .Height = 23}
+      Me.PreferredDeliveryDayTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PreferredDeliveryDayTextBox", .Height = 23}
       Me.PreferredDeliveryDayTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.PreferredDeliveryDayTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.PreferredDeliveryDayTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Preferred Delivery Day:"}
       Me.PreferredDeliveryDayTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.ScheduledDispatchDateDatePicker = New Controls.DateTimePickers.DatePicker() With {.Name = "ScheduledDispatchDateDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .Height = 23}
+      Me.ScheduledDispatchDateDatePicker = New CloudStreet.WinForms.Controls.DateTimePickers.DatePicker() With {.Name = "ScheduledDispatchDateDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .Height = 23}
       Me.ScheduledDispatchDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
       Me.ScheduledDispatchDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.ScheduledDispatchDateDatePicker_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Scheduled Dispatch Date:"}
       Me.ScheduledDispatchDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryAddressIDComboBox = New Controls.ComboBoxes.ComboBox With {.Name = "DeliveryAddressIDComboBox", .Height = 23}
+      Me.DeliveryAddressIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "DeliveryAddressIDComboBox", .Height = 23}
       Me.DeliveryAddressIDComboBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryAddressIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryAddressIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Address:"}
       Me.DeliveryAddressIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryContactIDComboBox = New Controls.ComboBoxes.ComboBox With {.Name = "DeliveryContactIDComboBox", .Height = 23}
+      Me.DeliveryContactIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "DeliveryContactIDComboBox", .Height = 23}
       Me.DeliveryContactIDComboBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryContactIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryContactIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Contact:"}
       Me.DeliveryContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.CustomerPurchaseRefTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "CustomerPurchaseRefTextBox", .Height = 23}
+      Me.CustomerPurchaseRefTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "CustomerPurchaseRefTextBox", .Height = 23}
       Me.CustomerPurchaseRefTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.CustomerPurchaseRefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.CustomerPurchaseRefTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Customer Purchase Ref:"}
       Me.CustomerPurchaseRefTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryAddressTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryAddressTextTextBox", .IsMultiLine = True, .Height = 23}
+      Me.DeliveryAddressTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryAddressTextTextBox", .IsMultiLine = True, .Height = 23}
       Me.DeliveryAddressTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryAddressTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryAddressTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Address:"}
       Me.DeliveryAddressTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryContactNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryContactNameTextBox", .Height = 23}
+      Me.DeliveryContactNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryContactNameTextBox", .Height = 23}
       Me.DeliveryContactNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryContactNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryContactNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Contact Name:"}
       Me.DeliveryContactNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryContactPhoneTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryContactPhoneTextBox", .Height = 23}
+      Me.DeliveryContactPhoneTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryContactPhoneTextBox", .Height = 23}
       Me.DeliveryContactPhoneTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryContactPhoneTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryContactPhoneTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Contact Phone:"}
       Me.DeliveryContactPhoneTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryInstructionsTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryInstructionsTextBox", .IsMultiLine = True, .Height = 23}
+      Me.DeliveryInstructionsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryInstructionsTextBox", .IsMultiLine = True, .Height = 23}
       Me.DeliveryInstructionsTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryInstructionsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryInstructionsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Instructions:"}
       Me.DeliveryInstructionsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryMethodTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryMethodTextTextBox", .Height = 23}
+      Me.DeliveryMethodTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryMethodTextTextBox", .Height = 23}
       Me.DeliveryMethodTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryMethodTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryMethodTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Method:"}
       Me.DeliveryMethodTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryPointNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryPointNameTextBox", .Height = 23}
+      Me.DeliveryPointNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryPointNameTextBox", .Height = 23}
       Me.DeliveryPointNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryPointNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryPointNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Point Name:"}
       Me.DeliveryPointNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.AddedTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "AddedTextTextBox", .Height = 23}
+      Me.AddedTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "AddedTextTextBox", .Height = 23}
       Me.AddedTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.AddedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.AddedTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Added:"}
       Me.AddedTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.CancelledTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "CancelledTextTextBox", .Height = 23}
+      Me.CancelledTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "CancelledTextTextBox", .Height = 23}
       Me.CancelledTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.CancelledTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.CancelledTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Cancelled:"}
       Me.CancelledTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.ConfirmedTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "ConfirmedTextTextBox", .Height = 23}
+      Me.ConfirmedTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ConfirmedTextTextBox", .Height = 23}
       Me.ConfirmedTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.ConfirmedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.ConfirmedTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Confirmed:"}
       Me.ConfirmedTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.LastUpdatedTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "LastUpdatedTextTextBox", .Height = 23}
+      Me.LastUpdatedTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "LastUpdatedTextTextBox", .Height = 23}
       Me.LastUpdatedTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.LastUpdatedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.LastUpdatedTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Last Updated:"}
       Me.LastUpdatedTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.BondedPickListRefTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "BondedPickListRefTextBox", .Height = 23}
+      Me.BondedPickListRefTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "BondedPickListRefTextBox", .Height = 23}
       Me.BondedPickListRefTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.BondedPickListRefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.BondedPickListRefTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Bonded Pick List Ref:"}
       Me.BondedPickListRefTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.ClientBalanceTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "ClientBalanceTextBox", .FormatString = "c2", .Height = 23}
+      Me.ClientBalanceTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "ClientBalanceTextBox", .FormatString = "c2", .Height = 23}
       Me.ClientBalanceTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientBalanceTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.ClientBalanceTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client Balance:"}
       Me.ClientBalanceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.ClientPORefTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientPORefTextBox", .Height = 23}
+      Me.ClientPORefTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientPORefTextBox", .Height = 23}
       Me.ClientPORefTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientPORefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.ClientPORefTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client PO Ref:"}
       Me.ClientPORefTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.ClientTypeNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientTypeNameTextBox", .Height = 23}
+      Me.ClientTypeNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientTypeNameTextBox", .Height = 23}
       Me.ClientTypeNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.ClientTypeNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client Type Name:"}
       Me.ClientTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.CreditExcVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditExcVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.CreditExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.CreditExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.CreditExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.CreditExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Credit Exc VAT:"}
       Me.CreditExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.CreditIncVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditIncVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.CreditIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.CreditIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.CreditIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.CreditVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.CreditVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditVATTextBox", .FormatString = "c2", .Height = 23}
       Me.CreditVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.CreditVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.DefaultDiscPercentTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DefaultDiscPercentTextBox", .FormatString = "n2", .Height = 23}
+      Me.DefaultDiscPercentTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DefaultDiscPercentTextBox", .FormatString = "n2", .Height = 23}
       Me.DefaultDiscPercentTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DefaultDiscPercentTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DefaultDiscPercentTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Default Disc Percent:"}
       Me.DefaultDiscPercentTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryExcVatTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryExcVatTextBox", .FormatString = "c2", .Height = 23}
+      Me.DeliveryExcVatTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryExcVatTextBox", .FormatString = "c2", .Height = 23}
       Me.DeliveryExcVatTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryExcVatTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryExcVatTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Exc Vat:"}
       Me.DeliveryExcVatTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryIncVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryIncVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.DeliveryIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.DeliveryIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DeliveryIncVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Inc VAT:"}
       Me.DeliveryIncVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryLocationNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryLocationNameTextBox", .Height = 23}
+      Me.DeliveryLocationNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryLocationNameTextBox", .Height = 23}
       Me.DeliveryLocationNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryLocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.DeliveryLocationNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Location Name:"}
       Me.DeliveryLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.DeliveryVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryVATTextBox", .FormatString = "c2", .Height = 23}
       Me.DeliveryVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.GoodsExcVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsExcVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.GoodsExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.GoodsExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.GoodsExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.GoodsExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Goods Exc VAT:"}
       Me.GoodsExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.GoodsIncVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsIncVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.GoodsIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.GoodsIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.GoodsIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.GoodsVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.GoodsVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsVATTextBox", .FormatString = "c2", .Height = 23}
       Me.GoodsVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.GoodsVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.GoodsVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Goods VAT:"}
       Me.GoodsVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.InvoiceDateTextBox = New Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "InvoiceDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
+      Me.InvoiceDateTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "InvoiceDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
       Me.InvoiceDateTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.InvoiceDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.InvoiceDateTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Invoice Date:"}
       Me.InvoiceDateTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.InvoiceDueDateDatePicker = New Controls.DateTimePickers.DatePicker() With {.Name = "InvoiceDueDateDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .Height = 23}
+      Me.InvoiceDueDateDatePicker = New CloudStreet.WinForms.Controls.DateTimePickers.DatePicker() With {.Name = "InvoiceDueDateDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .Height = 23}
       Me.InvoiceDueDateDatePicker.ControlPermissions.SecurityGroup = "Sales"
       Me.InvoiceDueDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.InvoiceDueDateDatePicker_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Invoice Due Date:"}
       Me.InvoiceDueDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.MagicNoTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "MagicNoTextBox", .Height = 23}
+      Me.MagicNoTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "MagicNoTextBox", .Height = 23}
       Me.MagicNoTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.MagicNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.MagicNoTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Magic No:"}
       Me.MagicNoTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.NetTotalExcVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalExcVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.NetTotalExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.NetTotalExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.NetTotalExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.NetTotalExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Net Total Exc VAT:"}
       Me.NetTotalExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.NetTotalIncVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalIncVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.NetTotalIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.NetTotalIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.NetTotalIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.NetTotalVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.NetTotalVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalVATTextBox", .FormatString = "c2", .Height = 23}
       Me.NetTotalVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.NetTotalVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.OrderDateTimeTextBox = New Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "OrderDateTimeTextBox", .FormatString = "dd MMM yyyy HH:mm", .Height = 23}
+      Me.OrderDateTimeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "OrderDateTimeTextBox", .FormatString = "dd MMM yyyy HH:mm", .Height = 23}
       Me.OrderDateTimeTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.OrderDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.OrderDateTimeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order Date Time:"}
       Me.OrderDateTimeTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.OrderStatusNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "OrderStatusNameTextBox", .Height = 23}
+      Me.OrderStatusNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "OrderStatusNameTextBox", .Height = 23}
       Me.OrderStatusNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.OrderStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.OrderStatusNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order Status Name:"}
       Me.OrderStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.PaymentMethodNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "PaymentMethodNameTextBox", .Height = 23}
+      Me.PaymentMethodNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PaymentMethodNameTextBox", .Height = 23}
       Me.PaymentMethodNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.PaymentMethodNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.PaymentMethodNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Payment Method Name:"}
       Me.PaymentMethodNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.SaleByUserInitialsTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "SaleByUserInitialsTextBox", .Height = 23}
+      Me.SaleByUserInitialsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SaleByUserInitialsTextBox", .Height = 23}
       Me.SaleByUserInitialsTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.SaleByUserInitialsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.SaleByUserInitialsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Sale By User Initials:"}
       Me.SaleByUserInitialsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.SaleLocationNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "SaleLocationNameTextBox", .Height = 23}
+      Me.SaleLocationNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SaleLocationNameTextBox", .Height = 23}
       Me.SaleLocationNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.SaleLocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.SaleLocationNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Sale Location Name:"}
       Me.SaleLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.SalesOrderNoTextTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "SalesOrderNoTextTextBox", .Height = 23}
+      Me.SalesOrderNoTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SalesOrderNoTextTextBox", .Height = 23}
       Me.SalesOrderNoTextTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.SalesOrderNoTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.SalesOrderNoTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Sales Order No:"}
       Me.SalesOrderNoTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.SellingClientIDSelector = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "SellingClientIDSelector", .Height = 23}
+      Me.SellingClientIDSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SellingClientIDSelector", .Height = 23}
       Me.SellingClientIDSelector.ControlPermissions.SecurityGroup = "Sales"
       Me.SellingClientIDSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.SellingClientIDSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Selling Client:"}
       Me.SellingClientIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.StockTypeNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "StockTypeNameTextBox", .Height = 23}
+      Me.StockTypeNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "StockTypeNameTextBox", .Height = 23}
       Me.StockTypeNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.StockTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.StockTypeNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Stock Type Name:"}
       Me.StockTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalBatchQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalBatchQtyTextBox", .FormatString = "n0", .Height = 23}
+      Me.TotalBatchQtyTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalBatchQtyTextBox", .FormatString = "n0", .Height = 23}
       Me.TotalBatchQtyTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalBatchQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalBatchQtyTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Batch Qty:"}
       Me.TotalBatchQtyTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalCaseEquivalentsTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCaseEquivalentsTextBox", .FormatString = "n0", .Height = 23}
+      Me.TotalCaseEquivalentsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCaseEquivalentsTextBox", .FormatString = "n0", .Height = 23}
       Me.TotalCaseEquivalentsTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalCaseEquivalentsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalCaseEquivalentsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Case Equivalents:"}
       Me.TotalCaseEquivalentsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalDiscAmtTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDiscAmtTextBox", .FormatString = "c2", .Height = 23}
+      Me.TotalDiscAmtTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDiscAmtTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalDiscAmtTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalDiscAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalDiscAmtTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Disc Amt:"}
       Me.TotalDiscAmtTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalDiscPercentTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDiscPercentTextBox", .FormatString = "n2", .Height = 23}
+      Me.TotalDiscPercentTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDiscPercentTextBox", .FormatString = "n2", .Height = 23}
       Me.TotalDiscPercentTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalDiscPercentTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalDiscPercentTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Disc Percent:"}
       Me.TotalDiscPercentTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalExcVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalExcVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.TotalExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Exc VAT:"}
       Me.TotalExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalIncVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalIncVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.TotalIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalIncVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Inc VAT:"}
       Me.TotalIncVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalItemQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalItemQtyTextBox", .FormatString = "n0", .Height = 23}
+      Me.TotalItemQtyTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalItemQtyTextBox", .FormatString = "n0", .Height = 23}
       Me.TotalItemQtyTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalItemQtyTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Item Qty:"}
       Me.TotalItemQtyTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalReceiptAmtTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalReceiptAmtTextBox", .FormatString = "c2", .Height = 23}
+      Me.TotalReceiptAmtTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalReceiptAmtTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalReceiptAmtTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalReceiptAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalReceiptAmtTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Receipt Amt:"}
       Me.TotalReceiptAmtTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalVATTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVATTextBox", .FormatString = "c2", .Height = 23}
+      Me.TotalVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVATTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalVATTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
-      Me.TotalVolumeTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVolumeTextBox", .FormatString = "n2", .Height = 23}
+      Me.TotalVolumeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVolumeTextBox", .FormatString = "n2", .Height = 23}
       Me.TotalVolumeTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalVolumeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalVolumeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Volume:"}
       Me.TotalVolumeTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalWeightTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalWeightTextBox", .FormatString = "n2", .Height = 23}
+      Me.TotalWeightTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalWeightTextBox", .FormatString = "n2", .Height = 23}
       Me.TotalWeightTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalWeightTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.TotalWeightTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Weight:"}
       Me.TotalWeightTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.WooCommerceNoTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "WooCommerceNoTextBox", .FormatString = "d0", .Height = 23}
+      Me.WooCommerceNoTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "WooCommerceNoTextBox", .FormatString = "d0", .Height = 23}
       Me.WooCommerceNoTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.WooCommerceNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.WooCommerceNoTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Woo Commerce No:"}
       Me.WooCommerceNoTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.ClientIDSelector = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientIDSelector", .Height = 23}
+      Me.ClientIDSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientIDSelector", .Height = 23}
       Me.ClientIDSelector.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientIDSelector.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.ClientIDSelector_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client:"}
       Me.ClientIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.DispatchLocationIDComboBox = New Controls.ComboBoxes.ComboBox With {.Name = "DispatchLocationIDComboBox", .Height = 23}
+      Me.DispatchLocationIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "DispatchLocationIDComboBox", .Height = 23}
       Me.DispatchLocationIDComboBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DispatchLocationIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.DispatchLocationIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Dispatch Location:"}
       Me.DispatchLocationIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.InvoiceAddressIDComboBox = New Controls.ComboBoxes.ComboBox With {.Name = "InvoiceAddressIDComboBox", .Height = 23}
+      Me.InvoiceAddressIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "InvoiceAddressIDComboBox", .Height = 23}
       Me.InvoiceAddressIDComboBox.ControlPermissions.SecurityGroup = "Sales"
       Me.InvoiceAddressIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.InvoiceAddressIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Invoice Address:"}
       Me.InvoiceAddressIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.OrderContactIDComboBox = New Controls.ComboBoxes.ComboBox With {.Name = "OrderContactIDComboBox", .Height = 23}
+      Me.OrderContactIDComboBox = New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "OrderContactIDComboBox", .Height = 23}
       Me.OrderContactIDComboBox.ControlPermissions.SecurityGroup = "Sales"
       Me.OrderContactIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
       Me.OrderContactIDComboBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order Contact:"}
       Me.OrderContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.WooCommerceErrorMessageTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "WooCommerceErrorMessageTextBox", .IsMultiLine = True, .Height = 23}
+      Me.WooCommerceErrorMessageTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "WooCommerceErrorMessageTextBox", .IsMultiLine = True, .Height = 23}
       Me.WooCommerceErrorMessageTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.WooCommerceErrorMessageTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.WooCommerceErrorMessageTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Woo Commerce Error Message:"}
       Me.WooCommerceErrorMessageTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
-      Me.AccountManagerUserDisplayNameTextBox = New Controls.TextBoxes.NonMaskedTextBox With {.Name = "AccountManagerUserDisplayNameTextBox", .Height = 23}
+      Me.AccountManagerUserDisplayNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "AccountManagerUserDisplayNameTextBox", .Height = 23}
       Me.AccountManagerUserDisplayNameTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.AccountManagerUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Me.AccountManagerUserDisplayNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Account Manager User Display Name:"}
@@ -493,7 +494,7 @@ Namespace SalesOrder.Details
       Fields.SalesOrderLineGrid_Columns.ShortNotes = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SHORTNOTES, ColumnType.Text, "Short Notes", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Fields.SalesOrderLineGrid_Columns.EditSalesOrderLineButton = New GridColumn("SALESORDERLINEGRID_EDITSALESORDERLINEBUTTON", ColumnType.Button, "Edit >>", 70, PinnedColumnPosition.Right, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, "Sales")
       Fields.SalesOrderLineGrid_Columns.DeleteButton = New GridColumn("SALESORDERLINEGRID_DELETEBUTTON", ColumnType.Button, "Delete", 70, PinnedColumnPosition.Right, PermissionType.ReadWrite, False, True, False, False, Nothing, Nothing, Nothing, "Sales")
-      Me.SalesOrderLineGrid = New Controls.Grids.Grid("SalesOrderLineGrid", GetType(Fields.SalesOrderLineGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SALESORDERLINEID, PermissionType.ReadWrite, True, True, True, True, False, False, "Sales")
+      Me.SalesOrderLineGrid = New CloudStreet.WinForms.Controls.Grids.Grid("SalesOrderLineGrid", GetType(Fields.SalesOrderLineGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderLine_GridList.Fields.SALESORDERLINEID, PermissionType.ReadWrite, True, True, True, True, False, False, "Sales")
 
       Fields.SalesOrderCreditLineGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
       Fields.SalesOrderCreditLineGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
@@ -513,7 +514,7 @@ Namespace SalesOrder.Details
       Fields.SalesOrderCreditLineGrid_Columns.CreditLinePriceIncVAT = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine_GridLIst.Fields.CREDITLINEPRICEINCVAT, ColumnType.Numeric, "Credit Line Price Inc VAT", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.Sum, "c2", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
       Fields.SalesOrderCreditLineGrid_Columns.ShortNotes = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine_GridLIst.Fields.SHORTNOTES, ColumnType.Text, "Short Notes", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Fields.SalesOrderCreditLineGrid_Columns.EditSalesOrderCreditLineButton = New GridColumn("SALESORDERCREDITLINEGRID_EDITSALESORDERCREDITLINEBUTTON", ColumnType.Button, "Edit >>", 70, PinnedColumnPosition.Right, PermissionType.ReadWrite, False, False, False, False, Nothing, Nothing, Nothing, "Sales")
-      Me.SalesOrderCreditLineGrid = New Controls.Grids.Grid("SalesOrderCreditLineGrid", GetType(Fields.SalesOrderCreditLineGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine_GridLIst.Fields.SALESORDERCREDITLINEID, PermissionType.Read, False, False, False, False, False, False, "Sales")
+      Me.SalesOrderCreditLineGrid = New CloudStreet.WinForms.Controls.Grids.Grid("SalesOrderCreditLineGrid", GetType(Fields.SalesOrderCreditLineGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine_GridLIst.Fields.SALESORDERCREDITLINEID, PermissionType.Read, False, False, False, False, False, False, "Sales")
 
       Fields.SalesOrderLine_VCISGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
       Fields.SalesOrderLine_VCISGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
@@ -527,7 +528,7 @@ Namespace SalesOrder.Details
       Fields.SalesOrderLine_VCISGrid_Columns.DispatchRotationNo = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_VCISList.Fields.DISPATCHROTATIONNO, ColumnType.Text, "Dispatch Rotation No", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
       Fields.SalesOrderLine_VCISGrid_Columns.ItemQty = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_VCISList.Fields.ITEMQTY, ColumnType.Numeric, "Item Qty", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
       Fields.SalesOrderLine_VCISGrid_Columns.CasePriceExcVAT = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_VCISList.Fields.CASEPRICEEXCVAT, ColumnType.Numeric, "Case Price Exc VAT", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.Sum, "c2", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
-      Me.SalesOrderLine_VCISGrid = New Controls.Grids.Grid("SalesOrderLine_VCISGrid", GetType(Fields.SalesOrderLine_VCISGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderLine_VCISList.Fields.SALESORDERLINEID, PermissionType.Read, False, False, False, False, False, False, "Sales")
+      Me.SalesOrderLine_VCISGrid = New CloudStreet.WinForms.Controls.Grids.Grid("SalesOrderLine_VCISGrid", GetType(Fields.SalesOrderLine_VCISGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderLine_VCISList.Fields.SALESORDERLINEID, PermissionType.Read, False, False, False, False, False, False, "Sales")
 
       Fields.ClientReceiptReconciliationGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
       Fields.ClientReceiptReconciliationGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
@@ -546,7 +547,7 @@ Namespace SalesOrder.Details
       Fields.ClientReceiptReconciliationGrid_Columns.ReceiptAmt = New GridColumn(QUAVIRA.Common.DAL.Silos.ClientReceiptReconciliation.Fields.RECEIPTAMT, ColumnType.Numeric, "Receipt Amt", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.Sum, "c2", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
       Fields.ClientReceiptReconciliationGrid_Columns.AllocatedAmt = New GridColumn(QUAVIRA.Common.DAL.Silos.ClientReceiptReconciliation.Fields.ALLOCATEDAMT, ColumnType.Numeric, "Allocated Amt", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.Sum, "c2", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
       Fields.ClientReceiptReconciliationGrid_Columns.GridDropdownButton = New GridColumn("GridDropdownButton", ColumnType.DropdownButton, "View Related >>", 100, PinnedColumnPosition.Right, PermissionType.Read, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, New List(Of DropDownButtonMenuItem) From {New DropDownButtonMenuItem("CLIENTRECEIPTRECONCILIATIONGRID_EDITCLIENTRECEIPTBUTTON", "Receipt >>", Nothing, "GridDropdownButton", "Sales", False, False, DropDownButtonMenuItemType.Standard, Nothing, Fields.ClientReceiptReconciliationGrid_Columns.IsReceipt), New DropDownButtonMenuItem("CLIENTRECEIPTRECONCILIATIONGRID_EDITCLIENTPAYMENTBUTTON", "Payment >>", Nothing, "GridDropdownButton", "Sales", False, False, DropDownButtonMenuItemType.Standard, Nothing, Fields.ClientReceiptReconciliationGrid_Columns.IsPayment)})
-      Me.ClientReceiptReconciliationGrid = New Controls.Grids.Grid("ClientReceiptReconciliationGrid", GetType(Fields.ClientReceiptReconciliationGrid_Columns), QUAVIRA.Common.DAL.Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID, PermissionType.Read, False, False, False, False, False, False, "Sales")
+      Me.ClientReceiptReconciliationGrid = New CloudStreet.WinForms.Controls.Grids.Grid("ClientReceiptReconciliationGrid", GetType(Fields.ClientReceiptReconciliationGrid_Columns), QUAVIRA.Common.DAL.Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID, PermissionType.Read, False, False, False, False, False, False, "Sales")
 
       Fields.SalesOrderLine_DispatchGrid_Columns.COLUMN_ISVALID = New GridColumn("COLUMN_ISVALID", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
       Fields.SalesOrderLine_DispatchGrid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Text, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.Hidden)
@@ -565,7 +566,7 @@ Namespace SalesOrder.Details
       Fields.SalesOrderLine_DispatchGrid_Columns.OutstandingQty = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_DispatchList.Fields.OUTSTANDINGQTY, ColumnType.Numeric, "Outstanding Qty", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
       Fields.SalesOrderLine_DispatchGrid_Columns.ReturnQty = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_DispatchList.Fields.RETURNQTY, ColumnType.Numeric, "Return Qty", 80, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
       Fields.SalesOrderLine_DispatchGrid_Columns.DeliveryStatusName = New GridColumn(QUAVIRA.Common.DAL.Silos.SalesOrderLine_DispatchList.Fields.DELIVERYSTATUSNAME, ColumnType.Text, "Delivery Status Name", Nothing, PinnedColumnPosition.None, PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Sales", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-      Me.SalesOrderLine_DispatchGrid = New Controls.Grids.Grid("SalesOrderLine_DispatchGrid", GetType(Fields.SalesOrderLine_DispatchGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderLine_DispatchList.Fields.SALESORDERLINEID, PermissionType.Read, False, False, False, False, False, False, "Sales")
+      Me.SalesOrderLine_DispatchGrid = New CloudStreet.WinForms.Controls.Grids.Grid("SalesOrderLine_DispatchGrid", GetType(Fields.SalesOrderLine_DispatchGrid_Columns), QUAVIRA.Common.DAL.Silos.SalesOrderLine_DispatchList.Fields.SALESORDERLINEID, PermissionType.Read, False, False, False, False, False, False, "Sales")
 
       Me.Tabs = New TabStrip(New List(Of Tab)({Me.MainTab, Me.WooCommerceErrorTab, Me.SalesOrderLineTab, Me.SalesOrderCreditLineTab, Me.DeliveryDetailsTab, Me.SalesOrderLine_VCISTab, Me.ClientReceiptReconciliationTab, Me.SalesOrderLine_DispatchTab, Me.SalesOrder_DispatchReportTab, Me.SalesOrder_PickListReportTab, Me.SalesOrder_VCISOrderReportTab, Me.SalesOrder_TastingNotesGiftReportTab, Me.SalesOrder_TastingNotesReportTab, Me.SalesOrderReportTab, Me.SalesOrder_BrokingReportTab, Me.HistoryTab}), "Main")
       Me.Tabs.UseCustomKeyHandlers(_cfg)

@@ -1,3 +1,4 @@
+Imports QUAVIRA.Common.Structures
 Imports QUAVIRA.Common.Helpers
 Imports CloudStreet.WinForms.Base
 Imports CloudStreet.WinForms.Controls.TextBoxes
