@@ -1,0 +1,29 @@
+Imports QUAVIRA.Common.Helpers
+
+Namespace TillReconciliation.Details
+Module SCREENDATA
+
+    Public Property CacheItem As QUAVIRA.Common.DAL.Framework.CacheItem
+
+    ''' <summary>
+    ''' Valid only while the cache entry still exists and has not expired; a stale item is dropped,
+    ''' so later calls fail without the lookup.
+    ''' </summary>
+    Public Function IsValid() As Boolean
+
+        If CacheItem Is Nothing Then
+            Return False
+        End If
+
+        If Not RENNONOR.DataLayer.TillReconciliation.CacheExists(CacheItem.CacheItemID) _
+                OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+            CacheItem = Nothing
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+End Module
+End Namespace
