@@ -79,6 +79,7 @@ Public Module GeneralHelpers
     ''' The rows whose field equals value (Nothing matches DBNull), as a new table with the same
     ''' columns. Nothing in gives Nothing out.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Function Filter(data As DataTable, fieldName As String, value As Object) As DataTable
         If data Is Nothing Then Return Nothing
         Dim result As DataTable = data.Clone
@@ -93,6 +94,7 @@ Public Module GeneralHelpers
         Return data.AsEnumerable.Select(Function(row) row.Field(Of T)(fieldName)).Distinct.ToList
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function Sum(Of T)(data As DataTable, fieldName As String) As T
         Dim total As Decimal = 0
         For Each value In NumericValues(data, fieldName)
@@ -101,12 +103,14 @@ Public Module GeneralHelpers
         Return ToType(Of T)(total)
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function Max(Of T)(data As DataTable, fieldName As String) As T
         Dim values = NumericValues(data, fieldName)
         If values.Count = 0 Then Return Nothing
         Return ToType(Of T)(values.Max)
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function Min(Of T)(data As DataTable, fieldName As String) As T
         Dim values = NumericValues(data, fieldName)
         If values.Count = 0 Then Return Nothing
