@@ -1,0 +1,14 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace DirectDebitScheduleType.List
+
+    Public Class SpawnParameters
+        Implements ISpawnParameters
+
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+    End Class
+
+End Namespace
