@@ -63,7 +63,7 @@ Public Class Configuration
 		IsInitialised = False
 		MyBase.ClearAbortAndClose()
 		MyBase.ScreenName = "SupplierInvoice_Allocation.List"
-		MyBase.ScreenTitle = "Supplier Invoice Allocations"
+		MyBase.ScreenTitle = "Supplier Inv Allocations"
 
 		Try
 			If _fields Is Nothing Then _fields = New Fields(Me)

@@ -63,7 +63,7 @@ Public Class Configuration
 		IsInitialised = False
 		MyBase.ClearAbortAndClose()
 		MyBase.ScreenName = "SupplierInvoice_Balance.List"
-		MyBase.ScreenTitle = "Supplier Invoice Balances"
+		MyBase.ScreenTitle = "Supplier Balances"
 
 		Try
 			If _fields Is Nothing Then _fields = New Fields(Me)

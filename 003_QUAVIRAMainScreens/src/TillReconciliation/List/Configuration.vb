@@ -71,7 +71,7 @@ Public Class Configuration
 		IsInitialised = False
 		MyBase.ClearAbortAndClose()
 		MyBase.ScreenName = "TillReconciliation.List"
-		MyBase.ScreenTitle = "Till Reconciliations"
+		MyBase.ScreenTitle = "Till Reconciliation"
 
 		Try
 			If _fields Is Nothing Then _fields = New Fields(Me)
