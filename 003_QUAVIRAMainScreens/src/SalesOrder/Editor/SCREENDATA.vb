@@ -35,7 +35,7 @@ Module SCREENDATA
             ' An expiry equal to the current time counts as expired. Because Or evaluates both
             ' sides, CacheExists runs even when the expiry test alone would fail. Clearing the
             ' main entry makes the next call return False at once.
-            If (Not SalesOrder_Editor.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now) Then
+            If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_Editor.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now) Then
                 CacheItem = Nothing
                 Return False
             End If
@@ -43,19 +43,19 @@ Module SCREENDATA
             ' cleared and ends the check, which leaves any entries after it untouched until a
             ' later call.
             If (Not SaleByUIDComboBox_CACHEITEM Is Nothing) Then
-                If (Not DBUser_SimpleList.CacheExists(SaleByUIDComboBox_CACHEITEM.CacheItemID) Or SaleByUIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(SaleByUIDComboBox_CACHEITEM.CacheItemID) Or SaleByUIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                     SaleByUIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If (Not StockTypeIDComboBox_CACHEITEM Is Nothing) Then
-                If (Not StockType.CacheExists(StockTypeIDComboBox_CACHEITEM.CacheItemID) Or StockTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeIDComboBox_CACHEITEM.CacheItemID) Or StockTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                     StockTypeIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If (Not DeliveryLocationIDComboBox_CACHEITEM Is Nothing) Then
-                If (Not Location_ByStockType.CacheExists(DeliveryLocationIDComboBox_CACHEITEM.CacheItemID) Or DeliveryLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_ByStockType.CacheExists(DeliveryLocationIDComboBox_CACHEITEM.CacheItemID) Or DeliveryLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                     DeliveryLocationIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
@@ -63,19 +63,19 @@ Module SCREENDATA
             ' Dispatch, like delivery, is checked against Location_ByStockType, while sale
             ' location uses Location_SimpleList.
             If (Not DispatchLocationIDComboBox_CACHEITEM Is Nothing) Then
-                If (Not Location_ByStockType.CacheExists(DispatchLocationIDComboBox_CACHEITEM.CacheItemID) Or DispatchLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_ByStockType.CacheExists(DispatchLocationIDComboBox_CACHEITEM.CacheItemID) Or DispatchLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                     DispatchLocationIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If (Not OrderContactIDComboBox_CACHEITEM Is Nothing) Then
-                If (Not Contact_SimpleList.CacheExists(OrderContactIDComboBox_CACHEITEM.CacheItemID) Or OrderContactIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Contact_SimpleList.CacheExists(OrderContactIDComboBox_CACHEITEM.CacheItemID) Or OrderContactIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                     OrderContactIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
             If (Not SaleLocationIDComboBox_CACHEITEM Is Nothing) Then
-                If (Not Location_SimpleList.CacheExists(SaleLocationIDComboBox_CACHEITEM.CacheItemID) Or SaleLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(SaleLocationIDComboBox_CACHEITEM.CacheItemID) Or SaleLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                     SaleLocationIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If

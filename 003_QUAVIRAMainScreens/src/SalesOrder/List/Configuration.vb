@@ -115,7 +115,7 @@ Namespace SalesOrder.List
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
             Catch ex As Exception
-                Me.SetAbortAndClose(ErrorTypes.UnknownError, Nothing, ex, Nothing, Nothing, Nothing)
+                Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
             Finally
                 ' Either catch sets the abort flag, so a failure in any step ends in
@@ -242,7 +242,7 @@ Namespace SalesOrder.List
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
             Catch ex As Exception
-                Me.SetAbortAndClose(ErrorTypes.UnknownError, Nothing, ex, Nothing, Nothing, Nothing)
+                Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
             Finally
                 If Me.IsAbortAndClose Then

@@ -128,9 +128,9 @@ Public Class BusinessLogic
                 ' When SalesOrderID is empty, If() takes the Boolean type of GetSingleValue, so
                 ' PriceHasVAT receives False rather than Nothing. Each of these three lines
                 ' fetches the sales order separately.
-                .PriceHasVAT = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of Boolean)(SalesOrder.Fields.PRICEHASVAT), Nothing)
-                .DispatchLocationNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(SalesOrder.Fields.DISPATCHLOCATIONNAME), Nothing)
-                .SaleByUserDisplayNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(SalesOrder.Fields.SALEBYUSERDISPLAYNAME), Nothing)
+                .PriceHasVAT = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.PRICEHASVAT), Nothing)
+                .DispatchLocationNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONNAME), Nothing)
+                .SaleByUserDisplayNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME), Nothing)
             End With
 
         Catch ex As ScreenDataException

@@ -88,10 +88,10 @@ Namespace SalesOrderLine_Dispatch.Editor
 
                         ' A failed lookup throws, and the handler below aborts the screen instead
                         ' of leaving an empty list.
-                        SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM = Helpers.RENNONOR.DataLayer.StockLocation.Get(.DispatchLocationID)
+                        SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockLocation.Get(.DispatchLocationID)
                         If Not SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM)
                         WFSV.IsSuppressEvents = True
-                        .DefaultDispatchStockLocationIDComboBox.Initialize(SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                        .DefaultDispatchStockLocationIDComboBox.Initialize(SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                         WFSV.IsSuppressEvents = False
 
                     Else
@@ -319,35 +319,35 @@ Namespace SalesOrderLine_Dispatch.Editor
                 Dim procRes As DAL.Framework.ProcResult
                 ' The purchase recalculations leave the first argument out and are keyed by the
                 ' sales order ID alone.
-                procRes = Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(, .SalesOrderID)
+                procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(, .SalesOrderID)
                 If Not procRes.Success Then
                     result = False
                     If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
-                procRes = Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(, .SalesOrderID)
+                procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(, .SalesOrderID)
                 If Not procRes.Success Then
                     result = False
                     If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
-                procRes = Helpers.RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(.SalesOrderID)
+                procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(.SalesOrderID)
                 If Not procRes.Success Then
                     result = False
                     If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
-                procRes = Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(.SalesOrderID)
+                procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(.SalesOrderID)
                 If Not procRes.Success Then
                     result = False
                     If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
-                procRes = Helpers.RENNONOR.DataLayer.Movement_PopulateSalesOrderStock.Execute(.SalesOrderID)
+                procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_PopulateSalesOrderStock.Execute(.SalesOrderID)
                 If Not procRes.Success Then
                     result = False
                     If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
@@ -356,7 +356,7 @@ Namespace SalesOrderLine_Dispatch.Editor
 
                 ' The client balance is keyed by ClientID, the one step not tied to the sales
                 ' order.
-                procRes = Helpers.RENNONOR.DataLayer.Client_CalcBalance.Execute(.ClientID)
+                procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_CalcBalance.Execute(.ClientID)
                 If Not procRes.Success Then
                     result = False
                     If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)

@@ -59,9 +59,9 @@ Namespace SalesOrderLine_Dispatch.Editor
                     WFSV.IsSuppressEvents = False
                     Exit Sub
                 End If
-                If .SalesOrderLineID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(SalesOrderLine.Fields.CLIENTID)
-                If .SalesOrderLineID IsNot Nothing Then .DispatchLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(SalesOrderLine.Fields.DISPATCHLOCATIONID)
-                If .SalesOrderLineID IsNot Nothing Then .SalesOrderID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(SalesOrderLine.Fields.SALESORDERID)
+                If .SalesOrderLineID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.CLIENTID)
+                If .SalesOrderLineID IsNot Nothing Then .DispatchLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.DISPATCHLOCATIONID)
+                If .SalesOrderLineID IsNot Nothing Then .SalesOrderID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.SALESORDERID)
                 ' IsSaleProcess is set to False only on the first load. Main_Save reads its Value,
                 ' so it must not be null by then.
                 If Not (.SalesOrderLineID Is Nothing) Then
@@ -71,15 +71,15 @@ Namespace SalesOrderLine_Dispatch.Editor
                 ElseIf Not _cfg.IsInitialised Then
                     .IsSaleProcess = New Boolean?(False)
                 End If
-                If .SalesOrderLineID IsNot Nothing Then .ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(SalesOrderLine.Fields.CLIENTNAME)
+                If .SalesOrderLineID IsNot Nothing Then .ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.CLIENTNAME)
                 ' Prefilled with the outstanding quantity, so confirming unchanged dispatches
                 ' everything left. For example, 10 ordered with 4 outstanding gives 4.
-                If .SalesOrderLineID IsNot Nothing Then .DispatchQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(SalesOrderLine.Fields.OUTSTANDINGQTY)
-                If .SalesOrderLineID IsNot Nothing Then .ItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(SalesOrderLine.Fields.ITEMQTY)
-                If .SalesOrderLineID IsNot Nothing Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(SalesOrderLine.Fields.NOTES)
-                If .SalesOrderLineID IsNot Nothing Then .OutstandingQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(SalesOrderLine.Fields.OUTSTANDINGQTY)
-                If .SalesOrderLineID IsNot Nothing Then .ProductFullNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(SalesOrderLine.Fields.PRODUCTFULLNAME)
-                If .SalesOrderLineID IsNot Nothing Then .SalesOrderNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(SalesOrderLine.Fields.SALESORDERNO)
+                If .SalesOrderLineID IsNot Nothing Then .DispatchQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.OUTSTANDINGQTY)
+                If .SalesOrderLineID IsNot Nothing Then .ItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.ITEMQTY)
+                If .SalesOrderLineID IsNot Nothing Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.NOTES)
+                If .SalesOrderLineID IsNot Nothing Then .OutstandingQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.OUTSTANDINGQTY)
+                If .SalesOrderLineID IsNot Nothing Then .ProductFullNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.PRODUCTFULLNAME)
+                If .SalesOrderLineID IsNot Nothing Then .SalesOrderNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.SALESORDERNO)
                 ' With a dispatch location, the combo lists only that location and is read-only.
                 ' Without one, it is hidden.
                 If .DispatchLocationID IsNot Nothing Then
@@ -88,12 +88,12 @@ Namespace SalesOrderLine_Dispatch.Editor
                     If Not SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM.Success Then
                         Throw New ScreenDataException(SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM)
                     End If
-                    .DefaultDispatchStockLocationIDComboBox.Initialize(SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                    .DefaultDispatchStockLocationIDComboBox.Initialize(SCREENDATA.DefaultDispatchStockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 Else
                     .DefaultDispatchStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
                 End If
                 ' Set after Initialize so the list already holds the value being selected.
-                If .SalesOrderLineID IsNot Nothing Then .DefaultDispatchStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(SalesOrderLine.Fields.DEFAULTDISPATCHSTOCKLOCATIONID)
+                If .SalesOrderLineID IsNot Nothing Then .DefaultDispatchStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.DEFAULTDISPATCHSTOCKLOCATIONID)
                 WFSV.IsSuppressEvents = False
                 IsDirty = False
             End With

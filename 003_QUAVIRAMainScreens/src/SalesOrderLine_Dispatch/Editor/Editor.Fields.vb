@@ -102,14 +102,14 @@ Namespace SalesOrderLine_Dispatch.Editor
 
             HeaderPanelTitleLabel = New Controls.Labels.Label() _
             With {
-                .Font = Helpers.StyleHelper.GetFont(14),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14),
                 .ForeColor = Color.White,
                 .Caption = "Confirm Order Item Dispatch"
             }
 
             HeaderPanelSubTitleLabel = New Controls.Labels.Label() _
             With {
-                .Font = Helpers.StyleHelper.GetFont(12),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12),
                 .ForeColor = Color.Yellow
             }
 

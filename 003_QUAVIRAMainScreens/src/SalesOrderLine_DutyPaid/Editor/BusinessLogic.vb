@@ -114,7 +114,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
             .ProductIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
             ' A failed load throws ScreenDataException, which the Catch below turns into
             ' abort-and-close of the whole screen.
-            SCREENDATA.ProductIDComboBox_CACHEITEM = Helpers.RENNONOR.DataLayer.Product_BySalesOrder.Get(.SalesOrderID, .SalesOrderLineID)
+            SCREENDATA.ProductIDComboBox_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_BySalesOrder.Get(.SalesOrderID, .SalesOrderLineID)
             If Not SCREENDATA.ProductIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductIDComboBox_CACHEITEM, False, False)
             ' IsSuppressEvents is held True only around Initialize, so filling the list is not
             ' handled as a product change.
@@ -125,16 +125,16 @@ Namespace SalesOrderLine_DutyPaid.Editor
             .ProductIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Deny
           End If
           'denorm fields
-          If .SalesOrderID IsNot Nothing Then .ClientID = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.SalesOrder.Fields.CLIENTID, True) Else .ClientID = Nothing
-          If .SalesOrderID IsNot Nothing Then .ClientTypeID = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.SalesOrder.Fields.CLIENTTYPEID, True) Else .ClientTypeID = Nothing
-          If .SalesOrderID IsNot Nothing Then .DispatchLocationID = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONID, True) Else .DispatchLocationID = Nothing
-          If .SalesOrderID IsNot Nothing Then .IsDispatchTilburyDutyPaid = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.SalesOrder.Fields.ISDISPATCHTILBURYDUTYPAID, True) Else .IsDispatchTilburyDutyPaid = False
-          If .SalesOrderID IsNot Nothing Then .IsDutyPaidDispatchFromBond = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.SalesOrder.Fields.ISDUTYPAIDDISPATCHFROMBOND, True) Else .IsDutyPaidDispatchFromBond = False
-          If .SalesOrderID IsNot Nothing Then .MarginFloorPercent = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Decimal?)(Common.DAL.Silos.SalesOrder.Fields.MARGINFLOORPERCENT, True) Else .MarginFloorPercent = Nothing
-          If .SalesOrderID IsNot Nothing Then .PriceHasVAT = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.SalesOrder.Fields.PRICEHASVAT, True) Else .PriceHasVAT = False
+          If .SalesOrderID IsNot Nothing Then .ClientID = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.SalesOrder.Fields.CLIENTID, True) Else .ClientID = Nothing
+          If .SalesOrderID IsNot Nothing Then .ClientTypeID = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.SalesOrder.Fields.CLIENTTYPEID, True) Else .ClientTypeID = Nothing
+          If .SalesOrderID IsNot Nothing Then .DispatchLocationID = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Integer?)(Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONID, True) Else .DispatchLocationID = Nothing
+          If .SalesOrderID IsNot Nothing Then .IsDispatchTilburyDutyPaid = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.SalesOrder.Fields.ISDISPATCHTILBURYDUTYPAID, True) Else .IsDispatchTilburyDutyPaid = False
+          If .SalesOrderID IsNot Nothing Then .IsDutyPaidDispatchFromBond = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.SalesOrder.Fields.ISDUTYPAIDDISPATCHFROMBOND, True) Else .IsDutyPaidDispatchFromBond = False
+          If .SalesOrderID IsNot Nothing Then .MarginFloorPercent = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Decimal?)(Common.DAL.Silos.SalesOrder.Fields.MARGINFLOORPERCENT, True) Else .MarginFloorPercent = Nothing
+          If .SalesOrderID IsNot Nothing Then .PriceHasVAT = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.SalesOrder.Fields.PRICEHASVAT, True) Else .PriceHasVAT = False
           'denorm textboxes
-          If .SalesOrderID IsNot Nothing Then .DispatchLocationNameTextBox.Value = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of String)(Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONNAME, True) Else .DispatchLocationNameTextBox.Value = Nothing
-          If .SalesOrderID IsNot Nothing Then .SaleByUserDisplayNameTextBox.Value = DirectCast(Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of String)(Common.DAL.Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME, True) Else .SaleByUserDisplayNameTextBox.Value = Nothing
+          If .SalesOrderID IsNot Nothing Then .DispatchLocationNameTextBox.Value = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of String)(Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONNAME, True) Else .DispatchLocationNameTextBox.Value = Nothing
+          If .SalesOrderID IsNot Nothing Then .SaleByUserDisplayNameTextBox.Value = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID), CacheItem).GetSingleValue(Of String)(Common.DAL.Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME, True) Else .SaleByUserDisplayNameTextBox.Value = Nothing
         End With
       Catch ex_ds As ScreenDataException
         _cfg.SetAbortAndClose(ex_ds.ErrorType, ex_ds.Message, Nothing, ex_ds.ParameterText, ex_ds.UserErrorMessage, Nothing)
@@ -157,7 +157,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
           .ProductIDComboBox.SelectedValue = Nothing
           If .SalesOrderID IsNot Nothing Then
             .ProductIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
-            SCREENDATA.ProductIDComboBox_CACHEITEM = Helpers.RENNONOR.DataLayer.Product_BySalesOrder.Get(.SalesOrderID, .SalesOrderLineID)
+            SCREENDATA.ProductIDComboBox_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_BySalesOrder.Get(.SalesOrderID, .SalesOrderLineID)
             If Not SCREENDATA.ProductIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductIDComboBox_CACHEITEM, False, False)
             WFSV.IsSuppressEvents = True
             .ProductIDComboBox.Initialize(SCREENDATA.ProductIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Product_BySalesOrder.Fields.PRODUCTID, Common.DAL.Silos.Product_BySalesOrder.Fields.PRODUCTFULLNAME)
@@ -326,7 +326,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
       Try
         With _cfg.Fields
           If .ProductIDComboBox.SelectedValue IsNot Nothing Then
-            .ItemCostPrice = DirectCast(Helpers.RENNONOR.DataLayer.Product.Get(.ProductIDComboBox.SelectedValue), CacheItem).GetSingleValue(Of Decimal?)(Common.DAL.Silos.Product.Fields.ITEMCOSTPRICE, True)
+            .ItemCostPrice = DirectCast(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product.Get(.ProductIDComboBox.SelectedValue), CacheItem).GetSingleValue(Of Decimal?)(Common.DAL.Silos.Product.Fields.ITEMCOSTPRICE, True)
           Else
             .ItemCostPrice = Nothing
           End If
@@ -826,7 +826,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
     Friend Sub ApplyTrafficLight()
       With _cfg.Fields
         .StockQtyTextBox.ForeColor = Nothing
-        .StockQtyTextBox.ReadOnlyBackColor = Helpers.TrafficLightHelper.TrafficLightBGColour(12)
+        .StockQtyTextBox.ReadOnlyBackColor = QUAVIRA.Common.Helpers.TrafficLightHelper.TrafficLightBGColour(12)
 
         If .StockQtyTrafficLightID IsNot Nothing Then
           .StockQtyTextBox.ForeColor = TrafficLightHelper.TrafficLightFGColour(CInt(.StockQtyTrafficLightID))
@@ -850,14 +850,14 @@ Namespace SalesOrderLine_DutyPaid.Editor
         Dim procR As ProcResult
         Dim startingIsValid As Boolean = True
 
-        procR = Helpers.RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(.SalesOrderID)
+        procR = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(.SalesOrderID)
         If Not procR.Success Then
           startingIsValid = False
           If procR.IsNotValidation Then MainForm.LogScreenProcResultError(procR, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_DutyPaid\SalesOrderLine_DutyPaid.Editor\BusinessLogic.vb", "PostDelete")
           MessageBoxHelper.ShowOK(procR.UserErrorMessage(Nothing, Nothing), False)
         End If
 
-        procR = Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(.SalesOrderID)
+        procR = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(.SalesOrderID)
         If Not procR.Success Then
           startingIsValid = False
           If procR.IsNotValidation Then MainForm.LogScreenProcResultError(procR, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_DutyPaid\SalesOrderLine_DutyPaid.Editor\BusinessLogic.vb", "PostDelete")

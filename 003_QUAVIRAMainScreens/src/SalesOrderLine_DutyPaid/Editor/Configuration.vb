@@ -75,7 +75,7 @@ Partial Public Class Configuration
         Catch err As ScreenDataException
             SetAbortAndClose(err.ErrorType, err.Message, Nothing, err.ParameterText, err.UserErrorMessage)
         Catch err As Exception
-            SetAbortAndClose(ScreenErrorType.ScreenLoadError, Nothing, err)
+            SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, err)
         Finally
             ' A failure recorded by SetAbortAndClose in either catch is reported here.
             If IsAbortAndClose Then
@@ -164,7 +164,7 @@ Partial Public Class Configuration
         Catch err As ScreenDataException
             SetAbortAndClose(err.ErrorType, err.Message, Nothing, err.ParameterText, err.UserErrorMessage)
         Catch err As Exception
-            SetAbortAndClose(ScreenErrorType.ScreenRefreshError, Nothing, err)
+            SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, err)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

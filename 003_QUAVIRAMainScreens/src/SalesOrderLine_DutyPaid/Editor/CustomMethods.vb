@@ -317,7 +317,7 @@ Public Class CustomMethods
           Return New CustomMethodSingleRowDataError(clientResult)
         End If
 
-        Dim clientPriceGroupID As Integer? = clientResult.Data.Rows(0).Field(Of Integer?)(Client.Fields.CLIENTPRICEGROUPID)
+        Dim clientPriceGroupID As Integer? = clientResult.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTPRICEGROUPID)
 
         If clientPriceGroupID.HasValue Then
 
@@ -366,7 +366,7 @@ Public Class CustomMethods
               Return New CustomMethodSingleRowDataError(cResult)
             End If
 
-            Dim gResult = RENNONOR.DataLayer.ClientPriceGroupPrice.Get(cResult.Data.Rows(0).Field(Of Integer?)(Client.Fields.CLIENTPRICEGROUPID), .ProductIDComboBox.SelectedValue, Nothing, Nothing, Nothing, Nothing)
+            Dim gResult = RENNONOR.DataLayer.ClientPriceGroupPrice.Get(cResult.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTPRICEGROUPID), .ProductIDComboBox.SelectedValue, Nothing, Nothing, Nothing, Nothing)
 
             If Not gResult.Success Then
               Return New CustomMethodError(gResult)
@@ -375,7 +375,7 @@ Public Class CustomMethods
             If MessageBoxHelper.ShowYesNo("Do you want to update the Group Exception Price for this Product?") = DialogResult.Yes Then
               ' Group, group price ID and product come from the group row, so only the price
               ' changes.
-              result = RENNONOR.DataLayer.ClientPriceGroupPrice.Save(gResult.Data.Rows(0).Field(Of Integer?)(ClientPriceGroupPrice.Fields.CLIENTPRICEGROUPID), gResult.Data.Rows(0).Field(Of Integer?)(ClientPriceGroupPrice.Fields.CLIENTPRICEGROUPPRICEID), .ItemPriceTextBox.Value, gResult.Data.Rows(0).Field(Of Integer?)(ClientPriceGroupPrice.Fields.PRODUCTID))
+              result = RENNONOR.DataLayer.ClientPriceGroupPrice.Save(gResult.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.ClientPriceGroupPrice.Fields.CLIENTPRICEGROUPID), gResult.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.ClientPriceGroupPrice.Fields.CLIENTPRICEGROUPPRICEID), .ItemPriceTextBox.Value, gResult.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.ClientPriceGroupPrice.Fields.PRODUCTID))
               If Not result.Success Then
                 Return New CustomMethodError(result)
               End If

@@ -22,13 +22,13 @@ Module SCREENDATA
     Public Function IsValid() As Boolean
         If CacheItem Is Nothing Then Return False
         ' Clearing a stale entry makes later calls fail at the Nothing check.
-        If Not SalesOrderLine.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+        If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
             CacheItem = Nothing
             Return False
         End If
 
         If ProductIDComboBox_CACHEITEM IsNot Nothing Then
-            If Not Product_BySalesOrder.CacheExists(ProductIDComboBox_CACHEITEM.CacheItemID) Or ProductIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_BySalesOrder.CacheExists(ProductIDComboBox_CACHEITEM.CacheItemID) Or ProductIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
                 ProductIDComboBox_CACHEITEM = Nothing
                 Return False
             End If

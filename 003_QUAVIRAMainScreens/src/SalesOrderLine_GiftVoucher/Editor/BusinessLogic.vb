@@ -176,7 +176,7 @@ Public Class BusinessLogic
                 If .SalesOrderID.HasValue Then
                     ' Both order lookups run only when an order ID is present; otherwise the
                     ' fields are blanked.
-                    .DispatchLocationNameTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(SalesOrder.Fields.DISPATCHLOCATIONNAME, True)
+                    .DispatchLocationNameTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONNAME, True)
                 Else
                     .DispatchLocationNameTextBox.Value = Nothing
                 End If
@@ -184,7 +184,7 @@ Public Class BusinessLogic
                 ' Page field.
                 '
                 If .SalesOrderID.HasValue Then
-                    .SaleByUserDisplayNameTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(SalesOrder.Fields.SALEBYUSERDISPLAYNAME, True)
+                    .SaleByUserDisplayNameTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME, True)
                 Else
                     .SaleByUserDisplayNameTextBox.Value = Nothing
                 End If

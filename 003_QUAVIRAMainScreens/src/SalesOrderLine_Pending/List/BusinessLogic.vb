@@ -223,7 +223,7 @@ Namespace SalesOrderLine_Pending.List
             ' Dispatch locations depend on the chosen stock type, so the list is reloaded for the
             ' new stock type. A failed load is raised as a ScreenDataException, which aborts and
             ' closes the screen through the Catch below.
-            FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM = Helpers.RENNONOR.DataLayer.Location_ByStockType.Get(False, .StockTypeIDFilterComboBox.SelectedValue, False)
+            FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_ByStockType.Get(False, .StockTypeIDFilterComboBox.SelectedValue, False)
             If FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM.Success = False Then Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM)
             ' Initialize runs between setting and clearing WFSV.IsSuppressEvents. Keep the two
             ' assignments paired around it.

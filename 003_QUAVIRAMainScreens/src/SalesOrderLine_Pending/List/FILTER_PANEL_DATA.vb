@@ -19,7 +19,7 @@ Module FILTER_PANEL_DATA
             If StockTypeID_CACHEITEM Is Nothing Then Return False
             ' An expiry equal to Date.Now counts as expired. Clearing the stale item makes later
             ' calls return False straight away.
-            If StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) = False OrElse StockTypeID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) = False OrElse StockTypeID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                 StockTypeID_CACHEITEM = Nothing
                 Return False
             End If
@@ -27,7 +27,7 @@ Module FILTER_PANEL_DATA
 
         If fields.DispatchLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Use Then
             If DispatchLocationID_CACHEITEM Is Nothing Then Return False
-            If Location_ByStockType.CacheExists(DispatchLocationID_CACHEITEM.CacheItemID) = False OrElse DispatchLocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_ByStockType.CacheExists(DispatchLocationID_CACHEITEM.CacheItemID) = False OrElse DispatchLocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                 DispatchLocationID_CACHEITEM = Nothing
                 Return False
             End If
@@ -35,7 +35,7 @@ Module FILTER_PANEL_DATA
 
         If fields.SaleByUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Use Then
             If SaleByUID_CACHEITEM Is Nothing Then Return False
-            If DBUser_SimpleList.CacheExists(SaleByUID_CACHEITEM.CacheItemID) = False OrElse SaleByUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(SaleByUID_CACHEITEM.CacheItemID) = False OrElse SaleByUID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                 SaleByUID_CACHEITEM = Nothing
                 Return False
             End If
@@ -43,7 +43,7 @@ Module FILTER_PANEL_DATA
 
         If fields.SaleLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Use Then
             If SaleLocationID_CACHEITEM Is Nothing Then Return False
-            If Location_SimpleList.CacheExists(SaleLocationID_CACHEITEM.CacheItemID) = False OrElse SaleLocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(SaleLocationID_CACHEITEM.CacheItemID) = False OrElse SaleLocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
                 SaleLocationID_CACHEITEM = Nothing
                 Return False
             End If

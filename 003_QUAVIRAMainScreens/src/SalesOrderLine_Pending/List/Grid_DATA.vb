@@ -14,7 +14,7 @@ Module Grid_DATA
         If CacheItem Is Nothing Then Return False
         ' An expiry exactly equal to Date.Now counts as expired. A stale item is cleared, so the
         ' next call fails at the Nothing check.
-        If SalesOrderLine_PendingList.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine_PendingList.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= Date.Now Then
             CacheItem = Nothing
             Return False
         End If

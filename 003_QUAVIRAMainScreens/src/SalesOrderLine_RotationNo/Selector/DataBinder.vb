@@ -37,7 +37,7 @@ Public Class DataBinder
                 If (.SalesOrderLineID.HasValue OrElse .SearchTextBox.Value IsNot Nothing OrElse _cfg.IsInitialised) OrElse _cfg.IsDisplayOnLoad Then
 
                     ' Passes the search text, the three filters and any preselected line ID.
-                    Grid_DATA.CacheItem = BondedStockSaleSummary_Search.Get(.SearchTextBox.Value, .Main_ClientIDFilter, .Main_LocationIDFilter, .Main_ProductIDFilter, .SalesOrderLineID)
+                    Grid_DATA.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.BondedStockSaleSummary_Search.Get(.SearchTextBox.Value, .Main_ClientIDFilter, .Main_LocationIDFilter, .Main_ProductIDFilter, .SalesOrderLineID)
                     ' A failed lookup is raised as a ScreenDataException instead of leaving
                     ' earlier rows in the grid.
                     If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)

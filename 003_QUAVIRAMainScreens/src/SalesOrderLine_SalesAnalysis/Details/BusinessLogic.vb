@@ -213,7 +213,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                 ' IsAbortAndClose is set.
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 ' Abort if necessary
@@ -577,7 +577,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DateFromFilterDatePicker_ValueChanged")
@@ -619,7 +619,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DateToFilterDatePicker_ValueChanged")
@@ -661,7 +661,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DBSearchTextFilterTextBox_TextChanged")
@@ -703,7 +703,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ClientIDFilterSelector_TextChanged")
@@ -745,7 +745,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ClientPriceGroupIDFilterComboBox_SelectedValueChanged")
@@ -786,7 +786,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "FilterSaleLocationIDFilterComboBox_SelectedValueChanged")
@@ -827,7 +827,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DispatchLocationIDFilterComboBox_SelectedValueChanged")
@@ -868,7 +868,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsTilburyDispatchFilterCheckBox_ToggleStateChanged")
@@ -909,7 +909,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ClientTypeIDFilterComboBox_SelectedValueChanged")
@@ -950,7 +950,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DeliveryMethodIDFilterComboBox_SelectedValueChanged")
@@ -992,7 +992,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductIDFilterSelector_TextChanged")
@@ -1065,7 +1065,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductTypeIDFilterComboBox_SelectedValueChanged")
@@ -1130,7 +1130,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductCategoryIDFilterComboBox_SelectedValueChanged")
@@ -1175,7 +1175,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductSubCategoryIDFilterComboBox_SelectedValueChanged")
@@ -1221,7 +1221,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsOrganicFilterCheckBox_ToggleStateChanged")
@@ -1266,7 +1266,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsBiodynamicFilterCheckBox_ToggleStateChanged")
@@ -1311,7 +1311,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsFineWineFilterCheckBox_ToggleStateChanged")
@@ -1356,7 +1356,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsSparklingFilterCheckBox_ToggleStateChanged")
@@ -1401,7 +1401,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsVegetarianFilterCheckBox_ToggleStateChanged")
@@ -1446,7 +1446,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsVeganFilterCheckBox_ToggleStateChanged")
@@ -1487,7 +1487,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductTagIDFilterComboBox_SelectedValueChanged")
@@ -1533,7 +1533,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "RegionIDFilterComboBox_SelectedValueChanged")
@@ -1579,7 +1579,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProducerIDFilterComboBox_SelectedValueChanged")
@@ -1620,7 +1620,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "SupplierIDFilterSelector_TextChanged")
@@ -1662,7 +1662,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "StockTypeIDFilterComboBox_SelectedValueChanged")
@@ -1708,7 +1708,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "VarietyIDFilterComboBox_SelectedValueChanged")
@@ -1754,7 +1754,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ColourIDFilterComboBox_SelectedValueChanged")
@@ -1796,7 +1796,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "MinProductStrengthFilterTextBox_TextChanged")
@@ -1838,7 +1838,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "MaxProductStrengthFilterTextBox_TextChanged")
@@ -1879,7 +1879,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "FilterOrderStatusIDFilterComboBox_SelectedValueChanged")
@@ -1920,7 +1920,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "AccountManagerUIDFilterComboBox_SelectedValueChanged")
@@ -1961,7 +1961,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "SaleByUIDFilterComboBox_SelectedValueChanged")
@@ -2002,7 +2002,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "PaymentMethodIDFilterComboBox_SelectedValueChanged")
@@ -2043,7 +2043,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsCreditFilterCheckBox_ToggleStateChanged")
@@ -2174,7 +2174,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "RefreshState")

@@ -53,7 +53,7 @@ Friend Module FILTER_PANEL_DATA
             ' OrElse skips the expiry test when the cache entry is already gone. An expiry equal
             ' to the current time counts as expired. The comparison uses local time, so
             ' ExpiryDateTime must be in local time for the test to mean what it says.
-            If ClientPriceGroup.CacheExists(ClientPriceGroupID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientPriceGroup.CacheExists(ClientPriceGroupID_CACHEITEM.CacheItemID) = False OrElse
                ClientPriceGroupID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ' Clearing the item makes the next call fail at the Nothing check instead of asking
                ' the cache again.
@@ -70,7 +70,7 @@ Friend Module FILTER_PANEL_DATA
             ' Sale locations are checked against Location_CompositeList, while dispatch locations
             ' use Location_SimpleList. Each item must belong to the list it is checked against, or
             ' it will be treated as missing and dropped.
-            If Location_CompositeList.CacheExists(FilterSaleLocationID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_CompositeList.CacheExists(FilterSaleLocationID_CACHEITEM.CacheItemID) = False OrElse
                FilterSaleLocationID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                FilterSaleLocationID_CACHEITEM = Nothing
                Return False
@@ -82,7 +82,7 @@ Friend Module FILTER_PANEL_DATA
          If DispatchLocationID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If Location_SimpleList.CacheExists(DispatchLocationID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(DispatchLocationID_CACHEITEM.CacheItemID) = False OrElse
                DispatchLocationID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                DispatchLocationID_CACHEITEM = Nothing
                Return False
@@ -94,7 +94,7 @@ Friend Module FILTER_PANEL_DATA
          If ClientTypeID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) = False OrElse
                ClientTypeID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ClientTypeID_CACHEITEM = Nothing
                Return False
@@ -106,7 +106,7 @@ Friend Module FILTER_PANEL_DATA
          If DeliveryMethodID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If DeliveryMethod_List.CacheExists(DeliveryMethodID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DeliveryMethod_List.CacheExists(DeliveryMethodID_CACHEITEM.CacheItemID) = False OrElse
                DeliveryMethodID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                DeliveryMethodID_CACHEITEM = Nothing
                Return False
@@ -118,7 +118,7 @@ Friend Module FILTER_PANEL_DATA
          If ProductTypeID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False OrElse
                ProductTypeID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ProductTypeID_CACHEITEM = Nothing
                Return False
@@ -130,7 +130,7 @@ Friend Module FILTER_PANEL_DATA
          If ProductCategoryID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False OrElse
                ProductCategoryID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ProductCategoryID_CACHEITEM = Nothing
                Return False
@@ -142,7 +142,7 @@ Friend Module FILTER_PANEL_DATA
          If ProductSubCategoryID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False OrElse
                ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ProductSubCategoryID_CACHEITEM = Nothing
                Return False
@@ -154,7 +154,7 @@ Friend Module FILTER_PANEL_DATA
          If ProductTagID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) = False OrElse
                ProductTagID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ProductTagID_CACHEITEM = Nothing
                Return False
@@ -166,7 +166,7 @@ Friend Module FILTER_PANEL_DATA
          If RegionID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If Region_SimpleList.CacheExists(RegionID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.CacheExists(RegionID_CACHEITEM.CacheItemID) = False OrElse
                RegionID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                RegionID_CACHEITEM = Nothing
                Return False
@@ -178,7 +178,7 @@ Friend Module FILTER_PANEL_DATA
          If ProducerID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False OrElse
                ProducerID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ProducerID_CACHEITEM = Nothing
                Return False
@@ -190,7 +190,7 @@ Friend Module FILTER_PANEL_DATA
          If StockTypeID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) = False OrElse
                StockTypeID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                StockTypeID_CACHEITEM = Nothing
                Return False
@@ -202,7 +202,7 @@ Friend Module FILTER_PANEL_DATA
          If VarietyID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If Variety.CacheExists(VarietyID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Variety.CacheExists(VarietyID_CACHEITEM.CacheItemID) = False OrElse
                VarietyID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                VarietyID_CACHEITEM = Nothing
                Return False
@@ -214,7 +214,7 @@ Friend Module FILTER_PANEL_DATA
          If ColourID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False OrElse
                ColourID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                ColourID_CACHEITEM = Nothing
                Return False
@@ -226,7 +226,7 @@ Friend Module FILTER_PANEL_DATA
          If FilterOrderStatusID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If SalesOrderStatus.CacheExists(FilterOrderStatusID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderStatus.CacheExists(FilterOrderStatusID_CACHEITEM.CacheItemID) = False OrElse
                FilterOrderStatusID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                FilterOrderStatusID_CACHEITEM = Nothing
                Return False
@@ -240,7 +240,7 @@ Friend Module FILTER_PANEL_DATA
          Else
             ' Account manager and sale-by both use DBUser_SimpleList but keep separate cache
             ' items, so one can be dropped while the other stays valid.
-            If DBUser_SimpleList.CacheExists(AccountManagerUID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(AccountManagerUID_CACHEITEM.CacheItemID) = False OrElse
                AccountManagerUID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                AccountManagerUID_CACHEITEM = Nothing
                Return False
@@ -252,7 +252,7 @@ Friend Module FILTER_PANEL_DATA
          If SaleByUID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If DBUser_SimpleList.CacheExists(SaleByUID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(SaleByUID_CACHEITEM.CacheItemID) = False OrElse
                SaleByUID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                SaleByUID_CACHEITEM = Nothing
                Return False
@@ -264,7 +264,7 @@ Friend Module FILTER_PANEL_DATA
          If PaymentMethodID_CACHEITEM Is Nothing Then
             Return False
          Else
-            If PaymentMethod.CacheExists(PaymentMethodID_CACHEITEM.CacheItemID) = False OrElse
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PaymentMethod.CacheExists(PaymentMethodID_CACHEITEM.CacheItemID) = False OrElse
                PaymentMethodID_CACHEITEM.ExpiryDateTime <= System.DateTime.Now Then
                PaymentMethodID_CACHEITEM = Nothing
                Return False

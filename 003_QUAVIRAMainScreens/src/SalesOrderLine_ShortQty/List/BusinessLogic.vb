@@ -113,7 +113,7 @@ Namespace SalesOrderLine_ShortQty.List
                 ' block closes it through ScreenCriticalError.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -347,7 +347,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -376,7 +376,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -405,7 +405,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -434,7 +434,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -464,7 +464,7 @@ Namespace SalesOrderLine_ShortQty.List
                         ' Events are suppressed while the category list is repopulated, so that
                         ' loading it does not run the category change handler partway through.
                         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
-                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
                         .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.EnabledAndVisible
                     Else
@@ -493,7 +493,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -530,7 +530,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -559,7 +559,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -588,7 +588,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -617,7 +617,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -646,7 +646,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -675,7 +675,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -704,7 +704,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -733,7 +733,7 @@ Namespace SalesOrderLine_ShortQty.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -853,7 +853,7 @@ Namespace SalesOrderLine_ShortQty.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(UserErrorTypes.ExceptionOccurred, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)

@@ -28,7 +28,7 @@ Namespace SalesOrderLine_ShortQty.List
       With _cfg.Fields
         ' Populate the Grid cache
 
-        DataSources.Grid_DATA.CacheItem = RENNONOR.DataLayer.SalesOrderLine_ShortQty.Get(.OrderDateFromFilterDatePicker.Value,
+        Grid_DATA.CacheItem = RENNONOR.DataLayer.SalesOrderLine_ShortQty.Get(.OrderDateFromFilterDatePicker.Value,
                                                                                      .OrderDateToFilterDatePicker.Value,
                                                                                      .AccountManagerUIDFilterComboBox.SelectedValue,
                                                                                      .ClientID,
@@ -44,9 +44,9 @@ Namespace SalesOrderLine_ShortQty.List
 
         ' This throws before any columns are added or the grid is touched, so a failed fetch
         ' leaves the grid showing its previous rows.
-        If Not DataSources.Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(DataSources.Grid_DATA.CacheItem, False, False)
+        If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
         .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
-        Dim binderData As DataTable = DataSources.Grid_DATA.CacheItem.Data
+        Dim binderData As DataTable = Grid_DATA.CacheItem.Data
 
         ' The bookkeeping columns must be added before the error rows are merged below. ItemArray
         ' is copied position by position, so this table's columns must line up with the error
@@ -163,9 +163,9 @@ Namespace SalesOrderLine_ShortQty.List
         End If
 
         '==================================================================================================================
-        DataSources.FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM = RENNONOR.DataLayer.SalesOrderStatus.Get
-        If Not DataSources.FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM.Success Then Throw New ScreenDataException(DataSources.FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
-        .FilterOrderStatusIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM.Data,
+        FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM = RENNONOR.DataLayer.SalesOrderStatus.Get
+        If Not FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
+        .FilterOrderStatusIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterOrderStatusID_CACHEITEM.Data,
                                             SalesOrderStatus.Fields.ORDERSTATUSID,
                                             SalesOrderStatus.Fields.ORDERSTATUSNAME)
         ' A status default is applied only on a plain first open. When the screen is opened with
@@ -175,30 +175,30 @@ Namespace SalesOrderLine_ShortQty.List
         End If
 
         '==================================================================================================================
-        DataSources.FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(True, False)
-        If Not DataSources.FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Success Then Throw New ScreenDataException(DataSources.FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
-        .AccountManagerUIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Data,
+        FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(True, False)
+        If Not FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
+        .AccountManagerUIDFilterComboBox.Initialize(FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Data,
                                             DBUser_SimpleList.Fields.DBUSERID,
                                             DBUser_SimpleList.Fields.DISPLAYNAME)
 
         '==================================================================================================================
-        DataSources.FILTER_PANEL_DATA.StockTypeID_CACHEITEM = RENNONOR.DataLayer.StockType.Get(False, False, False, Nothing, False, True)
-        If Not DataSources.FILTER_PANEL_DATA.StockTypeID_CACHEITEM.Success Then Throw New ScreenDataException(DataSources.FILTER_PANEL_DATA.StockTypeID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
-        .StockTypeIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.StockTypeID_CACHEITEM.Data,
+        FILTER_PANEL_DATA.StockTypeID_CACHEITEM = RENNONOR.DataLayer.StockType.Get(False, False, False, Nothing, False, True)
+        If Not FILTER_PANEL_DATA.StockTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.StockTypeID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
+        .StockTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockTypeID_CACHEITEM.Data,
                                             StockType.Fields.STOCKTYPEID,
                                             StockType.Fields.STOCKTYPENAME)
 
         '================================================================================================================== .ProductTypeID
-        DataSources.FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType_SimpleList.Get(False)
-        If Not DataSources.FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then Throw New ScreenDataException(DataSources.FILTER_PANEL_DATA.ProductTypeID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
-        .ProductTypeIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data,
+        FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType_SimpleList.Get(False)
+        If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
+        .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data,
                                              ProductType_SimpleList.Fields.PRODUCTTYPEID,
                                              ProductType_SimpleList.Fields.PRODUCTTYPENAME)
 
         '================================================================================================================== .ProducerID
-        DataSources.FILTER_PANEL_DATA.ProducerID_CACHEITEM = RENNONOR.DataLayer.Producer_List.Get(Nothing, False)
-        If Not DataSources.FILTER_PANEL_DATA.ProducerID_CACHEITEM.Success Then Throw New ScreenDataException(DataSources.FILTER_PANEL_DATA.ProducerID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
-        .ProducerIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.ProducerID_CACHEITEM.Data,
+        FILTER_PANEL_DATA.ProducerID_CACHEITEM = RENNONOR.DataLayer.Producer_List.Get(Nothing, False)
+        If Not FILTER_PANEL_DATA.ProducerID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProducerID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
+        .ProducerIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProducerID_CACHEITEM.Data,
                                             Producer_List.Fields.PRODUCERID,
                                             Producer_List.Fields.PRODUCERNAME)
 
@@ -213,11 +213,11 @@ Namespace SalesOrderLine_ShortQty.List
         ' Enable .CategoryID control
         If .ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then
           '==================================================================================================================  
-          DataSources.FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
-          If Not DataSources.FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(DataSources.FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
-          .ProductCategoryIDFilterComboBox.Initialize(DataSources.FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data,
-                                               ProductCategory.Fields.PRODUCTCATEGORYID,
-                                               ProductCategory.Fields.PRODUCTCATEGORYNAME)
+          FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
+          If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, False, False) 'An error occured while attempting to retrieve requested data below, please try again.  
+          .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data,
+                                               QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID,
+                                               QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
           .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
         Else
           .ProductCategoryIDFilterComboBox.SelectedValue = Nothing

@@ -675,7 +675,7 @@ Public Class BusinessLogic
                     ' IsSuppressEvents is raised only around the Initialize call and lowered on
                     ' the line after it. Any code added between the two runs with it raised.
                     WFSV.IsSuppressEvents = True
-                    .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                    .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                     WFSV.IsSuppressEvents = False
                     ' Category becomes editable only once a product type is chosen. Without a type
                     ' it is cleared and read-only below.
@@ -740,7 +740,7 @@ Public Class BusinessLogic
                     End If
                     ' Suppression covers only Initialize, as in the product type handler.
                     WFSV.IsSuppressEvents = True
-                    .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                    .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                     WFSV.IsSuppressEvents = False
                     .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Full
                 Else

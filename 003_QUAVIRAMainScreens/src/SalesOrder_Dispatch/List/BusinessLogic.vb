@@ -96,7 +96,7 @@ Namespace SalesOrder_Dispatch.List
                 ' exception is reported as UnknownLoadDataError.
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -313,7 +313,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -343,7 +343,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -373,7 +373,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -403,7 +403,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -434,7 +434,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -521,7 +521,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -548,7 +548,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -575,7 +575,7 @@ Namespace SalesOrder_Dispatch.List
             Catch ex1 As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Structures.ErrorType.UnknownLoadDataError, Nothing, ex)
+                _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(_cfg)
             End Try

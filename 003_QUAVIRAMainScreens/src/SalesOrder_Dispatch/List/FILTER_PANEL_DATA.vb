@@ -22,7 +22,7 @@ Namespace SalesOrder_Dispatch.List
                     If DispatchLocationID_CACHEITEM Is Nothing Then Return False
                     ' Or does not short-circuit, so CacheExists runs even when the item has
                     ' already expired.
-                    If Not Location_SimpleList.CacheExists(DispatchLocationID_CACHEITEM.CacheItemID) Or (DispatchLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                    If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(DispatchLocationID_CACHEITEM.CacheItemID) Or (DispatchLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                         ' Clearing the item makes the next call fail at the Nothing check without
                         ' querying the cache.
                         DispatchLocationID_CACHEITEM = Nothing
@@ -32,7 +32,7 @@ Namespace SalesOrder_Dispatch.List
 
                 If .DeliveryLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Available Then
                     If DeliveryLocationID_CACHEITEM Is Nothing Then Return False
-                    If Not Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) Or (DeliveryLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                    If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) Or (DeliveryLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                         DeliveryLocationID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -42,7 +42,7 @@ Namespace SalesOrder_Dispatch.List
                     If FilterSaleLocationID_CACHEITEM Is Nothing Then Return False
                     ' This filter is checked against Location_CompositeList, not
                     ' Location_SimpleList like the other location filters.
-                    If Not Location_CompositeList.CacheExists(FilterSaleLocationID_CACHEITEM.CacheItemID) Or (FilterSaleLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                    If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_CompositeList.CacheExists(FilterSaleLocationID_CACHEITEM.CacheItemID) Or (FilterSaleLocationID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                         FilterSaleLocationID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -50,7 +50,7 @@ Namespace SalesOrder_Dispatch.List
 
                 If .DeliveryMethodIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Available Then
                     If DeliveryMethodID_CACHEITEM Is Nothing Then Return False
-                    If Not DeliveryMethod_List.CacheExists(DeliveryMethodID_CACHEITEM.CacheItemID) Or (DeliveryMethodID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
+                    If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DeliveryMethod_List.CacheExists(DeliveryMethodID_CACHEITEM.CacheItemID) Or (DeliveryMethodID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
                         DeliveryMethodID_CACHEITEM = Nothing
                         Return False
                     End If

@@ -17,7 +17,7 @@ Namespace SalesOrder_Dispatch.List
 
             ' Expiry exactly at the current time counts as expired. A stale item is cleared so the
             ' next call fails at the Nothing check.
-            If Not SalesOrder_DispatchList.CacheExists(CacheItem.CacheItemID) Or (CacheItem.ExpiryDateTime <= Date.Now) Then
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_DispatchList.CacheExists(CacheItem.CacheItemID) Or (CacheItem.ExpiryDateTime <= Date.Now) Then
                 CacheItem = Nothing
                 Return False
             End If
@@ -27,7 +27,7 @@ Namespace SalesOrder_Dispatch.List
             If ChildCacheItem IsNot Nothing Then
                 ' A missing child cache is allowed; only one that is set but gone or expired
                 ' fails.
-                If Not SalesOrderLine_List.CacheExists(ChildCacheItem.CacheItemID) Or (ChildCacheItem.ExpiryDateTime <= Date.Now) Then
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine_List.CacheExists(ChildCacheItem.CacheItemID) Or (ChildCacheItem.ExpiryDateTime <= Date.Now) Then
                     ChildCacheItem = Nothing
                     Return False
                 End If

@@ -83,7 +83,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			' Errors are not shown where they occur. The screen-level critical error handler runs
 			' once abort-and-close is set.
@@ -180,7 +180,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -218,7 +218,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -274,7 +274,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -325,7 +325,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -348,7 +348,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -375,7 +375,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try
@@ -503,7 +503,7 @@ Public Class BusinessLogic
 		Catch ex As Common.Structures.ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(Common.Structures.ResultProperty.ErrorType.ApplicationError, , ex)
+			_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 		End Try

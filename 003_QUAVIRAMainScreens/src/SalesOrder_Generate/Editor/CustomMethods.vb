@@ -45,7 +45,7 @@ Namespace SalesOrder_Generate.Editor
                             & $"Credit Outstanding: {String.Format("{0:C2}", cout)}{vbNewLine}" _
                             & $"Credit Remaining: {String.Format("{0:C2}", crem)}{vbNewLine}{vbNewLine}" _
                             & "Are you sure you want to continue?"
-                        Dim ok As Windows.Forms.DialogResult = Helpers.MessageBoxHelper.ShowYesNo(message, False)
+                        Dim ok As Windows.Forms.DialogResult = CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowYesNo(message, False)
                         ' Only an explicit Yes lets the save continue. Any other answer returns a
                         ' cancel result.
                         If ok = Windows.Forms.DialogResult.Yes Then

@@ -167,10 +167,10 @@ Public Class CustomMethods
 				If Not balance.Success Then
 					Return New CustomMethodError(balance)
 				ElseIf Not balance.IsEmpty Then
-					Dim strClientName = balance.Data.Rows(0).Field(Of String)(ClientReceipt_Balance.Fields.CLIENTNAME)
-					Dim CreditLimit = balance.Data.Rows(0).Field(Of Decimal?)(ClientReceipt_Balance.Fields.CREDITLIMIT)
-					Dim CreditOutstanding = balance.Data.Rows(0).Field(Of Decimal?)(ClientReceipt_Balance.Fields.CLIENTBALANCE)
-					Dim CreditRemaining = balance.Data.Rows(0).Field(Of Decimal?)(ClientReceipt_Balance.Fields.CREDITLIMITREMAINING)
+					Dim strClientName = balance.Data.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.ClientReceipt_Balance.Fields.CLIENTNAME)
+					Dim CreditLimit = balance.Data.Rows(0).Field(Of Decimal?)(QUAVIRA.Common.DAL.Silos.ClientReceipt_Balance.Fields.CREDITLIMIT)
+					Dim CreditOutstanding = balance.Data.Rows(0).Field(Of Decimal?)(QUAVIRA.Common.DAL.Silos.ClientReceipt_Balance.Fields.CLIENTBALANCE)
+					Dim CreditRemaining = balance.Data.Rows(0).Field(Of Decimal?)(QUAVIRA.Common.DAL.Silos.ClientReceipt_Balance.Fields.CREDITLIMITREMAINING)
 
 					' CreditRemaining is nullable, so a null value compares as Nothing and no
 					' prompt is shown. An empty balance result also skips the check.

@@ -137,11 +137,11 @@ Namespace StockLocation.List
 
             ' This hidden column uses the same STOCKLOCATIONID field that the grid is given as its
             ' key.
-            Grid_Columns.StockLocationID = New GridColumn(StockLocation.Fields.STOCKLOCATIONID, ColumnType.Hidden)
-            Grid_Columns.StockLocationName = New GridColumn(StockLocation.Fields.STOCKLOCATIONNAME, ColumnType.Text, "Stock Location", , , PermissionType.ReadWrite, False, False, False, True, 50, , , "Stock Locations")
+            Grid_Columns.StockLocationID = New GridColumn(QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, ColumnType.Hidden)
+            Grid_Columns.StockLocationName = New GridColumn(QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME, ColumnType.Text, "Stock Location", , , PermissionType.ReadWrite, False, False, False, True, 50, , , "Stock Locations")
             ' The depot column is a combo box that takes its choices from the Location_SimpleList
             ' LOCATIONID and LOCATIONNAME fields.
-            Grid_Columns.LocationID = New GridColumn(StockLocation.Fields.LOCATIONID, ColumnType.ComboBox, "Depot", , , PermissionType.ReadWrite, False, False, True, True, , , , "Stock Locations", , , , , , Location_SimpleList.Fields.LOCATIONID, Location_SimpleList.Fields.LOCATIONNAME)
+            Grid_Columns.LocationID = New GridColumn(QUAVIRA.Common.DAL.Silos.StockLocation.Fields.LOCATIONID, ColumnType.ComboBox, "Depot", , , PermissionType.ReadWrite, False, False, True, True, , , , "Stock Locations", , , , , , Location_SimpleList.Fields.LOCATIONID, Location_SimpleList.Fields.LOCATIONNAME)
             ' The delete button is pinned to the right, and the error button to the left, so both
             ' stay visible when the grid scrolls sideways.
             Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 22, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.ReadWrite, False, True, False, False, , , , "Stock Locations")
@@ -150,7 +150,7 @@ Namespace StockLocation.List
             Grid = New CloudStreet.WinForms.Controls.Grids.Grid(
                 "Grid",
                 GetType(Grid_Columns),
-                StockLocation.Fields.STOCKLOCATIONID,
+                QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID,
                 PermissionType.ReadWrite, False, False, False, False, False, False, "Stock Locations", True)
 
             ' The strip holds only the grid tab.

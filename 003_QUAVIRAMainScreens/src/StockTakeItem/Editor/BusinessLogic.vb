@@ -94,7 +94,7 @@ Namespace StockTakeItem.Editor
             ' Events are suppressed while the list is filled, so loading it does not count as a
             ' user edit and mark the entry dirty.
             WFSV.IsSuppressEvents = True
-            .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+            .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
             WFSV.IsSuppressEvents = False
           Else
             .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.None

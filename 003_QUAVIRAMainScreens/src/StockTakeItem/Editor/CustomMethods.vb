@@ -32,7 +32,7 @@ Namespace StockTakeItem.Editor
           If LocationResult.IsSingleRow = False Then Return New CustomMethodSingleRowDataError(LocationResult)
 
           ' A null default leaves the stock location empty, which keeps Save disabled.
-          .StockLocationIDComboBox.SelectedValue = LocationResult.Data.Rows(0).Field(Of Int32?)(Location.Fields.DEFAULTSTOCKLOCATIONID)
+          .StockLocationIDComboBox.SelectedValue = LocationResult.Data.Rows(0).Field(Of Int32?)(QUAVIRA.Common.DAL.Silos.Location.Fields.DEFAULTSTOCKLOCATIONID)
         End If
 
       End With

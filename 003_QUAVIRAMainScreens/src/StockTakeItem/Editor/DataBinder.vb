@@ -112,7 +112,7 @@ Namespace StockTakeItem.Editor
                     If Not SCREENDATA.StockLocationIDComboBox_CACHEITEM.Success Then
                         Throw New ScreenDataException(SCREENDATA.StockLocationIDComboBox_CACHEITEM)
                     End If
-                    .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                    .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 Else
                     .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 End If

@@ -34,7 +34,7 @@ Namespace Stock_Discontinuation.List
 
                 ' An entry expiring exactly now counts as stale. Setting it to Nothing makes the
                 ' next call fail at the Nothing check until it is set again.
-                If ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False OrElse ProductTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False OrElse ProductTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     ProductTypeID_CACHEITEM = Nothing
                     Return False
@@ -50,7 +50,7 @@ Namespace Stock_Discontinuation.List
                     Return False
                 End If
 
-                If ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False OrElse ProductCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False OrElse ProductCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     ProductCategoryID_CACHEITEM = Nothing
                     Return False
@@ -64,7 +64,7 @@ Namespace Stock_Discontinuation.List
                     Return False
                 End If
 
-                If ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False OrElse ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False OrElse ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     ProductSubCategoryID_CACHEITEM = Nothing
                     Return False
@@ -78,7 +78,7 @@ Namespace Stock_Discontinuation.List
                     Return False
                 End If
 
-                If Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False OrElse ProducerID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False OrElse ProducerID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     ProducerID_CACHEITEM = Nothing
                     Return False
@@ -92,7 +92,7 @@ Namespace Stock_Discontinuation.List
                     Return False
                 End If
 
-                If Region_SimpleList.CacheExists(FilterRegionID_CACHEITEM.CacheItemID) = False OrElse FilterRegionID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.CacheExists(FilterRegionID_CACHEITEM.CacheItemID) = False OrElse FilterRegionID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     FilterRegionID_CACHEITEM = Nothing
                     Return False
@@ -106,7 +106,7 @@ Namespace Stock_Discontinuation.List
                     Return False
                 End If
 
-                If Variety.CacheExists(ProductVarietyID_CACHEITEM.CacheItemID) = False OrElse ProductVarietyID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Variety.CacheExists(ProductVarietyID_CACHEITEM.CacheItemID) = False OrElse ProductVarietyID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     ProductVarietyID_CACHEITEM = Nothing
                     Return False
@@ -120,7 +120,7 @@ Namespace Stock_Discontinuation.List
                     Return False
                 End If
 
-                If Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False OrElse ColourID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False OrElse ColourID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     'something is wrong with the cache so reset everything
                     ColourID_CACHEITEM = Nothing
                     Return False

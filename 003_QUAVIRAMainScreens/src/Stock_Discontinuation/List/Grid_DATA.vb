@@ -13,7 +13,7 @@ Namespace Stock_Discontinuation.List
 
             ' An entry whose ExpiryDateTime equals DateTime.Now already counts as stale. Clearing
             ' CacheItem makes later calls return False until it is set again.
-            If Movement_DiscontinuationStock.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_DiscontinuationStock.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
                 'something is wrong with the cache so reset everything
                 CacheItem = Nothing
                 Return False

@@ -42,7 +42,7 @@ Namespace Stock_Location.List
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(E_ERROR_TYPE.TODO_RESOURCE, , ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
             Finally
                 ' Either catch sets the abort flag, and the error is then reported once from here.
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
@@ -153,7 +153,7 @@ Namespace Stock_Location.List
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(E_ERROR_TYPE.TODO_RESOURCE, , ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

@@ -40,7 +40,7 @@ Namespace Stock_Location.List
                     ' An entry expiring exactly now counts as stale. Or evaluates both sides,
                     ' which is harmless here because the item is not Nothing. Clearing it makes
                     ' later calls fail on Nothing until the list is cached again.
-                    If Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) = False Or LocationID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) = False Or LocationID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         LocationID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -52,7 +52,7 @@ Namespace Stock_Location.List
                 If ProductTypeID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False Or ProductTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False Or ProductTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ProductTypeID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -62,7 +62,7 @@ Namespace Stock_Location.List
                 If ProductCategoryID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False Or ProductCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False Or ProductCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ProductCategoryID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -72,7 +72,7 @@ Namespace Stock_Location.List
                 If ProductSubCategoryID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False Or ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False Or ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ProductSubCategoryID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -82,7 +82,7 @@ Namespace Stock_Location.List
                 If ProductTagID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) = False Or ProductTagID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) = False Or ProductTagID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ProductTagID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -92,7 +92,7 @@ Namespace Stock_Location.List
                 If ProducerID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False Or ProducerID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False Or ProducerID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ProducerID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -102,7 +102,7 @@ Namespace Stock_Location.List
                 If RegionID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Region_SimpleList.CacheExists(RegionID_CACHEITEM.CacheItemID) = False Or RegionID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.CacheExists(RegionID_CACHEITEM.CacheItemID) = False Or RegionID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         RegionID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -112,7 +112,7 @@ Namespace Stock_Location.List
                 If ProductVarietyID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Variety.CacheExists(ProductVarietyID_CACHEITEM.CacheItemID) = False Or ProductVarietyID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Variety.CacheExists(ProductVarietyID_CACHEITEM.CacheItemID) = False Or ProductVarietyID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ProductVarietyID_CACHEITEM = Nothing
                         Return False
                     End If
@@ -122,7 +122,7 @@ Namespace Stock_Location.List
                 If ColourID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False Or ColourID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False Or ColourID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ColourID_CACHEITEM = Nothing
                         Return False
                     End If

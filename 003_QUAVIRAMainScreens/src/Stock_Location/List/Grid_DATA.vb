@@ -13,7 +13,7 @@ Namespace Stock_Location.List
             If CacheItem Is Nothing Then
                 Return False
             Else
-                If Movement_LocationStock_DutyPaidList.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= DateTime.Now Then
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_LocationStock_DutyPaidList.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= DateTime.Now Then
                     CacheItem = Nothing
                     Return False
                 End If

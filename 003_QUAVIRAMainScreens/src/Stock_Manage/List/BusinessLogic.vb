@@ -180,7 +180,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -401,7 +401,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -457,7 +457,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -495,7 +495,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -555,7 +555,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -615,7 +615,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -657,7 +657,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -700,7 +700,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -745,7 +745,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -789,7 +789,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -833,7 +833,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -877,7 +877,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -921,7 +921,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -965,7 +965,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -1004,7 +1004,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -1042,7 +1042,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -1094,7 +1094,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(sde.ErrorType, sde.Message, Nothing, sde.ParameterText, sde.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorHelper.ErrorType.Main_Exception, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If _cfg.IsAbortAndClose Then

@@ -172,7 +172,7 @@ Partial Public Class DataBinder
             '80079F
             FILTER_PANEL_DATA.ProductTagID_CACHEITEM = DataLayer.ProductTag.Get()
             If Not FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProductTagID_CACHEITEM)
-            .ProductTagIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Data, ProductTag.Fields.PRODUCTTAGID, ProductTag.Fields.PRODUCTTAGNAME)
+            .ProductTagIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGID, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGNAME)
             '------------
 
             '******** PRESET DEFAULT VALUES
@@ -223,7 +223,7 @@ Partial Public Class DataBinder
             If .LocationIDFilterComboBox.SelectedValue IsNot Nothing Then
                 FILTER_PANEL_DATA.StockLocationID_CACHEITEM = DataLayer.StockLocation.Get(Nothing, .LocationIDFilterComboBox.SelectedValue)
                 If Not FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.StockLocationID_CACHEITEM)
-                .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 .StockLocationIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.CanUse
             Else
                 ' With no location, the stock location is cleared and disabled, so a stale value
@@ -236,7 +236,7 @@ Partial Public Class DataBinder
             If .ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then
                 FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
                 If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM)
-                .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                 .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.CanUse
             Else
                 ' Clearing the category here also makes the subcategory block below clear and
@@ -248,7 +248,7 @@ Partial Public Class DataBinder
             If .ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then
                 FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = DataLayer.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue, Nothing)
                 If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM)
-                .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                 .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.CanUse
             Else
                 .ProductSubCategoryIDFilterComboBox.SelectedValue = Nothing

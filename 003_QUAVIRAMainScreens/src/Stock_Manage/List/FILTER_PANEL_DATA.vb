@@ -48,7 +48,7 @@ Namespace Stock_Manage.List
                 If LocationID_CACHEITEM Is Nothing Then Return False
                 ' A stale or deleted item is cleared so the next call fails fast. Each list is
                 ' checked against its own data layer cache.
-                If Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) = False OrElse
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) = False OrElse
                     LocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     LocationID_CACHEITEM = Nothing
@@ -59,7 +59,7 @@ Namespace Stock_Manage.List
             If fields.StockLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 'Return false if it's nothing or if the cache data has expired
                 If StockLocationID_CACHEITEM Is Nothing Then Return False
-                If Helpers.RENNONOR.DataLayer.StockLocation.CacheExists(StockLocationID_CACHEITEM.CacheItemID) = False OrElse
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockLocation.CacheExists(StockLocationID_CACHEITEM.CacheItemID) = False OrElse
                     StockLocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     StockLocationID_CACHEITEM = Nothing
@@ -70,7 +70,7 @@ Namespace Stock_Manage.List
             If fields.ProductTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 'Return false if it's nothing or if the cache data has expired
                 If ProductTypeID_CACHEITEM Is Nothing Then Return False
-                If Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False OrElse
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False OrElse
                     ProductTypeID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     ProductTypeID_CACHEITEM = Nothing
@@ -81,7 +81,7 @@ Namespace Stock_Manage.List
             If fields.ProductCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 'Return false if it's nothing or if the cache data has expired
                 If ProductCategoryID_CACHEITEM Is Nothing Then Return False
-                If Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False OrElse
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False OrElse
                     ProductCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     ProductCategoryID_CACHEITEM = Nothing
@@ -92,7 +92,7 @@ Namespace Stock_Manage.List
             If fields.ProductSubCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 'Return false if it's nothing or if the cache data has expired
                 If ProductSubCategoryID_CACHEITEM Is Nothing Then Return False
-                If Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False OrElse
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False OrElse
                     ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     ProductSubCategoryID_CACHEITEM = Nothing
@@ -103,7 +103,7 @@ Namespace Stock_Manage.List
             If fields.ProductTagIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled Then
                 'Return false if it's nothing or if the cache data has expired
                 If ProductTagID_CACHEITEM Is Nothing Then Return False
-                If Helpers.RENNONOR.DataLayer.ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) = False OrElse
+                If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) = False OrElse
                     ProductTagID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     ProductTagID_CACHEITEM = Nothing

@@ -27,7 +27,7 @@ Namespace Stock_Manage.List
         Public Function IsValid() As Boolean
             'Return false if it is nothing or if the cache data has 'expired' or been deleted
             If CacheItem Is Nothing OrElse
-                Helpers.RENNONOR.DataLayer.Movement_CurrentStock.CacheExists(CacheItem.CacheItemID) = False OrElse
+                QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_CurrentStock.CacheExists(CacheItem.CacheItemID) = False OrElse
                 CacheItem.ExpiryDateTime <= Date.Now Then
 
                 CacheItem = Nothing

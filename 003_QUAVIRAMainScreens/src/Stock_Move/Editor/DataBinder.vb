@@ -124,8 +124,8 @@ Public Class DataBinder
                 Else
                     .ToStockLocationIDComboBox.Initialize(
                             SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Data,
-                            StockLocation.Fields.STOCKLOCATIONID,
-                            StockLocation.Fields.STOCKLOCATIONNAME
+                            QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID,
+                            QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME
                         )
                 End If
 

@@ -161,7 +161,7 @@ Public Class DataBinder
                 Throw New ScreenDataException(FILTER_PANEL_DATA.StockLocationID_CACHEITEM, False, False)
             End If
 
-            .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+            .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
 
             ' If spawn call then set the default value
             If Not _cfg.IsInitialised Then If _cfg.SpawnParameters.HasSpawnCallValue Then .StockLocationIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.StockLocationID

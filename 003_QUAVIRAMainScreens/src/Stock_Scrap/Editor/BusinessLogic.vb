@@ -271,7 +271,7 @@ Namespace Stock_Scrap.Editor
         ' RULE: Call RENNONOR Movement Populate Stored procedure
         ' WHEN: Always!!
         '------------------------------------------------------------
-        result = Movement_PopulateCurrentStock.Execute(Nothing, Nothing, .ProductID, Nothing, .StockLocationID, False)
+        result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_PopulateCurrentStock.Execute(Nothing, Nothing, .ProductID, Nothing, .StockLocationID, False)
         If Not result.Success Then
           success = False
           ' Only non-validation failures are logged. The user sees the message in both cases.

@@ -45,13 +45,13 @@ Namespace Stock_Scrap.Editor
 
 			' Define the fields
 			HeaderPanelTitleLabel = New Controls.Labels.Label With {
-				.Font = Helpers.StyleHelper.GetFont(14),
+				.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14),
 				.ForeColor = Color.White,
 				.Caption = "Scrap Stock"
 			}
 
 			HeaderPanelSubTitleLabel = New Controls.Labels.Label With {
-				.Font = Helpers.StyleHelper.GetFont(12),
+				.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12),
 				.ForeColor = Color.Yellow
 			}
 

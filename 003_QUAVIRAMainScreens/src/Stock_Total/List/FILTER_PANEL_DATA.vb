@@ -38,7 +38,7 @@ Module FILTER_PANEL_DATA
 
 			' An expiry equal to now counts as expired. Clearing the property makes later calls
 			' fail at the null check above until a new cache item is assigned.
-			If Not SupplierQuote.CacheExists(FilterSupplierQuoteID_CACHEITEM.CacheItemID) Or FilterSupplierQuoteID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SupplierQuote.CacheExists(FilterSupplierQuoteID_CACHEITEM.CacheItemID) Or FilterSupplierQuoteID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 				FilterSupplierQuoteID_CACHEITEM = Nothing
 
 				Return False
@@ -48,7 +48,7 @@ Module FILTER_PANEL_DATA
 		If fields.ProductTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Visible Then
 			If ProductTypeID_CACHEITEM Is Nothing Then Return False
 
-			If Not ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) Or ProductTypeID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) Or ProductTypeID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 				ProductTypeID_CACHEITEM = Nothing
 
 				Return False
@@ -58,7 +58,7 @@ Module FILTER_PANEL_DATA
 		If fields.ProductCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Visible Then
 			If ProductCategoryID_CACHEITEM Is Nothing Then Return False
 
-			If Not ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) Or ProductCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) Or ProductCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 				ProductCategoryID_CACHEITEM = Nothing
 
 				Return False
@@ -68,7 +68,7 @@ Module FILTER_PANEL_DATA
 		If fields.ProductSubCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Visible Then
 			If ProductSubCategoryID_CACHEITEM Is Nothing Then Return False
 
-			If Not ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) Or ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) Or ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 				ProductSubCategoryID_CACHEITEM = Nothing
 
 				Return False
@@ -78,7 +78,7 @@ Module FILTER_PANEL_DATA
 		If fields.ProductTagIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Visible Then
 			If ProductTagID_CACHEITEM Is Nothing Then Return False
 
-			If Not ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) Or ProductTagID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductTag.CacheExists(ProductTagID_CACHEITEM.CacheItemID) Or ProductTagID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 				ProductTagID_CACHEITEM = Nothing
 
 				Return False
@@ -88,7 +88,7 @@ Module FILTER_PANEL_DATA
 		If fields.ProducerIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Visible Then
 			If ProducerID_CACHEITEM Is Nothing Then Return False
 
-			If Not Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) Or ProducerID_CACHEITEM.ExpiryDateTime <= Date.Now Then
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) Or ProducerID_CACHEITEM.ExpiryDateTime <= Date.Now Then
 				ProducerID_CACHEITEM = Nothing
 
 				Return False

@@ -22,7 +22,7 @@ Module Grid_DATA
 	Function IsValid() As Boolean
 		If CacheItem Is Nothing Then Return False
 
-		If Not Movement_TotalStockList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+		If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_TotalStockList.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
 			CacheItem = Nothing
 
 			Return False
