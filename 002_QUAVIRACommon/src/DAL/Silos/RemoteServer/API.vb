@@ -119,5 +119,71 @@ Public Class API
     End Function
 #End Region
 
+#Region "Save Functions"
+    ''' <summary>
+    ''' Adds (RemoteServerID Nothing) or updates a remote server; ReturnValue is its RemoteServerID.
+    ''' The cached server lists are dropped, saved or not, so the next Get reads the table again.
+    ''' </summary>
+    Public Function Save(RemoteServerID As Integer?, ServerTypeID As Integer?, RemoteServerName As String, ServerName As String, DisplayName As String,
+                         UserName As String, LoginPassword As String, Port As Integer?, IsSecure As Boolean, EmailSignature As String) As ProcResult
+
+        Dim params As New List(Of SqlParameter)
+        Dim result As ProcResult
+        Dim additionalFlags As String = Nothing
+        LastActivityDateTime = DateTime.Now
+
+        Try
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.InputOutput, RemoteServerID))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerTypeID", SqlDbType.Int, ParameterDirection.Input, ServerTypeID))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerName", SqlDbType.VarChar, ParameterDirection.Input, RemoteServerName))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerName", SqlDbType.VarChar, ParameterDirection.Input, ServerName))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("LoginPassword", SqlDbType.VarChar, ParameterDirection.Input, LoginPassword))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("Port", SqlDbType.Int, ParameterDirection.Input, Port))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSecure", SqlDbType.Bit, ParameterDirection.Input, IsSecure))
+            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailSignature", SqlDbType.VarChar, ParameterDirection.Input, EmailSignature))
+
+            result = New ProcResult With {.ProcName = "usp_System_SaveRemoteServer", .RootName = "RemoteServer", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
+
+            ShowDALHourGlass?.Invoke()
+            Dim conn As New Connection
+            Dim command As SqlCommand
+            Dim queryStartTicks As Long = DateTime.Now.Ticks
+
+            Try
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
+                End If
+
+                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveRemoteServer), .CommandText = result.ProcName}
+                command.Parameters.AddRange(params.ToArray)
+                command.ExecuteNonQuery()
+
+                If command.Parameters("@RemoteServerID").Value Is DBNull.Value Then
+                    Throw New Exception("No value was returned for RemoteServerID")
+                End If
+                result.ReturnValue = CType(command.Parameters("@RemoteServerID").Value, Integer?)
+
+                result.Finalise(additionalFlags, queryStartTicks)
+            Catch ex As SqlException
+                result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+            Catch ex As Exception
+                result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+            Finally
+                Dim staleItem As CacheItem = Nothing
+                While CacheItemList.TryTake(staleItem)
+                End While
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
+            End Try
+
+            Return result
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
 End Class
 End Namespace

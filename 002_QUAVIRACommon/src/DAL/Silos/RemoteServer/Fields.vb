@@ -9,6 +9,7 @@ Namespace DAL.Silos.RemoteServer
 		Public ISSECURE As String = "ISSECURE"
 		Public LOGINPASSWORD As String = "LOGINPASSWORD"
 		Public PORT As String = "PORT"
+		Public REMOTESERVERNAME As String = "REMOTESERVERNAME"
 		Public REMOTESERVERID As String = "REMOTESERVERID"
 		Public SERVERNAME As String = "SERVERNAME"
 		Public USERNAME As String = "USERNAME"

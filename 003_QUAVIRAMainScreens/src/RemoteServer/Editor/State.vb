@@ -1,0 +1,16 @@
+Namespace RemoteServer.Editor
+  ''' <summary>
+  ''' Add (no server yet) or Edit, read-only once constructed.
+  ''' </summary>
+  Public Structure State
+
+    Public Sub New(ByVal Add As Boolean, ByVal Edit As Boolean)
+      Me.Add = Add
+      Me.Edit = Edit
+    End Sub
+
+    Public ReadOnly Property [Add] As Boolean
+    Public ReadOnly Property [Edit] As Boolean
+
+  End Structure
+End Namespace

@@ -1,0 +1,24 @@
+Imports QUAVIRA.Common.DAL.Framework
+Imports QUAVIRA.Common.Helpers
+
+Namespace RemoteServer.List
+
+    ''' <summary>
+    ''' Valid only while the list cache exists and is unexpired.
+    ''' </summary>
+    Module Grid_DATA
+
+        Public Property CacheItem As CacheItem
+
+        Public Function IsValid() As Boolean
+            If CacheItem Is Nothing Then Return False
+            If Not RENNONOR.DataLayer.RemoteServer.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
+                CacheItem = Nothing
+                Return False
+            End If
+            Return True
+        End Function
+
+    End Module
+
+End Namespace
