@@ -1,4 +1,4 @@
-Imports CloudStreet.WinForms
+Imports CloudStreet
 
 Namespace WooCommerceImport.Details
 
