@@ -93,10 +93,10 @@ Public Class BusinessLogic
 
         Catch ex As Common.Structures.ScreenDataException
             ' Data errors keep their own error type and message. Any other exception is reported
-            ' as UnknownError.
-            Me._cfg.SetAbortAndClose(CType(ex.ErrorType, Main.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+            ' as a screen critical error.
+            Me._cfg.SetAbortAndClose(CType(ex.ErrorType, QUAVIRA.Common.DAL.Constants.Enums.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As System.Exception
-            Me._cfg.SetAbortAndClose(Main.ErrorType.UnknownError, Nothing, ex, Nothing, Nothing, Nothing)
+            Me._cfg.SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             ' Checks the abort flag whatever set it, so an abort flag that is already set is
             ' reported here as well.
@@ -432,9 +432,9 @@ Public Class BusinessLogic
                 .MainTab.ControlPermissions.ApplyPermissionType()
             End With
         Catch ex As Common.Structures.ScreenDataException
-            Me._cfg.SetAbortAndClose(CType(ex.ErrorType, Main.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+            Me._cfg.SetAbortAndClose(CType(ex.ErrorType, QUAVIRA.Common.DAL.Constants.Enums.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As System.Exception
-            Me._cfg.SetAbortAndClose(Main.ErrorType.UnknownError, Nothing, ex, Nothing, Nothing, Nothing)
+            Me._cfg.SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If Me._cfg.IsAbortAndClose = True Then
                 MainForm.ScreenCriticalError(Me._cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt_Balance\ClientReceipt_Balance.Details\BusinessLogic.vb", System.Reflection.MethodInfo.GetCurrentMethod.Name)

@@ -146,7 +146,7 @@ Namespace ClientReceipt_Balance.Details
 
       ' Events are suppressed so clearing the caches and grids does not fire the grid change
       ' handlers.
-      Settings.WFSV.IsSuppressEvents = True
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
       SCREENDATA.CacheItem = Nothing
 
@@ -155,7 +155,7 @@ Namespace ClientReceipt_Balance.Details
       SalesOrder_UnallocatedGrid_DATA.CacheItem = Nothing
       Fields.SalesOrder_UnallocatedGrid.Clear()
 
-      Settings.WFSV.IsSuppressEvents = False
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
       ' IsInitialised is still False here, so Refresh always reloads the controls on first show.
       Refresh()
@@ -183,7 +183,7 @@ Namespace ClientReceipt_Balance.Details
         ' Only the "Main" tab has refresh work; any other tab skips grids and permissions.
         Select Case Fields.Tabs.SelectedTab
           Case "Main"
-            If MyBase.IsContentShowing Then _businessLogic.RefreshGrids_MainTab()
+            If MyBase.IsContentShowing Then _businessLogic.RefreshGrids_MainTab(Nothing, Nothing)
             _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
         End Select
         ' screen-specific operations

@@ -286,6 +286,23 @@ Partial Public Class DataBinder
     Return True
   End Function
 
+  ''' <summary>
+  ''' Whether any filter is set: the list shows only once one is.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    With _cfg.Fields
+      If .DBSearchTextFilterTextBox.Value IsNot Nothing Then Return True
+      If .ClientTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .AccountManagerUIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .FilterDirectDebitScheduleTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .LastUnallocatedInvoiceDateFromFilterDatePicker.Value IsNot Nothing Then Return True
+      If .LastUnallocatedInvoiceDateToFilterDatePicker.Value IsNot Nothing Then Return True
+      If .LastSaleLocationIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .IsWWAgencyFilterCheckBox.IsChecked OrElse .IsNotWWAgencyFilterCheckBox.IsChecked OrElse .IsActiveFilterCheckBox.IsChecked Then Return True
+    End With
+    Return False
+  End Function
+
 #End Region
 
 End Class
