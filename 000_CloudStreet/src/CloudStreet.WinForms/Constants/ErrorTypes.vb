@@ -199,4 +199,17 @@ Namespace CloudStreet.WinForms.Constants
     Unspecified = 19
   End Enum
 
+  Public Enum ExceptionDataType
+    UnhandledException = 19
+  End Enum
+
+  Public Enum ErrorTypeCodes
+    UnexpectedError = 19
+  End Enum
+
+  Public Enum UserErrorMessageType
+    ScreenDataError = 19
+    ScreenInitialisationError = 19
+  End Enum
+
 End Namespace
