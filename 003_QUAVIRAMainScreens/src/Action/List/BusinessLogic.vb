@@ -135,7 +135,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             ' This is checked even when nothing was caught here, so an abort flag set elsewhere
@@ -410,7 +410,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -443,7 +443,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -476,7 +476,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -509,7 +509,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -553,7 +553,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -595,7 +595,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex)
 
         Finally
             If _cfg.IsAbortAndClose Then
@@ -651,7 +651,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(Ex.ErrorType, Ex.Message, Nothing, Ex.ParameterText, Ex.UserErrorMessage)
 
         Catch Ex As Exception
-            _cfg.SetAbortAndClose(Common.Enums.LogTopics.Unexpected, Nothing, Ex)
+            _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, Ex)
 
         Finally
             If _cfg.IsAbortAndClose Then

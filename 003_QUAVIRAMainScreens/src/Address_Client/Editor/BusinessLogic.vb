@@ -94,7 +94,7 @@ Namespace Address_Client.Editor
                 ' abort flag is set.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -110,7 +110,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -124,7 +124,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -138,7 +138,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -152,7 +152,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -166,7 +166,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -180,7 +180,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -194,7 +194,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -211,7 +211,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -225,7 +225,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -367,7 +367,7 @@ Namespace Address_Client.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Structures.ErrorType.UnexpectedError, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorType.Unexpected, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -85,7 +85,7 @@ Public Class Configuration
             SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ParameterText:=ex.ParameterText, UserErrorMessage:=ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(QUAVIRA.Common.Structures.ErrorType.ScreenError, ex:=ex)
+            SetAbortAndClose(ErrorType.Unexpected, ex:=ex)
 
         Finally
             ' This covers both catch paths and any abort set earlier without an exception.
@@ -165,7 +165,7 @@ Public Class Configuration
             SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ParameterText:=ex.ParameterText, UserErrorMessage:=ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(QUAVIRA.Common.Structures.ErrorType.ScreenError, ex:=ex)
+            SetAbortAndClose(ErrorType.Unexpected, ex:=ex)
 
         Finally
             If IsAbortAndClose Then

@@ -22,7 +22,7 @@ Namespace BondedPickList.Editor
 
 			' An entry is stale when the data layer no longer holds it or its expiry is now or
 			' earlier. The stale reference is cleared, so the next check sees Nothing.
-			If Helpers.RENNONOR.DataLayer.BondedPickList.CacheExists(CacheItem.CacheItemID) = False Or Date.Compare(CacheItem.ExpiryDateTime, Date.Now) <= 0 Then
+			If Common.Helpers.RENNONOR.DataLayer.BondedPickList.CacheExists(CacheItem.CacheItemID) = False Or Date.Compare(CacheItem.ExpiryDateTime, Date.Now) <= 0 Then
 				CacheItem = Nothing
 				Return False
 			End If
@@ -30,21 +30,21 @@ Namespace BondedPickList.Editor
 			' Checking stops at the first stale entry, so later entries are neither checked nor
 			' cleared on this call.
 			If BondedPickListTypeIDComboBox_CACHEITEM IsNot Nothing Then
-				If Helpers.RENNONOR.DataLayer.BondedPickListType.CacheExists(BondedPickListTypeIDComboBox_CACHEITEM.CacheItemID) = False Or Date.Compare(BondedPickListTypeIDComboBox_CACHEITEM.ExpiryDateTime, Date.Now) <= 0 Then
+				If Common.Helpers.RENNONOR.DataLayer.BondedPickListType.CacheExists(BondedPickListTypeIDComboBox_CACHEITEM.CacheItemID) = False Or Date.Compare(BondedPickListTypeIDComboBox_CACHEITEM.ExpiryDateTime, Date.Now) <= 0 Then
 					BondedPickListTypeIDComboBox_CACHEITEM = Nothing
 					Return False
 				End If
 			End If
 
 			If FromLocationIDComboBox_CACHEITEM IsNot Nothing Then
-				If Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(FromLocationIDComboBox_CACHEITEM.CacheItemID) = False Or Date.Compare(FromLocationIDComboBox_CACHEITEM.ExpiryDateTime, Date.Now) <= 0 Then
+				If Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(FromLocationIDComboBox_CACHEITEM.CacheItemID) = False Or Date.Compare(FromLocationIDComboBox_CACHEITEM.ExpiryDateTime, Date.Now) <= 0 Then
 					FromLocationIDComboBox_CACHEITEM = Nothing
 					Return False
 				End If
 			End If
 
 			If ToLocationIDComboBox_CACHEITEM IsNot Nothing Then
-				If Helpers.RENNONOR.DataLayer.Location_ByBondedPickListType.CacheExists(ToLocationIDComboBox_CACHEITEM.CacheItemID) = False Or Date.Compare(ToLocationIDComboBox_CACHEITEM.ExpiryDateTime, Date.Now) <= 0 Then
+				If Common.Helpers.RENNONOR.DataLayer.Location_ByBondedPickListType.CacheExists(ToLocationIDComboBox_CACHEITEM.CacheItemID) = False Or Date.Compare(ToLocationIDComboBox_CACHEITEM.ExpiryDateTime, Date.Now) <= 0 Then
 					ToLocationIDComboBox_CACHEITEM = Nothing
 					Return False
 				End If

@@ -77,7 +77,7 @@ Namespace BondedPickListItem.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                SetAbortAndClose(GeneralException.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+                SetAbortAndClose(ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 ' Runs for both caught exception types, and also when construction succeeded but
                 ' an abort was already flagged.
@@ -163,7 +163,7 @@ Namespace BondedPickListItem.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                SetAbortAndClose(GeneralException.ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
+                SetAbortAndClose(ErrorType.Unknown, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
             End Try

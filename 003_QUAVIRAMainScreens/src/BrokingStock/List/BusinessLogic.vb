@@ -135,7 +135,7 @@ Public Class BusinessLogic
     Catch ce As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ScreenDataType.BusinessLogic, , ex)
+      _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ErrorTypes.Exception, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -378,7 +378,7 @@ Public Class BusinessLogic
         Catch ce As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ScreenDataType.BusinessLogic, , ex)
+            _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -417,7 +417,7 @@ Public Class BusinessLogic
         Catch ce As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ScreenDataType.BusinessLogic, , ex)
+            _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -456,7 +456,7 @@ Public Class BusinessLogic
     Catch ce As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ScreenDataType.BusinessLogic, , ex)
+      _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ErrorTypes.Exception, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -509,7 +509,7 @@ Public Class BusinessLogic
     Catch ce As Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ce.ErrorType, ce.Message, , ce.ParameterText, ce.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ScreenDataType.BusinessLogic, , ex)
+      _cfg.SetAbortAndClose(Common.Structures.ScreenDataException.ErrorTypes.Exception, , ex)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)

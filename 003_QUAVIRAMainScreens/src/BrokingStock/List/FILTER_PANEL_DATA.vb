@@ -21,7 +21,7 @@ Namespace BrokingStock.List
 			Else
 				' An expiry equal to now counts as expired; a stale item is cleared before
 				' returning False.
-				If Not Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) _
+				If Not Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) _
 					Or LocationID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					LocationID_CACHEITEM = Nothing
 					Return False

@@ -28,7 +28,7 @@ Public Class DataBinder
                 If Not (Not .ClientID.HasValue AndAlso .SearchTextBox.Value Is Nothing AndAlso
                         Not _cfg.IsInitialised) OrElse
                    _cfg.IsDisplayOnLoad Then
-                    Grid_DATA.CacheItem = Helpers.RENNONOR.DataLayer.Client_Search.Get(.SearchTextBox.Value, .ClientID, , .Main_IsActiveFilter, .Main_IsNotAnonymousFilter, .Main_IsNotWWAgencyFilter)
+                    Grid_DATA.CacheItem = Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(.SearchTextBox.Value, .ClientID, , .Main_IsActiveFilter, .Main_IsNotAnonymousFilter, .Main_IsNotWWAgencyFilter)
                     ' A failed lookup becomes a ScreenDataException, so the caller's handler
                     ' aborts the screen.
                     If Not Grid_DATA.CacheItem.Success Then Throw New Structures.ScreenDataException(Grid_DATA.CacheItem)

@@ -220,7 +220,7 @@ Namespace ClientInvoiceSummary.Details
 
                 Me.SelectInitialControl()
 
-                If Helpers.RENNONOR.IsRefreshMenuCount Then Forms.MainForm.RefreshMenuItems()
+                If Common.Helpers.RENNONOR.IsRefreshMenuCount Then Forms.MainForm.RefreshMenuItems()
 
                 ' The filter panel collapses only when content is showing and the auto-collapse
                 ' setting is on; otherwise it expands.

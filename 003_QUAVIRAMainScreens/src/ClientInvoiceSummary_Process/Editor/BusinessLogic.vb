@@ -69,7 +69,7 @@ Namespace ClientInvoiceSummary_Process.Editor
                     If .ClientInvoiceSummaryID.HasValue Then
                         ' The communication type is only editable once a summary ID is present.
                         .CommTypeIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Write
-                        SCREENDATA.CommTypeIDComboBox_CACHEITEM = Helpers.RENNONOR.DataLayer.CommType_ByClientInvoiceSummary.Get(.ClientInvoiceSummaryID)
+                        SCREENDATA.CommTypeIDComboBox_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.CommType_ByClientInvoiceSummary.Get(.ClientInvoiceSummaryID)
                         ' A failed lookup is raised as ScreenDataException, so the catch below can
                         ' abort and close the screen with the lookup's own error details.
                         If Not SCREENDATA.CommTypeIDComboBox_CACHEITEM.Success Then Throw New Common.Structures.ScreenDataException(SCREENDATA.CommTypeIDComboBox_CACHEITEM)
@@ -277,7 +277,7 @@ Namespace ClientInvoiceSummary_Process.Editor
 
                 Try
                     _cfg.CustomMethodResult = _cfg.CustomMethods.Main_Save()
-                    If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+                    If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
                     isOK = _cfg.CustomMethodResult.Success
 
                     If isOK Then isSaveHappened = True

@@ -130,7 +130,7 @@ Namespace ClientPayment.Editor
           ' A ScreenDataException result aborts the screen through the catch below. A plain
           ' message is only shown and processing continues.
           If _cfg.CustomMethodResult.IsScreenDataException Then Throw New QUAVIRA.Common.Structures.ScreenDataException(_cfg.CustomMethodResult)
-          If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+          If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
 
         End With
 
@@ -372,7 +372,7 @@ Namespace ClientPayment.Editor
         Try
           ' Post-save runs whether or not the save succeeded and receives saveResult.
           _cfg.CustomMethodResult = _cfg.CustomMethods.Main_PostSave(sender, e, saveResult)
-          If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+          If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex)
           ' If post-save throws, the exception is logged and the reset-on-save refresh below is

@@ -237,7 +237,7 @@ Public Class Configuration
       ' Select the correct control.
       SelectInitialControl()
 
-      If Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
+      If Common.Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
 
       ' Show Filter or Content Panel.
       If Me.IsContentShowing AndAlso CloudStreet.WinForms.Settings.WFSV.IsAutoCollapseFilterPanel Then

@@ -22,7 +22,7 @@ Namespace ClientPrice.Details
         Public Sub Refresh_ClientPriceGrid()
             Dim f As Fields = _cfg.Fields
 
-            ClientPriceGrid_DATA.CacheItem = Helpers.RENNONOR.DataLayer.ClientPrice_List.Get(
+            ClientPriceGrid_DATA.CacheItem = Common.Helpers.RENNONOR.DataLayer.ClientPrice_List.Get(
                 f.DBSearchTextFilterTextBox.Value _
                 , f.AccountManagerUIDFilterComboBox.SelectedValue _
                 , f.ClientID _
@@ -136,7 +136,7 @@ Namespace ClientPrice.Details
         Public Sub Refresh_ClientPrice_InternalGrid()
             Dim f As Fields = _cfg.Fields
 
-            ClientPrice_InternalGrid_DATA.CacheItem = Helpers.RENNONOR.DataLayer.ClientPrice_List.Get(
+            ClientPrice_InternalGrid_DATA.CacheItem = Common.Helpers.RENNONOR.DataLayer.ClientPrice_List.Get(
                 f.DBSearchTextFilterTextBox.Value _
                 , f.AccountManagerUIDFilterComboBox.SelectedValue _
                 , f.ClientID _
@@ -262,7 +262,7 @@ Namespace ClientPrice.Details
                 f.AccountManagerUIDFilterComboBox.SelectedValue = Nothing
             End If
 
-            FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM = Helpers.RENNONOR.DataLayer.ClientPriceGroup.Get()
+            FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.ClientPriceGroup.Get()
             If Not FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM.Success Then
                 Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM)
             End If
@@ -273,7 +273,7 @@ Namespace ClientPrice.Details
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsAgencyOrVindiesFilterCheckBox.IsChecked = False
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked = False
 
-            FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = Helpers.RENNONOR.DataLayer.ProductType_SimpleList.Get()
+            FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.Get()
             If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then
                 Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM)
             End If
@@ -286,13 +286,13 @@ Namespace ClientPrice.Details
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsVegetarianFilterCheckBox.IsChecked = False
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsVeganFilterCheckBox.IsChecked = False
 
-            FILTER_PANEL_DATA.ProducerID_CACHEITEM = Helpers.RENNONOR.DataLayer.Producer_List.Get()
+            FILTER_PANEL_DATA.ProducerID_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.Producer_List.Get()
             If Not FILTER_PANEL_DATA.ProducerID_CACHEITEM.Success Then
                 Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProducerID_CACHEITEM)
             End If
             f.ProducerIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProducerID_CACHEITEM.Data, Producer_List.Fields.PRODUCERID, Producer_List.Fields.PRODUCERNAME)
 
-            FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM = Helpers.RENNONOR.DataLayer.DBUser_SimpleList.Get(True)
+            FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.DBUser_SimpleList.Get(True)
             If Not FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Success Then
                 Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM)
             End If
@@ -302,7 +302,7 @@ Namespace ClientPrice.Details
             ' matters. With no type, the category is cleared and made read-only. Its value is then
             ' Nothing, so the subcategory is cleared too.
             If f.ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then
-                FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = Helpers.RENNONOR.DataLayer.ProductCategory.Get(Nothing, f.ProductTypeIDFilterComboBox.SelectedValue)
+                FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.ProductCategory.Get(Nothing, f.ProductTypeIDFilterComboBox.SelectedValue)
                 If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then
                     Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM)
                 End If
@@ -314,7 +314,7 @@ Namespace ClientPrice.Details
             End If
 
             If f.ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then
-                FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = Helpers.RENNONOR.DataLayer.ProductSubCategory.Get(f.ProductCategoryIDFilterComboBox.SelectedValue)
+                FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.Get(f.ProductCategoryIDFilterComboBox.SelectedValue)
                 If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then
                     Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM)
                 End If
@@ -371,9 +371,9 @@ Namespace ClientPrice.Details
 
             ' If the lookup finds no client, the selector shows blank but ClientID stays set.
             If f.ClientID IsNot Nothing Then
-                Dim dt As DataTable = Helpers.RENNONOR.DataLayer.Client_Search.Get(, f.ClientID).Data
+                Dim dt As DataTable = Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(, f.ClientID).Data
 
-                If Helpers.GeneralHelpers.IsNotEmpty(dt) Then
+                If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     f.ClientIDFilterSelector.Value = (dt.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString)
                 Else
                     f.ClientIDFilterSelector.Value = Nothing
@@ -388,9 +388,9 @@ Namespace ClientPrice.Details
 
             ' If the lookup finds no supplier, the selector shows blank but SupplierID stays set.
             If f.SupplierID IsNot Nothing Then
-                Dim dt As DataTable = Helpers.RENNONOR.DataLayer.Supplier_Search.Get(, False, f.SupplierID).Data
+                Dim dt As DataTable = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(, False, f.SupplierID).Data
 
-                If Helpers.GeneralHelpers.IsNotEmpty(dt) Then
+                If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     f.SupplierIDFilterSelector.Value = (dt.Rows(0).Field(Of String)(DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString)
                 Else
                     f.SupplierIDFilterSelector.Value = Nothing
@@ -405,9 +405,9 @@ Namespace ClientPrice.Details
 
             ' If the lookup finds no product, the selector shows blank but ProductID stays set.
             If f.ProductID IsNot Nothing Then
-                Dim dt As DataTable = Helpers.RENNONOR.DataLayer.Product_Search.Get(,, f.ProductID,,,,,,,,,,,,,, False, False, False, False).Data
+                Dim dt As DataTable = Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(,, f.ProductID,,,,,,,,,,,,,, False, False, False, False).Data
 
-                If Helpers.GeneralHelpers.IsNotEmpty(dt) Then
+                If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     f.ProductIDFilterSelector.Value = (dt.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString)
                 Else
                     f.ProductIDFilterSelector.Value = Nothing
@@ -437,7 +437,7 @@ Namespace ClientPrice.Details
                         Select row
                         )
 
-                        Dim result As ProcResult = Helpers.RENNONOR.DataLayer.ClientPrice.Delete(
+                        Dim result As ProcResult = Common.Helpers.RENNONOR.DataLayer.ClientPrice.Delete(
                             deletedRow.Field(Of Integer?)(DAL.Silos.ClientPrice_List.Fields.CLIENTPRICEID))
                         ' A failed delete leaves the row in the grid with its error message.
                         ' Successful rows only add to the count.
@@ -468,7 +468,7 @@ Namespace ClientPrice.Details
                             And row.Field(Of Boolean?)(Screens.ClientPrice.Details.Fields.ClientPriceGrid_Columns.COLUMN_ISDELETED.ColumnName) = False _
                         )
 
-                        Dim result As ProcResult = Helpers.RENNONOR.DataLayer.ClientPrice.Save(
+                        Dim result As ProcResult = Common.Helpers.RENNONOR.DataLayer.ClientPrice.Save(
                             changedRow.Field(Of Integer?)(DAL.Silos.ClientPrice_List.Fields.CLIENTID),
                             changedRow.Field(Of Integer?)(DAL.Silos.ClientPrice_List.Fields.CLIENTPRICEID),
                             changedRow.Field(Of Decimal?)(DAL.Silos.ClientPrice_List.Fields.CLIENTRESALEPRICE),

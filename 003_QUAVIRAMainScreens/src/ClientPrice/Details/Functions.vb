@@ -29,7 +29,7 @@ Namespace ClientPrice.Details
             If CacheItem Is Nothing Then Return False
             ' Or evaluates both sides, so the expiry check always runs. Expiry equal to now counts
             ' as expired.
-            If Not Helpers.RENNONOR.DataLayer.ClientPrice_List.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If Not Common.Helpers.RENNONOR.DataLayer.ClientPrice_List.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
                 ' Clearing the item makes later calls stop at the Nothing check without querying
                 ' the data layer.
                 CacheItem = Nothing
@@ -65,7 +65,7 @@ Namespace ClientPrice.Details
         Public Function IsValid() As Boolean
 
             If CacheItem Is Nothing Then Return False
-            If Not Helpers.RENNONOR.DataLayer.ClientPrice_List.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If Not Common.Helpers.RENNONOR.DataLayer.ClientPrice_List.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
                 CacheItem = Nothing
                 Return False
             End If

@@ -91,7 +91,7 @@ Namespace ClientPrice.Editor
 					' Looks up the name for the ID. When no row comes back, the selector is left
 					' blank.
 					Dim cacheItem As DAL.Framework.CacheItem = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
-					If Helpers.GeneralHelpers.IsNotEmpty(cacheItem.Data) Then
+					If Common.Helpers.GeneralHelpers.IsNotEmpty(cacheItem.Data) Then
 						.ClientIDSelector.Value = cacheItem.Data.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
 					Else
 						.ClientIDSelector.Value = Nothing
@@ -106,7 +106,7 @@ Namespace ClientPrice.Editor
 			With _cfg.Fields
 				If .ProductID IsNot Nothing Then
 					Dim cacheItem As DAL.Framework.CacheItem = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
-					If Helpers.GeneralHelpers.IsNotEmpty(cacheItem.Data) Then
+					If Common.Helpers.GeneralHelpers.IsNotEmpty(cacheItem.Data) Then
 						.ProductIDSelector.Value = cacheItem.Data.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
 					Else
 						.ProductIDSelector.Value = Nothing

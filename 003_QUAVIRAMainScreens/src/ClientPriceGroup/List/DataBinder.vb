@@ -85,7 +85,7 @@ Namespace ClientPriceGroup.List
           Next
           'Display error message about any invalid rows that had error data
           If InvalidRows.Count > 0 Then
-            Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, InvalidRows.ToArray)), False)
+            CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, InvalidRows.ToArray)), False)
           End If
           'Show the Edit button on the grid if there is error information available
           If .Grid.ErrorData.Rows.Count > InvalidRows.Count Then

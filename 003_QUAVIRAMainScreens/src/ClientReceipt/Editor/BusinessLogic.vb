@@ -45,7 +45,7 @@ Namespace ClientReceipt.Editor
 
         Try
           _cfg.CustomMethodResult = _cfg.CustomMethods.MAIN_EDITVOUCHERNOBUTTON_PostNav(sender, e, DirectCast(res.Fields, VoucherNo.Editor.Fields))
-          If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+          If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
         Catch ex As System.Exception
           ' A failing custom hook is logged and not rethrown, so the screen stays open. The file
           ' path and method name are passed as log context.
@@ -92,7 +92,7 @@ Namespace ClientReceipt.Editor
         ' is recorded as an application error.
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         ' The screen escalates whenever the abort flag is set, including when it was set before
         ' this handler ran.
@@ -162,7 +162,7 @@ Namespace ClientReceipt.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "SalesOrderID_TextChanged")
       End Try
@@ -188,13 +188,13 @@ Namespace ClientReceipt.Editor
           ' A custom failure flagged as a screen-data error becomes an exception, so the handler
           ' below aborts and closes the screen.
           If _cfg.CustomMethodResult.IsScreenDataException Then Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
-          If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+          If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
 
         End With
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "ClientIDSelector_TextChanged")
       End Try
@@ -227,13 +227,13 @@ Namespace ClientReceipt.Editor
 
           _cfg.CustomMethodResult = _cfg.CustomMethods.PaymentMethodIDComboBox_SelectedValueChanged(sender, e)
           If _cfg.CustomMethodResult.IsScreenDataException Then Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
-          If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+          If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
 
         End With
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "PaymentMethodIDComboBox_SelectedValueChanged")
       End Try
@@ -250,7 +250,7 @@ Namespace ClientReceipt.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "ReceiptDateTimeDateTimePicker_ValueChanged")
       End Try
@@ -267,7 +267,7 @@ Namespace ClientReceipt.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "VoucherNoTextTextBox_TextChanged")
       End Try
@@ -284,7 +284,7 @@ Namespace ClientReceipt.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "Amount_TenderedTextBox_TextChanged")
       End Try
@@ -302,7 +302,7 @@ Namespace ClientReceipt.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "ReceiptAmtTextBox_TextChanged")
       End Try
@@ -317,14 +317,14 @@ Namespace ClientReceipt.Editor
 
             _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender, e)
             If _cfg.CustomMethodResult.IsScreenDataException Then Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
-            If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+            If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
             .VoucherNoTextTextBox.ResetPrevText()
           End If
         End With
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "VoucherNoTextTextBox_Validated")
       End Try
@@ -337,14 +337,14 @@ Namespace ClientReceipt.Editor
 
             _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender, e)
             If _cfg.CustomMethodResult.IsScreenDataException Then Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
-            If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+            If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
             .Amount_TenderedTextBox.ResetPrevText()
           End If
         End With
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "Amount_TenderedTextBox_Validated")
       End Try
@@ -357,14 +357,14 @@ Namespace ClientReceipt.Editor
 
             _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender, e)
             If _cfg.CustomMethodResult.IsScreenDataException Then Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
-            If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+            If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
             .ReceiptAmtTextBox.ResetPrevText()
           End If
         End With
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "ReceiptAmtTextBox_Validated")
       End Try
@@ -524,7 +524,7 @@ Namespace ClientReceipt.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
       Catch ex As System.Exception
-        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.ApplicationError, Nothing, ex, Nothing, Nothing, Nothing)
+        _cfg.SetAbortAndClose(ErrorTypes.APPLICATION_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "RefreshState")
       End Try
@@ -556,7 +556,7 @@ Namespace ClientReceipt.Editor
           _cfg.CustomMethodResult = _cfg.CustomMethods.Main_PreSave( _
                                                           sender, e)
           If Not _cfg.CustomMethodResult.Success Then
-            If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+            If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
             Exit Sub
           End If
         Catch ex As System.Exception
@@ -592,7 +592,7 @@ Namespace ClientReceipt.Editor
           ' PostSave runs whether or not Main_Save succeeded and is told which through isValid.
           _cfg.CustomMethodResult = _cfg.CustomMethods.Main_PostSave( _
                                                     sender, e, isValid)
-          If _cfg.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
+          If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
         Catch ex As System.Exception
           MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientReceipt\ClientReceipt.Editor\BusinessLogic.vb", "MainSaveButton_Click")
           Exit Sub

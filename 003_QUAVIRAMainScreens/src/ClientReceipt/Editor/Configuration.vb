@@ -193,7 +193,7 @@ Public Class Configuration
       _businessLogic.RefreshState()
       SelectInitialControl()
 
-      If Helpers.RENNONOR.IsRefreshMenuCount Then
+      If Common.Helpers.RENNONOR.IsRefreshMenuCount Then
         MainForm.RefreshMenuItems()
       End If
 
