@@ -99,7 +99,7 @@ Namespace ProductPriceImport.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorType.CustomCodeUnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -124,7 +124,7 @@ Namespace ProductPriceImport.Details
                 _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorType.CustomCodeUnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 ' This runs whether or not an exception occurred, so an abort flag already set on
@@ -237,7 +237,7 @@ Namespace ProductPriceImport.Details
                 _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorType.CustomCodeUnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)

@@ -116,7 +116,7 @@ Namespace ProductPriceImport.Details
                 SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ScreenErrorType.ScreenInitialisationUnhandledException, Nothing, ex)
+                SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
@@ -210,7 +210,7 @@ Namespace ProductPriceImport.Details
                 SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ScreenErrorType.ScreenRefreshUnhandledException, Nothing, ex)
+                SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)

@@ -9,7 +9,7 @@ Module ProductPrice_InvalidImportGrid_DATA
 		If CacheItem Is Nothing Then Return False
 		' Same rule as the valid grid, but checked against the invalid-import cache; an expiry
 		' equal to now already counts as stale.
-		If (Not ProductPrice_InvalidImport.CacheExists(ID:=CacheItem.CacheItemID)) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+		If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductPrice_InvalidImport.CacheExists(ID:=CacheItem.CacheItemID)) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
 			CacheItem = Nothing
 			Return False
 		End If

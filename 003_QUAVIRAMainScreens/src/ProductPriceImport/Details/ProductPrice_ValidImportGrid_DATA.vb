@@ -9,7 +9,7 @@ Module ProductPrice_ValidImportGrid_DATA
 		If CacheItem Is Nothing Then Return False
 		' Stale when the cache entry is gone or expired; clearing it makes later calls fail at the
 		' first check.
-		If (Not ProductPrice_validImport.CacheExists(ID:=CacheItem.CacheItemID)) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+		If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductPrice_validImport.CacheExists(ID:=CacheItem.CacheItemID)) OrElse CacheItem.ExpiryDateTime <= Date.Now Then
 			CacheItem = Nothing
 			Return False
 		End If

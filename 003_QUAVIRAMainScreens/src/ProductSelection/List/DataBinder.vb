@@ -29,10 +29,7 @@ Namespace ProductSelection.List
                          Nothing, f.ChildProductID)
       ' A failed load stops the refresh here, before any error rows are merged or the grid is
       ' rebound.
-      If Not Grid_DATA.CacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(Grid_DATA.CacheItem,
-                                                                                         IncludeCacheItemDetails:=
-                                                                                            False,
-                                                                                         DisplayErrorTrace:=False)
+      If Not Grid_DATA.CacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
       f.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
       With Grid_DATA.CacheItem.Data
         ' These status columns are added after loading, so error rows copied by ItemArray must

@@ -79,7 +79,7 @@ Namespace ProductSubCategory.List
 			Catch ex As ScreenDataException
 				Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				Me._cfg.SetAbortAndClose(enumScreenDataExceptionType.Exception, , ex)
+				Me._cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
 			Finally
 				' Both catch blocks only set the abort flag. The critical error is raised here
 				' once, whichever path set it.
@@ -182,7 +182,7 @@ Namespace ProductSubCategory.List
 		Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 			App.MainForm.CollapseFilterPanel(Me._cfg.IsContentShowing)
 			' By this stage the content panel contains the controls!
-			Me._cfg.SelectNextControl(CType(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+			Me._cfg.SelectNextControl(CType(Me._cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 		End Sub
 
 		Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -212,7 +212,7 @@ Namespace ProductSubCategory.List
 			Catch dex As ScreenDataException
 				Me._cfg.SetAbortAndClose(dex.ErrorType, dex.Message, , dex.ParameterText, dex.UserErrorMessage)
 			Catch ex As Exception
-				Me._cfg.SetAbortAndClose(enumScreenDataExceptionType.Exception, , ex)
+				Me._cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
 			Finally
 				If Me._cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(Me._cfg)

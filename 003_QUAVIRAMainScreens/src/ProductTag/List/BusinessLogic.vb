@@ -57,7 +57,7 @@ Namespace ProductTag.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(FormErrorType.UnknownError, Nothing, ex)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 			Finally
 				' Either catch marks the screen for abort, and it is then reported as a critical
 				' error.

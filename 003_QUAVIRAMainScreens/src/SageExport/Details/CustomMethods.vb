@@ -80,7 +80,7 @@ Namespace SageExport.Details
 
             ' Switches to the event log tab before the job runs, so the log is the tab on screen
             ' when the refresh below reloads it.
-            fields.Tabs.SelectTab(tabKey:="EventLog")
+            fields.Tabs.SelectTab("EventLog")
 
             'Execute the Job
             Me.LockScreen()
@@ -109,7 +109,7 @@ Namespace SageExport.Details
                 Return New CustomMethodCancel()
             End If
 
-            fields.Tabs.SelectTab(tabKey:="EventLog")
+            fields.Tabs.SelectTab("EventLog")
 
             'Execute the Job
             Me.LockScreen()
@@ -134,7 +134,7 @@ Namespace SageExport.Details
                 Return New CustomMethodCancel()
             End If
 
-            fields.Tabs.SelectTab(tabKey:="EventLog")
+            fields.Tabs.SelectTab("EventLog")
 
             'Execute the Job
             Me.LockScreen()
