@@ -8,6 +8,8 @@
 INSERT INTO currentversion (currentversionid, majorversion, minorversion, buildversion)
 VALUES (1, 1, 0, 0) ON CONFLICT DO NOTHING;
 
+-- The program takes exactly one of SESSIONLOGOUTINACTIVITYMINS and TIMERSLEEPINACTIVITYMINS
+-- (MainForm.PostLoginProcess): this database logs a session out after 60 idle minutes.
 INSERT INTO config (configid, appid, appnamespace, databaseid, companyname, reporttitle, downloadurl,
   alertemailaddress, smsalertemailaddress, testemailaddress, purchaseorderemailcc,
   bankdetailstext, companyfootertext, wwagencybankdetailstext, wwagencycompanyfootertext,
@@ -22,7 +24,7 @@ VALUES (1, 1, 'QUAVIRA', 6, 'QUAVIRA Wine Merchants', 'QUAVIRA', 'http://localho
   'Bank: Example Bank, Sort code 00-00-00, Account 00000000', 'QUAVIRA Wine Merchants',
   'Bank: Example Bank, Sort code 00-00-00, Account 00000001', 'QUAVIRA Wine Agency',
   -14774017, 20, 30, 5, 12,
-  60, 15, 3,
+  60, NULL, 3,
   8, 50, 5, 60,
   1440, 10, 30,
   5, 10, 'S0', 'S3',

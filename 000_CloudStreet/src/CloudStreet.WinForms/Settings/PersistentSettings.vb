@@ -13,7 +13,8 @@ Namespace CloudStreet.WinForms.Settings
     Public Property LastDatabaseServer As String
     Public Property LastDatabase As String
     Public Property LastApplicationBackColor As Color?
-    Public Property AppWindowState As FormWindowState = FormWindowState.Normal
+    ' A window whose size was never kept opens maximized: a window of no size cannot be drawn.
+    Public Property AppWindowState As FormWindowState = FormWindowState.Maximized
     Public Property AppWindowLoc As Point
     Public Property AppWindowSize As Size
 
@@ -45,6 +46,7 @@ Namespace CloudStreet.WinForms.Settings
             settings.AppWindowSize = New Size(CInt(wh(0)), CInt(wh(1)))
         End Select
       Next
+      If settings.AppWindowSize.IsEmpty Then settings.AppWindowState = FormWindowState.Maximized
       Return settings
     End Function
 

@@ -43,8 +43,8 @@ Public Class View
     Private Function GetMainPanel() As Panel
 
         Dim columns = New List(Of ViewSection)
-        ' The rows below plus 10 top and 10 bottom padding.
-        columns.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 165})
+        ' The rows take the room above the buttons.
+        columns.Add(New ViewSection)
 
         columns(0).AddViewColumn(New ViewColumn With {.Padding = New Padding(10, 10, 10, 10)})
         AddRow(columns(0).ViewColumns(0), 29, _cfg.Fields.ApplicationTextBox_Label, _cfg.Fields.ApplicationTextBox)
