@@ -211,7 +211,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                 ' SetAbortAndClose. Anything else is reported as DetailsControlProcessException.
                 ' Either way the Finally block hands the screen to ScreenCriticalError once
                 ' IsAbortAndClose is set.
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
@@ -575,7 +575,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -617,7 +617,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -659,7 +659,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -701,7 +701,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -743,7 +743,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -784,7 +784,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -825,7 +825,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -866,7 +866,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -907,7 +907,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -948,7 +948,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -990,7 +990,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1063,7 +1063,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1128,7 +1128,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1173,7 +1173,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1219,7 +1219,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1264,7 +1264,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1309,7 +1309,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1354,7 +1354,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1399,7 +1399,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1444,7 +1444,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1485,7 +1485,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1531,7 +1531,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1577,7 +1577,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1618,7 +1618,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1660,7 +1660,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1706,7 +1706,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1752,7 +1752,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1794,7 +1794,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1836,7 +1836,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1877,7 +1877,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1918,7 +1918,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -1959,7 +1959,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -2000,7 +2000,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -2041,7 +2041,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
@@ -2172,7 +2172,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
