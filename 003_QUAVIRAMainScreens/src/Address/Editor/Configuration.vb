@@ -129,10 +129,10 @@ Public Class Configuration
       End If
       Me.IsContentShowing = True
 
-      _businessLogic.Main_RefreshControlPermissions()
+      _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
       _businessLogic.RefreshState()
       Me.SelectInitialControl()
-      If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
+      If Common.Helpers.RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
 
     Catch screenDataEx As QUAVIRA.Common.Structures.ScreenDataException
       Me.SetAbortAndClose(screenDataEx.ErrorType, screenDataEx.Message, , screenDataEx.ParameterText, screenDataEx.UserErrorMessage)

@@ -14,7 +14,7 @@ Public Class DataBinder
   Private Sub LoadScreenData()
     With _cfg.Fields
       If .AddressID IsNot Nothing Then
-        Dim cacheItem As QUAVIRA.Common.DAL.Framework.CacheItem = RENNONOR.DataLayer.Address.Get(.AddressID)
+        Dim cacheItem As QUAVIRA.Common.DAL.Framework.CacheItem = Common.Helpers.RENNONOR.DataLayer.Address.Get(.AddressID)
         ' A failed read or anything other than one row throws. Refresh catches this and aborts and
         ' closes the screen.
         If Not cacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(cacheItem, False)
@@ -99,7 +99,7 @@ Public Class DataBinder
   Public Function Main_Save() As Boolean
     With _cfg.Fields
       Dim procResult As QUAVIRA.Common.DAL.Framework.ProcResult =
-        RENNONOR.DataLayer.Address.Save(.Address1TextBox.Value,
+        Common.Helpers.RENNONOR.DataLayer.Address.Save(.Address1TextBox.Value,
                                     .Address2TextBox.Value,
                                     .Address3TextBox.Value,
                                     .AddressID,

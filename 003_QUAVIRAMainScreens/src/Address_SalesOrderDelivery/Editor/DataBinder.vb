@@ -32,7 +32,7 @@ Public Class DataBinder
 				If Not cache.Success Then
 					Throw New ScreenDataException(cache)
 				ElseIf Not cache.IsSingleRow Then
-					Throw New ScreenDataException(cache, inDatabase:=True)
+					Throw New ScreenDataException(cache, True)
 				End If
 				SCREENDATA.CacheItem = cache
 			Else

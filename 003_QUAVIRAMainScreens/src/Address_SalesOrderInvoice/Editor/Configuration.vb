@@ -153,7 +153,7 @@ Public Class Configuration : Inherits CloudStreet.WinForms.Base.Configuration
                 _dataBinder.RefreshControls()
             End If
             IsContentShowing = True
-            _businessLogic.Main_RefreshControlPermissions()
+            _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
             _businessLogic.RefreshState()
             SelectInitialControl()
             If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()

@@ -166,11 +166,11 @@ Public Class CustomMethods
       End Select
 
       ' Update Stock amounts
-      result = RENNONOR.DataLayer.Movement_PopulateCurrentStock.Execute(fromLocationID:=.FromLocationID)
+      result = RENNONOR.DataLayer.Movement_PopulateCurrentStock.Execute(LocationID:=.FromLocationID)
       If Not result.Success Then Return New CustomMethodError(result)
 
       If .ToLocationID IsNot Nothing Then
-        result = RENNONOR.DataLayer.Movement_PopulateCurrentStock.Execute(toLocationID:=.ToLocationID)
+        result = RENNONOR.DataLayer.Movement_PopulateCurrentStock.Execute(LocationID:=.ToLocationID)
         If Not result.Success Then Return New CustomMethodError(result)
       End If
 

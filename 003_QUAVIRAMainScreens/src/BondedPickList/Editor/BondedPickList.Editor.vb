@@ -436,7 +436,7 @@ Namespace BondedPickList.Editor
                 ' opened with a default from-location then gets the same follow-up work as a user
                 ' selection.
                 If (.BondedPickListID Is Nothing) AndAlso (.FromLocationIDComboBox.SelectedValue IsNot Nothing) Then
-                    _cfg.CustomMethodResult = _cfg.CustomMethods.FromLocationIDComboBox_SelectedValueChanged(.FromLocationIDComboBox)
+                    _cfg.CustomMethodResult = _cfg.CustomMethods.FromLocationIDComboBox_SelectedValueChanged(.FromLocationIDComboBox, Nothing)
                     If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                 End If
                 If .BondedPickListID IsNot Nothing Then

@@ -100,7 +100,7 @@ Public Class BusinessLogic
 
         ' A column width of 0 means the filter panel is collapsed. F4 highlights the expand button
         ' then, and the collapse button otherwise; it highlights rather than clicks.
-        Dim FilterPanelColumn As Column = App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
+        Dim FilterPanelColumn As CloudStreet.WinForms.Layout.Views.ViewColumn = App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL)
 
         If FilterPanelColumn.Width = 0 Then
           _cfg.Fields.FilterPanelExpandButton.Highlight()

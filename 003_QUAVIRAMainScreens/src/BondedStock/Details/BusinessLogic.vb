@@ -104,38 +104,38 @@ Public Class BusinessLogic
 			' Every button returns without opening anything when the row has no purchase order
 			' line ID.
 			Select Case buttonName
-				Case .Grid_Columns.EditPurchaseOrderButton
+				Case GRID_EDITPURCHASEORDERBUTTON
 					If row.Value(.Grid_Columns.PurchaseOrderLineID) Is Nothing Then Return
 
-					App.MainForm.OpenScreen(GetType(PurchaseOrder.Details.Configuration), New PurchaseOrder.Details.SpawnParameters With {.PurchaseOrderID = CType(row.Value(.Grid_Columns.PurchaseOrderID), Integer?)}, False)
-				Case .Grid_Columns.EditPurchaseOrderLineButton
+					App.MainForm.OpenScreen(GetType(PurchaseOrder.Details.Configuration), New PurchaseOrder.Details.SpawnParameters With {.PurchaseOrderID = CType(row.Value(Fields.Grid_Columns.PurchaseOrderID), Integer?)}, False)
+				Case GRID_EDITPURCHASEORDERLINEBUTTON
 					If row.Value(.Grid_Columns.PurchaseOrderLineID) Is Nothing Then Return
 
 					Dim result = App.MainForm.OpenDialog(GetType(PurchaseOrderLine.Editor.Configuration),
-													   New PurchaseOrderLine.Editor.SpawnParameters With {.PurchaseOrderLineID = CType(row.Value(.Grid_Columns.PurchaseOrderLineID), Integer?)})
+													   New PurchaseOrderLine.Editor.SpawnParameters With {.PurchaseOrderLineID = CType(row.Value(Fields.Grid_Columns.PurchaseOrderLineID), Integer?)})
 					' Refreshes after any result other than Cancel, and also after Cancel when the
 					' dialog reports row version validation.
 					If Not result.Result = DialogResult.Cancel OrElse result.HasRowVersionValidation Then
 						_cfg.Refresh()
 					End If
-				Case .Grid_Columns.EditSalesOrderButton
+				Case GRID_EDITSALESORDERBUTTON
 					If row.Value(.Grid_Columns.PurchaseOrderLineID) Is Nothing Then Return
 
 					App.MainForm.OpenScreen(GetType(SalesOrder.Details.Configuration),
-										  New SalesOrder.Details.SpawnParameters With {.SalesOrderID = CType(row.Value(.Grid_Columns.SalesOrderID), Integer?)}, False)
-				Case .Grid_Columns.EditSalesOrderLineBondedButton
+										  New SalesOrder.Details.SpawnParameters With {.SalesOrderID = CType(row.Value(Fields.Grid_Columns.SalesOrderID), Integer?)}, False)
+				Case GRID_EDITSALESORDERLINE_BONDEDBUTTON
 					If row.Value(.Grid_Columns.PurchaseOrderLineID) Is Nothing Then Return
 
 					Dim result = App.MainForm.OpenDialog(GetType(SalesOrderLine_Bonded.Editor.Configuration),
-														   New SalesOrderLine_Bonded.Editor.SpawnParameters With {.SalesOrderLineID = CType(row.Value(.Grid_Columns.SalesOrderLineID), Integer?)})
+														   New SalesOrderLine_Bonded.Editor.SpawnParameters With {.SalesOrderLineID = CType(row.Value(Fields.Grid_Columns.SalesOrderLineID), Integer?)})
 					If Not result.Result = DialogResult.Cancel OrElse result.HasRowVersionValidation Then
 						_cfg.Refresh()
 					End If
-				Case .Grid_Columns.EditBondedPickListButton
+				Case GRID_EDITBONDEDPICKLISTBUTTON
 					If row.Value(.Grid_Columns.PurchaseOrderLineID) Is Nothing Then Return
 
 					App.MainForm.OpenScreen(GetType(BondedPickList.Details.Configuration),
-										   New BondedPickList.Details.SpawnParameters With {.BondedPickListID = CType(row.Value(.Grid_Columns.BondedPickListID), Integer?)}, False)
+										   New BondedPickList.Details.SpawnParameters With {.BondedPickListID = CType(row.Value(Fields.Grid_Columns.BondedPickListID), Integer?)}, False)
 			End Select
 		End With
 	End Sub
@@ -148,7 +148,7 @@ Public Class BusinessLogic
 				Not .Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(DropdownItem.EditBondedPickList).IsDataAction AndAlso
 				Not .Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(DropdownItem.EditBondedPickList).ControlPermissions.IsModal), Boolean) AndAlso
 				CType(row.Value(.Grid_Columns.HasBondedPickList), Boolean) Then
-				Grid_ButtonClick(sender, .Grid_Columns.EditBondedPickListButton, row)
+				Grid_ButtonClick(sender, GRID_EDITBONDEDPICKLISTBUTTON, row)
 			End If
 		End With
 	End Sub

@@ -335,7 +335,7 @@ Namespace BondedStock.List
                         Throw New ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, False, False)
                     End If
 
-                    .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                    .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                     .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Edit
                 Else
                     ' With no product type there is no category. Clearing it here also makes the
@@ -360,7 +360,7 @@ Namespace BondedStock.List
                     If Not CType(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, CacheItem).Success Then
                         Throw New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, False, False)
                     End If
-                    .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                    .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                     .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Edit
                 Else
                     ' With no category there is no sub-category list, so any earlier sub-category
@@ -486,6 +486,41 @@ Namespace BondedStock.List
         End Sub
 
 #End Region
+
+
+      ''' <summary>
+      ''' True when at least one filter is set.
+      ''' </summary>
+      Public Function Filters_IsSelected() As Boolean
+        Dim f As Fields = _cfg.Fields
+        f.Filter_ValidationLabel.Caption = ""
+        If f.DBSearchTextFilterTextBox.Value IsNot Nothing Then Return True
+        If f.LocationIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ProductID IsNot Nothing Then Return True
+        If f.ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ProductSubCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.IsOrganicFilterCheckBox.IsChecked = True Then Return True
+        If f.IsBiodynamicFilterCheckBox.IsChecked = True Then Return True
+        If f.IsFineWineFilterCheckBox.IsChecked = True Then Return True
+        If f.IsSparklingFilterCheckBox.IsChecked = True Then Return True
+        If f.IsVegetarianFilterCheckBox.IsChecked = True Then Return True
+        If f.IsVeganFilterCheckBox.IsChecked = True Then Return True
+        If f.ProducerIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.FilterRegionIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ColourIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.SupplierID IsNot Nothing Then Return True
+        If f.IsAgencyFilterCheckBox.IsChecked = True Then Return True
+        If f.IsVindiesFilterCheckBox.IsChecked = True Then Return True
+        If f.IsAgencyOrVindiesFilterCheckBox.IsChecked = True Then Return True
+        If f.IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked = True Then Return True
+        If f.FilterVarietyIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.VintageFilterTextBox.Value IsNot Nothing Then Return True
+        If f.IsNonZeroStockFilterCheckBox.IsChecked = True Then Return True
+        If f.PurchaseOrderNoFilterTextBox.Value IsNot Nothing Then Return True
+        f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+        Return False
+      End Function
 
     End Class
 

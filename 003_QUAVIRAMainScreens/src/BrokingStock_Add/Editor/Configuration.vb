@@ -379,7 +379,7 @@ Namespace BrokingStock_Add.Editor
                     .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Enabled
                     SCREENDATA.StockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Nothing, .LocationIDComboBox.SelectedValue)
                     If Not SCREENDATA.StockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.StockLocationIDComboBox_CACHEITEM, False, False)
-                    .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                    .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 Else
                     .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Disabled
                 End If

@@ -19,22 +19,22 @@ Namespace BrokingStock_Add.Editor
     ''' </summary>
     Function IsValid() As Boolean
       If CacheItem Is Nothing Then Return False
-      If Not DAL.Movement_CurrentStock_Editor.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
+      If Not Common.Helpers.RENNONOR.DataLayer.Movement_CurrentStock_Editor.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False
       End If
 
-      If (LocationIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not DAL.Location_SimpleList.CacheExists(LocationIDComboBox_CACHEITEM.CacheItemID) Or LocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
+      If (LocationIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationIDComboBox_CACHEITEM.CacheItemID) Or LocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
         LocationIDComboBox_CACHEITEM = Nothing
         Return False
       End If
 
-      If (ProductIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not DAL.Product_SimpleList.CacheExists(ProductIDComboBox_CACHEITEM.CacheItemID) Or ProductIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
+      If (ProductIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.CacheExists(ProductIDComboBox_CACHEITEM.CacheItemID) Or ProductIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
         ProductIDComboBox_CACHEITEM = Nothing
         Return False
       End If
 
-      If (StockLocationIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not DAL.StockLocation.CacheExists(StockLocationIDComboBox_CACHEITEM.CacheItemID) Or StockLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
+      If (StockLocationIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not Common.Helpers.RENNONOR.DataLayer.StockLocation.CacheExists(StockLocationIDComboBox_CACHEITEM.CacheItemID) Or StockLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
         StockLocationIDComboBox_CACHEITEM = Nothing
         Return False
       End If

@@ -215,5 +215,25 @@ Partial Public Class DataBinder
 
 #End Region
 
+
+  ''' <summary>
+  ''' True when at least one filter is set.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    Dim f As Fields = _cfg.Fields
+    f.Filter_ValidationLabel.Caption = ""
+    If f.DBSearchTextFilterTextBox.Value IsNot Nothing Then Return True
+    If f.ClientTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.AccountManagerUIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.FilterDirectDebitScheduleTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.IsWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsWooCommerceFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotWooCommerceFilterCheckBox.IsChecked = True Then Return True
+    If f.IsActiveFilterCheckBox.IsChecked = True Then Return True
+    f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+    Return False
+  End Function
+
 End Class
 End Namespace

@@ -235,5 +235,23 @@ Partial Public Class DataBinder
 
 #End Region
 
+
+  ''' <summary>
+  ''' True when at least one filter is set.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    Dim f As Fields = _cfg.Fields
+    f.Filter_ValidationLabel.Caption = ""
+    If f.DirectDebitScheduleTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.DateFromFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.DateToFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.IsWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotCreditFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotZeroFilterCheckBox.IsChecked = True Then Return True
+    f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+    Return False
+  End Function
+
 End Class
 End Namespace

@@ -374,5 +374,24 @@ Public Class DataBinder
         End With
     End Sub
 
+
+  ''' <summary>
+  ''' True when at least one filter is set.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    Dim f As Fields = _cfg.Fields
+    f.Filter_ValidationLabel.Caption = ""
+    If f.ClientID IsNot Nothing Then Return True
+    If f.SaleByUIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.SalesOrderNoFilterTextBox.Value IsNot Nothing Then Return True
+    If f.StatementDateFromFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.StatementDateToFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.IsWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotSentFilterCheckBox.IsChecked = True Then Return True
+    f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+    Return False
+  End Function
+
 End Class
 End Namespace

@@ -70,7 +70,7 @@ Public Class CustomMethods
             End If
 
             ' Row 0 exists here because the single-row check above returned otherwise.
-            Dim _remoteServerID As Integer? = _location.Data.Rows(0).Field(Of Int32?)(Location.Fields.REMOTESERVERID)
+            Dim _remoteServerID As Integer? = _location.Data.Rows(0).Field(Of Int32?)(Common.DAL.Silos.Location.Fields.REMOTESERVERID)
             ' This check runs before any other action, so even a "Mark As Sent"-only save fails
             ' without a remote server.
             If Not _remoteServerID.HasValue Then

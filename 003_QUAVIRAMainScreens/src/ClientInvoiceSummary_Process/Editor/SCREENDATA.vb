@@ -18,12 +18,12 @@ Module SCREENDATA
 
 		If CacheItem Is Nothing Then Return False
 
-		If Not DAL.ClientInvoiceSummary.CacheExists(CacheItem.CacheItemID) OrElse (CacheItem.ExpiryDateTime <= Date.Now) Then
+		If Not Common.Helpers.RENNONOR.DataLayer.ClientInvoiceSummary.CacheExists(CacheItem.CacheItemID) OrElse (CacheItem.ExpiryDateTime <= Date.Now) Then
 			CacheItem = Nothing
 			Return False
 		End If
 
-		If CommTypeIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not DAL.CommType_ByClientInvoiceSummary.CacheExists(CommTypeIDComboBox_CACHEITEM.CacheItemID) OrElse (CommTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
+		If CommTypeIDComboBox_CACHEITEM IsNot Nothing AndAlso (Not Common.Helpers.RENNONOR.DataLayer.CommType_ByClientInvoiceSummary.CacheExists(CommTypeIDComboBox_CACHEITEM.CacheItemID) OrElse (CommTypeIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now)) Then
 			CommTypeIDComboBox_CACHEITEM = Nothing
 			Return False
 		End If

@@ -266,7 +266,7 @@ Namespace ClientPrice.Details
             If Not FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM.Success Then
                 Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM)
             End If
-            f.ClientPriceGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM.Data, ClientPriceGroup.Fields.CLIENTPRICEGROUPID, ClientPriceGroup.Fields.CLIENTPRICEGROUPNAME)
+            f.ClientPriceGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ClientPriceGroupID_CACHEITEM.Data, Common.DAL.Silos.ClientPriceGroup.Fields.CLIENTPRICEGROUPID, Common.DAL.Silos.ClientPriceGroup.Fields.CLIENTPRICEGROUPNAME)
 
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsAgencyFilterCheckBox.IsChecked = False
             If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then f.IsVindiesFilterCheckBox.IsChecked = False
@@ -306,7 +306,7 @@ Namespace ClientPrice.Details
                 If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then
                     Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM)
                 End If
-                f.ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                f.ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                 f.ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
             Else
                 f.ProductCategoryIDFilterComboBox.SelectedValue = Nothing
@@ -318,7 +318,7 @@ Namespace ClientPrice.Details
                 If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then
                     Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM)
                 End If
-                f.ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                f.ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                 f.ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
             Else
                 f.ProductSubCategoryIDFilterComboBox.SelectedValue = Nothing
@@ -497,5 +497,38 @@ Namespace ClientPrice.Details
             Finally
             End Try
         End Function
+
+      ''' <summary>
+      ''' True when at least one filter is set.
+      ''' </summary>
+      Public Function Filters_IsSelected() As Boolean
+        Dim f As Fields = _cfg.Fields
+        f.Filter_ValidationLabel.Caption = ""
+        If f.DBSearchTextFilterTextBox.Value IsNot Nothing Then Return True
+        If f.ClientID IsNot Nothing Then Return True
+        If f.ClientPriceGroupIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.SupplierID IsNot Nothing Then Return True
+        If f.IsAgencyFilterCheckBox.IsChecked = True Then Return True
+        If f.IsVindiesFilterCheckBox.IsChecked = True Then Return True
+        If f.IsAgencyOrVindiesFilterCheckBox.IsChecked = True Then Return True
+        If f.IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked = True Then Return True
+        If f.ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ProductSubCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.IsOrganicFilterCheckBox.IsChecked = True Then Return True
+        If f.IsBiodynamicFilterCheckBox.IsChecked = True Then Return True
+        If f.IsFineWineFilterCheckBox.IsChecked = True Then Return True
+        If f.IsSparklingFilterCheckBox.IsChecked = True Then Return True
+        If f.IsVegetarianFilterCheckBox.IsChecked = True Then Return True
+        If f.IsVeganFilterCheckBox.IsChecked = True Then Return True
+        If f.ProducerIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        If f.ProductID IsNot Nothing Then Return True
+        If f.MinProductStrengthFilterTextBox.Value IsNot Nothing Then Return True
+        If f.MaxProductStrengthFilterTextBox.Value IsNot Nothing Then Return True
+        If f.AccountManagerUIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+        f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+        Return False
+      End Function
+
     End Class
 End Namespace

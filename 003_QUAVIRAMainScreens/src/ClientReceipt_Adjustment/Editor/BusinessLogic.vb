@@ -79,7 +79,7 @@ Public Class BusinessLogic
       With _cfg.Fields
         ' A blank ID clears the displayed name instead of looking it up.
         If (.ClientID.HasValue) Then
-          .ClientNameTextBox.Value = Common.Helpers.RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of String)(Client.Fields.CLIENTNAME)
+          .ClientNameTextBox.Value = Common.Helpers.RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of String)(Common.DAL.Silos.Client.Fields.CLIENTNAME)
         Else
           .ClientNameTextBox.Value = Nothing
         End If
@@ -97,7 +97,7 @@ Public Class BusinessLogic
     Try
       With _cfg.Fields
         If (.LocationID.HasValue) Then
-          .LocationNameTextBox.Value = Common.Helpers.RENNONOR.DataLayer.Location.Get(False, False, .LocationID, False).GetSingleValue(Of String)(Location.Fields.LOCATIONNAME)
+          .LocationNameTextBox.Value = Common.Helpers.RENNONOR.DataLayer.Location.Get(False, False, .LocationID, False).GetSingleValue(Of String)(Common.DAL.Silos.Location.Fields.LOCATIONNAME)
         Else
           .LocationNameTextBox.Value = Nothing
         End If

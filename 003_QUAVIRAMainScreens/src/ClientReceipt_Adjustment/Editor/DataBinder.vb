@@ -102,7 +102,7 @@ Namespace ClientReceipt_Adjustment.Editor
                     ' A loaded receipt takes its values from the cached row. A new receipt on
                     ' first load takes ClientID from the spawn parameters and fixed default IDs
                     ' for location and payment method.
-                    .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ClientReceipt.Fields.CLIENTID, True)
+                    .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.ClientReceipt.Fields.CLIENTID, True)
                 End If
 
                 If .ClientReceiptID Is Nothing AndAlso Not _cfg.IsInitialised Then
@@ -110,7 +110,7 @@ Namespace ClientReceipt_Adjustment.Editor
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ClientReceipt.Fields.LOCATIONID, True)
+                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.ClientReceipt.Fields.LOCATIONID, True)
                 End If
 
                 If .ClientReceiptID Is Nothing AndAlso Not _cfg.IsInitialised Then
@@ -118,7 +118,7 @@ Namespace ClientReceipt_Adjustment.Editor
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .PaymentMethodID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ClientReceipt.Fields.PAYMENTMETHODID, True)
+                    .PaymentMethodID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.ClientReceipt.Fields.PAYMENTMETHODID, True)
                 End If
 
                 If .ClientReceiptID Is Nothing AndAlso Not _cfg.IsInitialised Then
@@ -126,11 +126,11 @@ Namespace ClientReceipt_Adjustment.Editor
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .VoucherNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ClientReceipt.Fields.VOUCHERNO, True)
+                    .VoucherNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.ClientReceipt.Fields.VOUCHERNO, True)
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .WooCommerceTransactionID = SCREENDATA.CacheItem.GetSingleValue(Of String)(ClientReceipt.Fields.WOOCOMMERCETRANSACTIONID, True)
+                    .WooCommerceTransactionID = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.ClientReceipt.Fields.WOOCOMMERCETRANSACTIONID, True)
                 End If
 
                 ' On first load, IsPayment and SalesOrderID are reset whether or not a receipt was
@@ -152,11 +152,11 @@ Namespace ClientReceipt_Adjustment.Editor
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .ReceiptAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(ClientReceipt.Fields.RECEIPTAMT, True)
+                    .ReceiptAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Common.DAL.Silos.ClientReceipt.Fields.RECEIPTAMT, True)
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .ReceiptDateTimeDateTimePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(ClientReceipt.Fields.RECEIPTDATETIME, True)
+                    .ReceiptDateTimeDateTimePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(Common.DAL.Silos.ClientReceipt.Fields.RECEIPTDATETIME, True)
                 End If
 
                 If .ClientReceiptID Is Nothing AndAlso Not _cfg.IsInitialised Then
@@ -165,17 +165,17 @@ Namespace ClientReceipt_Adjustment.Editor
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ClientReceipt.Fields.CLIENTNAME, True)
+                    .ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.ClientReceipt.Fields.CLIENTNAME, True)
                 ' Without a receipt, the client name is looked up by ClientID. If both IDs are
                 ' Nothing, the text box keeps its current value.
                 ElseIf .ClientID IsNot Nothing Then
-                    .ClientNameTextBox.Value = RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of String)(Client.Fields.CLIENTNAME, True)
+                    .ClientNameTextBox.Value = RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of String)(Common.DAL.Silos.Client.Fields.CLIENTNAME, True)
                 End If
 
                 If .ClientReceiptID IsNot Nothing Then
-                    .LocationNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ClientReceipt.Fields.LOCATIONNAME, True)
+                    .LocationNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.ClientReceipt.Fields.LOCATIONNAME, True)
                 ElseIf .LocationID IsNot Nothing Then
-                    .LocationNameTextBox.Value = RENNONOR.DataLayer.Location.Get(False, False, .LocationID, False).GetSingleValue(Of String)(Location.Fields.LOCATIONNAME, True)
+                    .LocationNameTextBox.Value = RENNONOR.DataLayer.Location.Get(False, False, .LocationID, False).GetSingleValue(Of String)(Common.DAL.Silos.Location.Fields.LOCATIONNAME, True)
                 End If
 
                 WFSV.IsSuppressEvents = False
