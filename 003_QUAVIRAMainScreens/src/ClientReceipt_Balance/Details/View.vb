@@ -40,10 +40,15 @@ Namespace ClientReceipt_Balance.Details
 
         Private Function GetMainPanel() As Panel
             Dim sections As New List(Of ViewSection)
-            sections.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 39})
+            sections.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 184})
             sections(0).AddViewColumn(New ViewColumn With {.WidthSizeType = SizeType.Absolute, .Width = 600, .Padding = New Padding(10, 10, 10, 0)})
             sections(0).AddViewColumn(New ViewColumn)
             AddRow(sections(0).ViewColumns(0), _cfg.Fields.ClientNameTextBox_Label, _cfg.Fields.ClientNameTextBox)
+            AddRow(sections(0).ViewColumns(0), _cfg.Fields.ClientBalanceTextBox_Label, _cfg.Fields.ClientBalanceTextBox)
+            AddRow(sections(0).ViewColumns(0), _cfg.Fields.UnallocatedInvoiceAmtTextBox_Label, _cfg.Fields.UnallocatedInvoiceAmtTextBox)
+            AddRow(sections(0).ViewColumns(0), _cfg.Fields.UnallocatedReceiptAmtTextBox_Label, _cfg.Fields.UnallocatedReceiptAmtTextBox)
+            AddRow(sections(0).ViewColumns(0), _cfg.Fields.ClientReceiptTotalTextBox_Label, _cfg.Fields.ClientReceiptTotalTextBox)
+            AddRow(sections(0).ViewColumns(0), _cfg.Fields.SalesOrderTotalTextBox_Label, _cfg.Fields.SalesOrderTotalTextBox)
             sections.Add(New ViewSection With {.HeightSizeType = SizeType.Percent, .Height = 100})
             sections(1).AddViewColumn(New ViewColumn With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
             sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23})

@@ -27,13 +27,13 @@ Public Class Fields
         Me.UserNameTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Username:"}
 
         ' The caption is set again by PostInitialise_Action, for a temporary password.
-        Me.Enter_Current_PasswordTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "Enter_Current_PasswordTextBox", .IsRequired = True, .MaxLength = 128, .Height = 23}
+        Me.Enter_Current_PasswordTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "Enter_Current_PasswordTextBox", .IsRequired = True, .IsPassword = True, .MaxLength = 128, .Height = 23}
         Me.Enter_Current_PasswordTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Enter Current Password: *"}
 
-        Me.UserPasswordTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "UserPasswordTextBox", .IsRequired = True, .MaxLength = 128, .Height = 23}
+        Me.UserPasswordTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "UserPasswordTextBox", .IsRequired = True, .IsPassword = True, .MaxLength = 128, .Height = 23}
         Me.UserPasswordTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Enter New Password: *"}
 
-        Me.Confirm_New_PasswordTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "Confirm_New_PasswordTextBox", .IsRequired = True, .MaxLength = 128, .Height = 23}
+        Me.Confirm_New_PasswordTextBox = New WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "Confirm_New_PasswordTextBox", .IsRequired = True, .IsPassword = True, .MaxLength = 128, .Height = 23}
         Me.Confirm_New_PasswordTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Confirm New Password: *"}
     End Sub
 
