@@ -1,0 +1,26 @@
+Imports QUAVIRA.Common
+
+Namespace Variety.List
+
+    Friend Module Grid_DATA
+
+        Public Property CacheItem As QUAVIRA.Common.DAL.Framework.CacheItem
+
+        Public Function IsValid() As Boolean
+
+            If CacheItem Is Nothing Then Return False
+
+            If Not Helpers.RENNONOR.DataLayer.Variety.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
+
+                CacheItem = Nothing
+
+                Return False
+            End If
+
+
+            Return True
+        End Function
+
+    End Module
+
+End Namespace

@@ -1,0 +1,16 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace Variety.List
+
+    ''' <summary>
+    ''' Opened from the menu with no values: the list does not count as spawned.
+    ''' </summary>
+    Public Class SpawnParameters
+        Implements ISpawnParameters
+
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+    End Class
+
+End Namespace
