@@ -214,7 +214,7 @@ Public Class DataBinder
         With _cfg.Fields
             If .ClientID IsNot Nothing Then
                 Dim dt = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
-                If dt.IsNotEmpty Then
+                If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString()
                 Else
                     .ClientIDSelector.Value = Nothing
@@ -232,7 +232,7 @@ Public Class DataBinder
         With _cfg.Fields
             If .SellingClientID IsNot Nothing Then
                 Dim dt = RENNONOR.DataLayer.Client_Search.Get(Nothing, .SellingClientID, Nothing, False, False, False, False, Nothing).Data
-                If dt.IsNotEmpty Then
+                If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     .SellingClientIDSelector.Value = dt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString()
                 Else
                     .SellingClientIDSelector.Value = Nothing

@@ -262,7 +262,7 @@ Namespace SalesOrder.List
                 If .ClientID IsNot Nothing Then
                     Dim tbl As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing,
                     .ClientID, Nothing, False, False, False, False, Nothing).Data
-                    If tbl.IsNotEmpty Then
+                    If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(tbl) Then
                         .ClientIDFilterSelector.Value = tbl.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
                     Else
                         .ClientIDFilterSelector.Value = Nothing

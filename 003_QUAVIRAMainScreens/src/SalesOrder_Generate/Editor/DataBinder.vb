@@ -174,7 +174,7 @@ Namespace SalesOrder_Generate.Editor
           ' If the client is not found, the selector is cleared rather than left showing a stale
           ' name.
           Dim clientData As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
-          If clientData.IsNotEmpty Then
+          If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(clientData) Then
             .ClientIDSelector.Value = clientData.Rows(0).Field(Of String)(Client_Search.Fields.ClientName).ToString
           Else
             .ClientIDSelector.Value = Nothing

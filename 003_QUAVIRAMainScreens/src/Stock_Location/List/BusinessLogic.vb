@@ -206,7 +206,7 @@ Namespace Stock_Location.List
                 Select Case buttonName
 
                     ' (*) Grid toolbar command short codes.
-                    Case Fields.Grid_Columns.GRID_VIEWSTOCK_TOTALBUTTON
+                    Case GRID_VIEWSTOCK_TOTALBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -216,7 +216,7 @@ Namespace Stock_Location.List
                                 .ProductID = row.Value(Fields.Grid_Columns.ProductID)
                             })
 
-                    Case Fields.Grid_Columns.GRID_VIEWSTOCK_MANAGEBUTTON
+                    Case GRID_VIEWSTOCK_MANAGEBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -227,10 +227,10 @@ Namespace Stock_Location.List
                             New Screens.Stock_Manage.List.SpawnParameters() With {
                                 .LocationID = row.Value(Fields.Grid_Columns.LocationID),
                                 .ProductID = row.Value(Fields.Grid_Columns.ProductID),
-                                .StockTypeID = CInt(QUAVIRA.Common.Constants.StockType.CURRENT)
+                                .StockTypeID = CInt(Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid)
                             })
 
-                    Case Fields.Grid_Columns.GRID_VIEWPRODUCTPRICEBUTTON
+                    Case GRID_VIEWPRODUCTPRICEBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -238,10 +238,10 @@ Namespace Stock_Location.List
                             GetType(Screens.ProductPrice.List.Configuration),
                             New Screens.ProductPrice.List.SpawnParameters() With {
                                 .ProductID = row.Value(Fields.Grid_Columns.ProductID),
-                                .StockTypeID = CInt(QUAVIRA.Common.Constants.StockType.CURRENT)
+                                .StockTypeID = CInt(Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid)
                             })
 
-                    Case Fields.Grid_Columns.GRID_VIEWSUPPLIERPRICEBUTTON
+                    Case GRID_VIEWSUPPLIERPRICEBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -251,11 +251,11 @@ Namespace Stock_Location.List
                             GetType(Screens.SupplierPrice.List.Configuration),
                             New Screens.SupplierPrice.List.SpawnParameters() With {
                                 .ProductID = row.Value(Fields.Grid_Columns.ProductID),
-                                .StockTypeID = CInt(QUAVIRA.Common.Constants.StockType.CURRENT),
+                                .StockTypeID = CInt(Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid),
                                 .SupplierID = row.Value(Fields.Grid_Columns.SupplierID)
                             })
 
-                    Case Fields.Grid_Columns.GRID_EDITPRODUCTBUTTON
+                    Case GRID_EDITPRODUCTBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -265,7 +265,7 @@ Namespace Stock_Location.List
                                 .ProductID = row.Value(Fields.Grid_Columns.ProductID)
                             })
 
-                    Case Fields.Grid_Columns.GRID_VIEWSTOCKTARGETBUTTON
+                    Case GRID_VIEWSTOCKTARGETBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -275,7 +275,7 @@ Namespace Stock_Location.List
                                 .LocationID = row.Value(Fields.Grid_Columns.LocationID),
                                 .ProductID = row.Value(Fields.Grid_Columns.ProductID)
                             })
-                    Case Fields.Grid_Columns.GRID_VIEWSTOCK_MOVEMENTBUTTON
+                    Case GRID_VIEWSTOCK_MOVEMENTBUTTON
 
                         If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then Exit Sub
 
@@ -289,7 +289,7 @@ Namespace Stock_Location.List
                                .LocationID = row.Value(Fields.Grid_Columns.LocationID),
                                .ProductID = row.Value(Fields.Grid_Columns.ProductID),
                                .ProductTypeID = row.Value(Fields.Grid_Columns.ProductTypeID),
-                               .StockTypeID = CInt(QUAVIRA.Common.Constants.StockType.CURRENT)
+                               .StockTypeID = CInt(Global.QUAVIRA.Common.DAL.Constants.StockType.DutyPaid)
                            })
 
                 End Select

@@ -136,7 +136,7 @@ Namespace Stock_Location.List
                 ' name does nothing here.
                 Select Case Fields.Tabs.SelectedTab
                     Case "Grid"
-                        If IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+                        If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                 End Select
                 ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
                 _businessLogic.RefreshState()

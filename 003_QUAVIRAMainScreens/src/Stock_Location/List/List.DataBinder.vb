@@ -386,7 +386,7 @@ Partial Public Class DataBinder
 				Dim ProductID_CACHEITEM As QUAVIRA.Common.DAL.Silos.Product_Search.API = RENNONOR.DataLayer.Product_Search
 				' Searches by ProductID alone. Only the first returned row's full name is used.
 				Dim ProductDt As DataTable = ProductID_CACHEITEM.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
-				If (ProductDt.IsNotEmpty) Then
+				If (QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(ProductDt)) Then
 					.ProductIDFilterSelector.Value = ProductDt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
 				Else
 					.ProductIDFilterSelector.Value = Nothing
@@ -402,7 +402,7 @@ Partial Public Class DataBinder
 			If (.SupplierID IsNot Nothing) Then
 				' Searches by SupplierID. Only the first returned row's name is used.
 				Dim SupplierDt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
-				If (SupplierDt.IsNotEmpty) Then
+				If (QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(SupplierDt)) Then
 					.SupplierIDFilterSelector.Value = SupplierDt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
 				Else
 					.SupplierIDFilterSelector.Value = Nothing
