@@ -85,7 +85,7 @@ Namespace SalesOrderLine_TradingComparison.List
                 ' Any other exception is reported as a generic dialog error.
                 Me.SetAbortAndClose(CInt(sdex.ErrorType), sdex.Message, Nothing, sdex.ParameterText, sdex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(QUAVIRA.Common.Enums.WWErrorType.None_ShowDialog, Nothing, ex)
+                Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Runs after either catch, so any abort raised during setup reaches the main form.
                 If Me.IsAbortAndClose Then
@@ -247,7 +247,7 @@ Namespace SalesOrderLine_TradingComparison.List
             Catch sdex As QUAVIRA.Common.Structures.ScreenDataException
                 Me.SetAbortAndClose(CInt(sdex.ErrorType), sdex.Message, Nothing, sdex.ParameterText, sdex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(QUAVIRA.Common.Enums.WWErrorType.None_ShowDialog, Nothing, ex)
+                Me.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
             Finally
                 If Me.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(Me)

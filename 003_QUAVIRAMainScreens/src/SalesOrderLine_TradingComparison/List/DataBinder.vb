@@ -57,7 +57,7 @@ Public Class DataBinder
                       , ProductTagID:=.ProductTagIDFilterComboBox.SelectedValue _
                       , ProductTypeID:=.ProductTypeIDFilterComboBox.SelectedValue _
                       , ProducerID:=.ProducerIDFilterComboBox.SelectedValue _
-                      , SaleLocationID:=.FilterSaleLocationIDFilterComboBox.SelectedValue _
+                      , FilterSaleLocationID:=.FilterSaleLocationIDFilterComboBox.SelectedValue _
                       , IsAgency:=.IsAgencyFilterCheckBox.IsChecked.Value _
                       , IsVegan:=.IsVeganFilterCheckBox.IsChecked.Value _
                       , IsVegetarian:=.IsVegetarianFilterCheckBox.IsChecked.Value _
@@ -66,7 +66,7 @@ Public Class DataBinder
                       , IsNotAgencyAndNotVindies:=.IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked.Value _
                       )
       ' This throws before any column or grid change, so a failed fetch leaves the grid as it was.
-      If Not GRID_DATA.CacheItem.Success Then Throw New ScreenDataException(cacheItem:=GRID_DATA.CacheItem, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      If Not GRID_DATA.CacheItem.Success Then Throw New ScreenDataException(GRID_DATA.CacheItem)
 
       .Grid.ControlPermissions.RuntimePermissionType = Enumerations.PermissionType.Allow 'IMPORTANT: AddHandlers!
 
@@ -187,15 +187,15 @@ Public Class DataBinder
       End If
 
       ClientTypeID_CACHEITEM = RENNONOR.DataLayer.ClientType.Get(ClientTypeID:=Nothing)
-      If Not ClientTypeID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=ClientTypeID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      If Not ClientTypeID_CACHEITEM.Success Then Throw New ScreenDataException(ClientTypeID_CACHEITEM)
       .ClientTypeIDFilterComboBox.Initialize(ClientTypeID_CACHEITEM.Data, DAL.Silos.ClientType.Fields.CLIENTTYPEID, DAL.Silos.ClientType.Fields.CLIENTTYPENAME)
 
-      AccountManagerUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(IncludeOnlyActive:=True, IncludeSystemUsers:=False)
-      If Not AccountManagerUID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=AccountManagerUID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      AccountManagerUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(IsActive:=True)
+      If Not AccountManagerUID_CACHEITEM.Success Then Throw New ScreenDataException(AccountManagerUID_CACHEITEM)
       .AccountManagerUIDFilterComboBox.Initialize(AccountManagerUID_CACHEITEM.Data, DAL.Silos.DBUser_SimpleList.Fields.DBUSERID, DAL.Silos.DBUser_SimpleList.Fields.DISPLAYNAME)
 
       FilterSaleLocationID_CACHEITEM = RENNONOR.DataLayer.Location_CompositeList.Get
-      If Not FilterSaleLocationID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=FilterSaleLocationID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      If Not FilterSaleLocationID_CACHEITEM.Success Then Throw New ScreenDataException(FilterSaleLocationID_CACHEITEM)
       .FilterSaleLocationIDFilterComboBox.Initialize(FilterSaleLocationID_CACHEITEM.Data, DAL.Silos.Location_CompositeList.Fields.LOCATIONID, DAL.Silos.Location_CompositeList.Fields.LOCATIONNAME)
 
       If Not _cfg.IsInitialised Then
@@ -207,8 +207,8 @@ Public Class DataBinder
         End If
       End If
 
-      ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType_SimpleList.Get(QuoteableOnly:=False)
-      If Not ProductTypeID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=ProductTypeID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType_SimpleList.Get(IsNotSelection:=False)
+      If Not ProductTypeID_CACHEITEM.Success Then Throw New ScreenDataException(ProductTypeID_CACHEITEM)
       .ProductTypeIDFilterComboBox.Initialize(ProductTypeID_CACHEITEM.Data, DAL.Silos.ProductType_SimpleList.Fields.PRODUCTTYPEID, DAL.Silos.ProductType_SimpleList.Fields.PRODUCTTYPENAME)
 
       If Not _cfg.IsInitialised Then
@@ -282,11 +282,11 @@ Public Class DataBinder
       End If
 
       ProductTagID_CACHEITEM = RENNONOR.DataLayer.ProductTag.Get
-      If Not ProductTagID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=ProductTagID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      If Not ProductTagID_CACHEITEM.Success Then Throw New ScreenDataException(ProductTagID_CACHEITEM)
       .ProductTagIDFilterComboBox.Initialize(ProductTagID_CACHEITEM.Data, DAL.Silos.ProductTag.Fields.PRODUCTTAGID, DAL.Silos.ProductTag.Fields.PRODUCTTAGNAME)
 
-      ProducerID_CACHEITEM = RENNONOR.DataLayer.Producer_List.Get(SearchText:=Nothing, ActiveOnly:=False)
-      If Not ProducerID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=ProducerID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+      ProducerID_CACHEITEM = RENNONOR.DataLayer.Producer_List.Get(DBSearchText:=Nothing, IsActive:=False)
+      If Not ProducerID_CACHEITEM.Success Then Throw New ScreenDataException(ProducerID_CACHEITEM)
       .ProducerIDFilterComboBox.Initialize(ProducerID_CACHEITEM.Data, DAL.Silos.Producer_List.Fields.PRODUCERID, DAL.Silos.Producer_List.Fields.PRODUCERNAME)
 
       ' Category depends on product type, and sub-category depends on category, so this block must
@@ -294,7 +294,7 @@ Public Class DataBinder
       ' clears and locks the sub-category too.
       If .ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then
         ProductCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(ProductCategoryID:=Nothing, ProductTypeID:=.ProductTypeIDFilterComboBox.SelectedValue)
-        If Not ProductCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=ProductCategoryID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+        If Not ProductCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(ProductCategoryID_CACHEITEM)
         .ProductCategoryIDFilterComboBox.Initialize(ProductCategoryID_CACHEITEM.Data, DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
         .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = Enumerations.PermissionType.Allow
       Else
@@ -304,7 +304,7 @@ Public Class DataBinder
 
       If .ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then
         ProductSubCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductSubCategory.Get(ProductCategoryID:=.ProductCategoryIDFilterComboBox.SelectedValue, ProductSubCategoryID:=Nothing)
-        If Not ProductSubCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(cacheItem:=ProductSubCategoryID_CACHEITEM, deleteAfterException:=False, dataRowToDelete:=Nothing)
+        If Not ProductSubCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(ProductSubCategoryID_CACHEITEM)
         .ProductSubCategoryIDFilterComboBox.Initialize(ProductSubCategoryID_CACHEITEM.Data, DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
         .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = Enumerations.PermissionType.Allow
       Else
