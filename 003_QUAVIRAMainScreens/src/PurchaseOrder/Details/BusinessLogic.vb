@@ -265,7 +265,7 @@ Namespace PurchaseOrder.Details
 					'no specific entity logic required
 
 					If e.KeyCode = Keys.F7 Then    'Next control
-						Me._cfg.SelectNextControl(Me._cfg.Screen.ActiveControl)
+						Me._cfg.SelectNextControl(Me._cfg.Screen.ActiveControl, True)
 						Exit Sub
 					End If
 
@@ -1568,13 +1568,13 @@ Namespace PurchaseOrder.Details
 				Else
 					' Counts come from the cached screen data, so they are only as current as the
 					' last Refresh.
-					.Tabs.SetCaption("PurchaseOrderLine", "Purchase Order Lines (F3) (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.PURCHASEORDERLINECOUNT) & ")")
-					.Tabs.SetCaption("DeliveryOrderLine", "Delivery Order Lines (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.COUNTDELIVERYORDERLINE) & ")")
+					.Tabs.SetCaption("PurchaseOrderLine", "Purchase Order Lines (F3) (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrder.Fields.PURCHASEORDERLINECOUNT) & ")")
+					.Tabs.SetCaption("DeliveryOrderLine", "Delivery Order Lines (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrder.Fields.COUNTDELIVERYORDERLINE) & ")")
 					' This caption shows the purchase order line count, the same value as the line
 					' tab.
-					.Tabs.SetCaption("PurchaseOrderLine_Delivery", "Deliveries (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.PURCHASEORDERLINECOUNT) & ")")
-					.Tabs.SetCaption("PurchaseOrderCreditLine", "Credit Requests (F4) (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.PURCHASEORDERCREDITLINECOUNT) & ")")
-					.Tabs.SetCaption("SupplierInvoiceReconciliation", "Supplier Invoices (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.SUPPLIERINVOICERECONCILIATIONCOUNT) & ")")
+					.Tabs.SetCaption("PurchaseOrderLine_Delivery", "Deliveries (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrder.Fields.PURCHASEORDERLINECOUNT) & ")")
+					.Tabs.SetCaption("PurchaseOrderCreditLine", "Credit Requests (F4) (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrder.Fields.PURCHASEORDERCREDITLINECOUNT) & ")")
+					.Tabs.SetCaption("SupplierInvoiceReconciliation", "Supplier Invoices (" & SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrder.Fields.SUPPLIERINVOICERECONCILIATIONCOUNT) & ")")
 				End If
 
 			End With
@@ -1597,7 +1597,7 @@ Namespace PurchaseOrder.Details
 				Dim result As ProcResult
 				Dim success As Boolean = True
 
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrder_Cancel.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_Cancel.Execute(.PurchaseOrderID)
 
 				' Each step reports its own failure but does not stop the later steps. Totals are
 				' recalculated even when the cancel itself failed, and the result is False if any
@@ -1610,7 +1610,7 @@ Namespace PurchaseOrder.Details
 
 				' Order totals are recalculated here before line totals.
 				' PurchaseOrderLine_PostSave runs the two in the reverse order.
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
 
 				If Not result.Success Then
 					success = False
@@ -1618,7 +1618,7 @@ Namespace PurchaseOrder.Details
 					CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage())
 				End If
 
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(.PurchaseOrderID)
 
 				If Not result.Success Then
 					success = False
@@ -1648,7 +1648,7 @@ Namespace PurchaseOrder.Details
 
 				Dim success As Boolean = True
 				Dim result As ProcResult
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
 				If Not result.Success Then
 					success = False
 					If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
@@ -1674,7 +1674,7 @@ Namespace PurchaseOrder.Details
 				' guarantees only one is true, so at most one state change runs.
 				If .IsNotPending Then
 
-					result = Helpers.RENNONOR.DataLayer.PurchaseOrder_SetAsPending.Execute(.PurchaseOrderID)
+					result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_SetAsPending.Execute(.PurchaseOrderID)
 
 					If Not result.Success Then
 						success = False
@@ -1686,7 +1686,7 @@ Namespace PurchaseOrder.Details
 
 				If .IsPending Then
 
-					result = Helpers.RENNONOR.DataLayer.PurchaseOrder_ReOpen.Execute(.PurchaseOrderID)
+					result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_ReOpen.Execute(.PurchaseOrderID)
 
 					If Not result.Success Then
 						success = False
@@ -1698,7 +1698,7 @@ Namespace PurchaseOrder.Details
 
 				' Totals are recalculated even if the state change failed. The screen is refreshed
 				' in every case, so it always shows the stored order.
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
 
 				If Not result.Success Then
 					success = False
@@ -1724,14 +1724,14 @@ Namespace PurchaseOrder.Details
 
 				' Line totals are recalculated before order totals. A failure in the first does
 				' not skip the second.
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(.PurchaseOrderID)
 				If Not result.Success Then
 					success = False
 					If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
 					CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(result.UserErrorMessage())
 				End If
 
-				result = Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
+				result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(.PurchaseOrderID)
 				If Not result.Success Then
 					success = False
 					If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)

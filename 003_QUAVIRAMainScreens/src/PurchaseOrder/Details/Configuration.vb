@@ -333,17 +333,17 @@ Namespace PurchaseOrder.Details
         Select Case Fields.Tabs.SelectedTab
 
           Case "Main"
-            _businessLogic.Main_RefreshControlPermissions()
+            _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
 
           Case "PurchaseOrderLine"
             If IsContentShowing Then
-              _businessLogic.RefreshGrids_PurchaseOrderLineTab()
+              _businessLogic.RefreshGrids_PurchaseOrderLineTab(Nothing, Nothing)
             End If
-            _businessLogic.PurchaseOrderLine_RefreshControlPermissions()
+            _businessLogic.PurchaseOrderLine_RefreshControlPermissions(UserInteractionType.Program)
 
           Case "DeliveryOrderLine"
             If IsContentShowing Then
-              _businessLogic.RefreshGrids_DeliveryOrderLineTab()
+              _businessLogic.RefreshGrids_DeliveryOrderLineTab(Nothing, Nothing)
             End If
 
           Case "PurchaseOrderLine_Delivery"
@@ -357,18 +357,18 @@ Namespace PurchaseOrder.Details
             End If
             IsScreenTabFilterRefreshInProgress = False
             If IsContentShowing Then
-              _businessLogic.RefreshGrids_PurchaseOrderLine_DeliveryTab()
+              _businessLogic.RefreshGrids_PurchaseOrderLine_DeliveryTab(Nothing, Nothing)
             End If
             PurchaseOrderLine_DeliveryTab_IsInitialised = True
 
           Case "PurchaseOrderCreditLine"
             If IsContentShowing Then
-              _businessLogic.RefreshGrids_PurchaseOrderCreditLineTab()
+              _businessLogic.RefreshGrids_PurchaseOrderCreditLineTab(Nothing, Nothing)
             End If
 
           Case "SupplierInvoiceReconciliation"
             If IsContentShowing Then
-              _businessLogic.RefreshGrids_SupplierInvoiceReconciliationTab()
+              _businessLogic.RefreshGrids_SupplierInvoiceReconciliationTab(Nothing, Nothing)
             End If
 
           Case "PurchaseOrderReport"
@@ -416,7 +416,7 @@ Namespace PurchaseOrder.Details
         ' is handed to ScreenCriticalError.
         If IsAbortAndClose Then
           DataBinder.IsDirty = False
-          BusinessLogic.Main_RefreshControlPermissions()
+          BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
           MainForm.ScreenCriticalError(Me)
         End If
 

@@ -88,7 +88,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         ' Runs after either catch so any abort, known or unknown, is escalated to the main form.
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -155,7 +155,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -179,7 +179,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -267,7 +267,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -328,7 +328,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -363,7 +363,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -411,7 +411,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -435,7 +435,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -459,7 +459,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -622,7 +622,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try

@@ -195,7 +195,7 @@ Namespace PurchaseOrder.Editor
 
 
       Catch ex As Exception
-        SetAbortAndClose(CInt(Common.Enumerations.RaiseErrorType.ScreenInitialiseFailed), Nothing, ex, Nothing, Nothing, Nothing)
+        SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
 
       Finally
@@ -369,7 +369,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Exception
         ' Failures during a refresh are also reported as ScreenInitialiseFailed. The Finally block
         ' labels them with "Refresh".
-        SetAbortAndClose(CInt(Common.Enumerations.RaiseErrorType.ScreenInitialiseFailed), Nothing, ex, Nothing, Nothing, Nothing)
+        SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
 
       Finally

@@ -100,14 +100,14 @@ Public Class DataBinder
         If Not fields.PurchaseOrderID.HasValue AndAlso
            Not _cfg.IsInitialised Then fields.InBondDeliveryCheckBox.IsChecked = False
         ' Deleted users are included only for new orders.
-        SCREENDATA.PurchaseByUIDComboBox_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(includeInactive:=False, includeDeleted:=Not fields.PurchaseOrderID.HasValue)
+        SCREENDATA.PurchaseByUIDComboBox_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(IsActive:=Not fields.PurchaseOrderID.HasValue)
         If Not SCREENDATA.PurchaseByUIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.PurchaseByUIDComboBox_CACHEITEM)
         fields.PurchaseByUIDComboBox.Initialize(SCREENDATA.PurchaseByUIDComboBox_CACHEITEM.Data, DBUser_SimpleList.Fields.DBUserID, DBUser_SimpleList.Fields.DISPLAYNAME)
         If fields.PurchaseOrderID.HasValue Then fields.PurchaseByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.PurchaseByUID)
         If Not fields.PurchaseOrderID.HasValue AndAlso
            Not _cfg.IsInitialised Then fields.PurchaseByUIDComboBox.SelectedValue = _cfg.SpawnParameters.PurchaseByUID
         If fields.PurchaseOrderID.HasValue Then fields.ScheduledDeliveryDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(Silos.PurchaseOrder.Fields.ScheduledDeliveryDate)
-        SCREENDATA.StockTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockType.Get(includeInactive:=False, includeDeleted:=False, hasStock:=False, stockTypeID:=Nothing, includeBlank:=True)
+        SCREENDATA.StockTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockType.Get(IsPurchaseOrder:=True)
         If Not SCREENDATA.StockTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.StockTypeIDComboBox_CACHEITEM)
         fields.StockTypeIDComboBox.Initialize(SCREENDATA.StockTypeIDComboBox_CACHEITEM.Data, StockType.Fields.StockTypeID, StockType.Fields.StockTypeName)
         If fields.PurchaseOrderID.HasValue Then fields.StockTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrder.Fields.StockTypeID)
@@ -140,10 +140,10 @@ Public Class DataBinder
         ' New orders take their currency from the supplier. Saved orders keep their stored
         ' currency even if the supplier's currency has since changed.
         If Not fields.PurchaseOrderID.HasValue AndAlso
-           fields.SupplierID.HasValue Then fields.CurrencyID = RENNONOR.DataLayer.Supplier.Get(fields.SupplierID).GetSingleValue(Of Integer?)(Supplier.Fields.CurrencyID)
+           fields.SupplierID.HasValue Then fields.CurrencyID = RENNONOR.DataLayer.Supplier.Get(fields.SupplierID).GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Supplier.Fields.CurrencyID)
         If fields.PurchaseOrderID.HasValue Then fields.CurrencyCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.PurchaseOrder.Fields.CurrencyCode)
         If Not fields.PurchaseOrderID.HasValue AndAlso
-           fields.SupplierID.HasValue Then fields.CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Supplier.Get(fields.SupplierID).GetSingleValue(Of String)(Supplier.Fields.CurrencyCode)
+           fields.SupplierID.HasValue Then fields.CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Supplier.Get(fields.SupplierID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Supplier.Fields.CurrencyCode)
         ' The delivery location list is loaded only once a stock type is chosen. Otherwise it is
         ' disabled.
         If fields.StockTypeIDComboBox.SelectedValue.HasValue Then
@@ -163,7 +163,7 @@ Public Class DataBinder
         ' New orders take the currency's current rate, so CurrencyID must be set before this line.
         ' Saved orders keep the rate stored with the order.
         If Not fields.PurchaseOrderID.HasValue AndAlso
-           fields.CurrencyID.HasValue Then fields.ExchangeRate = RENNONOR.DataLayer.Currency.Get(fields.CurrencyID).GetSingleValue(Of Decimal?)(Currency.Fields.EXCHANGERATE)
+           fields.CurrencyID.HasValue Then fields.ExchangeRate = RENNONOR.DataLayer.Currency.Get(fields.CurrencyID).GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Currency.Fields.EXCHANGERATE)
         ' The quote list is loaded only when currency, stock type and supplier are all set. If any
         ' is missing, the list is disabled instead.
         If fields.CurrencyID.HasValue And
@@ -172,7 +172,7 @@ Public Class DataBinder
             fields.SupplierQuoteIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Hidden
             SCREENDATA.SupplierQuoteIDComboBox_CACHEITEM = RENNONOR.DataLayer.SupplierQuote.Get(fields.CurrencyID, Not fields.PurchaseOrderID.HasValue, fields.StockTypeIDComboBox.SelectedValue, fields.SupplierID, Nothing)
             If Not SCREENDATA.SupplierQuoteIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.SupplierQuoteIDComboBox_CACHEITEM)
-            fields.SupplierQuoteIDComboBox.Initialize(SCREENDATA.SupplierQuoteIDComboBox_CACHEITEM.Data, SupplierQuote.Fields.SUPPLIERQUOTEID, SupplierQuote.Fields.SUPPLIERQUOTENAME)
+            fields.SupplierQuoteIDComboBox.Initialize(SCREENDATA.SupplierQuoteIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SUPPLIERQUOTEID, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SUPPLIERQUOTENAME)
         Else
             fields.SupplierQuoteIDComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Disabled
         End If
@@ -202,7 +202,7 @@ Public Class DataBinder
         ' If no supplier is set, or the search returns no row, the selector is cleared.
         If fields.SupplierID.HasValue Then
             Dim tbl As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID).Data
-            If tbl.IsNotEmpty Then
+            If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(tbl) Then
                 fields.SupplierIDSelector.Value = tbl.Rows(0).Field(Of String)(Supplier_Search.Fields.SupplierName).ToString
             Else
                 fields.SupplierIDSelector.Value = Nothing

@@ -19,7 +19,7 @@ Public Class DataBinder
 	Public Sub New(configuration As Configuration)
 
 		With Me
-			._cfg = configuration
+			_cfg = configuration
 			.IsDirty = False
 
 		End With

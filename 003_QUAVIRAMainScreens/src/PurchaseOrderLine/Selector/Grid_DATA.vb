@@ -15,7 +15,7 @@ Namespace PurchaseOrderLine.Selector
             If CacheItem Is Nothing Then Return False
 
             ' check cache exists and hasn't expired
-            If QUAVIRA.Common.DAL.Silos.PurchaseOrderLine_Search.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= Date.Now Then
+            If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheExists(CacheItem.CacheItemID) = False Or CacheItem.ExpiryDateTime <= Date.Now Then
 
                 ' Dropped here so later calls return False at the first check.
                 CacheItem = Nothing

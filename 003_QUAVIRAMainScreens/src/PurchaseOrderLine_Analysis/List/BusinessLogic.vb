@@ -117,7 +117,7 @@ Public Class BusinessLogic
         Catch ex As System.Exception
             ' Any failure marks the screen for abort. The Finally block then reports it as a
             ' critical error.
-            _cfg.SetAbortAndClose(MainErrorFlags.ERROR_SOURCE_IS_UI, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, , _
@@ -286,7 +286,7 @@ Public Class BusinessLogic
         Catch ex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(MainErrorFlags.ERROR_SOURCE_IS_UI, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrderLine_Analysis\PurchaseOrderLine_Analysis.List\BusinessLogic.vb", "PurchaseOrderNoFilterTextBox_TextChanged")
@@ -314,7 +314,7 @@ Public Class BusinessLogic
         Catch ex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(MainErrorFlags.ERROR_SOURCE_IS_UI, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrderLine_Analysis\PurchaseOrderLine_Analysis.List\BusinessLogic.vb", "ProductIDFilterSelector_TextChanged")
@@ -342,7 +342,7 @@ Public Class BusinessLogic
         Catch ex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(MainErrorFlags.ERROR_SOURCE_IS_UI, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrderLine_Analysis\PurchaseOrderLine_Analysis.List\BusinessLogic.vb", "ProducerIDFilterComboBox_SelectedValueChanged")
@@ -370,7 +370,7 @@ Public Class BusinessLogic
         Catch ex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(MainErrorFlags.ERROR_SOURCE_IS_UI, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrderLine_Analysis\PurchaseOrderLine_Analysis.List\BusinessLogic.vb", "OrderStatusIDFilterComboBox_SelectedValueChanged")
@@ -438,7 +438,7 @@ Public Class BusinessLogic
         Catch ex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(MainErrorFlags.ERROR_SOURCE_IS_UI, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrderLine_Analysis\PurchaseOrderLine_Analysis.List\BusinessLogic.vb", "RefreshState")

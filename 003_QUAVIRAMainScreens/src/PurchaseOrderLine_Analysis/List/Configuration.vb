@@ -148,7 +148,7 @@ Public Class Configuration
 			If Not _dataBinder.Filters_IsValid() OrElse Not Me.SpawnParameters.HasSpawnCallValue AndAlso Not Me.IsInitialised Then
 
 				Me.IsContentShowing = False
-				Me.Fields.Tabs.SelectDefaultTab(columnsRefresh:=False)
+				Me.Fields.Tabs.SelectDefaultTab(False)
 
 			Else
 
@@ -165,7 +165,7 @@ Public Class Configuration
 			Select Case Me.Fields.Tabs.SelectedTab
 
 				Case "Grid"
-					If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+					If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
 
 			End Select
 

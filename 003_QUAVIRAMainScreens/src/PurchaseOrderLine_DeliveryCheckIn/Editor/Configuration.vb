@@ -181,7 +181,7 @@ Inherits CloudStreet.WinForms.Base.Configuration
             IsContentShowing = True
 
             'PERMISSIONS
-            _businessLogic.Main_RefreshControlPermissions()
+            _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
             _businessLogic.RefreshState()
 
             'SET FOCUS

@@ -121,29 +121,29 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
 
                 ' Each read is guarded by the line ID because the cache is Nothing when there is
                 ' no ID.
-                If .PurchaseOrderLineID.HasValue Then .DefaultDeliveryStockLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.DEFAULTDELIVERYSTOCKLOCATIONID, True)
-                If .PurchaseOrderLineID.HasValue Then .DeliveryLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.DELIVERYLOCATIONID, True)
-                If .PurchaseOrderLineID.HasValue Then .InBondDelivery = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(PurchaseOrderLine.Fields.INBONDDELIVERY, True)
-                If .PurchaseOrderLineID.HasValue Then .IsDutyPaid = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(PurchaseOrderLine.Fields.ISDUTYPAID, True)
-                If .PurchaseOrderLineID.HasValue Then .ProductID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.PRODUCTID, True)
-                If .PurchaseOrderLineID.HasValue Then .PurchaseOrderID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.PURCHASEORDERID, True)
-                If .PurchaseOrderLineID.HasValue Then .PurchaseOrderNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.PURCHASEORDERNO, True)
-                If .PurchaseOrderLineID.HasValue Then .StockTargetID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.STOCKTARGETID, True)
-                If .PurchaseOrderLineID.HasValue Then .StockTargetMaxQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(PurchaseOrderLine.Fields.STOCKTARGETMAXQTY, True)
-                If .PurchaseOrderLineID.HasValue Then .StockTargetMinQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(PurchaseOrderLine.Fields.STOCKTARGETMINQTY, True)
-                If .PurchaseOrderLineID.HasValue Then .StockTargetRowVersionID = SCREENDATA.CacheItem.GetSingleValue(Of Long?)(PurchaseOrderLine.Fields.STOCKTARGETROWVERSIONID, True)
-                If .PurchaseOrderLineID.HasValue Then .StockTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.STOCKTYPEID, True)
-                If .PurchaseOrderLineID.HasValue Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.SUPPLIERID, True)
+                If .PurchaseOrderLineID.HasValue Then .DefaultDeliveryStockLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.DEFAULTDELIVERYSTOCKLOCATIONID, True)
+                If .PurchaseOrderLineID.HasValue Then .DeliveryLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.DELIVERYLOCATIONID, True)
+                If .PurchaseOrderLineID.HasValue Then .InBondDelivery = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.INBONDDELIVERY, True)
+                If .PurchaseOrderLineID.HasValue Then .IsDutyPaid = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.ISDUTYPAID, True)
+                If .PurchaseOrderLineID.HasValue Then .ProductID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.PRODUCTID, True)
+                If .PurchaseOrderLineID.HasValue Then .PurchaseOrderID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.PURCHASEORDERID, True)
+                If .PurchaseOrderLineID.HasValue Then .PurchaseOrderNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.PURCHASEORDERNO, True)
+                If .PurchaseOrderLineID.HasValue Then .StockTargetID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.STOCKTARGETID, True)
+                If .PurchaseOrderLineID.HasValue Then .StockTargetMaxQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.STOCKTARGETMAXQTY, True)
+                If .PurchaseOrderLineID.HasValue Then .StockTargetMinQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.STOCKTARGETMINQTY, True)
+                If .PurchaseOrderLineID.HasValue Then .StockTargetRowVersionID = SCREENDATA.CacheItem.GetSingleValue(Of Long?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.STOCKTARGETROWVERSIONID, True)
+                If .PurchaseOrderLineID.HasValue Then .StockTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.STOCKTYPEID, True)
+                If .PurchaseOrderLineID.HasValue Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.SUPPLIERID, True)
                 ' The delivered quantity defaults to the outstanding quantity and is re-read on
                 ' every refresh. For example, 12 outstanding puts 12 in both boxes.
-                If .PurchaseOrderLineID.HasValue Then .DeliveryQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(PurchaseOrderLine.Fields.OUTSTANDINGQTY, True)
-                If .PurchaseOrderLineID.HasValue Then .DeliveryRotationNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrderLine.Fields.DELIVERYROTATIONNO, True)
-                If .PurchaseOrderLineID.HasValue Then .ItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(PurchaseOrderLine.Fields.ITEMQTY, True)
-                If .PurchaseOrderLineID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrderLine.Fields.NOTES, True)
-                If .PurchaseOrderLineID.HasValue Then .OutstandingQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(PurchaseOrderLine.Fields.OUTSTANDINGQTY, True)
-                If .PurchaseOrderLineID.HasValue Then .ProductFullNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrderLine.Fields.PRODUCTFULLNAME, True)
-                If .PurchaseOrderLineID.HasValue Then .PurchaseOrderLineNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrderLine.Fields.PURCHASEORDERLINENOTEXT, True)
-                If .PurchaseOrderLineID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrderLine.Fields.SUPPLIERNAME, True)
+                If .PurchaseOrderLineID.HasValue Then .DeliveryQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.OUTSTANDINGQTY, True)
+                If .PurchaseOrderLineID.HasValue Then .DeliveryRotationNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.DELIVERYROTATIONNO, True)
+                If .PurchaseOrderLineID.HasValue Then .ItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.ITEMQTY, True)
+                If .PurchaseOrderLineID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.NOTES, True)
+                If .PurchaseOrderLineID.HasValue Then .OutstandingQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.OUTSTANDINGQTY, True)
+                If .PurchaseOrderLineID.HasValue Then .ProductFullNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.PRODUCTFULLNAME, True)
+                If .PurchaseOrderLineID.HasValue Then .PurchaseOrderLineNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.PURCHASEORDERLINENOTEXT, True)
+                If .PurchaseOrderLineID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.SUPPLIERNAME, True)
                 ' Each pair of lines sets the quantity to 0 on the first load whether or not there
                 ' is a line ID. Refreshes leave the user's value alone.
                 If .PurchaseOrderLineID.HasValue Then If Not _cfg.IsInitialised Then .FaultyQtyTextBox.Value = 0
@@ -161,14 +161,14 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
                     .DeliveryStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Full
                     SCREENDATA.DeliveryStockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Nothing, .DeliveryLocationID)
                     If Not SCREENDATA.DeliveryStockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.DeliveryStockLocationIDComboBox_CACHEITEM, False, False)
-                    .DeliveryStockLocationIDComboBox.Initialize(SCREENDATA.DeliveryStockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                    .DeliveryStockLocationIDComboBox.Initialize(SCREENDATA.DeliveryStockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
                 Else
                     .DeliveryStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
 
                 ' The selection is set after the list is initialised, so the default value can be
                 ' matched against the loaded items.
-                If .PurchaseOrderLineID.HasValue Then .DeliveryStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrderLine.Fields.DEFAULTDELIVERYSTOCKLOCATIONID, True)
+                If .PurchaseOrderLineID.HasValue Then .DeliveryStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.DEFAULTDELIVERYSTOCKLOCATIONID, True)
 
                 WFSV.IsSuppressEvents = False
 

@@ -74,7 +74,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
                 ' for critical-error handling.
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.CriticalErrorTypeEnum.UnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -108,7 +108,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.CriticalErrorTypeEnum.UnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -123,7 +123,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.CriticalErrorTypeEnum.UnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -138,7 +138,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.CriticalErrorTypeEnum.UnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -154,7 +154,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.CriticalErrorTypeEnum.UnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -240,7 +240,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(QUAVIRA.Common.Enums.CriticalErrorTypeEnum.UnhandledException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -128,7 +128,7 @@ Public Class BusinessLogic
       ' critical error whenever the flag is set, including a flag set before this call.
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)
@@ -252,7 +252,7 @@ Public Class BusinessLogic
       
       If errorList.Count > 0 Then
         
-        Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, errorList), False)
+        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbCrLf, errorList), False)
 
         Exit Sub
       End If
@@ -375,7 +375,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)
@@ -412,7 +412,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)
@@ -517,7 +517,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)
@@ -554,7 +554,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)
@@ -591,7 +591,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)
@@ -610,7 +610,7 @@ Public Class BusinessLogic
              .PurchaseOrderNoFilterTextBox.Value < .PurchaseOrderNoFilterTextBox.MinValue Then
         
           ' The # format prints the whole number without group separators or decimals.
-          Helpers.MessageBoxHelper.ShowOK(String.Format("'PO No' cannot be less than {0:#################}", .PurchaseOrderNoFilterTextBox.MinValue), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'PO No' cannot be less than {0:#################}", .PurchaseOrderNoFilterTextBox.MinValue), False)
         
         ' An out-of-range PO No is cleared, not clamped. Clearing it empties the filter, and if
         ' the PO No change handler runs, it unlocks and restores the other filters.
@@ -623,7 +623,7 @@ Public Class BusinessLogic
       If Not .PurchaseOrderNoFilterTextBox.Value Is Nothing AndAlso
              .PurchaseOrderNoFilterTextBox.Value > .PurchaseOrderNoFilterTextBox.MaxValue Then
         
-          Helpers.MessageBoxHelper.ShowOK(String.Format("'PO No' cannot be greater than {0:#################}", .PurchaseOrderNoFilterTextBox.MaxValue), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'PO No' cannot be greater than {0:#################}", .PurchaseOrderNoFilterTextBox.MaxValue), False)
         
         .PurchaseOrderNoFilterTextBox.Value = Nothing
 
@@ -641,7 +641,7 @@ Public Class BusinessLogic
              DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then
         
           ' In a custom format the / prints the current culture's date separator.
-          Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date From' cannot be before {0:dd/MM/yyyy}", DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date From' cannot be before {0:dd/MM/yyyy}", DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue), False)
         
         DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
 
@@ -651,7 +651,7 @@ Public Class BusinessLogic
       If DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing AndAlso
              DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then
         
-          Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date From' cannot be after {0:dd/MM/yyyy}", DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date From' cannot be after {0:dd/MM/yyyy}", DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue), False)
         
         DirectCast(.DeliveryFromDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
 
@@ -667,7 +667,7 @@ Public Class BusinessLogic
       If DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing AndAlso
              DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value < DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then
         
-          Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date To' cannot be before {0:dd/MM/yyyy}", DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date To' cannot be before {0:dd/MM/yyyy}", DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue), False)
         
         DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
 
@@ -677,7 +677,7 @@ Public Class BusinessLogic
       If DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value IsNot Nothing AndAlso
              DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value > DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then
         
-          Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date To' cannot be after {0:dd/MM/yyyy}", DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue), False)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("'Delivery Date To' cannot be after {0:dd/MM/yyyy}", DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue), False)
         
         DirectCast(.DeliveryToDateFilterDatePicker, CloudStreet.WinForms.Controls.DateTimePickers.DateTimePicker).Value = Nothing
 
@@ -814,7 +814,7 @@ Public Class BusinessLogic
     Catch ex As Common.Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(Common.Enums.ErrorType.SystemError, Nothing, ex, Nothing, Nothing, Nothing)
+      Me._cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
     Finally
       'Post processing here...
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg)

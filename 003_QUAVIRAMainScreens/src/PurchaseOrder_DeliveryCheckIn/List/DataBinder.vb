@@ -234,7 +234,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
                 ' bound.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Classes.Enumerators.ErrorTypeEnumerator.GeneralFail, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 ' Runs whether or not an exception occurred, so an abort flag already set on the
                 ' configuration also raises the critical error.

@@ -19,7 +19,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
             Dim dtNow As DateTime = DateTime.Now
             ' An entry that is gone or expired is cleared so the next check fails without querying
             ' again.
-            If Not Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) _
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) _
            OrElse DeliveryLocationID_CACHEITEM.ExpiryDateTime <= dtNow Then
 
                DeliveryLocationID_CACHEITEM = Nothing

@@ -17,18 +17,16 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
          If CacheItem Is Nothing Then Return False
 
          Dim dtNow As DateTime = DateTime.Now
-         Dim cacheItemID As New Markers.CacheItemID_PurchaseOrder_DeliveryCheckInList
-         If Not Helpers.RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.CacheExists(CacheItem.CacheItemID) _
+         If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.CacheExists(CacheItem.CacheItemID) _
          OrElse CacheItem.ExpiryDateTime <= dtNow Then
             CacheItem = Nothing
             Return False
          End If
-         Dim childCacheItemID As New Markers.CacheItemID_PurchaseOrderLine_DeliveryCheckInList
 
          ' A missing child cache is allowed. An expired or vanished one is cleared and fails the
          ' check, while CacheItem is kept.
          If Not ChildCacheItem Is Nothing Then
-            If Not Helpers.RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.CacheExists(ChildCacheItem.CacheItemID) _
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.CacheExists(ChildCacheItem.CacheItemID) _
             OrElse ChildCacheItem.ExpiryDateTime <= dtNow Then
                ChildCacheItem = Nothing
                Return False

@@ -81,7 +81,7 @@ Public Class BusinessLogic
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ParameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(DisplayMessageIds.ControlBizGenericCriticalError, exception:=ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, exception:=ex)
         Finally
 
             ' Any failure caught above sets abort, and control then passes to the main form's
@@ -119,7 +119,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ParameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Enums.DisplayMessageIds.ControlBizGenericCriticalError, exception:=ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, exception:=ex)
         Finally
 
             If _cfg.IsAbortAndClose Then
@@ -147,7 +147,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ParameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Enums.DisplayMessageIds.ControlBizGenericCriticalError, exception:=ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, exception:=ex)
         Finally
 
             If _cfg.IsAbortAndClose Then
@@ -250,7 +250,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ParameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Enums.DisplayMessageIds.ControlBizGenericCriticalError, exception:=ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, exception:=ex)
         Finally
 
             If _cfg.IsAbortAndClose Then

@@ -199,7 +199,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 				.CurrencyIDFilterComboBox.SelectedValue = Nothing
 				' The date filter goes back to the configured default from the first config row.
 				' If that row is missing, the date is cleared.
-				.OrderFromDateFilterDatePicker.Value = GeneralHelpers.SafeRows(RENNONOR.DataLayer.Config.Get(Nothing).Data, 0)?.Field(Of DateTime?)(Config.Fields.SAGEFROMDATE)
+				.OrderFromDateFilterDatePicker.Value = GeneralHelpers.SafeRows(RENNONOR.DataLayer.Config.Get(Nothing).Data, 0)?.Field(Of DateTime?)(QUAVIRA.Common.DAL.Silos.Config.Fields.SAGEFROMDATE)
 
 				' Unlike Filter, clearing leaves the flag off, so the refresh does not treat it as
 				' a filter run.

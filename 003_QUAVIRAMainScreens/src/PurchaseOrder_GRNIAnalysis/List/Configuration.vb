@@ -202,10 +202,10 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 				SetContentPanelVisibility(IsContentShowing)
 
 				Select Case Me.Fields.Tabs.SelectedTab
-					Case Constants.Tab.GRID
+					Case Constants.TAB_GRID
 						' The grid is queried only while content is showing, so invalid filters
 						' never trigger a data call.
-						If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+						If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
 				End Select
 
 				MyBase.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()

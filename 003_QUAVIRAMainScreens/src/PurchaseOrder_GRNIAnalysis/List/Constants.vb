@@ -5,6 +5,9 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 Module Constants
     Public Const FILTER_DATA As String = "FILTER_DATA"
 
+    Public Const ScreenName As String = "PurchaseOrder_GRNIAnalysis.List"
+    Public Const ScreenTitle As String = "GRNI Analysis"
+
     Public Const TAB_GRID As String = "Grid"
 
     Public Const GRID As String = "Grid"

@@ -139,7 +139,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 					' The default date comes from the first config row. With no row the date stays
 					' Nothing, which fails Filters_IsValid. This applies only when the screen is
 					' not spawned with a call value.
-					Fields.OrderFromDateFilterDatePicker.Value = Common.Helpers.RENNONOR.DataLayer.Config.Get.Data.SafeRows(0)?.Field(Of Date?)(Common.DAL.Silos.Config.Fields.SAGEFROMDATE)
+					Fields.OrderFromDateFilterDatePicker.Value = Common.Helpers.RENNONOR.DataLayer.Config.Get.Data.AsEnumerable().FirstOrDefault()?.Field(Of Date?)(Common.DAL.Silos.Config.Fields.SAGEFROMDATE)
 				End If
 			End If
 

@@ -58,7 +58,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				' Once an abort has been flagged by either catch, the screen is reported as a
@@ -127,7 +127,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -149,7 +149,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -174,7 +174,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -196,7 +196,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -218,7 +218,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -311,7 +311,7 @@ Namespace PurchaseOrder_Process.Editor
 				_cfg.SetAbortAndClose(exception.ErrorType, exception.Message, Nothing, exception.ParameterText, exception.UserErrorMessage)
 
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(Common.Enums.UserErrorType.UnexpectedError, , exception)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, , exception)
 
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)

@@ -79,7 +79,7 @@ Namespace PurchaseOrder_StockReturn.List
                 _cfg.SetAbortAndClose(ex)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.Screen.ErrorTypes.Misc, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 ' The screen is closed only after a catch has flagged it for abort.
@@ -267,7 +267,7 @@ Namespace PurchaseOrder_StockReturn.List
                 _cfg.SetAbortAndClose(ex)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.Screen.ErrorTypes.Misc, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -296,7 +296,7 @@ Namespace PurchaseOrder_StockReturn.List
                 _cfg.SetAbortAndClose(ex)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.Screen.ErrorTypes.Misc, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -366,7 +366,7 @@ Namespace PurchaseOrder_StockReturn.List
                 _cfg.SetAbortAndClose(ex)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.Screen.ErrorTypes.Misc, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -396,7 +396,7 @@ Namespace PurchaseOrder_StockReturn.List
                 _cfg.SetAbortAndClose(ex)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.Screen.ErrorTypes.Misc, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -426,7 +426,7 @@ Namespace PurchaseOrder_StockReturn.List
                 _cfg.SetAbortAndClose(ex)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.Screen.ErrorTypes.Misc, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)

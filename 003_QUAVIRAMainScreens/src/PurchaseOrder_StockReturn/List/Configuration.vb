@@ -112,7 +112,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            SetAbortAndClose(ErrorLogType.UnknownError, Nothing, ex, Nothing, Nothing, Nothing)
+            SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If MyBase.IsAbortAndClose Then
@@ -236,7 +236,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
         Catch ex As Exception
-            SetAbortAndClose(ErrorLogType.UnknownError, Nothing, ex, Nothing, Nothing, Nothing)
+            SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
         Finally
             If MyBase.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , )

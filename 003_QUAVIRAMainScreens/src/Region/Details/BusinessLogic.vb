@@ -70,7 +70,7 @@ Namespace Region.Details
                     _cfg.CustomMethodResult = _cfg.CustomMethods.EDITNAVIGATEBACKBUTTON_PreNav(sender, e)
                     If Not _cfg.CustomMethodResult.Success Then
                         If _cfg.CustomMethodResult.HasMessage Then
-                            Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+                            CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                         End If
                         Return
                     End If
@@ -134,12 +134,12 @@ Namespace Region.Details
                         Return
                     End If
                 End With
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 ' ScreenDataException carries its own error type and user message. Any other
                 ' exception is reported as a general error.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -273,15 +273,15 @@ Namespace Region.Details
                     If .ContinentRegionIDFilterComboBox.SelectedValue.HasValue Then
                         ' The country list is reloaded for the chosen continent. A failed load
                         ' aborts the screen through ScreenDataException.
-                        FILTER_PANEL_DATA.CountryRegionID_CACHEITEM = RENNONOR.DataLayer.Region_SimpleList.Get(.ContinentRegionIDFilterComboBox.SelectedValue, 3)
+                        FILTER_PANEL_DATA.CountryRegionID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.Get(.ContinentRegionIDFilterComboBox.SelectedValue, 3)
                         If Not FILTER_PANEL_DATA.CountryRegionID_CACHEITEM.Success Then
-                            Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.CountryRegionID_CACHEITEM)
+                            Throw New QUAVIRA.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.CountryRegionID_CACHEITEM)
                         End If
                         ' Change events are suppressed only while the list is repopulated, so
                         ' loading the items does not run filter handlers. The flag must be turned
                         ' off again right after Initialize.
                         WFSV.IsSuppressEvents = True
-                        .CountryRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CountryRegionID_CACHEITEM.Data, DAL.Silos.Region_SimpleList.Fields.REGIONID, DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
+                        .CountryRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CountryRegionID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Region_SimpleList.Fields.REGIONID, QUAVIRA.Common.DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
                         WFSV.IsSuppressEvents = False
                         .CountryRegionIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Edit
                     Else
@@ -305,10 +305,10 @@ Namespace Region.Details
                     ' result aborts the screen, and any other message is shown without stopping.
                     _cfg.CustomMethodResult = _cfg.CustomMethods.ContinentRegionIDFilterComboBox_SelectedValueChanged(sender, e)
                     If _cfg.CustomMethodResult.IsScreenDataException Then
-                        Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
+                        Throw New QUAVIRA.Common.Structures.ScreenDataException(_cfg.CustomMethodResult)
                     End If
                     If _cfg.CustomMethodResult.HasMessage Then
-                        Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+                        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                     End If
 
                     ' State is refreshed last. The grid cache is now Nothing, so the add and back
@@ -316,10 +316,10 @@ Namespace Region.Details
                     Me.RefreshState()
                 End With
 
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -345,12 +345,12 @@ Namespace Region.Details
 
                     'RegionRegionIDFilterComboBox
                     If .CountryRegionIDFilterComboBox.SelectedValue.HasValue Then
-                        FILTER_PANEL_DATA.RegionRegionID_CACHEITEM = RENNONOR.DataLayer.Region_SimpleList.Get(.CountryRegionIDFilterComboBox.SelectedValue, 4)
+                        FILTER_PANEL_DATA.RegionRegionID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.Get(.CountryRegionIDFilterComboBox.SelectedValue, 4)
                         If Not FILTER_PANEL_DATA.RegionRegionID_CACHEITEM.Success Then
-                            Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.RegionRegionID_CACHEITEM)
+                            Throw New QUAVIRA.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.RegionRegionID_CACHEITEM)
                         End If
                         WFSV.IsSuppressEvents = True
-                        .RegionRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.RegionRegionID_CACHEITEM.Data, DAL.Silos.Region_SimpleList.Fields.REGIONID, DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
+                        .RegionRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.RegionRegionID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Region_SimpleList.Fields.REGIONID, QUAVIRA.Common.DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
                         WFSV.IsSuppressEvents = False
                         .RegionRegionIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Edit
                     Else
@@ -366,19 +366,19 @@ Namespace Region.Details
 
                     _cfg.CustomMethodResult = _cfg.CustomMethods.CountryRegionIDFilterComboBox_SelectedValueChanged(sender, e)
                     If _cfg.CustomMethodResult.IsScreenDataException Then
-                        Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
+                        Throw New QUAVIRA.Common.Structures.ScreenDataException(_cfg.CustomMethodResult)
                     End If
                     If _cfg.CustomMethodResult.HasMessage Then
-                        Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+                        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                     End If
 
                     Me.RefreshState()
                 End With
 
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -404,12 +404,12 @@ Namespace Region.Details
 
                     'SubRegionRegionIDFilterComboBox
                     If .RegionRegionIDFilterComboBox.SelectedValue.HasValue Then
-                        FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM = RENNONOR.DataLayer.Region_SimpleList.Get(.RegionRegionIDFilterComboBox.SelectedValue, 5)
+                        FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.Get(.RegionRegionIDFilterComboBox.SelectedValue, 5)
                         If Not FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM.Success Then
-                            Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM)
+                            Throw New QUAVIRA.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM)
                         End If
                         WFSV.IsSuppressEvents = True
-                        .SubRegionRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM.Data, DAL.Silos.Region_SimpleList.Fields.REGIONID, DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
+                        .SubRegionRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.SubRegionRegionID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Region_SimpleList.Fields.REGIONID, QUAVIRA.Common.DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
                         WFSV.IsSuppressEvents = False
                         .SubRegionRegionIDFilterComboBox.ControlPermissions.DependencyPermissionType = Security.PermissionType.Edit
                     Else
@@ -425,19 +425,19 @@ Namespace Region.Details
 
                     _cfg.CustomMethodResult = _cfg.CustomMethods.RegionRegionIDFilterComboBox_SelectedValueChanged(sender, e)
                     If _cfg.CustomMethodResult.IsScreenDataException Then
-                        Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
+                        Throw New QUAVIRA.Common.Structures.ScreenDataException(_cfg.CustomMethodResult)
                     End If
                     If _cfg.CustomMethodResult.HasMessage Then
-                        Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+                        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                     End If
 
                     Me.RefreshState()
                 End With
 
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -467,19 +467,19 @@ Namespace Region.Details
 
                     _cfg.CustomMethodResult = _cfg.CustomMethods.SubRegionRegionIDFilterComboBox_SelectedValueChanged(sender, e)
                     If _cfg.CustomMethodResult.IsScreenDataException Then
-                        Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
+                        Throw New QUAVIRA.Common.Structures.ScreenDataException(_cfg.CustomMethodResult)
                     End If
                     If _cfg.CustomMethodResult.HasMessage Then
-                        Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+                        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                     End If
 
                     Me.RefreshState()
                 End With
 
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -523,18 +523,18 @@ Namespace Region.Details
 
                     _cfg.CustomMethodResult = _cfg.CustomMethods.DBSearchTextFilterTextBox_TextChanged(sender, e)
                     If _cfg.CustomMethodResult.IsScreenDataException Then
-                        Throw New Structures.ScreenDataException(_cfg.CustomMethodResult)
+                        Throw New QUAVIRA.Common.Structures.ScreenDataException(_cfg.CustomMethodResult)
                     End If
                     If _cfg.CustomMethodResult.HasMessage Then
-                        Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
+                        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                     End If
 
                     Me.RefreshState()
                 End With
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -550,8 +550,8 @@ Namespace Region.Details
                 ' The State arguments are positional: invalid grid first, then the add-child and
                 ' navigate-back flags.
                 Return New State(Grid_DATA.CacheItem Is Nothing,
-                                 GeneralHelpers.ExactMatch(.CanAddChildRegion, False),
-                                 GeneralHelpers.ExactMatch(.CanNavBack, False)
+                                 QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.CanAddChildRegion, False),
+                                 QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.CanNavBack, False)
                                  )
             End With
         End Function
@@ -588,10 +588,10 @@ Namespace Region.Details
                     .MainTab.ControlPermissions.ApplyPermissionType()
                 End With
 
-            Catch ex As Structures.ScreenDataException
+            Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorType.General, , ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

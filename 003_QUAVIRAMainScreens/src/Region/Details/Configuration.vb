@@ -204,7 +204,7 @@ Namespace Region.Details
 
                     Case CloudStreet.WinForms.Screens.Common.Constants.Tab.MAIN
                         ' The main grid loads only while the content is showing.
-                        If Me.IsContentShowing Then Me._businessLogic.RefreshGrids_MainTab(CommonOption.Reload)
+                        If Me.IsContentShowing Then Me._businessLogic.RefreshGrids_MainTab(Nothing, Nothing)
 
                 End Select
 
@@ -214,7 +214,7 @@ Namespace Region.Details
                 ' Errors from PostRefresh are rethrown so they take the same abort path as other
                 ' screen errors.
                 If Me.CustomMethodResult.IsScreenDataException Then Throw New ScreenDataException(Me.CustomMethodResult)
-                If Me.CustomMethodResult.HasMessage Then Helpers.MessageBoxHelper.ShowOK(Me.CustomMethodResult.UserMessage)
+                If Me.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(Me.CustomMethodResult.UserMessage)
 
                 Me._businessLogic.RefreshState()
 

@@ -262,7 +262,7 @@ Public Class DataBinder
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(DialogError.UnhandledException, Nothing, ex, Nothing, Nothing, Nothing)
+				_cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 			End Try
