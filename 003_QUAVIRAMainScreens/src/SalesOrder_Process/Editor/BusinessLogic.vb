@@ -413,19 +413,19 @@ Public Class BusinessLogic
   Protected Function GetState() As State
     With _cfg.Fields
       Return New State( _
-        clientID_IsNull:=Not .SalesOrderID.HasValue, _
+        Add:=Not .SalesOrderID.HasValue, _
         clientID_Anonymous:=GeneralHelpers.ExactMatch(.ClientID, 1), _
-        clientID_HasValue:=.SalesOrderID.HasValue, _
-        clientInvoiceSummaryID_HasValue:=.ClientInvoiceSummaryID.HasValue, _
-        hasGiftVoucher_IsTrue:=GeneralHelpers.ExactMatch(.HasGiftVoucher, True), _
-        hasSalesOrderLineItem_IsFalse:=GeneralHelpers.ExactMatch(.HasSalesOrderLineItem, False), _
-        clientID_AnonymousNotFullyPaid:=GeneralHelpers.ExactMatch(.ClientID, 1) AndAlso Not .IsFullyPaid AndAlso .PaymentMethodComboBox.SelectedValue Is Nothing, _
-        isDutyOnly_IsTrue:=GeneralHelpers.ExactMatch(.IsDutyOnly, True), _
-        isDutyPaidDispatchFromBond_IsTrue:=GeneralHelpers.ExactMatch(.IsDutyPaidDispatchFromBond, True), _
-        isFullyDispatched_IsTrue:=GeneralHelpers.ExactMatch(.IsFullyDispatched, True), _
-        isFullyPaid_IsTrue:=GeneralHelpers.ExactMatch(.IsFullyPaid, True), _
-        isMarkAllItemsAsDispatchedCheckBox_IsFalse:=GeneralHelpers.ExactMatch(.IsMarkAllItemsAsDispatchedCheckBox.IsChecked, False) AndAlso GeneralHelpers.ExactMatch(.IsDutyOnly, False), _
-        isPrintEmailTastingNotesCheckBox_IsFalse:=GeneralHelpers.ExactMatch(.IsPrintEmailTastingNotesCheckBox.IsChecked, False) _
+        Edit:=.SalesOrderID.HasValue, _
+        HasClientInvoiceSummaryID:=.ClientInvoiceSummaryID.HasValue, _
+        HasGiftVoucher:=GeneralHelpers.ExactMatch(.HasGiftVoucher, True), _
+        HasNoSalesOrderLineItem:=GeneralHelpers.ExactMatch(.HasSalesOrderLineItem, False), _
+        IsAnonymousNotFullyPaid:=GeneralHelpers.ExactMatch(.ClientID, 1) AndAlso Not .IsFullyPaid AndAlso .PaymentMethodComboBox.SelectedValue Is Nothing, _
+        IsDutyOnly:=GeneralHelpers.ExactMatch(.IsDutyOnly, True), _
+        IsDutyPaidDispatchFromBond:=GeneralHelpers.ExactMatch(.IsDutyPaidDispatchFromBond, True), _
+        IsFullyDispatched:=GeneralHelpers.ExactMatch(.IsFullyDispatched, True), _
+        IsFullyPaid:=GeneralHelpers.ExactMatch(.IsFullyPaid, True), _
+        IsNotMarkAllItemsAsDispatched:=GeneralHelpers.ExactMatch(.IsMarkAllItemsAsDispatchedCheckBox.IsChecked, False) AndAlso GeneralHelpers.ExactMatch(.IsDutyOnly, False), _
+        IsNotPrintEmailTastingNotes:=GeneralHelpers.ExactMatch(.IsPrintEmailTastingNotesCheckBox.IsChecked, False) _
         )
     End With
   End Function
