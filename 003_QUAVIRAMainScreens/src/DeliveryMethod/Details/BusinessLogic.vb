@@ -46,7 +46,7 @@ Namespace DeliveryMethod.Details
                     ' Each shortcut exits once handled, so only one shortcut acts per key press.
                     If e.KeyCode = Keys.F7 Then
 
-                        _cfg.SelectNextControl(_cfg.Screen.ActiveControl)
+                        _cfg.SelectNextControl(_cfg.Screen.ActiveControl, False)
 
                         Exit Sub
 

@@ -34,6 +34,7 @@ Namespace DeliveryMethod.Details
 
         Public Property IsInitialised As Boolean
         Public Property SpawnParameters As SpawnParameters
+        Friend Property IsDeleteAllowed As Boolean = True
 
         ''' <summary>
         ''' Typed as Object, so every member used on Screen is late-bound and checked only at run

@@ -76,7 +76,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             ' This runs on every path, but it only escalates when a handler above has set the
             ' abort flag.
@@ -220,7 +220,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -246,7 +246,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -304,7 +304,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -330,7 +330,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -356,7 +356,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -382,7 +382,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -409,7 +409,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(UserWarningError.MetaDataError, , ex)
+            _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -446,7 +446,7 @@ Public Class BusinessLogic
 
             If result.Success = False Then
                 success = False
-                If result.IsNotValidation Then Screens.Main.MainForm.LogScreenProcResultError(result)
+                If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
                 ShowOK(result.UserErrorMessage)
             End If
 
@@ -467,7 +467,7 @@ Public Class BusinessLogic
 
             If result.Success = False Then
                 success = False
-                If result.IsNotValidation Then Screens.Main.MainForm.LogScreenProcResultError(result)
+                If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
                 ShowOK(result.UserErrorMessage)
             End If
 
@@ -488,7 +488,7 @@ Public Class BusinessLogic
 
             If result.Success = False Then
                 success = False
-                If result.IsNotValidation Then Screens.Main.MainForm.LogScreenProcResultError(result)
+                If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
                 ShowOK(result.UserErrorMessage)
             End If
 

@@ -76,7 +76,7 @@ Namespace EventLog.List
             WFSV.IsSuppressEvents = True
 
             If Not _cfg.IsInitialised Then
-                fld.EventDateFilterDatePicker.Value = WFSV.SysDate
+                fld.EventDateFilterDatePicker.Value = RENNONOR.SysDate
                 fld.FilterEventStatusIDFilterComboBox.SelectedValue = Nothing
                 fld.SchedulerIDFilterComboBox.SelectedValue = Nothing
                 fld.ScheduleIDFilterComboBox.SelectedValue = Nothing

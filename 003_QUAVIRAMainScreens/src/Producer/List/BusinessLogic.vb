@@ -130,7 +130,7 @@ Public Class BusinessLogic
             ' is wrapped as a BusinessLogic error.
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorWrapper.ErrorType.BusinessLogic, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             ' The screen reports a critical error whenever an abort has been flagged, including
             ' one set by a handler called above.
@@ -372,7 +372,7 @@ Public Class BusinessLogic
         Catch odbex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(odbex.ErrorType, odbex.Message, Nothing, odbex.ParameterText, odbex.UserErrorMessage, Nothing)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorWrapper.ErrorType.BusinessLogic, Nothing, ex, Nothing, Nothing, Nothing)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg, Nothing)
