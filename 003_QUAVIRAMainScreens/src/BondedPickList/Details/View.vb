@@ -22,8 +22,6 @@ Namespace BondedPickList.Details
       header.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.HeaderPanelTitleLabel}, New ViewCell With {.Control = _cfg.Fields.HeaderPanelUserInfoLabel, .WidthSizeType = SizeType.Absolute, .Width = 300}}})
       header.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel}}})
       Dim buttons As New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29}
-      buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.NotesCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
-      buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.NotesSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
       buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.ConfirmBondedStockPickListButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
       buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.DiscardBondedStockPickListButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
       buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.ViewStock_MovementButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
@@ -49,22 +47,15 @@ Namespace BondedPickList.Details
       sections(1).AddViewColumn(content)
       _cfg.Fields.Tabs.AddTabToTabDock("Main", GetMainPanel())
       _cfg.Fields.Tabs.AddTabToTabDock("Notes", GetNotesPanel())
-      _cfg.Fields.Tabs.AddTabToTabDock("BondedPickListReport", GetBondedPickListReportPanel())
       content.AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
       Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
-    Private Function GetMainPanel() As Panel
-      Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Percent, .Height = 100}}
-      Dim col As New ViewColumn With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)}
-      sections(0).AddViewColumn(col)
-      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
-          New ViewCell With {.Control = _cfg.Fields.NotesTextBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
-          New ViewCell With {.Control = _cfg.Fields.NotesTextBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
-      Return New Panel(sections) With {.AutoScrollMinSize = New System.Drawing.Size(935, 200), .AutoScroll = True}
-    End Function
+    Public Sub DisplayBondedPickListReportReportPanel()
+      _cfg.Fields.Tabs.AddTabToTabDock("BondedPickListReport", GetBondedPickListReportPanel())
+    End Sub
 
-    Private Function GetNotesPanel() As Panel
+    Private Function GetMainPanel() As Panel
       Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Percent, .Height = 100}}
       Dim col As New ViewColumn With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)}
       sections(0).AddViewColumn(col)
@@ -72,11 +63,24 @@ Namespace BondedPickList.Details
       Return New Panel(sections) With {.AutoScrollMinSize = New System.Drawing.Size(935, 200), .AutoScroll = True}
     End Function
 
-    Private Function GetBondedPickListReportPanel() As Panel
+    Private Function GetNotesPanel() As Panel
       Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Percent, .Height = 100}}
       Dim col As New ViewColumn With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)}
       sections(0).AddViewColumn(col)
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.NotesTextBox_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.NotesTextBox, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 35, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell,
+          New ViewCell With {.Control = _cfg.Fields.NotesCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)},
+          New ViewCell With {.Control = _cfg.Fields.NotesSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)}}})
       Return New Panel(sections) With {.AutoScrollMinSize = New System.Drawing.Size(935, 200), .AutoScroll = True}
+    End Function
+
+    Private Function GetBondedPickListReportPanel() As Panel
+      Dim sections As New List(Of ViewSection) From {New ViewSection}
+      sections(0).AddViewColumn(New ViewColumn)
+      sections(0).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Report = _cfg.Fields.BondedPickListReport_TabReport}}})
+      Return New Panel(sections)
     End Function
 
     Private Function GetFilterPanel() As Panel

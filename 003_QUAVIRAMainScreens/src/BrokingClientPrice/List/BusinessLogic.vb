@@ -80,12 +80,12 @@ Public Class BusinessLogic
             ' F12 and F11 only move focus to Save or Cancel. Alt+S and Alt+C also run the click,
             ' but only with write permission and only on the grid tab.
             If e.KeyCode = Keys.F12 Then
-                If c.Fields.Tabs.SelectedTab = Fields.Tabs.Tab.Grid.ToString Then
+                If c.Fields.Tabs.SelectedTab = TAB_GRID Then
                     _cfg.Fields.GridSaveButton.Select()
                 End If
             ElseIf e.Alt And e.KeyCode = Keys.S Then
                 If c.Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Write Then
-                    If c.Fields.Tabs.SelectedTab = Fields.Tabs.Tab.Grid.ToString Then
+                    If c.Fields.Tabs.SelectedTab = TAB_GRID Then
                         c.Fields.GridSaveButton.Select()
                         ' The save handler checks its own permission again, so this path cannot
                         ' bypass a disabled button.
@@ -93,12 +93,12 @@ Public Class BusinessLogic
                     End If
                 End If
             ElseIf e.KeyCode = Keys.F11 Then
-                If c.Fields.Tabs.SelectedTab = Fields.Tabs.Tab.Grid.ToString Then
+                If c.Fields.Tabs.SelectedTab = TAB_GRID Then
                     _cfg.Fields.GridCancelButton.Select()
                 End If
             ElseIf e.Alt And e.KeyCode = Keys.C Then
                 If c.Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Write Then
-                    If c.Fields.Tabs.SelectedTab = Fields.Tabs.Tab.Grid.ToString Then
+                    If c.Fields.Tabs.SelectedTab = TAB_GRID Then
                         c.Fields.GridCancelButton.Select()
                         c.BusinessLogic.CancelButton_Click(Nothing, Nothing)
                     End If
@@ -209,14 +209,14 @@ Public Class BusinessLogic
             ' binding an empty list.
             Case Fields.Grid_Columns.SellingClientID.ColumnName
                 If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then
-                    dt = Client_SimpleList.Get(Nothing, True)
+                    dt = Common.Helpers.RENNONOR.DataLayer.Client_SimpleList.Get(Nothing, True)
                     If Not dt.Success Then Throw New ScreenDataException(dt)
                     Fields.Grid.RebindCombo(dt.Data)
                 End If
 
             Case Fields.Grid_Columns.ProductID.ColumnName
                 If row.Value(Fields.Grid_Columns.ProductID) Is Nothing Then
-                    dt = Product_SimpleList.Get(True, False, Nothing, Nothing)
+                    dt = Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.Get(True, False, Nothing, Nothing)
                     If Not dt.Success Then Throw New ScreenDataException(dt)
                     Fields.Grid.RebindCombo(dt.Data)
                 End If

@@ -62,6 +62,8 @@ Namespace BrokingClientPrice.List
         If _businessLogic Is Nothing Then _businessLogic = New BusinessLogic(Me)
         If _controller Is Nothing Then _controller = New Controller(Me)
         If _view Is Nothing Then _view = New View(Me)
+        Fields.Tabs.SelectDefaultTab()
+        _view.Initialise()
       Catch ex As ScreenDataException
         SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
@@ -117,6 +119,7 @@ Namespace BrokingClientPrice.List
     End Sub
 
     Public Overrides Sub ShowScreen()
+      Fields.Tabs.SuspendDrawing()
       WFSV.IsSuppressEvents = True
       FILTER_PANEL_DATA.ProducerID_CACHEITEM = Nothing
       FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = Nothing
@@ -135,6 +138,7 @@ Namespace BrokingClientPrice.List
 
     Public Overrides Sub Refresh()
       Try
+        Fields.Tabs.SuspendDrawing()
         If Not (IsInitialised AndAlso Not DataBinder.IsDirty) OrElse Not FILTER_PANEL_DATA.IsValid(Fields) Then
           DataBinder.RefreshMainFilters()
         End If
@@ -145,6 +149,11 @@ Namespace BrokingClientPrice.List
           IsContentShowing = IsFilterButtonClicked
         End If
         SetContentPanelVisibility(IsContentShowing)
+        Select Case Fields.Tabs.SelectedTab
+          Case "Grid"
+            If IsContentShowing Then BusinessLogic.RefreshGrids_GridTab(Nothing, Nothing)
+            BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.NotSet)
+        End Select
         ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
         BusinessLogic.RefreshState()
         SelectInitialControl()
@@ -154,6 +163,7 @@ Namespace BrokingClientPrice.List
         Else
           App.MainForm.ExpandFilterPanel(IsContentShowing)
         End If
+        Fields.Tabs.ResumeDrawing()
       Catch ex As ScreenDataException
         SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
@@ -169,6 +179,14 @@ Namespace BrokingClientPrice.List
 
     Public Overrides Sub KeyDown(ByVal key As System.Windows.Forms.KeyEventArgs)
       _businessLogic.KeyDown(key)
+    End Sub
+
+    Public Overrides Sub SelectNext()
+      If Fields IsNot Nothing AndAlso Fields.Tabs IsNot Nothing Then Fields.Tabs.SelectNext()
+    End Sub
+
+    Public Overrides Sub SelectPrevious()
+      If Fields IsNot Nothing AndAlso Fields.Tabs IsNot Nothing Then Fields.Tabs.SelectPrevious()
     End Sub
 
     Public Overrides Sub SelectInitialControl()

@@ -11,6 +11,10 @@ Namespace BrokingClientPrice.List
       _cfg = config
     End Sub
 
+    Public Sub Initialise()
+      _cfg.Fields.Tabs.SelectTab("Grid")
+    End Sub
+
     Public Function CreateScreen() As LayoutPanel
       Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 118}}
       Dim header As New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)}
@@ -34,8 +38,25 @@ Namespace BrokingClientPrice.List
       collapsed.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.FilterPanelCollapsedFilterLabel, .WidthSizeType = SizeType.Absolute, .Width = 36}}})
       Dim content As New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL}
       sections(1).AddViewColumn(content)
+      _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
       content.AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
       Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
+    End Function
+
+    Private Function GetGridPanel() As Panel
+      Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Percent, .Height = 100}}
+      Dim col As New ViewColumn With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)}
+      sections(0).AddViewColumn(col)
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Grid, .Padding = New Padding(0, 0, 0, 6)}}})
+      sections.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 35})
+      Dim buttons As New ViewColumn
+      sections(1).AddViewColumn(buttons)
+      Dim buttonRow As New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 30}
+      buttonRow.ViewCells.Add(New ViewCell)
+      buttonRow.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.GridCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
+      buttonRow.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
+      buttons.AddViewRow(buttonRow)
+      Return New Panel(sections) With {.AutoScrollMinSize = New System.Drawing.Size(935, 240), .AutoScroll = True}
     End Function
 
     Private Function GetFilterPanel() As Panel

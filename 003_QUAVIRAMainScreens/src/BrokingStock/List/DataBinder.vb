@@ -62,7 +62,7 @@ Namespace BrokingStock.List
 
                         If selectedID.HasValue Then
                             ' Only the first matching row is overwritten.
-                            Dim matchedRows As IEnumerable(Of DataRow) = From row As DataRow In dt.Rows.Cast(Of Object)() Where row.Field(Of Integer?)(Fields.Grid_Columns.ProductID.ColumnName) = selectedID Select row
+                            Dim matchedRows As IEnumerable(Of DataRow) = From row As DataRow In dt.Rows.Cast(Of DataRow)() Where row.Field(Of Integer?)(Fields.Grid_Columns.ProductID.ColumnName) = selectedID Select row
                             If Not matchedRows.Any() Then
                                 Dim errorText As String = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                                 ' Only the error text from the first "*" onward is listed.

@@ -348,7 +348,7 @@ Namespace BrokingStock_Add.Editor
                 ' defaults to Broking and the client, location and product come from the spawn
                 ' parameters. Later refreshes leave those values as they are.
                 If .CurrentStockID IsNot Nothing Then .StockTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Movement_CurrentStock_Editor.Fields.STOCKTYPEID, True)
-                If .CurrentStockID Is Nothing AndAlso _cfg.IsInitialised = False Then .StockTypeID = EnumStockType.Broking
+                If .CurrentStockID Is Nothing AndAlso _cfg.IsInitialised = False Then .StockTypeID = Common.DAL.Constants.Enums.StockType.Broking
                 If .CurrentStockID IsNot Nothing Then If Not _cfg.IsInitialised Then .Notes = Nothing
                 If .CurrentStockID Is Nothing Then If Not _cfg.IsInitialised Then .Notes = Nothing
                 If .CurrentStockID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Movement_CurrentStock_Editor.Fields.CLIENTID, True)

@@ -239,7 +239,7 @@ Public Class Configuration
         Case "AccountDetails"
           _businessLogic.AccountDetails_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
         Case "Address"
-          If Me.IsContentShowing Then _businessLogic.RefreshGrids_AddressTab()
+          If Me.IsContentShowing Then _businessLogic.RefreshGrids_AddressTab(Nothing, Nothing)
         Case "Contact"
           ' This flag stays set only while the contact filters are being rebuilt, so code that
           ' checks it can tell a filter rebuild from a user change.
@@ -250,13 +250,13 @@ Public Class Configuration
             _dataBinder.RefreshTabFilters_ContactTab()
           End If
           Me.IsScreenTabFilterRefreshInProgress = False
-          If Me.IsContentShowing Then _businessLogic.RefreshGrids_ContactTab()
+          If Me.IsContentShowing Then _businessLogic.RefreshGrids_ContactTab(Nothing, Nothing)
           _businessLogic.Contact_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
           ' Set only after the first full contact-tab refresh, so later visits keep the user's
           ' filter values unless they become invalid.
           Me.ContactTab_IsInitialised = True
         Case "ContactLog"
-          If Me.IsContentShowing Then _businessLogic.RefreshGrids_ContactLogTab()
+          If Me.IsContentShowing Then _businessLogic.RefreshGrids_ContactLogTab(Nothing, Nothing)
       End Select
 
       Fields.HeaderPanelSubTitleLabel.Caption = Me.DataBinder.GetScreenSubTitle()

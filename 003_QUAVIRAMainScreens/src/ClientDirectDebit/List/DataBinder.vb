@@ -145,7 +145,7 @@ Partial Public Class DataBinder
 
             End If
             ' The schedule type list is reloaded with active types on every refresh.
-            FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DirectDebitScheduleType.Get(active:=True)
+            FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DirectDebitScheduleType.Get()
             If Not FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM)
             .DirectDebitScheduleTypeIDFilterComboBox.Initialize(Of Integer)(FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DIRECTDEBITSCHEDULETYPEID, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DIRECTDEBITSCHEDULETYPENAME)
 

@@ -103,7 +103,7 @@ Namespace ClientInvoiceSummary.Details
 			Finally
                 ' Runs after success or failure; any abort flagged above is passed to the main
                 ' form.
-                If Me.IsAbortAndClose Then Forms.MainForm.ScreenCriticalError(Me)
+                If Me.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(Me)
 			End Try
 
 		End Sub
@@ -195,11 +195,11 @@ Namespace ClientInvoiceSummary.Details
                 'load the data for this tab into the controls
                 With Me.Fields.Tabs
                     Select Case .SelectedTab
-                        Case Is = .MainTab
+                        Case Is = TAB_MAIN
                             ' The grid is loaded only when content is visible; when hidden it
                             ' keeps the rows cleared by ShowScreen.
                             If Me.IsContentShowing Then _businessLogic.RefreshGrids_MainTab(Nothing, Nothing)
-                        Case Is = .ClientInvoiceSummaryReportTab
+                        Case Is = TAB_CLIENTINVOICESUMMARYREPORT
                             IsScreenTabFilterRefreshInProgress = True
                             ' Report tab filters are reloaded on the first visit, or later only
                             ' when they are no longer valid.
@@ -220,7 +220,7 @@ Namespace ClientInvoiceSummary.Details
 
                 Me.SelectInitialControl()
 
-                If Common.Helpers.RENNONOR.IsRefreshMenuCount Then Forms.MainForm.RefreshMenuItems()
+                If Common.Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
 
                 ' The filter panel collapses only when content is showing and the auto-collapse
                 ' setting is on; otherwise it expands.
@@ -237,7 +237,7 @@ Namespace ClientInvoiceSummary.Details
             Catch ex As exception
                 Me.SetAbortAndClose(UserErrorMessageType.ScreenDataError, exception:=ex)
             Finally
-                If Me.IsAbortAndClose Then Forms.MainForm.ScreenCriticalError(Me)
+                If Me.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(Me)
             End Try
 
         End Sub

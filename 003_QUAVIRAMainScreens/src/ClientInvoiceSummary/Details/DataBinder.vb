@@ -286,7 +286,7 @@ Public Class DataBinder
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Constants.EventLog.ErrorNumber.System_Exception, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
 
         Finally
             ' Runs after either catch, so any failure here ends in the screen's critical error

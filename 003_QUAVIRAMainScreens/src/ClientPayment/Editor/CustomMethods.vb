@@ -28,7 +28,7 @@ Namespace ClientPayment.Editor
 						' lookup must return exactly one row, or initialisation ends with an
 						' error.
 						If Not .LocationID.HasValue Then
-							Dim siloLocation As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location.Get(False, False, QUAVIRA.Common.DAL.Silos.Location.LocationTypes.StockLocation, False)
+							Dim siloLocation As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location.Get(False, False, QUAVIRA.Common.DAL.Constants.Enums.Location.Unit, False)
 							If Not siloLocation.Success Then
 								Return New QUAVIRA.Common.Structures.CustomMethodError(siloLocation)
 							ElseIf Not siloLocation.IsSingleRow Then
@@ -78,7 +78,7 @@ Namespace ClientPayment.Editor
 					roProcResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(.SalesOrderID)
 					If Not roProcResult.Success Then Return New QUAVIRA.Common.Structures.CustomMethodError(roProcResult)
 
-					Dim ci2 As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderCreditLine.Get(, QUAVIRA.Common.DAL.Silos.SalesOrderCreditLine.CreditFormTypes.Invoice, , .SalesOrderID)
+					Dim ci2 As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderCreditLine.Get(, QUAVIRA.Common.DAL.Constants.Enums.CreditType.StockReturn, , .SalesOrderID)
 					If Not ci2.Success Then
 						Return New QUAVIRA.Common.Structures.CustomMethodError(ci2)
 					ElseIf Not ci2.IsEmpty Then
@@ -102,7 +102,7 @@ Namespace ClientPayment.Editor
 			With _cfg.Fields
 				' The Cash client never gets a balance shown. An empty balance result leaves the
 				' textbox unchanged.
-				If .ClientID.HasValue AndAlso .ClientID <> QUAVIRA.Common.DAL.Silos.Client.MainClients.Cash Then
+				If .ClientID.HasValue AndAlso .ClientID <> QUAVIRA.Common.DAL.Constants.Enums.Client.Anonymous Then
 					Dim ci As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientReceipt_Balance.Get(.ClientID)
 					If Not ci.Success Then
 						Return New QUAVIRA.Common.Structures.CustomMethodError(ci)

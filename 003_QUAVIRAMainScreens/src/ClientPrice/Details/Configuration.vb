@@ -220,7 +220,7 @@ Public Class Configuration
           ' Grids load only while content is visible; permissions are refreshed either way so
           ' buttons match the current state.
           If IsContentShowing Then
-            _businessLogic.RefreshGrids_ClientPriceTab()
+            _businessLogic.RefreshGrids_ClientPriceTab(Nothing, Nothing)
           End If
           _businessLogic.ClientPrice_RefreshControlPermissions(UserInteractionType.Refresh)
 

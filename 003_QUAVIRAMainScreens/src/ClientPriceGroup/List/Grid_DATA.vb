@@ -26,7 +26,7 @@ Module Grid_DATA
 
         ' Having no child item still passes. A stale child item is cleared, but CacheItem is kept.
         If ChildCacheItem IsNot Nothing Then
-            If Not Client_List.CacheExists(ChildCacheItem.CacheItemID) _
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_List.CacheExists(ChildCacheItem.CacheItemID) _
             Or DateTime.Compare(ChildCacheItem.ExpiryDateTime, DateTime.Now) < 1 Then
                 ChildCacheItem = Nothing
                 Return False

@@ -69,24 +69,24 @@ Namespace ClientPriceGroupPrice.Details
 					' selected.
 					If e.KeyCode = Keys.F12 Then
 						'Grid Save Button
-						If .Fields.Tabs.SelectedTab = Fields.GridTab.Text Then _cfg.Fields.GridSaveButton.Select()
+						If .Fields.Tabs.SelectedTab = TAB_GRID Then _cfg.Fields.GridSaveButton.Select()
 
 					ElseIf e.Alt And e.KeyCode = Keys.S Then
 						'Grid Save Button
 						If .Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Active AndAlso
-							.Fields.Tabs.SelectedTab = Fields.GridTab.Text Then
+							.Fields.Tabs.SelectedTab = TAB_GRID Then
 							_cfg.Fields.GridSaveButton.Select()
 							.BusinessLogic.GridSaveButton_Click(Nothing, Nothing)
 						End If
 
 					ElseIf e.KeyCode = Keys.F11 Then
 						'Grid Cancel Button
-						If .Fields.Tabs.SelectedTab = Fields.GridTab.Text Then _cfg.Fields.GridCancelButton.Select()
+						If .Fields.Tabs.SelectedTab = TAB_GRID Then _cfg.Fields.GridCancelButton.Select()
 
 					ElseIf e.Alt And e.KeyCode = Keys.C Then
 						'Grid Cancel Button
 						If .Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Active AndAlso
-							.Fields.Tabs.SelectedTab = Fields.GridTab.Text Then
+							.Fields.Tabs.SelectedTab = TAB_GRID Then
 							_cfg.Fields.GridCancelButton.Select()
 							.BusinessLogic.CancelButton_Click(Nothing, Nothing)
 						End If

@@ -106,7 +106,7 @@ Namespace ClientReceipt.Editor
                     ' custom method directly, and only for a new receipt with a client.
                     If .ClientReceiptID Is Nothing Then
                         If .ClientID IsNot Nothing Then
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.SetClientBalance(ClientIDSelctorControl:=.ClientIDSelector)
+                            _cfg.CustomMethodResult = _cfg.CustomMethods.SetClientBalance(.ClientIDSelector, Nothing)
                             If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                         End If
                     End If
@@ -126,7 +126,7 @@ Namespace ClientReceipt.Editor
                     ' cleared it.
                     If .ClientReceiptID Is Nothing Then
                         If .PaymentMethodIDComboBox.SelectedValue IsNot Nothing Then
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.PaymentMethodIDComboBox_SelectedValueChanged(sender:=.PaymentMethodIDComboBox)
+                            _cfg.CustomMethodResult = _cfg.CustomMethods.PaymentMethodIDComboBox_SelectedValueChanged(sender:=.PaymentMethodIDComboBox, e:=Nothing)
                             If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                         End If
                     End If
@@ -135,13 +135,13 @@ Namespace ClientReceipt.Editor
                     If .ClientReceiptID IsNot Nothing Then .VoucherNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.ClientReceipt.Fields.VOUCHERNOTEXT)
                     If .ClientReceiptID Is Nothing Then
                         If .VoucherNoTextTextBox.Value IsNot Nothing Then
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender:=.VoucherNoTextTextBox)
+                            _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender:=.VoucherNoTextTextBox, e:=Nothing)
                             If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                         End If
                     End If
                     If .ClientReceiptID Is Nothing Then
                         If .Amount_TenderedTextBox.Value IsNot Nothing Then
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender:=.Amount_TenderedTextBox)
+                            _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender:=.Amount_TenderedTextBox, e:=Nothing)
                             If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                         End If
                     End If
@@ -177,7 +177,7 @@ Namespace ClientReceipt.Editor
                     ' amounts are recalculated from the defaulted value.
                     If .ClientReceiptID Is Nothing Then
                         If .ReceiptAmtTextBox.Value IsNot Nothing Then
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender:=.ReceiptAmtTextBox)
+                            _cfg.CustomMethodResult = _cfg.CustomMethods.UpdateAmounts(sender:=.ReceiptAmtTextBox, e:=Nothing)
                             If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage)
                         End If
                     End If

@@ -182,7 +182,7 @@ Namespace ClientReceipt.List
 
                 ' -- ALWAYS pre-LOAD CACHEITEMs for all convenient dropdown lists
 
-                FILTER_PANEL_DATA.PaymentMethodID_CACHEITEM = RENNONOR.DataLayer.PaymentMethod.Get(isValid:=True)
+                FILTER_PANEL_DATA.PaymentMethodID_CACHEITEM = RENNONOR.DataLayer.PaymentMethod.Get()
                 If FILTER_PANEL_DATA.PaymentMethodID_CACHEITEM.Success = False Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.PaymentMethodID_CACHEITEM)
                 End If

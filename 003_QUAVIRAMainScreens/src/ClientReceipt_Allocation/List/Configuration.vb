@@ -130,7 +130,7 @@ Namespace ClientReceipt_Allocation.List
     Public Overrides Sub Refresh()
       Try
         Fields.Tabs.SuspendDrawing()
-        If Not (IsInitialised AndAlso Not DataBinder.IsDirty) Then
+        If Not (IsInitialised AndAlso Not DataBinder.IsDirty) OrElse Not FILTER_PANEL_DATA.IsValid(Fields) Then
           DataBinder.RefreshMainFilters()
         End If
         If Not DataBinder.Filters_IsValid() Then

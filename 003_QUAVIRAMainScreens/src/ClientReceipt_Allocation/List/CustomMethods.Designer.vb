@@ -20,11 +20,11 @@ Public Class CustomMethods
         With _cfg.Fields
             Dim result As ProcResult
 
-            result = ClientReceiptReconciliation.Delete(row.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID), row.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.SALESORDERID))
+            result = Common.Helpers.RENNONOR.DataLayer.ClientReceiptReconciliation.Delete(row.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID), row.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.SALESORDERID))
 
             If Not result.Success Then Return result
 
-            result = SalesOrder_CalcTotals.Execute(row.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.SALESORDERID))
+            result = Common.Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(row.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.SALESORDERID))
 
             If Not result.Success Then Return result
 

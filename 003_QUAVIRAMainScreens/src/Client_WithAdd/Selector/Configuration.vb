@@ -80,7 +80,7 @@ Namespace Client_WithAdd.Selector
     ''' True afterwards.
     ''' </summary>
     Public Overrides Sub ShowScreen()
-      Dim cachedValue As Common.Structures.ICacheItem = Nothing
+      Dim cachedValue As Common.DAL.Framework.CacheItem = Nothing
       Grid_DATA.CacheItem = cachedValue
       Fields.Grid.Clear()
       Refresh()
