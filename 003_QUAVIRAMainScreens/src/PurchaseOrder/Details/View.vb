@@ -102,9 +102,14 @@ Namespace PurchaseOrder.Details
 
         Private Function GetPurchaseOrderLine_DeliveryPanel() As Panel
             Dim sections As New List(Of ViewSection)
-            sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100})
-            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
-            sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.PurchaseOrderLine_DeliveryGrid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+            sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 39})
+            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 420, .Padding = New Padding(10, 10, 10, 0)})
+            sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.PurchaseOrderLine_Delivery_DeliveryStatusIDFilterComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)}, New ViewCell() With {.Control = _cfg.Fields.PurchaseOrderLine_Delivery_DeliveryStatusIDFilterComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+            sections(0).AddViewColumn(New ViewColumn())
+            Dim gridSection As New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100}
+            sections.Add(gridSection)
+            gridSection.AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
+            gridSection.ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.PurchaseOrderLine_DeliveryGrid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
             Return New Panel(sections) With {.AutoScroll = True}
         End Function
 
@@ -132,6 +137,21 @@ Namespace PurchaseOrder.Details
             sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100})
             sections(0).AddViewColumn(New ViewColumn())
             Return New Panel(sections) With {.AutoScroll = True}
+        End Function
+
+        ''' <summary>
+        ''' Puts the bound report in the PurchaseOrderReport tab, in place of the panel it had.
+        ''' </summary>
+        Public Sub DisplayPurchaseOrderReportReportPanel()
+            _cfg.Fields.Tabs.AddTabToTabDock("PurchaseOrderReport", GetPurchaseOrderReportReportPanel())
+        End Sub
+
+        Private Function GetPurchaseOrderReportReportPanel() As Panel
+            Dim sections As New List(Of ViewSection)
+            sections.Add(New ViewSection())
+            sections(0).AddViewColumn(New ViewColumn)
+            sections(0).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Report = _cfg.Fields.PurchaseOrderReport_TabReport}}})
+            Return New Panel(sections)
         End Function
 
     End Class

@@ -372,6 +372,44 @@ Namespace PurchaseOrder.Editor
 
 #End Region
 
+#Region "InBondDeliveryCheckBox_ToggleStateChanged"
+
+    ''' <summary>
+    ''' The delivery locations offered depend on whether the stock is delivered in bond, so the
+    ''' location is cleared and its list reloaded for the stock type chosen.
+    ''' </summary>
+    Public Sub InBondDeliveryCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+
+      Try
+
+        With _cfg.Fields
+          .DeliveryLocationIDComboBox.SelectedValue = Nothing
+          If .StockTypeIDComboBox.SelectedValue.HasValue Then
+            SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.Location_ByStockType.Get(.InBondDeliveryCheckBox.IsChecked.GetValueOrDefault(), .StockTypeIDComboBox.SelectedValue, (Not .PurchaseOrderID.HasValue), False)
+            If Not SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM.Success Then
+              Throw New Common.Structures.ScreenDataException(SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM, False, False)
+            End If
+            WFSV.IsSuppressEvents = True
+            .DeliveryLocationIDComboBox.Initialize(SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Location_ByStockType.Fields.LocationID, Common.DAL.Silos.Location_ByStockType.Fields.LocationName)
+            WFSV.IsSuppressEvents = False
+          End If
+          _cfg.DataBinder.IsDirty = True
+          Main_RefreshControlPermissions(UserInteractionType.ValueChanged)
+          RefreshState()
+        End With
+
+      Catch ex As Common.Structures.ScreenDataException
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
+      Finally
+        If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+      End Try
+
+    End Sub
+
+#End Region
+
 #Region "CurrencyID_TextChanged"
 
     Public Sub CurrencyID_TextChanged(sender As Object, e As EventArgs)

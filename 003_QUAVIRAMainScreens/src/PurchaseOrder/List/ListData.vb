@@ -21,7 +21,7 @@ Namespace PurchaseOrder.List
             ' An entry is stale when the cache no longer holds its ID or its expiry time is now or
             ' past. Clearing it makes later calls return False at the Nothing check, without
             ' querying the cache again.
-            If Not PurchaseOrder_List.CacheExists(CacheItem.CacheItemID) Or
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_List.CacheExists(CacheItem.CacheItemID) Or
                     CacheItem.ExpiryDateTime <= DateTime.Now Then
                 CacheItem = Nothing
                 Return False
@@ -58,7 +58,7 @@ Namespace PurchaseOrder.List
 
             If fields.DeliveryLocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Read Then
                 If DeliveryLocationID_CACHEITEM Is Nothing Then Return False
-                If Not Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) Or
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(DeliveryLocationID_CACHEITEM.CacheItemID) Or
                         DeliveryLocationID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     ' Cleared so later calls fail at the Nothing check until a new entry is
                     ' assigned.
@@ -69,7 +69,7 @@ Namespace PurchaseOrder.List
 
             If fields.CurrencyIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Read Then
                 If CurrencyID_CACHEITEM Is Nothing Then Return False
-                If Not Currency.CacheExists(CurrencyID_CACHEITEM.CacheItemID) Or
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Currency.CacheExists(CurrencyID_CACHEITEM.CacheItemID) Or
                         CurrencyID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     CurrencyID_CACHEITEM = Nothing
                     Return False
@@ -79,7 +79,7 @@ Namespace PurchaseOrder.List
 
             If fields.PurchaseByUIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Read Then
                 If PurchaseByUID_CACHEITEM Is Nothing Then Return False
-                If Not DBUser_SimpleList.CacheExists(PurchaseByUID_CACHEITEM.CacheItemID) Or
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBUser_SimpleList.CacheExists(PurchaseByUID_CACHEITEM.CacheItemID) Or
                         PurchaseByUID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     PurchaseByUID_CACHEITEM = Nothing
                     Return False
@@ -89,7 +89,7 @@ Namespace PurchaseOrder.List
             If fields.FilterStockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Read Then
 
                 If FilterStockTypeID_CACHEITEM Is Nothing Then Return False
-                If Not StockType.CacheExists(FilterStockTypeID_CACHEITEM.CacheItemID) Or
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(FilterStockTypeID_CACHEITEM.CacheItemID) Or
                         FilterStockTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     FilterStockTypeID_CACHEITEM = Nothing
                     Return False
@@ -99,7 +99,7 @@ Namespace PurchaseOrder.List
             If fields.FilterOrderStatusIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Read Then
 
                 If FilterOrderStatusID_CACHEITEM Is Nothing Then Return False
-                If Not PurchaseOrderStatus.CacheExists(FilterOrderStatusID_CACHEITEM.CacheItemID) Or
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderStatus.CacheExists(FilterOrderStatusID_CACHEITEM.CacheItemID) Or
                         FilterOrderStatusID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     FilterOrderStatusID_CACHEITEM = Nothing
                     Return False

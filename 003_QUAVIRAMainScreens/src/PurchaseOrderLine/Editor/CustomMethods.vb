@@ -105,11 +105,8 @@ Namespace PurchaseOrderLine.Editor
 
             'Recalc CurrentStock for PurchaseOrder
             result = Common.Helpers.RENNONOR.DataLayer.Movement_PopulateCurrentStock.Execute(
-                physicalStockReportID:=Nothing,
-                resellerID:=Nothing, productID:=Nothing,
-                purchaseOrderID:=fields.PurchaseOrderID,
-                workOrderID:=Nothing,
-                doCommit:=False)
+                productID:=Nothing,
+                purchaseOrderID:=fields.PurchaseOrderID)
             If Not result.Success Then
                 Return New Common.Structures.CustomMethodError(result)
             End If
@@ -123,9 +120,8 @@ Namespace PurchaseOrderLine.Editor
                 'Update SupplierPrice if they changed the batchPrice in this line
                 Dim recordset As Common.DAL.Framework.CacheItem = Common.Helpers.RENNONOR.DataLayer.SupplierPrice_List.Get(
                     batchSize:=fields.BatchSizeTextBox.Value,
-                    onlyEffective:=False, onlyValid:=Nothing,
-                    productID:=fields.ProductIDComboBox.SelectedValue, measureID:=Nothing,
-                    warehouseID:=Nothing, supplierQuoteID:=fields.SupplierQuoteIDComboBox.SelectedValue)
+                    productID:=fields.ProductIDComboBox.SelectedValue,
+                    supplierQuoteID:=fields.SupplierQuoteIDComboBox.SelectedValue)
                 If Not recordset.Success Then Return New Common.Structures.CustomMethodError(recordset)
 
                 If Not recordset.IsEmpty Then
@@ -144,8 +140,9 @@ Namespace PurchaseOrderLine.Editor
                         'Update
                         result = Common.Helpers.RENNONOR.DataLayer.SupplierPrice_Update.Save(
                             batchPrice:=fields.BatchPriceTextBox.Value, batchSize:=fields.BatchSizeTextBox.Value,
-                            productID:=fields.ProductIDComboBox.SelectedValue, warehouseID:=Nothing,
-                            supplierPriceID:=fields.SupplierQuoteIDComboBox.SelectedValue)
+                            productID:=fields.ProductIDComboBox.SelectedValue,
+                            supplierPriceID:=recordset.Data.Rows(0).Field(Of Integer?)(Common.DAL.Silos.SupplierPrice_List.Fields.SUPPLIERPRICEID),
+                            supplierQuoteID:=fields.SupplierQuoteIDComboBox.SelectedValue)
                         If Not result.Success Then
                             Return New Common.Structures.CustomMethodError(result)
                         End If
@@ -199,7 +196,7 @@ Namespace PurchaseOrderLine.Editor
             If fields.BatchSizeTextBox.Value > 0 Then
                 ' Only whole cases count, so the quotient is floored. A case size that is missing
                 ' or not positive clears the case count.
-                fields.BatchQtyTextBox.Value = Math.Floor(fields.ItemQtyTextBox.Value / CDec(fields.BatchSizeTextBox.Value))
+                fields.BatchQtyTextBox.Value = Math.Floor(CDec(fields.ItemQtyTextBox.Value / CDec(fields.BatchSizeTextBox.Value)))
             Else
                 fields.BatchQtyTextBox.Value = Nothing
             End If
@@ -232,7 +229,7 @@ Namespace PurchaseOrderLine.Editor
                 ' The price per item is the case price divided by the case size, then multiplied
                 ' by ItemQty and rounded to 2 places away from zero, e.g. 10.00 / 3 * 2 = 6.666…
                 ' which gives 6.67.
-                fields.LinePriceTextBox.Value = Math.Round((fields.BatchPriceTextBox.Value / CDec(fields.BatchSizeTextBox.Value)) * fields.ItemQtyTextBox.Value, 2, MidpointRounding.AwayFromZero)
+                fields.LinePriceTextBox.Value = Math.Round(CDec((fields.BatchPriceTextBox.Value / CDec(fields.BatchSizeTextBox.Value)) * fields.ItemQtyTextBox.Value), 2, MidpointRounding.AwayFromZero)
             Else
                 fields.LinePriceTextBox.Value = Nothing
             End If

@@ -39,7 +39,7 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
                 With _cfg
                     Select Case e.KeyCode
                         Case Keys.F7        'Next Control
-                            _cfg.SelectNextControl(_cfg.Screen.ActiveControl)
+                            _cfg.SelectNextControl(_cfg.Screen.ActiveControl, False)
                             Return
                         Case Keys.F8        'Previous Control
                             _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)

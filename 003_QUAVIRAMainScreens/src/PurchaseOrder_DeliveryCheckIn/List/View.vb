@@ -79,6 +79,21 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
             Return New Panel(sections, 360)
         End Function
 
+        ''' <summary>
+        ''' Puts the bound report in the DeliveryCheckInReport tab, in place of the panel it had.
+        ''' </summary>
+        Public Sub DisplayDeliveryCheckInReportReportPanel()
+            _cfg.Fields.Tabs.AddTabToTabDock("DeliveryCheckInReport", GetDeliveryCheckInReportReportPanel())
+        End Sub
+
+        Private Function GetDeliveryCheckInReportReportPanel() As Panel
+            Dim sections As New List(Of ViewSection)
+            sections.Add(New ViewSection())
+            sections(0).AddViewColumn(New ViewColumn)
+            sections(0).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Report = _cfg.Fields.DeliveryCheckInReport_TabReport}}})
+            Return New Panel(sections)
+        End Function
+
     End Class
 
 End Namespace
