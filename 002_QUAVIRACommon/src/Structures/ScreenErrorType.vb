@@ -14,4 +14,8 @@ Namespace Structures
         Unknown = DAL.Constants.Enums.ErrorType.ScreenCriticalError
     End Enum
 
+    Public Enum ScreenErrorTypes
+        Unhandled = DAL.Constants.Enums.ErrorType.ScreenCriticalError
+    End Enum
+
 End Namespace

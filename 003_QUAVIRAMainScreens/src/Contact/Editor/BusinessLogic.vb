@@ -39,7 +39,7 @@ Public Class BusinessLogic
                     ' Shortcuts act only when the target button is at Edit, so Alt+S and Alt+C
                     ' cannot bypass a button shown as View or hidden.
                     If (.Fields.MainSaveButton.ControlPermissions.CurrentPermissionType =
-                        Security.PermissionType.Edit) Then
+                        CloudStreet.WinForms.Security.PermissionType.Edit) Then
 
                         ' Focus moves onto the button before its handler runs. The handler is
                         ' called with Nothing for both sender and event arguments, and it does not
@@ -53,7 +53,7 @@ Public Class BusinessLogic
 
                 ElseIf (e.Alt And e.KeyCode = Keys.C) Then
                     If (.Fields.MainCancelButton.ControlPermissions.CurrentPermissionType =
-                        Security.PermissionType.Edit) Then
+                        CloudStreet.WinForms.Security.PermissionType.Edit) Then
 
                         .Fields.MainCancelButton.Select()
                         .BusinessLogic.CancelButton_Click(Nothing, Nothing)
@@ -89,8 +89,8 @@ Public Class BusinessLogic
                 ' A change of client only updates the client name and the role flags. Unlike the
                 ' other change handlers, it does not set IsDirty or refresh permissions.
                 If .ClientID.HasValue Then
-                    .ClientName = RENNONOR.DataLayer.Client.Get(.ClientID) _
-                        .GetSingleValue(Of String)(Client.Fields.CLIENTNAME, True)
+                    .ClientName = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client.Get(.ClientID) _
+                        .GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Client.Fields.CLIENTNAME, True)
                 Else
                     .ClientName = Nothing
                 End If
@@ -100,7 +100,7 @@ Public Class BusinessLogic
                     ' All three role flags take their default from the client's HASNOCONTACT
                     ' value. When no client is set, each flag is cleared.
                     .IsInvoiceContactCheckBox.IsChecked =
-                        RENNONOR.DataLayer.Client_SimpleList.Get(.ClientID, False) _
+                        QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_SimpleList.Get(.ClientID, False) _
                             .GetSingleValue(Of Boolean)(Client_SimpleList.Fields.HASNOCONTACT, True)
                 Else
                     .IsInvoiceContactCheckBox.IsChecked = False
@@ -109,7 +109,7 @@ Public Class BusinessLogic
 
                 If .ClientID.HasValue Then
                     .IsKeyContactCheckBox.IsChecked =
-                        RENNONOR.DataLayer.Client_SimpleList.Get(.ClientID, False) _
+                        QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_SimpleList.Get(.ClientID, False) _
                             .GetSingleValue(Of Boolean)(Client_SimpleList.Fields.HASNOCONTACT, True)
                 Else
                     .IsKeyContactCheckBox.IsChecked = False
@@ -118,7 +118,7 @@ Public Class BusinessLogic
 
                 If .ClientID.HasValue Then
                     .IsStatementContactCheckBox.IsChecked =
-                        RENNONOR.DataLayer.Client_SimpleList.Get(.ClientID, False) _
+                        QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_SimpleList.Get(.ClientID, False) _
                             .GetSingleValue(Of Boolean)(Client_SimpleList.Fields.HASNOCONTACT, True)
                 Else
                     .IsStatementContactCheckBox.IsChecked = False
@@ -382,8 +382,8 @@ Public Class BusinessLogic
 
         With _cfg.Fields
 
-            Dim changedPT As Security.PermissionType
-            Dim unchangedPT As Security.PermissionType
+            Dim changedPT As CloudStreet.WinForms.Security.PermissionType
+            Dim unchangedPT As CloudStreet.WinForms.Security.PermissionType
 
 
             Dim dirtyStatus As Boolean = _cfg.DataBinder.IsDirty
@@ -398,11 +398,11 @@ Public Class BusinessLogic
                 _lastIsDirtyStatus = dirtyStatus
 
                 If dirtyStatus Then
-                    changedPT = Security.PermissionType.Hide
-                    unchangedPT = Security.PermissionType.View
+                    changedPT = CloudStreet.WinForms.Security.PermissionType.Hide
+                    unchangedPT = CloudStreet.WinForms.Security.PermissionType.View
                 Else
-                    changedPT = Security.PermissionType.Edit
-                    unchangedPT = Security.PermissionType.Edit
+                    changedPT = CloudStreet.WinForms.Security.PermissionType.Edit
+                    unchangedPT = CloudStreet.WinForms.Security.PermissionType.Edit
                 End If
             End If
 
@@ -410,9 +410,9 @@ Public Class BusinessLogic
             ' Save can be used only when there are unsaved changes and the form passes
             ' Main_IsValid. Otherwise it drops to View.
             If dirtyStatus And controlPermissionsIsValid Then
-                .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
             Else
-                .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
             End If
 
 
@@ -424,14 +424,14 @@ Public Class BusinessLogic
             End If
 
             ' Cancel can always be used, whether or not anything has changed.
-            .MainCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+            .MainCancelButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
 
             ' Delete can be used only for a stored contact, meaning one with a ContactID. A new
             ' record leaves it at View.
             If .ContactID.HasValue() Then
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
             Else
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
             End If
 
 
@@ -533,7 +533,7 @@ Public Class BusinessLogic
             ' This handler is also reached from Alt+S with Nothing arguments, so the button's own
             ' permission is checked again here. Unless the save button is at Edit, clicking or
             ' pressing the shortcut does nothing.
-            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> Security.PermissionType.Edit Then Exit Sub
+            If .MainSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Edit Then Exit Sub
 
             'saves based entirely on the databinder
             If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
@@ -588,7 +588,7 @@ Public Class BusinessLogic
 
         With _cfg.Fields
             Dim result As DialogResult
-            result = Helpers.MessageBoxHelper.ShowYesNo("Are you sure you want to delete this record and all associated data?", False)
+            result = CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowYesNo("Are you sure you want to delete this record and all associated data?", False)
 
             ' Records are deleted only after an explicit Yes. If the delete fails, the dialog
             ' stays open with no result set.

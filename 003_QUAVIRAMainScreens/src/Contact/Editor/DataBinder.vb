@@ -59,7 +59,7 @@ Namespace Contact.Editor
           If Not cacheItem.Success Then
             Throw New ScreenDataException(cacheItem)
           ElseIf Not cacheItem.IsSingleRow Then
-            Throw New ScreenDataException(cacheItem, IsNoDataException:=True)
+            Throw New ScreenDataException(cacheItem, True)
           End If
 
           SCREENDATA.CacheItem = cacheItem

@@ -100,27 +100,27 @@ Namespace Contact_Supplier.Editor
         ' An existing contact takes every value from its cached row. A new contact gets defaults
         ' only on first load: ClientID and SupplierID from spawn parameters, Active checked, other
         ' flags cleared.
-        If .ContactID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(Contact.Fields.CLIENTID)
+        If .ContactID IsNot Nothing Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(QUAVIRA.Common.DAL.Silos.Contact.Fields.CLIENTID)
         If .ContactID Is Nothing AndAlso Not _cfg.IsInitialised Then .ClientID = _cfg.SpawnParameters.ClientID
-        If .ContactID IsNot Nothing Then .IsInvoiceContact = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Contact.Fields.ISINVOICECONTACT)
+        If .ContactID IsNot Nothing Then .IsInvoiceContact = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Contact.Fields.ISINVOICECONTACT)
         If .ContactID Is Nothing AndAlso Not _cfg.IsInitialised Then .IsInvoiceContact = False
-        If .ContactID IsNot Nothing Then .IsStatementContact = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Contact.Fields.ISSTATEMENTCONTACT)
-        If .ContactID IsNot Nothing Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(Contact.Fields.SUPPLIERID)
+        If .ContactID IsNot Nothing Then .IsStatementContact = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Contact.Fields.ISSTATEMENTCONTACT)
+        If .ContactID IsNot Nothing Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(QUAVIRA.Common.DAL.Silos.Contact.Fields.SUPPLIERID)
         If .ContactID Is Nothing AndAlso Not _cfg.IsInitialised Then .SupplierID = _cfg.SpawnParameters.SupplierID
-        If .ContactID IsNot Nothing Then .EmailAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.EMAILADDRESS)
-        If .ContactID IsNot Nothing Then .FirstNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.FIRSTNAME)
-        If .ContactID IsNot Nothing Then .HomePhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.HOMEPHONE)
-        If .ContactID IsNot Nothing Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Contact.Fields.ISACTIVE)
+        If .ContactID IsNot Nothing Then .EmailAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.EMAILADDRESS)
+        If .ContactID IsNot Nothing Then .FirstNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.FIRSTNAME)
+        If .ContactID IsNot Nothing Then .HomePhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.HOMEPHONE)
+        If .ContactID IsNot Nothing Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Contact.Fields.ISACTIVE)
         If .ContactID Is Nothing AndAlso Not _cfg.IsInitialised Then .IsActiveCheckBox.IsChecked = True
-        If .ContactID IsNot Nothing Then .IsKeyContactCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Contact.Fields.ISKEYCONTACT)
+        If .ContactID IsNot Nothing Then .IsKeyContactCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Contact.Fields.ISKEYCONTACT)
         If .ContactID Is Nothing AndAlso Not _cfg.IsInitialised Then .IsKeyContactCheckBox.IsChecked = False
-        If .ContactID IsNot Nothing Then .IsPOContactCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Contact.Fields.ISPOCONTACT)
+        If .ContactID IsNot Nothing Then .IsPOContactCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Contact.Fields.ISPOCONTACT)
         If .ContactID Is Nothing AndAlso Not _cfg.IsInitialised Then .IsPOContactCheckBox.IsChecked = False
-        If .ContactID IsNot Nothing Then .LastNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.LASTNAME)
-        If .ContactID IsNot Nothing Then .MobilePhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.MOBILEPHONE)
-        If .ContactID IsNot Nothing Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.NOTES)
-        If .ContactID IsNot Nothing Then .OfficePhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.OFFICEPHONE)
-        If .ContactID IsNot Nothing Then .PositionTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Contact.Fields.POSITION)
+        If .ContactID IsNot Nothing Then .LastNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.LASTNAME)
+        If .ContactID IsNot Nothing Then .MobilePhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.MOBILEPHONE)
+        If .ContactID IsNot Nothing Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.NOTES)
+        If .ContactID IsNot Nothing Then .OfficePhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.OFFICEPHONE)
+        If .ContactID IsNot Nothing Then .PositionTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.POSITION)
         ' The title list is fetched on every refresh. The combo is filled before its value is set
         ' so the stored TitleID can match an item.
         SCREENDATA.TitleIDComboBox_CACHEITEM = RENNONOR.DataLayer.Title.[Get]()
@@ -129,9 +129,9 @@ Namespace Contact_Supplier.Editor
             Throw New ScreenDataException(SCREENDATA.TitleIDComboBox_CACHEITEM)
 
         Else
-          .TitleIDComboBox.Initialize(SCREENDATA.TitleIDComboBox_CACHEITEM.Data, Title.Fields.TITLEID, Title.Fields.TITLENAME)
+          .TitleIDComboBox.Initialize(SCREENDATA.TitleIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Title.Fields.TITLEID, QUAVIRA.Common.DAL.Silos.Title.Fields.TITLENAME)
         End If
-        If .ContactID IsNot Nothing Then .TitleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(Contact.Fields.TITLEID)
+        If .ContactID IsNot Nothing Then .TitleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(QUAVIRA.Common.DAL.Silos.Contact.Fields.TITLEID)
 
         IsSuppressEvents = False
         ' Freshly loaded values count as unchanged.

@@ -1,0 +1,50 @@
+Imports CloudStreet.WinForms.Interfaces
+
+Namespace Contact_Supplier.Editor
+
+    ''' <summary>
+    ''' What a caller passes when it opens the screen. Setting any value marks the screen as spawned.
+    ''' </summary>
+    Public Class SpawnParameters
+        Implements ISpawnParameters
+
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+
+        Private _ContactID As Integer? = Nothing
+        Public Property ContactID As Integer?
+            Get
+                Return _ContactID
+            End Get
+            Set(value As Integer?)
+                _ContactID = value
+                HasSpawnCallValue = True
+            End Set
+        End Property
+
+        Private _SupplierID As Integer? = Nothing
+        Public Property SupplierID As Integer?
+            Get
+                Return _SupplierID
+            End Get
+            Set(value As Integer?)
+                _SupplierID = value
+                HasSpawnCallValue = True
+            End Set
+        End Property
+
+        Private _ClientID As Integer? = Nothing
+        Public Property ClientID As Integer?
+            Get
+                Return _ClientID
+            End Get
+            Set(value As Integer?)
+                _ClientID = value
+                HasSpawnCallValue = True
+            End Set
+        End Property
+
+    End Class
+
+End Namespace
