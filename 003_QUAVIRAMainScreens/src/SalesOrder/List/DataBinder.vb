@@ -162,7 +162,7 @@ Namespace SalesOrder.List
                 ' A standalone first load defaults the location to the current user's
                 ' CURRENTLOCATIONID. If SafeRows(0) is Nothing, the ?. leaves no location
                 ' selected.
-                If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .FilterSaleLocationIDFilterComboBox.SelectedValue = RENNONOR.DataLayer.DBUser.Get(WFSV.CurrentUser.UserID, False).Data.SafeRows(0)?.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUser.Fields.CURRENTLOCATIONID)
+                If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .FilterSaleLocationIDFilterComboBox.SelectedValue = RENNONOR.DataLayer.DBUser.Get(WFSV.CurrentUser.UserID, False).Data.Rows.Cast(Of DataRow)().FirstOrDefault()?.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUser.Fields.CURRENTLOCATIONID)
                 ' When opened with spawn values, the client and order dates come from the spawn
                 ' parameters. Otherwise no client is set and both order dates start at
                 ' RENNONOR.SysDate.

@@ -31,13 +31,13 @@ Namespace SalesOrderCreditLine.Editor
 
 			With _cfg.Fields
 
-				If .CreditTypeIDComboBox.SelectedValue = CreditType.CarriageOK Then
+				If .CreditTypeIDComboBox.SelectedValue = Global.QUAVIRA.Common.DAL.Constants.CreditType.Delivery Then
 					.SalesOrderLineID = Nothing
 					.SalesOrderLineIDSelector.Value = Nothing
 					.CreditItemQtyTextBox.Value = 1
 				End If
 
-				If .CreditTypeIDComboBox.SelectedValue = CreditType.Product Then
+				If .CreditTypeIDComboBox.SelectedValue = Global.QUAVIRA.Common.DAL.Constants.CreditType.NotStockRelated Then
 					' Both result checks run before any field is changed, so a failed or ambiguous
 					' rate lookup leaves the line as it was.
 					Dim rslt = DataLayer.VATRate.Get(True, Nothing, True)
@@ -61,7 +61,7 @@ Namespace SalesOrderCreditLine.Editor
 
 			With _cfg.Fields
 
-				If .CreditTypeIDComboBox.SelectedValue = CreditType.CarriageOK Then
+				If .CreditTypeIDComboBox.SelectedValue = Global.QUAVIRA.Common.DAL.Constants.CreditType.Delivery Then
 					' Carriage credits keep the VAT amount as typed, so the rate is not applied
 					' here.
 					.CreditLinePriceIncVATTextBox.Value = .CreditLinePriceExcVATTextBox.Value + .CreditLinePriceVATTextBox.Value
@@ -85,7 +85,7 @@ Namespace SalesOrderCreditLine.Editor
 
 			With _cfg.Fields
 
-				If .CreditTypeIDComboBox.SelectedValue = CreditType.CarriageOK Then
+				If .CreditTypeIDComboBox.SelectedValue = Global.QUAVIRA.Common.DAL.Constants.CreditType.Delivery Then
 					.CreditLinePriceExcVATTextBox.Value = .CreditLinePriceIncVATTextBox.Value - .CreditLinePriceVATTextBox.Value
 				Else
 					' This reverses the exc-VAT edit: inc 120 at rate 0.2 gives exc 100 and VAT
@@ -152,7 +152,7 @@ Namespace SalesOrderCreditLine.Editor
 
 				' Rotation numbers are listed only for bonded stock on a chosen order line.
 				' Otherwise the list is emptied so no entries from another line remain.
-				If .SalesOrderLineID.HasValue AndAlso .StockTypeID = Common.Enums.StockTypes.BondedStock Then
+				If .SalesOrderLineID.HasValue AndAlso .StockTypeID = Global.QUAVIRA.Common.DAL.Constants.StockType.Bonded Then
 
 					Dim rslt = DataLayer.BondedStockSaleSummary.Get(.DispatchLocationID, .SalesOrderLineID, True)
 					If Not rslt.Success Then
@@ -184,7 +184,7 @@ Namespace SalesOrderCreditLine.Editor
 
 			With _cfg.Fields
 
-				If .CreditTypeIDComboBox.SelectedValue = CreditType.CarriageOK Then
+				If .CreditTypeIDComboBox.SelectedValue = Global.QUAVIRA.Common.DAL.Constants.CreditType.Delivery Then
 					.CreditLinePriceExcVATTextBox.Value = .CreditItemPriceTextBox.Value * .CreditItemQtyTextBox.Value
 					.CreditLinePriceVATTextBox.Value = Nothing
 					.CreditLinePriceIncVATTextBox.Value = Nothing
@@ -221,7 +221,7 @@ Namespace SalesOrderCreditLine.Editor
 				If .CreditItemQtyTextBox.Value > 0 Then
 					' The unit price follows PriceHasVAT, except on carriage lines, where it is
 					' always worked from the exc-VAT total.
-					If .PriceHasVAT AndAlso .CreditTypeIDComboBox.SelectedValue <> CreditType.CarriageOK Then
+					If .PriceHasVAT AndAlso .CreditTypeIDComboBox.SelectedValue <> Global.QUAVIRA.Common.DAL.Constants.CreditType.Delivery Then
 						.CreditItemPriceTextBox.Value = .CreditLinePriceIncVATTextBox.Value / .CreditItemQtyTextBox.Value
 					Else
 						.CreditItemPriceTextBox.Value = .CreditLinePriceExcVATTextBox.Value / .CreditItemQtyTextBox.Value

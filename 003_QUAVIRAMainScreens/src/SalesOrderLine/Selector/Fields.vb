@@ -88,7 +88,7 @@ Public Class Fields
         ' displayed.
         Grid_Columns.ClientID = New GridColumn(SalesOrderLine_Search.Fields.CLIENTID, ColumnType.Hidden, Nothing, Nothing, PinnedColumnPosition.None,
                                         PermissionType.None)
-        With Grid_Columns
+        With New Grid_Columns()
             .SalesOrderLineID = New GridColumn(SalesOrderLine_Search.Fields.SALESORDERLINEID, ColumnType.Hidden, Nothing, Nothing, PinnedColumnPosition.None,
                                             PermissionType.None)
             .StockTypeID = New GridColumn(SalesOrderLine_Search.Fields.STOCKTYPEID, ColumnType.Hidden, Nothing, Nothing, PinnedColumnPosition.None,

@@ -105,7 +105,7 @@ Namespace SalesOrderLine_Bonded.Editor
                     ' Splits the item quantity into whole batches, with the remainder going to
                     ' extra on the next line. Quantity 25 with batch size 12 gives 2 batches and 1
                     ' extra.
-                    .BatchQtyTextBox.Value = Math.Floor(.ItemQtyTextBox.Value / .BatchSizeTextBox.Value)
+                    .BatchQtyTextBox.Value = Math.Floor(CDec(.ItemQtyTextBox.Value / .BatchSizeTextBox.Value))
                 Else
                     .BatchQtyTextBox.Value = 0
                 End If

@@ -58,7 +58,7 @@ Public Class BusinessLogic
                 ' reads as Alt pressed and the key matching. Alt+S and Alt+C act only when the
                 ' button has FullAccess, so a locked or incomplete screen ignores them.
                 If e.KeyCode = Keys.F7 Then
-                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl)
+                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
                 ElseIf e.KeyCode = Keys.F8 Then
                     _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
                 ElseIf e.KeyCode = Keys.F12 Then

@@ -154,7 +154,7 @@ Public Class CustomMethods
             If .BatchSize > 0 AndAlso .ItemQtyTextBox.Value > 0 Then
                 ' Whole batches only: ItemQty 25 with BatchSize 10 gives BatchQty 2, and the
                 ' remaining 5 becomes ExtraQty below.
-                .BatchQtyTextBox.Value = Math.Floor(.ItemQtyTextBox.Value / .BatchSize)
+                .BatchQtyTextBox.Value = Math.Floor(CDec(.ItemQtyTextBox.Value / .BatchSize))
             Else
                 .BatchQtyTextBox.Value = 0
             End If

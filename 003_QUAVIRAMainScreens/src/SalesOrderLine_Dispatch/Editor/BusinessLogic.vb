@@ -322,35 +322,35 @@ Namespace SalesOrderLine_Dispatch.Editor
                 procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(, .SalesOrderID)
                 If Not procRes.Success Then
                     result = False
-                    If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
+                    If procRes.IsNotValidation Then MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
                 procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(, .SalesOrderID)
                 If Not procRes.Success Then
                     result = False
-                    If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
+                    If procRes.IsNotValidation Then MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
                 procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(.SalesOrderID)
                 If Not procRes.Success Then
                     result = False
-                    If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
+                    If procRes.IsNotValidation Then MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
                 procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(.SalesOrderID)
                 If Not procRes.Success Then
                     result = False
-                    If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
+                    If procRes.IsNotValidation Then MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
                 procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_PopulateSalesOrderStock.Execute(.SalesOrderID)
                 If Not procRes.Success Then
                     result = False
-                    If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
+                    If procRes.IsNotValidation Then MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 
@@ -359,7 +359,7 @@ Namespace SalesOrderLine_Dispatch.Editor
                 procRes = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_CalcBalance.Execute(.ClientID)
                 If Not procRes.Success Then
                     result = False
-                    If procRes.IsNotValidation Then Screens.MainForm.LogScreenProcResultError(procRes)
+                    If procRes.IsNotValidation Then MainForm.LogScreenProcResultError(procRes)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(procRes.UserErrorMessage())
                 End If
 

@@ -155,7 +155,7 @@ Partial Public Class Configuration
                 CustomMethodResult = _customMethods.PostInitialise()
                 If CustomMethodResult.HasMessage Then Throw New ScreenDataException(CustomMethodResult)
             End If
-            _businessLogic.Main_RefreshControlPermissions()
+            _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
             Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
             _businessLogic.RefreshState()
             SelectInitialControl()

@@ -191,7 +191,7 @@ Public Class CustomMethods
 
         ' Splits items into whole batches plus a remainder. Example: 40 items with a batch size of
         ' 12 gives 3 batches and 4 extra. With a zero batch size, every item counts as extra.
-        .BatchQtyTextBox.Value = Math.Floor(.ItemQtyTextBox.Value / .BatchSize)
+        .BatchQtyTextBox.Value = Math.Floor(CDec(.ItemQtyTextBox.Value / .BatchSize))
 
       Else
 

@@ -113,7 +113,7 @@ Public Class Configuration
     Catch ex As Common.Structures.ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(QUAVIRA.Common.Utility.ABORTANDCLOSE.DISPLAY_ERROR_MESSAGE, Nothing, ex)
+      SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
     Finally
       ' Runs after either catch has set the abort flag, so both failure kinds are reported the
       ' same way.
@@ -200,7 +200,7 @@ Public Class Configuration
     Catch ex As Common.Structures.ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(QUAVIRA.Common.Utility.ABORTANDCLOSE.DISPLAY_ERROR_MESSAGE, Nothing, ex)
+      SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
     Finally
       ' Also covers a ScreenDataException thrown by LoadScreenData during the refresh.
       If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)

@@ -53,7 +53,7 @@ Namespace SalesOrderLine_Pending.List
 
         End With
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, Nothing, ex)
@@ -197,7 +197,7 @@ Namespace SalesOrderLine_Pending.List
           End If
         End With
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, Nothing, ex)
@@ -224,11 +224,11 @@ Namespace SalesOrderLine_Pending.List
             ' new stock type. A failed load is raised as a ScreenDataException, which aborts and
             ' closes the screen through the Catch below.
             FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_ByStockType.Get(False, .StockTypeIDFilterComboBox.SelectedValue, False)
-            If FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM.Success = False Then Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM)
+            If FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM.Success = False Then Throw New QUAVIRA.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM)
             ' Initialize runs between setting and clearing WFSV.IsSuppressEvents. Keep the two
             ' assignments paired around it.
             WFSV.IsSuppressEvents = True
-            .DispatchLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM.Data, DAL.Silos.Location_ByStockType.Fields.LOCATIONID, DAL.Silos.Location_ByStockType.Fields.LOCATIONNAME)
+            .DispatchLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.DispatchLocationID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Location_ByStockType.Fields.LOCATIONID, QUAVIRA.Common.DAL.Silos.Location_ByStockType.Fields.LOCATIONNAME)
             WFSV.IsSuppressEvents = False
             .DispatchLocationIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
           Else
@@ -245,7 +245,7 @@ Namespace SalesOrderLine_Pending.List
           End If
         End With
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, Nothing, ex)
@@ -272,7 +272,7 @@ Namespace SalesOrderLine_Pending.List
           End If
         End With
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, Nothing, ex)
@@ -299,7 +299,7 @@ Namespace SalesOrderLine_Pending.List
           End If
         End With
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, Nothing, ex)
@@ -326,7 +326,7 @@ Namespace SalesOrderLine_Pending.List
           End If
         End With
 
-      Catch ex As Structures.ScreenDataException
+      Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, Nothing, ex)

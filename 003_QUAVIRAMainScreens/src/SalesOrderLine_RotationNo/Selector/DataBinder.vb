@@ -42,9 +42,7 @@ Public Class DataBinder
                     ' earlier rows in the grid.
                     If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
 
-                    Grid_DATA.Set()
-
-                    .Grid.RefreshGrid(Grid_DATA.Data)
+                    .Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
 
                     ' This happens only on the first load. The preselected line is selected and
                     ' its rotation number is shown in the search box.

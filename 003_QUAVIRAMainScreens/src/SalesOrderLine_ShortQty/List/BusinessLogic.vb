@@ -262,7 +262,7 @@ Namespace SalesOrderLine_ShortQty.List
         Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
 
             CloudStreet.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
-            _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL).Controls(0))
+            _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL).Controls(0), True)
 
         End Sub
 

@@ -104,7 +104,7 @@ Namespace SalesOrder_Dispatch.List
 
             Catch ex As Exception
 
-                SetAbortAndClose(ErrorType:=CloudStreetException.MessageType.GeneralError, ex:=ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
 
             Finally
 
@@ -206,7 +206,7 @@ Namespace SalesOrder_Dispatch.List
                 Case "Grid"
 
                     If IsContentShowing Then
-                        _businessLogic.RefreshGrids_GridTab()
+                        _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
 
                     End If
 
@@ -235,7 +235,7 @@ Namespace SalesOrder_Dispatch.List
 
             Catch ex As Exception
 
-                SetAbortAndClose(ErrorType:=CloudStreetException.MessageType.GeneralError, ex:=ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 If IsAbortAndClose Then

@@ -76,7 +76,7 @@ Public Class DataBinder
                                                      msg.Substring(msg.IndexOf("*")) & vbCrLf & ""))
                         Else
                             ' Grid row exists - update the data row with the latest values
-                            dt.Rows.Item(dt.Rows.IndexOf(updatingRows.Item(0))).ItemArray = errorRow.ItemArray
+                            dt.Rows.Item(dt.Rows.IndexOf(updatingRows.ElementAt(0))).ItemArray = errorRow.ItemArray
                         End If
 
                     Else
@@ -144,7 +144,7 @@ Public Class DataBinder
         With _cfg.Fields
             ' Only supplier and owner locations are listed. The filter combo requests the same
             ' flags, so the grid and the filter offer the same locations.
-            Grid_DATA.LocationID_CACHEITEM = RENNONOR.DataLayer.Location_SimpleList.Get(HasCustomers:=False, IsCustomer:=False, HasSuppliers:=False, IsSupplier:=True, HasOwners:=False, IsOwner:=True, HasHauliers:=False, IsHaulier:=False)
+            Grid_DATA.LocationID_CACHEITEM = RENNONOR.DataLayer.Location_SimpleList.Get(False, False, False, True, False, True, False, False)
             If Not Grid_DATA.LocationID_CACHEITEM.Success Then Throw New ScreenDataException(Grid_DATA.LocationID_CACHEITEM)
             .Grid.SetComboData(.Grid_Columns.LocationID, Grid_DATA.LocationID_CACHEITEM?.Data)
         End With

@@ -386,7 +386,7 @@ Namespace StockTake.Details
             ' Only new rows get the product list. A failed lookup is thrown to the caller, because
             ' this method has no handler of its own.
             If row.Value(Fields.Grid_Columns.StocktakeItemID) Is Nothing Then
-              Dim result = Product_SimpleList.Get(True, True, Nothing, Nothing)
+              Dim result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.Get(True, True, Nothing, Nothing)
               If Not result.Success Then Throw New ScreenDataException(result, False, False)
               .Grid.RebindCombo(result.Data)
             End If
@@ -1089,7 +1089,7 @@ Namespace StockTake.Details
         Dim result As ProcResult
         Dim success = True
 
-        result = StockTake_Confirm.Execute(.StocktakeID)
+        result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockTake_Confirm.Execute(.StocktakeID)
 
         If Not result.Success Then
           success = False
@@ -1100,7 +1100,7 @@ Namespace StockTake.Details
           Return False
         End If
 
-        result = DBSchedule_Immediate.Execute(565, Nothing)
+        result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBSchedule_Immediate.Execute(565, Nothing)
         If Not result.Success Then
           success = False
           If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)
@@ -1110,7 +1110,7 @@ Namespace StockTake.Details
         End If
 
         ' The parameter is serialized to {"IsTimeBasedSchedule":true}.
-        result = DBSchedule_Immediate.Execute(585, Newtonsoft.Json.JsonConvert.SerializeObject(New With {.IsTimeBasedSchedule = True}))
+        result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DBSchedule_Immediate.Execute(585, Newtonsoft.Json.JsonConvert.SerializeObject(New With {.IsTimeBasedSchedule = True}))
         If Not result.Success Then
           success = False
           If result.IsNotValidation Then MainForm.LogScreenProcResultError(result)

@@ -1,4 +1,5 @@
 Imports CloudStreet.WinForms.Settings
+Imports CloudStreet.WinForms.Helpers
 Imports QUAVIRA.Common.DAL.Silos
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.Common.Structures

@@ -70,21 +70,21 @@ Namespace StockTakeItem.Editor
                 ' An existing item takes its values from the cached record; a new item takes spawn
                 ' values only on the first refresh, and later refreshes leave them as they are.
                 If .StocktakeItemID IsNot Nothing Then
-                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(StocktakeItem.Fields.LOCATIONID, True)
+                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.StocktakeItem.Fields.LOCATIONID, True)
                 End If
                 If .StocktakeItemID Is Nothing AndAlso Not _cfg.IsInitialised Then
                     .LocationID = _cfg.SpawnParameters.LocationID
                 End If
 
                 If .StocktakeItemID IsNot Nothing Then
-                    .StocktakeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(StocktakeItem.Fields.STOCKTAKEID, True)
+                    .StocktakeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.StocktakeItem.Fields.STOCKTAKEID, True)
                 End If
                 If .StocktakeItemID Is Nothing AndAlso Not _cfg.IsInitialised Then
                     .StocktakeID = _cfg.SpawnParameters.StocktakeID
                 End If
 
                 If .StocktakeItemID IsNot Nothing Then
-                    .ActualItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(StocktakeItem.Fields.ACTUALITEMQTY, True)
+                    .ActualItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.StocktakeItem.Fields.ACTUALITEMQTY, True)
                 End If
 
                 ' ProductIDComboBox
@@ -97,7 +97,7 @@ Namespace StockTakeItem.Editor
                 ' The list is bound before SelectedValue is set so the value has an item to match.
                 .ProductIDComboBox.Initialize(SCREENDATA.ProductIDComboBox_CACHEITEM.Data, Product_SimpleList.Fields.PRODUCTID, Product_SimpleList.Fields.PRODUCTFULLNAME)
                 If .StocktakeItemID IsNot Nothing Then
-                    .ProductIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(StocktakeItem.Fields.PRODUCTID, True)
+                    .ProductIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.StocktakeItem.Fields.PRODUCTID, True)
                 End If
                 If .StocktakeItemID Is Nothing AndAlso Not _cfg.IsInitialised Then
                     .ProductIDComboBox.SelectedValue = _cfg.SpawnParameters.ProductID
@@ -117,7 +117,7 @@ Namespace StockTakeItem.Editor
                     .StockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 End If
                 If .StocktakeItemID IsNot Nothing Then
-                    .StockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(StocktakeItem.Fields.STOCKLOCATIONID, True)
+                    .StockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.StocktakeItem.Fields.STOCKLOCATIONID, True)
                 End If
                 If .StocktakeItemID Is Nothing AndAlso Not _cfg.IsInitialised Then
                     .StockLocationIDComboBox.SelectedValue = _cfg.SpawnParameters.StockLocationID

@@ -137,7 +137,6 @@ Namespace Stock_Discontinuation.List
 
         MyBase.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
-        Me.BusinessLogic.RefreshState()
 
         Me.SelectInitialControl()
 

@@ -117,7 +117,7 @@ Public Class DataBinder
                 ' Target places depend on the depot. The combo is enabled and loaded from that
                 ' depot's places only when LocationID is known.
                 .ToStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
-                SCREENDATA.ToStockLocationIDComboBox_CACHEITEM = DataLayerHelper.StockLocation.Get(Nothing, .LocationID)
+                SCREENDATA.ToStockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Nothing, .LocationID)
 
                 If Not SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Success Then
                     Throw New ScreenDataException(SCREENDATA.ToStockLocationIDComboBox_CACHEITEM)
