@@ -53,6 +53,16 @@ Public Class Configuration
 
         With Me.Fields
             .MainCancelButton.ControlPermissions.ApplyPermissionType()
+            .ApplicationTextBox.ControlPermissions.ApplyPermissionType()
+            .ApplicationTextBox_Label.ControlPermissions.ApplyPermissionType()
+            .VersionTextBox.ControlPermissions.ApplyPermissionType()
+            .VersionTextBox_Label.ControlPermissions.ApplyPermissionType()
+            .ServerTextBox.ControlPermissions.ApplyPermissionType()
+            .ServerTextBox_Label.ControlPermissions.ApplyPermissionType()
+            .DatabaseTextBox.ControlPermissions.ApplyPermissionType()
+            .DatabaseTextBox_Label.ControlPermissions.ApplyPermissionType()
+            .UserTextBox.ControlPermissions.ApplyPermissionType()
+            .UserTextBox_Label.ControlPermissions.ApplyPermissionType()
         End With
 
     End Sub
