@@ -434,6 +434,9 @@ Public Class BusinessLogic
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
             End If
 
+            .MainSaveButton.ControlPermissions.ApplyPermissionType()
+            .MainCancelButton.ControlPermissions.ApplyPermissionType()
+            .MainDeleteButton.ControlPermissions.ApplyPermissionType()
 
         End With
 
