@@ -28,7 +28,20 @@ Namespace CloudStreet.WinForms.Security
 
     Public Property SecurityGroup As String
     Public Property DesignPermissionType As PermissionType
+    ''' <summary>
+    ''' The modal layer the screens set as their data turns dirty or clean; a change shows on the owner at once.
+    ''' </summary>
     Public Property ModalPermissionType As PermissionType
+      Get
+        Return _modalPermissionType
+      End Get
+      Set(value As PermissionType)
+        If value = _modalPermissionType Then Return
+        _modalPermissionType = value
+        ApplyPermissionType()
+      End Set
+    End Property
+    Private _modalPermissionType As PermissionType
     Public Property StatePermissionType As PermissionType
     Public Property DependencyPermissionType As PermissionType
     Public Property RuntimePermissionType As PermissionType

@@ -434,9 +434,6 @@ Public Class BusinessLogic
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
             End If
 
-            .MainSaveButton.ControlPermissions.ApplyPermissionType()
-            .MainCancelButton.ControlPermissions.ApplyPermissionType()
-            .MainDeleteButton.ControlPermissions.ApplyPermissionType()
 
         End With
 
