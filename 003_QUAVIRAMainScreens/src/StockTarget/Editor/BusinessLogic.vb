@@ -42,7 +42,7 @@ Public Class BusinessLogic
                 ' F7 and F8 move focus between controls; F12 and F11 only highlight the Save and
                 ' Cancel buttons.
                 If e.KeyCode = Keys.F7 Then
-                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl)
+                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
 
                 ElseIf e.KeyCode = Keys.F8 Then
                     _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
@@ -73,7 +73,7 @@ Public Class BusinessLogic
             ' flag, so the screen closes however the flag was set.
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -121,7 +121,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -144,7 +144,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -167,7 +167,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -190,7 +190,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -213,7 +213,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -338,7 +338,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(SystemEnums.ScreenExceptionType.General, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.General, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

@@ -86,7 +86,7 @@ Namespace StockTarget.Editor
                 ' is reported as unhandled.
                 SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ERROR_UnHandled, , ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Unhandled, , ex)
             Finally
                 ' This runs on success and on failure, but reports a critical error only when one
                 ' of the handlers above set the abort flag.
@@ -169,7 +169,7 @@ Namespace StockTarget.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ERROR_UnHandled, , ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Unhandled, , ex)
             Finally
                 If IsAbortAndClose Then DirectCast(My.Forms.MainForm, MainForm).ScreenCriticalError(Me)
             End Try

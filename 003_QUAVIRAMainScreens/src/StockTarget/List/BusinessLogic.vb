@@ -156,7 +156,7 @@ Public Class BusinessLogic
             ' critical error once, whichever catch set the abort.
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -391,7 +391,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -445,7 +445,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -477,7 +477,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -516,7 +516,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -549,7 +549,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -581,7 +581,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -630,7 +630,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CacheItemException.ErrorTypes.ApplicationError, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.APPLICATION_ERROR, , ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

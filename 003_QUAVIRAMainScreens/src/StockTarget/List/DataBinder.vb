@@ -172,7 +172,7 @@ Namespace StockTarget.List
       If screenFields.LocationIDFilterComboBox.SelectedValue IsNot Nothing Then
         FILTER_PANEL_DATA.DefaultStockLocationID_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Nothing, screenFields.LocationIDFilterComboBox.SelectedValue)
         If Not FILTER_PANEL_DATA.DefaultStockLocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.DefaultStockLocationID_CACHEITEM, False, False)
-        screenFields.DefaultStockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.DefaultStockLocationID_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+        screenFields.DefaultStockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.DefaultStockLocationID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
         screenFields.DefaultStockLocationIDFilterComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Update
       Else
         screenFields.DefaultStockLocationIDFilterComboBox.SelectedValue = Nothing

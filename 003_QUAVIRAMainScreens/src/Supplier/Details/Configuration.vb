@@ -175,15 +175,15 @@ Namespace Supplier.Details
                 ' Only the selected tab's grids and permissions are refreshed.
                 Select Case Fields.Tabs.SelectedTab
                     Case "Main"
-                        _businessLogic.Main_RefreshControlPermissions()
+                        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
                     Case "Contact"
                         If IsContentShowing Then
-                            _businessLogic.RefreshGrids_ContactTab()
+                            _businessLogic.RefreshGrids_ContactTab(Nothing, Nothing)
                         End If
-                        _businessLogic.Contact_RefreshControlPermissions()
+                        _businessLogic.Contact_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
                     Case "ContactLog"
                         If IsContentShowing Then
-                            _businessLogic.RefreshGrids_ContactLogTab()
+                            _businessLogic.RefreshGrids_ContactLogTab(Nothing, Nothing)
                         End If
                 End Select
 
@@ -208,7 +208,7 @@ Namespace Supplier.Details
                 ' unsaved edits. Main permissions are then reapplied before the error is reported.
                 If IsAbortAndClose Then
                     _dataBinder.IsDirty = False
-                    _businessLogic.Main_RefreshControlPermissions()
+                    _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
                     MainForm.ScreenCriticalError(Me)
                 End If
 

@@ -18,7 +18,7 @@ Namespace Supplier.List
             ' never makes the panel invalid.
             If fields.SupplierTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.NoCheck Then
                 If SupplierTypeID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.SupplierType.CacheExists(SupplierTypeID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SupplierType.CacheExists(SupplierTypeID_CACHEITEM.CacheItemID) _
                 Or Now >= SupplierTypeID_CACHEITEM.ExpiryDateTime Then
 
                     ' Clearing makes later checks fail at the Nothing test.
@@ -30,7 +30,7 @@ Namespace Supplier.List
 
             If fields.CurrencyIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.NoCheck Then
                 If CurrencyID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.Currency.CacheExists(CurrencyID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Currency.CacheExists(CurrencyID_CACHEITEM.CacheItemID) _
                 Or Now >= CurrencyID_CACHEITEM.ExpiryDateTime Then
 
                     CurrencyID_CACHEITEM = Nothing

@@ -12,7 +12,7 @@ Namespace Supplier.List
 
             ' An entry counts only while the data layer still holds it and its expiry time lies
             ' ahead; otherwise it is dropped.
-            If Not Helpers.RENNONOR.DataLayer.Supplier_List.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_List.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
 
                 CacheItem = Nothing
 

@@ -38,7 +38,7 @@ Public Class BusinessLogic
         Catch cdex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(cdex.ErrorType, cdex.Message, Nothing, cdex.ParameterText, cdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Constants.ErrorTypes.PROBLEM_SHOWING_DATA, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             ' Both catches set the abort flag, so any error passes the screen to
             ' MainForm.ScreenCriticalError.
@@ -63,7 +63,7 @@ Public Class BusinessLogic
         Catch cdex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(cdex.ErrorType, cdex.Message, Nothing, cdex.ParameterText, cdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Constants.ErrorTypes.PROBLEM_SHOWING_DATA, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

@@ -107,7 +107,7 @@ Public Class Configuration
         Catch cdex As QUAVIRA.Common.Structures.ScreenDataException
             SetAbortAndClose(cdex.ErrorType, cdex.Message, Nothing, cdex.ParameterText, cdex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(QUAVIRA.Common.Constants.ErrorTypes.PROBLEM_INITIALISING_PAGE, , ex)
+            SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me)
@@ -165,7 +165,7 @@ Public Class Configuration
         Catch cdex As QUAVIRA.Common.Structures.ScreenDataException
             SetAbortAndClose(cdex.ErrorType, cdex.Message, Nothing, cdex.ParameterText, cdex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(QUAVIRA.Common.Constants.ErrorTypes.PROBLEM_SHOWING_DATA, , ex)
+            SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me)

@@ -89,7 +89,7 @@ Public Class DataBinder
         Catch cdex As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(cdex.ErrorType, cdex.Message, Nothing, cdex.ParameterText, cdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Constants.ErrorTypes.PROBLEM_SHOWING_DATA, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

@@ -23,8 +23,8 @@ Friend Module Grid_DATA
 		'No CacheItem
 		If CacheItem Is Nothing Then Return False
 
-		'Invalid ClassCache or expired CacheItem
-		If ClassCache.CacheExists(Of Supplier_Search, Selector_PayLoad)(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= AdoHelper.Now Then
+		'Invalid cache entry or expired CacheItem
+		If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= Now Then
 			' Dropping the stale item makes later calls return False at the null check.
 			CacheItem = Nothing
 			Return False

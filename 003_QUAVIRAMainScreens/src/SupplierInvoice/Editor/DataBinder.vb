@@ -146,7 +146,7 @@ Namespace SupplierInvoice.Editor
       With _cfg.Fields
         If .SupplierID.HasValue Then
           Dim dataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
-          If dataTable.IsNotEmpty Then
+          If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dataTable) Then
             ' Shows the first matching supplier's name. No match clears the display text.
             .SupplierIDSelector.Value = dataTable.Rows(0).Field(Of String)(SupplierSearchFields.SUPPLIERNAME).ToString
           Else

@@ -10,7 +10,7 @@ Namespace SupplierInvoice_Allocation.List
 
             If CacheItem Is Nothing Then Return False
 
-            If Not Helpers.RENNONOR.DataLayer.SupplierInvoiceReconciliation.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SupplierInvoiceReconciliation.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
 
                 CacheItem = Nothing
 

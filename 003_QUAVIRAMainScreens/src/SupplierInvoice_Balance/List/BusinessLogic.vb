@@ -98,7 +98,7 @@ Namespace SupplierInvoice_Balance.List
                     Case .Grid_Columns.EditSupplierInvoice_BalanceButton.Name
                         ' A row without a SupplierID opens nothing.
                         If row.Value(.Grid_Columns.SupplierID) Is Nothing Then Return
-                        App.MainForm.OpenScreen(GetType(SupplierInvoice_Balance.Details.Configuration), New SupplierInvoice_Balance.Details.SpawnParameters() With {.SupplierID = row.Value(.Grid_Columns.SupplierID)})
+                        App.MainForm.OpenScreen(GetType(SupplierInvoice_Balance.Details.Configuration), New SupplierInvoice_Balance.Details.SpawnParameters() With {.SupplierID = row.Value(Fields.Grid_Columns.SupplierID)})
 
                 End Select
             End With

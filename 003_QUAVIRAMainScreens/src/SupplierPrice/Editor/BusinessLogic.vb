@@ -116,7 +116,7 @@ Namespace SupplierPrice.Editor
           If .ProductID.HasValue Then
             ' The volume is looked up fresh on each change. It is display only and is not checked
             ' by Main_IsValid.
-            .ProductVolumeTextBox.Value = RENNONOR.DataLayer.Product.Get(.ProductID).GetSingleValue(Of Decimal?)(Product.Fields.PRODUCTVOLUME)
+            .ProductVolumeTextBox.Value = RENNONOR.DataLayer.Product.Get(.ProductID).GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTVOLUME)
           Else
             .ProductVolumeTextBox.Value = Nothing
           End If
@@ -196,7 +196,7 @@ Namespace SupplierPrice.Editor
             ' the quote change handler. That handler would otherwise fetch a currency and mark the
             ' record dirty midway.
             WFSV.IsSuppressEvents = True
-            .SupplierQuoteIDComboBox.Initialize(ScreenData.SupplierQuoteIDComboBox_CACHEITEM.Data, SupplierQuote.Fields.SUPPLIERQUOTEID, SupplierQuote.Fields.SUPPLIERQUOTENAME)
+            .SupplierQuoteIDComboBox.Initialize(ScreenData.SupplierQuoteIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SUPPLIERQUOTEID, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SUPPLIERQUOTENAME)
             WFSV.IsSuppressEvents = False
           Else
             'Set SupplierQuoteCBO permissions to DependencyDisabled
@@ -235,7 +235,7 @@ Namespace SupplierPrice.Editor
             If Not (ScreenData.SupplierQuoteIDComboBox_CACHEITEM.Success) Then Throw New ScreenDataException(ScreenData.SupplierQuoteIDComboBox_CACHEITEM)
 
             WFSV.IsSuppressEvents = True
-            .SupplierQuoteIDComboBox.Initialize(ScreenData.SupplierQuoteIDComboBox_CACHEITEM.Data, SupplierQuote.Fields.SUPPLIERQUOTEID, SupplierQuote.Fields.SUPPLIERQUOTENAME)
+            .SupplierQuoteIDComboBox.Initialize(ScreenData.SupplierQuoteIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SUPPLIERQUOTEID, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SUPPLIERQUOTENAME)
             WFSV.IsSuppressEvents = False
           Else
             'Set SupplierQuoteCBO permissions to DependencyDisabled
@@ -263,7 +263,7 @@ Namespace SupplierPrice.Editor
 
           If .SupplierQuoteIDComboBox.SelectedValue IsNot Nothing Then
             ' The currency is fetched by quote ID alone. The other filters are passed as Nothing.
-            .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.SupplierQuote.Get(Nothing, False, Nothing, Nothing, .SupplierQuoteIDComboBox.SelectedValue).GetSingleValue(Of String)(SupplierQuote.Fields.CURRENCYCODE)
+            .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.SupplierQuote.Get(Nothing, False, Nothing, Nothing, .SupplierQuoteIDComboBox.SelectedValue).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.CURRENCYCODE)
           Else
             .CurrencyCodeTextBox.Value = Nothing
           End If

@@ -173,7 +173,7 @@ Namespace SupplierPrice.Editor
             End If
 
             ' Display errors
-            If errors.Count > 0 Then Helpers.MessageBoxHelper.ShowOK(String.Join(vbNewLine, errors))
+            If errors.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbNewLine, errors))
 
             Return (errors.Count = 0)
         End Function
@@ -194,7 +194,7 @@ Namespace SupplierPrice.Editor
                 ' Only non-validation failures are logged, but the user sees the message in both
                 ' cases.
                 If procResult.IsNotValidation Then MainForm.LogScreenProcResultError(procResult)
-                Helpers.MessageBoxHelper.ShowOK(procResult.UserErrorMessage())
+                CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(procResult.UserErrorMessage())
             End If
 
             ' This is copied whether the save succeeded or failed.
@@ -215,7 +215,7 @@ Namespace SupplierPrice.Editor
                 Return True
             Else
                 If procResult.IsNotValidation Then MainForm.LogScreenProcResultError(procResult)
-                Helpers.MessageBoxHelper.ShowOK(procResult.UserErrorMessage)
+                CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(procResult.UserErrorMessage)
                 Return False
             End If
 

@@ -18,7 +18,7 @@ Namespace SupplierPrice.List
                     Case DAL.Silos.SupplierPrice_List.Fields.SUPPLIERQUOTEID
                         ' Clearing the quote leaves currency and stock type as they were.
                         If row.Value(Fields.Grid_Columns.SupplierQuoteID) IsNot Nothing Then
-                            Dim scSupplierQuote As DAL.Framework.CacheItem = Helpers.RENNONOR.DataLayer.SupplierQuote.Get(supplierquoteid:=row.Value(Fields.Grid_Columns.SupplierQuoteID))
+                            Dim scSupplierQuote As DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SupplierQuote.Get(supplierquoteid:=row.Value(Fields.Grid_Columns.SupplierQuoteID))
                             If Not scSupplierQuote.Success Then Return New CustomMethodError(scSupplierQuote)
                             ' Rows(0) is read below, so the lookup must return exactly one row. On
                             ' an error or a row count other than one, the method returns before

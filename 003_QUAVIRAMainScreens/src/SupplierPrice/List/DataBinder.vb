@@ -89,12 +89,12 @@ Public Class DataBinder
       'function or operations.
 
       With Grid_DATA.CacheItem.Data
-        .Columns.Add(New DataColumn(Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
-        .Columns.Add(New DataColumn(Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
-        .Columns.Add(New DataColumn(Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
-        .Columns.Add(New DataColumn(Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+        .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
+        .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+        .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+        .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
         'add the field that has the error text
-        .Columns.Add(New DataColumn(Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
+        .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
 
       End With
 #End Region
@@ -104,18 +104,18 @@ Public Class DataBinder
       If .Grid.ErrorData IsNot Nothing Then
         Dim errorList As New List(Of String)
         For Each errorRow As DataRow In .Grid.ErrorData.Rows
-          Dim current_id As Int32? = errorRow.Field(Of Int32?)(Grid_Columns.SupplierPriceID.ColumnName)
+          Dim current_id As Int32? = errorRow.Field(Of Int32?)(Fields.Grid_Columns.SupplierPriceID.ColumnName)
           If current_id IsNot Nothing Then
 
             'get matching existing row
             Dim rows = (From row As DataRow In
                         Grid_DATA.CacheItem.Data.Rows
-                        Where row.Field(Of Int32?)(Grid_Columns.SupplierPriceID.ColumnName) = current_id)
+                        Where row.Field(Of Int32?)(Fields.Grid_Columns.SupplierPriceID.ColumnName) = current_id)
 
             If Not rows.Any Then
               'no rows found, do not sink data, store error and continue
-              Dim errorString As String = errorRow.Field(Of String)(Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
-              errorList.Add(String.Format("{0}: {1}{2}{3}", Grid_Columns.SupplierPriceID.ColumnName, current_id, vbCrLf,
+              Dim errorString As String = errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
+              errorList.Add(String.Format("{0}: {1}{2}{3}", Fields.Grid_Columns.SupplierPriceID.ColumnName, current_id, vbCrLf,
               errorString.Substring(errorString.IndexOf("*")) + vbCrLf))
               Continue For
 
@@ -200,13 +200,13 @@ Public Class DataBinder
       'will be wiped. See SetComboData method on Grid for more information.
       Grid_DATA.SupplierID_CACHEITEM = RENNONOR.DataLayer.Supplier_SimpleList.Get(False)
       If Not Grid_DATA.SupplierID_CACHEITEM.Success Then Throw New ScreenDataException(Grid_DATA.SupplierID_CACHEITEM)
-      .Grid.SetComboData(COLUMN_SUPPLIERID, Grid_DATA.SupplierID_CACHEITEM?.Data)
+      .Grid.SetComboData(Fields.Grid_Columns.SupplierID, Grid_DATA.SupplierID_CACHEITEM?.Data)
       Grid_DATA.SupplierQuoteID_CACHEITEM = RENNONOR.DataLayer.SupplierQuote.Get(Nothing, False , Nothing, Nothing, Nothing)
       If Not Grid_DATA.SupplierQuoteID_CACHEITEM.Success Then Throw New ScreenDataException(Grid_DATA.SupplierQuoteID_CACHEITEM)
-      .Grid.SetComboData(COLUMN_SUPPLIERQUOTEID, Grid_DATA.SupplierQuoteID_CACHEITEM?.Data)
+      .Grid.SetComboData(Fields.Grid_Columns.SupplierQuoteID, Grid_DATA.SupplierQuoteID_CACHEITEM?.Data)
       Grid_DATA.ProductID_CACHEITEM = RENNONOR.DataLayer.Product_SimpleList.Get(False , False , Nothing, Nothing)
       If Not Grid_DATA.ProductID_CACHEITEM.Success Then Throw New ScreenDataException(Grid_DATA.ProductID_CACHEITEM)
-      .Grid.SetComboData(COLUMN_PRODUCTID, Grid_DATA.ProductID_CACHEITEM?.Data)
+      .Grid.SetComboData(Fields.Grid_Columns.ProductID, Grid_DATA.ProductID_CACHEITEM?.Data)
 #End Region
 
     End With
@@ -290,7 +290,7 @@ Public Class DataBinder
 
         FILTER_PANEL_DATA.SupplierQuoteID_CACHEITEM = RENNONOR.DataLayer.SupplierQuote.Get(Nothing, False, Nothing, .SupplierID, Nothing)
         If Not FILTER_PANEL_DATA.SupplierQuoteID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.SupplierQuoteID_CACHEITEM, False, False)
-        .SupplierQuoteIDFilterComboBox.Initialize(FILTER_PANEL_DATA.SupplierQuoteID_CACHEITEM.Data, SupplierQuote.Fields.SupplierQuoteID, SupplierQuote.Fields.SupplierQuoteName)
+        .SupplierQuoteIDFilterComboBox.Initialize(FILTER_PANEL_DATA.SupplierQuoteID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SupplierQuoteID, QUAVIRA.Common.DAL.Silos.SupplierQuote.Fields.SupplierQuoteName)
 
         If Not _cfg.IsInitialised Then
           If _cfg.SpawnParameters.HasSpawnCallValue Then .SupplierQuoteIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.SupplierQuoteID
@@ -458,7 +458,7 @@ Public Class DataBinder
 
           For Each deletedRow As DataRow In (From dr As DataRow In .Grid.Data
                                              Where dr.Field(Of Boolean?)(
-                                               Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault)
+                                               Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault)
 
             Dim result As ProcResult = RENNONOR.DataLayer.SupplierPrice.Delete(deletedRow.Field(Of Int32?)(SupplierPrice_List.Fields.SupplierPriceID))
 
@@ -472,8 +472,8 @@ Public Class DataBinder
 #End Region
 
               'update row with info to display in a grid error modal
-              deletedRow.SetField(Of String)(Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
-              deletedRow.SetField(Of Boolean)(Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+              deletedRow.SetField(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
+              deletedRow.SetField(Of Boolean)(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
 
               'import the changed row to error data, this is shown in the error modal
               If .Grid.ErrorData Is Nothing Then .Grid.ErrorData = .Grid.Data.Clone 'get the cloned data source on first error only
@@ -495,9 +495,9 @@ Public Class DataBinder
           For Each changedRow As DataRow In (From cr As DataRow In .Grid.Data
                                              Where
                                              cr.Field(Of Boolean?)(
-                                               Grid_Columns.COLUMN_HASCHANGED.ColumnName) And
+                                               Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName) And
                                              Not cr.Field(Of Boolean?)(
-                                               Grid_Columns.COLUMN_ISDELETED.ColumnName))
+                                               Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName))
 
 
 
@@ -518,8 +518,8 @@ Public Class DataBinder
 #End Region
 
               'update row with info to display in a grid error modal
-              changedRow.SetField(Of String)(Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
-              changedRow.SetField(Of Boolean)(Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+              changedRow.SetField(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
+              changedRow.SetField(Of Boolean)(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
 
               'import the changed row to error data, this is shown in the error modal
               If .Grid.ErrorData Is Nothing Then .Grid.ErrorData = .Grid.Data.Clone 'get the cloned data source on first error only

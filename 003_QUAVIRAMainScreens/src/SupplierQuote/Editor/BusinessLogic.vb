@@ -57,7 +57,7 @@ Public Class BusinessLogic
           End If
         End If
       End With
-    Catch ex As ScreenDataException
+    Catch ex As QUAVIRA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ErrorCodes.Unexpected_Error, Nothing, ex, Nothing, Nothing, Nothing)
@@ -103,7 +103,7 @@ Public Class BusinessLogic
         _cfg.DataBinder.IsDirty = True
         Main_RefreshControlPermissions(UserInteractionType.Text)
       End With
-    Catch ex As ScreenDataException
+    Catch ex As QUAVIRA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ErrorCodes.Unexpected_Error, Nothing, ex, Nothing, Nothing, Nothing)
@@ -119,7 +119,7 @@ Public Class BusinessLogic
         _cfg.DataBinder.IsDirty = True
         Main_RefreshControlPermissions(UserInteractionType.Text)
       End With
-    Catch ex As ScreenDataException
+    Catch ex As QUAVIRA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ErrorCodes.Unexpected_Error, Nothing, ex, Nothing, Nothing, Nothing)
@@ -142,7 +142,7 @@ Public Class BusinessLogic
         _cfg.DataBinder.IsDirty = True
         Main_RefreshControlPermissions(UserInteractionType.Text)
       End With
-    Catch ex As ScreenDataException
+    Catch ex As QUAVIRA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ErrorCodes.Unexpected_Error, Nothing, ex, Nothing, Nothing, Nothing)
@@ -158,7 +158,7 @@ Public Class BusinessLogic
         _cfg.DataBinder.IsDirty = True
         Main_RefreshControlPermissions(UserInteractionType.Text)
       End With
-    Catch ex As ScreenDataException
+    Catch ex As QUAVIRA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ErrorCodes.Unexpected_Error, Nothing, ex, Nothing, Nothing, Nothing)
@@ -232,8 +232,8 @@ Public Class BusinessLogic
     With _cfg.Fields
       ' isNew and isEdit are always opposites, both derived from whether SupplierQuoteID has a
       ' value.
-      state = (New State(isNew:=Not .SupplierQuoteID.HasValue,
-                         isEdit:=.SupplierQuoteID.HasValue))
+      state = (New State(Add:=Not .SupplierQuoteID.HasValue,
+                         Edit:=.SupplierQuoteID.HasValue))
     End With
     Return state
   End Function
@@ -263,7 +263,7 @@ Public Class BusinessLogic
         .MainDeleteButton.ControlPermissions.ApplyPermissionType()
 
       End With
-    Catch ex As ScreenDataException
+    Catch ex As QUAVIRA.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
     Catch ex As Exception
       _cfg.SetAbortAndClose(ErrorCodes.Unexpected_Error, Nothing, ex, Nothing, Nothing, Nothing)

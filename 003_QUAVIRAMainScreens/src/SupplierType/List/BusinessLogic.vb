@@ -57,7 +57,7 @@ Namespace SupplierType.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(FormErrorType.UnknownError, Nothing, ex)
+				_cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.UnknownError, Nothing, ex)
 			Finally
 				' Either catch marks the screen for abort, and it is then reported as a critical
 				' error.

@@ -62,7 +62,7 @@ Public Class DataBinder
 						.Rows.InsertAt(newRow, 0)
 					Else
             'Get the related row in the main grid by searching for the ID and get the index number of the found row
-            Dim row As Data.DataRow = (From d As Data.DataRow In .Rows Where d.Field(Of Integer?)(Fields.Grid_Columns.SupplierTypeID.ColumnName) = rowID Select d).FirstOrDefault()
+            Dim row As Data.DataRow = (From d As Data.DataRow In .AsEnumerable() Where Nullable.Equals(d.Field(Of Integer?)(Fields.Grid_Columns.SupplierTypeID.ColumnName), rowID) Select d).FirstOrDefault()
             'Check to see if the related row was found in the main Grid DataTable
             If row Is Nothing Then
               'Could not find the related row ID on the main grid (which typically suggests that it has since been deleted or is stale and needs refreshing)

@@ -187,7 +187,7 @@ Public Class BusinessLogic
         Catch rex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, , rex.ParameterText, rex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Constants.ExceptionType.ScreenProgramming, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             ' Abort is flagged by the catch blocks. Finally reports it once, whichever path ended
             ' the handler.
@@ -313,7 +313,7 @@ Public Class BusinessLogic
         Catch rex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, , rex.ParameterText, rex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Constants.ExceptionType.ScreenProgramming, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -339,7 +339,7 @@ Public Class BusinessLogic
         Catch rex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, , rex.ParameterText, rex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Constants.ExceptionType.ScreenProgramming, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -365,7 +365,7 @@ Public Class BusinessLogic
         Catch rex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, , rex.ParameterText, rex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Constants.ExceptionType.ScreenProgramming, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -451,7 +451,7 @@ Public Class BusinessLogic
         Catch rex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, , rex.ParameterText, rex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(Common.Constants.ExceptionType.ScreenProgramming, , ex)
+            _cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
         End Try

@@ -58,7 +58,7 @@ Namespace TillReconciliation.List
 
             'DATA GRID
             With GRID_DATA
-                .CacheItem = Helpers.RENNONOR.DataLayer.TillReconciliation_List.Get(screenFields.ReconciliationDateFromFilterDatePicker.Value,
+                .CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.TillReconciliation_List.Get(screenFields.ReconciliationDateFromFilterDatePicker.Value,
                                                                                screenFields.ReconciliationDateToFilterDatePicker.Value,
                                                                                screenFields.LocationIDFilterComboBox.SelectedValue)
                 ' A failed load stops the refresh before the grid is touched.
@@ -153,7 +153,7 @@ Namespace TillReconciliation.List
                 End If
 
                 With FILTER_PANEL_DATA
-                    .LocationID_CACHEITEM = Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(False, False, False, False, False, True, False, True)
+                    .LocationID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(False, False, False, False, False, True, False, True)
                     If Not .LocationID_CACHEITEM.Success Then Throw New ScreenDataException(.LocationID_CACHEITEM, False, False)
                 End With
 

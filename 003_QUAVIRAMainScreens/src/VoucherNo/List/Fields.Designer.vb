@@ -47,32 +47,32 @@ Namespace VoucherNo.List
             _cfg = configuration
 
             HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label With {
-                .Font = Helpers.StyleHelper.GetFont(14, False, False),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False),
                 .ForeColor = Color.White,
                 .Caption = "Gift Vouchers"
             }
 
             HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label With {
-                .Font = Helpers.StyleHelper.GetFont(12, False, False),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12, False, False),
                 .ForeColor = Color.Yellow
             }
 
             HeaderPanelUserInfoLabel = New CloudStreet.WinForms.Controls.Labels.Label With {
                 .Caption = CloudStreet.WinForms.Settings.WFSV.CurrentUser.DisplayName & " - " & CloudStreet.WinForms.Settings.WFSV.CurrentUser.UserRole,
                 .AutoSize = False,
-                .Font = Helpers.StyleHelper.GetFont(8.25!, False, False),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(8.25!, False, False),
                 .ForeColor = Color.White,
                 .TextAlignment = ContentAlignment.TopRight
             }
 
             FilterPanelExpandedFilterLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Filters",
-                .Font = Helpers.StyleHelper.GetFont(14, False, False),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False),
                 .ForeColor = Color.White}
 
             FilterPanelCollapsedFilterLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "Filters",
-                .Font = Helpers.StyleHelper.GetFont(14, False, False),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(14, False, False),
                 .ForeColor = Color.White,
                 .TextOrientation = System.Windows.Forms.Orientation.Vertical}
 
@@ -94,7 +94,7 @@ Namespace VoucherNo.List
 
             Filter_ValidationLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {
                 .Caption = "",
-                .Font = Helpers.StyleHelper.GetFont(8, True, False),
+                .Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(8, True, False),
                 .ForeColor = Color.FromArgb(255, 247, 91)}
 
             FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.None

@@ -301,7 +301,7 @@ Namespace WineSearcherReport.List
                         ' flag must be set back straight after Initialize, or every later handler
                         ' on the screen is silenced.
                         SETTINGS.WFSV.IsSuppressEvents = True
-                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                         SETTINGS.WFSV.IsSuppressEvents = False
                         ' The category box is editable only while a type is chosen, and read-only
                         ' with an empty list otherwise.
@@ -374,7 +374,7 @@ Namespace WineSearcherReport.List
                         ' not fire the sub-category change handler. The flag must be set back
                         ' straight after Initialize.
                         SETTINGS.WFSV.IsSuppressEvents = True
-                        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                         SETTINGS.WFSV.IsSuppressEvents = False
                         .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Full
                     Else

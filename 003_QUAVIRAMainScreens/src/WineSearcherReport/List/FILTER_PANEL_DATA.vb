@@ -17,7 +17,7 @@ Namespace WineSearcherReport.List
 
             If fields.ProductTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Read Then
                 If ProductTypeID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
                 Or Now >= ProductTypeID_CACHEITEM.ExpiryDateTime Then
 
                     ProductTypeID_CACHEITEM = Nothing
@@ -28,7 +28,7 @@ Namespace WineSearcherReport.List
 
             If fields.ProductCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Read Then
                 If ProductCategoryID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) _
                 Or Now >= ProductCategoryID_CACHEITEM.ExpiryDateTime Then
 
                     ProductCategoryID_CACHEITEM = Nothing
@@ -39,7 +39,7 @@ Namespace WineSearcherReport.List
 
             If fields.ProductSubCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Read Then
                 If ProductSubCategoryID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) _
                 Or Now >= ProductSubCategoryID_CACHEITEM.ExpiryDateTime Then
 
                     ProductSubCategoryID_CACHEITEM = Nothing
@@ -50,7 +50,7 @@ Namespace WineSearcherReport.List
 
             If fields.ProducerIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Read Then
                 If ProducerID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) _
                 Or Now >= ProducerID_CACHEITEM.ExpiryDateTime Then
 
                     ProducerID_CACHEITEM = Nothing
@@ -61,7 +61,7 @@ Namespace WineSearcherReport.List
 
             If fields.LocationIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Read Then
                 If LocationID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) _
                 Or Now >= LocationID_CACHEITEM.ExpiryDateTime Then
 
                     LocationID_CACHEITEM = Nothing
@@ -72,7 +72,7 @@ Namespace WineSearcherReport.List
 
             If fields.StockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.Read Then
                 If StockTypeID_CACHEITEM Is Nothing Then Return False
-                If Not Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
+                If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
                 Or Now >= StockTypeID_CACHEITEM.ExpiryDateTime Then
 
                     StockTypeID_CACHEITEM = Nothing

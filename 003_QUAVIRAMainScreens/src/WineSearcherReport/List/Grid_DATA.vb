@@ -10,7 +10,7 @@ Namespace WineSearcherReport.List
 
             If CacheItem Is Nothing Then Return False
 
-            If Not Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
 
                 CacheItem = Nothing
 

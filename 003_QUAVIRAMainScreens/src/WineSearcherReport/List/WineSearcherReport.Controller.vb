@@ -42,7 +42,7 @@ Namespace WineSearcherReport.List
             ' for each one. A checkbox left at Nothing makes this call throw.
             With Me._cfg.Fields
                 'call db
-                Grid_DATA.CacheItem = Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.Get(.HasNoSellingPriceFilterCheckBox.IsChecked.Value, 
+                Grid_DATA.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Movement_WineSearcherReport.Get(.HasNoSellingPriceFilterCheckBox.IsChecked.Value, 
                                                                                              .HasSellingPriceFilterCheckBox.IsChecked.Value, 
                                                                                              .IsBiodynamicFilterCheckBox.IsChecked.Value, 
                                                                                              .IsFineWineFilterCheckBox.IsChecked.Value, 
@@ -231,7 +231,7 @@ Namespace WineSearcherReport.List
                 'filter panel data
                 '........................
                 '   ProductTypeID
-                FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = Helpers.RENNONOR.DataLayer.ProductType_SimpleList.Get()
+                FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.Get()
 
                 'check for error
                 If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then
@@ -288,7 +288,7 @@ Namespace WineSearcherReport.List
 
                 '........................
                 '   ProducerID
-                FILTER_PANEL_DATA.ProducerID_CACHEITEM = Helpers.RENNONOR.DataLayer.Producer_List.Get()
+                FILTER_PANEL_DATA.ProducerID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.Get()
 
                 'check for error
                 If Not FILTER_PANEL_DATA.ProducerID_CACHEITEM.Success Then
@@ -301,7 +301,7 @@ Namespace WineSearcherReport.List
 
                 '........................
                 '   locationID
-                FILTER_PANEL_DATA.LocationID_CACHEITEM = Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(False, False, False, True, False, True, False, False)
+                FILTER_PANEL_DATA.LocationID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(False, False, False, True, False, True, False, False)
 
                 'check for error
                 If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then
@@ -313,7 +313,7 @@ Namespace WineSearcherReport.List
 
                 '........................
                 '   stockTypeID
-                FILTER_PANEL_DATA.StockTypeID_CACHEITEM = Helpers.RENNONOR.DataLayer.StockType.Get(False, True, False, Nothing, True, False)
+                FILTER_PANEL_DATA.StockTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.Get(False, True, False, Nothing, True, False)
 
                 'check for error
                 If Not FILTER_PANEL_DATA.StockTypeID_CACHEITEM.Success Then
@@ -344,7 +344,7 @@ Namespace WineSearcherReport.List
                 If .ProductTypeIDFilterComboBox.SelectedValue.HasValue Then
 
                     'its a start selector so allow inactives, its a load selector so do not filter inactives
-                    FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = Helpers.RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
+                    FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
 
                     'check for error
                     If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then
@@ -371,7 +371,7 @@ Namespace WineSearcherReport.List
                 If .ProductCategoryIDFilterComboBox.SelectedValue.HasValue Then
 
                     'its a start selector so allow inactives, its a load selector so do not filter inactives
-                    FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = Helpers.RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue)
+                    FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue)
 
                     'check for error
                     If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then
@@ -437,7 +437,7 @@ Namespace WineSearcherReport.List
                 If .ProductID.HasValue Then
 
                     'call lookup process
-                    Dim data As DataTable = Helpers.RENNONOR.DataLayer.Product_Search.Get(ID:=.ProductID).Data
+                    Dim data As DataTable = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(ProductID:=.ProductID).Data
 
                     'if we have data, there can only be one record at the top for start selectors
                     If Common.Helpers.GeneralHelpers.IsNotEmpty(data) Then

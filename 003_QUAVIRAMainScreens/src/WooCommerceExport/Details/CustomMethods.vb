@@ -25,7 +25,7 @@ Namespace WooCommerceExport.Details
         ''' </summary>
         Friend Function ExportToWebButton_Click(ByVal sender As Object, ByVal e As EventArgs) As ICustomMethodResult
             With _cfg.Fields
-                Dim ap As CacheItem
+                Dim ap As QUAVIRA.Common.DAL.Silos.Config.CacheItem
                 Dim result As ProcResult
                 Dim DatabaseID As Integer?
 

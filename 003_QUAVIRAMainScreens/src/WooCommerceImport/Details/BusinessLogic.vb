@@ -1,4 +1,4 @@
-Imports CloudStreet
+Imports CloudStreet.WinForms.Helpers
 
 Namespace WooCommerceImport.Details
 
@@ -136,7 +136,7 @@ Namespace WooCommerceImport.Details
 
 #Region " Grid  Events "
 
-        Public Sub WooCommerceImport_LogGrid_GridChanged(ByVal sender As Object, ByVal row As WinForms.Controls.Grids.GridRow)
+        Public Sub WooCommerceImport_LogGrid_GridChanged(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             ' A null row skips the IsValid update, but the Save and Cancel permissions are still
             ' refreshed.
             If row IsNot Nothing Then row.Value(Fields.WooCommerceImport_LogGrid_Columns.COLUMN_ISVALID) = WooCommerceImport_LogGrid_RowIsValid(row)
@@ -144,7 +144,7 @@ Namespace WooCommerceImport.Details
             Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.GridChanged, _cfg.Fields.WooCommerceImport_LogGrid.Name)
         End Sub
 
-        Public Sub WooCommerceImport_LogGrid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As WinForms.Controls.Grids.GridRow)
+        Public Sub WooCommerceImport_LogGrid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 Select Case buttonName
                     Case "WOOCOMMERCEIMPORT_LOGGRID_EDITSALESORDERBUTTON"
@@ -187,7 +187,7 @@ Namespace WooCommerceImport.Details
             End With
         End Sub
 
-        Public Sub EventLog_WooCommerceGrid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As WinForms.Controls.Grids.GridRow)
+        Public Sub EventLog_WooCommerceGrid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 Select Case buttonName
                     Case "EVENTLOG_WOOCOMMERCEGRID_EDITEVENTLOGBUTTON"
@@ -199,7 +199,7 @@ Namespace WooCommerceImport.Details
             End With
         End Sub
 
-        Friend Sub WooCommerceImport_LogGrid_RowClick(ByVal sender As Object, ByVal column As WinForms.Controls.Grids.GridColumn, ByVal row As WinForms.Controls.Grids.GridRow)
+        Friend Sub WooCommerceImport_LogGrid_RowClick(ByVal sender As Object, ByVal column As CloudStreet.WinForms.Controls.Grids.GridColumn, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 ' The error text is shown only for a click on the error button column of a row
                 ' whose error flag is set. An empty text gets a fixed fallback message.
@@ -213,7 +213,7 @@ Namespace WooCommerceImport.Details
             End With
         End Sub
 
-        Friend Sub WooCommerceImport_LogGrid_RowDoubleClick(ByVal sender As Object, ByVal row As WinForms.Controls.Grids.GridRow)
+        Friend Sub WooCommerceImport_LogGrid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
 
             ' Uses the permission of dropdown menu item 0, so this matches the edit sales order
             ' action only while that item stays first in the menu.
@@ -231,7 +231,7 @@ Namespace WooCommerceImport.Details
             End With
         End Sub
 
-        Friend Sub EventLog_WooCommerceGrid_RowDoubleClick(ByVal sender As Object, ByVal row As WinForms.Controls.Grids.GridRow)
+        Friend Sub EventLog_WooCommerceGrid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
                 ' Double-click opens the editor when its button is Modal, or when it is View and
                 ' the button is neither a data action nor modal.

@@ -90,7 +90,7 @@ Public Class Configuration
 			SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
 		Catch ex As Exception
-			SetAbortAndClose(Common.Enumerations.BusinessLogicError.UNKNOWN_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
+			SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
@@ -168,7 +168,7 @@ Public Class Configuration
 			SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
 		Catch ex As Exception
-			SetAbortAndClose(Common.Enumerations.BusinessLogicError.UNKNOWN_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
+			SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)

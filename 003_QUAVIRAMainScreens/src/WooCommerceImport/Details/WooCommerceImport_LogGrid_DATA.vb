@@ -10,7 +10,7 @@ Namespace WooCommerceImport.Details
 
             If CacheItem Is Nothing Then Return False
 
-            If Not Helpers.RENNONOR.DataLayer.WooCommerceImport_Log.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
+            If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.WooCommerceImport_Log.CacheExists(CacheItem.CacheItemID) Or Now >= CacheItem.ExpiryDateTime Then
 
                 CacheItem = Nothing
 
