@@ -420,14 +420,15 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_permissions_getdbuserrole(p_isnotsystem boolean DEFAULT false, p_userroleid int DEFAULT NULL,
-  p_iswebuser boolean DEFAULT false)
+  p_iswebserviceuser boolean DEFAULT false)
 RETURNS TABLE ("USERROLEID" int, "USERROLENAME" varchar, "USERROLETYPEID" int, "SQLROLENAME" varchar,
   "ISNOTSYSTEM" boolean, "ISWEBUSER" boolean, "ISWINDOWSUSER" boolean, "ISWEBSERVICEUSER" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT userroleid, userrolename, userroletypeid, sqlrolename, isnotsystem, iswebuser, iswindowsuser, iswebserviceuser
   FROM dbuserrole
-  WHERE (NOT coalesce(p_isnotsystem, false) OR isnotsystem OR userroleid = p_userroleid)
-    AND (NOT coalesce(p_iswebuser, false) OR iswebuser)
+  WHERE (CASE WHEN coalesce(p_isnotsystem, false) THEN isnotsystem OR userroleid = p_userroleid
+              ELSE p_userroleid IS NULL OR userroleid = p_userroleid END)
+    AND (NOT coalesce(p_iswebserviceuser, false) OR iswebserviceuser)
   ORDER BY userrolename
 $$;
 
