@@ -58,7 +58,7 @@ Public Class DataBinder
         .WebUserNameTextBox.Value = ci.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.WEBUSERNAME, True)
         .ErrorTextTextBox.Value = ci.GetSingleValue(Of String)("ERRORTEXT", True)
         .ParameterTextTextBox.Value = ci.GetSingleValue(Of String)("PARAMETERTEXT", True)
-        .ErrorNoTextBox.Value = CStr(ci.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.ERRORNO, True))
+        .ErrorNoTextBox.Value = String.Format("{0}", ci.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.ERRORNO, True))
         .AddedDateTimeTextBox.Value = String.Format("{0:dd/MM/yyyy HH:mm:ss}", ci.GetSingleValue(Of Date?)("ADDEDDATETIME", True))
         .VersionTextBox.Value = String.Format("{0}.{1}", ci.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.MAJORVERSION, True), ci.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.MINORVERSION, True))
       End If
