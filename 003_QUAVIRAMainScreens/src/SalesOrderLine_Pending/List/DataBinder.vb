@@ -135,7 +135,7 @@ Namespace SalesOrderLine_Pending.List
 
                 ' Setting filter values and reloading lists would otherwise fire change handlers
                 ' halfway through the rebuild.
-                Settings.WFSV.IsSuppressEvents = True
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
 
                 ' On the first load every filter is cleared, and only then can spawn parameters
                 ' prefill them. Later calls keep the user's choices.
@@ -189,7 +189,7 @@ Namespace SalesOrderLine_Pending.List
                 ' This runs after ProductID is settled so the shown name matches the filter.
                 ProductIDFilterSelector_SetDisplayValue()
 
-                Settings.WFSV.IsSuppressEvents = False
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
                 ' Filters_IsValid always returns True here, so the filter button is always
                 ' writable.

@@ -248,12 +248,12 @@ Namespace SalesOrder_Process.Editor
                 ' the default selection above.
                 If Not .SalesOrderID.HasValue Then
                     If .TastingNotesContactIDComboBox.SelectedValue.HasValue Then
-                        .TastingNotesContactEmailAddress = DirectCast(RENNONOR.DataLayer.Contact.Get(Nothing, .TastingNotesContactIDComboBox.SelectedValue, False, Nothing), CacheItem).GetSingleValue(Of String)(Contact.Fields.EMAILADDRESS, True)
+                        .TastingNotesContactEmailAddress = DirectCast(RENNONOR.DataLayer.Contact.Get(Nothing, .TastingNotesContactIDComboBox.SelectedValue, False, Nothing), CacheItem).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.EMAILADDRESS, True)
                     End If
                 End If
                 If Not .SalesOrderID.HasValue Then
                     If .TastingNotesContactIDComboBox.SelectedValue.HasValue Then
-                        .TastingNotesContactName = DirectCast(RENNONOR.DataLayer.Contact.Get(Nothing, .TastingNotesContactIDComboBox.SelectedValue, False, Nothing), CacheItem).GetSingleValue(Of String)(Contact.Fields.CONTACTSHORTNAME, True)
+                        .TastingNotesContactName = DirectCast(RENNONOR.DataLayer.Contact.Get(Nothing, .TastingNotesContactIDComboBox.SelectedValue, False, Nothing), CacheItem).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Contact.Fields.CONTACTSHORTNAME, True)
                     End If
                 End If
 

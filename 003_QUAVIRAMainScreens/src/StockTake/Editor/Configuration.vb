@@ -107,7 +107,7 @@ Namespace StockTake.Editor
 
         IsContentShowing = True
 
-        _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
+        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
         _businessLogic.RefreshState()
 
         SelectInitialControl()

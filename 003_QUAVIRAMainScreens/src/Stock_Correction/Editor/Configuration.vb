@@ -114,7 +114,7 @@ Namespace Stock_Correction.Editor
 
         IsContentShowing = True
 
-        _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
+        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
         _businessLogic.RefreshState()
 
         SelectInitialControl()

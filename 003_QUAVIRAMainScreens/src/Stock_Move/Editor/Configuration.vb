@@ -113,7 +113,7 @@ Namespace Stock_Move.Editor
 
         IsContentShowing = True
 
-        _businessLogic.Main_RefreshControlPermissions(UserInteractionType.Program)
+        _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
         _businessLogic.RefreshState()
 
         SelectInitialControl()

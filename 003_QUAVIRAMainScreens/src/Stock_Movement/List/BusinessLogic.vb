@@ -112,7 +112,7 @@ Public Class BusinessLogic
 
                 If e.Alt And e.KeyCode = Keys.F Then
                     ' Click the filter 'Filter' button
-                    If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Normal Then
+                    If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal Then
                         ' The Filter shortcut runs only when the button's permission is Normal,
                         ' which mirrors what a mouse click would allow. Moving focus to the button
                         ' first fires the Leave handler of the focused filter, so its range check
@@ -127,7 +127,7 @@ Public Class BusinessLogic
 
                 If e.Alt And e.KeyCode = Keys.L Then
                     'Click the filter 'Clear' button
-                    If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Normal Then
+                    If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal Then
                         ' Focus moves here before clearing, just as for the Filter shortcut.
                         .Fields.FilterPanelClearButton.Select()
                         .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
@@ -167,7 +167,7 @@ Public Class BusinessLogic
         _cfg.DataBinder.Refresh_Grid()
 
         ' The grid's dependency permission is set to Normal only after a refresh has bound data.
-        _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = Security.PermissionType.Normal
+        _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
     End Sub
 
     ''' <summary>
@@ -225,7 +225,7 @@ Public Class BusinessLogic
             ' The check reads the grid dropdown's menu item at index 4. The user needs Normal
             ' permission on it, or ReadOnly when that item is neither a data action nor modal.
             ' Reordering the dropdown menu changes which item this checks.
-            If Not (Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).ControlPermissions.CurrentPermissionType = Security.PermissionType.Normal OrElse (Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).ControlPermissions.CurrentPermissionType = Security.PermissionType.[ReadOnly] AndAlso Not Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).IsDataAction AndAlso Not Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).ControlPermissions.IsModal)) Then Exit Sub 'does not have permission to view the row
+            If Not (Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal OrElse (Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.[ReadOnly] AndAlso Not Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).IsDataAction AndAlso Not Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(4).ControlPermissions.IsModal)) Then Exit Sub 'does not have permission to view the row
 
             'handle the bonded pick list
             If CBool(row.Value(Fields.Grid_Columns.HasBondedPickList)) Then
@@ -369,9 +369,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -405,9 +405,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -438,16 +438,16 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 ' A product chosen under the old type may not belong to the new one, so the
                 ' product is cleared and its selector button is re-enabled.
                 .ProductID = Nothing
                 .ProductIDFilterSelector.Value = Nothing
-                .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = Security.PermissionType.Normal
+                .ProductIDFilterSelector_Button.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
 
                 Grid_DATA.CacheItem = Nothing
 
@@ -477,9 +477,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -510,9 +510,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -543,9 +543,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -576,9 +576,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -609,9 +609,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -642,9 +642,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -675,9 +675,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -708,9 +708,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -741,9 +741,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -774,9 +774,9 @@ Public Class BusinessLogic
         Try
             With _cfg.Fields
                 If Not _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 Else
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Normal
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
                 End If
 
                 Grid_DATA.CacheItem = Nothing
@@ -883,7 +883,7 @@ Public Class BusinessLogic
 
 
                 If _currentState.HasNoGridData Then
-                    .ExportReportButton.ControlPermissions.StatePermissionType = Security.PermissionType.Disabled
+                    .ExportReportButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If
 
                 ' The state permission takes effect only when ApplyPermissionType runs, so this
