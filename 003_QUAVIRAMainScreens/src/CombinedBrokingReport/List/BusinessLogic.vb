@@ -15,11 +15,11 @@ Namespace CombinedBrokingReport.List
 
         Private ReadOnly _cfg As Configuration
 
-        Friend ReadOnly Property CurrentState() As BusinessLogic.State
+        Friend ReadOnly Property CurrentState() As State
             Get
                 Return _currentState
             End Get
-        End Property : Private _currentState As BusinessLogic.State
+        End Property : Private _currentState As State
 
         Public Sub New(ByVal config As Configuration)
             _cfg = config
@@ -62,7 +62,7 @@ Namespace CombinedBrokingReport.List
                     ElseIf e.KeyCode = Keys.F4 Then
                         ' A width of 0 means the filter panel is collapsed, so F4 points the user
                         ' at the expand button rather than the collapse button.
-                        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                        If CloudStreet.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                             _cfg.Fields.FilterPanelExpandButton.Highlight()
                         Else
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -72,7 +72,7 @@ Namespace CombinedBrokingReport.List
                         ' The shortcut runs only when the button itself would be usable. The
                         ' filter change handlers drop it to View while the filters are invalid,
                         ' and this check keeps Alt+F from getting round that.
-                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
+                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit Then
                             .Fields.FilterPanelFilterButton.Select()
                             ' Nothing is passed for sender and e because the click handlers do not
                             ' read them.
@@ -80,7 +80,7 @@ Namespace CombinedBrokingReport.List
                         End If
                         Exit Sub
                     ElseIf e.Alt And e.KeyCode = Keys.L Then 'clear filter button
-                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
+                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit Then
                             .Fields.FilterPanelClearButton.Select()
                             .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
                         End If
@@ -108,7 +108,7 @@ Namespace CombinedBrokingReport.List
             If _cfg.IsInitialised AndAlso Not _cfg.Fields.Grid.IsDirty _
             AndAlso Grid_DATA.IsValid Then Exit Sub
             _cfg.DataBinder.Refresh_Grid()
-            _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = Security.PermissionType.Edit
+            _cfg.Fields.Grid.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
         End Sub
 
         Public Sub FilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -157,14 +157,14 @@ Namespace CombinedBrokingReport.List
         End Sub
 
         Public Sub CollapseFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-            App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
+            CloudStreet.WinForms.Base.App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing, focus moves to the first control of the content panel. The cast
             ' assumes that panel is a TableLayoutPanel.
             _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-            App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
+            CloudStreet.WinForms.Base.App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
             _cfg.SelectFirstFilter()
         End Sub
 
@@ -172,7 +172,7 @@ Namespace CombinedBrokingReport.List
             With _cfg.Fields
                 ' The selector opens with no client preselected.
                 Dim result As CloudStreet.WinForms.Layout.Screens.ScreenResult =
-                    App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.Client.Selector.Configuration),
+                    CloudStreet.WinForms.Base.App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.Client.Selector.Configuration),
                                             New QUAVIRA.Main.Screens.Client.Selector.SpawnParameters With {.ClientID = Nothing})
 
                 ' A cancelled dialog leaves the current client filter as it was. Any other result
@@ -188,7 +188,7 @@ Namespace CombinedBrokingReport.List
         Public Sub ProductIDFilterSelector_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
             With _cfg.Fields
                 Dim result As CloudStreet.WinForms.Layout.Screens.ScreenResult =
-                    App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.Product.Selector.Configuration),
+                    CloudStreet.WinForms.Base.App.MainForm.OpenDialog(GetType(QUAVIRA.Main.Screens.Product.Selector.Configuration),
                                             New QUAVIRA.Main.Screens.Product.Selector.SpawnParameters With {.ProductID = Nothing})
 
                 If result.Result = DialogResult.Cancel Then Exit Sub
@@ -205,9 +205,9 @@ Namespace CombinedBrokingReport.List
                     ' Edit enables the filter button only while the whole set of filters is valid.
                     ' View leaves it visible but unusable.
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                     End If
 
                     'INVALIDATE DATA
@@ -242,9 +242,9 @@ Namespace CombinedBrokingReport.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                     End If
 
                     'INVALIDATE DATA
@@ -279,9 +279,9 @@ Namespace CombinedBrokingReport.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                     End If
 
                     'INVALIDATE DATA
@@ -316,9 +316,9 @@ Namespace CombinedBrokingReport.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                     End If
 
                     'INVALIDATE DATA
@@ -353,9 +353,9 @@ Namespace CombinedBrokingReport.List
                 With _cfg.Fields
 
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                     End If
 
                     'INVALIDATE DATA
@@ -422,7 +422,7 @@ Namespace CombinedBrokingReport.List
 
                     If _currentState.HasNoGridData Then
                         ' Export stays hidden until the grid holds at least one row.
-                        .ExportReportButton.ControlPermissions.StatePermissionType = Security.PermissionType.Hide
+                        .ExportReportButton.ControlPermissions.StatePermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
                     End If
                     .ExportReportButton.ControlPermissions.ApplyPermissionType()
 
