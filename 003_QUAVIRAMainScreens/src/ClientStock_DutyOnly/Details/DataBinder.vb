@@ -34,7 +34,7 @@ Namespace ClientStock_DutyOnly.Details
           If Not result.Success Then Throw New ScreenDataException(result)
 
           If Not result.IsSingleRow Then
-            Throw New ScreenDataException(result, isSingleRowError:=True)
+            Throw New ScreenDataException(result, True)
           End If
 
           SCREENDATA.CacheItem = result
