@@ -161,8 +161,8 @@ Namespace DeliveryOrderLine.Editor
       ' The flag is set only around the cache reset and cleared straight after. Keep the reset
       ' between these two lines.
       Settings.WFSV.IsSuppressEvents = True
-      Me.SCREENDATA.CacheItem = Nothing
-      Me.SCREENDATA.DeliveryServiceLevelIDComboBox_CACHEITEM = Nothing
+      SCREENDATA.CacheItem = Nothing
+      SCREENDATA.DeliveryServiceLevelIDComboBox_CACHEITEM = Nothing
       Settings.WFSV.IsSuppressEvents = False
 
       ' Runs while IsInitialised is still False, so the first Refresh always calls
@@ -182,7 +182,7 @@ Namespace DeliveryOrderLine.Editor
         ' invalid. Otherwise the current control values are kept.
         If Not Me.IsInitialised OrElse Me._dataBinder.IsDirty OrElse Not SCREENDATA.IsValid() Then Me._dataBinder.RefreshControls()
         Me.IsContentShowing = True
-        Me._businessLogic.Main_RefreshControlPermissions()
+        Me._businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
         Me.Fields.HeaderPanelSubTitleLabel.Caption = Me.DataBinder.GetScreenSubTitle
         Me._businessLogic.RefreshState()
         Me.SelectInitialControl()

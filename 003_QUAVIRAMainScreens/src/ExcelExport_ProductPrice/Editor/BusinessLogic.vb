@@ -61,7 +61,7 @@ Namespace ExcelExport_ProductPrice.Editor
             Catch sdEx As ScreenDataException
                 _cfg.SetAbortAndClose(sdEx.ErrorType, sdEx.Message, Nothing, sdEx.ParameterText, sdEx.UserErrorMessage, Nothing)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenDataException.ScreenInternalLogicError.None, Nothing, ex, Nothing, Nothing, Nothing)
+                _cfg.SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
             Finally
                 ' This runs after either catch, and also when the abort flag was set elsewhere, so
                 ' every abort is reported.

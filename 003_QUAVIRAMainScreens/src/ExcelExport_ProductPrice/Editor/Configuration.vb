@@ -145,7 +145,7 @@ Namespace ExcelExport_ProductPrice.Editor
                 SetAbortAndClose(sdEx.ErrorType, sdEx.Message, Nothing, sdEx.ParameterText, sdEx.UserErrorMessage, Nothing)
 
             Catch ex As Exception
-                SetAbortAndClose(ScreenDataException.ScreenInternalLogicError.None, Nothing, ex, Nothing, Nothing, Nothing)
+                SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
             Finally
                 ' Reached after either catch, so both kinds of failure report the critical error
@@ -254,7 +254,7 @@ Namespace ExcelExport_ProductPrice.Editor
                 SetAbortAndClose(sdEx.ErrorType, sdEx.Message, Nothing, sdEx.ParameterText, sdEx.UserErrorMessage, Nothing)
 
             Catch ex As Exception
-                SetAbortAndClose(ScreenDataException.ScreenInternalLogicError.None, Nothing, ex, Nothing, Nothing, Nothing)
+                SetAbortAndClose(ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
             Finally
                 If IsAbortAndClose = True Then MainForm.ScreenCriticalError(Me)

@@ -241,8 +241,8 @@ Public Class DataBinder
 		Catch ex As Exception
 
 			' Any other exception is recorded as unhandled, with the exception attached.
-			_cfg.SetAbortAndClose(Structures.ScreenDataExceptionType.
-				                      UnhandledException, , ex)
+			_cfg.SetAbortAndClose(Structures.ScreenDataException.ErrorTypes.
+				                      Exception, , ex)
 
 		Finally
 

@@ -63,7 +63,7 @@ Namespace ExcelExport_SupplierPrice.Editor
 
 				Dim helper As New Common.Helpers.ExcelExportHelper.ExcelExportHelper(workSheetData)
 				' UpdateProgress is called back while rows are written.
-				Dim helpPermissionEx As Common.Helpers.ExcelExportHelper.ExcelExportResult = helper.Export(AddressOf UpdateProgress)
+				Dim helpPermissionEx As Common.Helpers.ExcelExportHelper.Model.ExcelExportResult = helper.Export(AddressOf UpdateProgress)
 				If Not (helpPermissionEx.IsSuccess) Then Return New CustomMethodError(helpPermissionEx.ErrorMessage)
 
 				' The file is opened only after the export reports success.

@@ -81,7 +81,7 @@ Namespace ExcelImport_SupplierPrice.Editor
         End With
 
       Catch ex As ScreenDataException
-        Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.Ex, ex.ParameterText, ex.UserErrorMessage)
+        Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         Me._cfg.SetAbortAndClose(CloudStreet.WinForms.Constants.Errors.CUSTOM_SCREEN_CODE_EXCEPTION, ex:=ex)

@@ -124,7 +124,7 @@ Public Class DataBinder
                 Throw New ScreenDataException(SCREENDATA.RemoteServerIDComboBox_CACHEITEM, False, False)
             End If
             ' Remote servers are shown by their USERNAME column.
-            .RemoteServerIDComboBox.Initialize(SCREENDATA.RemoteServerIDComboBox_CACHEITEM.Data, RemoteServer.Fields.REMOTESERVERID, RemoteServer.Fields.USERNAME)
+            .RemoteServerIDComboBox.Initialize(SCREENDATA.RemoteServerIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.RemoteServer.Fields.REMOTESERVERID, QUAVIRA.Common.DAL.Silos.RemoteServer.Fields.USERNAME)
             If .LocationID IsNot Nothing Then
                 .RemoteServerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Location.Fields.REMOTESERVERID, True)
             End If
@@ -145,7 +145,7 @@ Public Class DataBinder
                 If SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM.Success = False Then
                     Throw New ScreenDataException(SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM, False, False)
                 End If
-                .DefaultStockLocationIDComboBox.Initialize(SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                .DefaultStockLocationIDComboBox.Initialize(SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
             Else
                 .DefaultStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Hide
             End If

@@ -103,7 +103,7 @@ Namespace Movement_RetailStock.Details
                     ' boxes convert to Nothing through the nullable casts, which leaves that
                     ' filter unused. The same list is repeated for the categorised export, so keep
                     ' both calls in step when adding a filter.
-                    Dim retailstocks = New Reports.RetailStock.Excel.Report(.DBSearchTextFilterTextBox.Value, .ProductTypeIDFilterComboBox.SelectedValue, .ProductCategoryIDFilterComboBox.SelectedValue, .ProductSubCategoryIDFilterComboBox.SelectedValue, .ProductID, .IsOrganicFilterCheckBox.IsChecked.Value, .IsBiodynamicFilterCheckBox.IsChecked.Value, .IsFineWineFilterCheckBox.IsChecked.Value, .IsSparklingFilterCheckBox.IsChecked.Value, .IsVegetarianFilterCheckBox.IsChecked.Value, .IsVeganFilterCheckBox.IsChecked.Value, .ProducerIDFilterComboBox.SelectedValue, .SearchRegionIDFilterComboBox.SelectedValue, .SupplierID, .IsAgencyFilterCheckBox.IsChecked.Value, .IsVindiesFilterCheckBox.IsChecked.Value, .IsAgencyOrVindiesFilterCheckBox.IsChecked.Value, .IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked.Value, .ProductTagIDFilterComboBox.SelectedValue, .ProductVarietyIDFilterComboBox.SelectedValue, .ColourIDFilterComboBox.SelectedValue, CType(.VintageFilterTextBox.Value, Integer?), CType(.MinProductStrengthFilterTextBox.Value, Decimal?), CType(.MaxProductStrengthFilterTextBox.Value, Decimal?), .IsActiveFilterCheckBox.IsChecked.Value, .HasStockFilterCheckBox.IsChecked.Value)
+                    Dim retailstocks = New Common.Reports.RetailStock.Excel.Report(.DBSearchTextFilterTextBox.Value, .ProductTypeIDFilterComboBox.SelectedValue, .ProductCategoryIDFilterComboBox.SelectedValue, .ProductSubCategoryIDFilterComboBox.SelectedValue, .ProductID, .IsOrganicFilterCheckBox.IsChecked.Value, .IsBiodynamicFilterCheckBox.IsChecked.Value, .IsFineWineFilterCheckBox.IsChecked.Value, .IsSparklingFilterCheckBox.IsChecked.Value, .IsVegetarianFilterCheckBox.IsChecked.Value, .IsVeganFilterCheckBox.IsChecked.Value, .ProducerIDFilterComboBox.SelectedValue, .SearchRegionIDFilterComboBox.SelectedValue, .SupplierID, .IsAgencyFilterCheckBox.IsChecked.Value, .IsVindiesFilterCheckBox.IsChecked.Value, .IsAgencyOrVindiesFilterCheckBox.IsChecked.Value, .IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked.Value, .ProductTagIDFilterComboBox.SelectedValue, .ProductVarietyIDFilterComboBox.SelectedValue, .ColourIDFilterComboBox.SelectedValue, CType(.VintageFilterTextBox.Value, Integer?), CType(.MinProductStrengthFilterTextBox.Value, Decimal?), CType(.MaxProductStrengthFilterTextBox.Value, Decimal?), .IsActiveFilterCheckBox.IsChecked.Value, .HasStockFilterCheckBox.IsChecked.Value)
 
                     Dim Helper = New ReportHelper(CType(retailstocks, IReport))
                     Dim result As Boolean
@@ -278,80 +278,80 @@ Namespace Movement_RetailStock.Details
             With _cfg.Fields
                 Select Case buttonName
                     Case "GRID_EDITPRODUCTBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
                         ' The last argument is False for every screen opened from this grid.
-                        App.MainForm.OpenScreen(GetType(Product.Details.Configuration), New Product.Details.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(Product.Details.Configuration), New Product.Details.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                     Case "GRID_VIEWSTOCK_TOTALBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(Stock_Total.List.Configuration), New Stock_Total.List.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(Stock_Total.List.Configuration), New Stock_Total.List.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                     Case "GRID_VIEWSTOCK_LOCATIONBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(Stock_Location.List.Configuration), New Stock_Location.List.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(Stock_Location.List.Configuration), New Stock_Location.List.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                     Case "GRID_VIEWSTOCK_MANAGEBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(Stock_Manage.List.Configuration), New Stock_Manage.List.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?), .StockTypeID = 1}, False)
+                        App.MainForm.OpenScreen(GetType(Stock_Manage.List.Configuration), New Stock_Manage.List.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?), .StockTypeID = 1}, False)
 
                     Case "GRID_VIEWSTOCK_MOVEMENTBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
                         ' ProductTypeID is read from the row without a check. If it is empty, the
                         ' cast yields Nothing and only the ProductID narrows the movement list.
-                        App.MainForm.OpenScreen(GetType(Stock_Movement.List.Configuration), New Stock_Movement.List.SpawnParameters With {.IsCurrent = True, .IsOurStock = True, .ProductID = CType(row(Grid_Columns.ProductID), Integer?), .ProductTypeID = CType(row(Grid_Columns.ProductTypeID), Integer?), .StockTypeID = 1}, False)
+                        App.MainForm.OpenScreen(GetType(Stock_Movement.List.Configuration), New Stock_Movement.List.SpawnParameters With {.IsCurrent = True, .IsOurStock = True, .ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?), .ProductTypeID = CType(row(Fields.Grid_Columns.ProductTypeID), Integer?), .StockTypeID = 1}, False)
 
                     Case "GRID_VIEWPRODUCTPRICEBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(ProductPrice.List.Configuration), New ProductPrice.List.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(ProductPrice.List.Configuration), New ProductPrice.List.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                     Case "GRID_VIEWBONDEDSTOCKBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
                         ' The bonded stock list opens restricted to non-zero stock for this
                         ' product.
-                        App.MainForm.OpenScreen(GetType(BondedStock.List.Configuration), New BondedStock.List.SpawnParameters With {.IsNonZeroStock = True, .ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(BondedStock.List.Configuration), New BondedStock.List.SpawnParameters With {.IsNonZeroStock = True, .ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                     Case "GRID_VIEWSALESORDERLINE_PENDINGBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(SalesOrderLine_Pending.List.Configuration), New SalesOrderLine_Pending.List.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(SalesOrderLine_Pending.List.Configuration), New SalesOrderLine_Pending.List.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                     Case "GRID_VIEWPURCHASEORDERLINE_ANALYSISBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(PurchaseOrderLine_Analysis.List.Configuration), New PurchaseOrderLine_Analysis.List.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(PurchaseOrderLine_Analysis.List.Configuration), New PurchaseOrderLine_Analysis.List.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
 
                     Case "GRID_VIEWCLIENTPRICEBUTTON"
-                        If row(Grid_Columns.ProductID) Is Nothing Then
+                        If row(Fields.Grid_Columns.ProductID) Is Nothing Then
                             Return
                         End If
 
-                        App.MainForm.OpenScreen(GetType(ClientPrice.Details.Configuration), New ClientPrice.Details.SpawnParameters With {.ProductID = CType(row(Grid_Columns.ProductID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(ClientPrice.Details.Configuration), New ClientPrice.Details.SpawnParameters With {.ProductID = CType(row(Fields.Grid_Columns.ProductID), Integer?)}, False)
 
                 End Select
             End With
@@ -364,7 +364,7 @@ Namespace Movement_RetailStock.Details
         ''' </summary>
         Friend Sub Grid_RowDoubleClick(sender As Object, row As GridRow)
             With _cfg.Fields
-                If Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = PermissionType.Allow OrElse (Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = PermissionType.Modal AndAlso Not Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).IsDataAction AndAlso Not Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.IsModal) Then
+                If Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = PermissionType.Allow OrElse (Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = PermissionType.Modal AndAlso Not Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).IsDataAction AndAlso Not Fields.Grid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.IsModal) Then
 
                     Grid_ButtonClick(sender, "GRID_EDITPRODUCTBUTTON", row)
                 End If
@@ -570,7 +570,7 @@ Namespace Movement_RetailStock.Details
                         ' Events are suppressed only while the list is rebuilt, so the category
                         ' change handler does not run mid-initialise.
                         WFSV.IsSuppressEvents = True
-                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                         WFSV.IsSuppressEvents = False
                         .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
                     Else
@@ -635,7 +635,7 @@ Namespace Movement_RetailStock.Details
 
                         ' The same suppression pattern as the category reload applies here.
                         WFSV.IsSuppressEvents = True
-                        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                         WFSV.IsSuppressEvents = False
                         .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Allow
                     Else

@@ -272,15 +272,15 @@ Namespace Movement_RetailStock.Details
 
                 FILTER_PANEL_DATA.ProductTagID_CACHEITEM = RENNONOR.DataLayer.ProductTag.Get()
                 If Not FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTagID_CACHEITEM, False, False)
-                .ProductTagIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Data, ProductTag.Fields.PRODUCTTAGID, ProductTag.Fields.PRODUCTTAGNAME)
+                .ProductTagIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGID, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGNAME)
 
                 FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM = RENNONOR.DataLayer.Variety.Get(Nothing)
                 If Not FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM, False, False)
-                .ProductVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM.Data, Variety.Fields.VARIETYID, Variety.Fields.VARIETYNAME)
+                .ProductVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Variety.Fields.VARIETYID, QUAVIRA.Common.DAL.Silos.Variety.Fields.VARIETYNAME)
 
                 FILTER_PANEL_DATA.ColourID_CACHEITEM = RENNONOR.DataLayer.Colour.Get()
                 If Not FILTER_PANEL_DATA.ColourID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ColourID_CACHEITEM, False, False)
-                .ColourIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ColourID_CACHEITEM.Data, Colour.Fields.COLOURID, Colour.Fields.COLOURNAME)
+                .ColourIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ColourID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Colour.Fields.COLOURID, QUAVIRA.Common.DAL.Silos.Colour.Fields.COLOURNAME)
 
                 If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .IsActiveFilterCheckBox.IsChecked = True
                 If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .HasStockFilterCheckBox.IsChecked = True
@@ -290,7 +290,7 @@ Namespace Movement_RetailStock.Details
                 If .ProductTypeIDFilterComboBox.SelectedValue.HasValue Then
                     FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
                     If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, False, False)
-                    .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                    .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                     DirectCast(.ProductCategoryIDFilterComboBox, BaseControl).ControlPermissions.DependencyPermissionType = PermissionType.Full
                 Else
                     .ProductCategoryIDFilterComboBox.SelectedValue = Nothing
@@ -302,7 +302,7 @@ Namespace Movement_RetailStock.Details
                 If .ProductCategoryIDFilterComboBox.SelectedValue.HasValue Then
                     FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue, Nothing)
                     If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, False, False)
-                    .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                    .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                     DirectCast(.ProductSubCategoryIDFilterComboBox, BaseControl).ControlPermissions.DependencyPermissionType = PermissionType.Full
                 Else
                     .ProductSubCategoryIDFilterComboBox.SelectedValue = Nothing

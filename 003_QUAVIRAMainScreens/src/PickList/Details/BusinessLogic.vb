@@ -583,7 +583,7 @@ Namespace PickList.Details
                         ' Events are suppressed while the new items load. Otherwise the category
                         ' handler would run for a value the user did not pick, clearing the
                         ' product filter again and fetching subcategories.
-                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                         ' Setting IsSuppressEvents to false enables the control's Changed and Changing events.
                         WFSV.IsSuppressEvents = False
                         ' Set the permission type of the Child ComboBox (Enabled if a filter has been selected).
@@ -648,7 +648,7 @@ Namespace PickList.Details
                         If FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success = False Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, False, False)
                         ' Setting IsSuppressEvents to true disables the control's Changed and Changing events.
                         WFSV.IsSuppressEvents = True
-                        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                         ' Setting IsSuppressEvents to false enables the control's Changed and Changing events.
                         WFSV.IsSuppressEvents = False
                         ' Set the permission type of the Child ComboBox (Enabled if a filter has been selected).

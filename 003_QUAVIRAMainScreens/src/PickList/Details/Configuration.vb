@@ -124,7 +124,7 @@ Namespace PickList.Details
         SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        SetAbortAndClose(App.ErrorTypes.UnexpectedError, Nothing, ex)
+        SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, Nothing, ex)
 
       Finally
         ' Any failure caught above ends as a critical screen error on the main form.
@@ -233,12 +233,12 @@ Namespace PickList.Details
         Select Case Me.Fields.Tabs.SelectedTab
           Case "Main"
             If Me.IsContentShowing Then
-              _businessLogic.RefreshGrids_MainTab()
+              _businessLogic.RefreshGrids_MainTab(Nothing, Nothing)
             End If
-            _businessLogic.Main_RefreshControlPermissions()
+            _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
 
           Case "Notes"
-            _businessLogic.Notes_RefreshControlPermissions()
+            _businessLogic.Notes_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
 
           Case "PickListItemReport"
             If Me.IsContentShowing Then
@@ -278,14 +278,14 @@ Namespace PickList.Details
         SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        SetAbortAndClose(App.ErrorTypes.UnexpectedError, Nothing, ex)
+        SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, Nothing, ex)
 
       Finally
         ' Before the critical error is raised, the dirty flag is cleared and the main tab
         ' permissions are reapplied.
         If Me.IsAbortAndClose Then
           Me.DataBinder.IsDirty = False
-          Me.BusinessLogic.Main_RefreshControlPermissions()
+          Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.NotSet)
           CType(My.Forms.MainForm, MainForm).ScreenCriticalError(Me)
         End If
       End Try

@@ -143,14 +143,14 @@ Namespace PickList.List
                                 .FilterPanelFilterButton.Select()
                                 ' The handlers are called directly with Nothing arguments. They do
                                 ' not use sender or e.
-                                .BusinessLogic.FilterButton_Click(Nothing, Nothing)
+                                FilterButton_Click(Nothing, Nothing)
                             End If
                             Exit Sub
                         End If
                         If e.Alt And e.KeyCode = Keys.L Then
                             If .FilterPanelClearButton.ControlPermissions.CurrentPermissionType = WinForms.Security.PermissionType.Enabled Then
                                 .FilterPanelClearButton.Select()
-                                .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                                ClearFilterButton_Click(Nothing, Nothing)
                             End If
                             Exit Sub
                         End If

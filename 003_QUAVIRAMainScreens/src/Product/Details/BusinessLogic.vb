@@ -1,3 +1,4 @@
+Imports CloudStreet.WinForms.Base
 Imports CloudStreet.WinForms.Constants
 Imports CloudStreet.WinForms.Controls.Buttons
 Imports CloudStreet.WinForms.Controls.Grids
@@ -250,9 +251,9 @@ Namespace Product.Details
         If .ProductTypeIDComboBox.SelectedValue.HasValue Then
           SCREENDATA.ProductCategoryIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDComboBox.SelectedValue())
           If Not SCREENDATA.ProductCategoryIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductCategoryIDComboBox_CACHEITEM)
-          .ProductCategoryIDComboBox.Initialize(SCREENDATA.ProductCategoryIDComboBox_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+          .ProductCategoryIDComboBox.Initialize(SCREENDATA.ProductCategoryIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
           .ProductCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Available
-          .IsStrengthReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(ProductType.Fields.ISSTRENGTHREQ, True)
+          .IsStrengthReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.ProductType.Fields.ISSTRENGTHREQ, True)
         Else
           .ProductCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewOnly
           .IsStrengthReq = False
@@ -276,7 +277,7 @@ Namespace Product.Details
         If .ProductCategoryIDComboBox.SelectedValue.HasValue Then
           SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDComboBox.SelectedValue(), Nothing)
           If Not SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM)
-          .ProductSubCategoryIDComboBox.Initialize(SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+          .ProductSubCategoryIDComboBox.Initialize(SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
           .ProductSubCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Available
         Else
           .ProductSubCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewOnly
@@ -675,10 +676,10 @@ Namespace Product.Details
 
     Friend Sub SetScreenTabModalPermissionType(excludeScreenTab As String, permissionType As PermissionType)
       With _cfg.Fields
-        For Each tab In {.MainTab, .ProductNotesTab, .AdditionalDetailsTab, .Movement_LocationStockTab, .ProductItemCostTab}
-          If tab.Name <> excludeScreenTab Then
-            tab.ControlPermissions.ModalPermissionType = permissionType
-            tab.ControlPermissions.ApplyPermissionType()
+        For Each screenTab As CloudStreet.WinForms.Layout.Tabs.Tab In {.MainTab, .ProductNotesTab, .AdditionalDetailsTab, .Movement_LocationStockTab, .ProductItemCostTab}
+          If screenTab.Name <> excludeScreenTab Then
+            screenTab.ControlPermissions.ModalPermissionType = permissionType
+            screenTab.ControlPermissions.ApplyPermissionType()
           End If
         Next
       End With

@@ -188,21 +188,21 @@ Namespace Product.Details
                 End If
 
                 '### CACHEITEM
-                If .ProductID.HasValue = True Then .BondedProductPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.BONDEDPRODUCTPRICEID, True)
+                If .ProductID.HasValue = True Then .BondedProductPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.BONDEDPRODUCTPRICEID, True)
                 ' These hidden values come only from the product row. For a new product they keep
                 ' what they held before, which is the cleared state on the first call.
-                If .ProductID.HasValue = True Then .HasMultipleSupplierPrice = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.HASMULTIPLESUPPLIERPRICE, True)
-                If .ProductID.HasValue = True Then .ProductFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTFULLNAME, True)
-                If .ProductID.HasValue = True Then .RetailProductPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.RETAILPRODUCTPRICEID, True)
-                If .ProductID.HasValue = True Then .SupplierPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.SUPPLIERPRICEID, True)
-                If .ProductID.HasValue = True Then .TotalStockQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.TOTALSTOCKQTY, True)
-                If .ProductID.HasValue = True Then .TradeProductPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.TRADEPRODUCTPRICEID, True)
+                If .ProductID.HasValue = True Then .HasMultipleSupplierPrice = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.HASMULTIPLESUPPLIERPRICE, True)
+                If .ProductID.HasValue = True Then .ProductFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTFULLNAME, True)
+                If .ProductID.HasValue = True Then .RetailProductPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.RETAILPRODUCTPRICEID, True)
+                If .ProductID.HasValue = True Then .SupplierPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.SUPPLIERPRICEID, True)
+                If .ProductID.HasValue = True Then .TotalStockQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.TOTALSTOCKQTY, True)
+                If .ProductID.HasValue = True Then .TradeProductPriceID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.TRADEPRODUCTPRICEID, True)
 
                 '### Bonded Price
-                If .ProductID.HasValue = True Then .BondedPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.BONDEDPRICE, True)
+                If .ProductID.HasValue = True Then .BondedPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.BONDEDPRICE, True)
 
                 '### Client Price Count
-                If .ProductID.HasValue = True Then .ClientPriceCountTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.CLIENTPRICECOUNT, True)
+                If .ProductID.HasValue = True Then .ClientPriceCountTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.CLIENTPRICECOUNT, True)
 
                 '### Colour
                 SCREENDATA.ColourIDComboBox_CACHEITEM = RENNONOR.DataLayer.Colour.Get()
@@ -211,26 +211,26 @@ Namespace Product.Details
                 If Not SCREENDATA.ColourIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ColourIDComboBox_CACHEITEM)
                 ' Initialize must run before SelectedValue is set below, so the saved ID can match
                 ' an item in the list.
-                .ColourIDComboBox.Initialize(SCREENDATA.ColourIDComboBox_CACHEITEM.Data, Colour.Fields.COLOURID, Colour.Fields.COLOURNAME)
-                If .ProductID.HasValue = True Then .ColourIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.COLOURID, True)
+                .ColourIDComboBox.Initialize(SCREENDATA.ColourIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Colour.Fields.COLOURID, QUAVIRA.Common.DAL.Silos.Colour.Fields.COLOURNAME)
+                If .ProductID.HasValue = True Then .ColourIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.COLOURID, True)
 
                 '### Duty Item Price
-                If .ProductID.HasValue = True Then .DutyItemPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.DUTYITEMPRICE, True)
+                If .ProductID.HasValue = True Then .DutyItemPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.DUTYITEMPRICE, True)
 
                 '### Excise Code
-                If .ProductID.HasValue = True Then .ExciseCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.EXCISECODE, True)
+                If .ProductID.HasValue = True Then .ExciseCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.EXCISECODE, True)
 
                 '### Active
-                If .ProductID.HasValue = True Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISACTIVE, True)
+                If .ProductID.HasValue = True Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISACTIVE, True)
                 ' A new product defaults to Active on its first load only. After that the user's
                 ' choice survives a refresh, because neither line above assigns the box.
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsActiveCheckBox.IsChecked = True
 
                 '### Item Cost Price
-                If .ProductID.HasValue = True Then .ItemCostPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.ITEMCOSTPRICE, True)
+                If .ProductID.HasValue = True Then .ItemCostPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.ITEMCOSTPRICE, True)
 
                 '### Item Delivery Cost
-                If .ProductID.HasValue = True Then .ItemDeliveryCostTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.ITEMDELIVERYCOST, True)
+                If .ProductID.HasValue = True Then .ItemDeliveryCostTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.ITEMDELIVERYCOST, True)
 
                 '### Producer
                 SCREENDATA.ProducerIDComboBox_CACHEITEM = RENNONOR.DataLayer.Producer_List.Get(Nothing, (.ProductID.HasValue = False))
@@ -238,19 +238,19 @@ Namespace Product.Details
                 ' products ask for the producer list differently.
                 If Not SCREENDATA.ProducerIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProducerIDComboBox_CACHEITEM)
                 .ProducerIDComboBox.Initialize(SCREENDATA.ProducerIDComboBox_CACHEITEM.Data, Producer_List.Fields.PRODUCERID, Producer_List.Fields.PRODUCERNAME)
-                If .ProductID.HasValue = True Then .ProducerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.PRODUCERID, True)
+                If .ProductID.HasValue = True Then .ProducerIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCERID, True)
 
                 '### Product Code
-                If .ProductID.HasValue = True Then .ProductCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTCODE, True)
+                If .ProductID.HasValue = True Then .ProductCodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTCODE, True)
 
                 '### Product Name
-                If .ProductID.HasValue = True Then .ProductNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTNAME, True)
+                If .ProductID.HasValue = True Then .ProductNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTNAME, True)
 
                 '### Product No. Text
-                If .ProductID.HasValue = True Then .ProductNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTNOTEXT, True)
+                If .ProductID.HasValue = True Then .ProductNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTNOTEXT, True)
 
                 '### Strength (%)
-                If .ProductID.HasValue = True Then .ProductStrengthTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.PRODUCTSTRENGTH, True)
+                If .ProductID.HasValue = True Then .ProductStrengthTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTSTRENGTH, True)
 
                 '### Product Type
                 SCREENDATA.ProductTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductType_SimpleList.Get(True)
@@ -258,152 +258,152 @@ Namespace Product.Details
                 ' the category list below, which both read its SelectedValue.
                 If Not SCREENDATA.ProductTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductTypeIDComboBox_CACHEITEM)
                 .ProductTypeIDComboBox.Initialize(SCREENDATA.ProductTypeIDComboBox_CACHEITEM.Data, ProductType_SimpleList.Fields.PRODUCTTYPEID, ProductType_SimpleList.Fields.PRODUCTTYPENAME)
-                If .ProductID.HasValue = True Then .ProductTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.PRODUCTTYPEID, True)
+                If .ProductID.HasValue = True Then .ProductTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTTYPEID, True)
 
                 '### Volume (litres)
-                If .ProductID.HasValue = True Then .ProductVolumeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.PRODUCTVOLUME, True)
+                If .ProductID.HasValue = True Then .ProductVolumeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTVOLUME, True)
 
                 '### Weight (kg)
-                If .ProductID.HasValue = True Then .ProductWeightTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.PRODUCTWEIGHT, True)
+                If .ProductID.HasValue = True Then .ProductWeightTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTWEIGHT, True)
 
                 '### Region
                 SCREENDATA.RegionIDComboBox_CACHEITEM = RENNONOR.DataLayer.Region_SimpleList.Get(Nothing, Nothing)
                 If Not SCREENDATA.RegionIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.RegionIDComboBox_CACHEITEM)
                 .RegionIDComboBox.Initialize(SCREENDATA.RegionIDComboBox_CACHEITEM.Data, Region_SimpleList.Fields.REGIONID, Region_SimpleList.Fields.REGIONNAME)
-                If .ProductID.HasValue = True Then .RegionIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.REGIONID, True)
+                If .ProductID.HasValue = True Then .RegionIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.REGIONID, True)
 
                 '### Retail Price
-                If .ProductID.HasValue = True Then .RetailPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.RETAILPRICE, True)
+                If .ProductID.HasValue = True Then .RetailPriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.RETAILPRICE, True)
 
                 '### RRP
-                If .ProductID.HasValue = True Then .RRPTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.RRP, True)
+                If .ProductID.HasValue = True Then .RRPTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.RRP, True)
 
                 '### Supplier Item Price Text
-                If .ProductID.HasValue = True Then .SupplierItemPriceTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.SUPPLIERITEMPRICETEXT, True)
+                If .ProductID.HasValue = True Then .SupplierItemPriceTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.SUPPLIERITEMPRICETEXT, True)
 
                 '### Trade Price
-                If .ProductID.HasValue = True Then .TradePriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.TRADEPRICE, True)
+                If .ProductID.HasValue = True Then .TradePriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.Product.Fields.TRADEPRICE, True)
 
                 '### VAT Type
                 SCREENDATA.VATTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.VATType.Get()
                 If Not SCREENDATA.VATTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.VATTypeIDComboBox_CACHEITEM)
-                .VATTypeIDComboBox.Initialize(SCREENDATA.VATTypeIDComboBox_CACHEITEM.Data, VATType.Fields.VATTYPEID, VATType.Fields.VATTYPENAME)
-                If .ProductID.HasValue = True Then .VATTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.VATTYPEID, True)
+                .VATTypeIDComboBox.Initialize(SCREENDATA.VATTypeIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.VATType.Fields.VATTYPEID, QUAVIRA.Common.DAL.Silos.VATType.Fields.VATTYPENAME)
+                If .ProductID.HasValue = True Then .VATTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.VATTYPEID, True)
 
                 '### Vintage
-                If .ProductID.HasValue = True Then .VintageTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.VINTAGE, True)
+                If .ProductID.HasValue = True Then .VintageTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.VINTAGE, True)
 
                 '### Agency
-                If .ProductID.HasValue = True Then .IsAgencyCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISAGENCY, True)
+                If .ProductID.HasValue = True Then .IsAgencyCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISAGENCY, True)
                 ' On a new product's first load each flag box stays unticked. Once initialised, a
                 ' refresh of a new product leaves the user's ticks alone, since neither line
                 ' assigns the box. Every flag box below follows the same pattern.
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsAgencyCheckBox.IsChecked = False
 
                 '### Biodynamic
-                If .ProductID.HasValue = True Then .IsBiodynamicCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISBIODYNAMIC, True)
+                If .ProductID.HasValue = True Then .IsBiodynamicCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISBIODYNAMIC, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsBiodynamicCheckBox.IsChecked = False
 
                 '### Fine Wine
-                If .ProductID.HasValue = True Then .IsFineWineCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISFINEWINE, True)
+                If .ProductID.HasValue = True Then .IsFineWineCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISFINEWINE, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsFineWineCheckBox.IsChecked = False
 
                 '### Organic
-                If .ProductID.HasValue = True Then .IsOrganicCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISORGANIC, True)
+                If .ProductID.HasValue = True Then .IsOrganicCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISORGANIC, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsOrganicCheckBox.IsChecked = False
 
                 '### Pending
-                If .ProductID.HasValue = True Then .IsPendingCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISPENDING, True)
+                If .ProductID.HasValue = True Then .IsPendingCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISPENDING, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsPendingCheckBox.IsChecked = False
 
                 '### Sparkling
-                If .ProductID.HasValue = True Then .IsSparklingCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISSPARKLING, True)
+                If .ProductID.HasValue = True Then .IsSparklingCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISSPARKLING, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsSparklingCheckBox.IsChecked = False
 
                 '### Vegan
-                If .ProductID.HasValue = True Then .IsVeganCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISVEGAN, True)
+                If .ProductID.HasValue = True Then .IsVeganCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISVEGAN, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsVeganCheckBox.IsChecked = False
 
                 '### Vegetarian
-                If .ProductID.HasValue = True Then .IsVegetarianCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISVEGETARIAN, True)
+                If .ProductID.HasValue = True Then .IsVegetarianCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISVEGETARIAN, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsVegetarianCheckBox.IsChecked = False
 
                 '### Vindies
-                If .ProductID.HasValue = True Then .IsVindiesCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISVINDIES, True)
+                If .ProductID.HasValue = True Then .IsVindiesCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISVINDIES, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsVindiesCheckBox.IsChecked = False
 
                 '### Web Always
-                If .ProductID.HasValue = True Then .IsWebAlwaysCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISWEBALWAYS, True)
+                If .ProductID.HasValue = True Then .IsWebAlwaysCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISWEBALWAYS, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsWebAlwaysCheckBox.IsChecked = False
 
                 '### Web Bonded
-                If .ProductID.HasValue = True Then .IsWebBondedCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISWEBBONDED, True)
+                If .ProductID.HasValue = True Then .IsWebBondedCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISWEBBONDED, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsWebBondedCheckBox.IsChecked = False
 
                 '### Web Duty Paid
-                If .ProductID.HasValue = True Then .IsWebDutyPaidCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISWEBDUTYPAID, True)
+                If .ProductID.HasValue = True Then .IsWebDutyPaidCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISWEBDUTYPAID, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsWebDutyPaidCheckBox.IsChecked = False
 
                 '### Web If Stock
-                If .ProductID.HasValue = True Then .IsWebIfStockCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISWEBIFSTOCK, True)
+                If .ProductID.HasValue = True Then .IsWebIfStockCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISWEBIFSTOCK, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .IsWebIfStockCheckBox.IsChecked = False
 
                 '### Long Tasting Note
-                If .ProductID.HasValue = True Then .LongTastingNoteTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.LONGTASTINGNOTE, True)
+                If .ProductID.HasValue = True Then .LongTastingNoteTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.LONGTASTINGNOTE, True)
 
                 '### Producer Short Notes
-                If .ProductID.HasValue = True Then .ProducerShortNotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCERSHORTNOTES, True)
+                If .ProductID.HasValue = True Then .ProducerShortNotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCERSHORTNOTES, True)
 
                 '### Short Tasting Note
-                If .ProductID.HasValue = True Then .ShortTastingNoteTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.SHORTTASTINGNOTE, True)
+                If .ProductID.HasValue = True Then .ShortTastingNoteTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.SHORTTASTINGNOTE, True)
 
                 '### Age to 120 Days
-                If .ProductID.HasValue = True Then .Age120DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.AGE120DAYS, True)
+                If .ProductID.HasValue = True Then .Age120DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.AGE120DAYS, True)
 
                 '### Age to 30 Days
-                If .ProductID.HasValue = True Then .Age30DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.AGE30DAYS, True)
+                If .ProductID.HasValue = True Then .Age30DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.AGE30DAYS, True)
 
                 '### Age to 365 Days
-                If .ProductID.HasValue = True Then .Age365DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.AGE365DAYS, True)
+                If .ProductID.HasValue = True Then .Age365DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.AGE365DAYS, True)
 
                 '### Age to 60 Days
-                If .ProductID.HasValue = True Then .Age60DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.AGE60DAYS, True)
+                If .ProductID.HasValue = True Then .Age60DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.AGE60DAYS, True)
 
                 '### Age to 90 Days
-                If .ProductID.HasValue = True Then .Age90DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.AGE90DAYS, True)
+                If .ProductID.HasValue = True Then .Age90DaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.AGE90DAYS, True)
 
                 '### Age Older than Days
-                If .ProductID.HasValue = True Then .AgeOlderDaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.AGEOLDERDAYS, True)
+                If .ProductID.HasValue = True Then .AgeOlderDaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.AGEOLDERDAYS, True)
 
                 '### Allow Split Case Transfer
-                If .ProductID.HasValue = True Then .AllowSplitCaseTransferCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ALLOWSPLITCASETRANSFER, True)
+                If .ProductID.HasValue = True Then .AllowSplitCaseTransferCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ALLOWSPLITCASETRANSFER, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .AllowSplitCaseTransferCheckBox.IsChecked = False
 
                 '### Bar Code (Case)
-                If .ProductID.HasValue = True Then .BarCodeCaseNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.BARCODECASENO, True)
+                If .ProductID.HasValue = True Then .BarCodeCaseNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.BARCODECASENO, True)
 
                 '### Bar Code (No.)
-                If .ProductID.HasValue = True Then .BarCodeNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.BARCODENO, True)
+                If .ProductID.HasValue = True Then .BarCodeNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.BARCODENO, True)
 
                 '### Can Be Bottled
-                If .ProductID.HasValue = True Then .CanBeBottledCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.CANBEBOTTLED, True)
+                If .ProductID.HasValue = True Then .CanBeBottledCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.CANBEBOTTLED, True)
                 If .ProductID.HasValue = False AndAlso _cfg.IsInitialised = False Then .CanBeBottledCheckBox.IsChecked = False
 
                 '### Delivery Time (days)
-                If .ProductID.HasValue = True Then .DeliveryLeadTimeDaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.DELIVERYLEADTIMEDAYS, True)
+                If .ProductID.HasValue = True Then .DeliveryLeadTimeDaysTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.DELIVERYLEADTIMEDAYS, True)
 
                 '### Last Updated Text
-                If .ProductID.HasValue = True Then .LastUpdatedTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.LASTUPDATEDTEXT, True)
+                If .ProductID.HasValue = True Then .LastUpdatedTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.LASTUPDATEDTEXT, True)
 
                 '### Product URL
-                If .ProductID.HasValue = True Then .ProductURLTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTURL, True)
+                If .ProductID.HasValue = True Then .ProductURLTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTURL, True)
 
                 '### Is Category Required
-                If .ProductID.HasValue = True Then .IsProductCategoryReq = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISPRODUCTCATEGORYREQ, True)
+                If .ProductID.HasValue = True Then .IsProductCategoryReq = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISPRODUCTCATEGORYREQ, True)
                 ' An existing product takes this flag from its own row; a new product takes it
                 ' from the chosen product type. With no product and no type chosen, the flag keeps
                 ' its current value, which is False after the first-load clear.
-                If .ProductID.HasValue = False AndAlso .ProductTypeIDComboBox.SelectedValue.HasValue Then .IsProductCategoryReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(ProductType.Fields.ISPRODUCTCATEGORYREQ, True)
+                If .ProductID.HasValue = False AndAlso .ProductTypeIDComboBox.SelectedValue.HasValue Then .IsProductCategoryReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.ProductType.Fields.ISPRODUCTCATEGORYREQ, True)
                 ' The trailing asterisk is the only sign on screen that the field is required, so
                 ' each caption is set from its flag on every refresh.
                 If .IsProductCategoryReq Then
@@ -413,10 +413,10 @@ Namespace Product.Details
                 End If
 
                 '### Strength (%) 
-                If .ProductID.HasValue = True Then .IsStrengthReq = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISSTRENGTHREQ, True)
+                If .ProductID.HasValue = True Then .IsStrengthReq = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISSTRENGTHREQ, True)
                 ' Same rule as the category flag: the product row when editing, the product type
                 ' when new.
-                If .ProductID.HasValue = False AndAlso .ProductTypeIDComboBox.SelectedValue.HasValue Then .IsStrengthReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(ProductType.Fields.ISSTRENGTHREQ, True)
+                If .ProductID.HasValue = False AndAlso .ProductTypeIDComboBox.SelectedValue.HasValue Then .IsStrengthReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.ProductType.Fields.ISSTRENGTHREQ, True)
                 If .IsStrengthReq Then
                     .ProductStrengthTextBox_Label.Caption = "Strength (%): *"
                 Else
@@ -424,10 +424,10 @@ Namespace Product.Details
                 End If
 
                 '### Volume (litres)
-                If .ProductID.HasValue = True Then .IsVolumeReq = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISVOLUMEREQ, True)
+                If .ProductID.HasValue = True Then .IsVolumeReq = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Product.Fields.ISVOLUMEREQ, True)
                 ' Same rule again for volume: the product row when editing, the product type when
                 ' new.
-                If .ProductID.HasValue = False AndAlso .ProductTypeIDComboBox.SelectedValue.HasValue Then .IsVolumeReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(ProductType.Fields.ISVOLUMEREQ, True)
+                If .ProductID.HasValue = False AndAlso .ProductTypeIDComboBox.SelectedValue.HasValue Then .IsVolumeReq = RENNONOR.DataLayer.ProductType.Get(.ProductTypeIDComboBox.SelectedValue).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.ProductType.Fields.ISVOLUMEREQ, True)
                 If .IsVolumeReq Then
                     .ProductVolumeTextBox_Label.Caption = "Volume (litres): *"
                 Else
@@ -443,13 +443,13 @@ Namespace Product.Details
                     ' saved category is set below, or the category ID would have no matching item.
                     SCREENDATA.ProductCategoryIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDComboBox.SelectedValue())
                     If Not SCREENDATA.ProductCategoryIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductCategoryIDComboBox_CACHEITEM)
-                    .ProductCategoryIDComboBox.Initialize(SCREENDATA.ProductCategoryIDComboBox_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+                    .ProductCategoryIDComboBox.Initialize(SCREENDATA.ProductCategoryIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
                 Else
                     .ProductCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewOnly
                 End If
 
                 '### Product Category
-                If .ProductID.HasValue = True Then .ProductCategoryIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.PRODUCTCATEGORYID, True)
+                If .ProductID.HasValue = True Then .ProductCategoryIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTCATEGORYID, True)
 
                 ' Sub-categories are filtered by category, so this check must follow the category
                 ' selection above. On a new product's first load no category is selected, so the
@@ -458,13 +458,13 @@ Namespace Product.Details
                     .ProductSubCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Available
                     SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDComboBox.SelectedValue(), Nothing)
                     If Not SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM)
-                    .ProductSubCategoryIDComboBox.Initialize(SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+                    .ProductSubCategoryIDComboBox.Initialize(SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
                 Else
                     .ProductSubCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewOnly
                 End If
 
                 '### Product Sub-Category
-                If .ProductID.HasValue = True Then .ProductSubCategoryIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.PRODUCTSUBCATEGORYID, True)
+                If .ProductID.HasValue = True Then .ProductSubCategoryIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTSUBCATEGORYID, True)
 
                 '### Unsuppress all events
                 WFSV.IsSuppressEvents = False

@@ -1042,7 +1042,7 @@ Partial Public Class Fields
             False, False, True, True,
             Nothing, Nothing, Nothing, "Products",
             CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
-            ContentAlignment.MiddleLeft, ProductTag.Fields.PRODUCTTAGID, ProductTag.Fields.PRODUCTTAGNAME,
+            ContentAlignment.MiddleLeft, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGID, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGNAME,
             Nothing, Nothing, Nothing, Nothing
         )
         ' The delete column's name is the grid name in capitals followed by _DELETEBUTTON. That
@@ -1223,7 +1223,7 @@ Partial Public Class Fields
             False, False, True, True,
             Nothing, Nothing, Nothing, "Products",
             CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing,
-            ContentAlignment.MiddleLeft, Variety.Fields.VARIETYID, Variety.Fields.VARIETYNAME,
+            ContentAlignment.MiddleLeft, QUAVIRA.Common.DAL.Silos.Variety.Fields.VARIETYID, QUAVIRA.Common.DAL.Silos.Variety.Fields.VARIETYNAME,
             Nothing, Nothing, Nothing, Nothing
         )
         ProductVarietyGrid_Columns.DeleteButton = New CloudStreet.WinForms.Controls.Grids.GridColumn(

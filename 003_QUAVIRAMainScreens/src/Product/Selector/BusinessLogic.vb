@@ -40,7 +40,7 @@ Public Class BusinessLogic
         Catch e1 As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(e1.ErrorType, e1.Message, , e1.ParameterText, e1.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.Unhandled,,ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception,,ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -69,7 +69,7 @@ Public Class BusinessLogic
         Catch e1 As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(e1.ErrorType, e1.Message, , e1.ParameterText, e1.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.Unhandled,,ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception,,ex)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

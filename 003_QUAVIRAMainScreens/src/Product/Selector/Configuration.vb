@@ -87,7 +87,7 @@ Public Class Configuration
         Catch e1 As QUAVIRA.Common.Structures.ScreenDataException
             SetAbortAndClose(e1.ErrorType, e1.Message, , e1.ParameterText, e1.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.Unhandled,,ex)
+            SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception,,ex)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -154,7 +154,7 @@ Public Class Configuration
         Catch e1 As QUAVIRA.Common.Structures.ScreenDataException
             SetAbortAndClose(e1.ErrorType, e1.Message, , e1.ParameterText, e1.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(QUAVIRA.Common.Structures.ErrorTypes.Unhandled,,ex)
+            SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception,,ex)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

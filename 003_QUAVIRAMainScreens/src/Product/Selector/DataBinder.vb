@@ -132,7 +132,7 @@ Public Class DataBinder
         Catch e1 As QUAVIRA.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(e1.ErrorType, e1.Message, , e1.ParameterText, e1.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.Unhandled,,ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception,,ex)
         Finally
             If _cfg.IsAbortAndClose Then QUAVIRA.Main.MainForm.ScreenCriticalError(_cfg)
         End Try

@@ -138,20 +138,15 @@ Namespace Product.Selector
                             .HeightSizeType = SizeType.Absolute, .Height = 40
                         }.AddViewCell(
                             New ViewCell()
-                        ).AddViewCellRange(
-                            New List(Of ViewCell) From {
-                                New ViewCell With {
+                        ).AddViewCell(New ViewCell With {
                                     .WidthSizeType = SizeType.Absolute,
                                     .Width = 100,
                                     .Padding = New Padding(0, 10, 10, 0)
-                                }.SetControl(_cfg.Fields.MainClearButton),
-                                New ViewCell With {
+                                }.SetControl(_cfg.Fields.MainClearButton)).AddViewCell(New ViewCell With {
                                     .WidthSizeType = SizeType.Absolute,
                                     .Width = 100,
                                     .Padding = New Padding(0, 10, 0, 0)
-                                }.SetControl(_cfg.Fields.MainCancelButton)
-                            }
-                        )
+                                }.SetControl(_cfg.Fields.MainCancelButton))
                     )
                 )
             })

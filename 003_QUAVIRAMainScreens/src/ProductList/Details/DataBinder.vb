@@ -375,28 +375,28 @@ Partial Public Class DataBinder
         Throw (New ScreenDataException(FILTER_PANEL_DATA.ProductTagID_CACHEITEM, False, False))
       End If
 
-      .ProductTagIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Data, ProductTag.Fields.PRODUCTTAGID, ProductTag.Fields.PRODUCTTAGNAME)
+      .ProductTagIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTagID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGID, QUAVIRA.Common.DAL.Silos.ProductTag.Fields.PRODUCTTAGNAME)
 
       FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM = RENNONOR.DataLayer.Variety.Get(Nothing)
       If (Not (FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM.Success)) Then
         Throw (New ScreenDataException(FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM, False, False))
       End If
 
-      .ProductVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM.Data, Variety.Fields.VARIETYID, Variety.Fields.VARIETYNAME)
+      .ProductVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductVarietyID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Variety.Fields.VARIETYID, QUAVIRA.Common.DAL.Silos.Variety.Fields.VARIETYNAME)
 
       FILTER_PANEL_DATA.ColourID_CACHEITEM = RENNONOR.DataLayer.Colour.Get()
       If (Not (FILTER_PANEL_DATA.ColourID_CACHEITEM.Success)) Then
         Throw (New ScreenDataException(FILTER_PANEL_DATA.ColourID_CACHEITEM, False, False))
       End If
 
-      .ColourIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ColourID_CACHEITEM.Data, Colour.Fields.COLOURID, Colour.Fields.COLOURNAME)
+      .ColourIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ColourID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Colour.Fields.COLOURID, QUAVIRA.Common.DAL.Silos.Colour.Fields.COLOURNAME)
 
       FILTER_PANEL_DATA.ExciseCodeID_CACHEITEM = RENNONOR.DataLayer.ExciseCode.Get()
       If (Not (FILTER_PANEL_DATA.ExciseCodeID_CACHEITEM.Success)) Then
         Throw (New ScreenDataException(FILTER_PANEL_DATA.ExciseCodeID_CACHEITEM, False, False))
       End If
 
-      .ExciseCodeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ExciseCodeID_CACHEITEM.Data, ExciseCode.Fields.EXCISECODEID, ExciseCode.Fields.EXCISECODE)
+      .ExciseCodeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ExciseCodeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ExciseCode.Fields.EXCISECODEID, QUAVIRA.Common.DAL.Silos.ExciseCode.Fields.EXCISECODE)
 
       If (Not (_cfg.IsInitialised)) Then
         If (Not (_cfg.SpawnParameters.HasSpawnCallValue)) Then
@@ -445,7 +445,7 @@ Partial Public Class DataBinder
           Throw (New ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, False, False))
         End If
 
-        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, ProductCategory.Fields.PRODUCTCATEGORYID, ProductCategory.Fields.PRODUCTCATEGORYNAME)
+        .ProductCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
         .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Editable
       Else
         ' Without a type, the category list is not reloaded and the combo is made read-only.
@@ -459,7 +459,7 @@ Partial Public Class DataBinder
           Throw (New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, False, False))
         End If
 
-        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+        .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
         .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Editable
       Else
         .ProductSubCategoryIDFilterComboBox.SelectedValue = Nothing

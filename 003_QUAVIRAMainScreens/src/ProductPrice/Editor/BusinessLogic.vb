@@ -92,7 +92,7 @@ Namespace ProductPrice.Editor
 				With _cfg.Fields
 					' Clearing the id also clears the shown name, so a stale name never stays
 					' beside an empty id.
-					If .ClientTypeID.HasValue Then .ClientTypeNameTextBox.Value = RENNONOR.DataLayer.ClientType.Get(.ClientTypeID).GetSingleValue(Of String)(ClientType.Fields.CLIENTTYPENAME, True) Else .ClientTypeNameTextBox.Value = Nothing
+					If .ClientTypeID.HasValue Then .ClientTypeNameTextBox.Value = RENNONOR.DataLayer.ClientType.Get(.ClientTypeID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.ClientType.Fields.CLIENTTYPENAME, True) Else .ClientTypeNameTextBox.Value = Nothing
 				End With
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
@@ -109,7 +109,7 @@ Namespace ProductPrice.Editor
 				With _cfg.Fields
 					' The product name goes into Fields.ProductFullName, not a text box like the
 					' other lookups.
-					If .ProductID.HasValue Then .ProductFullName = RENNONOR.DataLayer.Product.Get(.ProductID).GetSingleValue(Of String)(Product.Fields.PRODUCTFULLNAME, True) Else .ProductFullName = Nothing
+					If .ProductID.HasValue Then .ProductFullName = RENNONOR.DataLayer.Product.Get(.ProductID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTFULLNAME, True) Else .ProductFullName = Nothing
 				End With
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)

@@ -34,7 +34,7 @@ Namespace ProductPrice.List
           Catch exdb As Structures.ScreenDataException
             _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
           Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
           Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
           End Try
@@ -69,7 +69,7 @@ Namespace ProductPrice.List
           Catch exdb As Structures.ScreenDataException
             _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
           Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
           Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
           End Try
@@ -104,7 +104,7 @@ Namespace ProductPrice.List
           Catch exdb As Structures.ScreenDataException
             _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
           Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
           Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
           End Try
@@ -139,7 +139,7 @@ Namespace ProductPrice.List
           Catch exdb As Structures.ScreenDataException
             _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
           Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+            _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
           Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
           End Try

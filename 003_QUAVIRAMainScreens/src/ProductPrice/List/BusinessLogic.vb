@@ -184,7 +184,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -567,7 +567,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -598,7 +598,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -629,7 +629,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -685,7 +685,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -736,7 +736,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -771,7 +771,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -806,7 +806,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -841,7 +841,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -876,7 +876,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -911,7 +911,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -946,7 +946,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -981,7 +981,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -1016,7 +1016,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -1046,7 +1046,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -1076,7 +1076,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -1107,7 +1107,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -1138,7 +1138,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -1408,7 +1408,7 @@ Namespace ProductPrice.List
       Catch exdb As Structures.ScreenDataException
         _cfg.SetAbortAndClose(exdb.ErrorType, exdb.Message, parameterText:=exdb.ParameterText, userErrorMessage:=exdb.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenError.General, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try

@@ -233,8 +233,8 @@ Partial Public Class DataBinder
       If Not FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM)
       .ClientTypeIDFilterComboBox.Initialize(
         FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Data,
-        ClientType.Fields.CLIENTTYPEID,
-        ClientType.Fields.CLIENTTYPENAME)
+        QUAVIRA.Common.DAL.Silos.ClientType.Fields.CLIENTTYPEID,
+        QUAVIRA.Common.DAL.Silos.ClientType.Fields.CLIENTTYPENAME)
       If Not _cfg.IsInitialised Then
         ' The spawn value is assigned after Initialize so that it is chosen from the freshly
         ' loaded list.
@@ -324,8 +324,8 @@ Partial Public Class DataBinder
         If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM)
         .ProductCategoryIDFilterComboBox.Initialize(
           FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Data,
-          ProductCategory.Fields.PRODUCTCATEGORYID,
-          ProductCategory.Fields.PRODUCTCATEGORYNAME)
+          QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYID,
+          QUAVIRA.Common.DAL.Silos.ProductCategory.Fields.PRODUCTCATEGORYNAME)
         .ProductCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
       Else
         .ProductCategoryIDFilterComboBox.SelectedValue = Nothing
@@ -337,8 +337,8 @@ Partial Public Class DataBinder
         If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM)
         .ProductSubCategoryIDFilterComboBox.Initialize(
           FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data,
-          ProductSubCategory.Fields.PRODUCTSUBCATEGORYID,
-          ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
+          QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID,
+          QUAVIRA.Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)
         .ProductSubCategoryIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
       Else
         .ProductSubCategoryIDFilterComboBox.SelectedValue = Nothing

@@ -117,7 +117,7 @@ Public Class Configuration
 			SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
 		Catch ex As Exception
-			SetAbortAndClose(Common.Enumerations.BusinessLogicError.UNKNOWN_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
+			SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
@@ -233,7 +233,7 @@ Public Class Configuration
 			SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
 
 		Catch ex As Exception
-			SetAbortAndClose(Common.Enumerations.BusinessLogicError.UNKNOWN_ERROR, Nothing, ex, Nothing, Nothing, Nothing)
+			SetAbortAndClose(QUAVIRA.Common.Structures.ScreenDataException.ErrorTypes.Exception, Nothing, ex, Nothing, Nothing, Nothing)
 
 		Finally
 			If IsAbortAndClose Then

@@ -1,0 +1,34 @@
+Namespace ProductPrice.List
+Partial Public Class DataBinder
+
+    ''' <summary>
+    ''' True once any filter of the panel holds a value.
+    ''' </summary>
+    Public Function Filters_IsSelected() As Boolean
+        With _cfg.Fields
+            Return Not String.IsNullOrEmpty(.DBSearchTextFilterTextBox.Value) _
+                OrElse .ClientTypeIDFilterComboBox.SelectedValue IsNot Nothing _
+                OrElse .StockTypeIDFilterComboBox.SelectedValue IsNot Nothing _
+                OrElse .ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing _
+                OrElse .ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing _
+                OrElse .ProductSubCategoryIDFilterComboBox.SelectedValue IsNot Nothing _
+                OrElse .IsOrganicFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsBiodynamicFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsFineWineFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsSparklingFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsVegetarianFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsVeganFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .ProducerIDFilterComboBox.SelectedValue IsNot Nothing _
+                OrElse .FilterSupplierID.HasValue _
+                OrElse .IsAgencyFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsVindiesFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsAgencyOrVindiesFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked.GetValueOrDefault() _
+                OrElse .ProductID.HasValue _
+                OrElse .MinProductStrengthFilterTextBox.Value IsNot Nothing _
+                OrElse .MaxProductStrengthFilterTextBox.Value IsNot Nothing
+        End With
+    End Function
+
+End Class
+End Namespace
