@@ -220,6 +220,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If View.IsCurrentCellInEditMode Then View.CancelEdit()
         View.DataSource = Nothing
         _data = data_MAIN
+        If _data IsNot Nothing Then AddBookkeepingColumns(_data)
         If _data IsNot Nothing Then _data.AcceptChanges()
         BuildColumns(View, _columns, _data)
         If _data IsNot Nothing Then View.DataSource = _data
@@ -488,6 +489,18 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Private Shared Function KindOf(column As GridColumn) As ColumnKind
       Return CType(CInt(column.ColumnType), ColumnKind)
     End Function
+
+    ''' <summary>
+    ''' The bookkeeping columns a data binder adds to the cache item's rows land on a copy (CacheItem.Data is
+    ''' a copy each time it is read), so the grid adds to its own table those it does not find.
+    ''' </summary>
+    Private Shared Sub AddBookkeepingColumns(data As DataTable)
+      If DataColumnOf(data, "COLUMN_ISVALID") Is Nothing Then data.Columns.Add(New DataColumn("COLUMN_ISVALID", GetType(Boolean)) With {.DefaultValue = True})
+      For Each flagName As String In {COLUMN_ISDELETED, COLUMN_HASCHANGED, COLUMN_ERRORFLAG}
+        If DataColumnOf(data, flagName) Is Nothing Then data.Columns.Add(New DataColumn(flagName, GetType(Boolean)) With {.DefaultValue = False})
+      Next
+      If DataColumnOf(data, COLUMN_ERRORTEXT) Is Nothing Then data.Columns.Add(New DataColumn(COLUMN_ERRORTEXT, GetType(String)) With {.DefaultValue = ""})
+    End Sub
 
     ''' <summary>The bookkeeping columns that the data binders add for themselves are never shown.</summary>
     Private Shared Function IsBookkeeping(column As GridColumn) As Boolean
