@@ -7,6 +7,8 @@ Namespace DAL.Silos.Currency
 		Public CURRENCYCODE As String = "CURRENCYCODE"
 		Public CURRENCYID As String = "CURRENCYID"
 		Public EXCHANGERATE As String = "EXCHANGERATE"
+		Public CURRENCYNAME As String = "CURRENCYNAME"
+		Public SAGECURRENCY As String = "SAGECURRENCY"
 
 	End Module
 
