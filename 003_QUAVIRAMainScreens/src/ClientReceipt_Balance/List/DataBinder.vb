@@ -224,7 +224,7 @@ Partial Public Class DataBinder
       'Fetch filter specific data
       FILTER_PANEL_DATA.ClientTypeID_CACHEITEM = RENNONOR.DataLayer.ClientType.Get(Nothing)
       If Not FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM, False, False)
-      .ClientTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Data, ClientType.Fields.ClientTypeID, ClientType.Fields.ClientTypeName)
+      .ClientTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ClientType.Fields.ClientTypeID, QUAVIRA.Common.DAL.Silos.ClientType.Fields.ClientTypeName)
 
       FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(True, False)
       If Not FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM, False, False)
