@@ -662,12 +662,14 @@ Namespace Product.Details
     End Sub
 
     ''' <summary>
-    ''' A product needs a name, a type and a VAT type; a strength when its type needs one.
+    ''' A product needs its required fields (name, type, producer, VAT type); a strength when its
+    ''' type needs one.
     ''' </summary>
     Public Function Main_IsValid() As Boolean
       With _cfg.Fields
         If String.IsNullOrWhiteSpace(.ProductNameTextBox.Value) Then Return False
         If Not .ProductTypeIDComboBox.SelectedValue.HasValue Then Return False
+        If Not .ProducerIDComboBox.SelectedValue.HasValue Then Return False
         If Not .VATTypeIDComboBox.SelectedValue.HasValue Then Return False
         If .IsStrengthReq.GetValueOrDefault AndAlso .ProductStrengthTextBox.Value Is Nothing Then Return False
         Return True
