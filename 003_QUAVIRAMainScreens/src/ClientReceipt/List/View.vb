@@ -19,12 +19,25 @@ Namespace ClientReceipt.List
       Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 118}}
       Dim header As New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)}
       sections(0).AddViewColumn(header)
-      header.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.HeaderPanelTitleLabel}}})
+      header.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.HeaderPanelTitleLabel}, New ViewCell With {.Control = _cfg.Fields.HeaderPanelUserInfoLabel, .WidthSizeType = SizeType.Absolute, .Width = 300}}})
       header.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel}}})
       Dim buttons As New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29}
+      buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.AddClientReceiptButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
+      buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.AddClientPaymentButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
+      buttons.ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.ExportReportButton, .WidthSizeType = SizeType.Absolute, .Width = 160, .Padding = New Padding(0, 0, 10, 0)})
       buttons.ViewCells.Add(New ViewCell)
       header.AddViewRow(buttons)
       sections.Add(New ViewSection)
+      Dim expanded As New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)}
+      sections(1).AddViewColumn(expanded)
+      expanded.AddViewRow(New ViewRow With {.Padding = New Padding(0, 0, 2, 0), .HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.FilterPanelExpandedFilterLabel}, New ViewCell With {.Control = _cfg.Fields.FilterPanelCollapseButton, .WidthSizeType = SizeType.Absolute, .Width = 30}}})
+      expanded.AddViewRow(New ViewRow With {.Id = CloudStreet.WinForms.Constants.View.FILTER_PANEL, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = GetFilterPanel()}}})
+      expanded.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 22, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Filter_ValidationLabel}}})
+      expanded.AddViewRow(New ViewRow With {.Padding = New Padding(5, 0, 10, 0), .HeightSizeType = SizeType.Absolute, .Height = 39, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.FilterPanelClearButton}, New ViewCell With {.WidthSizeType = SizeType.Absolute, .Width = 10}, New ViewCell With {.Control = _cfg.Fields.FilterPanelFilterButton}}})
+      Dim collapsed As New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0}
+      sections(1).AddViewColumn(collapsed)
+      collapsed.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.FilterPanelExpandButton, .WidthSizeType = SizeType.Absolute, .Width = 30}, New ViewCell}})
+      collapsed.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.FilterPanelCollapsedFilterLabel, .WidthSizeType = SizeType.Absolute, .Width = 36}}})
       Dim content As New ViewColumn With {.Id = CloudStreet.WinForms.Constants.View.CONTENT_PANEL}
       sections(1).AddViewColumn(content)
       _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
@@ -36,7 +49,38 @@ Namespace ClientReceipt.List
       Dim sections As New List(Of ViewSection) From {New ViewSection With {.HeightSizeType = SizeType.Percent, .Height = 100}}
       Dim col As New ViewColumn With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)}
       sections(0).AddViewColumn(col)
-      Return New Panel(sections) With {.AutoScrollMinSize = New System.Drawing.Size(935, 200), .AutoScroll = True}
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Grid, .Padding = New Padding(0, 0, 0, 6)}}})
+      Return New Panel(sections) With {.AutoScrollMinSize = New System.Drawing.Size(935, 240), .AutoScroll = True}
+    End Function
+
+    Private Function GetFilterPanel() As Panel
+      Dim sections As New List(Of ViewSection) From {New ViewSection With {.Padding = New Padding(0, 20, 0, 0)}}
+      Dim col As New ViewColumn With {.Padding = New Padding(0, 0, 5, 0)}
+      sections(0).AddViewColumn(col)
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.ClientIDFilterSelector_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.ClientIDFilterSelector, .Padding = New Padding(0, 0, 3, 0)}, New ViewCell With {.Control = _cfg.Fields.ClientIDFilterSelector_Button, .WidthSizeType = SizeType.Absolute, .Width = 28, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.PaymentMethodIDFilterComboBox_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.PaymentMethodIDFilterComboBox}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.VoucherNoFilterTextBox_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.VoucherNoFilterTextBox}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.LocationIDFilterComboBox_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.LocationIDFilterComboBox}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.DateFromFilterDatePicker_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.DateFromFilterDatePicker}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 23, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.DateToFilterDatePicker_Label}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.DateToFilterDatePicker}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.IsWWAgencyFilterCheckBox_Label}, New ViewCell With {.Control = _cfg.Fields.IsWWAgencyFilterCheckBox, .WidthSizeType = SizeType.Absolute, .Width = 13}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.IsNotWWAgencyFilterCheckBox_Label}, New ViewCell With {.Control = _cfg.Fields.IsNotWWAgencyFilterCheckBox, .WidthSizeType = SizeType.Absolute, .Width = 13}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 12})
+      col.AddRow()
+      Return New Panel(sections, 682)
     End Function
 
   End Class
