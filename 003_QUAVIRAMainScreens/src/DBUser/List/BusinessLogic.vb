@@ -107,7 +107,7 @@ Namespace DBUser.List
                 ' is reported as Screen_Other.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorTypes.Screen_Other, Nothing, ex)
+                _cfg.SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex)
             Finally
                 ' Runs whenever the abort flag is set, including when it was set before this
                 ' handler ran.
@@ -227,7 +227,7 @@ Namespace DBUser.List
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorTypes.Screen_Other, Nothing, ex)
+                _cfg.SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -254,7 +254,7 @@ Namespace DBUser.List
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorTypes.Screen_Other, Nothing, ex)
+                _cfg.SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -281,7 +281,7 @@ Namespace DBUser.List
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorTypes.Screen_Other, Nothing, ex)
+                _cfg.SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -324,7 +324,7 @@ Namespace DBUser.List
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Common.Enums.ErrorTypes.Screen_Other, Nothing, ex)
+                _cfg.SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, Nothing, ex)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -336,7 +336,7 @@ Namespace DBUser.List
                 If MessageBoxHelper.ShowYesNo(String.Format("Are you sure you want to reset the password for User '{0}'?", row(Fields.Grid_Columns.DisplayName))) = DialogResult.Yes Then
                     ' On failure, the request is not confirmed and the grid is not refreshed. Only
                     ' non-validation failures are logged.
-                    Dim r As ProcResult = DBUser_PasswordResetRequest.Execute(row(Fields.Grid_Columns.DBUserID))
+                    Dim r As ProcResult = RENNONOR.DataLayer.DBUser_PasswordResetRequest.Execute(row(Fields.Grid_Columns.DBUserID))
                     If Not r.Success Then
                         MessageBoxHelper.ShowOK(r.UserErrorMessage)
                         If r.IsNotValidation Then MainForm.LogScreenProcResultError(r)
