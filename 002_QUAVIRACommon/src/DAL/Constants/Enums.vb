@@ -78,6 +78,12 @@ Public Module Enums
   End Enum
   Public Enum DBUserRoleType
     Internal = 1
+    ' The type of the seeded Admin role; new roles take it.
+    Admin = 1
+  End Enum
+  ' Screen numbers the screens' Fields name for AppScreenID; nothing reads them back.
+  Public Enum AppScreen
+    DBUserRole
   End Enum
   Public Enum LocationType
     Shop = 1

@@ -231,7 +231,7 @@ Public Class BusinessLogic
         ' The role's ISWEBUSER flag decides the post-save wording and whether an email change
         ' needs confirmation. Clearing the role treats the user as not a web user.
         If .UserRoleIDComboBox.SelectedValue.HasValue Then
-          .IsWebUser = DataLayer.DBUserRole.Get(False, .UserRoleIDComboBox.SelectedValue, False).GetSingleValue(Of Boolean)(DBUserRole.Fields.ISWEBUSER, True)
+          .IsWebUser = DataLayer.DBUserRole.Get(False, .UserRoleIDComboBox.SelectedValue, False).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.ISWEBUSER, True)
         Else
           .IsWebUser = False
         End If

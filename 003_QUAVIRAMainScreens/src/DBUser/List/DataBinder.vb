@@ -43,6 +43,8 @@ Namespace DBUser.List
                 FILTER_PANEL_DATA.UserRoleID_CACHEITEM = RENNONOR.DataLayer.DBUserRole.Get(True, Nothing, False)
                 If Not FILTER_PANEL_DATA.UserRoleID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.UserRoleID_CACHEITEM, False, False)
                 .UserRoleIDFilterComboBox.Initialize(FILTER_PANEL_DATA.UserRoleID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.USERROLEID, QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.USERROLENAME)
+                ' A caller (the role list) may open the list on one role.
+                If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.UserRoleID.HasValue Then .UserRoleIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.UserRoleID
 
                 WFSV.IsSuppressEvents = False
             End With

@@ -12,6 +12,17 @@ Namespace DBUser.List
 
         Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
 
+        Private _UserRoleID As Integer? = Nothing
+        Public Property UserRoleID As Integer?
+            Get
+                Return _UserRoleID
+            End Get
+            Set(value As Integer?)
+                _UserRoleID = value
+                HasSpawnCallValue = True
+            End Set
+        End Property
+
     End Class
 
 End Namespace

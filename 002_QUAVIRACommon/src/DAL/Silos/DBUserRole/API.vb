@@ -120,5 +120,85 @@ Public Class API
     End Function
 #End Region
 
+#Region "Save and Delete"
+
+    ''' <summary>
+    ''' Saves a role (a new one when UserRoleID is Nothing); ReturnValue is the role's ID.
+    ''' </summary>
+    Public Function Save(ByVal UserRoleID As Integer?, ByVal UserRoleName As String, ByVal UserRoleTypeID As Integer?, ByVal IsWebUser As Boolean?, ByVal IsWindowsUser As Boolean?) As ProcResult
+        Dim parameters As New List(Of SqlParameter)
+        Dim errString As String = Nothing
+        LastActivityDateTime = Date.Now
+        Try
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleID))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleName", SqlDbType.VarChar, ParameterDirection.Input, UserRoleName))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleTypeID", SqlDbType.Int, ParameterDirection.Input, UserRoleTypeID))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWebUser", SqlDbType.Bit, ParameterDirection.Input, IsWebUser))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWindowsUser", SqlDbType.Bit, ParameterDirection.Input, IsWindowsUser))
+            Dim result As New ProcResult With {.ProcName = "usp_Permissions_SaveDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
+            ShowDALHourGlass?.Invoke()
+            Dim dbConn As New Connection
+            Dim queryStartTime = Date.Now.Ticks
+            Try
+                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(dbConn.ConnectionError)
+                End If
+                Dim sqlcmd As New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
+                                                  .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRole)}
+                sqlcmd.Parameters.AddRange(parameters.ToArray)
+                sqlcmd.ExecuteNonQuery()
+                If sqlcmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
+                result.ReturnValue = DirectCast(sqlcmd.Parameters("@UserRoleID").Value, Integer?)
+                result.Finalise(errString, queryStartTime)
+            Catch ex As SqlException
+                result.Finalise(errString, queryStartTime, , , ex)
+            Catch ex As Exception
+                result.Finalise(errString, queryStartTime, , ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+                dbConn.CloseConn()
+                dbConn.Dispose()
+            End Try
+            Return result
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+
+    Public Function Delete(ByVal UserRoleID As Integer?) As ProcResult
+        Dim parameters As New List(Of SqlParameter)
+        Dim errString As String = Nothing
+        LastActivityDateTime = Date.Now
+        Try
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+            Dim result As New ProcResult With {.ProcName = "usp_Permissions_DeleteDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
+            ShowDALHourGlass?.Invoke()
+            Dim dbConn As New Connection
+            Dim queryStartTime = Date.Now.Ticks
+            Try
+                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(dbConn.ConnectionError)
+                End If
+                Dim sqlcmd As New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
+                                                  .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUserRole)}
+                sqlcmd.Parameters.AddRange(parameters.ToArray)
+                sqlcmd.ExecuteNonQuery()
+                result.Finalise(errString, queryStartTime)
+            Catch ex As SqlException
+                result.Finalise(errString, queryStartTime, , , ex)
+            Catch ex As Exception
+                result.Finalise(errString, queryStartTime, , ex)
+            Finally
+                CacheExpiry.ExpireDeleteRelatedCache()
+                dbConn.CloseConn()
+                dbConn.Dispose()
+            End Try
+            Return result
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
 End Class
 End Namespace

@@ -1,0 +1,157 @@
+Imports QUAVIRA.Common.DAL.Silos
+Imports QUAVIRA.Common.Helpers
+
+Namespace DBUserRole.List
+
+    Public Class DataBinder
+        Private ReadOnly _cfg As Configuration
+
+        Public Property IsDirty As Boolean = False
+
+        Public Sub New(configuration As Configuration)
+            _cfg = configuration
+        End Sub
+
+        ''' <summary>
+        ''' Method to populate the grid
+        ''' </summary>
+        Public Sub Refresh_Grid()
+            Dim f As Fields = _cfg.Fields
+            Grid_DATA.CacheItem = RENNONOR.DataLayer.DBUserRole.Get(False, Nothing, False)
+            If Not Grid_DATA.CacheItem.Success Then
+                Throw New QUAVIRA.Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
+            End If
+
+            f.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
+
+            With Grid_DATA.CacheItem.Data
+                ' ItemArray copies values by position, so these columns must keep the same order
+                ' as the grid data that ErrorData was cloned from.
+                .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
+                .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+                .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+                .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+                .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
+            End With
+
+            If f.Grid.ErrorData IsNot Nothing Then 'In the event of a error on save
+                Dim failedRowKeys As New List(Of String)
+                For Each row As DataRow In f.Grid.ErrorData.Rows
+                    Dim built As New With {
+                        .UserRoleID = row.Field(Of Integer?)(Fields.Grid_Columns.UserRoleID.ColumnName)
+                    }
+
+                    If built.UserRoleID IsNot Nothing Then
+                        Dim existing = Grid_DATA.CacheItem.Data.Rows.Cast(Of DataRow).Where(Function(r) _
+                            r.Field(Of Integer?)(Fields.Grid_Columns.UserRoleID.ColumnName) = built.UserRoleID)
+
+                        If existing.Select(Function(r) r).Any Then
+                            ' A failed row whose UserRoleID is still loaded replaces that row
+                            ' entirely, so the user sees their unsaved values and error text, not
+                            ' the stored values.
+                            Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(existing(0))).ItemArray = row.ItemArray
+                        Else
+                            Dim errorText As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
+
+                            failedRowKeys.Add($"{Fields.Grid_Columns.UserRoleID.ColumnName}: {built.UserRoleID}{vbNewLine}{If(errorText.Substring(errorText.IndexOf("*")) & vbNewLine, "")}")
+                        End If
+                    Else
+                        ' A failed row without a UserRoleID has no stored row to match, so it is put
+                        ' back at the top of the grid.
+                        Dim insertRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+                        insertRow.ItemArray = row.ItemArray
+                        Grid_DATA.CacheItem.Data.Rows.InsertAt(insertRow, 0)
+                    End If
+                Next
+
+                If failedRowKeys.Count > 0 Then
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbNewLine}{vbNewLine}Rows affected:{vbNewLine}{vbNewLine}{String.Join(vbNewLine, failedRowKeys.ToArray())}", False)
+                End If
+
+                ' The error button shows only if at least one failed row reached the grid. For
+                ' example, 3 error rows with 3 unmatched gives Hidden.
+                If f.Grid.ErrorData.Rows.Count > failedRowKeys.Count Then
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
+                Else
+                    Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+                End If
+
+                ' While failed rows are shown, new rows are blocked and the grid stays dirty, so
+                ' the next save retries them.
+                f.Grid.IsInsertable = False
+                f.Grid.IsDirty = True
+            Else
+                Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
+                f.Grid.IsInsertable = True
+                f.Grid.IsDirty = False
+            End If
+            ' The errors are shown once; the next refresh loads a clean grid unless another save
+            ' fails.
+            f.Grid.ErrorData = Nothing
+            f.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+
+            f.Grid.ControlPermissions.ApplyPermissionType()
+        End Sub
+
+        ''' <summary>
+        ''' Save the grid
+        ''' </summary>
+        Public Function Grid_Save() As Boolean
+            Dim f As Fields = _cfg.Fields
+
+            ' With nothing changed, the previous outcome is returned without calling the data
+            ' layer.
+            If Not f.Grid.IsDirty Then
+                Return f.Grid.IsSuccess
+            End If
+
+            ' The counts are reset so IsSuccess reflects only this save.
+            f.Grid.ResetCounts()
+
+            ' Deletes run before edits. A row that is both deleted and changed is only deleted,
+            ' because the edit query skips deleted rows. A null delete flag counts as not deleted.
+            For Each deletedRow As DataRow In From dr In f.Grid.Data Where dr.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault Select dr
+                Dim result As QUAVIRA.Common.DAL.Framework.ProcResult = RENNONOR.DataLayer.DBUserRole.Delete(deletedRow.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.USERROLEID))
+                If Not result.Success Then
+                    ' Only non-validation failures are logged; validation messages are kept on the
+                    ' row for the user.
+                    If result.IsNotValidation Then
+                        MainForm.LogScreenProcResultError(result, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\DBUserRole\DBUserRole.List\DataBinder.vb", "Grid_Save")
+                    End If
+                    deletedRow.SetField(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
+                    deletedRow.SetField(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+
+                    ' ErrorData is created only on the first failure, as an empty copy of the
+                    ' grid's schema. It stays Nothing when every call succeeds, and Refresh_Grid
+                    ' uses that to tell whether the last save failed.
+                    If f.Grid.ErrorData Is Nothing Then f.Grid.ErrorData = f.Grid.Data.Clone
+                    f.Grid.ErrorData.ImportRow(deletedRow)
+                    f.Grid.ErrorCount += 1
+                Else
+                    f.Grid.SuccessCount += 1
+                End If
+            Next
+
+            For Each changedRow As DataRow In From cr In f.Grid.Data Where cr.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName) AndAlso Not cr.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName) Select cr
+                Dim result As QUAVIRA.Common.DAL.Framework.ProcResult = RENNONOR.DataLayer.DBUserRole.Save(changedRow.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.USERROLEID), changedRow.Field(Of String)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.USERROLENAME), changedRow.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.USERROLETYPEID), changedRow.Field(Of Boolean?)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.ISWEBUSER), changedRow.Field(Of Boolean?)(QUAVIRA.Common.DAL.Silos.DBUserRole.Fields.ISWINDOWSUSER))
+                If Not result.Success Then
+                    If result.IsNotValidation Then
+                        MainForm.LogScreenProcResultError(result, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\DBUserRole\DBUserRole.List\DataBinder.vb", "Grid_Save")
+                    End If
+                    changedRow.SetField(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
+                    changedRow.SetField(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+
+                    If f.Grid.ErrorData Is Nothing Then f.Grid.ErrorData = f.Grid.Data.Clone
+                    f.Grid.ErrorData.ImportRow(changedRow)
+                    f.Grid.ErrorCount += 1
+                Else
+                    f.Grid.SuccessCount += 1
+                End If
+            Next
+
+            Return f.Grid.IsSuccess
+        End Function
+
+    End Class
+
+End Namespace
