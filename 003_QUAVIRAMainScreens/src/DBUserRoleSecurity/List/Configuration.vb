@@ -188,7 +188,7 @@ Namespace DBUserRoleSecurity.List
                 ' Only the selected tab's grid is refreshed.
                 Select Case Fields.Tabs.SelectedTab
 
-                    Case Tab_GridTab.Name
+                    Case Fields.GridTab.Name
                         If IsContentShowing = True Then
                             _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                         End If
