@@ -133,7 +133,7 @@ Namespace Location.Editor
                         ' SelectedValueChanged handler does not mark the record dirty during the
                         ' load.
                         WFSV.IsSuppressEvents = True
-                        .DefaultStockLocationIDComboBox.Initialize(SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.StockLocationId, StockLocation.Fields.StockLocationName)
+                        .DefaultStockLocationIDComboBox.Initialize(SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.StockLocationId, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.StockLocationName)
                         WFSV.IsSuppressEvents = False
                     Else
                         .DefaultStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled

@@ -13,7 +13,7 @@ Namespace PickList.Details
 			If CacheItem Is Nothing Then Return False
 			' An item expiring exactly now counts as expired. The Nothing check above must come
 			' first, since CacheItemID is read here.
-			If Not Helpers.RENNONOR.DataLayer.PickList.CacheExists(CacheItem.CacheItemID) _
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PickList.CacheExists(CacheItem.CacheItemID) _
 				OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
 				CacheItem = Nothing
 				Return False
@@ -26,7 +26,7 @@ Namespace PickList.Details
 		Public Property CacheItem As Common.DAL.Framework.CacheItem
 		Public Function IsValid() As Boolean
 			If CacheItem Is Nothing Then Return False
-			If Not Helpers.RENNONOR.DataLayer.PickListItem.CacheExists(CacheItem.CacheItemID) _
+			If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.PickListItem.CacheExists(CacheItem.CacheItemID) _
 				OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
 				CacheItem = Nothing
 				Return False
@@ -47,7 +47,7 @@ Namespace PickList.Details
 			If fields.ProductTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType _
 				= CloudStreet.WinForms.Security.PermissionType.Full Then
 				If ProductTypeID_CACHEITEM Is Nothing Then Return False
-				If Not Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
+				If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
 					OrElse ProductTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					ProductTypeID_CACHEITEM = Nothing
 					Return False
@@ -56,7 +56,7 @@ Namespace PickList.Details
 			If fields.ProductCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType _
 				= CloudStreet.WinForms.Security.PermissionType.Full Then
 				If ProductCategoryID_CACHEITEM Is Nothing Then Return False
-				If Not Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) _
+				If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) _
 					OrElse ProductCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					ProductCategoryID_CACHEITEM = Nothing
 					Return False
@@ -65,7 +65,7 @@ Namespace PickList.Details
 			If fields.ProductSubCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType _
 				= CloudStreet.WinForms.Security.PermissionType.Full Then
 				If ProductSubCategoryID_CACHEITEM Is Nothing Then Return False
-				If Not Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) _
+				If Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) _
 					OrElse ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 					ProductSubCategoryID_CACHEITEM = Nothing
 					Return False

@@ -17,7 +17,7 @@ Friend Module Grid_DATA
 
 		If (CacheItem Is Nothing) Then
 			Return False
-		ElseIf (Not Helpers.RENNONOR.DataLayer.ProductPrice_List.CacheExists(CacheItem.CacheItemID) _
+		ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductPrice_List.CacheExists(CacheItem.CacheItemID) _
 				Or CacheItem.ExpiryDateTime <= Date.Now) Then
 
 			' Clearing the stale item makes the next call fail at the Nothing test without asking
@@ -29,7 +29,7 @@ Friend Module Grid_DATA
 		' Checks stop at the first failure, so later items are neither checked nor cleared in that
 		' call.
 		If (Not (ClientTypeID_CACHEITEM Is Nothing)) Then
-			If (Not Helpers.RENNONOR.DataLayer.ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) _
+			If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) _
 					Or ClientTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				ClientTypeID_CACHEITEM = Nothing
@@ -37,7 +37,7 @@ Friend Module Grid_DATA
 			End If
 		End If
 		If (Not (StockTypeID_CACHEITEM Is Nothing)) Then
-			If (Not Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
+			If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
 					Or StockTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				StockTypeID_CACHEITEM = Nothing
@@ -45,7 +45,7 @@ Friend Module Grid_DATA
 			End If
 		End If
 		If (Not (ProductID_CACHEITEM Is Nothing)) Then
-			If (Not Helpers.RENNONOR.DataLayer.Product_SimpleList.CacheExists(ProductID_CACHEITEM.CacheItemID) _
+			If (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.CacheExists(ProductID_CACHEITEM.CacheItemID) _
 					Or ProductID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				ProductID_CACHEITEM = Nothing
@@ -77,7 +77,7 @@ Friend Module FILTER_PANEL_DATA
 		If (fields.ClientTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.FullAccess) Then
 			If (ClientTypeID_CACHEITEM Is Nothing) Then
 				Return False
-			ElseIf (Not Helpers.RENNONOR.DataLayer.ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) _
+			ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientType.CacheExists(ClientTypeID_CACHEITEM.CacheItemID) _
 					Or ClientTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				' This is cleared as in Grid_DATA, so a later call reports it missing straight
@@ -89,7 +89,7 @@ Friend Module FILTER_PANEL_DATA
 		If (fields.StockTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.FullAccess) Then
 			If (StockTypeID_CACHEITEM Is Nothing) Then
 				Return False
-			ElseIf (Not Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
+			ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.StockType.CacheExists(StockTypeID_CACHEITEM.CacheItemID) _
 					Or StockTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				StockTypeID_CACHEITEM = Nothing
@@ -99,7 +99,7 @@ Friend Module FILTER_PANEL_DATA
 		If (fields.ProductTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.FullAccess) Then
 			If (ProductTypeID_CACHEITEM Is Nothing) Then
 				Return False
-			ElseIf (Not Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
+			ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
 					Or ProductTypeID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				ProductTypeID_CACHEITEM = Nothing
@@ -109,7 +109,7 @@ Friend Module FILTER_PANEL_DATA
 		If (fields.ProductCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.FullAccess) Then
 			If (ProductCategoryID_CACHEITEM Is Nothing) Then
 				Return False
-			ElseIf (Not Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) _
+			ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) _
 					Or ProductCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				ProductCategoryID_CACHEITEM = Nothing
@@ -119,7 +119,7 @@ Friend Module FILTER_PANEL_DATA
 		If (fields.ProductSubCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.FullAccess) Then
 			If (ProductSubCategoryID_CACHEITEM Is Nothing) Then
 				Return False
-			ElseIf (Not Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) _
+			ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) _
 					Or ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				ProductSubCategoryID_CACHEITEM = Nothing
@@ -129,7 +129,7 @@ Friend Module FILTER_PANEL_DATA
 		If (fields.ProducerIDFilterComboBox.ControlPermissions.CurrentPermissionType = CloudStreet.WinForms.Security.PermissionType.FullAccess) Then
 			If (ProducerID_CACHEITEM Is Nothing) Then
 				Return False
-			ElseIf (Not Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) _
+			ElseIf (Not QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) _
 					Or ProducerID_CACHEITEM.ExpiryDateTime <= Date.Now) Then
 
 				ProducerID_CACHEITEM = Nothing
