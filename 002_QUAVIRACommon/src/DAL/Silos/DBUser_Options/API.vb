@@ -29,12 +29,15 @@ Public Class API
     ''' Runs usp_Permissions_SaveDBUser_Options. Errors are reported through the returned ProcResult rather than thrown, and
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
-    Public Function Save(Optional ByVal DBUserID As Integer? = Nothing) As ProcResult
+    Public Function Save(Optional ByVal DBUserID As Integer? = Nothing, Optional ByVal IsAutoCollapseLeftMenu As Boolean? = Nothing, Optional ByVal IsAutoCollapseFilterPanel As Boolean? = Nothing, Optional ByVal HasChangeLog As Boolean? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
         Dim ErrorMessage As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseLeftMenu", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseLeftMenu))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseFilterPanel", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseFilterPanel))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("HasChangeLog", SqlDbType.Bit, ParameterDirection.Input, HasChangeLog))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_Permissions_SaveDBUser_Options",

@@ -1,0 +1,16 @@
+Namespace DBUser_Options.Editor
+  ''' <summary>
+  ''' Read-only snapshot of the screen's state, built by BusinessLogic.GetState.
+  ''' </summary>
+  Public Structure State
+
+    Public ReadOnly Property Add As Boolean
+    Public ReadOnly Property Edit As Boolean
+
+    Public Sub New(ByVal Add As Boolean, ByVal Edit As Boolean)
+      _Add = Add
+      _Edit = Edit
+    End Sub
+
+  End Structure
+End Namespace
