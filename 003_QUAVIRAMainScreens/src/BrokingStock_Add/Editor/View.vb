@@ -27,6 +27,22 @@ Namespace BrokingStock_Add.Editor
       Dim sections As New List(Of ViewSection) From {New ViewSection}
       Dim col As New ViewColumn With {.Padding = New Padding(10, 10, 10, 10)}
       sections(0).AddViewColumn(col)
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.ClientIDSelector_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.ClientIDSelector, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.ClientIDSelector_Button, .WidthSizeType = SizeType.Absolute, .Width = 37, .Padding = New Padding(6, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.LocationIDComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.LocationIDComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.ProductIDComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.ProductIDComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.StockQtyTextBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.StockQtyTextBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.StockLocationIDComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.StockLocationIDComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
       col.AddRow()
       sections.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 55})
       Dim buttons As New ViewColumn With {.Padding = New Padding(5, 0, 5, 10)}
