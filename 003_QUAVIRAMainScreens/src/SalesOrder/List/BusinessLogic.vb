@@ -350,7 +350,7 @@ Public Class BusinessLogic
             .ClientPORefFilterTextBox.Value = Nothing
             ' The sale location defaults to the current user's location. If no user row comes
             ' back, the ?. operator yields Nothing and no location filter is set.
-            .FilterSaleLocationIDFilterComboBox.SelectedValue = GeneralHelpers.SafeRows(RENNONOR.DataLayer.DBUser.Get(WFSV.CurrentUser.UserID, False).Data, 0)?.Field(Of Integer?)(DBUser.Fields.CURRENTLOCATIONID)
+            .FilterSaleLocationIDFilterComboBox.SelectedValue = GeneralHelpers.SafeRows(RENNONOR.DataLayer.DBUser.Get(WFSV.CurrentUser.UserID, False).Data, 0)?.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUser.Fields.CURRENTLOCATIONID)
 
             .ClientID = Nothing
             .ClientIDFilterSelector.Value = Nothing
