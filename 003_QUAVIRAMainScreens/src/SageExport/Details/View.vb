@@ -90,7 +90,8 @@ Namespace SageExport.Details
         Private Function GetEventLogPanel() As Panel
             Dim sections As New List(Of ViewSection)
             sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100})
-            sections(0).AddViewColumn(New ViewColumn())
+            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
+            sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.EventLog_SageGrid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
             Return New Panel(sections) With {.AutoScroll = True}
         End Function
 
