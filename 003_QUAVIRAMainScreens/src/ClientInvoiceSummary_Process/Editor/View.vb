@@ -27,6 +27,27 @@ Namespace ClientInvoiceSummary_Process.Editor
       Dim sections As New List(Of ViewSection) From {New ViewSection}
       Dim col As New ViewColumn With {.Padding = New Padding(10, 10, 10, 10)}
       sections(0).AddViewColumn(col)
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.InvoiceContactEmailAddressTextBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.InvoiceContactEmailAddressTextBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.IsMarkAsSentCheckBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.IsMarkAsSentCheckBox, .WidthSizeType = SizeType.Absolute, .Width = 20, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.IsPrintEmailIndividualInvoicesCheckBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.IsPrintEmailIndividualInvoicesCheckBox, .WidthSizeType = SizeType.Absolute, .Width = 20, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.IsPrintEmailInvoiceSummaryCheckBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.IsPrintEmailInvoiceSummaryCheckBox, .WidthSizeType = SizeType.Absolute, .Width = 20, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.ProcessingTextBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.ProcessingTextBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
+      col.AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {
+          New ViewCell With {.Control = _cfg.Fields.CommTypeIDComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 150, .Padding = New Padding(0, 0, 0, 6)},
+          New ViewCell With {.Control = _cfg.Fields.CommTypeIDComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
       col.AddRow()
       sections.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 55})
       Dim buttons As New ViewColumn With {.Padding = New Padding(5, 0, 5, 10)}
