@@ -232,7 +232,7 @@ Partial Public Class DataBinder
 
       FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM = RENNONOR.DataLayer.DirectDebitScheduleType.Get(False, False)
       If Not FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM, False, False)
-      .FilterDirectDebitScheduleTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM.Data, DirectDebitScheduleType.Fields.DirectDebitScheduleTypeID, DirectDebitScheduleType.Fields.DirectDebitScheduleTypeName)
+      .FilterDirectDebitScheduleTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DirectDebitScheduleTypeID, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DirectDebitScheduleTypeName)
 
       FILTER_PANEL_DATA.LastSaleLocationID_CACHEITEM = RENNONOR.DataLayer.Location_SimpleList.Get(False, False, True, False, False, False, True, False)
       If Not FILTER_PANEL_DATA.LastSaleLocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LastSaleLocationID_CACHEITEM, False, False)

@@ -208,10 +208,10 @@ Inherits CloudStreet.WinForms.Base.Configuration
       'Refresh per tab with real data from cache
       Select Case Fields.Tabs.SelectedTab
         Case "Main"
-              _businessLogic.Main_RefreshControlPermissions()
+              _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
         Case "Orders"
           If Me.IsContentShowing Then
-            _businessLogic.RefreshGrids_OrdersTab()
+            _businessLogic.RefreshGrids_OrdersTab(Nothing, Nothing)
           End If
         Case "ClientStatementReport"
           If Me.IsContentShowing Then
@@ -244,7 +244,7 @@ Inherits CloudStreet.WinForms.Base.Configuration
       ' reloads every control.
       If Me.IsAbortAndClose Then
         Me.DataBinder.IsDirty = False 'Make sure adding comes back next time.
-        Me.BusinessLogic.Main_RefreshControlPermissions()
+        Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)
         MainForm.ScreenCriticalError(Me)
       End If
     End Try

@@ -35,7 +35,7 @@ Namespace ClientStatement.Details
 				' Regenerate first, so the Get below reads the rebuilt statement and not the
 				' earlier one.
 				Dim procResult =
-						ClientStatement_Generate.Execute(Nothing, .ClientStatementID)
+						QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientStatement_Generate.Execute(Nothing, .ClientStatementID)
 
 				If Not procResult.Success Then
 					Return New CustomMethodError(procResult)
@@ -70,7 +70,7 @@ Namespace ClientStatement.Details
 			With _cfg.Fields
 
 				Dim companyConfigData =
-					Config.Get(Nothing)
+					QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Config.Get(Nothing)
 
 				If Not companyConfigData.Success Then
 					Return New CustomMethodError(companyConfigData)
@@ -83,7 +83,7 @@ Namespace ClientStatement.Details
 				End If
 
 				Dim companyName =
-						companyConfigData.Data.Rows(0).Field(Of String)(Config.Fields.COMPANYNAME)
+						companyConfigData.Data.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Config.Fields.COMPANYNAME)
 
 				' Answering anything but Yes returns before the statement is fetched, emailed or
 				' marked.
@@ -108,7 +108,7 @@ Namespace ClientStatement.Details
 
 				' Marking happens only after the email step has returned.
 				Dim procResult =
-					ClientStatement_MarkAsSent.Execute(.ClientStatementID)
+					QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientStatement_MarkAsSent.Execute(.ClientStatementID)
 
 				If Not procResult.Success Then
 					Return New CustomMethodError("Failed to mark as Sent: " & procResult.ErrorMessage)
@@ -144,7 +144,7 @@ Namespace ClientStatement.Details
 			End If
 
 			Dim contacts =
-					ClientStatement_EmailList.Get(clientStatementID)
+					QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientStatement_EmailList.Get(clientStatementID)
 
 			If Not contacts.Success Then
 				Return New CustomMethodError(contacts)

@@ -54,7 +54,7 @@ Namespace ClientStatement.Details
                     ' Success is checked first so the row count is only judged on a result that
                     ' actually loaded.
                     If Not CacheItem_ClientStatement.Success Then Throw New ScreenDataException(CacheItem:=CacheItem_ClientStatement)
-                    If Not CacheItem_ClientStatement.IsSingleRow Then Throw New ScreenDataException(CacheItem:=CacheItem_ClientStatement, isMultipleRowsError:=True)
+                    If Not CacheItem_ClientStatement.IsSingleRow Then Throw New ScreenDataException(CacheItem_ClientStatement, True)
 
                     ' All field values below are read from this stored cache item, not from the
                     ' local variable.
@@ -174,7 +174,7 @@ Namespace ClientStatement.Details
                 If .ClientStatementID Is Nothing AndAlso Not _cfg.IsInitialised Then .IsSentCheckBox.IsChecked = False
 
                 'LocationIDComboBox
-                SCREENDATA.LocationIDComboBox_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(uiShowAll:=(.ClientStatementID Is Nothing))
+                SCREENDATA.LocationIDComboBox_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(IsActive:=(.ClientStatementID IsNot Nothing))
                 ' The location list is requested with uiShowAll only when no statement is loaded.
                 ' A failed list load aborts the refresh like a failed record load.
                 If Not SCREENDATA.LocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(CacheItem:=SCREENDATA.LocationIDComboBox_CACHEITEM)

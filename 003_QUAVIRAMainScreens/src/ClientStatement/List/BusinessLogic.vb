@@ -562,6 +562,60 @@ Namespace ClientStatement.List
             End Try
         End Sub
 
+        Public Sub IsWWAgencyFilterCheckBox_ToggleStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Try
+                With _cfg.Fields
+
+                    If _cfg.DataBinder.Filters_IsValid Then
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+                    Else
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+                    End If
+
+                    Grid_DATA.CacheItem = Nothing
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+                    RefreshState()
+
+                End With
+            Catch ex As ScreenDataException
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ErrorType.Unspecified, Nothing, ex, Nothing, Nothing, Nothing)
+            Finally
+                If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
+            End Try
+        End Sub
+
+        Public Sub IsNotWWAgencyFilterCheckBox_ToggleStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+            Try
+                With _cfg.Fields
+
+                    If _cfg.DataBinder.Filters_IsValid Then
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+                    Else
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
+                    End If
+
+                    Grid_DATA.CacheItem = Nothing
+                    If _cfg.IsInitialised Then
+                        _cfg.IsFilterButtonClicked = False
+                        _cfg.SetContentPanelVisibility(False)
+                    End If
+                    RefreshState()
+
+                End With
+            Catch ex As ScreenDataException
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+            Catch ex As Exception
+                _cfg.SetAbortAndClose(ErrorType.Unspecified, Nothing, ex, Nothing, Nothing, Nothing)
+            Finally
+                If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
+            End Try
+        End Sub
+
         Public Sub IsNotSentFilterCheckBox_ToggleStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
             Try
                 With _cfg.Fields
@@ -706,7 +760,7 @@ Namespace ClientStatement.List
 
                 ' No filter values are passed, so the run is not limited to the clients shown in
                 ' the list.
-                result = Helpers.RENNONOR.DataLayer.ClientStatement_Generate.Execute(Nothing, Nothing)
+                result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientStatement_Generate.Execute(Nothing, Nothing)
 
                 If Not result.Success Then
 

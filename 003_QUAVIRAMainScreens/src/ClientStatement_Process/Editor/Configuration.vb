@@ -117,9 +117,9 @@ Namespace ClientStatement_Process.Editor
 
     Public Overrides Sub ShowScreen()
       ' Events are suppressed only while the cached item is cleared.
-      SCREENDATA.IsSuppressEvents = True
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
       SCREENDATA.CacheItem = Nothing
-      SCREENDATA.IsSuppressEvents = False
+      CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 
       ' Runs while IsInitialised is still False, which forces a full rebind of the controls.
       Me.Refresh()
@@ -150,7 +150,7 @@ Namespace ClientStatement_Process.Editor
         Me.IsContentShowing = True
 
         'Refresh permissions
-        Me.BusinessLogic.Main_RefreshControlPermissions(Common.Constants.UserInteractionType.PreDataLoad)
+        Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.PreDataLoad)
 
         'Refresh state
         Me.BusinessLogic.RefreshState()

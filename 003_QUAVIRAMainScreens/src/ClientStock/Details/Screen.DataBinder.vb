@@ -71,8 +71,8 @@ Partial Public Class DataBinder
 
             ' CacheItem is Nothing when there is no order line, so it is read only when an ID is
             ' present.
-            If .SalesOrderLineID.HasValue Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(SalesOrderLine.Fields.CLIENTID, True)
-            If .SalesOrderLineID.HasValue Then .SubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(SalesOrderLine.Fields.SUBTITLETEXT, True)
+            If .SalesOrderLineID.HasValue Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.CLIENTID, True)
+            If .SalesOrderLineID.HasValue Then .SubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.SUBTITLETEXT, True)
 
             WFSV.IsSuppressEvents = False
             IsDirty = False

@@ -1313,6 +1313,110 @@ Namespace ClientStock.List
       End Try
     End Sub
 
+    Public Sub IsWWAgencyFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+      Try
+        With _cfg.Fields
+          If _cfg.DataBinder.Filters_IsValid Then
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
+          Else
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+          End If
+          Grid_DATA.CacheItem = Nothing
+          If _cfg.IsInitialised Then
+            _cfg.IsFilterButtonClicked = False
+            _cfg.SetContentPanelVisibility(False)
+          End If
+          RefreshState()
+        End With
+      Catch ex1 As ScreenDataException
+        _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage, Nothing)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+      Finally
+        If _cfg.IsAbortAndClose Then
+          MainForm.ScreenCriticalError(_cfg, Nothing)
+        End If
+      End Try
+    End Sub
+
+    Public Sub IsNotWWAgencyFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+      Try
+        With _cfg.Fields
+          If _cfg.DataBinder.Filters_IsValid Then
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
+          Else
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+          End If
+          Grid_DATA.CacheItem = Nothing
+          If _cfg.IsInitialised Then
+            _cfg.IsFilterButtonClicked = False
+            _cfg.SetContentPanelVisibility(False)
+          End If
+          RefreshState()
+        End With
+      Catch ex1 As ScreenDataException
+        _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage, Nothing)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+      Finally
+        If _cfg.IsAbortAndClose Then
+          MainForm.ScreenCriticalError(_cfg, Nothing)
+        End If
+      End Try
+    End Sub
+
+    Public Sub IsWooCommerceFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+      Try
+        With _cfg.Fields
+          If _cfg.DataBinder.Filters_IsValid Then
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
+          Else
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+          End If
+          Grid_DATA.CacheItem = Nothing
+          If _cfg.IsInitialised Then
+            _cfg.IsFilterButtonClicked = False
+            _cfg.SetContentPanelVisibility(False)
+          End If
+          RefreshState()
+        End With
+      Catch ex1 As ScreenDataException
+        _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage, Nothing)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+      Finally
+        If _cfg.IsAbortAndClose Then
+          MainForm.ScreenCriticalError(_cfg, Nothing)
+        End If
+      End Try
+    End Sub
+
+    Public Sub IsNotWooCommerceFilterCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+      Try
+        With _cfg.Fields
+          If _cfg.DataBinder.Filters_IsValid Then
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
+          Else
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
+          End If
+          Grid_DATA.CacheItem = Nothing
+          If _cfg.IsInitialised Then
+            _cfg.IsFilterButtonClicked = False
+            _cfg.SetContentPanelVisibility(False)
+          End If
+          RefreshState()
+        End With
+      Catch ex1 As ScreenDataException
+        _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, Nothing, ex1.ParameterText, ex1.UserErrorMessage, Nothing)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+      Finally
+        If _cfg.IsAbortAndClose Then
+          MainForm.ScreenCriticalError(_cfg, Nothing)
+        End If
+      End Try
+    End Sub
+
 
     ''' <summary>
     ''' The range check runs on leaving the box, not on each keystroke. An out-of-range number is

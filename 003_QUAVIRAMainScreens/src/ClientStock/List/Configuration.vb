@@ -80,7 +80,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ErrorType.ApplicationError, ex:=ex)
+            SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, ex:=ex)
         Finally
             ' Both Catch blocks set the abort flag, so this one check covers every failure.
             If IsAbortAndClose = True Then
@@ -184,7 +184,7 @@ Public Class Configuration
             _businessLogic.RefreshState()
 
             SelectInitialControl()
-            If Helpers.RENNONOR.IsRefreshMenuCount Then
+            If QUAVIRA.Common.Helpers.RENNONOR.IsRefreshMenuCount Then
                 MainForm.RefreshMenuItems()
             End If
             ' The filter panel collapses only when there is content to see and the auto-collapse
@@ -198,7 +198,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ErrorType.ApplicationError, ex:=ex)
+            SetAbortAndClose(Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError, ex:=ex)
         Finally
             If IsAbortAndClose = True Then
                 MainForm.ScreenCriticalError(Me)

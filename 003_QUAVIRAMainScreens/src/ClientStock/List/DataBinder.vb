@@ -40,7 +40,7 @@ Namespace ClientStock.List
 
                 ' Set the Data property on the grid control (triggers a read from the database)
                 Grid_DATA.CacheItem = _
-                        RENNONOR.BondedStockSaleSummary_List.Get(.DBSearchTextFilterTextBox.Value,
+                        QUAVIRA.Common.Helpers.RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(.DBSearchTextFilterTextBox.Value,
                                                              .ClientID,
                                                              .ColourIDFilterComboBox.SelectedValue,
                                                              .FilterRegionIDFilterComboBox.SelectedValue,
@@ -145,7 +145,7 @@ Namespace ClientStock.List
                         If rowsNotFound.Count > 0 Then
                             ' This message is shown before the grid is refreshed, listing every
                             ' error row whose grid row was not found.
-                            MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, rowsNotFound.ToArray)))
+                            CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, rowsNotFound.ToArray)))
                         End If
 
                         ' The error button shows if at least one error row reached the grid,
@@ -231,7 +231,7 @@ Namespace ClientStock.List
 
                 ' Each lookup list is re-fetched on every call, and every failed fetch throws
                 ' ScreenDataException.
-                FILTER_PANEL_DATA.LocationID_CACHEITEM = RENNONOR.Location_SimpleList.Get(False, True, False, False, False, False, False, False)
+                FILTER_PANEL_DATA.LocationID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.Get(False, True, False, False, False, False, False, False)
 
                 If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then
                     Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM)
@@ -241,7 +241,7 @@ Namespace ClientStock.List
                 .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Common.DAL.Silos.Location_SimpleList.Fields.LOCATIONID, Common.DAL.Silos.Location_SimpleList.Fields.LOCATIONNAME)
 
                 'Initialize the combobox
-                FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.ProductType_SimpleList.Get(False)
+                FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.Get(False)
 
                 If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then
                     Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM)
@@ -286,26 +286,26 @@ Namespace ClientStock.List
                     End If
                 End If
 
-                FILTER_PANEL_DATA.ProducerID_CACHEITEM = RENNONOR.Producer_List.Get(Nothing, False)
+                FILTER_PANEL_DATA.ProducerID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.Get(Nothing, False)
                 If Not FILTER_PANEL_DATA.ProducerID_CACHEITEM.Success Then
                     Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProducerID_CACHEITEM)
                 End If
                 .ProducerIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProducerID_CACHEITEM.Data, Common.DAL.Silos.Producer_List.Fields.PRODUCERID, Common.DAL.Silos.Producer_List.Fields.PRODUCERNAME)
 
 
-                FILTER_PANEL_DATA.FilterRegionID_CACHEITEM = RENNONOR.Region_SimpleList.Get(Nothing, Nothing)
+                FILTER_PANEL_DATA.FilterRegionID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.Get(Nothing, Nothing)
                 If Not FILTER_PANEL_DATA.FilterRegionID_CACHEITEM.Success Then
                     Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.FilterRegionID_CACHEITEM)
                 End If
                 .FilterRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterRegionID_CACHEITEM.Data, Common.DAL.Silos.Region_SimpleList.Fields.REGIONID, Common.DAL.Silos.Region_SimpleList.Fields.REGIONNAME)
 
-                FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM = RENNONOR.Variety.Get(Nothing)
+                FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Variety.Get(Nothing)
                 If Not FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM.Success Then
                     Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM)
                 End If
                 .FilterVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM.Data, Common.DAL.Silos.Variety.Fields.VARIETYID, Common.DAL.Silos.Variety.Fields.VARIETYNAME)
 
-                FILTER_PANEL_DATA.ColourID_CACHEITEM = RENNONOR.Colour.Get
+                FILTER_PANEL_DATA.ColourID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Colour.Get
                 If Not FILTER_PANEL_DATA.ColourID_CACHEITEM.Success Then
                     Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ColourID_CACHEITEM)
                 End If
@@ -353,7 +353,7 @@ Namespace ClientStock.List
                 ' first. With no type, category is cleared and disabled, and that in turn clears
                 ' and disables subcategory below.
                 If .ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = RENNONOR.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
+                    FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
                     If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then
                         Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM)
                     End If
@@ -379,7 +379,7 @@ Namespace ClientStock.List
                 ' This runs after the category step, so a category cleared above also forces the
                 ' subcategory to be cleared and disabled.
                 If .ProductCategoryIDFilterComboBox.SelectedValue IsNot Nothing Then
-                    FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = RENNONOR.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue, Nothing)
+                    FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue, Nothing)
                     If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then
                         Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM)
                     End If
@@ -448,8 +448,8 @@ Namespace ClientStock.List
                 ' stays set and still filters the grid.
                 If .ClientID IsNot Nothing Then
                     Dim dt As DataTable
-                    dt = RENNONOR.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
-                    If IsNotEmpty(dt) Then
+                    dt = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+                    If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                         ' The name is taken from the first row returned for this ClientID.
                         .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
                     Else
@@ -468,8 +468,8 @@ Namespace ClientStock.List
                 ' itself stays set and still filters the grid.
                 If .ProductID IsNot Nothing Then
                     Dim dt As DataTable
-                    dt = RENNONOR.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
-                    If IsNotEmpty(dt) Then
+                    dt = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+                    If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                         ' The full product name is taken from the first row returned for this
                         ' ProductID.
                         .ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString

@@ -34,7 +34,7 @@ Namespace ClientStock.List
         If LocationID_CACHEITEM Is Nothing Then Return False
 
         ' An expiry time equal to Date.Now already counts as expired.
-        If Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Location_SimpleList.CacheExists(LocationID_CACHEITEM.CacheItemID) = False _
         OrElse LocationID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           ' Clearing the stale item stops any later call from passing until a fresh item is
           ' stored.
@@ -46,7 +46,7 @@ Namespace ClientStock.List
       If fields.ProductTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If ProductTypeID_CACHEITEM Is Nothing Then Return False
 
-        If ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductType_SimpleList.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) = False _
         OrElse ProductTypeID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           ProductTypeID_CACHEITEM = Nothing
           Return False
@@ -56,7 +56,7 @@ Namespace ClientStock.List
       If fields.ProductCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If ProductCategoryID_CACHEITEM Is Nothing Then Return False
 
-        If ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductCategory.CacheExists(ProductCategoryID_CACHEITEM.CacheItemID) = False _
         OrElse ProductCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           ProductCategoryID_CACHEITEM = Nothing
           Return False
@@ -66,7 +66,7 @@ Namespace ClientStock.List
       If fields.ProductSubCategoryIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If ProductSubCategoryID_CACHEITEM Is Nothing Then Return False
 
-        If ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ProductSubCategory.CacheExists(ProductSubCategoryID_CACHEITEM.CacheItemID) = False _
         OrElse ProductSubCategoryID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           ProductSubCategoryID_CACHEITEM = Nothing
           Return False
@@ -76,7 +76,7 @@ Namespace ClientStock.List
       If fields.ProducerIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If ProducerID_CACHEITEM Is Nothing Then Return False
 
-        If Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Producer_List.CacheExists(ProducerID_CACHEITEM.CacheItemID) = False _
         OrElse ProducerID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           ProducerID_CACHEITEM = Nothing
           Return False
@@ -86,7 +86,7 @@ Namespace ClientStock.List
       If fields.FilterRegionIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If FilterRegionID_CACHEITEM Is Nothing Then Return False
 
-        If Region_SimpleList.CacheExists(FilterRegionID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region_SimpleList.CacheExists(FilterRegionID_CACHEITEM.CacheItemID) = False _
         OrElse FilterRegionID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           FilterRegionID_CACHEITEM = Nothing
           Return False
@@ -96,7 +96,7 @@ Namespace ClientStock.List
       If fields.FilterVarietyIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If FilterVarietyID_CACHEITEM Is Nothing Then Return False
 
-        If Variety.CacheExists(FilterVarietyID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Variety.CacheExists(FilterVarietyID_CACHEITEM.CacheItemID) = False _
         OrElse FilterVarietyID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           FilterVarietyID_CACHEITEM = Nothing
           Return False
@@ -106,7 +106,7 @@ Namespace ClientStock.List
       If fields.ColourIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.[Optional] Then
         If ColourID_CACHEITEM Is Nothing Then Return False
 
-        If Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False _
+        If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Colour.CacheExists(ColourID_CACHEITEM.CacheItemID) = False _
         OrElse ColourID_CACHEITEM.ExpiryDateTime <= Date.Now Then
           ColourID_CACHEITEM = Nothing
           Return False

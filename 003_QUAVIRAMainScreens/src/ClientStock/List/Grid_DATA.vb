@@ -17,7 +17,7 @@ Namespace ClientStock.List
 
       ' An item that is gone from the cache or has reached its expiry time is cleared, so later
       ' calls fail on the Nothing check.
-      If CacheExists(CacheItem.CacheItemID) = False _
+      If QUAVIRA.Common.Helpers.RENNONOR.DataLayer.BondedStockSaleSummary_List.CacheExists(CacheItem.CacheItemID) = False _
       OrElse CacheItem.ExpiryDateTime <= Date.Now Then
         CacheItem = Nothing
         Return False

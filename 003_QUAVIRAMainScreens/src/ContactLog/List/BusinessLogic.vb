@@ -132,7 +132,7 @@ Public Class BusinessLogic
             ' flag ends up set.
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -383,7 +383,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -420,7 +420,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -457,7 +457,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -494,7 +494,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -529,7 +529,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -574,7 +574,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -619,7 +619,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -654,7 +654,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -689,7 +689,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -780,7 +780,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CType(ScreenErrors.ErrorType.Unknown, Integer), Nothing, ex)
+            _cfg.SetAbortAndClose(CType(CloudStreet.WinForms.Constants.ErrorType.Unknown, Integer), Nothing, ex)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

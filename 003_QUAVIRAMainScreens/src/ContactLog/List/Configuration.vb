@@ -226,7 +226,7 @@ Namespace ContactLog.List
                 Me._businessLogic.RefreshState()
                 Me.SelectInitialControl()
 
-                If Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
+                If QUAVIRA.Common.Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
 
 
                 ' Handle collapsing the filter panel

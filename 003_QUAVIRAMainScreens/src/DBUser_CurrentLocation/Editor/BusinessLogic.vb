@@ -79,7 +79,7 @@ Namespace DBUser_CurrentLocation.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ProcResult.enumProcResultError.SORT_OF_OK,, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError,, exception:=ex)
       Finally
 
         If _cfg.IsAbortAndClose Then
@@ -108,7 +108,7 @@ Namespace DBUser_CurrentLocation.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ProcResult.enumProcResultError.SORT_OF_OK,, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError,, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then
           MainForm.ScreenCriticalError(_cfg)
@@ -198,7 +198,7 @@ Namespace DBUser_CurrentLocation.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ProcResult.enumProcResultError.SORT_OF_OK,, exception:=ex)
+        _cfg.SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError,, exception:=ex)
       Finally
         If _cfg.IsAbortAndClose Then
           MainForm.ScreenCriticalError(_cfg)

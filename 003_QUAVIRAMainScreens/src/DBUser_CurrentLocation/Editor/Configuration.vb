@@ -93,7 +93,7 @@ Namespace DBUser_CurrentLocation.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         SetAbortAndClose(ex.ErrorType, ex.Message, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(ProcResult.enumProcResultError.SORT_OF_OK,, exception:=ex)
+        SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError,, exception:=ex)
       Finally
 
         ' Any abort set in the Try, including by the parts' constructors, is reported here as a
@@ -192,7 +192,7 @@ Namespace DBUser_CurrentLocation.Editor
       Catch ex As QUAVIRA.Common.Structures.ScreenDataException
         SetAbortAndClose(ex.ErrorType, ex.Message, parameterText:=ex.ParameterText, userErrorMessage:=ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(ProcResult.enumProcResultError.SORT_OF_OK,, exception:=ex)
+        SetAbortAndClose(QUAVIRA.Common.DAL.Constants.Enums.ErrorType.ScreenCriticalError,, exception:=ex)
       Finally
 
         If IsAbortAndClose Then

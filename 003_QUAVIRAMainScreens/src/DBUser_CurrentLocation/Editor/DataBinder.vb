@@ -90,7 +90,7 @@ Namespace DBUser_CurrentLocation.Editor
 
 
         If .DBUserID.HasValue Then
-          .DisplayName = SCREENDATA.CacheItem.GetSingleValue(Of String)(DBUser.Fields.DISPLAYNAME)
+          .DisplayName = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.DBUser.Fields.DISPLAYNAME)
         End If
 
         SCREENDATA.CurrentLocationIDComboBox_CACHEITEM = _
@@ -109,11 +109,11 @@ Namespace DBUser_CurrentLocation.Editor
 
 
         If .DBUserID.HasValue Then
-          .CurrentLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DBUser.Fields.CURRENTLOCATIONID)
+          .CurrentLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.DBUser.Fields.CURRENTLOCATIONID)
         End If
 
         If .DBUserID.HasValue Then
-          .UserNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DBUser.Fields.USERNAME)
+          .UserNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.DBUser.Fields.USERNAME)
         End If
 
         WFSV.IsSuppressEvents = False
