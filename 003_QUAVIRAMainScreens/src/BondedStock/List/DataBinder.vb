@@ -296,7 +296,7 @@ Namespace BondedStock.List
                     Throw New ScreenDataException(FILTER_PANEL_DATA.ColourID_CACHEITEM, False, False)
                 End If
 
-                .ColourIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ColourID_CACHEITEM.Data, Colour.Fields.COLOURID, Colour.Fields.COLOURNAME)
+                .ColourIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ColourID_CACHEITEM.Data, Common.DAL.Silos.Colour.Fields.COLOURID, Common.DAL.Silos.Colour.Fields.COLOURNAME)
 
                 ' Filter by agencies..
                 If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .IsAgencyFilterCheckBox.IsChecked = False
@@ -309,7 +309,7 @@ Namespace BondedStock.List
                 If Not CType(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM, CacheItem).Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM, False, False)
                 End If
-                .FilterVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM.Data, Variety.Fields.VARIETYID, Variety.Fields.VARIETYNAME)
+                .FilterVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM.Data, Common.DAL.Silos.Variety.Fields.VARIETYID, Common.DAL.Silos.Variety.Fields.VARIETYNAME)
 
                 ' This overrides the False set in the reset block. A plain first open shows only
                 ' non-zero stock. A spawn call uses its own IsNonZeroStock value.

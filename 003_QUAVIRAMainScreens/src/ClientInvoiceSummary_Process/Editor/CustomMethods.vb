@@ -202,7 +202,7 @@ Public Class CustomMethods
 
             Dim _emailHelper As EmailHelper = New EmailHelper(remoteServerID, Nothing)
 
-            _emailHelper.Subject = String.Format("Your Order with {0}", _config.Data.Rows(0).Field(Of String)(Config.Fields.COMPANYNAME))
+            _emailHelper.Subject = String.Format("Your Order with {0}", _config.Data.Rows(0).Field(Of String)(Common.DAL.Silos.Config.Fields.COMPANYNAME))
             _emailHelper.Body = "Please see the attached document(s) relating to your recent Order."
 
             For Each _report As IReport In reports

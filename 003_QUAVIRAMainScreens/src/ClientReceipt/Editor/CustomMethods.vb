@@ -30,8 +30,8 @@ Namespace ClientReceipt.Editor
                     If Not userCache.Success Then Return New CustomMethodError(userCache)
                     If Not userCache.IsSingleRow Then Return New CustomMethodSingleRowDataError(userCache)
 
-                    .LocationID = userCache.Data.Rows(0).Field(Of Integer?)(DBUser.Fields.CURRENTLOCATIONID)
-                    .LocationNameTextBox.Value = userCache.Data.Rows(0).Field(Of String)(DBUser.Fields.CURRENTLOCATIONNAME)
+                    .LocationID = userCache.Data.Rows(0).Field(Of Integer?)(Common.DAL.Silos.DBUser.Fields.CURRENTLOCATIONID)
+                    .LocationNameTextBox.Value = userCache.Data.Rows(0).Field(Of String)(Common.DAL.Silos.DBUser.Fields.CURRENTLOCATIONNAME)
 
                     'If the User has NO set Location, then default to WAREHOUSE
                     If Not .LocationID.HasValue Then
