@@ -157,12 +157,12 @@ Namespace PurchaseOrderLine.Selector
 
             ' Pinned right and 55 wide, so the Select button stays in view however far the grid
             ' scrolls.
-            Grid_Columns.SelectButton = New GridColumn("GRID_SELECTBUTTON", ColumnType.Button, "Select", 55, PinnedColumnPosition.Right, PermissionType.ReadonlyDisabled, True, False, , False, Nothing, Nothing, Nothing, "Universal Full Access")
+            Grid_Columns.SelectButton = New GridColumn("GRID_SELECTBUTTON", ColumnType.Button, "Select", 55, PinnedColumnPosition.Right, PermissionType.Visible, True, False, , False, Nothing, Nothing, Nothing, "Universal Full Access")
 
             ' Created only after every Grid_Columns member is assigned, because it is given that
             ' structure's type. Rows are keyed on PURCHASEORDERLINEID, the same ID the screen
             ' keeps as PurchaseOrderLineID.
-            Me.Grid = New Grid("Grid", GetType(Grid_Columns), PurchaseOrderLine_Search.Fields.PURCHASEORDERLINEID, PermissionType.ReadonlyDisabled, , , , , , , "Universal Full Access")
+            Me.Grid = New Grid("Grid", GetType(Grid_Columns), PurchaseOrderLine_Search.Fields.PURCHASEORDERLINEID, PermissionType.Visible, , , , , , , "Universal Full Access")
 
         End Sub
 

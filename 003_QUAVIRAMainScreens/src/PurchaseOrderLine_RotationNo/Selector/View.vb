@@ -30,7 +30,7 @@ Namespace PurchaseOrderLine_RotationNo.Selector
             sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Absolute, .Width = 900, .Padding = New Padding(10, 10, 10, 10)})
             sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 29, .ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.SearchTextBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 170, .Padding = New Padding(0, 0, 0, 6)}, New ViewCell() With {.Control = _cfg.Fields.SearchTextBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)}}})
             sections(0).AddViewColumn(New ViewColumn())
-            sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 320})
+            sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 270})
             sections(1).AddViewColumn(New ViewColumn() With {.Padding = New Padding(10, 0, 10, 10)})
             sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100, .ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100}}})
             sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 55})
