@@ -93,8 +93,8 @@ Namespace TillReconciliation.Details
     ''' expected balance of 180.
     ''' </summary>
     Private Sub CalculateField(targetField As MaskedNumericTextBox(Of Decimal), lhs As MaskedNumericTextBox(Of Decimal), rhs As MaskedNumericTextBox(Of Decimal), Optional additionalDebit As MaskedNumericTextBox(Of Decimal) = Nothing, Optional credit As MaskedNumericTextBox(Of Decimal) = Nothing)
-      Dim lhsValue As Decimal = lhs.Value
-      Dim rhsValue As Decimal = rhs.Value
+      Dim lhsValue As Decimal = If(lhs.Value, 0D)
+      Dim rhsValue As Decimal = If(rhs.Value, 0D)
 
       targetField.Value = lhsValue - rhsValue
 

@@ -16,7 +16,7 @@ Namespace VoucherNo.Editor
         ''' </summary>
         Friend Function PostInitialise() As ICustomMethodResult
             With _cfg.Fields
-                .SearchTextBox.Value = .VoucherNo
+                .SearchTextBox.Value = .VoucherNo?.ToString()
                 _cfg.BusinessLogic.SearchTextBox_Validated(Nothing, Nothing)
             End With
             Return New CustomMethodSuccess()
