@@ -145,7 +145,7 @@ Partial Public Class DataBinder
 
             End If
             ' The schedule type list is reloaded with active types on every refresh.
-            FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DirectDebitScheduleType.Get(active:=True)
+            FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.DirectDebitScheduleType.Get()
             If Not FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM)
             .DirectDebitScheduleTypeIDFilterComboBox.Initialize(Of Integer)(FILTER_PANEL_DATA.DirectDebitScheduleTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DIRECTDEBITSCHEDULETYPEID, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DIRECTDEBITSCHEDULETYPENAME)
 
@@ -234,6 +234,24 @@ Partial Public Class DataBinder
     End Function
 
 #End Region
+
+
+  ''' <summary>
+  ''' True when at least one filter is set.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    Dim f As Fields = _cfg.Fields
+    f.Filter_ValidationLabel.Caption = ""
+    If f.DirectDebitScheduleTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.DateFromFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.DateToFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.IsWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotCreditFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotZeroFilterCheckBox.IsChecked = True Then Return True
+    f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+    Return False
+  End Function
 
 End Class
 End Namespace

@@ -286,7 +286,7 @@ Public Class DataBinder
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Constants.EventLog.ErrorNumber.System_Exception, , ex)
+            _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
 
         Finally
             ' Runs after either catch, so any failure here ends in the screen's critical error
@@ -373,6 +373,25 @@ Public Class DataBinder
             End Try
         End With
     End Sub
+
+
+  ''' <summary>
+  ''' True when at least one filter is set.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    Dim f As Fields = _cfg.Fields
+    f.Filter_ValidationLabel.Caption = ""
+    If f.ClientID IsNot Nothing Then Return True
+    If f.SaleByUIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+    If f.SalesOrderNoFilterTextBox.Value IsNot Nothing Then Return True
+    If f.StatementDateFromFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.StatementDateToFilterDatePicker.Value IsNot Nothing Then Return True
+    If f.IsWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotWWAgencyFilterCheckBox.IsChecked = True Then Return True
+    If f.IsNotSentFilterCheckBox.IsChecked = True Then Return True
+    f.Filter_ValidationLabel.Caption = "Please select at least one filter"
+    Return False
+  End Function
 
 End Class
 End Namespace

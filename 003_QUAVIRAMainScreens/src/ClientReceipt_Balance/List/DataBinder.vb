@@ -224,7 +224,7 @@ Partial Public Class DataBinder
       'Fetch filter specific data
       FILTER_PANEL_DATA.ClientTypeID_CACHEITEM = RENNONOR.DataLayer.ClientType.Get(Nothing)
       If Not FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM, False, False)
-      .ClientTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Data, ClientType.Fields.ClientTypeID, ClientType.Fields.ClientTypeName)
+      .ClientTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ClientTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.ClientType.Fields.ClientTypeID, QUAVIRA.Common.DAL.Silos.ClientType.Fields.ClientTypeName)
 
       FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM = RENNONOR.DataLayer.DBUser_SimpleList.Get(True, False)
       If Not FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.AccountManagerUID_CACHEITEM, False, False)
@@ -232,7 +232,7 @@ Partial Public Class DataBinder
 
       FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM = RENNONOR.DataLayer.DirectDebitScheduleType.Get(False, False)
       If Not FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM, False, False)
-      .FilterDirectDebitScheduleTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM.Data, DirectDebitScheduleType.Fields.DirectDebitScheduleTypeID, DirectDebitScheduleType.Fields.DirectDebitScheduleTypeName)
+      .FilterDirectDebitScheduleTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterDirectDebitScheduleTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DirectDebitScheduleTypeID, QUAVIRA.Common.DAL.Silos.DirectDebitScheduleType.Fields.DirectDebitScheduleTypeName)
 
       FILTER_PANEL_DATA.LastSaleLocationID_CACHEITEM = RENNONOR.DataLayer.Location_SimpleList.Get(False, False, True, False, False, False, True, False)
       If Not FILTER_PANEL_DATA.LastSaleLocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LastSaleLocationID_CACHEITEM, False, False)
@@ -284,6 +284,23 @@ Partial Public Class DataBinder
 
 
     Return True
+  End Function
+
+  ''' <summary>
+  ''' Whether any filter is set: the list shows only once one is.
+  ''' </summary>
+  Public Function Filters_IsSelected() As Boolean
+    With _cfg.Fields
+      If .DBSearchTextFilterTextBox.Value IsNot Nothing Then Return True
+      If .ClientTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .AccountManagerUIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .FilterDirectDebitScheduleTypeIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .LastUnallocatedInvoiceDateFromFilterDatePicker.Value IsNot Nothing Then Return True
+      If .LastUnallocatedInvoiceDateToFilterDatePicker.Value IsNot Nothing Then Return True
+      If .LastSaleLocationIDFilterComboBox.SelectedValue IsNot Nothing Then Return True
+      If .IsWWAgencyFilterCheckBox.IsChecked OrElse .IsNotWWAgencyFilterCheckBox.IsChecked OrElse .IsActiveFilterCheckBox.IsChecked Then Return True
+    End With
+    Return False
   End Function
 
 #End Region

@@ -10,7 +10,7 @@ Imports QUAVIRA.Common.Structures
 
 Namespace ContactLog.List
 
-    Partial Class Configuration
+    Partial Public Class Configuration
         Inherits CloudStreet.WinForms.Base.Configuration
 
 #Region "Class Variables"
@@ -226,7 +226,7 @@ Namespace ContactLog.List
                 Me._businessLogic.RefreshState()
                 Me.SelectInitialControl()
 
-                If Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
+                If QUAVIRA.Common.Helpers.RENNONOR.IsRefreshMenuCount Then My.Forms.MainForm.RefreshMenuItems()
 
 
                 ' Handle collapsing the filter panel

@@ -88,7 +88,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         ' Runs after either catch so any abort, known or unknown, is escalated to the main form.
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -155,7 +155,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -179,7 +179,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -267,7 +267,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -328,7 +328,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -363,7 +363,45 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
+      Finally
+        If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+      End Try
+
+    End Sub
+
+#End Region
+
+#Region "InBondDeliveryCheckBox_ToggleStateChanged"
+
+    ''' <summary>
+    ''' The delivery locations offered depend on whether the stock is delivered in bond, so the
+    ''' location is cleared and its list reloaded for the stock type chosen.
+    ''' </summary>
+    Public Sub InBondDeliveryCheckBox_ToggleStateChanged(sender As Object, e As EventArgs)
+
+      Try
+
+        With _cfg.Fields
+          .DeliveryLocationIDComboBox.SelectedValue = Nothing
+          If .StockTypeIDComboBox.SelectedValue.HasValue Then
+            SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.Location_ByStockType.Get(.InBondDeliveryCheckBox.IsChecked.GetValueOrDefault(), .StockTypeIDComboBox.SelectedValue, (Not .PurchaseOrderID.HasValue), False)
+            If Not SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM.Success Then
+              Throw New Common.Structures.ScreenDataException(SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM, False, False)
+            End If
+            WFSV.IsSuppressEvents = True
+            .DeliveryLocationIDComboBox.Initialize(SCREENDATA.DeliveryLocationIDComboBox_CACHEITEM.Data, Common.DAL.Silos.Location_ByStockType.Fields.LocationID, Common.DAL.Silos.Location_ByStockType.Fields.LocationName)
+            WFSV.IsSuppressEvents = False
+          End If
+          _cfg.DataBinder.IsDirty = True
+          Main_RefreshControlPermissions(UserInteractionType.ValueChanged)
+          RefreshState()
+        End With
+
+      Catch ex As Common.Structures.ScreenDataException
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -411,7 +449,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -435,7 +473,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -459,7 +497,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -622,7 +660,7 @@ Namespace PurchaseOrder.Editor
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorType.Unknown, , ex)
+        _cfg.SetAbortAndClose(ErrorTypes.Exception, , ex)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try

@@ -58,7 +58,7 @@ Public Class BusinessLogic
                 ' reads as Alt pressed and the key matching. Alt+S and Alt+C act only when the
                 ' button has FullAccess, so a locked or incomplete screen ignores them.
                 If e.KeyCode = Keys.F7 Then
-                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl)
+                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
                 ElseIf e.KeyCode = Keys.F8 Then
                     _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
                 ElseIf e.KeyCode = Keys.F12 Then
@@ -128,9 +128,9 @@ Public Class BusinessLogic
                 ' When SalesOrderID is empty, If() takes the Boolean type of GetSingleValue, so
                 ' PriceHasVAT receives False rather than Nothing. Each of these three lines
                 ' fetches the sales order separately.
-                .PriceHasVAT = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of Boolean)(SalesOrder.Fields.PRICEHASVAT), Nothing)
-                .DispatchLocationNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(SalesOrder.Fields.DISPATCHLOCATIONNAME), Nothing)
-                .SaleByUserDisplayNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(SalesOrder.Fields.SALEBYUSERDISPLAYNAME), Nothing)
+                .PriceHasVAT = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.PRICEHASVAT), Nothing)
+                .DispatchLocationNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.DISPATCHLOCATIONNAME), Nothing)
+                .SaleByUserDisplayNameTextBox.Value = If(.SalesOrderID.HasValue, RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME), Nothing)
             End With
 
         Catch ex As ScreenDataException

@@ -37,14 +37,12 @@ Public Class DataBinder
                 If (.SalesOrderLineID.HasValue OrElse .SearchTextBox.Value IsNot Nothing OrElse _cfg.IsInitialised) OrElse _cfg.IsDisplayOnLoad Then
 
                     ' Passes the search text, the three filters and any preselected line ID.
-                    Grid_DATA.CacheItem = BondedStockSaleSummary_Search.Get(.SearchTextBox.Value, .Main_ClientIDFilter, .Main_LocationIDFilter, .Main_ProductIDFilter, .SalesOrderLineID)
+                    Grid_DATA.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.BondedStockSaleSummary_Search.Get(.SearchTextBox.Value, .Main_ClientIDFilter, .Main_LocationIDFilter, .Main_ProductIDFilter, .SalesOrderLineID)
                     ' A failed lookup is raised as a ScreenDataException instead of leaving
                     ' earlier rows in the grid.
                     If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
 
-                    Grid_DATA.Set()
-
-                    .Grid.RefreshGrid(Grid_DATA.Data)
+                    .Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
 
                     ' This happens only on the first load. The preselected line is selected and
                     ' its rotation number is shown in the search box.

@@ -211,9 +211,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                 ' SetAbortAndClose. Anything else is reported as DetailsControlProcessException.
                 ' Either way the Finally block hands the screen to ScreenCriticalError once
                 ' IsAbortAndClose is set.
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
 
             Finally
                 ' Abort if necessary
@@ -575,9 +575,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DateFromFilterDatePicker_ValueChanged")
@@ -617,9 +617,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DateToFilterDatePicker_ValueChanged")
@@ -659,9 +659,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DBSearchTextFilterTextBox_TextChanged")
@@ -701,9 +701,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ClientIDFilterSelector_TextChanged")
@@ -743,9 +743,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ClientPriceGroupIDFilterComboBox_SelectedValueChanged")
@@ -784,9 +784,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "FilterSaleLocationIDFilterComboBox_SelectedValueChanged")
@@ -825,9 +825,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DispatchLocationIDFilterComboBox_SelectedValueChanged")
@@ -866,9 +866,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsTilburyDispatchFilterCheckBox_ToggleStateChanged")
@@ -907,9 +907,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ClientTypeIDFilterComboBox_SelectedValueChanged")
@@ -948,9 +948,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "DeliveryMethodIDFilterComboBox_SelectedValueChanged")
@@ -990,9 +990,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductIDFilterSelector_TextChanged")
@@ -1063,9 +1063,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductTypeIDFilterComboBox_SelectedValueChanged")
@@ -1128,9 +1128,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductCategoryIDFilterComboBox_SelectedValueChanged")
@@ -1173,9 +1173,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductSubCategoryIDFilterComboBox_SelectedValueChanged")
@@ -1219,9 +1219,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsOrganicFilterCheckBox_ToggleStateChanged")
@@ -1264,9 +1264,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsBiodynamicFilterCheckBox_ToggleStateChanged")
@@ -1309,9 +1309,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsFineWineFilterCheckBox_ToggleStateChanged")
@@ -1354,9 +1354,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsSparklingFilterCheckBox_ToggleStateChanged")
@@ -1399,9 +1399,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsVegetarianFilterCheckBox_ToggleStateChanged")
@@ -1444,9 +1444,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsVeganFilterCheckBox_ToggleStateChanged")
@@ -1485,9 +1485,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProductTagIDFilterComboBox_SelectedValueChanged")
@@ -1531,9 +1531,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "RegionIDFilterComboBox_SelectedValueChanged")
@@ -1577,9 +1577,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ProducerIDFilterComboBox_SelectedValueChanged")
@@ -1618,9 +1618,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "SupplierIDFilterSelector_TextChanged")
@@ -1660,9 +1660,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "StockTypeIDFilterComboBox_SelectedValueChanged")
@@ -1706,9 +1706,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "VarietyIDFilterComboBox_SelectedValueChanged")
@@ -1752,9 +1752,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ColourIDFilterComboBox_SelectedValueChanged")
@@ -1794,9 +1794,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "MinProductStrengthFilterTextBox_TextChanged")
@@ -1836,9 +1836,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "MaxProductStrengthFilterTextBox_TextChanged")
@@ -1877,9 +1877,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "FilterOrderStatusIDFilterComboBox_SelectedValueChanged")
@@ -1918,9 +1918,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "AccountManagerUIDFilterComboBox_SelectedValueChanged")
@@ -1959,9 +1959,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "SaleByUIDFilterComboBox_SelectedValueChanged")
@@ -2000,9 +2000,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "PaymentMethodIDFilterComboBox_SelectedValueChanged")
@@ -2041,9 +2041,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "IsCreditFilterCheckBox_ToggleStateChanged")
@@ -2172,9 +2172,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
 
                 End With
             Catch ex As ScreenDataException
-                _cfg.SetAbortAndClose(CType(ex.ErrorType, ErrorMessage.ErrorTypes), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
+                _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorMessage.ErrorTypes.DetailsControlProcessException, Nothing, ex)
+                _cfg.SetAbortAndClose(ErrorTypes.Exception, Nothing, ex)
             Finally
                 ' Abort if necessary
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "RefreshState")

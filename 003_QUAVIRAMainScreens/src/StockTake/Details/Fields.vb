@@ -15,7 +15,7 @@ Public Class Fields
   ''' Kept only for Tabs.UseCustomKeyHandlers at the end of the constructor. ReadOnly, so it cannot
   ''' be replaced after construction.
   ''' </summary>
-  Private ReadOnly _cfg As QUAVIRA.Main.Configuration
+  Private ReadOnly _cfg As Configuration
 
   Public Property HeaderPanelTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
   Public Property HeaderPanelSubTitleLabel As CloudStreet.WinForms.Controls.Labels.Label Implements CloudStreet.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
@@ -85,7 +85,7 @@ Public Class Fields
   ''' Order inside the constructor: labels and buttons first, then each grid's columns before that
   ''' grid, then the TabStrip once all three tabs exist, then the key handlers on it.
   ''' </summary>
-  Public Sub New(configuration As QUAVIRA.Main.Configuration)
+  Public Sub New(configuration As Configuration)
     _cfg = configuration
     'HEADER PANEL
     HeaderPanelTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label() With {
@@ -341,7 +341,7 @@ Public Class Fields
 
     ' Same lookup pattern over StockLocation STOCKLOCATIONID and STOCKLOCATIONNAME. The vbCrLf
     ' splits the header over two lines, as in the other two-line captions.
-    Grid_Columns.StockLocationID = New CloudStreet.WinForms.Controls.Grids.GridColumn(StocktakeItem_List.Fields.STOCKLOCATIONID, CloudStreet.WinForms.Controls.Grids.ColumnType.LookupColumn, "Stock" & vbCrLf & "Location", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadWrite, False, False, True, True, Nothing, Nothing, Nothing, "Stock Control", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME, Nothing, Nothing, Nothing, Nothing)
+    Grid_Columns.StockLocationID = New CloudStreet.WinForms.Controls.Grids.GridColumn(StocktakeItem_List.Fields.STOCKLOCATIONID, CloudStreet.WinForms.Controls.Grids.ColumnType.LookupColumn, "Stock" & vbCrLf & "Location", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ReadWrite, False, False, True, True, Nothing, Nothing, Nothing, "Stock Control", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, QUAVIRA.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME, Nothing, Nothing, Nothing, Nothing)
 
     Grid_Columns.StockLocationName = New CloudStreet.WinForms.Controls.Grids.GridColumn(StocktakeItem_List.Fields.STOCKLOCATIONNAME, CloudStreet.WinForms.Controls.Grids.ColumnType.String, "Stock" & vbCrLf & "Location", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, CloudStreet.WinForms.Security.PermissionType.ViewOnly, False, False, False, False, 50, Nothing, Nothing, "Stock Control", CloudStreet.WinForms.Controls.Grids.ColumnSummaryType.None, Nothing, False, Nothing, System.Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 

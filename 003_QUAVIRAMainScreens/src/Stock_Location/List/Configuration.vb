@@ -42,7 +42,7 @@ Namespace Stock_Location.List
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(E_ERROR_TYPE.TODO_RESOURCE, , ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
             Finally
                 ' Either catch sets the abort flag, and the error is then reported once from here.
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
@@ -136,7 +136,7 @@ Namespace Stock_Location.List
                 ' name does nothing here.
                 Select Case Fields.Tabs.SelectedTab
                     Case "Grid"
-                        If IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+                        If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                 End Select
                 ScreenWindow.ScreenPanel.FindPanelById(CloudStreet.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
                 _businessLogic.RefreshState()
@@ -153,7 +153,7 @@ Namespace Stock_Location.List
             Catch ex As QUAVIRA.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, , ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(E_ERROR_TYPE.TODO_RESOURCE, , ex)
+                SetAbortAndClose(CloudStreet.WinForms.Constants.ErrorTypes.Exception, , ex)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
