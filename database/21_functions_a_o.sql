@@ -2635,7 +2635,7 @@ RETURNS TABLE ("CURRENTSTOCKID" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean,
   "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.currentstockid)::int, (coalesce(cl1466.isactive, false))::boolean, (coalesce(pr1467.isbiodynamic,
+  SELECT (t.currentstockid)::int, (coalesce(pr1467.isactive, false))::boolean, (coalesce(pr1467.isbiodynamic,
     false))::boolean, (coalesce(pr1467.isfinewine, false))::boolean, (coalesce(pr1467.isorganic,
     false))::boolean, (coalesce(pr1467.issparkling, false))::boolean, (coalesce(pr1482.isstockitem,
     false))::boolean, (coalesce(pr1467.isvegan, false))::boolean, (coalesce(pr1467.isvegetarian,
@@ -2653,7 +2653,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN location lo1489 ON lo1489.locationid = st1468.locationid
   WHERE t.stockqty <> 0
     AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1489.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1468.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isactive, false) OR coalesce(cl1466.isactive, false))
+    AND (NOT coalesce(p_isactive, false) OR coalesce(pr1467.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1467.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1467.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1467.isorganic, false))
