@@ -108,8 +108,9 @@ ON CONFLICT DO NOTHING;
 INSERT INTO client (clientid, clientname, clientshortname, clienttypeid, isactive, isallowedsales)
 VALUES (1, 'Anonymous', 'Anonymous', 1, true, true) ON CONFLICT DO NOTHING;
 INSERT INTO producer (producerid, producername) VALUES (1, 'OUR') ON CONFLICT DO NOTHING;
-INSERT INTO supplier (supplierid, suppliername, suppliershortname, isactive)
-VALUES (4, 'QUAVIRA Internal', 'Internal', true) ON CONFLICT DO NOTHING;
+INSERT INTO supplier (supplierid, suppliername, suppliershortname, isactive, currencyid)
+VALUES (4, 'QUAVIRA Internal', 'Internal', true, 1) ON CONFLICT DO NOTHING;
+UPDATE supplier SET currencyid = 1 WHERE supplierid = 4 AND currencyid IS NULL;
 
 INSERT INTO dayofweek (dayofweekid, dayofweekname) VALUES
   (1, 'Monday'), (2, 'Tuesday'), (3, 'Wednesday'), (4, 'Thursday'), (5, 'Friday'), (6, 'Saturday'), (7, 'Sunday')
@@ -154,3 +155,7 @@ INSERT INTO creditfromtype (creditfromtypeid, creditfromtypename) VALUES (1, 'In
 ON CONFLICT DO NOTHING;
 INSERT INTO deliveryservicelevel (deliveryservicelevelid, deliveryservicelevelname) VALUES (1, 'Standard'), (2, 'Next Day')
 ON CONFLICT DO NOTHING;
+
+-- The root of the region tree, under which continents, countries and regions are added.
+INSERT INTO region (regionid, regioncode, regionname, regiontypeid, childregiontypeid)
+VALUES (1, 'WORLD', 'The World', 1, 2) ON CONFLICT DO NOTHING;

@@ -1831,8 +1831,10 @@ CREATE FUNCTION usp_saveregion(p_parentregionid int DEFAULT NULL, p_regioncode v
 LANGUAGE plpgsql AS $$
 BEGIN
   IF coalesce(p_regionid, 0) = 0 THEN
-    INSERT INTO region (parentregionid, regioncode, regionname, regiontypeid)
-    VALUES (p_parentregionid, p_regioncode, p_regionname, p_regiontypeid) RETURNING regionid INTO p_regionid;
+    -- A region's children are of the next type down (continent, country, region ...).
+    INSERT INTO region (parentregionid, regioncode, regionname, regiontypeid, childregiontypeid)
+    VALUES (p_parentregionid, p_regioncode, p_regionname, p_regiontypeid,
+      (SELECT regiontypeid FROM regiontype WHERE regiontypeid = p_regiontypeid + 1)) RETURNING regionid INTO p_regionid;
   ELSE
     UPDATE region SET parentregionid = p_parentregionid, regioncode = p_regioncode, regionname = p_regionname, regiontypeid = p_regiontypeid
     WHERE regionid = p_regionid;
