@@ -380,12 +380,12 @@ $$;
 CREATE FUNCTION usp_getproduct(p_productid int DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ALLOWSPLITCASETRANSFER" boolean, "BARCODECASENO" varchar, "BARCODENO" varchar, "BONDEDPRICE" numeric, "BONDEDPRODUCTPRICEID" int, "CANBEBOTTLED" boolean, "CLIENTPRICECOUNT" int, "COLOURID" int, "DELIVERYLEADTIMEDAYS" int, "DUTYITEMPRICE" numeric, "EXCISECODE" varchar, "HASMULTIPLESUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISPENDING" boolean, "ISPRODUCTCATEGORYREQ" boolean, "ISSPARKLING" boolean, "ISSTRENGTHREQ" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISVOLUMEREQ" boolean, "ISWEBALWAYS" boolean, "ISWEBBONDED" boolean, "ISWEBDUTYPAID" boolean, "ISWEBIFSTOCK" boolean, "ITEMCOSTPRICE" numeric, "ITEMDELIVERYCOST" numeric, "LASTUPDATEDTEXT" varchar, "LONGTASTINGNOTE" varchar, "PRODUCERID" int, "PRODUCERSHORTNOTES" varchar, "PRODUCTCATEGORYID" int, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTITEMCOSTCOUNT" int, "PRODUCTNAME" varchar, "PRODUCTNOTEXT" varchar, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTURL" varchar, "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "RETAILPRICE" numeric, "RETAILPRODUCTPRICEID" int, "RRP" numeric, "SHORTTASTINGNOTE" varchar, "SUPPLIERITEMPRICETEXT" varchar, "SUPPLIERPRICEID" int, "TOTALSTOCKQTY" numeric, "TRADEPRICE" numeric, "TRADEPRODUCTPRICEID" int, "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '120 days' AND m.movementdatetime < localtimestamp - interval '90 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '365 days' AND m.movementdatetime < localtimestamp - interval '120 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '60 days' AND m.movementdatetime < localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '90 days' AND m.movementdatetime < localtimestamp - interval '60 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime < localtimestamp - interval '365 days'))::int,
+  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime < localtimestamp - interval '365 days'))::int,
     coalesce(m.allowsplitcasetransfer, false)::boolean,
     m.barcodecaseno::varchar,
     m.barcodeno::varchar,
@@ -395,8 +395,8 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM clientprice cp WHERE cp.productid = m.productid))::int,
     m.colourid::int,
     m.deliveryleadtimedays::int,
-    NULL::numeric,
-    NULL::varchar,
+    (round(coalesce(m_excisecode.exciserate, 0) * coalesce(m.productvolume, 0) * coalesce(m.productstrength, 0) / 100, 2))::numeric,
+    m_excisecode.excisecode::varchar,
     coalesce(((SELECT count(*) > 1 FROM supplierprice sp WHERE sp.productid = m.productid)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
@@ -447,6 +447,9 @@ LANGUAGE sql STABLE AS $$
     m.vattypeid::int,
     m.vintage::int
   FROM product m
+  LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
+                     AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
+                     ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
   WHERE (p_productid IS NULL OR m.productid = p_productid)
   ORDER BY m.productname
 $$;
@@ -454,12 +457,12 @@ $$;
 CREATE FUNCTION usp_getproduct_agedstockreport(p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ITEMCOSTPRICE" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "STOCKQTY" numeric, "TOTALVALUE" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '120 days' AND m.movementdatetime < localtimestamp - interval '90 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '365 days' AND m.movementdatetime < localtimestamp - interval '120 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '60 days' AND m.movementdatetime < localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '90 days' AND m.movementdatetime < localtimestamp - interval '60 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime < localtimestamp - interval '365 days'))::int,
+  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime < localtimestamp - interval '365 days'))::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
     coalesce(m.isfinewine, false)::boolean,
@@ -511,8 +514,8 @@ RETURNS TABLE ("PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESORDERID" int, "
 LANGUAGE sql STABLE AS $$
   SELECT (fn_productfullname(m.productid))::varchar,
     m.productid::int,
-    NULL::int,
-    NULL::int
+    p_salesorderid::int,
+    p_salesorderlineid::int
   FROM product m
   WHERE (p_salesorderid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderid = p_salesorderid))
     AND (p_salesorderlineid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderlineid = p_salesorderlineid))
@@ -523,7 +526,7 @@ CREATE FUNCTION usp_getproduct_flaglist(p_addeddatefrom timestamp DEFAULT NULL, 
 RETURNS TABLE ("COLOURID" int, "EXCISECODEID" int, "HASSTOCK" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTSELECTION" boolean, "ISORGANIC" boolean, "ISPENDING" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISWEBALWAYS" boolean, "ISWEBBONDED" boolean, "ISWEBDUTYPAID" boolean, "ISWEBIFSTOCK" boolean, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "SEARCHREGIONID" int, "SUPPLIERID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.colourid::int,
-    NULL::int,
+    m_excisecode.excisecodeid::int,
     coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
@@ -548,18 +551,22 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     (m.productcode)::varchar,
     m.productsubcategoryid::int,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
-    NULL::int,
-    NULL::int,
+    p_productvarietyid::int,
+    p_searchregionid::int,
     m_supplierpriceid.supplierid::int,
     m.vintage::int
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
+                     AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
+                     ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
   WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
     AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
+    AND (p_excisecodeid IS NULL OR m_excisecode.excisecodeid = p_excisecodeid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
@@ -593,12 +600,12 @@ $$;
 CREATE FUNCTION usp_getproduct_labellist()
 RETURNS TABLE ("COUNTRYNAME" varchar, "PRODUCERNAME" varchar, "PRODUCTID" int, "PRODUCTNAME" varchar, "REGIONNAME" varchar, "RETAILPRICETEXT" varchar, "SHORTTASTINGNOTE" varchar, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
+  SELECT ((SELECT c.regionname FROM region c WHERE c.regionid = coalesce(m_regionid.countryregionid, CASE WHEN m_regionid.regiontypeid = 3 THEN m_regionid.regionid END)))::varchar,
     m_producerid.producername::varchar,
     m.productid::int,
     m.productname::varchar,
     m_regionid.regionname::varchar,
-    NULL::varchar,
+    ((SELECT '£' || to_char(pp.itemprice, 'FM999999990.00') FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::varchar,
     m.shorttastingnote::varchar,
     m.vintage::int
   FROM product m
@@ -612,8 +619,8 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "EXCISECODE" varchar, "EXCI
 LANGUAGE sql STABLE AS $$
   SELECT m.colourid::int,
     m_colourid.colourname::varchar,
-    NULL::varchar,
-    NULL::int,
+    m_excisecode.excisecode::varchar,
+    m_excisecode.excisecodeid::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
     coalesce((coalesce(m.isagency, false) OR coalesce(m.isvindies, false)), false)::boolean,
@@ -625,7 +632,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.ispending, false)::boolean,
     coalesce((m.producttypeid = 3), false)::boolean,
     coalesce(m.issparkling, false)::boolean,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM dbuserproduct x WHERE x.productid = m.productid AND x.dbuserid = fn_currentdbuserid()))::boolean,
     coalesce(m.isvegan, false)::boolean,
     coalesce(m.isvegetarian, false)::boolean,
     coalesce(m.isvindies, false)::boolean,
@@ -634,8 +641,8 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     m.producerid::int,
     m_producerid.producername::varchar,
     m.productcategoryid::int,
@@ -646,13 +653,13 @@ LANGUAGE sql STABLE AS $$
     m.productstrength::numeric,
     m.productsubcategoryid::int,
     m_productsubcategoryid.productsubcategoryname::varchar,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
     m_producttypeid.producttypename::varchar,
-    NULL::int,
+    p_productvarietyid::int,
     m_regionid.regionname::varchar,
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
-    NULL::int,
+    p_searchregionid::int,
     m_supplierpriceid.supplierid::int,
     m.vintage::int
   FROM product m
@@ -664,9 +671,13 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
+                     AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
+                     ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
   WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
     AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
+    AND (p_excisecodeid IS NULL OR m_excisecode.excisecodeid = p_excisecodeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
@@ -720,9 +731,9 @@ LANGUAGE sql STABLE AS $$
     (m.productcode)::varchar,
     m.productstrength::numeric,
     m.productsubcategoryid::int,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
-    NULL::int,
+    p_productvarietyid::int,
     m.productvolume::numeric,
     m.regionid::int,
     m_regionid.regionname::varchar,
@@ -758,7 +769,7 @@ $$;
 CREATE FUNCTION usp_getproduct_simplelist(p_isactive boolean DEFAULT NULL, p_isnotselection boolean DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("HASSUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISNOTSELECTION" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTYPEID" int, "SUPPLIERID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT false::boolean,
+  SELECT (EXISTS (SELECT 1 FROM supplierprice sp WHERE sp.productid = m.productid AND (p_supplierid IS NULL OR sp.supplierid = p_supplierid)))::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce((m.producttypeid IS DISTINCT FROM 3), false)::boolean,
     (fn_productfullname(m.productid))::varchar,

@@ -118,8 +118,8 @@ $$;
 CREATE FUNCTION usp_getvariety(p_dbsearchtext varchar DEFAULT NULL)
 RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "INACTIVEPRODUCTCOUNT" int, "PARENTVARIETYID" int, "VARIETYID" int, "VARIETYNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::int,
-    NULL::int,
+  SELECT ((SELECT count(*) FROM productvariety x JOIN product p ON p.productid = x.productid WHERE x.varietyid = m.varietyid AND coalesce(p.isactive, false)))::int,
+    ((SELECT count(*) FROM productvariety x JOIN product p ON p.productid = x.productid WHERE x.varietyid = m.varietyid AND NOT coalesce(p.isactive, false)))::int,
     m.parentvarietyid::int,
     m.varietyid::int,
     m.varietyname::varchar
@@ -133,8 +133,8 @@ RETURNS TABLE ("DATEFROM" date, "DATETO" date, "ISCURRENT" boolean, "ISSTANDARD"
 LANGUAGE sql STABLE AS $$
   SELECT m.datefrom::date,
     m.dateto::date,
-    false::boolean,
-    false::boolean,
+    (coalesce(m.datefrom, '-infinity') <= current_date AND coalesce(m.dateto, 'infinity') >= current_date)::boolean,
+    (m.vattypeid = 1)::boolean,
     m.vatrate::numeric,
     m.vatrateid::int,
     m.vattypeid::int
