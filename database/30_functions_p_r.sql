@@ -1035,7 +1035,7 @@ LANGUAGE sql STABLE AS $$
     m.exchangerate::numeric,
     m.goodsexcvat::numeric,
     coalesce((EXISTS (SELECT 1 FROM purchaseorderline l WHERE l.purchaseorderid = m.purchaseorderid)), false)::boolean,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM bondedpicklist b WHERE b.relatedpurchaseorderid = m.purchaseorderid))::boolean,
     coalesce(m.inbonddelivery, false)::boolean,
     coalesce((m.orderstatusid = 8), false)::boolean,
     coalesce((m.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
@@ -1058,7 +1058,7 @@ LANGUAGE sql STABLE AS $$
     ('PO' || m.purchaseorderid)::varchar,
     ((SELECT concat_ws(', ', s.suppliername, a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM supplier s LEFT JOIN address a ON a.addressid = s.mainaddressid WHERE s.supplierid = m.supplierid))::varchar,
     m.redsexcvat::numeric,
-    NULL::varchar,
+    ((SELECT 'BPL' || lpad(b.bondedpicklistid::text, 6, '0') FROM bondedpicklist b WHERE b.relatedpurchaseorderid = m.purchaseorderid ORDER BY b.bondedpicklistid DESC LIMIT 1))::varchar,
     m.relatedpicklistid::int,
     m.relatedsalesorderid::int,
     (m.relatedsalesorderid)::int,
@@ -1117,7 +1117,8 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CURRENCYID" int, "GRNIVALUE" n
 LANGUAGE sql STABLE AS $$
   SELECT m_addedbyuid.displayname::varchar,
     m.currencyid::int,
-    NULL::numeric,
+    (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN 0
+     ELSE coalesce((SELECT round(sum(mv.itemqty * coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0)), 2) FROM purchaseorderline pl JOIN movement mv ON mv.purchaseorderlineid = pl.purchaseorderlineid AND mv.movementtypeid IN (8, 15, 18) WHERE pl.purchaseorderid = m.purchaseorderid), 0) END)::numeric,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
@@ -1145,7 +1146,7 @@ LANGUAGE sql STABLE AS $$
     m_deliverylocationid.locationname::varchar,
     m.orderstatusid::int,
     m.stocktypeid::int,
-    false::boolean,
+    coalesce((m.orderstatusid IN (4, 5)), false)::boolean,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchasebyuid::int,
@@ -1153,8 +1154,8 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
-    NULL::int,
-    NULL::int,
+    p_relatedpurchaseorderlineid::int,
+    (coalesce(m.dutyonlypurchaseorderid, (SELECT min(d.relatedpurchaseorderid) FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid)))::int,
     (m.relatedsalesorderid)::int,
     m.scheduleddeliverydate::date,
     m.stocktypeid::int,
@@ -1181,6 +1182,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
     AND (p_relatedsalesorderno IS NULL OR (m.relatedsalesorderid) = p_relatedsalesorderno)
+    AND (p_relatedpurchaseorderno IS NULL OR m.dutyonlypurchaseorderid = p_relatedpurchaseorderno
+      OR EXISTS (SELECT 1 FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid AND d.relatedpurchaseorderid = p_relatedpurchaseorderno))
     AND (p_relatedpurchaseorderlineid IS NULL OR EXISTS (SELECT 1 FROM purchaseorderline x WHERE x.purchaseorderid = m.purchaseorderid AND x.purchaseorderlineid = p_relatedpurchaseorderlineid))
     AND (p_filterstocktypeid IS NULL OR m.stocktypeid = p_filterstocktypeid)
     AND (NOT coalesce(p_isdeliverycheckin, false) OR m.orderstatusid IN (4, 5))
@@ -1258,7 +1261,7 @@ RETURNS TABLE ("CREDITITEMPRICE" numeric, "CREDITITEMQTY" numeric, "CREDITITEMSU
 LANGUAGE sql STABLE AS $$
   SELECT m.credititemprice::numeric,
     m.credititemqty::numeric,
-    NULL::varchar,
+    (concat(m_credittypeid.credittypename, ': ', coalesce(fn_productfullname(m.productid) || ', ', ''), to_char(m.credititemqty, 'FM999999990.##'), ' x ', to_char(m.credititemprice, 'FM999999990.00')))::varchar,
     m.creditlineprice::numeric,
     m.credittypeid::int,
     m_credittypeid.credittypename::varchar,
@@ -1266,8 +1269,8 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
     coalesce(m_productid.ispending, false)::boolean,
     m.notes::varchar,
-    NULL::timestamp,
-    NULL::varchar,
+    m_purchaseorderlineid_po.orderdatetime::timestamp,
+    (concat('PO', m_purchaseorderlineid.purchaseorderid, '/', m_purchaseorderlineid.purchaseorderlineid, ': ', fn_productfullname(m_purchaseorderlineid.productid), ', ', to_char(m_purchaseorderlineid.itemqty, 'FM999999990.##'), ' x ', to_char(m_purchaseorderlineid.batchprice / nullif(m_purchaseorderlineid.batchsize, 0), 'FM999999990.00')))::varchar,
     m.productid::int,
     m.purchaseordercreditlineid::int,
     m.purchaseorderid::int,
@@ -1285,6 +1288,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN purchaseorderline m_purchaseorderlineid ON m_purchaseorderlineid.purchaseorderlineid = m.purchaseorderlineid
+  LEFT JOIN purchaseorder m_purchaseorderlineid_po ON m_purchaseorderlineid_po.purchaseorderid = coalesce(m_purchaseorderlineid.purchaseorderid, m.purchaseorderid)
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseordercreditlineid IS NULL OR m.purchaseordercreditlineid = p_purchaseordercreditlineid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
@@ -1297,7 +1301,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
     (m.itemqty / nullif(m.batchsize, 0))::numeric,
     m.batchsize::int,
-    NULL::varchar,
+    (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ' - ', fn_productfullname(m.productid), coalesce(' - ' || nullif(m.deliveryrotationno, ''), '')))::varchar,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m.defaultdeliverystocklocationid::int,
     m.deliverylocationid::int,
@@ -1316,7 +1320,7 @@ LANGUAGE sql STABLE AS $$
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     m.notes::varchar,
     m_purchaseorderid.orderdatetime::timestamp,
-    NULL::varchar,
+    (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ': ', fn_productfullname(m.productid), ', ', to_char(m.itemqty, 'FM999999990.##'), ' x ', to_char(m.batchprice / nullif(m.batchsize, 0), 'FM999999990.00')))::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
@@ -1391,23 +1395,23 @@ CREATE FUNCTION usp_getpurchaseorderline_deliverycheckinlist(p_deliverylocationi
 RETURNS TABLE ("BATCHSIZE" int, "DELIVERYDEFAULTSTOCKLOCATIONNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYQTY" numeric, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ISORGANIC" boolean, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "NOTES" varchar, "OUTSTANDINGBATCHQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "REJECTQTY" numeric, "SHORTNOTES" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchsize::int,
-    NULL::varchar,
+    ((SELECT sl.stocklocationname FROM stocklocation sl WHERE sl.stocklocationid = coalesce(m.defaultdeliverystocklocationid, fn_location_stocklocationid(coalesce(m.deliverylocationid, m_purchaseorderid.deliverylocationid)))))::varchar,
     m.deliverylocationid::int,
     m.deliveryqty::numeric,
-    NULL::varchar,
-    NULL::numeric,
+    ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
+    ((SELECT coalesce(sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 15))::numeric,
     coalesce(m_productid.isorganic, false)::boolean,
     m.itemqty::numeric,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 3))::numeric,
     m.notes::varchar,
-    NULL::numeric,
+    ((coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0)) / nullif(m.batchsize, 0))::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     (m_purchaseorderid.purchaseorderid)::int,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 1))::numeric,
     (left(m_productid_producerid.notes, 50))::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
@@ -1428,24 +1432,25 @@ CREATE FUNCTION usp_getpurchaseorderline_deliverylist(p_deliverystatusid int DEF
 RETURNS TABLE ("DELIVERYQTY" numeric, "DELIVERYSTATUSID" int, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "REJECTQTY" numeric, "RETURNQTY" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.deliveryqty::numeric,
-    NULL::int,
-    NULL::varchar,
-    NULL::numeric,
+    (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)::int,
+    ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
+    ((SELECT coalesce(sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 15))::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 3))::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     m_productid.productcode::varchar,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
-    NULL::numeric,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 1))::numeric,
+    ((SELECT coalesce(-sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 18))::numeric,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
+    AND (p_deliverystatusid IS NULL OR (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END) = p_deliverystatusid)
   ORDER BY m.purchaseorderlineid DESC
 $$;
 
@@ -1484,7 +1489,7 @@ CREATE FUNCTION usp_getpurchaseorderline_search(p_dbsearchtext varchar DEFAULT N
 RETURNS TABLE ("ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "PRODUCERNAME" varchar, "PRODUCTCODE" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m_purchaseorderid.orderdatetime::timestamp,
-    NULL::varchar,
+    (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ': ', fn_productfullname(m.productid), ', ', to_char(m.itemqty, 'FM999999990.##'), ' x ', to_char(m.batchprice / nullif(m.batchsize, 0), 'FM999999990.00')))::varchar,
     m_productid_producerid.producername::varchar,
     m_productid.productcode::varchar,
     m.purchaseorderid::int,
