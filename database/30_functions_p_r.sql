@@ -1462,7 +1462,7 @@ LANGUAGE sql STABLE AS $$
     m.batchsize::int,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m_deliverylocationid.locationname::varchar,
-    NULL::numeric,
+    (nullif(greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0), 0))::numeric,
     (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
