@@ -493,7 +493,7 @@ $$;
 CREATE FUNCTION usp_getsalesorder_report(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("BROKINGGOODSINCVAT" numeric, "CLIENTFULLNAME" varchar, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYINCVAT" numeric, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "INVOICEADDRESSTEXT" varchar, "INVOICEDATE" date, "INVOICEDUEDATE" date, "ISBROKING" boolean, "ISWWAGENCY" boolean, "ISWWAGENCYSALELOCATION" boolean, "LASTDISPATCHDATETIME" timestamp, "NETTOTALINCVAT" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERCONTACTNAME" varchar, "ORDERCONTACTPHONE" varchar, "ORDERDATETIME" timestamp, "PERSONALMSG" varchar, "PICKLISTANDDISPATCHNOTES" varchar, "PICKLISTMSG" varchar, "PROMOTIONTEXT" varchar, "SALELOCATIONID" int, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTADDRESSTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
+  SELECT ((SELECT sum(round(l.brokingitemprice * l.itemqty, 2)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid))::numeric,
     ((SELECT c.clientname FROM client c WHERE c.clientid = m.clientid))::varchar,
     m_clientid.clientname::varchar,
     m.clientporef::varchar,
@@ -511,7 +511,7 @@ LANGUAGE sql STABLE AS $$
     m.invoiceduedate::date,
     coalesce((m.stocktypeid IN (2, 5)), false)::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
-    false::boolean,
+    coalesce((SELECT sl.iswwagency FROM location sl WHERE sl.locationid = m.salelocationid), false)::boolean,
     m.lastdispatchdatetime::timestamp,
     m.nettotalincvat::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m.ordercontactid))::varchar,
@@ -527,7 +527,7 @@ LANGUAGE sql STABLE AS $$
     (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
-    NULL::varchar
+    ((SELECT concat_ws(', ', c.clientname, a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM client c LEFT JOIN address a ON a.addressid = (SELECT min(x.addressid) FROM address x WHERE x.clientid = c.clientid AND coalesce(x.ismaininvoiceaddress, false)) WHERE c.clientid = m.sellingclientid))::varchar
   FROM salesorder m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
@@ -563,7 +563,7 @@ LANGUAGE sql STABLE AS $$
     m_clientid.clientname::varchar,
     m.credititemprice::numeric,
     m.credititemqty::numeric,
-    NULL::varchar,
+    (concat((SELECT t.credittypename FROM credittype t WHERE t.credittypeid = m.credittypeid), ': ', coalesce(fn_productfullname(m.productid) || ', ', ''), to_char(m.credititemqty, 'FM999999990.##'), ' x ', to_char(m.credititemprice, 'FM999999990.00')))::varchar,
     m.creditlinepriceexcvat::numeric,
     m.creditlinepriceincvat::numeric,
     m.creditlinepricevat::numeric,
@@ -643,7 +643,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_salesorderid.orderstatusid = 8), false)::boolean,
     coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.stocktypeid = 1 AND EXISTS (SELECT 1 FROM location dl WHERE dl.locationid = coalesce(m.dispatchlocationid, m_salesorderid.dispatchlocationid) AND dl.candutypaiddispatchfrombond)), false)::boolean,
     coalesce((m_salesorderid.salelocationid = (SELECT c.woocommercesalelocationid FROM config c ORDER BY c.configid LIMIT 1)), false)::boolean,
     m.itemcostprice::numeric,
     m.itemlistprice::numeric,
@@ -691,13 +691,13 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_dispatchlist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYSTATUSNAME" varchar, "DISPATCHQTY" numeric, "ITEMQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "RETURNQTY" numeric, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
-    NULL::numeric,
+  SELECT ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.dispatchedqty, 0) = 0 THEN 1 WHEN m.dispatchedqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.dispatchedqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
+    m.dispatchedqty::numeric,
     m.itemqty::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     m_productid.productcode::varchar,
     (fn_productfullname(m_productid.productid))::varchar,
-    NULL::numeric,
+    ((SELECT sum(c.credititemqty) FROM salesordercreditline c WHERE c.salesorderlineid = m.salesorderlineid AND c.credittypeid = 2))::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
@@ -719,7 +719,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.stocktypeid = 1 AND NOT EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     m.itemlistprice::numeric,
     m.itemprice::numeric,
     m.itemqty::numeric,
@@ -754,17 +754,17 @@ LANGUAGE sql STABLE AS $$
     m_defaultdispatchstocklocationid.stocklocationname::varchar,
     m_salesorderid.deliverylocationid::int,
     m.dispatchlocationid::int,
-    NULL::numeric,
+    m.dispatchedqty::numeric,
     m_salesorderid.salelocationid::int,
-    false::boolean,
-    false::boolean,
+    (coalesce(m.itemqty, 0) <> 0)::boolean,
+    coalesce((m_salesorderid.orderstatusid IN (4, 5)), false)::boolean,
     m.itemprice::numeric,
     m.itemqty::numeric,
     (round(m.itemprice * m.itemqty, 2))::numeric,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
-    NULL::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
     m.salesorderlineid::int,
@@ -789,23 +789,34 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m.batchsize::int,
-    m.brokingitemprice::numeric,
-    m.clientpriceid::int,
-    m_salesorderid.defaultdiscpercent::numeric,
-    m.itemlistprice::numeric,
-    m.itemprice::numeric,
-    m.productid::int,
-    m.salesorderid::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::int,
-    NULL::int,
-    NULL::int
-  FROM salesorderline m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY m.salesorderlineid DESC
+  -- One row for the product as it would be added to the order (it need not be on the order yet): the
+  -- client's price, the list price for the order's client type and stock type, stock and open demand.
+  SELECT x.batchsize::int,
+    x.brokingitemprice::numeric,
+    x.clientpriceid::int,
+    x.defaultdiscpercent::numeric,
+    x.itemlistprice::numeric,
+    (coalesce(x.clientitemprice, round(x.itemlistprice * (100 - coalesce(x.defaultdiscpercent, 0)) / 100, 2)))::numeric,
+    x.productid::int,
+    x.salesorderid::int,
+    x.stockqty::int,
+    (CASE WHEN coalesce(x.stockqty, 0) <= 0 THEN 3 WHEN x.stockqty < coalesce(x.outstandingqty, 0) THEN 2 ELSE 1 END)::int,
+    x.outstandingqty::int
+  FROM (SELECT p.productid, s.salesorderid, s.defaultdiscpercent,
+          coalesce((SELECT sp.batchsize FROM supplierprice sp WHERE sp.supplierpriceid = p.supplierpriceid), 12) AS batchsize,
+          (SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = p.productid AND b.sellingclientid = s.sellingclientid
+             AND (b.stocktypeid IS NULL OR b.stocktypeid = s.stocktypeid) ORDER BY b.brokingclientpriceid DESC LIMIT 1) AS brokingitemprice,
+          cp.clientpriceid, cp.itemprice AS clientitemprice,
+          coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productid = p.productid AND pp.clienttypeid = s.clienttypeid AND pp.stocktypeid = s.stocktypeid ORDER BY pp.productpriceid DESC LIMIT 1),
+            (SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = CASE WHEN s.stocktypeid IN (3, 5) THEN p.bondedproductpriceid ELSE p.retailproductpriceid END)) AS itemlistprice,
+          (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid) AS stockqty,
+          (SELECT sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid
+            WHERE l.productid = p.productid AND o.orderstatusid IN (4, 5)) AS outstandingqty
+        FROM product p
+        JOIN salesorder s ON s.salesorderid = p_salesorderid
+        LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid
+                           ORDER BY c.clientpriceid DESC LIMIT 1) cp ON true
+        WHERE p.productid = p_productid) x
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_pendinglist(p_dispatchlocationid int DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL)
@@ -847,15 +858,17 @@ CREATE FUNCTION usp_getsalesorderline_picklist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("DEFAULTDISPATCHSTOCKLOCATIONNAME" varchar, "ITEMQTY" numeric, "NOTES" varchar, "PARENTPRODUCTFULLNAME" varchar, "PARENTPRODUCTID" int, "PRODUCTFULLNAME" varchar, "SALESORDERID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m_defaultdispatchstocklocationid.stocklocationname::varchar,
-    m.itemqty::numeric,
+    (m.itemqty * coalesce(m_selectionitem.quantity, 1))::numeric,
     m.notes::varchar,
-    NULL::varchar,
-    NULL::int,
-    (fn_productfullname(m_productid.productid))::varchar,
+    (CASE WHEN m_selectionitem.productid IS NOT NULL THEN fn_productfullname(m.productid) END)::varchar,
+    (CASE WHEN m_selectionitem.productid IS NOT NULL THEN m.productid END)::int,
+    (fn_productfullname(coalesce(m_selectionitem.productid, m_productid.productid)))::varchar,
     m.salesorderid::int
   FROM salesorderline m
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  -- A selection is picked as its items, grouped under the selection.
+  LEFT JOIN productselectionitem m_selectionitem ON m_selectionitem.parentproductid = m.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY m.salesorderlineid DESC
 $$;
