@@ -886,25 +886,25 @@ LANGUAGE sql STABLE AS $$
     m_productid.colourid::int,
     m_productid_colourid.colourname::varchar,
     m_salesorderid.deliverymethodid::int,
-    NULL::varchar,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.deliveryaddressid))::varchar,
     m.discpercent::numeric,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderstatusid::int,
     m_salesorderid.salelocationid::int,
-    NULL::int,
-    NULL::varchar,
+    m.salesorderlineid::int,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.invoiceaddressid))::varchar,
     coalesce(m_productid.isagency, false)::boolean,
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
     coalesce((false), false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false)::boolean,
     coalesce(m_salesorderid.isdutypaid, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    false::boolean,
+    (NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
@@ -921,8 +921,8 @@ LANGUAGE sql STABLE AS $$
     m.linepriceexcvat::numeric,
     m.linepriceincvat::numeric,
     (CASE WHEN m.producttypeid = 4 THEN 'Gift Voucher' ELSE 'Sale' END)::varchar,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
     m_salesorderid.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
@@ -936,7 +936,7 @@ LANGUAGE sql STABLE AS $$
     m_productid.productstrength::numeric,
     m_productid.productsubcategoryid::int,
     m_productid_productsubcategoryid.productsubcategoryname::varchar,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
     m_producttypeid.producttypename::varchar,
     m_productid.regionid::int,
@@ -952,7 +952,7 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
-    NULL::int
+    p_varietyid::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
@@ -1003,6 +1003,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
+    AND (NOT coalesce(p_isdelivery, false) OR coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
+    AND (NOT coalesce(p_isnotdelivery, false) OR NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
@@ -1024,23 +1026,23 @@ LANGUAGE sql STABLE AS $$
     m.dispatchlocationid::int,
     m_salesorderid.orderstatusid::int,
     m_salesorderid.salelocationid::int,
-    NULL::varchar,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.invoiceaddressid))::varchar,
     coalesce(m_productid.isagency, false)::boolean,
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((false), false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    false::boolean,
+    (NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
     coalesce(m_productid.isvegetarian, false)::boolean,
     coalesce(m_productid.isvindies, false)::boolean,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
     m_salesorderid_ordercontactid.firstname::varchar,
     m_salesorderid.ordercontactid::int,
@@ -1050,13 +1052,13 @@ LANGUAGE sql STABLE AS $$
     m_productid.productcategoryid::int,
     m.productid::int,
     m_productid.productsubcategoryid::int,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
     m_productid.regionid::int,
     m_salesorderid.salebyuid::int,
     m_salesorderid.stocktypeid::int,
     m_productid_supplierpriceid.supplierid::int,
-    NULL::int
+    p_varietyid::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -1096,6 +1098,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_iscredit, false) OR coalesce((false), false))
+    AND (NOT coalesce(p_isdelivery, false) OR coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
+    AND (NOT coalesce(p_isnotdelivery, false) OR NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
