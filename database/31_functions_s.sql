@@ -1113,7 +1113,7 @@ RETURNS TABLE ("CLIENTID" int, "ORDERDATETIME" timestamp, "ORDERLINESUMMARY" var
 LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
     m_salesorderid.orderdatetime::timestamp,
-    NULL::varchar,
+    (concat('SO', m.salesorderid, '/', m.salesorderlineid, ': ', fn_productfullname(m.productid), ', ', to_char(m.itemqty, 'FM999999990.##'), ' x ', to_char(m.itemprice, 'FM999999990.00')))::varchar,
     m_productid.productcode::varchar,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
@@ -1212,17 +1212,43 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.stocklocationname
 $$;
 
+CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
+RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
+LANGUAGE sql STABLE AS $$
+  -- Unpurchased corrections: per product of the stocktake, a counted surplus that would take the duty paid
+  -- stock above all the duty paid stock ever delivered (less returns).
+  SELECT (x.stockqty + x.diff - x.purchaseqty)::numeric,
+    x.itemcostprice::numeric,
+    (fn_productfullname(x.productid))::varchar,
+    x.productid::int,
+    x.stocktakeid::int,
+    (x.stockqty + x.diff)::numeric,
+    x.purchaseqty::numeric,
+    x.stockqty::numeric,
+    (to_char(x.diff, 'FM999999990.###'))::varchar
+  FROM (SELECT m.stocktakeid, m.productid, max(m.itemcostprice) AS itemcostprice,
+          sum(coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) FILTER (WHERE m.actualitemqty IS NOT NULL) AS diff,
+          coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid AND cs.stocktypeid = 1), 0) AS stockqty,
+          coalesce((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.stocktypeid = 1 AND mv.movementtypeid IN (8, 15, 18, 29)), 0) AS purchaseqty
+        FROM stocktakeitem m
+        WHERE (p_productid IS NULL OR m.productid = p_productid)
+          AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
+        GROUP BY m.stocktakeid, m.productid) x
+  WHERE x.diff > 0 AND x.stockqty + x.diff > x.purchaseqty
+  ORDER BY fn_productfullname(x.productid)
+$$;
+
 CREATE FUNCTION usp_getstocktake(p_stocktakeid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDDATETIME" timestamp, "HASINVALIDCORRECTION" boolean, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "STOCKTAKEID" int, "STOCKTAKEITEMCOUNT" int, "STOCKTAKEITEMTOTALCOUNT" int, "STOCKTAKEITEM_INVALIDCORRECTIONCOUNT" int, "STOCKTAKETYPEID" int, "SUBTITLETEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m.addeddatetime::timestamp,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM usp_getstocktakeitem_invalidcorrectionlist(NULL, m.stocktakeid)))::boolean,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m.stocktakeid::int,
     ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid AND i.actualitemqty IS NOT NULL))::int,
     ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::int,
-    NULL::int,
+    ((SELECT count(*) FROM usp_getstocktakeitem_invalidcorrectionlist(NULL, m.stocktakeid)))::int,
     m.stocktaketypeid::int,
     ('ST' || m.stocktakeid)::varchar
   FROM stocktake m
@@ -1262,25 +1288,6 @@ LANGUAGE sql STABLE AS $$
     m.stocktakeitemid::int
   FROM stocktakeitem m
   WHERE (p_stocktakeitemid IS NULL OR m.stocktakeitemid = p_stocktakeitemid)
-  ORDER BY m.stocktakeitemid DESC
-$$;
-
-CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
-RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
-    m.itemcostprice::numeric,
-    (fn_productfullname(m_productid.productid))::varchar,
-    m.productid::int,
-    m.stocktakeid::int,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::varchar
-  FROM stocktakeitem m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
   ORDER BY m.stocktakeitemid DESC
 $$;
 
