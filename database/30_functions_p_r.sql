@@ -826,7 +826,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT p.itemcostprice FROM productprice pp JOIN product p ON p.productid = pp.productid WHERE pp.productpriceid = m.productpriceid))::numeric,
     (fn_productfullname(m_productpriceid_productid.productid))::varchar,
     m.productpriceid::int,
-    NULL::varchar,
+    ((SELECT t.producttypename FROM producttype t WHERE t.producttypeid = m_productpriceid_productid.producttypeid))::varchar,
     m.rowno::int,
     ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
     m_productpriceid_stocktypeid.stocktypename::varchar
@@ -916,7 +916,7 @@ LANGUAGE sql STABLE AS $$
     m.itemprice::numeric,
     (fn_productfullname(m_productpriceid_productid.productid))::varchar,
     m.productpriceid::int,
-    NULL::varchar,
+    ((SELECT t.producttypename FROM producttype t WHERE t.producttypeid = m_productpriceid_productid.producttypeid))::varchar,
     m.rowno::int,
     ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
     m_productpriceid_stocktypeid.stocktypename::varchar

@@ -1618,7 +1618,7 @@ CREATE FUNCTION usp_getsupplierprice_invalidimport()
 RETURNS TABLE ("BATCHSIZE" int, "CURRENCYCODE" varchar, "ERRORMESSAGE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTVOLUME" numeric, "ROWNO" int, "STOCKTYPENAME" varchar, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m_supplierpriceid.batchsize::int,
-    NULL::varchar,
+    ((SELECT c.currencycode FROM currency c WHERE c.currencyid = m_supplierpriceid_supplierquoteid.currencyid))::varchar,
     m.errormessage::varchar,
     (fn_productfullname(m_supplierpriceid_productid.productid))::varchar,
     m_supplierpriceid_productid.productvolume::numeric,
@@ -1684,7 +1684,7 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     m.stocktypeid::int,
     m.supplierid::int,
-    NULL::varchar,
+    (concat_ws(': ', (SELECT q.supplierquotename FROM supplierquote q WHERE q.supplierquoteid = m.supplierquoteid), to_char(m.batchprice / nullif(m.batchsize, 0), 'FM999999990.00') || ' (' || m.batchsize || ' x ' || to_char(m.batchprice, 'FM999999990.00') || ')'))::varchar,
     m.supplierquoteid::int
   FROM supplierprice m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -1700,7 +1700,7 @@ RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "E
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
     m_supplierpriceid.batchsize::int,
-    NULL::varchar,
+    ((SELECT c.currencycode FROM currency c WHERE c.currencyid = m_supplierpriceid_supplierquoteid.currencyid))::varchar,
     m.errormessage::varchar,
     coalesce(m.isvalid, false)::boolean,
     (fn_productfullname(m_supplierpriceid_productid.productid))::varchar,
@@ -1726,12 +1726,12 @@ LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
     m.currencyid::int,
     coalesce(m.isactive, false)::boolean,
-    false::boolean,
+    coalesce((m.stocktypeid = 3), false)::boolean,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    NULL::int,
+    ((SELECT count(*) FROM supplierprice sp WHERE sp.supplierquoteid = m.supplierquoteid))::int,
     m.supplierquoteid::int,
     m.supplierquotename::varchar
   FROM supplierquote m
