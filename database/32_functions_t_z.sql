@@ -74,14 +74,14 @@ LANGUAGE sql STABLE AS $$
     m_locationid.locationname::varchar,
     m.notes::varchar,
     ((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid))::timestamp,
-    NULL::numeric,
-    NULL::numeric,
+    ((SELECT sum(coalesce(t2.cashtosafe, 0) - coalesce(t2.cashfromsafe, 0)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid <= m.tillreconciliationid))::numeric,
+    (coalesce((SELECT sum(coalesce(t2.cashtosafe, 0) - coalesce(t2.cashfromsafe, 0)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), 0))::numeric,
     ('TR' || m.tillreconciliationid || coalesce(' - ' || (SELECT l.locationname FROM location l WHERE l.locationid = m.locationid), ''))::varchar,
     m.tillreconciliationid::int,
     (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
     (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
     (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 5 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
-    NULL::numeric
+    (coalesce((SELECT sum(l.linepriceincvat) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.producttypeid = 4 AND s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   WHERE (p_tillreconciliationid IS NULL OR m.tillreconciliationid = p_tillreconciliationid)
