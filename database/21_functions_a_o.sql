@@ -1227,7 +1227,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
-    0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
+    0)) / t.itemprice * 100, 2) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
     (t.itemprice)::numeric, (round(t.itemprice * 1.2, 2))::numeric, (pr891.producerid)::int,
     (pr891.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (pr891.productstrength)::numeric, (pr891.productsubcategoryid)::int, (pr891.producttypeid)::int,
@@ -1323,7 +1323,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
-    0)) / t.itemprice * 100, 2) END)::numeric, (NULL::numeric)::numeric, (NULL::numeric)::numeric,
+    0)) / t.itemprice * 100, 2) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
     (t.productid)::int, (pr919.productname)::varchar, (pr919.productstrength)::numeric, (t.producttypeid)::int,
     (pr920.producttypename)::varchar
   FROM clientpricegroupprice t
