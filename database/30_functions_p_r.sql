@@ -262,8 +262,8 @@ RETURNS TABLE ("CONFIRMEDDATETIME" timestamp, "FROMLOCATIONID" int, "ISFROMLOCAT
 LANGUAGE sql STABLE AS $$
   SELECT m.confirmeddatetime::timestamp,
     m.fromlocationid::int,
-    false::boolean,
-    false::boolean,
+    ((SELECT count(*) FROM stocklocation sl WHERE sl.locationid = m.fromlocationid) > 1)::boolean,
+    ((SELECT count(*) FROM stocklocation sl WHERE sl.locationid = m.tolocationid) > 1)::boolean,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.notes::varchar,
     m.picklistid::int,
