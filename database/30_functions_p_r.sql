@@ -1539,7 +1539,7 @@ $$;
 CREATE FUNCTION usp_getregion(p_dbsearchtext varchar DEFAULT NULL, p_parentregionid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_continentregionid int DEFAULT NULL, p_countryregionid int DEFAULT NULL, p_regionregionid int DEFAULT NULL, p_subregionregionid int DEFAULT NULL)
 RETURNS TABLE ("CANADDCHILDREGION" boolean, "CANNAVBACK" boolean, "CANNAVTOCHILDREGION" boolean, "CHILDREGIONTYPEID" int, "CHILDREGIONTYPENAME" varchar, "CONTINENTREGIONID" int, "COUNTCHILDREGION" varchar, "COUNTRYREGIONID" int, "PARENTREGIONID" int, "PARENTREGIONNAME" varchar, "REGIONCODE" varchar, "REGIONID" int, "REGIONNAME" varchar, "REGIONREGIONID" int, "REGIONTYPEID" int, "REGIONTYPENAME" varchar, "SUBREGIONREGIONID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT coalesce((true), false)::boolean,
+  SELECT coalesce((m.childregiontypeid IS NOT NULL OR coalesce(m.regiontypeid, 1) < 6), false)::boolean,
     coalesce((m.parentregionid IS NOT NULL), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM region r WHERE r.parentregionid = m.regionid)), false)::boolean,
     m.childregiontypeid::int,

@@ -920,9 +920,9 @@ RETURNS TABLE ("PRODUCTITEMCOSTID" int, "PRODUCTID" int, "PURCHASEORDERID" int, 
 LANGUAGE sql STABLE AS $$
   SELECT x.purchaseorderlineid, x.productid, x.purchaseorderid, x.purchaseorderid, x.purchaseorderlineid,
     ('PO' || x.purchaseorderid || '/' || x.purchaseorderlineid)::varchar, x.lastdelivery, x.currencycode, x.rate, x.itemqty,
-    x.delivered, x.returned, x.delivered - x.returned, x.delivered - x.returned, x.price, 0::numeric,
-    round(x.delivery, 4), round(x.reds, 4), round(x.delivery + x.reds, 4), round(x.duty, 4), 0::numeric, 0::numeric, 0::numeric,
-    1::numeric, round(x.price * x.rate + x.delivery + x.reds + x.duty, 4),
+    x.delivered, x.returned, x.delivered - x.returned, x.delivered - x.returned, x.price, round(x.pricecorrection, 4),
+    round(x.delivery, 4), round(x.reds, 4), round(x.delivery + x.reds, 4), round(x.duty, 4), round(x.dutycorrection, 4), 0::numeric, 0::numeric,
+    1::numeric, round((x.price + x.pricecorrection) * x.rate + x.delivery + x.reds + x.duty + x.dutycorrection, 4),
     x.delivered - x.returned, x.delivered - x.returned, x.delivery + x.reds <> 0, x.duty <> 0,
     x.orderdate, x.orderdate, x.dutydate, x.dutydate
   FROM (SELECT pl.purchaseorderlineid, pl.productid, po.purchaseorderid, cu.currencycode, coalesce(nullif(po.exchangerate, 0), 1) AS rate,
@@ -934,6 +934,12 @@ LANGUAGE sql STABLE AS $$
           coalesce(po.redsexcvat, 0) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0) AS reds,
           coalesce((SELECT sum(d.batchprice / nullif(d.batchsize, 0) * d.itemqty) / nullif(sum(d.itemqty), 0) FROM purchaseorderline d
                     WHERE d.purchaseorderid = po.dutyonlypurchaseorderid AND d.productid = pl.productid), 0) AS duty,
+          -- Price Correction credits (credit type 5) lower the item cost of the line and of its duty only order.
+          coalesce(-(SELECT sum(c.creditlineprice) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = pl.purchaseorderlineid AND c.credittypeid = 5)
+                   / nullif(pl.itemqty, 0), 0) AS pricecorrection,
+          coalesce(-(SELECT sum(c.creditlineprice) FROM purchaseordercreditline c JOIN purchaseorderline d ON d.purchaseorderlineid = c.purchaseorderlineid
+                     WHERE d.purchaseorderid = po.dutyonlypurchaseorderid AND d.productid = pl.productid AND c.credittypeid = 5)
+                   / nullif((SELECT sum(d.itemqty) FROM purchaseorderline d WHERE d.purchaseorderid = po.dutyonlypurchaseorderid AND d.productid = pl.productid), 0), 0) AS dutycorrection,
           po.orderdatetime::date AS orderdate,
           (SELECT d.orderdatetime::date FROM purchaseorder d WHERE d.purchaseorderid = po.dutyonlypurchaseorderid) AS dutydate
         FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
