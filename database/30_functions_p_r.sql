@@ -1404,7 +1404,7 @@ LANGUAGE sql STABLE AS $$
     m.itemqty::numeric,
     ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 3))::numeric,
     m.notes::varchar,
-    ((coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0)) / nullif(m.batchsize, 0))::numeric,
+    (round((coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0)) / nullif(m.batchsize, 0), 2))::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
