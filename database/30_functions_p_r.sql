@@ -416,7 +416,11 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
-    NULL::numeric,
+    -- The delivery and REDS cost per item of the product's latest confirmed purchase (as in its item costs).
+    ((SELECT round((coalesce(po.deliveryexcvat, 0) + coalesce(po.redsexcvat, 0)) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0), 4)
+      FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+      WHERE pl.productid = m.productid AND po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
+      ORDER BY po.orderdatetime DESC, pl.purchaseorderlineid DESC LIMIT 1))::numeric,
     ('Last updated ' || to_char(coalesce(m.updateddatetime, m.addeddatetime), 'DD/MM/YYYY HH24:MI'))::varchar,
     m.longtastingnote::varchar,
     m.producerid::int,
