@@ -262,8 +262,8 @@ RETURNS TABLE ("CONFIRMEDDATETIME" timestamp, "FROMLOCATIONID" int, "ISFROMLOCAT
 LANGUAGE sql STABLE AS $$
   SELECT m.confirmeddatetime::timestamp,
     m.fromlocationid::int,
-    false::boolean,
-    false::boolean,
+    ((SELECT count(*) FROM stocklocation sl WHERE sl.locationid = m.fromlocationid) > 1)::boolean,
+    ((SELECT count(*) FROM stocklocation sl WHERE sl.locationid = m.tolocationid) > 1)::boolean,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.notes::varchar,
     m.picklistid::int,
@@ -380,12 +380,12 @@ $$;
 CREATE FUNCTION usp_getproduct(p_productid int DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ALLOWSPLITCASETRANSFER" boolean, "BARCODECASENO" varchar, "BARCODENO" varchar, "BONDEDPRICE" numeric, "BONDEDPRODUCTPRICEID" int, "CANBEBOTTLED" boolean, "CLIENTPRICECOUNT" int, "COLOURID" int, "DELIVERYLEADTIMEDAYS" int, "DUTYITEMPRICE" numeric, "EXCISECODE" varchar, "HASMULTIPLESUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISPENDING" boolean, "ISPRODUCTCATEGORYREQ" boolean, "ISSPARKLING" boolean, "ISSTRENGTHREQ" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISVOLUMEREQ" boolean, "ISWEBALWAYS" boolean, "ISWEBBONDED" boolean, "ISWEBDUTYPAID" boolean, "ISWEBIFSTOCK" boolean, "ITEMCOSTPRICE" numeric, "ITEMDELIVERYCOST" numeric, "LASTUPDATEDTEXT" varchar, "LONGTASTINGNOTE" varchar, "PRODUCERID" int, "PRODUCERSHORTNOTES" varchar, "PRODUCTCATEGORYID" int, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTITEMCOSTCOUNT" int, "PRODUCTNAME" varchar, "PRODUCTNOTEXT" varchar, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTURL" varchar, "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "RETAILPRICE" numeric, "RETAILPRODUCTPRICEID" int, "RRP" numeric, "SHORTTASTINGNOTE" varchar, "SUPPLIERITEMPRICETEXT" varchar, "SUPPLIERPRICEID" int, "TOTALSTOCKQTY" numeric, "TRADEPRICE" numeric, "TRADEPRODUCTPRICEID" int, "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '120 days' AND m.movementdatetime < localtimestamp - interval '90 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '365 days' AND m.movementdatetime < localtimestamp - interval '120 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '60 days' AND m.movementdatetime < localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '90 days' AND m.movementdatetime < localtimestamp - interval '60 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime < localtimestamp - interval '365 days'))::int,
+  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime < localtimestamp - interval '365 days'))::int,
     coalesce(m.allowsplitcasetransfer, false)::boolean,
     m.barcodecaseno::varchar,
     m.barcodeno::varchar,
@@ -395,8 +395,8 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM clientprice cp WHERE cp.productid = m.productid))::int,
     m.colourid::int,
     m.deliveryleadtimedays::int,
-    NULL::numeric,
-    NULL::varchar,
+    (round(coalesce(m_excisecode.exciserate, 0) * coalesce(m.productvolume, 0) * coalesce(m.productstrength, 0) / 100, 2))::numeric,
+    m_excisecode.excisecode::varchar,
     coalesce(((SELECT count(*) > 1 FROM supplierprice sp WHERE sp.productid = m.productid)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
@@ -416,7 +416,11 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
-    NULL::numeric,
+    -- The delivery and REDS cost per item of the product's latest confirmed purchase (as in its item costs).
+    ((SELECT round((coalesce(po.deliveryexcvat, 0) + coalesce(po.redsexcvat, 0)) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0), 4)
+      FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+      WHERE pl.productid = m.productid AND po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
+      ORDER BY po.orderdatetime DESC, pl.purchaseorderlineid DESC LIMIT 1))::numeric,
     ('Last updated ' || to_char(coalesce(m.updateddatetime, m.addeddatetime), 'DD/MM/YYYY HH24:MI'))::varchar,
     m.longtastingnote::varchar,
     m.producerid::int,
@@ -447,6 +451,9 @@ LANGUAGE sql STABLE AS $$
     m.vattypeid::int,
     m.vintage::int
   FROM product m
+  LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
+                     AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
+                     ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
   WHERE (p_productid IS NULL OR m.productid = p_productid)
   ORDER BY m.productname
 $$;
@@ -454,12 +461,12 @@ $$;
 CREATE FUNCTION usp_getproduct_agedstockreport(p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ITEMCOSTPRICE" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "STOCKQTY" numeric, "TOTALVALUE" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '120 days' AND m.movementdatetime < localtimestamp - interval '90 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '365 days' AND m.movementdatetime < localtimestamp - interval '120 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '60 days' AND m.movementdatetime < localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime >= localtimestamp - interval '90 days' AND m.movementdatetime < localtimestamp - interval '60 days'))::int,
-    ((SELECT sum(m.itemqty) FROM movement m WHERE m.productid = m.productid AND m.itemqty > 0 AND m.movementdatetime < localtimestamp - interval '365 days'))::int,
+  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days'))::int,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime < localtimestamp - interval '365 days'))::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
     coalesce(m.isfinewine, false)::boolean,
@@ -511,8 +518,8 @@ RETURNS TABLE ("PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALESORDERID" int, "
 LANGUAGE sql STABLE AS $$
   SELECT (fn_productfullname(m.productid))::varchar,
     m.productid::int,
-    NULL::int,
-    NULL::int
+    p_salesorderid::int,
+    p_salesorderlineid::int
   FROM product m
   WHERE (p_salesorderid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderid = p_salesorderid))
     AND (p_salesorderlineid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderlineid = p_salesorderlineid))
@@ -523,7 +530,7 @@ CREATE FUNCTION usp_getproduct_flaglist(p_addeddatefrom timestamp DEFAULT NULL, 
 RETURNS TABLE ("COLOURID" int, "EXCISECODEID" int, "HASSTOCK" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTSELECTION" boolean, "ISORGANIC" boolean, "ISPENDING" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISWEBALWAYS" boolean, "ISWEBBONDED" boolean, "ISWEBDUTYPAID" boolean, "ISWEBIFSTOCK" boolean, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "SEARCHREGIONID" int, "SUPPLIERID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.colourid::int,
-    NULL::int,
+    m_excisecode.excisecodeid::int,
     coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
@@ -548,18 +555,22 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     (m.productcode)::varchar,
     m.productsubcategoryid::int,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
-    NULL::int,
-    NULL::int,
+    p_productvarietyid::int,
+    p_searchregionid::int,
     m_supplierpriceid.supplierid::int,
     m.vintage::int
   FROM product m
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
+                     AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
+                     ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
   WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
     AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
+    AND (p_excisecodeid IS NULL OR m_excisecode.excisecodeid = p_excisecodeid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce((EXISTS (SELECT 1 FROM currentstock cs WHERE cs.productid = m.productid AND cs.stockqty > 0)), false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(m.isagency, false))
@@ -593,12 +604,12 @@ $$;
 CREATE FUNCTION usp_getproduct_labellist()
 RETURNS TABLE ("COUNTRYNAME" varchar, "PRODUCERNAME" varchar, "PRODUCTID" int, "PRODUCTNAME" varchar, "REGIONNAME" varchar, "RETAILPRICETEXT" varchar, "SHORTTASTINGNOTE" varchar, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
+  SELECT ((SELECT c.regionname FROM region c WHERE c.regionid = coalesce(m_regionid.countryregionid, CASE WHEN m_regionid.regiontypeid = 3 THEN m_regionid.regionid END)))::varchar,
     m_producerid.producername::varchar,
     m.productid::int,
     m.productname::varchar,
     m_regionid.regionname::varchar,
-    NULL::varchar,
+    ((SELECT '£' || to_char(pp.itemprice, 'FM999999990.00') FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::varchar,
     m.shorttastingnote::varchar,
     m.vintage::int
   FROM product m
@@ -612,8 +623,8 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "EXCISECODE" varchar, "EXCI
 LANGUAGE sql STABLE AS $$
   SELECT m.colourid::int,
     m_colourid.colourname::varchar,
-    NULL::varchar,
-    NULL::int,
+    m_excisecode.excisecode::varchar,
+    m_excisecode.excisecodeid::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isagency, false)::boolean,
     coalesce((coalesce(m.isagency, false) OR coalesce(m.isvindies, false)), false)::boolean,
@@ -625,7 +636,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.ispending, false)::boolean,
     coalesce((m.producttypeid = 3), false)::boolean,
     coalesce(m.issparkling, false)::boolean,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM dbuserproduct x WHERE x.productid = m.productid AND x.dbuserid = fn_currentdbuserid()))::boolean,
     coalesce(m.isvegan, false)::boolean,
     coalesce(m.isvegetarian, false)::boolean,
     coalesce(m.isvindies, false)::boolean,
@@ -634,8 +645,8 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.iswebdutypaid, false)::boolean,
     coalesce(m.iswebifstock, false)::boolean,
     m.itemcostprice::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     m.producerid::int,
     m_producerid.producername::varchar,
     m.productcategoryid::int,
@@ -646,13 +657,13 @@ LANGUAGE sql STABLE AS $$
     m.productstrength::numeric,
     m.productsubcategoryid::int,
     m_productsubcategoryid.productsubcategoryname::varchar,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
     m_producttypeid.producttypename::varchar,
-    NULL::int,
+    p_productvarietyid::int,
     m_regionid.regionname::varchar,
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.retailproductpriceid))::numeric,
-    NULL::int,
+    p_searchregionid::int,
     m_supplierpriceid.supplierid::int,
     m.vintage::int
   FROM product m
@@ -664,9 +675,13 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
   LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
   LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
+                     AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
+                     ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
   WHERE (p_addeddatefrom IS NULL OR m.addeddatetime >= p_addeddatefrom::date)
     AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.barcodecaseno, m.barcodeno, m.productcode, m.productname, (fn_productfullname(m.productid)), m_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR m.colourid = p_colourid)
+    AND (p_excisecodeid IS NULL OR m_excisecode.excisecodeid = p_excisecodeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
@@ -720,9 +735,9 @@ LANGUAGE sql STABLE AS $$
     (m.productcode)::varchar,
     m.productstrength::numeric,
     m.productsubcategoryid::int,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
-    NULL::int,
+    p_productvarietyid::int,
     m.productvolume::numeric,
     m.regionid::int,
     m_regionid.regionname::varchar,
@@ -758,7 +773,7 @@ $$;
 CREATE FUNCTION usp_getproduct_simplelist(p_isactive boolean DEFAULT NULL, p_isnotselection boolean DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("HASSUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISNOTSELECTION" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTYPEID" int, "SUPPLIERID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT false::boolean,
+  SELECT (EXISTS (SELECT 1 FROM supplierprice sp WHERE sp.productid = m.productid AND (p_supplierid IS NULL OR sp.supplierid = p_supplierid)))::boolean,
     coalesce(m.isactive, false)::boolean,
     coalesce((m.producttypeid IS DISTINCT FROM 3), false)::boolean,
     (fn_productfullname(m.productid))::varchar,
@@ -815,7 +830,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT p.itemcostprice FROM productprice pp JOIN product p ON p.productid = pp.productid WHERE pp.productpriceid = m.productpriceid))::numeric,
     (fn_productfullname(m_productpriceid_productid.productid))::varchar,
     m.productpriceid::int,
-    NULL::varchar,
+    ((SELECT t.producttypename FROM producttype t WHERE t.producttypeid = m_productpriceid_productid.producttypeid))::varchar,
     m.rowno::int,
     ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
     m_productpriceid_stocktypeid.stocktypename::varchar
@@ -848,8 +863,8 @@ LANGUAGE sql STABLE AS $$
     m_productid.itemcostprice::numeric,
     m.itemprice::numeric,
     (m.itemprice - (SELECT p.itemcostprice FROM product p WHERE p.productid = m.productid))::numeric,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     (m.itemprice)::numeric,
     (m.itemprice + round(m.itemprice * fn_vatrate((SELECT p.vattypeid FROM product p WHERE p.productid = m.productid)) / 100, 2))::numeric,
     m_productid.producerid::int,
@@ -905,7 +920,7 @@ LANGUAGE sql STABLE AS $$
     m.itemprice::numeric,
     (fn_productfullname(m_productpriceid_productid.productid))::varchar,
     m.productpriceid::int,
-    NULL::varchar,
+    ((SELECT t.producttypename FROM producttype t WHERE t.producttypeid = m_productpriceid_productid.producttypeid))::varchar,
     m.rowno::int,
     ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
     m_productpriceid_stocktypeid.stocktypename::varchar
@@ -1024,7 +1039,7 @@ LANGUAGE sql STABLE AS $$
     m.exchangerate::numeric,
     m.goodsexcvat::numeric,
     coalesce((EXISTS (SELECT 1 FROM purchaseorderline l WHERE l.purchaseorderid = m.purchaseorderid)), false)::boolean,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM bondedpicklist b WHERE b.relatedpurchaseorderid = m.purchaseorderid))::boolean,
     coalesce(m.inbonddelivery, false)::boolean,
     coalesce((m.orderstatusid = 8), false)::boolean,
     coalesce((m.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
@@ -1047,7 +1062,7 @@ LANGUAGE sql STABLE AS $$
     ('PO' || m.purchaseorderid)::varchar,
     ((SELECT concat_ws(', ', s.suppliername, a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM supplier s LEFT JOIN address a ON a.addressid = s.mainaddressid WHERE s.supplierid = m.supplierid))::varchar,
     m.redsexcvat::numeric,
-    NULL::varchar,
+    ((SELECT 'BPL' || lpad(b.bondedpicklistid::text, 6, '0') FROM bondedpicklist b WHERE b.relatedpurchaseorderid = m.purchaseorderid ORDER BY b.bondedpicklistid DESC LIMIT 1))::varchar,
     m.relatedpicklistid::int,
     m.relatedsalesorderid::int,
     (m.relatedsalesorderid)::int,
@@ -1106,7 +1121,8 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CURRENCYID" int, "GRNIVALUE" n
 LANGUAGE sql STABLE AS $$
   SELECT m_addedbyuid.displayname::varchar,
     m.currencyid::int,
-    NULL::numeric,
+    (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN 0
+     ELSE coalesce((SELECT round(sum(mv.itemqty * coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0)), 2) FROM purchaseorderline pl JOIN movement mv ON mv.purchaseorderlineid = pl.purchaseorderlineid AND mv.movementtypeid IN (8, 15, 18) WHERE pl.purchaseorderid = m.purchaseorderid), 0) END)::numeric,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
@@ -1134,7 +1150,7 @@ LANGUAGE sql STABLE AS $$
     m_deliverylocationid.locationname::varchar,
     m.orderstatusid::int,
     m.stocktypeid::int,
-    false::boolean,
+    coalesce((m.orderstatusid IN (4, 5)), false)::boolean,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchasebyuid::int,
@@ -1142,8 +1158,8 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
-    NULL::int,
-    NULL::int,
+    p_relatedpurchaseorderlineid::int,
+    (coalesce(m.dutyonlypurchaseorderid, (SELECT min(d.relatedpurchaseorderid) FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid)))::int,
     (m.relatedsalesorderid)::int,
     m.scheduleddeliverydate::date,
     m.stocktypeid::int,
@@ -1170,6 +1186,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_filterorderstatusid IS NULL OR m.orderstatusid = p_filterorderstatusid)
     AND (p_relatedsalesorderno IS NULL OR (m.relatedsalesorderid) = p_relatedsalesorderno)
+    AND (p_relatedpurchaseorderno IS NULL OR m.dutyonlypurchaseorderid = p_relatedpurchaseorderno
+      OR EXISTS (SELECT 1 FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid AND d.relatedpurchaseorderid = p_relatedpurchaseorderno))
     AND (p_relatedpurchaseorderlineid IS NULL OR EXISTS (SELECT 1 FROM purchaseorderline x WHERE x.purchaseorderid = m.purchaseorderid AND x.purchaseorderlineid = p_relatedpurchaseorderlineid))
     AND (p_filterstocktypeid IS NULL OR m.stocktypeid = p_filterstocktypeid)
     AND (NOT coalesce(p_isdeliverycheckin, false) OR m.orderstatusid IN (4, 5))
@@ -1247,7 +1265,7 @@ RETURNS TABLE ("CREDITITEMPRICE" numeric, "CREDITITEMQTY" numeric, "CREDITITEMSU
 LANGUAGE sql STABLE AS $$
   SELECT m.credititemprice::numeric,
     m.credititemqty::numeric,
-    NULL::varchar,
+    (concat(m_credittypeid.credittypename, ': ', coalesce(fn_productfullname(m.productid) || ', ', ''), to_char(m.credititemqty, 'FM999999990.##'), ' x ', to_char(m.credititemprice, 'FM999999990.00')))::varchar,
     m.creditlineprice::numeric,
     m.credittypeid::int,
     m_credittypeid.credittypename::varchar,
@@ -1255,8 +1273,8 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
     coalesce(m_productid.ispending, false)::boolean,
     m.notes::varchar,
-    NULL::timestamp,
-    NULL::varchar,
+    m_purchaseorderlineid_po.orderdatetime::timestamp,
+    (concat('PO', m_purchaseorderlineid.purchaseorderid, '/', m_purchaseorderlineid.purchaseorderlineid, ': ', fn_productfullname(m_purchaseorderlineid.productid), ', ', to_char(m_purchaseorderlineid.itemqty, 'FM999999990.##'), ' x ', to_char(m_purchaseorderlineid.batchprice / nullif(m_purchaseorderlineid.batchsize, 0), 'FM999999990.00')))::varchar,
     m.productid::int,
     m.purchaseordercreditlineid::int,
     m.purchaseorderid::int,
@@ -1274,6 +1292,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN purchaseorderline m_purchaseorderlineid ON m_purchaseorderlineid.purchaseorderlineid = m.purchaseorderlineid
+  LEFT JOIN purchaseorder m_purchaseorderlineid_po ON m_purchaseorderlineid_po.purchaseorderid = coalesce(m_purchaseorderlineid.purchaseorderid, m.purchaseorderid)
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   WHERE (p_purchaseordercreditlineid IS NULL OR m.purchaseordercreditlineid = p_purchaseordercreditlineid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
@@ -1286,7 +1305,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
     (m.itemqty / nullif(m.batchsize, 0))::numeric,
     m.batchsize::int,
-    NULL::varchar,
+    (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ' - ', fn_productfullname(m.productid), coalesce(' - ' || nullif(m.deliveryrotationno, ''), '')))::varchar,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m.defaultdeliverystocklocationid::int,
     m.deliverylocationid::int,
@@ -1305,7 +1324,7 @@ LANGUAGE sql STABLE AS $$
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     m.notes::varchar,
     m_purchaseorderid.orderdatetime::timestamp,
-    NULL::varchar,
+    (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ': ', fn_productfullname(m.productid), ', ', to_char(m.itemqty, 'FM999999990.##'), ' x ', to_char(m.batchprice / nullif(m.batchsize, 0), 'FM999999990.00')))::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
@@ -1380,23 +1399,23 @@ CREATE FUNCTION usp_getpurchaseorderline_deliverycheckinlist(p_deliverylocationi
 RETURNS TABLE ("BATCHSIZE" int, "DELIVERYDEFAULTSTOCKLOCATIONNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYQTY" numeric, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ISORGANIC" boolean, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "NOTES" varchar, "OUTSTANDINGBATCHQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "REJECTQTY" numeric, "SHORTNOTES" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchsize::int,
-    NULL::varchar,
+    ((SELECT sl.stocklocationname FROM stocklocation sl WHERE sl.stocklocationid = coalesce(m.defaultdeliverystocklocationid, fn_location_stocklocationid(coalesce(m.deliverylocationid, m_purchaseorderid.deliverylocationid)))))::varchar,
     m.deliverylocationid::int,
     m.deliveryqty::numeric,
-    NULL::varchar,
-    NULL::numeric,
+    ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
+    ((SELECT coalesce(sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 15))::numeric,
     coalesce(m_productid.isorganic, false)::boolean,
     m.itemqty::numeric,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 3))::numeric,
     m.notes::varchar,
-    NULL::numeric,
+    (round((coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0)) / nullif(m.batchsize, 0), 2))::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     (m_purchaseorderid.purchaseorderid)::int,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 1))::numeric,
     (left(m_productid_producerid.notes, 50))::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
@@ -1417,24 +1436,25 @@ CREATE FUNCTION usp_getpurchaseorderline_deliverylist(p_deliverystatusid int DEF
 RETURNS TABLE ("DELIVERYQTY" numeric, "DELIVERYSTATUSID" int, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "REJECTQTY" numeric, "RETURNQTY" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.deliveryqty::numeric,
-    NULL::int,
-    NULL::varchar,
-    NULL::numeric,
+    (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)::int,
+    ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
+    ((SELECT coalesce(sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 15))::numeric,
     m.itemqty::numeric,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 3))::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.deliveryqty, 0))::numeric,
     m_productid.productcode::varchar,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
-    NULL::numeric,
-    NULL::numeric,
+    ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 1))::numeric,
+    ((SELECT coalesce(-sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 18))::numeric,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
+    AND (p_deliverystatusid IS NULL OR (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END) = p_deliverystatusid)
   ORDER BY m.purchaseorderlineid DESC
 $$;
 
@@ -1446,7 +1466,7 @@ LANGUAGE sql STABLE AS $$
     m.batchsize::int,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m_deliverylocationid.locationname::varchar,
-    NULL::numeric,
+    (nullif(greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0), 0))::numeric,
     (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
@@ -1473,7 +1493,7 @@ CREATE FUNCTION usp_getpurchaseorderline_search(p_dbsearchtext varchar DEFAULT N
 RETURNS TABLE ("ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "PRODUCERNAME" varchar, "PRODUCTCODE" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m_purchaseorderid.orderdatetime::timestamp,
-    NULL::varchar,
+    (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ': ', fn_productfullname(m.productid), ', ', to_char(m.itemqty, 'FM999999990.##'), ' x ', to_char(m.batchprice / nullif(m.batchsize, 0), 'FM999999990.00')))::varchar,
     m_productid_producerid.producername::varchar,
     m_productid.productcode::varchar,
     m.purchaseorderid::int,
@@ -1523,7 +1543,7 @@ $$;
 CREATE FUNCTION usp_getregion(p_dbsearchtext varchar DEFAULT NULL, p_parentregionid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_continentregionid int DEFAULT NULL, p_countryregionid int DEFAULT NULL, p_regionregionid int DEFAULT NULL, p_subregionregionid int DEFAULT NULL)
 RETURNS TABLE ("CANADDCHILDREGION" boolean, "CANNAVBACK" boolean, "CANNAVTOCHILDREGION" boolean, "CHILDREGIONTYPEID" int, "CHILDREGIONTYPENAME" varchar, "CONTINENTREGIONID" int, "COUNTCHILDREGION" varchar, "COUNTRYREGIONID" int, "PARENTREGIONID" int, "PARENTREGIONNAME" varchar, "REGIONCODE" varchar, "REGIONID" int, "REGIONNAME" varchar, "REGIONREGIONID" int, "REGIONTYPEID" int, "REGIONTYPENAME" varchar, "SUBREGIONREGIONID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT coalesce((true), false)::boolean,
+  SELECT coalesce((m.childregiontypeid IS NOT NULL OR coalesce(m.regiontypeid, 1) < 6), false)::boolean,
     coalesce((m.parentregionid IS NOT NULL), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM region r WHERE r.parentregionid = m.regionid)), false)::boolean,
     m.childregiontypeid::int,

@@ -173,7 +173,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m_clientid_accountmanageruid.displayname::varchar,
     (m.orderdatetime)::timestamp,
     (CASE WHEN m.orderdatetime IS NOT NULL THEN 'Added ' || to_char(m.orderdatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.addedbyuid), '') END)::varchar,
-    NULL::varchar,
+    ((SELECT 'BPL' || lpad(b.bondedpicklistid::text, 6, '0') FROM bondedpicklist b WHERE b.relatedsalesorderid = m.salesorderid ORDER BY b.bondedpicklistid DESC LIMIT 1))::varchar,
     (coalesce(m.overridedeliverycost, m.deliveryexcvat))::numeric,
     (CASE WHEN m.cancelleddatetime IS NOT NULL THEN 'Cancelled ' || to_char(m.cancelleddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || (SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.cancelledbyuid), '') END)::varchar,
     m_clientid.clientbalance::numeric,
@@ -215,7 +215,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid)), false)::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = m.salesorderid AND l.itemprice < l.itemcostprice)), false)::boolean,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM bondedpicklist b WHERE b.relatedsalesorderid = m.salesorderid))::boolean,
     coalesce((EXISTS (SELECT 1 FROM salesordercreditline c WHERE c.salesorderid = m.salesorderid AND c.credittypeid = 2)), false)::boolean,
     m.invoiceaddressid::int,
     m.invoicedate::date,
@@ -231,7 +231,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m.stocktypeid = 4), false)::boolean,
     coalesce(m.isdutyonlyorbrokingdutypaid, false)::boolean,
     coalesce(m.isdutypaid, false)::boolean,
-    false::boolean,
+    coalesce((m.stocktypeid = 1 AND EXISTS (SELECT 1 FROM location dl WHERE dl.locationid = m.dispatchlocationid AND dl.candutypaiddispatchfrombond)), false)::boolean,
     coalesce(m.isfullypaid, false)::boolean,
     coalesce((m.orderstatusid = 9), false)::boolean,
     coalesce((m.clientid <> 1), false)::boolean,
@@ -260,7 +260,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT pm.paymentmethodname FROM clientreceipt r JOIN paymentmethod pm ON pm.paymentmethodid = r.paymentmethodid WHERE r.salesorderid = m.salesorderid ORDER BY r.clientreceiptid DESC LIMIT 1))::varchar,
     m.personalmsg::varchar,
     m.picklistmsg::varchar,
-    NULL::varchar,
+    ((SELECT d.dayofweekname FROM dayofweek d WHERE d.dayofweekid = m_clientid.deliverydayofweekid))::varchar,
     false::boolean,
     m.relatedpicklistid::int,
     m.salebyuid::int,
@@ -312,7 +312,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "HASINVOICESUMMARY"
 LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
     m.clientinvoicesummaryid::int,
-    false::boolean,
+    (m.clientinvoicesummaryid IS NOT NULL)::boolean,
     m.invoicedate::date,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.salebyuid::int,
@@ -347,7 +347,7 @@ LANGUAGE sql STABLE AS $$
     m_deliverymethodid.deliverymethodname::varchar,
     m.dispatchlocationid::int,
     m.salelocationid::int,
-    false::boolean,
+    coalesce((m.orderstatusid IN (4, 5)), false)::boolean,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.salesorderid::int,
     (m.salesorderid)::int,
@@ -394,7 +394,7 @@ LANGUAGE sql STABLE AS $$
     m.invoiceduedate::date,
     coalesce((m.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     coalesce((m.stocktypeid = 4), false)::boolean,
-    false::boolean,
+    coalesce((m.stocktypeid = 1 AND EXISTS (SELECT 1 FROM location dl WHERE dl.locationid = m.dispatchlocationid AND dl.candutypaiddispatchfrombond)), false)::boolean,
     coalesce((m.orderstatusid IN (6, 7)), false)::boolean,
     coalesce(m.isfullypaid, false)::boolean,
     coalesce((NOT EXISTS (SELECT 1 FROM client c WHERE c.clientid = m.clientid AND c.iswwagency)), false)::boolean,
@@ -403,7 +403,7 @@ LANGUAGE sql STABLE AS $$
     m.ordercontactid::int,
     m.outstandingreceiptamt::numeric,
     m.parentclienttypeid::int,
-    NULL::int,
+    m_salelocationid.remoteserverid::int,
     m.salebyuid::int,
     m.salelocationid::int,
     m_salelocationid.locationtypeid::int,
@@ -431,7 +431,7 @@ LANGUAGE sql STABLE AS $$
     m.clienttypeid::int,
     m.deliveryincvat::numeric,
     (coalesce(m.deliveryexcvat, 0))::numeric,
-    NULL::numeric,
+    (round(100 * coalesce(m.deliveryexcvat, 0) / nullif(m.deliveryexcvat, 0), 2))::numeric,
     m_deliverymethodid.deliverymethodname::varchar,
     m.orderstatusid::int,
     m.salelocationid::int,
@@ -441,7 +441,7 @@ LANGUAGE sql STABLE AS $$
     NULL::int,
     (coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::varchar,
     (round(100 * (coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(m.goodsexcvat, 0), 2))::numeric,
-    NULL::varchar,
+    (coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::varchar,
     (round(100 * (coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0), 0), 2))::numeric,
     m.nettotalexcvat::numeric,
     m.nettotalincvat::numeric,
@@ -493,7 +493,7 @@ $$;
 CREATE FUNCTION usp_getsalesorder_report(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("BROKINGGOODSINCVAT" numeric, "CLIENTFULLNAME" varchar, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "DELIVERYADDRESSTEXT" varchar, "DELIVERYCONTACTNAME" varchar, "DELIVERYCONTACTPHONE" varchar, "DELIVERYEXCVAT" numeric, "DELIVERYINCVAT" numeric, "DELIVERYMETHODTEXT" varchar, "DELIVERYVAT" numeric, "DISPATCHLOCATIONNAME" varchar, "GIFTMSG" varchar, "INVOICEADDRESSTEXT" varchar, "INVOICEDATE" date, "INVOICEDUEDATE" date, "ISBROKING" boolean, "ISWWAGENCY" boolean, "ISWWAGENCYSALELOCATION" boolean, "LASTDISPATCHDATETIME" timestamp, "NETTOTALINCVAT" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERCONTACTNAME" varchar, "ORDERCONTACTPHONE" varchar, "ORDERDATETIME" timestamp, "PERSONALMSG" varchar, "PICKLISTANDDISPATCHNOTES" varchar, "PICKLISTMSG" varchar, "PROMOTIONTEXT" varchar, "SALELOCATIONID" int, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTADDRESSTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
+  SELECT ((SELECT sum(round(l.brokingitemprice * l.itemqty, 2)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid))::numeric,
     ((SELECT c.clientname FROM client c WHERE c.clientid = m.clientid))::varchar,
     m_clientid.clientname::varchar,
     m.clientporef::varchar,
@@ -511,7 +511,7 @@ LANGUAGE sql STABLE AS $$
     m.invoiceduedate::date,
     coalesce((m.stocktypeid IN (2, 5)), false)::boolean,
     coalesce(m_clientid.iswwagency, false)::boolean,
-    false::boolean,
+    coalesce((SELECT sl.iswwagency FROM location sl WHERE sl.locationid = m.salelocationid), false)::boolean,
     m.lastdispatchdatetime::timestamp,
     m.nettotalincvat::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m.ordercontactid))::varchar,
@@ -527,7 +527,7 @@ LANGUAGE sql STABLE AS $$
     (m.salesorderid)::int,
     ('SO' || m.salesorderid)::varchar,
     m.scheduleddispatchdate::date,
-    NULL::varchar
+    ((SELECT concat_ws(', ', c.clientname, a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM client c LEFT JOIN address a ON a.addressid = (SELECT min(x.addressid) FROM address x WHERE x.clientid = c.clientid AND coalesce(x.ismaininvoiceaddress, false)) WHERE c.clientid = m.sellingclientid))::varchar
   FROM salesorder m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
@@ -563,7 +563,7 @@ LANGUAGE sql STABLE AS $$
     m_clientid.clientname::varchar,
     m.credititemprice::numeric,
     m.credititemqty::numeric,
-    NULL::varchar,
+    (concat((SELECT t.credittypename FROM credittype t WHERE t.credittypeid = m.credittypeid), ': ', coalesce(fn_productfullname(m.productid) || ', ', ''), to_char(m.credititemqty, 'FM999999990.##'), ' x ', to_char(m.credititemprice, 'FM999999990.00')))::varchar,
     m.creditlinepriceexcvat::numeric,
     m.creditlinepriceincvat::numeric,
     m.creditlinepricevat::numeric,
@@ -643,7 +643,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_salesorderid.orderstatusid = 8), false)::boolean,
     coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.stocktypeid = 1 AND EXISTS (SELECT 1 FROM location dl WHERE dl.locationid = coalesce(m.dispatchlocationid, m_salesorderid.dispatchlocationid) AND dl.candutypaiddispatchfrombond)), false)::boolean,
     coalesce((m_salesorderid.salelocationid = (SELECT c.woocommercesalelocationid FROM config c ORDER BY c.configid LIMIT 1)), false)::boolean,
     m.itemcostprice::numeric,
     m.itemlistprice::numeric,
@@ -691,13 +691,13 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_dispatchlist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYSTATUSNAME" varchar, "DISPATCHQTY" numeric, "ITEMQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "RETURNQTY" numeric, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT NULL::varchar,
-    NULL::numeric,
+  SELECT ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.dispatchedqty, 0) = 0 THEN 1 WHEN m.dispatchedqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.dispatchedqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
+    m.dispatchedqty::numeric,
     m.itemqty::numeric,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     m_productid.productcode::varchar,
     (fn_productfullname(m_productid.productid))::varchar,
-    NULL::numeric,
+    ((SELECT sum(c.credititemqty) FROM salesordercreditline c WHERE c.salesorderlineid = m.salesorderlineid AND c.credittypeid = 2))::numeric,
     m.salesorderid::int,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
@@ -719,7 +719,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.stocktypeid = 1 AND NOT EXISTS (SELECT 1 FROM salesorderline l JOIN product p ON p.productid = l.productid WHERE l.salesorderid = m_salesorderid.salesorderid AND coalesce(l.producttypeid, p.producttypeid) = 4)), false)::boolean,
     m.itemlistprice::numeric,
     m.itemprice::numeric,
     m.itemqty::numeric,
@@ -754,17 +754,17 @@ LANGUAGE sql STABLE AS $$
     m_defaultdispatchstocklocationid.stocklocationname::varchar,
     m_salesorderid.deliverylocationid::int,
     m.dispatchlocationid::int,
-    NULL::numeric,
+    m.dispatchedqty::numeric,
     m_salesorderid.salelocationid::int,
-    false::boolean,
-    false::boolean,
+    (coalesce(m.itemqty, 0) <> 0)::boolean,
+    coalesce((m_salesorderid.orderstatusid IN (4, 5)), false)::boolean,
     m.itemprice::numeric,
     m.itemqty::numeric,
     (round(m.itemprice * m.itemqty, 2))::numeric,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
-    NULL::varchar,
+    (fn_productfullname(m_productid.productid))::varchar,
     m.salesorderid::int,
     m.salesorderlineid::int,
     m.salesorderlineid::int,
@@ -789,23 +789,34 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m.batchsize::int,
-    m.brokingitemprice::numeric,
-    m.clientpriceid::int,
-    m_salesorderid.defaultdiscpercent::numeric,
-    m.itemlistprice::numeric,
-    m.itemprice::numeric,
-    m.productid::int,
-    m.salesorderid::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m_productid.productid))::int,
-    NULL::int,
-    NULL::int
-  FROM salesorderline m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
-  ORDER BY m.salesorderlineid DESC
+  -- One row for the product as it would be added to the order (it need not be on the order yet): the
+  -- client's price, the list price for the order's client type and stock type, stock and open demand.
+  SELECT x.batchsize::int,
+    x.brokingitemprice::numeric,
+    x.clientpriceid::int,
+    x.defaultdiscpercent::numeric,
+    x.itemlistprice::numeric,
+    (coalesce(x.clientitemprice, round(x.itemlistprice * (100 - coalesce(x.defaultdiscpercent, 0)) / 100, 2)))::numeric,
+    x.productid::int,
+    x.salesorderid::int,
+    x.stockqty::int,
+    (CASE WHEN coalesce(x.stockqty, 0) <= 0 THEN 3 WHEN x.stockqty < coalesce(x.outstandingqty, 0) THEN 2 ELSE 1 END)::int,
+    x.outstandingqty::int
+  FROM (SELECT p.productid, s.salesorderid, s.defaultdiscpercent,
+          coalesce((SELECT sp.batchsize FROM supplierprice sp WHERE sp.supplierpriceid = p.supplierpriceid), 12) AS batchsize,
+          (SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = p.productid AND b.sellingclientid = s.sellingclientid
+             AND (b.stocktypeid IS NULL OR b.stocktypeid = s.stocktypeid) ORDER BY b.brokingclientpriceid DESC LIMIT 1) AS brokingitemprice,
+          cp.clientpriceid, cp.itemprice AS clientitemprice,
+          coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productid = p.productid AND pp.clienttypeid = s.clienttypeid AND pp.stocktypeid = s.stocktypeid ORDER BY pp.productpriceid DESC LIMIT 1),
+            (SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = CASE WHEN s.stocktypeid IN (3, 5) THEN p.bondedproductpriceid ELSE p.retailproductpriceid END)) AS itemlistprice,
+          (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid) AS stockqty,
+          (SELECT sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid
+            WHERE l.productid = p.productid AND o.orderstatusid IN (4, 5)) AS outstandingqty
+        FROM product p
+        JOIN salesorder s ON s.salesorderid = p_salesorderid
+        LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid
+                           ORDER BY c.clientpriceid DESC LIMIT 1) cp ON true
+        WHERE p.productid = p_productid) x
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_pendinglist(p_dispatchlocationid int DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL)
@@ -847,15 +858,17 @@ CREATE FUNCTION usp_getsalesorderline_picklist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("DEFAULTDISPATCHSTOCKLOCATIONNAME" varchar, "ITEMQTY" numeric, "NOTES" varchar, "PARENTPRODUCTFULLNAME" varchar, "PARENTPRODUCTID" int, "PRODUCTFULLNAME" varchar, "SALESORDERID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m_defaultdispatchstocklocationid.stocklocationname::varchar,
-    m.itemqty::numeric,
+    (m.itemqty * coalesce(m_selectionitem.quantity, 1))::numeric,
     m.notes::varchar,
-    NULL::varchar,
-    NULL::int,
-    (fn_productfullname(m_productid.productid))::varchar,
+    (CASE WHEN m_selectionitem.productid IS NOT NULL THEN fn_productfullname(m.productid) END)::varchar,
+    (CASE WHEN m_selectionitem.productid IS NOT NULL THEN m.productid END)::int,
+    (fn_productfullname(coalesce(m_selectionitem.productid, m_productid.productid)))::varchar,
     m.salesorderid::int
   FROM salesorderline m
   LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  -- A selection is picked as its items, grouped under the selection.
+  LEFT JOIN productselectionitem m_selectionitem ON m_selectionitem.parentproductid = m.productid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY m.salesorderlineid DESC
 $$;
@@ -873,25 +886,25 @@ LANGUAGE sql STABLE AS $$
     m_productid.colourid::int,
     m_productid_colourid.colourname::varchar,
     m_salesorderid.deliverymethodid::int,
-    NULL::varchar,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.deliveryaddressid))::varchar,
     m.discpercent::numeric,
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderstatusid::int,
     m_salesorderid.salelocationid::int,
-    NULL::int,
-    NULL::varchar,
+    m.salesorderlineid::int,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.invoiceaddressid))::varchar,
     coalesce(m_productid.isagency, false)::boolean,
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
     coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
     coalesce((false), false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false)::boolean,
     coalesce(m_salesorderid.isdutypaid, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    false::boolean,
+    (NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
@@ -908,8 +921,8 @@ LANGUAGE sql STABLE AS $$
     m.linepriceexcvat::numeric,
     m.linepriceincvat::numeric,
     (CASE WHEN m.producttypeid = 4 THEN 'Gift Voucher' ELSE 'Sale' END)::varchar,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
     m_salesorderid.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM salesorderstatus s WHERE s.orderstatusid = m_salesorderid.orderstatusid))::varchar,
@@ -923,7 +936,7 @@ LANGUAGE sql STABLE AS $$
     m_productid.productstrength::numeric,
     m_productid.productsubcategoryid::int,
     m_productid_productsubcategoryid.productsubcategoryname::varchar,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
     m_producttypeid.producttypename::varchar,
     m_productid.regionid::int,
@@ -939,7 +952,7 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid_stocktypeid.stocktypename::varchar,
     m_productid_supplierpriceid.supplierid::int,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
-    NULL::int
+    p_varietyid::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
@@ -990,6 +1003,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
+    AND (NOT coalesce(p_isdelivery, false) OR coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
+    AND (NOT coalesce(p_isnotdelivery, false) OR NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
@@ -1011,23 +1026,23 @@ LANGUAGE sql STABLE AS $$
     m.dispatchlocationid::int,
     m_salesorderid.orderstatusid::int,
     m_salesorderid.salelocationid::int,
-    NULL::varchar,
+    ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.invoiceaddressid))::varchar,
     coalesce(m_productid.isagency, false)::boolean,
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((false), false)::boolean,
-    false::boolean,
+    coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    false::boolean,
+    (NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
     coalesce(m_productid.isvegan, false)::boolean,
     coalesce(m_productid.isvegetarian, false)::boolean,
     coalesce(m_productid.isvindies, false)::boolean,
-    NULL::numeric,
-    NULL::numeric,
+    p_maxproductstrength::numeric,
+    p_minproductstrength::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
     m_salesorderid_ordercontactid.firstname::varchar,
     m_salesorderid.ordercontactid::int,
@@ -1037,13 +1052,13 @@ LANGUAGE sql STABLE AS $$
     m_productid.productcategoryid::int,
     m.productid::int,
     m_productid.productsubcategoryid::int,
-    NULL::int,
+    p_producttagid::int,
     m.producttypeid::int,
     m_productid.regionid::int,
     m_salesorderid.salebyuid::int,
     m_salesorderid.stocktypeid::int,
     m_productid_supplierpriceid.supplierid::int,
-    NULL::int
+    p_varietyid::int
   FROM salesorderline m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -1083,6 +1098,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_iscredit, false) OR coalesce((false), false))
+    AND (NOT coalesce(p_isdelivery, false) OR coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
+    AND (NOT coalesce(p_isnotdelivery, false) OR NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
@@ -1096,7 +1113,7 @@ RETURNS TABLE ("CLIENTID" int, "ORDERDATETIME" timestamp, "ORDERLINESUMMARY" var
 LANGUAGE sql STABLE AS $$
   SELECT m.clientid::int,
     m_salesorderid.orderdatetime::timestamp,
-    NULL::varchar,
+    (concat('SO', m.salesorderid, '/', m.salesorderlineid, ': ', fn_productfullname(m.productid), ', ', to_char(m.itemqty, 'FM999999990.##'), ' x ', to_char(m.itemprice, 'FM999999990.00')))::varchar,
     m_productid.productcode::varchar,
     m.salesorderlineid::int,
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
@@ -1195,17 +1212,43 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.stocklocationname
 $$;
 
+CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
+RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
+LANGUAGE sql STABLE AS $$
+  -- Unpurchased corrections: per product of the stocktake, a counted surplus that would take the duty paid
+  -- stock above all the duty paid stock ever delivered (less returns).
+  SELECT (x.stockqty + x.diff - x.purchaseqty)::numeric,
+    x.itemcostprice::numeric,
+    (fn_productfullname(x.productid))::varchar,
+    x.productid::int,
+    x.stocktakeid::int,
+    (x.stockqty + x.diff)::numeric,
+    x.purchaseqty::numeric,
+    x.stockqty::numeric,
+    (to_char(x.diff, 'FM999999990.###'))::varchar
+  FROM (SELECT m.stocktakeid, m.productid, max(m.itemcostprice) AS itemcostprice,
+          sum(coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) FILTER (WHERE m.actualitemqty IS NOT NULL) AS diff,
+          coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid AND cs.stocktypeid = 1), 0) AS stockqty,
+          coalesce((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.stocktypeid = 1 AND mv.movementtypeid IN (8, 15, 18, 29)), 0) AS purchaseqty
+        FROM stocktakeitem m
+        WHERE (p_productid IS NULL OR m.productid = p_productid)
+          AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
+        GROUP BY m.stocktakeid, m.productid) x
+  WHERE x.diff > 0 AND x.stockqty + x.diff > x.purchaseqty
+  ORDER BY fn_productfullname(x.productid)
+$$;
+
 CREATE FUNCTION usp_getstocktake(p_stocktakeid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDDATETIME" timestamp, "HASINVALIDCORRECTION" boolean, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "STOCKTAKEID" int, "STOCKTAKEITEMCOUNT" int, "STOCKTAKEITEMTOTALCOUNT" int, "STOCKTAKEITEM_INVALIDCORRECTIONCOUNT" int, "STOCKTAKETYPEID" int, "SUBTITLETEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m.addeddatetime::timestamp,
-    false::boolean,
+    (EXISTS (SELECT 1 FROM usp_getstocktakeitem_invalidcorrectionlist(NULL, m.stocktakeid)))::boolean,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m.stocktakeid::int,
     ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid AND i.actualitemqty IS NOT NULL))::int,
     ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::int,
-    NULL::int,
+    ((SELECT count(*) FROM usp_getstocktakeitem_invalidcorrectionlist(NULL, m.stocktakeid)))::int,
     m.stocktaketypeid::int,
     ('ST' || m.stocktakeid)::varchar
   FROM stocktake m
@@ -1245,25 +1288,6 @@ LANGUAGE sql STABLE AS $$
     m.stocktakeitemid::int
   FROM stocktakeitem m
   WHERE (p_stocktakeitemid IS NULL OR m.stocktakeitemid = p_stocktakeitemid)
-  ORDER BY m.stocktakeitemid DESC
-$$;
-
-CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
-RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
-LANGUAGE sql STABLE AS $$
-  SELECT NULL::numeric,
-    m.itemcostprice::numeric,
-    (fn_productfullname(m_productid.productid))::varchar,
-    m.productid::int,
-    m.stocktakeid::int,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::numeric,
-    NULL::varchar
-  FROM stocktakeitem m
-  LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  WHERE (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
   ORDER BY m.stocktakeitemid DESC
 $$;
 
@@ -1594,7 +1618,7 @@ CREATE FUNCTION usp_getsupplierprice_invalidimport()
 RETURNS TABLE ("BATCHSIZE" int, "CURRENCYCODE" varchar, "ERRORMESSAGE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTVOLUME" numeric, "ROWNO" int, "STOCKTYPENAME" varchar, "SUPPLIERNAME" varchar, "SUPPLIERPRICEID" int, "SUPPLIERQUOTENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m_supplierpriceid.batchsize::int,
-    NULL::varchar,
+    ((SELECT c.currencycode FROM currency c WHERE c.currencyid = m_supplierpriceid_supplierquoteid.currencyid))::varchar,
     m.errormessage::varchar,
     (fn_productfullname(m_supplierpriceid_productid.productid))::varchar,
     m_supplierpriceid_productid.productvolume::numeric,
@@ -1660,7 +1684,7 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     m.stocktypeid::int,
     m.supplierid::int,
-    NULL::varchar,
+    (concat_ws(': ', (SELECT q.supplierquotename FROM supplierquote q WHERE q.supplierquoteid = m.supplierquoteid), to_char(m.batchprice / nullif(m.batchsize, 0), 'FM999999990.00') || ' (' || m.batchsize || ' x ' || to_char(m.batchprice, 'FM999999990.00') || ')'))::varchar,
     m.supplierquoteid::int
   FROM supplierprice m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
@@ -1676,7 +1700,7 @@ RETURNS TABLE ("BATCHPRICE" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "E
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
     m_supplierpriceid.batchsize::int,
-    NULL::varchar,
+    ((SELECT c.currencycode FROM currency c WHERE c.currencyid = m_supplierpriceid_supplierquoteid.currencyid))::varchar,
     m.errormessage::varchar,
     coalesce(m.isvalid, false)::boolean,
     (fn_productfullname(m_supplierpriceid_productid.productid))::varchar,
@@ -1702,12 +1726,12 @@ LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
     m.currencyid::int,
     coalesce(m.isactive, false)::boolean,
-    false::boolean,
+    coalesce((m.stocktypeid = 3), false)::boolean,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
-    NULL::int,
+    ((SELECT count(*) FROM supplierprice sp WHERE sp.supplierquoteid = m.supplierquoteid))::int,
     m.supplierquoteid::int,
     m.supplierquotename::varchar
   FROM supplierquote m
