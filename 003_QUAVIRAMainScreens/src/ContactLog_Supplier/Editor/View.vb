@@ -34,7 +34,7 @@ Public Class View
 
     Private Function GetMainPanel() As Panel
         Dim columns = New List(Of ViewSection)
-        columns.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 339})
+        columns.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 376})
         columns(0).AddViewColumn(New ViewColumn With {.WidthSizeType = SizeType.Absolute, .Width = 500, .Padding = New Padding(10, 10, 10, 10)})
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.ActionByUIDComboBox_Label, _cfg.Fields.ActionByUIDComboBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.ActionDateDatePicker_Label, _cfg.Fields.ActionDateDatePicker)
@@ -44,7 +44,7 @@ Public Class View
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.CompletedByUIDComboBox_Label, _cfg.Fields.CompletedByUIDComboBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.CompletedDateTimeDateTimePicker_Label, _cfg.Fields.CompletedDateTimeDateTimePicker)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.ContactNameTextBox_Label, _cfg.Fields.ContactNameTextBox)
-        AddRow(columns(0).ViewColumns(0), _cfg.Fields.NotesTextBox_Label, _cfg.Fields.NotesTextBox)
+        AddRow(columns(0).ViewColumns(0), _cfg.Fields.NotesTextBox_Label, _cfg.Fields.NotesTextBox, height:=66)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.SubjectTextBox_Label, _cfg.Fields.SubjectTextBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.SupplierNameTextBox_Label, _cfg.Fields.SupplierNameTextBox)
 
