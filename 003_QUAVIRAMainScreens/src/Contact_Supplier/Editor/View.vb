@@ -34,7 +34,7 @@ Public Class View
 
     Private Function GetMainPanel() As Panel
         Dim columns = New List(Of ViewSection)
-        columns.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 368})
+        columns.Add(New ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 405})
         columns(0).AddViewColumn(New ViewColumn With {.WidthSizeType = SizeType.Absolute, .Width = 500, .Padding = New Padding(10, 10, 10, 10)})
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.EmailAddressTextBox_Label, _cfg.Fields.EmailAddressTextBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.FirstNameTextBox_Label, _cfg.Fields.FirstNameTextBox)
@@ -44,7 +44,7 @@ Public Class View
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.IsPOContactCheckBox_Label, _cfg.Fields.IsPOContactCheckBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.LastNameTextBox_Label, _cfg.Fields.LastNameTextBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.MobilePhoneTextBox_Label, _cfg.Fields.MobilePhoneTextBox)
-        AddRow(columns(0).ViewColumns(0), _cfg.Fields.NotesTextBox_Label, _cfg.Fields.NotesTextBox)
+        AddRow(columns(0).ViewColumns(0), _cfg.Fields.NotesTextBox_Label, _cfg.Fields.NotesTextBox, height:=66)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.OfficePhoneTextBox_Label, _cfg.Fields.OfficePhoneTextBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.PositionTextBox_Label, _cfg.Fields.PositionTextBox)
         AddRow(columns(0).ViewColumns(0), _cfg.Fields.TitleIDComboBox_Label, _cfg.Fields.TitleIDComboBox)
