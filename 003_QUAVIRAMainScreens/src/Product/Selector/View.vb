@@ -138,15 +138,20 @@ Namespace Product.Selector
                             .HeightSizeType = SizeType.Absolute, .Height = 40
                         }.AddViewCell(
                             New ViewCell()
-                        ).AddViewCell(New ViewCell With {
+                        ).AddViewCellRange(
+                            New List(Of ViewCell) From {
+                                New ViewCell With {
                                     .WidthSizeType = SizeType.Absolute,
                                     .Width = 100,
                                     .Padding = New Padding(0, 10, 10, 0)
-                                }.SetControl(_cfg.Fields.MainClearButton)).AddViewCell(New ViewCell With {
+                                }.SetControl(_cfg.Fields.MainClearButton),
+                                New ViewCell With {
                                     .WidthSizeType = SizeType.Absolute,
                                     .Width = 100,
                                     .Padding = New Padding(0, 10, 0, 0)
-                                }.SetControl(_cfg.Fields.MainCancelButton))
+                                }.SetControl(_cfg.Fields.MainCancelButton)
+                            }
+                        )
                     )
                 )
             })

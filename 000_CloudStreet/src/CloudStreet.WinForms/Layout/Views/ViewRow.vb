@@ -13,6 +13,12 @@ Namespace CloudStreet.WinForms.Layout.Views
       ViewCells.Add(cell)
       Return Me
     End Function
+
+    ''' <summary>Adds the cells in their order and gives the row back.</summary>
+    Public Function AddViewCellRange(cells As IEnumerable(Of ViewCell)) As ViewRow
+      ViewCells.AddRange(cells)
+      Return Me
+    End Function
   End Class
 
 End Namespace
