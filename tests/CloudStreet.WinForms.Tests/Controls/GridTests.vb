@@ -98,6 +98,33 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub ARowStillBeingTypedWhenSaveIsClickedReachesTheData()
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Grid_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Controls.Add(saveButton)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      view.CurrentCell = view.Rows(view.Rows.Count - 1).Cells("qty")
+      view.BeginEdit(True)
+      view.EditingControl.Text = "4"
+      view.NotifyCurrentCellDirty(True)
+
+      saveButton.Focus()
+
+      Assert.Equal(4, data.Rows.Count)
+      Assert.Equal(4, data.Rows(3).Field(Of Integer)("QTY"))
+      Assert.True(data.Rows(3).Field(Of Boolean)("COLUMN_HASCHANGED"))
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub AColumnShowsNoMoreThanItsDesignAllows()
     Dim grid = NewGrid(NewData())
     grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled

@@ -273,6 +273,19 @@ Namespace CloudStreet.WinForms.Controls.Grids
       RaiseEvent GridChanged(Me, Nothing)
     End Sub
 
+    ''' <summary>
+    ''' Leaving the grid (Save clicked while a row being added is still typed in, or after Mono moved on to the
+    ''' fresh empty row without ending the added one) commits the cell and the added rows, so they reach the data.
+    ''' </summary>
+    Protected Overrides Sub OnLeave(e As EventArgs)
+      If _data IsNot Nothing AndAlso (Not View.IsCurrentCellInEditMode OrElse View.EndEdit()) Then
+        Dim added = View.Rows.Cast(Of DataGridViewRow).Select(Function(r) TryCast(r.DataBoundItem, DataRowView)).
+                                                    Where(Function(v) v IsNot Nothing AndAlso v.IsNew).ToList()
+        added.ForEach(Sub(v) v.EndEdit())
+      End If
+      MyBase.OnLeave(e)
+    End Sub
+
     ''' <summary>Moves to the empty row for adding and starts typing in it.</summary>
     Public Sub InsertRow()
       If Not IsInsertable OrElse View.Rows.Count = 0 Then Return
