@@ -24,7 +24,8 @@ Namespace CloudStreet.WinForms.Menu
       Items.Clear()
       _sectionKeys.Clear()
       For Each section In menuSections
-        Dim sectionItem As New ToolStripMenuItem(If(section.TopCaption, section.Name)) With {.Name = section.Name}
+        ' A caption shows as written: "&" is no mnemonic sign (Mono takes it for one on the bar itself).
+        Dim sectionItem As New ToolStripMenuItem(If(section.TopCaption, section.Name).Replace("&", "&&")) With {.Name = section.Name}
         If section.ShortCutKeyMapping <> Keys.None Then _sectionKeys(section.ShortCutKeyMapping Or section.ShortCutKeyModifier) = sectionItem
         For Each subSection In section.MenuSubSections
           Dim subSectionItem As New ToolStripMenuItem(If(subSection.TopCaption, subSection.Name)) With {.Name = subSection.Name}
