@@ -15,6 +15,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
     Private _maxValue As Date = Date.MaxValue
     Private _isSetting As Boolean
     Private _prevValue As Date?
+    Private _wasChecked As Boolean
 
     Public Event ValueChanged(sender As Object, e As EventArgs)
 
@@ -27,6 +28,8 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
       Picker.Checked = False
       AddHandler Picker.ValueChanged, AddressOf Picker_ValueChanged
       AddHandler Picker.KeyDown, AddressOf Picker_KeyDown
+      AddHandler Picker.MouseUp, AddressOf Picker_CheckedMayHaveChanged
+      AddHandler Picker.KeyUp, AddressOf Picker_CheckedMayHaveChanged
     End Sub
 
     ''' <summary>The control belongs to a filter panel.</summary>
@@ -85,6 +88,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
           End If
           Picker.Checked = value.HasValue
         Finally
+          _wasChecked = Picker.Checked
           _isSetting = False
         End Try
         If changed AndAlso Not AreEventsSuppressed Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
@@ -114,7 +118,14 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
     End Sub
 
     Private Sub Picker_ValueChanged(sender As Object, e As EventArgs)
+      If Not _isSetting Then _wasChecked = Picker.Checked
       If Not _isSetting AndAlso Not AreEventsSuppressed Then RaiseEvent ValueChanged(Me, e)
+    End Sub
+
+    ''' <summary>Mono's picker raises no ValueChanged when its tick box is ticked or cleared: the change is raised here.</summary>
+    Private Sub Picker_CheckedMayHaveChanged(sender As Object, e As EventArgs)
+      If _isSetting OrElse Picker.Checked = _wasChecked Then Return
+      Picker_ValueChanged(sender, EventArgs.Empty)
     End Sub
 
     Private Sub Picker_KeyDown(sender As Object, e As KeyEventArgs)
