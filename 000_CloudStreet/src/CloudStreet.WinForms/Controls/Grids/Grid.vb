@@ -221,6 +221,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Try
         If View.IsCurrentCellInEditMode Then View.CancelEdit()
         View.DataSource = Nothing
+        DirectCast(View, GridView).ForgetRowBeingAdded()
         _data = data_MAIN
         If _data IsNot Nothing Then AddBookkeepingColumns(_data)
         If _data IsNot Nothing Then _data.AcceptChanges()
@@ -855,12 +856,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>
     ''' The DataGridView of the grid. Under Mono, committing the row being added moves the current cell onto the
-    ''' fresh empty row, which at once starts adding another row and fails; that second start is skipped.
+    ''' fresh empty row, which at once starts adding another row and fails; that second start is skipped. Mono
+    ''' may also still take a committed row for one being added, and then leaves the last row of the next data
+    ''' out (a reloaded grid showed one row fewer than its data); reloading forgets it.
     ''' </summary>
     Private Class GridView
       Inherits DataGridView
 
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+      Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
 
       Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
@@ -879,6 +883,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
           Return
         End If
         MyBase.OnUserAddedRow(e)
+      End Sub
+
+      ''' <summary>Called with no data bound: no row is being added any more.</summary>
+      Friend Sub ForgetRowBeingAdded()
+        NewRowEditingField?.SetValue(Me, False)
       End Sub
 
     End Class
