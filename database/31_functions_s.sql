@@ -230,7 +230,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
     coalesce((m.stocktypeid = 4), false)::boolean,
     coalesce(m.isdutyonlyorbrokingdutypaid, false)::boolean,
-    coalesce(m.isdutypaid, false)::boolean,
+    coalesce(m.isdutypaid, m.stocktypeid = 1, false)::boolean,
     coalesce((m.stocktypeid = 1 AND EXISTS (SELECT 1 FROM location dl WHERE dl.locationid = m.dispatchlocationid AND dl.candutypaiddispatchfrombond)), false)::boolean,
     coalesce(m.isfullypaid, false)::boolean,
     coalesce((m.orderstatusid = 9), false)::boolean,
