@@ -521,8 +521,9 @@ LANGUAGE sql STABLE AS $$
     p_salesorderid::int,
     p_salesorderlineid::int
   FROM product m
-  WHERE (p_salesorderid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderid = p_salesorderid))
-    AND (p_salesorderlineid IS NULL OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderlineid = p_salesorderlineid))
+  -- The products a line of the order can take: every active product, and the line's own one.
+  WHERE (coalesce(m.isactive, false) AND m.producttypeid IS DISTINCT FROM 4)
+    OR EXISTS (SELECT 1 FROM salesorderline x WHERE x.productid = m.productid AND x.salesorderlineid = p_salesorderlineid)
   ORDER BY m.productname
 $$;
 
