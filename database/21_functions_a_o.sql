@@ -1402,7 +1402,14 @@ CREATE FUNCTION usp_saveclientreceipt(p_clientid int DEFAULT NULL, INOUT p_clien
   p_receiptdatetime timestamp DEFAULT NULL, p_salesorderid int DEFAULT NULL, p_voucherno int DEFAULT NULL,
   p_woocommercetransactionid varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
+DECLARE v_isnew boolean;
 BEGIN
+  -- A receipt taken for a sales order (order processing passes only the order) is for the order's
+  -- client, at its sale depot, for what it still owes.
+  IF p_salesorderid IS NOT NULL THEN
+    SELECT coalesce(p_clientid, s.clientid), coalesce(p_locationid, s.salelocationid), coalesce(p_receiptamt, abs(fn_salesorder_unallocatedamt(s.salesorderid)))
+    INTO p_clientid, p_locationid, p_receiptamt FROM salesorder s WHERE s.salesorderid = p_salesorderid;
+  END IF;
   IF p_clientid IS NULL THEN
     RAISE EXCEPTION '*Client is required';
   END IF;
@@ -1412,7 +1419,8 @@ BEGIN
   IF p_paymentmethodid IS NULL THEN
     RAISE EXCEPTION '*Payment Method is required';
   END IF;
-  IF coalesce(p_clientreceiptid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientreceipt WHERE clientreceiptid = p_clientreceiptid) THEN
+  v_isnew := coalesce(p_clientreceiptid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM clientreceipt WHERE clientreceiptid = p_clientreceiptid);
+  IF v_isnew THEN
     INSERT INTO clientreceipt (clientid, ispayment, locationid, paymentmethodid, receiptamt, receiptdatetime, salesorderid, voucherno,
       woocommercetransactionid, addedbyuid)
     VALUES (p_clientid, p_ispayment, p_locationid, p_paymentmethodid, p_receiptamt, coalesce(p_receiptdatetime,
@@ -1423,6 +1431,10 @@ BEGIN
       salesorderid = p_salesorderid, voucherno = p_voucherno,
       woocommercetransactionid = p_woocommercetransactionid
     WHERE clientreceiptid = p_clientreceiptid;
+  END IF;
+  -- A new receipt for a sales order is allocated to it, as far as the order still owes.
+  IF v_isnew AND p_salesorderid IS NOT NULL AND NOT coalesce(p_ispayment, false) AND fn_salesorder_unallocatedamt(p_salesorderid) > 0 THEN
+    PERFORM usp_saveclientreceiptreconciliation(p_clientreceiptid, p_salesorderid);
   END IF;
   UPDATE client SET clientbalance = fn_client_balance(clientid) WHERE clientid = p_clientid;
 END $$;
