@@ -1181,6 +1181,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+    AND coalesce(m.requestedqty, 0) > coalesce(m.itemqty, 0)
   ORDER BY m.salesorderlineid DESC
 $$;
 
