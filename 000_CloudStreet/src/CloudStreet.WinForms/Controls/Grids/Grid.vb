@@ -506,8 +506,12 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If DataColumnOf(data, COLUMN_ERRORTEXT) Is Nothing Then data.Columns.Add(New DataColumn(COLUMN_ERRORTEXT, GetType(String)) With {.DefaultValue = ""})
     End Sub
 
-    ''' <summary>The bookkeeping columns that the data binders add for themselves are never shown.</summary>
+    ''' <summary>
+    ''' The bookkeeping columns that the data binders add for themselves are never shown, nor are the key and
+    ''' filter columns the screens declare with neither caption nor width (buttons aside).
+    ''' </summary>
     Private Shared Function IsBookkeeping(column As GridColumn) As Boolean
+      If column.HeaderText Is Nothing AndAlso column.ColumnWidth Is Nothing AndAlso KindOf(column) <> ColumnKind.Button AndAlso KindOf(column) <> ColumnKind.DropDownButton Then Return True
       Select Case column.ColumnName.ToUpperInvariant()
         Case "COLUMN_ISVALID", COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
           Return True
