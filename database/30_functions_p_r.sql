@@ -1058,7 +1058,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM purchaseordercreditline c WHERE c.purchaseorderid = m.purchaseorderid))::int,
     ((SELECT concat_ws(chr(10), l.locationname, l.addresstext) FROM location l WHERE l.locationid = m.deliverylocationid))::varchar,
     m.purchaseorderid::int,
-    m.purchaseorderlinecount::int,
+    (SELECT count(*) FROM purchaseorderline l WHERE l.purchaseorderid = m.purchaseorderid)::int,
     (m.purchaseorderid)::int,
     ('PO' || m.purchaseorderid)::varchar,
     ((SELECT concat_ws(', ', s.suppliername, a.address1, a.address2, a.address3, a.town, a.county, a.postcode, a.country) FROM supplier s LEFT JOIN address a ON a.addressid = s.mainaddressid WHERE s.supplierid = m.supplierid))::varchar,
