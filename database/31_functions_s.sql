@@ -1986,10 +1986,13 @@ BEGIN
     RAISE EXCEPTION '*Please select a supplier';
   END IF;
   IF coalesce(p_supplierquoteid, 0) = 0 THEN
-    INSERT INTO supplierquote (isactive, stocktypeid, supplierid, supplierquotename)
-    VALUES (p_isactive, p_stocktypeid, p_supplierid, p_supplierquotename) RETURNING supplierquoteid INTO p_supplierquoteid;
+    -- A quote is in its supplier's currency.
+    INSERT INTO supplierquote (isactive, stocktypeid, supplierid, supplierquotename, currencyid)
+    VALUES (p_isactive, p_stocktypeid, p_supplierid, p_supplierquotename, (SELECT currencyid FROM supplier WHERE supplierid = p_supplierid))
+    RETURNING supplierquoteid INTO p_supplierquoteid;
   ELSE
-    UPDATE supplierquote SET isactive = p_isactive, stocktypeid = p_stocktypeid, supplierid = p_supplierid, supplierquotename = p_supplierquotename
+    UPDATE supplierquote SET isactive = p_isactive, stocktypeid = p_stocktypeid, supplierid = p_supplierid, supplierquotename = p_supplierquotename,
+      currencyid = (SELECT currencyid FROM supplier WHERE supplierid = p_supplierid)
     WHERE supplierquoteid = p_supplierquoteid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The supplier quote no longer exists';
