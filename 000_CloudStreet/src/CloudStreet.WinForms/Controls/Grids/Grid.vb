@@ -107,6 +107,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Controls.Add(New Splitter With {.Dock = DockStyle.Bottom})
         Controls.Add(_childView)
         AddHandler _childView.CellDoubleClick, AddressOf ChildView_CellDoubleClick
+        AddHandler _childView.CellClick, AddressOf ChildView_CellClick
         AddHandler View.CurrentCellChanged, Sub(s, e) FilterChildRows()
       End If
       View.BringToFront()
@@ -713,6 +714,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim column = ColumnAt(View, e.ColumnIndex)
       If column IsNot Nothing AndAlso (KindOf(column) = ColumnKind.Button OrElse KindOf(column) = ColumnKind.DropDownButton) Then Return
       RaiseEvent RowDoubleClick(Me, New GridRow(View.Rows(e.RowIndex)))
+    End Sub
+
+    ''' <summary>A button in a child row raises ButtonClick with that row, as the parent grid's buttons do.</summary>
+    Private Sub ChildView_CellClick(sender As Object, e As DataGridViewCellEventArgs)
+      If e.RowIndex < 0 Then Return
+      Dim column = ColumnAt(_childView, e.ColumnIndex)
+      If column Is Nothing OrElse KindOf(column) <> ColumnKind.Button Then Return
+      Dim row As New GridRow(_childView.Rows(e.RowIndex))
+      If IsClickable(column.ControlPermissions, column.IsDataAction, column.RuleColumn, row) Then RaiseEvent ButtonClick(Me, column.ColumnName, row)
     End Sub
 
     Private Sub ChildView_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs)
