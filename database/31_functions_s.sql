@@ -230,7 +230,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m.isdispatchtilburydutypaid, false)::boolean,
     coalesce((m.stocktypeid = 4), false)::boolean,
     coalesce(m.isdutyonlyorbrokingdutypaid, false)::boolean,
-    coalesce(m.isdutypaid, false)::boolean,
+    coalesce(m.isdutypaid, m.stocktypeid = 1, false)::boolean,
     coalesce((m.stocktypeid = 1 AND EXISTS (SELECT 1 FROM location dl WHERE dl.locationid = m.dispatchlocationid AND dl.candutypaiddispatchfrombond)), false)::boolean,
     coalesce(m.isfullypaid, false)::boolean,
     coalesce((m.orderstatusid = 9), false)::boolean,
@@ -1181,6 +1181,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
+    AND coalesce(m.requestedqty, 0) > coalesce(m.itemqty, 0)
   ORDER BY m.salesorderlineid DESC
 $$;
 
@@ -1985,10 +1986,13 @@ BEGIN
     RAISE EXCEPTION '*Please select a supplier';
   END IF;
   IF coalesce(p_supplierquoteid, 0) = 0 THEN
-    INSERT INTO supplierquote (isactive, stocktypeid, supplierid, supplierquotename)
-    VALUES (p_isactive, p_stocktypeid, p_supplierid, p_supplierquotename) RETURNING supplierquoteid INTO p_supplierquoteid;
+    -- A quote is in its supplier's currency.
+    INSERT INTO supplierquote (isactive, stocktypeid, supplierid, supplierquotename, currencyid)
+    VALUES (p_isactive, p_stocktypeid, p_supplierid, p_supplierquotename, (SELECT currencyid FROM supplier WHERE supplierid = p_supplierid))
+    RETURNING supplierquoteid INTO p_supplierquoteid;
   ELSE
-    UPDATE supplierquote SET isactive = p_isactive, stocktypeid = p_stocktypeid, supplierid = p_supplierid, supplierquotename = p_supplierquotename
+    UPDATE supplierquote SET isactive = p_isactive, stocktypeid = p_stocktypeid, supplierid = p_supplierid, supplierquotename = p_supplierquotename,
+      currencyid = (SELECT currencyid FROM supplier WHERE supplierid = p_supplierid)
     WHERE supplierquoteid = p_supplierquoteid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The supplier quote no longer exists';
