@@ -490,11 +490,13 @@ $$;
 
 CREATE FUNCTION usp_permissions_getdbuserrolesecurity_list(p_securitygroupid int DEFAULT NULL, p_userroleid int DEFAULT NULL)
 RETURNS TABLE ("USERROLESECURITYID" int, "USERROLEID" int, "USERROLENAME" varchar, "SECURITYGROUPID" int,
-  "SECURITYGROUPNAME" varchar, "PERMISSIONTYPEID" int, "PERMISSIONTYPENAME" varchar, "LASTUPDATEDTEXT" varchar)
+  "SECURITYGROUPNAME" varchar, "PERMISSIONTYPEID" int, "PERMISSIONTYPENAME" varchar, "LASTUPDATEDTEXT" varchar,
+  "ISCOMPOSITEUSERCONFIGURABLE" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT s.userrolesecurityid, s.userroleid, r.userrolename, s.securitygroupid, g.securitygroupname,
     s.permissiontypeid, p.permissiontypename,
-    (to_char(s.lastupdateddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || u.displayname, ''))::varchar
+    (to_char(s.lastupdateddatetime, 'DD/MM/YYYY HH24:MI') || coalesce(' by ' || u.displayname, ''))::varchar,
+    g.isuserconfigurable AND r.isnotsystem
   FROM dbuserrolesecurity s JOIN dbuserrole r ON r.userroleid = s.userroleid
   JOIN dbsecuritygroup g ON g.securitygroupid = s.securitygroupid JOIN permissiontype p ON p.permissiontypeid = s.permissiontypeid
   LEFT JOIN dbuser u ON u.dbuserid = s.lastupdateduid
