@@ -917,7 +917,7 @@ LANGUAGE sql STABLE AS $$
     m.itemqty::numeric,
     (round(coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0), 2))::numeric,
     (coalesce(m.linepriceexcvat, round(m.itemprice * m.itemqty, 2)) - round(coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0), 2))::numeric,
-    (round(100 * (coalesce(m.linepriceexcvat, 0) - coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0)) / nullif(m.linepriceexcvat, 0), 2))::numeric,
+    (round((coalesce(m.linepriceexcvat, 0) - coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0)) / nullif(m.linepriceexcvat, 0), 4))::numeric,
     m.linepriceexcvat::numeric,
     m.linepriceincvat::numeric,
     (CASE WHEN m.producttypeid = 4 THEN 'Gift Voucher' ELSE 'Sale' END)::varchar,
