@@ -448,7 +448,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim result As DataGridViewColumn
       Select Case kind
         Case ColumnKind.CheckBox
-          result = New DataGridViewCheckBoxColumn()
+          ' A flag column over data that is not Boolean (EventLog/List names every column Flag) shows its text.
+          result = If(dataColumn Is Nothing OrElse dataColumn.DataType Is GetType(Boolean), New DataGridViewCheckBoxColumn(), CType(New DataGridViewTextBoxColumn(), DataGridViewColumn))
         Case ColumnKind.Button, ColumnKind.DropDownButton
           result = New DataGridViewButtonColumn With {.Text = If(column.HeaderText, "") & If(kind = ColumnKind.DropDownButton, " ▾", ""),
                                                       .UseColumnTextForButtonValue = True, .FlatStyle = FlatStyle.Popup}
