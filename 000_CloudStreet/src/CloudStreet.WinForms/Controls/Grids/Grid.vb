@@ -368,7 +368,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
       Dim permission = PermissionOf(column.ControlPermissions)
       Dim kind = KindOf(column)
-      dgvColumn.Visible = permission <> PermissionType.Hidden AndAlso kind <> ColumnKind.Hidden AndAlso Not IsBookkeeping(column)
+      dgvColumn.Visible = permission <> PermissionType.Hidden AndAlso kind <> ColumnKind.Hidden AndAlso Not IsBookkeeping(column) AndAlso Not IsDataOnly(column)
       If kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton Then
         dgvColumn.ReadOnly = True
       Else
@@ -424,7 +424,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' </summary>
     Private Sub BuildColumns(target As DataGridView, columns As List(Of GridColumn), data As DataTable)
       target.Columns.Clear()
-      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso PermissionOf(c.ControlPermissions) <> PermissionType.Hidden).ToList()
+      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso Not IsDataOnly(c) AndAlso PermissionOf(c.ControlPermissions) <> PermissionType.Hidden).ToList()
       Dim ordered = shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Left).
                     Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.None)).
                     Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)).
@@ -512,6 +512,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Select Case column.ColumnName.ToUpperInvariant()
         Case "COLUMN_ISVALID", COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
           Return True
+      End Select
+      Return False
+    End Function
+
+    ''' <summary>A data column without a caption (IDs and flags the screens filter or test on) is not shown; the error button is.</summary>
+    Private Shared Function IsDataOnly(column As GridColumn) As Boolean
+      Select Case KindOf(column)
+        Case ColumnKind.Text, ColumnKind.Number, ColumnKind.CheckBox, ColumnKind.Combo
+          Return String.IsNullOrEmpty(column.HeaderText) AndAlso column.ColumnName <> COLUMN_ERRORBUTTON
       End Select
       Return False
     End Function
