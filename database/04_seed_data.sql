@@ -23,7 +23,7 @@ VALUES (1, 1, 'QUAVIRA', 6, 'QUAVIRA Wine Merchants', 'QUAVIRA', 'http://localho
   'alerts@quavira.example', 'sms@quavira.example', 'test@quavira.example', 'purchasing@quavira.example',
   'Bank: Example Bank, Sort code 00-00-00, Account 00000000', 'QUAVIRA Wine Merchants',
   'Bank: Example Bank, Sort code 00-00-00, Account 00000001', 'QUAVIRA Wine Agency',
-  -14774017, 20, 30, 5, 12,
+  -14774017, 0.2, 0.3, 5, 12,
   60, NULL, 3,
   8, 50, 5, 60,
   1440, 10, 30,
