@@ -277,10 +277,10 @@ INSERT INTO deliverycosttype (deliverycosttypeid, deliverycosttypename) VALUES
   (4, 'Flat Cost')
 ON CONFLICT DO NOTHING;
 
-INSERT INTO deliverymethod (deliverymethodid, deliverymethodname) VALUES
-  (1, 'WW Van'),
-  (2, 'LCB Band1'),
-  (3, 'Collection')
+INSERT INTO deliverymethod (deliverymethodid, deliverymethodname, isactive) VALUES
+  (1, 'WW Van', true),
+  (2, 'LCB Band1', true),
+  (3, 'Collection', true)
 ON CONFLICT DO NOTHING;
 
 INSERT INTO woocommerceexport_categorytype (woocommerceexport_categorytypeid, woocommerceexport_categorytypename) VALUES
