@@ -505,6 +505,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If DataColumnOf(data, flagName) Is Nothing Then data.Columns.Add(New DataColumn(flagName, GetType(Boolean)) With {.DefaultValue = False})
       Next
       If DataColumnOf(data, COLUMN_ERRORTEXT) Is Nothing Then data.Columns.Add(New DataColumn(COLUMN_ERRORTEXT, GetType(String)) With {.DefaultValue = ""})
+      ' A binder that sets DefaultValue after Columns.Add leaves the rows it already has empty; they take the default.
+      For Each flagName As String In {"COLUMN_ISVALID", COLUMN_ISDELETED, COLUMN_HASCHANGED, COLUMN_ERRORFLAG}
+        Dim flag = DataColumnOf(data, flagName)
+        For Each row As DataRow In data.Rows
+          If row.RowState <> DataRowState.Deleted AndAlso row.IsNull(flag) Then row(flag) = flag.DefaultValue
+        Next
+      Next
     End Sub
 
     ''' <summary>The bookkeeping columns that the data binders add for themselves are never shown.</summary>
