@@ -383,7 +383,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
       Dim permission = PermissionOf(column.ControlPermissions)
       Dim kind = KindOf(column)
-      dgvColumn.Visible = permission <> PermissionType.Hidden AndAlso kind <> ColumnKind.Hidden AndAlso Not IsBookkeeping(column)
+      dgvColumn.Visible = permission <> PermissionType.Hidden AndAlso kind <> ColumnKind.Hidden AndAlso Not IsBookkeeping(column) AndAlso Not IsDataOnly(column)
       If kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton Then
         dgvColumn.ReadOnly = True
       Else
@@ -439,7 +439,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' </summary>
     Private Sub BuildColumns(target As DataGridView, columns As List(Of GridColumn), data As DataTable)
       target.Columns.Clear()
-      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso PermissionOf(c.ControlPermissions) <> PermissionType.Hidden).ToList()
+      Dim shown = columns.Where(Function(c) KindOf(c) <> ColumnKind.Hidden AndAlso Not IsBookkeeping(c) AndAlso Not IsDataOnly(c) AndAlso PermissionOf(c.ControlPermissions) <> PermissionType.Hidden).ToList()
       Dim ordered = shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Left).
                     Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.None)).
                     Concat(shown.Where(Function(c) c.PinnedColumnPosition = PinnedColumnPosition.Right)).
@@ -463,7 +463,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim result As DataGridViewColumn
       Select Case kind
         Case ColumnKind.CheckBox
-          result = New DataGridViewCheckBoxColumn()
+          ' A flag column over data that is not Boolean (EventLog/List names every column Flag) shows its text.
+          result = If(dataColumn Is Nothing OrElse dataColumn.DataType Is GetType(Boolean), New DataGridViewCheckBoxColumn(), CType(New DataGridViewTextBoxColumn(), DataGridViewColumn))
         Case ColumnKind.Button, ColumnKind.DropDownButton
           result = New DataGridViewButtonColumn With {.Text = If(column.HeaderText, "") & If(kind = ColumnKind.DropDownButton, " ▾", ""),
                                                       .UseColumnTextForButtonValue = True, .FlatStyle = FlatStyle.Popup}
@@ -519,6 +520,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If DataColumnOf(data, flagName) Is Nothing Then data.Columns.Add(New DataColumn(flagName, GetType(Boolean)) With {.DefaultValue = False})
       Next
       If DataColumnOf(data, COLUMN_ERRORTEXT) Is Nothing Then data.Columns.Add(New DataColumn(COLUMN_ERRORTEXT, GetType(String)) With {.DefaultValue = ""})
+      ' A binder that sets DefaultValue after Columns.Add leaves the rows it already has empty; they take the default.
+      For Each flagName As String In {"COLUMN_ISVALID", COLUMN_ISDELETED, COLUMN_HASCHANGED, COLUMN_ERRORFLAG}
+        Dim flag = DataColumnOf(data, flagName)
+        For Each row As DataRow In data.Rows
+          If row.RowState <> DataRowState.Deleted AndAlso row.IsNull(flag) Then row(flag) = flag.DefaultValue
+        Next
+      Next
     End Sub
 
     ''' <summary>
@@ -530,6 +538,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Select Case column.ColumnName.ToUpperInvariant()
         Case "COLUMN_ISVALID", COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
           Return True
+      End Select
+      Return False
+    End Function
+
+    ''' <summary>A data column without a caption (IDs and flags the screens filter or test on) is not shown; the error button is.</summary>
+    Private Shared Function IsDataOnly(column As GridColumn) As Boolean
+      Select Case KindOf(column)
+        Case ColumnKind.Text, ColumnKind.Number, ColumnKind.CheckBox, ColumnKind.Combo
+          Return String.IsNullOrEmpty(column.HeaderText) AndAlso column.ColumnName <> COLUMN_ERRORBUTTON
       End Select
       Return False
     End Function
