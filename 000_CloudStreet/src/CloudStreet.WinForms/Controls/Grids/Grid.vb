@@ -529,12 +529,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Next
     End Sub
 
-    ''' <summary>
-    ''' The bookkeeping columns that the data binders add for themselves are never shown, nor are the key and
-    ''' filter columns the screens declare with neither caption nor width (buttons aside).
-    ''' </summary>
+    ''' <summary>The bookkeeping columns that the data binders add for themselves are never shown.</summary>
     Private Shared Function IsBookkeeping(column As GridColumn) As Boolean
-      If column.HeaderText Is Nothing AndAlso column.ColumnWidth Is Nothing AndAlso KindOf(column) <> ColumnKind.Button AndAlso KindOf(column) <> ColumnKind.DropDownButton Then Return True
       Select Case column.ColumnName.ToUpperInvariant()
         Case "COLUMN_ISVALID", COLUMN_HASCHANGED, COLUMN_ISDELETED, COLUMN_ERRORFLAG, COLUMN_ERRORTEXT
           Return True
