@@ -180,4 +180,40 @@ Public Class GridTests
     Assert.Equal("Qty: 9", grid.SummaryText())
   End Sub
 
+  Friend Structure Flag_Columns
+    Public Shared Property COLUMN_HASCHANGED As GridColumn
+    Public Shared Property ProductName As GridColumn
+    Public Shared Property Selected As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub ClickingATickBoxTogglesItAndMarksTheRowChanged()
+    Flag_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Hidden)
+    Flag_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Flag_Columns.Selected = New GridColumn("SELECTED", ColumnType.CheckBox, "Select")
+    Dim data = NewData()
+    data.Columns.Add("SELECTED", GetType(Boolean)).DefaultValue = False
+    data.AsEnumerable.ToList().ForEach(Sub(r) r("SELECTED") = False)
+    Dim grid As New Grid("Grid", GetType(Flag_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+    Dim changed As GridColumn = Nothing
+    AddHandler grid.CellValueChanged, Sub(sender, column, row) changed = column
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      Dim bounds = view.GetCellDisplayRectangle(view.Columns("SELECTED").Index, 1, False)
+      Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+      For Each name In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
+      Next
+
+      Assert.Equal({False, True, False}, data.AsEnumerable.Select(Function(r) r.Field(Of Boolean)("SELECTED")).ToArray())
+      Assert.True(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
+      Assert.Same(Flag_Columns.Selected, changed)
+    End Using
+  End Sub
+
 End Class

@@ -912,6 +912,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
         MyBase.OnUserAddedRow(e)
       End Sub
 
+      ''' <summary>Mono ticks a clicked check box only in its editing value and never commits it; it is committed here, as a tick counts at once.</summary>
+      Protected Overrides Sub OnCellContentClick(e As DataGridViewCellEventArgs)
+        MyBase.OnCellContentClick(e)
+        Dim cell = TryCast(CurrentCell, DataGridViewCheckBoxCell)
+        If IsMono AndAlso cell IsNot Nothing AndAlso cell.IsInEditMode AndAlso cell.EditingCellValueChanged Then CommitEdit(DataGridViewDataErrorContexts.Commit)
+      End Sub
+
       ''' <summary>Called with no data bound: no row is being added any more.</summary>
       Friend Sub ForgetRowBeingAdded()
         NewRowEditingField?.SetValue(Me, False)
