@@ -228,11 +228,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If _data IsNot Nothing Then _data.AcceptChanges()
         BuildColumns(View, _columns, _data)
         If _data IsNot Nothing Then View.DataSource = _data
-        ' Mono keeps its empty row for adding from before the reload; it is made afresh for the new rows.
-        If IsInsertable Then
-          IsInsertable = False
-          IsInsertable = True
-        End If
         If _childView IsNot Nothing Then
           _childData = childData
           _childView.DataSource = Nothing
