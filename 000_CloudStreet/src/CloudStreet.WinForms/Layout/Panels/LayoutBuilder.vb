@@ -46,7 +46,7 @@ Namespace CloudStreet.WinForms.Layout.Panels
         For i = 0 To row.ViewCells.Count - 1
           Dim cell = row.ViewCells(i)
           rowPanel.ColumnStyles.Add(New ColumnStyle(cell.WidthSizeType, cell.Width))
-          Dim control = If(cell.Control, TryCast(cell.Report, Control))
+          Dim control = If(cell.Control, If(TryCast(cell.Report, Control), ReportViewer.ForReport(cell.Report)))
           If control Is Nothing Then Continue For
           control.Margin = cell.Padding
           control.Dock = DockStyle.Fill
