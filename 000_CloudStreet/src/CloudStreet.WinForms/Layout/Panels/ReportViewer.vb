@@ -25,15 +25,25 @@ Namespace CloudStreet.WinForms.Layout.Panels
       WrapContents = False
       AutoScroll = True
       BackColor = Color.Gray
-      Dim pages = RenderPages(New ReportHelper(report).GetPDFBytes())
+      Dim pages As List(Of Image)
+      Try
+        pages = RenderPages(New ReportHelper(report).GetPDFBytes())
+      Catch ex As Exception
+        ' As a report viewer does, a report that cannot be generated shows why in its place.
+        AddMessage(ex.Message)
+        Exit Sub
+      End Try
       If pages Is Nothing Then
-        Controls.Add(New Label With {.AutoSize = True, .BackColor = Color.White, .Margin = New Padding(8),
-                                     .Text = "This report cannot be shown here (pdftoppm is not installed): open it as PDF."})
+        AddMessage("This report cannot be shown here (pdftoppm is not installed): open it as PDF.")
         Exit Sub
       End If
       For Each page In pages
         Controls.Add(New PictureBox With {.Image = page, .SizeMode = PictureBoxSizeMode.AutoSize, .Margin = New Padding(8)})
       Next
+    End Sub
+
+    Private Sub AddMessage(text As String)
+      Controls.Add(New Label With {.AutoSize = True, .BackColor = Color.White, .Margin = New Padding(8), .Text = text})
     End Sub
 
     ''' <summary>The PDF's pages as images, or Nothing when pdftoppm cannot be started.</summary>
