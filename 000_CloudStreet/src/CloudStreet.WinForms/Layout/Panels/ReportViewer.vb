@@ -63,10 +63,17 @@ Namespace CloudStreet.WinForms.Layout.Panels
         End Try
         ' pdftoppm pads the page numbers to one width, so the names sort in page order.
         Return Directory.GetFiles(folder, "page-*.png").OrderBy(Function(f) f, StringComparer.Ordinal).
-          Select(Function(f) CType(New Bitmap(New MemoryStream(File.ReadAllBytes(f))), Image)).ToList()
+          Select(AddressOf LoadPage).ToList()
       Finally
         Directory.Delete(folder, True)
       End Try
+    End Function
+
+    ''' <summary>A copy of the page image: under Mono a PictureBox left a bitmap read from a stream unpainted.</summary>
+    Private Shared Function LoadPage(file As String) As Image
+      Using page As New Bitmap(New MemoryStream(IO.File.ReadAllBytes(file)))
+        Return New Bitmap(page)
+      End Using
     End Function
 
   End Class
