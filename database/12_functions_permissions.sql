@@ -152,13 +152,13 @@ LANGUAGE sql STABLE AS $$
   WHERE isactive AND isverifyemailpending ORDER BY dbuserid
 $$;
 
--- Users who sign in to the database server (not web-only users).
-CREATE FUNCTION usp_permissions_getdbuser_sqlserverlist()
+-- Users who sign in to the database server (not web-only users); only the active ones when asked.
+CREATE FUNCTION usp_permissions_getdbuser_sqlserverlist(p_isactive boolean DEFAULT false)
 RETURNS TABLE ("DBUSERID" int, "USERNAME" varchar, "LOGINNAME" varchar, "ISALLPASSWORDRESETEMAILPENDING" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT u.dbuserid, u.username, ('QUAVIRA_' || u.username)::varchar, u.ispasswordresetemailpending
   FROM dbuser u JOIN dbuserrole r ON r.userroleid = u.userroleid
-  WHERE u.isactive AND r.iswindowsuser AND NOT u.iswebuser ORDER BY u.username
+  WHERE (NOT coalesce(p_isactive, false) OR u.isactive) AND r.iswindowsuser AND NOT u.iswebuser ORDER BY u.username
 $$;
 
 CREATE FUNCTION usp_permissions_processdbuser_forcedlogoutdatetime(p_dbuserid int DEFAULT NULL, p_logoutnotes varchar DEFAULT NULL)

@@ -37,3 +37,15 @@ BEGIN
     EXECUTE format('CREATE ROLE %I LOGIN PASSWORD %L IN ROLE quavira_users, %I', 'QUAVIRA_' || u.username, u.temporarypassword, u.sqlrolename);
   END LOOP;
 END $$;
+
+-- The administrators' logins (active users of the Admin role) manage the logins, roles and role members
+-- as the server's security administrator does: the Security Refresh job, signed in as one of them,
+-- creates, alters and drops them through the SQL Server stand-in.
+DO $$
+DECLARE u record;
+BEGIN
+  FOR u IN SELECT p.rolname FROM dbuser d JOIN pg_roles p ON lower(p.rolname) = lower('QUAVIRA_' || d.username)
+           WHERE d.userroleid = 1 AND d.isactive AND p.rolcanlogin AND NOT p.rolcreaterole AND NOT p.rolsuper LOOP
+    EXECUTE format('ALTER ROLE %I CREATEROLE', u.rolname);
+  END LOOP;
+END $$;

@@ -99,7 +99,7 @@ Namespace Jobs.Models
     End Function
 
     ''' <summary>
-    ''' Closes the EventLog record with the run's status and notes, and emails the alert address
+    ''' Closes the EventLog record with the run's status, notes and error message, and emails the alert address
     ''' (through the given Email Remote Server) when the run aborted or ended with errors.
     ''' </summary>
     Public Sub CompleteJob(remoteServerCacheItem As CacheItem, customJobName As String)
@@ -107,7 +107,7 @@ Namespace Jobs.Models
       If result.Result = DAL.Constants.Enums.EventStatus.InProgress Then result.Result = DAL.Constants.Enums.EventStatus.Completed
 
       If EventLogID.HasValue Then
-        Dim procResult As ProcResult = RENNONOR.DataLayer.EventLog_Complete.Execute(EventLogID, CInt(result.Result), result.NotesText)
+        Dim procResult As ProcResult = RENNONOR.DataLayer.EventLog_Complete.Execute(EventLogID, CInt(result.Result), result.NotesText, result.JobErrorMessage)
         If Not procResult.Success Then
           result.Result = DAL.Constants.Enums.EventStatus.AbortedWithCriticalError
           result.JobErrorMessage = If(result.JobErrorMessage Is Nothing, "", result.JobErrorMessage & vbCrLf & vbCrLf) & procResult.ExtendedErrorMessage

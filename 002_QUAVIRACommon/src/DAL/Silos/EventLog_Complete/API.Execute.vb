@@ -10,11 +10,11 @@ Partial Public Class API
 #Region "Execute Functions"
     ''' <summary>
     ''' Runs usp_System_ProcessEventLog_Complete for one job run (JobExecution.CompleteJob): closes
-    ''' the EventLog record with its final status and notes. Errors are reported through the
+    ''' the EventLog record with its final status, notes and the run's error message. Errors are reported through the
     ''' returned ProcResult rather than thrown, and related caches are expired whether or not it
     ''' succeeded.
     ''' </summary>
-    Public Function Execute(ByVal EventLogID As Integer?, ByVal EventStatusID As Integer?, ByVal Notes As String) As ProcResult
+    Public Function Execute(ByVal EventLogID As Integer?, ByVal EventStatusID As Integer?, ByVal Notes As String, Optional ByVal JobErrorMessage As String = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
         Dim ErrorMessage As String = Nothing
         LastActivityDateTime = DateTime.Now
@@ -22,6 +22,7 @@ Partial Public Class API
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.Input, EventLogID))
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, EventStatusID))
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ErrorMessage", SqlDbType.VarChar, ParameterDirection.Input, JobErrorMessage))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_System_ProcessEventLog_Complete",
