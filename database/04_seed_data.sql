@@ -131,6 +131,15 @@ INSERT INTO dbschedulejob (jobid, jobdefid, databaseid, jobname, jobdisplayname,
   backupfilefolder, todatabasename)
 VALUES (9000, 900, 6, 'BackupDatabasejhzx0qn7udWW', 'Backup Database', 30, false, '/var/tmp/quavira-backups', 'QUAVIRA')
 ON CONFLICT DO NOTHING;
+-- Its Manage Backups job (ManageBackups, operation sub type 33) deletes the backups of that folder past
+-- their retention days.
+INSERT INTO dbschedulejobdef (jobdefid, jobname, jobdisplayname, operationsubtypeid)
+VALUES (901, 'ManageBackups', 'Manage Backups', 33) ON CONFLICT DO NOTHING;
+INSERT INTO dbschedulejob (jobid, jobdefid, databaseid, jobname, jobdisplayname, operationsubtypeid, isimmediate,
+  backupfilefolder, parametertext)
+VALUES (9001, 901, 6, 'ManageBackupsjhzx0qn7udWW', 'Manage Backups', 33, false, '/var/tmp/quavira-backups',
+  '{"BackupRetentionDays":14}')
+ON CONFLICT DO NOTHING;
 
 -- Flags of the fixed look-ups, and the first rows of the editable ones.
 UPDATE paymentmethod SET isnonvoucher = paymentmethodid <> 5,

@@ -440,6 +440,7 @@ Friend Class Session
             args.Add($"p_{params(i).Name.TrimStart("@"c).ToLowerInvariant()} => ${i + 1}")
             pgParams.Add(ToPostgres(params(i)))
         Next
+        If fn.EndsWith("usp_admin_processdatabasebackup") Then OpenBackupFolder(params)
         Dim rs As ResultSet = Nothing
         Try
             Using reader = Run($"SELECT * FROM {fn}({String.Join(", ", args)})", pgParams)
@@ -469,6 +470,26 @@ Friend Class Session
             w.ReturnValue(i, params(i).Name, params(i).Type.AsColumn(params(i).Name), value)
         Next
         w.Done(TK_DONEPROC, more_, 0)
+    End Sub
+
+    ''' <summary>
+    ''' SQL Server writes a backup under its own service account, so the folder must let that account
+    ''' write. The database server here (pg_dump run by PostgreSQL's account) is another user than the
+    ''' one that made the folder (the Job Manager Service), so the folder of @BackupFilePath is opened
+    ''' for writing to every account with the sticky bit, as /tmp is: each may delete only its own files.
+    ''' </summary>
+    Private Shared Sub OpenBackupFolder(params As List(Of Param))
+        Dim path = TryCast(params.FirstOrDefault(Function(p) p.Name.TrimStart("@"c).Equals("BackupFilePath", StringComparison.OrdinalIgnoreCase))?.Value, String)
+        If String.IsNullOrWhiteSpace(path) OrElse OperatingSystem.IsWindows() Then Return
+        Dim folder = IO.Path.GetDirectoryName(path)
+        If String.IsNullOrEmpty(folder) OrElse Not Directory.Exists(folder) Then Return
+        Dim open = UnixFileMode.UserRead Or UnixFileMode.UserWrite Or UnixFileMode.UserExecute Or UnixFileMode.GroupRead Or UnixFileMode.GroupWrite Or
+                   UnixFileMode.GroupExecute Or UnixFileMode.OtherRead Or UnixFileMode.OtherWrite Or UnixFileMode.OtherExecute Or UnixFileMode.StickyBit
+        Try
+            If (File.GetUnixFileMode(folder) And open) <> open Then File.SetUnixFileMode(folder, open)
+        Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
+            Log($"backup folder {folder} left as it is: {ex.Message}")
+        End Try
     End Sub
 
     Private Function FunctionExists(fn As String) As Boolean
