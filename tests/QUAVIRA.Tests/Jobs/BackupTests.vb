@@ -1,0 +1,34 @@
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Jobs
+Imports EventStatus = QUAVIRA.Common.DAL.Constants.Enums.EventStatus
+
+Namespace Jobs
+
+    ''' <summary>
+    ''' The Backup Database job (JobID 9000, folder /var/tmp/quavira-backups) run by JobManager as the
+    ''' seeded administrator: the job makes the folder, the database server behind the SQL Server
+    ''' stand-in writes the backup, and the job compresses it.
+    ''' </summary>
+    <Collection("RENNONOR.DataLayer")>
+    Public Class BackupTests
+
+        <Fact>
+        Public Sub BackupDatabaseWritesACompressedBackup()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                Dim started As Date = Date.Now.AddSeconds(-1)
+
+                Dim result = JobManager.Execute(jobID:=9000)
+
+                Assert.True(result.Result = EventStatus.Completed, result.NotesText)
+                Assert.Contains(New IO.DirectoryInfo("/var/tmp/quavira-backups").GetFiles("QUAVIRA_*.bak.gz"), Function(f) f.LastWriteTime >= started AndAlso f.Length > 0)
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace
