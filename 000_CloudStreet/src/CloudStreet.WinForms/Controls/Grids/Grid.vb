@@ -225,6 +225,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         DirectCast(View, GridView).ForgetRowBeingAdded()
         _data = data_MAIN
         If _data IsNot Nothing Then AddBookkeepingColumns(_data)
+        If _data IsNot Nothing Then SetColumnDefaults(_data, _columns)
         If _data IsNot Nothing Then _data.AcceptChanges()
         BuildColumns(View, _columns, _data)
         If _data IsNot Nothing Then View.DataSource = _data
@@ -526,6 +527,21 @@ Namespace CloudStreet.WinForms.Controls.Grids
         For Each row As DataRow In data.Rows
           If row.RowState <> DataRowState.Deleted AndAlso row.IsNull(flag) Then row(flag) = flag.DefaultValue
         Next
+      Next
+    End Sub
+
+    ''' <summary>
+    ''' A column's default value becomes its table column's default, so that a row added in the grid takes it
+    ''' even where DefaultValuesNeeded is never raised (Mono's grid never raises it).
+    ''' </summary>
+    Private Shared Sub SetColumnDefaults(data As DataTable, columns As List(Of GridColumn))
+      For Each column In columns.Where(Function(c) c.DefaultValue IsNot Nothing)
+        Dim dataColumn = DataColumnOf(data, column.ColumnName)
+        If dataColumn Is Nothing OrElse dataColumn.DefaultValue IsNot DBNull.Value Then Continue For
+        Try
+          dataColumn.DefaultValue = Convert.ChangeType(column.DefaultValue, dataColumn.DataType)
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is ArgumentException
+        End Try
       Next
     End Sub
 
