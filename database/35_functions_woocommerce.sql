@@ -105,19 +105,21 @@ LANGUAGE sql STABLE AS $$
   ORDER BY tagid
 $$;
 
+-- The categories to send at one level, a parent only once the shop has it. The parent is the shop's ID, 0 for
+-- none, as the shop gives it back.
 CREATE FUNCTION usp_getwoocommerceexport_category(p_levelno int DEFAULT NULL)
 RETURNS TABLE ("CATEGORYID" int, "LEVELNO" int, "CATEGORYNAME" varchar, "PREVCATEGORYNAME" varchar, "WOOCOMMERCECATEGORYID" int,
   "PARENTWOOCOMMERCECATEGORYID" int, "PREVPARENTWOOCOMMERCECATEGORYID" int, "ISADD" boolean, "ISUPDATE" boolean)
 LANGUAGE sql STABLE AS $$
   SELECT c.categoryid, c.levelno, c.categoryname, coalesce(c.prevcategoryname, c.categoryname), c.woocommercecategoryid,
-    p.woocommercecategoryid, c.prevparentwoocommercecategoryid, c.woocommercecategoryid IS NULL,
+    coalesce(p.woocommercecategoryid, 0), coalesce(c.prevparentwoocommercecategoryid, 0), c.woocommercecategoryid IS NULL,
     c.woocommercecategoryid IS NOT NULL AND (c.prevcategoryname IS DISTINCT FROM c.categoryname
-      OR c.prevparentwoocommercecategoryid IS DISTINCT FROM p.woocommercecategoryid)
+      OR coalesce(c.prevparentwoocommercecategoryid, 0) <> coalesce(p.woocommercecategoryid, 0))
   FROM woocommerceexport_category c LEFT JOIN woocommerceexport_category p ON p.categoryid = c.parentcategoryid
   WHERE (p_levelno IS NULL OR c.levelno = p_levelno)
     AND (c.parentcategoryid IS NULL OR p.woocommercecategoryid IS NOT NULL)
     AND (c.woocommercecategoryid IS NULL OR c.prevcategoryname IS DISTINCT FROM c.categoryname
-         OR c.prevparentwoocommercecategoryid IS DISTINCT FROM p.woocommercecategoryid)
+         OR coalesce(c.prevparentwoocommercecategoryid, 0) <> coalesce(p.woocommercecategoryid, 0))
   ORDER BY c.categoryid
 $$;
 
