@@ -1405,8 +1405,11 @@ LANGUAGE plpgsql AS $$
 DECLARE v_isnew boolean;
 BEGIN
   -- A receipt taken for a sales order (order processing passes only the order) is for the order's
-  -- client, at its sale depot, for what it still owes.
+  -- client, at its sale depot, for what it still owes, from its totals worked out afresh (an imported
+  -- order's receipt comes before its totals are worked out).
   IF p_salesorderid IS NOT NULL THEN
+    PERFORM usp_processsalesorderline_calctotals(p_salesorderid);
+    PERFORM usp_processsalesorder_calctotals(p_salesorderid);
     SELECT coalesce(p_clientid, s.clientid), coalesce(p_locationid, s.salelocationid), coalesce(p_receiptamt, abs(fn_salesorder_unallocatedamt(s.salesorderid)))
     INTO p_clientid, p_locationid, p_receiptamt FROM salesorder s WHERE s.salesorderid = p_salesorderid;
   END IF;

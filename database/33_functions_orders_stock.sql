@@ -38,7 +38,10 @@ $$;
 -- Sales orders ------------------------------------------------------------------------------
 
 -- Each line's VAT rate, cost, discount and prices: VAT is charged on duty paid and duty only sales,
--- not on bonded or broking ones. (The dispatched quantity is kept by the Movement dispatch procedures.)
+-- not on bonded or broking ones. A duty paid line's item price includes VAT (the price the customer pays, as
+-- the retail price and the shop's price do; the line editor shows it as "Inc VAT"), so its VAT is taken out
+-- of the line price; other lines' prices are before VAT. (The dispatched quantity is kept by the Movement
+-- dispatch procedures.)
 CREATE FUNCTION usp_processsalesorderline_calctotals(p_salesorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -49,12 +52,17 @@ BEGIN
                        THEN round(100 * (l.itemlistprice - coalesce(l.itemprice, 0)) / l.itemlistprice, 2) ELSE 0 END
   FROM salesorder s, product p
   WHERE s.salesorderid = l.salesorderid AND p.productid = l.productid AND l.salesorderid = p_salesorderid;
-  UPDATE salesorderline SET
-    linepriceexcvat = round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2),
-    linepricevat = round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2),
-    linepriceincvat = round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2)
-      + round(round(coalesce(itemprice, 0) * coalesce(itemqty, 0), 2) * coalesce(vatrate, 0) / 100, 2)
-  WHERE salesorderid = p_salesorderid;
+  UPDATE salesorderline l SET
+    linepriceexcvat = CASE WHEN s.stocktypeid = 1
+                           THEN round(round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) * 100 / (100 + coalesce(l.vatrate, 0)), 2)
+                           ELSE round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) END,
+    linepriceincvat = CASE WHEN s.stocktypeid = 1
+                           THEN round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2)
+                           ELSE round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2)
+                             + round(round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) * coalesce(l.vatrate, 0) / 100, 2) END
+  FROM salesorder s
+  WHERE s.salesorderid = l.salesorderid AND l.salesorderid = p_salesorderid;
+  UPDATE salesorderline SET linepricevat = linepriceincvat - linepriceexcvat WHERE salesorderid = p_salesorderid;
 END $$;
 
 -- The order's goods, credit, delivery and net totals, receipts, outstanding amount and counts, and its
