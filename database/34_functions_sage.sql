@@ -170,9 +170,12 @@ BEGIN
           terms_agreed_flag)
   LEFT JOIN sage_importcustomer i ON i.account_ref = x.account_ref
   WHERE i.account_ref IS NULL
-     OR (i.name, i.address_1, i.address_2, i.address_3, i.address_4, i.address_5, i.contact_name, i.telephone, i.vat_reg_number, i.credit_limit)
-        IS DISTINCT FROM (x.name, x.address_1, x.address_2, x.address_3, x.address_4, x.address_5, x.contact_name, x.telephone,
-                          x.vat_reg_number, x.credit_limit);
+     -- Sage gives an empty field as '', the business data as NULL: the same to Sage.
+     OR (nullif(i.name, ''), nullif(i.address_1, ''), nullif(i.address_2, ''), nullif(i.address_3, ''), nullif(i.address_4, ''),
+         nullif(i.address_5, ''), nullif(i.contact_name, ''), nullif(i.telephone, ''), nullif(i.vat_reg_number, ''), i.credit_limit)
+        IS DISTINCT FROM (nullif(x.name, ''), nullif(x.address_1, ''), nullif(x.address_2, ''), nullif(x.address_3, ''),
+                          nullif(x.address_4, ''), nullif(x.address_5, ''), nullif(x.contact_name, ''), nullif(x.telephone, ''),
+                          nullif(x.vat_reg_number, ''), x.credit_limit);
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% customer(s) to send to Sage', n;
 END $$;
@@ -200,9 +203,12 @@ BEGIN
           credit_limit, terms_agreed_flag, bank_name, bank_account_number, bank_sort_code, bank_address_1)
   LEFT JOIN sage_importsupplier i ON i.account_ref = x.account_ref
   WHERE i.account_ref IS NULL
-     OR (i.name, i.address_1, i.address_2, i.address_3, i.address_4, i.address_5, i.vat_reg_number, i.bank_account_number, i.bank_sort_code)
-        IS DISTINCT FROM (x.name, x.address_1, x.address_2, x.address_3, x.address_4, x.address_5, x.vat_reg_number,
-                          x.bank_account_number, x.bank_sort_code);
+     -- Sage gives an empty field as '', the business data as NULL: the same to Sage.
+     OR (nullif(i.name, ''), nullif(i.address_1, ''), nullif(i.address_2, ''), nullif(i.address_3, ''), nullif(i.address_4, ''),
+         nullif(i.address_5, ''), nullif(i.vat_reg_number, ''), nullif(i.bank_account_number, ''), nullif(i.bank_sort_code, ''))
+        IS DISTINCT FROM (nullif(x.name, ''), nullif(x.address_1, ''), nullif(x.address_2, ''), nullif(x.address_3, ''),
+                          nullif(x.address_4, ''), nullif(x.address_5, ''), nullif(x.vat_reg_number, ''),
+                          nullif(x.bank_account_number, ''), nullif(x.bank_sort_code, ''));
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% supplier(s) to send to Sage', n;
 END $$;
