@@ -1,0 +1,105 @@
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.Helpers
+Imports QUAVIRA.Common.Jobs
+Imports EventStatus = QUAVIRA.Common.DAL.Constants.Enums.EventStatus
+
+Namespace Jobs
+
+    ''' <summary>
+    ''' The WooCommerce and Sage jobs run by JobManager, as the Job Manager Service runs them, against the
+    ''' shop stand-in and the Sage stand-in's company (./start --services), as the seeded administrator.
+    ''' </summary>
+    <Collection("RENNONOR.DataLayer")>
+    Public Class ShopAndSageJobTests
+
+        Private Const SHOPURL As String = "http://localhost:8089/wp-json/wc/v3/"
+
+        Private Shared Sub Open()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+        End Sub
+
+        Private Shared Sub Run(jobDefID As Integer)
+            Dim result = JobManager.Execute(jobDefID:=jobDefID)
+            Assert.True(result.Result = EventStatus.Completed, $"{result.JobErrorMessage}{vbCrLf}{result.NotesText}")
+        End Sub
+
+        Private Shared Function SqlValue(sql As String) As Object
+            Dim ci = RENNONOR.DataLayer.ExecuteSqlSelect(sql)
+            Assert.True(ci.Success, ci.ExtendedErrorMessage)
+            Return If(ci.Data.Rows.Count = 0, Nothing, ci.Data.Rows(0)(0))
+        End Function
+
+        <Fact>
+        Public Sub AFullSyncSendsATopLevelCategoryAndTheExportRunsAfterIt()
+            Open()
+            Try
+                Dim name As String = $"Test Category {Guid.NewGuid():N}"
+                Assert.True(RENNONOR.DataLayer.ProductCategory.Save(Nothing, name, 1).Success)
+
+                Run(173) ' Woo Commerce Export Full Sync
+                Run(139) ' Woo Commerce Export
+
+                Assert.Equal(True, SqlValue($"SELECT issent FROM dbo.woocommerceexport_category WHERE categoryname = '{name}'"))
+                Assert.Matches($"""name"":\s*""{name}"",\s*""parent"":\s*0", IO.File.ReadAllText("/tmp/quavira/woocommerce-shop.json"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AnImportedShopOrderTotalsWhatTheShopTookAndItsReceiptPaysIt()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                SqlValue($"WITH p AS (INSERT INTO dbo.product (productname, producttypeid, vattypeid, isactive) VALUES ('{sku}', 1, 1, true) RETURNING productid) " &
+                         $"INSERT INTO dbo.woocommerceexport_product (productid, isbonded, sku, name, regularprice, status, taxstatus, isweb) " &
+                         $"SELECT productid, false, '{sku}', '{sku}', 19.99, 'publish', 'taxable', true FROM p RETURNING exportproductid")
+
+                ' 2 x 19.99 with the tax included, and 4.95 delivery with its tax: the shop took 44.93.
+                Using web As New Net.WebClient()
+                    web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
+                    web.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+                    web.UploadString(SHOPURL & "orders", $"{{""status"":""processing"",""transaction_id"":""{sku}"",""shipping_total"":""4.13"",""shipping_tax"":""0.82""," &
+                        $"""billing"":{{""first_name"":""Test"",""last_name"":""{sku}"",""email"":""{sku}@example.com""}},""shipping"":{{}}," &
+                        $"""line_items"":[{{""sku"":""{sku}"",""quantity"":2,""total"":""33.32"",""total_tax"":""6.66""}}]}}")
+                End Using
+
+                Run(172) ' Woo Commerce Sales Order Import
+
+                Dim order = RENNONOR.DataLayer.ExecuteSqlSelect($"SELECT s.nettotalincvat, s.outstandingreceiptamt FROM dbo.salesorder s " &
+                                                                $"JOIN dbo.clientreceipt r ON r.salesorderid = s.salesorderid WHERE r.woocommercetransactionid = '{sku}'")
+                Assert.True(order.IsSingleRow, order.ExtendedErrorMessage)
+                Assert.Equal(44.93D, order.Data.Rows(0).Field(Of Decimal)(0))
+                Assert.Equal(0D, order.Data.Rows(0).Field(Of Decimal)(1))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ACustomerSentToSageIsNotSentAgainAfterAnImport()
+            Open()
+            Try
+                Dim name As String = $"Test Client {Guid.NewGuid():N}".Substring(0, 24)
+                Dim saved = RENNONOR.DataLayer.Client.Save(Nothing, Nothing, name, Nothing, Nothing, 2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                                                           Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing)
+                Assert.True(saved.Success, saved.ExtendedErrorMessage)
+                Dim accountRef = CStr(SqlValue($"SELECT dbo.fn_sage_clientref({saved.ReturnValue})"))
+                Assert.True(RENNONOR.DataLayer.Sage_PopulateExportCustomer.Execute().Success)
+
+                Run(31) ' Sage Export sends it
+                Run(32) ' Sage Import reads it back and stages what is still to send
+
+                Assert.Equal(name, SqlValue($"SELECT name FROM dbo.sage_importcustomer WHERE account_ref = '{accountRef}'"))
+                Dim staged = RENNONOR.DataLayer.Sage_ExportCustomer.Get()
+                Assert.True(staged.Success, staged.ExtendedErrorMessage)
+                Assert.DoesNotContain(accountRef, staged.Data.AsEnumerable().Select(Function(r) r.Field(Of String)(Silos.Sage_ExportCustomer.Fields.ACCOUNT_REF)))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+    End Class
+
+End Namespace
