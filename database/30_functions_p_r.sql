@@ -616,6 +616,7 @@ LANGUAGE sql STABLE AS $$
   FROM product m
   LEFT JOIN producer m_producerid ON m_producerid.producerid = m.producerid
   LEFT JOIN region m_regionid ON m_regionid.regionid = m.regionid
+  WHERE EXISTS (SELECT 1 FROM dbuserproduct x WHERE x.productid = m.productid AND x.dbuserid = fn_currentdbuserid())
   ORDER BY m.productname
 $$;
 
