@@ -529,6 +529,7 @@ Namespace Global.QUAVIRA.Main
 
                                 ' IsUserLoggedIn is set only when every check passes. Otherwise
                                 ' the connection is closed below and the loop asks again.
+                                RENNONOR.DataLayer.Login.Execute()
                                 WFSV.IsUserLoggedIn = True
                                 WFSV.CurrentUser = New CloudStreet.WinForms.Security.DBUser With {.UserID = DBUserID,
                                                                                  .UserRoleID = UserRoleID,
