@@ -21,10 +21,17 @@ Namespace Global.QUAVIRA.Main
       Process.Start(New ProcessStartInfo(url) With {.UseShellExecute = True})
     End Sub
 
-    ''' <summary>Opens a file (an exported workbook) with its program.</summary>
+    ''' <summary>
+    ''' Opens a file (an exported workbook) with its program. Where there is none (a machine without a
+    ''' desktop opener) the user is told where the file was saved.
+    ''' </summary>
     Public Sub ViewFile(fileName As String)
       If String.IsNullOrEmpty(fileName) Then Exit Sub
-      Process.Start(New ProcessStartInfo(fileName) With {.UseShellExecute = True})
+      Try
+        Process.Start(New ProcessStartInfo(fileName) With {.UseShellExecute = True})
+      Catch ex As Exception
+        Global.CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"The file was saved as {fileName} but could not be opened: {ex.Message}")
+      End Try
     End Sub
 
     ''' <summary>Asks where to save a file; Nothing when the user cancels.</summary>
