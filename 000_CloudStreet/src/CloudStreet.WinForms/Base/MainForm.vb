@@ -340,8 +340,12 @@ Namespace CloudStreet.WinForms.Base
       BringToFront()
     End Sub
 
-    ''' <summary>Ends the application at once.</summary>
+    ''' <summary>
+    ''' Ends the application at once. Under Mono, Environment.Exit can wait for ever in the runtime's clean-up
+    ''' (on the finalizer) once the main form has run, so the process is ended outright there.
+    ''' </summary>
     Public Sub MainForm_ForceExit()
+      If Type.GetType("Mono.Runtime") IsNot Nothing Then Process.GetCurrentProcess().Kill()
       Environment.Exit(0)
     End Sub
 
@@ -368,6 +372,15 @@ Namespace CloudStreet.WinForms.Base
     Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
       If IsLocked AndAlso e.CloseReason = CloseReason.UserClosing Then e.Cancel = True
       MyBase.OnFormClosing(e)
+      ' Application.Exit raises ApplicationExit before it returns (the program logs out and ends there, after a
+      ' Critical Error has started its new instance). Mono closes the forms but, when Application.Exit is called
+      ' inside a modal dialog, leaves the message loop running and ApplicationExit unraised, so the old process
+      ' lived on; there the handlers run here, and MainForm_ForceExit ends the process if they do not.
+      If e.CloseReason = CloseReason.ApplicationExitCall AndAlso Not e.Cancel AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+        Dim applicationExit = TryCast(GetType(Application).GetField("ApplicationExit", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.GetValue(Nothing), EventHandler)
+        applicationExit?.Invoke(Nothing, EventArgs.Empty)
+        MainForm_ForceExit()
+      End If
     End Sub
 
 #End Region
