@@ -2,6 +2,7 @@ Imports CloudStreet.WinForms.Security
 Imports CloudStreet.WinForms.Settings
 
 ''' <summary>Which permission wins: the most limiting layer that is set, with the user's grant for the control's group resolved through its design permission.</summary>
+<Collection("Signed-in user")>
 Public Class PermissionTests
 
   Private Shared Function Grants(ParamArray groups() As Object) As SecurityContext

@@ -58,8 +58,9 @@ Namespace CloudStreet.WinForms.Security
 
     ''' <summary>
     ''' The user's grant for SecurityGroup through the design permission: a group the user is not granted
-    ''' hides the control; a read-only grant gives the design permission, at most ReadOnly; a full grant, no
-    ''' group, or no user signed in yet limits nothing.
+    ''' hides the control; a limited grant gives the design permission, at most the grant; a full grant
+    ''' leaves the control for use, limited only by a design level that holds whatever the grant (ReadOnlyEx,
+    ''' Visible___Disabled); no group, or no user signed in yet, limits nothing.
     ''' </summary>
     Public ReadOnly Property SecurityPermissionType As PermissionType
       Get
@@ -68,8 +69,8 @@ Namespace CloudStreet.WinForms.Security
         If user Is Nothing OrElse user.SecurityContext Is Nothing Then Return PermissionType.NotSet
         Dim granted = Level(user.SecurityContext.GetPermissionType(SecurityGroup, False))
         If granted = PermissionType.None Then Return PermissionType.Hidden
-        If granted = PermissionType.Enabled Then Return PermissionType.NotSet
         Dim design = Level(DesignPermissionType)
+        If granted = PermissionType.Enabled Then Return If(IsFixed(DesignPermissionType), design, PermissionType.NotSet)
         Return If(design <> PermissionType.NotSet AndAlso design < granted, design, granted)
       End Get
     End Property
@@ -106,12 +107,21 @@ Namespace CloudStreet.WinForms.Security
 
     ''' <summary>
     ''' Values added together (FullAccess + Disabled + ...) land outside the five levels: they count as the
-    ''' most limiting level below them.
+    ''' most limiting level below them. A level marked as holding whatever the grant (Fixed + level) counts as
+    ''' that level.
     ''' </summary>
-    Private Shared Function Level(value As PermissionType) As PermissionType
+    Friend Shared Function Level(value As PermissionType) As PermissionType
+      If IsFixed(value) Then Return CType(value - Fixed, PermissionType)
       If value > PermissionType.Enabled Then Return PermissionType.Enabled
       If value < PermissionType.NotSet Then Return PermissionType.NotSet
       Return value
+    End Function
+
+    ''' <summary>Added to a level in PermissionType: the design level holds whatever the user's grant.</summary>
+    Friend Const Fixed As Integer = 16
+
+    Private Shared Function IsFixed(value As PermissionType) As Boolean
+      Return value > Fixed AndAlso value <= Fixed + PermissionType.Enabled
     End Function
 
   End Class

@@ -2,7 +2,8 @@ Namespace CloudStreet.WinForms.Security
 
   ''' <summary>
   ''' The permission of a control. The screens name many spellings; every one of them is one of five levels,
-  ''' from the most limiting (Hidden) to the least (Enabled), and NotSet, which limits nothing.
+  ''' from the most limiting (Hidden) to the least (Enabled), and NotSet, which limits nothing; a few design
+  ''' levels also hold whatever the user's grant.
   ''' ControlPermissions combines the layers by taking the most limiting level that is set.
   ''' </summary>
   Public Enum PermissionType
@@ -100,10 +101,10 @@ Namespace CloudStreet.WinForms.Security
     ModalDisabled = 2
     ModifyDisable = 2
     ReadonlyDisabled = 2
+    RW = 2
     StaticDisabled = 2
     Unconfigurable = 2
     Universal_ControlDisabled = 2
-    Visible___Disabled = 2
     VisibleAndDisabled = 2
     VisibleButDisabled = 2
     VisibleDisabled = 2
@@ -129,16 +130,15 @@ Namespace CloudStreet.WinForms.Security
     NonEditable = 3
     OpenForView = 3
     Passive = 3
-    R = 3
     Read = 3
     Read_Only = 3
     Readable = 3
     ReadAccess = 3
     ReadAllowed = 3
     ReadData = 3
+    EditOnly = 3
     ReadOnlyControl = 3
     ReadonlyEnabled = 3
-    ReadOnlyEx = 3
     ReadOnlyPermission = 3
     ReadonlyUI = 3
     ReadOnlyWaterMark = 3
@@ -214,7 +214,6 @@ Namespace CloudStreet.WinForms.Security
     EditEnabled = 4
     Editing = 4
     EditMode = 4
-    EditOnly = 4
     Editor = 4
     Enabled_and_Editable = 4
     EnabledAndVisible = 4
@@ -273,7 +272,7 @@ Namespace CloudStreet.WinForms.Security
     RequiredField = 4
     RequiredReadWrite = 4
     Run = 4
-    RW = 4
+    R = 4
     Save = 4
     Secured = 4
     SecurityGroupChecked = 4
@@ -305,6 +304,9 @@ Namespace CloudStreet.WinForms.Security
     [WriteOnly] = 4
     WrittenPermission = 4
     Zoomable = 4
+    ' Levels that hold whatever the user's grant (ControlPermissions.Fixed + level): a full grant does not lift them
+    Visible___Disabled = 18
+    ReadOnlyEx = 19
   End Enum
 
 End Namespace

@@ -546,7 +546,7 @@ Namespace DeliveryOrderLine.Editor
                     .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.FullControl
                 Else
                     'Disable the Save Button.
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                 End If
 
                 ' The & in the caption marks C as the access key, matching the Alt+C shortcut in
@@ -567,7 +567,7 @@ Namespace DeliveryOrderLine.Editor
                 'If The Screen is In Add Mode then Disable Delete Button
                 If .DeliveryOrderLineID Is Nothing Then 'Add Mode
                     'Disable The Delete Button
-                    .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
+                    .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.View
                 Else
                     'Enable the Delete Button
                     .MainDeleteButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.FullControl

@@ -259,7 +259,7 @@ Public Class BusinessLogic
             If isDirty AndAlso isValid Then
                 .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Allow
             Else
-                .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
             End If
 
             'Cancel
@@ -276,7 +276,7 @@ Public Class BusinessLogic
             If .StockTargetID.HasValue Then
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Allow
             Else
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = Security.PermissionType.View
             End If
 
         End With

@@ -56,7 +56,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Private _childView As DataGridView
     Private _data As DataTable
     Private _childData As DataTable
-    Private _isReadOnly As Boolean
     Private _isBinding As Boolean
 
     Friend ReadOnly View As DataGridView = NewView()
@@ -354,8 +353,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ApplyColumnPermissions()
     End Sub
 
+    ''' <summary>
+    ''' A read-only grid stays usable: its columns and buttons show their own permissions (the screens set
+    ''' those of a read-only grid's columns themselves, and keep data-action buttons such as Return there).
+    ''' </summary>
     Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
-      _isReadOnly = isReadOnly
       ApplyColumnPermissions()
     End Sub
 
@@ -368,14 +370,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
     ''' <summary>
-    ''' The permission a column or menu item shows: its current permission, limited by its design permission
-    ''' (a key column designed Invisible stays hidden, a column designed ReadOnly stays read-only, whatever the
-    ''' user's grant; the data binders switch the error button between ReadOnly and Save this way).
+    ''' The permission a column or menu item shows: its current permission, in which the user's grant for its
+    ''' security group is resolved through its design permission (a column designed Hidden is hidden for a
+    ''' limited grant and shown for a full one). A column without a group has no grant to resolve its design
+    ''' through, so its design applies as it is: the data binders switch the error button between Hidden and
+    ''' ReadOnly this way, and key columns designed Invisible stay hidden.
     ''' </summary>
-    Private Shared Function PermissionOf(permissions As ControlPermissions) As PermissionType
+    Friend Shared Function PermissionOf(permissions As ControlPermissions) As PermissionType
       Dim current = permissions.CurrentPermissionType
-      Dim design = permissions.DesignPermissionType
-      If design > PermissionType.Enabled Then design = PermissionType.Enabled
+      If Not String.IsNullOrEmpty(permissions.SecurityGroup) Then Return current
+      Dim design = ControlPermissions.Level(permissions.DesignPermissionType)
       If design > PermissionType.NotSet AndAlso design < current Then Return design
       Return current
     End Function
@@ -387,21 +391,19 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If kind = ColumnKind.Button OrElse kind = ColumnKind.DropDownButton Then
         dgvColumn.ReadOnly = True
       Else
-        dgvColumn.ReadOnly = _isReadOnly OrElse permission <> PermissionType.Enabled OrElse String.IsNullOrEmpty(dgvColumn.DataPropertyName) OrElse
+        dgvColumn.ReadOnly = permission <> PermissionType.Enabled OrElse String.IsNullOrEmpty(dgvColumn.DataPropertyName) OrElse
                              kind = ColumnKind.Separator OrElse kind = ColumnKind.Image
       End If
     End Sub
 
     ''' <summary>
     ''' Whether a button works: Enabled, or ReadOnly on a button that is neither a data action nor modal (the
-    ''' rule the screens follow too); the grid itself must not be read-only for a data action, and the column's
-    ''' rule column, when it has one, must be True in the row.
+    ''' rule the screens follow too), and the column's rule column, when it has one, must be True in the row.
     ''' </summary>
-    Private Function IsClickable(permissions As ControlPermissions, isDataAction As Boolean, ruleColumn As GridColumn, row As GridRow) As Boolean
+    Friend Function IsClickable(permissions As ControlPermissions, isDataAction As Boolean, ruleColumn As GridColumn, row As GridRow) As Boolean
       Dim permission = PermissionOf(permissions)
       Dim allowed = permission = PermissionType.Enabled OrElse
                     (permission = PermissionType.ReadOnly AndAlso Not isDataAction AndAlso Not permissions.IsModal)
-      If isDataAction AndAlso _isReadOnly Then allowed = False
       If allowed AndAlso ruleColumn IsNot Nothing AndAlso row IsNot Nothing Then
         Dim rule = row.Value(ruleColumn)
         If rule IsNot Nothing AndAlso Not CBool(rule) Then allowed = False
