@@ -229,7 +229,7 @@ Namespace PurchaseOrderLine.Editor
                 ' The price per item is the case price divided by the case size, then multiplied
                 ' by ItemQty and rounded to 2 places away from zero, e.g. 10.00 / 3 * 2 = 6.666…
                 ' which gives 6.67.
-                fields.LinePriceTextBox.Value = Math.Round(CDec((fields.BatchPriceTextBox.Value / CDec(fields.BatchSizeTextBox.Value)) * fields.ItemQtyTextBox.Value), 2, MidpointRounding.AwayFromZero)
+                fields.LinePriceTextBox.Value = Math.Round(If((fields.BatchPriceTextBox.Value / CDec(fields.BatchSizeTextBox.Value)) * fields.ItemQtyTextBox.Value, 0), 2, MidpointRounding.AwayFromZero)
             Else
                 fields.LinePriceTextBox.Value = Nothing
             End If
