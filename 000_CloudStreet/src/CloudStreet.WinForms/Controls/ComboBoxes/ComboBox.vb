@@ -4,12 +4,13 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
 
   ''' <summary>
   ''' A drop-down list over the rows of a DataTable: it shows the display member and its value is the value
-  ''' member of the chosen row (an Integer key), Nothing when no row is chosen. Typing completes from the list.
+  ''' member of the chosen row (an Integer key), Nothing when no row is chosen. The choice is from the fixed
+  ''' list only: typing moves to the item it starts, and text that is no item cannot be entered.
   ''' </summary>
   Public Class ComboBox
     Inherits BaseControl
 
-    Private ReadOnly _combo As New System.Windows.Forms.ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDown,
+    Private ReadOnly _combo As New System.Windows.Forms.ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDownList,
                                                                          .AutoCompleteMode = AutoCompleteMode.SuggestAppend,
                                                                          .AutoCompleteSource = AutoCompleteSource.ListItems}
     Private _isAutoComplete As Boolean = True
@@ -24,7 +25,6 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
       _combo.BindingContext = New BindingContext()
       AddHandler _combo.SelectedIndexChanged, Sub(s, e) If Not AreEventsSuppressed Then RaiseEvent SelectedValueChanged(Me, e)
       AddHandler _combo.KeyDown, AddressOf Combo_KeyDown
-      AddHandler _combo.Leave, AddressOf Combo_Leave
     End Sub
 
     ''' <summary>The control belongs to a filter panel.</summary>
@@ -134,14 +134,6 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
       If e.KeyCode = Keys.Enter AndAlso Not _combo.DroppedDown Then
         e.SuppressKeyPress = True
         RaiseEvent EnterKeyPressed(Me, EventArgs.Empty)
-      End If
-    End Sub
-
-    ''' <summary>Text typed that matches no item leaves nothing chosen.</summary>
-    Private Sub Combo_Leave(sender As Object, e As EventArgs)
-      If _combo.SelectedIndex < 0 AndAlso _combo.Text <> "" Then
-        Dim index = _combo.FindStringExact(_combo.Text)
-        If index >= 0 Then _combo.SelectedIndex = index Else _combo.Text = ""
       End If
     End Sub
 
