@@ -19,6 +19,8 @@ Namespace CloudStreet.WinForms.Layout.Panels
       Margin = System.Windows.Forms.Padding.Empty
       If padding.HasValue Then Me.Padding = padding.Value
       Dock = DockStyle.Fill
+      ' A layout of its own height (a filter panel's list of filters) is scrolled to when it is taller than the panel.
+      If height.HasValue Then AutoScroll = True
     End Sub
 
     Public Property Id As String
