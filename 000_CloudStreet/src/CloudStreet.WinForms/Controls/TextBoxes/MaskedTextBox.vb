@@ -9,6 +9,7 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
 
     Private _formatString As String
     Private _isFormatting As Boolean
+    Private _isFocusFormatting As Boolean
 
     Public Property FormatString As String
       Get
@@ -45,22 +46,36 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       End Try
     End Sub
 
+    ''' <summary>
+    ''' The same value shown in the other format as the box takes or loses the focus is no change: it raises no
+    ''' TextChanged (the screens' handlers would mark a screen changed that was only tabbed through after loading).
+    ''' </summary>
     Protected Overrides Sub OnTextChanged(e As EventArgs)
+      If _isFocusFormatting Then Return
       If Not _isFormatting AndAlso ContainsFocus Then ReadText(Box.Text)
       MyBase.OnTextChanged(e)
+    End Sub
+
+    Private Sub ShowValueOnFocus(forEditing As Boolean)
+      _isFocusFormatting = True
+      Try
+        ShowValue(forEditing)
+      Finally
+        _isFocusFormatting = False
+      End Try
     End Sub
 
     Protected Overrides Sub OnEnter(e As EventArgs)
       MyBase.OnEnter(e)
       If Not Box.ReadOnly Then
-        ShowValue(True)
+        ShowValueOnFocus(True)
         Box.SelectAll()
       End If
     End Sub
 
     Protected Overrides Sub OnLeave(e As EventArgs)
       ReadText(Box.Text)
-      ShowValue(False)
+      ShowValueOnFocus(False)
       MyBase.OnLeave(e)
     End Sub
 
