@@ -49,8 +49,8 @@ Public Class PermissionLevelTests
       ' Add Supplier's address boxes and Discontinue Stock's names stay read-only whatever the grant.
       Assert.Equal(PermissionType.ReadOnly, Grid.PermissionOf(Column(PermissionType.ReadOnlyEx)))
       Assert.Equal(PermissionType.Disabled, Grid.PermissionOf(Column(PermissionType.Visible___Disabled)))
-      ' The error button has no group: the data binders switch it between Hidden and ReadOnly.
-      Dim errorButton = Column(PermissionType.Hidden, Nothing)
+      ' The error button has no group: the data binders switch it between Hidden (or None) and ReadOnly.
+      Dim errorButton = Column(PermissionType.None, Nothing)
       Assert.Equal(PermissionType.Hidden, Grid.PermissionOf(errorButton))
       errorButton.DesignPermissionType = PermissionType.ReadOnly
       Assert.Equal(PermissionType.ReadOnly, Grid.PermissionOf(errorButton))

@@ -20,7 +20,6 @@ Namespace CloudStreet.WinForms.Security
     Inherit = 0
     Inherited = 0
     NoCheck = 0
-    None = 0
     Residual = 0
     Value = 0
     ' Hidden: the control is not shown
@@ -58,6 +57,7 @@ Namespace CloudStreet.WinForms.Security
     NonDisplay = 1
     NoPermission = 1
     NoRights = 1
+    None = 1
     NotAllowed = 1
     NotAvailable = 1
     NotVisible = 1
