@@ -77,6 +77,27 @@ Namespace CloudStreet.WinForms.Layout.Panels
       table.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
     End Sub
 
+    ''' <summary>
+    ''' The height the fixed parts of a layout need: fixed sections at their height, other sections as tall as
+    ''' their tallest column's fixed rows, with the paddings.
+    ''' </summary>
+    Friend Function FixedHeight(sections As List(Of ViewSection)) As Single
+      Dim total As Single = 0
+      For Each section In sections
+        If section.HeightSizeType = SizeType.Absolute Then
+          total += section.Height
+        Else
+          Dim tallest As Single = 0
+          For Each column In section.ViewColumns
+            Dim rows = column.ViewRows.Where(Function(r) r.HeightSizeType = SizeType.Absolute).Sum(Function(r) r.Height)
+            tallest = Math.Max(tallest, rows + column.Padding.Vertical)
+          Next
+          total += tallest + section.Padding.Vertical
+        End If
+      Next
+      Return total
+    End Function
+
     ''' <summary>Lays out the panels a cell holds, also those inside a control such as a tab dock.</summary>
     Friend Sub ApplyNested(control As Control)
       If TypeOf control Is Panel Then

@@ -60,7 +60,8 @@ Namespace CloudStreet.WinForms.Layout.Panels
       _isApplied = True
       If _height.HasValue Then
         Dock = DockStyle.Top
-        Height = _height.Value
+        ' Never shorter than its fixed rows need, so the last filters are not cut off but scrolled to.
+        Height = Math.Max(_height.Value, CInt(Math.Ceiling(LayoutBuilder.FixedHeight(ViewSections))))
       End If
       LayoutBuilder.Build(Me, ViewSections)
     End Sub
