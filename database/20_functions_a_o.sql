@@ -689,7 +689,8 @@ BEGIN
   END IF;
   FOR r IN SELECT c.clientid FROM client c WHERE coalesce(c.isactive, false) AND coalesce(c.issentstatements, false)
              AND c.clientid <> 1 AND fn_client_balance(c.clientid) <> 0 ORDER BY c.clientid LOOP
-    INSERT INTO clientstatement (clientid, addedbyuid, statementdatetime) VALUES (r.clientid, fn_currentdbuserid(), localtimestamp)
+    INSERT INTO clientstatement (clientid, locationid, addedbyuid, statementdatetime)
+    VALUES (r.clientid, (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid()), fn_currentdbuserid(), localtimestamp)
     RETURNING clientstatementid INTO p_clientstatementid;
     PERFORM fn_clientstatement_build(p_clientstatementid);
     n := n + 1;
