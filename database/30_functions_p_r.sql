@@ -501,15 +501,17 @@ $$;
 CREATE FUNCTION usp_getproduct_byclientid(p_isactive boolean DEFAULT NULL, p_clientid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "ISACTIVE" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m_supplierpriceid_supplierid.clientid::int,
+  SELECT p_clientid::int,
     coalesce(m.isactive, false)::boolean,
     (fn_productfullname(m.productid))::varchar,
     m.productid::int
   FROM product m
-  LEFT JOIN supplierprice m_supplierpriceid ON m_supplierpriceid.supplierpriceid = m.supplierpriceid
-  LEFT JOIN supplier m_supplierpriceid_supplierid ON m_supplierpriceid_supplierid.supplierid = m_supplierpriceid.supplierid
+  -- The products the client's sales orders can hold: every active product, and every product already
+  -- on a line of one of the client's orders.
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
-    AND (p_clientid IS NULL OR m_supplierpriceid_supplierid.clientid = p_clientid)
+    AND (p_clientid IS NULL OR coalesce(m.isactive, false)
+      OR EXISTS (SELECT 1 FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
+                 WHERE l.productid = m.productid AND s.clientid = p_clientid))
   ORDER BY m.productname
 $$;
 
