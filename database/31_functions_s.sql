@@ -823,7 +823,7 @@ CREATE FUNCTION usp_getsalesorderline_pendinglist(p_dispatchlocationid int DEFAU
 RETURNS TABLE ("CLIENTNAME" varchar, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "ORDERDATETIME" timestamp, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "SALEBYUID" int, "SALEBYUSERDISPLAYNAME" varchar, "SALELOCATIONID" int, "SALELOCATIONNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m_clientid.clientname::varchar,
-    m.dispatchlocationid::int,
+    coalesce(m.dispatchlocationid, m_salesorderid.dispatchlocationid)::int,
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderdatetime::timestamp,
     (coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0))::numeric,
@@ -839,14 +839,17 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.stocktypeid::int,
     m_salesorderid_stocktypeid.stocktypename::varchar
   FROM salesorderline m
-  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
-  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = m.dispatchlocationid
+  JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN client m_clientid ON m_clientid.clientid = m_salesorderid.clientid
+  LEFT JOIN location m_dispatchlocationid ON m_dispatchlocationid.locationid = coalesce(m.dispatchlocationid, m_salesorderid.dispatchlocationid)
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   LEFT JOIN dbuser m_salesorderid_salebyuid ON m_salesorderid_salebyuid.dbuserid = m_salesorderid.salebyuid
   LEFT JOIN location m_salesorderid_salelocationid ON m_salesorderid_salelocationid.locationid = m_salesorderid.salelocationid
   LEFT JOIN stocktype m_salesorderid_stocktypeid ON m_salesorderid_stocktypeid.stocktypeid = m_salesorderid.stocktypeid
-  WHERE (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+  -- Pending: a line of a confirmed order (not open, incomplete or cancelled) with something left to dispatch.
+  WHERE m_salesorderid.orderstatusid IN (4, 5, 6, 7)
+    AND coalesce(m.itemqty, 0) - coalesce(m.dispatchedqty, 0) > 0
+    AND (p_dispatchlocationid IS NULL OR coalesce(m.dispatchlocationid, m_salesorderid.dispatchlocationid) = p_dispatchlocationid)
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_salebyuid IS NULL OR m_salesorderid.salebyuid = p_salebyuid)
