@@ -167,6 +167,10 @@ INSERT INTO clienttype (clienttypeid, clienttypename) VALUES
   (4, 'Corporate'),
   (5, 'Staff')
 ON CONFLICT DO NOTHING;
+-- Each client type sells as one of the two parent types that the code names by id: 1 Retail (a sales
+-- order's gift vouchers and tasting notes) and 3 Trade (a client company).
+UPDATE clienttype SET parentclienttypeid = CASE WHEN clienttypeid IN (3, 4) THEN 3 ELSE 1 END
+WHERE clienttypeid IN (1, 2, 3, 4, 5) AND parentclienttypeid IS NULL;
 
 INSERT INTO bondedpicklisttype (bondedpicklisttypeid, bondedpicklisttypename) VALUES
   (1, 'BS Transfer'),

@@ -1775,6 +1775,10 @@ BEGIN
       RAISE EXCEPTION '*The sales order no longer exists';
     END IF;
   END IF;
+  -- The order keeps its client's type and that type's parent (1 Retail, 3 Trade), which its screens read.
+  UPDATE salesorder s SET clienttypeid = c.clienttypeid, parentclienttypeid = t.parentclienttypeid
+  FROM client c LEFT JOIN clienttype t ON t.clienttypeid = c.clienttypeid
+  WHERE s.salesorderid = p_salesorderid AND c.clientid = s.clientid;
 END $$;
 
 CREATE FUNCTION usp_savesalesorder_delivery(p_deliverycontactid int DEFAULT NULL, p_giftmsg varchar DEFAULT NULL, p_personalmsg varchar DEFAULT NULL, p_picklistmsg varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_scheduleddispatchdate timestamp DEFAULT NULL, p_deliveryfirstname varchar DEFAULT NULL, p_deliverylastname varchar DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_overridedeliverycost numeric DEFAULT NULL, p_deliveryaddressid int DEFAULT NULL)

@@ -228,11 +228,11 @@ BEGIN
     RAISE EXCEPTION '*Please select a client';
   END IF;
   IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
+    INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, parentclienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
       salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent)
-    SELECT c.clientid, c.clientid, c.clienttypeid, p_deliverylocationid, p_dispatchlocationid,
+    SELECT c.clientid, c.clientid, c.clienttypeid, t.parentclienttypeid, p_deliverylocationid, p_dispatchlocationid,
       coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent
-    FROM client c WHERE c.clientid = p_clientid
+    FROM client c LEFT JOIN clienttype t ON t.clienttypeid = c.clienttypeid WHERE c.clientid = p_clientid
     RETURNING salesorderid INTO p_salesorderid;
     IF p_salesorderid IS NULL THEN
       RAISE EXCEPTION '*The client no longer exists';
