@@ -145,6 +145,9 @@ UPDATE bondedpicklisttype SET hasclient = bondedpicklisttypeid IN (5, 6, 7, 8),
 UPDATE purchaseorderstatus SET isuseroption = orderstatusid IN (1, 4, 8, 11);
 UPDATE vattype SET sortorder = vattypeid WHERE sortorder IS NULL;
 UPDATE producttype SET sortorder = producttypeid, isstockitem = producttypeid <> 4 WHERE sortorder IS NULL;
+-- The one gift voucher product (type 4, zero-rated) that a sales order's gift voucher lines sell.
+INSERT INTO product (productname, producerid, producttypeid, isactive, vattypeid)
+SELECT 'Gift Voucher', 1, 4, true, 2 WHERE NOT EXISTS (SELECT 1 FROM product WHERE producttypeid = 4);
 
 INSERT INTO title (titleid, titlename) VALUES (1, 'Mr'), (2, 'Mrs'), (3, 'Miss'), (4, 'Ms'), (5, 'Dr')
 ON CONFLICT DO NOTHING;

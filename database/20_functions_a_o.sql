@@ -1027,7 +1027,8 @@ BEGIN
     v_qty := CASE WHEN p_salesorderlineid IS NOT NULL THEN coalesce(p_dispatchqty, 0)
                   ELSE coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0) END;
     IF v_qty = 0 THEN CONTINUE; END IF;
-    IF l.st <> 4 THEN
+    -- Duty-only lines and lines of a product type that is no stock item (a gift voucher) move no stock.
+    IF l.st <> 4 AND coalesce((SELECT t.isstockitem FROM producttype t WHERE t.producttypeid = l.producttypeid), true) THEN
       v_sl := coalesce(p_dispatchstocklocationid, l.defaultdispatchstocklocationid, fn_location_stocklocationid(l.loc));
       IF v_sl IS NULL THEN
         RAISE EXCEPTION '*A dispatch stock location is required';
