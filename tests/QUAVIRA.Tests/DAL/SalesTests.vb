@@ -1,0 +1,161 @@
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.Helpers
+Imports Silos = QUAVIRA.Common.DAL.Silos
+
+''' <summary>
+''' Sales orders as the screens save and read them (Sales Orders, Sales Order Details, Pending Sales,
+''' Generate All Statements, gift vouchers), through the data layer, the SQL Server stand-in and the
+''' database, as the seeded administrator. Each test adds its own client and orders.
+''' </summary>
+<Collection("RENNONOR.DataLayer")>
+Public Class SalesTests
+
+    Private Const SERVER As String = "sqlserver.example"
+
+    Private Shared Sub Open()
+        RENNONOR.DataLayer = New AppDBService()
+        Assert.True(RENNONOR.DataLayer.OpenConn(SERVER, "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+    End Sub
+
+    Private Shared Function Saved(result As Framework.ProcResult) As Integer
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+        Return CInt(result.ReturnValue)
+    End Function
+
+    Private Shared Function NewClient(clientTypeID As Integer, Optional isSentStatements As Boolean = False) As Integer
+        Return Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, clientTypeID,
+            Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, isSentStatements, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+    End Function
+
+    Private Shared Function NewOrder(clientID As Integer) As Integer
+        Return Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+    End Function
+
+    ''' <summary>A gift voucher line on the order; returns the line (the voucher number).</summary>
+    Private Shared Function AddGiftVoucher(salesOrderID As Integer) As Integer
+        Return Saved(RENNONOR.DataLayer.SalesOrderLine_GiftVoucher.Save(20D, Nothing, salesOrderID, Nothing, Nothing))
+    End Function
+
+    Private Shared Sub Confirm(salesOrderID As Integer)
+        Dim result = RENNONOR.DataLayer.SalesOrder_Confirm.Execute(salesOrderID)
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+    End Sub
+
+    Private Shared Sub DispatchAll(salesOrderID As Integer)
+        Dim result = RENNONOR.DataLayer.Movement_SaleStockDispatch.Execute(IsSaleProcess:=True, SalesOrderID:=salesOrderID)
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+    End Sub
+
+    Private Shared Function Ids(data As DataTable, column As String) As List(Of Integer?)
+        Return data.AsEnumerable().Select(Function(row) row.Field(Of Integer?)(column)).ToList()
+    End Function
+
+    <Fact>
+    Public Sub ASavedOrderKeepsItsClientsType()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+
+            Dim order = RENNONOR.DataLayer.SalesOrder.Get(salesOrderID)
+            Assert.Equal("Trade", order.GetSingleValue(Of String)(Silos.SalesOrder.Fields.CLIENTTYPENAME))
+            Dim byType = RENNONOR.DataLayer.SalesOrder_List.Get(ClientID:=clientID, ClientTypeID:=3)
+            Assert.Equal({CType(salesOrderID, Integer?)}, Ids(byType.Data, Silos.SalesOrder_List.Fields.SALESORDERID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheClientsProductListHoldsTheProductsOnItsOrders()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim salesOrderLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim productID = RENNONOR.DataLayer.SalesOrderLine.Get(Nothing, salesOrderLineID).GetSingleValue(Of Integer?)(Silos.SalesOrderLine.Fields.PRODUCTID)
+
+            Dim products = RENNONOR.DataLayer.Product_ByClientID.Get(False, clientID)
+
+            Assert.True(products.Success, products.ExtendedErrorMessage)
+            Assert.Contains(productID, Ids(products.Data, Silos.Product_ByClientID.Fields.PRODUCTID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PendingSalesAreConfirmedLinesWithSomethingLeftToSend()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            AddGiftVoucher(salesOrderID)
+            Dim pending = Function() Ids(RENNONOR.DataLayer.SalesOrderLine_PendingList.Get().Data, Silos.SalesOrderLine_PendingList.Fields.SALESORDERID)
+
+            Assert.DoesNotContain(salesOrderID, pending())
+            Confirm(salesOrderID)
+            Assert.Contains(salesOrderID, pending())
+            DispatchAll(salesOrderID)
+            Assert.DoesNotContain(salesOrderID, pending())
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheSaleNoFilterFindsEachOrder()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim salesOrderIDs = {NewOrder(clientID), NewOrder(clientID), NewOrder(clientID)}
+
+            For Each salesOrderID In salesOrderIDs
+                Dim found = RENNONOR.DataLayer.SalesOrder_List.Get(SalesOrderNo:=salesOrderID)
+                Assert.Equal({CType(salesOrderID, Integer?)}, Ids(found.Data, Silos.SalesOrder_List.Fields.SALESORDERNO))
+            Next
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GenerateAllGivesEachStatementTheUsersDepot()
+        Open()
+        Dim adminID = RENNONOR.DataLayer.DBUser_ByUserName.Get("admin").GetSingleValue(Of Integer?)(Silos.DBUser_ByUserName.Fields.DBUSERID)
+        Dim formerLocationID = RENNONOR.DataLayer.DBUser.Get(adminID, False).GetSingleValue(Of Integer?)(Silos.DBUser.Fields.CURRENTLOCATIONID)
+        Try
+            Dim locationID = Saved(RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, "Test depot " & Guid.NewGuid().ToString("N").Substring(0, 8), 1, Nothing, Nothing, Nothing))
+            Assert.True(RENNONOR.DataLayer.DBUser_UpdateCurrentLocation.Execute(locationID, adminID).Success)
+            Dim clientID = NewClient(3, isSentStatements:=True)
+            Dim salesOrderID = NewOrder(clientID)
+            AddGiftVoucher(salesOrderID)
+            Confirm(salesOrderID)
+
+            Assert.True(RENNONOR.DataLayer.ClientStatement_Generate.Execute(Nothing, Nothing).Success)
+
+            Dim statementID = RENNONOR.DataLayer.ClientStatement_List.Get(ClientID:=clientID).GetSingleValue(Of Integer?)(Silos.ClientStatement_List.Fields.CLIENTSTATEMENTID)
+            Assert.Equal(locationID, RENNONOR.DataLayer.ClientStatement.Get(statementID).GetSingleValue(Of Integer?)(Silos.ClientStatement.Fields.LOCATIONID))
+        Finally
+            RENNONOR.DataLayer.DBUser_UpdateCurrentLocation.Execute(formerLocationID, adminID)
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AGiftVoucherSoldToARetailClientCanBeSelectedOnAReceipt()
+        Open()
+        Try
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder_AddFromClientPrice.Execute(NewClient(2)))
+            Assert.Equal(1, RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.PARENTCLIENTTYPEID))
+
+            Dim voucherNo = AddGiftVoucher(salesOrderID)
+            Confirm(salesOrderID)
+            DispatchAll(salesOrderID)
+
+            Dim vouchers = RENNONOR.DataLayer.VoucherNo_Search.Get(Nothing)
+            Assert.Contains(CType(voucherNo, Integer?), Ids(vouchers.Data, Silos.VoucherNo_Search.Fields.VOUCHERNO))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+End Class
