@@ -1,4 +1,4 @@
--- Business procedures of the entities A to O: Gets, Saves and Deletes (DESIGN.md section 3).
+-- Business procedures of the entities A to O: Gets, Saves and Deletes.
 -- A Get filters on every parameter it is given (an empty parameter or a False flag filters nothing);
 -- a Save inserts when its key is empty or unknown and updates otherwise; a Delete refuses while other
 -- records use the row.

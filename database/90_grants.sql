@@ -1,6 +1,6 @@
 -- Sets the identity counters past the seeded keys, grants the program's group role its rights, and
 -- makes a login role QUAVIRA_<user name> for every active user that has none yet, with the user's
--- temporary password (DESIGN.md section 3). Safe to run again: existing login roles keep their password.
+-- temporary password. Safe to run again: existing login roles keep their password.
 SET client_min_messages = warning;
 DO $$
 DECLARE t record;

@@ -1,4 +1,4 @@
-' Stand-in for the security web service (DESIGN.md section 2): its two back ends, the QUAVIRA database
+' Stand-in for the security web service: its two back ends, the QUAVIRA database
 ' (PostgreSQL through Npgsql, calling the database's own functions) and the e-mail server (the SMTP server of
 ' RemoteServer 1, as the program's EmailHelper uses it).
 Imports System.Net.Mail

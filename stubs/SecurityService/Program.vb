@@ -1,4 +1,4 @@
-' Stand-in for the security web service that SecurityHelper calls (DESIGN.md section 2): an HTTPS JSON service
+' Stand-in for the security web service that SecurityHelper calls: an HTTPS JSON service
 ' at https://securityservice.example answering POST VerifyLogin, TwoFactorAccessCodeRequest,
 ' TwoFactorAuthenticatorRequest, passwordreset and passwordchange. It checks users against the QUAVIRA
 ' database through its own functions and sends access codes and temporary passwords by e-mail. Usage:

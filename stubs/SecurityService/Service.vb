@@ -1,4 +1,4 @@
-' Stand-in for the security web service (DESIGN.md section 2): the five calls of SecurityHelper, with the
+' Stand-in for the security web service: the five calls of SecurityHelper, with the
 ' request and answer shapes it sends and reads. A plain sign-in service: the user's password is checked by the
 ' database (usp_permissions_processdbuser_checkpassword), a second factor is asked for where DBUser.HASTWOFACTOR
 ' says so (unless the device is trusted), and access codes, authenticator setups and temporary passwords go out

@@ -1,4 +1,4 @@
--- The database login of the security service stand-in (DESIGN.md section 2), run by ./start as PostgreSQL's
+-- The database login of the security service stand-in, run by ./start as PostgreSQL's
 -- superuser with the password in the psql variable pw. Safe to run again: it makes the role when missing and
 -- sets its password each time. It works through the program's rights (quavira_users) and may change the
 -- password of the users' login roles QUAVIRA_<user> (CREATEROLE), as a password reset needs.

@@ -1,4 +1,4 @@
-' Stand-in for Microsoft SQL Server (DESIGN.md section 2): listens for TDS 7.4 clients and hands every
+' Stand-in for Microsoft SQL Server: listens for TDS 7.4 clients and hands every
 ' call to PostgreSQL 15. Usage:
 '   SqlServerStandIn [--listen host:port] [--postgres host:port] [--master-database name]
 ' or the environment variables SQLSERVER_STANDIN_LISTEN, SQLSERVER_STANDIN_POSTGRES and

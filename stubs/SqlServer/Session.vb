@@ -499,7 +499,7 @@ Friend Class Session
         End Using
     End Function
 
-    ''' <summary>The PostgreSQL parameter for a TDS value (DESIGN.md section 3 types).</summary>
+    ''' <summary>The PostgreSQL parameter for a TDS value (SqlDbType to PostgreSQL type).</summary>
     Private Shared Function ToPostgres(p As Param) As NpgsqlParameter
         Dim t As NpgsqlDbType
         Select Case p.Type.Code

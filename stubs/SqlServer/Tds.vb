@@ -314,7 +314,7 @@ Friend Enum ColKind
     Bin
 End Enum
 
-''' <summary>A result column as the stand-in announces it in COLMETADATA (DESIGN.md type mapping).</summary>
+''' <summary>A result column as the stand-in announces it in COLMETADATA (the PostgreSQL type's TDS type).</summary>
 Friend Class ColumnInfo
     Public Name As String
     Public Kind As ColKind

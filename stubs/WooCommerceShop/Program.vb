@@ -1,4 +1,4 @@
-' Stand-in for a WooCommerce shop (DESIGN.md section 2): the REST API under /wp-json/wc/v3/ that WooCommerceHelper
+' Stand-in for a WooCommerce shop: the REST API under /wp-json/wc/v3/ that WooCommerceHelper
 ' reaches through WooCommerceNET (products, products/categories, products/tags, orders, customers), over plain
 ' HTTP, with the records kept in one JSON file. Usage:
 '   WooCommerceShopStandIn [--listen host:port] [--data file.json] [--key consumer-key] [--secret consumer-secret]

@@ -1,4 +1,4 @@
-' Stand-in for a WooCommerce shop (DESIGN.md section 2): the records and the rules of the REST API calls that
+' Stand-in for a WooCommerce shop: the records and the rules of the REST API calls that
 ' WooCommerceHelper makes: lists with paging (per_page, page) and the filters include, exclude, after, status
 ' and order; read, add, change and delete one record. All records live in one JSON file, written after each
 ' change: {"next_id": n, "products": [...], "products/categories": [...], "products/tags": [...],

@@ -5,7 +5,7 @@ Imports Telerik.WinControls.UI
 
 Namespace Currency.List
 	''' <summary>
-	''' Builds the product tag list screen: a fixed header band above a tab dock whose "Grid" tab
+	''' Builds the currency list screen: a fixed header band above a tab dock whose "Grid" tab
 	''' holds the grid and its buttons.
 	''' </summary>
 	Public Class View
