@@ -76,7 +76,7 @@ Namespace PurchaseOrder.Details
 
 					' The new order opens in a fresh detail screen; this screen keeps its own
 					' order.
-					My.Forms.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With {.PurchaseOrderID = .PurchaseOrderID}, False)
+					My.Forms.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters With {.PurchaseOrderID = CType(result.Fields, Editor.Fields).PurchaseOrderID}, False)
 
 				End With
 
