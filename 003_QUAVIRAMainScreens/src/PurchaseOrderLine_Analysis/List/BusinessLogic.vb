@@ -45,7 +45,7 @@ Public Class BusinessLogic
                 ' product part tests ProductID but prints the selector text.
                 Dim reportHelper As New CloudStreet.Reporting.Helpers.ReportHelper(
                                                         New QUAVIRA.Common.Reports.PurchaseOrderLine_Analysis.Excel.Report(
-                                                                                  String.Format("Purchase Analysis{0}{1}", If(.PurchaseOrderNoFilterTextBox.Value IsNot Nothing, " - " + .PurchaseOrderNoFilterTextBox.Value, ""), If(.ProductID.HasValue, " - " + .ProductIDFilterSelector.Value, "")),
+                                                                                  String.Format("Purchase Analysis{0}{1}", If(.PurchaseOrderNoFilterTextBox.Value IsNot Nothing, " - " & .PurchaseOrderNoFilterTextBox.Value, ""), If(.ProductID.HasValue, " - " + .ProductIDFilterSelector.Value, "")),
                                                                                   .PurchaseOrderNoFilterTextBox.Value, .ProductID, .ProducerIDFilterComboBox.SelectedValue, .OrderStatusIDFilterComboBox.SelectedValue))
                 ' A false result means the export failed. The helper's own message is shown.
                 If Not reportHelper.OpenAsExcel(Nothing, Nothing) Then
