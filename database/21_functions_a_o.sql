@@ -2433,6 +2433,9 @@ BEGIN
   DELETE FROM location WHERE locationid = p_locationid;
 END $$;
 
+-- Callers without a LocationID want the one letterhead and sender depot: the head office (the purchase
+-- order document and Process Purchase, a report whose order has no depot), or the wine agency depot
+-- when they ask for it.
 CREATE FUNCTION usp_getlocation(p_isactive boolean DEFAULT NULL, p_isheadoffice boolean DEFAULT NULL, p_locationid int DEFAULT NULL,
   p_iswwagency boolean DEFAULT NULL)
 RETURNS TABLE ("ADDRESSTEXT" varchar, "CONTACTTEXT" varchar, "DEFAULTSTOCKLOCATIONID" int, "DEPARTMENTCODE" varchar,
@@ -2448,6 +2451,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isheadoffice, false) OR coalesce(t.isheadoffice, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
+    AND (p_locationid IS NOT NULL OR coalesce(p_iswwagency, false) OR coalesce(t.isheadoffice, false))
   ORDER BY t.sortorder, t.locationname
 $$;
 
