@@ -1095,6 +1095,8 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.purchaseorderid DESC
 $$;
 
+-- The orders that Delivery Check-In can still take in: neither cancelled nor invoiced, with a line that has
+-- something outstanding (the same orders that "Delivered >>" on the order checks in as a whole).
 CREATE FUNCTION usp_getpurchaseorder_deliverycheckinlist(p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYLOCATIONID" int, "ORDERSTATUSNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "SCHEDULEDDELIVERYDATE" date, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
@@ -1114,6 +1116,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchaseorderno IS NULL OR (m.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
+    AND fn_purchaseorder_hasdeliverydue(m.purchaseorderid)
   ORDER BY m.purchaseorderid DESC
 $$;
 
@@ -1195,6 +1198,8 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.purchaseorderid DESC
 $$;
 
+-- The purchase order selector: the search text finds an order by its number (PO12 or 12) or by its
+-- supplier's or client's name; an empty search lists every order.
 CREATE FUNCTION usp_getpurchaseorder_search(p_dbsearchtext varchar DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("CURRENCYCODE" varchar, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric)
 LANGUAGE sql STABLE AS $$
@@ -1211,7 +1216,8 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(trim(p_dbsearchtext), '') = ''
+         OR concat_ws(' ', 'PO' || m.purchaseorderid, m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || trim(p_dbsearchtext) || '%')
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY m.purchaseorderid DESC
@@ -1396,6 +1402,7 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.purchaseorderlineid DESC
 $$;
 
+-- The lines of the orders that Delivery Check-In lists, filtered by the same scheduled delivery dates.
 CREATE FUNCTION usp_getpurchaseorderline_deliverycheckinlist(p_deliverylocationid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL)
 RETURNS TABLE ("BATCHSIZE" int, "DELIVERYDEFAULTSTOCKLOCATIONNAME" varchar, "DELIVERYLOCATIONID" int, "DELIVERYQTY" numeric, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ISORGANIC" boolean, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "NOTES" varchar, "OUTSTANDINGBATCHQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "REJECTQTY" numeric, "SHORTNOTES" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
@@ -1428,8 +1435,9 @@ LANGUAGE sql STABLE AS $$
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
     AND (p_purchaseorderno IS NULL OR (m_purchaseorderid.purchaseorderid) = p_purchaseorderno)
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-    AND (p_deliveryfromdate IS NULL OR m_purchaseorderid.orderdatetime >= p_deliveryfromdate::date)
-    AND (p_deliverytodate IS NULL OR m_purchaseorderid.orderdatetime < p_deliverytodate::date + 1)
+    AND (p_deliveryfromdate IS NULL OR m_purchaseorderid.scheduleddeliverydate >= p_deliveryfromdate::date)
+    AND (p_deliverytodate IS NULL OR m_purchaseorderid.scheduleddeliverydate < p_deliverytodate::date + 1)
+    AND fn_purchaseorder_hasdeliverydue(m.purchaseorderid)
   ORDER BY m.purchaseorderlineid DESC
 $$;
 

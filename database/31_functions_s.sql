@@ -1871,6 +1871,9 @@ BEGIN
   IF coalesce(trim(p_stocklocationname), '') = '' THEN
     RAISE EXCEPTION '*Please enter the stock location name';
   END IF;
+  IF p_locationid IS NULL THEN
+    RAISE EXCEPTION '*Please select the depot';
+  END IF;
   IF coalesce(p_stocklocationid, 0) = 0 THEN
     INSERT INTO stocklocation (locationid, stocklocationname)
     VALUES (p_locationid, p_stocklocationname) RETURNING stocklocationid INTO p_stocklocationid;
@@ -1937,18 +1940,28 @@ BEGIN
   END IF;
 END $$;
 
+-- A price takes its supplier and stock type from its quote; a new price becomes its product's supplier
+-- price (Product Details shows it, and purchase order lines offer the product for that supplier).
 CREATE FUNCTION usp_savesupplierprice(p_batchprice numeric DEFAULT NULL, p_batchsize int DEFAULT NULL, p_productid int DEFAULT NULL, INOUT p_supplierpriceid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
+DECLARE q supplierquote;
 BEGIN
+  SELECT * INTO q FROM supplierquote WHERE supplierquoteid = p_supplierquoteid;
+  IF NOT FOUND THEN
+    RAISE EXCEPTION '*Please select the supplier quote';
+  END IF;
   IF coalesce(p_supplierpriceid, 0) = 0 THEN
-    INSERT INTO supplierprice (batchprice, batchsize, productid, supplierquoteid)
-    VALUES (p_batchprice, p_batchsize, p_productid, p_supplierquoteid) RETURNING supplierpriceid INTO p_supplierpriceid;
+    INSERT INTO supplierprice (batchprice, batchsize, productid, stocktypeid, supplierid, supplierquoteid)
+    VALUES (p_batchprice, p_batchsize, p_productid, q.stocktypeid, q.supplierid, p_supplierquoteid) RETURNING supplierpriceid INTO p_supplierpriceid;
+    UPDATE product SET supplierpriceid = p_supplierpriceid WHERE productid = p_productid;
   ELSE
-    UPDATE supplierprice SET batchprice = p_batchprice, batchsize = p_batchsize, productid = p_productid, supplierquoteid = p_supplierquoteid
+    UPDATE supplierprice SET batchprice = p_batchprice, batchsize = p_batchsize, productid = p_productid, stocktypeid = q.stocktypeid,
+      supplierid = q.supplierid, supplierquoteid = p_supplierquoteid
     WHERE supplierpriceid = p_supplierpriceid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The supplier price no longer exists';
     END IF;
+    UPDATE product SET supplierpriceid = p_supplierpriceid WHERE productid = p_productid AND supplierpriceid IS NULL;
   END IF;
 END $$;
 
