@@ -1,0 +1,104 @@
+Imports System.Data.SqlClient
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.Helpers
+Imports Silos = QUAVIRA.Common.DAL.Silos
+
+''' <summary>
+''' Purchasing and depots through the program's DAL, the SQL Server stand-in and the database (both started
+''' by ./start --services), as the seeded administrator. Each test adds its own supplier, product and orders.
+''' </summary>
+<Collection("RENNONOR.DataLayer")>
+Public Class PurchasingTests
+    Implements IDisposable
+
+    Public Sub New()
+        RENNONOR.DataLayer = New AppDBService()
+        Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        RENNONOR.DataLayer.CloseConn()
+    End Sub
+
+    ''' <summary>Runs one SQL batch that adds test rows and returns its single row.</summary>
+    Private Shared Function AddRows(sql As String) As DataRow
+        Dim table As New DataTable
+        Using adapter As New SqlDataAdapter(New SqlCommand(sql, RENNONOR.DataLayer.DBConnection.Conn))
+            adapter.Fill(table)
+        End Using
+        Return table.Rows(0)
+    End Function
+
+    ''' <summary>A supplier with a bonded quote, an active wine, and an open order (delivery to depot 3) of 12 of it.</summary>
+    Private Shared Function AddSupplierAndOrder(orderStatusID As Integer) As DataRow
+        Return AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " q AS (INSERT INTO dbo.supplierquote (supplierid, stocktypeid, supplierquotename, isactive, currencyid) SELECT supplierid, 3, 'PurchasingTests Quote', true, 1 FROM s RETURNING supplierquoteid, supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 3, 1, 1, " & orderStatusID & " FROM s RETURNING purchaseorderid, supplierid)," &
+            " l AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT o.purchaseorderid, o.supplierid, p.productid, 1, 12, 6, 60 FROM o, p RETURNING purchaseorderid)" &
+            " SELECT q.supplierquoteid, q.supplierid, p.productid, o.purchaseorderid FROM q, p, o")
+    End Function
+
+    <Fact>
+    Public Sub ASupplierPriceKeepsItsSupplierAndOffersTheProductForAPurchaseOrderLine()
+        Dim rows = AddSupplierAndOrder(1)
+        Dim supplierID = rows.Field(Of Integer)("supplierid"), productID = rows.Field(Of Integer)("productid")
+
+        Dim saved = RENNONOR.DataLayer.SupplierPrice.Save(150D, 6, productID, Nothing, rows.Field(Of Integer)("supplierquoteid"))
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Dim price = RENNONOR.DataLayer.SupplierPrice.Get(saved.ReturnValue).Data.Rows(0)
+        Assert.Equal(supplierID, price.Field(Of Integer?)(Silos.SupplierPrice.Fields.SUPPLIERID))
+        Assert.Equal(3, price.Field(Of Integer?)(Silos.SupplierPrice.Fields.STOCKTYPEID))
+        Dim offered = RENNONOR.DataLayer.Product_SimpleList.Get(True, True, Nothing, supplierID).Data
+        Assert.Contains(offered.AsEnumerable, Function(r) r.Field(Of Integer?)(Silos.Product_SimpleList.Fields.PRODUCTID) = productID AndAlso r.Field(Of Boolean)(Silos.Product_SimpleList.Fields.HASSUPPLIERPRICE))
+    End Sub
+
+    <Fact>
+    Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
+        For Each locationID In {1, 2, 3, 127}
+            Assert.True(RENNONOR.DataLayer.Location.Get(False, False, locationID, False).IsSingleRow, "depot " & locationID)
+        Next
+        Dim saleLocationID = RENNONOR.DataLayer.Config.Get().Data.Rows(0).Field(Of Integer?)(Silos.Config.Fields.WOOCOMMERCESALELOCATIONID)
+        Assert.True(saleLocationID.HasValue AndAlso RENNONOR.DataLayer.Location.Get(False, False, saleLocationID, False).IsSingleRow)
+    End Sub
+
+    <Fact>
+    Public Sub ALocationGetWithoutAnIdGivesTheOneHeadOffice()
+        Dim noID = RENNONOR.DataLayer.Location.Get()
+        Assert.True(noID.IsSingleRow, noID.ExtendedErrorMessage)
+        Assert.True(noID.Data.Rows(0).Field(Of Boolean)(Silos.Location.Fields.ISHEADOFFICE))
+        Assert.True(noID.Data.Rows(0).Field(Of Integer?)(Silos.Location.Fields.REMOTESERVERID).HasValue)
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryCheckInListsWhatCanBeDeliveredAndChecksInAWholeOrder()
+        Dim open = AddSupplierAndOrder(1)
+        Dim cancelled = AddSupplierAndOrder(8)
+        Dim openID = open.Field(Of Integer)("purchaseorderid")
+        Dim listed = Function() RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.Get(Nothing, Nothing, 3, Nothing, Nothing).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer)(Silos.PurchaseOrder_DeliveryCheckInList.Fields.PURCHASEORDERID)).ToList
+        Assert.Contains(openID, listed())
+        Assert.DoesNotContain(cancelled.Field(Of Integer)("purchaseorderid"), listed())
+
+        Dim delivered = RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(Nothing, 3, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, openID, Nothing, openID, Nothing, open.Field(Of Integer)("supplierid"))
+        Assert.True(delivered.Success, delivered.ExtendedErrorMessage)
+        Assert.DoesNotContain(openID, listed())
+    End Sub
+
+    <Fact>
+    Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
+        Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
+        Dim found = Function(text As String) RENNONOR.DataLayer.PurchaseOrder_Search.Get(text, Nothing, Nothing).Data.AsEnumerable.Any(Function(r) r.Field(Of Integer?)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERID) = orderID)
+        Assert.True(found("PO" & orderID))
+        Assert.True(found(Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub AStockLocationWithoutItsDepotIsRefused()
+        Dim saved = RENNONOR.DataLayer.StockLocation.Save(Nothing, Nothing, "PurchasingTests Bin")
+        Assert.False(saved.Success)
+        Assert.Equal(Constants.Enums.ErrorType.SQLValidation, saved.ErrorTypeID)
+    End Sub
+
+End Class
