@@ -49,14 +49,15 @@ INSERT INTO dbscheduler (schedulerid, schedulername, schedulerservername, databa
 VALUES (1, 'Job Manager Service', 'localhost', 6) ON CONFLICT DO NOTHING;
 
 -- The depots that the code names by id (Enums.Location: BoA 1, Edin 2, Unit 3, Inv 127), each with a
--- default stock location and the e-mail server as its sender. Unit, the warehouse that Add Receipt and
+-- default stock location and the e-mail server as its sender; Inv, the investment stock, is the bond
+-- warehouse that bonded purchases are delivered to. Unit, the warehouse that Add Receipt and
 -- Add Adjustment fall back to, is the head office: the letterhead and sender of purchase orders and of
 -- any document without a depot of its own. Orders imported from WooCommerce are sold from it.
 INSERT INTO location (locationid, locationname, locationtypeid, isactive, isheadoffice, remoteserverid, sortorder, addresstext, contacttext)
 VALUES (1, 'BoA', 1, true, false, 1, 2, 'QUAVIRA Wine Merchants' || chr(10) || 'BoA Shop', 'quavira@quavira.example'),
        (2, 'Edin', 1, true, false, 1, 3, 'QUAVIRA Wine Merchants' || chr(10) || 'Edinburgh Shop', 'quavira@quavira.example'),
        (3, 'Unit', 2, true, true, 1, 1, 'QUAVIRA Wine Merchants' || chr(10) || 'The Unit', 'quavira@quavira.example'),
-       (127, 'Inv', 2, true, false, 1, 4, 'QUAVIRA Wine Merchants' || chr(10) || 'Investment Stock', 'quavira@quavira.example')
+       (127, 'Inv', 3, true, false, 1, 4, 'QUAVIRA Wine Merchants' || chr(10) || 'Investment Stock', 'quavira@quavira.example')
 ON CONFLICT DO NOTHING;
 INSERT INTO stocklocation (locationid, stocklocationname)
 SELECT l.locationid, l.locationname || ' Main' FROM location l
