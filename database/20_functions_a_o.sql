@@ -871,19 +871,20 @@ BEGIN
   WHERE purchaseorderid = p_purchaseorderid AND coalesce(orderstatusid, 1) NOT IN (8, 10);
 END $$;
 
--- True while an order can still be delivered: it is neither cancelled nor invoiced and a line has
--- something outstanding.
+-- True while an order awaits delivery, as Delivery Check-In takes it in: it is confirmed or partially
+-- delivered (Purchase Details offers check-in only for confirmed orders not yet delivered or cancelled)
+-- and a line has something outstanding.
 CREATE OR REPLACE FUNCTION fn_purchaseorder_hasdeliverydue(p_purchaseorderid int) RETURNS boolean
 LANGUAGE sql STABLE AS $$
   SELECT EXISTS (SELECT 1 FROM purchaseorder po JOIN purchaseorderline pl ON pl.purchaseorderid = po.purchaseorderid
-                 WHERE po.purchaseorderid = p_purchaseorderid AND coalesce(po.orderstatusid, 1) NOT IN (8, 10)
+                 WHERE po.purchaseorderid = p_purchaseorderid AND coalesce(po.orderstatusid, 1) IN (4, 5)
                    AND coalesce(pl.deliveryqty, 0) < coalesce(pl.itemqty, 0))
 $$;
 
 -- Books a purchase delivery: the delivered quantity into stock (faulty bottles as faulty stock), rejected
 -- and undelivered quantities as credit lines, the line's delivered quantity and the order's status. With
--- no line given, every line with something outstanding of the order (or of the supplier's orders scheduled
--- in the date range, at the delivery location), unless cancelled or invoiced, is delivered in full.
+-- no line given, every open line of the order (or of the supplier's orders scheduled in the date range,
+-- at the delivery location) is delivered in full.
 CREATE FUNCTION usp_processmovement_purchasestockdelivery(p_deliveryfromdate timestamp DEFAULT NULL,
   p_deliverylocationid int DEFAULT NULL, p_deliveryqty numeric DEFAULT NULL, p_deliveryrotationno varchar DEFAULT NULL,
   p_deliverystocklocationid int DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL, p_faultyqty numeric DEFAULT NULL,
@@ -903,7 +904,7 @@ BEGIN
                   AND (p_deliverylocationid IS NULL OR coalesce(pl.deliverylocationid, po.deliverylocationid) = p_deliverylocationid)
                   AND (p_deliveryfromdate IS NULL OR po.scheduleddeliverydate >= p_deliveryfromdate::date)
                   AND (p_deliverytodate IS NULL OR po.scheduleddeliverydate <= p_deliverytodate::date)
-                  AND coalesce(po.orderstatusid, 1) NOT IN (8, 10) AND coalesce(pl.deliveryqty, 0) < coalesce(pl.itemqty, 0))
+                  AND coalesce(po.orderstatusid, 1) IN (4, 5) AND coalesce(pl.deliveryqty, 0) < coalesce(pl.itemqty, 0))
            ORDER BY pl.purchaseorderlineid LOOP
     IF l.orderstatusid IN (8, 10) THEN
       RAISE EXCEPTION '*Purchase order % is cancelled or invoiced', l.purchaseorderid;

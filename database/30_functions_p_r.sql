@@ -1095,8 +1095,8 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.purchaseorderid DESC
 $$;
 
--- The orders that Delivery Check-In can still take in: neither cancelled nor invoiced, with a line that has
--- something outstanding (the same orders that "Delivered >>" on the order checks in as a whole).
+-- The orders that Delivery Check-In can still take in: confirmed or partially delivered, with a line that
+-- has something outstanding (the orders that "Delivered >>" on the order checks in as a whole).
 CREATE FUNCTION usp_getpurchaseorder_deliverycheckinlist(p_deliveryfromdate timestamp DEFAULT NULL, p_deliverytodate timestamp DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYLOCATIONID" int, "ORDERSTATUSNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "SCHEDULEDDELIVERYDATE" date, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$

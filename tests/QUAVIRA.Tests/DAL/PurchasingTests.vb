@@ -29,7 +29,7 @@ Public Class PurchasingTests
         Return table.Rows(0)
     End Function
 
-    ''' <summary>A supplier with a bonded quote, an active wine, and an open order (delivery to depot 3) of 12 of it.</summary>
+    ''' <summary>A supplier with a bonded quote, an active wine, and an order in the given status (delivery to depot 3) of 12 of it.</summary>
     Private Shared Function AddSupplierAndOrder(orderStatusID As Integer) As DataRow
         Return AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
@@ -74,16 +74,15 @@ Public Class PurchasingTests
 
     <Fact>
     Public Sub DeliveryCheckInListsWhatCanBeDeliveredAndChecksInAWholeOrder()
-        Dim open = AddSupplierAndOrder(1)
-        Dim cancelled = AddSupplierAndOrder(8)
-        Dim openID = open.Field(Of Integer)("purchaseorderid")
+        Dim confirmed = AddSupplierAndOrder(4)
+        Dim confirmedID = confirmed.Field(Of Integer)("purchaseorderid")
         Dim listed = Function() RENNONOR.DataLayer.PurchaseOrder_DeliveryCheckInList.Get(Nothing, Nothing, 3, Nothing, Nothing).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer)(Silos.PurchaseOrder_DeliveryCheckInList.Fields.PURCHASEORDERID)).ToList
-        Assert.Contains(openID, listed())
-        Assert.DoesNotContain(cancelled.Field(Of Integer)("purchaseorderid"), listed())
+        Assert.Contains(confirmedID, listed())
+        Assert.DoesNotContain(AddSupplierAndOrder(8).Field(Of Integer)("purchaseorderid"), listed())
 
-        Dim delivered = RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(Nothing, 3, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, openID, Nothing, openID, Nothing, open.Field(Of Integer)("supplierid"))
+        Dim delivered = RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(Nothing, 3, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, confirmedID, Nothing, confirmedID, Nothing, confirmed.Field(Of Integer)("supplierid"))
         Assert.True(delivered.Success, delivered.ExtendedErrorMessage)
-        Assert.DoesNotContain(openID, listed())
+        Assert.DoesNotContain(confirmedID, listed())
     End Sub
 
     <Fact>
