@@ -471,7 +471,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
           dataColumn = Nothing
         Case ColumnKind.Combo
           If comboData IsNot Nothing AndAlso column.KeyMember IsNot Nothing Then
-            result = New DataGridViewComboBoxColumn With {.DataSource = comboData, .ValueMember = column.KeyMember,
+            result = New DataGridViewComboBoxColumn With {.CellTemplate = New LookupCell(), .DataSource = comboData, .ValueMember = column.KeyMember,
                                                           .DisplayMember = column.TextMember, .FlatStyle = FlatStyle.Flat,
                                                           .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
           Else
@@ -941,6 +941,32 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim target = If(Nullable.GetUnderlyingType(ValueType), ValueType)
         If target Is GetType(Object) OrElse target Is GetType(String) Then Return number.Value
         Return Convert.ChangeType(number.Value, target, CultureInfo.CurrentCulture)
+      End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The cell of a look-up column: the name chosen from its list is stored as that row's key (Mono reads the
+    ''' shown name as the key itself: "Inv is not a valid value for Int32").
+    ''' </summary>
+    Private Class LookupCell
+      Inherits DataGridViewComboBoxCell
+
+      Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
+                                                    formattedValueTypeConverter As ComponentModel.TypeConverter,
+                                                    valueTypeConverter As ComponentModel.TypeConverter) As Object
+        Dim text = TryCast(formattedValue, String)
+        Dim column = TryCast(OwningColumn, DataGridViewComboBoxColumn)
+        Dim data = TryCast(If(DataSource, column?.DataSource), DataTable)
+        Dim shown = If(String.IsNullOrEmpty(DisplayMember), column?.DisplayMember, DisplayMember)
+        Dim key = If(String.IsNullOrEmpty(ValueMember), column?.ValueMember, ValueMember)
+        If text Is Nothing OrElse data Is Nothing OrElse String.IsNullOrEmpty(shown) OrElse String.IsNullOrEmpty(key) Then
+          Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End If
+        If text.Trim() = "" Then Return DBNull.Value
+        Dim row = data.AsEnumerable().FirstOrDefault(Function(r) String.Equals(Convert.ToString(r(shown), CultureInfo.CurrentCulture), text, StringComparison.CurrentCulture))
+        If row Is Nothing Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        Return row(key)
       End Function
 
     End Class
