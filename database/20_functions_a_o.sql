@@ -872,6 +872,16 @@ BEGIN
   WHERE purchaseorderid = p_purchaseorderid AND coalesce(orderstatusid, 1) NOT IN (8, 10);
 END $$;
 
+-- True while an order awaits delivery, as Delivery Check-In takes it in: it is confirmed or partially
+-- delivered (Purchase Details offers check-in only for confirmed orders not yet delivered or cancelled)
+-- and a line has something outstanding.
+CREATE OR REPLACE FUNCTION fn_purchaseorder_hasdeliverydue(p_purchaseorderid int) RETURNS boolean
+LANGUAGE sql STABLE AS $$
+  SELECT EXISTS (SELECT 1 FROM purchaseorder po JOIN purchaseorderline pl ON pl.purchaseorderid = po.purchaseorderid
+                 WHERE po.purchaseorderid = p_purchaseorderid AND coalesce(po.orderstatusid, 1) IN (4, 5)
+                   AND coalesce(pl.deliveryqty, 0) < coalesce(pl.itemqty, 0))
+$$;
+
 -- Books a purchase delivery: the delivered quantity into stock (faulty bottles as faulty stock), rejected
 -- and undelivered quantities as credit lines, the line's delivered quantity and the order's status. With
 -- no line given, every open line of the order (or of the supplier's orders scheduled in the date range,
