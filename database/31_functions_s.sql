@@ -1512,8 +1512,8 @@ LANGUAGE sql STABLE AS $$
   FROM supplierinvoice m
   LEFT JOIN supplier m_supplierid ON m_supplierid.supplierid = m.supplierid
   LEFT JOIN client m_supplierid_clientid ON m_supplierid_clientid.clientid = m_supplierid.clientid
-  WHERE (p_datefrom IS NULL OR m_supplierid_clientid.addeddatetime >= p_datefrom::date)
-    AND (p_dateto IS NULL OR m_supplierid_clientid.addeddatetime < p_dateto::date + 1)
+  WHERE (p_datefrom IS NULL OR m.invoicedate >= p_datefrom::date)
+    AND (p_dateto IS NULL OR m.invoicedate <= p_dateto::date)
     AND (p_dbsearchtext IS NULL OR concat_ws(' ', m.invoiceno, m_supplierid.suppliername, m_supplierid_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_currencyid IS NULL OR m.currencyid = p_currencyid)
     AND (p_invoiceid IS NULL OR m.invoiceid = p_invoiceid)
