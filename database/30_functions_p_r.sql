@@ -1696,6 +1696,13 @@ BEGIN
       RAISE EXCEPTION '*The product price no longer exists';
     END IF;
   END IF;
+  -- The price of its kind becomes the product's, as Product Details edits them: Retail (client type 1, duty paid),
+  -- Trade (client type 3, duty paid) and Bonded (stock type 3).
+  UPDATE product SET
+    retailproductpriceid = CASE WHEN p_stocktypeid = 1 AND p_clienttypeid = 1 THEN p_productpriceid ELSE retailproductpriceid END,
+    tradeproductpriceid = CASE WHEN p_stocktypeid = 1 AND p_clienttypeid = 3 THEN p_productpriceid ELSE tradeproductpriceid END,
+    bondedproductpriceid = CASE WHEN p_stocktypeid = 3 THEN p_productpriceid ELSE bondedproductpriceid END
+  WHERE productid = p_productid;
 END $$;
 
 CREATE FUNCTION usp_saveproductpriceimport(p_isvalid boolean DEFAULT NULL, p_errormessage varchar DEFAULT NULL, p_rowno int DEFAULT NULL, p_itemprice numeric DEFAULT NULL, INOUT p_productpriceid int DEFAULT NULL)
