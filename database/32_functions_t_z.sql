@@ -44,46 +44,66 @@ BEGIN
   DELETE FROM vattype WHERE vattypeid = p_vattypeid;
 END $$;
 
+-- Expected balances, write-offs (surplus) and floats as the Till Reconciliation screen computes them:
+-- cash expected = opening - spent + receipts, safe float = safe opening - from safe + to safe,
+-- write-off = actual - expected, cash float = actual - banked - to safe + from safe, cheques float = actual - banked.
 CREATE FUNCTION usp_gettillreconciliation(p_tillreconciliationid int DEFAULT NULL)
 RETURNS TABLE ("ADDEDDATETIME" timestamp, "CARDEXPECTEDBALANCE" numeric, "CARDRECEIPTS" numeric, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" numeric, "CASHACTUALBALANCE" numeric, "CASHBANKED" numeric, "CASHEXPECTEDBALANCE" numeric, "CASHFLOATBALANCE" numeric, "CASHFROMSAFE" numeric, "CASHOPENINGBALANCE" numeric, "CASHRECEIPTS" numeric, "CASHSPENT" numeric, "CASHTOSAFE" numeric, "CASHWRITEOFF" numeric, "CHEQUERECEIPTS" numeric, "CHEQUESACTUALBALANCE" numeric, "CHEQUESBANKED" numeric, "CHEQUESEXPECTEDBALANCE" numeric, "CHEQUESFLOATBALANCE" numeric, "CHEQUESOPENINGBALANCE" numeric, "CHEQUESWRITEOFF" numeric, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONNAME" varchar, "NOTES" varchar, "PREVDATETIME" timestamp, "SAFEFLOATBALANCE" numeric, "SAFEOPENINGBALANCE" numeric, "SUBTITLETEXT" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" numeric, "TOTALSALES" numeric, "VOUCHERSREDEEMED" numeric, "VOUCHERSSOLD" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m.addeddatetime::timestamp,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 2 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 2 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
+    r.card::numeric,
+    r.card::numeric,
     m.cardsactualbalance::numeric,
-    (coalesce(m.cardsactualbalance, 0) - coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 2 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
+    (coalesce(m.cardsactualbalance, 0) - r.card)::numeric,
     m.cashactualbalance::numeric,
     m.cashbanked::numeric,
-    (coalesce((SELECT t2.cashactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1), 0) + coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 1 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0) + coalesce(m.cashfromsafe, 0) - coalesce(m.cashtosafe, 0) - coalesce(m.cashbanked, 0) - coalesce(m.cashspent, 0))::numeric,
-    (coalesce(m.cashactualbalance, 0))::numeric,
+    (coalesce(p.cashfloat, 0) - coalesce(m.cashspent, 0) + r.cash)::numeric,
+    (coalesce(m.cashactualbalance, 0) - coalesce(m.cashbanked, 0) - coalesce(m.cashtosafe, 0) + coalesce(m.cashfromsafe, 0))::numeric,
     m.cashfromsafe::numeric,
-    ((SELECT t2.cashactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1))::numeric,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 1 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
+    p.cashfloat::numeric,
+    r.cash::numeric,
     m.cashspent::numeric,
     m.cashtosafe::numeric,
-    (coalesce(m.cashactualbalance, 0) - (coalesce((SELECT t2.cashactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1), 0) + coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 1 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0) + coalesce(m.cashfromsafe, 0) - coalesce(m.cashtosafe, 0) - coalesce(m.cashbanked, 0) - coalesce(m.cashspent, 0)))::numeric,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 3 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
+    (coalesce(m.cashactualbalance, 0) - (coalesce(p.cashfloat, 0) - coalesce(m.cashspent, 0) + r.cash))::numeric,
+    r.cheque::numeric,
     m.chequesactualbalance::numeric,
     m.chequesbanked::numeric,
-    (coalesce((SELECT t2.chequesactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1), 0) + coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 3 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0) - coalesce(m.chequesbanked, 0))::numeric,
-    (coalesce(m.chequesactualbalance, 0))::numeric,
-    ((SELECT t2.chequesactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1))::numeric,
-    (coalesce(m.chequesactualbalance, 0) - (coalesce((SELECT t2.chequesactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1), 0) + coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 3 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0) - coalesce(m.chequesbanked, 0)))::numeric,
+    (coalesce(p.chequesfloat, 0) + r.cheque)::numeric,
+    (coalesce(m.chequesactualbalance, 0) - coalesce(m.chequesbanked, 0))::numeric,
+    p.chequesfloat::numeric,
+    (coalesce(m.chequesactualbalance, 0) - (coalesce(p.chequesfloat, 0) + r.cheque))::numeric,
     m.confirmedbyuid::int,
     m.confirmeddatetime::timestamp,
     m_locationid.locationname::varchar,
     m.notes::varchar,
-    ((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid))::timestamp,
+    w.prevdatetime::timestamp,
     ((SELECT sum(coalesce(t2.cashtosafe, 0) - coalesce(t2.cashfromsafe, 0)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid <= m.tillreconciliationid))::numeric,
     (coalesce((SELECT sum(coalesce(t2.cashtosafe, 0) - coalesce(t2.cashfromsafe, 0)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), 0))::numeric,
     ('TR' || m.tillreconciliationid || coalesce(' - ' || (SELECT l.locationname FROM location l WHERE l.locationid = m.locationid), ''))::varchar,
     m.tillreconciliationid::int,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
-    (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 5 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
-    (coalesce((SELECT sum(l.linepriceincvat) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.producttypeid = 4 AND s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric
+    r.total::numeric,
+    (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce(w.prevdatetime, '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
+    r.voucher::numeric,
+    (coalesce((SELECT sum(l.linepriceincvat) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.producttypeid = 4 AND s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce(w.prevdatetime, '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  -- The period runs from the location's previous reconciliation to this one's confirmation (or now).
+  CROSS JOIN LATERAL (SELECT max(t2.addeddatetime) AS prevdatetime FROM tillreconciliation t2
+                      WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid) w
+  -- The opening balances are the floats the previous reconciliation left, as the screen computes floats:
+  -- cash actual - banked - to safe + from safe, cheques actual - banked.
+  LEFT JOIN LATERAL (SELECT coalesce(t2.cashactualbalance, 0) - coalesce(t2.cashbanked, 0) - coalesce(t2.cashtosafe, 0) + coalesce(t2.cashfromsafe, 0) AS cashfloat,
+                            coalesce(t2.chequesactualbalance, 0) - coalesce(t2.chequesbanked, 0) AS chequesfloat
+                     FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid
+                     ORDER BY t2.tillreconciliationid DESC LIMIT 1) p ON true
+  CROSS JOIN LATERAL (SELECT coalesce(sum(a.amt) FILTER (WHERE a.paymentmethodid = 1), 0) AS cash,
+                             coalesce(sum(a.amt) FILTER (WHERE a.paymentmethodid = 2), 0) AS card,
+                             coalesce(sum(a.amt) FILTER (WHERE a.paymentmethodid = 3), 0) AS cheque,
+                             coalesce(sum(a.amt) FILTER (WHERE a.paymentmethodid = 5), 0) AS voucher,
+                             coalesce(sum(a.amt), 0) AS total
+                      FROM (SELECT cr.paymentmethodid, CASE WHEN cr.ispayment THEN -cr.receiptamt ELSE cr.receiptamt END AS amt
+                            FROM clientreceipt cr WHERE cr.locationid = m.locationid AND cr.receiptdatetime > coalesce(w.prevdatetime, '-infinity')
+                              AND cr.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)) a) r
   WHERE (p_tillreconciliationid IS NULL OR m.tillreconciliationid = p_tillreconciliationid)
   ORDER BY m.tillreconciliationid DESC
 $$;
@@ -94,11 +114,11 @@ LANGUAGE sql STABLE AS $$
   SELECT ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.addedbyuid))::varchar,
     m.addeddatetime::timestamp,
     m.cardsactualbalance::numeric,
-    (coalesce(m.cardsactualbalance, 0) - coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 2 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar,
+    d."CARDSWRITEOFF"::varchar,
     m.cashbanked::numeric,
-    (coalesce(m.cashactualbalance, 0) - (coalesce((SELECT t2.cashactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1), 0) + coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 1 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0) + coalesce(m.cashfromsafe, 0) - coalesce(m.cashtosafe, 0) - coalesce(m.cashbanked, 0) - coalesce(m.cashspent, 0)))::varchar,
+    d."CASHWRITEOFF"::varchar,
     m.chequesbanked::numeric,
-    (coalesce(m.chequesactualbalance, 0) - (coalesce((SELECT t2.chequesactualbalance FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid ORDER BY t2.tillreconciliationid DESC LIMIT 1), 0) + coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.paymentmethodid = 3 AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0) - coalesce(m.chequesbanked, 0)))::varchar,
+    d."CHEQUESWRITEOFF"::varchar,
     ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
     m.confirmedbyuid::int,
     m.confirmeddatetime::timestamp,
@@ -109,6 +129,7 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
+  CROSS JOIN LATERAL usp_gettillreconciliation(m.tillreconciliationid) d
   WHERE (p_reconciliationdatefrom IS NULL OR m.addeddatetime >= p_reconciliationdatefrom::date)
     AND (p_reconciliationdateto IS NULL OR m.addeddatetime < p_reconciliationdateto::date + 1)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)

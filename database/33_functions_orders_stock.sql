@@ -663,6 +663,10 @@ BEGIN
     RAISE EXCEPTION '*The till reconciliation no longer exists';
   ELSIF EXISTS (SELECT 1 FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid AND confirmeddatetime IS NOT NULL) THEN
     RAISE EXCEPTION '*The till reconciliation is already confirmed';
+  ELSIF EXISTS (SELECT 1 FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid AND cashactualbalance IS NULL) THEN
+    RAISE EXCEPTION '*Actual Closing Balance is required';
+  ELSIF EXISTS (SELECT 1 FROM tillreconciliation WHERE tillreconciliationid = p_tillreconciliationid AND cashbanked IS NULL) THEN
+    RAISE EXCEPTION '*Cash / Cheques To Bank is required';
   END IF;
   UPDATE tillreconciliation SET confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid()
   WHERE tillreconciliationid = p_tillreconciliationid;
