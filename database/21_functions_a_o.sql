@@ -2536,7 +2536,9 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotbonded, false) OR t.locationtypeid IS DISTINCT FROM 3)
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (NOT coalesce(p_isstocklocation, false) OR EXISTS (SELECT 1 FROM stocklocation s WHERE s.locationid = t.locationid))
+    -- A stock location is a depot of a type that holds stock (shop, warehouse, bond warehouse, at supplier: each takes
+    -- deliveries into its bins), whether or not it has a bin yet.
+    AND (NOT coalesce(p_isstocklocation, false) OR t.locationtypeid IN (1, 2, 3, 4))
     AND (NOT coalesce(p_issalelocation, false) OR t.locationtypeid IN (1, 2))
     AND (NOT coalesce(p_isshop, false) OR t.locationtypeid = 1)
   ORDER BY t.sortorder, t.locationname
