@@ -483,7 +483,8 @@ BEGIN
           max(ancestorid) FILTER (WHERE ancestortypeid = 5) AS subreg FROM chain GROUP BY regionid)
   UPDATE region r SET continentregionid = a.continent, countryregionid = a.country, regionregionid = a.reg,
     subregionregionid = a.subreg,
-    childregiontypeid = (SELECT min(c.regiontypeid) FROM region c WHERE c.parentregionid = r.regionid)
+    -- A region without children keeps the child type usp_saveregion gave it.
+    childregiontypeid = coalesce((SELECT min(c.regiontypeid) FROM region c WHERE c.parentregionid = r.regionid), r.childregiontypeid)
   FROM a WHERE a.regionid = r.regionid;
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% region(s) refreshed', n;

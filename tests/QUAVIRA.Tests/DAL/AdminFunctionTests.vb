@@ -1,0 +1,91 @@
+Imports QUAVIRA.Common.DAL
+Imports QUAVIRA.Common.Helpers
+Imports Silos = QUAVIRA.Common.DAL.Silos
+
+''' <summary>
+''' Depots, till reconciliations and the geo tree as their screens save and read them, through the
+''' SQL Server stand-in and the database. Each test adds its own depot or region.
+''' </summary>
+<Collection("RENNONOR.DataLayer")>
+Public Class AdminFunctionTests
+
+    Private Shared Sub OpenAsAdmin()
+        RENNONOR.DataLayer = New AppDBService()
+        Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+    End Sub
+
+    ''' <summary>A new shop, without bins or till reconciliations.</summary>
+    Private Shared Function NewShop() As Integer
+        Dim saved = RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, "Test shop " & Guid.NewGuid.ToString("N").Substring(0, 8), Constants.Enums.LocationType.Shop, Nothing, Nothing, Nothing)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+        Return saved.ReturnValue
+    End Function
+
+    <Fact>
+    Public Sub StockLocationsOfferANewShopWithoutBins()
+        OpenAsAdmin()
+        Try
+            Dim shopID = NewShop()
+
+            Dim depots = RENNONOR.DataLayer.Location_SimpleList.Get(False, False, False, True, False, True, False, False)
+
+            Assert.True(depots.Success, depots.ExtendedErrorMessage)
+            Assert.Contains(depots.Data.AsEnumerable, Function(r) r.Field(Of Integer?)(Silos.Location_SimpleList.Fields.LOCATIONID) = shopID)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ATillReconciliationComputesAsItsScreen()
+        OpenAsAdmin()
+        Try
+            Dim added = RENNONOR.DataLayer.TillReconciliation_Add.Execute(NewShop(), Nothing)
+            Assert.True(added.Success, added.ExtendedErrorMessage)
+            Dim saved = RENNONOR.DataLayer.TillReconciliation.Save(Nothing, 120D, 20D, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, added.ReturnValue)
+            Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+            Dim till = RENNONOR.DataLayer.TillReconciliation.Get(added.ReturnValue)
+
+            ' No opening balance, receipts or spending: nothing expected, 120 over, and 100 left after banking 20.
+            Assert.Equal(0D, CDec(till.GetSingleValue(Of Decimal?)(Silos.TillReconciliation.Fields.CASHEXPECTEDBALANCE)))
+            Assert.Equal(120D, CDec(till.GetSingleValue(Of Decimal?)(Silos.TillReconciliation.Fields.CASHWRITEOFF)))
+            Assert.Equal(100D, CDec(till.GetSingleValue(Of Decimal?)(Silos.TillReconciliation.Fields.CASHFLOATBALANCE)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ATillReconciliationIsNotConfirmedWithoutItsRequiredFields()
+        OpenAsAdmin()
+        Try
+            Dim added = RENNONOR.DataLayer.TillReconciliation_Add.Execute(NewShop(), Nothing)
+            Assert.True(added.Success, added.ExtendedErrorMessage)
+
+            Dim confirmed = RENNONOR.DataLayer.TillReconciliation_Confirm.Execute(added.ReturnValue)
+
+            Assert.Equal(Constants.Enums.ErrorType.SQLValidation, confirmed.ErrorTypeID)
+            Assert.Contains("Actual Closing Balance is required", confirmed.UserErrorMessage())
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AChildlessRegionKeepsItsChildRegionType()
+        OpenAsAdmin()
+        Try
+            Dim saved = RENNONOR.DataLayer.Region.Save(Nothing, Nothing, Nothing, "Test continent " & Guid.NewGuid.ToString("N").Substring(0, 8), 2)
+            Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+            Dim refreshed = RENNONOR.DataLayer.ChildRegion_Refresh.Execute
+            Assert.True(refreshed.Success, refreshed.ExtendedErrorMessage)
+
+            Assert.Equal(3, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, saved.ReturnValue).GetSingleValue(Of Integer?)(Silos.Region.Fields.CHILDREGIONTYPEID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+End Class
