@@ -1901,18 +1901,18 @@ END $$;
 CREATE FUNCTION usp_getcontactlog(p_clientid int DEFAULT NULL, p_contactlogid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" timestamp, "ACTIONPRIORITYID" int,
   "ACTIONPRIORITYNAME" varchar, "ADDEDBYUID" int, "ADDEDBYUSERINITIALS" varchar, "ADDEDDATETIME" timestamp,
-  "CLIENTID" bigint, "CLIENTNAME" varchar, "COMPLETEDBYUID" int, "COMPLETEDBYUSERINITIALS" varchar,
-  "COMPLETEDDATETIME" timestamp, "CONTACTLOGID" bigint, "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar,
-  "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" bigint,
+  "CLIENTID" int, "CLIENTNAME" varchar, "COMPLETEDBYUID" int, "COMPLETEDBYUSERINITIALS" varchar,
+  "COMPLETEDDATETIME" timestamp, "CONTACTLOGID" int, "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar,
+  "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int,
   "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.actionbyuid)::int, (db1197.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
     (ac1198.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1199.userinitials)::varchar,
-    (t.addeddatetime)::timestamp, (t.clientid)::bigint, (cl1200.clientname)::varchar, (t.completedbyuid)::int,
-    (db1201.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
+    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1200.clientname)::varchar, (t.completedbyuid)::int,
+    (db1201.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.notes)::varchar, (coalesce(t.actionpriorityid, 99))::int, (left(t.notes,
-    100))::varchar, (t.subject)::varchar, (t.supplierid)::bigint, (su1202.suppliername)::varchar,
+    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1202.suppliername)::varchar,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
   LEFT JOIN dbuser db1197 ON db1197.dbuserid = t.actionbyuid

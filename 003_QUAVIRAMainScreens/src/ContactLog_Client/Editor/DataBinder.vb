@@ -86,7 +86,7 @@ Public Class DataBinder
                 'visible at all - it depends on whether we want them to be displayed or changed.
                 'For example, if the screen is being used to display a ClaimHistory against a Client
                 'for the GP Screens, then the Client context would not normally be visible
-                If (.ContactLogID.HasValue) Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Long?)(QUAVIRA.Common.DAL.Silos.ContactLog.Fields.CLIENTID, True)
+                If (.ContactLogID.HasValue) Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ContactLog.Fields.CLIENTID, True)
                 ' An existing entry takes ClientID from its own record. A new one takes it from
                 ' the spawn parameters, and only on first initialisation, so later refreshes keep
                 ' the current value.

@@ -77,7 +77,7 @@ Namespace ContactLog_Supplier.Editor
         End If
 
 
-        If .ContactLogID.HasValue Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Long?)(DAL.Silos.ContactLog.Fields.SUPPLIERID)
+        If .ContactLogID.HasValue Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.ContactLog.Fields.SUPPLIERID)
         ' An existing entry takes its supplier from the loaded row. A new entry takes it from the
         ' spawn parameters only once, so a refresh of an unsaved entry keeps the supplier already
         ' set.

@@ -240,7 +240,7 @@ Public Class BusinessLogic
 					If row.Value(Fields.ContactLogGrid_Columns.ContactLogID) Is Nothing Then Return
 					Dim res = App.MainForm.OpenDialog(GetType(Screens.ContactLog_Supplier.Editor.Configuration), _
 														New Screens.ContactLog_Supplier.Editor.SpawnParameters() With _
-														{.ContactLogID = CType(row.Value(Fields.ContactLogGrid_Columns.ContactLogID), Int32?)})
+														{.ContactLogID = DirectCast(row.Value(Fields.ContactLogGrid_Columns.ContactLogID), Int32?)})
 
 					If res.Result <> DialogResult.Cancel OrElse res.HasRowVersionValidation Then
 						_cfg.Refresh()

@@ -49,10 +49,10 @@ Namespace DAL.Silos.ContactLog
         Friend Function ApplyLinq(ByVal [ClientID] As Integer?, ByVal [ContactLogID] As Integer?, ByVal [SupplierID] As Integer?) As CacheItem
             Dim query As IEnumerable(Of DataRow) = MasterData.AsEnumerable
 
-            ' Columns are read as Int64?, and a row holding null in the column never matches.
-            If [ClientID].HasValue Then query = query.Where(Function(r) r.Field(Of Int64?)(ContactLog.Fields.CLIENTID) = [ClientID])
-            If [ContactLogID].HasValue Then query = query.Where(Function(r) r.Field(Of Int64?)(ContactLog.Fields.CONTACTLOGID) = [ContactLogID])
-            If [SupplierID].HasValue Then query = query.Where(Function(r) r.Field(Of Int64?)(ContactLog.Fields.SUPPLIERID) = [SupplierID])
+            ' Columns are read as Integer?, and a row holding null in the column never matches.
+            If [ClientID].HasValue Then query = query.Where(Function(r) r.Field(Of Integer?)(ContactLog.Fields.CLIENTID) = [ClientID])
+            If [ContactLogID].HasValue Then query = query.Where(Function(r) r.Field(Of Integer?)(ContactLog.Fields.CONTACTLOGID) = [ContactLogID])
+            If [SupplierID].HasValue Then query = query.Where(Function(r) r.Field(Of Integer?)(ContactLog.Fields.SUPPLIERID) = [SupplierID])
 
             ' CopyToDataTable throws on an empty sequence, so when nothing matches, Clone keeps
             ' the same columns with zero rows.
