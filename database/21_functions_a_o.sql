@@ -1725,11 +1725,11 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getclienttype(p_clienttypeid int DEFAULT NULL)
-RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEPARTMENTCODE" varchar, "MARGINFLOORPERCENT" numeric,
+RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEPARTMENTCODE" int, "MARGINFLOORPERCENT" numeric,
   "MARGININCLDELIVERYFLOORPERCENT" numeric, "NOMINALCODE" varchar, "PARENTCLIENTTYPEID" int,
   "PARENTCLIENTTYPENAME" varchar, "PROMOTIONTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clienttypeid)::int, (t.clienttypename)::varchar, (t.departmentcode)::varchar,
+  SELECT (t.clienttypeid)::int, (t.clienttypename)::varchar, (t.departmentcode)::int,
     (t.marginfloorpercent)::numeric, (t.marginincldeliveryfloorpercent)::numeric, (t.nominalcode)::varchar,
     (t.parentclienttypeid)::int, (cl1159.clienttypename)::varchar, (t.promotiontext)::varchar
   FROM clienttype t
@@ -1905,14 +1905,14 @@ CREATE FUNCTION usp_getcontactlog(p_clientid int DEFAULT NULL, p_contactlogid in
 RETURNS TABLE ("ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" timestamp, "ACTIONPRIORITYID" int,
   "ACTIONPRIORITYNAME" varchar, "ADDEDBYUID" int, "ADDEDBYUSERINITIALS" varchar, "ADDEDDATETIME" timestamp,
   "CLIENTID" int, "CLIENTNAME" varchar, "COMPLETEDBYUID" int, "COMPLETEDBYUSERINITIALS" varchar,
-  "COMPLETEDDATETIME" timestamp, "CONTACTLOGID" bigint, "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar,
+  "COMPLETEDDATETIME" timestamp, "CONTACTLOGID" int, "CONTACTLOGSTATUSNAME" varchar, "CONTACTNAME" varchar,
   "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int,
   "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.actionbyuid)::int, (db1197.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
     (ac1198.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1199.userinitials)::varchar,
     (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1200.clientname)::varchar, (t.completedbyuid)::int,
-    (db1201.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::bigint,
+    (db1201.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.notes)::varchar, (coalesce(t.actionpriorityid, 99))::int, (left(t.notes,
     100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1202.suppliername)::varchar,
@@ -2543,7 +2543,9 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotbonded, false) OR t.locationtypeid IS DISTINCT FROM 3)
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (NOT coalesce(p_isstocklocation, false) OR EXISTS (SELECT 1 FROM stocklocation s WHERE s.locationid = t.locationid))
+    -- A stock location is a depot of a type that holds stock (shop, warehouse, bond warehouse, at supplier: each takes
+    -- deliveries into its bins), whether or not it has a bin yet.
+    AND (NOT coalesce(p_isstocklocation, false) OR t.locationtypeid IN (1, 2, 3, 4))
     AND (NOT coalesce(p_issalelocation, false) OR t.locationtypeid IN (1, 2))
     AND (NOT coalesce(p_isshop, false) OR t.locationtypeid = 1)
   ORDER BY t.sortorder, t.locationname
