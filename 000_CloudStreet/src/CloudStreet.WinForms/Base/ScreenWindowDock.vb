@@ -56,13 +56,28 @@ Namespace CloudStreet.WinForms.Base
       End Try
     End Sub
 
+    ''' <summary>
+    ''' Removes a window. When it is the active one, its neighbour (the next, else the one before) becomes
+    ''' active first: Mono neither shows the tab that takes the removed one's place nor, for the last tab,
+    ''' forgets the removed index before it paints.
+    ''' </summary>
     Friend Sub RemoveWindow(window As BaseScreenWindow)
       Dim page = TryCast(window.Parent, TabPage)
       If page Is Nothing Then Exit Sub
       Dim isLocked = IsNonActiveWindowsLocked
       IsNonActiveWindowsLocked = False
-      _tabs.TabPages.Remove(page)
-      IsNonActiveWindowsLocked = isLocked
+      Dim index = _tabs.TabPages.IndexOf(page)
+      Dim isActive = _tabs.SelectedTab Is page
+      Dim isQuiet = Me.IsQuiet
+      Me.IsQuiet = True
+      Try
+        If isActive AndAlso _tabs.TabCount > 1 Then _tabs.SelectedIndex = If(index = _tabs.TabCount - 1, index - 1, index + 1)
+        _tabs.TabPages.Remove(page)
+      Finally
+        Me.IsQuiet = isQuiet
+        IsNonActiveWindowsLocked = isLocked
+      End Try
+      If isActive AndAlso Not isQuiet AndAlso _tabs.TabCount > 0 Then RaiseEvent ActiveWindowChanged(Me, EventArgs.Empty)
     End Sub
 
     Friend Sub SetCaption(window As BaseScreenWindow)
