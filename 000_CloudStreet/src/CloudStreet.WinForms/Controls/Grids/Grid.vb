@@ -907,9 +907,30 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
         If _isCommittingNewRow Then
           _isCommittingNewRow = False
+          Dim source = DataSource
+          If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() SettleAddedRow(source)))
           Return
         End If
         MyBase.OnUserAddedRow(e)
+      End Sub
+
+      ''' <summary>
+      ''' Mono leaves the committed row pending in the data and its own rows out of step with it, so that typing
+      ''' in or leaving the fresh empty row lost the text, left blank rows or failed. Once the commit is over the
+      ''' row is ended, the rows read again and the current cell entered afresh: on the empty row this starts
+      ''' adding the next row, as a click there does.
+      ''' </summary>
+      Private Sub SettleAddedRow(source As Object)
+        If DataSource IsNot source OrElse CurrentCell Is Nothing OrElse IsCurrentCellInEditMode Then Return
+        Dim column = CurrentCell.ColumnIndex
+        Dim row = CurrentCell.RowIndex
+        Dim manager = DirectCast(BindingContext(DataSource, DataMember), CurrencyManager)
+        manager.EndCurrentEdit()
+        manager.Refresh()
+        OnDataBindingComplete(New DataGridViewBindingCompleteEventArgs(ComponentModel.ListChangedType.Reset))
+        If row >= Rows.Count Then Return
+        CurrentCell = Rows(0).Cells(column)
+        CurrentCell = Rows(row).Cells(column)
       End Sub
 
       ''' <summary>Mono ticks a clicked check box only in its editing value and never commits it; it is committed here, as a tick counts at once.</summary>
