@@ -38,7 +38,8 @@ Namespace BondedStockTransfer.List
 			If Grid_DATA.CacheItem.Success = False Then Throw New Structures.ScreenDataException(Grid_DATA.CacheItem)
 			f.Grid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enabled
 
-			With Grid_DATA.CacheItem.Data
+			Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+			With gridData
 				' Error rows are cloned from the grid's previous data, which had these five
 				' columns appended, so they must be added here in the same order for the ItemArray
 				' copies below.
@@ -64,7 +65,7 @@ Namespace BondedStockTransfer.List
 
 						'This will enable the grid to update existing rows correctly
 
-						Dim rows As IEnumerable(Of DataRow) = From rRow As DataRow In Grid_DATA.CacheItem.Data.Rows
+						Dim rows As IEnumerable(Of DataRow) = From rRow As DataRow In gridData.Rows
 															   Where rRow.Field(Of Integer?)(Fields.Grid_Columns.ID.ColumnName) = rowId
 															   Select rRow
 
@@ -80,13 +81,13 @@ Namespace BondedStockTransfer.List
 							' the user's unsaved edits and error text reappear. This relies on
 							' ErrorData having the same column order as this table, which is why
 							' the extra columns above are appended.
-							Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(rows(0))).ItemArray = row.ItemArray
+							gridData.Rows(gridData.Rows.IndexOf(rows(0))).ItemArray = row.ItemArray
 
 						End If
 					Else
-						Dim newRow = Grid_DATA.CacheItem.Data.NewRow()
+						Dim newRow = gridData.NewRow()
 						newRow.ItemArray = row.ItemArray
-						Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+						gridData.Rows.InsertAt(newRow, 0)
 
 					End If
 
@@ -118,7 +119,7 @@ Namespace BondedStockTransfer.List
 			' ErrorData is cleared once copied in; Grid_Save creates it again only when a row
 			' fails.
 			f.Grid.ErrorData = Nothing
-			f.Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+			f.Grid.RefreshGrid(gridData)
 			f.Grid.ControlPermissions.ApplyPermissionType()
 
 		End Sub

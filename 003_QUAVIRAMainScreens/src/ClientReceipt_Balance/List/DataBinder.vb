@@ -74,7 +74,8 @@ Partial Public Class DataBinder
       '***--------------------------------------------------------------------------------------------***
       '*If you get a failure here then you've got two columns with the same name(s)
       '*Initialize the Update Flag Functionality - Grid specific functionality
-      With Grid_DATA.CacheItem.Data
+      Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+      With gridData
         '***--------------------------------------------------------------------------------------------***
         '* Required IsValid, IsDeleted and HasChanged columns - Grid specific functionality
         '***--------------------------------------------------------------------------------------------***
@@ -180,7 +181,7 @@ Partial Public Class DataBinder
       '***--------------------------------------------------------------------------------------------***
       '* Load DB values into grid, handle pages and post grid load calculated column values
       '***--------------------------------------------------------------------------------------------***
-      _cfg.Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+      _cfg.Fields.Grid.RefreshGrid(gridData, Nothing)
 
       '***--------------------------------------------------------------------------------------------***
       '* Run permission code

@@ -74,7 +74,8 @@ Namespace ClientStock.List
                 .Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
                 ' Add Row Control columns to the data source
-                With Grid_DATA.CacheItem.Data
+                Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+                With gridData
                     ' The row-control columns must exist before the error merge below, because
                     ' error rows are copied into rows of this table by position. The defaults
                     ' start every fetched row as valid, not deleted, unchanged and without error
@@ -174,7 +175,7 @@ Namespace ClientStock.List
                     _cfg.Fields.Grid.ErrorData = Nothing
 
                     ' Refresh the grid
-                    _cfg.Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+                    _cfg.Fields.Grid.RefreshGrid(gridData)
 
                 End With
 

@@ -24,7 +24,8 @@ Namespace DBUserRole.List
 
             f.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 
-            With Grid_DATA.CacheItem.Data
+            Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+            With gridData
                 ' ItemArray copies values by position, so these columns must keep the same order
                 ' as the grid data that ErrorData was cloned from.
                 .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
@@ -42,14 +43,14 @@ Namespace DBUserRole.List
                     }
 
                     If built.UserRoleID IsNot Nothing Then
-                        Dim existing = Grid_DATA.CacheItem.Data.Rows.Cast(Of DataRow).Where(Function(r) _
+                        Dim existing = gridData.Rows.Cast(Of DataRow).Where(Function(r) _
                             r.Field(Of Integer?)(Fields.Grid_Columns.UserRoleID.ColumnName) = built.UserRoleID)
 
                         If existing.Select(Function(r) r).Any Then
                             ' A failed row whose UserRoleID is still loaded replaces that row
                             ' entirely, so the user sees their unsaved values and error text, not
                             ' the stored values.
-                            Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(existing(0))).ItemArray = row.ItemArray
+                            gridData.Rows(gridData.Rows.IndexOf(existing(0))).ItemArray = row.ItemArray
                         Else
                             Dim errorText As String = row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
 
@@ -58,9 +59,9 @@ Namespace DBUserRole.List
                     Else
                         ' A failed row without a UserRoleID has no stored row to match, so it is put
                         ' back at the top of the grid.
-                        Dim insertRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+                        Dim insertRow As DataRow = gridData.NewRow
                         insertRow.ItemArray = row.ItemArray
-                        Grid_DATA.CacheItem.Data.Rows.InsertAt(insertRow, 0)
+                        gridData.Rows.InsertAt(insertRow, 0)
                     End If
                 Next
 
@@ -88,7 +89,7 @@ Namespace DBUserRole.List
             ' The errors are shown once; the next refresh loads a clean grid unless another save
             ' fails.
             f.Grid.ErrorData = Nothing
-            f.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+            f.Grid.RefreshGrid(gridData, Nothing)
 
             f.Grid.ControlPermissions.ApplyPermissionType()
         End Sub

@@ -221,7 +221,8 @@ Namespace DeliveryMethod.Details
         .DeliveryItemCostGrid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
 
         'Row validation columns
-        With DeliveryItemCostGrid_DATA.CacheItem.Data
+        Dim gridData As DataTable = DeliveryItemCostGrid_DATA.CacheItem.Data
+        With gridData
           ' These row-state columns are added to each freshly fetched table. Failed rows are
           ' copied back by ItemArray from a clone of the grid data, so the column set and order
           ' must match what was bound here.
@@ -240,7 +241,7 @@ Namespace DeliveryMethod.Details
             Dim primaryKeyValue As Integer? = errorRow.Field(Of Integer?)(Fields.DeliveryItemCostGrid_Columns.DeliveryItemCostID.ColumnName)
             If primaryKeyValue IsNot Nothing Then
               'Updated Row
-              Dim existingRow = From row As DataRow In DeliveryItemCostGrid_DATA.CacheItem.Data.Rows
+              Dim existingRow = From row As DataRow In gridData.Rows
                                 Where row.Field(Of Integer?)(Fields.DeliveryItemCostGrid_Columns.DeliveryItemCostID.ColumnName) = primaryKeyValue
                                 Select row
               ' The key is no longer in the fetched rows, so the row cannot be shown. Its ID and
@@ -249,14 +250,14 @@ Namespace DeliveryMethod.Details
                 Dim fullErrorText As String = errorRow.Field(Of String)(Fields.DeliveryItemCostGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
                 errorList.Add($"{Fields.DeliveryItemCostGrid_Columns.DeliveryItemCostID.ColumnName}: {primaryKeyValue}{vbCrLf}{If(fullErrorText.Substring(fullErrorText.IndexOf("*")) & vbCrLf, "")}")
               Else
-                DeliveryItemCostGrid_DATA.CacheItem.Data.Rows(DeliveryItemCostGrid_DATA.CacheItem.Data.Rows.IndexOf(existingRow(0))).ItemArray = errorRow.ItemArray
+                gridData.Rows(gridData.Rows.IndexOf(existingRow(0))).ItemArray = errorRow.ItemArray
               End If
             Else
               'New Row
-              Dim newRow As DataRow = DeliveryItemCostGrid_DATA.CacheItem.Data.NewRow()
+              Dim newRow As DataRow = gridData.NewRow()
               newRow.ItemArray = errorRow.ItemArray
               ' Position 0 puts failed new rows at the top of the grid.
-              DeliveryItemCostGrid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+              gridData.Rows.InsertAt(newRow, 0)
             End If
           Next
 
@@ -288,7 +289,7 @@ Namespace DeliveryMethod.Details
         ' methods create it again on the first failure.
         .DeliveryItemCostGrid.ErrorData = Nothing
 
-        .DeliveryItemCostGrid.RefreshGrid(DeliveryItemCostGrid_DATA.CacheItem.Data, Nothing)
+        .DeliveryItemCostGrid.RefreshGrid(gridData, Nothing)
         .DeliveryItemCostGrid.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         .DeliveryItemCostGrid.ControlPermissions.ApplyPermissionType()
       End With
@@ -317,7 +318,8 @@ Namespace DeliveryMethod.Details
         .DeliveryBandCostGrid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
 
         'Row validation columns
-        With DeliveryBandCostGrid_DATA.CacheItem.Data
+        Dim gridData As DataTable = DeliveryBandCostGrid_DATA.CacheItem.Data
+        With gridData
           .Columns.Add(New DataColumn(Fields.DeliveryBandCostGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
           .Columns.Add(New DataColumn(Fields.DeliveryBandCostGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
           .Columns.Add(New DataColumn(Fields.DeliveryBandCostGrid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -333,20 +335,20 @@ Namespace DeliveryMethod.Details
             Dim primaryKeyValue As Integer? = errorRow.Field(Of Integer?)(Fields.DeliveryBandCostGrid_Columns.DeliveryBandCostID.ColumnName)
             If primaryKeyValue IsNot Nothing Then
               'Updated Row
-              Dim existingRow = From row As DataRow In DeliveryBandCostGrid_DATA.CacheItem.Data.Rows
+              Dim existingRow = From row As DataRow In gridData.Rows
                                 Where row.Field(Of Integer?)(Fields.DeliveryBandCostGrid_Columns.DeliveryBandCostID.ColumnName) = primaryKeyValue
                                 Select row
               If Not existingRow.Any Then
                 Dim fullErrorText As String = errorRow.Field(Of String)(Fields.DeliveryBandCostGrid_Columns.COLUMN_ERRORTEXT.ColumnName)
                 errorList.Add($"{Fields.DeliveryBandCostGrid_Columns.DeliveryBandCostID.ColumnName}: {primaryKeyValue}{vbCrLf}{If(fullErrorText.Substring(fullErrorText.IndexOf("*")) & vbCrLf, "")}")
               Else
-                DeliveryBandCostGrid_DATA.CacheItem.Data.Rows(DeliveryBandCostGrid_DATA.CacheItem.Data.Rows.IndexOf(existingRow(0))).ItemArray = errorRow.ItemArray
+                gridData.Rows(gridData.Rows.IndexOf(existingRow(0))).ItemArray = errorRow.ItemArray
               End If
             Else
               'New Row
-              Dim newRow As DataRow = DeliveryBandCostGrid_DATA.CacheItem.Data.NewRow()
+              Dim newRow As DataRow = gridData.NewRow()
               newRow.ItemArray = errorRow.ItemArray
-              DeliveryBandCostGrid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+              gridData.Rows.InsertAt(newRow, 0)
             End If
           Next
 
@@ -374,7 +376,7 @@ Namespace DeliveryMethod.Details
 
         .DeliveryBandCostGrid.ErrorData = Nothing
 
-        .DeliveryBandCostGrid.RefreshGrid(DeliveryBandCostGrid_DATA.CacheItem.Data, Nothing)
+        .DeliveryBandCostGrid.RefreshGrid(gridData, Nothing)
         .DeliveryBandCostGrid.ControlPermissions.DesignPermissionType = PermissionType.Enabled
         .DeliveryBandCostGrid.ControlPermissions.ApplyPermissionType()
 

@@ -115,7 +115,8 @@ Public Class DataBinder
                 'this grid is a slave grid - the runtime permission is determined by a parent screen
                 .Grid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Edit 'if the user has access to this screen at all, allow them to change quantities
 
-                With Grid_DATA.CacheItem.Data
+                Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+                With gridData
 
                     'add the error columns
                     .Columns.Add(New Data.DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
@@ -186,7 +187,7 @@ Public Class DataBinder
 
                     'set the grid data to the new cacheitem + any rows left in error
                     _cfg.Fields.Grid.ErrorData = Nothing
-                    _cfg.Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+                    _cfg.Fields.Grid.RefreshGrid(gridData)
                     _cfg.Fields.Grid.ControlPermissions.DesignPermissionType = Security.PermissionType.Edit
 
                 End With

@@ -31,7 +31,8 @@ Namespace ProductSelection.List
       ' rebound.
       If Not Grid_DATA.CacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False, False)
       f.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
-      With Grid_DATA.CacheItem.Data
+      Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+      With gridData
         ' These status columns are added after loading, so error rows copied by ItemArray must
         ' have the same columns in the same order as this table.
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {
@@ -97,7 +98,7 @@ Namespace ProductSelection.List
         f.Grid.ErrorData = Nothing
 
         '-- bind
-        f.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+        f.Grid.RefreshGrid(gridData, Nothing)
         f.Grid.ControlPermissions.ApplyPermissionType()
       End With
     End Sub

@@ -77,7 +77,8 @@ Namespace PurchaseOrder.List
 
         .Grid.ControlPermissions.RuntimePermissionType = PermissionType.Edit
 
-        With Grid_DATA.CacheItem.Data
+        Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+        With gridData
 
 #Region " Add Fields Required For Processing / Validation "
 
@@ -195,7 +196,7 @@ Namespace PurchaseOrder.List
 
 #End Region
 
-          _cfg.Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+          _cfg.Fields.Grid.RefreshGrid(gridData)
 
           ' Runs after RefreshGrid so the Edit permission set above and the error button setting
           ' apply to the new rows.

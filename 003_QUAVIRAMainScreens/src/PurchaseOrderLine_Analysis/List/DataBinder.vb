@@ -60,23 +60,24 @@ Public Class DataBinder
 			' (these columns could also be hidden from the grid and in the Grid.Initialise() function or defined in the grid layout designer)
 
 			' Add in the IsValid Column
-			Grid_DATA.CacheItem.Data.Columns.Add(
+			Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+			gridData.Columns.Add(
 			New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 
 			' Add in the IsDeleted Column 
-			Grid_DATA.CacheItem.Data.Columns.Add(
+			gridData.Columns.Add(
 			New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
 
 			' Add in the HasChanged Column 
-			Grid_DATA.CacheItem.Data.Columns.Add(
+			gridData.Columns.Add(
 			New DataColumn(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
 
 			' Add in the ErrorFlag Column
-			Grid_DATA.CacheItem.Data.Columns.Add(
+			gridData.Columns.Add(
 			New DataColumn(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
 
 			' Add in the ErrorText Column
-			Grid_DATA.CacheItem.Data.Columns.Add(
+			gridData.Columns.Add(
 			New DataColumn(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
 
 			' merge any error data into the main data table
@@ -92,7 +93,7 @@ Public Class DataBinder
 					idBeingMerged = errorRow.Field(Of Integer?)(Fields.Grid_Columns.PurchaseOrderLineID.ColumnName)
 					If idBeingMerged.HasValue Then
 						' find the matching row in the main grid data table and replace it with the error row data
-						Dim matchingrows = From row As DataRow In Grid_DATA.CacheItem.Data.Rows
+						Dim matchingrows = From row As DataRow In gridData.Rows
 										   Where row.Field(Of Integer?)(Fields.Grid_Columns.PurchaseOrderLineID.ColumnName) = idBeingMerged Select row
 						' Only the first matching row is overwritten. Copying ItemArray requires
 						' the error table's columns to line up with this table, including the five
@@ -105,15 +106,15 @@ Public Class DataBinder
 							merge_Errors.Add(String.Format("{0}: {1}{2}{3}", Fields.Grid_Columns.PurchaseOrderLineID.ColumnName, idBeingMerged, vbCrLf, errormessage.Substring(errormessage.IndexOf("*")) & vbCrLf & ""))
 						Else
 							' we found an existing row in the local grid data table that matches the error row, so over-write the grid row with the error row
-							Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(matchingrows(0))).ItemArray = errorRow.ItemArray
+							gridData.Rows(gridData.Rows.IndexOf(matchingrows(0))).ItemArray = errorRow.ItemArray
 						End If
 					Else
 						' if no id, then it is a new row, so insert error row as the first row in the grid view
-						Dim newRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+						Dim newRow As DataRow = gridData.NewRow
 						newRow.ItemArray = errorRow.ItemArray
 						' Each unsaved row is inserted at the top. With several unsaved rows, the
 						' grid shows them in reverse order of the error table.
-						Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+						gridData.Rows.InsertAt(newRow, 0)
 					End If
 				Next
 
@@ -143,7 +144,7 @@ Public Class DataBinder
 			' Cleared so errors are merged only once. The next refresh shows plain server data.
 			.Grid.ErrorData = Nothing
 
-			.Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+			.Grid.RefreshGrid(gridData)
 
 			.Grid.ControlPermissions.ApplyPermissionType()
 

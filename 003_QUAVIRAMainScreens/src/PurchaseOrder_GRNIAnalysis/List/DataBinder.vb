@@ -31,7 +31,8 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			' ---------------------------------------------------------------------------------
 			' Column setup
 			' --------------------------------------------------------------------------------
-			With Grid_DATA.CacheItem.Data
+			Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+			With gridData
 				' Add the ISVALID column.
 				.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 				' Add the ISDELETED column.
@@ -53,7 +54,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 					Dim errorPurchaseOrderID As Integer? = rowErrored.Field(Of Integer?)(Fields.Grid_Columns.PurchaseOrderID.ColumnName)
 					' Must do another loop to find the first unique pk  that has been affected by an error.
 					If errorPurchaseOrderID.HasValue Then
-						Dim rowsResolved = From row As DataRow In Grid_DATA.CacheItem.Data.Rows
+						Dim rowsResolved = From row As DataRow In gridData.Rows
 															 Let rowPurchaseOrderID As Integer? = row.Field(Of Integer?)(Fields.Grid_Columns.PurchaseOrderID.ColumnName)
 															 Where rowPurchaseOrderID.HasValue = True AndAlso rowPurchaseOrderID = errorPurchaseOrderID
 															 Select row
@@ -69,18 +70,18 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 							rowErrorUnresolveable.Add(String.Format("{0}: {1}{2}{3}", Fields.Grid_Columns.PurchaseOrderID.ColumnName, errorPurchaseOrderID, vbNewLine, errorText.Substring(errorText.IndexOf("*")) & vbNewLine & vbNullString))
 						Else
 							' Overwrite, error row will be displayed on the grid.
-							Dim indexRow As Integer = Grid_DATA.CacheItem.Data.Rows.IndexOf(rowsResolved(0))
+							Dim indexRow As Integer = gridData.Rows.IndexOf(rowsResolved(0))
 							' Only the first matching row is replaced, and the whole row, error
 							' columns included, takes the error row's values.
-							Grid_DATA.CacheItem.Data.Rows(indexRow).ItemArray = rowErrored.ItemArray
+							gridData.Rows(indexRow).ItemArray = rowErrored.ItemArray
 						End If
 					Else
 						' Add the row from the past error which is a new row.
-						Dim rowError As DataRow = Grid_DATA.CacheItem.Data.NewRow
+						Dim rowError As DataRow = gridData.NewRow
 						rowError.ItemArray = rowErrored.ItemArray
 						' New rows go in at index 0, so later error rows end up above earlier
 						' ones.
-						Grid_DATA.CacheItem.Data.Rows.InsertAt(rowError, 0)
+						gridData.Rows.InsertAt(rowError, 0)
 					End If
 				Next
 				' Check if a warning should be displayed
@@ -105,7 +106,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			' Clear the error data, for the next refresh.
 			_cfg.Fields.Grid.ErrorData = Nothing
 			' Load the grid.
-			Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+			Fields.Grid.RefreshGrid(gridData)
 			' After grid load, set the permissions.
 			Fields.Grid.ControlPermissions.ApplyPermissionType()
 		End Sub

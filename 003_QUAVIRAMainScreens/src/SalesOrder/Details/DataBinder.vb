@@ -751,7 +751,8 @@ Namespace SalesOrder.Details
 
 					.SalesOrderLineGrid.ControlPermissions.RuntimePermissionType = PermissionType.VisibleEnabled
 
-					With SalesOrderLineGrid_DATA.CacheItem.Data
+					Dim gridData As DataTable = SalesOrderLineGrid_DATA.CacheItem.Data
+					With gridData
 
 						' The five bookkeeping columns are added to the fetched table on every
 						' refresh, after the server columns. Error rows saved earlier were cloned
@@ -852,7 +853,7 @@ Namespace SalesOrder.Details
 					' Cleared after the merge so a later refresh does not apply the same errors
 					' again. The next failed save builds a new table.
 					.SalesOrderLineGrid.ErrorData = Nothing
-					.SalesOrderLineGrid.RefreshGrid(SalesOrderLineGrid_DATA.CacheItem.Data, Nothing)
+					.SalesOrderLineGrid.RefreshGrid(gridData, Nothing)
 					.SalesOrderLineGrid.ControlPermissions.DesignPermissionType = PermissionType.VisibleEnabled
 				Else
 					.SalesOrderLineGrid.ControlPermissions.DesignPermissionType = PermissionType.InvisibleDisabled
@@ -884,7 +885,8 @@ Namespace SalesOrder.Details
 					' below decides visibility in both cases.
 					.SalesOrderCreditLineGrid.ControlPermissions.RuntimePermissionType = PermissionType.VisibleEnabled
 
-					With SalesOrderCreditLineGrid_DATA.CacheItem.Data
+					Dim gridData As DataTable = SalesOrderCreditLineGrid_DATA.CacheItem.Data
+					With gridData
 
 						.Columns.Add(New DataColumn(Fields.SalesOrderCreditLineGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 						.Columns.Add(New DataColumn(Fields.SalesOrderCreditLineGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -960,7 +962,7 @@ Namespace SalesOrder.Details
 					End With
 
 					.SalesOrderCreditLineGrid.ErrorData = Nothing
-					.SalesOrderCreditLineGrid.RefreshGrid(SalesOrderCreditLineGrid_DATA.CacheItem.Data, Nothing)
+					.SalesOrderCreditLineGrid.RefreshGrid(gridData, Nothing)
 					.SalesOrderCreditLineGrid.ControlPermissions.DesignPermissionType = PermissionType.VisibleEnabled
 				Else
 					.SalesOrderCreditLineGrid.ControlPermissions.DesignPermissionType = PermissionType.InvisibleDisabled
@@ -990,7 +992,8 @@ Namespace SalesOrder.Details
 
 					.SalesOrderLine_VCISGrid.ControlPermissions.RuntimePermissionType = PermissionType.VisibleEnabled
 
-					With SalesOrderLine_VCISGrid_DATA.CacheItem.Data
+					Dim gridData As DataTable = SalesOrderLine_VCISGrid_DATA.CacheItem.Data
+					With gridData
 
 						.Columns.Add(New DataColumn(Fields.SalesOrderLine_VCISGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 						.Columns.Add(New DataColumn(Fields.SalesOrderLine_VCISGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -1066,7 +1069,7 @@ Namespace SalesOrder.Details
 					End With
 
 					.SalesOrderLine_VCISGrid.ErrorData = Nothing
-					.SalesOrderLine_VCISGrid.RefreshGrid(SalesOrderLine_VCISGrid_DATA.CacheItem.Data, Nothing)
+					.SalesOrderLine_VCISGrid.RefreshGrid(gridData, Nothing)
 					.SalesOrderLine_VCISGrid.ControlPermissions.DesignPermissionType = PermissionType.VisibleEnabled
 				Else
 					.SalesOrderLine_VCISGrid.ControlPermissions.DesignPermissionType = PermissionType.InvisibleDisabled
@@ -1096,7 +1099,8 @@ Namespace SalesOrder.Details
 
 					.ClientReceiptReconciliationGrid.ControlPermissions.RuntimePermissionType = PermissionType.VisibleEnabled
 
-					With ClientReceiptReconciliationGrid_DATA.CacheItem.Data
+					Dim gridData As DataTable = ClientReceiptReconciliationGrid_DATA.CacheItem.Data
+					With gridData
 
 						.Columns.Add(New DataColumn(Fields.ClientReceiptReconciliationGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 						.Columns.Add(New DataColumn(Fields.ClientReceiptReconciliationGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -1172,7 +1176,7 @@ Namespace SalesOrder.Details
 					End With
 
 					.ClientReceiptReconciliationGrid.ErrorData = Nothing
-					.ClientReceiptReconciliationGrid.RefreshGrid(ClientReceiptReconciliationGrid_DATA.CacheItem.Data, Nothing)
+					.ClientReceiptReconciliationGrid.RefreshGrid(gridData, Nothing)
 					.ClientReceiptReconciliationGrid.ControlPermissions.DesignPermissionType = PermissionType.VisibleEnabled
 				Else
 					.ClientReceiptReconciliationGrid.ControlPermissions.DesignPermissionType = PermissionType.InvisibleDisabled
@@ -1202,7 +1206,8 @@ Namespace SalesOrder.Details
 
 					.SalesOrderLine_DispatchGrid.ControlPermissions.RuntimePermissionType = PermissionType.VisibleEnabled
 
-					With SalesOrderLine_DispatchGrid_DATA.CacheItem.Data
+					Dim gridData As DataTable = SalesOrderLine_DispatchGrid_DATA.CacheItem.Data
+					With gridData
 
 						.Columns.Add(New DataColumn(Fields.SalesOrderLine_DispatchGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 						.Columns.Add(New DataColumn(Fields.SalesOrderLine_DispatchGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -1278,7 +1283,7 @@ Namespace SalesOrder.Details
 					End With
 
 					.SalesOrderLine_DispatchGrid.ErrorData = Nothing
-					.SalesOrderLine_DispatchGrid.RefreshGrid(SalesOrderLine_DispatchGrid_DATA.CacheItem.Data, Nothing)
+					.SalesOrderLine_DispatchGrid.RefreshGrid(gridData, Nothing)
 					.SalesOrderLine_DispatchGrid.ControlPermissions.DesignPermissionType = PermissionType.VisibleEnabled
 				Else
 					.SalesOrderLine_DispatchGrid.ControlPermissions.DesignPermissionType = PermissionType.InvisibleDisabled

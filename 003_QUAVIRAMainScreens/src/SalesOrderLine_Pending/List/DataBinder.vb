@@ -55,7 +55,8 @@ Namespace SalesOrderLine_Pending.List
 
                 .Grid.ControlPermissions.RuntimePermissionType = ControlPermissionType.Write 'reset control permission
 
-                With Grid_DATA.CacheItem.Data
+                Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+                With gridData
                     ' These columns must exist before any error rows are merged. Their defaults
                     ' mark every fetched line as valid, not deleted, unchanged and error free.
                     .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
@@ -119,7 +120,7 @@ Namespace SalesOrderLine_Pending.List
                     ' Clearing the error data stops the next refresh from applying the same errors
                     ' again.
                     _cfg.Fields.Grid.ErrorData = Nothing ' Flag that this refresh was done
-                    _cfg.Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+                    _cfg.Fields.Grid.RefreshGrid(gridData, Nothing)
 
                     _cfg.Fields.Grid.ControlPermissions.ApplyPermissionType()
 

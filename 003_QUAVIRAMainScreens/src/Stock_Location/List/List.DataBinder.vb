@@ -60,7 +60,8 @@ Partial Public Class DataBinder
 			.Grid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Modal
 
 			'add required columns to table for use in the screen/component
-			With Grid_DATA.CacheItem.Data
+			Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+			With gridData
 				' These columns must exist before the error rows below are copied in, because
 				' ItemArray fills by position and server error rows carry these columns, including
 				' the error text read further down.
@@ -78,7 +79,7 @@ Partial Public Class DataBinder
 						' Rows are matched on ProductID only. A grid row with a null ProductID
 						' never matches, because comparing Nothing gives Nothing, which Where
 						' treats as False.
-						Dim existingGridRow = Grid_DATA.CacheItem.Data.Rows.Cast(Of DataRow)().
+						Dim existingGridRow = gridData.Rows.Cast(Of DataRow)().
 							Where(Function(row As DataRow) row.Field(Of Integer?)(Fields.Grid_Columns.ProductID.ColumnName) = productID).
 							Select(Function(row As DataRow) row)
 						If (existingGridRow.Any = False) Then
@@ -88,15 +89,15 @@ Partial Public Class DataBinder
 						Else
 							' If several grid rows share the ProductID, only the first one takes
 							' the error row's values.
-							Dim gridRowIndex = Grid_DATA.CacheItem.Data.Rows.IndexOf(existingGridRow(0))
-							Grid_DATA.CacheItem.Data.Rows(gridRowIndex).ItemArray = serverRowWithError.ItemArray
+							Dim gridRowIndex = gridData.Rows.IndexOf(existingGridRow(0))
+							gridData.Rows(gridRowIndex).ItemArray = serverRowWithError.ItemArray
 						End If
 					Else
-						Dim newGridRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+						Dim newGridRow As DataRow = gridData.NewRow
 						newGridRow.ItemArray = serverRowWithError.ItemArray
 						' Inserted at index 0 so unmatched error rows appear at the top of the
 						' grid.
-						Grid_DATA.CacheItem.Data.Rows.InsertAt(newGridRow, 0)
+						gridData.Rows.InsertAt(newGridRow, 0)
 					End If
 				Next
 				If (myRowsFailedToPickUp.Count > 0) Then
@@ -120,7 +121,7 @@ Partial Public Class DataBinder
 
 			' Cleared after merging so the next refresh does not apply the same errors again.
 			.Grid.ErrorData = Nothing
-			.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+			.Grid.RefreshGrid(gridData, Nothing)
 			.Grid.ControlPermissions.ApplyPermissionType()
 
 		End With

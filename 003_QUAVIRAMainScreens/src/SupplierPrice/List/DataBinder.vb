@@ -88,7 +88,8 @@ Public Class DataBinder
       'add any columns to the data that will be bound to local
       'function or operations.
 
-      With Grid_DATA.CacheItem.Data
+      Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+      With gridData
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -109,7 +110,7 @@ Public Class DataBinder
 
             'get matching existing row
             Dim rows = (From row As DataRow In
-                        Grid_DATA.CacheItem.Data.Rows
+                        gridData.Rows
                         Where row.Field(Of Int32?)(Fields.Grid_Columns.SupplierPriceID.ColumnName) = current_id)
 
             If Not rows.Any Then
@@ -127,13 +128,13 @@ Public Class DataBinder
             'and is now an updated row and not a new row and should
             'overwrite the already fixed row, else the wrong row will
             'updated when attempting to fix that row
-            Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(rows(0))).ItemArray = errorRow.ItemArray
+            gridData.Rows(gridData.Rows.IndexOf(rows(0))).ItemArray = errorRow.ItemArray
 
           Else
             'add new row
-            Dim newRow = Grid_DATA.CacheItem.Data.NewRow
+            Dim newRow = gridData.NewRow
             newRow.ItemArray = errorRow.ItemArray
-            Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+            gridData.Rows.InsertAt(newRow, 0)
 
           End If
         Next
@@ -162,7 +163,7 @@ Public Class DataBinder
 #Region "Refresh Grid"
       '-----------------------------------------------------------------
       .Grid.ErrorData = Nothing
-      .Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+      .Grid.RefreshGrid(gridData, Nothing)
       .Grid.ControlPermissions.ApplyPermissionType()
 #End Region
 

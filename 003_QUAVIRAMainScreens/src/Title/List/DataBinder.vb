@@ -33,7 +33,8 @@ Public Class DataBinder
     Grid_DATA.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Title.Get()
 		If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
 		screenFields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Full
-		With Grid_DATA.CacheItem.Data
+		Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+		With gridData
 
 			' These columns must be added before the error rows are merged. ItemArray copies
 			' values by position, and ErrorData was cloned from a grid table that already had
@@ -99,7 +100,7 @@ Public Class DataBinder
     End With
     ' The titles grid is read-only, so no save leaves error rows to show.
     screenFields.Grid.ErrorData = Nothing
-    screenFields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+    screenFields.Grid.RefreshGrid(gridData, Nothing)
     screenFields.Grid.ControlPermissions.ApplyPermissionType()
   End Sub
 

@@ -33,7 +33,8 @@ Public Class DataBinder
     Grid_DATA.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.VATRate.Get()
 		If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
 		screenFields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Full
-		With Grid_DATA.CacheItem.Data
+		Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+		With gridData
 
 			' These columns must be added before the error rows are merged. ItemArray copies
 			' values by position, and ErrorData was cloned from a grid table that already had
@@ -104,7 +105,7 @@ Public Class DataBinder
     Dim vatTypes As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.VATType.Get()
     If Not vatTypes.Success Then Throw New ScreenDataException(vatTypes, False, False)
     screenFields.Grid.SetComboData(Fields.Grid_Columns.VATTypeID, vatTypes.Data)
-    screenFields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+    screenFields.Grid.RefreshGrid(gridData, Nothing)
     screenFields.Grid.ControlPermissions.ApplyPermissionType()
   End Sub
 

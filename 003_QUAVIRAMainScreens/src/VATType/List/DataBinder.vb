@@ -33,7 +33,8 @@ Public Class DataBinder
     Grid_DATA.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.VATType.Get()
 		If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
 		screenFields.Grid.ControlPermissions.RuntimePermissionType = CloudStreet.WinForms.Security.PermissionType.Full
-		With Grid_DATA.CacheItem.Data
+		Dim gridData As DataTable = Grid_DATA.CacheItem.Data
+		With gridData
 
 			' These columns must be added before the error rows are merged. ItemArray copies
 			' values by position, and ErrorData was cloned from a grid table that already had
@@ -100,7 +101,7 @@ Public Class DataBinder
     ' Clearing this makes the error rows show only once. Grid_Save builds it again on the next
     ' failure.
     screenFields.Grid.ErrorData = Nothing
-    screenFields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+    screenFields.Grid.RefreshGrid(gridData, Nothing)
     screenFields.Grid.ControlPermissions.ApplyPermissionType()
   End Sub
 

@@ -28,7 +28,8 @@ Namespace WooCommerceExport.Details
 
                 .EventLog_WooCommerceGrid.ControlPermissions.RuntimePermissionType = PermissionType.Editable
 
-                With EventLog_WooCommerceGrid_DATA.CacheItem.Data
+                Dim gridData As DataTable = EventLog_WooCommerceGrid_DATA.CacheItem.Data
+                With gridData
                     'Add row validation columns
                     .Columns.Add(New DataColumn(Fields.EventLog_WooCommerceGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
                     .Columns.Add(New DataColumn(Fields.EventLog_WooCommerceGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -43,7 +44,7 @@ Namespace WooCommerceExport.Details
                     For Each row As DataRow In .EventLog_WooCommerceGrid.ErrorData.Rows
                         Dim eventLogID As Nullable(Of Integer) = row.Field(Of Nullable(Of Integer))(Fields.EventLog_WooCommerceGrid_Columns.EventLogID.ColumnName)
                         If eventLogID.HasValue Then
-                            Dim rows = EventLog_WooCommerceGrid_DATA.CacheItem.Data.Rows.Cast(Of DataRow)().Where(Function(r As DataRow) r.Field(Of Nullable(Of Integer))(Fields.EventLog_WooCommerceGrid_Columns.EventLogID.ColumnName) = eventLogID.Value).Select(Function(r) r)
+                            Dim rows = gridData.Rows.Cast(Of DataRow)().Where(Function(r As DataRow) r.Field(Of Nullable(Of Integer))(Fields.EventLog_WooCommerceGrid_Columns.EventLogID.ColumnName) = eventLogID.Value).Select(Function(r) r)
                             ' The row is gone from the fresh data, so its error is listed in a
                             ' message instead of being shown on the grid.
                             If Not rows.Any Then
@@ -54,15 +55,15 @@ Namespace WooCommerceExport.Details
                                 ' Overwrites the fresh row with the error row's values. ErrorData
                                 ' must therefore have the same columns, in the same order, as this
                                 ' table, including the five added above.
-                                EventLog_WooCommerceGrid_DATA.CacheItem.Data.Rows(EventLog_WooCommerceGrid_DATA.CacheItem.Data.Rows.IndexOf(rows(0))).ItemArray = row.ItemArray
+                                gridData.Rows(gridData.Rows.IndexOf(rows(0))).ItemArray = row.ItemArray
                             End If
                         Else
                             ' Error rows with no EventLogID have no stored counterpart, so they
                             ' are inserted at the top of the grid.
                             Dim r As DataRow
-                            r = EventLog_WooCommerceGrid_DATA.CacheItem.Data.NewRow()
+                            r = gridData.NewRow()
                             r.ItemArray = row.ItemArray
-                            EventLog_WooCommerceGrid_DATA.CacheItem.Data.Rows.InsertAt(r, 0)
+                            gridData.Rows.InsertAt(r, 0)
                         End If
                     Next
                     If missingRows.Count > 0 Then MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", ControlChars.CrLf & ControlChars.CrLf, ControlChars.CrLf & ControlChars.CrLf, String.Join(ControlChars.CrLf, missingRows.ToArray())), False)
@@ -82,7 +83,7 @@ Namespace WooCommerceExport.Details
                 End If
                 ' Cleared so that each set of errors is merged into the grid only once.
                 .EventLog_WooCommerceGrid.ErrorData = Nothing
-                .EventLog_WooCommerceGrid.RefreshGrid(EventLog_WooCommerceGrid_DATA.CacheItem.Data, Nothing)
+                .EventLog_WooCommerceGrid.RefreshGrid(gridData, Nothing)
 
                 ' Apply all possible permissions to the controls classes within the GROUP
                 .EventLog_WooCommerceGrid.ControlPermissions.ApplyPermissionType()
