@@ -29,7 +29,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Virtual = 0
     Ignore = 0
     NonUserSelect = 0
-    List = 0
     LISTOFITEMS = 0
     Hyperlink = 0
     Blank = 0
@@ -90,6 +89,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Drop_Down_List = 5
     LookupColumn = 5
     ReadOnlyLookup = 5
+    List = 5
     ' Image
     Image = 6
     FlagIcon = 6

@@ -153,10 +153,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
 #Region " State "
 
-    ''' <summary>The rows the grid shows (the table given to RefreshGrid).</summary>
+    ''' <summary>The rows the grid shows (the table given to RefreshGrid); an empty table while it has none (the grid of a record not saved yet).</summary>
     Public ReadOnly Property Data As DataTable
       Get
-        Return _data
+        Return If(_data, New DataTable())
       End Get
     End Property
 
@@ -471,7 +471,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
           dataColumn = Nothing
         Case ColumnKind.Combo
           If comboData IsNot Nothing AndAlso column.KeyMember IsNot Nothing Then
-            result = New DataGridViewComboBoxColumn With {.DataSource = comboData, .ValueMember = column.KeyMember,
+            result = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboCell(), .DataSource = comboData, .ValueMember = column.KeyMember,
                                                           .DisplayMember = column.TextMember, .FlatStyle = FlatStyle.Flat,
                                                           .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
           Else
@@ -510,10 +510,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Return CType(CInt(column.ColumnType), ColumnKind)
     End Function
 
-    ''' <summary>
-    ''' The bookkeeping columns a data binder adds to the cache item's rows land on a copy (CacheItem.Data is
-    ''' a copy each time it is read), so the grid adds to its own table those it does not find.
-    ''' </summary>
+    ''' <summary>The bookkeeping columns that the data given lacks are added to it, so that every grid can mark its rows.</summary>
     Private Shared Sub AddBookkeepingColumns(data As DataTable)
       If DataColumnOf(data, "COLUMN_ISVALID") Is Nothing Then data.Columns.Add(New DataColumn("COLUMN_ISVALID", GetType(Boolean)) With {.DefaultValue = True})
       For Each flagName As String In {COLUMN_ISDELETED, COLUMN_HASCHANGED, COLUMN_ERRORFLAG}
@@ -780,9 +777,19 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
     Private Sub View_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+      Dim combo = TryCast(e.Control, DataGridViewComboBoxEditingControl)
+      If combo IsNot Nothing Then
+        ' Mono raises no CurrentCellDirtyStateChanged: a choice made in the list is committed here.
+        RemoveHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
+        AddHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
+      End If
       Dim column = ColumnAt(View, View.CurrentCell.ColumnIndex)
       If column Is Nothing Then Return
       RaiseEvent CellEditorInitialised(Me, column, New GridRow(View.CurrentRow))
+    End Sub
+
+    Private Sub Combo_SelectionChangeCommitted(sender As Object, e As EventArgs)
+      If View.IsCurrentCellInEditMode Then View.CommitEdit(DataGridViewDataErrorContexts.Commit)
     End Sub
 
     ''' <summary>
@@ -963,6 +970,39 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If target Is GetType(Object) OrElse target Is GetType(String) Then Return number.Value
         Return Convert.ChangeType(number.Value, target, CultureInfo.CurrentCulture)
       End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The cell of a look-up column. Mono's combo cell takes the text chosen for the key itself ("... is not a
+    ''' valid value for Int32") and opens its list on the first item: the text is read back to its key here, and
+    ''' the list opens on the cell's own value.
+    ''' </summary>
+    Private Class ComboCell
+      Inherits DataGridViewComboBoxCell
+
+      Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
+                                                    formattedValueTypeConverter As ComponentModel.TypeConverter,
+                                                    valueTypeConverter As ComponentModel.TypeConverter) As Object
+        Dim list = TryCast(DataSource, DataTable)
+        Dim text = TryCast(formattedValue, String)
+        Dim keyColumn = DataColumnOf(list, ValueMember)
+        Dim textColumn = DataColumnOf(list, DisplayMember)
+        If text Is Nothing OrElse keyColumn Is Nothing OrElse textColumn Is Nothing Then
+          Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+        End If
+        If text = "" Then Return DBNull.Value
+        Dim match = list.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) Convert.ToString(r(textColumn)) = text)
+        Return If(match Is Nothing, MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter), match(keyColumn))
+      End Function
+
+      Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, dataGridViewCellStyle As DataGridViewCellStyle)
+        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        Dim editor = TryCast(DataGridView.EditingControl, ComboBox)
+        If editor Is Nothing OrElse editor.DataSource Is Nothing Then Return
+        Dim value = GetValue(rowIndex)
+        If value Is Nothing OrElse TypeOf value Is DBNull Then editor.SelectedIndex = -1 Else editor.SelectedValue = value
+      End Sub
 
     End Class
 
