@@ -763,6 +763,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim dataRow = row.DataRow
       Dim changed = If(dataRow Is Nothing, Nothing, DataColumnOf(dataRow.Table, COLUMN_HASCHANGED))
       If changed IsNot Nothing Then dataRow(changed) = True
+      ' The change is ended into the row at once (Mono ends a row's edit only when another row becomes current):
+      ' the screens copy failed rows with ImportRow, which takes no pending edit.
+      Dim rowView = TryCast(View.Rows(e.RowIndex).DataBoundItem, DataRowView)
+      If rowView IsNot Nothing AndAlso rowView.IsEdit AndAlso Not rowView.IsNew Then rowView.EndEdit()
       IsDirty = True
       RaiseEvent CellValueChanged(Me, column, row)
       RaiseEvent GridChanged(Me, row)
