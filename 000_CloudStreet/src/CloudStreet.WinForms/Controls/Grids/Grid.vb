@@ -340,7 +340,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         editor.DataSource = data
         editor.DisplayMember = column.TextMember
         editor.ValueMember = column.KeyMember
-        If cell.Value IsNot Nothing AndAlso Not TypeOf cell.Value Is DBNull Then editor.SelectedValue = cell.Value
+        If cell.Value IsNot Nothing AndAlso Not TypeOf cell.Value Is DBNull Then editor.SelectedValue = cell.Value Else editor.SelectedIndex = -1
       End If
     End Sub
 
@@ -903,7 +903,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
+      Private _isAddingRow As Boolean
 
       Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
         _isCommittingNewRow = IsMono AndAlso e.RowIndex >= 0 AndAlso e.RowIndex = NewRowIndex
@@ -922,8 +924,45 @@ Namespace CloudStreet.WinForms.Controls.Grids
           If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() SettleAddedRow(source)))
           Return
         End If
-        MyBase.OnUserAddedRow(e)
+        ' Mono starts adding again from inside a start (when the empty row was the grid's only row) and cancels the
+        ' first: one row is added, and it counts as being added.
+        If _isAddingRow Then Return
+        _isAddingRow = True
+        Try
+          MyBase.OnUserAddedRow(e)
+          Dim added = If(NewRowIndex < 0, Nothing, TryCast(Rows(NewRowIndex).DataBoundItem, DataRowView))
+          If IsMono AndAlso added IsNot Nothing AndAlso added.IsNew Then NewRowEditingField.SetValue(Me, True)
+        Finally
+          _isAddingRow = False
+        End Try
       End Sub
+
+      ''' <summary>
+      ''' Leaving the row being added before anything is typed: Mono cancelled it and then failed on a cell of the
+      ''' removed row ("The specified cell does not belong to this DataGridView") or started adding again and again,
+      ''' leaving blank rows. A move within the row keeps it; a move to another row cancels it and shows the empty
+      ''' row again.
+      ''' </summary>
+      Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean,
+                                                             validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+        If Not IsMono OrElse rowIndex < 0 OrElse DataSource Is Nothing OrElse CurrentCell Is Nothing OrElse CurrentCell.RowIndex <> NewRowIndex OrElse
+           IsCurrentCellInEditMode OrElse Not CBool(NewRowEditingField.GetValue(Me)) Then
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End If
+        NewRowEditingField.SetValue(Me, False)
+        If rowIndex <> NewRowIndex Then
+          DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
+          PrepareEditingRowMethod.Invoke(Me, {False, False})
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End If
+        _isAddingRow = True
+        Try
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        Finally
+          _isAddingRow = False
+          NewRowEditingField.SetValue(Me, True)
+        End Try
+      End Function
 
       ''' <summary>
       ''' Mono leaves the committed row pending in the data and its own rows out of step with it, so that typing
