@@ -152,10 +152,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
 #Region " State "
 
-    ''' <summary>The rows the grid shows (the table given to RefreshGrid).</summary>
+    ''' <summary>The rows the grid shows (the table given to RefreshGrid); an empty table while it has none (the grid of a record not saved yet).</summary>
     Public ReadOnly Property Data As DataTable
       Get
-        Return _data
+        Return If(_data, New DataTable())
       End Get
     End Property
 
@@ -340,7 +340,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         editor.DataSource = data
         editor.DisplayMember = column.TextMember
         editor.ValueMember = column.KeyMember
-        If cell.Value IsNot Nothing AndAlso Not TypeOf cell.Value Is DBNull Then editor.SelectedValue = cell.Value
+        If cell.Value IsNot Nothing AndAlso Not TypeOf cell.Value Is DBNull Then editor.SelectedValue = cell.Value Else editor.SelectedIndex = -1
       End If
     End Sub
 
@@ -474,7 +474,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
           dataColumn = Nothing
         Case ColumnKind.Combo
           If comboData IsNot Nothing AndAlso column.KeyMember IsNot Nothing Then
-            result = New DataGridViewComboBoxColumn With {.CellTemplate = New LookupCell(), .DataSource = comboData, .ValueMember = column.KeyMember,
+            result = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboCell(), .DataSource = comboData, .ValueMember = column.KeyMember,
                                                           .DisplayMember = column.TextMember, .FlatStyle = FlatStyle.Flat,
                                                           .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing}
           Else
@@ -513,10 +513,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Return CType(CInt(column.ColumnType), ColumnKind)
     End Function
 
-    ''' <summary>
-    ''' The bookkeeping columns a data binder adds to the cache item's rows land on a copy (CacheItem.Data is
-    ''' a copy each time it is read), so the grid adds to its own table those it does not find.
-    ''' </summary>
+    ''' <summary>The bookkeeping columns that the data given lacks are added to it, so that every grid can mark its rows.</summary>
     Private Shared Sub AddBookkeepingColumns(data As DataTable)
       If DataColumnOf(data, "COLUMN_ISVALID") Is Nothing Then data.Columns.Add(New DataColumn("COLUMN_ISVALID", GetType(Boolean)) With {.DefaultValue = True})
       For Each flagName As String In {COLUMN_ISDELETED, COLUMN_HASCHANGED, COLUMN_ERRORFLAG}
@@ -784,6 +781,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim dataRow = row.DataRow
       Dim changed = If(dataRow Is Nothing, Nothing, DataColumnOf(dataRow.Table, COLUMN_HASCHANGED))
       If changed IsNot Nothing Then dataRow(changed) = True
+      ' The change is ended into the row at once (Mono ends a row's edit only when another row becomes current):
+      ' the screens copy failed rows with ImportRow, which takes no pending edit.
+      Dim rowView = TryCast(View.Rows(e.RowIndex).DataBoundItem, DataRowView)
+      If rowView IsNot Nothing AndAlso rowView.IsEdit AndAlso Not rowView.IsNew Then rowView.EndEdit()
       IsDirty = True
       RaiseEvent CellValueChanged(Me, column, row)
       RaiseEvent GridChanged(Me, row)
@@ -798,9 +799,19 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
     Private Sub View_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+      Dim combo = TryCast(e.Control, DataGridViewComboBoxEditingControl)
+      If combo IsNot Nothing Then
+        ' Mono raises no CurrentCellDirtyStateChanged: a choice made in the list is committed here.
+        RemoveHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
+        AddHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
+      End If
       Dim column = ColumnAt(View, View.CurrentCell.ColumnIndex)
       If column Is Nothing Then Return
       RaiseEvent CellEditorInitialised(Me, column, New GridRow(View.CurrentRow))
+    End Sub
+
+    Private Sub Combo_SelectionChangeCommitted(sender As Object, e As EventArgs)
+      If View.IsCurrentCellInEditMode Then View.CommitEdit(DataGridViewDataErrorContexts.Commit)
     End Sub
 
     ''' <summary>
@@ -910,7 +921,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
+      Private _isAddingRow As Boolean
 
       Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
         _isCommittingNewRow = IsMono AndAlso e.RowIndex >= 0 AndAlso e.RowIndex = NewRowIndex
@@ -925,9 +938,67 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnUserAddedRow(e As DataGridViewRowEventArgs)
         If _isCommittingNewRow Then
           _isCommittingNewRow = False
+          Dim source = DataSource
+          If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() SettleAddedRow(source)))
           Return
         End If
-        MyBase.OnUserAddedRow(e)
+        ' Mono starts adding again from inside a start (when the empty row was the grid's only row) and cancels the
+        ' first: one row is added, and it counts as being added.
+        If _isAddingRow Then Return
+        _isAddingRow = True
+        Try
+          MyBase.OnUserAddedRow(e)
+          Dim added = If(NewRowIndex < 0, Nothing, TryCast(Rows(NewRowIndex).DataBoundItem, DataRowView))
+          If IsMono AndAlso added IsNot Nothing AndAlso added.IsNew Then NewRowEditingField.SetValue(Me, True)
+        Finally
+          _isAddingRow = False
+        End Try
+      End Sub
+
+      ''' <summary>
+      ''' Leaving the row being added before anything is typed: Mono cancelled it and then failed on a cell of the
+      ''' removed row ("The specified cell does not belong to this DataGridView") or started adding again and again,
+      ''' leaving blank rows. A move within the row keeps it; a move to another row cancels it and shows the empty
+      ''' row again.
+      ''' </summary>
+      Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean,
+                                                             validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+        If Not IsMono OrElse rowIndex < 0 OrElse DataSource Is Nothing OrElse CurrentCell Is Nothing OrElse CurrentCell.RowIndex <> NewRowIndex OrElse
+           IsCurrentCellInEditMode OrElse Not CBool(NewRowEditingField.GetValue(Me)) Then
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End If
+        NewRowEditingField.SetValue(Me, False)
+        If rowIndex <> NewRowIndex Then
+          DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
+          PrepareEditingRowMethod.Invoke(Me, {False, False})
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End If
+        _isAddingRow = True
+        Try
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        Finally
+          _isAddingRow = False
+          NewRowEditingField.SetValue(Me, True)
+        End Try
+      End Function
+
+      ''' <summary>
+      ''' Mono leaves the committed row pending in the data and its own rows out of step with it, so that typing
+      ''' in or leaving the fresh empty row lost the text, left blank rows or failed. Once the commit is over the
+      ''' row is ended, the rows read again and the current cell entered afresh: on the empty row this starts
+      ''' adding the next row, as a click there does.
+      ''' </summary>
+      Private Sub SettleAddedRow(source As Object)
+        If DataSource IsNot source OrElse CurrentCell Is Nothing OrElse IsCurrentCellInEditMode Then Return
+        Dim column = CurrentCell.ColumnIndex
+        Dim row = CurrentCell.RowIndex
+        Dim manager = DirectCast(BindingContext(DataSource, DataMember), CurrencyManager)
+        manager.EndCurrentEdit()
+        manager.Refresh()
+        OnDataBindingComplete(New DataGridViewBindingCompleteEventArgs(ComponentModel.ListChangedType.Reset))
+        If row >= Rows.Count Then Return
+        CurrentCell = Rows(0).Cells(column)
+        CurrentCell = Rows(row).Cells(column)
       End Sub
 
       ''' <summary>Mono ticks a clicked check box only in its editing value and never commits it; it is committed here, as a tick counts at once.</summary>
@@ -964,28 +1035,35 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Class
 
     ''' <summary>
-    ''' The cell of a look-up column: the name chosen from its list is stored as that row's key (Mono reads the
-    ''' shown name as the key itself: "Inv is not a valid value for Int32").
+    ''' The cell of a look-up column. Mono's combo cell takes the text chosen for the key itself ("... is not a
+    ''' valid value for Int32") and opens its list on the first item: the text is read back to its key here, and
+    ''' the list opens on the cell's own value.
     ''' </summary>
-    Private Class LookupCell
+    Private Class ComboCell
       Inherits DataGridViewComboBoxCell
 
       Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
                                                     formattedValueTypeConverter As ComponentModel.TypeConverter,
                                                     valueTypeConverter As ComponentModel.TypeConverter) As Object
+        Dim list = TryCast(DataSource, DataTable)
         Dim text = TryCast(formattedValue, String)
-        Dim column = TryCast(OwningColumn, DataGridViewComboBoxColumn)
-        Dim data = TryCast(If(DataSource, column?.DataSource), DataTable)
-        Dim shown = If(String.IsNullOrEmpty(DisplayMember), column?.DisplayMember, DisplayMember)
-        Dim key = If(String.IsNullOrEmpty(ValueMember), column?.ValueMember, ValueMember)
-        If text Is Nothing OrElse data Is Nothing OrElse String.IsNullOrEmpty(shown) OrElse String.IsNullOrEmpty(key) Then
+        Dim keyColumn = DataColumnOf(list, ValueMember)
+        Dim textColumn = DataColumnOf(list, DisplayMember)
+        If text Is Nothing OrElse keyColumn Is Nothing OrElse textColumn Is Nothing Then
           Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
         End If
-        If text.Trim() = "" Then Return DBNull.Value
-        Dim row = data.AsEnumerable().FirstOrDefault(Function(r) String.Equals(Convert.ToString(r(shown), CultureInfo.CurrentCulture), text, StringComparison.CurrentCulture))
-        If row Is Nothing Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
-        Return row(key)
+        If text = "" Then Return DBNull.Value
+        Dim match = list.Rows.Cast(Of DataRow).FirstOrDefault(Function(r) Convert.ToString(r(textColumn)) = text)
+        Return If(match Is Nothing, MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter), match(keyColumn))
       End Function
+
+      Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, dataGridViewCellStyle As DataGridViewCellStyle)
+        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        Dim editor = TryCast(DataGridView.EditingControl, ComboBox)
+        If editor Is Nothing OrElse editor.DataSource Is Nothing Then Return
+        Dim value = GetValue(rowIndex)
+        If value Is Nothing OrElse TypeOf value Is DBNull Then editor.SelectedIndex = -1 Else editor.SelectedValue = value
+      End Sub
 
     End Class
 
