@@ -241,6 +241,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       FilterChildRows()
       ApplyPermissionType()
       ShowSummaries()
+      ' With no row given, the screens refresh their buttons for the rows just loaded.
+      RaiseEvent GridChanged(Me, Nothing)
     End Sub
 
     ''' <summary>Empties the grid.</summary>
