@@ -28,6 +28,7 @@ Namespace Stock_Discontinuation.List
       AddHandler config.Fields.VintageFilterTextBox.TextChanged, AddressOf config.BusinessLogic.VintageFilterTextBox_TextChanged
       AddHandler config.Fields.VintageFilterTextBox.Leave, AddressOf config.BusinessLogic.VintageFilterTextBox_Leave
       AddHandler config.Fields.GridSaveButton.Click, AddressOf config.BusinessLogic.GridSaveButton_Click
+      AddHandler config.Fields.GridCancelButton.Click, AddressOf config.BusinessLogic.CancelButton_Click
       AddHandler config.Fields.Grid.Leave, AddressOf config.BusinessLogic.Grid_Leave
       AddHandler config.Fields.DBSearchTextFilterTextBox.EnterKeyPressed, AddressOf config.BusinessLogic.FilterButton_Click
       AddHandler config.Fields.ProductTypeIDFilterComboBox.EnterKeyPressed, AddressOf config.BusinessLogic.FilterButton_Click
