@@ -28,6 +28,25 @@ Namespace CloudStreet.WinForms.Security
 
     Public Property SecurityGroup As String
     Public Property DesignPermissionType As PermissionType
+      Get
+        Return _designPermissionType
+      End Get
+      Set(value As PermissionType)
+        _designPermissionType = value
+        _isDesignFromData = _isBuilt
+      End Set
+    End Property
+    Private _designPermissionType As PermissionType
+    Private _isBuilt, _isDesignFromData As Boolean
+
+    ''' <summary>
+    ''' Called by an owner once it is built (a grid as it first takes its columns): a design permission given
+    ''' after that is the data binder's (a grid hidden while its record is not saved yet, shown once it has
+    ''' data) and applies as it is, whatever the grant.
+    ''' </summary>
+    Friend Sub MarkBuilt()
+      _isBuilt = True
+    End Sub
     ''' <summary>
     ''' The modal layer the screens set as their data turns dirty or clean; a change shows on the owner at once.
     ''' </summary>
@@ -60,20 +79,28 @@ Namespace CloudStreet.WinForms.Security
     ''' The user's grant for SecurityGroup through the design permission: a group the user is not granted
     ''' hides the control; a limited grant gives the design permission, at most the grant; a full grant
     ''' leaves the control for use, limited only by a design level that holds whatever the grant (ReadOnlyEx,
-    ''' Visible___Disabled); no group, or no user signed in yet, limits nothing.
+    ''' Visible___Disabled); no group, or no user signed in yet, limits nothing. A design given after the
+    ''' owner was built (MarkBuilt) limits as it is.
     ''' </summary>
     Public ReadOnly Property SecurityPermissionType As PermissionType
       Get
-        If String.IsNullOrEmpty(SecurityGroup) Then Return PermissionType.NotSet
-        Dim user = Settings.WFSV.CurrentUser
-        If user Is Nothing OrElse user.SecurityContext Is Nothing Then Return PermissionType.NotSet
-        Dim granted = Level(user.SecurityContext.GetPermissionType(SecurityGroup, False))
-        If granted = PermissionType.None Then Return PermissionType.Hidden
+        Dim granted = GrantThroughDesign()
         Dim design = Level(DesignPermissionType)
-        If granted = PermissionType.Enabled Then Return If(IsFixed(DesignPermissionType), design, PermissionType.NotSet)
-        Return If(design <> PermissionType.NotSet AndAlso design < granted, design, granted)
+        If _isDesignFromData AndAlso design <> PermissionType.NotSet AndAlso (granted = PermissionType.NotSet OrElse design < granted) Then Return design
+        Return granted
       End Get
     End Property
+
+    Private Function GrantThroughDesign() As PermissionType
+      If String.IsNullOrEmpty(SecurityGroup) Then Return PermissionType.NotSet
+      Dim user = Settings.WFSV.CurrentUser
+      If user Is Nothing OrElse user.SecurityContext Is Nothing Then Return PermissionType.NotSet
+      Dim granted = Level(user.SecurityContext.GetPermissionType(SecurityGroup, False))
+      If granted = PermissionType.None Then Return PermissionType.Hidden
+      Dim design = Level(DesignPermissionType)
+      If granted = PermissionType.Enabled Then Return If(IsFixed(DesignPermissionType), design, PermissionType.NotSet)
+      Return If(design <> PermissionType.NotSet AndAlso design < granted, design, granted)
+    End Function
 
     Public ReadOnly Property CurrentPermissionType As PermissionType
       Get

@@ -207,11 +207,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
 #Region " Data "
 
-    ''' <summary>Reads the columns again (the screen may have made new ones) and builds them.</summary>
+    ''' <summary>
+    ''' Reads the columns again (the screen may have made new ones) and builds them. A design permission the
+    ''' data binder gives the grid after this applies as it is (ControlPermissions.MarkBuilt).
+    ''' </summary>
     Public Sub Initialise()
       ReadColumns()
       BuildColumns(View, _columns, _data)
       _IsInitialised = True
+      ControlPermissions.MarkBuilt()
     End Sub
 
     ''' <summary>Shows the rows of data_MAIN (and, in a hierarchical grid, the child rows of childData).</summary>
