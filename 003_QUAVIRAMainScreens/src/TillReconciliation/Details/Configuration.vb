@@ -241,13 +241,10 @@ Namespace TillReconciliation.Details
           If CustomMethodResult.HasMessage Then Throw New QUAVIRA.Common.Structures.ScreenDataException(CustomMethodResult)
         End If
 
-        ' Control permissions are recalculated only while the Main tab is selected. The Details
-        ' tab has none to refresh.
+        ' The Details tab's amounts are edited under the Main permissions, so both tabs refresh them.
         Select Case Fields.Tabs.SelectedTab
-          Case "Main"
+          Case "Main", "Details"
             _businessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh, Nothing)
-          Case "Details"
-            ' nothing
         End Select
 
         Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
