@@ -189,7 +189,10 @@ Namespace CloudStreet.WinForms.Base
           configuration.DialogForm = form
           configuration.ScreenWindow = window
           AddHandler form.KeyDown, Sub(s, e) configuration.KeyDown(e)
-          AddHandler form.Shown, Sub(s, e) configuration.SelectInitialControl()
+          AddHandler form.Shown, Sub(s, e)
+                                   ReleaseHeldModifierKeys()
+                                   configuration.SelectInitialControl()
+                                 End Sub
           configuration.ApplyInitialPermissions()
           configuration.ShowScreen()
           If Not configuration.IsAborted Then result.Result = form.ShowDialog(If(Visible, Me, Nothing))
@@ -204,6 +207,23 @@ Namespace CloudStreet.WinForms.Base
       End Try
       Return result
     End Function
+
+    ''' <summary>
+    ''' Under Mono (X11) the program knows that a modifier key is held only from the key events its own windows
+    ''' receive, and forgets it only when one of them loses the focus. A dialog opened by a key press (Alt+F5 on the
+    ''' login opens the full login) may appear after the key was let go while no window of the program had the focus:
+    ''' Mono then still took Alt as held, and the first letter typed became Alt+letter (Alt+C = Cancel ended the
+    ''' program). A dialog therefore starts, as after a change of focus, with no modifier key held.
+    ''' </summary>
+    Private Shared Sub ReleaseHeldModifierKeys()
+      If ModifierKeys = Keys.None Then Exit Sub
+      Dim keyboard = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11")?.GetField("Keyboard", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.GetValue(Nothing)
+      Dim keyState = TryCast(keyboard?.GetType().GetField("key_state_table", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(keyboard), Byte())
+      If keyState Is Nothing Then Exit Sub
+      For Each key In {Keys.ShiftKey, Keys.ControlKey, Keys.Menu}
+        keyState(key) = CByte(keyState(key) And &H7F)
+      Next
+    End Sub
 
     ''' <summary>Closes a screen: a dialog ends with Cancel, a docked screen leaves the form.</summary>
     Public Sub CloseScreen(configuration As Configuration)
