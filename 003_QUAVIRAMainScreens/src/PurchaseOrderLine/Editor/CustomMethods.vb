@@ -171,7 +171,7 @@ Namespace PurchaseOrderLine.Editor
             ' ItemQty is rebuilt from cases plus loose items, e.g. 2 cases of 12 plus 1 extra
             ' gives 25. LinePrice is then recalculated from it.
             fields.ItemQtyTextBox.Value =
-                fields.BatchQtyTextBox.Value * CDec(fields.BatchSizeTextBox.Value) + fields.ExtraQtyTextBox.Value
+                fields.BatchQtyTextBox.Value * CDec(If(fields.BatchSizeTextBox.Value, 0)) + fields.ExtraQtyTextBox.Value
 
             Dim result As Common.Structures.ICustomMethodResult
 
@@ -196,14 +196,14 @@ Namespace PurchaseOrderLine.Editor
             If fields.BatchSizeTextBox.Value > 0 Then
                 ' Only whole cases count, so the quotient is floored. A case size that is missing
                 ' or not positive clears the case count.
-                fields.BatchQtyTextBox.Value = Math.Floor(CDec(fields.ItemQtyTextBox.Value / CDec(fields.BatchSizeTextBox.Value)))
+                fields.BatchQtyTextBox.Value = Math.Floor(CDec(If(fields.ItemQtyTextBox.Value / CDec(fields.BatchSizeTextBox.Value), 0)))
             Else
                 fields.BatchQtyTextBox.Value = Nothing
             End If
 
             ' Extra is the remainder once whole cases are taken out, e.g. ItemQty 25 with
             ' BatchSize 12 gives BatchQty 2 and ExtraQty 1.
-            fields.ExtraQtyTextBox.Value = fields.ItemQtyTextBox.Value - (fields.BatchQtyTextBox.Value * CDec(fields.BatchSizeTextBox.Value))
+            fields.ExtraQtyTextBox.Value = fields.ItemQtyTextBox.Value - If(fields.BatchQtyTextBox.Value * fields.BatchSizeTextBox.Value, 0)
 
             Dim result As Common.Structures.ICustomMethodResult
 
