@@ -15,10 +15,17 @@ Namespace Global.QUAVIRA.Main
       Return False
     End Function
 
-    ''' <summary>Opens a web address (a postcode map) in the user's browser.</summary>
+    ''' <summary>
+    ''' Opens a web address (a postcode map) in the user's browser. Where there is none the user is told so, as
+    ''' Product Details' web link does.
+    ''' </summary>
     Public Sub ViewItem(url As String)
       If String.IsNullOrEmpty(url) Then Exit Sub
-      Process.Start(New ProcessStartInfo(url) With {.UseShellExecute = True})
+      Try
+        Process.Start(New ProcessStartInfo(url) With {.UseShellExecute = True})
+      Catch ex As Exception
+        Global.CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK($"'{url}' could not be opened: {ex.Message}")
+      End Try
     End Sub
 
     ''' <summary>
