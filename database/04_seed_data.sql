@@ -28,7 +28,7 @@ VALUES (1, 1, 'QUAVIRA', 6, 'QUAVIRA Wine Merchants', 'QUAVIRA', 'http://localho
   8, 50, 5, 60,
   1440, 10, 30,
   5, 10, 'S0', 'S3',
-  24, 100)
+  24, 300000)
 ON CONFLICT DO NOTHING;
 
 INSERT INTO remoteserver (remoteserverid, servertypeid, remoteservername, servername, displayname, username, loginpassword, port, issecure, emailsignature)
@@ -65,6 +65,8 @@ WHERE l.locationid IN (1, 2, 3, 127) AND NOT EXISTS (SELECT 1 FROM stocklocation
 UPDATE location l SET defaultstocklocationid = (SELECT min(s.stocklocationid) FROM stocklocation s WHERE s.locationid = l.locationid)
 WHERE l.locationid IN (1, 2, 3, 127) AND l.defaultstocklocationid IS NULL;
 UPDATE config SET woocommercesalelocationid = 3 WHERE configid = 1 AND woocommercesalelocationid IS NULL;
+-- The shop import waits this many ms for the shop (WooCommerceHelper); 100 ms was too short for a first request.
+UPDATE config SET woocommerceimporttimeout = 300000 WHERE configid = 1 AND woocommerceimporttimeout = 100;
 
 INSERT INTO dbsecuritygroup (securitygroupid, securitygroupname, adminname, dbmenusectionid, issystem, isuniversalfullaccess, isuserconfigurable) VALUES
   (1, 'Addresses', 'ADDRESSES', 24, false, false, true),
