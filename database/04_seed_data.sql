@@ -65,6 +65,9 @@ WHERE l.locationid IN (1, 2, 3, 127) AND NOT EXISTS (SELECT 1 FROM stocklocation
 UPDATE location l SET defaultstocklocationid = (SELECT min(s.stocklocationid) FROM stocklocation s WHERE s.locationid = l.locationid)
 WHERE l.locationid IN (1, 2, 3, 127) AND l.defaultstocklocationid IS NULL;
 UPDATE config SET woocommercesalelocationid = 3 WHERE configid = 1 AND woocommercesalelocationid IS NULL;
+-- An imported shop order is dispatched from these depots (WooCommerceHelper): duty paid from the Unit, bonded from the bond warehouse.
+UPDATE config SET woocommercedutypaidlocationid = 3 WHERE configid = 1 AND woocommercedutypaidlocationid IS NULL;
+UPDATE config SET woocommercebondedlocationid = 127 WHERE configid = 1 AND woocommercebondedlocationid IS NULL;
 -- The shop import waits this many ms for the shop (WooCommerceHelper); 100 ms was too short for a first request.
 UPDATE config SET woocommerceimporttimeout = 300000 WHERE configid = 1 AND woocommerceimporttimeout = 100;
 
