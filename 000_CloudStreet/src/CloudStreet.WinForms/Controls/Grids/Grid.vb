@@ -559,10 +559,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Return False
     End Function
 
-    ''' <summary>A data column without a caption (IDs and flags the screens filter or test on) is not shown; the error button is.</summary>
+    ''' <summary>
+    ''' A data column without a caption (IDs, names and flags the screens filter or test on, also those designed as a
+    ''' status icon: DP Broking Client Prices' client and product names) is not shown; the error button is.
+    ''' </summary>
     Private Shared Function IsDataOnly(column As GridColumn) As Boolean
       Select Case KindOf(column)
-        Case ColumnKind.Text, ColumnKind.Number, ColumnKind.CheckBox, ColumnKind.Combo
+        Case ColumnKind.Text, ColumnKind.Number, ColumnKind.CheckBox, ColumnKind.Combo, ColumnKind.Image
           Return String.IsNullOrEmpty(column.HeaderText) AndAlso column.ColumnName <> COLUMN_ERRORBUTTON
       End Select
       Return False
