@@ -755,8 +755,8 @@ RETURNS TABLE ("COMMISSIONEXCVAT" numeric, "COMMISSIONINCVAT" numeric, "COMMISSI
   "RETAILPRICEEXCVAT" numeric, "SELLINGCLIENTID" int, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * 1.2, 2))::numeric,
-    (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat * 100,
-    2) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric, (coalesce(pr774.isbiodynamic,
+    (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat,
+    4) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * 0.2, 2))::numeric, (coalesce(pr774.isbiodynamic,
     false))::boolean, (coalesce(pr774.isfinewine, false))::boolean, (coalesce(pr774.isorganic,
     false))::boolean, (coalesce(pr774.issparkling, false))::boolean, (coalesce(pr774.isvegan, false))::boolean,
     (coalesce(pr774.isvegetarian, false))::boolean, (t.itempriceexcvat)::numeric, (t.producerid)::int,
@@ -1323,7 +1323,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
     0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
-    0)) / t.itemprice * 100, 2) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
+    0)) / t.itemprice, 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
     (t.productid)::int, (pr919.productname)::varchar, (pr919.productstrength)::numeric, (t.producttypeid)::int,
     (pr920.producttypename)::varchar
   FROM clientpricegroupprice t
