@@ -1,8 +1,11 @@
 Imports System.Globalization
 Imports System.Threading
+Imports System.Windows.Forms
+Imports CloudStreet.WinForms.Controls.Grids
 Imports CloudStreet.WinForms.Controls.TextBoxes
+Imports CloudStreet.WinForms.Security
 
-''' <summary>What the numeric and date boxes read from the text typed into them.</summary>
+''' <summary>What the numeric and date boxes, and a percent grid cell, read from the text typed into them.</summary>
 Public Class TextBoxTests
 
   Public Sub New()
@@ -24,6 +27,37 @@ Public Class TextBoxTests
     Assert.Equal(New Date?(New Date(2024, 3, 5, 14, 30, 0)), MaskedDateTimeTextBox(Of Date?).ParseText("05 Mar 2024 14:30", "dd MMM yyyy HH:mm"))
     Assert.Equal(New Date?(New Date(2024, 3, 5)), MaskedDateTimeTextBox(Of Date?).ParseText("05/03/2024", "dd MMM yyyy HH:mm"))
     Assert.Null(MaskedDateTimeTextBox(Of Date?).ParseText("soon", "dd MMM yyyy HH:mm"))
+  End Sub
+
+  Friend Structure Rate_Columns
+    Public Shared Property Rate As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub APercentBoxOrCellTakesATypedNumberAsAPercent()
+    Dim box As New MaskedNumericTextBox(Of Decimal) With {.FormatString = "p2", .Value = 0.2D}
+    Rate_Columns.Rate = New GridColumn("RATE", ColumnType.Numeric, "Rate", 80, designPermissionType:=PermissionType.Full, formatString:="p2")
+    Dim grid As New Grid("Grid", GetType(Rate_Columns), "RATE", PermissionType.Full, False, False, False, False, False, False, Nothing, False)
+    Dim data As New DataTable()
+    data.Columns.Add("RATE", GetType(Decimal))
+    data.Rows.Add(0.2D)
+    Using form As New Form With {.Size = New Size(600, 400)}
+      form.Controls.Add(box)
+      grid.Top = 50
+      form.Controls.Add(grid)
+      form.Show()
+      grid.RefreshGrid(data)
+      box.Focus()
+      Assert.Equal(20D, Decimal.Parse(box.Controls(0).Text))
+      box.Controls(0).Text = "13.5"
+      Assert.Equal(New Decimal?(0.135D), box.Value)
+
+      grid.View.CurrentCell = grid.View.Rows(0).Cells("RATE")
+      grid.View.BeginEdit(True)
+      grid.View.EditingControl.Text = "13.5"
+      Assert.True(grid.View.EndEdit())
+      Assert.Equal(0.135D, data.Rows(0).Field(Of Decimal)("RATE"))
+    End Using
   End Sub
 
 End Class

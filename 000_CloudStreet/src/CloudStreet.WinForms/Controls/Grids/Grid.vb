@@ -615,9 +615,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' <summary>
     ''' Checks the text typed for a column against its rules; the message to show, or Nothing when it passes.
     ''' A required column must not be empty, a text no longer than its length, a number a number within the
-    ''' column's minimum and maximum.
+    ''' column's minimum and maximum. A value already read (isTyped False) is no percent typed in a percent column.
     ''' </summary>
-    Friend Shared Function CheckValue(column As GridColumn, text As String) As String
+    Friend Shared Function CheckValue(column As GridColumn, text As String, Optional isTyped As Boolean = True) As String
       Dim caption = If(String.IsNullOrEmpty(column.HeaderText), column.ColumnName, column.HeaderText.Replace(vbCrLf, " "))
       Dim s = If(text, "").Trim()
       If s = "" Then Return If(column.IsRequired, caption & " is required.", Nothing)
@@ -625,7 +625,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Return String.Format("{0} may be at most {1} characters long.", caption, column.MaxLength.Value)
       End If
       If KindOf(column) = ColumnKind.Number Then
-        Dim number = ParseNumber(s)
+        Dim number = ParseNumber(s, If(isTyped, column.FormatString, Nothing))
         If Not number.HasValue Then Return caption & " must be a number."
         If column.MinValue IsNot Nothing AndAlso number.Value < Convert.ToDecimal(column.MinValue) Then
           Return String.Format("{0} must be at least {1}.", caption, column.MinValue)
@@ -637,11 +637,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Return Nothing
     End Function
 
-    ''' <summary>A number as typed or formatted (group separators, currency symbol, trailing "%"); Nothing if none.</summary>
-    Private Shared Function ParseNumber(text As String) As Decimal?
+    ''' <summary>A number as typed or formatted (group separators, currency symbol, trailing "%"; plain in a percent format, "p2", a percent too); Nothing if none.</summary>
+    Private Shared Function ParseNumber(text As String, format As String) As Decimal?
       Dim culture = CultureInfo.CurrentCulture
       Dim s = text.Trim()
-      Dim isPercent = s.EndsWith("%")
+      Dim isPercent = s.EndsWith("%") OrElse (format IsNot Nothing AndAlso format.StartsWith("p", StringComparison.OrdinalIgnoreCase))
       If isPercent Then s = s.TrimEnd("%"c).Trim()
       Dim number As Decimal
       If Not Decimal.TryParse(s, NumberStyles.Number Or NumberStyles.AllowCurrencySymbol Or NumberStyles.AllowParentheses, culture, number) Then Return Nothing
@@ -834,7 +834,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If column Is Nothing OrElse cell.ReadOnly OrElse View.Rows(e.RowIndex).IsNewRow Then Return
       ' The value typed (Mono passes it already read into the cell's type).
       Dim text = If(TypeOf e.FormattedValue Is DBNull, "", Convert.ToString(e.FormattedValue, CultureInfo.CurrentCulture))
-      Dim message = CheckValue(column, text)
+      Dim message = CheckValue(column, text, TypeOf e.FormattedValue Is String)
       cell.ErrorText = If(message, "")
       If message IsNot Nothing AndAlso text.Trim() <> "" Then e.Cancel = True
     End Sub
@@ -1034,7 +1034,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim text = TryCast(formattedValue, String)
         If text Is Nothing OrElse ValueType Is Nothing Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
         If text.Trim() = "" Then Return DBNull.Value
-        Dim number = ParseNumber(text)
+        Dim number = ParseNumber(text, cellStyle.Format)
         If Not number.HasValue Then Throw New FormatException(String.Format("{0} is not a number.", text))
         Dim target = If(Nullable.GetUnderlyingType(ValueType), ValueType)
         If target Is GetType(Object) OrElse target Is GetType(String) Then Return number.Value

@@ -50,6 +50,8 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
     Protected Overrides Function FormatValue(forEditing As Boolean) As String
       If Not _value.HasValue Then Return ""
       Dim number = DirectCast(_value.Value, IFormattable)
+      ' A percent box is typed in as a percent: 0.135 is typed as 13.5.
+      If forEditing AndAlso IsPercentFormat(FormatString) Then number = Convert.ToDecimal(number) * 100D
       If forEditing OrElse String.IsNullOrEmpty(FormatString) Then Return number.ToString(Nothing, CultureInfo.CurrentCulture)
       Try
         Return number.ToString(FormatString, CultureInfo.CurrentCulture)
@@ -60,14 +62,14 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
     End Function
 
     Protected Overrides Sub ReadText(text As String)
-      _value = ParseText(text)
+      _value = ParseText(text, FormatString)
     End Sub
 
     ''' <summary>
     ''' Reads typed or formatted text: group separators and the currency symbol are allowed, a trailing "%"
-    ''' divides by a hundred, and a number that T cannot hold (or no number) gives Nothing.
+    ''' or a percent format ("p2") divides by a hundred, and a number that T cannot hold (or no number) gives Nothing.
     ''' </summary>
-    Friend Shared Function ParseText(text As String) As T?
+    Friend Shared Function ParseText(text As String, Optional formatString As String = Nothing) As T?
       Dim culture = CultureInfo.CurrentCulture
       Dim s = If(text, "").Trim()
       If s = "" Then Return Nothing
@@ -75,12 +77,16 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       If isPercent Then s = s.TrimEnd("%"c, culture.NumberFormat.PercentSymbol(0)).Trim()
       Dim number As Decimal
       If Not Decimal.TryParse(s, NumberStyles.Number Or NumberStyles.AllowCurrencySymbol Or NumberStyles.AllowParentheses, culture, number) Then Return Nothing
-      If isPercent Then number /= 100D
+      If isPercent OrElse IsPercentFormat(formatString) Then number /= 100D
       Try
         Return CType(Convert.ChangeType(number, GetType(T), culture), T)
       Catch ex As OverflowException
         Return Nothing
       End Try
+    End Function
+
+    Private Shared Function IsPercentFormat(formatString As String) As Boolean
+      Return formatString IsNot Nothing AndAlso formatString.StartsWith("p", StringComparison.OrdinalIgnoreCase)
     End Function
 
   End Class
