@@ -120,6 +120,7 @@ Namespace CloudStreet.WinForms.Base
       MainMenuStrip = _topMenu
       statusBarTimer = New System.Timers.Timer(60000) With {.AutoReset = True, .Enabled = False}
       AddHandler _screenDock.ActiveWindowChanged, AddressOf ScreenDock_ActiveWindowChanged
+      AddHandler _screenDock.CloseRequested, Sub(s, e) CloseActiveScreen()
       ResumeLayout(False)
       PerformLayout()
     End Sub
@@ -237,6 +238,11 @@ Namespace CloudStreet.WinForms.Base
       ScreenDock.RemoveWindow(window)
       ' The screen may close itself from one of its own event handlers: dispose of it afterwards.
       If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf window.Dispose)) Else window.Dispose()
+    End Sub
+
+    ''' <summary>Closes the active screen (its tab's Close, Ctrl+F4); refused, as leaving it is, while it holds unsaved changes.</summary>
+    Friend Sub CloseActiveScreen()
+      If Not ScreenDock.IsNonActiveWindowsLocked Then CloseScreen(ScreenDock.ActiveWindow?.Configuration)
     End Sub
 
     Public Sub CloseAllScreens()
@@ -378,6 +384,9 @@ Namespace CloudStreet.WinForms.Base
         e.Handled = True
       ElseIf e.KeyData = (Keys.Control Or Keys.Shift Or Keys.Tab) Then
         configuration.SelectPrevious()
+        e.Handled = True
+      ElseIf e.KeyData = (Keys.Control Or Keys.F4) Then
+        CloseActiveScreen()
         e.Handled = True
       Else
         configuration.KeyDown(e)

@@ -12,15 +12,22 @@ Namespace CloudStreet.WinForms.Base
     Inherits UserControl
 
     Private ReadOnly _tabs As New TabControl With {.Dock = DockStyle.Fill}
+    Private ReadOnly _tabMenu As New ContextMenuStrip()
 
     Public Sub New()
       Controls.Add(_tabs)
       AddHandler _tabs.Selecting, Sub(s, e) e.Cancel = IsNonActiveWindowsLocked
       AddHandler _tabs.SelectedIndexChanged, Sub(s, e) If Not IsQuiet Then RaiseEvent ActiveWindowChanged(Me, EventArgs.Empty)
+      ' A right click on the active screen's tab offers to close it.
+      _tabMenu.Items.Add("Close", Nothing, Sub(s, e) RaiseEvent CloseRequested(Me, EventArgs.Empty))
+      AddHandler _tabs.MouseUp, Sub(s, e) If e.Button = MouseButtons.Right AndAlso _tabs.SelectedIndex >= 0 AndAlso _tabs.GetTabRect(_tabs.SelectedIndex).Contains(e.Location) Then _tabMenu.Show(_tabs, e.Location)
     End Sub
 
     ''' <summary>Raised when the user (or a closed screen) makes another window the active one; not for a window just added.</summary>
     Friend Event ActiveWindowChanged As EventHandler
+
+    ''' <summary>Raised when the user asks to close the active screen (Close on its tab's menu).</summary>
+    Friend Event CloseRequested As EventHandler
 
     ''' <summary>While True, a change of the active window raises no ActiveWindowChanged (windows being added or all closed).</summary>
     Friend Property IsQuiet As Boolean
@@ -57,9 +64,9 @@ Namespace CloudStreet.WinForms.Base
     End Sub
 
     ''' <summary>
-    ''' Removes a window. When it is the active one, its neighbour (the next, else the one before) becomes
-    ''' active first: Mono neither shows the tab that takes the removed one's place nor, for the last tab,
-    ''' forgets the removed index before it paints.
+    ''' Removes a window. When it is the active one, its neighbour (the next, else the one before; none for the
+    ''' only one) becomes active first: Mono neither shows the tab that takes the removed one's place nor, for the
+    ''' last tab, forgets the removed index before it paints.
     ''' </summary>
     Friend Sub RemoveWindow(window As BaseScreenWindow)
       Dim page = TryCast(window.Parent, TabPage)
@@ -71,7 +78,7 @@ Namespace CloudStreet.WinForms.Base
       Dim isQuiet = Me.IsQuiet
       Me.IsQuiet = True
       Try
-        If isActive AndAlso _tabs.TabCount > 1 Then _tabs.SelectedIndex = If(index = _tabs.TabCount - 1, index - 1, index + 1)
+        If isActive Then _tabs.SelectedIndex = If(_tabs.TabCount = 1, -1, If(index = _tabs.TabCount - 1, index - 1, index + 1))
         _tabs.TabPages.Remove(page)
       Finally
         Me.IsQuiet = isQuiet
