@@ -1870,6 +1870,8 @@ BEGIN
     producttypeid = coalesce((SELECT p.producttypeid FROM product p WHERE p.productid = l.productid), l.producttypeid),
     dispatchlocationid = coalesce(l.dispatchlocationid, s.dispatchlocationid)
   FROM salesorder s WHERE l.salesorderlineid = p_salesorderlineid AND s.salesorderid = l.salesorderid;
+  PERFORM usp_processsalesorderline_calctotals(p_salesorderid);
+  PERFORM usp_processsalesorder_calctotals(p_salesorderid);
 END $$;
 
 CREATE FUNCTION usp_savestocklocation(p_locationid int DEFAULT NULL, INOUT p_stocklocationid int DEFAULT NULL, p_stocklocationname varchar DEFAULT NULL)

@@ -158,4 +158,19 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ALineSavedAsTheSalesLinesGridSavesItCountsInTheOrdersTotals()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+
+            Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 21D, 21D, 2D, Nothing, productID, salesOrderID, Nothing, 2D, Nothing, Nothing, Nothing))
+
+            Assert.Equal(CType(42D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.NETTOTALINCVAT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
