@@ -86,7 +86,7 @@ BEGIN
           coalesce(sum(greatest(coalesce(l.itemlistprice, l.itemprice, 0) - coalesce(l.itemprice, 0), 0) * coalesce(l.itemqty, 0)), 0) AS disc,
           coalesce(sum(l.itemqty * p.productweight), 0) AS weight,
           coalesce(sum(l.itemqty * p.productvolume), 0) AS volume,
-          coalesce(sum(l.itemqty * coalesce(p.productvolume, 75) / 900), 0) AS caseeq,
+          coalesce(sum(l.itemqty * coalesce(p.productvolume, 0.75) / 9), 0) AS caseeq,
           count(l.salesorderlineid)::int AS cnt, count(l.salesorderlineid) FILTER (WHERE coalesce(l.itemqty, 0) <> 0)::int AS nonzero
         FROM salesorderline l LEFT JOIN product p ON p.productid = l.productid
         WHERE l.salesorderid = p_salesorderid) t
@@ -306,7 +306,7 @@ BEGIN
                       CASE WHEN t.delivered = 0 THEN 4 WHEN t.delivered < t.qty THEN 5 WHEN t.delivered = t.qty THEN 6 ELSE 7 END
                     ELSE o.orderstatusid END
   FROM (SELECT pl.purchaseorderid, coalesce(sum(pl.lineprice), 0) AS goods, coalesce(sum(pl.itemqty / nullif(pl.batchsize, 0)), 0) AS cases,
-          coalesce(sum(pl.itemqty * coalesce(p.productvolume, 75) / 900), 0) AS caseeq,
+          coalesce(sum(pl.itemqty * coalesce(p.productvolume, 0.75) / 9), 0) AS caseeq,
           coalesce(sum(pl.itemqty * p.productweight), 0) AS weight, coalesce(sum(pl.itemqty * p.productvolume), 0) AS volume,
           count(*)::int AS cnt, coalesce(sum(pl.itemqty), 0) AS qty, coalesce(sum(pl.deliveryqty), 0) AS delivered
         FROM purchaseorderline pl LEFT JOIN product p ON p.productid = pl.productid
