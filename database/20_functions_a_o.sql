@@ -1018,12 +1018,13 @@ END $$;
 
 -- Dispatches sold stock: the quantity leaves the dispatch stock location (client-owned broking stock is
 -- taken from the client's holding), the line's dispatched quantity and the order's status follow. With no
--- line given, every line of the order is dispatched in full from its default dispatch stock location.
+-- line given, every line of the order is dispatched in full from its default dispatch stock location. A sale
+-- process is refused naming every line short of stock.
 CREATE FUNCTION usp_processmovement_salestockdispatch(p_dispatchqty numeric DEFAULT NULL, p_dispatchstocklocationid int DEFAULT NULL,
   p_issaleprocess boolean DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL,
   p_salesorderlineid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
-DECLARE l record; v_qty numeric; v_sl int; n int := 0;
+DECLARE l record; v_qty numeric; v_sl int; n int := 0; v_short text;
 BEGIN
   FOR l IN SELECT sl.*, s.orderstatusid, coalesce(s.stocktypeid, 1) AS st, s.clientid AS soclientid, s.sellingclientid,
                   coalesce(sl.dispatchlocationid, s.dispatchlocationid) AS loc
@@ -1044,9 +1045,14 @@ BEGIN
       IF v_sl IS NULL THEN
         RAISE EXCEPTION '*A dispatch stock location is required';
       END IF;
-      PERFORM fn_movement_add(22, l.productid, v_sl, l.st, -v_qty, CASE WHEN l.st IN (2, 5) THEN l.sellingclientid END,
-        l.dispatchrotationno, p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
-        p_purchaseorderlineid => l.relatedpurchaseorderlineid, p_allownegative => NOT coalesce(p_issaleprocess, false));
+      BEGIN
+        PERFORM fn_movement_add(22, l.productid, v_sl, l.st, -v_qty, CASE WHEN l.st IN (2, 5) THEN l.sellingclientid END,
+          l.dispatchrotationno, p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
+          p_purchaseorderlineid => l.relatedpurchaseorderlineid, p_allownegative => NOT coalesce(p_issaleprocess, false));
+      EXCEPTION WHEN raise_exception THEN
+        v_short := concat_ws(E'\n', v_short, SQLERRM);
+        CONTINUE;
+      END;
       IF l.st IN (3, 5) THEN
         -- bonded stock sold in bond stays in bond as the buying client's stock
         PERFORM fn_movement_add(25, l.productid, v_sl, 5, v_qty, l.soclientid, l.dispatchrotationno, p_notes,
@@ -1058,6 +1064,9 @@ BEGIN
     p_salesorderid := l.salesorderid;
     n := n + 1;
   END LOOP;
+  IF v_short IS NOT NULL THEN
+    RAISE EXCEPTION '%', v_short;
+  END IF;
   IF n = 0 THEN
     RAISE EXCEPTION '*There is nothing to dispatch';
   END IF;
