@@ -233,7 +233,7 @@ ON CONFLICT DO NOTHING;
 
 -- The VAT rates in force per VAT type (VATType_*: the rate on a date is the row whose dates cover it).
 INSERT INTO vatrate (vatrateid, vattypeid, vatrate, datefrom, dateto) VALUES
-  (1, 1, 20, '2011-01-04', NULL),
+  (1, 1, 0.2, '2011-01-04', NULL),
   (2, 2, 0, '2000-01-01', NULL)
 ON CONFLICT DO NOTHING;
 

@@ -28,7 +28,7 @@ RETURNS numeric LANGUAGE sql STABLE AS $$
     AND (p_stocktypeid IS NULL OR stocktypeid = p_stocktypeid)
 $$;
 
--- The VAT rate (percent) of a VAT type on a date.
+-- The VAT rate (a fraction: 0.2 for 20 %) of a VAT type on a date.
 CREATE OR REPLACE FUNCTION fn_vatrate(p_vattypeid int, p_date date DEFAULT current_date)
 RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce((SELECT vatrate FROM vatrate WHERE vattypeid = p_vattypeid AND coalesce(datefrom, '-infinity') <= p_date
@@ -54,12 +54,12 @@ BEGIN
   WHERE s.salesorderid = l.salesorderid AND p.productid = l.productid AND l.salesorderid = p_salesorderid;
   UPDATE salesorderline l SET
     linepriceexcvat = CASE WHEN s.stocktypeid = 1
-                           THEN round(round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) * 100 / (100 + coalesce(l.vatrate, 0)), 2)
+                           THEN round(round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) / (1 + coalesce(l.vatrate, 0)), 2)
                            ELSE round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) END,
     linepriceincvat = CASE WHEN s.stocktypeid = 1
                            THEN round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2)
                            ELSE round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2)
-                             + round(round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) * coalesce(l.vatrate, 0) / 100, 2) END
+                             + round(round(coalesce(l.itemprice, 0) * coalesce(l.itemqty, 0), 2) * coalesce(l.vatrate, 0), 2) END
   FROM salesorder s
   WHERE s.salesorderid = l.salesorderid AND l.salesorderid = p_salesorderid;
   UPDATE salesorderline SET linepricevat = linepriceincvat - linepriceexcvat WHERE salesorderid = p_salesorderid;
@@ -98,8 +98,8 @@ BEGIN
         FROM salesordercreditline WHERE salesorderid = p_salesorderid) t
   WHERE o.salesorderid = p_salesorderid;
   UPDATE salesorder SET
-    deliveryexcvat = coalesce(deliveryexcvat, round(coalesce(deliveryincvat, 0) * 100 / (100 + v_rate), 2)),
-    deliveryincvat = coalesce(deliveryincvat, round(coalesce(deliveryexcvat, 0) * (100 + v_rate) / 100, 2))
+    deliveryexcvat = coalesce(deliveryexcvat, round(coalesce(deliveryincvat, 0) / (1 + v_rate), 2)),
+    deliveryincvat = coalesce(deliveryincvat, round(coalesce(deliveryexcvat, 0) * (1 + v_rate), 2))
   WHERE salesorderid = p_salesorderid;
   UPDATE salesorder SET
     deliveryvat = coalesce(deliveryincvat, 0) - coalesce(deliveryexcvat, 0),

@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.Helpers
 Imports Silos = QUAVIRA.Common.DAL.Silos
@@ -41,6 +42,63 @@ Public Class PriceAndInvoiceTests
             Assert.True(price.Success, price.ExtendedErrorMessage)
 
             Assert.Equal(18.5D, CDec(RENNONOR.DataLayer.Product.Get(product.ReturnValue).GetSingleValue(Of Decimal?)(Silos.Product.Fields.RETAILPRICE)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    ''' <summary>An active wine of the given VAT type and item cost, and a client; returns the product.</summary>
+    Private Shared Function NewWine(vatTypeID As Integer, itemCostPrice As Decimal, ByRef clientID As Integer) As Integer
+        Dim client = RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "vat client " & Guid.NewGuid.ToString("N").Substring(0, 8), Nothing, Nothing, 2,
+            Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing)
+        Assert.True(client.Success, client.ExtendedErrorMessage)
+        clientID = CInt(client.ReturnValue)
+        Dim product = RENNONOR.DataLayer.Product.Save(Nothing, True, Nothing, Nothing, Nothing, Nothing, "vat wine " & Guid.NewGuid.ToString("N").Substring(0, 8), Nothing, Nothing, 1, Nothing, Nothing, Nothing, vatTypeID, Nothing)
+        Assert.True(product.Success, product.ExtendedErrorMessage)
+        Using command As New SqlCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "UPDATE dbo.product SET itemcostprice = {0} WHERE productid = {1}", itemCostPrice, CInt(product.ReturnValue)), RENNONOR.DataLayer.DBConnection.Conn)
+            command.ExecuteNonQuery()
+        End Using
+        Return CInt(product.ReturnValue)
+    End Function
+
+    <Fact>
+    Public Sub ADutyPaidLineAndDeliveryTakeTheVATRateAsAFraction()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 5D, clientID)
+            Dim order = RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, 6D, Nothing, Nothing, Nothing)
+            Assert.True(order.Success, order.ExtendedErrorMessage)
+            Dim line = RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, Nothing, 12D, 1D, Nothing, productID, order.ReturnValue, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(line.Success, line.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(order.ReturnValue).Success)
+            Assert.True(RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(order.ReturnValue).Success)
+
+            Dim saved = RENNONOR.DataLayer.SalesOrderLine.Get(Nothing, line.ReturnValue)
+            Assert.Equal(0.2D, saved.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.VATRATE).Value)
+            Assert.Equal(10D, saved.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.LINEPRICEEXCVAT).Value)
+            Assert.Equal(2D, saved.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.LINEPRICEVAT).Value)
+            Assert.Equal(5D, RENNONOR.DataLayer.SalesOrder.Get(order.ReturnValue).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.DELIVERYEXCVAT).Value)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnExceptionPricesMarginsAreFractionsAndItsIncVATPriceTakesTheProductsRate()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(2, 15D, clientID)
+            Dim price = RENNONOR.DataLayer.ClientPrice.Save(clientID, Nothing, 30D, 20D, productID, Nothing)
+            Assert.True(price.Success, price.ExtendedErrorMessage)
+
+            Dim listed = RENNONOR.DataLayer.ClientPrice_List.Get(ClientID:=clientID)
+
+            Assert.True(listed.IsSingleRow, listed.ExtendedErrorMessage)
+            Assert.Equal(0.25D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.MARGIN).Value)
+            Assert.Equal(0.3333D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.CLIENTMARGIN).Value)
+            Assert.Equal(20D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.PRICEINCVAT).Value)
         Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
