@@ -67,7 +67,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                                     New CSVColumn With {.Caption = $"Delivery{vbCrLf}Postcode", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.DeliveryPostCode},
                                     New CSVColumn With {.Caption = "Order No", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.SalesOrderNo},
                                     New CSVColumn With {.Caption = "Order Date", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.OrderDateTime, .Format = Constant.Constants.Format.Date},
-                                    New CSVColumn With {.Caption = "Order Status", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.AccountManagerUserDisplayName},
+                                    New CSVColumn With {.Caption = "Order Status", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.OrderStatusName},
                                     New CSVColumn With {.Caption = "Account Manager", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.AccountManagerUserDisplayName},
                                     New CSVColumn With {.Caption = "Sale Depot", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.SaleLocationName},
                                     New CSVColumn With {.Caption = "Dispatch Depot", .FieldName = DAL.Silos.SalesOrderLine_SalesAnalysis.Fields.DispatchLocationName},
