@@ -268,8 +268,8 @@ BEGIN
   INSERT INTO salesorderline (salesorderid, clientid, productid, producttypeid, itemqty, requestedqty, itemprice, itemlistprice,
     relatedpurchaseorderlineid, notes)
   SELECT p_salesorderid, b.clientid, i.productid, p.producttypeid, i.actualitemqty, i.actualitemqty,
-    round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0) / 100, 2),
-    round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0) / 100, 2),
+    round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0), 2),
+    round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0), 2),
     i.purchaseorderlineid, 'Duty for bonded pick list ' || b.bondedpicklistid
   FROM bondedpicklistitem i JOIN product p ON p.productid = i.productid
   LEFT JOIN LATERAL (SELECT x.exciserate FROM excisecode x WHERE x.producttypeid = p.producttypeid
@@ -336,7 +336,7 @@ BEGIN
   INSERT INTO purchaseorderline (purchaseorderid, productid, itemqty, batchsize, batchprice, stocktypeid, isdutypaid, notes,
     deliverylocationid)
   SELECT p_purchaseorderid, i.productid, i.actualitemqty, 1,
-    round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0) / 100, 2), 4, true,
+    round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0), 2), 4, true,
     'Bonded pick list ' || b.bondedpicklistid, b.fromlocationid
   FROM bondedpicklistitem i JOIN product p ON p.productid = i.productid
   LEFT JOIN LATERAL (SELECT x.exciserate FROM excisecode x WHERE x.producttypeid = p.producttypeid

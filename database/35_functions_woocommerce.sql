@@ -147,8 +147,8 @@ LANGUAGE sql STABLE AS $$
     (4, 'Colour', (SELECT colourname FROM colour WHERE colourid = p.colourid)),
     (5, 'Grape', (SELECT string_agg(v.varietyname, ', ' ORDER BY pv.sortorder) FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid
                   WHERE pv.productid = p.productid)),
-    (6, 'Strength', trim_scale(p.productstrength) || '%'),
-    (7, 'Volume', trim_scale(p.productvolume) || 'cl')) a (sortorder, name, value)
+    (6, 'Strength', trim_scale(p.productstrength * 100) || '%'),
+    (7, 'Volume', trim_scale(p.productvolume * 100) || 'cl')) a (sortorder, name, value)
   WHERE e.exportproductid = p_exportproductid AND a.value IS NOT NULL
   ORDER BY a.sortorder
 $$;
