@@ -1572,13 +1572,13 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoicereconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
-RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" int, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
+RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT o.totalinccreditexcvat FROM purchaseorder o WHERE o.purchaseorderid = m.purchaseorderid))::numeric,
     ((SELECT c.currencycode FROM supplierinvoice si JOIN currency c ON c.currencyid = si.currencyid WHERE si.invoiceid = m.invoiceid))::varchar,
     ((SELECT si.invoicedate FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::date,
     m.invoiceid::int,
-    ((SELECT si.invoiceno FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::int,
+    ((SELECT si.invoiceno FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::varchar,
     m_purchaseorderid.orderdatetime::timestamp,
     m.purchaseorderid::int,
     (m_purchaseorderid.purchaseorderid)::int,
@@ -1943,7 +1943,8 @@ BEGIN
   END IF;
   PERFORM 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
   IF NOT FOUND THEN
-    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid) VALUES (p_invoiceid, p_purchaseorderid);
+    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid, supplierid)
+    VALUES (p_invoiceid, p_purchaseorderid, (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid));
   END IF;
 END $$;
 
