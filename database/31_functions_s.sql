@@ -68,9 +68,7 @@ BEGIN
   IF EXISTS (SELECT 1 FROM movement WHERE stocktakeid = p_stocktakeid) THEN
     RAISE EXCEPTION '*This stock take is used by movement records and cannot be deleted';
   END IF;
-  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE stocktakeid = p_stocktakeid) THEN
-    RAISE EXCEPTION '*This stock take is used by stocktake item records and cannot be deleted';
-  END IF;
+  DELETE FROM stocktakeitem WHERE stocktakeid = p_stocktakeid;
   DELETE FROM stocktake WHERE stocktakeid = p_stocktakeid;
 END $$;
 
