@@ -100,4 +100,28 @@ Public Class PurchasingTests
         Assert.Equal(Constants.Enums.ErrorType.SQLValidation, saved.ErrorTypeID)
     End Sub
 
+    <Fact>
+    Public Sub AMatchedSupplierInvoiceIsListedUnderItsSupplierWithItsInvoiceNo()
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid")
+        Dim invoice = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "F5-INV-001", Nothing, supplierID, 60D, 72D, 12D)
+        Assert.True(invoice.Success, invoice.ExtendedErrorMessage)
+        Dim saved = RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(CInt(invoice.ReturnValue), order.Field(Of Integer)("purchaseorderid"))
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Dim listed = RENNONOR.DataLayer.SupplierInvoiceReconciliation.Get(Date.Today.AddDays(-1), Nothing, Nothing, supplierID)
+        Assert.True(listed.Success, listed.ExtendedErrorMessage)
+        Assert.Equal("F5-INV-001", listed.Data.AsEnumerable.Single.Field(Of String)(Silos.SupplierInvoiceReconciliation.Fields.INVOICENO))
+    End Sub
+
+    <Fact>
+    Public Sub DiscardingAStockTakeRemovesItAndItsItems()
+        Dim stockTakeID = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 1) RETURNING stocktakeid)" &
+            " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, actualitemqty) SELECT stocktakeid, 3, 5 FROM t RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
+
+        Dim deleted = RENNONOR.DataLayer.StockTake.Delete(stockTakeID)
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+        Assert.Equal(0, AddRows("SELECT ((SELECT count(*) FROM dbo.stocktake WHERE stocktakeid = " & stockTakeID & ") + (SELECT count(*) FROM dbo.stocktakeitem WHERE stocktakeid = " & stockTakeID & "))::int AS n").Field(Of Integer)("n"))
+    End Sub
+
 End Class
