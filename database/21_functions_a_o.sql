@@ -139,13 +139,15 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
+-- An order's address lists: its own address rows and its client's addresses.
 CREATE FUNCTION usp_getaddress_salesorderdeliverylist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("ADDRESSID" int, "SALESORDERID" int, "SHORTADDRESS" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.addressid)::int, (t.salesorderid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.town, ''),
     nullif(t.postcode, '')))::varchar
   FROM address t
-  WHERE (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
+  WHERE (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid
+    OR (t.salesorderid IS NULL AND t.clientid = (SELECT clientid FROM salesorder WHERE salesorderid = p_salesorderid)))
   ORDER BY 1
 $$;
 
@@ -169,7 +171,8 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.addressid)::int, (t.salesorderid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.town, ''),
     nullif(t.postcode, '')))::varchar
   FROM address t
-  WHERE (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
+  WHERE (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid
+    OR (t.salesorderid IS NULL AND t.clientid = (SELECT clientid FROM salesorder WHERE salesorderid = p_salesorderid)))
   ORDER BY 1
 $$;
 
