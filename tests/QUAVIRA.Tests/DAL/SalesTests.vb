@@ -158,4 +158,23 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ANewOrderTakesItsClientsMainInvoiceAndDeliveryAddressesAndListsThem()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim invoiceID = Saved(RENNONOR.DataLayer.Address.Save("1 Invoice Street", Nothing, Nothing, Nothing, Nothing, Nothing, "SA1 1AA", "Leeds", clientID, False, True))
+            Dim deliveryID = Saved(RENNONOR.DataLayer.Address.Save("2 Delivery Road", Nothing, Nothing, Nothing, Nothing, Nothing, "SA2 2BB", "York", clientID, True, False))
+            Dim salesOrderID = NewOrder(clientID)
+
+            Dim order = RENNONOR.DataLayer.SalesOrder.Get(salesOrderID)
+            Assert.Equal(CType(invoiceID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.INVOICEADDRESSID))
+            Assert.Equal(CType(deliveryID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.DELIVERYADDRESSID))
+            Assert.Contains(CType(invoiceID, Integer?), Ids(RENNONOR.DataLayer.Address_SalesOrderInvoiceList.Get(salesOrderID).Data, Silos.Address_SalesOrderInvoiceList.Fields.ADDRESSID))
+            Assert.Contains(CType(deliveryID, Integer?), Ids(RENNONOR.DataLayer.Address_SalesOrderDeliveryList.Get(salesOrderID).Data, Silos.Address_SalesOrderDeliveryList.Fields.ADDRESSID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
