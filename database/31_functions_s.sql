@@ -68,9 +68,7 @@ BEGIN
   IF EXISTS (SELECT 1 FROM movement WHERE stocktakeid = p_stocktakeid) THEN
     RAISE EXCEPTION '*This stock take is used by movement records and cannot be deleted';
   END IF;
-  IF EXISTS (SELECT 1 FROM stocktakeitem WHERE stocktakeid = p_stocktakeid) THEN
-    RAISE EXCEPTION '*This stock take is used by stocktake item records and cannot be deleted';
-  END IF;
+  DELETE FROM stocktakeitem WHERE stocktakeid = p_stocktakeid;
   DELETE FROM stocktake WHERE stocktakeid = p_stocktakeid;
 END $$;
 
@@ -1572,13 +1570,13 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoicereconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
-RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" int, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
+RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT o.totalinccreditexcvat FROM purchaseorder o WHERE o.purchaseorderid = m.purchaseorderid))::numeric,
     ((SELECT c.currencycode FROM supplierinvoice si JOIN currency c ON c.currencyid = si.currencyid WHERE si.invoiceid = m.invoiceid))::varchar,
     ((SELECT si.invoicedate FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::date,
     m.invoiceid::int,
-    ((SELECT si.invoiceno FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::int,
+    ((SELECT si.invoiceno FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::varchar,
     m_purchaseorderid.orderdatetime::timestamp,
     m.purchaseorderid::int,
     (m_purchaseorderid.purchaseorderid)::int,
@@ -1766,10 +1764,10 @@ BEGIN
     RAISE EXCEPTION '*Please select a client';
   END IF;
   IF coalesce(p_salesorderid, 0) = 0 THEN
-    INSERT INTO salesorder (clientid, defaultdiscpercent, deliveryexcvat, deliverylocationid, dispatchlocationid, invoiceduedate, salebyuid, salelocationid, sellingclientid, stocktypeid, woocommerceid, woocommerceno, deliveryincvat, clientporef, invoiceaddressid, ordercontactid, addedbyuid)
-    VALUES (p_clientid, p_defaultdiscpercent, p_deliveryexcvat, p_deliverylocationid, p_dispatchlocationid, p_invoiceduedate::date, p_salebyuid, p_salelocationid, p_sellingclientid, p_stocktypeid, p_woocommerceid, p_woocommerceno, p_deliveryincvat, p_clientporef, p_invoiceaddressid, p_ordercontactid, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
+    INSERT INTO salesorder (clientid, defaultdiscpercent, deliveryexcvat, deliverylocationid, dispatchlocationid, invoiceduedate, salebyuid, salelocationid, sellingclientid, stocktypeid, woocommerceid, woocommerceno, deliveryincvat, clientporef, invoiceaddressid, deliveryaddressid, ordercontactid, addedbyuid)
+    VALUES (p_clientid, p_defaultdiscpercent, p_deliveryexcvat, p_deliverylocationid, p_dispatchlocationid, p_invoiceduedate::date, p_salebyuid, p_salelocationid, p_sellingclientid, p_stocktypeid, p_woocommerceid, p_woocommerceno, p_deliveryincvat, p_clientporef, coalesce(p_invoiceaddressid, fn_client_mainaddressid(p_clientid, false)), fn_client_mainaddressid(p_clientid, true), p_ordercontactid, fn_currentdbuserid()) RETURNING salesorderid INTO p_salesorderid;
   ELSE
-    UPDATE salesorder SET clientid = p_clientid, defaultdiscpercent = p_defaultdiscpercent, deliveryexcvat = p_deliveryexcvat, deliverylocationid = p_deliverylocationid, dispatchlocationid = p_dispatchlocationid, invoiceduedate = p_invoiceduedate::date, salebyuid = p_salebyuid, salelocationid = p_salelocationid, sellingclientid = p_sellingclientid, stocktypeid = p_stocktypeid, woocommerceid = p_woocommerceid, woocommerceno = p_woocommerceno, deliveryincvat = p_deliveryincvat, clientporef = p_clientporef, invoiceaddressid = p_invoiceaddressid, ordercontactid = p_ordercontactid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
+    UPDATE salesorder SET clientid = p_clientid, defaultdiscpercent = p_defaultdiscpercent, deliveryexcvat = p_deliveryexcvat, deliverylocationid = p_deliverylocationid, dispatchlocationid = p_dispatchlocationid, invoiceduedate = p_invoiceduedate::date, salebyuid = p_salebyuid, salelocationid = p_salelocationid, sellingclientid = p_sellingclientid, stocktypeid = p_stocktypeid, woocommerceid = p_woocommerceid, woocommerceno = p_woocommerceno, deliveryincvat = p_deliveryincvat, clientporef = p_clientporef, invoiceaddressid = coalesce(p_invoiceaddressid, fn_client_mainaddressid(p_clientid, false)), ordercontactid = p_ordercontactid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
     WHERE salesorderid = p_salesorderid;
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The sales order no longer exists';
@@ -1784,7 +1782,7 @@ END $$;
 CREATE FUNCTION usp_savesalesorder_delivery(p_deliverycontactid int DEFAULT NULL, p_giftmsg varchar DEFAULT NULL, p_personalmsg varchar DEFAULT NULL, p_picklistmsg varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL, p_scheduleddispatchdate timestamp DEFAULT NULL, p_deliveryfirstname varchar DEFAULT NULL, p_deliverylastname varchar DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_overridedeliverycost numeric DEFAULT NULL, p_deliveryaddressid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = p_deliveryaddressid, updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
+  UPDATE salesorder SET deliverycontactid = p_deliverycontactid, giftmsg = p_giftmsg, personalmsg = p_personalmsg, picklistmsg = p_picklistmsg, scheduleddispatchdate = p_scheduleddispatchdate::date, deliveryfirstname = p_deliveryfirstname, deliverylastname = p_deliverylastname, deliverymethodid = p_deliverymethodid, overridedeliverycost = p_overridedeliverycost, deliveryaddressid = coalesce(p_deliveryaddressid, fn_client_mainaddressid(clientid, true)), updateddatetime = localtimestamp, updatedbyuid = fn_currentdbuserid()
   WHERE salesorderid = p_salesorderid;
   IF NOT FOUND THEN
     RAISE EXCEPTION '*The sales order no longer exists';
@@ -1945,7 +1943,8 @@ BEGIN
   END IF;
   PERFORM 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
   IF NOT FOUND THEN
-    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid) VALUES (p_invoiceid, p_purchaseorderid);
+    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid, supplierid)
+    VALUES (p_invoiceid, p_purchaseorderid, (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid));
   END IF;
 END $$;
 
