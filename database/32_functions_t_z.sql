@@ -184,15 +184,15 @@ END $$;
 CREATE FUNCTION usp_savetitle(INOUT p_titleid int DEFAULT NULL, p_titlename varchar DEFAULT NULL)
 LANGUAGE plpgsql AS $$
 BEGIN
-  IF coalesce(p_titleid, 0) = 0 THEN
+  IF coalesce(trim(p_titlename), '') = '' THEN
+    RAISE EXCEPTION '*Title is required';
+  END IF;
+  IF coalesce(p_titleid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM title WHERE titleid = p_titleid) THEN
     INSERT INTO title (titlename)
     VALUES (p_titlename) RETURNING titleid INTO p_titleid;
   ELSE
     UPDATE title SET titlename = p_titlename
     WHERE titleid = p_titleid;
-    IF NOT FOUND THEN
-      RAISE EXCEPTION '*The title no longer exists';
-    END IF;
   END IF;
 END $$;
 

@@ -88,4 +88,21 @@ Public Class AdminFunctionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ATitleIsSavedAndDeletedAsColoursAre()
+        OpenAsAdmin()
+        Try
+            Dim name = "docs Title " & Guid.NewGuid.ToString("N").Substring(0, 8)
+            Dim saved = RENNONOR.DataLayer.Title.Save(Nothing, name)
+            Assert.True(saved.Success, saved.ExtendedErrorMessage)
+            Assert.Contains(RENNONOR.DataLayer.Title.Get().Data.AsEnumerable, Function(r) r.Field(Of Integer?)(Silos.Title.Fields.TITLEID) = saved.ReturnValue AndAlso r.Field(Of String)(Silos.Title.Fields.TITLENAME) = name)
+
+            Dim deleted = RENNONOR.DataLayer.Title.Delete(saved.ReturnValue)
+            Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+            Assert.DoesNotContain(RENNONOR.DataLayer.Title.Get().Data.AsEnumerable, Function(r) r.Field(Of Integer?)(Silos.Title.Fields.TITLEID) = saved.ReturnValue)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class

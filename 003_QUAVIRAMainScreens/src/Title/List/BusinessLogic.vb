@@ -43,6 +43,10 @@ Namespace Title.List
 						End If
 						Return
 					End If
+					If e.Alt AndAlso e.KeyCode = Keys.S AndAlso .Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Grid" Then
+						_cfg.Fields.GridSaveButton.Select()
+						.BusinessLogic.GridSaveButton_Click(Nothing, Nothing)
+					End If
 					If e.Alt AndAlso e.KeyCode = Keys.C AndAlso .Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled AndAlso .Fields.Tabs.SelectedTab = "Grid" Then
 						_cfg.Fields.GridCancelButton.Select()
 						.BusinessLogic.CancelButton_Click(Nothing, Nothing)
@@ -246,6 +250,24 @@ Namespace Title.List
 		End Function
 
 #End Region
+
+		Public Sub GridSaveButton_Click(sender As Object, e As EventArgs)
+			With _cfg.Fields
+				If .GridSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled Then Return
+				Dim saved As Boolean = _cfg.DataBinder.Grid_Save()
+				If .Grid.HasError Then
+					.Grid.SaveErrorMessage = $"{.Grid.ErrorCount} record(s) could not be saved. Please click the red error icon(s) to view details then amend and save, or cancel your changes."
+				Else
+					.Grid.SaveErrorMessage = Nothing
+				End If
+				If saved Then
+					_cfg.Refresh()
+				Else
+					_cfg.DataBinder.Refresh_Grid()
+					If .Grid.HasError Then MessageBoxHelper.ShowOK(.Grid.SaveErrorMessage)
+				End If
+			End With
+		End Sub
 
 		Public Sub CancelButton_Click(sender As Object, e As EventArgs)
 			With _cfg.Fields

@@ -6,6 +6,7 @@ Public Class Controller
 
     Public Sub New(config As Configuration)
         With config
+            AddHandler .Fields.GridSaveButton.Click, AddressOf .BusinessLogic.GridSaveButton_Click
             AddHandler .Fields.GridCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
 
             AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick

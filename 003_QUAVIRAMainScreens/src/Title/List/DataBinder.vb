@@ -98,10 +98,38 @@ Public Class DataBinder
         screenFields.Grid.IsDirty = False
       End If
     End With
-    ' The titles grid is read-only, so no save leaves error rows to show.
     screenFields.Grid.ErrorData = Nothing
     screenFields.Grid.RefreshGrid(gridData, Nothing)
     screenFields.Grid.ControlPermissions.ApplyPermissionType()
+  End Sub
+
+  Public Function Grid_Save() As Boolean
+    Dim f As Fields = _cfg.Fields
+    If Not f.Grid.IsDirty Then Return f.Grid.IsSuccess
+    f.Grid.ResetCounts()
+    ' Deletes run before edits; a deleted row is not saved.
+    For Each row As DataRow In f.Grid.Data.Rows
+      If Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault Then Continue For
+      Grid_SaveResult(f, row, QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Title.Delete(row.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.Title.Fields.TITLEID)))
+    Next
+    For Each row As DataRow In f.Grid.Data.Rows
+      If row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault OrElse Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName).GetValueOrDefault Then Continue For
+      Grid_SaveResult(f, row, QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Title.Save(row.Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.Title.Fields.TITLEID), row.Field(Of String)(QUAVIRA.Common.DAL.Silos.Title.Fields.TITLENAME)))
+    Next
+    Return f.Grid.IsSuccess
+  End Function
+
+  Private Sub Grid_SaveResult(f As Fields, row As DataRow, result As QUAVIRA.Common.DAL.Framework.ProcResult)
+    If result.Success Then
+      f.Grid.SuccessCount += 1
+      Return
+    End If
+    If result.IsNotValidation Then MainForm.LogScreenProcResultError(result, "Title.List.DataBinder", "Grid_Save")
+    row.SetField(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, result.UserErrorMessage(Nothing, Nothing))
+    row.SetField(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, True)
+    If f.Grid.ErrorData Is Nothing Then f.Grid.ErrorData = f.Grid.Data.Clone
+    f.Grid.ErrorData.ImportRow(row)
+    f.Grid.ErrorCount += 1
   End Sub
 
 #End Region

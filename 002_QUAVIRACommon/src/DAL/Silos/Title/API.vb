@@ -116,5 +116,117 @@ Public Class API
     End Function
 #End Region
 
+#Region "Save Functions"
+    Public Function Save(ByVal TitleID As Integer?, ByVal TitleName As String) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+        Try
+            'build params
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.InputOutput, TitleID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleName", SqlDbType.VarChar, ParameterDirection.Input, TitleName))
+
+            Dim objSaveResult As New ProcResult With {
+                .ProcName = "usp_SaveTitle",
+                .RootName = "Title",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.SAVE
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                'get connections
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTitle),
+                    .CommandText = objSaveResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.ExecuteNonQuery()
+                    If cmd.Parameters("@TitleID").Value Is System.DBNull.Value Then
+                    Throw New Exception("No value was returned for TitleID")
+                Else
+                    objSaveResult.ReturnValue = CType(cmd.Parameters("@TitleID").Value, Integer?)
+                End If
+                objSaveResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objSaveResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objSaveResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                CacheExpiry.ExpireSaveRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objSaveResult
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
+#Region "Delete Functions"
+    Public Function Delete(ByVal TitleID As Integer?) As ProcResult
+        Dim procParams As New List(Of SqlParameter)
+        Dim ErrorMessage As String = Nothing
+        LastActivityDateTime = DateTime.Now
+
+        Try
+            'build params
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.Input, TitleID))
+
+            'build objDeleteResult
+            Dim objDeleteResult As New ProcResult With {
+                .ProcName = "usp_DeleteTitle",
+                .RootName = "Title",
+                .Parameters = procParams,
+                .ProcType = Constants.Enums.ProcType.DELETE
+            }
+
+            ShowDALHourGlass?.Invoke()
+            Dim objConn As New Connection
+            Dim cmd As SqlCommand
+            Dim StartTicks As Long = DateTime.Now.Ticks
+            Try
+                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(objConn.ConnectionError)
+                End If
+                cmd = New SqlCommand With {
+                    .Connection = objConn.Conn,
+                    .CommandType = CommandType.StoredProcedure,
+                    .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTitle),
+                    .CommandText = objDeleteResult.ProcName
+                }
+                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.ExecuteNonQuery()
+                objDeleteResult.Finalise(ErrorMessage, StartTicks)
+            Catch ex As SqlException
+                objDeleteResult.Finalise(ErrorMessage, StartTicks, , , ex)
+            Catch ex As Exception
+                objDeleteResult.Finalise(ErrorMessage, StartTicks, , ex)
+            Finally
+                CacheExpiry.ExpireDeleteRelatedCache()
+
+                If objConn IsNot Nothing Then objConn.CloseConn()
+                objConn.Dispose()
+            End Try
+
+            Return objDeleteResult
+
+        Finally
+            HideDALHourGlass?.Invoke()
+        End Try
+    End Function
+#End Region
+
 End Class
 End Namespace
