@@ -1313,7 +1313,7 @@ CREATE FUNCTION usp_getpurchaseorderline(p_purchaseorderlineid int DEFAULT NULL)
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int, "BONDEDSTOCKSUBTITLETEXT" varchar, "CURRENCYCODE" varchar, "DEFAULTDELIVERYSTOCKLOCATIONID" int, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYQTY" numeric, "DELIVERYROTATIONNO" varchar, "EXTRAQTY" numeric, "INBONDDELIVERY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDELIVERED" boolean, "ISDUTYPAID" boolean, "ISPENDING" boolean, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "NOTES" varchar, "ORDERDATETIME" timestamp, "ORDERLINESUMMARY" varchar, "OUTSTANDINGQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "STOCKTARGETID" int, "STOCKTARGETMAXQTY" numeric, "STOCKTARGETMINQTY" numeric, "STOCKTARGETROWVERSIONID" bigint, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERQUOTEID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    (m.itemqty / nullif(m.batchsize, 0))::numeric,
+    (floor(m.itemqty / nullif(m.batchsize, 0)))::numeric,
     m.batchsize::int,
     (concat('PO', m.purchaseorderid, '/', m.purchaseorderlineid, ' - ', fn_productfullname(m.productid), coalesce(' - ' || nullif(m.deliveryrotationno, ''), '')))::varchar,
     m_purchaseorderid_currencyid.currencycode::varchar,
@@ -1322,7 +1322,7 @@ LANGUAGE sql STABLE AS $$
     m_deliverylocationid.locationname::varchar,
     m.deliveryqty::numeric,
     m.deliveryrotationno::varchar,
-    (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
+    (m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0))::numeric,
     coalesce(m_purchaseorderid.inbonddelivery, false)::boolean,
     coalesce((m_purchaseorderid.orderstatusid = 8), false)::boolean,
     coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
@@ -1369,11 +1369,11 @@ CREATE FUNCTION usp_getpurchaseorderline_analysislist(p_purchaseorderno int DEFA
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "DELIVERYLOCATIONNAME" varchar, "EXTRAQTY" numeric, "LINEPRICE" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "PRODUCERID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "PURCHASEORDERNO" int, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "SUPPLIERQUOTENAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    (m.itemqty / nullif(m.batchsize, 0))::numeric,
+    (floor(m.itemqty / nullif(m.batchsize, 0)))::numeric,
     m.batchsize::int,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m_deliverylocationid.locationname::varchar,
-    (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
+    (m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0))::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     m_purchaseorderid.orderdatetime::timestamp,
     m_purchaseorderid.orderstatusid::int,
@@ -1474,12 +1474,12 @@ CREATE FUNCTION usp_getpurchaseorderline_list(p_purchaseorderid int DEFAULT NULL
 RETURNS TABLE ("BATCHPRICE" numeric, "BATCHQTY" numeric, "BATCHSIZE" int, "CURRENCYCODE" varchar, "DELIVERYLOCATIONNAME" varchar, "DISPLAYEXTRAQTY" numeric, "EXTRAQTY" numeric, "LINEPRICE" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "SHORTNOTES" varchar, "STOCKTYPENAME" varchar, "SUPPLIERQUOTENAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.batchprice::numeric,
-    (m.itemqty / nullif(m.batchsize, 0))::numeric,
+    (floor(m.itemqty / nullif(m.batchsize, 0)))::numeric,
     m.batchsize::int,
     m_purchaseorderid_currencyid.currencycode::varchar,
     m_deliverylocationid.locationname::varchar,
-    (nullif(greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0), 0))::numeric,
-    (greatest(coalesce(m.deliveryqty, 0) - coalesce(m.itemqty, 0), 0))::numeric,
+    (nullif(m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0), 0))::numeric,
+    (m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0))::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,
