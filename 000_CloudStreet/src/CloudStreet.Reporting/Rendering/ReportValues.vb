@@ -47,7 +47,6 @@ Namespace CloudStreet.Reporting.Rendering
             If value Is Nothing Then Return SummaryKind.None
             Select Case value.ToString()
                 Case "Sum", "SumCurrency", "Summary_Total", "Total" : Return SummaryKind.Sum
-                Case "Count" : Return SummaryKind.Count
             End Select
             Return SummaryKind.None
         End Function
