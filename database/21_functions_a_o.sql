@@ -371,7 +371,8 @@ LANGUAGE sql STABLE AS $$
     ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid,
     (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
     ((SELECT s.orderstatusname FROM purchaseorder o JOIN purchaseorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.purchaseorderid = t.purchaseorderid))::varchar,
-    (p_originalpurchaseorderlineid)::int, (p_originalpurchaseorderlineid::varchar)::varchar,
+    (p_originalpurchaseorderlineid)::int,
+    ((SELECT 'PO' || o.purchaseorderid || '/' || o.purchaseorderlineid FROM purchaseorderline o WHERE o.purchaseorderlineid = p_originalpurchaseorderlineid))::varchar,
     (fn_productfullname(t.productid))::varchar, (pr359.productstrength)::numeric,
     (pr359.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     (su363.suppliername)::varchar,
@@ -412,31 +413,21 @@ LANGUAGE sql STABLE AS $$
     1))::numeric, (t.batchsize)::int, (pr399.colourid)::int, (cu416.currencycode)::varchar,
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 1 AND m.locationid IN (SELECT locationid FROM location WHERE locationtypeid = 3)))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) * coalesce(t.batchprice,
-    0) / greatest(coalesce(t.batchsize, 1), 1))::numeric, (-(SELECT coalesce(sum(m.itemqty),
+    (h.qty)::numeric, (h.qty * coalesce(t.batchprice, 0) / greatest(coalesce(t.batchsize, 1), 1))::numeric, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 28))::numeric,
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 1))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
+    (h.qty)::numeric,
     (pr399.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     (coalesce(pr399.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
     (coalesce(pr399.isbiodynamic, false))::boolean, (coalesce(pr399.isfinewine, false))::boolean,
-    (coalesce((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0,
-    false))::boolean, (coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
+    (h.qty <> 0)::boolean, (coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
     false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr399.isorganic,
     false))::boolean, (coalesce(pr399.issparkling, false))::boolean, (coalesce(pr399.isvegan, false))::boolean,
     (coalesce(pr399.isvegetarian, false))::boolean, (coalesce(pr399.isvindies, false))::boolean,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
-    (coalesce(t.deliverylocationid,
-    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
-    ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid,
-    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar,
+    (h.locationid)::int, ((SELECT locationname FROM location WHERE locationid = h.locationid))::varchar,
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 3))::numeric,
     (pu400.orderdatetime)::timestamp, (t.itemqty)::numeric, (pr399.producerid)::int,
@@ -444,9 +435,9 @@ LANGUAGE sql STABLE AS $$
     (t.productid)::int, ((SELECT bondedproductpriceid FROM product WHERE productid = t.productid))::int,
     (pr399.productsubcategoryid)::int, (pr399.producttypeid)::int, (pr410.producttypename)::varchar,
     (pr399.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (-(SELECT coalesce(sum(m.itemqty),
+    ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.purchaseorderid)::int, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 18))::numeric,
-    (t.deliveryrotationno)::varchar, (t.supplierid)::int, (su403.suppliername)::varchar, (pr399.vintage)::int
+    (h.rotationno)::varchar, (t.supplierid)::int, (su403.suppliername)::varchar, (pr399.vintage)::int
   FROM purchaseorderline t
   LEFT JOIN product pr399 ON pr399.productid = t.productid
   LEFT JOIN purchaseorder pu400 ON pu400.purchaseorderid = t.purchaseorderid
@@ -454,8 +445,15 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producer pr407 ON pr407.producerid = pr399.producerid
   LEFT JOIN producttype pr410 ON pr410.producttypeid = pr399.producttypeid
   LEFT JOIN supplier su403 ON su403.supplierid = t.supplierid
+  -- one row for each location and rotation number where the line's bonded stock lies now (transfers move
+  -- it); a line without stock shows its delivery location and rotation number
+  LEFT JOIN LATERAL (SELECT m.locationid, m.rotationno, sum(m.itemqty) AS qty FROM movement m
+                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3
+                     GROUP BY m.locationid, m.rotationno HAVING sum(m.itemqty) <> 0) s ON true
+  CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, pu400.deliverylocationid) ELSE s.locationid END AS locationid,
+                        CASE WHEN s.qty IS NULL THEN t.deliveryrotationno ELSE s.rotationno END AS rotationno, coalesce(s.qty, 0) AS qty) h
   WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cu416.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))))::varchar, (pr407.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pr410.producttypename)::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, (su403.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cu416.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = h.locationid))::varchar, (pr407.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pr410.producttypename)::varchar, ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, (su403.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR pr399.colourid = p_colourid)
     AND (p_filterregionid IS NULL OR pr399.regionid = p_filterregionid)
     AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
@@ -463,7 +461,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr399.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(pr399.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(pr399.issparkling, false))
-    AND (p_locationid IS NULL OR coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = p_locationid)
+    AND (p_locationid IS NULL OR h.locationid = p_locationid)
     AND (p_producerid IS NULL OR pr399.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR pr399.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
@@ -478,8 +476,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(pr399.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isnonzerostock, false) OR coalesce((SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3) <> 0, false))
-  ORDER BY t.purchaseorderlineid DESC
+    AND (NOT coalesce(p_isnonzerostock, false) OR h.qty <> 0)
+  ORDER BY t.purchaseorderlineid DESC, h.locationid, h.rotationno
 $$;
 
 CREATE FUNCTION usp_getbondedstockpurchasesummary_search(p_dbsearchtext varchar DEFAULT NULL, p_locationid int DEFAULT NULL, p_productid int DEFAULT NULL,
@@ -488,21 +486,22 @@ RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DUTYUNPAIDQTY" numeric, "LOCATIONID" 
   "PRODUCTID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar,
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
-    ((SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3))::numeric,
-    (coalesce(t.deliverylocationid,
-    (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)))::int,
+  SELECT (h.qty)::numeric, (h.qty)::numeric, (h.locationid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.purchaseorderlineid)::int,
-    (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, ('Bonded')::varchar
+    ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, ('Bonded')::varchar
   FROM purchaseorderline t
+  -- where the line's bonded stock lies now, as in usp_getbondedstockpurchasesummary
+  LEFT JOIN LATERAL (SELECT m.locationid, m.rotationno, sum(m.itemqty) AS qty FROM movement m
+                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3
+                     GROUP BY m.locationid, m.rotationno HAVING sum(m.itemqty) <> 0) s ON true
+  CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) ELSE s.locationid END AS locationid,
+                        CASE WHEN s.qty IS NULL THEN t.deliveryrotationno ELSE s.rotationno END AS rotationno, coalesce(s.qty, 0) AS qty) h
   WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (t.purchaseorderlineid::varchar)::varchar, (t.deliveryrotationno)::varchar, ('Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_locationid IS NULL OR coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = p_locationid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, ('Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_locationid IS NULL OR h.locationid = p_locationid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_purchaseorderlineid IS NULL OR t.purchaseorderlineid = p_purchaseorderlineid)
-  ORDER BY t.purchaseorderlineid DESC
+  ORDER BY t.purchaseorderlineid DESC, h.rotationno
 $$;
 
 CREATE FUNCTION usp_getbondedstocksaledetails(p_clientid int DEFAULT NULL, p_locationid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL)
@@ -2581,9 +2580,9 @@ LANGUAGE sql STABLE AS $$
     (t.itemqty)::numeric, (t.locationid)::int, (lo1340.locationname)::varchar, (t.movementdatetime)::timestamp,
     (t.movementid)::int, (t.movementtypeid)::int, (mo1337.movementtypename)::varchar, (t.notes)::varchar,
     (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1354.producername)::varchar,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1338.productcode)::varchar,
     (pr1338.producttypeid)::int, (pr1357.producttypename)::varchar, (t.purchaseorderid)::int,
-    (t.purchaseorderlineid::varchar)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
+    ('PO' || pl1358.purchaseorderid || '/' || pl1358.purchaseorderlineid)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
     (t.salesorderid)::int, (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar,
     (t.stocklocationid)::int, (st1339.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
     (st1341.stocktypename)::varchar
@@ -2595,6 +2594,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN product pr1338 ON pr1338.productid = t.productid
   LEFT JOIN producer pr1354 ON pr1354.producerid = pr1338.producerid
   LEFT JOIN producttype pr1357 ON pr1357.producttypeid = pr1338.producttypeid
+  LEFT JOIN purchaseorderline pl1358 ON pl1358.purchaseorderlineid = t.purchaseorderlineid
   LEFT JOIN stocklocation st1339 ON st1339.stocklocationid = t.stocklocationid
   LEFT JOIN stocktype st1341 ON st1341.stocktypeid = t.stocktypeid
   WHERE (p_datefrom IS NULL OR t.movementdatetime >= p_datefrom::date)
