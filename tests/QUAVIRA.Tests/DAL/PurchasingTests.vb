@@ -100,4 +100,34 @@ Public Class PurchasingTests
         Assert.Equal(Constants.Enums.ErrorType.SQLValidation, saved.ErrorTypeID)
     End Sub
 
+    <Fact>
+    Public Sub BondedStockTransferredToANewRotationIsOfferedThereAndASaleOfItDispatches()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)," &
+            " l AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 18, 6, 60, 'PT-ROT1' FROM o, p RETURNING purchaseorderid, purchaseorderlineid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)" &
+            " SELECT l.purchaseorderid, l.purchaseorderlineid, p.productid, c.clientid FROM l, p, c")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=18D, PurchaseOrderLineID:=lineID).Success)
+        Dim moved = RENNONOR.DataLayer.BondedStock_Multi.Execute(127, 1, "PT-ROT2", lineID, "PT-ROT1")
+        Assert.True(moved.Success, moved.ExtendedErrorMessage)
+        moved = RENNONOR.DataLayer.BondedStock_Multi.Execute(1, 127, "PT-ROT3", lineID, "PT-ROT2")
+        Assert.True(moved.Success, moved.ExtendedErrorMessage)
+
+        Dim offered = RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.Get(Nothing, 127, productID, Nothing).Data.Rows
+        Assert.Equal(1, offered.Count)
+        Assert.Equal("PT-ROT3", offered(0).Field(Of String)(Silos.BondedStockPurchaseSummary_Search.Fields.ROTATIONNO))
+        Assert.Equal(18D, offered(0).Field(Of Decimal)(Silos.BondedStockPurchaseSummary_Search.Fields.CURRENTSTOCKQTY))
+        Assert.Equal("PO" & rows.Field(Of Integer)("purchaseorderid") & "/" & lineID, offered(0).Field(Of String)(Silos.BondedStockPurchaseSummary_Search.Fields.PURCHASEORDERLINENOTEXT))
+
+        Dim sale = AddRows(
+            "WITH o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) VALUES (" & rows.Field(Of Integer)("clientid") & ", 3, 3, 4, 127, 127) RETURNING salesorderid)" &
+            " INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, itemprice, batchsize, dispatchrotationno, deliveryrotationno, relatedpurchaseorderlineid)" &
+            " SELECT salesorderid, " & productID & ", 1, 6, 10, 6, 'PT-ROT3', 'PT-ROT3', " & lineID & " FROM o RETURNING salesorderid")
+        Dim dispatched = RENNONOR.DataLayer.Movement_SaleStockDispatch.Execute(SalesOrderID:=sale.Field(Of Integer)("salesorderid"), IsSaleProcess:=True)
+        Assert.True(dispatched.Success, dispatched.ExtendedErrorMessage)
+    End Sub
+
 End Class
