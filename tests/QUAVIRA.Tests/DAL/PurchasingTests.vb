@@ -101,7 +101,7 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
-    Public Sub BondedStockTransferredToANewRotationIsOfferedThereAndASaleOfItDispatches()
+    Public Sub BondedStockTransferredToANewRotationIsOfferedUnderItAndASaleOfItDispatches()
         Dim rows = AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
             " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
@@ -111,9 +111,7 @@ Public Class PurchasingTests
             " SELECT l.purchaseorderid, l.purchaseorderlineid, p.productid, c.clientid FROM l, p, c")
         Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid")
         Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=18D, PurchaseOrderLineID:=lineID).Success)
-        Dim moved = RENNONOR.DataLayer.BondedStock_Multi.Execute(127, 1, "PT-ROT2", lineID, "PT-ROT1")
-        Assert.True(moved.Success, moved.ExtendedErrorMessage)
-        moved = RENNONOR.DataLayer.BondedStock_Multi.Execute(1, 127, "PT-ROT3", lineID, "PT-ROT2")
+        Dim moved = RENNONOR.DataLayer.BondedStock_Multi.Execute(127, Nothing, "PT-ROT3", lineID, "PT-ROT1")
         Assert.True(moved.Success, moved.ExtendedErrorMessage)
 
         Dim offered = RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.Get(Nothing, 127, productID, Nothing).Data.Rows
