@@ -2575,7 +2575,7 @@ LANGUAGE sql STABLE AS $$
     ('BPL' || lpad(t.bondedpicklistid::text, 6, '0'))::varchar,
     ((SELECT c.clientname FROM salesorder s JOIN client c ON c.clientid = s.clientid WHERE s.salesorderid = t.salesorderid))::varchar,
     (t.clientid)::int, (cl1342.clientname)::varchar, (t.creditsalesorderid)::int,
-    (t.creditsalesorderid::varchar)::varchar, (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean,
+    ('SO' || t.creditsalesorderid)::varchar, (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean,
     (coalesce((t.creditsalesorderid IS NOT NULL), false))::boolean, (coalesce((t.picklistid IS NOT NULL),
     false))::boolean, (coalesce((t.purchaseorderid IS NOT NULL), false))::boolean,
     (coalesce((t.salesorderid IS NOT NULL), false))::boolean, (coalesce(t.iscurrent, false))::boolean,
@@ -2586,7 +2586,7 @@ LANGUAGE sql STABLE AS $$
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1338.productcode)::varchar,
     (pr1338.producttypeid)::int, (pr1357.producttypename)::varchar, (t.purchaseorderid)::int,
     ('PO' || pl1358.purchaseorderid || '/' || pl1358.purchaseorderlineid)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
-    (t.salesorderid)::int, (t.salesorderlineid::varchar)::varchar, (left(t.notes, 100))::varchar,
+    (t.salesorderid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (left(t.notes, 100))::varchar,
     (t.stocklocationid)::int, (st1339.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
     (st1341.stocktypename)::varchar
   FROM movement t
