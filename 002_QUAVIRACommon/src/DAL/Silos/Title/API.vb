@@ -150,7 +150,7 @@ Public Class API
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
                 cmd.ExecuteNonQuery()
-                    If cmd.Parameters("@TitleID").Value Is System.DBNull.Value Then
+                If cmd.Parameters("@TitleID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for TitleID")
                 Else
                     objSaveResult.ReturnValue = CType(cmd.Parameters("@TitleID").Value, Integer?)
