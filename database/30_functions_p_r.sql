@@ -395,7 +395,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM clientprice cp WHERE cp.productid = m.productid))::int,
     m.colourid::int,
     m.deliveryleadtimedays::int,
-    (round(coalesce(m_excisecode.exciserate, 0) * coalesce(m.productvolume, 0) * coalesce(m.productstrength, 0) / 100, 2))::numeric,
+    (round(coalesce(m_excisecode.exciserate, 0) * coalesce(m.productvolume, 0) * coalesce(m.productstrength, 0), 2))::numeric,
     m_excisecode.excisecode::varchar,
     coalesce(((SELECT count(*) > 1 FROM supplierprice sp WHERE sp.productid = m.productid)), false)::boolean,
     coalesce(m.isactive, false)::boolean,
