@@ -332,6 +332,14 @@ INSERT INTO producttype (producttypeid, producttypename) VALUES
   (53, 'Beer Cider')
 ON CONFLICT DO NOTHING;
 
+-- One excise code per excise category, at its rate per litre of alcohol (duty per item = rate x litres x strength):
+-- wine at the strength rate, gift vouchers at the zero rate.
+INSERT INTO excisecode (excisecodeid, excisecode, excisecategoryid, producttypeid, productcategoryid, exciserate) VALUES
+  (1, 'Flat Rate', 1, NULL, NULL, 28.74),
+  (2, 'Strength Rate', 2, 1, NULL, 28.74),
+  (3, 'Zero Rate', 3, 4, NULL, 0)
+ON CONFLICT DO NOTHING;
+
 INSERT INTO dbdatabase (databaseid, databasename) VALUES
   (2, 'WW_SERVER4SQL2019_WWTEST'),
   (6, 'WW_jhzx0qn7ud_WW'),
