@@ -866,11 +866,11 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isvindies, false)::boolean,
     m_productid.itemcostprice::numeric,
     m.itemprice::numeric,
-    (CASE WHEN coalesce(m.itemprice, 0) <> 0 THEN round((m.itemprice - coalesce((SELECT p.itemcostprice FROM product p WHERE p.productid = m.productid), 0)) / m.itemprice, 4) END)::numeric,
+    (CASE WHEN coalesce(m.itemprice, 0) <> 0 THEN round((m.itemprice / (1 + fn_vatrate(m_productid.vattypeid)) - coalesce((SELECT p.itemcostprice FROM product p WHERE p.productid = m.productid), 0)) / (m.itemprice / (1 + fn_vatrate(m_productid.vattypeid))), 4) END)::numeric,
     p_maxproductstrength::numeric,
     p_minproductstrength::numeric,
+    (round(m.itemprice / (1 + fn_vatrate(m_productid.vattypeid)), 2))::numeric,
     (m.itemprice)::numeric,
-    (m.itemprice + round(m.itemprice * fn_vatrate((SELECT p.vattypeid FROM product p WHERE p.productid = m.productid)), 2))::numeric,
     m_productid.producerid::int,
     m_productid.productcategoryid::int,
     (fn_productfullname(m_productid.productid))::varchar,
@@ -883,7 +883,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
-    (round(m.itemprice * fn_vatrate((SELECT p.vattypeid FROM product p WHERE p.productid = m.productid)), 2))::numeric
+    (m.itemprice - round(m.itemprice / (1 + fn_vatrate(m_productid.vattypeid)), 2))::numeric
   FROM productprice m
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid

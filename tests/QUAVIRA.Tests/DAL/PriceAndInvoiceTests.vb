@@ -85,19 +85,20 @@ Public Class PriceAndInvoiceTests
     End Sub
 
     <Fact>
-    Public Sub AnExceptionPricesMarginsAreFractionsAndItsIncVATPriceTakesTheProductsRate()
+    Public Sub AnExceptionPriceIsItsIncVATPriceAndItsMarginIsAFractionBeforeVAT()
         OpenAsAdmin()
         Try
             Dim clientID As Integer
-            Dim productID = NewWine(2, 15D, clientID)
+            Dim productID = NewWine(1, 15D, clientID)
             Dim price = RENNONOR.DataLayer.ClientPrice.Save(clientID, Nothing, 30D, 20D, productID, Nothing)
             Assert.True(price.Success, price.ExtendedErrorMessage)
 
             Dim listed = RENNONOR.DataLayer.ClientPrice_List.Get(ClientID:=clientID)
 
             Assert.True(listed.IsSingleRow, listed.ExtendedErrorMessage)
-            Assert.Equal(0.25D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.MARGIN).Value)
+            Assert.Equal(0.1D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.MARGIN).Value)
             Assert.Equal(0.3333D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.CLIENTMARGIN).Value)
+            Assert.Equal(16.67D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.PRICEEXCVAT).Value)
             Assert.Equal(20D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.PRICEINCVAT).Value)
         Finally
             RENNONOR.DataLayer.CloseConn()
