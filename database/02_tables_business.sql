@@ -1134,6 +1134,7 @@ ALTER TABLE purchaseorder ADD COLUMN IF NOT EXISTS orderdatetime timestamp DEFAU
 ALTER TABLE purchaseorderline ADD COLUMN IF NOT EXISTS lineprice numeric(19,4),
   ADD COLUMN IF NOT EXISTS deliveryqty numeric(19,6),
   ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE supplierinvoicereconciliation ADD COLUMN IF NOT EXISTS allocatedamt numeric(19,4) NOT NULL DEFAULT 0;
 ALTER TABLE picklist ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp,
   ADD COLUMN IF NOT EXISTS addedbyuid int,
   ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp,

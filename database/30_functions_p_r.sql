@@ -1174,7 +1174,7 @@ LANGUAGE sql STABLE AS $$
     m.supplierid::int,
     m_supplierid.suppliername::varchar,
     m.totalinccreditexcvat::numeric,
-    (coalesce(m.totalinccreditexcvat, 0) - (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN coalesce(m.totalinccreditexcvat, 0) ELSE 0 END))::numeric,
+    (coalesce(m.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric,
     (CASE WHEN m.orderstatusid = 8 THEN 3 WHEN m.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
@@ -1260,13 +1260,14 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     (m.purchaseorderid)::int,
     m.supplierid::int,
-    ((CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN coalesce(m.totalinccreditexcvat, 0) ELSE 0 END))::numeric,
+    (coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric,
     m.totalinccreditexcvat::numeric,
-    (coalesce(m.totalinccreditexcvat, 0) - (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN coalesce(m.totalinccreditexcvat, 0) ELSE 0 END))::numeric
+    (coalesce(m.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid), 0))::numeric
   FROM purchaseorder m
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-    AND m.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid)
+    AND m.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid)
+      OR coalesce(m.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid), 0))
   ORDER BY m.purchaseorderid DESC
 $$;
 

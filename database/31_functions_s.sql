@@ -1527,27 +1527,27 @@ RETURNS TABLE ("CURRENCYCODE" varchar, "ISACTIVE" boolean, "ISNOTRECONCILLED" bo
 LANGUAGE sql STABLE AS $$
   SELECT m_currencyid.currencycode::varchar,
     coalesce(m.isactive, false)::boolean,
-    coalesce(((coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0)) <> 0 OR (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0)) <> 0), false)::boolean,
+    coalesce(((coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0))), 0)) <> 0 OR (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0)) <> 0), false)::boolean,
     ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid <> 8))::date,
-    ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)))::date,
-    (coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0) - coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0))::numeric,
+    ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0))))::date,
+    (coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0))), 0) - coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0))::numeric,
     m.supplierid::int,
     m.suppliername::varchar,
     m.suppliertypeid::int,
     m_suppliertypeid.suppliertypename::varchar,
-    (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0))::numeric,
-    (coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0))::numeric
+    (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0))::numeric,
+    (coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0))), 0))::numeric
   FROM supplier m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   LEFT JOIN suppliertype m_suppliertypeid ON m_suppliertypeid.suppliertypeid = m.suppliertypeid
   WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', m.awrscode, m.bankaccountno, m.bankname, m.banksortcode, m.suppliername, m.suppliershortname, m.vatno, m_clientid.clientname) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isnotreconcilled, false) OR coalesce(((coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid)), 0)) <> 0 OR (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0)) <> 0), false))
+    AND (NOT coalesce(p_isnotreconcilled, false) OR coalesce(((coalesce((SELECT sum(coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0)) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0))), 0)) <> 0 OR (coalesce((SELECT sum(coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0)) FROM supplierinvoice si WHERE si.supplierid = m.supplierid), 0)) <> 0), false))
     AND (p_supplierid IS NULL OR m.supplierid = p_supplierid)
     AND (p_suppliertypeid IS NULL OR m.suppliertypeid = p_suppliertypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(m.isactive, false))
-    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid))) >= p_lastunallocatedpurchaseorderdatefrom::date)
-    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid))) < p_lastunallocatedpurchaseorderdateto::date + 1)
+    AND (p_lastunallocatedpurchaseorderdatefrom IS NULL OR ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0)))) >= p_lastunallocatedpurchaseorderdatefrom::date)
+    AND (p_lastunallocatedpurchaseorderdateto IS NULL OR ((SELECT max(o.orderdatetime) FROM purchaseorder o WHERE o.supplierid = m.supplierid AND o.orderstatusid IN (4, 5, 6, 7, 10) AND (NOT EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid) OR coalesce(o.totalinccreditexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0)))) < p_lastunallocatedpurchaseorderdateto::date + 1)
   ORDER BY m.suppliername
 $$;
 
@@ -1560,19 +1560,19 @@ LANGUAGE sql STABLE AS $$
     m.invoiceno::varchar,
     coalesce((false), false)::boolean,
     m.supplierid::int,
-    (coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = m.invoiceid), 0))::numeric,
+    (coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = m.invoiceid), 0))::numeric,
     m.totalexcvat::numeric,
-    (coalesce(m.totalexcvat, 0) - coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = m.invoiceid), 0))::numeric
+    (coalesce(m.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = m.invoiceid), 0))::numeric
   FROM supplierinvoice m
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
-    AND coalesce(m.totalexcvat, 0) <> coalesce((SELECT sum(o.totalinccreditexcvat) FROM supplierinvoicereconciliation r JOIN purchaseorder o ON o.purchaseorderid = r.purchaseorderid WHERE r.invoiceid = m.invoiceid), 0)
+    AND coalesce(m.totalexcvat, 0) <> coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = m.invoiceid), 0)
   ORDER BY m.supplierinvoiceid DESC
 $$;
 
 CREATE FUNCTION usp_getsupplierinvoicereconciliation(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("ALLOCATEDAMT" numeric, "CURRENCYCODE" varchar, "INVOICEDATE" date, "INVOICEID" int, "INVOICENO" varchar, "ORDERDATETIME" timestamp, "PURCHASEORDERID" int, "PURCHASEORDERNO" int, "SUPPLIERID" int, "SUPPLIERNAME" varchar, "TOTALEXCVAT" numeric, "TOTALINCVAT" numeric, "TOTALVAT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT o.totalinccreditexcvat FROM purchaseorder o WHERE o.purchaseorderid = m.purchaseorderid))::numeric,
+  SELECT m.allocatedamt::numeric,
     ((SELECT c.currencycode FROM supplierinvoice si JOIN currency c ON c.currencyid = si.currencyid WHERE si.invoiceid = m.invoiceid))::varchar,
     ((SELECT si.invoicedate FROM supplierinvoice si WHERE si.invoiceid = m.invoiceid))::date,
     m.invoiceid::int,
@@ -1935,16 +1935,21 @@ BEGIN
   END IF;
 END $$;
 
+-- A match allocates what is left of the invoice or of the order, whichever is the smaller; the rest stays unallocated.
 CREATE FUNCTION usp_savesupplierinvoicereconciliation(p_invoiceid int DEFAULT NULL, INOUT p_purchaseorderid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
+DECLARE v_invoiceamt numeric; v_orderamt numeric;
 BEGIN
   IF p_purchaseorderid IS NULL THEN
     RAISE EXCEPTION '*Please select the purchase order';
   END IF;
   PERFORM 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
   IF NOT FOUND THEN
-    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid, supplierid)
-    VALUES (p_invoiceid, p_purchaseorderid, (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid));
+    v_invoiceamt := (SELECT coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0) FROM supplierinvoice si WHERE si.invoiceid = p_invoiceid);
+    v_orderamt := (SELECT coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0) FROM purchaseorder o WHERE o.purchaseorderid = p_purchaseorderid);
+    INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid, supplierid, allocatedamt)
+    VALUES (p_invoiceid, p_purchaseorderid, (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid),
+      CASE WHEN abs(v_invoiceamt) < abs(v_orderamt) THEN v_invoiceamt ELSE v_orderamt END);
   END IF;
 END $$;
 

@@ -115,6 +115,21 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AnInvoiceMatchedWithALargerOrderIsFullyAllocatedAndTheRestOfTheOrderStaysUnallocated()
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim invoice = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-100", Nothing, supplierID, 100D, 120D, 20D)
+        Assert.True(RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-50", Nothing, supplierID, 50D, 60D, 10D).Success)
+        Dim saved = RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(CInt(invoice.ReturnValue), orderID)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Assert.Equal(100D, RENNONOR.DataLayer.SupplierInvoiceReconciliation.Get(Nothing, Nothing, orderID).Data.Rows(0).Field(Of Decimal)(Silos.SupplierInvoiceReconciliation.Fields.ALLOCATEDAMT))
+        Assert.Equal(20D, RENNONOR.DataLayer.PurchaseOrder_Unallocated.Get(supplierID).Data.Rows(0).Field(Of Decimal)(Silos.PurchaseOrder_Unallocated.Fields.TOTALUNALLOCATEDAMT))
+        Assert.Equal(50D, RENNONOR.DataLayer.SupplierInvoice_Balance.Get(SupplierID:=supplierID).Data.Rows(0).Field(Of Decimal)(Silos.SupplierInvoice_Balance.Fields.UNALLOCATEDINVOICEAMT))
+    End Sub
+
+    <Fact>
     Public Sub DiscardingAStockTakeRemovesItAndItsItems()
         Dim stockTakeID = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 1) RETURNING stocktakeid)" &
             " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, actualitemqty) SELECT stocktakeid, 3, 5 FROM t RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
