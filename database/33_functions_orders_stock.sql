@@ -86,7 +86,7 @@ BEGIN
           coalesce(sum(greatest(coalesce(l.itemlistprice, l.itemprice, 0) - coalesce(l.itemprice, 0), 0) * coalesce(l.itemqty, 0)), 0) AS disc,
           coalesce(sum(l.itemqty * p.productweight), 0) AS weight,
           coalesce(sum(l.itemqty * p.productvolume), 0) AS volume,
-          coalesce(sum(l.itemqty * coalesce(p.productvolume, 0.75) / 9), 0) AS caseeq,
+          coalesce(sum(l.itemqty * coalesce(p.productvolume, 0.75) / 9) FILTER (WHERE coalesce(l.producttypeid, 0) <> 4), 0) AS caseeq,
           count(l.salesorderlineid)::int AS cnt, count(l.salesorderlineid) FILTER (WHERE coalesce(l.itemqty, 0) <> 0)::int AS nonzero
         FROM salesorderline l LEFT JOIN product p ON p.productid = l.productid
         WHERE l.salesorderid = p_salesorderid) t
