@@ -569,7 +569,8 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
--- Active users with no login role / login roles with no active user.
+-- Active users with no login role / database users (the role granted to its login QUAVIRA_<user>) with
+-- no active user; a login without a database user is not one.
 CREATE FUNCTION usp_permissions_getsqluser_missing()
 RETURNS TABLE ("USERNAME" varchar)
 LANGUAGE sql STABLE AS $$
@@ -582,8 +583,9 @@ $$;
 CREATE FUNCTION usp_permissions_getsqluser_invalid()
 RETURNS TABLE ("USERNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT regexp_replace(p.rolname, '^QUAVIRA_', '')::varchar FROM pg_roles p
+  SELECT d.rolname::varchar FROM pg_roles p JOIN pg_auth_members m ON m.member = p.oid JOIN pg_roles d ON d.oid = m.roleid
   WHERE p.rolcanlogin AND p.rolname LIKE 'QUAVIRA\_%' AND p.rolname <> 'QUAVIRA_SQLAgent'
+    AND NOT d.rolcanlogin AND lower(d.rolname) = lower(regexp_replace(p.rolname, '^QUAVIRA_', ''))
     AND NOT EXISTS (SELECT 1 FROM dbuser u WHERE u.isactive AND lower('QUAVIRA_' || u.username) = lower(p.rolname))
   ORDER BY 1
 $$;

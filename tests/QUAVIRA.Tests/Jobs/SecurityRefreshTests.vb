@@ -35,6 +35,32 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub AnInactiveUsersDatabaseUserIsDroppedOnceAndItsLoginLeftDoesNotAbortLaterRefreshes()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Dim name As String = "Test" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Try
+                Dim role = RENNONOR.DataLayer.DBUserRole.Save(Nothing, name, 1, False, True)
+                Dim user = RENNONOR.DataLayer.DBUser.Save(Nothing, name, $"{name}@quavira.example", True, Nothing, Nothing, name, role.ReturnValue, False, Nothing, False)
+                Assert.True(user.Success, user.ExtendedErrorMessage)
+                Assert.True(JobManager.Execute(jobID:=674).Result = EventStatus.Completed)
+                user = RENNONOR.DataLayer.DBUser.Save(user.ReturnValue, name, $"{name}@quavira.example", False, Nothing, Nothing, name, role.ReturnValue, False, Nothing, False)
+                Assert.True(user.Success, user.ExtendedErrorMessage)
+
+                Dim result = JobManager.Execute(jobID:=674)
+
+                Assert.True(result.Result = EventStatus.Completed, result.NotesText)
+                Assert.Contains($"Dropped inactive SQL User '{name}'", result.NotesText)
+                result = JobManager.Execute(jobID:=674)
+                Assert.True(result.Result = EventStatus.Completed, result.NotesText)
+                Assert.DoesNotContain($"Dropped inactive SQL User '{name}'", result.NotesText)
+            Finally
+                RENNONOR.DataLayer.ExecuteSqlCommand($"DROP LOGIN [{RENNONOR.AppNamespace}_{name}]")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
