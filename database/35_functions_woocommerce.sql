@@ -73,7 +73,8 @@ BEGIN
   RAISE NOTICE 'WooCommerce export refreshed: % product(s) listed', (SELECT count(*) FROM woocommerceexport_product WHERE isweb);
 END $$;
 
--- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID.
+-- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID; a listed row
+-- that the shop holds in another status (a removal leaves it draft) is sent again.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -81,7 +82,8 @@ BEGIN
   FROM woocommerceimport_product i WHERE e.woocommerceproductid IS NULL AND i.sku = e.sku;
   UPDATE woocommerceexport_product e SET
     isadd = e.isweb AND e.woocommerceproductid IS NULL,
-    isupdate = e.isweb AND e.woocommerceproductid IS NOT NULL AND e.senthash IS DISTINCT FROM fn_woocommerce_producthash(e),
+    isupdate = e.isweb AND e.woocommerceproductid IS NOT NULL AND (e.senthash IS DISTINCT FROM fn_woocommerce_producthash(e)
+      OR EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status <> e.status)),
     isremove = NOT e.isweb AND e.woocommerceproductid IS NOT NULL;
   UPDATE woocommerceexport_category e SET woocommercecategoryid = i.woocommercecategoryid, prevcategoryname = coalesce(e.prevcategoryname, i.categoryname),
     prevparentwoocommercecategoryid = i.parentwoocommercecategoryid

@@ -48,6 +48,32 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductMadeActiveAgainIsPublishedInTheShopAgain()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebdutypaid) " &
+                                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
+                Dim shopProduct = Function()
+                                      Using web As New Net.WebClient()
+                                          web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
+                                          Return web.DownloadString(SHOPURL & "products?sku=" & sku)
+                                      End Using
+                                  End Function
+
+                Run(173) ' Woo Commerce Export Full Sync adds it
+                SqlValue($"UPDATE dbo.product SET isactive = false WHERE productid = {productID} RETURNING productid")
+                Run(139) ' Woo Commerce Export sets it to draft
+                Assert.Matches("""status"":\s*""draft""", shopProduct())
+                SqlValue($"UPDATE dbo.product SET isactive = true WHERE productid = {productID} RETURNING productid")
+                Run(139)
+                Assert.Matches("""status"":\s*""publish""", shopProduct())
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnImportedShopOrderTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
