@@ -420,7 +420,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getsalesorder_list(p_dispatchfromdate timestamp DEFAULT NULL, p_dispatchtodate timestamp DEFAULT NULL, p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isnotfullydispatched boolean DEFAULT NULL, p_isunpaid boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salesorderno int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL, p_woocommerceno int DEFAULT NULL, p_clientporef varchar DEFAULT NULL)
-RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTTYPEID" int, "DELIVERYINCVAT" numeric, "DELIVERYMARGIN" numeric, "DELIVERYMARGINPERCENT" numeric, "DELIVERYMETHODNAME" varchar, "FILTERORDERSTATUSID" int, "FILTERSALELOCATIONID" int, "ISNOTFULLYDISPATCHED" boolean, "ISTILBURYDISPATCH" boolean, "ISUNPAID" boolean, "MAGICNO" int, "MARGINEXCLDELIVERY" varchar, "MARGINEXCLDELIVERYPERCENT" numeric, "MARGININCLDELIVERY" varchar, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "SALEBYUID" int, "SALEBYUSERINITIALS" varchar, "SALELOCATIONNAME" varchar, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "TOTALRECEIPTAMT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCENO" int)
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPOREF" varchar, "CLIENTTYPEID" int, "DELIVERYINCVAT" numeric, "DELIVERYMARGIN" numeric, "DELIVERYMARGINPERCENT" numeric, "DELIVERYMETHODNAME" varchar, "FILTERORDERSTATUSID" int, "FILTERSALELOCATIONID" int, "ISNOTFULLYDISPATCHED" boolean, "ISTILBURYDISPATCH" boolean, "ISUNPAID" boolean, "MAGICNO" int, "MARGINEXCLDELIVERY" numeric, "MARGINEXCLDELIVERYPERCENT" numeric, "MARGININCLDELIVERY" numeric, "MARGININCLDELIVERYPERCENT" numeric, "NETTOTALEXCVAT" numeric, "NETTOTALINCVAT" numeric, "ORDERDATETIME" timestamp, "ORDERSTATUSNAME" varchar, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "SALEBYUID" int, "SALEBYUSERINITIALS" varchar, "SALELOCATIONNAME" varchar, "SALESORDERID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "SCHEDULEDDISPATCHDATE" date, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "TOTALRECEIPTAMT" numeric, "TRAFFICLIGHTID" int, "WOOCOMMERCENO" int)
 LANGUAGE sql STABLE AS $$
   SELECT m_clientid.accountmanageruid::int,
     m.clientid::int,
@@ -437,9 +437,9 @@ LANGUAGE sql STABLE AS $$
     coalesce((coalesce(m.isdispatchtilburydutypaid, false)), false)::boolean,
     coalesce((coalesce(m.isnotfullypaid, false)), false)::boolean,
     NULL::int,
-    (coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::varchar,
+    (coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::numeric,
     (round((coalesce(m.goodsexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(m.goodsexcvat, 0), 4))::numeric,
-    (coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::varchar,
+    (coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0))::numeric,
     (round((coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0) - coalesce((SELECT sum(coalesce(l.itemcostprice, 0) * coalesce(l.itemqty, 0)) FROM salesorderline l WHERE l.salesorderid = m.salesorderid), 0)) / nullif(coalesce(m.goodsexcvat, 0) + coalesce(m.deliveryexcvat, 0), 0), 4))::numeric,
     m.nettotalexcvat::numeric,
     m.nettotalincvat::numeric,
@@ -1215,7 +1215,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
-RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" varchar)
+RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" numeric)
 LANGUAGE sql STABLE AS $$
   -- Unpurchased corrections: per product of the stocktake, a counted surplus that would take the duty paid
   -- stock above all the duty paid stock ever delivered (less returns).
@@ -1227,7 +1227,7 @@ LANGUAGE sql STABLE AS $$
     (x.stockqty + x.diff)::numeric,
     x.purchaseqty::numeric,
     x.stockqty::numeric,
-    (to_char(x.diff, 'FM999999990.###'))::varchar
+    x.diff::numeric
   FROM (SELECT m.stocktakeid, m.productid, max(m.itemcostprice) AS itemcostprice,
           sum(coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) FILTER (WHERE m.actualitemqty IS NOT NULL) AS diff,
           coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid AND cs.stocktypeid = 1), 0) AS stockqty,
@@ -1259,13 +1259,13 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getstocktake_list()
-RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "CONFIRMEDBYUSERDISPLAYNAME" varchar, "CONFIRMEDDATETIME" timestamp, "COSTPRICEDIFFERENCE" varchar, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKETYPENAME" varchar, "TOTALCOSTPRICE" numeric, "TRAFFICLIGHTID" int)
+RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "ADDEDDATETIME" timestamp, "CONFIRMEDBYUSERDISPLAYNAME" varchar, "CONFIRMEDDATETIME" timestamp, "COSTPRICEDIFFERENCE" numeric, "ISUNCONFIRMED" boolean, "LOCATIONID" int, "LOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKETYPENAME" varchar, "TOTALCOSTPRICE" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.addedbyuid))::varchar,
     m.addeddatetime::timestamp,
     ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
     m.confirmeddatetime::timestamp,
-    ((SELECT sum((coalesce(i.actualitemqty, 0) - coalesce(i.expecteditemqty, 0)) * i.itemcostprice) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::varchar,
+    ((SELECT sum((coalesce(i.actualitemqty, 0) - coalesce(i.expecteditemqty, 0)) * i.itemcostprice) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::numeric,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m_locationid.locationname::varchar,
@@ -1294,10 +1294,10 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem_list(p_dbsearchtext varchar DEFAULT NULL, p_countbyuid int DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
-RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" varchar, "COUNTBYINITIALS" varchar, "COUNTBYUID" int, "COUNTDATETIME" timestamp, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" varchar, "LINECOSTPRICE" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKEITEMID" int, "TRAFFICLIGHTID" int)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" numeric, "COUNTBYINITIALS" varchar, "COUNTBYUID" int, "COUNTDATETIME" timestamp, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" numeric, "LINECOSTPRICE" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKEITEMID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::varchar,
+    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
     ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.countbyuid))::varchar,
     m.countbyuid::int,
     m.countdatetime::timestamp,
@@ -1305,7 +1305,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
     coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
     m.itemcostprice::numeric,
-    (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::varchar,
+    (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::numeric,
     (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
     m.locationid::int,
     (fn_productfullname(m_productid.productid))::varchar,
@@ -1331,15 +1331,15 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
-RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" varchar, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" varchar, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
+RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" numeric, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" numeric, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::varchar,
+    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
     m.expecteditemqty::numeric,
     coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
     coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
     m.itemcostprice::numeric,
-    (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::varchar,
+    (coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0))::numeric,
     (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
