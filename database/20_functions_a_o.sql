@@ -452,12 +452,12 @@ CREATE FUNCTION usp_getbondedstocksummary(p_purchaseorderid int DEFAULT NULL, p_
 RETURNS TABLE ("CURRENTCLIENTSTOCKQTY" numeric, "CURRENTSTOCKQTY" numeric, "CURRENTTOTALSTOCKQTY" numeric, "ID" int,
   "LOCATIONID" int, "LOCATIONNAME" varchar, "NEWLOCATIONID" int, "NEWROTATIONNO" varchar,
   "ORIGINALPURCHASEQTY" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PURCHASEORDERID" int,
-  "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" int, "ROTATIONNO" varchar)
+  "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" varchar, "ROTATIONNO" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT sum(m.itemqty) FILTER (WHERE m.stocktypeid = 5), coalesce(sum(m.itemqty) FILTER (WHERE m.stocktypeid = 3), 0),
     sum(m.itemqty), (row_number() OVER (ORDER BY m.purchaseorderlineid, m.locationid, m.rotationno))::int, m.locationid,
     l.locationname, NULL::int, NULL::varchar, pl.itemqty, fn_productfullname(m.productid), m.productid, pl.purchaseorderid,
-    m.purchaseorderlineid, m.purchaseorderlineid, m.rotationno
+    m.purchaseorderlineid, ('PO' || pl.purchaseorderid || '/' || m.purchaseorderlineid)::varchar, m.rotationno
   FROM movement m JOIN purchaseorderline pl ON pl.purchaseorderlineid = m.purchaseorderlineid
   LEFT JOIN location l ON l.locationid = m.locationid
   WHERE m.stocktypeid IN (3, 5) AND (p_purchaseorderid IS NULL OR pl.purchaseorderid = p_purchaseorderid)

@@ -566,7 +566,7 @@ RETURNS TABLE ("BATCHSIZE" int, "HASSTOCK" boolean, "LOCATIONID" int, "ROTATIONN
   "SALESORDERLINENO" int, "SALESORDERLINENOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.batchsize)::int, (coalesce(t.hasstock, false))::boolean, (t.locationid)::int, (t.rotationno)::varchar,
-    (t.salesorderlineid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar
+    (t.salesorderlineid)::int, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar
   FROM bondedstocksalesummary t
   WHERE (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_salesorderlineid IS NULL OR t.salesorderlineid = p_salesorderlineid)
@@ -621,19 +621,19 @@ LANGUAGE sql STABLE AS $$
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr669.productsubcategoryid)::int,
     (sa667.producttypeid)::int, (pr669.productvolume)::numeric,
     ((SELECT o.orderdatetime FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid JOIN purchaseorder o ON o.purchaseorderid = x.purchaseorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
-    ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
+    ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar,
     ((SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::int,
     (t.rotationno)::varchar, ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.stocktypeid = 5 AND m.clientid IS NOT NULL))::numeric,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int,
-    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    (t.salesorderlineid)::int, ('SO' || sa667.salesorderid || '/' || t.salesorderlineid)::varchar,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int
   FROM bondedstocksalesummary t
   LEFT JOIN client cl670 ON cl670.clientid = t.clientid
   LEFT JOIN product pr669 ON pr669.productid = t.productid
   LEFT JOIN location lo668 ON lo668.locationid = t.locationid
   LEFT JOIN salesorderline sa667 ON sa667.salesorderlineid = t.salesorderlineid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl670.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (lo668.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderlineid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl670.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (lo668.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, ('SO' || sa667.salesorderid || '/' || t.salesorderlineid)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_colourid IS NULL OR pr669.colourid = p_colourid)
     AND (p_filterregionid IS NULL OR pr669.regionid = p_filterregionid)
@@ -668,11 +668,11 @@ RETURNS TABLE ("CLIENTID" int, "CURRENTSTOCKQTY" numeric, "LOCATIONID" int, "PRO
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.stockqty)::numeric, (t.locationid)::int, (fn_productfullname(t.productid))::varchar,
     (t.productid)::int,
-    ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
-    (t.rotationno)::varchar, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar,
+    (t.rotationno)::varchar, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
     ('Broking Bonded')::varchar
   FROM bondedstocksalesummary t
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, ((SELECT relatedpurchaseorderlineid::varchar FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderlineid::varchar)::varchar, ('Broking Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar, ('Broking Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_productid IS NULL OR t.productid = p_productid)
@@ -700,7 +700,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM bondedstocksalesummary x WHERE x.salesorderlineid = t.salesorderlineid))::numeric,
     (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo738.locationname)::varchar,
     (t.notes)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (t.rotationno)::varchar, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    (t.rotationno)::varchar, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
     ('Broking Bonded')::varchar, (coalesce(t.itemqty, 0) * (coalesce(t.itempriceexcvat,
     0) - coalesce(t.commissionexcvat, 0)))::numeric, (coalesce(t.itemqty, 0) * coalesce(t.itempriceexcvat,
     0))::numeric, (CASE WHEN coalesce(t.itemqty, 0) > 0 THEN 1 ELSE 12 END)::int
