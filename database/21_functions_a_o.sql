@@ -1236,7 +1236,7 @@ LANGUAGE sql STABLE AS $$
     (pr904.producttypename)::varchar, (t.refno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
-    (CASE WHEN coalesce(t.itemprice,
+    (CASE WHEN coalesce(t.itemprice / (1 + fn_vatrate(pr891.vattypeid)),
     0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0) THEN 3 ELSE 1 END)::int
   FROM clientprice t
