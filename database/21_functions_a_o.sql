@@ -518,8 +518,8 @@ LANGUAGE sql STABLE AS $$
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
     (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
-    (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar, (t.movementdatetime)::timestamp
+    ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
+    (t.salesorderlineid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
   LEFT JOIN client cl482 ON cl482.clientid = t.clientid
   LEFT JOIN location lo480 ON lo480.locationid = t.locationid
@@ -547,10 +547,10 @@ LANGUAGE sql STABLE AS $$
     ((SELECT l.locationname FROM salesorder o JOIN location l ON l.locationid = o.dispatchlocationid WHERE o.salesorderid = t.salesorderid))::varchar,
     ((SELECT s.orderstatusname FROM salesorder o JOIN salesorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.salesorderid = t.salesorderid))::varchar,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = p_originalsalesorderlineid))::int,
-    (p_originalsalesorderlineid)::int, (p_originalsalesorderlineid::varchar)::varchar,
+    (p_originalsalesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = p_originalsalesorderlineid))::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr587.productstrength)::numeric,
     (pr587.productvolume)::numeric, (t.salesorderid)::int, (t.salesorderlineid)::int,
-    (t.salesorderlineid::varchar)::varchar,
+    ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar,
     (CASE WHEN (SELECT orderstatusid FROM salesorder WHERE salesorderid = t.salesorderid) = 8 THEN 3 ELSE 1 END)::int,
     ((SELECT orderdatetime FROM salesorder WHERE salesorderid = t.salesorderid))::timestamp
   FROM salesorderline t
