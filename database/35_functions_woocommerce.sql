@@ -74,7 +74,8 @@ BEGIN
 END $$;
 
 -- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID; a listed row
--- that the shop holds in another status (a removal leaves it draft) is sent again.
+-- that the shop holds in another status (a removal leaves it draft) is sent again, and one that is no longer listed is
+-- removed once, while the shop does not yet hold it as draft.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
@@ -84,7 +85,8 @@ BEGIN
     isadd = e.isweb AND e.woocommerceproductid IS NULL,
     isupdate = e.isweb AND e.woocommerceproductid IS NOT NULL AND (e.senthash IS DISTINCT FROM fn_woocommerce_producthash(e)
       OR EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status <> e.status)),
-    isremove = NOT e.isweb AND e.woocommerceproductid IS NOT NULL;
+    isremove = NOT e.isweb AND e.woocommerceproductid IS NOT NULL
+      AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status = 'draft');
   UPDATE woocommerceexport_category e SET woocommercecategoryid = i.woocommercecategoryid, prevcategoryname = coalesce(e.prevcategoryname, i.categoryname),
     prevparentwoocommercecategoryid = i.parentwoocommercecategoryid
   FROM woocommerceimport_category i WHERE e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
