@@ -249,7 +249,7 @@ End Enum
 ''' Config.DATABASEID of each database the program runs against.
 ''' </summary>
 Public Enum DatabaseType
-    Live = 1
+    Live = DBDatabase.WW_jhzx0qn7ud_WW
 End Enum
 
 End Namespace
