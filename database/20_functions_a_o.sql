@@ -386,16 +386,20 @@ BEGIN
   IF v_to IS NULL THEN
     RAISE EXCEPTION '*The new location has no stock location';
   END IF;
-  FOR r IN SELECT m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno, sum(m.itemqty) AS qty
+  -- a client's stock is moved per sales order line, which its movements carry
+  FOR r IN SELECT m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno,
+             CASE WHEN m.clientid IS NOT NULL THEN m.salesorderlineid END AS salesorderlineid, sum(m.itemqty) AS qty
            FROM movement m
            WHERE m.purchaseorderlineid = p_purchaseorderlineid AND m.locationid = p_locationid
              AND m.rotationno IS NOT DISTINCT FROM nullif(p_rotationno, '') AND (p_productid IS NULL OR m.productid = p_productid)
              AND m.stocktypeid IN (3, 5)
-           GROUP BY m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno HAVING sum(m.itemqty) > 0 LOOP
+           GROUP BY m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno, 6 HAVING sum(m.itemqty) > 0 LOOP
     PERFORM fn_movement_add(27, r.productid, r.stocklocationid, r.stocktypeid, -r.qty, r.clientid, r.rotationno, 'Bonded stock moved',
+      (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = r.salesorderlineid), r.salesorderlineid,
       p_purchaseorderlineid => p_purchaseorderlineid);
     PERFORM fn_movement_add(26, r.productid, v_to, r.stocktypeid, r.qty, r.clientid, coalesce(nullif(p_newrotationno, ''), r.rotationno),
-      'Bonded stock moved', p_purchaseorderlineid => p_purchaseorderlineid);
+      'Bonded stock moved', (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = r.salesorderlineid), r.salesorderlineid,
+      p_purchaseorderlineid => p_purchaseorderlineid);
     n := n + 1;
   END LOOP;
   IF n = 0 THEN
@@ -412,11 +416,16 @@ DECLARE n int;
 BEGIN
   DELETE FROM bondedstocksalesummary;
   INSERT INTO bondedstocksalesummary (salesorderlineid, locationid, productid, clientid, rotationno, batchsize, itemqty, stockqty, hasstock)
-  SELECT l.salesorderlineid, coalesce(l.dispatchlocationid, s.dispatchlocationid), l.productid, s.clientid,
-    coalesce(l.dispatchrotationno, l.deliveryrotationno), l.batchsize, l.itemqty, coalesce(m.qty, 0), coalesce(m.qty, 0) > 0
+  SELECT l.salesorderlineid, coalesce(w.locationid, l.dispatchlocationid, s.dispatchlocationid), l.productid, s.clientid,
+    CASE WHEN w.locationid IS NULL THEN coalesce(l.dispatchrotationno, l.deliveryrotationno) ELSE w.rotationno END,
+    l.batchsize, l.itemqty, coalesce(m.qty, 0), coalesce(m.qty, 0) > 0
   FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
   LEFT JOIN (SELECT salesorderlineid, sum(itemqty) AS qty FROM movement WHERE stocktypeid IN (2, 5) AND clientid IS NOT NULL
              GROUP BY salesorderlineid) m ON m.salesorderlineid = l.salesorderlineid
+  -- where the client's stock lies now (transfers move it); a line without stock shows its dispatch depot and rotation
+  LEFT JOIN LATERAL (SELECT x.locationid, x.rotationno FROM movement x
+                     WHERE x.salesorderlineid = l.salesorderlineid AND x.stocktypeid IN (2, 5) AND x.clientid IS NOT NULL
+                     GROUP BY x.locationid, x.rotationno HAVING sum(x.itemqty) > 0 ORDER BY sum(x.itemqty) DESC LIMIT 1) w ON true
   WHERE s.stocktypeid IN (3, 5) AND coalesce(s.orderstatusid, 0) <> 8;
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% bonded sale line(s) summarised', n;

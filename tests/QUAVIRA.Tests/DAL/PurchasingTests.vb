@@ -167,4 +167,30 @@ Public Class PurchasingTests
         Assert.True(dispatched.Success, dispatched.ExtendedErrorMessage)
     End Sub
 
+    <Fact>
+    Public Sub AClientsBondedStockTransferredToAnotherDepotIsShownThereAndItsHistoryListsTheMove()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)," &
+            " l AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 18, 6, 60, 'PT-CHB1' FROM o, p RETURNING purchaseorderlineid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 4, 127, 127 FROM c RETURNING salesorderid)" &
+            " INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, itemprice, batchsize, dispatchrotationno, deliveryrotationno, relatedpurchaseorderlineid)" &
+            " SELECT so.salesorderid, p.productid, 1, 6, 10, 6, 'PT-CHB1', 'PT-CHB1', l.purchaseorderlineid FROM so, p, l RETURNING salesorderid, salesorderlineid, relatedpurchaseorderlineid, (SELECT clientid FROM c) AS clientid")
+        Dim lineID = rows.Field(Of Integer)("relatedpurchaseorderlineid"), clientID = rows.Field(Of Integer)("clientid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=18D, PurchaseOrderLineID:=lineID).Success)
+        Assert.True(RENNONOR.DataLayer.Movement_SaleStockDispatch.Execute(SalesOrderID:=rows.Field(Of Integer)("salesorderid"), IsSaleProcess:=True).Success)
+
+        Dim moved = RENNONOR.DataLayer.BondedStock_Multi.Execute(127, 2, "PT-CHB2", lineID, "PT-CHB1")
+        Assert.True(moved.Success, moved.ExtendedErrorMessage)
+        Assert.True(RENNONOR.DataLayer.BondedStockSaleSummary_Populate.Execute().Success)
+
+        Dim overview = RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=clientID).Data.Rows(0)
+        Assert.Equal(2, overview.Field(Of Integer?)(Silos.BondedStockSaleSummary_List.Fields.LOCATIONID))
+        Assert.Equal("PT-CHB2", overview.Field(Of String)(Silos.BondedStockSaleSummary_List.Fields.ROTATIONNO))
+        Dim history = RENNONOR.DataLayer.BondedStockSaleDetails.Get(clientID, Nothing, rows.Field(Of Integer)("salesorderlineid")).Data.AsEnumerable
+        Assert.Contains(history, Function(r) r.Field(Of Integer?)(Silos.BondedStockSaleDetails.Fields.LOCATIONID) = 2 AndAlso r.Field(Of Decimal)(Silos.BondedStockSaleDetails.Fields.ITEMQTY) = 6D)
+    End Sub
+
 End Class
