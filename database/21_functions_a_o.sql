@@ -347,14 +347,15 @@ LANGUAGE sql STABLE AS $$
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (coalesce((t.salesorderid IS NOT NULL),
     false))::boolean, (t.itemqty)::numeric, (t.locationid)::int, (lo255.locationname)::varchar,
     (mo252.movementtypename)::varchar, (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int,
-    (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar, (t.rotationno)::varchar,
-    (t.salesorderid)::int, (t.salesorderlineid)::int, (t.salesorderlineid::varchar)::varchar,
+    (t.purchaseorderlineid)::int, ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar,
+    (t.salesorderid)::int, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
     (su283.suppliername)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
   LEFT JOIN client cl257 ON cl257.clientid = t.clientid
   LEFT JOIN location lo255 ON lo255.locationid = t.locationid
   LEFT JOIN movementtype mo252 ON mo252.movementtypeid = t.movementtypeid
-  LEFT JOIN supplier su283 ON su283.supplierid = lo255.supplierid
+  LEFT JOIN purchaseorderline pl ON pl.purchaseorderlineid = t.purchaseorderlineid
+  LEFT JOIN supplier su283 ON su283.supplierid = (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = pl.purchaseorderid)
   WHERE t.purchaseorderlineid IS NOT NULL
     AND t.stocktypeid IN (3, 5)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -518,7 +519,7 @@ LANGUAGE sql STABLE AS $$
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
     (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
+    ((SELECT 'PO' || purchaseorderid || '/' || purchaseorderlineid FROM purchaseorderline WHERE purchaseorderlineid = t.purchaseorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
     (t.salesorderlineid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
   LEFT JOIN client cl482 ON cl482.clientid = t.clientid
