@@ -346,7 +346,7 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (cl257.clientname)::varchar,
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (coalesce((t.salesorderid IS NOT NULL),
     false))::boolean, (t.itemqty)::numeric, (t.locationid)::int, (lo255.locationname)::varchar,
-    (mo252.movementtypename)::varchar, (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int,
+    (mo252.movementtypename)::varchar, (fn_productfullname(t.productid))::varchar, (pl.purchaseorderid)::int,
     (t.purchaseorderlineid)::int, ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar,
     (t.salesorderid)::int, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
     (su283.suppliername)::varchar, (t.movementdatetime)::timestamp
@@ -518,7 +518,7 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl482.clientname)::varchar,
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
     (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
-    (fn_productfullname(t.productid))::varchar, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (fn_productfullname(t.productid))::varchar, ((SELECT purchaseorderid FROM purchaseorderline WHERE purchaseorderlineid = t.purchaseorderlineid))::int, (t.purchaseorderlineid)::int,
     ((SELECT 'PO' || purchaseorderid || '/' || purchaseorderlineid FROM purchaseorderline WHERE purchaseorderlineid = t.purchaseorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
     (t.salesorderlineid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
