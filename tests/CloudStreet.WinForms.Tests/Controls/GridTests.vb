@@ -150,6 +150,27 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub ARowTakesTheColoursOfItsTrafficLight()
+    Settings.WFSV.TrafficLightBGColour = Function(id) If(id = 3, Color.Red, Color.Green)
+    Settings.WFSV.TrafficLightFGColour = Function(id) Color.White
+    Dim data = NewData()
+    data.Columns.Add("TRAFFICLIGHTID", GetType(Integer))
+    data.Rows(0)("TRAFFICLIGHTID") = 3
+    data.Rows(1)("TRAFFICLIGHTID") = 1
+    Dim grid = NewGrid(data)
+    Dim colours As New Dictionary(Of Integer, Color())
+    AddHandler grid.View.CellFormatting, Sub(sender, e) colours(e.RowIndex) = {e.CellStyle.BackColor, e.CellStyle.ForeColor}
+
+    For i = 0 To 2
+      Dim shown = grid.View.Rows(i).Cells("PRODUCTNAME").FormattedValue
+    Next
+
+    Assert.Equal({Color.Red, Color.White}, colours(0))
+    Assert.Equal({Color.Green, Color.White}, colours(1))
+    Assert.NotEqual(Color.Red, colours(2)(0))
+  End Sub
+
+  <Fact>
   Public Sub SaveCountsGiveTheOutcome()
     Dim grid = NewGrid(NewData())
     grid.SuccessCount += 1

@@ -859,8 +859,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
     ''' <summary>
-    ''' Buttons whose rule column is False are greyed, rows flagged deleted are struck through, and the error
-    ''' button column shows "!" on a row with an error.
+    ''' A row with a TRAFFICLIGHTID takes its light's colours, buttons whose rule column is False are greyed, rows
+    ''' flagged deleted are struck through, and the error button column shows "!" on a row with an error.
     ''' </summary>
     Private Sub View_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
       Dim target = DirectCast(sender, DataGridView)
@@ -873,6 +873,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim flag = row.DataRow.Table.Columns.Contains(COLUMN_ERRORFLAG) AndAlso TypeOf row.DataRow(COLUMN_ERRORFLAG) Is Boolean AndAlso CBool(row.DataRow(COLUMN_ERRORFLAG))
         e.Value = If(flag, "!", "")
         e.FormattingApplied = True
+      End If
+      Dim light = DataColumnOf(row.DataRow.Table, "TRAFFICLIGHTID")
+      If light IsNot Nothing AndAlso Not TypeOf row.DataRow(light) Is DBNull AndAlso Settings.WFSV.TrafficLightBGColour IsNot Nothing Then
+        e.CellStyle.BackColor = Settings.WFSV.TrafficLightBGColour(Convert.ToInt32(row.DataRow(light)))
+        e.CellStyle.ForeColor = Settings.WFSV.TrafficLightFGColour(Convert.ToInt32(row.DataRow(light)))
       End If
       Dim kind = KindOf(column)
       Dim comboData As DataTable = Nothing
