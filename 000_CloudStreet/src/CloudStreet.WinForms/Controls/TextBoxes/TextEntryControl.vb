@@ -72,6 +72,11 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       If Not AreEventsSuppressed Then MyBase.OnTextChanged(e)
     End Sub
 
+    ''' <summary>A box the user cannot change raises no Validated when it is left: its screen recomputes nothing from it.</summary>
+    Protected Overrides Sub OnValidated(e As EventArgs)
+      If Not Box.ReadOnly Then MyBase.OnValidated(e)
+    End Sub
+
     Protected Overrides Sub OnEnter(e As EventArgs)
       MyBase.OnEnter(e)
       Box.Focus()
