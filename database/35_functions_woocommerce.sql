@@ -27,6 +27,18 @@ RETURNS void LANGUAGE plpgsql AS $$
 DECLARE v_dp int; v_ib int; n int;
 BEGIN
   SELECT woocommercedutypaidlocationid, woocommercebondedlocationid INTO v_dp, v_ib FROM config ORDER BY configid LIMIT 1;
+  -- Duty Paid Web List? when listed always, or listed while in stock and the duty paid location holds some; Bonded Web
+  -- List? when listed either way and the bonded location holds some in bond (stock the shop would show, as below).
+  UPDATE product p SET iswebdutypaid = w.isdutypaid, iswebbonded = w.isbonded
+  FROM (SELECT x.productid,
+          coalesce(x.iswebalways, false) OR coalesce(x.iswebifstock, false)
+            AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_dp AND cs.stocktypeid = 1), 0) >= 1 AS isdutypaid,
+          (coalesce(x.iswebalways, false) OR coalesce(x.iswebifstock, false))
+            AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_ib AND cs.stocktypeid = 3), 0) >= 1 AS isbonded
+        FROM product x LEFT JOIN currentstock cs ON cs.productid = x.productid AND cs.clientid IS NULL
+        LEFT JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+        GROUP BY x.productid) w
+  WHERE w.productid = p.productid AND (p.iswebdutypaid IS DISTINCT FROM w.isdutypaid OR p.iswebbonded IS DISTINCT FROM w.isbonded);
   INSERT INTO woocommerceexport_product AS e (productid, isbonded, sku, name, description, shortdescription, regularprice,
     stockquantity, status, taxstatus, isweb)
   SELECT p.productid, b.isbonded,
@@ -42,15 +54,14 @@ BEGIN
   FROM product p
   CROSS JOIN (VALUES (false), (true)) b (isbonded)
   LEFT JOIN producer pr ON pr.producerid = p.producerid
-  WHERE CASE WHEN b.isbonded THEN coalesce(p.iswebbonded, false) ELSE coalesce(p.iswebdutypaid, false) OR coalesce(p.iswebalways, false) END
+  WHERE CASE WHEN b.isbonded THEN coalesce(p.iswebbonded, false) ELSE coalesce(p.iswebdutypaid, false) END
      OR EXISTS (SELECT 1 FROM woocommerceexport_product x WHERE x.productid = p.productid AND x.isbonded = b.isbonded)
   ON CONFLICT (productid, isbonded) DO UPDATE SET sku = excluded.sku, name = excluded.name, description = excluded.description,
     shortdescription = excluded.shortdescription, regularprice = excluded.regularprice, stockquantity = excluded.stockquantity,
     status = excluded.status, taxstatus = excluded.taxstatus;
-  -- Listed when active and flagged for the web, unless it is listed only while in stock and has none.
+  -- Listed when active and its Duty Paid or Bonded Web List? is set.
   UPDATE woocommerceexport_product e SET isweb = coalesce(p.isactive, true)
-      AND CASE WHEN e.isbonded THEN coalesce(p.iswebbonded, false) ELSE coalesce(p.iswebdutypaid, false) OR coalesce(p.iswebalways, false) END
-      AND (coalesce(p.iswebalways, false) OR NOT coalesce(p.iswebifstock, false) OR e.stockquantity > 0)
+      AND CASE WHEN e.isbonded THEN coalesce(p.iswebbonded, false) ELSE coalesce(p.iswebdutypaid, false) END
   FROM product p WHERE p.productid = e.productid;
   DELETE FROM woocommerceexport_product WHERE NOT isweb AND woocommerceproductid IS NULL;
   GET DIAGNOSTICS n = ROW_COUNT;

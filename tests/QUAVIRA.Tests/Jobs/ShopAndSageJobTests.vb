@@ -52,7 +52,7 @@ Namespace Jobs
             Open()
             Try
                 Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
-                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebdutypaid) " &
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways) " &
                                          $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
                 Dim shopProduct = Function()
                                       Using web As New Net.WebClient()
@@ -68,6 +68,37 @@ Namespace Jobs
                 SqlValue($"UPDATE dbo.product SET isactive = true WHERE productid = {productID} RETURNING productid")
                 Run(139)
                 Assert.Matches("""status"":\s*""publish""", shopProduct())
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AProductListedIfInStockIsListedDutyPaidAndInBondWhereTheShopsLocationsHoldItsStock()
+            Open()
+            Try
+                Dim skus = {$"T{Guid.NewGuid():N}".Substring(0, 12), $"T{Guid.NewGuid():N}".Substring(0, 12)}
+                Dim productIDs = skus.Select(Function(sku) SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebifstock) " &
+                                                                    $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")).ToArray()
+                ' The first has 12 duty paid at the shop's duty paid location and 12 bonded at its bonded location, the second none.
+                SqlValue($"INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) " &
+                         $"SELECT {productIDs(0)}, min(sl.stocklocationid), t.stocktypeid, 12 FROM dbo.config c CROSS JOIN (VALUES (1), (3)) t (stocktypeid) " &
+                         $"JOIN dbo.stocklocation sl ON sl.locationid = CASE t.stocktypeid WHEN 1 THEN c.woocommercedutypaidlocationid ELSE c.woocommercebondedlocationid END " &
+                         $"GROUP BY t.stocktypeid RETURNING currentstockid")
+                Dim shopProducts = Function(sku As String)
+                                       Using web As New Net.WebClient()
+                                           web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
+                                           Return web.DownloadString(SHOPURL & "products?sku=" & sku)
+                                       End Using
+                                   End Function
+
+                Run(173) ' Woo Commerce Export Full Sync
+
+                Assert.Equal("true|true", SqlValue($"SELECT coalesce(iswebdutypaid, false) || '|' || coalesce(iswebbonded, false) FROM dbo.product WHERE productid = {productIDs(0)}"))
+                Assert.Matches($"""name"":\s*""{skus(0)}"",[^}}]*""status"":\s*""publish""", shopProducts(skus(0)))
+                Assert.Matches($"""name"":\s*""{skus(0)} \(In Bond\)"",[^}}]*""status"":\s*""publish""", shopProducts(skus(0) & "-IB"))
+                Assert.Equal("false|false", SqlValue($"SELECT coalesce(iswebdutypaid, false) || '|' || coalesce(iswebbonded, false) FROM dbo.product WHERE productid = {productIDs(1)}"))
+                Assert.Equal("[]", shopProducts(skus(1)).Trim())
             Finally
                 RENNONOR.DataLayer.CloseConn()
             End Try
