@@ -445,7 +445,7 @@ LANGUAGE sql STABLE AS $$
     m.shorttastingnote::varchar,
     ((SELECT to_char(sp.batchprice / nullif(sp.batchsize, 0), 'FM999999990.00') || ' (' || sp.batchsize || ' x ' || to_char(sp.batchprice, 'FM999999990.00') || ')' FROM supplierprice sp WHERE sp.supplierpriceid = m.supplierpriceid))::varchar,
     m.supplierpriceid::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid))::numeric,
+    coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid), 0)::numeric,
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m.tradeproductpriceid))::numeric,
     m.tradeproductpriceid::int,
     m.vattypeid::int,
