@@ -280,7 +280,7 @@ LANGUAGE sql STABLE AS $$
     m.totalbatchqty::numeric,
     m.totalcaseequivalents::numeric,
     m.totaldiscamt::numeric,
-    (CASE WHEN coalesce(m.goodsexcvat, 0) + coalesce(m.totaldiscamt, 0) <> 0 THEN round(100 * coalesce(m.totaldiscamt, 0) / (m.goodsexcvat + coalesce(m.totaldiscamt, 0)), 2) END)::numeric,
+    (round(100 * coalesce(m.totaldiscamt, 0) / nullif(coalesce(CASE WHEN m.stocktypeid = 1 THEN m.goodsincvat ELSE m.goodsexcvat END, 0) + coalesce(m.totaldiscamt, 0), 0), 2))::numeric,
     m.totalexcvat::numeric,
     m.totalincvat::numeric,
     m.totalitemqty::numeric,
