@@ -1218,25 +1218,27 @@ CREATE FUNCTION usp_getstocktakeitem_invalidcorrectionlist(p_productid int DEFAU
 RETURNS TABLE ("INVALIDQTY" numeric, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TOTALCORRECTEDDUTYPAIDSTOCKQTY" numeric, "TOTALDUTYPAIDPURCHASEQTY" numeric, "TOTALDUTYPAIDSTOCKQTY" numeric, "TOTALITEMQTYDIFFERENCE" numeric)
 LANGUAGE sql STABLE AS $$
   -- Unpurchased corrections: per product of the stocktake, a counted surplus that would take the duty paid
-  -- stock above all the duty paid stock ever delivered (less returns).
-  SELECT (x.stockqty + x.diff - x.purchaseqty)::numeric,
+  -- stock above all the duty paid stock ever delivered (less returns). Once the stocktake is confirmed its
+  -- correction is already in the stock.
+  SELECT (x.stockqty + CASE WHEN x.isconfirmed THEN 0 ELSE x.diff END - x.purchaseqty)::numeric,
     x.itemcostprice::numeric,
     (fn_productfullname(x.productid))::varchar,
     x.productid::int,
     x.stocktakeid::int,
-    (x.stockqty + x.diff)::numeric,
+    (x.stockqty + CASE WHEN x.isconfirmed THEN 0 ELSE x.diff END)::numeric,
     x.purchaseqty::numeric,
     x.stockqty::numeric,
     x.diff::numeric
   FROM (SELECT m.stocktakeid, m.productid, max(m.itemcostprice) AS itemcostprice,
           sum(coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) FILTER (WHERE m.actualitemqty IS NOT NULL) AS diff,
+          EXISTS (SELECT 1 FROM stocktake s WHERE s.stocktakeid = m.stocktakeid AND s.confirmeddatetime IS NOT NULL) AS isconfirmed,
           coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid AND cs.stocktypeid = 1), 0) AS stockqty,
           coalesce((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.stocktypeid = 1 AND mv.movementtypeid IN (8, 15, 18, 29)), 0) AS purchaseqty
         FROM stocktakeitem m
         WHERE (p_productid IS NULL OR m.productid = p_productid)
           AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
         GROUP BY m.stocktakeid, m.productid) x
-  WHERE x.diff > 0 AND x.stockqty + x.diff > x.purchaseqty
+  WHERE x.diff > 0 AND x.stockqty + CASE WHEN x.isconfirmed THEN 0 ELSE x.diff END > x.purchaseqty
   ORDER BY fn_productfullname(x.productid)
 $$;
 
