@@ -371,8 +371,7 @@ Namespace Product.Details
     Public Sub ProductTagItemGrid_GridChanged(sender As Object, row As GridRow)
       If WFSV.IsSuppressEvents Then Exit Sub
       If row IsNot Nothing Then row.Value(Fields.ProductTagItemGrid_Columns.COLUMN_ISVALID) = row.Value(Fields.ProductTagItemGrid_Columns.ProductTagID) IsNot Nothing AndAlso row.Value(Fields.ProductTagItemGrid_Columns.ProductTagID) IsNot DBNull.Value
-      _cfg.Fields.ProductTagItemGrid.IsDirty = True
-      FieldChanged("ProductNotes")
+      If _cfg.Fields.ProductTagItemGrid.IsDirty Then FieldChanged("ProductNotes")
     End Sub
 
     Friend Sub ProductTagItemGrid_Leave(sender As Object, e As EventArgs)
@@ -403,8 +402,7 @@ Namespace Product.Details
     Public Sub ProductVarietyGrid_GridChanged(sender As Object, row As GridRow)
       If WFSV.IsSuppressEvents Then Exit Sub
       If row IsNot Nothing Then row.Value(Fields.ProductVarietyGrid_Columns.COLUMN_ISVALID) = row.Value(Fields.ProductVarietyGrid_Columns.VarietyID) IsNot Nothing AndAlso row.Value(Fields.ProductVarietyGrid_Columns.VarietyID) IsNot DBNull.Value
-      _cfg.Fields.ProductVarietyGrid.IsDirty = True
-      FieldChanged("ProductNotes")
+      If _cfg.Fields.ProductVarietyGrid.IsDirty Then FieldChanged("ProductNotes")
     End Sub
 
     Friend Sub ProductVarietyGrid_Leave(sender As Object, e As EventArgs)
