@@ -980,7 +980,7 @@ LANGUAGE sql STABLE AS $$
     m.sortorder::int
   FROM producttagitem m
   WHERE (p_productid IS NULL OR m.productid = p_productid)
-  ORDER BY m.producttagitemid DESC
+  ORDER BY m.sortorder, m.producttagitemid
 $$;
 
 CREATE FUNCTION usp_getproducttype(p_producttypeid int DEFAULT NULL)
@@ -1022,7 +1022,7 @@ LANGUAGE sql STABLE AS $$
     m.varietyid::int
   FROM productvariety m
   WHERE (p_productid IS NULL OR m.productid = p_productid)
-  ORDER BY m.productvarietyid DESC
+  ORDER BY m.sortorder, m.productvarietyid
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder(p_purchaseorderid int DEFAULT NULL)

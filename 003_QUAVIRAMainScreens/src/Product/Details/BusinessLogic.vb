@@ -354,6 +354,13 @@ Namespace Product.Details
       grid.IsDirty = True
     End Sub
 
+    ''' <summary>A new row is stamped with this product, which its save sends, and placed after the last row.</summary>
+    Private Sub Grid_StampNewRow(grid As Grid, row As GridRow, productIDColumn As GridColumn, sortOrderColumn As GridColumn)
+      If row Is Nothing OrElse Not (row.Value(productIDColumn) Is Nothing OrElse row.Value(productIDColumn) Is DBNull.Value) Then Exit Sub
+      row.Value(productIDColumn) = _cfg.Fields.ProductID
+      row.Value(sortOrderColumn) = (From r As DataRow In grid.Data.Rows Where r.RowState <> DataRowState.Deleted Select r.Field(Of Integer?)(sortOrderColumn.ColumnName)).Max().GetValueOrDefault + 1
+    End Sub
+
     Public Sub ProductTagItemGrid_ButtonClick(sender As Object, buttonName As String, row As GridRow)
       With _cfg.Fields
         Select Case buttonName
@@ -380,6 +387,7 @@ Namespace Product.Details
     End Sub
 
     Public Sub ProductTagItemGrid_CellEditorInitialised(sender As Object, column As GridColumn, row As GridRow)
+      Grid_StampNewRow(_cfg.Fields.ProductTagItemGrid, row, Fields.ProductTagItemGrid_Columns.ProductID, Fields.ProductTagItemGrid_Columns.SortOrder)
     End Sub
 
     Friend Sub ProductTagItemGrid_RowClick(sender As Object, column As GridColumn, row As GridRow)
@@ -411,6 +419,7 @@ Namespace Product.Details
     End Sub
 
     Public Sub ProductVarietyGrid_CellEditorInitialised(sender As Object, column As GridColumn, row As GridRow)
+      Grid_StampNewRow(_cfg.Fields.ProductVarietyGrid, row, Fields.ProductVarietyGrid_Columns.ProductID, Fields.ProductVarietyGrid_Columns.SortOrder)
     End Sub
 
     Friend Sub ProductVarietyGrid_RowClick(sender As Object, column As GridColumn, row As GridRow)
