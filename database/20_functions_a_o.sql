@@ -388,17 +388,16 @@ BEGIN
   END IF;
   -- a client's stock is moved per sales order line, which its movements carry
   FOR r IN SELECT m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno,
-             CASE WHEN m.clientid IS NOT NULL THEN m.salesorderlineid END AS salesorderlineid, sum(m.itemqty) AS qty
-           FROM movement m
+             sl.salesorderid, sl.salesorderlineid, sum(m.itemqty) AS qty
+           FROM movement m LEFT JOIN salesorderline sl ON sl.salesorderlineid = m.salesorderlineid AND m.clientid IS NOT NULL
            WHERE m.purchaseorderlineid = p_purchaseorderlineid AND m.locationid = p_locationid
              AND m.rotationno IS NOT DISTINCT FROM nullif(p_rotationno, '') AND (p_productid IS NULL OR m.productid = p_productid)
              AND m.stocktypeid IN (3, 5)
-           GROUP BY m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno, 6 HAVING sum(m.itemqty) > 0 LOOP
-    PERFORM fn_movement_add(27, r.productid, r.stocklocationid, r.stocktypeid, -r.qty, r.clientid, r.rotationno, 'Bonded stock moved',
-      (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = r.salesorderlineid), r.salesorderlineid,
+           GROUP BY m.productid, m.stocklocationid, m.stocktypeid, m.clientid, m.rotationno, sl.salesorderid, sl.salesorderlineid HAVING sum(m.itemqty) > 0 LOOP
+    PERFORM fn_movement_add(27, r.productid, r.stocklocationid, r.stocktypeid, -r.qty, r.clientid, r.rotationno, 'Bonded stock moved', r.salesorderid, r.salesorderlineid,
       p_purchaseorderlineid => p_purchaseorderlineid);
     PERFORM fn_movement_add(26, r.productid, v_to, r.stocktypeid, r.qty, r.clientid, coalesce(nullif(p_newrotationno, ''), r.rotationno),
-      'Bonded stock moved', (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = r.salesorderlineid), r.salesorderlineid,
+      'Bonded stock moved', r.salesorderid, r.salesorderlineid,
       p_purchaseorderlineid => p_purchaseorderlineid);
     n := n + 1;
   END LOOP;

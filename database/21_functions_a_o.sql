@@ -518,13 +518,14 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl482.clientname)::varchar,
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
     (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
-    (fn_productfullname(t.productid))::varchar, ((SELECT purchaseorderid FROM purchaseorderline WHERE purchaseorderlineid = t.purchaseorderlineid))::int, (t.purchaseorderlineid)::int,
-    ((SELECT 'PO' || purchaseorderid || '/' || purchaseorderlineid FROM purchaseorderline WHERE purchaseorderlineid = t.purchaseorderlineid))::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
+    (fn_productfullname(t.productid))::varchar, (pl.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
     (t.salesorderlineid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
   LEFT JOIN client cl482 ON cl482.clientid = t.clientid
   LEFT JOIN location lo480 ON lo480.locationid = t.locationid
   LEFT JOIN movementtype mo477 ON mo477.movementtypeid = t.movementtypeid
+  LEFT JOIN purchaseorderline pl ON pl.purchaseorderlineid = t.purchaseorderlineid
   WHERE t.salesorderlineid IS NOT NULL
     AND t.stocktypeid IN (2, 5)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
