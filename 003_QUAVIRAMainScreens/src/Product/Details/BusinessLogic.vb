@@ -518,7 +518,7 @@ Namespace Product.Details
     End Sub
 
     Public Sub MAIN_EDITPRODUCTPRICE_BONDEDBUTTON_Click(sender As Object, e As EventArgs)
-      EditProductPrice(_cfg.Fields.BondedProductPriceID, Nothing, QUAVIRA.Common.DAL.Constants.Enums.StockType.Bonded)
+      EditProductPrice(_cfg.Fields.BondedProductPriceID, QUAVIRA.Common.DAL.Constants.Enums.ClientType.Retail, QUAVIRA.Common.DAL.Constants.Enums.StockType.Bonded)
     End Sub
 
     Public Sub MAIN_EDITSUPPLIERPRICEBUTTON_Click(sender As Object, e As EventArgs)
