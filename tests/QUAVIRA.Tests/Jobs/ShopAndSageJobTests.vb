@@ -6,13 +6,20 @@ Imports EventStatus = QUAVIRA.Common.DAL.Constants.Enums.EventStatus
 Namespace Jobs
 
     ''' <summary>
-    ''' The WooCommerce and Sage jobs run by JobManager, as the Job Manager Service runs them, against the
-    ''' shop stand-in and the Sage stand-in's company (./start --services), as the seeded administrator.
+    ''' The WooCommerce and Sage jobs run by JobManager, as the Job Manager Service runs them, against a
+    ''' shop stand-in and a Sage company of the tests' own (OwnShopAndSage), as the seeded administrator.
     ''' </summary>
     <Collection("RENNONOR.DataLayer")>
     Public Class ShopAndSageJobTests
+        Implements IClassFixture(Of OwnShopAndSage)
 
-        Private Const SHOPURL As String = "http://localhost:8089/wp-json/wc/v3/"
+        Private ReadOnly SHOPURL As String
+        Private ReadOnly _own As OwnShopAndSage
+
+        Public Sub New(own As OwnShopAndSage)
+            _own = own
+            SHOPURL = own.ShopUrl
+        End Sub
 
         Private Shared Sub Open()
             RENNONOR.DataLayer = New AppDBService()
@@ -41,7 +48,7 @@ Namespace Jobs
                 Run(139) ' Woo Commerce Export
 
                 Assert.Equal(True, SqlValue($"SELECT issent FROM dbo.woocommerceexport_category WHERE categoryname = '{name}'"))
-                Assert.Matches($"""name"":\s*""{name}"",\s*""parent"":\s*0", IO.File.ReadAllText("/tmp/quavira/woocommerce-shop.json"))
+                Assert.Matches($"""name"":\s*""{name}"",\s*""parent"":\s*0", IO.File.ReadAllText(_own.ShopData))
             Finally
                 RENNONOR.DataLayer.CloseConn()
             End Try
@@ -154,6 +161,91 @@ Namespace Jobs
                 Assert.DoesNotContain(accountRef, staged.Data.AsEnumerable().Select(Function(r) r.Field(Of String)(Silos.Sage_ExportCustomer.Fields.ACCOUNT_REF)))
             Finally
                 RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' The shop and Sage company that ShopAndSageJobTests work on, so that nothing they add stays where the
+    ''' program looks (/tmp/quavira/woocommerce-shop.json, /var/lib/quavira/sage): a shop stand-in of their own
+    ''' (stubs/WooCommerceShop/start on a free port, its store in a folder of their own) and a copy of the Sage
+    ''' starter company (stubs/Sage50/seed) in that folder. While they run, the database's WooCommerce remote
+    ''' server and Sage application path name these; Dispose puts the database's own back, stops that shop
+    ''' and removes the folder.
+    ''' </summary>
+    Public Class OwnShopAndSage
+        Implements IDisposable
+
+        Public ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), $"quavira-tests-{Guid.NewGuid():N}")
+        Public ReadOnly ShopUrl As String
+        Public ReadOnly ShopData As String
+        Private ReadOnly _shopPid As Integer
+        Private ReadOnly _programShopUrl As String
+        Private ReadOnly _programSagePath As String
+
+        Public Sub New()
+            Dim root As String = AppDomain.CurrentDomain.BaseDirectory
+            Do Until IO.File.Exists(IO.Path.Combine(root, "stubs/WooCommerceShop/start"))
+                root = IO.Path.GetDirectoryName(root.TrimEnd("/"c))
+            Loop
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            listener.Start()
+            Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+            listener.Stop()
+            ShopUrl = $"http://localhost:{port}/wp-json/wc/v3/"
+            ShopData = IO.Path.Combine(Folder, "woocommerce-shop.json")
+
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                ' The import leaves out the shop orders whose ids its log holds, from whichever shop: this shop's ids start
+                ' above them all and above a million, out of the way of the program's shop.
+                Dim program = RENNONOR.DataLayer.ExecuteSqlSelect("SELECT r.servername, c.sageapplicationpath, c.sagecompanyname, " &
+                                                                  "greatest(1000000, (SELECT max(salesorderwoocommerceid) FROM dbo.woocommerceimport_log)) + 1 " &
+                                                                  "FROM dbo.config c JOIN dbo.remoteserver r ON r.remoteserverid = c.woocommerceremoteserverid")
+                Assert.True(program.IsSingleRow, program.ExtendedErrorMessage)
+                _programShopUrl = program.Data.Rows(0).Field(Of String)(0)
+                _programSagePath = program.Data.Rows(0).Field(Of String)(1)
+
+                IO.Directory.CreateDirectory(Folder)
+                IO.File.WriteAllText(ShopData, $"{{""next_id"": {program.Data.Rows(0)(3)}}}")
+                Dim start As New Diagnostics.ProcessStartInfo("bash", $"""{root}/stubs/WooCommerceShop/start""") With {.UseShellExecute = False}
+                start.EnvironmentVariables("WOOCOMMERCESHOP_LISTEN") = $"127.0.0.1:{port}"
+                start.EnvironmentVariables("WOOCOMMERCESHOP_DATA") = ShopData
+                start.EnvironmentVariables("QUAVIRA_RUN") = Folder
+                Using shop = Diagnostics.Process.Start(start)
+                    shop.WaitForExit()
+                    If shop.ExitCode <> 0 Then Throw New InvalidOperationException($"The tests' shop stand-in did not start; see {Folder}/woocommerceshop.log")
+                End Using
+                _shopPid = CInt(IO.File.ReadAllText(IO.Path.Combine(Folder, "woocommerceshop.pid")).Trim())
+
+                Dim company = IO.Path.Combine(Folder, "sage", program.Data.Rows(0).Field(Of String)(2))
+                IO.Directory.CreateDirectory(company)
+                For Each file In IO.Directory.GetFiles(IO.Path.Combine(root, "stubs/Sage50/seed/QUAVIRA"))
+                    IO.File.Copy(file, IO.Path.Combine(company, IO.Path.GetFileName(file)))
+                Next
+                PointDatabaseAt(ShopUrl, IO.Path.Combine(Folder, "sage"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        Private Shared Sub PointDatabaseAt(shopUrl As String, sagePath As String)
+            Dim result = RENNONOR.DataLayer.ExecuteSqlSelect($"WITH r AS (UPDATE dbo.remoteserver SET servername = '{shopUrl}' WHERE remoteserverid = (SELECT woocommerceremoteserverid FROM dbo.config) RETURNING remoteserverid) " &
+                                                             $"UPDATE dbo.config SET sageapplicationpath = '{sagePath}' WHERE EXISTS (SELECT 1 FROM r) RETURNING sageapplicationpath")
+            Assert.True(result.IsSingleRow, result.ExtendedErrorMessage)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                PointDatabaseAt(_programShopUrl, _programSagePath)
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+                IO.Directory.Delete(Folder, True)
+                Diagnostics.Process.GetProcessById(_shopPid).Kill()
             End Try
         End Sub
 
