@@ -61,7 +61,7 @@ LANGUAGE sql STABLE AS $$
          OR u.emailaddress ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isnotsystem, false) OR r.isnotsystem)
     AND (p_userroleid IS NULL OR u.userroleid = p_userroleid)
-    AND (p_iscompositeactive IS NULL OR p_iscompositeactive = (u.isactive AND NOT u.islocked AND NOT u.isunauthorised))
+    AND (NOT coalesce(p_iscompositeactive, false) OR (u.isactive AND NOT u.islocked AND NOT u.isunauthorised))
   ORDER BY u.displayname
 $$;
 
