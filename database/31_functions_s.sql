@@ -1267,7 +1267,7 @@ LANGUAGE sql STABLE AS $$
     m.addeddatetime::timestamp,
     ((SELECT u.displayname FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
     m.confirmeddatetime::timestamp,
-    ((SELECT sum((coalesce(i.actualitemqty, 0) - coalesce(i.expecteditemqty, 0)) * i.itemcostprice) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::numeric,
+    ((SELECT sum((coalesce(i.actualitemqty, i.expecteditemqty, 0) - coalesce(i.expecteditemqty, 0)) * i.itemcostprice) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::numeric,
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m_locationid.locationname::varchar,
@@ -1299,7 +1299,7 @@ CREATE FUNCTION usp_getstocktakeitem_list(p_dbsearchtext varchar DEFAULT NULL, p
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" numeric, "COUNTBYINITIALS" varchar, "COUNTBYUID" int, "COUNTDATETIME" timestamp, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" numeric, "LINECOSTPRICE" numeric, "LOCATIONID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTAKEITEMID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
+    (round((m.actualitemqty - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
     ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.countbyuid))::varchar,
     m.countbyuid::int,
     m.countdatetime::timestamp,
@@ -1336,7 +1336,7 @@ CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL,
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" numeric, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" numeric, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.actualitemqty::numeric,
-    (round((coalesce(m.actualitemqty, 0) - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
+    (round((m.actualitemqty - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
     m.expecteditemqty::numeric,
     coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
     coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,

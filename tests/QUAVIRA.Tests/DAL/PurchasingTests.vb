@@ -140,6 +140,18 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AStockTakesValueDifferenceCountsOnlyTheCountedLines()
+        Dim stockTakeID = AddRows("INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
+        AddRows("INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, expecteditemqty, itemcostprice, actualitemqty) VALUES" &
+            " (" & stockTakeID & ", 3, 6, 7, 8), (" & stockTakeID & ", 3, 6, 6, 4), (" & stockTakeID & ", 3, 36, 7, NULL) RETURNING stocktakeid")
+
+        Dim listed = RENNONOR.DataLayer.StockTake_List.Get().Data.AsEnumerable().Single(Function(r) r.Field(Of Integer?)(Silos.StockTake_List.Fields.STOCKTAKEID) = stockTakeID)
+        Assert.Equal(2D, listed.Field(Of Decimal)(Silos.StockTake_List.Fields.COSTPRICEDIFFERENCE))
+        Dim totals = RENNONOR.DataLayer.StocktakeItem_Totals.Get(StockTakeID:=stockTakeID).Data.AsEnumerable()
+        Assert.Equal(2D, totals.Sum(Function(r) If(r.Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.COSTPRICEDIFFERENCE), 0D)))
+    End Sub
+
+    <Fact>
     Public Sub BondedStockTransferredToANewRotationIsOfferedUnderItAndASaleOfItDispatches()
         Dim rows = AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
