@@ -1105,7 +1105,7 @@ ALTER TABLE salesorder ADD COLUMN IF NOT EXISTS orderdatetime timestamp DEFAULT 
   ADD COLUMN IF NOT EXISTS salesorderlinenonzerocount int,
   ADD COLUMN IF NOT EXISTS salesordercreditlinecount int,
   ADD COLUMN IF NOT EXISTS woocommerceerrormessage varchar;
-ALTER TABLE salesorderline ADD COLUMN IF NOT EXISTS discpercent numeric(19,4),
+ALTER TABLE salesorderline ADD COLUMN IF NOT EXISTS discpercent numeric(19,6),
   ADD COLUMN IF NOT EXISTS vatrate numeric(19,4),
   ADD COLUMN IF NOT EXISTS itemcostprice numeric(19,4),
   ADD COLUMN IF NOT EXISTS linepriceexcvat numeric(19,4),
@@ -1113,6 +1113,7 @@ ALTER TABLE salesorderline ADD COLUMN IF NOT EXISTS discpercent numeric(19,4),
   ADD COLUMN IF NOT EXISTS linepriceincvat numeric(19,4),
   ADD COLUMN IF NOT EXISTS dispatchedqty numeric(19,6),
   ADD COLUMN IF NOT EXISTS addeddatetime timestamp DEFAULT localtimestamp;
+ALTER TABLE salesorderline ALTER COLUMN discpercent TYPE numeric(19,6);
 ALTER TABLE purchaseorder ADD COLUMN IF NOT EXISTS orderdatetime timestamp DEFAULT localtimestamp,
   ADD COLUMN IF NOT EXISTS addedbyuid int,
   ADD COLUMN IF NOT EXISTS confirmeddatetime timestamp,

@@ -792,7 +792,7 @@ LANGUAGE sql STABLE AS $$
   SELECT x.batchsize::int,
     x.brokingitemprice::numeric,
     x.clientpriceid::int,
-    x.defaultdiscpercent::numeric,
+    (x.defaultdiscpercent / 100)::numeric,
     x.itemlistprice::numeric,
     (coalesce(x.clientitemprice, round(x.itemlistprice * (100 - coalesce(x.defaultdiscpercent, 0)) / 100, 2)))::numeric,
     x.productid::int,

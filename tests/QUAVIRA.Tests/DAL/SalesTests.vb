@@ -174,6 +174,28 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ALinesDiscountIsTheFractionTheLineEditorsTakeAndGivesBackItsPrice()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim salesOrderID = NewOrder(clientID)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 24D, 20D, 1D, Nothing, productID, salesOrderID, Nothing, 1D, Nothing, Nothing, Nothing))
+
+            ' The editors show it "p4" and work the price out as list * (1 - discount).
+            Dim disc = RENNONOR.DataLayer.SalesOrderLine.Get(Nothing, lineID).GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.DISCPERCENT).Value
+            Assert.Equal(0.1667D, Math.Round(disc, 4))
+            Assert.Equal(20D, Math.Round(24D * (1 - disc), 4))
+
+            ' The order's Default Disc Percent 10 comes to a new line's discount box as 0.1.
+            Dim defaulted = Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, 10D, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Assert.Equal(CType(0.1D, Decimal?), RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, defaulted).GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.DEFAULTDISCPERCENT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ANewOrderTakesItsClientsMainInvoiceAndDeliveryAddressesAndListsThem()
         Open()
         Try

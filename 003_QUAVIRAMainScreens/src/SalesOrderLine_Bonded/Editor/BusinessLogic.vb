@@ -177,7 +177,7 @@ Public Class BusinessLogic
                 If .SalesOrderID.HasValue Then
                     ' The order's default discount overwrites any discount already on the line
                     ' whenever the order changes.
-                    .DiscPercentTextBox.Value = DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of Nullable(Of Decimal))(DAL.Silos.SalesOrder.Fields.DEFAULTDISCPERCENT)
+                    .DiscPercentTextBox.Value = DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of Nullable(Of Decimal))(DAL.Silos.SalesOrder.Fields.DEFAULTDISCPERCENT) / 100
                 Else
                     .DiscPercentTextBox.Value = Nothing
                 End If

@@ -255,7 +255,7 @@ Public Class DataBinder
         End If
         If screenFields.SalesOrderLineID Is Nothing Then
             If screenFields.SalesOrderID IsNot Nothing Then
-                screenFields.DiscPercentTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(screenFields.SalesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.DEFAULTDISCPERCENT, True)
+                screenFields.DiscPercentTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(screenFields.SalesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.DEFAULTDISCPERCENT, True) / 100
             End If
         End If
         If screenFields.SalesOrderLineID Is Nothing Then
