@@ -57,6 +57,27 @@ Public Class PermissionTests
   End Sub
 
   <Fact>
+  Public Sub AGuardComparesTheNameTheScreenSetWhileTheControlShowsItsLevel()
+    ' The grid lists (Colour, Title ...): Save is Mandatory while the grid is not valid, Enabled while it is,
+    ' and GridSaveButton_Click returns unless the button is Enabled.
+    Dim button As New System.Windows.Forms.Button()
+    Dim save As New ControlPermissions(button)
+    save.ModalPermissionType = PermissionType.Mandatory
+    Assert.True(save.CurrentPermissionType <> PermissionType.Enabled)
+    Assert.True(save.CurrentPermissionType = PermissionType.Mandatory)
+    Assert.True(button.Enabled)
+    save.ModalPermissionType = PermissionType.Enabled
+    Assert.True(save.CurrentPermissionType = PermissionType.Enabled)
+    ' A spelling the screen never set on the control goes by the level (Sales Order sets Enabled, asks Allowed).
+    Assert.True(save.CurrentPermissionType = PermissionType.Allowed)
+
+    ' The duty paid line: Allow while valid, Prompt while not; its Save returns unless Allow.
+    Dim dutyPaid As New ControlPermissions() With {.ModalPermissionType = PermissionType.Allow}
+    dutyPaid.ModalPermissionType = PermissionType.Prompt
+    Assert.True(dutyPaid.CurrentPermissionType <> PermissionType.Allow)
+  End Sub
+
+  <Fact>
   Public Sub ApplyPushesTheCurrentPermissionOntoTheControl()
     Dim box As New System.Windows.Forms.TextBox()
     Dim permissions As New ControlPermissions(box) With {.RuntimePermissionType = PermissionType.Disabled}

@@ -280,7 +280,8 @@ Namespace CloudStreet.WinForms.Base
 
     ''' <summary>With a permission below Enabled the user cannot leave the active screen for another.</summary>
     Public Sub SetNonActiveWindows(modalPermissionType As PermissionType)
-      ScreenDock.IsNonActiveWindowsLocked = (modalPermissionType <> PermissionType.NotSet AndAlso modalPermissionType < PermissionType.Enabled)
+      Dim level = ControlPermissions.Level(modalPermissionType)
+      ScreenDock.IsNonActiveWindowsLocked = (level <> PermissionType.NotSet AndAlso level < PermissionType.Enabled)
     End Sub
 
     Public Sub ResetTabFilterEventTally()

@@ -56,15 +56,55 @@ Namespace CloudStreet.WinForms.Security
       End Get
       Set(value As PermissionType)
         If value = _modalPermissionType Then Return
-        _modalPermissionType = value
+        _modalPermissionType = Remember(value)
         ApplyPermissionType()
       End Set
     End Property
     Private _modalPermissionType As PermissionType
     Public Property StatePermissionType As PermissionType
+      Get
+        Return _statePermissionType
+      End Get
+      Set(value As PermissionType)
+        _statePermissionType = Remember(value)
+      End Set
+    End Property
+    Private _statePermissionType As PermissionType
     Public Property DependencyPermissionType As PermissionType
+      Get
+        Return _dependencyPermissionType
+      End Get
+      Set(value As PermissionType)
+        _dependencyPermissionType = Remember(value)
+      End Set
+    End Property
+    Private _dependencyPermissionType As PermissionType
     Public Property RuntimePermissionType As PermissionType
+      Get
+        Return _runtimePermissionType
+      End Get
+      Set(value As PermissionType)
+        _runtimePermissionType = Remember(value)
+      End Set
+    End Property
+    Private _runtimePermissionType As PermissionType
     Public Property SuperFilterLockPermissionType As PermissionType
+      Get
+        Return _superFilterLockPermissionType
+      End Get
+      Set(value As PermissionType)
+        _superFilterLockPermissionType = Remember(value)
+      End Set
+    End Property
+    Private _superFilterLockPermissionType As PermissionType
+
+    ''' <summary>The names the screen has set on this control's layers.</summary>
+    Private ReadOnly _setNames As New HashSet(Of PermissionType)
+
+    Private Function Remember(value As PermissionType) As PermissionType
+      _setNames.Add(value)
+      Return value
+    End Function
 
     ''' <summary>
     ''' True while the modal layer is what holds the control back from Enabled.
@@ -96,13 +136,30 @@ Namespace CloudStreet.WinForms.Security
       Dim user = Settings.WFSV.CurrentUser
       If user Is Nothing OrElse user.SecurityContext Is Nothing Then Return PermissionType.NotSet
       Dim granted = Level(user.SecurityContext.GetPermissionType(SecurityGroup, False))
-      If granted = PermissionType.None Then Return PermissionType.Hidden
+      If granted = PermissionType.Hidden Then Return PermissionType.Hidden
       Dim design = Level(DesignPermissionType)
       If granted = PermissionType.Enabled Then Return If(IsFixed(DesignPermissionType), design, PermissionType.NotSet)
       Return If(design <> PermissionType.NotSet AndAlso design < granted, design, granted)
     End Function
 
-    Public ReadOnly Property CurrentPermissionType As PermissionType
+    ''' <summary>
+    ''' The most limiting level over the layers, with the name the screen set at that level: the last of the
+    ''' Runtime, Dependency, State, Modal and SuperFilterLock layers holding it (see CurrentPermission).
+    ''' </summary>
+    Public ReadOnly Property CurrentPermissionType As CurrentPermission
+      Get
+        Dim current = CurrentLevel
+        Dim name = PermissionType.NotSet, hasName = False
+        For Each layer In {RuntimePermissionType, DependencyPermissionType, StatePermissionType,
+                           ModalPermissionType, SuperFilterLockPermissionType}
+          If Level(layer) = current Then name = layer : hasName = True
+        Next
+        Return New CurrentPermission(current, name, hasName, _setNames)
+      End Get
+    End Property
+
+    ''' <summary>The most limiting level over the layers; Enabled where none limits.</summary>
+    Friend ReadOnly Property CurrentLevel As PermissionType
       Get
         Dim current = PermissionType.Enabled
         For Each layer In {SecurityPermissionType, RuntimePermissionType, DependencyPermissionType,
@@ -123,7 +180,7 @@ Namespace CloudStreet.WinForms.Security
     End Sub
 
     Public Sub ApplyPermissionType()
-      Dim current = CurrentPermissionType
+      Dim current = CurrentLevel
       If ApplyAction IsNot Nothing Then
         ApplyAction.Invoke(current)
       ElseIf _owner IsNot Nothing Then
@@ -133,11 +190,12 @@ Namespace CloudStreet.WinForms.Security
     End Sub
 
     ''' <summary>
-    ''' Values added together (FullAccess + Disabled + ...) land outside the five levels: they count as the
-    ''' most limiting level below them. A level marked as holding whatever the grant (Fixed + level) counts as
-    ''' that level.
+    ''' A name's level is in its low five bits. Values added together (FullAccess + Disabled + ...) land outside
+    ''' the five levels: they count as the most limiting level below them. A level marked as holding whatever
+    ''' the grant (Fixed + level) counts as that level.
     ''' </summary>
     Friend Shared Function Level(value As PermissionType) As PermissionType
+      value = CType(value And LevelBits, PermissionType)
       If IsFixed(value) Then Return CType(value - Fixed, PermissionType)
       If value > PermissionType.Enabled Then Return PermissionType.Enabled
       If value < PermissionType.NotSet Then Return PermissionType.NotSet
@@ -146,8 +204,10 @@ Namespace CloudStreet.WinForms.Security
 
     ''' <summary>Added to a level in PermissionType: the design level holds whatever the user's grant.</summary>
     Friend Const Fixed As Integer = 16
+    Private Const LevelBits As Integer = 31
 
     Private Shared Function IsFixed(value As PermissionType) As Boolean
+      value = CType(value And LevelBits, PermissionType)
       Return value > Fixed AndAlso value <= Fixed + PermissionType.Enabled
     End Function
 

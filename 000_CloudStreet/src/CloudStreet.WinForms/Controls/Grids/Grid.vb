@@ -384,7 +384,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' ReadOnly this way, and key columns designed Invisible stay hidden.
     ''' </summary>
     Friend Shared Function PermissionOf(permissions As ControlPermissions) As PermissionType
-      Dim current = permissions.CurrentPermissionType
+      Dim current = permissions.CurrentLevel
       If Not String.IsNullOrEmpty(permissions.SecurityGroup) Then Return current
       Dim design = ControlPermissions.Level(permissions.DesignPermissionType)
       If design > PermissionType.NotSet AndAlso design < current Then Return design

@@ -40,7 +40,7 @@ Namespace CloudStreet.WinForms.Layout.Tabs
 
     Friend ReadOnly Property IsSelectable As Boolean
       Get
-        Return ControlPermissions.CurrentPermissionType >= PermissionType.ReadOnly
+        Return ControlPermissions.CurrentLevel >= PermissionType.ReadOnly
       End Get
     End Property
 
