@@ -125,6 +125,33 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub ADoubleClickThatOpensTheRecordLeavesTheGridUnchanged()
+    Dim data = NewData()
+    Dim grid = NewGrid(data)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      Dim record As New System.Windows.Forms.TextBox() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Controls.Add(record)
+      form.Show()
+      AddHandler grid.RowDoubleClick, Sub(sender, row) record.Focus()
+      Dim view = grid.View
+      grid.Focus()
+      Dim bounds = view.GetCellDisplayRectangle(view.Columns("qty").Index, 1, False)
+      Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+      For Each name In {"OnMouseDown", "OnMouseUp", "OnMouseDown", "OnMouseUp"}
+        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
+      Next
+      GetType(System.Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+        Invoke(view, {New System.Windows.Forms.DataGridViewCellEventArgs(view.Columns("qty").Index, 1)})
+
+      Assert.False(grid.IsDirty)
+      Assert.True(record.Focused)
+      Assert.False(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub AColumnShowsNoMoreThanItsDesignAllows()
     Dim grid = NewGrid(NewData())
     grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled

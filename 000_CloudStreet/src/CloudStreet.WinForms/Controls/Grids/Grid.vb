@@ -764,6 +764,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If e.RowIndex < 0 OrElse View.Rows(e.RowIndex).IsNewRow Then Return
       Dim column = ColumnAt(View, e.ColumnIndex)
       If column IsNot Nothing AndAlso (KindOf(column) = ColumnKind.Button OrElse KindOf(column) = ColumnKind.DropDownButton) Then Return
+      ' Mono begins editing the cell clicked twice, and stores its unchanged value as a change when the record opened takes the focus.
+      If View.IsCurrentCellInEditMode Then View.CancelEdit()
       RaiseEvent RowDoubleClick(Me, New GridRow(View.Rows(e.RowIndex)))
     End Sub
 
