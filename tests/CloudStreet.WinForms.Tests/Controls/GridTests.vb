@@ -264,4 +264,45 @@ Public Class GridTests
     End Using
   End Sub
 
+  Friend Structure Removable_Columns
+    Public Shared Property ProductName As GridColumn
+    Public Shared Property DeleteButton As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub ARowAddedAndRemovedWithItsButtonLeavesTheGridUsable()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    AddHandler grid.ButtonClick, Sub(sender, name, row) grid.DeleteCurrentRow()
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      Dim click = Sub(column As String, index As Integer)
+                    Dim bounds = view.GetCellDisplayRectangle(view.Columns(column).Index, index, False)
+                    Dim e As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+                    For Each name In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                      GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {e})
+                    Next
+                  End Sub
+      click("PRODUCTNAME", 3)
+      click("PRODUCTNAME", 3)
+      view.EditingControl.Text = "Barolo"
+      click("GRID_DELETEBUTTON", 3)
+      click("PRODUCTNAME", 3)
+      click("PRODUCTNAME", 3)
+
+      Assert.True(view.IsCurrentCellInEditMode)
+      Assert.Same(view, view.CurrentCell.DataGridView)
+      Assert.Equal(3, data.Rows.Count)
+      Assert.Equal(4, view.Rows.Count)
+    End Using
+  End Sub
+
 End Class

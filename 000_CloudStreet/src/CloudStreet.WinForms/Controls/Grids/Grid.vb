@@ -272,9 +272,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim rowView = TryCast(row.DataBoundItem, DataRowView)
       If row.IsNewRow OrElse (rowView IsNot Nothing AndAlso rowView.IsNew) Then
         View.CancelEdit()
+        ' Mono leaves the current cell on a row removed under it (the next focus change failed: "The specified cell
+        ' does not belong to this DataGridView"), or moves it onto the empty row and starts adding there: it is taken off first.
+        If Not row.IsNewRow Then View.CurrentCell = Nothing
         If rowView IsNot Nothing AndAlso rowView.IsNew Then rowView.CancelEdit()
       ElseIf rowView IsNot Nothing Then
         If View.IsCurrentCellInEditMode Then View.CancelEdit()
+        View.CurrentCell = Nothing
         _data.Rows.Remove(rowView.Row)
       End If
       ShowSummaries()
