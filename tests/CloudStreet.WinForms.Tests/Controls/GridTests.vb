@@ -305,4 +305,39 @@ Public Class GridTests
     End Using
   End Sub
 
+  Friend Structure Wide_Columns
+    Public Shared Property A As GridColumn
+    Public Shared Property B As GridColumn
+    Public Shared Property C As GridColumn
+    Public Shared Property D As GridColumn
+    Public Shared Property E As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub TheScrollBarsEndBringsTheLastColumnIntoView()
+    Dim data As New DataTable()
+    For Each name In {"A", "B", "C", "D", "E"}
+      data.Columns.Add(name, GetType(String))
+      GetType(Wide_Columns).GetProperty(name).SetValue(Nothing, New GridColumn(name, ColumnType.String, name, 300))
+    Next
+    data.Rows.Add("1", "2", "3", "4", "5")
+    Dim grid As New Grid("Grid", GetType(Wide_Columns), "A", PermissionType.Full)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 300)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.RefreshGrid(data)
+      Dim view = grid.View
+      view.Refresh()
+      Dim bar = DirectCast(GetType(System.Windows.Forms.DataGridView).GetProperty("HorizontalScrollBar", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(view), System.Windows.Forms.ScrollBar)
+      bar.Value = bar.Maximum - bar.LargeChange + 1
+      GetType(System.Windows.Forms.ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+        Invoke(bar, {New System.Windows.Forms.ScrollEventArgs(System.Windows.Forms.ScrollEventType.EndScroll, bar.Value)})
+
+      Dim last = view.GetColumnDisplayRectangle(view.Columns("E").Index, False)
+      Assert.Equal(300, last.Width)
+      Assert.True(last.Right <= view.ClientSize.Width)
+    End Using
+  End Sub
+
 End Class

@@ -942,8 +942,35 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly FirstColumnField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("first_col_index", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
       Private _isAddingRow As Boolean
+
+      Public Sub New()
+        If IsMono Then AddHandler HorizontalScrollBar.Scroll, AddressOf HorizontalScrollBar_Scroll
+      End Sub
+
+      ''' <summary>
+      ''' Mono scrolls by whole columns, from the column its scroll offset falls in, so where the scroll bar's end
+      ''' falls in a wide column the last columns stayed out of view (Client Stock Movement History, its filters
+      ''' collapsed, never showed Item Qty and View Related). Scrolled into that column, the columns are shown from the
+      ''' first from which the rest fit.
+      ''' </summary>
+      Private Sub HorizontalScrollBar_Scroll(sender As Object, e As ScrollEventArgs)
+        Dim shown = CInt(FirstColumnField.GetValue(Me))
+        If shown >= Columns.Count OrElse Columns.Cast(Of DataGridViewColumn).Take(shown + 1).Sum(Function(c) c.Width) <= HorizontalScrollBar.Maximum - HorizontalScrollBar.LargeChange + 1 Then Return
+        Dim room = ClientSize.Width - If(RowHeadersVisible, RowHeadersWidth, 0) - If(VerticalScrollBar.Visible, VerticalScrollBar.Width, 0)
+        Dim first = Columns.Count
+        Dim width = 0
+        Do While first > 0 AndAlso width + If(Columns(first - 1).Visible, Columns(first - 1).Width, 0) <= room
+          first -= 1
+          If Columns(first).Visible Then width += Columns(first).Width
+        Loop
+        If first > shown Then
+          FirstColumnField.SetValue(Me, first)
+          Invalidate()
+        End If
+      End Sub
 
       Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
         _isCommittingNewRow = IsMono AndAlso e.RowIndex >= 0 AndAlso e.RowIndex = NewRowIndex
