@@ -18,6 +18,7 @@ Public Class GridTests
     Public Shared Property ProductID As GridColumn
     Public Shared Property ProductName As GridColumn
     Public Shared Property Qty As GridColumn
+    Public Shared Property DeliveredButton As GridColumn
   End Structure
 
   Public Sub New()
@@ -31,6 +32,7 @@ Public Class GridTests
     ' Lower case on purpose: the grid finds the data column QTY without regard to case.
     Grid_Columns.Qty = New GridColumn("qty", ColumnType.Numeric, "Qty", 60, PinnedColumnPosition.None, PermissionType.Full, False, False, False, True, Nothing, 0, 100, Nothing,
                                       ColumnSummaryType.Sum, "n0", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
+    Grid_Columns.DeliveredButton = New GridColumn("GRID_DELIVEREDBUTTON", ColumnType.Button, "Delivered >>", 100, PinnedColumnPosition.Right, PermissionType.ReadOnly)
   End Sub
 
   Private Shared Function NewData() As DataTable
@@ -195,6 +197,9 @@ Public Class GridTests
     Assert.Equal({Color.Red, Color.White}, colours(0))
     Assert.Equal({Color.Green, Color.White}, colours(1))
     Assert.NotEqual(Color.Red, colours(2)(0))
+    ' A button keeps a caption that reads on its face.
+    Dim button = grid.View.Rows(0).Cells("GRID_DELIVEREDBUTTON").FormattedValue
+    Assert.NotEqual(Color.White, colours(0)(1))
   End Sub
 
   <Fact>

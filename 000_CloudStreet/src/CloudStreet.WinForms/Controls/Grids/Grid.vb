@@ -880,12 +880,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
         e.Value = If(flag, "!", "")
         e.FormattingApplied = True
       End If
+      Dim kind = KindOf(column)
       Dim light = DataColumnOf(row.DataRow.Table, "TRAFFICLIGHTID")
       If light IsNot Nothing AndAlso Not TypeOf row.DataRow(light) Is DBNull AndAlso Settings.WFSV.TrafficLightBGColour IsNot Nothing Then
         e.CellStyle.BackColor = Settings.WFSV.TrafficLightBGColour(Convert.ToInt32(row.DataRow(light)))
-        e.CellStyle.ForeColor = Settings.WFSV.TrafficLightFGColour(Convert.ToInt32(row.DataRow(light)))
+        ' A button's caption sits on the button face, not on the light's colour.
+        If kind <> ColumnKind.Button AndAlso kind <> ColumnKind.DropDownButton Then e.CellStyle.ForeColor = Settings.WFSV.TrafficLightFGColour(Convert.ToInt32(row.DataRow(light)))
       End If
-      Dim kind = KindOf(column)
       Dim comboData As DataTable = Nothing
       If kind = ColumnKind.Combo AndAlso e.Value IsNot Nothing AndAlso Not TypeOf e.Value Is DBNull AndAlso _comboData.TryGetValue(column, comboData) AndAlso comboData IsNot Nothing Then
         ' A look-up cell shows the text of its key (Mono's combo cell shows the key itself).
