@@ -127,7 +127,7 @@ Public Class GridTests
   End Sub
 
   <Fact>
-  Public Sub ADoubleClickThatOpensTheRecordLeavesTheGridUnchanged()
+  Public Sub ADoubleClickThatOpensTheRecordOrAClickLeftUnchangedLeavesTheGridUnchanged()
     Dim data = NewData()
     Dim grid = NewGrid(data)
     Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
@@ -149,6 +149,17 @@ Public Class GridTests
 
       Assert.False(grid.IsDirty)
       Assert.True(record.Focused)
+      Assert.False(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
+
+      ' A click on the current cell begins editing it too; leaving it as it was is no change.
+      grid.Focus()
+      For Each name In {"OnMouseDown", "OnMouseUp"}
+        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
+      Next
+      Assert.True(view.IsCurrentCellInEditMode)
+      record.Focus()
+
+      Assert.False(grid.IsDirty)
       Assert.False(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
     End Using
   End Sub

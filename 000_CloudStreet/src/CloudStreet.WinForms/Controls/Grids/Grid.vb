@@ -768,7 +768,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If e.RowIndex < 0 OrElse View.Rows(e.RowIndex).IsNewRow Then Return
       Dim column = ColumnAt(View, e.ColumnIndex)
       If column IsNot Nothing AndAlso (KindOf(column) = ColumnKind.Button OrElse KindOf(column) = ColumnKind.DropDownButton) Then Return
-      ' Mono begins editing the cell clicked twice, and stores its unchanged value as a change when the record opened takes the focus.
+      ' Mono begins editing the cell clicked twice; the record opened then stayed behind the list.
       If View.IsCurrentCellInEditMode Then View.CancelEdit()
       RaiseEvent RowDoubleClick(Me, New GridRow(View.Rows(e.RowIndex)))
     End Sub
@@ -794,11 +794,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If column Is Nothing Then Return
       Dim row As New GridRow(View.Rows(e.RowIndex))
       Dim dataRow = row.DataRow
+      ' Mono commits a cell left in edit mode also when nothing was typed (a list's cell clicked twice, or double-clicked
+      ' to open its record, turned the list dirty): the value the edit began with is no change.
+      Dim rowView = TryCast(View.Rows(e.RowIndex).DataBoundItem, DataRowView)
+      Dim cell = View.Rows(e.RowIndex).Cells(e.ColumnIndex)
+      If rowView IsNot Nothing AndAlso Not rowView.IsNew AndAlso cell.IsInEditMode AndAlso Equals(DirectCast(View, GridView).ValueBeforeEdit, cell.Value) Then Return
       Dim changed = If(dataRow Is Nothing, Nothing, DataColumnOf(dataRow.Table, COLUMN_HASCHANGED))
       If changed IsNot Nothing Then dataRow(changed) = True
       ' The change is ended into the row at once (Mono ends a row's edit only when another row becomes current):
       ' the screens copy failed rows with ImportRow, which takes no pending edit.
-      Dim rowView = TryCast(View.Rows(e.RowIndex).DataBoundItem, DataRowView)
       If rowView IsNot Nothing AndAlso rowView.IsEdit AndAlso Not rowView.IsNew Then rowView.EndEdit()
       IsDirty = True
       RaiseEvent CellValueChanged(Me, column, row)
@@ -971,6 +975,14 @@ Namespace CloudStreet.WinForms.Controls.Grids
           FirstColumnField.SetValue(Me, first)
           Invalidate()
         End If
+      End Sub
+
+      ''' <summary>The value of the cell whose edit began last, as it began.</summary>
+      Friend Property ValueBeforeEdit As Object
+
+      Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
+        ValueBeforeEdit = Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+        MyBase.OnCellBeginEdit(e)
       End Sub
 
       Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
