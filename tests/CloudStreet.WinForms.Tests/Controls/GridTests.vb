@@ -18,6 +18,7 @@ Public Class GridTests
     Public Shared Property ProductID As GridColumn
     Public Shared Property ProductName As GridColumn
     Public Shared Property Qty As GridColumn
+    Public Shared Property DeliveredButton As GridColumn
   End Structure
 
   Public Sub New()
@@ -31,6 +32,7 @@ Public Class GridTests
     ' Lower case on purpose: the grid finds the data column QTY without regard to case.
     Grid_Columns.Qty = New GridColumn("qty", ColumnType.Numeric, "Qty", 60, PinnedColumnPosition.None, PermissionType.Full, False, False, False, True, Nothing, 0, 100, Nothing,
                                       ColumnSummaryType.Sum, "n0", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
+    Grid_Columns.DeliveredButton = New GridColumn("GRID_DELIVEREDBUTTON", ColumnType.Button, "Delivered >>", 100, PinnedColumnPosition.Right, PermissionType.ReadOnly)
   End Sub
 
   Private Shared Function NewData() As DataTable
@@ -125,6 +127,44 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub ADoubleClickThatOpensTheRecordOrAClickLeftUnchangedLeavesTheGridUnchanged()
+    Dim data = NewData()
+    Dim grid = NewGrid(data)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      Dim record As New System.Windows.Forms.TextBox() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Controls.Add(record)
+      form.Show()
+      AddHandler grid.RowDoubleClick, Sub(sender, row) record.Focus()
+      Dim view = grid.View
+      grid.Focus()
+      Dim bounds = view.GetCellDisplayRectangle(view.Columns("qty").Index, 1, False)
+      Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+      For Each name In {"OnMouseDown", "OnMouseUp", "OnMouseDown", "OnMouseUp"}
+        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
+      Next
+      GetType(System.Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+        Invoke(view, {New System.Windows.Forms.DataGridViewCellEventArgs(view.Columns("qty").Index, 1)})
+
+      Assert.False(grid.IsDirty)
+      Assert.True(record.Focused)
+      Assert.False(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
+
+      ' A click on the current cell begins editing it too; leaving it as it was is no change.
+      grid.Focus()
+      For Each name In {"OnMouseDown", "OnMouseUp"}
+        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
+      Next
+      Assert.True(view.IsCurrentCellInEditMode)
+      record.Focus()
+
+      Assert.False(grid.IsDirty)
+      Assert.False(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub AColumnShowsNoMoreThanItsDesignAllows()
     Dim grid = NewGrid(NewData())
     grid.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
@@ -168,6 +208,9 @@ Public Class GridTests
     Assert.Equal({Color.Red, Color.White}, colours(0))
     Assert.Equal({Color.Green, Color.White}, colours(1))
     Assert.NotEqual(Color.Red, colours(2)(0))
+    ' A button keeps a caption that reads on its face.
+    Dim button = grid.View.Rows(0).Cells("GRID_DELIVEREDBUTTON").FormattedValue
+    Assert.NotEqual(Color.White, colours(0)(1))
   End Sub
 
   <Fact>
@@ -234,6 +277,82 @@ Public Class GridTests
       Assert.Equal({False, True, False}, data.AsEnumerable.Select(Function(r) r.Field(Of Boolean)("SELECTED")).ToArray())
       Assert.True(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
       Assert.Same(Flag_Columns.Selected, changed)
+    End Using
+  End Sub
+
+  Friend Structure Removable_Columns
+    Public Shared Property ProductName As GridColumn
+    Public Shared Property DeleteButton As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub ARowAddedAndRemovedWithItsButtonLeavesTheGridUsable()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    AddHandler grid.ButtonClick, Sub(sender, name, row) grid.DeleteCurrentRow()
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      Dim click = Sub(column As String, index As Integer)
+                    Dim bounds = view.GetCellDisplayRectangle(view.Columns(column).Index, index, False)
+                    Dim e As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+                    For Each name In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+                      GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {e})
+                    Next
+                  End Sub
+      click("PRODUCTNAME", 3)
+      click("PRODUCTNAME", 3)
+      view.EditingControl.Text = "Barolo"
+      click("GRID_DELETEBUTTON", 3)
+      click("PRODUCTNAME", 3)
+      click("PRODUCTNAME", 3)
+
+      Assert.True(view.IsCurrentCellInEditMode)
+      Assert.Same(view, view.CurrentCell.DataGridView)
+      Assert.Equal(3, data.Rows.Count)
+      Assert.Equal(4, view.Rows.Count)
+    End Using
+  End Sub
+
+  Friend Structure Wide_Columns
+    Public Shared Property A As GridColumn
+    Public Shared Property B As GridColumn
+    Public Shared Property C As GridColumn
+    Public Shared Property D As GridColumn
+    Public Shared Property E As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub TheScrollBarsEndBringsTheLastColumnIntoView()
+    Dim data As New DataTable()
+    For Each name In {"A", "B", "C", "D", "E"}
+      data.Columns.Add(name, GetType(String))
+      GetType(Wide_Columns).GetProperty(name).SetValue(Nothing, New GridColumn(name, ColumnType.String, name, 300))
+    Next
+    data.Rows.Add("1", "2", "3", "4", "5")
+    Dim grid As New Grid("Grid", GetType(Wide_Columns), "A", PermissionType.Full)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 300)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.RefreshGrid(data)
+      Dim view = grid.View
+      view.Refresh()
+      Dim bar = DirectCast(GetType(System.Windows.Forms.DataGridView).GetProperty("HorizontalScrollBar", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(view), System.Windows.Forms.ScrollBar)
+      bar.Value = bar.Maximum - bar.LargeChange + 1
+      GetType(System.Windows.Forms.ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+        Invoke(bar, {New System.Windows.Forms.ScrollEventArgs(System.Windows.Forms.ScrollEventType.EndScroll, bar.Value)})
+
+      Dim last = view.GetColumnDisplayRectangle(view.Columns("E").Index, False)
+      Assert.Equal(300, last.Width)
+      Assert.True(last.Right <= view.ClientSize.Width)
     End Using
   End Sub
 

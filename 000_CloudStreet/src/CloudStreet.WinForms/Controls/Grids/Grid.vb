@@ -272,9 +272,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim rowView = TryCast(row.DataBoundItem, DataRowView)
       If row.IsNewRow OrElse (rowView IsNot Nothing AndAlso rowView.IsNew) Then
         View.CancelEdit()
+        ' Mono leaves the current cell on a row removed under it (the next focus change failed: "The specified cell
+        ' does not belong to this DataGridView"), or moves it onto the empty row and starts adding there: it is taken off first.
+        If Not row.IsNewRow Then View.CurrentCell = Nothing
         If rowView IsNot Nothing AndAlso rowView.IsNew Then rowView.CancelEdit()
       ElseIf rowView IsNot Nothing Then
         If View.IsCurrentCellInEditMode Then View.CancelEdit()
+        View.CurrentCell = Nothing
         _data.Rows.Remove(rowView.Row)
       End If
       ShowSummaries()
@@ -764,6 +768,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If e.RowIndex < 0 OrElse View.Rows(e.RowIndex).IsNewRow Then Return
       Dim column = ColumnAt(View, e.ColumnIndex)
       If column IsNot Nothing AndAlso (KindOf(column) = ColumnKind.Button OrElse KindOf(column) = ColumnKind.DropDownButton) Then Return
+      ' Mono begins editing the cell clicked twice; the record opened then stayed behind the list.
+      If View.IsCurrentCellInEditMode Then View.CancelEdit()
       RaiseEvent RowDoubleClick(Me, New GridRow(View.Rows(e.RowIndex)))
     End Sub
 
@@ -788,11 +794,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       If column Is Nothing Then Return
       Dim row As New GridRow(View.Rows(e.RowIndex))
       Dim dataRow = row.DataRow
+      ' Mono commits a cell left in edit mode also when nothing was typed (a list's cell clicked twice, or double-clicked
+      ' to open its record, turned the list dirty): the value the edit began with is no change.
+      Dim rowView = TryCast(View.Rows(e.RowIndex).DataBoundItem, DataRowView)
+      Dim cell = View.Rows(e.RowIndex).Cells(e.ColumnIndex)
+      If rowView IsNot Nothing AndAlso Not rowView.IsNew AndAlso cell.IsInEditMode AndAlso Equals(DirectCast(View, GridView).ValueBeforeEdit, cell.Value) Then Return
       Dim changed = If(dataRow Is Nothing, Nothing, DataColumnOf(dataRow.Table, COLUMN_HASCHANGED))
       If changed IsNot Nothing Then dataRow(changed) = True
       ' The change is ended into the row at once (Mono ends a row's edit only when another row becomes current):
       ' the screens copy failed rows with ImportRow, which takes no pending edit.
-      Dim rowView = TryCast(View.Rows(e.RowIndex).DataBoundItem, DataRowView)
       If rowView IsNot Nothing AndAlso rowView.IsEdit AndAlso Not rowView.IsNew Then rowView.EndEdit()
       IsDirty = True
       RaiseEvent CellValueChanged(Me, column, row)
@@ -874,12 +884,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
         e.Value = If(flag, "!", "")
         e.FormattingApplied = True
       End If
+      Dim kind = KindOf(column)
       Dim light = DataColumnOf(row.DataRow.Table, "TRAFFICLIGHTID")
       If light IsNot Nothing AndAlso Not TypeOf row.DataRow(light) Is DBNull AndAlso Settings.WFSV.TrafficLightBGColour IsNot Nothing Then
         e.CellStyle.BackColor = Settings.WFSV.TrafficLightBGColour(Convert.ToInt32(row.DataRow(light)))
-        e.CellStyle.ForeColor = Settings.WFSV.TrafficLightFGColour(Convert.ToInt32(row.DataRow(light)))
+        ' A button's caption sits on the button face, not on the light's colour.
+        If kind <> ColumnKind.Button AndAlso kind <> ColumnKind.DropDownButton Then e.CellStyle.ForeColor = Settings.WFSV.TrafficLightFGColour(Convert.ToInt32(row.DataRow(light)))
       End If
-      Dim kind = KindOf(column)
       Dim comboData As DataTable = Nothing
       If kind = ColumnKind.Combo AndAlso e.Value IsNot Nothing AndAlso Not TypeOf e.Value Is DBNull AndAlso _comboData.TryGetValue(column, comboData) AndAlso comboData IsNot Nothing Then
         ' A look-up cell shows the text of its key (Mono's combo cell shows the key itself).
@@ -936,8 +947,43 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly FirstColumnField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("first_col_index", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
       Private _isAddingRow As Boolean
+
+      Public Sub New()
+        If IsMono Then AddHandler HorizontalScrollBar.Scroll, AddressOf HorizontalScrollBar_Scroll
+      End Sub
+
+      ''' <summary>
+      ''' Mono scrolls by whole columns, from the column its scroll offset falls in, so where the scroll bar's end
+      ''' falls in a wide column the last columns stayed out of view (Client Stock Movement History, its filters
+      ''' collapsed, never showed Item Qty and View Related). Scrolled into that column, the columns are shown from the
+      ''' first from which the rest fit.
+      ''' </summary>
+      Private Sub HorizontalScrollBar_Scroll(sender As Object, e As ScrollEventArgs)
+        Dim shown = CInt(FirstColumnField.GetValue(Me))
+        If shown >= Columns.Count OrElse Columns.Cast(Of DataGridViewColumn).Take(shown + 1).Sum(Function(c) c.Width) <= HorizontalScrollBar.Maximum - HorizontalScrollBar.LargeChange + 1 Then Return
+        Dim room = ClientSize.Width - If(RowHeadersVisible, RowHeadersWidth, 0) - If(VerticalScrollBar.Visible, VerticalScrollBar.Width, 0)
+        Dim first = Columns.Count
+        Dim width = 0
+        Do While first > 0 AndAlso width + If(Columns(first - 1).Visible, Columns(first - 1).Width, 0) <= room
+          first -= 1
+          If Columns(first).Visible Then width += Columns(first).Width
+        Loop
+        If first > shown Then
+          FirstColumnField.SetValue(Me, first)
+          Invalidate()
+        End If
+      End Sub
+
+      ''' <summary>The value of the cell whose edit began last, as it began.</summary>
+      Friend Property ValueBeforeEdit As Object
+
+      Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
+        ValueBeforeEdit = Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+        MyBase.OnCellBeginEdit(e)
+      End Sub
 
       Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
         _isCommittingNewRow = IsMono AndAlso e.RowIndex >= 0 AndAlso e.RowIndex = NewRowIndex
