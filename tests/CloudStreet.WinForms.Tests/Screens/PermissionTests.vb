@@ -57,24 +57,25 @@ Public Class PermissionTests
   End Sub
 
   <Fact>
-  Public Sub AGuardComparesTheNameTheScreenSetWhileTheControlShowsItsLevel()
-    ' The grid lists (Colour, Title ...): Save is Mandatory while the grid is not valid, Enabled while it is,
-    ' and GridSaveButton_Click returns unless the button is Enabled.
-    Dim button As New System.Windows.Forms.Button()
-    Dim save As New ControlPermissions(button)
-    save.ModalPermissionType = PermissionType.Mandatory
-    Assert.True(save.CurrentPermissionType <> PermissionType.Enabled)
-    Assert.True(save.CurrentPermissionType = PermissionType.Mandatory)
-    Assert.True(button.Enabled)
-    save.ModalPermissionType = PermissionType.Enabled
-    Assert.True(save.CurrentPermissionType = PermissionType.Enabled)
-    ' A spelling the screen never set on the control goes by the level (Sales Order sets Enabled, asks Allowed).
-    Assert.True(save.CurrentPermissionType = PermissionType.Allowed)
+  Public Sub ASaveGuardComparesTheNameTheScreenSetWhileTheButtonShowsItsLevel()
+    ' Delivery Check-In: Save is Editable while the input is not valid, Enabled while it is, and its Click returns
+    ' unless Enabled; the button stays usable either way.
+    Dim save As New CloudStreet.WinForms.Controls.Buttons.Button()
+    save.ControlPermissions.ModalPermissionType = PermissionType.Editable
+    Assert.True(save.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled)
+    Assert.True(save.Enabled)
+    save.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+    Assert.True(save.ControlPermissions.CurrentPermissionType = PermissionType.Enabled)
+    ' The level's own name leaves the level to decide (Sales Order sets Enabled and asks Allowed), and a more
+    ' limiting layer wins whatever the name.
+    Assert.True(save.ControlPermissions.CurrentPermissionType = PermissionType.Allowed)
+    save.ControlPermissions.StatePermissionType = PermissionType.View
+    Assert.True(save.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled)
 
-    ' The duty paid line: Allow while valid, Prompt while not; its Save returns unless Allow.
-    Dim dutyPaid As New ControlPermissions() With {.ModalPermissionType = PermissionType.Allow}
-    dutyPaid.ModalPermissionType = PermissionType.Prompt
-    Assert.True(dutyPaid.CurrentPermissionType <> PermissionType.Allow)
+    ' The duty paid line opened with a product without a price: Prompt from the start, and Save asks Allow.
+    Dim dutyPaid As New CloudStreet.WinForms.Controls.Buttons.Button()
+    dutyPaid.ControlPermissions.ModalPermissionType = PermissionType.Prompt
+    Assert.True(dutyPaid.ControlPermissions.CurrentPermissionType <> PermissionType.Allow)
   End Sub
 
   <Fact>

@@ -56,55 +56,15 @@ Namespace CloudStreet.WinForms.Security
       End Get
       Set(value As PermissionType)
         If value = _modalPermissionType Then Return
-        _modalPermissionType = Remember(value)
+        _modalPermissionType = value
         ApplyPermissionType()
       End Set
     End Property
     Private _modalPermissionType As PermissionType
     Public Property StatePermissionType As PermissionType
-      Get
-        Return _statePermissionType
-      End Get
-      Set(value As PermissionType)
-        _statePermissionType = Remember(value)
-      End Set
-    End Property
-    Private _statePermissionType As PermissionType
     Public Property DependencyPermissionType As PermissionType
-      Get
-        Return _dependencyPermissionType
-      End Get
-      Set(value As PermissionType)
-        _dependencyPermissionType = Remember(value)
-      End Set
-    End Property
-    Private _dependencyPermissionType As PermissionType
     Public Property RuntimePermissionType As PermissionType
-      Get
-        Return _runtimePermissionType
-      End Get
-      Set(value As PermissionType)
-        _runtimePermissionType = Remember(value)
-      End Set
-    End Property
-    Private _runtimePermissionType As PermissionType
     Public Property SuperFilterLockPermissionType As PermissionType
-      Get
-        Return _superFilterLockPermissionType
-      End Get
-      Set(value As PermissionType)
-        _superFilterLockPermissionType = Remember(value)
-      End Set
-    End Property
-    Private _superFilterLockPermissionType As PermissionType
-
-    ''' <summary>The names the screen has set on this control's layers.</summary>
-    Private ReadOnly _setNames As New HashSet(Of PermissionType)
-
-    Private Function Remember(value As PermissionType) As PermissionType
-      _setNames.Add(value)
-      Return value
-    End Function
 
     ''' <summary>
     ''' True while the modal layer is what holds the control back from Enabled.
@@ -143,18 +103,20 @@ Namespace CloudStreet.WinForms.Security
     End Function
 
     ''' <summary>
-    ''' The most limiting level over the layers, with the name the screen set at that level: the last of the
-    ''' Runtime, Dependency, State, Modal and SuperFilterLock layers holding it (see CurrentPermission).
+    ''' The most limiting level over the layers; for a button, with the name its screen set at that level: the last of
+    ''' the Runtime, Dependency, State, Modal and SuperFilterLock layers holding it (see CurrentPermission).
     ''' </summary>
     Public ReadOnly Property CurrentPermissionType As CurrentPermission
       Get
         Dim current = CurrentLevel
-        Dim name = PermissionType.NotSet, hasName = False
-        For Each layer In {RuntimePermissionType, DependencyPermissionType, StatePermissionType,
-                           ModalPermissionType, SuperFilterLockPermissionType}
-          If Level(layer) = current Then name = layer : hasName = True
-        Next
-        Return New CurrentPermission(current, name, hasName, _setNames)
+        Dim name = current
+        If TypeOf _owner Is Controls.Buttons.Button Then
+          For Each layer In {RuntimePermissionType, DependencyPermissionType, StatePermissionType,
+                             ModalPermissionType, SuperFilterLockPermissionType}
+            If Level(layer) = current Then name = layer
+          Next
+        End If
+        Return New CurrentPermission(current, name)
       End Get
     End Property
 

@@ -89,7 +89,7 @@ Namespace SalesOrder.Details
 
       With _cfg.Fields
 
-        If .DeliveryDetailsSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Allowed Then Return
+        If .DeliveryDetailsSaveButton.ControlPermissions.CurrentPermissionType <> CloudStreet.WinForms.Security.PermissionType.Editable Then Return
 
         If Not _cfg.DataBinder.DeliveryDetails_PreSave() Then Return
 

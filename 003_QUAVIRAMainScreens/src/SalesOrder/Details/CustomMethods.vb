@@ -238,7 +238,7 @@ Namespace SalesOrder.Details
             If .Tabs.IsTabEnabled("Main") Then .Tabs.SelectTab("Main")
 
           Case Keys.F2
-            If .AddSalesOrderButton.ControlPermissions.CurrentPermissionType = PermissionType.Write Then
+            If .AddSalesOrderButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
               _cfg.BusinessLogic.ADDSALESORDERBUTTON_Click(Nothing, Nothing)
             End If
 
@@ -266,7 +266,7 @@ Namespace SalesOrder.Details
             End If
 
           Case Keys.F6
-            If .CancelSalesOrderButton.ControlPermissions.CurrentPermissionType = PermissionType.Write Then
+            If .CancelSalesOrderButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
               _cfg.BusinessLogic.CancelSalesOrderButton_Click(Nothing, Nothing)
             End If
 
@@ -279,7 +279,7 @@ Namespace SalesOrder.Details
             End If
 
           Case Keys.F9
-            If .EditSalesOrder_ProcessButton.ControlPermissions.CurrentPermissionType = PermissionType.Write Then
+            If .EditSalesOrder_ProcessButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
               _cfg.BusinessLogic.EDITSALESORDER_PROCESSBUTTON_Click(Nothing, Nothing)
             End If
         End Select

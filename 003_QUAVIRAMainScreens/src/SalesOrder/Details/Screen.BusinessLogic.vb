@@ -54,7 +54,7 @@ Partial Public Class BusinessLogic
           cfg.Fields.SalesOrderLineSaveButton.Select()
           cfg.BusinessLogic.SalesOrderLineSaveButton_Click(Nothing, Nothing)
         End If
-        If cfg.Fields.DeliveryDetailsSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.AllowWrite AndAlso
+        If cfg.Fields.DeliveryDetailsSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable AndAlso
            cfg.Fields.Tabs.SelectedTab = "DeliveryDetails" Then
           cfg.Fields.DeliveryDetailsSaveButton.Select()
           cfg.BusinessLogic.DeliveryDetailsSaveButton_Click(Nothing, Nothing)
@@ -78,7 +78,7 @@ Partial Public Class BusinessLogic
           cfg.Fields.SalesOrderLineCancelButton.Select()
           cfg.BusinessLogic.CancelButton_Click(Nothing, Nothing)
         End If
-        If cfg.Fields.DeliveryDetailsCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.AllowWrite AndAlso
+        If cfg.Fields.DeliveryDetailsCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable AndAlso
            cfg.Fields.Tabs.SelectedTab = "DeliveryDetails" Then
           cfg.Fields.DeliveryDetailsCancelButton.Select()
           cfg.BusinessLogic.CancelButton_Click(Nothing, Nothing)
