@@ -76,6 +76,11 @@ Public Class PermissionTests
     Dim dutyPaid As New CloudStreet.WinForms.Controls.Buttons.Button()
     dutyPaid.ControlPermissions.ModalPermissionType = PermissionType.Prompt
     Assert.True(dutyPaid.ControlPermissions.CurrentPermissionType <> PermissionType.Allow)
+
+    ' A grid list (Colour, Title ...) skips its rows' check only for a Mandatory grid; its grid is Enabled.
+    Dim grid As New CloudStreet.WinForms.Controls.Grids.Grid("Grid", Nothing, "ID")
+    grid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
+    Assert.True(grid.ControlPermissions.CurrentPermissionType <> PermissionType.Mandatory)
   End Sub
 
   <Fact>

@@ -103,20 +103,21 @@ Namespace CloudStreet.WinForms.Security
     End Function
 
     ''' <summary>
-    ''' The most limiting level over the layers; for a button, with the name its screen set at that level: the last of
-    ''' the Runtime, Dependency, State, Modal and SuperFilterLock layers holding it (see CurrentPermission).
+    ''' The most limiting level over the layers; for a button or a grid, with the name its screen set at that level: the
+    ''' last of the Runtime, Dependency, State, Modal and SuperFilterLock layers holding it (see CurrentPermission).
     ''' </summary>
     Public ReadOnly Property CurrentPermissionType As CurrentPermission
       Get
         Dim current = CurrentLevel
         Dim name = current
-        If TypeOf _owner Is Controls.Buttons.Button Then
+        Dim isGrid = TypeOf _owner Is Controls.Grids.Grid
+        If isGrid OrElse TypeOf _owner Is Controls.Buttons.Button Then
           For Each layer In {RuntimePermissionType, DependencyPermissionType, StatePermissionType,
                              ModalPermissionType, SuperFilterLockPermissionType}
             If Level(layer) = current Then name = layer
           Next
         End If
-        Return New CurrentPermission(current, name)
+        Return New CurrentPermission(current, name, isGrid)
       End Get
     End Property
 
