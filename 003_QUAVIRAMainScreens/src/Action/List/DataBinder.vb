@@ -159,7 +159,7 @@ Namespace Action.List
 
             ' The filter button is hidden until an action filter is chosen.
             If _cfg.DataBinder.Filters_IsValid Then
-                fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadWrite
+                fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
                 fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
             End If

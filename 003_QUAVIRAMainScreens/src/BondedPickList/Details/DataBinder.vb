@@ -297,7 +297,7 @@ Namespace BondedPickList.Details
 
 				' The Filter button is hidden while the purchase order number is out of range.
 				If _cfg.DataBinder.Filters_IsValid() Then
-					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
+					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
 				Else
 					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
 				End If

@@ -202,7 +202,7 @@ Public Class DataBinder
       WinForms.Settings.WFSV.IsSuppressEvents = False
 
       If _cfg.DataBinder.Filters_IsValid() Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Allow
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Editable
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Hidden
       End If

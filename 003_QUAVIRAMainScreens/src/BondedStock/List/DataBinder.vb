@@ -380,7 +380,7 @@ Namespace BondedStock.List
                 ' This runs after events are turned back on. Invalid filters hide the filter
                 ' button rather than letting a bad search go to the server.
                 If _cfg.DataBinder.Filters_IsValid Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
                 End If

@@ -194,7 +194,7 @@ Partial Public Class DataBinder
 
         ' Checked after events resume; the filter button shows only when the filters are valid.
         If _cfg.DataBinder.Filters_IsValid Then
-            cfg.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Visible
+            cfg.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
         Else
             cfg.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
         End If

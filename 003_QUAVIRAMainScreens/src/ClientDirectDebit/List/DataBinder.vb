@@ -176,7 +176,7 @@ Partial Public Class DataBinder
 
             ' The filter button is hidden until the filters pass validation.
             If _cfg.DataBinder.Filters_IsValid() Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.OpenForEdit
             Else
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
             End If

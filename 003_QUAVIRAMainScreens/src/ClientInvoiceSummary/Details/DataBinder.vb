@@ -259,7 +259,7 @@ Public Class DataBinder
 
             'Set the access state for the grid's Filter button based on the state of its filters/values
             If _cfg.DataBinder.Filters_IsValid Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.FullPermission
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.HiddenPermission
             End If

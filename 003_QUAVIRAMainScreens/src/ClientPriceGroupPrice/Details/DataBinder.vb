@@ -179,7 +179,7 @@ Public Class DataBinder
         ' The filter button is hidden unless the strength bounds are in range and at least one
         ' filter is set.
         If _cfg.DataBinder.Filters_IsValid Then
-            f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ReadWrite
+            f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Active
         Else
             f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
         End If

@@ -149,7 +149,7 @@ Public Class DataBinder
             ' The Filter button is enabled only while both dates are within their pickers' bounds.
             If _cfg.DataBinder.Filters_IsValid Then
                 'Enable Filter Button
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndEnabled
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
                 'Disable Filter Button
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.VisibleAndDisabled

@@ -252,7 +252,7 @@ Partial Public Class DataBinder
       WFSV.IsSuppressEvents = False
       ' Checked after events are re-enabled, so the button state reflects the values set above.
       If _cfg.DataBinder.Filters_IsValid Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Write2
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Allow
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
       End If

@@ -192,7 +192,7 @@ Partial Public Class DataBinder
             WFSV.IsSuppressEvents = False
 
             If _cfg.DataBinder.Filters_IsValid() Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Authorise
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Full
             Else : .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Denied
             End If
 

@@ -253,7 +253,7 @@ Public Class DataBinder
 			' The filter button is hidden while the filters are invalid, for example when either
 			' date is empty.
 			If Me._cfg.DataBinder.Filters_IsValid Then
-				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
+				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 			Else
 				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
 			End If

@@ -281,7 +281,7 @@ Public Class DataBinder
 
             'update the 'Filter' button's modal permission type complete - filter values have changed
             If _cfg.DataBinder.Filters_IsValid Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
             Else
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hide
 

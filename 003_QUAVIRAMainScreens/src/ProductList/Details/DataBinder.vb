@@ -476,7 +476,7 @@ Partial Public Class DataBinder
       ' The filter button is hidden while any filter value is out of range or Filters_IsSelected
       ' returns False.
       If (_cfg.DataBinder.Filters_IsValid()) Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Access
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.NotVisibleAndNotUpdatable
       End If

@@ -127,7 +127,7 @@ Namespace ProductSelection.List
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
       '-- display with filters values
       If _cfg.DataBinder.Filters_IsValid Then
-        f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+        f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Active
       Else
         f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
       End If

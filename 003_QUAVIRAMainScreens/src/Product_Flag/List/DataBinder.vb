@@ -348,7 +348,7 @@ Namespace Product_Flag.List
 			' The filter button can be used only while every filter value is in range and
 			' Filters_IsSelected reports a selection.
 			If _cfg.DataBinder.Filters_IsValid Then
-				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Refresh
+				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 			Else
 				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
 			End If

@@ -404,7 +404,7 @@ Namespace PurchaseOrder.List
         ' The filter button is enabled only while every entered filter value is within its
         ' control's range.
         If _cfg.DataBinder.Filters_IsValid Then
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
         Else
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.NoAccess
         End If

@@ -202,7 +202,7 @@ Public Class DataBinder
 
 			' The filter button stays hidden until the filters are valid.
 			If _cfg.DataBinder.Filters_IsValid Then
-				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
+				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 			Else
 				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Invisible
 			End If

@@ -207,7 +207,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
                 If _cfg.DataBinder.Filters_IsValid Then
                     ' Runs after events are turned back on. The Filter button is enabled only
                     ' while Filters_IsValid holds.
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If

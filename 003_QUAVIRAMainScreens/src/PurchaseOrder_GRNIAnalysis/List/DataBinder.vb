@@ -151,7 +151,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			' Based on the control set the permission levels
 			If _cfg.DataBinder.Filters_IsValid Then
 				' The Filter button is hidden until the date filter is valid.
-				Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
+				Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
 			Else
 				Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
 			End If

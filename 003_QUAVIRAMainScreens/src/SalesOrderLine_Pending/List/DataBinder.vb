@@ -195,7 +195,7 @@ Namespace SalesOrderLine_Pending.List
                 ' Filters_IsValid always returns True here, so the filter button is always
                 ' writable.
                 If _cfg.DataBinder.Filters_IsValid() Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = ControlPermissionType.Write
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = ControlPermissionType.Enabled
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = ControlPermissionType.Hidden
                 End If

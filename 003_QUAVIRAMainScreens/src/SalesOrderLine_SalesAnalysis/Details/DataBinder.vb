@@ -639,7 +639,7 @@ Public Class DataBinder
       ' from another screen whose spawn parameters give no DateFrom is left with no way to run the
       ' filter until a date is entered.
       If _cfg.DataBinder.Filters_IsValid Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Full
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hidden
       End If

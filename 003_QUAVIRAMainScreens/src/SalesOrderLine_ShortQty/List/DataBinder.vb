@@ -234,7 +234,7 @@ Namespace SalesOrderLine_ShortQty.List
         ' This runs after events are re-enabled and after all values are set, so the check sees
         ' the final filter state.
         If _cfg.DataBinder.Filters_IsValid Then
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.EnabledAndVisible
         Else
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
         End If

@@ -322,7 +322,7 @@ Public Class DataBinder
       ' The filter button stays hidden until Filters_IsValid passes, so the grid cannot be queried
       ' without all four dates.
       If _cfg.DataBinder.Filters_IsValid Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Enumerations.PermissionType.Allow
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Enumerations.PermissionType.Full
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Enumerations.PermissionType.Hide
       End If

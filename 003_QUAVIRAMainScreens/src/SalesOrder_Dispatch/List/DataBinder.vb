@@ -203,7 +203,7 @@ Public Class DataBinder
       ' The filter button is enabled only when Filters_IsValid passes, which requires a dispatch
       ' location.
       If _cfg.DataBinder.Filters_IsValid Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.EDIT
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ActionAllow
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DISABLED
       End If

@@ -183,7 +183,7 @@ Public Class DataBinder
             ' PLACE FILTER BY STATUS - MOVED TO FILTERS_IsValid
 
             If _cfg.DataBinder.Filters_IsValid Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Write
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Run
             Else
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
             End If

@@ -348,7 +348,7 @@ Public Class DataBinder
       WFSV.IsSuppressEvents = False
       ' Filters_IsValid always returns True, so the filter button is always given Update.
       If _cfg.DataBinder.Filters_IsValid() Then
-        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Update
+        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Allow
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hide
       End If

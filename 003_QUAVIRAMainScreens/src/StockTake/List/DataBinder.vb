@@ -68,7 +68,7 @@ Public Class DataBinder
 
             WFSV.IsSuppressEvents = False
 
-            If Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowEdit Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowNoAccess
+            If Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ALLOW Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowNoAccess
         End With
     End Sub
 

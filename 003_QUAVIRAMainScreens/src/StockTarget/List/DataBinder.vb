@@ -191,7 +191,7 @@ Namespace StockTarget.List
 
       ' The filter button is enabled only while at least one filter is set.
       If _cfg.DataBinder.Filters_IsValid Then
-        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Update
+        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Normal
       Else
         screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disable
       End If

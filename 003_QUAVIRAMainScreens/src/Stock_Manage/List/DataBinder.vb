@@ -271,7 +271,7 @@ Partial Public Class DataBinder
 
             'check parameters?
             If _cfg.DataBinder.Filters_IsValid Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.CanUse
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
             Else
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.CannotSee
             End If

@@ -239,7 +239,7 @@ Public Class DataBinder
             WFSV.IsSuppressEvents = False
 
             'set initial state of filter button
-            If _cfg.DataBinder.Filters_IsValid Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowEdit Else _cfg.Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowNoAccess
+            If _cfg.DataBinder.Filters_IsValid Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Normal Else _cfg.Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowNoAccess
 
         End With
 

@@ -135,7 +135,7 @@ Namespace SupplierInvoice.List
 
                 ' The filter button is hidden while any date lies outside its picker's range.
                 If _cfg.DataBinder.Filters_IsValid() Then
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Write
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Allowed
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hide
                 End If

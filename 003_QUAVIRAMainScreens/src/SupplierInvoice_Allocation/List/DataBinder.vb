@@ -111,7 +111,7 @@ Public Class DataBinder
 			WFSV.IsSuppressEvents = False
 
 			If _cfg.DataBinder.Filters_IsValid Then
-				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.EditDelete
+				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Add
 			Else
 				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hide
 			End If

@@ -327,7 +327,7 @@ Public Class DataBinder
 
       If _cfg.DataBinder.Filters_IsValid Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType =
-          PermissionType.Edit
+          PermissionType.Enabled
       Else
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType =
           PermissionType.Disable

@@ -133,7 +133,7 @@ Partial Public Class DataBinder
 
             WFSV.IsSuppressEvents = False
             If _cfg.DataBinder.Filters_IsValid() Then
-                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Allow
+                .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             End If

@@ -170,7 +170,7 @@ Namespace TillReconciliation.List
 
             ' The filter button stays hidden while any date is out of range.
             If _cfg.DataBinder.Filters_IsValid = True Then
-                screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.AllowEditDelete
+                screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
                 screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
             End If

@@ -406,7 +406,7 @@ Namespace WineSearcherReport.List
                 If _cfg.DataBinder.Filters_IsValid Then
                     ' Filters_IsValid always returns True, so the filter button always ends up
                     ' editable.
-                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Editable
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Full
                 Else
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
                 End If
