@@ -189,7 +189,8 @@ LANGUAGE sql STABLE AS $$
   ORDER BY i.sortorder
 $$;
 
--- The product a shop order line's SKU stands for, and whether it is sold duty paid or in bond.
+-- The product a shop order line's SKU stands for, and whether it is sold duty paid or in bond;
+-- a SKU of no product gives a row with no product, neither duty paid nor bonded.
 CREATE FUNCTION usp_getwoocommerceexport_productbysku(p_sku varchar DEFAULT NULL)
 RETURNS TABLE ("PRODUCTID" int, "SKU" varchar, "ISBONDED" boolean, "ISDUTYPAID" boolean, "CASESIZE" int)
 LANGUAGE sql STABLE AS $$
@@ -197,6 +198,9 @@ LANGUAGE sql STABLE AS $$
   FROM woocommerceexport_product e JOIN product p ON p.productid = e.productid
   LEFT JOIN producttype t ON t.producttypeid = p.producttypeid
   WHERE lower(e.sku) = lower(p_sku)
+  UNION ALL
+  SELECT NULL, p_sku, false, false, NULL
+  ORDER BY 1 NULLS LAST
   LIMIT 1
 $$;
 

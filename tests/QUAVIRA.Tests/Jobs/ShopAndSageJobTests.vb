@@ -142,6 +142,34 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AShopOrderWithAnUnknownSkuIsImportedWithItsKnownLinesAndTheUnknownOneLogged()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                SqlValue($"WITH p AS (INSERT INTO dbo.product (productname, producttypeid, vattypeid, isactive) VALUES ('{sku}', 1, 1, true) RETURNING productid) " &
+                         $"INSERT INTO dbo.woocommerceexport_product (productid, isbonded, sku, name, regularprice, status, taxstatus, isweb) " &
+                         $"SELECT productid, false, '{sku}', '{sku}', 12, 'publish', 'taxable', true FROM p RETURNING exportproductid")
+
+                Using web As New Net.WebClient()
+                    web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
+                    web.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+                    web.UploadString(SHOPURL & "orders", $"{{""status"":""processing"",""transaction_id"":""{sku}"",""billing"":{{""first_name"":""Test"",""last_name"":""{sku}"",""email"":""{sku}@example.com""}},""shipping"":{{}}," &
+                        $"""line_items"":[{{""sku"":""{sku}"",""quantity"":1,""total"":""10.00"",""total_tax"":""2.00""}},{{""sku"":""X{sku}"",""name"":""Unknown {sku}"",""quantity"":1,""total"":""10.00"",""total_tax"":""2.00""}}]}}")
+                End Using
+
+                Run(172) ' Woo Commerce Sales Order Import
+
+                ' The order holds the known line, and the import log names the unknown one.
+                Assert.Equal("1|true", SqlValue($"SELECT (SELECT count(*) FROM dbo.salesorderline l WHERE l.salesorderid = s.salesorderid) || '|' || " &
+                                                $"(g.errormessage LIKE '%''Unknown {sku}'' is not a recognized Product%') FROM dbo.salesorder s " &
+                                                $"JOIN dbo.clientreceipt r ON r.salesorderid = s.salesorderid JOIN dbo.woocommerceimport_log g ON g.salesorderwoocommerceid = s.woocommerceid " &
+                                                $"WHERE r.woocommercetransactionid = '{sku}'"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ACustomerSentToSageIsNotSentAgainAfterAnImport()
             Open()
             Try
