@@ -1812,6 +1812,10 @@ BEGIN
   IF p_productid IS NULL THEN
     RAISE EXCEPTION '*Please select a product';
   END IF;
+  -- A web order's line comes back with its shop line id when the import is retried: it updates that line.
+  IF coalesce(p_salesorderlineid, 0) = 0 AND p_woocommerceid IS NOT NULL THEN
+    SELECT salesorderlineid INTO p_salesorderlineid FROM salesorderline WHERE salesorderid = p_salesorderid AND woocommerceid = p_woocommerceid LIMIT 1;
+  END IF;
   IF coalesce(p_salesorderlineid, 0) = 0 THEN
     INSERT INTO salesorderline (batchsize, deliveryrotationno, dispatchrotationno, itemlistprice, itemprice, itemqty, notes, productid, relatedpurchaseorderlineid, salesorderid, requestedqty, woocommerceid)
     VALUES (p_batchsize, p_deliveryrotationno, p_dispatchrotationno, p_itemlistprice, p_itemprice, p_itemqty, p_notes, p_productid, p_relatedpurchaseorderlineid, p_salesorderid, p_requestedqty, p_woocommerceid) RETURNING salesorderlineid INTO p_salesorderlineid;
@@ -1855,6 +1859,10 @@ LANGUAGE plpgsql AS $$
 BEGIN
   IF p_productid IS NULL THEN
     RAISE EXCEPTION '*Please select a product';
+  END IF;
+  -- A web order's line comes back with its shop line id when the import is retried: it updates that line.
+  IF coalesce(p_salesorderlineid, 0) = 0 AND p_woocommerceid IS NOT NULL THEN
+    SELECT salesorderlineid INTO p_salesorderlineid FROM salesorderline WHERE salesorderid = p_salesorderid AND woocommerceid = p_woocommerceid LIMIT 1;
   END IF;
   IF coalesce(p_salesorderlineid, 0) = 0 THEN
     INSERT INTO salesorderline (batchsize, itemlistprice, itemprice, itemqty, notes, productid, salesorderid, requestedqty, woocommerceid, dispatchrotationno, relatedpurchaseorderlineid)

@@ -158,8 +158,9 @@ Namespace Jobs
                 End Using
 
                 Run(172) ' Woo Commerce Sales Order Import
+                Run(172) ' the next run retries the order
 
-                ' The order holds the known line, and the import log names the unknown one.
+                ' The order holds the known line once, and the import log names the unknown one.
                 Assert.Equal("1|true", SqlValue($"SELECT (SELECT count(*) FROM dbo.salesorderline l WHERE l.salesorderid = s.salesorderid) || '|' || " &
                                                 $"(g.errormessage LIKE '%''Unknown {sku}'' is not a recognized Product%') FROM dbo.salesorder s " &
                                                 $"JOIN dbo.clientreceipt r ON r.salesorderid = s.salesorderid JOIN dbo.woocommerceimport_log g ON g.salesorderwoocommerceid = s.woocommerceid " &
