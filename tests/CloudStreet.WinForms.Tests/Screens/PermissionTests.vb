@@ -84,6 +84,21 @@ Public Class PermissionTests
   End Sub
 
   <Fact>
+  Public Sub ANotValidNameLeavesTheButtonUnusable()
+    ' Stock Locations sets Save Ignored while a row is not valid and Run while all are; Total Stock sets Filter
+    ' Selectable without a filter; WooCommerce Import sets Filter Dependency while its filters are not valid.
+    Dim button As New CloudStreet.WinForms.Controls.Buttons.Button()
+    For Each name In {PermissionType.Ignored, PermissionType.Selectable, PermissionType.Dependency}
+      button.ControlPermissions.ModalPermissionType = name
+      Assert.False(button.Enabled)
+      Assert.True(button.ControlPermissions.CurrentPermissionType <> PermissionType.Run)
+    Next
+    button.ControlPermissions.ModalPermissionType = PermissionType.Run
+    Assert.True(button.Enabled)
+    Assert.True(button.ControlPermissions.CurrentPermissionType = PermissionType.Run)
+  End Sub
+
+  <Fact>
   Public Sub ApplyPushesTheCurrentPermissionOntoTheControl()
     Dim box As New System.Windows.Forms.TextBox()
     Dim permissions As New ControlPermissions(box) With {.RuntimePermissionType = PermissionType.Disabled}

@@ -12,12 +12,10 @@ Namespace CloudStreet.WinForms.Security
     NotSet = 0
     CheckDefaults = 32
     Current = 64
-    Dependency = 96
     Design = 128
     EmptyControl = 160
     GetFromCaller = 192
     Ignore = 224
-    Ignored = 256
     Inherit = 288
     Inherited = 320
     NoCheck = 352
@@ -109,6 +107,9 @@ Namespace CloudStreet.WinForms.Security
     VisibleAndDisabled = 2978
     VisibleButDisabled = 3010
     VisibleDisabled = 3042
+    Ignored = 3074
+    Selectable = 3106
+    Dependency = 3138
     ' ReadOnly: shown, its value can be read and not changed (a button: not clickable)
     [ReadOnly] = 3
     [Select] = 3075
@@ -278,7 +279,6 @@ Namespace CloudStreet.WinForms.Security
     Secured = 8260
     SecurityGroupChecked = 8292
     SecurityGroupIDChecked = 8324
-    Selectable = 8356
     Show = 8388
     Standard = 8420
     temporarilyEnabled = 8452

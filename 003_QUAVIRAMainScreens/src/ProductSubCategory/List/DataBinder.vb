@@ -153,7 +153,7 @@ Namespace ProductSubCategory.List
 
                 WFSV.IsSuppressEvents = False
 
-                If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ModalPermission Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledPermission
+                If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledPermission
             End With
         End Sub
 

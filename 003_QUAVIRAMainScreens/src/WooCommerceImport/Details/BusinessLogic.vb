@@ -51,11 +51,11 @@ Namespace WooCommerceImport.Details
                         End If
 
                     ElseIf (e.Alt And e.KeyCode = Keys.S) Then
-                        ' The Alt shortcuts run only when the button is Modal and the Main tab is
+                        ' The Alt shortcuts run only when the button is Edit and the Main tab is
                         ' selected. F12 and F11 only move focus to Save or Cancel without running
                         ' them. Since "=" binds tighter than And, this reads as e.Alt And (KeyCode
                         ' = S).
-                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal Then
+                        If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
                             If .Fields.Tabs.SelectedTab = ScreenTabs.Main Then
                                 _cfg.Fields.MainSaveButton.Select()
                                 _cfg.BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
@@ -69,7 +69,7 @@ Namespace WooCommerceImport.Details
                         End If
 
                     ElseIf (e.Alt And e.KeyCode = Keys.C) Then
-                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal Then
+                        If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
                             If .Fields.Tabs.SelectedTab = ScreenTabs.Main Then
                                 _cfg.Fields.MainCancelButton.Select()
                                 _cfg.BusinessLogic.CancelButton_Click(Nothing, Nothing)
@@ -85,12 +85,12 @@ Namespace WooCommerceImport.Details
                             _cfg.Fields.FilterPanelCollapseButton.Highlight()
                         End If
                     ElseIf (e.Alt And e.KeyCode = Keys.F) Then
-                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal Then
+                        If .Fields.FilterPanelFilterButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
                             _cfg.Fields.FilterPanelFilterButton.Select()
                             _cfg.BusinessLogic.FilterButton_Click(Nothing, Nothing)
                         End If
                     ElseIf (e.Alt And e.KeyCode = Keys.L) Then
-                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal Then
+                        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then
                             _cfg.Fields.FilterPanelClearButton.Select()
                             _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
                         End If
@@ -325,7 +325,7 @@ Namespace WooCommerceImport.Details
                     ' valid. Both grid caches are then dropped so the next refresh reads with the
                     ' new values.
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Modal
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Dependency
                     End If
@@ -358,7 +358,7 @@ Namespace WooCommerceImport.Details
 
                     ' Same steps as the web order number handler, for a change of the start date.
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Modal
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Dependency
                     End If
@@ -388,7 +388,7 @@ Namespace WooCommerceImport.Details
 
                     ' Same steps as the web order number handler, for a change of the end date.
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Modal
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Dependency
                     End If
@@ -419,7 +419,7 @@ Namespace WooCommerceImport.Details
                     ' Same steps as the web order number handler, for a toggle of the current
                     ' error filter.
                     If _cfg.DataBinder.Filters_IsValid Then
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Modal
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
                     Else
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Dependency
                     End If
@@ -545,14 +545,14 @@ Namespace WooCommerceImport.Details
 
                     ' While there are unsaved changes, navigation, other windows and filter inputs
                     ' drop to View, and the filter, clear and import buttons drop to Dependency,
-                    ' so the user has to save or cancel first. A clean screen sets them all back
-                    ' to Modal.
+                    ' so the user has to save or cancel first. A clean screen sets them back to
+                    ' Modal, and the buttons to Edit.
                     If screenIsDirty Then
                         permissionType = Security.PermissionType.View
                         modalPermissionType = Security.PermissionType.Dependency
                     Else
                         permissionType = Security.PermissionType.Modal
-                        modalPermissionType = Security.PermissionType.Modal
+                        modalPermissionType = Security.PermissionType.Edit
                     End If
 
                     MainForm.SetNonActiveWindows(permissionType)
@@ -579,13 +579,13 @@ Namespace WooCommerceImport.Details
                 ' Save is offered only for changes that also pass grid validation. Cancel needs
                 ' changes only, so invalid edits can still be discarded.
                 If screenIsDirty AndAlso screenIsValid Then
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Modal
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
                 Else
                     .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Dependency
                 End If
 
                 If screenIsDirty Then
-                    .MainCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Modal
+                    .MainCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
                 Else
                     .MainCancelButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Dependency
                 End If
@@ -660,7 +660,7 @@ Namespace WooCommerceImport.Details
 
                 ' Also reached from Alt+S with Nothing arguments, so the permission is checked
                 ' again here before saving.
-                If Not .MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal Then Exit Sub
+                If Not .MainSaveButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit Then Exit Sub
 
                 ''VALIDATION PHASE
                 If isValidationSuccess Then
