@@ -58,8 +58,7 @@ Public Class PermissionTests
 
   <Fact>
   Public Sub ASaveGuardComparesTheNameTheScreenSetWhileTheButtonShowsItsLevel()
-    ' Delivery Check-In: Save is Editable while the input is not valid, Enabled while it is, and its Click returns
-    ' unless Enabled; the button stays usable either way.
+    ' A Save set Editable shows usable, and a Click that returns unless Enabled stops; set Enabled, the Click goes on.
     Dim save As New CloudStreet.WinForms.Controls.Buttons.Button()
     save.ControlPermissions.ModalPermissionType = PermissionType.Editable
     Assert.True(save.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled)
@@ -72,7 +71,7 @@ Public Class PermissionTests
     save.ControlPermissions.StatePermissionType = PermissionType.View
     Assert.True(save.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled)
 
-    ' The duty paid line opened with a product without a price: Prompt from the start, and Save asks Allow.
+    ' A Save set Prompt, another name of the same level, stops a Click that asks Allow.
     Dim dutyPaid As New CloudStreet.WinForms.Controls.Buttons.Button()
     dutyPaid.ControlPermissions.ModalPermissionType = PermissionType.Prompt
     Assert.True(dutyPaid.ControlPermissions.CurrentPermissionType <> PermissionType.Allow)

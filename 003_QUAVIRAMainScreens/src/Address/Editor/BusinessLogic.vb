@@ -434,7 +434,7 @@ Namespace Address.Editor
 
                 Else
 
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.NotSet
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Disabled
 
                 End If
 

@@ -248,7 +248,7 @@ Namespace BrokingClientPrice.List
       'override default permission type access
       If _cfg.DataBinder.Filters_IsValid Then
         ' Filters_IsValid currently always returns True, so the filter button always gets Read.
-        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
+        screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
       Else
         screenFields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.None
       End If

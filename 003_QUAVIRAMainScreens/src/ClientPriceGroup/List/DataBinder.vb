@@ -138,7 +138,7 @@ Namespace ClientPriceGroup.List
         Settings.WFSV.IsSuppressEvents = False
 
         If _cfg.DataBinder.Filters_IsValid() Then
-          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.View
+          .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Full
         Else
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Hidden
         End If

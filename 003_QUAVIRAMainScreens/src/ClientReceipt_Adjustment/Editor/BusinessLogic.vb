@@ -177,7 +177,7 @@ Public Class BusinessLogic
       If (isDirty AndAlso isValid) Then
         .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Write
       Else
-        .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Full
+        .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
       End If
 
       If (Not isDirty) Then

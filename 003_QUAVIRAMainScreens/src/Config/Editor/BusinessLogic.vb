@@ -488,10 +488,10 @@ Namespace Config.Editor
                 ' Only enable the save button if the data is dirty and valid. Otherwise disable it
                 If (isDirty AndAlso dataIsValid) Then
                     ' Save is live only when there are edits and Main_IsValid passes; any other
-                    ' case leaves it enabledOffline.
+                    ' case leaves it Disabled.
                     .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.enabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.enabledOffline
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
 
                 ' only show the Cancel caption if the record is dirty

@@ -243,7 +243,7 @@ Namespace ErrorLog.List
                         ' The combined permission value disables the Filter button while any
                         ' filter is invalid. The button's own full access setting is left
                         ' unchanged.
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -279,7 +279,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -309,7 +309,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -339,7 +339,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -369,7 +369,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -399,7 +399,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -429,7 +429,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -459,7 +459,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -493,7 +493,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again
@@ -523,7 +523,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess + PermissionType.Disabled + PermissionType.DenyAccess
+                        .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 
                     ' Data is being filtered - force it to refresh when posted again

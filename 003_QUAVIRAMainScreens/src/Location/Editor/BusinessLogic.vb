@@ -324,7 +324,7 @@ Namespace Location.Editor
                 If isDirty AndAlso isValid Then
                     .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Highlighted
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
                 If isDirty = False Then
                     .MainCancelButton.ResetCaption()

@@ -182,7 +182,7 @@ Public Class BusinessLogic
 #Region "State Maintenance Functions"
 
     ''' <summary>
-    ''' Save gets Edit only when the data is both dirty and valid, and Defaultable otherwise. Cancel
+    ''' Save gets Edit only when the data is both dirty and valid, and Disabled otherwise. Cancel
     ''' always stays Edit.
     ''' </summary>
     Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
@@ -218,10 +218,10 @@ Public Class BusinessLogic
         'Change Save Permission Based On Is Valid
         If ((currentIsDirty = True) AndAlso currentIsValid = True) Then
             ' Example: a from location is chosen but no to location. The data is dirty but not
-            ' valid, so save stays Defaultable.
+            ' valid, so save stays Disabled.
             _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
         Else
-            _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Defaultable
+            _cfg.Fields.MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
         End If
 
         If (currentIsDirty = False) Then

@@ -257,12 +257,12 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
                     End If
                 End If
 
-                ' Save is Enabled only while all inputs pass Main_IsValid. Editable is not
-                ' Enabled, so MainSaveButton_Click returns early in that state.
+                ' Save is Enabled only while all inputs pass Main_IsValid; otherwise it is
+                ' Disabled, and MainSaveButton_Click returns early in that state.
                 If isEditing AndAlso isValid Then
                     .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                 End If
 
                 If Not isEditing Then

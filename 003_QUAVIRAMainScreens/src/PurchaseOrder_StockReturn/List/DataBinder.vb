@@ -129,7 +129,7 @@ Namespace PurchaseOrder_StockReturn.List
 
 				' The filter button is hidden until the filters pass validation.
 				If _cfg.DataBinder.Filters_IsValid Then
-					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
+					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Allow
 				Else
 					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden
 				End If

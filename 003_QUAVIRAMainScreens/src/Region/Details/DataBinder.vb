@@ -245,7 +245,7 @@ Public Class DataBinder
 
 			If _cfg.DataBinder.Filters_IsValid() Then ' If the Filters are valid we must allow the FilterPanel to be submitted or refreshed
 
-				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Read
+				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Edit
 
 			Else
 

@@ -517,12 +517,12 @@ Namespace SalesOrderLine_DutyPaid.Editor
         End If
 
         ' Save is fully allowed only when something has changed and every required value is set;
-        ' otherwise it stays at Prompt. For example, an edited new line with product and price but
-        ' no quantity stays at Prompt.
+        ' otherwise it stays Disabled. For example, an edited new line with product and price but
+        ' no quantity stays Disabled.
         If isCentralDataValid AndAlso isFormValid Then
           .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Allow
         Else
-          .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Prompt
+          .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
         End If
 
         ' A clean form gets the button's default caption back. A dirty one shows "&Cancel", whose

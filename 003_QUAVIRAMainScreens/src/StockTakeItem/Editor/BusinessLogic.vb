@@ -53,7 +53,7 @@ Namespace StockTakeItem.Editor
           ElseIf (e.Alt And e.KeyCode = Keys.S) Then
             ' Alt+S acts only while Save is enabled, so an incomplete or unchanged entry cannot be
             ' saved from the keyboard.
-            If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Modal Then
+            If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
               ' Focus moves to the button first, so leaving the edited field happens as it would
               ' on a mouse click.
               .Fields.MainSaveButton.Select()
@@ -62,7 +62,7 @@ Namespace StockTakeItem.Editor
           ElseIf (e.KeyCode = Keys.F11) Then
             _cfg.Fields.MainCancelButton.Highlight()
           ElseIf e.Alt And e.KeyCode = Keys.C Then
-            If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Modal Then
+            If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
               .Fields.MainCancelButton.Select()
               .BusinessLogic.CancelButton_Click(Nothing, Nothing)
             End If
@@ -183,7 +183,7 @@ Namespace StockTakeItem.Editor
 
         ' Save is enabled only when something has changed and every required value is present.
         If isDirty AndAlso isValid Then
-          .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Modal
+          .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
         Else
           .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
         End If
@@ -191,7 +191,7 @@ Namespace StockTakeItem.Editor
         ' While dirty, the button reads Cancel with an Alt+C mnemonic; otherwise its default
         ' caption returns. It stays usable either way.
         If isDirty Then .MainCancelButton.Caption = "&Cancel" Else .MainCancelButton.ResetCaption()
-        .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Modal
+        .MainCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 
       End With
     End Sub
@@ -244,7 +244,7 @@ Namespace StockTakeItem.Editor
 
       With _cfg.Fields
         ' Re-checked here because the keyboard shortcut calls this handler directly.
-        If Not .MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Modal Then Return
+        If Not .MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then Return
         ' A failed pre-save check stops here and leaves the dialog open with the entry unchanged.
         If Not _cfg.DataBinder.Main_PreSave() Then Return
 

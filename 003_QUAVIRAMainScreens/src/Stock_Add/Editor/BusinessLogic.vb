@@ -276,11 +276,11 @@ Namespace Stock_Add.Editor
                 End If
 
                 ' Save is enabled only when the screen is dirty and every required field has a
-                ' value. In every other case it stays EnabledRequired.
+                ' value. In every other case it stays Disabled.
                 If (isDirty = True And isValid = True) Then
                     .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
                 Else
-                    .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.EnabledRequired
+                    .MainSaveButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 
                 End If
 

@@ -361,7 +361,7 @@ Partial Public Class DataBinder
 
 			' The filter button is hidden while Filters_IsValid is False.
 			If (_cfg.DataBinder.Filters_IsValid) Then
-				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Modal
+				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
 			Else
 				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Hidden
 			End If

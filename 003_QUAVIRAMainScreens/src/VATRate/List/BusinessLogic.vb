@@ -192,18 +192,18 @@ Namespace VATRate.List
 					If isGridValid Then
 						.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 					Else
-						.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Mandatory
+						.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 					End If
 				Else
-					' When nothing is modal, Save and Cancel are both Mandatory.
-					.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Mandatory
+					' When nothing is modal, Save and Cancel are both Disabled.
+					.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 				End If
 
 
 				If isModal Then
 					.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
 				Else
-					.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Mandatory
+					.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
 				End If
 
 				.Grid.ApplyPermissionType()
