@@ -58,8 +58,7 @@ Public Class PermissionTests
 
   <Fact>
   Public Sub ASaveGuardComparesTheNameTheScreenSetWhileTheButtonShowsItsLevel()
-    ' Delivery Check-In: Save is Editable while the input is not valid, Enabled while it is, and its Click returns
-    ' unless Enabled; the button stays usable either way.
+    ' A Save set Editable shows usable, and a Click that returns unless Enabled stops; set Enabled, the Click goes on.
     Dim save As New CloudStreet.WinForms.Controls.Buttons.Button()
     save.ControlPermissions.ModalPermissionType = PermissionType.Editable
     Assert.True(save.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled)
@@ -72,7 +71,7 @@ Public Class PermissionTests
     save.ControlPermissions.StatePermissionType = PermissionType.View
     Assert.True(save.ControlPermissions.CurrentPermissionType <> PermissionType.Enabled)
 
-    ' The duty paid line opened with a product without a price: Prompt from the start, and Save asks Allow.
+    ' A Save set Prompt, another name of the same level, stops a Click that asks Allow.
     Dim dutyPaid As New CloudStreet.WinForms.Controls.Buttons.Button()
     dutyPaid.ControlPermissions.ModalPermissionType = PermissionType.Prompt
     Assert.True(dutyPaid.ControlPermissions.CurrentPermissionType <> PermissionType.Allow)
@@ -81,6 +80,21 @@ Public Class PermissionTests
     Dim grid As New CloudStreet.WinForms.Controls.Grids.Grid("Grid", Nothing, "ID")
     grid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
     Assert.True(grid.ControlPermissions.CurrentPermissionType <> PermissionType.Mandatory)
+  End Sub
+
+  <Fact>
+  Public Sub ANotValidNameLeavesTheButtonUnusable()
+    ' Stock Locations sets Save Ignored while a row is not valid and Run while all are; Total Stock sets Filter
+    ' Selectable without a filter; WooCommerce Import sets Filter Dependency while its filters are not valid.
+    Dim button As New CloudStreet.WinForms.Controls.Buttons.Button()
+    For Each name In {PermissionType.Ignored, PermissionType.Selectable, PermissionType.Dependency}
+      button.ControlPermissions.ModalPermissionType = name
+      Assert.False(button.Enabled)
+      Assert.True(button.ControlPermissions.CurrentPermissionType <> PermissionType.Run)
+    Next
+    button.ControlPermissions.ModalPermissionType = PermissionType.Run
+    Assert.True(button.Enabled)
+    Assert.True(button.ControlPermissions.CurrentPermissionType = PermissionType.Run)
   End Sub
 
   <Fact>
