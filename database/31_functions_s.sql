@@ -280,7 +280,7 @@ LANGUAGE sql STABLE AS $$
     m.totalbatchqty::numeric,
     m.totalcaseequivalents::numeric,
     m.totaldiscamt::numeric,
-    (round(100 * coalesce(m.totaldiscamt, 0) / nullif(coalesce(CASE WHEN m.stocktypeid = 1 THEN m.goodsincvat ELSE m.goodsexcvat END, 0) + coalesce(m.totaldiscamt, 0), 0), 2))::numeric,
+    (round(100 * coalesce(m.totaldiscamt, 0) / nullif(coalesce(CASE WHEN m.stocktypeid = 1 AND m.clienttypeid = 2 THEN m.goodsincvat ELSE m.goodsexcvat END, 0) + coalesce(m.totaldiscamt, 0), 0), 2))::numeric,
     m.totalexcvat::numeric,
     m.totalincvat::numeric,
     m.totalitemqty::numeric,

@@ -66,7 +66,8 @@ BEGIN
 END $$;
 
 -- The order's goods, credit, delivery and net totals, receipts, outstanding amount and counts, and its
--- dispatch status once confirmed.
+-- dispatch status once confirmed. The discount is shown to Private clients including VAT and to other
+-- client types excluding it, so a duty paid line's discount (its prices include VAT) loses its VAT for them.
 CREATE FUNCTION usp_processsalesorder_calctotals(p_salesorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE s salesorder; v_rate numeric; v_disp numeric; v_qty numeric;
@@ -83,7 +84,8 @@ BEGIN
   FROM (SELECT coalesce(sum(l.linepriceexcvat), 0) AS excvat, coalesce(sum(l.linepricevat), 0) AS vat,
           coalesce(sum(l.linepriceincvat), 0) AS incvat, coalesce(sum(l.itemqty), 0) AS qty,
           coalesce(sum(l.itemqty / nullif(l.batchsize, 0)), 0) AS batches,
-          coalesce(sum(greatest(coalesce(l.itemlistprice, l.itemprice, 0) - coalesce(l.itemprice, 0), 0) * coalesce(l.itemqty, 0)), 0) AS disc,
+          coalesce(sum(greatest(coalesce(l.itemlistprice, l.itemprice, 0) - coalesce(l.itemprice, 0), 0) * coalesce(l.itemqty, 0)
+            / CASE WHEN s.stocktypeid = 1 AND s.clienttypeid IS DISTINCT FROM 2 THEN 1 + coalesce(l.vatrate, 0) ELSE 1 END), 0) AS disc,
           coalesce(sum(l.itemqty * p.productweight), 0) AS weight,
           coalesce(sum(l.itemqty * p.productvolume), 0) AS volume,
           coalesce(sum(l.itemqty * coalesce(p.productvolume, 0.75) / 9) FILTER (WHERE coalesce(l.producttypeid, 0) <> 4), 0) AS caseeq,

@@ -196,6 +196,26 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ADutyPaidOrdersDiscountIsExcVATForARetailClientAndIncVATForAPrivateOne()
+        Open()
+        Try
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim discount = Function(clientTypeID As Integer)
+                               Dim salesOrderID = NewOrder(NewClient(clientTypeID))
+                               Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 24D, 20D, 1D, Nothing, productID, salesOrderID, Nothing, 1D, Nothing, Nothing, Nothing))
+                               Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 15D, 12D, 1D, Nothing, productID, salesOrderID, Nothing, 1D, Nothing, Nothing, Nothing))
+                               Return Math.Round(RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.TOTALDISCAMT).Value, 2)
+                           End Function
+
+            ' Sales Order Details captions it "Discount Exc VAT" for a Retail client, "Discount Inc VAT" for a Private one.
+            Assert.Equal(5.83D, discount(1))
+            Assert.Equal(7D, discount(2))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ANewOrderTakesItsClientsMainInvoiceAndDeliveryAddressesAndListsThem()
         Open()
         Try
