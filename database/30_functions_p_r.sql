@@ -847,6 +847,7 @@ LANGUAGE sql STABLE AS $$
   ORDER BY m.productpriceimportid DESC
 $$;
 
+-- VAT is charged on duty paid and duty only prices, not on bonded or broking ones.
 CREATE FUNCTION usp_getproductprice_list(p_dbsearchtext varchar DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filtersupplierid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL)
 RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "FILTERSUPPLIERID" int, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "MARGIN" numeric, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRICEEXCVAT" numeric, "PRICEINCVAT" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTPRICEID" int, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "RRP" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "VAT" numeric)
 LANGUAGE sql STABLE AS $$
@@ -866,10 +867,10 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.isvindies, false)::boolean,
     m_productid.itemcostprice::numeric,
     m.itemprice::numeric,
-    (CASE WHEN coalesce(m.itemprice, 0) <> 0 THEN round((m.itemprice / (1 + fn_vatrate(m_productid.vattypeid)) - coalesce((SELECT p.itemcostprice FROM product p WHERE p.productid = m.productid), 0)) / (m.itemprice / (1 + fn_vatrate(m_productid.vattypeid))), 4) END)::numeric,
+    (CASE WHEN coalesce(m.itemprice, 0) <> 0 THEN round((m.itemprice / (1 + fn_vatrate(CASE WHEN m.stocktypeid IN (1, 4) THEN m_productid.vattypeid END)) - coalesce((SELECT p.itemcostprice FROM product p WHERE p.productid = m.productid), 0)) / (m.itemprice / (1 + fn_vatrate(CASE WHEN m.stocktypeid IN (1, 4) THEN m_productid.vattypeid END))), 4) END)::numeric,
     p_maxproductstrength::numeric,
     p_minproductstrength::numeric,
-    (round(m.itemprice / (1 + fn_vatrate(m_productid.vattypeid)), 2))::numeric,
+    (round(m.itemprice / (1 + fn_vatrate(CASE WHEN m.stocktypeid IN (1, 4) THEN m_productid.vattypeid END)), 2))::numeric,
     (m.itemprice)::numeric,
     m_productid.producerid::int,
     m_productid.productcategoryid::int,
@@ -883,7 +884,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
-    (m.itemprice - round(m.itemprice / (1 + fn_vatrate(m_productid.vattypeid)), 2))::numeric
+    (m.itemprice - round(m.itemprice / (1 + fn_vatrate(CASE WHEN m.stocktypeid IN (1, 4) THEN m_productid.vattypeid END)), 2))::numeric
   FROM productprice m
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid

@@ -105,4 +105,24 @@ Public Class PriceAndInvoiceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ABondedPriceHasNoVATAndItsMarginIsOnThePriceItself()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 7D, clientID)
+            Dim price = RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Trade, productID, Constants.Enums.StockType.Bonded, 19.25D, Nothing)
+            Assert.True(price.Success, price.ExtendedErrorMessage)
+
+            Dim listed = RENNONOR.DataLayer.ProductPrice_List.Get(ProductID:=productID)
+
+            Assert.True(listed.IsSingleRow, listed.ExtendedErrorMessage)
+            Assert.Equal(19.25D, listed.GetSingleValue(Of Decimal?)(Silos.ProductPrice_List.Fields.PRICEEXCVAT).Value)
+            Assert.Equal(0D, listed.GetSingleValue(Of Decimal?)(Silos.ProductPrice_List.Fields.VAT).Value)
+            Assert.Equal(0.6364D, listed.GetSingleValue(Of Decimal?)(Silos.ProductPrice_List.Fields.MARGIN).Value)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
