@@ -149,6 +149,7 @@ Public Class PurchasingTests
         Assert.Equal(2D, listed.Field(Of Decimal)(Silos.StockTake_List.Fields.COSTPRICEDIFFERENCE))
         Dim totals = RENNONOR.DataLayer.StocktakeItem_Totals.Get(StockTakeID:=stockTakeID).Data.AsEnumerable()
         Assert.Equal(2D, totals.Sum(Function(r) If(r.Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.COSTPRICEDIFFERENCE), 0D)))
+        Assert.Null(totals.Single(Function(r) r.Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.ACTUALITEMQTY) Is Nothing).Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.ITEMQTYDIFFERENCE))
     End Sub
 
     <Fact>
