@@ -35,6 +35,34 @@ LANGUAGE sql STABLE AS $$
   FROM salesorder s WHERE s.salesorderid = p_salesorderid
 $$;
 
+-- What an order's delivery method costs for its items, exc VAT, by the method's cost type: Item, each line's
+-- quantity at the method's cost per item of its product type; Batch, shipping for the first case of 12 and each
+-- subsequent case, with packing for each full case and for the last case by its items (up to 1, 3, 6 or 12);
+-- Band, the cost of the smallest bottle band that holds the order's item count; Flat, the flat cost.
+CREATE OR REPLACE FUNCTION fn_salesorder_calcdeliverycost(p_salesorderid int) RETURNS numeric
+LANGUAGE sql STABLE AS $$
+  SELECT CASE d.deliverycosttypeid
+    WHEN 1 THEN (SELECT coalesce(sum(coalesce(l.itemqty, 0) * coalesce(c.itemcost, 0)), 0) FROM salesorderline l
+                 LEFT JOIN product p ON p.productid = l.productid
+                 LEFT JOIN deliveryitemcost c ON c.deliverymethodid = d.deliverymethodid
+                   AND c.producttypeid = coalesce(l.producttypeid, p.producttypeid)
+                 WHERE l.salesorderid = s.salesorderid)
+    WHEN 2 THEN CASE WHEN q.n > 0 THEN coalesce(d.shippingcostfirstbatch, 0) + (ceil(q.n / 12) - 1) * coalesce(d.shippingcostsubsequentbatch, 0)
+                  + floor(q.n / 12) * coalesce(d.packingcostupto12item, 0)
+                  + CASE WHEN mod(q.n, 12) = 0 THEN 0 WHEN mod(q.n, 12) <= 1 THEN coalesce(d.packingcostupto1item, 0)
+                         WHEN mod(q.n, 12) <= 3 THEN coalesce(d.packingcostupto3item, 0)
+                         WHEN mod(q.n, 12) <= 6 THEN coalesce(d.packingcostupto6item, 0)
+                         ELSE coalesce(d.packingcostupto12item, 0) END
+                ELSE 0 END
+    WHEN 3 THEN (SELECT b.bandcost FROM deliverybandcost b WHERE b.deliverymethodid = d.deliverymethodid AND b.maxitemqty >= q.n
+                 ORDER BY b.maxitemqty LIMIT 1)
+    WHEN 4 THEN d.flatcost END
+  FROM salesorder s
+  JOIN deliverymethod d ON d.deliverymethodid = s.deliverymethodid
+  CROSS JOIN LATERAL (SELECT coalesce(sum(l.itemqty), 0) AS n FROM salesorderline l WHERE l.salesorderid = s.salesorderid) q
+  WHERE s.salesorderid = p_salesorderid
+$$;
+
 -- What is still unallocated of one receipt.
 CREATE OR REPLACE FUNCTION fn_clientreceipt_unallocatedamt(p_clientreceiptid int) RETURNS numeric
 LANGUAGE sql STABLE AS $$

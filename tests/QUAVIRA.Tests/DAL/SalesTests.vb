@@ -214,4 +214,35 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub CalcDeliveryCostIsWhatTheOrdersMethodGivesForItsItemsAndAnOverrideComesFirst()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 10D, 10D, 14D, Nothing, productID, salesOrderID, Nothing, 14D, Nothing, Nothing, Nothing))
+            Dim method = Function(costTypeID As Integer, flat As Decimal?) Saved(RENNONOR.DataLayer.DeliveryMethod.Save(costTypeID, Nothing, "delivery Test " & costTypeID, flat, False, 3D, 1D, 1.5D, 2D, 10D, 6D))
+            Dim itemMethodID = method(1, Nothing)
+            Saved(RENNONOR.DataLayer.DeliveryItemCost.Save(Nothing, itemMethodID, 0.5D, 1))
+            Dim bandMethodID = method(3, Nothing)
+            Saved(RENNONOR.DataLayer.DeliveryBandCost.Save(9D, Nothing, bandMethodID, 12))
+            Saved(RENNONOR.DataLayer.DeliveryBandCost.Save(11D, Nothing, bandMethodID, 24))
+            Dim chosen = Function(methodID As Integer, override As Decimal?)
+                             Saved(RENNONOR.DataLayer.SalesOrder_Delivery.Save(Nothing, Nothing, Nothing, Nothing, salesOrderID, Nothing, Nothing, Nothing, methodID, override, Nothing))
+                             Return RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.CALCDELIVERYCOST)
+                         End Function
+
+            ' 14 items: flat 7.50; 14 x 0.50; the band up to 24; two cases shipped (10 + 6), packed as 12 (3) and as up to 3 (1.50).
+            Assert.Equal(CType(7.5D, Decimal?), chosen(method(4, 7.5D), Nothing))
+            Assert.Equal(CType(7D, Decimal?), chosen(itemMethodID, Nothing))
+            Assert.Equal(CType(11D, Decimal?), chosen(bandMethodID, Nothing))
+            Assert.Equal(CType(20.5D, Decimal?), chosen(method(2, Nothing), 4D))
+            Assert.Equal(CType(4D, Decimal?), RENNONOR.DataLayer.SalesOrder_Editor.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder_Editor.Fields.COMPOSITEDELIVERYCOST))
+            chosen(bandMethodID, Nothing)
+            Assert.Equal(CType(11D, Decimal?), RENNONOR.DataLayer.SalesOrder_Editor.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder_Editor.Fields.COMPOSITEDELIVERYCOST))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
