@@ -321,6 +321,48 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>
+  ''' A name typed into the empty row of a look-up list (Colours, Titles ...), left by Tab, Enter, a click on
+  ''' another row or not left before Save: the screen's guard, on each change, asks whether the current row has a name.
+  ''' </summary>
+  <Fact>
+  Public Sub ATypedNewRowIsTheCurrentRowWhenTheListChecksItsChange()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    For Each leaving In {"Save", "Tab", "Enter", "Row"}
+      Dim data = NewData()
+      Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      Dim isValid As Boolean? = Nothing
+      AddHandler grid.GridChanged, Sub(sender, row) isValid = grid.CurrentRow() IsNot Nothing AndAlso grid.CurrentRow().ValidationValue(Removable_Columns.ProductName) IsNot Nothing
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Controls.Add(saveButton)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        Dim view = grid.View
+        grid.Focus()
+        view.CurrentCell = view.Rows(view.Rows.Count - 1).Cells("PRODUCTNAME")
+        view.BeginEdit(True)
+        view.EditingControl.Text = "Barolo"
+        view.NotifyCurrentCellDirty(True)
+        Dim processKey = GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDataGridViewKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Select Case leaving
+          Case "Tab" : processKey.Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Tab)})
+          Case "Enter" : processKey.Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Enter)})
+          Case "Row" : view.CurrentCell = view.Rows(0).Cells("PRODUCTNAME")
+        End Select
+        System.Windows.Forms.Application.DoEvents()
+        saveButton.Focus()
+
+        Assert.True(isValid, leaving)
+        Assert.Contains("Barolo", data.AsEnumerable.Select(Function(r) r.Field(Of String)("PRODUCTNAME")))
+      End Using
+    Next
+  End Sub
+
   Friend Structure Wide_Columns
     Public Shared Property A As GridColumn
     Public Shared Property B As GridColumn

@@ -256,12 +256,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>
     ''' The row with the current cell. The empty row for adding counts only when OKToAddRows is True; Nothing
-    ''' when there is no such row.
+    ''' when there is no such row. A row typed into is no longer the empty row, though Mono keeps it as the new
+    ''' row until the row is committed.
     ''' </summary>
     Public Function CurrentRow(Optional OKToAddRows As Boolean = False) As GridRow
       Dim row = View.CurrentRow
       If row Is Nothing OrElse row.Index < 0 Then Return Nothing
-      If row.IsNewRow AndAlso Not OKToAddRows Then Return Nothing
+      Dim typedRow = New GridRow(row).DataRow
+      Dim changed = If(typedRow Is Nothing, Nothing, DataColumnOf(typedRow.Table, COLUMN_HASCHANGED))
+      If row.IsNewRow AndAlso Not OKToAddRows AndAlso Not (changed IsNot Nothing AndAlso Equals(typedRow(changed), True)) Then Return Nothing
       Return New GridRow(row)
     End Function
 
