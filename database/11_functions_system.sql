@@ -407,7 +407,7 @@ LANGUAGE sql STABLE AS $$
     e.schedulername, e.scheduledatetime, e.startdatetime, e.enddatetime,
     extract(epoch FROM coalesce(e.enddatetime, localtimestamp) - e.startdatetime)::int, u.username,
     coalesce(e.blockeduntildatetime, j.blockeduntildatetime),
-    e.eventstatusid IN (1, 6, 9, 10) OR j.blockeduntildatetime > localtimestamp,
+    coalesce(e.eventstatusid IN (1, 6, 9, 10) OR j.blockeduntildatetime > localtimestamp, false),
     coalesce(j.blockeduntildatetime > localtimestamp, false) OR e.eventstatusid = 9,
     e.eventstatusid IN (1, 6), e.eventstatusid IN (1, 6, 9, 10), e.scheduleid IS NOT NULL
   FROM eventlog e

@@ -363,6 +363,23 @@ Public Class GridTests
     Next
   End Sub
 
+  Friend Structure Related_Columns
+    Public Shared Property ProductName As GridColumn
+    Public Shared Property RelatedButton As GridColumn
+  End Structure
+
+  <Fact>
+  Public Sub AColumnGivenMenuItemsIsADropDownButton()
+    Related_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    ' As Event Log's View Related >> is written.
+    Related_Columns.RelatedButton = New GridColumn("GridDropdownButton", ColumnType.Dropdown, "View Related >>",
+                                                   dropDownButtonMenuItems:=New List(Of DropDownButtonMenuItem) From {New DropDownButtonMenuItem("GRID_AUTOCOMPLETEBUTTON", "Force Complete")})
+    Dim grid As New Grid("Grid", GetType(Related_Columns), "PRODUCTNAME", PermissionType.Full)
+    grid.RefreshGrid(NewData())
+
+    Assert.IsType(Of System.Windows.Forms.DataGridViewButtonColumn)(grid.View.Columns("GridDropdownButton"))
+  End Sub
+
   Friend Structure Wide_Columns
     Public Shared Property A As GridColumn
     Public Shared Property B As GridColumn

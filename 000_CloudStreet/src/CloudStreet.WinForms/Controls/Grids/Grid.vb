@@ -523,6 +523,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Function
 
     Private Shared Function KindOf(column As GridColumn) As ColumnKind
+      ' A column given menu items is a drop-down button whatever its type is named (EventLog/List names it Dropdown).
+      If column.DropDownButtonMenuItems.Count > 0 Then Return ColumnKind.DropDownButton
       Return CType(CInt(column.ColumnType), ColumnKind)
     End Function
 

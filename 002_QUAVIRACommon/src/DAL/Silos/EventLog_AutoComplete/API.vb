@@ -30,12 +30,12 @@ Public Class API
     ''' Runs usp_System_ProcessEventLog_AutoComplete. Errors are reported through the returned ProcResult rather than thrown, and
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
-    Public Function Execute(Optional ByVal JobID As Integer? = Nothing, Optional ByVal EventLogID As Integer? = Nothing) As ProcResult
+    Public Function Execute(Optional ByVal EventStatusID As Integer? = Nothing, Optional ByVal EventLogID As Integer? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
         Dim ErrorMessage As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID))
+            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, EventStatusID))
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.Input, EventLogID))
 
             Dim objResult As New ProcResult With {
