@@ -189,7 +189,10 @@ Namespace CloudStreet.WinForms.Base
           form.Controls.Add(window)
           configuration.DialogForm = form
           configuration.ScreenWindow = window
-          AddHandler form.KeyDown, Sub(s, e) configuration.KeyDown(e)
+          AddHandler form.KeyDown, Sub(s, e)
+                                     If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.EndEditOfFocusedGrid(form)
+                                     configuration.KeyDown(e)
+                                   End Sub
           AddHandler form.Shown, Sub(s, e)
                                    ReleaseHeldModifierKeys()
                                    configuration.SelectInitialControl()
@@ -390,6 +393,7 @@ Namespace CloudStreet.WinForms.Base
         CloseActiveScreen()
         e.Handled = True
       Else
+        If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.EndEditOfFocusedGrid(Me)
         configuration.KeyDown(e)
       End If
     End Sub

@@ -383,6 +383,19 @@ Namespace CloudStreet.WinForms.Controls.Grids
       View.Invalidate()
     End Sub
 
+    ''' <summary>Commits the cell edit open in the grid that has the focus on form, so that an Alt shortcut (Alt+S …) acts on what is typed.</summary>
+    Friend Shared Sub EndEditOfFocusedGrid(form As Form)
+      Dim focused As Control = form.ActiveControl
+      Do While TypeOf focused Is ContainerControl AndAlso DirectCast(focused, ContainerControl).ActiveControl IsNot Nothing
+        focused = DirectCast(focused, ContainerControl).ActiveControl
+      Loop
+      Do Until focused Is Nothing OrElse TypeOf focused Is DataGridView
+        focused = focused.Parent
+      Loop
+      Dim view = TryCast(focused, DataGridView)
+      If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode Then view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
     ''' <summary>
     ''' The permission a column or menu item shows: its current permission, in which the user's grant for its
     ''' security group is resolved through its design permission (a column designed Hidden is hidden for a
