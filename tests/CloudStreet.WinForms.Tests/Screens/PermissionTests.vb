@@ -98,6 +98,20 @@ Public Class PermissionTests
   End Sub
 
   <Fact>
+  Public Sub TheNameADirtyScreenSetsLeavesTheMenusUnusable()
+    ' While dirty, Client Receipt Balance sets AlwaysEnabled, Supplier Invoice Balance Partial, Producers
+    ' AllowedIfModalButtonOrNoModal and Stock Targets DataMode on the menus, other windows and edit buttons.
+    Dim menu As New CloudStreet.WinForms.Menu.TopMenu()
+    For Each name In {PermissionType.AlwaysEnabled, PermissionType.Partial, PermissionType.AllowedIfModalButtonOrNoModal, PermissionType.DataMode}
+      menu.ControlPermissions.ModalPermissionType = name
+      Assert.False(menu.Enabled)
+      Assert.True(menu.ControlPermissions.IsModal)
+    Next
+    menu.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+    Assert.True(menu.Enabled)
+  End Sub
+
+  <Fact>
   Public Sub ApplyPushesTheCurrentPermissionOntoTheControl()
     Dim box As New System.Windows.Forms.TextBox()
     Dim permissions As New ControlPermissions(box) With {.RuntimePermissionType = PermissionType.Disabled}

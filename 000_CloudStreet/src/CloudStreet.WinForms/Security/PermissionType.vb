@@ -156,11 +156,14 @@ Namespace CloudStreet.WinForms.Security
     ViewMode = 4387
     ViewOnly = 4419
     VisibleEnabledReadOnly = 4451
+    [Partial] = 4547
+    AllowedIfModalButtonOrNoModal = 4995
+    AlwaysEnabled = 5251
+    DataMode = 5955
     ' Enabled: shown and usable
     Enabled = 4
     [Delete] = 4484
     [Optional] = 4516
-    [Partial] = 4548
     [Set] = 4580
     Access = 4612
     ActionAllow = 4644
@@ -174,7 +177,6 @@ Namespace CloudStreet.WinForms.Security
     Allow = 4900
     AllowAccess = 4932
     Allowed = 4964
-    AllowedIfModalButtonOrNoModal = 4996
     AllowEdit = 5028
     AllowEditDelete = 5060
     AllowedModal = 5092
@@ -182,7 +184,6 @@ Namespace CloudStreet.WinForms.Security
     AllowWrite = 5156
     Always = 5188
     AlwaysAllow = 5220
-    AlwaysEnabled = 5252
     Anyone = 5284
     API = 5316
     AppScreen = 5348
@@ -204,7 +205,6 @@ Namespace CloudStreet.WinForms.Security
     DataAction = 5860
     DataEditableOnly = 5892
     DataEditor = 5924
-    DataMode = 5956
     Defaultable = 5988
     DontDisable = 6020
     E = 6052

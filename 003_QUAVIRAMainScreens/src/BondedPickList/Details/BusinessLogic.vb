@@ -535,10 +535,10 @@ Namespace BondedPickList.Details
 
   Friend Sub Grid_RowDoubleClick(sender As System.Object, row As Controls.Grids.GridRow)
     With _cfg.Fields
-      ' Double-click acts as the edit button when that button has Edit permission. With Enabled
+      ' Double-click acts as the edit button when that button has Edit permission. With View
       ' permission, it does so only if the button is neither a data action nor modal.
       If Grid_Columns.EditBondedPickListItemButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit OrElse
-      (Grid_Columns.EditBondedPickListItemButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Enabled AndAlso
+      (Grid_Columns.EditBondedPickListItemButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.View AndAlso
       Not Grid_Columns.EditBondedPickListItemButton.IsDataAction AndAlso
       Not Grid_Columns.EditBondedPickListItemButton.ControlPermissions.IsModal) Then
         Grid_ButtonClick(sender, "GRID_EDITBONDEDPICKLISTITEMBUTTON", row)
@@ -866,7 +866,7 @@ Namespace BondedPickList.Details
         App.MainForm.IsModal = canSave
 
         If canSave Then
-          editPermission = Security.PermissionType.Enabled
+          editPermission = Security.PermissionType.View
           viewPermission = Security.PermissionType.View
         Else
           editPermission = Security.PermissionType.Edit
@@ -951,7 +951,7 @@ Namespace BondedPickList.Details
         App.MainForm.IsModal = canSave
 
         If canSave Then
-          editPermission = Security.PermissionType.Enabled
+          editPermission = Security.PermissionType.View
           viewPermission = Security.PermissionType.View
         Else
           editPermission = Security.PermissionType.Edit

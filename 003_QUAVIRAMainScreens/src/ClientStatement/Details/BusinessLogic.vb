@@ -296,10 +296,10 @@ Public Class BusinessLogic
                 CloudStreet.WinForms.Base.App.MainForm.IsModal = _isData
 
                 ' Dirty data puts the app in modal mode: other windows, menus and tabs drop to
-                ' Write, and the four action buttons drop to Read so they can't run over unsaved
+                ' Read, as do the four action buttons, so they can't run over unsaved
                 ' edits. Clean data restores Full everywhere.
                 If _isData Then
-                    _modalPermissionType = CloudStreet.WinForms.Security.PermissionType.Write
+                    _modalPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
                     _nonModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Read
                 Else
                     _modalPermissionType = CloudStreet.WinForms.Security.PermissionType.Full

@@ -431,8 +431,8 @@ Public Class BusinessLogic
                 Dim modalPermissionType As PermissionType
                 Dim negativeModalPermissionType As PermissionType
                 If isDirty Then
-                    ' When dirty, the menus, the search box and the edit button stay usable only
-                    ' through the modal rules. Filter, clear and add get NotAllowed so they cannot
+                    ' When dirty, the menus, the search box and the edit button are read-only
+                    ' under the modal rules. Filter, clear and add get NotAllowed so they cannot
                     ' reload data over unsaved edits.
                     modalPermissionType = PermissionType.AllowedIfModalButtonOrNoModal
                     negativeModalPermissionType = PermissionType.NotAllowed ' permission that is not allowed so that it will not be active

@@ -219,7 +219,7 @@ Namespace WooCommerceImport.Details
             ' action only while that item stays first in the menu.
             With _cfg.Fields
                 ''' If the edit action is available and the row has a sales order, open the sales order
-                If (Fields.WooCommerceImport_LogGrid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal OrElse
+                If (Fields.WooCommerceImport_LogGrid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit OrElse
                     (Fields.WooCommerceImport_LogGrid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.CurrentPermissionType = Security.PermissionType.View AndAlso
                      Not Fields.WooCommerceImport_LogGrid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).IsDataAction AndAlso
                      Not Fields.WooCommerceImport_LogGrid_Columns.GridDropdownButton.DropDownButtonMenuItems(0).ControlPermissions.IsModal)) AndAlso _
@@ -233,9 +233,9 @@ Namespace WooCommerceImport.Details
 
         Friend Sub EventLog_WooCommerceGrid_RowDoubleClick(ByVal sender As Object, ByVal row As CloudStreet.WinForms.Controls.Grids.GridRow)
             With _cfg.Fields
-                ' Double-click opens the editor when its button is Modal, or when it is View and
+                ' Double-click opens the editor when its button is Edit, or when it is View and
                 ' the button is neither a data action nor modal.
-                If Fields.EventLog_WooCommerceGrid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Modal OrElse
+                If Fields.EventLog_WooCommerceGrid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.Edit OrElse
                     (Fields.EventLog_WooCommerceGrid_Columns.EditEventLogButton.ControlPermissions.CurrentPermissionType = Security.PermissionType.View AndAlso
                      Not Fields.EventLog_WooCommerceGrid_Columns.EditEventLogButton.IsDataAction AndAlso
                      Not Fields.EventLog_WooCommerceGrid_Columns.EditEventLogButton.ControlPermissions.IsModal) Then
@@ -546,12 +546,12 @@ Namespace WooCommerceImport.Details
                     ' While there are unsaved changes, navigation, other windows and filter inputs
                     ' drop to View, and the filter, clear and import buttons drop to Dependency,
                     ' so the user has to save or cancel first. A clean screen sets them back to
-                    ' Modal, and the buttons to Edit.
+                    ' Edit, as the buttons.
                     If screenIsDirty Then
                         permissionType = Security.PermissionType.View
                         modalPermissionType = Security.PermissionType.Dependency
                     Else
-                        permissionType = Security.PermissionType.Modal
+                        permissionType = Security.PermissionType.Edit
                         modalPermissionType = Security.PermissionType.Edit
                     End If
 
