@@ -190,7 +190,7 @@ Namespace CloudStreet.WinForms.Base
           configuration.DialogForm = form
           configuration.ScreenWindow = window
           AddHandler form.KeyDown, Sub(s, e)
-                                     If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.EndEditOfFocusedGrid(form)
+                                     If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(form)
                                      configuration.KeyDown(e)
                                    End Sub
           AddHandler form.Shown, Sub(s, e)
@@ -393,7 +393,7 @@ Namespace CloudStreet.WinForms.Base
         CloseActiveScreen()
         e.Handled = True
       Else
-        If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.EndEditOfFocusedGrid(Me)
+        If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(Me)
         configuration.KeyDown(e)
       End If
     End Sub

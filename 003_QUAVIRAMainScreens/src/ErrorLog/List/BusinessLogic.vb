@@ -240,9 +240,7 @@ Namespace ErrorLog.List
                     If _cfg.DataBinder.Filters_IsValid() Then
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.FullAccess
                     Else
-                        ' The combined permission value disables the Filter button while any
-                        ' filter is invalid. The button's own full access setting is left
-                        ' unchanged.
+                        ' The Filter button is disabled while any filter is invalid.
                         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Disabled
                     End If
 

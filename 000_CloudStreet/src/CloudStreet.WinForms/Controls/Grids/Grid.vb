@@ -262,10 +262,12 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Public Function CurrentRow(Optional OKToAddRows As Boolean = False) As GridRow
       Dim row = View.CurrentRow
       If row Is Nothing OrElse row.Index < 0 Then Return Nothing
-      Dim typedRow = New GridRow(row).DataRow
-      Dim changed = If(typedRow Is Nothing, Nothing, DataColumnOf(typedRow.Table, COLUMN_HASCHANGED))
-      If row.IsNewRow AndAlso Not OKToAddRows AndAlso Not (changed IsNot Nothing AndAlso Equals(typedRow(changed), True)) Then Return Nothing
-      Return New GridRow(row)
+      Dim current As New GridRow(row)
+      If row.IsNewRow AndAlso Not OKToAddRows Then
+        Dim changed = If(current.DataRow Is Nothing, Nothing, DataColumnOf(current.DataRow.Table, COLUMN_HASCHANGED))
+        If changed Is Nothing OrElse Not Equals(current.DataRow(changed), True) Then Return Nothing
+      End If
+      Return current
     End Function
 
     ''' <summary>Removes the current row from the grid and its data.</summary>
@@ -384,7 +386,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     End Sub
 
     ''' <summary>Commits the cell edit open in the grid that has the focus on form, so that an Alt shortcut (Alt+S …) acts on what is typed.</summary>
-    Friend Shared Sub EndEditOfFocusedGrid(form As Form)
+    Friend Shared Sub CommitEditOfFocusedGrid(form As Form)
       Dim focused As Control = form.ActiveControl
       Do While TypeOf focused Is ContainerControl AndAlso DirectCast(focused, ContainerControl).ActiveControl IsNot Nothing
         focused = DirectCast(focused, ContainerControl).ActiveControl
