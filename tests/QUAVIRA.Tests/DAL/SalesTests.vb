@@ -265,4 +265,33 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheDeliveryMarginIsTheChargeLessTheOrdersDeliveryCost()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid, itemcostprice) VALUES ('SalesTests Wine', true, 1, 1, 5) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' 10 at 24 and 4 at 15 inc VAT: goods 250 exc VAT at a cost of 70, a goods margin of 180; the batch method costs 20.50 for 14 items.
+            Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 24D, 24D, 10D, Nothing, productID, salesOrderID, Nothing, 10D, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 15D, 15D, 4D, Nothing, productID, salesOrderID, Nothing, 4D, Nothing, Nothing, Nothing))
+            Dim methodID = Saved(RENNONOR.DataLayer.DeliveryMethod.Save(2, Nothing, "delivery Test margin", Nothing, False, 3D, 1D, 1.5D, 2D, 10D, 6D))
+            Dim delivery = Sub(override As Decimal?) Saved(RENNONOR.DataLayer.SalesOrder_Delivery.Save(Nothing, Nothing, Nothing, Nothing, salesOrderID, Nothing, Nothing, Nothing, methodID, override, Nothing))
+            Dim margins = Function()
+                              Dim listed = RENNONOR.DataLayer.SalesOrder_List.Get(ClientID:=clientID)
+                              Return {Silos.SalesOrder_List.Fields.DELIVERYMARGIN, Silos.SalesOrder_List.Fields.DELIVERYMARGINPERCENT, Silos.SalesOrder_List.Fields.MARGININCLDELIVERY, Silos.SalesOrder_List.Fields.MARGININCLDELIVERYPERCENT}.Select(Function(f) listed.GetSingleValue(Of Decimal?)(f)).ToArray()
+                          End Function
+
+            delivery(4D)
+            Assert.Equal(New Decimal?() {-4D, Nothing, 176D, 0.704D}, margins())
+            Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, 10D, Nothing, Nothing, Nothing, Nothing, Nothing, salesOrderID, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Assert.Equal(New Decimal?() {6D, 0.6D, 186D, 0.7154D}, margins())
+            Assert.Equal(CType(0.7154D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.MARGININCLDELIVERYPERCENT))
+            delivery(Nothing)
+            Assert.Equal(CType(-10.5D, Decimal?), margins()(0))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
