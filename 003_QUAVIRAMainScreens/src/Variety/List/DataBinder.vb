@@ -101,6 +101,10 @@ Public Class DataBinder
     ' Clearing this makes the error rows show only once. Grid_Save builds it again on the next
     ' failure.
     screenFields.Grid.ErrorData = Nothing
+    ' The parent column lists every variety, whatever the search text.
+    Dim varieties As QUAVIRA.Common.DAL.Framework.CacheItem = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Variety.Get(Nothing)
+    If Not varieties.Success Then Throw New ScreenDataException(varieties, False, False)
+    screenFields.Grid.SetComboData(Fields.Grid_Columns.ParentVarietyID, varieties.Data)
     screenFields.Grid.RefreshGrid(gridData, Nothing)
     screenFields.Grid.ControlPermissions.ApplyPermissionType()
   End Sub
