@@ -274,6 +274,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Public Sub DeleteCurrentRow()
       Dim row = View.CurrentRow
       If row Is Nothing OrElse row.Index < 0 Then Return
+      Dim index = row.Index
       Dim rowView = TryCast(row.DataBoundItem, DataRowView)
       If row.IsNewRow OrElse (rowView IsNot Nothing AndAlso rowView.IsNew) Then
         View.CancelEdit()
@@ -286,6 +287,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
         View.CurrentCell = Nothing
         _data.Rows.Remove(rowView.Row)
       End If
+      ' The row now in its place, or else the last row, is current, not the empty row for adding (the screen's check
+      ' of its current row would find that row blank).
+      Dim kept = Math.Min(index, If(View.NewRowIndex < 0, View.Rows.Count, View.NewRowIndex) - 1)
+      If kept >= 0 Then View.CurrentCell = View.Rows(kept).Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible)
       ShowSummaries()
       RaiseEvent GridChanged(Me, Nothing)
     End Sub
