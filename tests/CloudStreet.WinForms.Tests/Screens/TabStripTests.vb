@@ -48,4 +48,21 @@ Public Class TabStripTests
     Assert.Equal("Grid", tabs.SelectedTab)
   End Sub
 
+  <Fact>
+  Public Sub ADirtyScreensOtherTabsCannotBeChosenUntilItIsCleanAgain()
+    ' WooCommerce Import sets View on its other tabs while dirty and Edit once clean; Client Details
+    ' sets ViewOnly on an anonymous client's Main tab, which stays a tab to view.
+    Dim main As New Tab With {.Name = "Main"}
+    Dim eventLog As New Tab With {.Name = "EventLog_WooCommerce"}
+    Dim tabs As New TabStrip(New List(Of Tab) From {main, eventLog}, "Main")
+    main.ControlPermissions.StatePermissionType = PermissionType.ViewOnly
+    eventLog.ControlPermissions.ModalPermissionType = PermissionType.View
+    Assert.False(tabs.IsTabEnabled("EventLog_WooCommerce"))
+    tabs.SelectNext()
+    Assert.Equal("Main", tabs.SelectedTab)
+    eventLog.ControlPermissions.ModalPermissionType = PermissionType.Edit
+    Assert.True(tabs.IsTabEnabled("EventLog_WooCommerce"))
+    Assert.True(tabs.IsTabEnabled("Main"))
+  End Sub
+
 End Class

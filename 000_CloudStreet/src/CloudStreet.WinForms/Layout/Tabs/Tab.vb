@@ -4,7 +4,7 @@ Namespace CloudStreet.WinForms.Layout.Tabs
 
   ''' <summary>
   ''' One tab of a TabStrip: its key (Name), its caption and its permissions (Hidden hides the tab, a tab
-  ''' below ReadOnly cannot be chosen).
+  ''' below ReadOnly cannot be chosen, nor one the modal layer holds back: a dirty screen's other tabs).
   ''' </summary>
   Public Class Tab
 
@@ -40,7 +40,7 @@ Namespace CloudStreet.WinForms.Layout.Tabs
 
     Friend ReadOnly Property IsSelectable As Boolean
       Get
-        Return ControlPermissions.CurrentLevel >= PermissionType.ReadOnly
+        Return ControlPermissions.CurrentLevel >= PermissionType.ReadOnly AndAlso Not ControlPermissions.IsModal
       End Get
     End Property
 
