@@ -26,26 +26,28 @@ Public Class TabStripTests
   End Sub
 
   <Fact>
-  Public Sub TheProgramsSelectionShowsThatTabsPanelWithoutRaisingTabChanged()
-    Dim grid As New Tab With {.Name = "Grid"}
-    Dim contact As New Tab With {.Name = "Contact"}
-    Dim tabs As New TabStrip(New List(Of Tab) From {grid, contact}, "Grid")
-    AddHandler tabs.TabChanged, Sub(s, e) Assert.Fail("TabChanged")
-    Dim gridPanel As New Panel(New List(Of ViewSection))
-    Dim contactPanel As New Panel(New List(Of ViewSection))
-    tabs.AddTabToTabDock("Grid", gridPanel)
-    tabs.AddTabToTabDock("Contact", contactPanel)
+  Public Sub TheProgramsSelectionRaisesTabChangedAsAClickDoesButNotWhileTheScreenRefreshes()
+    ' Sales Order Details' F3 selects the Sales Lines tab; its TabChanged handler loads the lines.
+    Dim main As New Tab With {.Name = "Main"}
+    Dim lines As New Tab With {.Name = "SalesOrderLine"}
+    Dim tabs As New TabStrip(New List(Of Tab) From {main, lines}, "Main")
+    Dim changes = 0
+    AddHandler tabs.TabChanged, Sub(s, e) changes += 1
+    Dim linesPanel As New Panel(New List(Of ViewSection))
+    tabs.AddTabToTabDock("SalesOrderLine", linesPanel)
 
     Using form As New System.Windows.Forms.Form()
       form.Controls.Add(tabs.TabDock)
       form.Show()
-      tabs.SelectTab("Contact")
-      Assert.Equal("Contact", tabs.SelectedTab)
-      Assert.False(gridPanel.Visible)
-      Assert.True(contactPanel.Visible)
+      tabs.SelectTab("SalesOrderLine")
+      Assert.Equal(1, changes)
+      Assert.True(linesPanel.Visible)
+      tabs.SuspendDrawing()
+      tabs.SelectDefaultTab(False)
+      tabs.ResumeDrawing()
     End Using
-    tabs.SelectDefaultTab(False)
-    Assert.Equal("Grid", tabs.SelectedTab)
+    Assert.Equal("Main", tabs.SelectedTab)
+    Assert.Equal(1, changes)
   End Sub
 
   <Fact>

@@ -4,8 +4,9 @@ Namespace CloudStreet.WinForms.Layout.Tabs
 
   ''' <summary>
   ''' The tabs of a screen. TabDock is the control placed in the layout: a header with a button per tab
-  ''' over the body of the selected tab. TabChanged is raised when the user changes the tab (a click, or
-  ''' SelectNext/SelectPrevious), not when the program selects one.
+  ''' over the body of the selected tab. TabChanged is raised when the tab changes (a click, SelectNext/SelectPrevious,
+  ''' or SelectTab on a strip placed on its screen), so the screen loads the tab; not while the screen refreshes
+  ''' (SuspendDrawing to ResumeDrawing), as that refresh loads the tab it selects.
   ''' </summary>
   Public Class TabStrip
 
@@ -58,8 +59,12 @@ Namespace CloudStreet.WinForms.Layout.Tabs
       ShowSelectedTab()
     End Sub
 
-    ''' <summary>Selects the tab with the given key, without raising TabChanged.</summary>
+    ''' <summary>Selects the tab with the given key; a change raises TabChanged once the strip is on its screen and not refreshing.</summary>
     Public Sub SelectTab(listItemText As String)
+      If TabDock.Parent IsNot Nothing AndAlso Not _isDrawingSuspended Then
+        ChangeTab(listItemText)
+        Exit Sub
+      End If
       _selectedTab = listItemText
       ShowSelectedTab()
     End Sub
@@ -125,7 +130,8 @@ Namespace CloudStreet.WinForms.Layout.Tabs
 
     Private Sub ChangeTab(tabName As String)
       If String.Equals(tabName, _selectedTab, StringComparison.OrdinalIgnoreCase) Then Exit Sub
-      SelectTab(tabName)
+      _selectedTab = tabName
+      ShowSelectedTab()
       If Not Settings.WFSV.IsSuppressEvents Then RaiseEvent TabChanged(Me, EventArgs.Empty)
     End Sub
 
