@@ -38,4 +38,16 @@ Public Class ComboBoxTests
     Assert.Null(combo.SelectedDataRow)
   End Sub
 
+  <Fact>
+  Public Sub OneClearOfAShownListChoosesNothing()
+    Dim combo = NewCombo()
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(combo)
+      form.Show()
+      combo.SelectedValue = 2
+      combo.SelectedValue = Nothing
+      Assert.Null(combo.SelectedValue)
+    End Using
+  End Sub
+
 End Class

@@ -74,8 +74,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
       End Get
       Set(value As Integer?)
         If Not value.HasValue OrElse _combo.DataSource Is Nothing Then
-          _combo.SelectedIndex = -1
-          _combo.Text = ""
+          Clear()
           Return
         End If
         ' The key column may be of any whole-number type: compare as numbers. A value not in the list
@@ -86,8 +85,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
           Dim key = If(item Is Nothing, Nothing, item(_combo.ValueMember))
           If key IsNot Nothing AndAlso Not TypeOf key Is DBNull AndAlso Convert.ToInt64(key) = value.Value Then index = i : Exit For
         Next
-        _combo.SelectedIndex = index
-        If index < 0 Then _combo.Text = ""
+        If index < 0 Then Clear() Else _combo.SelectedIndex = index
       End Set
     End Property
 
@@ -106,12 +104,15 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
         Return _combo.GetItemText(_combo.SelectedItem)
       End Get
       Set(value As String)
-        _combo.SelectedIndex = If(value Is Nothing, -1, _combo.FindStringExact(value))
+        Dim index = If(value Is Nothing, -1, _combo.FindStringExact(value))
+        If index < 0 Then Clear() Else _combo.SelectedIndex = index
       End Set
     End Property
 
     ''' <summary>Chooses nothing.</summary>
     Public Sub Clear()
+      ' A list bound to data chooses its first row again after the first -1: the second -1 clears it.
+      _combo.SelectedIndex = -1
       _combo.SelectedIndex = -1
       _combo.Text = ""
     End Sub
