@@ -60,4 +60,26 @@ Public Class TextBoxTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub ABoxEnteredAndLeftWithoutTypingHasNotChanged()
+    Dim box As New MaskedNumericTextBox(Of Decimal) With {.FormatString = "n0"}
+    Dim other As New MaskedNumericTextBox(Of Decimal) With {.Top = 30}
+    Dim changed As Boolean? = Nothing
+    AddHandler box.Validated, Sub(s, e) changed = box.HasTextChanged
+    Using form As New Form()
+      form.Controls.Add(box)
+      form.Controls.Add(other)
+      form.Show()
+      other.Focus()
+      box.Value = 0
+      box.Focus()
+      other.Focus()
+      Assert.False(changed)
+      box.Focus()
+      box.Controls(0).Text = "2"
+      other.Focus()
+      Assert.True(changed)
+    End Using
+  End Sub
+
 End Class

@@ -358,8 +358,8 @@ Namespace SalesOrderLine_DutyPaid.Editor
     End Sub
 
     ''' <summary>
-    ''' Custom validation runs only when the text differs from the value recorded at the last
-    ''' ResetPrevText, so leaving the box unchanged runs nothing. ResetPrevText after the call makes
+    ''' Custom validation runs only when the text differs from the text on entering the box or at the
+    ''' last ResetPrevText, so leaving the box unchanged runs nothing. ResetPrevText after the call makes
     ''' the current text the new baseline. The other Validated handlers follow the same pattern.
     ''' </summary>
     Public Sub BatchQtyTextBox_Validated(sender As Object, e As EventArgs)

@@ -51,7 +51,7 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       End Set
     End Property
 
-    ''' <summary>Whether the text differs from the text remembered by the last ResetPrevText.</summary>
+    ''' <summary>Whether the text differs from the text remembered on entering the box or by the last ResetPrevText.</summary>
     Public ReadOnly Property HasTextChanged As Boolean
       Get
         Return Box.Text <> _prevText
@@ -77,7 +77,9 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       If Not Box.ReadOnly Then MyBase.OnValidated(e)
     End Sub
 
+    ''' <summary>A text set in code before the box is entered is no change made in it: entering the box remembers the text.</summary>
     Protected Overrides Sub OnEnter(e As EventArgs)
+      ResetPrevText()
       MyBase.OnEnter(e)
       Box.Focus()
     End Sub
