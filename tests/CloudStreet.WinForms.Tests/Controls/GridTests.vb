@@ -244,6 +244,36 @@ Public Class GridTests
     Assert.Equal("Qty: 9", grid.SummaryText())
   End Sub
 
+  ''' <summary>Counts typed into Stocktake Items sorted by their column: one ended with Enter, one left for Save.</summary>
+  <Fact>
+  Public Sub ValuesTypedIntoTheColumnTheGridIsSortedByStayOnTheirRows()
+    Dim data = NewData()
+    Dim grid = NewGrid(data)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Controls.Add(saveButton)
+      form.Show()
+      Dim view = grid.View
+      view.Sort(view.Columns("qty"), System.ComponentModel.ListSortDirection.Ascending)
+      grid.Focus()
+      view.CurrentCell = view.Rows(0).Cells("qty")
+      For Each count In {"50", "70"}
+        view.BeginEdit(True)
+        view.EditingControl.Text = count
+        view.NotifyCurrentCellDirty(True)
+        If count = "50" Then GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDataGridViewKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                               Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Enter)})
+      Next
+      saveButton.Focus()
+
+      Assert.Equal({12, 70, 50}, data.AsEnumerable.Select(Function(r) r.Field(Of Integer)("QTY")).ToArray())
+      Assert.Equal({12, 50, 70}, view.Rows.Cast(Of System.Windows.Forms.DataGridViewRow).Select(Function(r) CInt(r.Cells("qty").Value)).ToArray())
+      Assert.Equal({False, True, True}, data.AsEnumerable.Select(Function(r) r.Field(Of Boolean)("COLUMN_HASCHANGED")).ToArray())
+    End Using
+  End Sub
+
   Friend Structure Flag_Columns
     Public Shared Property COLUMN_HASCHANGED As GridColumn
     Public Shared Property ProductName As GridColumn

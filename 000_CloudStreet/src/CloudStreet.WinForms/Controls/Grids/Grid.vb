@@ -292,12 +292,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>
     ''' Leaving the grid (Save clicked while a row being added is still typed in, or after Mono moved on to the
-    ''' fresh empty row without ending the added one) commits the cell and the added rows, so they reach the data.
+    ''' fresh empty row without ending the added one) commits the cell and the rows added or changed in sorted
+    ''' data, so they reach the data.
     ''' </summary>
     Protected Overrides Sub OnLeave(e As EventArgs)
       If _data IsNot Nothing AndAlso (Not View.IsCurrentCellInEditMode OrElse View.EndEdit()) Then
         Dim added = View.Rows.Cast(Of DataGridViewRow).Select(Function(r) TryCast(r.DataBoundItem, DataRowView)).
-                                                    Where(Function(v) v IsNot Nothing AndAlso v.IsNew).ToList()
+                                                    Where(Function(v) v IsNot Nothing AndAlso (v.IsNew OrElse v.IsEdit)).ToList()
         added.ForEach(Sub(v) v.EndEdit())
       End If
       MyBase.OnLeave(e)
@@ -822,8 +823,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Dim changed = If(dataRow Is Nothing, Nothing, DataColumnOf(dataRow.Table, COLUMN_HASCHANGED))
       If changed IsNot Nothing Then dataRow(changed) = True
       ' The change is ended into the row at once (Mono ends a row's edit only when another row becomes current):
-      ' the screens copy failed rows with ImportRow, which takes no pending edit.
-      If rowView IsNot Nothing AndAlso rowView.IsEdit AndAlso Not rowView.IsNew Then rowView.EndEdit()
+      ' the screens copy failed rows with ImportRow, which takes no pending edit. In sorted data the ended row
+      ' moves, and Mono rebuilds its rows under the cell being committed: there the row is ended when it is left.
+      If rowView IsNot Nothing AndAlso rowView.IsEdit AndAlso Not rowView.IsNew AndAlso rowView.DataView.Sort = "" Then rowView.EndEdit()
       IsDirty = True
       RaiseEvent CellValueChanged(Me, column, row)
       RaiseEvent GridChanged(Me, row)
@@ -1002,6 +1004,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
         ValueBeforeEdit = Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+        ' Mono writes a committed value straight into the row, which in sorted data moved it and rebuilt the rows
+        ' under the cell being committed: there the row's edit begins with the cell's, so the row moves when it is left.
+        Dim rowView = TryCast(Rows(e.RowIndex).DataBoundItem, DataRowView)
+        If IsMono AndAlso rowView IsNot Nothing AndAlso rowView.DataView.Sort <> "" Then rowView.BeginEdit()
         MyBase.OnCellBeginEdit(e)
       End Sub
 
@@ -1039,10 +1045,25 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' Leaving the row being added before anything is typed: Mono cancelled it and then failed on a cell of the
       ''' removed row ("The specified cell does not belong to this DataGridView") or started adding again and again,
       ''' leaving blank rows. A move within the row keeps it; a move to another row cancels it and shows the empty
-      ''' row again.
+      ''' row again. In sorted data a changed row is ended before another row becomes current (ended by Mono's move,
+      ''' it moved under the move, which then failed on a cell of the rows it replaced), and the move goes on to the
+      ''' row chosen, wherever it now is.
       ''' </summary>
       Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean,
                                                              validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+        Dim edited = If(IsMono AndAlso CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex >= 0 AndAlso rowIndex >= 0 AndAlso rowIndex <> CurrentCell.RowIndex,
+                        TryCast(CurrentCell.OwningRow.DataBoundItem, DataRowView), Nothing)
+        If edited IsNot Nothing AndAlso Not edited.IsNew AndAlso edited.DataView.Sort <> "" AndAlso edited.IsEdit Then
+          Dim target = TryCast(Rows(rowIndex).DataBoundItem, DataRowView)
+          If Not EndEdit() Then Return False
+          edited.EndEdit()
+          If target IsNot Nothing Then rowIndex = Rows.Cast(Of DataGridViewRow).First(Function(r) TryCast(r.DataBoundItem, DataRowView)?.Row Is target.Row).Index
+          ' Mono then selects the cell at the row's old place.
+          If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub()
+                                                                 ClearSelection()
+                                                                 If CurrentCell IsNot Nothing Then CurrentCell.Selected = True
+                                                               End Sub))
+        End If
         If Not IsMono OrElse rowIndex < 0 OrElse DataSource Is Nothing OrElse CurrentCell Is Nothing OrElse CurrentCell.RowIndex <> NewRowIndex OrElse
            IsCurrentCellInEditMode OrElse Not CBool(NewRowEditingField.GetValue(Me)) Then
           Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
