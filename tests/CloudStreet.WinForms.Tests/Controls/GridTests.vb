@@ -127,6 +127,27 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub AKeyPressedInACellBeingEditedReachesTheFormAsAFieldsDoes()
+    Dim grid = NewGrid(NewData())
+    Dim pressed As New List(Of System.Windows.Forms.Keys)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400), .KeyPreview = True}
+      AddHandler form.KeyDown, Sub(sender, e) pressed.Add(e.KeyCode)
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.View.CurrentCell = grid.View.Rows(0).Cells("qty")
+      grid.View.BeginEdit(True)
+      Dim editor = grid.View.EditingControl
+
+      ' F9 pressed in the cell, as the message loop hands it to the focused editing control.
+      GetType(System.Windows.Forms.Control).GetMethod("ProcessKeyMessage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+        Invoke(editor, {System.Windows.Forms.Message.Create(editor.Handle, &H100, New IntPtr(CInt(System.Windows.Forms.Keys.F9)), IntPtr.Zero)})
+
+      Assert.Equal(System.Windows.Forms.Keys.F9, Assert.Single(pressed))
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub ADoubleClickThatOpensTheRecordOrAClickLeftUnchangedLeavesTheGridUnchanged()
     Dim data = NewData()
     Dim grid = NewGrid(data)

@@ -131,6 +131,7 @@ Namespace CloudStreet.WinForms.Base
       MinimumSize = New Size(1024, 700)
       StartPosition = FormStartPosition.CenterScreen
       If DialogIcon Is Nothing Then DialogIcon = Icon
+      RefocusWhenEnabled(Me)
     End Sub
 
 #End Region
@@ -189,9 +190,11 @@ Namespace CloudStreet.WinForms.Base
           form.Controls.Add(window)
           configuration.DialogForm = form
           configuration.ScreenWindow = window
+          RefocusWhenEnabled(form)
           AddHandler form.KeyDown, Sub(s, e)
-                                     If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(form)
+                                     If e.Alt OrElse e.KeyCode >= Keys.F1 AndAlso e.KeyCode <= Keys.F24 Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(form)
                                      configuration.KeyDown(e)
+                                     If Not form.ContainsFocus Then form.Focus()
                                    End Sub
           AddHandler form.Shown, Sub(s, e)
                                    ReleaseHeldModifierKeys()
@@ -227,6 +230,16 @@ Namespace CloudStreet.WinForms.Base
       For Each key In {Keys.ShiftKey, Keys.ControlKey, Keys.Menu}
         keyState(key) = CByte(keyState(key) And &H7F)
       Next
+    End Sub
+
+    ''' <summary>
+    ''' Under Mono, with no window manager to hand the focus back, no window of the program has the keyboard focus
+    ''' once a modal window (a dialog, a message box) has closed, and the keys reached nothing, the screen's
+    ''' shortcuts included, until a field was clicked. A form enabled again as its modal window closes therefore
+    ''' takes the focus back to its active control.
+    ''' </summary>
+    Private Shared Sub RefocusWhenEnabled(form As Form)
+      AddHandler form.EnabledChanged, Sub(s, e) If form.Enabled AndAlso form.IsHandleCreated Then form.BeginInvoke(New MethodInvoker(Sub() If form.Enabled AndAlso Not form.ContainsFocus Then form.Focus()))
     End Sub
 
     ''' <summary>Closes a screen: a dialog ends with Cancel, a docked screen leaves the form.</summary>
@@ -393,8 +406,10 @@ Namespace CloudStreet.WinForms.Base
         CloseActiveScreen()
         e.Handled = True
       Else
-        If e.Alt Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(Me)
+        If e.Alt OrElse e.KeyCode >= Keys.F1 AndAlso e.KeyCode <= Keys.F24 Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(Me)
         configuration.KeyDown(e)
+        ' Under Mono a shortcut that selects a button while a cell is edited (F12, Alt+S) left the focus nowhere.
+        If Not ContainsFocus Then Focus()
       End If
     End Sub
 

@@ -385,7 +385,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       View.Invalidate()
     End Sub
 
-    ''' <summary>Commits the cell edit open in the grid that has the focus on form, so that an Alt shortcut (Alt+S …) acts on what is typed.</summary>
+    ''' <summary>Commits the cell edit open in the grid that has the focus on form, so that a shortcut (Alt+S, F9 …) acts on what is typed.</summary>
     Friend Shared Sub CommitEditOfFocusedGrid(form As Form)
       Dim focused As Control = form.ActiveControl
       Do While TypeOf focused Is ContainerControl AndAlso DirectCast(focused, ContainerControl).ActiveControl IsNot Nothing
@@ -1091,6 +1091,29 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' <summary>Called with no data bound: no row is being added any more.</summary>
       Friend Sub ForgetRowBeingAdded()
         NewRowEditingField?.SetValue(Me, False)
+      End Sub
+
+      ''' <summary>
+      ''' Mono gives a key pressed in a cell being edited straight to the editing control when that control wants it,
+      ''' and a text cell wants nearly every key, so the form never saw it: the screen's shortcuts (F9 in Sales Order
+      ''' Details), which work in a field, did nothing there. The form sees such a key first, as it does a field's.
+      ''' </summary>
+      Protected Overrides Function ProcessKeyPreview(ByRef m As Message) As Boolean
+        Dim editor = TryCast(EditingControl, IDataGridViewEditingControl)
+        If IsMono AndAlso m.Msg = &H100 AndAlso editor IsNot Nothing AndAlso editor.EditingControlWantsInputKey(CType(m.WParam.ToInt32(), Keys) Or ModifierKeys, False) Then
+          Return DirectCast(Parent, Grid).ProcessKeyPreview(m)
+        End If
+        Return MyBase.ProcessKeyPreview(m)
+      End Function
+
+      ''' <summary>
+      ''' Mono focuses a clicked grid only while its form holds the focus, and a form loses it when its focused
+      ''' button is disabled (Save, Cancel): the grid clicked then stayed without the focus and the screen's
+      ''' shortcuts did nothing until a field was clicked. A click focuses the grid, as it does in .NET.
+      ''' </summary>
+      Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+        If Not ContainsFocus Then Focus()
+        MyBase.OnMouseDown(e)
       End Sub
 
     End Class
