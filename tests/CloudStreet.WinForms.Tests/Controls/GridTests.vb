@@ -126,6 +126,37 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>The empty row opened for typing (F3 in Sales Order Details) and left for another row untouched adds nothing.</summary>
+  <Fact>
+  Public Sub AnInsertedRowLeftUntypedAddsNothing()
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Grid_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      grid.InsertRow()
+      Assert.True(grid.View.IsCurrentCellInEditMode)
+      Dim changedRow As GridRow = Nothing
+      AddHandler grid.GridChanged, Sub(sender, row) changedRow = If(row, changedRow)
+
+      Dim bounds = grid.View.GetCellDisplayRectangle(grid.View.Columns("qty").Index, 2, False)
+      Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+      For Each name In {"OnMouseDown", "OnMouseUp"}
+        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid.View, {click})
+      Next
+
+      Assert.Equal(2, grid.View.CurrentCell.RowIndex)
+      Assert.Equal(3, data.Rows.Count)
+      Assert.Equal(4, grid.View.Rows.Count)
+      Assert.False(grid.IsDirty)
+      Assert.Null(changedRow)
+      Assert.False(grid.View.IsCurrentCellInEditMode)
+    End Using
+  End Sub
+
   <Fact>
   Public Sub AKeyPressedInACellBeingEditedReachesTheFormAsAFieldsDoes()
     Dim grid = NewGrid(NewData())

@@ -118,7 +118,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
       AddHandler View.CellValidating, AddressOf View_CellValidating
       AddHandler View.CellEndEdit, AddressOf View_CellEndEdit
       AddHandler View.DefaultValuesNeeded, AddressOf View_DefaultValuesNeeded
-      AddHandler View.UserAddedRow, AddressOf View_UserAddedRow
       AddHandler View.DataBindingComplete, Sub(s, e) ShowRowErrors()
     End Sub
 
@@ -891,10 +890,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Next
     End Sub
 
-    Private Sub View_UserAddedRow(sender As Object, e As DataGridViewRowEventArgs)
-      IsDirty = True
-    End Sub
-
     ''' <summary>
     ''' A row with a TRAFFICLIGHTID takes its light's colours, buttons whose rule column is False are greyed, rows
     ''' flagged deleted are struck through, and the error button column shows "!" on a row with an error.
@@ -1050,9 +1045,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' Leaving the row being added before anything is typed: Mono cancelled it and then failed on a cell of the
       ''' removed row ("The specified cell does not belong to this DataGridView") or started adding again and again,
       ''' leaving blank rows. A move within the row keeps it; a move to another row cancels it and shows the empty
-      ''' row again. In sorted data a changed row is ended before another row becomes current (ended by Mono's move,
-      ''' it moved under the move, which then failed on a cell of the rows it replaced), and the move goes on to the
-      ''' row chosen, wherever it now is.
+      ''' row again (Mono puts the current cell on the row above as it drops the row: a click there does not open
+      ''' that cell for typing). In sorted data a changed row is ended before another row becomes current (ended by
+      ''' Mono's move, it moved under the move, which then failed on a cell of the rows it replaced), and the move
+      ''' goes on to the row chosen, wherever it now is.
       ''' </summary>
       Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean,
                                                              validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
@@ -1077,7 +1073,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If rowIndex <> NewRowIndex Then
           DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
           PrepareEditingRowMethod.Invoke(Me, {False, False})
-          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+          Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, False)
         End If
         _isAddingRow = True
         Try
@@ -1136,9 +1132,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' Mono focuses a clicked grid only while its form holds the focus, and a form loses it when its focused
       ''' button is disabled (Save, Cancel): the grid clicked then stayed without the focus and the screen's
       ''' shortcuts did nothing until a field was clicked. A click focuses the grid, as it does in .NET.
+      ''' Mono also commits the cell being edited before the click moves: the empty row opened for typing (F3 in
+      ''' Sales Order Details) and left for another row untyped became a blank row. Its edit is cancelled first, as
+      ''' Escape does, so the move drops the row.
       ''' </summary>
       Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         If Not ContainsFocus Then Focus()
+        Dim hit = HitTest(e.X, e.Y)
+        If IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso
+           Equals(CurrentCell.EditedFormattedValue, CurrentCell.FormattedValue) AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing Then CancelEdit()
         MyBase.OnMouseDown(e)
       End Sub
 
