@@ -126,7 +126,7 @@ Public Class GridTests
     End Using
   End Sub
 
-  ''' <summary>The empty row opened for typing (F3 in Sales Order Details) and left for another row untouched adds nothing.</summary>
+  ''' <summary>The empty row opened for typing (F3 in Sales Order Details) and left untouched, for another row or another control, adds nothing.</summary>
   <Fact>
   Public Sub AnInsertedRowLeftUntypedAddsNothing()
     Dim data = NewData()
@@ -154,6 +154,16 @@ Public Class GridTests
       Assert.False(grid.IsDirty)
       Assert.Null(changedRow)
       Assert.False(grid.View.IsCurrentCellInEditMode)
+
+      ' Left for another control (a tab, a field, Save) instead.
+      Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+      form.Controls.Add(saveButton)
+      grid.InsertRow()
+      saveButton.Focus()
+
+      Assert.Equal(3, data.Rows.Count)
+      Assert.False(grid.IsDirty)
+      Assert.Null(changedRow)
     End Using
   End Sub
 

@@ -1139,9 +1139,30 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         If Not ContainsFocus Then Focus()
         Dim hit = HitTest(e.X, e.Y)
-        If IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso
-           Equals(CurrentCell.EditedFormattedValue, CurrentCell.FormattedValue) AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing Then CancelEdit()
+        If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow() Then CancelEdit()
         MyBase.OnMouseDown(e)
+      End Sub
+
+      ''' <summary>Whether the cell being edited is on the empty row with nothing typed (Mono began adding the row on entry).</summary>
+      Private Function IsEditingUntypedNewRow() As Boolean
+        Return IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso
+               Equals(CurrentCell.EditedFormattedValue, CurrentCell.FormattedValue) AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing
+      End Function
+
+      ''' <summary>
+      ''' The grid left (for a tab, a field, Save) with the empty row open for typing and nothing typed: Mono committed
+      ''' it as a blank row. The edit and the row Mono began adding are cancelled instead, as a move to another row does.
+      ''' </summary>
+      Protected Overrides Sub OnLeave(e As EventArgs)
+        If IsEditingUntypedNewRow() Then
+          CancelEdit()
+          If CBool(NewRowEditingField.GetValue(Me)) Then
+            NewRowEditingField.SetValue(Me, False)
+            DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
+            PrepareEditingRowMethod.Invoke(Me, {False, False})
+          End If
+        End If
+        MyBase.OnLeave(e)
       End Sub
 
     End Class
