@@ -167,6 +167,31 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>A tab clicked while a value is still typed into the grid: the value is taken, the screen turns dirty and holds the tab back.</summary>
+  <Fact>
+  Public Sub AValueStillBeingTypedIsTakenBeforeATabIsChosen()
+    Dim lines As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "SalesOrderLine"}
+    Dim main As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "Main"}
+    Dim tabs As New CloudStreet.WinForms.Layout.Tabs.TabStrip(New List(Of CloudStreet.WinForms.Layout.Tabs.Tab) From {lines, main}, "SalesOrderLine")
+    Dim grid = NewGrid(NewData())
+    AddHandler grid.GridChanged, Sub(sender, row) main.ControlPermissions.ModalPermissionType = PermissionType.View
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      form.Controls.Add(grid)
+      form.Controls.Add(tabs.TabDock)
+      form.Show()
+      grid.Focus()
+      grid.View.CurrentCell = grid.View.Rows(1).Cells("qty")
+      grid.View.BeginEdit(True)
+      grid.View.EditingControl.Text = "9"
+      grid.View.NotifyCurrentCellDirty(True)
+
+      main.Header.PerformClick()
+
+      Assert.Equal("SalesOrderLine", tabs.SelectedTab)
+      Assert.True(grid.IsDirty)
+    End Using
+  End Sub
+
   <Fact>
   Public Sub AKeyPressedInACellBeingEditedReachesTheFormAsAFieldsDoes()
     Dim grid = NewGrid(NewData())

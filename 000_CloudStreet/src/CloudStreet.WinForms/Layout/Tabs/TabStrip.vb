@@ -150,8 +150,11 @@ Namespace CloudStreet.WinForms.Layout.Tabs
       Next
     End Sub
 
+    ''' <summary>A value still being typed into a grid is taken first: the screen it turns dirty holds its other tabs back.</summary>
     Private Sub Header_Click(sender As Object, e As EventArgs)
-      ChangeTab(DirectCast(DirectCast(sender, Control).Tag, Tab).Name)
+      Dim tab = DirectCast(DirectCast(sender, Control).Tag, Tab)
+      If TabDock.FindForm() IsNot Nothing Then CloudStreet.WinForms.Controls.Grids.Grid.CommitEditOfFocusedGrid(TabDock.FindForm())
+      If tab.IsSelectable Then ChangeTab(tab.Name)
     End Sub
 
     Private Sub Header_KeyDown(sender As Object, e As KeyEventArgs)
