@@ -227,22 +227,37 @@ Public Class GridTests
       Dim view = grid.View
       grid.Focus()
       Dim bounds = view.GetCellDisplayRectangle(view.Columns("qty").Index, 1, False)
-      Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
-      For Each name In {"OnMouseDown", "OnMouseUp", "OnMouseDown", "OnMouseUp"}
-        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
-      Next
-      GetType(System.Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-        Invoke(view, {New System.Windows.Forms.DataGridViewCellEventArgs(view.Columns("qty").Index, 1)})
+      Dim click = Sub(clicks As Integer)
+                    Dim e As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, clicks, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+                    For Each name In {"OnMouseDown", "OnMouseUp"}
+                      GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {e})
+                    Next
+                  End Sub
+      Dim doubleClick = Sub() GetType(System.Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                          Invoke(view, {New System.Windows.Forms.DataGridViewCellEventArgs(view.Columns("qty").Index, 1)})
+      click(1)
+      click(2)
+      doubleClick()
 
       Assert.False(grid.IsDirty)
       Assert.True(record.Focused)
       Assert.False(data.Rows(1).Field(Of Boolean)("COLUMN_HASCHANGED"))
 
+      ' The cell, current now, double-clicked: an editor opened by the first click would take the second.
+      grid.Focus()
+      click(1)
+      Assert.False(view.IsCurrentCellInEditMode)
+      click(2)
+      doubleClick()
+      Assert.True(record.Focused)
+
       ' A click on the current cell begins editing it too; leaving it as it was is no change.
       grid.Focus()
-      For Each name In {"OnMouseDown", "OnMouseUp"}
-        GetType(System.Windows.Forms.DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
-      Next
+      click(1)
+      Dim waited = Stopwatch.StartNew()
+      Do Until view.IsCurrentCellInEditMode OrElse waited.ElapsedMilliseconds > 3000
+        System.Windows.Forms.Application.DoEvents()
+      Loop
       Assert.True(view.IsCurrentCellInEditMode)
       record.Focus()
 

@@ -972,6 +972,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Private Shared ReadOnly FirstColumnField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("first_col_index", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
       Private _isAddingRow As Boolean
+      Private _isClickOnCurrentCell As Boolean
+      Private WithEvents ClickEditTimer As New Timer With {.Interval = SystemInformation.DoubleClickTime}
 
       Public Sub New()
         If IsMono Then AddHandler HorizontalScrollBar.Scroll, AddressOf HorizontalScrollBar_Scroll
@@ -1052,6 +1054,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' </summary>
       Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean,
                                                              validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+        If _isClickOnCurrentCell Then throughMouseClick = False
         Dim edited = If(IsMono AndAlso CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex >= 0 AndAlso rowIndex >= 0 AndAlso rowIndex <> CurrentCell.RowIndex,
                         TryCast(CurrentCell.OwningRow.DataBoundItem, DataRowView), Nothing)
         If edited IsNot Nothing AndAlso Not edited.IsNew AndAlso edited.DataView.Sort <> "" AndAlso edited.IsEdit Then
@@ -1135,12 +1138,30 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' Mono also commits the cell being edited before the click moves: the empty row opened for typing (F3 in
       ''' Sales Order Details) and left for another row untyped became a blank row. Its edit is cancelled first, as
       ''' Escape does, so the move drops the row.
+      ''' Mono opens the editor of the current cell as soon as it is clicked, so the second click of a double-click
+      ''' there went to the editor and the record never opened (a list's first cell, current when it loads). The edit
+      ''' of a clicked current cell begins once the double-click time has passed without a second click.
       ''' </summary>
       Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         If Not ContainsFocus Then Focus()
         Dim hit = HitTest(e.X, e.Y)
         If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow() Then CancelEdit()
+        ClickEditTimer.Stop()
+        Dim cell = CurrentCell
+        _isClickOnCurrentCell = IsMono AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso cell IsNot Nothing AndAlso
+                                cell.RowIndex = hit.RowIndex AndAlso cell.ColumnIndex = hit.ColumnIndex AndAlso cell.EditType IsNot Nothing
+        Dim isEditDeferred = _isClickOnCurrentCell AndAlso e.Clicks = 1
         MyBase.OnMouseDown(e)
+        _isClickOnCurrentCell = False
+        If isEditDeferred Then
+          ClickEditTimer.Tag = cell
+          ClickEditTimer.Start()
+        End If
+      End Sub
+
+      Private Sub ClickEditTimer_Tick(sender As Object, e As EventArgs) Handles ClickEditTimer.Tick
+        ClickEditTimer.Stop()
+        If Focused AndAlso CurrentCell Is ClickEditTimer.Tag AndAlso Not IsCurrentCellInEditMode Then BeginEdit(True)
       End Sub
 
       ''' <summary>Whether the cell being edited is on the empty row with nothing typed (Mono began adding the row on entry).</summary>
