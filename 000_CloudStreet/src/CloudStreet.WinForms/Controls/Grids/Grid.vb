@@ -1074,8 +1074,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         End If
         NewRowEditingField.SetValue(Me, False)
         If rowIndex <> NewRowIndex Then
-          DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
-          PrepareEditingRowMethod.Invoke(Me, {False, False})
+          CancelAddedRow()
           Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, False)
         End If
         _isAddingRow = True
@@ -1177,13 +1176,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnLeave(e As EventArgs)
         If IsEditingUntypedNewRow() Then
           CancelEdit()
-          If CBool(NewRowEditingField.GetValue(Me)) Then
-            NewRowEditingField.SetValue(Me, False)
-            DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
-            PrepareEditingRowMethod.Invoke(Me, {False, False})
-          End If
+          If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
         End If
         MyBase.OnLeave(e)
+      End Sub
+
+      ''' <summary>Cancels the row Mono began adding and shows the empty row again.</summary>
+      Private Sub CancelAddedRow()
+        NewRowEditingField.SetValue(Me, False)
+        DirectCast(BindingContext(DataSource, DataMember), CurrencyManager).CancelCurrentEdit()
+        PrepareEditingRowMethod.Invoke(Me, {False, False})
       End Sub
 
     End Class
