@@ -1,6 +1,7 @@
 -- Seed rows the program assumes: the Config row, the current version, security groups and the
 -- permissions of roles 1 (Admin) and 8 (System), Client 1 Anonymous, Supplier 4 and Producer 1, the
--- e-mail and security web service RemoteServer rows, the first administrator and the scheduler.
+-- e-mail and security web service RemoteServer rows, the first administrator, the user that shop orders
+-- are sold by, and the scheduler.
 -- Existing rows are left alone, so this runs again safely.
 
 -- The program's version check (Helpers/VersionHelper.vb) compares Major, Minor and Revision of the
@@ -127,6 +128,13 @@ INSERT INTO dbuser (dbuserid, username, displayname, emailaddress, userinitials,
   istemporarypassword, temporarypassword, passworddatetime)
 VALUES (1, 'admin', 'Administrator', 'admin@quavira.example', 'ADM', 1, true, 'Quavira-Admin-1', localtimestamp)
 ON CONFLICT DO NOTHING;
+-- An imported shop order is sold by this user of the System role (its Sale By). It signs in nowhere, so it is
+-- inactive and has no login role; the next free id keeps it clear of users already added.
+INSERT INTO dbuser (dbuserid, username, displayname, userinitials, userroleid, isactive)
+SELECT (SELECT coalesce(max(dbuserid), 0) + 1 FROM dbuser), 'woocommerce', 'WooCommerce Shop', 'WEB', 8, false
+WHERE NOT EXISTS (SELECT 1 FROM dbuser WHERE username = 'woocommerce');
+UPDATE config SET woocommerceimportuid = (SELECT dbuserid FROM dbuser WHERE username = 'woocommerce')
+WHERE configid = 1 AND woocommerceimportuid IS NULL;
 
 INSERT INTO client (clientid, clientname, clientshortname, clienttypeid, isactive, isallowedsales)
 VALUES (1, 'Anonymous', 'Anonymous', 1, true, true) ON CONFLICT DO NOTHING;

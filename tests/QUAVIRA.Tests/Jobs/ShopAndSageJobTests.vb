@@ -112,7 +112,7 @@ Namespace Jobs
         End Sub
 
         <Fact>
-        Public Sub AnImportedShopOrderTotalsWhatTheShopTookAndItsReceiptPaysIt()
+        Public Sub AnImportedShopOrderIsSoldByTheShopsUserTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
                 Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
@@ -131,11 +131,14 @@ Namespace Jobs
 
                 Run(172) ' Woo Commerce Sales Order Import
 
-                Dim order = RENNONOR.DataLayer.ExecuteSqlSelect($"SELECT s.nettotalincvat, s.outstandingreceiptamt FROM dbo.salesorder s " &
-                                                                $"JOIN dbo.clientreceipt r ON r.salesorderid = s.salesorderid WHERE r.woocommercetransactionid = '{sku}'")
+                Dim order = RENNONOR.DataLayer.ExecuteSqlSelect($"SELECT s.nettotalincvat, s.outstandingreceiptamt, u.userinitials FROM dbo.salesorder s " &
+                                                                $"JOIN dbo.clientreceipt r ON r.salesorderid = s.salesorderid LEFT JOIN dbo.dbuser u ON u.dbuserid = s.salebyuid " &
+                                                                $"WHERE r.woocommercetransactionid = '{sku}'")
                 Assert.True(order.IsSingleRow, order.ExtendedErrorMessage)
                 Assert.Equal(44.93D, order.Data.Rows(0).Field(Of Decimal)(0))
                 Assert.Equal(0D, order.Data.Rows(0).Field(Of Decimal)(1))
+                ' Sold by the shop's user, so that its Main Details can be saved.
+                Assert.Equal("WEB", order.Data.Rows(0).Field(Of String)(2))
             Finally
                 RENNONOR.DataLayer.CloseConn()
             End Try
