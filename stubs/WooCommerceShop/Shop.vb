@@ -3,7 +3,7 @@
 ' and order; read, add, change and delete one record. All records live in one JSON file, written after each
 ' change: {"next_id": n, "products": [...], "products/categories": [...], "products/tags": [...],
 ' "orders": [...], "customers": [...]}. Records are kept as sent, with the fields the shop itself fills in
-' (id, dates, defaults, order numbers, line totals, stock).
+' (id, dates, defaults, order numbers, line and shipping totals, stock).
 Imports System.Globalization
 Imports System.Text.Json.Nodes
 
@@ -195,8 +195,9 @@ Friend Module Shop
     End Function
 
     ''' <summary>Order lines take name, SKU and price from the product they name, and the order its totals,
-    ''' where they were not sent; an order that is paid for (processing, on-hold, completed) takes its
-    ''' quantities off the stock of products that manage stock.</summary>
+    ''' where they were not sent; its shipping total and tax are always the sums of its shipping lines. An
+    ''' order that is paid for (processing, on-hold, completed) takes its quantities off the stock of
+    ''' products that manage stock.</summary>
     Private Sub PriceOrder(order As JsonObject)
         SetDefault(order, "line_items", New JsonArray())
         Dim linesTotal = 0D, taxTotal = 0D
@@ -225,8 +226,13 @@ Friend Module Shop
             linesTotal += Amount(line("total"), 0D)
             taxTotal += Amount(line("total_tax"), 0D)
         Next
-        order("shipping_total") = Money(Amount(order("shipping_total"), 0D))
-        order("shipping_tax") = Money(Amount(order("shipping_tax"), 0D))
+        Dim shippingTotal = 0D, shippingTax = 0D
+        For Each node In If(order("shipping_lines")?.AsArray(), New JsonArray())
+            shippingTotal += Amount(node("total"), 0D)
+            shippingTax += Amount(node("total_tax"), 0D)
+        Next
+        order("shipping_total") = Money(shippingTotal)
+        order("shipping_tax") = Money(shippingTax)
         order("total_tax") = Money(taxTotal + Amount(order("shipping_tax"), 0D))
         If order("total") Is Nothing Then order("total") = Money(linesTotal + taxTotal + Amount(order("shipping_total"), 0D) + Amount(order("shipping_tax"), 0D))
         order("total") = Money(Amount(order("total"), 0D))

@@ -124,7 +124,7 @@ Namespace Jobs
                 Using web As New Net.WebClient()
                     web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
                     web.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
-                    web.UploadString(SHOPURL & "orders", $"{{""status"":""processing"",""transaction_id"":""{sku}"",""shipping_total"":""4.13"",""shipping_tax"":""0.82""," &
+                    web.UploadString(SHOPURL & "orders", $"{{""status"":""processing"",""transaction_id"":""{sku}"",""shipping_lines"":[{{""method_title"":""Flat rate"",""total"":""4.13"",""total_tax"":""0.82""}}]," &
                         $"""billing"":{{""first_name"":""Test"",""last_name"":""{sku}"",""email"":""{sku}@example.com""}},""shipping"":{{}}," &
                         $"""line_items"":[{{""sku"":""{sku}"",""quantity"":2,""total"":""33.32"",""total_tax"":""6.66""}}]}}")
                 End Using
