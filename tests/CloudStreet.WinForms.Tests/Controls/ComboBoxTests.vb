@@ -50,4 +50,18 @@ Public Class ComboBoxTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub ClearingAShownListRaisesOneChangeToNothing()
+    Dim combo = NewCombo()
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(combo)
+      form.Show()
+      combo.SelectedValue = 2
+      Dim raised As New List(Of Integer?)
+      AddHandler combo.SelectedValueChanged, Sub(s, e) raised.Add(combo.SelectedValue)
+      combo.SelectedValue = Nothing
+      Assert.Equal(New Integer?() {Nothing}, raised)
+    End Using
+  End Sub
+
 End Class

@@ -14,6 +14,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
                                                                          .AutoCompleteMode = AutoCompleteMode.SuggestAppend,
                                                                          .AutoCompleteSource = AutoCompleteSource.ListItems}
     Private _isAutoComplete As Boolean = True
+    Private _isClearing As Boolean
 
     Public Event SelectedValueChanged(sender As Object, e As EventArgs)
 
@@ -23,7 +24,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
     Public Sub New()
       Controls.Add(_combo)
       _combo.BindingContext = New BindingContext()
-      AddHandler _combo.SelectedIndexChanged, Sub(s, e) If Not AreEventsSuppressed Then RaiseEvent SelectedValueChanged(Me, e)
+      AddHandler _combo.SelectedIndexChanged, Sub(s, e) If Not AreEventsSuppressed AndAlso Not _isClearing Then RaiseEvent SelectedValueChanged(Me, e)
       AddHandler _combo.KeyDown, AddressOf Combo_KeyDown
     End Sub
 
@@ -112,9 +113,14 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
     ''' <summary>Chooses nothing.</summary>
     Public Sub Clear()
       ' A list bound to data chooses its first row again after the first -1: the second -1 clears it.
+      ' That first row is never chosen, so one change is raised, once nothing is chosen.
+      Dim wasChosen = _combo.SelectedIndex >= 0
+      _isClearing = True
       _combo.SelectedIndex = -1
       _combo.SelectedIndex = -1
+      _isClearing = False
       _combo.Text = ""
+      If wasChosen AndAlso Not AreEventsSuppressed Then RaiseEvent SelectedValueChanged(Me, EventArgs.Empty)
     End Sub
 
     Public Sub SelectFirstItem()
