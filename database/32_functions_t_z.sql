@@ -23,6 +23,9 @@ BEGIN
   IF EXISTS (SELECT 1 FROM productvariety WHERE varietyid = p_varietyid) THEN
     RAISE EXCEPTION '*This variety is used by product variety records and cannot be deleted';
   END IF;
+  IF EXISTS (SELECT 1 FROM variety WHERE parentvarietyid = p_varietyid) THEN
+    RAISE EXCEPTION '*This variety is used by variety records and cannot be deleted';
+  END IF;
   DELETE FROM variety WHERE varietyid = p_varietyid;
 END $$;
 

@@ -105,4 +105,19 @@ Public Class AdminFunctionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AVarietyThatIsAnothersParentIsNotDeleted()
+        OpenAsAdmin()
+        Try
+            Dim parentID = RENNONOR.DataLayer.Variety.Save(Nothing, Nothing, "Test variety " & Guid.NewGuid.ToString("N").Substring(0, 8)).ReturnValue
+            Assert.True(RENNONOR.DataLayer.Variety.Save(parentID, Nothing, "Test variety " & Guid.NewGuid.ToString("N").Substring(0, 8)).Success)
+
+            Dim deleted = RENNONOR.DataLayer.Variety.Delete(parentID)
+
+            Assert.Equal(Constants.Enums.ErrorType.SQLValidation, deleted.ErrorTypeID)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
