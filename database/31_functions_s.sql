@@ -1335,18 +1335,18 @@ $$;
 CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" numeric, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" numeric, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m.actualitemqty::numeric,
-    (round((m.actualitemqty - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
-    m.expecteditemqty::numeric,
-    coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
-    coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
-    m.itemcostprice::numeric,
-    (m.actualitemqty - coalesce(m.expecteditemqty, 0))::numeric,
-    (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
-    (fn_productfullname(m_productid.productid))::varchar,
+  SELECT sum(m.actualitemqty)::numeric,
+    sum(round((m.actualitemqty - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
+    sum(m.expecteditemqty)::numeric,
+    coalesce((sum(coalesce(m.actualitemqty, 0)) <> sum(coalesce(m.expecteditemqty, 0))), false)::boolean,
+    coalesce((sum(coalesce(m.expecteditemqty, 0)) <> 0 OR sum(coalesce(m.actualitemqty, 0)) <> 0), false)::boolean,
+    max(m.itemcostprice)::numeric,
+    sum(m.actualitemqty - coalesce(m.expecteditemqty, 0))::numeric,
+    sum(round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     m.stocktakeid::int,
-    (CASE WHEN m.actualitemqty IS NULL THEN 2 WHEN m.actualitemqty <> coalesce(m.expecteditemqty, 0) THEN 3 ELSE 1 END)::int
+    (CASE WHEN sum(m.actualitemqty) IS NULL THEN 2 WHEN sum(m.actualitemqty - coalesce(m.expecteditemqty, 0)) <> 0 THEN 3 ELSE 1 END)::int
   FROM stocktakeitem m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
@@ -1357,7 +1357,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
-  ORDER BY m.stocktakeitemid DESC
+  GROUP BY m.stocktakeid, m.productid
+  ORDER BY max(m.stocktakeitemid) DESC
 $$;
 
 CREATE FUNCTION usp_getstocktarget(p_stocktargetid int DEFAULT NULL)

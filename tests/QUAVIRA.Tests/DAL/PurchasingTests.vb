@@ -142,14 +142,27 @@ Public Class PurchasingTests
     <Fact>
     Public Sub AStockTakesValueDifferenceCountsOnlyTheCountedLines()
         Dim stockTakeID = AddRows("INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
-        AddRows("INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, expecteditemqty, itemcostprice, actualitemqty) VALUES" &
-            " (" & stockTakeID & ", 3, 6, 7, 8), (" & stockTakeID & ", 3, 6, 6, 4), (" & stockTakeID & ", 3, 36, 7, NULL) RETURNING stocktakeid")
+        AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, expecteditemqty, itemcostprice, actualitemqty, productid) VALUES" &
+            " (" & stockTakeID & ", 3, 6, 7, 8, NULL), (" & stockTakeID & ", 3, 6, 6, 4, NULL), (" & stockTakeID & ", 3, 36, 7, NULL, (SELECT productid FROM p)) RETURNING stocktakeid")
 
         Dim listed = RENNONOR.DataLayer.StockTake_List.Get().Data.AsEnumerable().Single(Function(r) r.Field(Of Integer?)(Silos.StockTake_List.Fields.STOCKTAKEID) = stockTakeID)
         Assert.Equal(2D, listed.Field(Of Decimal)(Silos.StockTake_List.Fields.COSTPRICEDIFFERENCE))
         Dim totals = RENNONOR.DataLayer.StocktakeItem_Totals.Get(StockTakeID:=stockTakeID).Data.AsEnumerable()
         Assert.Equal(2D, totals.Sum(Function(r) If(r.Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.COSTPRICEDIFFERENCE), 0D)))
         Assert.Null(totals.Single(Function(r) r.Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.ACTUALITEMQTY) Is Nothing).Field(Of Decimal?)(Silos.StocktakeItem_Totals.Fields.ITEMQTYDIFFERENCE))
+    End Sub
+
+    <Fact>
+    Public Sub AProductCountedInTwoPlacesIsOneRowOfTheStockTakesTotals()
+        Dim stockTakeID = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, stocklocationid, productid, expecteditemqty, itemcostprice, actualitemqty)" &
+            " SELECT t.stocktakeid, 3, sl.stocklocationid, p.productid, 24, 7, sl.qty FROM t, p, (VALUES (3, 5), (NULL, 26)) sl (stocklocationid, qty) RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
+
+        Dim total = RENNONOR.DataLayer.StocktakeItem_Totals.Get(StockTakeID:=stockTakeID).Data.AsEnumerable().Single()
+        Assert.Equal(31D, total.Field(Of Decimal)(Silos.StocktakeItem_Totals.Fields.ACTUALITEMQTY))
+        Assert.Equal(-17D, total.Field(Of Decimal)(Silos.StocktakeItem_Totals.Fields.ITEMQTYDIFFERENCE))
     End Sub
 
     <Fact>
