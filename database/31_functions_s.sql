@@ -620,7 +620,7 @@ $$;
 CREATE FUNCTION usp_getsalesorderline(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_hasrequestedoritemqty boolean DEFAULT NULL)
 RETURNS TABLE ("BATCHQTY" numeric, "BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "CASEPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEID" int, "CLIENTTYPEID" int, "DEFAULTDISPATCHSTOCKLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYROTATIONNO" varchar, "DISCPERCENT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "DISPATCHROTATIONNO" varchar, "EXTRAQTY" numeric, "HASREQUESTEDORITEMQTY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISWEBSHOPSALELOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "LINEPRICEEXCVAT" numeric, "LINEPRICEINCVAT" numeric, "LINEPRICEVAT" numeric, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGINPERCENT" numeric, "NOTES" varchar, "OUTSTANDINGQTY" numeric, "PRICEHASVAT" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTEXT" varchar, "PRODUCTTYPEID" int, "RELATEDPURCHASEORDERLINEID" int, "REQUESTEDQTY" numeric, "SALEBYUSERDISPLAYNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SUBTITLETEXT" varchar, "VATRATE" numeric, "VOUCHERNO" int, "WOOCOMMERCEID" int, "WOOCOMMERCEVOUCHERNO" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (m.itemqty / nullif(m.batchsize, 0))::numeric,
+  SELECT (floor(m.itemqty / nullif(m.batchsize, 0)))::numeric,
     m.batchsize::int,
     m.brokingitemprice::numeric,
     (round(m.brokingitemprice * m.itemqty, 2))::numeric,
@@ -636,7 +636,7 @@ LANGUAGE sql STABLE AS $$
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m.dispatchrotationno::varchar,
-    (greatest(coalesce(m.itemqty, 0) - coalesce(m.requestedqty, m.itemqty, 0), 0))::numeric,
+    (m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0))::numeric,
     coalesce((coalesce(m.requestedqty, 0) <> 0 OR coalesce(m.itemqty, 0) <> 0), false)::boolean,
     coalesce((m_salesorderid.orderstatusid = 8), false)::boolean,
     coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,

@@ -174,6 +174,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ASavedLineGivesTheLineEditorsItsWholeCasesAndLooseItems()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(12, 10D, 10D, 25D, Nothing, productID, salesOrderID, Nothing, 25D, Nothing, Nothing, Nothing))
+
+            ' The editors work the items out again as cases * case size + extra: 25 of 12 is 2 + 1.
+            Dim line = RENNONOR.DataLayer.SalesOrderLine.Get(Nothing, lineID)
+            Assert.Equal(CType(2D, Decimal?), line.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.BATCHQTY))
+            Assert.Equal(CType(1D, Decimal?), line.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.EXTRAQTY))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ALinesDiscountIsTheFractionTheLineEditorsTakeAndGivesBackItsPrice()
         Open()
         Try
