@@ -620,7 +620,7 @@ $$;
 CREATE FUNCTION usp_getsalesorderline(p_salesorderid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_hasrequestedoritemqty boolean DEFAULT NULL)
 RETURNS TABLE ("BATCHQTY" numeric, "BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "BROKINGLINEPRICE" numeric, "CASEPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEID" int, "CLIENTTYPEID" int, "DEFAULTDISPATCHSTOCKLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DELIVERYROTATIONNO" varchar, "DISCPERCENT" numeric, "DISPATCHLOCATIONID" int, "DISPATCHLOCATIONNAME" varchar, "DISPATCHROTATIONNO" varchar, "EXTRAQTY" numeric, "HASREQUESTEDORITEMQTY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDISPATCHTILBURYDUTYPAID" boolean, "ISDUTYPAIDDISPATCHFROMBOND" boolean, "ISWEBSHOPSALELOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "ITEMQTY" numeric, "LINEPRICE" numeric, "LINEPRICEEXCVAT" numeric, "LINEPRICEINCVAT" numeric, "LINEPRICEVAT" numeric, "MAGICNO" varchar, "MARGINFLOORPERCENT" numeric, "MARGINPERCENT" numeric, "NOTES" varchar, "OUTSTANDINGQTY" numeric, "PRICEHASVAT" boolean, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTTEXT" varchar, "PRODUCTTYPEID" int, "RELATEDPURCHASEORDERLINEID" int, "REQUESTEDQTY" numeric, "SALEBYUSERDISPLAYNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SUBTITLETEXT" varchar, "VATRATE" numeric, "VOUCHERNO" int, "WOOCOMMERCEID" int, "WOOCOMMERCEVOUCHERNO" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (m.itemqty / nullif(m.batchsize, 0))::numeric,
+  SELECT (floor(m.itemqty / nullif(m.batchsize, 0)))::numeric,
     m.batchsize::int,
     m.brokingitemprice::numeric,
     (round(m.brokingitemprice * m.itemqty, 2))::numeric,
@@ -636,7 +636,7 @@ LANGUAGE sql STABLE AS $$
     m.dispatchlocationid::int,
     m_dispatchlocationid.locationname::varchar,
     m.dispatchrotationno::varchar,
-    (greatest(coalesce(m.itemqty, 0) - coalesce(m.requestedqty, m.itemqty, 0), 0))::numeric,
+    (m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0))::numeric,
     coalesce((coalesce(m.requestedqty, 0) <> 0 OR coalesce(m.itemqty, 0) <> 0), false)::boolean,
     coalesce((m_salesorderid.orderstatusid = 8), false)::boolean,
     coalesce((m_salesorderid.orderstatusid IN (4, 5, 6, 7)), false)::boolean,
@@ -1335,18 +1335,18 @@ $$;
 CREATE FUNCTION usp_getstocktakeitem_totals(p_dbsearchtext varchar DEFAULT NULL, p_isnotasplanned boolean DEFAULT NULL, p_isnotemptylocation boolean DEFAULT NULL, p_productid int DEFAULT NULL, p_stocktakeid int DEFAULT NULL)
 RETURNS TABLE ("ACTUALITEMQTY" numeric, "COSTPRICEDIFFERENCE" numeric, "EXPECTEDITEMQTY" numeric, "ISNOTASPLANNED" boolean, "ISNOTEMPTYLOCATION" boolean, "ITEMCOSTPRICE" numeric, "ITEMQTYDIFFERENCE" numeric, "LINECOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKTAKEID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m.actualitemqty::numeric,
-    (round((m.actualitemqty - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
-    m.expecteditemqty::numeric,
-    coalesce((coalesce(m.actualitemqty, 0) <> coalesce(m.expecteditemqty, 0)), false)::boolean,
-    coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false)::boolean,
-    m.itemcostprice::numeric,
-    (m.actualitemqty - coalesce(m.expecteditemqty, 0))::numeric,
-    (round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
-    (fn_productfullname(m_productid.productid))::varchar,
+  SELECT sum(m.actualitemqty)::numeric,
+    sum(round((m.actualitemqty - coalesce(m.expecteditemqty, 0)) * m.itemcostprice, 2))::numeric,
+    sum(m.expecteditemqty)::numeric,
+    coalesce((sum(coalesce(m.actualitemqty, 0)) <> sum(coalesce(m.expecteditemqty, 0))), false)::boolean,
+    coalesce((sum(coalesce(m.expecteditemqty, 0)) <> 0 OR sum(coalesce(m.actualitemqty, 0)) <> 0), false)::boolean,
+    max(m.itemcostprice)::numeric,
+    sum(m.actualitemqty - coalesce(m.expecteditemqty, 0))::numeric,
+    sum(round(coalesce(m.actualitemqty, 0) * m.itemcostprice, 2))::numeric,
+    (fn_productfullname(m.productid))::varchar,
     m.productid::int,
     m.stocktakeid::int,
-    (CASE WHEN m.actualitemqty IS NULL THEN 2 WHEN m.actualitemqty <> coalesce(m.expecteditemqty, 0) THEN 3 ELSE 1 END)::int
+    (CASE WHEN sum(m.actualitemqty) IS NULL THEN 2 WHEN sum(m.actualitemqty - coalesce(m.expecteditemqty, 0)) <> 0 THEN 3 ELSE 1 END)::int
   FROM stocktakeitem m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
@@ -1357,7 +1357,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotemptylocation, false) OR coalesce((coalesce(m.expecteditemqty, 0) <> 0 OR coalesce(m.actualitemqty, 0) <> 0), false))
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktakeid IS NULL OR m.stocktakeid = p_stocktakeid)
-  ORDER BY m.stocktakeitemid DESC
+  GROUP BY m.stocktakeid, m.productid
+  ORDER BY max(m.stocktakeitemid) DESC
 $$;
 
 CREATE FUNCTION usp_getstocktarget(p_stocktargetid int DEFAULT NULL)
