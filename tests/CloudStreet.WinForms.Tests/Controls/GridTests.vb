@@ -266,6 +266,32 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>A line's empty note (Sales Lines) opened for typing and left with nothing typed: no change, and the note stays empty (DBNull), not "".</summary>
+  <Fact>
+  Public Sub AnEmptyTextCellLeftEmptyIsNoChange()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    data.Rows(1)("PRODUCTNAME") = DBNull.Value
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      view.CurrentCell = view.Rows(1).Cells("PRODUCTNAME")
+      view.BeginEdit(True)
+
+      view.EndEdit()
+
+      Assert.False(grid.IsDirty)
+      Assert.True(data.Rows(1).IsNull("PRODUCTNAME"))
+    End Using
+  End Sub
+
   <Fact>
   Public Sub AColumnShowsNoMoreThanItsDesignAllows()
     Dim grid = NewGrid(NewData())

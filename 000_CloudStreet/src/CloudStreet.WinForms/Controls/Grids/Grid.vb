@@ -520,7 +520,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Case ColumnKind.Number
           result = New DataGridViewTextBoxColumn With {.CellTemplate = New NumberCell()}
         Case Else
-          result = New DataGridViewTextBoxColumn()
+          result = New DataGridViewTextBoxColumn With {.CellTemplate = New TextCell()}
           If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 Then
             DirectCast(result, DataGridViewTextBoxColumn).MaxInputLength = column.MaxLength.Value
           End If
@@ -1205,6 +1205,22 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim target = If(Nullable.GetUnderlyingType(ValueType), ValueType)
         If target Is GetType(Object) OrElse target Is GetType(String) Then Return number.Value
         Return Convert.ChangeType(number.Value, target, CultureInfo.CurrentCulture)
+      End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The cell of a text column: an empty text is no value (the data's null), as .NET reads it. Mono read it as "",
+    ''' so an empty note opened and left untyped changed the row and was saved as "".
+    ''' </summary>
+    Private Class TextCell
+      Inherits DataGridViewTextBoxCell
+
+      Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle,
+                                                    formattedValueTypeConverter As ComponentModel.TypeConverter,
+                                                    valueTypeConverter As ComponentModel.TypeConverter) As Object
+        If Equals(formattedValue, cellStyle.NullValue) Then Return cellStyle.DataSourceNullValue
+        Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
       End Function
 
     End Class
