@@ -521,6 +521,33 @@ Public Class GridTests
     Next
   End Sub
 
+  ''' <summary>A name being typed into the empty row of a look-up list (Titles): the list's guard lights Save as it is typed, not only once the cell is left.</summary>
+  <Fact>
+  Public Sub AValueBeingTypedIsAChangeTheListChecks()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    Dim isSaveEnabled As Boolean = False
+    AddHandler grid.GridChanged, Sub(sender, row) isSaveEnabled = grid.IsDirty AndAlso grid.CurrentRow() IsNot Nothing AndAlso grid.CurrentRow().ValidationValue(Removable_Columns.ProductName) IsNot Nothing
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      view.CurrentCell = view.Rows(view.Rows.Count - 1).Cells("PRODUCTNAME")
+      view.BeginEdit(True)
+
+      view.EditingControl.Text = "Sir"
+      Assert.True(isSaveEnabled)
+      view.EditingControl.Text = ""
+      Assert.False(isSaveEnabled)
+    End Using
+  End Sub
+
   Friend Structure Related_Columns
     Public Shared Property ProductName As GridColumn
     Public Shared Property RelatedButton As GridColumn

@@ -255,14 +255,14 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>
     ''' The row with the current cell. The empty row for adding counts only when OKToAddRows is True; Nothing
-    ''' when there is no such row. A row typed into is no longer the empty row, though Mono keeps it as the new
-    ''' row until the row is committed.
+    ''' when there is no such row. A row typed into, or being typed into, is no longer the empty row, though Mono
+    ''' keeps it as the new row until the row is committed.
     ''' </summary>
     Public Function CurrentRow(Optional OKToAddRows As Boolean = False) As GridRow
       Dim row = View.CurrentRow
       If row Is Nothing OrElse row.Index < 0 Then Return Nothing
       Dim current As New GridRow(row)
-      If row.IsNewRow AndAlso Not OKToAddRows Then
+      If row.IsNewRow AndAlso Not OKToAddRows AndAlso Not IsCurrentCellTyped() Then
         Dim changed = If(current.DataRow Is Nothing, Nothing, DataColumnOf(current.DataRow.Table, COLUMN_HASCHANGED))
         If changed Is Nothing OrElse Not Equals(current.DataRow(changed), True) Then Return Nothing
       End If
@@ -850,6 +850,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
         RemoveHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
         AddHandler combo.SelectionChangeCommitted, AddressOf Combo_SelectionChangeCommitted
       End If
+      Dim text = TryCast(e.Control, DataGridViewTextBoxEditingControl)
+      If text IsNot Nothing Then
+        RemoveHandler text.TextChanged, AddressOf Editor_TextChanged
+        AddHandler text.TextChanged, AddressOf Editor_TextChanged
+      End If
       Dim column = ColumnAt(View, View.CurrentCell.ColumnIndex)
       If column Is Nothing Then Return
       RaiseEvent CellEditorInitialised(Me, column, New GridRow(View.CurrentRow))
@@ -858,6 +863,22 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Private Sub Combo_SelectionChangeCommitted(sender As Object, e As EventArgs)
       If View.IsCurrentCellInEditMode Then View.CommitEdit(DataGridViewDataErrorContexts.Commit)
     End Sub
+
+    ''' <summary>
+    ''' A value being typed is a change at once (Mono tells the grid of it only when the cell is committed, so the
+    ''' lists kept Save greyed until Enter or Tab): the grid turns dirty and GridChanged lets the screen check the
+    ''' row with the value typed, also when it is typed away again. The text the editor opens with is no change.
+    ''' </summary>
+    Private Sub Editor_TextChanged(sender As Object, e As EventArgs)
+      If _isBinding OrElse AreEventsSuppressed OrElse Not View.IsCurrentCellInEditMode OrElse Not (IsDirty OrElse IsCurrentCellTyped()) Then Return
+      IsDirty = True
+      RaiseEvent GridChanged(Me, New GridRow(View.CurrentRow))
+    End Sub
+
+    ''' <summary>Whether the current cell is being edited and its text differs from its value.</summary>
+    Private Function IsCurrentCellTyped() As Boolean
+      Return View.IsCurrentCellInEditMode AndAlso Not Equals(View.CurrentCell.EditedFormattedValue, View.CurrentCell.FormattedValue)
+    End Function
 
     ''' <summary>
     ''' Checks the typed value against the column's rules: a number out of range, too long a text or no number
