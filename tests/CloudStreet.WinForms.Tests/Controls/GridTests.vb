@@ -306,6 +306,22 @@ Public Class GridTests
     Assert.True(grid.View.Columns("qty").ReadOnly)
   End Sub
 
+  ''' <summary>A list built Visible, to be seen (Users), whose columns are designed Editable: its cells take no typing and its boxes no tick.</summary>
+  <Fact>
+  Public Sub AGridBuiltVisibleShowsItsCellsReadOnly()
+    Flag_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Hidden)
+    Flag_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Editable)
+    Flag_Columns.Selected = New GridColumn("SELECTED", ColumnType.CheckBox, "Locked?", Nothing, PinnedColumnPosition.None, PermissionType.Editable)
+    Dim data = NewData()
+    data.Columns.Add("SELECTED", GetType(Boolean)).DefaultValue = False
+    Dim grid As New Grid("Grid", GetType(Flag_Columns), "PRODUCTNAME", PermissionType.Visible, False, False, True, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+
+    grid.RefreshGrid(data)
+
+    Assert.True(grid.View.Columns("PRODUCTNAME").ReadOnly)
+    Assert.True(grid.View.Columns("SELECTED").ReadOnly)
+  End Sub
+
   <Fact>
   Public Sub ARowThatFailedToSaveShowsItsErrorText()
     Dim data = NewData()

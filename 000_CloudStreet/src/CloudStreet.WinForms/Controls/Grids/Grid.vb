@@ -418,6 +418,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Return current
     End Function
 
+    ''' <summary>
+    ''' A grid built Visible is there to be seen (the Users list, edited in its editor): its cells are read-only
+    ''' whatever its columns are designed, and their grant, allow. (Visible is at the Enabled level, as a field
+    ''' built Visible is for use; grids whose screens save their cells are built at other names.)
+    ''' </summary>
     Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
       Dim permission = PermissionOf(column.ControlPermissions)
       Dim kind = KindOf(column)
@@ -426,7 +431,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         dgvColumn.ReadOnly = True
       Else
         dgvColumn.ReadOnly = permission <> PermissionType.Enabled OrElse String.IsNullOrEmpty(dgvColumn.DataPropertyName) OrElse
-                             kind = ColumnKind.Separator OrElse kind = ColumnKind.Image
+                             kind = ColumnKind.Separator OrElse kind = ColumnKind.Image OrElse ControlPermissions.DesignPermissionType = PermissionType.Visible
       End If
     End Sub
 
