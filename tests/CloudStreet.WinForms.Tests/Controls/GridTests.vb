@@ -266,6 +266,32 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>A line's empty note (Sales Lines) opened for typing and left with nothing typed: no change, and the note stays empty (DBNull), not "".</summary>
+  <Fact>
+  Public Sub AnEmptyTextCellLeftEmptyIsNoChange()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    data.Rows(1)("PRODUCTNAME") = DBNull.Value
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      view.CurrentCell = view.Rows(1).Cells("PRODUCTNAME")
+      view.BeginEdit(True)
+
+      view.EndEdit()
+
+      Assert.False(grid.IsDirty)
+      Assert.True(data.Rows(1).IsNull("PRODUCTNAME"))
+    End Using
+  End Sub
+
   <Fact>
   Public Sub AColumnShowsNoMoreThanItsDesignAllows()
     Dim grid = NewGrid(NewData())
@@ -278,6 +304,22 @@ Public Class GridTests
     Grid_Columns.Qty.ControlPermissions.ModalPermissionType = PermissionType.ReadOnly
     Grid_Columns.Qty.ControlPermissions.ApplyPermissionType()
     Assert.True(grid.View.Columns("qty").ReadOnly)
+  End Sub
+
+  ''' <summary>A list built Visible, to be seen (Users), whose columns are designed Editable: its cells take no typing and its boxes no tick.</summary>
+  <Fact>
+  Public Sub AGridBuiltVisibleShowsItsCellsReadOnly()
+    Flag_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Hidden)
+    Flag_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Editable)
+    Flag_Columns.Selected = New GridColumn("SELECTED", ColumnType.CheckBox, "Locked?", Nothing, PinnedColumnPosition.None, PermissionType.Editable)
+    Dim data = NewData()
+    data.Columns.Add("SELECTED", GetType(Boolean)).DefaultValue = False
+    Dim grid As New Grid("Grid", GetType(Flag_Columns), "PRODUCTNAME", PermissionType.Visible, False, False, True, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+
+    grid.RefreshGrid(data)
+
+    Assert.True(grid.View.Columns("PRODUCTNAME").ReadOnly)
+    Assert.True(grid.View.Columns("SELECTED").ReadOnly)
   End Sub
 
   <Fact>
@@ -493,6 +535,33 @@ Public Class GridTests
         Assert.Contains("Barolo", data.AsEnumerable.Select(Function(r) r.Field(Of String)("PRODUCTNAME")))
       End Using
     Next
+  End Sub
+
+  ''' <summary>A name being typed into the empty row of a look-up list (Titles): the list's guard lights Save as it is typed, not only once the cell is left.</summary>
+  <Fact>
+  Public Sub AValueBeingTypedIsAChangeTheListChecks()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    Dim isSaveEnabled As Boolean = False
+    AddHandler grid.GridChanged, Sub(sender, row) isSaveEnabled = grid.IsDirty AndAlso grid.CurrentRow() IsNot Nothing AndAlso grid.CurrentRow().ValidationValue(Removable_Columns.ProductName) IsNot Nothing
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      view.CurrentCell = view.Rows(view.Rows.Count - 1).Cells("PRODUCTNAME")
+      view.BeginEdit(True)
+
+      view.EditingControl.Text = "Sir"
+      Assert.True(isSaveEnabled)
+      view.EditingControl.Text = ""
+      Assert.False(isSaveEnabled)
+    End Using
   End Sub
 
   Friend Structure Related_Columns
