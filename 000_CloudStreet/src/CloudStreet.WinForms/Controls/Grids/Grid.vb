@@ -1191,8 +1191,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       ''' <summary>Whether the cell being edited is on the empty row with nothing typed (Mono began adding the row on entry).</summary>
       Private Function IsEditingUntypedNewRow() As Boolean
-        Return IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso
-               Equals(CurrentCell.EditedFormattedValue, CurrentCell.FormattedValue) AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing
+        Return IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing
       End Function
 
       ''' <summary>
