@@ -767,9 +767,10 @@ BEGIN
     WHERE stocktakeid = p_stocktakeid AND productid = p_productid AND stocklocationid = p_stocklocationid LIMIT 1;
   END IF;
   IF p_stocktakeitemid IS NULL THEN
-    INSERT INTO stocktakeitem (stocktakeid, locationid, productid, stocklocationid, actualitemqty, expecteditemqty, countbyuid, countdatetime)
+    INSERT INTO stocktakeitem (stocktakeid, locationid, productid, stocklocationid, actualitemqty, expecteditemqty, itemcostprice, countbyuid, countdatetime)
     VALUES (p_stocktakeid, (SELECT locationid FROM stocklocation WHERE stocklocationid = p_stocklocationid), p_productid,
-      p_stocklocationid, p_actualitemqty, fn_stock_qty(p_productid, p_stocklocationid), fn_currentdbuserid(), localtimestamp)
+      p_stocklocationid, p_actualitemqty, fn_stock_qty(p_productid, p_stocklocationid), (SELECT itemcostprice FROM product WHERE productid = p_productid),
+      fn_currentdbuserid(), localtimestamp)
     RETURNING stocktakeitemid INTO p_stocktakeitemid;
   ELSE
     UPDATE stocktakeitem SET actualitemqty = p_actualitemqty, productid = coalesce(p_productid, productid),

@@ -166,6 +166,22 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AnItemAddedToAStockTakeTakesTheProductsCostPrice()
+        Dim rows = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid, itemcostprice) VALUES ('PurchasingTests Wine', true, 1, 8) RETURNING productid)," &
+            " b AS (INSERT INTO dbo.stocklocation (locationid, stocklocationname) VALUES (3, 'PurchasingTests Bin') RETURNING stocklocationid)," &
+            " i AS (INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, stocklocationid, productid, expecteditemqty, itemcostprice, actualitemqty) SELECT t.stocktakeid, 3, 3, p.productid, 36, 8, 26 FROM t, p)" &
+            " SELECT t.stocktakeid, p.productid, b.stocklocationid FROM t, p, b")
+        Dim stockTakeID = rows.Field(Of Integer)("stocktakeid")
+
+        Dim added = RENNONOR.DataLayer.StocktakeItem.Save(5D, rows.Field(Of Integer)("productid"), rows.Field(Of Integer)("stocklocationid"), stockTakeID, Nothing)
+        Assert.True(added.Success, added.ExtendedErrorMessage)
+        Dim total = RENNONOR.DataLayer.StocktakeItem_Totals.Get(StockTakeID:=stockTakeID).Data.AsEnumerable().Single()
+        Assert.Equal(248D, total.Field(Of Decimal)(Silos.StocktakeItem_Totals.Fields.LINECOSTPRICE))
+        Assert.Equal(-40D, total.Field(Of Decimal)(Silos.StocktakeItem_Totals.Fields.COSTPRICEDIFFERENCE))
+    End Sub
+
+    <Fact>
     Public Sub BondedStockTransferredToANewRotationIsOfferedUnderItAndASaleOfItDispatches()
         Dim rows = AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
