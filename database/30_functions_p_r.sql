@@ -461,12 +461,12 @@ $$;
 CREATE FUNCTION usp_getproduct_agedstockreport(p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ITEMCOSTPRICE" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "STOCKQTY" numeric, "TOTALVALUE" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime < localtimestamp - interval '365 days'))::int,
+  SELECT ag.age120days::int,
+    ag.age30days::int,
+    ag.age365days::int,
+    ag.age60days::int,
+    ag.age90days::int,
+    ag.ageolderdays::int,
     coalesce(m.isactive, false)::boolean,
     coalesce(m.isbiodynamic, false)::boolean,
     coalesce(m.isfinewine, false)::boolean,
@@ -484,6 +484,16 @@ LANGUAGE sql STABLE AS $$
     ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid))::numeric,
     (round((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid) * m.itemcostprice, 2))::numeric
   FROM product m
+  -- The stock held, split by the age of the receipts (incoming movements) it came from, newest first.
+  LEFT JOIN LATERAL (SELECT sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days') AS age120days,
+                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '30 days') AS age30days,
+                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days') AS age365days,
+                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days') AS age60days,
+                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days') AS age90days,
+                       sum(mv.qty) FILTER (WHERE mv.movementdatetime < localtimestamp - interval '365 days') AS ageolderdays
+                     FROM (SELECT r.movementdatetime, least(r.itemqty, greatest(coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid), 0)
+                             - sum(r.itemqty) OVER (ORDER BY r.movementdatetime DESC, r.movementid DESC) + r.itemqty, 0)) AS qty
+                           FROM movement r WHERE r.productid = m.productid AND r.itemqty > 0) mv) ag ON true
   WHERE (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m.isorganic, false))

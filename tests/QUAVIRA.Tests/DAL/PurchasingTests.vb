@@ -235,4 +235,16 @@ Public Class PurchasingTests
         Assert.Contains(history, Function(r) r.Field(Of Integer?)(Silos.BondedStockSaleDetails.Fields.LOCATIONID) = 2 AndAlso r.Field(Of Decimal)(Silos.BondedStockSaleDetails.Fields.ITEMQTY) = 6D)
     End Sub
 
+    <Fact>
+    Public Sub AgedStockSplitsTheStockHeldByTheAgeOfTheReceiptsItCameFrom()
+        Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
+        For Each move In {"8, " & productID & ", 3, 1, 36", "10, " & productID & ", 3, 1, -10", "8, " & productID & ", 4, 3, 20"}
+            AddRows("SELECT dbo.fn_movement_add(" & move & ")")
+        Next
+
+        Dim aged = RENNONOR.DataLayer.Product_AgedStockReport.Get(ProductID:=productID).Data.Rows(0)
+        Assert.Equal(46, aged.Field(Of Integer?)(Silos.Product_AgedStockReport.Fields.AGE30DAYS))
+        Assert.Equal(46D, aged.Field(Of Decimal)(Silos.Product_AgedStockReport.Fields.STOCKQTY))
+    End Sub
+
 End Class
