@@ -807,9 +807,9 @@ LANGUAGE sql STABLE AS $$
           cp.clientpriceid, cp.itemprice AS clientitemprice,
           coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productid = p.productid AND pp.clienttypeid = s.clienttypeid AND pp.stocktypeid = s.stocktypeid ORDER BY pp.productpriceid DESC LIMIT 1),
             (SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = CASE WHEN s.stocktypeid IN (3, 5) THEN p.bondedproductpriceid ELSE p.retailproductpriceid END)) AS itemlistprice,
-          (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid) AS stockqty,
+          (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid AND cs.stocktypeid = s.stocktypeid) AS stockqty,
           (SELECT sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid
-            WHERE l.productid = p.productid AND o.orderstatusid IN (4, 5)) AS outstandingqty
+            WHERE l.productid = p.productid AND o.orderstatusid IN (4, 5) AND o.stocktypeid = s.stocktypeid) AS outstandingqty
         FROM product p
         JOIN salesorder s ON s.salesorderid = p_salesorderid
         LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid

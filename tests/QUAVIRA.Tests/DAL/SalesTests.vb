@@ -311,4 +311,28 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ALinesLookUpCountsTheStockAndOpenLinesOfTheOrdersStockType()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' 118 duty paid at Unit, 120 bonded at Inv, and 6 open on a confirmed bonded order.
+            Dim bondedOrderID = CInt(New System.Data.SqlClient.SqlCommand(
+                "WITH cs AS (INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) VALUES (" & productID & ", 3, 1, 118), (" & productID & ", 4, 3, 120))," &
+                " o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid) VALUES (" & clientID & ", 3, 3, 4) RETURNING salesorderid)" &
+                " INSERT INTO dbo.salesorderline (salesorderid, productid, itemqty) SELECT salesorderid, " & productID & ", 6 FROM o RETURNING salesorderid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim lookUp = Function(salesOrderID As Integer) RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, salesOrderID)
+
+            Dim dutyPaid = lookUp(NewOrder(clientID))
+            Assert.Equal(CType(118, Integer?), dutyPaid.GetSingleValue(Of Integer?)(Silos.SalesOrderLine_LookUpInfo.Fields.STOCKQTY))
+            Assert.Null(dutyPaid.GetSingleValue(Of Integer?)(Silos.SalesOrderLine_LookUpInfo.Fields.TOTALOUTSTANDINGQTY))
+            Dim bonded = lookUp(bondedOrderID)
+            Assert.Equal(CType(120, Integer?), bonded.GetSingleValue(Of Integer?)(Silos.SalesOrderLine_LookUpInfo.Fields.STOCKQTY))
+            Assert.Equal(CType(6, Integer?), bonded.GetSingleValue(Of Integer?)(Silos.SalesOrderLine_LookUpInfo.Fields.TOTALOUTSTANDINGQTY))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
