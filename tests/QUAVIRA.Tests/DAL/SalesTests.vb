@@ -319,8 +319,8 @@ Public Class SalesTests
             Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
             ' 118 duty paid at Unit, 120 bonded at Inv, and 6 open on a confirmed bonded order.
             Dim bondedOrderID = CInt(New System.Data.SqlClient.SqlCommand(
-                "WITH cs AS (INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) VALUES (" & productID & ", 3, 1, 118), (" & productID & ", 4, 3, 120))," &
-                " o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid) VALUES (" & clientID & ", 3, 3, 4) RETURNING salesorderid)" &
+                "WITH cs AS (SELECT dbo.fn_movement_add(8, " & productID & ", 3, 1, 118), dbo.fn_movement_add(8, " & productID & ", 4, 3, 120))," &
+                " o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid) SELECT " & clientID & ", 3, 3, 4 FROM cs RETURNING salesorderid)" &
                 " INSERT INTO dbo.salesorderline (salesorderid, productid, itemqty) SELECT salesorderid, " & productID & ", 6 FROM o RETURNING salesorderid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
             Dim lookUp = Function(salesOrderID As Integer) RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, salesOrderID)
 
