@@ -166,6 +166,22 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AnItemAddedToAStockTakeTakesTheProductsCostPrice()
+        Dim rows = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid, itemcostprice) VALUES ('PurchasingTests Wine', true, 1, 8) RETURNING productid)," &
+            " b AS (INSERT INTO dbo.stocklocation (locationid, stocklocationname) VALUES (3, 'PurchasingTests Bin') RETURNING stocklocationid)," &
+            " i AS (INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, stocklocationid, productid, expecteditemqty, itemcostprice, actualitemqty) SELECT t.stocktakeid, 3, 3, p.productid, 36, 8, 26 FROM t, p)" &
+            " SELECT t.stocktakeid, p.productid, b.stocklocationid FROM t, p, b")
+        Dim stockTakeID = rows.Field(Of Integer)("stocktakeid")
+
+        Dim added = RENNONOR.DataLayer.StocktakeItem.Save(5D, rows.Field(Of Integer)("productid"), rows.Field(Of Integer)("stocklocationid"), stockTakeID, Nothing)
+        Assert.True(added.Success, added.ExtendedErrorMessage)
+        Dim total = RENNONOR.DataLayer.StocktakeItem_Totals.Get(StockTakeID:=stockTakeID).Data.AsEnumerable().Single()
+        Assert.Equal(248D, total.Field(Of Decimal)(Silos.StocktakeItem_Totals.Fields.LINECOSTPRICE))
+        Assert.Equal(-40D, total.Field(Of Decimal)(Silos.StocktakeItem_Totals.Fields.COSTPRICEDIFFERENCE))
+    End Sub
+
+    <Fact>
     Public Sub BondedStockTransferredToANewRotationIsOfferedUnderItAndASaleOfItDispatches()
         Dim rows = AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
@@ -217,6 +233,18 @@ Public Class PurchasingTests
         Assert.Equal("PT-CHB2", overview.Field(Of String)(Silos.BondedStockSaleSummary_List.Fields.ROTATIONNO))
         Dim history = RENNONOR.DataLayer.BondedStockSaleDetails.Get(clientID, Nothing, rows.Field(Of Integer)("salesorderlineid")).Data.AsEnumerable
         Assert.Contains(history, Function(r) r.Field(Of Integer?)(Silos.BondedStockSaleDetails.Fields.LOCATIONID) = 2 AndAlso r.Field(Of Decimal)(Silos.BondedStockSaleDetails.Fields.ITEMQTY) = 6D)
+    End Sub
+
+    <Fact>
+    Public Sub AgedStockSplitsTheStockHeldByTheAgeOfTheReceiptsItCameFrom()
+        Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
+        For Each move In {"8, " & productID & ", 3, 1, 36", "10, " & productID & ", 3, 1, -10", "8, " & productID & ", 4, 3, 20"}
+            AddRows("SELECT dbo.fn_movement_add(" & move & ")")
+        Next
+
+        Dim aged = RENNONOR.DataLayer.Product_AgedStockReport.Get(ProductID:=productID).Data.Rows(0)
+        Assert.Equal(46, aged.Field(Of Integer?)(Silos.Product_AgedStockReport.Fields.AGE30DAYS))
+        Assert.Equal(46D, aged.Field(Of Decimal)(Silos.Product_AgedStockReport.Fields.STOCKQTY))
     End Sub
 
 End Class
