@@ -537,6 +537,43 @@ Public Class GridTests
     Next
   End Sub
 
+  ''' <summary>Two names typed into the empty rows of a look-up list (Titles), the second row started with a click, then Save: both reach the data.</summary>
+  <Fact>
+  Public Sub ASecondRowStartedWithAClickIsKeptOnSave()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    Dim data = NewData()
+    Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Controls.Add(saveButton)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim view = grid.View
+      grid.Focus()
+      Dim bounds = view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, view.NewRowIndex, False)
+      For Each name In {"Lord", "Lady"}
+        ' The empty row as shown: the row being typed in shows the next one below it.
+        Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+        bounds.Offset(0, bounds.Height)
+        For Each handler In {"OnMouseDown", "OnMouseUp"}
+          GetType(System.Windows.Forms.DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {click})
+        Next
+        System.Windows.Forms.Application.DoEvents()
+        ' A key typed opens the cell, where the click has not.
+        If Not view.IsCurrentCellInEditMode Then view.BeginEdit(True)
+        view.EditingControl.Text = name
+        view.NotifyCurrentCellDirty(True)
+      Next
+      saveButton.Focus()
+
+      Assert.Equal({"Lord", "Lady"}, data.AsEnumerable.Skip(3).Select(Function(r) r.Field(Of String)("PRODUCTNAME")).ToArray())
+    End Using
+  End Sub
+
   ''' <summary>A name being typed into the empty row of a look-up list (Titles): the list's guard lights Save as it is typed, not only once the cell is left.</summary>
   <Fact>
   Public Sub AValueBeingTypedIsAChangeTheListChecks()

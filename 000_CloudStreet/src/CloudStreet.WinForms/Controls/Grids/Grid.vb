@@ -1116,19 +1116,24 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' Mono leaves the committed row pending in the data and its own rows out of step with it, so that typing
       ''' in or leaving the fresh empty row lost the text, left blank rows or failed. Once the commit is over the
       ''' row is ended, the rows read again and the current cell entered afresh: on the empty row this starts
-      ''' adding the next row, as a click there does.
+      ''' adding the next row, as a click there does. A click on the empty row that committed the row has already
+      ''' opened it for typing, before Mono began adding it (the name typed there was lost on Save): that edit is
+      ''' opened again once the row is entered afresh.
       ''' </summary>
       Private Sub SettleAddedRow(source As Object)
-        If DataSource IsNot source OrElse CurrentCell Is Nothing OrElse IsCurrentCellInEditMode Then Return
+        If DataSource IsNot source OrElse CurrentCell Is Nothing Then Return
+        Dim isEditing = IsCurrentCellInEditMode
         Dim column = CurrentCell.ColumnIndex
         Dim row = CurrentCell.RowIndex
         Dim manager = DirectCast(BindingContext(DataSource, DataMember), CurrencyManager)
         manager.EndCurrentEdit()
+        If IsCurrentCellInEditMode Then CancelEdit()
         manager.Refresh()
         OnDataBindingComplete(New DataGridViewBindingCompleteEventArgs(ComponentModel.ListChangedType.Reset))
         If row >= Rows.Count Then Return
         CurrentCell = Rows(0).Cells(column)
         CurrentCell = Rows(row).Cells(column)
+        If isEditing Then BeginEdit(True)
       End Sub
 
       ''' <summary>Mono ticks a clicked check box only in its editing value and never commits it; it is committed here, as a tick counts at once.</summary>
