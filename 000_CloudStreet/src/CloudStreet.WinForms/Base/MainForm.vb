@@ -182,7 +182,7 @@ Namespace CloudStreet.WinForms.Base
         Dim configuration = CType(Activator.CreateInstance(spawnConfiguration), Configuration)
         configuration.Initialise(spawnParameters)
         If configuration.IsAbortAndClose OrElse configuration.IsAborted Then Return result
-        Using form As New Form With {.Text = configuration.ScreenTitle, .ClientSize = New Size(configuration.DialogWidth, configuration.DialogHeight),
+        Using form As New DialogForm With {.Text = configuration.ScreenTitle, .ClientSize = New Size(configuration.DialogWidth, configuration.DialogHeight),
                                      .FormBorderStyle = FormBorderStyle.FixedDialog, .MaximizeBox = False, .MinimizeBox = False,
                                      .ShowInTaskbar = False, .KeyPreview = True, .StartPosition = FormStartPosition.CenterScreen}
           If DialogIcon IsNot Nothing Then form.Icon = DialogIcon
@@ -241,6 +241,23 @@ Namespace CloudStreet.WinForms.Base
     Private Shared Sub RefocusWhenEnabled(form As Form)
       AddHandler form.EnabledChanged, Sub(s, e) If form.Enabled AndAlso form.IsHandleCreated Then form.BeginInvoke(New MethodInvoker(Sub() If form.Enabled AndAlso Not form.ContainsFocus Then form.Focus()))
     End Sub
+
+    ''' <summary>
+    ''' The form of a dialog. Mono's Enter makes the accept button the active control before it clicks it, also while
+    ''' the button is disabled (OK on the login while the password is empty): the focus left the field for the greyed
+    ''' button, and the keys typed next went to the buttons (the "c" of a password, the mnemonic of Cancel, ended the
+    ''' program). Enter with the accept button disabled does nothing, as in .NET, and the focus stays in the field.
+    ''' </summary>
+    Private Class DialogForm
+      Inherits Form
+
+      Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+        Dim accept = TryCast(AcceptButton, Control)
+        If keyData = Keys.Enter AndAlso accept IsNot Nothing AndAlso Not accept.CanSelect Then Return True
+        Return MyBase.ProcessDialogKey(keyData)
+      End Function
+
+    End Class
 
     ''' <summary>Closes a screen: a dialog ends with Cancel, a docked screen leaves the form.</summary>
     Public Sub CloseScreen(configuration As Configuration)
