@@ -12,6 +12,22 @@ LANGUAGE sql STABLE AS $$
   FROM product p LEFT JOIN producer pr ON pr.producerid = p.producerid WHERE p.productid = p_productid
 $$;
 
+-- A product's stock held, split by the age of the receipts (incoming movements) it came from, newest first, so
+-- that the bands add up to the stock held (Aged Stock and the product's details).
+CREATE OR REPLACE FUNCTION fn_product_agedstock(p_productid int)
+RETURNS TABLE (age120days numeric, age30days numeric, age365days numeric, age60days numeric, age90days numeric, ageolderdays numeric)
+LANGUAGE sql STABLE AS $$
+  SELECT sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days') AS age120days,
+    sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '30 days') AS age30days,
+    sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days') AS age365days,
+    sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days') AS age60days,
+    sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days') AS age90days,
+    sum(mv.qty) FILTER (WHERE mv.movementdatetime < localtimestamp - interval '365 days') AS ageolderdays
+  FROM (SELECT r.movementdatetime, least(r.itemqty, greatest(coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p_productid), 0)
+          - sum(r.itemqty) OVER (ORDER BY r.movementdatetime DESC, r.movementid DESC) + r.itemqty, 0)) AS qty
+        FROM movement r WHERE r.productid = p_productid AND r.itemqty > 0) mv
+$$;
+
 -- The invoiced value of a client's sales orders (invoiced = has an invoice date, not cancelled).
 CREATE OR REPLACE FUNCTION fn_client_invoicedamt(p_clientid int) RETURNS numeric
 LANGUAGE sql STABLE AS $$

@@ -380,12 +380,12 @@ $$;
 CREATE FUNCTION usp_getproduct(p_productid int DEFAULT NULL)
 RETURNS TABLE ("AGE120DAYS" int, "AGE30DAYS" int, "AGE365DAYS" int, "AGE60DAYS" int, "AGE90DAYS" int, "AGEOLDERDAYS" int, "ALLOWSPLITCASETRANSFER" boolean, "BARCODECASENO" varchar, "BARCODENO" varchar, "BONDEDPRICE" numeric, "BONDEDPRODUCTPRICEID" int, "CANBEBOTTLED" boolean, "CLIENTPRICECOUNT" int, "COLOURID" int, "DELIVERYLEADTIMEDAYS" int, "DUTYITEMPRICE" numeric, "EXCISECODE" varchar, "HASMULTIPLESUPPLIERPRICE" boolean, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISORGANIC" boolean, "ISPENDING" boolean, "ISPRODUCTCATEGORYREQ" boolean, "ISSPARKLING" boolean, "ISSTRENGTHREQ" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ISVOLUMEREQ" boolean, "ISWEBALWAYS" boolean, "ISWEBBONDED" boolean, "ISWEBDUTYPAID" boolean, "ISWEBIFSTOCK" boolean, "ITEMCOSTPRICE" numeric, "ITEMDELIVERYCOST" numeric, "LASTUPDATEDTEXT" varchar, "LONGTASTINGNOTE" varchar, "PRODUCERID" int, "PRODUCERSHORTNOTES" varchar, "PRODUCTCATEGORYID" int, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTITEMCOSTCOUNT" int, "PRODUCTNAME" varchar, "PRODUCTNOTEXT" varchar, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTURL" varchar, "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "RETAILPRICE" numeric, "RETAILPRODUCTPRICEID" int, "RRP" numeric, "SHORTTASTINGNOTE" varchar, "SUPPLIERITEMPRICETEXT" varchar, "SUPPLIERPRICEID" int, "TOTALSTOCKQTY" numeric, "TRADEPRICE" numeric, "TRADEPRODUCTPRICEID" int, "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days'))::int,
-    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.productid = m.productid AND mv.itemqty > 0 AND mv.movementdatetime < localtimestamp - interval '365 days'))::int,
+  SELECT ag.age120days::int,
+    ag.age30days::int,
+    ag.age365days::int,
+    ag.age60days::int,
+    ag.age90days::int,
+    ag.ageolderdays::int,
     coalesce(m.allowsplitcasetransfer, false)::boolean,
     m.barcodecaseno::varchar,
     m.barcodeno::varchar,
@@ -451,6 +451,7 @@ LANGUAGE sql STABLE AS $$
     m.vattypeid::int,
     m.vintage::int
   FROM product m
+  LEFT JOIN LATERAL fn_product_agedstock(m.productid) ag ON true
   LEFT JOIN LATERAL (SELECT x.excisecodeid, x.excisecode, x.exciserate FROM excisecode x WHERE x.producttypeid = m.producttypeid
                      AND (x.productcategoryid IS NULL OR x.productcategoryid = m.productcategoryid)
                      ORDER BY x.productcategoryid NULLS LAST LIMIT 1) m_excisecode ON true
@@ -484,16 +485,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid))::numeric,
     (round((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid) * m.itemcostprice, 2))::numeric
   FROM product m
-  -- The stock held, split by the age of the receipts (incoming movements) it came from, newest first.
-  LEFT JOIN LATERAL (SELECT sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '120 days' AND mv.movementdatetime < localtimestamp - interval '90 days') AS age120days,
-                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '30 days') AS age30days,
-                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '365 days' AND mv.movementdatetime < localtimestamp - interval '120 days') AS age365days,
-                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '60 days' AND mv.movementdatetime < localtimestamp - interval '30 days') AS age60days,
-                       sum(mv.qty) FILTER (WHERE mv.movementdatetime >= localtimestamp - interval '90 days' AND mv.movementdatetime < localtimestamp - interval '60 days') AS age90days,
-                       sum(mv.qty) FILTER (WHERE mv.movementdatetime < localtimestamp - interval '365 days') AS ageolderdays
-                     FROM (SELECT r.movementdatetime, least(r.itemqty, greatest(coalesce((SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = m.productid), 0)
-                             - sum(r.itemqty) OVER (ORDER BY r.movementdatetime DESC, r.movementid DESC) + r.itemqty, 0)) AS qty
-                           FROM movement r WHERE r.productid = m.productid AND r.itemqty > 0) mv) ag ON true
+  LEFT JOIN LATERAL fn_product_agedstock(m.productid) ag ON true
   WHERE (NOT coalesce(p_isbiodynamic, false) OR coalesce(m.isbiodynamic, false))
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m.isorganic, false))
