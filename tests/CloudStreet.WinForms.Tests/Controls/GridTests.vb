@@ -322,6 +322,35 @@ Public Class GridTests
     Assert.True(grid.View.Columns("SELECTED").ReadOnly)
   End Sub
 
+  ''' <summary>
+  ''' A confirmed purchase order puts its lines grid, Supplier Note and Scheduled Delivery in the Denied state: each
+  ''' shows its values locked (read-only), as an empty list shows its Export greyed; a column designed Denied (a key or
+  ''' bookkeeping column) stays hidden.
+  ''' </summary>
+  <Fact>
+  Public Sub AGridOrBoxInTheDeniedStateShowsItsValuesLocked()
+    Dim grid = NewGrid(NewData())
+    grid.ControlPermissions.StatePermissionType = PermissionType.Denied
+    grid.ApplyPermissionType()
+    Assert.True(grid.Visible)
+    Assert.True(grid.View.Columns("qty").Visible)
+    Assert.True(grid.View.Columns("qty").ReadOnly)
+
+    Dim note As New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox()
+    note.ControlPermissions.StatePermissionType = PermissionType.Denied
+    note.ControlPermissions.ApplyPermissionType()
+    Assert.True(note.Visible)
+    Assert.True(note.Controls.OfType(Of System.Windows.Forms.TextBox)().Single().ReadOnly)
+    Dim export As New CloudStreet.WinForms.Controls.Buttons.Button()
+    export.ControlPermissions.StatePermissionType = PermissionType.Denied
+    export.ControlPermissions.ApplyPermissionType()
+    Assert.True(export.Visible)
+    Assert.False(export.Enabled)
+
+    Dim errorButton As New GridColumn("COLUMN_ERRORBUTTON", ColumnType.Text, Nothing, 21, PinnedColumnPosition.Left, PermissionType.Denied)
+    Assert.Equal(PermissionType.Hidden, Grid.PermissionOf(errorButton.ControlPermissions))
+  End Sub
+
   <Fact>
   Public Sub ARowThatFailedToSaveShowsItsErrorText()
     Dim data = NewData()

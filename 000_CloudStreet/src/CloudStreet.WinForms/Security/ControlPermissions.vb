@@ -41,7 +41,7 @@ Namespace CloudStreet.WinForms.Security
 
     ''' <summary>
     ''' Called by an owner once it is built (a grid as it first takes its columns): a design permission given
-    ''' after that is the data binder's (a grid hidden while its record is not saved yet, shown once it has
+    ''' after that is the data binder's (a grid locked while its record is not saved yet, usable once it has
     ''' data) and applies as it is, whatever the grant.
     ''' </summary>
     Friend Sub MarkBuilt()

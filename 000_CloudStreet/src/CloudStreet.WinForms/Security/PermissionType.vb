@@ -27,7 +27,6 @@ Namespace CloudStreet.WinForms.Security
     ActionDeny = 481
     AllowNoAccess = 513
     CannotSee = 545
-    Denied = 577
     Deny = 609
     DenyAccess = 641
     DisabledHideRestriction = 673
@@ -121,6 +120,7 @@ Namespace CloudStreet.WinForms.Security
     DataReadonly = 3267
     DataViewer = 3299
     DeleteOrViewOnly = 3331
+    Denied = 579
     Display = 3363
     DisplayOnly = 3395
     Enquiry = 3427

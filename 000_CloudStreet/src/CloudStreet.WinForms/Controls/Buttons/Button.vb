@@ -44,9 +44,12 @@ Namespace CloudStreet.WinForms.Controls.Buttons
       If _button.CanFocus Then _button.Focus()
     End Sub
 
-    ''' <summary>A read-only button still works when it neither changes data nor is held back by a modal state.</summary>
+    ''' <summary>
+    ''' A read-only button still works when it neither changes data nor is held back by a modal state, nor is put
+    ''' in the Denied state by its screen (Supplier Invoices' Export while the list is empty).
+    ''' </summary>
     Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
-      If isReadOnly AndAlso (IsDataAction OrElse ControlPermissions.IsModal) Then Enabled = False
+      If isReadOnly AndAlso (IsDataAction OrElse ControlPermissions.IsModal OrElse ControlPermissions.CurrentPermissionType = Security.PermissionType.Denied) Then Enabled = False
     End Sub
 
     ''' <summary>Puts back the caption the button was given first.</summary>

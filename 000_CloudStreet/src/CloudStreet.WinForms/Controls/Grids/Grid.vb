@@ -408,11 +408,13 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' security group is resolved through its design permission (a column designed Hidden is hidden for a
     ''' limited grant and shown for a full one). A column without a group has no grant to resolve its design
     ''' through, so its design applies as it is: the data binders switch the error button between Hidden and
-    ''' ReadOnly this way, and key columns designed Invisible stay hidden.
+    ''' ReadOnly this way, and key columns designed Invisible stay hidden, as do those designed Denied (the key
+    ''' and bookkeeping columns of Suppliers and Till Reconciliations, Client Stock's error button without errors).
     ''' </summary>
     Friend Shared Function PermissionOf(permissions As ControlPermissions) As PermissionType
       Dim current = permissions.CurrentLevel
       If Not String.IsNullOrEmpty(permissions.SecurityGroup) Then Return current
+      If permissions.DesignPermissionType = PermissionType.Denied Then Return PermissionType.Hidden
       Dim design = ControlPermissions.Level(permissions.DesignPermissionType)
       If design > PermissionType.NotSet AndAlso design < current Then Return design
       Return current
@@ -421,7 +423,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' <summary>
     ''' A grid built Visible is there to be seen (the Users list, edited in its editor): its cells are read-only
     ''' whatever its columns are designed, and their grant, allow. (Visible is at the Enabled level, as a field
-    ''' built Visible is for use; grids whose screens save their cells are built at other names.)
+    ''' built Visible is for use; grids whose screens save their cells are built at other names.) So are the cells
+    ''' of a grid its screen locks by putting it in the Denied state (a confirmed or cancelled purchase order's
+    ''' lines), while a grid set Read or another ReadOnly name keeps the cells its columns allow.
     ''' </summary>
     Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
       Dim permission = PermissionOf(column.ControlPermissions)
@@ -431,7 +435,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
         dgvColumn.ReadOnly = True
       Else
         dgvColumn.ReadOnly = permission <> PermissionType.Enabled OrElse String.IsNullOrEmpty(dgvColumn.DataPropertyName) OrElse
-                             kind = ColumnKind.Separator OrElse kind = ColumnKind.Image OrElse ControlPermissions.DesignPermissionType = PermissionType.Visible
+                             kind = ColumnKind.Separator OrElse kind = ColumnKind.Image OrElse ControlPermissions.DesignPermissionType = PermissionType.Visible OrElse
+                             ControlPermissions.CurrentPermissionType = PermissionType.Denied
       End If
     End Sub
 
