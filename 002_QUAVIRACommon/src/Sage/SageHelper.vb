@@ -778,14 +778,15 @@ Public Class SageHelper
     End Function
 
     ''' <summary>
-    ''' Matches ProcessName exactly and case-sensitively against "Sage50API", without the ".exe"
-    ''' extension. The loop exits at the first match, so isKillProcess ends at most one process.
+    ''' Looks up only the processes named "Sage50API" (without the ".exe" extension), so other
+    ''' processes ending meanwhile do not matter, and matches ProcessName exactly and case-sensitively.
+    ''' The loop exits at the first match, so isKillProcess ends at most one process.
     ''' </summary>
     Private Function IsSageAPIRunning(Optional ByVal isKillProcess As Boolean = False) As Boolean
 
         Dim isRunning As Boolean = False
 
-        For Each p As Process In Process.GetProcesses()
+        For Each p As Process In Process.GetProcessesByName("Sage50API")
 
             If p.ProcessName = "Sage50API" Then
                 isRunning = True
