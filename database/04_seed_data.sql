@@ -60,6 +60,11 @@ VALUES (1, 'BoA', 1, true, false, 1, 2, 'QUAVIRA Wine Merchants' || chr(10) || '
        (3, 'Unit', 2, true, true, 1, 1, 'QUAVIRA Wine Merchants' || chr(10) || 'The Unit', 'quavira@quavira.example'),
        (127, 'Inv', 3, true, false, 1, 4, 'QUAVIRA Wine Merchants' || chr(10) || 'Investment Stock', 'quavira@quavira.example')
 ON CONFLICT DO NOTHING;
+-- The depot that QUAVIRA Agencies clients are sold from (location.iswwagency): the only sale depot that an
+-- agency client's order lists, and left out of every other client's and the users' depot lists. It holds no stock.
+INSERT INTO location (locationid, locationname, locationtypeid, isactive, isheadoffice, iswwagency, remoteserverid, sortorder, addresstext, contacttext)
+VALUES (4, 'Agencies', 2, true, false, true, 1, 5, 'QUAVIRA Wine Merchants' || chr(10) || 'QUAVIRA Agencies', 'quavira@quavira.example')
+ON CONFLICT DO NOTHING;
 INSERT INTO stocklocation (locationid, stocklocationname)
 SELECT l.locationid, l.locationname || ' Main' FROM location l
 WHERE l.locationid IN (1, 2, 3, 127) AND NOT EXISTS (SELECT 1 FROM stocklocation s WHERE s.locationid = l.locationid);

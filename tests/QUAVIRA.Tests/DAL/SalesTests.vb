@@ -22,9 +22,9 @@ Public Class SalesTests
         Return CInt(result.ReturnValue)
     End Function
 
-    Private Shared Function NewClient(clientTypeID As Integer, Optional isSentStatements As Boolean = False) As Integer
+    Private Shared Function NewClient(clientTypeID As Integer, Optional isSentStatements As Boolean = False, Optional isWWAgency As Boolean = False) As Integer
         Return Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, clientTypeID,
-            Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, isSentStatements, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, isSentStatements, Nothing, Nothing, Nothing, isWWAgency, Nothing, Nothing))
     End Function
 
     Private Shared Function NewOrder(clientID As Integer) As Integer
@@ -136,6 +136,28 @@ Public Class SalesTests
             Assert.Equal(locationID, RENNONOR.DataLayer.ClientStatement.Get(statementID).GetSingleValue(Of Integer?)(Silos.ClientStatement.Fields.LOCATIONID))
         Finally
             RENNONOR.DataLayer.DBUser_UpdateCurrentLocation.Execute(formerLocationID, adminID)
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnAgencyClientsOrderIsSoldFromTheAgencyDepotThatNoOtherDepotListHolds()
+        Open()
+        Try
+            Dim clientID = NewClient(2, isWWAgency:=True)
+            ' The Sale Depot list as Add Sales Order fills it for the client (SalesOrder Editor, IsWWAgency_TextChanged).
+            Dim client = RENNONOR.DataLayer.Client_SimpleList.Get(clientID, False)
+            Dim saleDepots = RENNONOR.DataLayer.Location_SimpleList.Get(True, False, True, client.GetSingleValue(Of Boolean)(Silos.Client_SimpleList.Fields.ISNOTWWAGENCY, True),
+                                                                        client.GetSingleValue(Of Boolean)(Silos.Client_SimpleList.Fields.ISWWAGENCY, True), False, True, False)
+            Dim depotID = Ids(saleDepots.Data, Silos.Location_SimpleList.Fields.LOCATIONID).FirstOrDefault()
+            Assert.NotNull(depotID)
+
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, 3, Nothing, Nothing, depotID, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Assert.Equal(depotID, RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.SALELOCATIONID))
+            ' Another client's Sale Depot list and the users' depot list (DBUser Editor) leave it out.
+            Assert.DoesNotContain(depotID, Ids(RENNONOR.DataLayer.Location_SimpleList.Get(True, False, True, True, False, False, True, False).Data, Silos.Location_SimpleList.Fields.LOCATIONID))
+            Assert.DoesNotContain(depotID, Ids(RENNONOR.DataLayer.Location_SimpleList.Get(True, False, True, True, False, True, True, False).Data, Silos.Location_SimpleList.Fields.LOCATIONID))
+        Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
     End Sub
