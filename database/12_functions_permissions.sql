@@ -209,11 +209,11 @@ BEGIN
 END $$;
 
 -- Issues a temporary password; the security refresh job sets the login role to it and e-mails it.
-CREATE FUNCTION usp_permissions_processdbuser_passwordresetrequest(p_dbuserid int DEFAULT NULL, p_webuid int DEFAULT NULL,
-  p_isadminreset boolean DEFAULT false)
+CREATE FUNCTION usp_permissions_processdbuser_passwordresetrequest(p_dbuserid int DEFAULT NULL, p_temporarypassword varchar DEFAULT NULL,
+  p_issqlloginmissing boolean DEFAULT false)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  UPDATE dbuser SET istemporarypassword = true, temporarypassword = encode(gen_random_bytes(9), 'base64'),
+  UPDATE dbuser SET istemporarypassword = true, temporarypassword = coalesce(p_temporarypassword, encode(gen_random_bytes(9), 'base64')),
     ispasswordresetemailpending = true, passwordresetrequestdatetime = localtimestamp, islocked = false, failedlogincount = 0
   WHERE dbuserid = p_dbuserid AND isactive;
   IF NOT FOUND THEN RAISE EXCEPTION '*The user could not be found or is inactive'; END IF;

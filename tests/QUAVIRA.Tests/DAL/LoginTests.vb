@@ -64,4 +64,21 @@ Public Class LoginTests
         Assert.False(RENNONOR.DataLayer.DBConnection.IsOpen)
     End Sub
 
+    <Fact>
+    Public Sub AnAdministratorResetsAUsersPasswordFromTheUsersList()
+        RENNONOR.DataLayer = New AppDBService()
+        Assert.True(RENNONOR.DataLayer.OpenConn(SERVER, "QUAVIRA", RENNONOR.AppNamespace & "_" & USER_NAME, PASSWORD), RENNONOR.DataLayer.DBConnection.ConnectionError)
+        Try
+            Dim name As String = "Test" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim user = RENNONOR.DataLayer.DBUser.Save(Nothing, name, $"{name}@quavira.example", True, Nothing, Nothing, name, 1, False, Nothing, False)
+            Assert.True(user.Success, user.ExtendedErrorMessage)
+
+            Dim reset = RENNONOR.DataLayer.DBUser_PasswordResetRequest.Execute(user.ReturnValue)
+
+            Assert.True(reset.Success, reset.ExtendedErrorMessage)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
