@@ -555,7 +555,7 @@ BEGIN
   IF v_job.isimmediate THEN
     RAISE EXCEPTION '*The job ''%'' is already queued', v_job.jobdisplayname;
   END IF;
-  UPDATE dbschedulejob SET isimmediate = true, immediatedatetime = localtimestamp, parametertext = p_parametertext,
+  UPDATE dbschedulejob SET isimmediate = true, immediatedatetime = localtimestamp, parametertext = coalesce(p_parametertext, parametertext),
     requestedbyuid = (SELECT dbuserid FROM dbuser WHERE lower('QUAVIRA_' || username) = lower(session_user))
   WHERE jobid = v_job.jobid;
   RAISE NOTICE 'The job ''%'' has been queued', v_job.jobdisplayname;

@@ -29,6 +29,24 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ManageBackupsQueuedWithoutParametersKeepsItsRetentionDays()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                ' Manage Backups (JobDefID 901, JobID 9001), cleared of a request left by an earlier run.
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(9001)
+                Dim queued = RENNONOR.DataLayer.DBSchedule_Immediate.Execute(901, Nothing)
+                Assert.True(queued.Success, queued.ExtendedErrorMessage)
+
+                Dim result = JobManager.Execute(jobID:=9001)
+
+                Assert.True(result.Result = EventStatus.Completed, result.NotesText)
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
