@@ -41,11 +41,11 @@ Namespace EventLog.List
 
             Dim gridFeedDataTable = Grid_DATA.CacheItem.Data.Clone
             For Each row As DataRow In Grid_DATA.CacheItem.Data.Rows
-                If eventDate.HasValue AndAlso row.Field(Of Date?)(EventLog_List.Fields.EVENTDATE) <> eventDate.Value.Date Then Continue For
-                If eventStatusID.HasValue AndAlso row.Field(Of Integer?)(EventLog_List.Fields.FILTEREVENTSTATUSID) <> eventStatusID Then Continue For
-                If schedulerID.HasValue AndAlso row.Field(Of Integer?)(EventLog_List.Fields.SCHEDULERID) <> schedulerID Then Continue For
-                If scheduleID.HasValue AndAlso row.Field(Of Integer?)(EventLog_List.Fields.SCHEDULEID) <> scheduleID Then Continue For
-                If jobID.HasValue AndAlso row.Field(Of Integer?)(EventLog_List.Fields.JOBID) <> jobID Then Continue For
+                If eventDate.HasValue AndAlso Not eventDate.Value.Date.Equals(row.Field(Of Date?)(EventLog_List.Fields.EVENTDATE)) Then Continue For
+                If eventStatusID.HasValue AndAlso Not eventStatusID.Equals(row.Field(Of Integer?)(EventLog_List.Fields.FILTEREVENTSTATUSID)) Then Continue For
+                If schedulerID.HasValue AndAlso Not schedulerID.Equals(row.Field(Of Integer?)(EventLog_List.Fields.SCHEDULERID)) Then Continue For
+                If scheduleID.HasValue AndAlso Not scheduleID.Equals(row.Field(Of Integer?)(EventLog_List.Fields.SCHEDULEID)) Then Continue For
+                If jobID.HasValue AndAlso Not jobID.Equals(row.Field(Of Integer?)(EventLog_List.Fields.JOBID)) Then Continue For
                 If isScheduled AndAlso Not row.Field(Of Boolean?)(EventLog_List.Fields.ISSCHEDULED).GetValueOrDefault Then Continue For
                 If searchText <> "" Then
                     Dim text = String.Join(" ", {EventLog_List.Fields.JOBDISPLAYNAME, EventLog_List.Fields.SCHEDULENAME, EventLog_List.Fields.COMPOSITEEVENTSTATUSNAME, EventLog_List.Fields.EVENTTYPENAME, EventLog_List.Fields.USERNAME}.Select(Function(c) If(row.Field(Of String)(c), ""))).ToUpperInvariant
