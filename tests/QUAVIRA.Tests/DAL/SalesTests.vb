@@ -141,6 +141,28 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TheStatementListGivesAnAgedDebtInPoundsAndPence()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderLine_GiftVoucher.Save(12.5D, Nothing, salesOrderID, Nothing, Nothing))
+            Confirm(salesOrderID)
+            ' Invoiced 40 days ago, so the debt falls in the 30-60 days band.
+            Using command As New SqlClient.SqlCommand("UPDATE dbo.salesorder SET invoicedate = current_date - 40 WHERE salesorderid = " & salesOrderID, RENNONOR.DataLayer.DBConnection.Conn)
+                command.ExecuteNonQuery()
+            End Using
+            Saved(RENNONOR.DataLayer.ClientStatement_Generate.Execute(clientID))
+
+            ' Read as the list's grid reads it (30-60 days, shown in pounds and pence).
+            Dim statement = RENNONOR.DataLayer.ClientStatement_List.Get(ClientID:=clientID)
+            Assert.Equal(12.5D, CDec(statement.Data.Rows(0)(Silos.ClientStatement_List.Fields.AGE30DAYS)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnAgencyClientsOrderIsSoldFromTheAgencyDepotThatNoOtherDepotListHolds()
         Open()
         Try
