@@ -1017,7 +1017,7 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_salesanalysis_emailaddress(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_varietyid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_iscredit boolean DEFAULT NULL, p_isdelivery boolean DEFAULT NULL, p_isnotdelivery boolean DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL)
 RETURNS TABLE ("ACCOUNTMANAGERUID" int, "CLIENTID" int, "CLIENTNAME" varchar, "CLIENTPRICEGROUPID" int, "CLIENTTYPEID" int, "COLOURID" int, "DELIVERYMETHODID" int, "DISPATCHLOCATIONID" int, "FILTERORDERSTATUSID" int, "FILTERSALELOCATIONID" int, "INVOICEPOSTCODE" varchar, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISCREDIT" boolean, "ISDELIVERY" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISNOTDELIVERY" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISTILBURYDISPATCH" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "ORDERCONTACTEMAIL" varchar, "ORDERCONTACTFIRSTNAME" varchar, "ORDERCONTACTID" int, "ORDERCONTACTLASTNAME" varchar, "PAYMENTMETHODID" int, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "REGIONID" int, "SALEBYUID" int, "STOCKTYPEID" int, "SUPPLIERID" int, "VARIETYID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m_clientid.accountmanageruid::int,
+  SELECT DISTINCT ON (m_clientid.clientname, m.clientid, m_salesorderid.ordercontactid) m_clientid.accountmanageruid::int,
     m.clientid::int,
     m_clientid.clientname::varchar,
     m_clientid.clientpricegroupid::int,
@@ -1106,7 +1106,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false))
-  ORDER BY m.salesorderlineid DESC
+  ORDER BY m_clientid.clientname, m.clientid, m_salesorderid.ordercontactid, m.salesorderlineid DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_search(p_dbsearchtext varchar DEFAULT NULL, p_clientid int DEFAULT NULL, p_salesorderlineid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL)

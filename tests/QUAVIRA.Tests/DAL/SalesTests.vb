@@ -163,6 +163,22 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TheSalesAnalysisEmailListHoldsAnOrdersContactOnceWhateverItsLines()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            AddGiftVoucher(salesOrderID)
+            AddGiftVoucher(salesOrderID)
+
+            Dim emailList = RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis_EMailAddress.Get(ClientID:=clientID)
+            Assert.Equal(1, emailList.Data.Rows.Count)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnAgencyClientsOrderIsSoldFromTheAgencyDepotThatNoOtherDepotListHolds()
         Open()
         Try
