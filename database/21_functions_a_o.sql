@@ -1705,8 +1705,8 @@ LANGUAGE sql STABLE AS $$
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (coalesce((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
-    (pa1127.paymentmethodname)::varchar, (cl1117.receiptamt)::numeric, (cl1117.receiptdatetime)::timestamp,
-    (t.unallocatedamt)::numeric
+    (pa1127.paymentmethodname)::varchar, (CASE WHEN coalesce(cl1117.ispayment, false) THEN -cl1117.receiptamt ELSE cl1117.receiptamt END)::numeric,
+    (cl1117.receiptdatetime)::timestamp, (CASE WHEN coalesce(cl1117.ispayment, false) THEN -t.unallocatedamt ELSE t.unallocatedamt END)::numeric
   FROM clientstatementreceipt t
   LEFT JOIN clientreceipt cl1117 ON cl1117.clientreceiptid = t.clientreceiptid
   LEFT JOIN paymentmethod pa1127 ON pa1127.paymentmethodid = cl1117.paymentmethodid

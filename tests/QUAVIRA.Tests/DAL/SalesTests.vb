@@ -163,6 +163,26 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub AStatementsPaymentsTotalTakesARefundOffAsItsPaymentsSummaryDoes()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            ' A BACS receipt of 50 and a BACS refund of 2, neither allocated.
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, False, Nothing, 4, 50D, Nothing, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, True, Nothing, 4, 2D, Nothing, Nothing, Nothing, Nothing))
+            Dim statementID = Saved(RENNONOR.DataLayer.ClientStatement_Generate.Execute(clientID))
+
+            ' The statement's Payments grid sums the unallocated amounts.
+            Dim receipts = RENNONOR.DataLayer.ClientStatementReceipt.Get(statementID)
+            Dim total = receipts.Data.AsEnumerable().Sum(Function(row) CDec(row(Silos.ClientStatementReceipt.Fields.UNALLOCATEDAMT)))
+            Assert.Equal(48D, CDec(RENNONOR.DataLayer.ClientStatement.Get(statementID).GetSingleValue(Of Decimal?)(Silos.ClientStatement.Fields.RECEIPTTOTAL)))
+            Assert.Equal(48D, total)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheSalesAnalysisEmailListHoldsAnOrdersContactOnceWhateverItsLines()
         Open()
         Try
