@@ -85,6 +85,31 @@ Public Class PriceAndInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub AConfirmedSaleKeepsTheCostItWasSoldAtInTheSalesAnalysis()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 5D, clientID)
+            Dim order = RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(order.Success, order.ExtendedErrorMessage)
+            Dim line = RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, Nothing, 12D, 1D, Nothing, productID, order.ReturnValue, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(line.Success, line.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Confirm.Execute(order.ReturnValue).Success)
+
+            ' The wine costs more afterwards, and the order's line totals are worked out again.
+            Using command As New SqlCommand("UPDATE dbo.product SET itemcostprice = 9 WHERE productid = " & productID, RENNONOR.DataLayer.DBConnection.Conn)
+                command.ExecuteNonQuery()
+            End Using
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(order.ReturnValue).Success)
+
+            Dim analysis = RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.Get(ClientID:=clientID)
+            Assert.Equal(5D, CDec(analysis.Data.Rows(0)(Silos.SalesOrderLine_SalesAnalysis.Fields.ITEMCOSTPRICE)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnExceptionPriceIsItsIncVATPriceAndItsMarginIsAFractionBeforeVAT()
         OpenAsAdmin()
         Try
