@@ -1654,16 +1654,16 @@ CREATE FUNCTION usp_getclientstatement_list(p_dbsearchtext varchar DEFAULT NULL,
   p_iswwagency boolean DEFAULT NULL, p_accountmanageruid int DEFAULT NULL,
   p_lastsalelocationid int DEFAULT NULL, p_haspositivestatementbalance boolean DEFAULT NULL,
   p_hasstatementcontact boolean DEFAULT NULL)
-RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "AGE30DAYS" int, "AGE60DAYS" int,
-  "AGE90DAYS" int, "AGECURRENT" numeric, "AGEOLDERDAYS" int, "CLIENTID" int, "CLIENTNAME" varchar,
+RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar, "AGE30DAYS" numeric, "AGE60DAYS" numeric,
+  "AGE90DAYS" numeric, "AGECURRENT" numeric, "AGEOLDERDAYS" numeric, "CLIENTID" int, "CLIENTNAME" varchar,
   "CLIENTSTATEMENTID" int, "CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DIRECTDEBITSCHEDULETYPENAME" varchar,
   "FILTERDIRECTDEBITSCHEDULETYPEID" int, "HASPOSITIVESTATEMENTBALANCE" boolean, "HASSTATEMENTCONTACT" boolean,
   "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISSENT" boolean, "ISWWAGENCY" boolean,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "RECEIPTTOTAL" numeric, "SALETOTAL" numeric,
   "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db1097.displayname)::varchar, (t.age30days)::int, (t.age60days)::int,
-    (t.age90days)::int, (t.agecurrent)::numeric, (t.ageolderdays)::int, (t.clientid)::int,
+  SELECT (t.accountmanageruid)::int, (db1097.displayname)::varchar, (t.age30days)::numeric, (t.age60days)::numeric,
+    (t.age90days)::numeric, (t.agecurrent)::numeric, (t.ageolderdays)::numeric, (t.clientid)::int,
     (cl1098.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
     (cl1099.clienttypename)::varchar, (di1100.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(coalesce(t.statementbalance, 0) > 0, false))::boolean,
@@ -1705,8 +1705,8 @@ LANGUAGE sql STABLE AS $$
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (coalesce((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
-    (pa1127.paymentmethodname)::varchar, (cl1117.receiptamt)::numeric, (cl1117.receiptdatetime)::timestamp,
-    (t.unallocatedamt)::numeric
+    (pa1127.paymentmethodname)::varchar, (CASE WHEN coalesce(cl1117.ispayment, false) THEN -cl1117.receiptamt ELSE cl1117.receiptamt END)::numeric,
+    (cl1117.receiptdatetime)::timestamp, (CASE WHEN coalesce(cl1117.ispayment, false) THEN -t.unallocatedamt ELSE t.unallocatedamt END)::numeric
   FROM clientstatementreceipt t
   LEFT JOIN clientreceipt cl1117 ON cl1117.clientreceiptid = t.clientreceiptid
   LEFT JOIN paymentmethod pa1127 ON pa1127.paymentmethodid = cl1117.paymentmethodid

@@ -141,6 +141,64 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TheStatementListGivesAnAgedDebtInPoundsAndPence()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderLine_GiftVoucher.Save(12.5D, Nothing, salesOrderID, Nothing, Nothing))
+            Confirm(salesOrderID)
+            ' Invoiced 40 days ago, so the debt falls in the 30-60 days band.
+            Using command As New SqlClient.SqlCommand("UPDATE dbo.salesorder SET invoicedate = current_date - 40 WHERE salesorderid = " & salesOrderID, RENNONOR.DataLayer.DBConnection.Conn)
+                command.ExecuteNonQuery()
+            End Using
+            Saved(RENNONOR.DataLayer.ClientStatement_Generate.Execute(clientID))
+
+            ' Read as the list's grid reads it (30-60 days, shown in pounds and pence).
+            Dim statement = RENNONOR.DataLayer.ClientStatement_List.Get(ClientID:=clientID)
+            Assert.Equal(12.5D, CDec(statement.Data.Rows(0)(Silos.ClientStatement_List.Fields.AGE30DAYS)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AStatementsPaymentsTotalTakesARefundOffAsItsPaymentsSummaryDoes()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            ' A BACS receipt of 50 and a BACS refund of 2, neither allocated.
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, False, Nothing, 4, 50D, Nothing, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, True, Nothing, 4, 2D, Nothing, Nothing, Nothing, Nothing))
+            Dim statementID = Saved(RENNONOR.DataLayer.ClientStatement_Generate.Execute(clientID))
+
+            ' The statement's Payments grid sums the unallocated amounts.
+            Dim receipts = RENNONOR.DataLayer.ClientStatementReceipt.Get(statementID)
+            Dim total = receipts.Data.AsEnumerable().Sum(Function(row) CDec(row(Silos.ClientStatementReceipt.Fields.UNALLOCATEDAMT)))
+            Assert.Equal(48D, CDec(RENNONOR.DataLayer.ClientStatement.Get(statementID).GetSingleValue(Of Decimal?)(Silos.ClientStatement.Fields.RECEIPTTOTAL)))
+            Assert.Equal(48D, total)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheSalesAnalysisEmailListHoldsAnOrdersContactOnceWhateverItsLines()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            AddGiftVoucher(salesOrderID)
+            AddGiftVoucher(salesOrderID)
+
+            Dim emailList = RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis_EMailAddress.Get(ClientID:=clientID)
+            Assert.Equal(1, emailList.Data.Rows.Count)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnAgencyClientsOrderIsSoldFromTheAgencyDepotThatNoOtherDepotListHolds()
         Open()
         Try
