@@ -67,6 +67,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderHoldingOnlyACreditLineHasALineItem()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim returnOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, returnOrderID, voucherLineID))
+
+            ' Sales Order Details shows Process for it, and Process takes back a returned line's stock.
+            Assert.True(RENNONOR.DataLayer.SalesOrder.Get(returnOrderID).GetSingleValue(Of Boolean)(Silos.SalesOrder.Fields.HASLINEITEM))
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Editor.Get(returnOrderID).GetSingleValue(Of Boolean)(Silos.SalesOrder_Editor.Fields.HASLINEITEM))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheClientsProductListHoldsTheProductsOnItsOrders()
         Open()
         Try
