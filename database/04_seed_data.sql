@@ -143,6 +143,9 @@ WHERE configid = 1 AND woocommerceimportuid IS NULL;
 
 INSERT INTO client (clientid, clientname, clientshortname, clienttypeid, isactive, isallowedsales)
 VALUES (1, 'Anonymous', 'Anonymous', 1, true, true) ON CONFLICT DO NOTHING;
+-- Add Sales Order starts on Anonymous and locks its order contact to the client's default contact.
+INSERT INTO contact (clientid, lastname, isactive, iskeycontact, isinvoicecontact, ispocontact, isstatementcontact)
+SELECT 1, 'Anonymous', true, true, false, false, false WHERE NOT EXISTS (SELECT 1 FROM contact WHERE clientid = 1);
 INSERT INTO producer (producerid, producername) VALUES (1, 'OUR') ON CONFLICT DO NOTHING;
 INSERT INTO supplier (supplierid, suppliername, suppliershortname, isactive, currencyid)
 VALUES (4, 'QUAVIRA Internal', 'Internal', true, 1) ON CONFLICT DO NOTHING;

@@ -84,6 +84,17 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TheAnonymousClientHasADefaultOrderContact()
+        Open()
+        Try
+            ' Add Sales Order starts on client 1 with its order contact locked to this default.
+            Assert.NotNull(RENNONOR.DataLayer.Contact_ClientDefault.Get(1).GetSingleValue(Of Integer?)(Silos.Contact_ClientDefault.Fields.CONTACTID, False))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheClientsProductListHoldsTheProductsOnItsOrders()
         Open()
         Try
