@@ -226,8 +226,9 @@ BEGIN
   RAISE NOTICE 'Sales order SO% added to invoice summary %', p_salesorderid, v_summaryid;
 END $$;
 
--- Starts an order for the client (when none is given) and adds a line for every product in the client's
--- price list that the order does not have yet, at the client's price.
+-- Starts an order for the client (when none is given), with the client's main invoice and delivery addresses
+-- and default contact, and adds a line for every product in the client's price list that the order does not
+-- have yet, at the client's price.
 CREATE FUNCTION usp_processsalesorder_addfromclientprice(p_clientid int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL,
   p_dispatchlocationid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_salelocationid int DEFAULT NULL,
   INOUT p_salesorderid int DEFAULT NULL)
@@ -239,9 +240,10 @@ BEGIN
   END IF;
   IF coalesce(p_salesorderid, 0) = 0 THEN
     INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, parentclienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
-      salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent)
+      salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent, invoiceaddressid, deliveryaddressid, ordercontactid)
     SELECT c.clientid, c.clientid, c.clienttypeid, t.parentclienttypeid, p_deliverylocationid, p_dispatchlocationid,
-      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent
+      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent,
+      fn_client_mainaddressid(c.clientid, false), fn_client_mainaddressid(c.clientid, true), fn_client_keycontactid(c.clientid)
     FROM client c LEFT JOIN clienttype t ON t.clienttypeid = c.clienttypeid WHERE c.clientid = p_clientid
     RETURNING salesorderid INTO p_salesorderid;
     IF p_salesorderid IS NULL THEN

@@ -302,6 +302,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderGeneratedFromClientPricesTakesItsClientsMainAddresses()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim invoiceID = Saved(RENNONOR.DataLayer.Address.Save("1 Invoice Street", Nothing, Nothing, Nothing, Nothing, Nothing, "SA1 1AA", "Leeds", clientID, False, True))
+            Dim deliveryID = Saved(RENNONOR.DataLayer.Address.Save("2 Delivery Road", Nothing, Nothing, Nothing, Nothing, Nothing, "SA2 2BB", "York", clientID, True, False))
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder_AddFromClientPrice.Execute(clientID))
+
+            Dim order = RENNONOR.DataLayer.SalesOrder.Get(salesOrderID)
+            Assert.Equal(CType(invoiceID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.INVOICEADDRESSID))
+            Assert.Equal(CType(deliveryID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.DELIVERYADDRESSID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CalcDeliveryCostIsWhatTheOrdersMethodGivesForItsItemsAndAnOverrideComesFirst()
         Open()
         Try
