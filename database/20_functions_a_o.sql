@@ -1070,8 +1070,9 @@ END $$;
 
 -- Dispatches sold stock: the quantity leaves the dispatch stock location (client-owned broking stock is
 -- taken from the client's holding), the line's dispatched quantity and the order's status follow. With no
--- line given, every line of the order is dispatched in full from its default dispatch stock location. A sale
--- process is refused naming every line short of stock.
+-- line given, every line of the order is dispatched in full from its default dispatch stock location (an
+-- order with nothing left to dispatch, such as a return, is left as it is). A sale process is refused naming
+-- every line short of stock.
 CREATE FUNCTION usp_processmovement_salestockdispatch(p_dispatchqty numeric DEFAULT NULL, p_dispatchstocklocationid int DEFAULT NULL,
   p_issaleprocess boolean DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL,
   p_salesorderlineid int DEFAULT NULL)
@@ -1119,7 +1120,7 @@ BEGIN
   IF v_short IS NOT NULL THEN
     RAISE EXCEPTION '%', v_short;
   END IF;
-  IF n = 0 THEN
+  IF n = 0 AND p_salesorderlineid IS NOT NULL THEN
     RAISE EXCEPTION '*There is nothing to dispatch';
   END IF;
   RAISE NOTICE '% sales order line(s) dispatched', n;

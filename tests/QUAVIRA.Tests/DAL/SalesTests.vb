@@ -84,6 +84,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub DispatchingAllOfAReturnWithNoSalesLinesIsNoError()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim returnOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, returnOrderID, voucherLineID))
+            Confirm(returnOrderID)
+
+            ' A shop's Process ticks Mark All Items As Dispatched, so the return's processing dispatches its order.
+            DispatchAll(returnOrderID)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheAnonymousClientHasADefaultOrderContact()
         Open()
         Try
