@@ -67,6 +67,51 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderHoldingOnlyACreditLineHasALineItem()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim returnOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, returnOrderID, voucherLineID))
+
+            ' Sales Order Details shows Process for it, and Process takes back a returned line's stock.
+            Assert.True(RENNONOR.DataLayer.SalesOrder.Get(returnOrderID).GetSingleValue(Of Boolean)(Silos.SalesOrder.Fields.HASLINEITEM))
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Editor.Get(returnOrderID).GetSingleValue(Of Boolean)(Silos.SalesOrder_Editor.Fields.HASLINEITEM))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DispatchingAllOfAReturnWithNoSalesLinesIsNoError()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim returnOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, returnOrderID, voucherLineID))
+            Confirm(returnOrderID)
+
+            ' A shop's Process ticks Mark All Items As Dispatched, so the return's processing dispatches its order.
+            DispatchAll(returnOrderID)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheAnonymousClientHasADefaultOrderContact()
+        Open()
+        Try
+            ' Add Sales Order starts on client 1 with its order contact locked to this default.
+            Assert.NotNull(RENNONOR.DataLayer.Contact_ClientDefault.Get(1).GetSingleValue(Of Integer?)(Silos.Contact_ClientDefault.Fields.CONTACTID, False))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheClientsProductListHoldsTheProductsOnItsOrders()
         Open()
         Try
@@ -326,6 +371,23 @@ Public Class SalesTests
             Assert.Equal(CType(deliveryID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.DELIVERYADDRESSID))
             Assert.Contains(CType(invoiceID, Integer?), Ids(RENNONOR.DataLayer.Address_SalesOrderInvoiceList.Get(salesOrderID).Data, Silos.Address_SalesOrderInvoiceList.Fields.ADDRESSID))
             Assert.Contains(CType(deliveryID, Integer?), Ids(RENNONOR.DataLayer.Address_SalesOrderDeliveryList.Get(salesOrderID).Data, Silos.Address_SalesOrderDeliveryList.Fields.ADDRESSID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderGeneratedFromClientPricesTakesItsClientsMainAddresses()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim invoiceID = Saved(RENNONOR.DataLayer.Address.Save("1 Invoice Street", Nothing, Nothing, Nothing, Nothing, Nothing, "SA1 1AA", "Leeds", clientID, False, True))
+            Dim deliveryID = Saved(RENNONOR.DataLayer.Address.Save("2 Delivery Road", Nothing, Nothing, Nothing, Nothing, Nothing, "SA2 2BB", "York", clientID, True, False))
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder_AddFromClientPrice.Execute(clientID))
+
+            Dim order = RENNONOR.DataLayer.SalesOrder.Get(salesOrderID)
+            Assert.Equal(CType(invoiceID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.INVOICEADDRESSID))
+            Assert.Equal(CType(deliveryID, Integer?), order.GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.DELIVERYADDRESSID))
         Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
