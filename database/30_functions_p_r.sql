@@ -1541,7 +1541,7 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderlineid::int,
     m.purchaseorderlineid::int,
     (m_purchaseorderid.purchaseorderid)::int,
-    NULL::numeric,
+    ((SELECT coalesce(-sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 18))::numeric,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int

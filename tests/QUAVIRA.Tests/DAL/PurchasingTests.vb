@@ -86,6 +86,19 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ReturnStockShowsWhatALineHasReturnedToTheSupplier()
+        Dim order = AddSupplierAndOrder(4)
+        Dim orderID = order.Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+        Dim returned = RENNONOR.DataLayer.Movement_PurchaseStockReturn.Execute(Nothing, lineID, 5D, 3)
+        Assert.True(returned.Success, returned.ExtendedErrorMessage)
+
+        Dim line = RENNONOR.DataLayer.PurchaseOrderLine_StockReturnList.Get(PurchaseOrderNo:=orderID).Data.Rows(0)
+        Assert.Equal(Of Decimal?)(5D, line.Field(Of Decimal?)(Silos.PurchaseOrderLine_StockReturnList.Fields.RETURNQTY))
+    End Sub
+
+    <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
         Dim found = Function(text As String) RENNONOR.DataLayer.PurchaseOrder_Search.Get(text, Nothing, Nothing).Data.AsEnumerable.Any(Function(r) r.Field(Of Integer?)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERID) = orderID)
