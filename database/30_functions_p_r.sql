@@ -8,15 +8,13 @@ BEGIN
   IF EXISTS (SELECT 1 FROM movement WHERE picklistid = p_picklistid) THEN
     RAISE EXCEPTION '*This pick list is used by movement records and cannot be deleted';
   END IF;
-  IF EXISTS (SELECT 1 FROM picklistitem WHERE picklistid = p_picklistid) THEN
-    RAISE EXCEPTION '*This pick list is used by pick list item records and cannot be deleted';
-  END IF;
   IF EXISTS (SELECT 1 FROM purchaseorder WHERE relatedpicklistid = p_picklistid) THEN
     RAISE EXCEPTION '*This pick list is used by purchase order records and cannot be deleted';
   END IF;
   IF EXISTS (SELECT 1 FROM salesorder WHERE relatedpicklistid = p_picklistid) THEN
     RAISE EXCEPTION '*This pick list is used by sales order records and cannot be deleted';
   END IF;
+  DELETE FROM picklistitem WHERE picklistid = p_picklistid;
   DELETE FROM picklist WHERE picklistid = p_picklistid;
 END $$;
 

@@ -153,6 +153,16 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub DiscardingAPickListRemovesItAndItsItems()
+        Dim pickListID = AddRows("WITH l AS (INSERT INTO dbo.picklist (fromlocationid, tolocationid, stocktypeid) VALUES (3, 1, 1) RETURNING picklistid)" &
+            " INSERT INTO dbo.picklistitem (picklistid, actualitemqty) SELECT picklistid, 0 FROM l RETURNING picklistid").Field(Of Integer)("picklistid")
+
+        Dim deleted = RENNONOR.DataLayer.PickList.Delete(pickListID)
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+        Assert.Equal(0, AddRows("SELECT ((SELECT count(*) FROM dbo.picklist WHERE picklistid = " & pickListID & ") + (SELECT count(*) FROM dbo.picklistitem WHERE picklistid = " & pickListID & "))::int AS n").Field(Of Integer)("n"))
+    End Sub
+
+    <Fact>
     Public Sub AStockTakesValueDifferenceCountsOnlyTheCountedLines()
         Dim stockTakeID = AddRows("INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
         AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
