@@ -8,15 +8,13 @@ BEGIN
   IF EXISTS (SELECT 1 FROM movement WHERE picklistid = p_picklistid) THEN
     RAISE EXCEPTION '*This pick list is used by movement records and cannot be deleted';
   END IF;
-  IF EXISTS (SELECT 1 FROM picklistitem WHERE picklistid = p_picklistid) THEN
-    RAISE EXCEPTION '*This pick list is used by pick list item records and cannot be deleted';
-  END IF;
   IF EXISTS (SELECT 1 FROM purchaseorder WHERE relatedpicklistid = p_picklistid) THEN
     RAISE EXCEPTION '*This pick list is used by purchase order records and cannot be deleted';
   END IF;
   IF EXISTS (SELECT 1 FROM salesorder WHERE relatedpicklistid = p_picklistid) THEN
     RAISE EXCEPTION '*This pick list is used by sales order records and cannot be deleted';
   END IF;
+  DELETE FROM picklistitem WHERE picklistid = p_picklistid;
   DELETE FROM picklist WHERE picklistid = p_picklistid;
 END $$;
 
@@ -1541,7 +1539,7 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderlineid::int,
     m.purchaseorderlineid::int,
     (m_purchaseorderid.purchaseorderid)::int,
-    NULL::numeric,
+    ((SELECT coalesce(-sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 18))::numeric,
     m_stocktypeid.stocktypename::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
