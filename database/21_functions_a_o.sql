@@ -817,10 +817,10 @@ RETURNS TABLE ("BATCHSIZE" int, "CLIENTID" int, "CLIENTNAME" varchar, "COMMISSIO
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT defaultclientbatchsize FROM producttype y JOIN product p ON p.producttypeid = y.producttypeid WHERE p.productid = t.productid))::int,
     (t.clientid)::int, (cl792.clientname)::varchar,
-    ((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
+    (bp.commissionexcvat)::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     (pr793.regionid)::int,
-    ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
+    (bp.itempriceexcvat)::numeric,
     (st794.locationid)::int, (lo815.locationname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int,
@@ -829,10 +829,10 @@ LANGUAGE sql STABLE AS $$
     (t.stockqty)::numeric, (st795.stocktypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
-    (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
-    0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    (t.stockqty * (coalesce(bp.itempriceexcvat,
+    0) - coalesce(bp.commissionexcvat,
     0)))::numeric,
-    (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
+    (t.stockqty * coalesce(bp.itempriceexcvat,
     0))::numeric, (t.rotationno)::varchar, (pr793.vintage)::int
   FROM currentstock t
   LEFT JOIN client cl792 ON cl792.clientid = t.clientid
@@ -840,6 +840,13 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN stocklocation st794 ON st794.stocklocationid = t.stocklocationid
   LEFT JOIN location lo815 ON lo815.locationid = st794.locationid
   LEFT JOIN stocktype st795 ON st795.stocktypeid = t.stocktypeid
+  -- duty paid broking stock is priced by the selling client's broking price, bonded broking stock by its Bonded Stock Broking offer
+  LEFT JOIN LATERAL ((SELECT b.itempriceexcvat, b.commissionexcvat FROM brokingclientprice b WHERE t.stocktypeid = 2 AND b.productid = t.productid
+                      AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1)
+                     UNION ALL
+                     (SELECT k.itempriceexcvat, k.commissionexcvat FROM brokingbondedstock k WHERE t.stocktypeid = 5 AND k.productid = t.productid
+                      AND k.clientid = t.clientid AND k.locationid = st794.locationid AND k.rotationno IS NOT DISTINCT FROM t.rotationno
+                      ORDER BY k.brokingbondedstockid DESC LIMIT 1)) bp ON true
   WHERE t.stocktypeid IN (2, 5)
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)

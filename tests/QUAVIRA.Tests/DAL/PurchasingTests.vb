@@ -259,6 +259,22 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub TheCombinedBrokingReportPricesAClientsBondedStockAtItsBondedStockBrokingOffer()
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)" &
+            " SELECT p.productid, c.clientid, dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-CBR1') FROM p, c")
+        Dim productID = rows.Field(Of Integer)("productid"), clientID = rows.Field(Of Integer)("clientid")
+        Dim offered = RENNONOR.DataLayer.BrokingBondedStock.Save(6, Nothing, clientID, 2D, 20D, 6D, 127, Nothing, productID, "PT-CBR1", Nothing)
+        Assert.True(offered.Success, offered.ExtendedErrorMessage)
+
+        Dim combined = RENNONOR.DataLayer.BrokingStock_CombinedList.Get(ClientID:=clientID).Data.Rows(0)
+        Assert.Equal(Of Decimal?)(20D, combined.Field(Of Decimal?)(Silos.BrokingStock_CombinedList.Fields.ITEMPRICEEXCVAT))
+        Assert.Equal(Of Decimal?)(120D, combined.Field(Of Decimal?)(Silos.BrokingStock_CombinedList.Fields.TOTALSELLINGVALUE))
+        Assert.Equal(Of Decimal?)(108D, combined.Field(Of Decimal?)(Silos.BrokingStock_CombinedList.Fields.TOTALBROKINGCLIENTVALUE))
+    End Sub
+
+    <Fact>
     Public Sub AgedStockSplitsTheStockHeldByTheAgeOfTheReceiptsItCameFrom()
         Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
         For Each move In {"8, " & productID & ", 3, 1, 36", "10, " & productID & ", 3, 1, -10", "8, " & productID & ", 4, 3, 20"}
