@@ -275,6 +275,29 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub BondedStockDutyPaidAndThenRedeemedFromBondCountsOnceAsDutyPaid()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-DPR1' FROM o, p RETURNING purchaseorderlineid, productid")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
+        ' 5 duty paid in bond (BS Duty Payment), then those 5 taken out of bond to depot 3 (BS Duty Paid Redemption)
+        For Each pickListType In {2, 4}
+            Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, Nothing, Nothing, Nothing).ReturnValue
+            Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(5D, pickList, Nothing, Nothing, "PT-DPR1", Nothing, Nothing, productID, lineID, Nothing, Nothing, Nothing, Nothing, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing).Success)
+            Dim processed = If(pickListType = 2, RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList), RENNONOR.DataLayer.BondedPickList_OurDutyPaidRedemption.Execute(pickList))
+            Assert.True(processed.Success, processed.ExtendedErrorMessage)
+        Next
+
+        Dim nextPickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 2, Nothing, 127, Nothing, Nothing, Nothing).ReturnValue
+        Dim item = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=nextPickList, ProductID:=productID).Data.Rows(0)
+        Assert.Equal(5D, item.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.DUTYPAIDITEMQTY))
+        Assert.Equal(7D, item.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.DUTYUNPAIDITEMQTY))
+    End Sub
+
+    <Fact>
     Public Sub AgedStockSplitsTheStockHeldByTheAgeOfTheReceiptsItCameFrom()
         Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
         For Each move In {"8, " & productID & ", 3, 1, 36", "10, " & productID & ", 3, 1, -10", "8, " & productID & ", 4, 3, 20"}
