@@ -157,7 +157,7 @@ BEGIN
     country_code, credit_limit, terms_agreed_flag)
   SELECT false, CASE WHEN i.account_ref IS NULL THEN 'Insert' ELSE 'Update' END, x.*
   FROM (SELECT c.clientid, fn_sage_clientref(c.clientid) AS account_ref, left(c.clientname, 60) AS name,
-          a.address1, a.address2, a.address3, a.town, a.postcode,
+          a.address1, a.address2, a.town, a.county, a.postcode,
           (SELECT left(concat_ws(' ', k.firstname, k.lastname), 30) FROM contact k WHERE k.clientid = c.clientid
            ORDER BY k.isinvoicecontact DESC NULLS LAST, k.contactid LIMIT 1) AS contact_name,
           c.mainphone, 0::smallint, 'T1'::varchar, '4000'::varchar, c.vatno, 0::smallint, 'GB'::varchar,
@@ -190,7 +190,7 @@ BEGIN
     country_code, credit_limit, terms_agreed_flag, bank_name, bank_account_number, bank_sort_code, bank_address_1)
   SELECT true, CASE WHEN i.account_ref IS NULL THEN 'Insert' ELSE 'Update' END, x.*
   FROM (SELECT s.supplierid, fn_sage_supplierref(s.supplierid) AS account_ref, left(s.suppliername, 60) AS name,
-          a.address1, a.address2, a.address3, a.town, a.postcode,
+          a.address1, a.address2, a.town, a.county, a.postcode,
           (SELECT left(concat_ws(' ', k.firstname, k.lastname), 30) FROM contact k WHERE k.supplierid = s.supplierid
            ORDER BY k.ispocontact DESC NULLS LAST, k.contactid LIMIT 1) AS contact_name,
           (SELECT k.officephone FROM contact k WHERE k.supplierid = s.supplierid ORDER BY k.ispocontact DESC NULLS LAST, k.contactid LIMIT 1),

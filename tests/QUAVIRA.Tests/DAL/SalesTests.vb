@@ -477,4 +477,22 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AClientsTownAndCountyGoToSagesTownAndCountyLines()
+        Open()
+        Try
+            Dim clientID = NewClient(1)
+            Saved(RENNONOR.DataLayer.Address.Save("1 Vine Street", Nothing, Nothing, Nothing, "GB", "Somerset", "BA1 1AA", "Bath", clientID, True, True))
+            Assert.True(RENNONOR.DataLayer.Sage_PopulateExportCustomer.Execute().Success)
+
+            Dim customers = RENNONOR.DataLayer.Sage_ExportCustomer.Get()
+            Assert.True(customers.Success, customers.ExtendedErrorMessage)
+            Dim customer = customers.Data.AsEnumerable().Single(Function(row) row.Field(Of String)(Silos.Sage_ExportCustomer.Fields.ACCOUNT_REF) = "C" & clientID.ToString("0000000"))
+            Assert.Equal("Bath", customer.Field(Of String)(Silos.Sage_ExportCustomer.Fields.ADDRESS_3))
+            Assert.Equal("Somerset", customer.Field(Of String)(Silos.Sage_ExportCustomer.Fields.ADDRESS_4))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
