@@ -12,11 +12,13 @@ RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_category $$;
 CREATE FUNCTION usp_processwoocommerceimport_clearproduct()
 RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_product $$;
 
--- The content of an export product that the shop shows; a change means the product needs an update.
+-- The content of an export product that the shop shows, its categories and tags among it; a change means the
+-- product needs an update.
 CREATE OR REPLACE FUNCTION fn_woocommerce_producthash(e woocommerceexport_product) RETURNS varchar
-LANGUAGE sql IMMUTABLE AS $$
+LANGUAGE sql STABLE AS $$
   SELECT md5(concat_ws('|', e.sku, e.name, e.description, e.shortdescription, e.regularprice, e.stockquantity, e.status,
-    e.taxstatus))::varchar
+    e.taxstatus, (SELECT concat_ws('/', p.productcategoryid, p.productsubcategoryid) FROM product p WHERE p.productid = e.productid),
+    (SELECT string_agg(i.producttagid::varchar, ',' ORDER BY i.producttagid) FROM producttagitem i WHERE i.productid = e.productid)))::varchar
 $$;
 
 -- What the shop should hold: every product listed for the web, duty paid and in bond, with its price and

@@ -81,6 +81,31 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductPutInACategoryIsShownInItInTheShop()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways) " &
+                                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
+                Run(173) ' Woo Commerce Export Full Sync adds it
+                Assert.True(RENNONOR.DataLayer.ProductCategory.Save(Nothing, sku, 1).Success)
+                SqlValue($"UPDATE dbo.product SET productcategoryid = (SELECT productcategoryid FROM dbo.productcategory WHERE productcategoryname = '{sku}') WHERE productid = {productID} RETURNING productid")
+
+                Run(139) ' Woo Commerce Export
+
+                Using web As New Net.WebClient()
+                    web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
+                    Assert.Matches($"""categories"":\s*\[\s*\{{\s*""id"":\s*{SqlValue($"SELECT woocommercecategoryid FROM dbo.woocommerceexport_category WHERE categoryname = '{sku}'")}\b", web.DownloadString(SHOPURL & "products?sku=" & sku))
+                End Using
+            Finally
+                ' Off the list again, so the shared database's export does not send it to another shop.
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceexport_product WHERE sku = '{sku}' RETURNING productid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AProductListedIfInStockIsListedDutyPaidAndInBondWhereTheShopsLocationsHoldItsStock()
             Open()
             Try
