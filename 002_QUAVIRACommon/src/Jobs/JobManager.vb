@@ -82,8 +82,10 @@ Public Class JobManager
        String.Format("JobID = {0}", jobID)), RENNONOR.DataLayer.DBConnection.AppDbCredentials.Database.ToUpper())
     Else
 
-      ' IsSingleRow has been confirmed above, so row 0 is the only job record.
-      With oICJobs.Data.Rows(0)
+      ' IsSingleRow has been confirmed above, so row 0 is the only job record. Data is a copy on
+      ' each read, so the one row read here is the one the overrides go into and the job is built from.
+      Dim jobRow As DataRow = oICJobs.Data.Rows(0)
+      With jobRow
 
         ' Replace requestedbyuid?
         If localUserID.HasValue Then
@@ -121,7 +123,7 @@ Public Class JobManager
         End If
 
         ' Save the EventLog record of the job being executed.
-        oJobExecution = New JobExecution(oEventType, scheduleID, oICJobs.Data.Rows(0), _
+        oJobExecution = New JobExecution(oEventType, scheduleID, jobRow, _
          scheduleDateTime, schedulerName, scheduleName, schedulerID)
         ' When the event log cannot be saved no job is created, but CompleteJob still runs below
         ' with a Nothing job name.

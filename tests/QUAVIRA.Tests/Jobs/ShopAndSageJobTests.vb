@@ -106,6 +106,21 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub ASageSyncRunFromTheProgramIsLoggedAsItsUsers()
+            Open()
+            Try
+                Dim adminID = SqlValue("SELECT dbuserid FROM dbo.dbuser WHERE username = 'admin'")
+
+                Dim result = JobManager.Execute(jobDefID:=33, localUserID:=CInt(adminID)) ' Sage Quick Sync, as the Sage Sync screen runs it
+
+                Assert.True(result.Result = EventStatus.Completed, $"{result.JobErrorMessage}{vbCrLf}{result.NotesText}")
+                Assert.Equal(adminID, SqlValue("SELECT requestedbyuid FROM dbo.eventlog WHERE eventtypeid = 3 ORDER BY eventlogid DESC LIMIT 1"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AProductListedIfInStockIsListedDutyPaidAndInBondWhereTheShopsLocationsHoldItsStock()
             Open()
             Try
