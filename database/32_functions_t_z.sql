@@ -90,8 +90,8 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT sum(l.linepriceincvat) FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.producttypeid = 4 AND s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce(w.prevdatetime, '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
-  -- The period runs from the location's previous reconciliation to this one's confirmation (or now).
-  CROSS JOIN LATERAL (SELECT max(t2.addeddatetime) AS prevdatetime FROM tillreconciliation t2
+  -- The period runs from the location's previous reconciliation's confirmation to this one's confirmation (or now).
+  CROSS JOIN LATERAL (SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) AS prevdatetime FROM tillreconciliation t2
                       WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid) w
   -- The opening balances are the floats the previous reconciliation left, as the screen computes floats:
   -- cash actual - banked - to safe + from safe, cheques actual - banked.
@@ -128,8 +128,8 @@ LANGUAGE sql STABLE AS $$
     m.locationid::int,
     m_locationid.locationname::varchar,
     m.tillreconciliationid::int,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.receiptdatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar,
-    (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(t2.addeddatetime) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar
+    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.receiptdatetime > coalesce((SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar,
+    (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   CROSS JOIN LATERAL usp_gettillreconciliation(m.tillreconciliationid) d

@@ -73,6 +73,30 @@ Public Class AdminFunctionTests
     End Sub
 
     <Fact>
+    Public Sub ATillReconciliationLeavesOutTheReceiptsThePreviousOneReconciled()
+        OpenAsAdmin()
+        Try
+            Dim shopID = NewShop()
+            Dim first = RENNONOR.DataLayer.TillReconciliation_Add.Execute(shopID, Nothing)
+            Assert.True(first.Success, first.ExtendedErrorMessage)
+            Dim receipt = RENNONOR.DataLayer.ClientReceipt.Save(1, Nothing, False, shopID, 2, 10D, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(receipt.Success, receipt.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.TillReconciliation.Save(10D, 0D, 0D, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, first.ReturnValue).Success)
+            Dim confirmed = RENNONOR.DataLayer.TillReconciliation_Confirm.Execute(first.ReturnValue)
+            Assert.True(confirmed.Success, confirmed.ExtendedErrorMessage)
+
+            Dim second = RENNONOR.DataLayer.TillReconciliation_Add.Execute(shopID, Nothing)
+            Assert.True(second.Success, second.ExtendedErrorMessage)
+            Dim till = RENNONOR.DataLayer.TillReconciliation.Get(second.ReturnValue)
+
+            ' The card receipt was taken while the first was open: it is the first's, not the second's.
+            Assert.Equal(0D, CDec(till.GetSingleValue(Of Decimal?)(Silos.TillReconciliation.Fields.CARDRECEIPTS)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AChildlessRegionKeepsItsChildRegionType()
         OpenAsAdmin()
         Try
