@@ -788,7 +788,7 @@ CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p
 RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
 LANGUAGE sql STABLE AS $$
   -- One row for the product as it would be added to the order (it need not be on the order yet): the
-  -- client's price, the list price for the order's client type and stock type, stock and open demand.
+  -- client's price (or its exception group's), the list price for the order's client type and stock type, stock and open demand.
   SELECT x.batchsize::int,
     x.brokingitemprice::numeric,
     x.clientpriceid::int,
@@ -804,7 +804,7 @@ LANGUAGE sql STABLE AS $$
           coalesce((SELECT sp.batchsize FROM supplierprice sp WHERE sp.supplierpriceid = p.supplierpriceid), 12) AS batchsize,
           (SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = p.productid AND b.sellingclientid = s.sellingclientid
              AND (b.stocktypeid IS NULL OR b.stocktypeid = s.stocktypeid) ORDER BY b.brokingclientpriceid DESC LIMIT 1) AS brokingitemprice,
-          cp.clientpriceid, cp.itemprice AS clientitemprice,
+          cp.clientpriceid, coalesce(cp.itemprice, gp.itemprice) AS clientitemprice,
           coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productid = p.productid AND pp.clienttypeid = s.clienttypeid AND pp.stocktypeid = s.stocktypeid ORDER BY pp.productpriceid DESC LIMIT 1),
             (SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = CASE WHEN s.stocktypeid IN (3, 5) THEN p.bondedproductpriceid ELSE p.retailproductpriceid END)) AS itemlistprice,
           (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid AND cs.stocktypeid = s.stocktypeid) AS stockqty,
@@ -814,6 +814,8 @@ LANGUAGE sql STABLE AS $$
         JOIN salesorder s ON s.salesorderid = p_salesorderid
         LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid
                            ORDER BY c.clientpriceid DESC LIMIT 1) cp ON true
+        LEFT JOIN LATERAL (SELECT g.itemprice FROM clientpricegroupprice g JOIN client k ON k.clientpricegroupid = g.clientpricegroupid
+                           WHERE k.clientid = s.clientid AND g.productid = p.productid ORDER BY g.clientpricegrouppriceid DESC LIMIT 1) gp ON true
         WHERE p.productid = p_productid) x
 $$;
 

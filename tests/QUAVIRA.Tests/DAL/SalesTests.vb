@@ -477,4 +477,22 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ALineForAClientInAnExceptionGroupTakesTheGroupsPrice()
+        Open()
+        Try
+            Dim groupID = Saved(RENNONOR.DataLayer.ClientPriceGroup.Save(Nothing, "Sales test group " & Guid.NewGuid().ToString("N").Substring(0, 8)))
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), groupID, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.ClientPriceGroupPrice.Save(groupID, Nothing, 9.5D, productID).Success)
+
+            Dim lookUp = RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, NewOrder(clientID))
+
+            Assert.Equal(CType(9.5D, Decimal?), lookUp.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
