@@ -112,24 +112,24 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_gettillreconciliation_list(p_reconciliationdatefrom timestamp DEFAULT NULL, p_reconciliationdateto timestamp DEFAULT NULL, p_locationid int DEFAULT NULL)
-RETURNS TABLE ("ADDEDBYINITIALS" varchar, "ADDEDDATETIME" timestamp, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" varchar, "CASHBANKED" numeric, "CASHWRITEOFF" varchar, "CHEQUESBANKED" numeric, "CHEQUESWRITEOFF" varchar, "CONFIRMEDBYINITIALS" varchar, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONID" int, "LOCATIONNAME" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" varchar, "TOTALSALES" varchar)
+RETURNS TABLE ("ADDEDBYINITIALS" varchar, "ADDEDDATETIME" timestamp, "CARDSACTUALBALANCE" numeric, "CARDSWRITEOFF" numeric, "CASHBANKED" numeric, "CASHWRITEOFF" numeric, "CHEQUESBANKED" numeric, "CHEQUESWRITEOFF" numeric, "CONFIRMEDBYINITIALS" varchar, "CONFIRMEDBYUID" int, "CONFIRMEDDATETIME" timestamp, "LOCATIONID" int, "LOCATIONNAME" varchar, "TILLRECONCILIATIONID" int, "TOTALRECEIPTS" numeric, "TOTALSALES" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.addedbyuid))::varchar,
     m.addeddatetime::timestamp,
     m.cardsactualbalance::numeric,
-    d."CARDSWRITEOFF"::varchar,
+    d."CARDSWRITEOFF"::numeric,
     m.cashbanked::numeric,
-    d."CASHWRITEOFF"::varchar,
+    d."CASHWRITEOFF"::numeric,
     m.chequesbanked::numeric,
-    d."CHEQUESWRITEOFF"::varchar,
+    d."CHEQUESWRITEOFF"::numeric,
     ((SELECT u.userinitials FROM dbuser u WHERE u.dbuserid = m.confirmedbyuid))::varchar,
     m.confirmedbyuid::int,
     m.confirmeddatetime::timestamp,
     m.locationid::int,
     m_locationid.locationname::varchar,
     m.tillreconciliationid::int,
-    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.receiptdatetime > coalesce((SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar,
-    (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::varchar
+    (coalesce((SELECT sum(CASE WHEN r.ispayment THEN -r.receiptamt ELSE r.receiptamt END) FROM clientreceipt r WHERE r.locationid = m.locationid AND r.receiptdatetime > coalesce((SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND r.receiptdatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric,
+    (coalesce((SELECT sum(s.nettotalincvat) FROM salesorder s WHERE s.salelocationid = m.locationid AND s.orderstatusid IN (4, 5, 6, 7) AND s.confirmeddatetime > coalesce((SELECT max(coalesce(t2.confirmeddatetime, t2.addeddatetime)) FROM tillreconciliation t2 WHERE t2.locationid = m.locationid AND t2.tillreconciliationid < m.tillreconciliationid), '-infinity') AND s.confirmeddatetime <= coalesce(m.confirmeddatetime, localtimestamp)), 0))::numeric
   FROM tillreconciliation m
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
   CROSS JOIN LATERAL usp_gettillreconciliation(m.tillreconciliationid) d

@@ -97,6 +97,23 @@ Public Class AdminFunctionTests
     End Sub
 
     <Fact>
+    Public Sub TheTillReconciliationListGivesItsTotalsAsAmounts()
+        OpenAsAdmin()
+        Try
+            Dim shopID = NewShop()
+            Dim added = RENNONOR.DataLayer.TillReconciliation_Add.Execute(shopID, Nothing)
+            Assert.True(added.Success, added.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.ClientReceipt.Save(1, Nothing, False, shopID, 1, 12.5D, Nothing, Nothing, Nothing, Nothing).Success)
+
+            Dim list = RENNONOR.DataLayer.TillReconciliation_List.Get(Nothing, Nothing, shopID)
+
+            Assert.Equal(CType(12.5D, Decimal?), list.GetSingleValue(Of Decimal?)(Silos.TillReconciliation_List.Fields.TOTALRECEIPTS))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AChildlessRegionKeepsItsChildRegionType()
         OpenAsAdmin()
         Try
