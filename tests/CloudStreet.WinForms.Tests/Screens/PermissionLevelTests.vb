@@ -90,4 +90,22 @@ Public Class PermissionLevelTests
     End Try
   End Sub
 
+  <Fact>
+  Public Sub ABoxDesignedFilterableIsReadOnlyForAFullGrantAndShowsItsReadOnlyBackColour()
+    Try
+      ' Duty paid line's Current Stock: shown read-only, in the traffic light colour its screen sets.
+      WFSV.CurrentUser = New DBUser With {.SecurityContext = Grants("Sales", 1)}
+      Dim stock As New Controls.TextBoxes.MaskedNumericTextBox(Of Integer)()
+      stock.ControlPermissions.SecurityGroup = "Sales"
+      stock.ControlPermissions.DesignPermissionType = PermissionType.Filterable
+      stock.ReadOnlyBackColor = Color.Red
+      stock.ControlPermissions.ApplyPermissionType()
+      Dim box = stock.Controls.OfType(Of System.Windows.Forms.TextBox)().Single()
+      Assert.True(box.ReadOnly)
+      Assert.Equal(Color.Red, box.BackColor)
+    Finally
+      WFSV.CurrentUser = Nothing
+    End Try
+  End Sub
+
 End Class

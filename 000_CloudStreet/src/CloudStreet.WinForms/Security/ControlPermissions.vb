@@ -78,7 +78,7 @@ Namespace CloudStreet.WinForms.Security
     ''' <summary>
     ''' The user's grant for SecurityGroup through the design permission: a group the user is not granted
     ''' hides the control; a limited grant gives the design permission, at most the grant; a full grant
-    ''' leaves the control for use, limited only by a design level that holds whatever the grant (ReadOnlyEx,
+    ''' leaves the control for use, limited only by a design level that holds whatever the grant (ReadOnlyEx, Filterable,
     ''' Visible___Disabled); no group, or no user signed in yet, limits nothing. A design given after the
     ''' owner was built (MarkBuilt) limits as it is.
     ''' </summary>

@@ -231,7 +231,6 @@ Namespace CloudStreet.WinForms.Security
     F = 6724
     Fields = 6756
     Filter = 6788
-    Filterable = 6820
     Filtered = 6852
     ForceLessThanSuper = 6884
     ForceMandatory = 6916
@@ -308,6 +307,7 @@ Namespace CloudStreet.WinForms.Security
     ' Levels that hold whatever the user's grant (ControlPermissions.Fixed + level): a full grant does not lift them
     Visible___Disabled = 9234
     ReadOnlyEx = 9267
+    Filterable = 9299
   End Enum
 
 End Namespace
