@@ -242,7 +242,7 @@ BEGIN
   IF coalesce(p_salesorderid, 0) = 0 THEN
     INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, parentclienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
       salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent, invoiceaddressid, deliveryaddressid, ordercontactid)
-    SELECT c.clientid, c.clientid, c.clienttypeid, t.parentclienttypeid, p_deliverylocationid, p_dispatchlocationid,
+    SELECT c.clientid, NULL, c.clienttypeid, t.parentclienttypeid, p_deliverylocationid, p_dispatchlocationid,
       coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent,
       fn_client_mainaddressid(c.clientid, false), fn_client_mainaddressid(c.clientid, true), fn_client_keycontactid(c.clientid)
     FROM client c LEFT JOIN clienttype t ON t.clienttypeid = c.clienttypeid WHERE c.clientid = p_clientid
@@ -253,10 +253,11 @@ BEGIN
   END IF;
   INSERT INTO salesorderline (salesorderid, clientid, clientpriceid, productid, producttypeid, batchsize, itemlistprice,
     itemprice, itemqty, requestedqty, dispatchlocationid)
-  SELECT p_salesorderid, p_clientid, cp.clientpriceid, cp.productid, p.producttypeid, 12,
-    coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = p.retailproductpriceid), cp.itemprice),
+  SELECT p_salesorderid, p_clientid, cp.clientpriceid, cp.productid, p.producttypeid, li."BATCHSIZE",
+    coalesce(li."ITEMLISTPRICE", cp.itemprice),
     cp.itemprice, 0, 0, p_dispatchlocationid
   FROM clientprice cp JOIN product p ON p.productid = cp.productid
+    CROSS JOIN LATERAL usp_getsalesorderline_lookupinfo(cp.productid, p_salesorderid) li
   WHERE cp.clientid = p_clientid AND coalesce(p.isactive, true)
     AND NOT EXISTS (SELECT 1 FROM salesorderline l WHERE l.salesorderid = p_salesorderid AND l.productid = cp.productid);
   GET DIAGNOSTICS v_count = ROW_COUNT;

@@ -513,4 +513,27 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnOrderGeneratedFromExceptionPricesHasTheLinesOfAHandAddedLine()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim quoteID = CInt(New System.Data.SqlClient.SqlCommand("WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('SalesTests Supplier', true, 1) RETURNING supplierid) INSERT INTO dbo.supplierquote (supplierid, stocktypeid, supplierquotename, isactive, currencyid) SELECT supplierid, 1, 'SalesTests Quote', true, 1 FROM s RETURNING supplierquoteid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Saved(RENNONOR.DataLayer.SupplierPrice.Save(60D, 6, productID, Nothing, quoteID))
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Retail, productID, Constants.Enums.StockType.DutyPaid, 20D, Nothing).Success)
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Trade, productID, Constants.Enums.StockType.DutyPaid, 15D, Nothing).Success)
+            Saved(RENNONOR.DataLayer.ClientPrice.Save(clientID, Nothing, Nothing, 14D, productID, Nothing))
+
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder_AddFromClientPrice.Execute(clientID))
+
+            Dim line = RENNONOR.DataLayer.SalesOrderLine.Get(salesOrderID)
+            Assert.Equal(CType(6, Integer?), line.GetSingleValue(Of Integer?)(Silos.SalesOrderLine.Fields.BATCHSIZE))
+            Assert.Equal(CType(15D, Decimal?), line.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine.Fields.ITEMLISTPRICE))
+            Assert.Null(RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.SELLINGCLIENTID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
