@@ -952,8 +952,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT coalesce(mobilephone, officephone,
     homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
-    (t.mainphone)::varchar, (t.notes)::varchar, (t.picklistanddispatchnotes)::varchar, (coalesce(t.sageref,
-    'C' || lpad(t.clientid::text, 6, '0')))::varchar, (t.vatno)::varchar
+    (t.mainphone)::varchar, (t.notes)::varchar, (t.picklistanddispatchnotes)::varchar, (fn_sage_clientref(t.clientid))::varchar, (t.vatno)::varchar
   FROM client t
   LEFT JOIN clienttype cl818 ON cl818.clienttypeid = t.clienttypeid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1100,10 +1099,10 @@ LANGUAGE sql STABLE AS $$
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
     ''), nullif(town, ''), nullif(postcode,
     '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
-    (cl845.parentclienttypeid)::int, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar
+    (cl845.parentclienttypeid)::int, (fn_sage_clientref(t.clientid))::varchar
   FROM client t
   LEFT JOIN clienttype cl845 ON cl845.clienttypeid = t.clienttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl845.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl845.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -1490,7 +1489,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::int,
     ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar,
     ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0))::timestamp,
-    (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar,
+    (fn_sage_clientref(t.clientid))::varchar,
     (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
     (fn_client_unallocatedreceiptamt(t.clientid))::numeric
   FROM client t
@@ -1498,7 +1497,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN clienttype cl980 ON cl980.clienttypeid = t.clienttypeid
   LEFT JOIN directdebitscheduletype di984 ON di984.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.clientid <> 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db978.displayname)::varchar, (t.clientname)::varchar, (cl980.clienttypename)::varchar, (di984.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (coalesce(t.sageref, 'C' || lpad(t.clientid::text, 6, '0')))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db978.displayname)::varchar, (t.clientname)::varchar, (cl980.clienttypename)::varchar, (di984.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_lastunallocatedinvoicedatefrom IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) >= p_lastunallocatedinvoicedatefrom::date)
     AND (p_lastunallocatedinvoicedateto IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) <= p_lastunallocatedinvoicedateto::date)
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)

@@ -536,4 +536,20 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AClientsSageRefIsTheAccountTheSageExportSends()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim account = "C" & clientID.ToString("0000000")
+
+            Assert.Equal(account, RENNONOR.DataLayer.Client.Get(clientID).GetSingleValue(Of String)(Silos.Client.Fields.SAGEREF))
+            Assert.Equal(account, RENNONOR.DataLayer.Client_Search.Get(ClientID:=clientID).GetSingleValue(Of String)(Silos.Client_Search.Fields.SAGEREF))
+            Dim balances = RENNONOR.DataLayer.ClientReceipt_BalanceList.Get(DBSearchText:=account)
+            Assert.Equal(account, balances.Data.AsEnumerable().Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt_BalanceList.Fields.CLIENTID) = clientID).Field(Of String)(Silos.ClientReceipt_BalanceList.Fields.SAGEREF))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
