@@ -1987,6 +1987,8 @@ BEGIN
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The supplier price no longer exists';
     END IF;
+    UPDATE product p SET supplierpriceid = (SELECT max(s.supplierpriceid) FROM supplierprice s WHERE s.productid = p.productid)
+    WHERE p.supplierpriceid = p_supplierpriceid AND p.productid IS DISTINCT FROM p_productid;
     UPDATE product SET supplierpriceid = p_supplierpriceid WHERE productid = p_productid AND supplierpriceid IS NULL;
   END IF;
 END $$;

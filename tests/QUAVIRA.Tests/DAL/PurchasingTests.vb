@@ -309,4 +309,19 @@ Public Class PurchasingTests
         Assert.Equal(46D, aged.Field(Of Decimal)(Silos.Product_AgedStockReport.Fields.STOCKQTY))
     End Sub
 
+    <Fact>
+    Public Sub ASupplierPriceMovedToAnotherProductLeavesTheFirstProduct()
+        Dim rows = AddSupplierAndOrder(1)
+        Dim productA = rows.Field(Of Integer)("productid")
+        Dim productB = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine B', true, 1) RETURNING productid").Field(Of Integer)("productid")
+        Dim saved = RENNONOR.DataLayer.SupplierPrice.Save(90D, 6, productA, Nothing, rows.Field(Of Integer)("supplierquoteid"))
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Dim moved = RENNONOR.DataLayer.SupplierPrice.Save(90D, 6, productB, saved.ReturnValue, rows.Field(Of Integer)("supplierquoteid"))
+        Assert.True(moved.Success, moved.ExtendedErrorMessage)
+
+        Assert.Null(RENNONOR.DataLayer.Product.Get(productA).GetSingleValue(Of String)(Silos.Product.Fields.SUPPLIERITEMPRICETEXT))
+        Assert.Equal("15.00 (6 x 90.00)", RENNONOR.DataLayer.Product.Get(productB).GetSingleValue(Of String)(Silos.Product.Fields.SUPPLIERITEMPRICETEXT))
+    End Sub
+
 End Class
