@@ -463,11 +463,11 @@ BEGIN
     CASE WHEN w.locationid IS NULL THEN coalesce(l.dispatchrotationno, l.deliveryrotationno) ELSE w.rotationno END,
     l.batchsize, l.itemqty, coalesce(m.qty, 0), coalesce(m.qty, 0) > 0
   FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
-  LEFT JOIN (SELECT salesorderlineid, sum(itemqty) AS qty FROM movement WHERE stocktypeid IN (2, 5) AND clientid IS NOT NULL
+  LEFT JOIN (SELECT salesorderlineid, sum(itemqty) AS qty FROM movement WHERE stocktypeid = 5 AND clientid IS NOT NULL
              GROUP BY salesorderlineid) m ON m.salesorderlineid = l.salesorderlineid
-  -- where the client's stock lies now (transfers move it); a line without stock shows its dispatch depot and rotation
+  -- where the client's stock still in bond lies now (transfers move it); a line without stock shows its dispatch depot and rotation
   LEFT JOIN LATERAL (SELECT x.locationid, x.rotationno FROM movement x
-                     WHERE x.salesorderlineid = l.salesorderlineid AND x.stocktypeid IN (2, 5) AND x.clientid IS NOT NULL
+                     WHERE x.salesorderlineid = l.salesorderlineid AND x.stocktypeid = 5 AND x.clientid IS NOT NULL
                      GROUP BY x.locationid, x.rotationno HAVING sum(x.itemqty) > 0 ORDER BY sum(x.itemqty) DESC LIMIT 1) w ON true
   WHERE s.stocktypeid IN (3, 5) AND coalesce(s.orderstatusid, 0) <> 8;
   GET DIAGNOSTICS n = ROW_COUNT;
@@ -485,7 +485,7 @@ BEGIN
               OR (p_salesorderlineid IS NULL AND (l.salesorderlineid IN (SELECT salesorderlineid FROM brokingbondedstock)
                   OR l.salesorderlineid IN (SELECT salesorderlineid FROM bondedstocksalesummary))) LOOP
     SELECT coalesce(sum(itemqty), 0) INTO v_qty FROM movement WHERE salesorderlineid = r.salesorderlineid AND clientid IS NOT NULL
-      AND stocktypeid IN (2, 5);
+      AND stocktypeid = 5;
     UPDATE bondedstocksalesummary SET stockqty = v_qty, hasstock = v_qty > 0 WHERE salesorderlineid = r.salesorderlineid;
     IF NOT FOUND THEN
       INSERT INTO bondedstocksalesummary (salesorderlineid, locationid, productid, clientid, rotationno, batchsize, itemqty, stockqty, hasstock)
@@ -1100,7 +1100,10 @@ BEGIN
       END IF;
       BEGIN
         PERFORM fn_movement_add(22, l.productid, v_sl, l.st, -v_qty, CASE WHEN l.st IN (2, 5) THEN l.sellingclientid END,
-          l.dispatchrotationno, p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
+          -- a broking line takes the selling client's duty paid stock under the rotation no. it is held under
+          coalesce(l.dispatchrotationno, (SELECT c.rotationno FROM currentstock c WHERE l.st = 2 AND c.clientid = l.sellingclientid
+            AND c.productid = l.productid AND c.stocklocationid = v_sl AND c.stocktypeid = 2 AND c.stockqty > 0
+            ORDER BY c.stockqty >= v_qty DESC, c.currentstockid LIMIT 1)), p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
           p_purchaseorderlineid => l.relatedpurchaseorderlineid, p_allownegative => NOT coalesce(p_issaleprocess, false));
       EXCEPTION WHEN raise_exception THEN
         v_short := concat_ws(E'\n', v_short, SQLERRM);
@@ -1192,13 +1195,18 @@ CREATE FUNCTION usp_processmovement_stockmove(p_clientid int DEFAULT NULL, p_fro
   p_notes varchar DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_stockqty numeric DEFAULT NULL, p_stocktypeid int DEFAULT NULL,
   p_tostocklocationid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
+DECLARE v_rotationno varchar;
 BEGIN
   PERFORM fn_movement_check(p_productid, p_fromstocklocationid, p_stockqty);
   IF p_tostocklocationid IS NULL OR p_tostocklocationid = p_fromstocklocationid THEN
     RAISE EXCEPTION '*A different To Stock Location is required';
   END IF;
-  PERFORM fn_movement_add(2, p_productid, p_fromstocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, NULL, p_notes);
-  PERFORM fn_movement_add(1, p_productid, p_tostocklocationid, coalesce(p_stocktypeid, 1), p_stockqty, p_clientid, NULL, p_notes);
+  -- the stock moves under the rotation no. it is held under
+  SELECT rotationno INTO v_rotationno FROM currentstock WHERE productid = p_productid AND stocklocationid = p_fromstocklocationid
+    AND stocktypeid = coalesce(p_stocktypeid, 1) AND clientid IS NOT DISTINCT FROM p_clientid AND stockqty > 0
+  ORDER BY stockqty >= p_stockqty DESC, currentstockid LIMIT 1;
+  PERFORM fn_movement_add(2, p_productid, p_fromstocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, v_rotationno, p_notes);
+  PERFORM fn_movement_add(1, p_productid, p_tostocklocationid, coalesce(p_stocktypeid, 1), p_stockqty, p_clientid, v_rotationno, p_notes);
   RAISE NOTICE '% moved', p_stockqty::numeric(19,2);
 END $$;
 

@@ -309,4 +309,49 @@ Public Class PurchasingTests
         Assert.Equal(46D, aged.Field(Of Decimal)(Silos.Product_AgedStockReport.Fields.STOCKQTY))
     End Sub
 
+    <Fact>
+    Public Sub DutyPaidBrokingStockMovedToAnotherDepotIsSoldFromTheSellersStockThere()
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " b AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Buyer', 3, true) RETURNING clientid)" &
+            " SELECT p.productid, c.clientid, b.clientid AS buyerid, dbo.fn_movement_add(29, p.productid, 4, 2, 12, c.clientid, 'PT-MBS1') FROM p, c, b")
+        Dim productID = rows.Field(Of Integer)("productid"), clientID = rows.Field(Of Integer)("clientid")
+        ' Move Stock (Inv Main to Unit Main) as the Move Broking Stock screen saves the row it opens on
+        Dim stock = RENNONOR.DataLayer.Movement_CurrentStock_Editor.Get(RENNONOR.DataLayer.Movement_BrokingStock.Get(ClientID:=clientID).GetSingleValue(Of Integer?)(Silos.Movement_BrokingStock.Fields.MINCURRENTSTOCKID))
+        Dim value = Function(name As String) stock.GetSingleValue(Of Integer?)(name)
+        Dim moved = RENNONOR.DataLayer.Movement_StockMove.Execute(value(Silos.Movement_CurrentStock_Editor.Fields.CLIENTID), value(Silos.Movement_CurrentStock_Editor.Fields.STOCKLOCATIONID), Nothing,
+            value(Silos.Movement_CurrentStock_Editor.Fields.PRODUCTID), 12D, value(Silos.Movement_CurrentStock_Editor.Fields.STOCKTYPEID), 3)
+        Assert.True(moved.Success, moved.ExtendedErrorMessage)
+
+        Dim salesOrderID = AddRows(
+            "WITH o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, sellingclientid, salelocationid, dispatchlocationid) VALUES (" & rows.Field(Of Integer)("buyerid") & ", 3, 2, 4, " & clientID & ", 3, 3) RETURNING salesorderid)" &
+            " INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, itemprice, batchsize) SELECT salesorderid, " & productID & ", 1, 6, 10, 6 FROM o RETURNING salesorderid").Field(Of Integer)("salesorderid")
+        Dim dispatched = RENNONOR.DataLayer.Movement_SaleStockDispatch.Execute(SalesOrderID:=salesOrderID, IsSaleProcess:=True)
+        Assert.True(dispatched.Success, dispatched.ExtendedErrorMessage)
+        Dim held = RENNONOR.DataLayer.Movement_BrokingStock.Get(ClientID:=clientID)
+        Assert.Equal(CType(3, Integer?), held.GetSingleValue(Of Integer?)(Silos.Movement_BrokingStock.Fields.LOCATIONID))
+        Assert.Equal(CType(6D, Decimal?), held.GetSingleValue(Of Decimal?)(Silos.Movement_BrokingStock.Fields.STOCKQTY))
+        Assert.Equal(CType(6, Integer?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.ORDERSTATUSID))
+    End Sub
+
+    <Fact>
+    Public Sub TheRotationSelectorOffersASaleLinesStockStillInBondAndNotWhatWasMadeDutyPaid()
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 127, 127 FROM c RETURNING salesorderid, clientid)" &
+            " INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno) SELECT o.salesorderid, p.productid, 1, 24, 24, 10, 6, 'PT-BSS1' FROM o, p" &
+            " RETURNING salesorderlineid, productid, (SELECT clientid FROM c) AS clientid")
+        Dim args = rows.Field(Of Integer)("productid") & ", 4, {0}, {1}, " & rows.Field(Of Integer)("clientid") & ", 'PT-BSS1', p_salesorderlineid => " & rows.Field(Of Integer)("salesorderlineid")
+        ' 24 bought in bond, then 12 of them duty paid (CBS Duty Payment)
+        For Each move In {"25, " & String.Format(args, 5, 24), "28, " & String.Format(args, 5, -12), "29, " & String.Format(args, 2, 12)}
+            AddRows("SELECT dbo.fn_movement_add(" & move & ")")
+        Next
+        Assert.True(RENNONOR.DataLayer.BondedStockSaleSummary_Populate.Execute().Success)
+
+        Dim offered = RENNONOR.DataLayer.BondedStockSaleSummary_Search.Get(ClientID:=rows.Field(Of Integer)("clientid"))
+        Assert.Equal(CType(12D, Decimal?), offered.GetSingleValue(Of Decimal?)(Silos.BondedStockSaleSummary_Search.Fields.CURRENTSTOCKQTY))
+    End Sub
+
 End Class

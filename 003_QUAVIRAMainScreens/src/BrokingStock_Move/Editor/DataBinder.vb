@@ -72,6 +72,7 @@ Namespace BrokingStock_Move.Editor
 
 					.ClientID = Nothing
 					.CurrentStockID = Nothing
+					.FromStockLocationID = Nothing
 					.ProductID = Nothing
 					.StockTypeID = Nothing
 					.Notes = Nothing
@@ -110,6 +111,7 @@ Namespace BrokingStock_Move.Editor
 				If .CurrentStockID.HasValue Then
 
 					.StockTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Movement_CurrentStock_Editor.Fields.STOCKTYPEID)
+					.FromStockLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Movement_CurrentStock_Editor.Fields.STOCKLOCATIONID)
 
 				End If
 
@@ -200,7 +202,7 @@ Namespace BrokingStock_Move.Editor
 		''' <remarks></remarks>
 		Public Function Main_Save() As Boolean
 			With _cfg.Fields
-				Dim oSaveResult = RENNONOR.DataLayer.Movement_StockMove.Execute(.ClientID, , .Notes, .ProductID, .StockQtyTextBox.Value, .StockTypeID, .ToStockLocationIDComboBox.SelectedValue)
+				Dim oSaveResult = RENNONOR.DataLayer.Movement_StockMove.Execute(.ClientID, .FromStockLocationID, .Notes, .ProductID, .StockQtyTextBox.Value, .StockTypeID, .ToStockLocationIDComboBox.SelectedValue)
 				If oSaveResult.Success Then
 					' The returned value becomes the current stock ID, so the next refresh loads
 					' that record.

@@ -152,6 +152,12 @@ Public Class Fields
     Public Property CurrentStockID As Integer? = Nothing
 
     ''' <summary>
+    ''' Gets or sets the stock location identifier the stock is moved from.
+    ''' </summary>
+    ''' <value>The from stock location identifier.</value>
+    Public Property FromStockLocationID As Integer? = Nothing
+
+    ''' <summary>
     ''' Gets or sets the product identifier.
     ''' </summary>
     ''' <value>The product identifier.</value>
