@@ -148,6 +148,24 @@ LANGUAGE sql STABLE AS $$
     (SELECT min(stocklocationid) FROM stocklocation WHERE locationid = p_locationid))
 $$;
 
+-- The stock location of a location where a product's stock of a kind (stock type, client) lies: the one
+-- holding the most of it, or the location's default when it holds none.
+CREATE OR REPLACE FUNCTION fn_stock_stocklocationid(p_productid int, p_locationid int, p_stocktypeid int, p_clientid int DEFAULT NULL)
+RETURNS int LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT cs.stocklocationid FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+    WHERE cs.productid = p_productid AND sl.locationid = p_locationid AND cs.stocktypeid = p_stocktypeid AND cs.clientid IS NOT DISTINCT FROM p_clientid
+    GROUP BY cs.stocklocationid HAVING sum(cs.stockqty) > 0 ORDER BY sum(cs.stockqty) DESC, cs.stocklocationid LIMIT 1),
+    fn_location_stocklocationid(p_locationid))
+$$;
+
+-- The stock location a sales order line is dispatched from: its own, or where its stock lies in its dispatch depot.
+CREATE OR REPLACE FUNCTION fn_salesorderline_stocklocationid(p_salesorderlineid int) RETURNS int
+LANGUAGE sql STABLE AS $$
+  SELECT coalesce(l.defaultdispatchstocklocationid, fn_stock_stocklocationid(l.productid, coalesce(l.dispatchlocationid, s.dispatchlocationid),
+    coalesce(s.stocktypeid, 1), CASE WHEN s.stocktypeid IN (2, 5) THEN s.sellingclientid END))
+  FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid WHERE l.salesorderlineid = p_salesorderlineid
+$$;
+
 -- Records one stock movement (signed quantity: in > 0, out < 0) and keeps current stock and the product's
 -- location stock in step. An outward movement may not take the stock below zero unless p_allownegative.
 CREATE OR REPLACE FUNCTION fn_movement_add(p_movementtypeid int, p_productid int, p_stocklocationid int, p_stocktypeid int,
@@ -1070,7 +1088,7 @@ END $$;
 
 -- Dispatches sold stock: the quantity leaves the dispatch stock location (client-owned broking stock is
 -- taken from the client's holding), the line's dispatched quantity and the order's status follow. With no
--- line given, every line of the order is dispatched in full from its default dispatch stock location (an
+-- line given, every line of the order is dispatched in full from the stock location where its stock lies (an
 -- order with nothing left to dispatch, such as a return, is left as it is). A sale process is refused naming
 -- every line short of stock.
 CREATE FUNCTION usp_processmovement_salestockdispatch(p_dispatchqty numeric DEFAULT NULL, p_dispatchstocklocationid int DEFAULT NULL,
@@ -1094,7 +1112,7 @@ BEGIN
     IF v_qty = 0 THEN CONTINUE; END IF;
     -- Duty-only lines and lines of a product type that is no stock item (a gift voucher) move no stock.
     IF l.st <> 4 AND coalesce((SELECT t.isstockitem FROM producttype t WHERE t.producttypeid = l.producttypeid), true) THEN
-      v_sl := coalesce(p_dispatchstocklocationid, l.defaultdispatchstocklocationid, fn_location_stocklocationid(l.loc));
+      v_sl := coalesce(p_dispatchstocklocationid, fn_salesorderline_stocklocationid(l.salesorderlineid));
       IF v_sl IS NULL THEN
         RAISE EXCEPTION '*A dispatch stock location is required';
       END IF;

@@ -629,7 +629,7 @@ LANGUAGE sql STABLE AS $$
     m_clientid.clientname::varchar,
     m.clientpriceid::int,
     m.clienttypeid::int,
-    m.defaultdispatchstocklocationid::int,
+    fn_salesorderline_stocklocationid(m.salesorderlineid)::int,
     m_salesorderid_deliverylocationid.locationname::varchar,
     m.deliveryrotationno::varchar,
     m.discpercent::numeric,
@@ -769,7 +769,7 @@ LANGUAGE sql STABLE AS $$
     ('SO' || m.salesorderid || '/' || m.salesorderlineid)::varchar,
     (m_salesorderid.salesorderid)::int
   FROM salesorderline m
-  LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
+  LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = fn_salesorderline_stocklocationid(m.salesorderlineid)
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_clientid IS NULL OR m.clientid = p_clientid)
@@ -868,7 +868,7 @@ LANGUAGE sql STABLE AS $$
     (fn_productfullname(coalesce(m_selectionitem.productid, m_productid.productid)))::varchar,
     m.salesorderid::int
   FROM salesorderline m
-  LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = m.defaultdispatchstocklocationid
+  LEFT JOIN stocklocation m_defaultdispatchstocklocationid ON m_defaultdispatchstocklocationid.stocklocationid = fn_salesorderline_stocklocationid(m.salesorderlineid)
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   -- A selection is picked as its items, grouped under the selection.
   LEFT JOIN productselectionitem m_selectionitem ON m_selectionitem.parentproductid = m.productid
@@ -1206,12 +1206,12 @@ $$;
 CREATE FUNCTION usp_getstocklocation(p_dispatchlocationid int DEFAULT NULL, p_locationid int DEFAULT NULL)
 RETURNS TABLE ("DISPATCHLOCATIONID" int, "LOCATIONID" int, "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT m.dispatchlocationid::int,
+  SELECT coalesce(m.dispatchlocationid, m.locationid)::int,
     m.locationid::int,
     m.stocklocationid::int,
     m.stocklocationname::varchar
   FROM stocklocation m
-  WHERE (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
+  WHERE (p_dispatchlocationid IS NULL OR coalesce(m.dispatchlocationid, m.locationid) = p_dispatchlocationid)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)
   ORDER BY m.stocklocationname
 $$;

@@ -513,4 +513,32 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ALineIsDispatchedFromTheStockLocationOfItsDepotWhereItsStockLies()
+        Open()
+        Try
+            Dim depotID = Saved(RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, "Test depot " & Guid.NewGuid().ToString("N").Substring(0, 8), 2, Nothing, Nothing, Nothing))
+            Dim mainID = Saved(RENNONOR.DataLayer.StockLocation.Save(depotID, Nothing, "Main"))
+            Dim binID = Saved(RENNONOR.DataLayer.StockLocation.Save(depotID, Nothing, "Bin B"))
+            Dim newWine = Function() CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim productA = newWine(), productB = newWine()
+            ' 24 of A in Bin B only, 6 of B in Main; a duty paid order from the depot for 6 of each.
+            Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productA, StockLocationID:=binID, StockQty:=24D, StockTypeID:=1).Success)
+            Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productB, StockLocationID:=mainID, StockQty:=6D, StockTypeID:=1).Success)
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder.Save(NewClient(2), Nothing, Nothing, Nothing, depotID, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Dim lineA = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 10D, 10D, 6D, Nothing, productA, salesOrderID, Nothing, 6D, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 10D, 10D, 6D, Nothing, productB, salesOrderID, Nothing, 6D, Nothing, Nothing, Nothing))
+            Confirm(salesOrderID)
+
+            DispatchAll(salesOrderID)
+            ' Process Order took A from Bin B; the dispatch dialog lists the depot's stock locations with the line's chosen; the pick list names it.
+            Assert.Equal({CType(binID, Integer?), mainID}, Ids(RENNONOR.DataLayer.StockLocation.Get(depotID).Data, Silos.StockLocation.Fields.STOCKLOCATIONID))
+            Assert.Equal(CType(binID, Integer?), RENNONOR.DataLayer.SalesOrderLine.Get(Nothing, lineA).GetSingleValue(Of Integer?)(Silos.SalesOrderLine.Fields.DEFAULTDISPATCHSTOCKLOCATIONID))
+            Assert.Equal({"Main", "Bin B"}, RENNONOR.DataLayer.SalesOrderLine_PickList.Get(salesOrderID).Data.AsEnumerable().Select(Function(row) row.Field(Of String)(Silos.SalesOrderLine_PickList.Fields.DEFAULTDISPATCHSTOCKLOCATIONNAME)))
+            Assert.Equal(18D, CDec(New System.Data.SqlClient.SqlCommand("SELECT dbo.fn_stock_qty(" & productA & ", " & binID & ")", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar()))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
