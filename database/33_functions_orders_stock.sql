@@ -595,7 +595,7 @@ END $$;
 
 -- Pick lists, stock takes, tills ------------------------------------------------------------
 
--- Moves each item's actual quantity from the from location's default stock location to the to location's.
+-- Moves each item's actual quantity from the from location's stock location where it lies to the to location's default one.
 CREATE FUNCTION usp_processpicklist_confirm(p_picklistid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE pl picklist; v_from int; v_to int; i record; n int := 0;
@@ -614,6 +614,7 @@ BEGIN
     RAISE EXCEPTION '*Both locations need a default stock location';
   END IF;
   FOR i IN SELECT * FROM picklistitem WHERE picklistid = p_picklistid AND coalesce(actualitemqty, 0) > 0 LOOP
+    v_from := fn_stock_stocklocationid(i.productid, pl.fromlocationid, coalesce(pl.stocktypeid, 1));
     PERFORM fn_stock_move(13, i.productid, v_from, coalesce(pl.stocktypeid, 1), NULL, NULL, -i.actualitemqty,
       p_picklistid => p_picklistid, p_notes => i.notes);
     PERFORM fn_stock_move(12, i.productid, v_to, coalesce(pl.stocktypeid, 1), NULL, NULL, i.actualitemqty,

@@ -309,4 +309,25 @@ Public Class PurchasingTests
         Assert.Equal(46D, aged.Field(Of Decimal)(Silos.Product_AgedStockReport.Fields.STOCKQTY))
     End Sub
 
+    <Fact>
+    Public Sub APickListTakesAnItemFromTheStockLocationWhereItsStockLies()
+        Dim depotName = "Test depot " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim depot = RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, depotName, 2, Nothing, Nothing, Nothing)
+        Assert.True(depot.Success, depot.ExtendedErrorMessage)
+        Dim mainID As Integer? = RENNONOR.DataLayer.StockLocation.Save(depot.ReturnValue, Nothing, "Main").ReturnValue
+        Assert.True(RENNONOR.DataLayer.Location.Save(Nothing, Nothing, mainID, Nothing, True, depot.ReturnValue, depotName, 2, Nothing, Nothing, Nothing).Success)
+        Dim binID As Integer = RENNONOR.DataLayer.StockLocation.Save(depot.ReturnValue, Nothing, "Bin B").ReturnValue
+        ' 24 in Bin B only, and a BoA stock target of 12.
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " INSERT INTO dbo.stocktarget (locationid, productid, minqty, maxqty) SELECT 1, productid, 6, 12 FROM p RETURNING productid").Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=binID, StockQty:=24D, StockTypeID:=1).Success)
+
+        Dim pickListID As Integer = RENNONOR.DataLayer.PickList.Save(depot.ReturnValue, Nothing, True, 1, 1, Nothing).ReturnValue
+        Assert.Equal("Bin B", RENNONOR.DataLayer.PickListItem.Get(PickListID:=pickListID, ProductID:=productID).GetSingleValue(Of String)(Silos.PickListItem.Fields.FROMSTOCKLOCATIONNAME))
+        Dim confirmed = RENNONOR.DataLayer.PickList_Confirm.Execute(pickListID)
+        Assert.True(confirmed.Success, confirmed.ExtendedErrorMessage)
+        Dim stock = AddRows("SELECT dbo.fn_stock_qty(" & productID & ", " & binID & ") AS bin, dbo.fn_stock_qty(" & productID & ", 1) AS boa")
+        Assert.Equal({12D, 12D}, {stock.Field(Of Decimal)("bin"), stock.Field(Of Decimal)("boa")})
+    End Sub
+
 End Class
