@@ -514,7 +514,6 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-<<<<<<< HEAD
     Public Sub AnOrderGeneratedFromExceptionPricesHasTheLinesOfAHandAddedLine()
         Open()
         Try
@@ -548,7 +547,12 @@ Public Class SalesTests
             Assert.Equal(account, RENNONOR.DataLayer.Client_Search.Get(ClientID:=clientID).GetSingleValue(Of String)(Silos.Client_Search.Fields.SAGEREF))
             Dim balances = RENNONOR.DataLayer.ClientReceipt_BalanceList.Get(DBSearchText:=account)
             Assert.Equal(account, balances.Data.AsEnumerable().Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt_BalanceList.Fields.CLIENTID) = clientID).Field(Of String)(Silos.ClientReceipt_BalanceList.Fields.SAGEREF))
-=======
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ALineIsDispatchedFromTheStockLocationOfItsDepotWhereItsStockLies()
         Open()
         Try
@@ -571,7 +575,6 @@ Public Class SalesTests
             Assert.Equal(CType(binID, Integer?), RENNONOR.DataLayer.SalesOrderLine.Get(Nothing, lineA).GetSingleValue(Of Integer?)(Silos.SalesOrderLine.Fields.DEFAULTDISPATCHSTOCKLOCATIONID))
             Assert.Equal({"Main", "Bin B"}, RENNONOR.DataLayer.SalesOrderLine_PickList.Get(salesOrderID).Data.AsEnumerable().Select(Function(row) row.Field(Of String)(Silos.SalesOrderLine_PickList.Fields.DEFAULTDISPATCHSTOCKLOCATIONNAME)))
             Assert.Equal(18D, CDec(New System.Data.SqlClient.SqlCommand("SELECT dbo.fn_stock_qty(" & productA & ", " & binID & ")", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar()))
->>>>>>> stockloc
         Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
