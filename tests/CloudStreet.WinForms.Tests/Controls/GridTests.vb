@@ -682,4 +682,61 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>
+  ''' A name typed into the empty row of a look-up list (Titles), the next row started with a click, a letter typed there and
+  ''' erased, then that row given up (Escape, a click on another row): the row goes, no blank row stays once the grid is
+  ''' left, and the list's guard lights Save again for the name typed before.
+  ''' </summary>
+  <Fact>
+  Public Sub AGivenUpNewRowWhoseTextWasErasedLeavesSaveLitForTheRowsTypedBefore()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    For Each givingUp In {"Escape", "Row"}
+      Dim data = NewData()
+      Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      Dim isSaveEnabled As Boolean = False
+      AddHandler grid.GridChanged, Sub(sender, row) isSaveEnabled = grid.IsDirty AndAlso grid.CurrentRow() IsNot Nothing AndAlso grid.CurrentRow().ValidationValue(Removable_Columns.ProductName) IsNot Nothing
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Controls.Add(saveButton)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        Dim view = grid.View
+        grid.Focus()
+        Dim click = Sub(bounds As Rectangle)
+                      Dim e As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+                      For Each handler In {"OnMouseDown", "OnMouseUp"}
+                        GetType(System.Windows.Forms.DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {e})
+                      Next
+                      System.Windows.Forms.Application.DoEvents()
+                    End Sub
+        Dim emptyRow = view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, view.NewRowIndex, False)
+        For Each typed In {"Earl", "x", ""}
+          If typed <> "" Then click(emptyRow)
+          If Not view.IsCurrentCellInEditMode Then view.BeginEdit(True)
+          view.EditingControl.Text = typed
+          view.NotifyCurrentCellDirty(True)
+          ' The empty row as shown: the row being typed in shows the next one below it.
+          If typed <> "" Then emptyRow.Offset(0, emptyRow.Height)
+        Next
+        Assert.False(isSaveEnabled)
+
+        If givingUp = "Escape" Then
+          GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDataGridViewKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Escape)})
+        Else
+          click(view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, 0, False))
+        End If
+        System.Windows.Forms.Application.DoEvents()
+        Assert.True(isSaveEnabled, givingUp)
+        saveButton.Focus()
+
+        Assert.Equal({"Claret", "Rioja", "Chablis", "Earl"}, data.AsEnumerable.Select(Function(r) r.Field(Of String)("PRODUCTNAME")).ToArray())
+      End Using
+    Next
+  End Sub
+
 End Class

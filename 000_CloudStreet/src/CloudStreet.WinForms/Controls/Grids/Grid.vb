@@ -308,6 +308,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       MyBase.OnLeave(e)
     End Sub
 
+    ''' <summary>The screen checks its rows again (the row being added was given up).</summary>
+    Private Sub RaiseGridChanged()
+      RaiseEvent GridChanged(Me, Nothing)
+    End Sub
+
     ''' <summary>Moves to the empty row for adding and starts typing in it.</summary>
     Public Sub InsertRow()
       If Not IsInsertable OrElse View.Rows.Count = 0 Then Return
@@ -1172,7 +1177,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' shortcuts did nothing until a field was clicked. A click focuses the grid, as it does in .NET.
       ''' Mono also commits the cell being edited before the click moves: the empty row opened for typing (F3 in
       ''' Sales Order Details) and left for another row untyped became a blank row. Its edit is cancelled first, as
-      ''' Escape does, so the move drops the row.
+      ''' Escape does, so the move drops the row, and the screen then checks its rows again without it (a name typed
+      ''' there and erased had left Save greyed).
       ''' Mono opens the editor of the current cell as soon as it is clicked, so the second click of a double-click
       ''' there went to the editor and the record never opened (a list's first cell, current when it loads). The edit
       ''' of a clicked current cell begins once the double-click time has passed without a second click.
@@ -1180,7 +1186,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         If Not ContainsFocus Then Focus()
         Dim hit = HitTest(e.X, e.Y)
-        If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow() Then CancelEdit()
+        Dim isRowDropped = hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow()
+        If isRowDropped Then CancelEdit()
         ClickEditTimer.Stop()
         Dim cell = CurrentCell
         _isClickOnCurrentCell = IsMono AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso cell IsNot Nothing AndAlso
@@ -1188,6 +1195,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim isEditDeferred = _isClickOnCurrentCell AndAlso e.Clicks = 1
         MyBase.OnMouseDown(e)
         _isClickOnCurrentCell = False
+        If isRowDropped Then DirectCast(Parent, Grid).RaiseGridChanged()
         If isEditDeferred Then
           ClickEditTimer.Tag = cell
           ClickEditTimer.Start()
@@ -1198,6 +1206,22 @@ Namespace CloudStreet.WinForms.Controls.Grids
         ClickEditTimer.Stop()
         If Focused AndAlso CurrentCell Is ClickEditTimer.Tag AndAlso Not IsCurrentCellInEditMode Then BeginEdit(True)
       End Sub
+
+      ''' <summary>
+      ''' Escape in the empty row opened for typing with nothing typed (or all of it erased): Mono dropped the row but began
+      ''' adding it again at once, a blank row once the grid was left, and the screen kept the check it made of the text
+      ''' erased (Titles: Save greyed for the names typed before). The row is dropped as a move to the row above drops
+      ''' it, and the screen checks its rows again with that row current (not the empty row, which its check finds blank).
+      ''' </summary>
+      Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
+        Dim above = NewRowIndex - 1
+        If e.KeyData <> Keys.Escape OrElse above < 0 OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
+        Dim column = CurrentCell.ColumnIndex
+        CancelEdit()
+        CurrentCell = Rows(above).Cells(column)
+        DirectCast(Parent, Grid).RaiseGridChanged()
+        Return True
+      End Function
 
       ''' <summary>Whether the cell being edited is on the empty row with nothing typed (Mono began adding the row on entry).</summary>
       Private Function IsEditingUntypedNewRow() As Boolean
