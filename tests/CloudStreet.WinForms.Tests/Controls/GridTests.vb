@@ -739,4 +739,46 @@ Public Class GridTests
     Next
   End Sub
 
+  ''' <summary>
+  ''' F1 right after F3 in Sales Order Details, on an order with lines and on one without: the shortcut takes nothing from the
+  ''' empty line opened for typing and left untouched, so the screen stays clean, Main Details is chosen (its first field
+  ''' takes the focus) and no line is added.
+  ''' </summary>
+  <Fact>
+  Public Sub AShortcutPressedInAnUntouchedInsertedRowLeavesTheScreenClean()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    For Each lineCount In {3, 0}
+      Dim data = NewData()
+      If lineCount = 0 Then data.Rows.Clear()
+      Dim lines As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "SalesOrderLine"}
+      Dim main As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "Main"}
+      Dim tabs As New CloudStreet.WinForms.Layout.Tabs.TabStrip(New List(Of CloudStreet.WinForms.Layout.Tabs.Tab) From {lines, main}, "SalesOrderLine")
+      Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      AddHandler grid.GridChanged, Sub(sender, row) main.ControlPermissions.ModalPermissionType = If(grid.IsDirty, PermissionType.View, PermissionType.NotSet)
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        Dim field As New System.Windows.Forms.TextBox() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Controls.Add(field)
+        form.Controls.Add(tabs.TabDock)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        grid.Focus()
+        grid.InsertRow()
+
+        Grid.CommitEditOfFocusedGrid(form)
+        If tabs.IsTabEnabled("Main") Then
+          tabs.SelectTab("Main")
+          field.Focus()
+        End If
+
+        Assert.Equal("Main", tabs.SelectedTab)
+        Assert.False(grid.IsDirty)
+        Assert.Equal(lineCount, data.Rows.Count)
+      End Using
+    Next
+  End Sub
+
 End Class

@@ -395,7 +395,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       View.Invalidate()
     End Sub
 
-    ''' <summary>Commits the cell edit open in the grid that has the focus on form, so that a shortcut (Alt+S, F9 …) acts on what is typed.</summary>
+    ''' <summary>
+    ''' Commits the cell edit open in the grid that has the focus on form, so that a shortcut (Alt+S, F9 …) acts on what is
+    ''' typed. An edit with nothing typed is left open: committed, the empty line F3 opens in Sales Order Details was a
+    ''' line added, which turned the screen dirty and held F1 back.
+    ''' </summary>
     Friend Shared Sub CommitEditOfFocusedGrid(form As Form)
       Dim focused As Control = form.ActiveControl
       Do While TypeOf focused Is ContainerControl AndAlso DirectCast(focused, ContainerControl).ActiveControl IsNot Nothing
@@ -405,7 +409,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
         focused = focused.Parent
       Loop
       Dim view = TryCast(focused, DataGridView)
-      If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode Then view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+      If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode AndAlso Not Equals(view.CurrentCell.EditedFormattedValue, view.CurrentCell.FormattedValue) Then
+        view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+      End If
     End Sub
 
     ''' <summary>
@@ -1005,6 +1011,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly SetIsInEditModeMethod As MethodInfo = If(IsMono, GetType(DataGridViewCell).GetMethod("SetIsInEditMode", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly FirstColumnField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("first_col_index", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
       Private _isAddingRow As Boolean
@@ -1230,11 +1237,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       ''' <summary>
       ''' The grid left (for a tab, a field, Save) with the empty row open for typing and nothing typed: Mono committed
-      ''' it as a blank row. The edit and the row Mono began adding are cancelled instead, as a move to another row does.
+      ''' it as a blank row. The edit and the row Mono began adding are cancelled instead, as a move to another row does: the
+      ''' editor is closed as Mono's CancelEdit closes it, without that CancelEdit, which drops the row and starts adding it
+      ''' again at once and failed where it was the grid's only row (F1 right after F3 on an order without lines closed
+      ''' Sales Order Details).
       ''' </summary>
       Protected Overrides Sub OnLeave(e As EventArgs)
         If IsEditingUntypedNewRow() Then
-          CancelEdit()
+          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
+          CurrentCell.DetachEditingControl()
           If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
         End If
         MyBase.OnLeave(e)
