@@ -684,14 +684,14 @@ Public Class GridTests
 
   ''' <summary>
   ''' A name typed into the empty row of a look-up list (Titles), the next row started with a click, a letter typed there and
-  ''' erased, then that row given up (Escape, a click on another row): the row goes, no blank row stays once the grid is
-  ''' left, and the list's guard lights Save again for the name typed before.
+  ''' erased, then that row given up (Escape, a click on another row, the grid left): the row goes, no blank row stays once
+  ''' the grid is left, and the list's guard lights Save again for the name typed before.
   ''' </summary>
   <Fact>
   Public Sub AGivenUpNewRowWhoseTextWasErasedLeavesSaveLitForTheRowsTypedBefore()
     Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
     Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
-    For Each givingUp In {"Escape", "Row"}
+    For Each givingUp In {"Escape", "Row", "Leave"}
       Dim data = NewData()
       Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
       Dim isSaveEnabled As Boolean = False
@@ -724,12 +724,13 @@ Public Class GridTests
         Next
         Assert.False(isSaveEnabled)
 
-        If givingUp = "Escape" Then
-          GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDataGridViewKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Escape)})
-        Else
-          click(view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, 0, False))
-        End If
+        Select Case givingUp
+          Case "Escape"
+            GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDataGridViewKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+              Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Escape)})
+          Case "Row" : click(view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, 0, False))
+          Case "Leave" : saveButton.Focus()
+        End Select
         System.Windows.Forms.Application.DoEvents()
         Assert.True(isSaveEnabled, givingUp)
         saveButton.Focus()

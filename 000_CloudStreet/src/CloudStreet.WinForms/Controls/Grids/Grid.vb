@@ -1240,13 +1240,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' it as a blank row. The edit and the row Mono began adding are cancelled instead, as a move to another row does: the
       ''' editor is closed as Mono's CancelEdit closes it, without that CancelEdit, which drops the row and starts adding it
       ''' again at once and failed where it was the grid's only row (F1 right after F3 on an order without lines closed
-      ''' Sales Order Details).
+      ''' Sales Order Details). The screen then checks its rows again without it, as after a click on another row (a name typed
+      ''' there and erased had left Save greyed).
       ''' </summary>
       Protected Overrides Sub OnLeave(e As EventArgs)
         If IsEditingUntypedNewRow() Then
           SetIsInEditModeMethod.Invoke(CurrentCell, {False})
           CurrentCell.DetachEditingControl()
           If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
+          DirectCast(Parent, Grid).RaiseGridChanged()
         End If
         MyBase.OnLeave(e)
       End Sub
