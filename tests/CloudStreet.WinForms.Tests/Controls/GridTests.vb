@@ -682,4 +682,104 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>
+  ''' A name typed into the empty row of a look-up list (Titles), the next row started with a click, a letter typed there and
+  ''' erased, then that row given up (Escape, a click on another row, the grid left): the row goes, no blank row stays once
+  ''' the grid is left, and the list's guard lights Save again for the name typed before.
+  ''' </summary>
+  <Fact>
+  Public Sub AGivenUpNewRowWhoseTextWasErasedLeavesSaveLitForTheRowsTypedBefore()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 15)
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    For Each givingUp In {"Escape", "Row", "Leave"}
+      Dim data = NewData()
+      Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Edit, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      Dim isSaveEnabled As Boolean = False
+      AddHandler grid.GridChanged, Sub(sender, row) isSaveEnabled = grid.IsDirty AndAlso grid.CurrentRow() IsNot Nothing AndAlso grid.CurrentRow().ValidationValue(Removable_Columns.ProductName) IsNot Nothing
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        Dim saveButton As New System.Windows.Forms.Button() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Controls.Add(saveButton)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        Dim view = grid.View
+        grid.Focus()
+        Dim click = Sub(bounds As Rectangle)
+                      Dim e As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+                      For Each handler In {"OnMouseDown", "OnMouseUp"}
+                        GetType(System.Windows.Forms.DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(view, {e})
+                      Next
+                      System.Windows.Forms.Application.DoEvents()
+                    End Sub
+        Dim emptyRow = view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, view.NewRowIndex, False)
+        For Each typed In {"Earl", "x", ""}
+          If typed <> "" Then click(emptyRow)
+          If Not view.IsCurrentCellInEditMode Then view.BeginEdit(True)
+          view.EditingControl.Text = typed
+          view.NotifyCurrentCellDirty(True)
+          ' The empty row as shown: the row being typed in shows the next one below it.
+          If typed <> "" Then emptyRow.Offset(0, emptyRow.Height)
+        Next
+        Assert.False(isSaveEnabled)
+
+        Select Case givingUp
+          Case "Escape"
+            GetType(System.Windows.Forms.DataGridView).GetMethod("ProcessDataGridViewKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+              Invoke(view, {New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Escape)})
+          Case "Row" : click(view.GetCellDisplayRectangle(view.Columns("PRODUCTNAME").Index, 0, False))
+          Case "Leave" : saveButton.Focus()
+        End Select
+        System.Windows.Forms.Application.DoEvents()
+        Assert.True(isSaveEnabled, givingUp)
+        saveButton.Focus()
+
+        Assert.Equal({"Claret", "Rioja", "Chablis", "Earl"}, data.AsEnumerable.Select(Function(r) r.Field(Of String)("PRODUCTNAME")).ToArray())
+      End Using
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' F1 right after F3 in Sales Order Details, on an order with lines and on one without: the shortcut takes nothing from the
+  ''' empty line opened for typing and left untouched, so the screen stays clean, Main Details is chosen (its first field
+  ''' takes the focus) and no line is added.
+  ''' </summary>
+  <Fact>
+  Public Sub AShortcutPressedInAnUntouchedInsertedRowLeavesTheScreenClean()
+    Removable_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Removable_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X")
+    For Each lineCount In {3, 0}
+      Dim data = NewData()
+      If lineCount = 0 Then data.Rows.Clear()
+      Dim lines As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "SalesOrderLine"}
+      Dim main As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "Main"}
+      Dim tabs As New CloudStreet.WinForms.Layout.Tabs.TabStrip(New List(Of CloudStreet.WinForms.Layout.Tabs.Tab) From {lines, main}, "SalesOrderLine")
+      Dim grid As New Grid("Grid", GetType(Removable_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      AddHandler grid.GridChanged, Sub(sender, row) main.ControlPermissions.ModalPermissionType = If(grid.IsDirty, PermissionType.View, PermissionType.NotSet)
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        Dim field As New System.Windows.Forms.TextBox() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Controls.Add(field)
+        form.Controls.Add(tabs.TabDock)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        grid.Focus()
+        grid.InsertRow()
+
+        Grid.CommitEditOfFocusedGrid(form)
+        If tabs.IsTabEnabled("Main") Then
+          tabs.SelectTab("Main")
+          field.Focus()
+        End If
+
+        Assert.Equal("Main", tabs.SelectedTab)
+        Assert.False(grid.IsDirty)
+        Assert.Equal(lineCount, data.Rows.Count)
+      End Using
+    Next
+  End Sub
+
 End Class

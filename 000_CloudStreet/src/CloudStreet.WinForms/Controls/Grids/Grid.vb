@@ -308,6 +308,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       MyBase.OnLeave(e)
     End Sub
 
+    ''' <summary>The screen checks its rows again (the row being added was given up).</summary>
+    Private Sub RaiseGridChanged()
+      RaiseEvent GridChanged(Me, Nothing)
+    End Sub
+
     ''' <summary>Moves to the empty row for adding and starts typing in it.</summary>
     Public Sub InsertRow()
       If Not IsInsertable OrElse View.Rows.Count = 0 Then Return
@@ -390,7 +395,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
       View.Invalidate()
     End Sub
 
-    ''' <summary>Commits the cell edit open in the grid that has the focus on form, so that a shortcut (Alt+S, F9 …) acts on what is typed.</summary>
+    ''' <summary>
+    ''' Commits the cell edit open in the grid that has the focus on form, so that a shortcut (Alt+S, F9 …) acts on what is
+    ''' typed. An edit with nothing typed is left open: committed, the empty line F3 opens in Sales Order Details was a
+    ''' line added, which turned the screen dirty and held F1 back.
+    ''' </summary>
     Friend Shared Sub CommitEditOfFocusedGrid(form As Form)
       Dim focused As Control = form.ActiveControl
       Do While TypeOf focused Is ContainerControl AndAlso DirectCast(focused, ContainerControl).ActiveControl IsNot Nothing
@@ -400,7 +409,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
         focused = focused.Parent
       Loop
       Dim view = TryCast(focused, DataGridView)
-      If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode Then view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+      If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode AndAlso Not Equals(view.CurrentCell.EditedFormattedValue, view.CurrentCell.FormattedValue) Then
+        view.CommitEdit(DataGridViewDataErrorContexts.Commit)
+      End If
     End Sub
 
     ''' <summary>
@@ -1000,6 +1011,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private Shared ReadOnly NewRowEditingField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("new_row_editing", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly SetIsInEditModeMethod As MethodInfo = If(IsMono, GetType(DataGridViewCell).GetMethod("SetIsInEditMode", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly FirstColumnField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("first_col_index", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
       Private _isAddingRow As Boolean
@@ -1172,7 +1184,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' shortcuts did nothing until a field was clicked. A click focuses the grid, as it does in .NET.
       ''' Mono also commits the cell being edited before the click moves: the empty row opened for typing (F3 in
       ''' Sales Order Details) and left for another row untyped became a blank row. Its edit is cancelled first, as
-      ''' Escape does, so the move drops the row.
+      ''' Escape does, so the move drops the row, and the screen then checks its rows again without it (a name typed
+      ''' there and erased had left Save greyed).
       ''' Mono opens the editor of the current cell as soon as it is clicked, so the second click of a double-click
       ''' there went to the editor and the record never opened (a list's first cell, current when it loads). The edit
       ''' of a clicked current cell begins once the double-click time has passed without a second click.
@@ -1180,7 +1193,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
         If Not ContainsFocus Then Focus()
         Dim hit = HitTest(e.X, e.Y)
-        If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow() Then CancelEdit()
+        Dim isRowDropped = hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow()
+        If isRowDropped Then CancelEdit()
         ClickEditTimer.Stop()
         Dim cell = CurrentCell
         _isClickOnCurrentCell = IsMono AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso cell IsNot Nothing AndAlso
@@ -1188,6 +1202,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim isEditDeferred = _isClickOnCurrentCell AndAlso e.Clicks = 1
         MyBase.OnMouseDown(e)
         _isClickOnCurrentCell = False
+        If isRowDropped Then DirectCast(Parent, Grid).RaiseGridChanged()
         If isEditDeferred Then
           ClickEditTimer.Tag = cell
           ClickEditTimer.Start()
@@ -1199,6 +1214,22 @@ Namespace CloudStreet.WinForms.Controls.Grids
         If Focused AndAlso CurrentCell Is ClickEditTimer.Tag AndAlso Not IsCurrentCellInEditMode Then BeginEdit(True)
       End Sub
 
+      ''' <summary>
+      ''' Escape in the empty row opened for typing with nothing typed (or all of it erased): Mono dropped the row but began
+      ''' adding it again at once, a blank row once the grid was left, and the screen kept the check it made of the text
+      ''' erased (Titles: Save greyed for the names typed before). The row is dropped as a move to the row above drops
+      ''' it, and the screen checks its rows again with that row current (not the empty row, which its check finds blank).
+      ''' </summary>
+      Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
+        Dim above = NewRowIndex - 1
+        If e.KeyData <> Keys.Escape OrElse above < 0 OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
+        Dim column = CurrentCell.ColumnIndex
+        CancelEdit()
+        CurrentCell = Rows(above).Cells(column)
+        DirectCast(Parent, Grid).RaiseGridChanged()
+        Return True
+      End Function
+
       ''' <summary>Whether the cell being edited is on the empty row with nothing typed (Mono began adding the row on entry).</summary>
       Private Function IsEditingUntypedNewRow() As Boolean
         Return IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing
@@ -1206,12 +1237,18 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       ''' <summary>
       ''' The grid left (for a tab, a field, Save) with the empty row open for typing and nothing typed: Mono committed
-      ''' it as a blank row. The edit and the row Mono began adding are cancelled instead, as a move to another row does.
+      ''' it as a blank row. The edit and the row Mono began adding are cancelled instead, as a move to another row does: the
+      ''' editor is closed as Mono's CancelEdit closes it, without that CancelEdit, which drops the row and starts adding it
+      ''' again at once and failed where it was the grid's only row (F1 right after F3 on an order without lines closed
+      ''' Sales Order Details). The screen then checks its rows again without it, as after a click on another row (a name typed
+      ''' there and erased had left Save greyed).
       ''' </summary>
       Protected Overrides Sub OnLeave(e As EventArgs)
         If IsEditingUntypedNewRow() Then
-          CancelEdit()
+          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
+          CurrentCell.DetachEditingControl()
           If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
+          DirectCast(Parent, Grid).RaiseGridChanged()
         End If
         MyBase.OnLeave(e)
       End Sub
