@@ -1219,14 +1219,21 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' adding it again at once, a blank row once the grid was left, and the screen kept the check it made of the text
       ''' erased (Titles: Save greyed for the names typed before). The row is dropped as a move to the row above drops
       ''' it, and the screen checks its rows again with that row current (not the empty row, which its check finds blank).
+      ''' With no row above (F3 on an order without lines), Mono's Escape failed and ended the program: the row is dropped
+      ''' as leaving the grid drops it. The grid then takes the focus the closed editor held, so the shortcuts (F1) work on.
       ''' </summary>
       Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
         Dim above = NewRowIndex - 1
-        If e.KeyData <> Keys.Escape OrElse above < 0 OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
-        Dim column = CurrentCell.ColumnIndex
-        CancelEdit()
-        CurrentCell = Rows(above).Cells(column)
-        DirectCast(Parent, Grid).RaiseGridChanged()
+        If e.KeyData <> Keys.Escape OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
+        If above < 0 Then
+          DropUntypedNewRow()
+        Else
+          Dim column = CurrentCell.ColumnIndex
+          CancelEdit()
+          CurrentCell = Rows(above).Cells(column)
+          DirectCast(Parent, Grid).RaiseGridChanged()
+        End If
+        Focus()
         Return True
       End Function
 
@@ -1244,13 +1251,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' there and erased had left Save greyed).
       ''' </summary>
       Protected Overrides Sub OnLeave(e As EventArgs)
-        If IsEditingUntypedNewRow() Then
-          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
-          CurrentCell.DetachEditingControl()
-          If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
-          DirectCast(Parent, Grid).RaiseGridChanged()
-        End If
+        If IsEditingUntypedNewRow() Then DropUntypedNewRow()
         MyBase.OnLeave(e)
+      End Sub
+
+      ''' <summary>Closes the editor of the untyped empty row and cancels the row, without Mono's CancelEdit (see OnLeave).</summary>
+      Private Sub DropUntypedNewRow()
+        SetIsInEditModeMethod.Invoke(CurrentCell, {False})
+        CurrentCell.DetachEditingControl()
+        If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
+        DirectCast(Parent, Grid).RaiseGridChanged()
       End Sub
 
       ''' <summary>Cancels the row Mono began adding and shows the empty row again.</summary>
