@@ -24,4 +24,21 @@ Public Class DatePickerTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub ADisabledDatePickerIsDrawnGreyed()
+    Dim datePicker As New DatePicker With {.Width = 120}
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(datePicker)
+      form.Show()
+      datePicker.Value = New Date(2024, 3, 5)
+      datePicker.Enabled = False
+      Dim picker = DirectCast(GetType(DateTimePicker).GetField("Picker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(datePicker), System.Windows.Forms.Control)
+      Using drawn As New Bitmap(picker.Width, picker.Height)
+        picker.DrawToBitmap(drawn, New Rectangle(0, 0, picker.Width, picker.Height))
+
+        Assert.NotEqual(SystemColors.Window.ToArgb(), drawn.GetPixel(picker.Width \ 2, 3).ToArgb())
+      End Using
+    End Using
+  End Sub
+
 End Class

@@ -30,6 +30,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
       AddHandler Picker.KeyDown, AddressOf Picker_KeyDown
       AddHandler Picker.MouseUp, AddressOf Picker_CheckedMayHaveChanged
       AddHandler Picker.KeyUp, AddressOf Picker_CheckedMayHaveChanged
+      AddHandler Picker.Paint, AddressOf Picker_Paint
     End Sub
 
     ''' <summary>The control belongs to a filter panel.</summary>
@@ -126,6 +127,14 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
     Private Sub Picker_CheckedMayHaveChanged(sender As Object, e As EventArgs)
       If _isSetting OrElse Picker.Checked = _wasChecked Then Return
       Picker_ValueChanged(sender, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Mono's picker draws itself the same enabled or not: a disabled one is greyed over here, as a disabled text box is.</summary>
+    Private Sub Picker_Paint(sender As Object, e As PaintEventArgs)
+      If Enabled Then Return
+      Using brush As New SolidBrush(Color.FromArgb(160, SystemColors.Control))
+        e.Graphics.FillRectangle(brush, Picker.ClientRectangle)
+      End Using
     End Sub
 
     Private Sub Picker_KeyDown(sender As Object, e As KeyEventArgs)
