@@ -161,4 +161,17 @@ Public Class AdminFunctionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AProceduresValidationMessageIsGivenOnce()
+        OpenAsAdmin()
+        Try
+            Dim saved = RENNONOR.DataLayer.Title.Save(Nothing, " ")
+
+            Assert.Equal(Constants.Enums.ErrorType.SQLValidation, saved.ErrorTypeID)
+            Assert.Equal("*Title is required", saved.ErrorMessage)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class

@@ -276,7 +276,8 @@ Namespace DAL.Framework
             ' errorMessage, then a missing WebUID.
             If sqlException IsNot Nothing Then
 
-                Me.ErrorMessage = sqlException.Message
+                ' The server's messages, once each: Mono's SqlException.Message repeats them after its own text.
+                Me.ErrorMessage = String.Join(vbNewLine, sqlException.Errors.Cast(Of SqlError).Select(Function(e) e.Message))
                 Me.ErrorNumber = sqlException.Number
                 ' Every failure branch sets the expiry to now and drops the data.
                 Me.CacheExpiryMins = 0

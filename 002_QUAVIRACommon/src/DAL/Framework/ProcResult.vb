@@ -57,7 +57,8 @@ Namespace DAL.Framework
         ''' </summary>
         Friend Sub Finalise(Optional webUserName As String = Nothing, Optional startTimer? As Long = Nothing, Optional errorMessage As String = Nothing, Optional exception As Exception = Nothing, Optional sqlException As SqlException = Nothing, Optional isWebUIDRequired As Boolean = False)
             If sqlException IsNot Nothing Then
-                Me.ErrorMessage = sqlException.Message
+                ' The server's messages, once each: Mono's SqlException.Message repeats them after its own text.
+                Me.ErrorMessage = String.Join(vbNewLine, sqlException.Errors.Cast(Of SqlError).Select(Function(e) e.Message))
                 ErrorNumber = sqlException.Number
                 ' 50000 is the number SQL Server gives user messages raised without their own
                 ' number. A leading "*" marks a message meant for the user as validation rather
