@@ -82,4 +82,13 @@ Public Class TextBoxTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub ABoxShowsItsTextInTheColourItIsGiven()
+    Dim box As New NonMaskedTextBox With {.Value = "12"}
+    box.ForeColor = Color.White
+    Assert.Equal(Color.White, box.Controls(0).ForeColor)
+    box.ForeColor = Nothing
+    Assert.Equal(SystemColors.WindowText, box.Controls(0).ForeColor)
+  End Sub
+
 End Class

@@ -51,6 +51,16 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       End Set
     End Property
 
+    ''' <summary>The colour of the text (a traffic light's): the inner box's, which keeps its own otherwise. Nothing gives the default back.</summary>
+    Public Overrides Property ForeColor As Color
+      Get
+        Return Box.ForeColor
+      End Get
+      Set(value As Color)
+        Box.ForeColor = If(value.IsEmpty, SystemColors.WindowText, value)
+      End Set
+    End Property
+
     ''' <summary>Whether the text differs from the text remembered on entering the box or by the last ResetPrevText.</summary>
     Public ReadOnly Property HasTextChanged As Boolean
       Get
