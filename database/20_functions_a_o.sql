@@ -469,8 +469,8 @@ BEGIN
   RAISE NOTICE 'Bonded stock moved (% holding(s))', n;
 END $$;
 
--- Rebuilds the bonded sale summary: one row per bonded or broking bonded sales order line with the stock
--- the client still holds from it.
+-- Rebuilds the bonded sale summary: one row per bonded or broking bonded sales order line, location and
+-- rotation number with the stock the client still holds from it there.
 CREATE FUNCTION usp_processbondedstocksalesummary_populate()
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
@@ -479,14 +479,15 @@ BEGIN
   INSERT INTO bondedstocksalesummary (salesorderlineid, locationid, productid, clientid, rotationno, batchsize, itemqty, stockqty, hasstock)
   SELECT l.salesorderlineid, coalesce(w.locationid, l.dispatchlocationid, s.dispatchlocationid), l.productid, s.clientid,
     CASE WHEN w.locationid IS NULL THEN coalesce(l.dispatchrotationno, l.deliveryrotationno) ELSE w.rotationno END,
-    l.batchsize, l.itemqty, coalesce(m.qty, 0), coalesce(m.qty, 0) > 0
+    l.batchsize, l.itemqty, coalesce(w.qty, m.qty, 0), coalesce(w.qty, m.qty, 0) > 0
   FROM salesorderline l JOIN salesorder s ON s.salesorderid = l.salesorderid
   LEFT JOIN (SELECT salesorderlineid, sum(itemqty) AS qty FROM movement WHERE stocktypeid = 5 AND clientid IS NOT NULL
              GROUP BY salesorderlineid) m ON m.salesorderlineid = l.salesorderlineid
-  -- where the client's stock still in bond lies now (transfers move it); a line without stock shows its dispatch depot and rotation
-  LEFT JOIN LATERAL (SELECT x.locationid, x.rotationno FROM movement x
+  -- each location and rotation where the client's stock still in bond lies now (transfers move it); a line without stock shows its
+  -- dispatch depot and rotation
+  LEFT JOIN LATERAL (SELECT x.locationid, x.rotationno, sum(x.itemqty) AS qty FROM movement x
                      WHERE x.salesorderlineid = l.salesorderlineid AND x.stocktypeid = 5 AND x.clientid IS NOT NULL
-                     GROUP BY x.locationid, x.rotationno HAVING sum(x.itemqty) > 0 ORDER BY sum(x.itemqty) DESC LIMIT 1) w ON true
+                     GROUP BY x.locationid, x.rotationno HAVING sum(x.itemqty) > 0) w ON true
   WHERE s.stocktypeid IN (3, 5) AND coalesce(s.orderstatusid, 0) <> 8;
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% bonded sale line(s) summarised', n;
@@ -504,7 +505,12 @@ BEGIN
                   OR l.salesorderlineid IN (SELECT salesorderlineid FROM bondedstocksalesummary))) LOOP
     SELECT coalesce(sum(itemqty), 0) INTO v_qty FROM movement WHERE salesorderlineid = r.salesorderlineid AND clientid IS NOT NULL
       AND stocktypeid = 5;
-    UPDATE bondedstocksalesummary SET stockqty = v_qty, hasstock = v_qty > 0 WHERE salesorderlineid = r.salesorderlineid;
+    -- each of the line's rows holds its stock at the row's location and rotation number
+    UPDATE bondedstocksalesummary b SET stockqty = x.qty, hasstock = x.qty > 0
+    FROM (SELECT y.bondedstocksalesummaryid, (SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.salesorderlineid = y.salesorderlineid
+            AND m.clientid IS NOT NULL AND m.stocktypeid = 5 AND m.locationid = y.locationid AND m.rotationno IS NOT DISTINCT FROM y.rotationno) AS qty
+          FROM bondedstocksalesummary y WHERE y.salesorderlineid = r.salesorderlineid) x
+    WHERE b.bondedstocksalesummaryid = x.bondedstocksalesummaryid;
     IF NOT FOUND THEN
       INSERT INTO bondedstocksalesummary (salesorderlineid, locationid, productid, clientid, rotationno, batchsize, itemqty, stockqty, hasstock)
       SELECT l.salesorderlineid, coalesce(l.dispatchlocationid, s.dispatchlocationid), l.productid, s.clientid,

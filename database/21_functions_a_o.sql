@@ -1224,14 +1224,14 @@ LANGUAGE sql STABLE AS $$
     (t.clientid)::int, (CASE WHEN coalesce(t.clientresaleprice,
     0) <> 0 THEN round((t.clientresaleprice - coalesce(t.itemprice, 0)) / t.clientresaleprice, 4) END)::numeric,
     (cl890.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
-    (t.clientpriceid)::int, (1)::int, ('Client Price')::varchar, (t.clientresaleprice)::numeric,
+    (t.clientpriceid)::int, (t.clientpricetypeid)::int, (cl905.clientpricetypename)::varchar, (t.clientresaleprice)::numeric,
     (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::int,
     (coalesce(cl890.isactive, false))::boolean, (coalesce(pr891.isagency, false))::boolean,
     (coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies,
     false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr891.isbiodynamic,
     false))::boolean, (coalesce(pr891.isfinewine, false))::boolean, (coalesce(NOT (SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
-    (coalesce(true, false))::boolean, (coalesce(pr891.isorganic, false))::boolean, (coalesce(pr891.issparkling,
+    (coalesce(t.clientpricetypeid <> 2, false))::boolean, (coalesce(pr891.isorganic, false))::boolean, (coalesce(pr891.issparkling,
     false))::boolean, (coalesce(pr891.isvegan, false))::boolean, (coalesce(pr891.isvegetarian,
     false))::boolean, (coalesce(pr891.isvindies, false))::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
@@ -1247,11 +1247,18 @@ LANGUAGE sql STABLE AS $$
     (CASE WHEN coalesce(t.itemprice / (1 + fn_vatrate(pr891.vattypeid)),
     0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0) THEN 3 ELSE 1 END)::int
-  FROM clientprice t
+  -- a client's own prices, and the prices of its exception group for the products it has no own price for
+  FROM (SELECT c.clientpriceid, c.clientid, c.clientresaleprice, c.itemprice, c.productid, c.refno, c.dayssincelastsale, 1 AS clientpricetypeid
+        FROM clientprice c
+        UNION ALL
+        SELECT NULL, k.clientid, NULL, g.itemprice, g.productid, NULL, NULL, 2
+        FROM clientpricegroupprice g JOIN client k ON k.clientpricegroupid = g.clientpricegroupid
+        WHERE NOT EXISTS (SELECT 1 FROM clientprice c WHERE c.clientid = k.clientid AND c.productid = g.productid)) t
+  LEFT JOIN clientpricetype cl905 ON cl905.clientpricetypeid = t.clientpricetypeid
   LEFT JOIN client cl890 ON cl890.clientid = t.clientid
   LEFT JOIN product pr891 ON pr891.productid = t.productid
   LEFT JOIN producttype pr904 ON pr904.producttypeid = pr891.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl890.clientname)::varchar, ('Client Price')::varchar, (fn_productfullname(t.productid))::varchar, (pr904.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl890.clientname)::varchar, (cl905.clientpricetypename)::varchar, (fn_productfullname(t.productid))::varchar, (pr904.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr891.isbiodynamic, false))
@@ -2513,6 +2520,8 @@ LANGUAGE sql STABLE AS $$
   FROM location t
   WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR (coalesce(p_candutypaiddispatchfrombond, false) AND coalesce(t.candutypaiddispatchfrombond, false)) END)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
+    -- stock is delivered to and dispatched from a depot that holds stock, never the agency depot
+    AND NOT coalesce(t.iswwagency, false)
   ORDER BY t.sortorder, t.locationname
 $$;
 

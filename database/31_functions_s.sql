@@ -1437,7 +1437,7 @@ LANGUAGE sql STABLE AS $$
     m.notes::varchar,
     m.operationcountryid::int,
     ((SELECT a.postcode FROM address a WHERE a.addressid = m.mainaddressid))::varchar,
-    m_clientid.sageref::varchar,
+    fn_sage_supplierref(m.supplierid)::varchar,
     m.supplierid::int,
     m.suppliername::varchar,
     m.suppliershortname::varchar,
@@ -1446,7 +1446,6 @@ LANGUAGE sql STABLE AS $$
     m.vatcountryid::int,
     m.vatno::varchar
   FROM supplier m
-  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN currency m_currencyid ON m_currencyid.currencyid = m.currencyid
   WHERE (p_supplierid IS NULL OR m.supplierid = p_supplierid)
   ORDER BY m.suppliername

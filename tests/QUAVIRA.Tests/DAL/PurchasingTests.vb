@@ -390,4 +390,31 @@ Public Class PurchasingTests
         Assert.Equal({12D, 12D}, {stock.Field(Of Decimal)("bin"), stock.Field(Of Decimal)("boa")})
     End Sub
 
+    <Fact>
+    Public Sub AClientsBondedStockSplitAcrossTwoBondsIsSummarisedAtEachBond()
+        Dim bondID = CInt(RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, "Test bond " & Guid.NewGuid().ToString("N").Substring(0, 8), 3, Nothing, Nothing, Nothing).ReturnValue)
+        Dim bondStockLocationID = CInt(RENNONOR.DataLayer.StockLocation.Save(bondID, Nothing, "Main").ReturnValue)
+        ' A sale in bond of 24 held at Inv, 12 of them transferred to the other bond.
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 4, 127, 127 FROM c RETURNING salesorderid, clientid)," &
+            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, itemprice, batchsize, dispatchrotationno) SELECT so.salesorderid, p.productid, 1, 24, 10, 6, 'PT-SPL1' FROM so, p RETURNING salesorderid, salesorderlineid, productid)" &
+            " SELECT so.clientid, dbo.fn_movement_add(25, l.productid, dbo.fn_location_stocklocationid(127), 5, 12, so.clientid, 'PT-SPL1', NULL, l.salesorderid, l.salesorderlineid)," &
+            " dbo.fn_movement_add(25, l.productid, " & bondStockLocationID & ", 5, 12, so.clientid, 'PT-SPL1', NULL, l.salesorderid, l.salesorderlineid) FROM so, l")
+        Assert.True(RENNONOR.DataLayer.BondedStockSaleSummary_Populate.Execute().Success)
+
+        Dim held = RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=rows.Field(Of Integer)("clientid")).Data.AsEnumerable.
+            OrderBy(Function(r) r.Field(Of Integer?)(Silos.BondedStockSaleSummary_List.Fields.LOCATIONID)).
+            Select(Function(r) Tuple.Create(r.Field(Of Integer?)(Silos.BondedStockSaleSummary_List.Fields.LOCATIONID), r.Field(Of Decimal?)(Silos.BondedStockSaleSummary_List.Fields.CURRENTSTOCKQTY)))
+        Assert.Equal({Tuple.Create(CType(127, Integer?), CType(12D, Decimal?)), Tuple.Create(CType(bondID, Integer?), CType(12D, Decimal?))}, held)
+    End Sub
+
+    <Fact>
+    Public Sub ASuppliersSageRefIsTheAccountTheSageExportSends()
+        Dim supplierID = AddSupplierAndOrder(1).Field(Of Integer)("supplierid")
+
+        Assert.Equal("S" & supplierID.ToString("0000000"), RENNONOR.DataLayer.Supplier.Get(supplierID).GetSingleValue(Of String)(Silos.Supplier.Fields.SAGEREF))
+    End Sub
+
 End Class

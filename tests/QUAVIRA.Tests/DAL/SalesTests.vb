@@ -580,4 +580,36 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheExceptionPricesOfAClientInAnExceptionGroupHoldTheGroupsPrice()
+        Open()
+        Try
+            Dim groupID = Saved(RENNONOR.DataLayer.ClientPriceGroup.Save(Nothing, "Sales test group " & Guid.NewGuid().ToString("N").Substring(0, 8)))
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), groupID, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.ClientPriceGroupPrice.Save(groupID, Nothing, 9.5D, productID).Success)
+
+            ' What the duty paid line editor reads before it offers to create an exception price.
+            Dim prices = RENNONOR.DataLayer.ClientPrice_List.Get(Nothing, Nothing, clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, productID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+
+            Assert.Equal(CType(Constants.Enums.ClientPriceType.GroupPrice, Integer?), prices.GetSingleValue(Of Integer?)(Silos.ClientPrice_List.Fields.CLIENTPRICETYPEID))
+            Assert.Equal(CType(9.5D, Decimal?), prices.GetSingleValue(Of Decimal?)(Silos.ClientPrice_List.Fields.ITEMPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheAgencyDepotIsNoPickupOrDeliveryDepot()
+        Open()
+        Try
+            ' Add Sales Order's Pickup Depot for a duty paid order, and a duty paid Purchase Order's Delivery depot.
+            Assert.DoesNotContain(4, Ids(RENNONOR.DataLayer.Location_ByStockType.Get(False, 1, True, True).Data, Silos.Location_ByStockType.Fields.LOCATIONID))
+            Assert.DoesNotContain(4, Ids(RENNONOR.DataLayer.Location_ByStockType.Get(False, 1, True, False).Data, Silos.Location_ByStockType.Fields.LOCATIONID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
