@@ -390,4 +390,11 @@ Public Class PurchasingTests
         Assert.Equal({12D, 12D}, {stock.Field(Of Decimal)("bin"), stock.Field(Of Decimal)("boa")})
     End Sub
 
+    <Fact>
+    Public Sub ASuppliersSageRefIsTheAccountTheSageExportSends()
+        Dim supplierID = AddSupplierAndOrder(1).Field(Of Integer)("supplierid")
+
+        Assert.Equal("S" & supplierID.ToString("0000000"), RENNONOR.DataLayer.Supplier.Get(supplierID).GetSingleValue(Of String)(Silos.Supplier.Fields.SAGEREF))
+    End Sub
+
 End Class
