@@ -895,19 +895,19 @@ LANGUAGE sql STABLE AS $$
     m_dispatchlocationid.locationname::varchar,
     m_salesorderid.orderstatusid::int,
     m_salesorderid.salelocationid::int,
-    m.salesorderlineid::int,
+    m.id::int,
     ((SELECT a.postcode FROM address a WHERE a.addressid = m_salesorderid.invoiceaddressid))::varchar,
     coalesce(m_productid.isagency, false)::boolean,
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
-    coalesce((m_salesorderid.stocktypeid = 3), false)::boolean,
-    coalesce((m_salesorderid.stocktypeid IN (2, 5)), false)::boolean,
-    coalesce((false), false)::boolean,
-    coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false)::boolean,
-    coalesce(m_salesorderid.isdutypaid, false)::boolean,
+    coalesce((m_salesorderid.stocktypeid = 3 AND m.salesorderlineid IS NOT NULL), false)::boolean,
+    coalesce((m_salesorderid.stocktypeid IN (2, 5) AND m.salesorderlineid IS NOT NULL), false)::boolean,
+    m.iscredit::boolean,
+    m.isdelivery::boolean,
+    coalesce(m_salesorderid.isdutypaid AND m.salesorderlineid IS NOT NULL, false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    (NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))::boolean,
+    (NOT m.isdelivery)::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
@@ -923,7 +923,7 @@ LANGUAGE sql STABLE AS $$
     (round((coalesce(m.linepriceexcvat, 0) - coalesce(m.itemcostprice, 0) * coalesce(m.itemqty, 0)) / nullif(m.linepriceexcvat, 0), 4))::numeric,
     m.linepriceexcvat::numeric,
     m.linepriceincvat::numeric,
-    (CASE WHEN m.producttypeid = 4 THEN 'Gift Voucher' ELSE 'Sale' END)::varchar,
+    (CASE WHEN m.iscredit THEN 'Credit' WHEN m.isdelivery THEN 'Delivery' WHEN m.producttypeid = 4 THEN 'Gift Voucher' ELSE 'Sale' END)::varchar,
     p_maxproductstrength::numeric,
     p_minproductstrength::numeric,
     ((SELECT k.emailaddress FROM contact k WHERE k.contactid = m_salesorderid.ordercontactid))::varchar,
@@ -934,7 +934,7 @@ LANGUAGE sql STABLE AS $$
     m_productid_producerid.producername::varchar,
     m_productid.productcategoryid::int,
     m_productid_productcategoryid.productcategoryname::varchar,
-    (fn_productfullname(m_productid.productid))::varchar,
+    coalesce(fn_productfullname(m_productid.productid), m.deliverymethodname)::varchar,
     m.productid::int,
     m_productid.productstrength::numeric,
     m_productid.productsubcategoryid::int,
@@ -946,7 +946,7 @@ LANGUAGE sql STABLE AS $$
     m_salesorderid.salebyuid::int,
     m_salesorderid_salebyuid.displayname::varchar,
     m_salesorderid_salelocationid.locationname::varchar,
-    NULL::int,
+    m.salesordercreditlineid::int,
     m.salesorderid::int,
     m.salesorderlineid::int,
     (m_salesorderid.salesorderid)::int,
@@ -956,7 +956,27 @@ LANGUAGE sql STABLE AS $$
     m_productid_supplierpriceid.supplierid::int,
     (CASE WHEN m_salesorderid.orderstatusid = 8 THEN 3 WHEN m_salesorderid.orderstatusid IN (1, 9) THEN 2 ELSE 1 END)::int,
     p_varietyid::int
-  FROM salesorderline m
+  -- The order's sales lines, its credit lines (taking off what they credit, exc VAT as the credit line gives it,
+  -- with no cost) and its delivery charge (at the delivery method's cost), so that an order's lines add up to its
+  -- net total.
+  FROM (SELECT l.salesorderlineid AS id, l.salesorderlineid, NULL::int AS salesordercreditlineid, false AS iscredit,
+          false AS isdelivery, NULL::varchar AS deliverymethodname, l.salesorderid, l.clientid, l.clienttypeid, l.productid,
+          l.producttypeid, l.dispatchlocationid, l.discpercent, l.itemqty, l.itemprice, l.vatrate, l.itemcostprice,
+          l.linepriceexcvat, l.linepriceincvat, l.deliveryrotationno, l.dispatchrotationno, l.woocommercevoucherno
+        FROM salesorderline l
+        UNION ALL
+        SELECT c.salesordercreditlineid, NULL, c.salesordercreditlineid, true, false, NULL, c.salesorderid, s.clientid,
+          s.clienttypeid, c.productid, p.producttypeid, coalesce(c.dispatchlocationid, s.dispatchlocationid), NULL,
+          -c.credititemqty, round(c.creditlinepriceexcvat / nullif(c.credititemqty, 0), 2), NULL, NULL,
+          -c.creditlinepriceexcvat, -c.creditlinepriceincvat, c.rotationno, NULL, NULL
+        FROM salesordercreditline c JOIN salesorder s ON s.salesorderid = c.salesorderid LEFT JOIN product p ON p.productid = c.productid
+        UNION ALL
+        SELECT s.salesorderid, NULL, NULL, false, true, d.deliverymethodname, s.salesorderid, s.clientid, s.clienttypeid, NULL,
+          NULL, s.dispatchlocationid, NULL, 1, s.deliveryexcvat, NULL,
+          coalesce(s.overridedeliverycost, fn_salesorder_calcdeliverycost(s.salesorderid), 0), s.deliveryexcvat,
+          s.deliveryincvat, NULL, NULL, NULL
+        FROM salesorder s LEFT JOIN deliverymethod d ON d.deliverymethodid = s.deliverymethodid
+        WHERE coalesce(s.deliveryexcvat, 0) <> 0 OR coalesce(s.deliveryincvat, 0) <> 0) m
   LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN dbuser m_clientid_accountmanageruid ON m_clientid_accountmanageruid.dbuserid = m_clientid.accountmanageruid
   LEFT JOIN clienttype m_clienttypeid ON m_clienttypeid.clienttypeid = m.clienttypeid
@@ -982,7 +1002,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_clienttypeid IS NULL OR m.clienttypeid = p_clienttypeid)
     AND (p_colourid IS NULL OR m_productid.colourid = p_colourid)
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(m_productid.isbiodynamic, false))
-    AND (NOT coalesce(p_iscredit, false) OR coalesce((false), false))
+    AND (NOT coalesce(p_iscredit, false) OR m.iscredit)
     AND (NOT coalesce(p_isfinewine, false) OR coalesce(m_productid.isfinewine, false))
     AND (NOT coalesce(p_isorganic, false) OR coalesce(m_productid.isorganic, false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(m_productid.issparkling, false))
@@ -1006,14 +1026,14 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isvindies, false) OR coalesce(m_productid.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
-    AND (NOT coalesce(p_isdelivery, false) OR coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
-    AND (NOT coalesce(p_isnotdelivery, false) OR NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
+    AND (NOT coalesce(p_isdelivery, false) OR m.isdelivery)
+    AND (NOT coalesce(p_isnotdelivery, false) OR NOT m.isdelivery)
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))
     AND (p_dispatchlocationid IS NULL OR m.dispatchlocationid = p_dispatchlocationid)
     AND (NOT coalesce(p_istilburydispatch, false) OR coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false))
-  ORDER BY m.salesorderlineid DESC
+  ORDER BY m.salesorderid DESC, m.isdelivery, m.iscredit, m.id DESC
 $$;
 
 CREATE FUNCTION usp_getsalesorderline_salesanalysis_emailaddress(p_datefrom timestamp DEFAULT NULL, p_dateto timestamp DEFAULT NULL, p_dbsearchtext varchar DEFAULT NULL, p_accountmanageruid int DEFAULT NULL, p_clientid int DEFAULT NULL, p_clientpricegroupid int DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_colourid int DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_paymentmethodid int DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttagid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_regionid int DEFAULT NULL, p_salebyuid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierid int DEFAULT NULL, p_varietyid int DEFAULT NULL, p_filterorderstatusid int DEFAULT NULL, p_filtersalelocationid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_iscredit boolean DEFAULT NULL, p_isdelivery boolean DEFAULT NULL, p_isnotdelivery boolean DEFAULT NULL, p_deliverymethodid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL, p_dispatchlocationid int DEFAULT NULL, p_istilburydispatch boolean DEFAULT NULL)
@@ -1034,10 +1054,10 @@ LANGUAGE sql STABLE AS $$
     coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false)::boolean,
     coalesce(m_productid.isbiodynamic, false)::boolean,
     coalesce((false), false)::boolean,
-    coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false)::boolean,
+    false::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
-    (NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))::boolean,
+    true::boolean,
     coalesce(m_productid.isorganic, false)::boolean,
     coalesce(m_productid.issparkling, false)::boolean,
     coalesce((coalesce(m_salesorderid.isdispatchtilburydutypaid, false)), false)::boolean,
@@ -1101,8 +1121,8 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((coalesce(m_productid.isagency, false) OR coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false))
     AND (NOT coalesce(p_iscredit, false) OR coalesce((false), false))
-    AND (NOT coalesce(p_isdelivery, false) OR coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
-    AND (NOT coalesce(p_isnotdelivery, false) OR NOT coalesce((m_salesorderid.deliverymethodid IS NOT NULL AND m_salesorderid.deliverymethodid <> 3), false))
+    -- Its rows are sales lines, none of them a delivery line.
+    AND NOT coalesce(p_isdelivery, false)
     AND (p_deliverymethodid IS NULL OR m_salesorderid.deliverymethodid = p_deliverymethodid)
     AND (p_maxproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength <= p_maxproductstrength))
     AND (p_minproductstrength IS NULL OR EXISTS (SELECT 1 FROM product x WHERE x.productid = m.productid AND x.productstrength >= p_minproductstrength))

@@ -150,4 +150,25 @@ Public Class PriceAndInvoiceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnOrdersSalesAnalysisLinesAddUpToItsNetTotalWithItsCreditAndDelivery()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 5D, clientID)
+            Dim order = RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, 6D, Nothing, Nothing, Nothing)
+            Assert.True(order.Success, order.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, Nothing, 12D, 1D, Nothing, productID, order.ReturnValue, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+            Assert.True(RENNONOR.DataLayer.SalesOrderCreditLine.Save(2.4D, 1D, 2D, 2.4D, 0.4D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, order.ReturnValue, Nothing).Success)
+            Assert.True(RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(order.ReturnValue).Success)
+
+            ' 10.00 of wine, 5.00 delivery and a 2.00 credit, all exc VAT: 13.00, as the order's own net total.
+            Dim analysis = RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.Get(ClientID:=clientID)
+            Assert.Equal(RENNONOR.DataLayer.SalesOrder.Get(order.ReturnValue).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.NETTOTALEXCVAT).Value,
+                         analysis.Data.AsEnumerable().Sum(Function(row) row.Field(Of Decimal)(Silos.SalesOrderLine_SalesAnalysis.Fields.LINEPRICEEXCVAT)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
