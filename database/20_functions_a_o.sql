@@ -79,11 +79,11 @@ LANGUAGE sql STABLE AS $$
   WHERE s.salesorderid = p_salesorderid
 $$;
 
--- What is still unallocated of one receipt.
+-- What is still unallocated of one receipt (or refund, whose allocations to credit notes are negative).
 CREATE OR REPLACE FUNCTION fn_clientreceipt_unallocatedamt(p_clientreceiptid int) RETURNS numeric
 LANGUAGE sql STABLE AS $$
-  SELECT coalesce(r.receiptamt, 0)
-    - coalesce((SELECT sum(c.allocatedamt) FROM clientreceiptreconciliation c WHERE c.clientreceiptid = r.clientreceiptid), 0)
+  SELECT coalesce(r.receiptamt, 0) - CASE WHEN coalesce(r.ispayment, false) THEN -1 ELSE 1 END
+    * coalesce((SELECT sum(c.allocatedamt) FROM clientreceiptreconciliation c WHERE c.clientreceiptid = r.clientreceiptid), 0)
   FROM clientreceipt r WHERE r.clientreceiptid = p_clientreceiptid
 $$;
 
@@ -95,8 +95,9 @@ $$;
 
 CREATE OR REPLACE FUNCTION fn_client_unallocatedreceiptamt(p_clientid int) RETURNS numeric
 LANGUAGE sql STABLE AS $$
-  SELECT coalesce(sum(fn_clientreceipt_unallocatedamt(r.clientreceiptid)), 0) FROM clientreceipt r
-  WHERE r.clientid = p_clientid AND NOT coalesce(r.ispayment, false)
+  -- A refund counts against the receipts.
+  SELECT coalesce(sum(CASE WHEN coalesce(r.ispayment, false) THEN -1 ELSE 1 END * fn_clientreceipt_unallocatedamt(r.clientreceiptid)), 0)
+  FROM clientreceipt r WHERE r.clientid = p_clientid
 $$;
 
 -- A client's key contact (the key contact first, then any active contact).

@@ -1385,7 +1385,7 @@ LANGUAGE sql STABLE AS $$
     false))::boolean, (coalesce(NOT coalesce(cl933.iswwagency, false), false))::boolean,
     (coalesce(cl933.iswwagency, false))::boolean, (t.locationid)::int, (lo934.locationname)::varchar,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
-    (pa935.paymentmethodname)::varchar, (t.receiptamt)::numeric, (t.receiptdatetime)::timestamp,
+    (pa935.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -t.receiptamt ELSE t.receiptamt END)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
     (t.salesorderid)::int, (t.salesorderid::varchar)::varchar, (t.voucherno)::int,
     (t.voucherno::varchar)::varchar, (t.woocommercetransactionid)::varchar
@@ -1445,8 +1445,8 @@ BEGIN
       woocommercetransactionid = p_woocommercetransactionid
     WHERE clientreceiptid = p_clientreceiptid;
   END IF;
-  -- A new receipt for a sales order is allocated to it, as far as the order still owes.
-  IF v_isnew AND p_salesorderid IS NOT NULL AND NOT coalesce(p_ispayment, false) AND fn_salesorder_unallocatedamt(p_salesorderid) > 0 THEN
+  -- A new receipt for a sales order (or refund for a credit note) is allocated to it, as far as the order still owes.
+  IF v_isnew AND p_salesorderid IS NOT NULL AND (CASE WHEN coalesce(p_ispayment, false) THEN -1 ELSE 1 END) * fn_salesorder_unallocatedamt(p_salesorderid) > 0 THEN
     PERFORM usp_saveclientreceiptreconciliation(p_clientreceiptid, p_salesorderid);
   END IF;
   UPDATE client SET clientbalance = fn_client_balance(clientid) WHERE clientid = p_clientid;
@@ -1515,15 +1515,15 @@ CREATE FUNCTION usp_getclientreceipt_unallocated(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "CLIENTRECEIPTID" int, "ISSELECTED" boolean, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETEXT" varchar, "TOTALALLOCATEDAMT" numeric, "TOTALUNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
+  -- Refunds as negatives, to be matched to credit notes.
   SELECT (t.clientid)::int, (t.clientreceiptid)::int, (coalesce(false, false))::boolean,
-    (pa989.paymentmethodname)::varchar, (t.receiptamt)::numeric, (to_char(t.receiptdatetime,
-    'DD/MM/YYYY'))::varchar, (coalesce(t.receiptamt,
-    0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric,
-    (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
+    (pa989.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * t.receiptamt)::numeric, (to_char(t.receiptdatetime,
+    'DD/MM/YYYY'))::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * (coalesce(t.receiptamt,
+    0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid)))::numeric,
+    (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
   FROM clientreceipt t
   LEFT JOIN paymentmethod pa989 ON pa989.paymentmethodid = t.paymentmethodid
-  WHERE NOT coalesce(t.ispayment, false)
-    AND fn_clientreceipt_unallocatedamt(t.clientreceiptid) <> 0
+  WHERE fn_clientreceipt_unallocatedamt(t.clientreceiptid) <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
   ORDER BY t.receiptdatetime, t.clientreceiptid
 $$;
@@ -1568,16 +1568,18 @@ LANGUAGE sql STABLE AS $$
   ORDER BY 1
 $$;
 
--- Allocates a receipt to a sales order: as much as both still have unallocated; returns the sales order.
+-- Allocates a receipt to a sales order (or a refund to a credit note, as a negative): as much as both still have
+-- unallocated; returns the sales order.
 CREATE FUNCTION usp_saveclientreceiptreconciliation(p_clientreceiptid int DEFAULT NULL, INOUT p_salesorderid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
-DECLARE v_amt numeric;
+DECLARE v_amt numeric; v_sign int;
 BEGIN
   IF p_clientreceiptid IS NULL OR p_salesorderid IS NULL THEN
     RAISE EXCEPTION '*Receipt and Sales Order are required';
   END IF;
-  v_amt := least(fn_clientreceipt_unallocatedamt(p_clientreceiptid), fn_salesorder_unallocatedamt(p_salesorderid));
-  IF coalesce(v_amt, 0) <= 0 THEN
+  SELECT CASE WHEN coalesce(ispayment, false) THEN -1 ELSE 1 END INTO v_sign FROM clientreceipt WHERE clientreceiptid = p_clientreceiptid;
+  v_amt := v_sign * least(fn_clientreceipt_unallocatedamt(p_clientreceiptid), v_sign * fn_salesorder_unallocatedamt(p_salesorderid));
+  IF coalesce(v_sign * v_amt, 0) <= 0 THEN
     RAISE EXCEPTION '*There is nothing left to allocate on this receipt or sales order';
   END IF;
   UPDATE clientreceiptreconciliation SET allocatedamt = allocatedamt + v_amt WHERE clientreceiptid = p_clientreceiptid AND salesorderid = p_salesorderid;

@@ -580,4 +580,20 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ARefundCountsAgainstTheReceiptsInTheReceiptsListAndTheUnallocatedReceipts()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, False, Nothing, 4, 50D, Nothing, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, True, Nothing, 4, 20D, Nothing, Nothing, Nothing, Nothing))
+
+            ' 50 paid on account, 20 of it refunded: Client Receipts/Refunds totals 30, and 30 is left to allocate.
+            Assert.Equal(30D, RENNONOR.DataLayer.ClientReceipt.Get(ClientID:=clientID).Data.AsEnumerable().Sum(Function(row) row.Field(Of Decimal)(Silos.ClientReceipt.Fields.RECEIPTAMT)))
+            Assert.Equal(30D, RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDRECEIPTAMT).Value)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
