@@ -236,6 +236,34 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub AShopOrderRetriedWithALineThatFailedBeforeIsPaidInFullByItsReceipt()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                Dim addToShop = Sub(code As String) SqlValue($"WITH p AS (INSERT INTO dbo.product (productname, producttypeid, vattypeid, isactive) VALUES ('{code}', 1, 1, true) RETURNING productid) " &
+                                                             $"INSERT INTO dbo.woocommerceexport_product (productid, isbonded, sku, name, regularprice, status, taxstatus, isweb) " &
+                                                             $"SELECT productid, false, '{code}', '{code}', 12, 'publish', 'taxable', true FROM p RETURNING exportproductid")
+                addToShop(sku)
+                Using web As New Net.WebClient()
+                    web.Headers(Net.HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("ck_quavira:cs_quavira"))
+                    web.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+                    web.UploadString(SHOPURL & "orders", $"{{""status"":""processing"",""transaction_id"":""{sku}"",""billing"":{{""first_name"":""Test"",""last_name"":""{sku}"",""email"":""{sku}@example.com""}},""shipping"":{{}}," &
+                        $"""line_items"":[{{""sku"":""{sku}"",""quantity"":1,""total"":""10.00"",""total_tax"":""2.00""}},{{""sku"":""X{sku}"",""name"":""Later {sku}"",""quantity"":1,""total"":""10.00"",""total_tax"":""2.00""}}]}}")
+                End Using
+
+                Run(172) ' Woo Commerce Sales Order Import: the second line's product is not known yet
+                addToShop("X" & sku)
+                Run(172) ' the next run retries the order and adds the second line
+
+                ' Both lines, 24.00, and the receipt of 24.00 the shop took pays all of it.
+                Assert.Equal("2|0.00", SqlValue($"SELECT (SELECT count(*) FROM dbo.salesorderline l WHERE l.salesorderid = s.salesorderid) || '|' || s.outstandingreceiptamt::numeric(10, 2) " &
+                                                $"FROM dbo.salesorder s JOIN dbo.clientreceipt r ON r.salesorderid = s.salesorderid WHERE r.woocommercetransactionid = '{sku}'"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>

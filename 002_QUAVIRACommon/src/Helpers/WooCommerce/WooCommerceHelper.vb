@@ -889,6 +889,14 @@ Namespace Helpers.WooCommerce
               RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(salesOrderID)
               RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(salesOrderID)
 
+              ' A receipt imported by an earlier attempt was allocated to the lines imported then; it pays the
+              ' lines imported since as well, as far as it goes.
+              If GeneralHelpers.SafeRows(lastLog, 0)?.Field(Of Boolean)(Silos.WooCommerceImport_LogRetryList.Fields.ISCLIENTRECEIPTSUCCESS) Then
+                For Each allocation As DataRow In RENNONOR.DataLayer.ClientReceiptReconciliation.Get(SalesOrderID:=salesOrderID).Data.Rows
+                  RENNONOR.DataLayer.ClientReceiptReconciliation.Save(allocation.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID), salesOrderID)
+                Next
+              End If
+
             Next
 
           Catch ex As Exception
