@@ -122,7 +122,11 @@ BEGIN
   IF s.orderstatusid IN (4, 5, 6, 7) THEN
     SELECT coalesce(sum(itemqty), 0), coalesce(sum(dispatchedqty), 0) INTO v_qty, v_disp
     FROM salesorderline WHERE salesorderid = p_salesorderid;
-    UPDATE salesorder SET orderstatusid = CASE WHEN v_disp = 0 THEN 4 WHEN v_disp < v_qty THEN 5 WHEN v_disp = v_qty THEN 6 ELSE 7 END,
+    -- a return (credit lines, nothing to dispatch) is dispatched once its returned stock is back
+    UPDATE salesorder SET orderstatusid = CASE WHEN v_qty = 0 AND EXISTS (SELECT 1 FROM salesordercreditline c WHERE c.salesorderid = p_salesorderid) AND NOT EXISTS (SELECT 1 FROM salesordercreditline c
+        WHERE c.salesorderid = p_salesorderid AND c.credittypeid = 2 AND coalesce(c.credititemqty, 0) <> 0
+          AND NOT EXISTS (SELECT 1 FROM movement m WHERE m.movementtypeid = 17 AND m.creditsalesorderid = c.salesordercreditlineid)) THEN 6
+      WHEN v_disp = 0 THEN 4 WHEN v_disp < v_qty THEN 5 WHEN v_disp = v_qty THEN 6 ELSE 7 END,
       lastdispatchdatetime = (SELECT max(movementdatetime) FROM movement WHERE salesorderid = p_salesorderid AND movementtypeid IN (22, 30))
     WHERE salesorderid = p_salesorderid;
   END IF;

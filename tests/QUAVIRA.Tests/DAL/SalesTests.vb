@@ -580,4 +580,33 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AProcessedReturnIsDispatchedAndLeavesTheSalesDispatchList()
+        Open()
+        Try
+            Dim depotID = Saved(RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, "Test depot " & Guid.NewGuid().ToString("N").Substring(0, 8), 2, Nothing, Nothing, Nothing))
+            Dim mainID = Saved(RENNONOR.DataLayer.StockLocation.Save(depotID, Nothing, "Main"))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=mainID, StockQty:=6D, StockTypeID:=1).Success)
+            Dim clientID = NewClient(2)
+            Dim saleID = Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, depotID, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 10D, 10D, 6D, Nothing, productID, saleID, Nothing, 6D, Nothing, Nothing, Nothing))
+            Confirm(saleID)
+            DispatchAll(saleID)
+            ' A return of 2, processed as Process Order does: confirm, return the stock, recalculate.
+            Dim returnID = Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, depotID, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(10D, 2D, 16.67D, 20D, 3.33D, 2, Nothing, Nothing, productID, Nothing, Nothing, returnID, lineID))
+            Confirm(returnID)
+            Assert.True(RENNONOR.DataLayer.Movement_SaleStockReturn.Execute(returnID).Success)
+            Assert.True(RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(returnID).Success)
+
+            Assert.Equal(2D, CDec(New System.Data.SqlClient.SqlCommand("SELECT dbo.fn_stock_qty(" & productID & ", " & mainID & ")", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar()))
+            Assert.Equal(CType(6, Integer?), RENNONOR.DataLayer.SalesOrder.Get(returnID).GetSingleValue(Of Integer?)(Silos.SalesOrder.Fields.ORDERSTATUSID))
+            Dim dispatch = RENNONOR.DataLayer.SalesOrder_DispatchList.Get(ClientID:=clientID, IsDispatchCheckout:=True)
+            Assert.DoesNotContain(CType(returnID, Integer?), Ids(dispatch.Data, Silos.SalesOrder_DispatchList.Fields.SALESORDERID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
