@@ -782,4 +782,13 @@ Public Class GridTests
     Next
   End Sub
 
+  <Fact>
+  Public Sub ASaveThatSavedEveryRowCountsAsSavedSoTheScreenRecalculatesItsTotals()
+    ' Sales Order Details recalculates the order's totals and line count after Save Lines only when
+    ' IsPartialSuccess says rows were saved (BondedStockTransfer names it hasBeenSaved).
+    Dim grid = NewGrid(NewData())
+    grid.SuccessCount += 2
+    Assert.True(grid.IsPartialSuccess)
+  End Sub
+
 End Class

@@ -191,9 +191,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
       End Get
     End Property
 
+    ''' <summary>Whether the save wrote any row, with or without errors: the screens then run their post-save.</summary>
     Public ReadOnly Property IsPartialSuccess As Boolean
       Get
-        Return ErrorCount > 0 AndAlso SuccessCount > 0
+        Return SuccessCount > 0
       End Get
     End Property
 
