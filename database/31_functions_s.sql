@@ -1252,7 +1252,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m.confirmeddatetime IS NULL), false)::boolean,
     m.locationid::int,
     m.stocktakeid::int,
-    ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid AND i.actualitemqty IS NOT NULL))::int,
+    ((SELECT count(*) FROM stocktakeitem i WHERE i.stocktakeid = m.stocktakeid))::int,
     ((SELECT count(*) FROM usp_getstocktakeitem_totals(NULL, NULL, NULL, NULL, m.stocktakeid)))::int,
     ((SELECT count(*) FROM usp_getstocktakeitem_invalidcorrectionlist(NULL, m.stocktakeid)))::int,
     m.stocktaketypeid::int,

@@ -390,4 +390,13 @@ Public Class PurchasingTests
         Assert.Equal({12D, 12D}, {stock.Field(Of Decimal)("bin"), stock.Field(Of Decimal)("boa")})
     End Sub
 
+    <Fact>
+    Public Sub AStockTakesItemsTabCountsEveryItemItLists()
+        ' A new stock take lists what is to be counted: the Stocktake Items tab counts those rows, counted or not.
+        Dim stockTakeID = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 2) RETURNING stocktakeid)" &
+            " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, expecteditemqty, actualitemqty) SELECT t.stocktakeid, 3, q.e, q.a FROM t, (VALUES (6, 6), (12, NULL), (24, NULL)) q (e, a) RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
+
+        Assert.Equal(CType(3, Integer?), RENNONOR.DataLayer.StockTake.Get(stockTakeID).GetSingleValue(Of Integer?)(Silos.StockTake.Fields.STOCKTAKEITEMCOUNT))
+    End Sub
+
 End Class
