@@ -791,4 +791,16 @@ Public Class GridTests
     Assert.True(grid.IsPartialSuccess)
   End Sub
 
+  <Fact>
+  Public Sub AGridItsScreenPutsInAReadOnlyStateShowsItsCellsLocked()
+    ' Sales Order Details puts a confirmed order's lines grid in the ReadOnly state ("the whole grid is read-only"), as a
+    ' confirmed pick list's is put in View and a confirmed stock take's in Modal.
+    For Each locked In {PermissionType.ReadOnly, PermissionType.View, PermissionType.Modal}
+      Dim grid = NewGrid(NewData())
+      grid.ControlPermissions.StatePermissionType = locked
+      grid.ApplyPermissionType()
+      Assert.True(grid.View.Columns("qty").ReadOnly)
+    Next
+  End Sub
+
 End Class

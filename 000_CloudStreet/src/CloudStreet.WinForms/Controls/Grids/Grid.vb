@@ -437,7 +437,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ''' whatever its columns are designed, and their grant, allow. (Visible is at the Enabled level, as a field
     ''' built Visible is for use; grids whose screens save their cells are built at other names.) So are the cells
     ''' of a grid its screen locks by putting it in the Denied state (a confirmed or cancelled purchase order's
-    ''' lines), while a grid set Read or another ReadOnly name keeps the cells its columns allow.
+    ''' lines) or in any other read-only state (a confirmed sales order's lines, pick list or stock take), while a grid
+    ''' set Read or another ReadOnly name in another layer keeps the cells its columns allow.
     ''' </summary>
     Private Sub ShowColumnPermission(dgvColumn As DataGridViewColumn, column As GridColumn)
       Dim permission = PermissionOf(column.ControlPermissions)
@@ -448,7 +449,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Else
         dgvColumn.ReadOnly = permission <> PermissionType.Enabled OrElse String.IsNullOrEmpty(dgvColumn.DataPropertyName) OrElse
                              kind = ColumnKind.Separator OrElse kind = ColumnKind.Image OrElse ControlPermissions.DesignPermissionType = PermissionType.Visible OrElse
-                             ControlPermissions.CurrentPermissionType = PermissionType.Denied
+                             ControlPermissions.CurrentPermissionType = PermissionType.Denied OrElse
+                             ControlPermissions.Level(ControlPermissions.StatePermissionType) = PermissionType.ReadOnly
       End If
     End Sub
 
