@@ -120,7 +120,7 @@ Namespace SalesOrder.Details
 
       Me.CalcDeliveryCostTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CalcDeliveryCostTextBox", .FormatString = "c2", .Height = 23}
       Me.CalcDeliveryCostTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.CalcDeliveryCostTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.CalcDeliveryCostTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.CalcDeliveryCostTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Calc Delivery Cost:"}
       Me.CalcDeliveryCostTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryFirstNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryFirstNameTextBox", .Height = 23}
@@ -145,7 +145,7 @@ Namespace SalesOrder.Details
       Me.GiftMsgTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.LastDispatchDateTimeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "LastDispatchDateTimeTextBox", .FormatString = "dd MMM yyyy HH:mm", .Height = 23}
       Me.LastDispatchDateTimeTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.LastDispatchDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.LastDispatchDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.LastDispatchDateTimeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Last Dispatch Date Time:"}
       Me.LastDispatchDateTimeTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.OverrideDeliveryCostTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "OverrideDeliveryCostTextBox", .FormatString = "c2", .Height = 23}
@@ -165,7 +165,7 @@ Namespace SalesOrder.Details
       Me.PickListMsgTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.PreferredDeliveryDayTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PreferredDeliveryDayTextBox", .Height = 23}
       Me.PreferredDeliveryDayTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.PreferredDeliveryDayTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.PreferredDeliveryDayTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.PreferredDeliveryDayTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Preferred Delivery Day:"}
       Me.PreferredDeliveryDayTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.ScheduledDispatchDateDatePicker = New CloudStreet.WinForms.Controls.DateTimePickers.DatePicker() With {.Name = "ScheduledDispatchDateDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .Height = 23}
@@ -185,67 +185,67 @@ Namespace SalesOrder.Details
       Me.DeliveryContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.CustomerPurchaseRefTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "CustomerPurchaseRefTextBox", .Height = 23}
       Me.CustomerPurchaseRefTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.CustomerPurchaseRefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.CustomerPurchaseRefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.CustomerPurchaseRefTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Customer Purchase Ref:"}
       Me.CustomerPurchaseRefTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryAddressTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryAddressTextTextBox", .IsMultiLine = True, .Height = 23}
       Me.DeliveryAddressTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryAddressTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryAddressTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryAddressTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Address:"}
       Me.DeliveryAddressTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryContactNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryContactNameTextBox", .Height = 23}
       Me.DeliveryContactNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryContactNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryContactNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryContactNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Contact Name:"}
       Me.DeliveryContactNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryContactPhoneTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryContactPhoneTextBox", .Height = 23}
       Me.DeliveryContactPhoneTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryContactPhoneTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryContactPhoneTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryContactPhoneTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Contact Phone:"}
       Me.DeliveryContactPhoneTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryInstructionsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryInstructionsTextBox", .IsMultiLine = True, .Height = 23}
       Me.DeliveryInstructionsTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryInstructionsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryInstructionsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryInstructionsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Instructions:"}
       Me.DeliveryInstructionsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryMethodTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryMethodTextTextBox", .Height = 23}
       Me.DeliveryMethodTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryMethodTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryMethodTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryMethodTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Method:"}
       Me.DeliveryMethodTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryPointNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryPointNameTextBox", .Height = 23}
       Me.DeliveryPointNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryPointNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryPointNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryPointNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Point Name:"}
       Me.DeliveryPointNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.AddedTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "AddedTextTextBox", .Height = 23}
       Me.AddedTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.AddedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.AddedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.AddedTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Added:"}
       Me.AddedTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.CancelledTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "CancelledTextTextBox", .Height = 23}
       Me.CancelledTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.CancelledTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.CancelledTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.CancelledTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Cancelled:"}
       Me.CancelledTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.ConfirmedTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ConfirmedTextTextBox", .Height = 23}
       Me.ConfirmedTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.ConfirmedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.ConfirmedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.ConfirmedTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Confirmed:"}
       Me.ConfirmedTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.LastUpdatedTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "LastUpdatedTextTextBox", .Height = 23}
       Me.LastUpdatedTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.LastUpdatedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.LastUpdatedTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.LastUpdatedTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Last Updated:"}
       Me.LastUpdatedTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.BondedPickListRefTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "BondedPickListRefTextBox", .Height = 23}
       Me.BondedPickListRefTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.BondedPickListRefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.BondedPickListRefTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.BondedPickListRefTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Bonded Pick List Ref:"}
       Me.BondedPickListRefTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientBalanceTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "ClientBalanceTextBox", .FormatString = "c2", .Height = 23}
       Me.ClientBalanceTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.ClientBalanceTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.ClientBalanceTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.ClientBalanceTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client Balance:"}
       Me.ClientBalanceTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientPORefTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientPORefTextBox", .Height = 23}
@@ -255,20 +255,20 @@ Namespace SalesOrder.Details
       Me.ClientPORefTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.ClientTypeNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "ClientTypeNameTextBox", .Height = 23}
       Me.ClientTypeNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.ClientTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.ClientTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.ClientTypeNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Client Type Name:"}
       Me.ClientTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.CreditExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.CreditExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.CreditExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.CreditExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.CreditExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Credit Exc VAT:"}
       Me.CreditExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.CreditIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.CreditIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.CreditIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.CreditIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.CreditVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "CreditVATTextBox", .FormatString = "c2", .Height = 23}
       Me.CreditVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.CreditVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.CreditVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DefaultDiscPercentTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DefaultDiscPercentTextBox", .FormatString = "n2", .Height = 23}
       Me.DefaultDiscPercentTextBox.ControlPermissions.SecurityGroup = "Sales"
       Me.DefaultDiscPercentTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
@@ -286,28 +286,28 @@ Namespace SalesOrder.Details
       Me.DeliveryIncVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryLocationNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "DeliveryLocationNameTextBox", .Height = 23}
       Me.DeliveryLocationNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryLocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryLocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.DeliveryLocationNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Delivery Location Name:"}
       Me.DeliveryLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.DeliveryVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "DeliveryVATTextBox", .FormatString = "c2", .Height = 23}
       Me.DeliveryVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.DeliveryVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.DeliveryVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.GoodsExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.GoodsExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.GoodsExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.GoodsExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.GoodsExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Goods Exc VAT:"}
       Me.GoodsExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.GoodsIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.GoodsIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.GoodsIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.GoodsIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.GoodsVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GoodsVATTextBox", .FormatString = "c2", .Height = 23}
       Me.GoodsVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.GoodsVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.GoodsVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.GoodsVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Exc VAT"}
       Me.GoodsVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.InvoiceDateTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "InvoiceDateTextBox", .FormatString = "dd MMM yyyy", .Height = 23}
       Me.InvoiceDateTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.InvoiceDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.InvoiceDateTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.InvoiceDateTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Invoice Date:"}
       Me.InvoiceDateTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.InvoiceDueDateDatePicker = New CloudStreet.WinForms.Controls.DateTimePickers.DatePicker() With {.Name = "InvoiceDueDateDatePicker", .FormatString = "dd/MM/yyyy", .MinValue = CDate("01/01/1900"), .MaxValue = CDate("01/01/2050"), .Height = 23}
@@ -317,48 +317,48 @@ Namespace SalesOrder.Details
       Me.InvoiceDueDateDatePicker_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.MagicNoTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "MagicNoTextBox", .Height = 23}
       Me.MagicNoTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.MagicNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.MagicNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.MagicNoTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Magic No:"}
       Me.MagicNoTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.NetTotalExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.NetTotalExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.NetTotalExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.NetTotalExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.NetTotalExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Net Total Exc VAT:"}
       Me.NetTotalExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.NetTotalIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.NetTotalIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.NetTotalIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.NetTotalIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.NetTotalVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "NetTotalVATTextBox", .FormatString = "c2", .Height = 23}
       Me.NetTotalVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.NetTotalVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.NetTotalVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.OrderDateTimeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedDateTimeTextBox(Of Nullable(Of Date)) With {.Name = "OrderDateTimeTextBox", .FormatString = "dd MMM yyyy HH:mm", .Height = 23}
       Me.OrderDateTimeTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.OrderDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.OrderDateTimeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.OrderDateTimeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order Date Time:"}
       Me.OrderDateTimeTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.OrderStatusNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "OrderStatusNameTextBox", .Height = 23}
       Me.OrderStatusNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.OrderStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.OrderStatusNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.OrderStatusNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order Status Name:"}
       Me.OrderStatusNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.PaymentMethodNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PaymentMethodNameTextBox", .Height = 23}
       Me.PaymentMethodNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.PaymentMethodNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.PaymentMethodNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.PaymentMethodNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Payment Method Name:"}
       Me.PaymentMethodNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.SaleByUserInitialsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SaleByUserInitialsTextBox", .Height = 23}
       Me.SaleByUserInitialsTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.SaleByUserInitialsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.SaleByUserInitialsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.SaleByUserInitialsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Sale By User Initials:"}
       Me.SaleByUserInitialsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.SaleLocationNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SaleLocationNameTextBox", .Height = 23}
       Me.SaleLocationNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.SaleLocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.SaleLocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.SaleLocationNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Sale Location Name:"}
       Me.SaleLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.SalesOrderNoTextTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SalesOrderNoTextTextBox", .Height = 23}
       Me.SalesOrderNoTextTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.SalesOrderNoTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.SalesOrderNoTextTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.SalesOrderNoTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Sales Order No:"}
       Me.SalesOrderNoTextTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.SellingClientIDSelector = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SellingClientIDSelector", .Height = 23}
@@ -368,60 +368,60 @@ Namespace SalesOrder.Details
       Me.SellingClientIDSelector_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.StockTypeNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "StockTypeNameTextBox", .Height = 23}
       Me.StockTypeNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.StockTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.StockTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.StockTypeNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Stock Type Name:"}
       Me.StockTypeNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalBatchQtyTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalBatchQtyTextBox", .FormatString = "n0", .Height = 23}
       Me.TotalBatchQtyTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalBatchQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalBatchQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalBatchQtyTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Batch Qty:"}
       Me.TotalBatchQtyTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalCaseEquivalentsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCaseEquivalentsTextBox", .FormatString = "n0", .Height = 23}
       Me.TotalCaseEquivalentsTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalCaseEquivalentsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalCaseEquivalentsTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalCaseEquivalentsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Case Equivalents:"}
       Me.TotalCaseEquivalentsTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalDiscAmtTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDiscAmtTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalDiscAmtTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalDiscAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalDiscAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalDiscAmtTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Disc Amt:"}
       Me.TotalDiscAmtTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalDiscPercentTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDiscPercentTextBox", .FormatString = "n2", .Height = 23}
       Me.TotalDiscPercentTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalDiscPercentTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalDiscPercentTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalDiscPercentTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Disc Percent:"}
       Me.TotalDiscPercentTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalExcVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalExcVATTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalExcVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalExcVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Exc VAT:"}
       Me.TotalExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalIncVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalIncVATTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalIncVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalIncVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalIncVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Inc VAT"}
       Me.TotalIncVATTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalItemQtyTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalItemQtyTextBox", .FormatString = "n0", .Height = 23}
       Me.TotalItemQtyTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalItemQtyTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Item Qty:"}
       Me.TotalItemQtyTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalReceiptAmtTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalReceiptAmtTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalReceiptAmtTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalReceiptAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalReceiptAmtTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalReceiptAmtTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Receipt Amt:"}
       Me.TotalReceiptAmtTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalVATTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVATTextBox", .FormatString = "c2", .Height = 23}
       Me.TotalVATTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalVATTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalVolumeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVolumeTextBox", .FormatString = "n2", .Height = 23}
       Me.TotalVolumeTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalVolumeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalVolumeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalVolumeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Volume:"}
       Me.TotalVolumeTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.TotalWeightTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalWeightTextBox", .FormatString = "n2", .Height = 23}
       Me.TotalWeightTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.TotalWeightTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.TotalWeightTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.TotalWeightTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Weight:"}
       Me.TotalWeightTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.WooCommerceNoTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "WooCommerceNoTextBox", .FormatString = "d0", .Height = 23}
@@ -451,12 +451,12 @@ Namespace SalesOrder.Details
       Me.OrderContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.WooCommerceErrorMessageTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "WooCommerceErrorMessageTextBox", .IsMultiLine = True, .Height = 23}
       Me.WooCommerceErrorMessageTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.WooCommerceErrorMessageTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.WooCommerceErrorMessageTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.WooCommerceErrorMessageTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Woo Commerce Error Message:"}
       Me.WooCommerceErrorMessageTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
       Me.AccountManagerUserDisplayNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "AccountManagerUserDisplayNameTextBox", .Height = 23}
       Me.AccountManagerUserDisplayNameTextBox.ControlPermissions.SecurityGroup = "Sales"
-      Me.AccountManagerUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+      Me.AccountManagerUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnlyEx
       Me.AccountManagerUserDisplayNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Account Manager User Display Name:"}
       Me.AccountManagerUserDisplayNameTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
