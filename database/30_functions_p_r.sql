@@ -952,8 +952,8 @@ $$;
 CREATE FUNCTION usp_getproductsubcategory(p_productcategoryid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL)
 RETURNS TABLE ("ACTIVEPRODUCTCOUNT" int, "INACTIVEPRODUCTCOUNT" int, "PRODUCTCATEGORYID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTSUBCATEGORYNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT ((SELECT count(*) FROM product p WHERE p.productcategoryid = m_productcategoryid.productcategoryid AND p.isactive))::int,
-    ((SELECT count(*) FROM product p WHERE p.productcategoryid = m_productcategoryid.productcategoryid AND NOT coalesce(p.isactive, false)))::int,
+  SELECT ((SELECT count(*) FROM product p WHERE p.productsubcategoryid = m.productsubcategoryid AND p.isactive))::int,
+    ((SELECT count(*) FROM product p WHERE p.productsubcategoryid = m.productsubcategoryid AND NOT coalesce(p.isactive, false)))::int,
     m.productcategoryid::int,
     m.productsubcategoryid::int,
     m.productsubcategoryname::varchar

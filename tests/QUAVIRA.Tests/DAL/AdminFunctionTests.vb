@@ -174,4 +174,22 @@ Public Class AdminFunctionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ASubCategoryCountsOnlyTheProductsInIt()
+        OpenAsAdmin()
+        Try
+            Dim categoryID = RENNONOR.DataLayer.ProductCategory.Save(Nothing, "Test category " & Guid.NewGuid.ToString("N").Substring(0, 8), 1).ReturnValue
+            Dim crianzaID = RENNONOR.DataLayer.ProductSubCategory.Save(categoryID, Nothing, "Crianza").ReturnValue
+            Dim reservaID = RENNONOR.DataLayer.ProductSubCategory.Save(categoryID, Nothing, "Reserva").ReturnValue
+            Dim product = RENNONOR.DataLayer.Product.Save(Nothing, True, Nothing, categoryID, Nothing, Nothing, "Test crianza " & Guid.NewGuid.ToString("N").Substring(0, 8), Nothing, crianzaID, 1, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(product.Success, product.ExtendedErrorMessage)
+
+            Dim list = RENNONOR.DataLayer.ProductSubCategory.Get(categoryID)
+
+            Assert.Equal("Crianza 1|Reserva 0", String.Join("|", list.Data.AsEnumerable.Select(Function(r) r.Field(Of String)(Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME) & " " & r.Field(Of Integer?)(Silos.ProductSubCategory.Fields.ACTIVEPRODUCTCOUNT))))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
