@@ -1192,21 +1192,23 @@ END $$;
 CREATE FUNCTION usp_processmovement_stockcorrection(p_actualqty numeric DEFAULT NULL, p_movementtypeid int DEFAULT NULL,
   p_notes varchar DEFAULT NULL, INOUT p_productid int DEFAULT NULL, p_stocklocationid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
-DECLARE v_st int; v_now numeric;
+DECLARE v_st int; v_now numeric; v_rotationno varchar;
 BEGIN
   IF p_productid IS NULL OR p_stocklocationid IS NULL OR p_actualqty IS NULL THEN
     RAISE EXCEPTION '*Product, Stock Location and Actual Qty are required';
   END IF;
   SELECT CASE WHEN l.locationtypeid = 3 THEN 3 ELSE 1 END INTO v_st
   FROM stocklocation s JOIN location l ON l.locationid = s.locationid WHERE s.stocklocationid = p_stocklocationid;
-  SELECT coalesce(sum(stockqty), 0) INTO v_now FROM currentstock WHERE productid = p_productid AND stocklocationid = p_stocklocationid
-    AND stocktypeid = coalesce(v_st, 1) AND clientid IS NULL AND rotationno IS NULL;
+  -- the stock is corrected under the rotation no. it is held under
+  SELECT coalesce(sum(stockqty), 0), (array_agg(rotationno ORDER BY stockqty DESC, currentstockid))[1] INTO v_now, v_rotationno
+  FROM currentstock WHERE productid = p_productid AND stocklocationid = p_stocklocationid
+    AND stocktypeid = coalesce(v_st, 1) AND clientid IS NULL;
   IF p_actualqty = v_now THEN
     RAISE NOTICE 'The stock is already %', v_now::numeric(19,2);
     RETURN;
   END IF;
   PERFORM fn_movement_add(coalesce(p_movementtypeid, 5), p_productid, p_stocklocationid, coalesce(v_st, 1), p_actualqty - v_now,
-    NULL, NULL, p_notes, p_allownegative => true);
+    NULL, v_rotationno, p_notes, p_allownegative => true);
   RAISE NOTICE 'Stock corrected from % to %', v_now::numeric(19,2), p_actualqty::numeric(19,2);
 END $$;
 
@@ -1232,9 +1234,14 @@ END $$;
 CREATE FUNCTION usp_processmovement_stockscrap(p_clientid int DEFAULT NULL, p_notes varchar DEFAULT NULL, INOUT p_productid int DEFAULT NULL,
   p_stocklocationid int DEFAULT NULL, p_stockqty numeric DEFAULT NULL, p_stocktypeid int DEFAULT NULL)
 LANGUAGE plpgsql AS $$
+DECLARE v_rotationno varchar;
 BEGIN
   PERFORM fn_movement_check(p_productid, p_stocklocationid, p_stockqty);
-  PERFORM fn_movement_add(6, p_productid, p_stocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, NULL, p_notes);
+  -- the stock is scrapped under the rotation no. it is held under
+  SELECT rotationno INTO v_rotationno FROM currentstock WHERE productid = p_productid AND stocklocationid = p_stocklocationid
+    AND stocktypeid = coalesce(p_stocktypeid, 1) AND clientid IS NOT DISTINCT FROM p_clientid AND stockqty > 0
+  ORDER BY stockqty >= p_stockqty DESC, currentstockid LIMIT 1;
+  PERFORM fn_movement_add(6, p_productid, p_stocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, v_rotationno, p_notes);
   RAISE NOTICE '% scrapped', p_stockqty::numeric(19,2);
 END $$;
 

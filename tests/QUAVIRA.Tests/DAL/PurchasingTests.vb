@@ -406,4 +406,25 @@ Public Class PurchasingTests
         Assert.Equal(CType(3, Integer?), RENNONOR.DataLayer.StockTake.Get(stockTakeID).GetSingleValue(Of Integer?)(Silos.StockTake.Fields.STOCKTAKEITEMCOUNT))
     End Sub
 
+    <Fact>
+    Public Sub ScrappingStockHeldUnderARotationNoTakesItFromThatHolding()
+        ' 12 duty paid made so from bond, held under its rotation no. as Manage Stock lists it.
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " SELECT productid, dbo.fn_movement_add(29, productid, 3, 1, 12, NULL, 'PT-R1') FROM p").Field(Of Integer)("productid")
+
+        Dim scrapped = RENNONOR.DataLayer.Movement_StockScrap.Execute(Nothing, Nothing, productID, 3, 2D, 1)
+        Assert.True(scrapped.Success, scrapped.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 3) AS qty").Field(Of Decimal)("qty"))
+    End Sub
+
+    <Fact>
+    Public Sub ACorrectionSetsStockHeldUnderARotationNoToTheCountedQty()
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " SELECT productid, dbo.fn_movement_add(29, productid, 3, 1, 12, NULL, 'PT-R1') FROM p").Field(Of Integer)("productid")
+
+        Dim corrected = RENNONOR.DataLayer.Movement_StockCorrection.Execute(10D, Nothing, Nothing, productID, 3)
+        Assert.True(corrected.Success, corrected.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 3) AS qty").Field(Of Decimal)("qty"))
+    End Sub
+
 End Class
