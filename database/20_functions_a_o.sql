@@ -1067,10 +1067,10 @@ BEGIN
   SELECT coalesce(sum(itemqty), 0) INTO v_stock FROM movement WHERE purchaseorderlineid = p_purchaseorderlineid
     AND (coalesce(p_rotationno, '') = '' OR rotationno = p_rotationno);
   IF coalesce(p_returnqty, 0) + v_returned > v_delivered THEN
-    RAISE NOTICE 'Warning: % would be returned in all, but only % was delivered', (p_returnqty + v_returned)::numeric(19,2), v_delivered::numeric(19,2);
+    RAISE EXCEPTION '*Warning: % would be returned in all, but only % was delivered', (p_returnqty + v_returned)::numeric(19,2), v_delivered::numeric(19,2);
   END IF;
   IF coalesce(p_returnqty, 0) > v_stock THEN
-    RAISE NOTICE 'Warning: only % of this delivery is still in stock', v_stock::numeric(19,2);
+    RAISE EXCEPTION '*Warning: only % of this delivery is still in stock', v_stock::numeric(19,2);
   END IF;
 END $$;
 

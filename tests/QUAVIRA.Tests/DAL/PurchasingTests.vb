@@ -427,4 +427,16 @@ Public Class PurchasingTests
         Assert.Equal(10D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 3) AS qty").Field(Of Decimal)("qty"))
     End Sub
 
+    <Fact>
+    Public Sub ReturningMoreThanWasDeliveredWarnsBeforeTheReturnIsConfirmed()
+        Dim order = AddSupplierAndOrder(4)
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid")).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        ' Return Stock shows the warning only from a failed (validation) result, before asking to confirm.
+        Dim warning = RENNONOR.DataLayer.Movement_PurchaseStockReturn_Warning.Execute(lineID, 20D, Nothing)
+        Assert.False(warning.Success)
+        Assert.Contains("only 12.00 was delivered", warning.ErrorMessage)
+    End Sub
+
 End Class
