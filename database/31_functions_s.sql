@@ -123,6 +123,7 @@ END $$;
 CREATE FUNCTION usp_deletesupplierinvoice(p_invoiceid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
+  DELETE FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid;
   DELETE FROM supplierinvoice WHERE invoiceid = p_invoiceid;
 END $$;
 

@@ -439,4 +439,17 @@ Public Class PurchasingTests
         Assert.Contains("only 12.00 was delivered", warning.ErrorMessage)
     End Sub
 
+    <Fact>
+    Public Sub DeletingAMatchedSupplierInvoiceLeavesItsOrderUnallocatedAgain()
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim invoice = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-DEL", Nothing, supplierID, 120D, 144D, 24D)
+        Assert.True(RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(CInt(invoice.ReturnValue), orderID).Success)
+
+        Dim deleted = RENNONOR.DataLayer.SupplierInvoice.Delete(CInt(invoice.ReturnValue))
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+        Assert.Equal(120D, RENNONOR.DataLayer.PurchaseOrder_Unallocated.Get(supplierID).Data.AsEnumerable.Single().Field(Of Decimal)(Silos.PurchaseOrder_Unallocated.Fields.TOTALUNALLOCATEDAMT))
+    End Sub
+
 End Class
