@@ -488,10 +488,11 @@ DECLARE n int;
 BEGIN
   UPDATE product p SET itemcostprice = c.cost
   FROM (SELECT pl.productid,
-          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * nullif(pl.deliveryqty, 0))
-                         / nullif(sum(nullif(pl.deliveryqty, 0)), 0),
+          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * nullif(d.qty, 0))
+                         / nullif(sum(nullif(d.qty, 0)), 0),
                          sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
         FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
+        CROSS JOIN LATERAL (SELECT sum(m.itemqty) AS qty FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15, 18)) d
         WHERE po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
           AND (p_productid IS NULL OR pl.productid = p_productid)
         GROUP BY pl.productid) c

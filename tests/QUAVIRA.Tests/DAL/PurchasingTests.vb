@@ -452,4 +452,20 @@ Public Class PurchasingTests
         Assert.Equal(120D, RENNONOR.DataLayer.PurchaseOrder_Unallocated.Get(supplierID).Data.AsEnumerable.Single().Field(Of Decimal)(Silos.PurchaseOrder_Unallocated.Fields.TOTALUNALLOCATEDAMT))
     End Sub
 
+    <Fact>
+    Public Sub AQuantityNotDeliveredDoesNotWeighOnTheProductsAverageCost()
+        ' 12 delivered at 10.00 a bottle; a second order of 12 at 20.00 is checked in as not delivered.
+        Dim order = AddSupplierAndOrder(4)
+        Dim productID = order.Field(Of Integer)("productid")
+        Dim lines = AddRows("WITH o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) VALUES (" & order.Field(Of Integer)("supplierid") & ", 3, 1, 1, 4) RETURNING purchaseorderid, supplierid)," &
+            " l AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT purchaseorderid, supplierid, " & productID & ", 1, 12, 6, 120 FROM o RETURNING purchaseorderlineid)" &
+            " SELECT l.purchaseorderlineid AS notdelivered, (SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ") AS delivered FROM l")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lines.Field(Of Integer)("delivered"), DeliveryStockLocationID:=3).Success)
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=0D, NonDeliveryQty:=12D, PurchaseOrderLineID:=lines.Field(Of Integer)("notdelivered"), DeliveryStockLocationID:=3).Success)
+
+        Dim calculated = RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False)
+        Assert.True(calculated.Success, calculated.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
+    End Sub
+
 End Class
