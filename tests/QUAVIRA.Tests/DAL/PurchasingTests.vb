@@ -406,4 +406,66 @@ Public Class PurchasingTests
         Assert.Equal(CType(3, Integer?), RENNONOR.DataLayer.StockTake.Get(stockTakeID).GetSingleValue(Of Integer?)(Silos.StockTake.Fields.STOCKTAKEITEMCOUNT))
     End Sub
 
+    <Fact>
+    Public Sub ScrappingStockHeldUnderARotationNoTakesItFromThatHolding()
+        ' 12 duty paid made so from bond, held under its rotation no. as Manage Stock lists it.
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " SELECT productid, dbo.fn_movement_add(29, productid, 3, 1, 12, NULL, 'PT-R1') FROM p").Field(Of Integer)("productid")
+
+        Dim scrapped = RENNONOR.DataLayer.Movement_StockScrap.Execute(Nothing, Nothing, productID, 3, 2D, 1)
+        Assert.True(scrapped.Success, scrapped.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 3) AS qty").Field(Of Decimal)("qty"))
+    End Sub
+
+    <Fact>
+    Public Sub ACorrectionSetsStockHeldUnderARotationNoToTheCountedQty()
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " SELECT productid, dbo.fn_movement_add(29, productid, 3, 1, 12, NULL, 'PT-R1') FROM p").Field(Of Integer)("productid")
+
+        Dim corrected = RENNONOR.DataLayer.Movement_StockCorrection.Execute(10D, Nothing, Nothing, productID, 3)
+        Assert.True(corrected.Success, corrected.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 3) AS qty").Field(Of Decimal)("qty"))
+    End Sub
+
+    <Fact>
+    Public Sub ReturningMoreThanWasDeliveredWarnsBeforeTheReturnIsConfirmed()
+        Dim order = AddSupplierAndOrder(4)
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid")).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        ' Return Stock shows the warning only from a failed (validation) result, before asking to confirm.
+        Dim warning = RENNONOR.DataLayer.Movement_PurchaseStockReturn_Warning.Execute(lineID, 20D, Nothing)
+        Assert.False(warning.Success)
+        Assert.Contains("only 12.00 was delivered", warning.ErrorMessage)
+    End Sub
+
+    <Fact>
+    Public Sub DeletingAMatchedSupplierInvoiceLeavesItsOrderUnallocatedAgain()
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim invoice = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-DEL", Nothing, supplierID, 120D, 144D, 24D)
+        Assert.True(RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(CInt(invoice.ReturnValue), orderID).Success)
+
+        Dim deleted = RENNONOR.DataLayer.SupplierInvoice.Delete(CInt(invoice.ReturnValue))
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+        Assert.Equal(120D, RENNONOR.DataLayer.PurchaseOrder_Unallocated.Get(supplierID).Data.AsEnumerable.Single().Field(Of Decimal)(Silos.PurchaseOrder_Unallocated.Fields.TOTALUNALLOCATEDAMT))
+    End Sub
+
+    <Fact>
+    Public Sub AQuantityNotDeliveredDoesNotWeighOnTheProductsAverageCost()
+        ' 12 delivered at 10.00 a bottle; a second order of 12 at 20.00 is checked in as not delivered.
+        Dim order = AddSupplierAndOrder(4)
+        Dim productID = order.Field(Of Integer)("productid")
+        Dim lines = AddRows("WITH o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) VALUES (" & order.Field(Of Integer)("supplierid") & ", 3, 1, 1, 4) RETURNING purchaseorderid, supplierid)," &
+            " l AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT purchaseorderid, supplierid, " & productID & ", 1, 12, 6, 120 FROM o RETURNING purchaseorderlineid)" &
+            " SELECT l.purchaseorderlineid AS notdelivered, (SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ") AS delivered FROM l")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lines.Field(Of Integer)("delivered"), DeliveryStockLocationID:=3).Success)
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=0D, NonDeliveryQty:=12D, PurchaseOrderLineID:=lines.Field(Of Integer)("notdelivered"), DeliveryStockLocationID:=3).Success)
+
+        Dim calculated = RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False)
+        Assert.True(calculated.Success, calculated.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
+    End Sub
+
 End Class
