@@ -609,11 +609,11 @@ LANGUAGE sql STABLE AS $$
     (coalesce(pr669.isbiodynamic, false))::boolean, (coalesce(pr669.isfinewine, false))::boolean,
     (coalesce(t.stockqty <> 0, false))::boolean,
     (coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
-    (coalesce(NOT coalesce(lo668.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
+    (coalesce(NOT coalesce(cl670.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
     false))::boolean, (coalesce(pr669.issparkling, false))::boolean, (coalesce(pr669.isvegan, false))::boolean,
     (coalesce(pr669.isvegetarian, false))::boolean,
     (coalesce((SELECT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
-    (coalesce(lo668.iswwagency, false))::boolean,
+    (coalesce(cl670.iswwagency, false))::boolean,
     ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (t.locationid)::int, (lo668.locationname)::varchar,
@@ -652,8 +652,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_producttypeid IS NULL OR sa667.producttypeid = p_producttypeid)
     AND (p_purchaseorderno IS NULL OR (SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid) = p_purchaseorderno)
     AND (p_salesorderno IS NULL OR (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid) = p_salesorderno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(lo668.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(lo668.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl670.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl670.iswwagency, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(pr669.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr669.isvegetarian, false))
     AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))

@@ -406,4 +406,20 @@ Public Class PurchasingTests
         Assert.Equal(CType(3, Integer?), RENNONOR.DataLayer.StockTake.Get(stockTakeID).GetSingleValue(Of Integer?)(Silos.StockTake.Fields.STOCKTAKEITEMCOUNT))
     End Sub
 
+    <Fact>
+    Public Sub AnAgencyClientsBondedStockIsListedUnderQUAVIRAAgenciesInTheClientStockOverview()
+        ' An agency client's order sold from the Agencies depot, its stock held in bond at Inv
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive, iswwagency) VALUES ('PurchasingTests Agency Client', 3, true, true) RETURNING clientid)," &
+            " o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 4, 127 FROM c RETURNING salesorderid)," &
+            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno) SELECT o.salesorderid, p.productid, 1, 6, 6, 10, 6, 'PT-AGY1' FROM o, p RETURNING salesorderlineid)" &
+            " SELECT c.clientid, dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-AGY1', p_salesorderlineid => l.salesorderlineid) FROM p, c, l")
+        Dim clientID = rows.Field(Of Integer)("clientid")
+        Assert.True(RENNONOR.DataLayer.BondedStockSaleSummary_Populate.Execute().Success)
+
+        Assert.Equal(1, RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=clientID, IsWWAgency:=True).Data.Rows.Count)
+        Assert.Equal(0, RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=clientID, IsNotWWAgency:=True).Data.Rows.Count)
+    End Sub
+
 End Class
