@@ -1287,7 +1287,7 @@ LANGUAGE sql STABLE AS $$
     r.fromrotationno, r.fromstocklocationid, r.available > 0, coalesce(r.actualitemqty, 0) <> 0,
     coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1)), r.misccostexcvat, r.notes,
     p.producerid, fn_productfullname(r.productid), r.productid, p.productstrength, p.productvolume, r.purchaseorderlineid,
-    r.purchaseorderlineid::varchar, pl.purchaseorderid, r.salesorderlineid, r.salesorderlineid::varchar,
+    ('PO' || pl.purchaseorderid || '/' || r.purchaseorderlineid)::varchar, pl.purchaseorderid, r.salesorderlineid, ('SO' || sl.salesorderid || '/' || r.salesorderlineid)::varchar,
     coalesce(pl.supplierid, po.supplierid), s.suppliername, r.toitemqty, fn_productfullname(r.toproductid), r.toproductid,
     r.torotationno, r.tostocklocationid, tsl.stocklocationname,
     coalesce(r.actualitemqty, 0) * coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1), 0)

@@ -294,7 +294,7 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT b.confirmeddatetime IS NOT NULL FROM bondedpicklist b WHERE b.bondedpicklistid = t.bondedpicklistid),
     false))::boolean, (t.misccostexcvat)::numeric, (t.notes)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.producttypeid)::int,
-    (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid)::int,
+    (t.purchaseorderlineid)::int, ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid))::varchar, (t.salesorderlineid)::int,
     (t.toitemqty)::numeric, (t.toproductid)::int, (t.torotationno)::varchar, (t.tostocklocationid)::int
   FROM bondedpicklistitem t
   WHERE (p_bondedpicklistitemid IS NULL OR t.bondedpicklistitemid = p_bondedpicklistitemid)
