@@ -559,7 +559,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client cl582 ON cl582.clientid = t.clientid
   LEFT JOIN product pr587 ON pr587.productid = t.productid
   WHERE (SELECT stocktypeid FROM salesorder WHERE salesorderid = t.salesorderid) = 4
-    AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
+    AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.purchaseorderlineid = t.relatedpurchaseorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
   ORDER BY 1
 $$;
 

@@ -442,4 +442,29 @@ Public Class PurchasingTests
         Assert.Equal("PO" & value("purchaseorderid") & "/" & value("purchaseorderlineid"), item.Field(Of String)(Silos.BondedPickListItem_List.Fields.PURCHASEORDERLINENOTEXT))
     End Sub
 
+    <Fact>
+    Public Sub AHoldingsDutyOnlySalesListOnlyTheDutyPaidOnThatHolding()
+        ' A client holds two wines bought in bond (each from its own purchase line); one CBS Duty Payment pays the duty on both
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine A', true, 1), ('PurchasingTests Wine B', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)," &
+            " pl AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 6, 6, 60 FROM o, p RETURNING productid, purchaseorderlineid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 127, 127 FROM c RETURNING salesorderid, clientid)" &
+            " INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno, relatedpurchaseorderlineid)" &
+            " SELECT so.salesorderid, pl.productid, 1, 6, 6, 10, 6, 'PT-DOS1', pl.purchaseorderlineid FROM so, pl" &
+            " RETURNING salesorderlineid, productid, relatedpurchaseorderlineid, (SELECT clientid FROM c) AS clientid").Table.Rows
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, rows(0).Field(Of Integer)("clientid"), 127, Nothing, Nothing, Nothing).ReturnValue
+        For Each line As DataRow In rows
+            AddRows("SELECT dbo.fn_movement_add(25, " & line.Field(Of Integer)("productid") & ", 4, 5, 6, " & line.Field(Of Integer)("clientid") & ", 'PT-DOS1', p_salesorderlineid => " & line.Field(Of Integer)("salesorderlineid") & ")")
+            Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickListID, Nothing, Nothing, "PT-DOS1", 4, Nothing, line.Field(Of Integer)("productid"), line.Field(Of Integer)("relatedpurchaseorderlineid"), line.Field(Of Integer)("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Next
+        Dim processed = RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(pickListID)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim duty = RENNONOR.DataLayer.BondedStockSaleDutyDetails.Get(rows(0).Field(Of Integer)("salesorderlineid")).Data.Rows
+        Assert.Equal({rows(0).Field(Of Integer)("productid")}, duty.Cast(Of DataRow).Select(Function(r) r.Field(Of Integer)(Silos.BondedStockSaleDutyDetails.Fields.PRODUCTID)).ToArray())
+    End Sub
+
 End Class
