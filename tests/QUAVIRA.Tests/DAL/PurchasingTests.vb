@@ -467,4 +467,20 @@ Public Class PurchasingTests
         Assert.Equal({rows(0).Field(Of Integer)("productid")}, duty.Cast(Of DataRow).Select(Function(r) r.Field(Of Integer)(Silos.BondedStockSaleDutyDetails.Fields.PRODUCTID)).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub TheDutyOnlySaleOfACBSDutyPaymentIsInvoicedToTheClient()
+        ' 6 bottles (0.75 l at 12 %) held in bond by a new client; the CBS Duty Payment charges 6 x 2.59 duty
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid, productvolume, productstrength) VALUES ('PurchasingTests Wine', true, 1, 0.75, 0.12) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)" &
+            " SELECT p.productid, c.clientid, dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-DOI1') FROM p, c")
+        Dim clientID = rows.Field(Of Integer)("clientid")
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, clientID, 127, Nothing, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickListID, Nothing, Nothing, "PT-DOI1", 4, Nothing, rows.Field(Of Integer)("productid"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(pickListID)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDINVOICEAMT))
+    End Sub
+
 End Class
