@@ -324,9 +324,9 @@ BEGIN
     RAISE EXCEPTION '*Bonded pick list % has no client', p_bondedpicklistid;
   END IF;
   INSERT INTO salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salebyuid, salelocationid, dispatchlocationid,
-    relatedpicklistid, orderdatetime, invoiceaddressid)
+    relatedpicklistid, orderdatetime, invoiceaddressid, confirmeddatetime, confirmedbyuid, invoicedate, invoiceduedate)
   SELECT c.clientid, c.clienttypeid, 4, 4, fn_currentdbuserid(), b.fromlocationid, b.fromlocationid, NULL, localtimestamp,
-    fn_client_mainaddressid(c.clientid, false)
+    fn_client_mainaddressid(c.clientid, false), localtimestamp, fn_currentdbuserid(), current_date, current_date + coalesce(c.creditdays, 0)
   FROM client c WHERE c.clientid = b.clientid RETURNING salesorderid INTO p_salesorderid;
   INSERT INTO salesorderline (salesorderid, clientid, productid, producttypeid, itemqty, requestedqty, itemprice, itemlistprice,
     relatedpurchaseorderlineid, notes)
@@ -1294,7 +1294,7 @@ LANGUAGE sql STABLE AS $$
     r.fromrotationno, r.fromstocklocationid, r.available > 0, coalesce(r.actualitemqty, 0) <> 0,
     coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1)), r.misccostexcvat, r.notes,
     p.producerid, fn_productfullname(r.productid), r.productid, p.productstrength, p.productvolume, r.purchaseorderlineid,
-    r.purchaseorderlineid::varchar, pl.purchaseorderid, r.salesorderlineid, r.salesorderlineid::varchar,
+    ('PO' || pl.purchaseorderid || '/' || r.purchaseorderlineid)::varchar, pl.purchaseorderid, r.salesorderlineid, ('SO' || sl.salesorderid || '/' || r.salesorderlineid)::varchar,
     coalesce(pl.supplierid, po.supplierid), s.suppliername, r.toitemqty, fn_productfullname(r.toproductid), r.toproductid,
     r.torotationno, r.tostocklocationid, tsl.stocklocationname,
     coalesce(r.actualitemqty, 0) * coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1), 0)

@@ -294,7 +294,7 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT b.confirmeddatetime IS NOT NULL FROM bondedpicklist b WHERE b.bondedpicklistid = t.bondedpicklistid),
     false))::boolean, (t.misccostexcvat)::numeric, (t.notes)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.producttypeid)::int,
-    (t.purchaseorderlineid)::int, (t.purchaseorderlineid::varchar)::varchar, (t.salesorderlineid)::int,
+    (t.purchaseorderlineid)::int, ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM purchaseorderline x WHERE x.purchaseorderlineid = t.purchaseorderlineid))::varchar, (t.salesorderlineid)::int,
     (t.toitemqty)::numeric, (t.toproductid)::int, (t.torotationno)::varchar, (t.tostocklocationid)::int
   FROM bondedpicklistitem t
   WHERE (p_bondedpicklistitemid IS NULL OR t.bondedpicklistitemid = p_bondedpicklistitemid)
@@ -559,7 +559,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN client cl582 ON cl582.clientid = t.clientid
   LEFT JOIN product pr587 ON pr587.productid = t.productid
   WHERE (SELECT stocktypeid FROM salesorder WHERE salesorderid = t.salesorderid) = 4
-    AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
+    AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.purchaseorderlineid = t.relatedpurchaseorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
   ORDER BY 1
 $$;
 
@@ -609,11 +609,11 @@ LANGUAGE sql STABLE AS $$
     (coalesce(pr669.isbiodynamic, false))::boolean, (coalesce(pr669.isfinewine, false))::boolean,
     (coalesce(t.stockqty <> 0, false))::boolean,
     (coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
-    (coalesce(NOT coalesce(lo668.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
+    (coalesce(NOT coalesce(cl670.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
     false))::boolean, (coalesce(pr669.issparkling, false))::boolean, (coalesce(pr669.isvegan, false))::boolean,
     (coalesce(pr669.isvegetarian, false))::boolean,
     (coalesce((SELECT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
-    (coalesce(lo668.iswwagency, false))::boolean,
+    (coalesce(cl670.iswwagency, false))::boolean,
     ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (t.locationid)::int, (lo668.locationname)::varchar,
@@ -652,8 +652,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_producttypeid IS NULL OR sa667.producttypeid = p_producttypeid)
     AND (p_purchaseorderno IS NULL OR (SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid) = p_purchaseorderno)
     AND (p_salesorderno IS NULL OR (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid) = p_salesorderno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(lo668.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(lo668.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl670.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl670.iswwagency, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(pr669.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr669.isvegetarian, false))
     AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))

@@ -468,4 +468,81 @@ Public Class PurchasingTests
         Assert.Equal(10D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
     End Sub
 
+    <Fact>
+    Public Sub AnAgencyClientsBondedStockIsListedUnderQUAVIRAAgenciesInTheClientStockOverview()
+        ' An agency client's order sold from the Agencies depot, its stock held in bond at Inv
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive, iswwagency) VALUES ('PurchasingTests Agency Client', 3, true, true) RETURNING clientid)," &
+            " o AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 4, 127 FROM c RETURNING salesorderid)," &
+            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno) SELECT o.salesorderid, p.productid, 1, 6, 6, 10, 6, 'PT-AGY1' FROM o, p RETURNING salesorderlineid)" &
+            " SELECT c.clientid, dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-AGY1', p_salesorderlineid => l.salesorderlineid) FROM p, c, l")
+        Dim clientID = rows.Field(Of Integer)("clientid")
+        Assert.True(RENNONOR.DataLayer.BondedStockSaleSummary_Populate.Execute().Success)
+
+        Assert.Equal(1, RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=clientID, IsWWAgency:=True).Data.Rows.Count)
+        Assert.Equal(0, RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=clientID, IsNotWWAgency:=True).Data.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ABondedPickListNamesTheSalesAndPurchaseOrderOfEachClientHolding()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)," &
+            " pl AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 6, 6, 60 FROM o, p RETURNING purchaseorderid, purchaseorderlineid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 127, 127 FROM c RETURNING salesorderid)," &
+            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno, relatedpurchaseorderlineid) SELECT so.salesorderid, p.productid, 1, 6, 6, 10, 6, 'PT-BPN1', pl.purchaseorderlineid FROM so, p, pl RETURNING salesorderid, salesorderlineid)" &
+            " SELECT c.clientid, l.salesorderid, l.salesorderlineid, pl.purchaseorderid, pl.purchaseorderlineid," &
+            " dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-BPN1', p_salesorderlineid => l.salesorderlineid, p_purchaseorderlineid => pl.purchaseorderlineid) FROM p, c, l, pl")
+        Dim value = Function(name As String) rows.Field(Of Integer)(name)
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, value("clientid"), 127, Nothing, Nothing, Nothing).ReturnValue
+
+        Dim item = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=pickListID).Data.Rows(0)
+        Assert.Equal("SO" & value("salesorderid") & "/" & value("salesorderlineid"), item.Field(Of String)(Silos.BondedPickListItem_List.Fields.SALESORDERLINENOTEXT))
+        Assert.Equal("PO" & value("purchaseorderid") & "/" & value("purchaseorderlineid"), item.Field(Of String)(Silos.BondedPickListItem_List.Fields.PURCHASEORDERLINENOTEXT))
+    End Sub
+
+    <Fact>
+    Public Sub AHoldingsDutyOnlySalesListOnlyTheDutyPaidOnThatHolding()
+        ' A client holds two wines bought in bond (each from its own purchase line); one CBS Duty Payment pays the duty on both
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine A', true, 1), ('PurchasingTests Wine B', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)," &
+            " pl AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 6, 6, 60 FROM o, p RETURNING productid, purchaseorderlineid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 127, 127 FROM c RETURNING salesorderid, clientid)" &
+            " INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno, relatedpurchaseorderlineid)" &
+            " SELECT so.salesorderid, pl.productid, 1, 6, 6, 10, 6, 'PT-DOS1', pl.purchaseorderlineid FROM so, pl" &
+            " RETURNING salesorderlineid, productid, relatedpurchaseorderlineid, (SELECT clientid FROM c) AS clientid").Table.Rows
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, rows(0).Field(Of Integer)("clientid"), 127, Nothing, Nothing, Nothing).ReturnValue
+        For Each line As DataRow In rows
+            AddRows("SELECT dbo.fn_movement_add(25, " & line.Field(Of Integer)("productid") & ", 4, 5, 6, " & line.Field(Of Integer)("clientid") & ", 'PT-DOS1', p_salesorderlineid => " & line.Field(Of Integer)("salesorderlineid") & ")")
+            Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickListID, Nothing, Nothing, "PT-DOS1", 4, Nothing, line.Field(Of Integer)("productid"), line.Field(Of Integer)("relatedpurchaseorderlineid"), line.Field(Of Integer)("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Next
+        Dim processed = RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(pickListID)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim duty = RENNONOR.DataLayer.BondedStockSaleDutyDetails.Get(rows(0).Field(Of Integer)("salesorderlineid")).Data.Rows
+        Assert.Equal({rows(0).Field(Of Integer)("productid")}, duty.Cast(Of DataRow).Select(Function(r) r.Field(Of Integer)(Silos.BondedStockSaleDutyDetails.Fields.PRODUCTID)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheDutyOnlySaleOfACBSDutyPaymentIsInvoicedToTheClient()
+        ' 6 bottles (0.75 l at 12 %) held in bond by a new client; the CBS Duty Payment charges 6 x 2.59 duty
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid, productvolume, productstrength) VALUES ('PurchasingTests Wine', true, 1, 0.75, 0.12) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)" &
+            " SELECT p.productid, c.clientid, dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-DOI1') FROM p, c")
+        Dim clientID = rows.Field(Of Integer)("clientid")
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, clientID, 127, Nothing, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickListID, Nothing, Nothing, "PT-DOI1", 4, Nothing, rows.Field(Of Integer)("productid"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(pickListID)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDINVOICEAMT))
+    End Sub
+
 End Class
