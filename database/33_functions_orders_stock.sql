@@ -247,7 +247,7 @@ BEGIN
     INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, parentclienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
       salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent, invoiceaddressid, deliveryaddressid, ordercontactid)
     SELECT c.clientid, NULL, c.clienttypeid, t.parentclienttypeid, p_deliverylocationid, p_dispatchlocationid,
-      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent,
+      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent * 100,
       fn_client_mainaddressid(c.clientid, false), fn_client_mainaddressid(c.clientid, true), fn_client_keycontactid(c.clientid)
     FROM client c LEFT JOIN clienttype t ON t.clienttypeid = c.clienttypeid WHERE c.clientid = p_clientid
     RETURNING salesorderid INTO p_salesorderid;

@@ -657,4 +657,24 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnOrderGeneratedForAClientTakesTheClientsDiscountAsItsDefaultDiscount()
+        Open()
+        Try
+            ' Client Details keeps Discount (%) as a fraction (0.1 for 10 %); the order's Default Disc Percent is a percent (10).
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0.1D, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Trade, productID, Constants.Enums.StockType.DutyPaid, 20D, Nothing).Success)
+
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder_AddFromClientPrice.Execute(clientID))
+
+            ' The Sales Line editor offers the product at the client's 10 % off.
+            Dim info = RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, salesOrderID)
+            Assert.Equal(CType(18D, Decimal?), info.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
