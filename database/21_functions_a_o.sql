@@ -1597,7 +1597,7 @@ BEGIN
   END IF;
   UPDATE salesorder SET totalreceiptamt = coalesce(nettotalincvat, 0) - fn_salesorder_unallocatedamt(p_salesorderid),
     outstandingreceiptamt = fn_salesorder_unallocatedamt(p_salesorderid),
-    isfullypaid = fn_salesorder_unallocatedamt(p_salesorderid) <= 0, isnotfullypaid = fn_salesorder_unallocatedamt(p_salesorderid) > 0
+    isfullypaid = fn_salesorder_unallocatedamt(p_salesorderid) = 0, isnotfullypaid = fn_salesorder_unallocatedamt(p_salesorderid) <> 0
   WHERE salesorderid = p_salesorderid;
 END $$;
 

@@ -116,8 +116,8 @@ BEGIN
   WHERE salesorderid = p_salesorderid;
   UPDATE salesorder SET
     outstandingreceiptamt = nettotalincvat - totalreceiptamt,
-    isfullypaid = nettotalincvat - totalreceiptamt <= 0 AND orderstatusid <> 8,
-    isnotfullypaid = nettotalincvat - totalreceiptamt > 0 AND orderstatusid <> 8
+    isfullypaid = nettotalincvat - totalreceiptamt = 0 AND orderstatusid <> 8,
+    isnotfullypaid = nettotalincvat - totalreceiptamt <> 0 AND orderstatusid <> 8
   WHERE salesorderid = p_salesorderid;
   IF s.orderstatusid IN (4, 5, 6, 7) THEN
     SELECT coalesce(sum(itemqty), 0), coalesce(sum(dispatchedqty), 0) INTO v_qty, v_disp

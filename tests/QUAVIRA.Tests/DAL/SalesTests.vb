@@ -677,4 +677,23 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ACreditNoteIsNotFullyPaidUntilItsRefundIsTaken()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim creditNoteID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 5, Nothing, Nothing, Nothing, Nothing, Nothing, creditNoteID, voucherLineID))
+            Confirm(creditNoteID)
+
+            ' Process Order offers Payment In Full (the refund) only while the order is not fully paid.
+            Assert.False(RENNONOR.DataLayer.SalesOrder_Editor.Get(creditNoteID).GetSingleValue(Of Boolean)(Silos.SalesOrder_Editor.Fields.ISFULLYPAID))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, True, Nothing, 2, Nothing, Nothing, creditNoteID, Nothing, Nothing))
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Editor.Get(creditNoteID).GetSingleValue(Of Boolean)(Silos.SalesOrder_Editor.Fields.ISFULLYPAID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
