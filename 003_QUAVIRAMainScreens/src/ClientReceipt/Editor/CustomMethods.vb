@@ -73,8 +73,11 @@ Namespace ClientReceipt.Editor
                 If dialogFields.VoucherNo.HasValue Then
                     .VoucherNo = dialogFields.VoucherNo
                     .VoucherNoTextTextBox.Value = dialogFields.VoucherNoTextTextBox.Value
-                    ' Choosing a voucher resets the receipt to the full outstanding amount.
+                    ' Choosing a voucher resets the receipt to the full outstanding amount, capped at
+                    ' what the voucher has left.
                     .ReceiptAmtTextBox.Value = .OutstandingReceiptAmt
+                    Dim amountsResult = UpdateAmounts(.VoucherNoTextTextBox, e)
+                    If amountsResult.IsScreenDataException Then Return amountsResult
 
 
                     ' These values are set in code rather than typed, so the form is flagged as
