@@ -1159,7 +1159,7 @@ LANGUAGE sql STABLE AS $$
     m_clientid_accountmanageruid.displayname::varchar,
     m.clientid::int,
     m_clientid.clientname::varchar,
-    NULL::date,
+    coalesce(m_salesorderid.lastdispatchdatetime::date, m_salesorderid.scheduleddispatchdate)::date,
     m_salesorderid.orderstatusid::int,
     m.itemqty::numeric,
     m_salesorderid.orderdatetime::timestamp,
@@ -1198,8 +1198,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_productid IS NULL OR m.productid = p_productid)
     AND (p_stocktypeid IS NULL OR m_salesorderid.stocktypeid = p_stocktypeid)
     AND (p_filterorderstatusid IS NULL OR m_salesorderid.orderstatusid = p_filterorderstatusid)
-    AND (p_dispatchdatefrom IS NULL OR m_salesorderid.orderdatetime >= p_dispatchdatefrom::date)
-    AND (p_dispatchdateto IS NULL OR m_salesorderid.orderdatetime < p_dispatchdateto::date + 1)
+    AND (p_dispatchdatefrom IS NULL OR coalesce(m_salesorderid.lastdispatchdatetime::date, m_salesorderid.scheduleddispatchdate) >= p_dispatchdatefrom::date)
+    AND (p_dispatchdateto IS NULL OR coalesce(m_salesorderid.lastdispatchdatetime::date, m_salesorderid.scheduleddispatchdate) < p_dispatchdateto::date + 1)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR m_productid.productcategoryid = p_productcategoryid)
     AND (p_producttypeid IS NULL OR m.producttypeid = p_producttypeid)

@@ -696,4 +696,25 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AShortItemIsFoundByItsOrdersScheduledDispatchDate()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Dim dispatchDate = Date.Today.AddDays(10)
+            Saved(RENNONOR.DataLayer.SalesOrder_Delivery.Save(Nothing, Nothing, Nothing, Nothing, salesOrderID, dispatchDate, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' 6 asked for, 4 on the order: 2 short.
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 10D, 10D, 4D, Nothing, productID, salesOrderID, Nothing, 6D, Nothing, Nothing, Nothing))
+
+            ' Short Items filtered on its Dispatch Date From/To shows the line with its Actual/Scheduled Dispatch Date.
+            Dim shortItems = RENNONOR.DataLayer.SalesOrderLine_ShortQty.Get(ClientID:=clientID, DispatchDateFrom:=dispatchDate, DispatchDateTo:=dispatchDate)
+            Assert.Equal({CType(lineID, Integer?)}, Ids(shortItems.Data, Silos.SalesOrderLine_ShortQty.Fields.SALESORDERLINEID))
+            Assert.Equal(CType(dispatchDate, Date?), shortItems.GetSingleValue(Of Date?)(Silos.SalesOrderLine_ShortQty.Fields.COMPOSITEDISPATCHDATE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
