@@ -116,8 +116,8 @@ BEGIN
   WHERE salesorderid = p_salesorderid;
   UPDATE salesorder SET
     outstandingreceiptamt = nettotalincvat - totalreceiptamt,
-    isfullypaid = nettotalincvat - totalreceiptamt <= 0 AND orderstatusid <> 8,
-    isnotfullypaid = nettotalincvat - totalreceiptamt > 0 AND orderstatusid <> 8
+    isfullypaid = nettotalincvat - totalreceiptamt = 0 AND orderstatusid <> 8,
+    isnotfullypaid = nettotalincvat - totalreceiptamt <> 0 AND orderstatusid <> 8
   WHERE salesorderid = p_salesorderid;
   IF s.orderstatusid IN (4, 5, 6, 7) THEN
     SELECT coalesce(sum(itemqty), 0), coalesce(sum(dispatchedqty), 0) INTO v_qty, v_disp
@@ -247,7 +247,7 @@ BEGIN
     INSERT INTO salesorder (clientid, sellingclientid, clienttypeid, parentclienttypeid, deliverylocationid, dispatchlocationid, salebyuid,
       salelocationid, stocktypeid, orderstatusid, addedbyuid, defaultdiscpercent, invoiceaddressid, deliveryaddressid, ordercontactid)
     SELECT c.clientid, NULL, c.clienttypeid, t.parentclienttypeid, p_deliverylocationid, p_dispatchlocationid,
-      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent,
+      coalesce(p_salebyuid, fn_currentdbuserid()), p_salelocationid, 1, 1, fn_currentdbuserid(), c.discpercent * 100,
       fn_client_mainaddressid(c.clientid, false), fn_client_mainaddressid(c.clientid, true), fn_client_keycontactid(c.clientid)
     FROM client c LEFT JOIN clienttype t ON t.clienttypeid = c.clienttypeid WHERE c.clientid = p_clientid
     RETURNING salesorderid INTO p_salesorderid;

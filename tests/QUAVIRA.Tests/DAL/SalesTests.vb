@@ -657,4 +657,64 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnOrderGeneratedForAClientTakesTheClientsDiscountAsItsDefaultDiscount()
+        Open()
+        Try
+            ' Client Details keeps Discount (%) as a fraction (0.1 for 10 %); the order's Default Disc Percent is a percent (10).
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0.1D, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Trade, productID, Constants.Enums.StockType.DutyPaid, 20D, Nothing).Success)
+
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder_AddFromClientPrice.Execute(clientID))
+
+            ' The Sales Line editor offers the product at the client's 10 % off.
+            Dim info = RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, salesOrderID)
+            Assert.Equal(CType(18D, Decimal?), info.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ACreditNoteIsNotFullyPaidUntilItsRefundIsTaken()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim creditNoteID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 5, Nothing, Nothing, Nothing, Nothing, Nothing, creditNoteID, voucherLineID))
+            Confirm(creditNoteID)
+
+            ' Process Order offers Payment In Full (the refund) only while the order is not fully paid.
+            Assert.False(RENNONOR.DataLayer.SalesOrder_Editor.Get(creditNoteID).GetSingleValue(Of Boolean)(Silos.SalesOrder_Editor.Fields.ISFULLYPAID))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, True, Nothing, 2, Nothing, Nothing, creditNoteID, Nothing, Nothing))
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Editor.Get(creditNoteID).GetSingleValue(Of Boolean)(Silos.SalesOrder_Editor.Fields.ISFULLYPAID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AShortItemIsFoundByItsOrdersScheduledDispatchDate()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Dim dispatchDate = Date.Today.AddDays(10)
+            Saved(RENNONOR.DataLayer.SalesOrder_Delivery.Save(Nothing, Nothing, Nothing, Nothing, salesOrderID, dispatchDate, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' 6 asked for, 4 on the order: 2 short.
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, 10D, 10D, 4D, Nothing, productID, salesOrderID, Nothing, 6D, Nothing, Nothing, Nothing))
+
+            ' Short Items filtered on its Dispatch Date From/To shows the line with its Actual/Scheduled Dispatch Date.
+            Dim shortItems = RENNONOR.DataLayer.SalesOrderLine_ShortQty.Get(ClientID:=clientID, DispatchDateFrom:=dispatchDate, DispatchDateTo:=dispatchDate)
+            Assert.Equal({CType(lineID, Integer?)}, Ids(shortItems.Data, Silos.SalesOrderLine_ShortQty.Fields.SALESORDERLINEID))
+            Assert.Equal(CType(dispatchDate, Date?), shortItems.GetSingleValue(Of Date?)(Silos.SalesOrderLine_ShortQty.Fields.COMPOSITEDISPATCHDATE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
