@@ -1420,19 +1420,20 @@ LANGUAGE sql STABLE AS $$
     (90)::int,
     ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid))::numeric,
     m.stocktargetid::int,
-    m_locationid.supplierid::int,
+    m_productid_supplierpriceid.supplierid::int,
     (CASE WHEN coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid), 0) < coalesce(m.minqty, 0) THEN 3 ELSE 1 END)::int
   FROM stocktarget m
   LEFT JOIN stocklocation m_defaultstocklocationid ON m_defaultstocklocationid.stocklocationid = m.defaultstocklocationid
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid
-  LEFT JOIN supplier m_locationid_supplierid ON m_locationid_supplierid.supplierid = m_locationid.supplierid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid)), m_locationid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN supplierprice m_productid_supplierpriceid ON m_productid_supplierpriceid.supplierpriceid = m_productid.supplierpriceid
+  LEFT JOIN supplier m_productid_supplierpriceid_supplierid ON m_productid_supplierpriceid_supplierid.supplierid = m_productid_supplierpriceid.supplierid
+  WHERE (p_dbsearchtext IS NULL OR concat_ws(' ', (fn_productfullname(m_productid.productid)), m_productid_supplierpriceid_supplierid.suppliername) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_defaultstocklocationid IS NULL OR m.defaultstocklocationid = p_defaultstocklocationid)
     AND (p_locationid IS NULL OR m.locationid = p_locationid)
     AND (p_producerid IS NULL OR m_productid.producerid = p_producerid)
     AND (p_productid IS NULL OR m.productid = p_productid)
-    AND (p_supplierid IS NULL OR m_locationid.supplierid = p_supplierid)
+    AND (p_supplierid IS NULL OR m_productid_supplierpriceid.supplierid = p_supplierid)
   ORDER BY m.stocktargetid DESC
 $$;
 

@@ -545,4 +545,16 @@ Public Class PurchasingTests
         Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDINVOICEAMT))
     End Sub
 
+    <Fact>
+    Public Sub TheStockTargetsSupplierFilterFindsTheTargetsOfTheProductsSupplier()
+        Dim rows = AddSupplierAndOrder(1)
+        Dim supplierID = rows.Field(Of Integer)("supplierid"), productID = rows.Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.SupplierPrice.Save(90D, 6, productID, Nothing, rows.Field(Of Integer)("supplierquoteid")).Success)
+        Dim saved = RENNONOR.DataLayer.StockTarget.Save(Nothing, 3, 24D, 6D, productID, Nothing, False, Nothing)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Dim targets = RENNONOR.DataLayer.StockTarget_List.Get(Nothing, Nothing, Nothing, Nothing, Nothing, supplierID).Data
+        Assert.Contains(targets.AsEnumerable, Function(r) r.Field(Of Integer?)(Silos.StockTarget_List.Fields.PRODUCTID) = productID)
+    End Sub
+
 End Class
