@@ -151,6 +151,7 @@ BEGIN
   WHERE salesorderid = p_salesorderid;
   PERFORM usp_processsalesorderline_calctotals(p_salesorderid);
   PERFORM usp_processsalesorder_calctotals(p_salesorderid);
+  UPDATE client SET clientbalance = fn_client_balance(clientid) WHERE clientid = s.clientid;
   RAISE NOTICE 'Sales order SO% confirmed', p_salesorderid;
 END $$;
 

@@ -717,4 +717,23 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ConfirmingAnOrderBringsTheClientsBalanceUpToDate()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            AddGiftVoucher(salesOrderID)
+
+            ' Sales Order Details' Confirm: the confirmation, then the line and order totals.
+            Confirm(salesOrderID)
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(salesOrderID).Success)
+            Assert.True(RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(salesOrderID).Success)
+
+            Assert.Equal(CType(20D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.CLIENTBALANCE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
