@@ -76,6 +76,9 @@ INSERT INTO errortype (errortypeid, errortypename) VALUES
   (40, 'Security Web Service Application Exception'),
   (41, 'Security Web Service API Error')
 ON CONFLICT DO NOTHING;
+-- What is logged beside the errors (validation messages, log-outs, a retry that worked, slow calls, a web data
+-- layer starting) is no error: Error Log's Errors Only? leaves it out.
+UPDATE errortype SET iserror = false WHERE errortypeid IN (2, 7, 9, 10, 12, 14, 27);
 
 INSERT INTO eventtype (eventtypeid, eventtypename) VALUES
   (1, 'Schedule'),

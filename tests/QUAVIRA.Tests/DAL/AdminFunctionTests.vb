@@ -192,4 +192,19 @@ Public Class AdminFunctionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ErrorsOnlyLeavesOutValidationMessages()
+        OpenAsAdmin()
+        Try
+            RENNONOR.DataLayer.Title.Save(Nothing, " ")
+
+            Dim validations = RENNONOR.DataLayer.ErrorLog.Get(DateFrom:=Date.Today, ErrorTypeID:=Constants.Enums.ErrorType.SQLValidation)
+            Assert.NotEmpty(validations.Data.Rows)
+            Dim errorsOnly = RENNONOR.DataLayer.ErrorLog.Get(DateFrom:=Date.Today, ErrorTypeID:=Constants.Enums.ErrorType.SQLValidation, IsError:=True)
+            Assert.Empty(errorsOnly.Data.Rows)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
