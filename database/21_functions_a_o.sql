@@ -418,7 +418,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 1 AND m.locationid IN (SELECT locationid FROM location WHERE locationtypeid = 3)))::numeric,
     (h.qty)::numeric, (h.qty * coalesce(t.batchprice, 0) / greatest(coalesce(t.batchsize, 1), 1))::numeric, (-(SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 28))::numeric,
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 28 AND m.stocktypeid = 1))::numeric,
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 1))::numeric,
     (h.qty)::numeric,

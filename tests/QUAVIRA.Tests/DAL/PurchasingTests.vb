@@ -545,4 +545,25 @@ Public Class PurchasingTests
         Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDINVOICEAMT))
     End Sub
 
+    <Fact>
+    Public Sub DutyPaidRedemptionsCountOnlyTheDutyPaidStockTakenOutOfBond()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-DPR2' FROM o, p RETURNING purchaseorderlineid, productid")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
+        ' 5 duty paid in bond (BS Duty Payment), then 3 of them taken out of bond to depot 3 (BS Duty Paid Redemption)
+        For Each pickListType In {2, 4}
+            Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, Nothing, Nothing, Nothing).ReturnValue
+            Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(If(pickListType = 2, 5D, 3D), pickList, Nothing, Nothing, "PT-DPR2", Nothing, Nothing, productID, lineID, Nothing, Nothing, Nothing, Nothing, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing).Success)
+            Dim processed = If(pickListType = 2, RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList), RENNONOR.DataLayer.BondedPickList_OurDutyPaidRedemption.Execute(pickList))
+            Assert.True(processed.Success, processed.ExtendedErrorMessage)
+        Next
+
+        Dim overview = RENNONOR.DataLayer.BondedStockPurchaseSummary.Get(ProductID:=productID)
+        Assert.Equal(3D, overview.Data.AsEnumerable.Sum(Function(r) r.Field(Of Decimal)(Silos.BondedStockPurchaseSummary.Fields.DUTYPAIDREDEMPTIONQTY)))
+    End Sub
+
 End Class
