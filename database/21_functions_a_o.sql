@@ -2507,7 +2507,8 @@ RETURNS TABLE ("BONDEDPICKLISTTYPEID" int, "LOCATIONID" int, "LOCATIONNAME" varc
 LANGUAGE sql STABLE AS $$
   SELECT (p_bondedpicklisttypeid)::int, (t.locationid)::int, (t.locationname)::varchar
   FROM location t
-  WHERE t.locationtypeid = 3 AND coalesce(t.isactive, true)
+  -- a BS Duty Paid Redemption takes our duty paid stock out of bond to a duty paid depot; every other list goes to a bond
+  WHERE CASE WHEN p_bondedpicklisttypeid = 4 THEN t.locationtypeid <> 3 ELSE t.locationtypeid = 3 END AND coalesce(t.isactive, true)
   ORDER BY t.sortorder, t.locationname
 $$;
 

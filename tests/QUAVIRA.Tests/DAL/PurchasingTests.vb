@@ -566,4 +566,13 @@ Public Class PurchasingTests
         Assert.Equal(3D, overview.Data.AsEnumerable.Sum(Function(r) r.Field(Of Decimal)(Silos.BondedStockPurchaseSummary.Fields.DUTYPAIDREDEMPTIONQTY)))
     End Sub
 
+    <Fact>
+    Public Sub ABSDutyPaidRedemptionOffersTheDutyPaidDepotsAsToDepot()
+        ' Add Bonded Pick List after a BS Duty Payment opens a BS Duty Paid Redemption to depot 3; a BS Transfer goes to a bond.
+        Dim ids = Function(typeID As Integer) RENNONOR.DataLayer.Location_ByBondedPickListType.Get(typeID).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer?)(Silos.Location_ByBondedPickListType.Fields.LOCATIONID)).ToList
+        Assert.Contains(3, ids(4))
+        Assert.DoesNotContain(127, ids(4))
+        Assert.Contains(127, ids(1))
+    End Sub
+
 End Class
