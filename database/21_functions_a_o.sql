@@ -418,7 +418,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 1 AND m.locationid IN (SELECT locationid FROM location WHERE locationtypeid = 3)))::numeric,
     (h.qty)::numeric, (h.qty * coalesce(t.batchprice, 0) / greatest(coalesce(t.batchsize, 1), 1))::numeric, (-(SELECT coalesce(sum(m.itemqty),
-    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 28))::numeric,
+    0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 28 AND m.stocktypeid = 1))::numeric,
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 1))::numeric,
     (h.qty)::numeric,
@@ -2507,7 +2507,8 @@ RETURNS TABLE ("BONDEDPICKLISTTYPEID" int, "LOCATIONID" int, "LOCATIONNAME" varc
 LANGUAGE sql STABLE AS $$
   SELECT (p_bondedpicklisttypeid)::int, (t.locationid)::int, (t.locationname)::varchar
   FROM location t
-  WHERE t.locationtypeid = 3 AND coalesce(t.isactive, true)
+  -- a BS Duty Paid Redemption takes our duty paid stock out of bond to a duty paid depot; every other list goes to a bond
+  WHERE CASE WHEN p_bondedpicklisttypeid = 4 THEN t.locationtypeid <> 3 ELSE t.locationtypeid = 3 END AND coalesce(t.isactive, true)
   ORDER BY t.sortorder, t.locationname
 $$;
 
