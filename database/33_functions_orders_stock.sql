@@ -208,6 +208,7 @@ BEGIN
     cancelledbyuid = NULL, invoicedate = NULL
   WHERE salesorderid = p_salesorderid;
   PERFORM usp_processsalesorder_calctotals(p_salesorderid);
+  UPDATE client SET clientbalance = fn_client_balance(clientid) WHERE clientid = (SELECT clientid FROM salesorder WHERE salesorderid = p_salesorderid);
   RAISE NOTICE 'Sales order SO% re-opened', p_salesorderid;
 END $$;
 

@@ -718,7 +718,7 @@ Public Class SalesTests
     End Sub
 
     <Fact>
-    Public Sub ConfirmingAnOrderBringsTheClientsBalanceUpToDate()
+    Public Sub ConfirmingOrReOpeningAnOrderBringsTheClientsBalanceUpToDate()
         Open()
         Try
             Dim clientID = NewClient(3)
@@ -731,6 +731,10 @@ Public Class SalesTests
             Assert.True(RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(salesOrderID).Success)
 
             Assert.Equal(CType(20D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.CLIENTBALANCE))
+
+            ' Re-Open takes the order out of the balance again.
+            Assert.True(RENNONOR.DataLayer.SalesOrder_ReOpen.Execute(salesOrderID).Success)
+            Assert.Equal(CType(0D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.CLIENTBALANCE))
         Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
