@@ -803,4 +803,37 @@ Public Class GridTests
     Next
   End Sub
 
+  <Fact>
+  Public Sub ARowsErrorTipIsHiddenWhenTheMouseLeavesTheGrid()
+    ' Under Mono the tip shown over a row's error icon (a Currencies row that failed to save) stayed on screen after a
+    ' switch of tab or screen, and clicks there landed in the grid.
+    Dim data = NewData()
+    data.Rows(0)("COLUMN_ERRORFLAG") = True
+    data.Rows(0)("COLUMN_ERRORTEXT") = "The currency code is already used."
+    Dim grid As New Grid("Grid", GetType(Grid_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, False, Nothing, Nothing, Nothing, False, False)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Initialise()
+      grid.RefreshGrid(data, Nothing)
+      Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+      Dim header = grid.View.GetCellDisplayRectangle(-1, 0, False)
+      Dim icon = DirectCast(GetType(System.Windows.Forms.DataGridViewCell).GetProperty("InternalErrorIconsBounds", flags).GetValue(grid.View.Rows(0).HeaderCell), Rectangle)
+      Dim hover As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.None, 0, icon.Left + icon.Width \ 2 + 1, header.Top + icon.Top + icon.Height \ 2, 0)
+      GetType(System.Windows.Forms.DataGridView).GetMethod("OnMouseMove", flags).Invoke(grid.View, {hover})
+      Dim shownAt = Date.Now
+      Do While (Date.Now - shownAt).TotalMilliseconds < 1000
+        System.Windows.Forms.Application.DoEvents()
+      Loop
+      Dim tip = GetType(System.Windows.Forms.DataGridView).GetField("tooltip_window", flags).GetValue(grid.View)
+      Dim tipWindow = DirectCast(GetType(System.Windows.Forms.ToolTip).GetField("tooltip_window", flags).GetValue(tip), System.Windows.Forms.Control)
+      Assert.True(tipWindow.Visible)
+
+      GetType(System.Windows.Forms.DataGridView).GetMethod("OnMouseLeave", flags).Invoke(grid.View, {EventArgs.Empty})
+
+      Assert.False(tipWindow.Visible)
+    End Using
+  End Sub
+
 End Class

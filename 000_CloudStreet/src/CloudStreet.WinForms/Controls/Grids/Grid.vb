@@ -1016,6 +1016,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Private Shared ReadOnly PrepareEditingRowMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("PrepareEditingRow", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly SetIsInEditModeMethod As MethodInfo = If(IsMono, GetType(DataGridViewCell).GetMethod("SetIsInEditMode", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private Shared ReadOnly FirstColumnField As FieldInfo = If(IsMono, GetType(DataGridView).GetField("first_col_index", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
+      Private Shared ReadOnly MouseLeftErrorIconMethod As MethodInfo = If(IsMono, GetType(DataGridView).GetMethod("MouseLeftErrorIcon", BindingFlags.NonPublic Or BindingFlags.Instance), Nothing)
       Private _isCommittingNewRow As Boolean
       Private _isAddingRow As Boolean
       Private _isClickOnCurrentCell As Boolean
@@ -1256,6 +1257,12 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnLeave(e As EventArgs)
         If IsEditingUntypedNewRow() Then DropUntypedNewRow()
         MyBase.OnLeave(e)
+      End Sub
+
+      ''' <summary>Mono hides the tip of an error icon only when the mouse moves on inside the grid: it stayed on screen, over other screens.</summary>
+      Protected Overrides Sub OnMouseLeave(e As EventArgs)
+        If IsMono Then MouseLeftErrorIconMethod.Invoke(Me, {Nothing})
+        MyBase.OnMouseLeave(e)
       End Sub
 
       ''' <summary>Closes the editor of the untyped empty row and cancels the row, without Mono's CancelEdit (see OnLeave).</summary>
