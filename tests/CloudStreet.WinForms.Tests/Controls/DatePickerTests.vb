@@ -41,4 +41,24 @@ Public Class DatePickerTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub OpeningTheCalendarOfAnUntickedPickerIsAChange()
+    ' Sales Order Details' Invoice Due Date: a click on the arrow ticks the picker with today's date and opens the
+    ' calendar, which takes the mouse, so under Mono the picker sees no MouseUp.
+    Dim datePicker As New DatePicker With {.Width = 120}
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(datePicker)
+      form.Show()
+      datePicker.Value = Nothing
+      Dim changes = 0
+      AddHandler datePicker.ValueChanged, Sub(sender, e) changes += 1
+      Dim picker = DirectCast(GetType(DateTimePicker).GetField("Picker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(datePicker), System.Windows.Forms.DateTimePicker)
+      Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, picker.Width - 6, picker.Height \ 2, 0)
+      GetType(System.Windows.Forms.Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(picker, {click})
+
+      Assert.True(datePicker.Value.HasValue)
+      Assert.Equal(1, changes)
+    End Using
+  End Sub
+
 End Class

@@ -30,6 +30,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
       AddHandler Picker.KeyDown, AddressOf Picker_KeyDown
       AddHandler Picker.MouseUp, AddressOf Picker_CheckedMayHaveChanged
       AddHandler Picker.KeyUp, AddressOf Picker_CheckedMayHaveChanged
+      AddHandler Picker.DropDown, AddressOf Picker_CheckedMayHaveChanged
       AddHandler Picker.Paint, AddressOf Picker_Paint
     End Sub
 
@@ -123,7 +124,7 @@ Namespace CloudStreet.WinForms.Controls.DateTimePickers
       If Not _isSetting AndAlso Not AreEventsSuppressed Then RaiseEvent ValueChanged(Me, e)
     End Sub
 
-    ''' <summary>Mono's picker raises no ValueChanged when its tick box is ticked or cleared: the change is raised here.</summary>
+    ''' <summary>Mono's picker raises no ValueChanged when its tick box is ticked or cleared, nor when opening its calendar ticks it: the change is raised here.</summary>
     Private Sub Picker_CheckedMayHaveChanged(sender As Object, e As EventArgs)
       If _isSetting OrElse Picker.Checked = _wasChecked Then Return
       Picker_ValueChanged(sender, EventArgs.Empty)
