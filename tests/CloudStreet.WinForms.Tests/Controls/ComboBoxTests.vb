@@ -64,4 +64,28 @@ Public Class ComboBoxTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub TypingTheStartOfAnItemChoosesIt()
+    ' Sales Order Line (Duty Paid)'s Product: under Mono the box moved by the first letter typed only.
+    Dim dt As New DataTable()
+    dt.Columns.Add("PRODUCTID", GetType(Integer))
+    dt.Columns.Add("PRODUCTNAME", GetType(String))
+    dt.Rows.Add(1, "Bordeaux Blanc")
+    dt.Rows.Add(2, "Bordeaux Rouge")
+    dt.Rows.Add(3, "Bourgogne Rouge")
+    Dim combo As New ComboBox()
+    combo.Initialize(dt, "PRODUCTID", "PRODUCTNAME")
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(combo)
+      form.Show()
+      Dim inner = GetType(ComboBox).GetField("_combo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(combo)
+      For Each typed In "bou"
+        GetType(System.Windows.Forms.Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+          Invoke(inner, {New System.Windows.Forms.KeyPressEventArgs(typed)})
+      Next
+
+      Assert.Equal(3, combo.SelectedValue)
+    End Using
+  End Sub
+
 End Class

@@ -10,7 +10,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
   Public Class ComboBox
     Inherits BaseControl
 
-    Private ReadOnly _combo As New System.Windows.Forms.ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDownList,
+    Private ReadOnly _combo As New TypeAheadComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDownList,
                                                                          .AutoCompleteMode = AutoCompleteMode.SuggestAppend,
                                                                          .AutoCompleteSource = AutoCompleteSource.ListItems}
     Private _isAutoComplete As Boolean = True
@@ -143,6 +143,31 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
         RaiseEvent EnterKeyPressed(Me, EventArgs.Empty)
       End If
     End Sub
+
+    ''' <summary>
+    ''' Mono's list ignores AutoCompleteMode and moves by the first letter typed only: here the letters typed one after
+    ''' another (within a second) choose the first item they start, as the list does under .NET.
+    ''' </summary>
+    Private Class TypeAheadComboBox
+      Inherits System.Windows.Forms.ComboBox
+
+      Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+      Private _typed As String = ""
+      Private _typedAt As Date
+
+      Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
+        If Not IsMono OrElse AutoCompleteMode = AutoCompleteMode.None OrElse Char.IsControl(e.KeyChar) Then
+          MyBase.OnKeyPress(e)
+          Return
+        End If
+        _typed = If((Date.Now - _typedAt).TotalSeconds < 1, _typed, "") & e.KeyChar
+        _typedAt = Date.Now
+        Dim index = FindString(_typed)
+        If index >= 0 Then SelectedIndex = index
+        e.Handled = True
+      End Sub
+
+    End Class
 
   End Class
 
