@@ -636,7 +636,9 @@ BEGIN
     RAISE NOTICE 'GRANT quavira_users TO %', m.rolname;
   END LOOP;
   FOR m IN SELECT p.rolname FROM dbuser u JOIN pg_roles p ON lower(p.rolname) = lower('QUAVIRA_' || u.username)
-           WHERE u.isactive AND NOT u.isunauthorised AND NOT pg_has_role(p.rolname, 'quavira_users', 'MEMBER') LOOP
+           WHERE u.isactive AND NOT u.isunauthorised
+             AND NOT EXISTS (SELECT 1 FROM pg_auth_members a JOIN pg_roles g ON g.oid = a.roleid
+                             WHERE a.member = p.oid AND g.rolname = 'quavira_users') LOOP
     EXECUTE format('GRANT quavira_users TO %I', m.rolname);
     RAISE NOTICE 'GRANT quavira_users TO %', m.rolname;
   END LOOP;

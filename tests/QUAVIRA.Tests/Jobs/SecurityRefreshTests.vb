@@ -61,6 +61,34 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ALoginMadeByTheProgramKeepsItsRightsWhenItsRoleMembershipIsDropped()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Dim name As String = "Test" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim asUser As New AppDBService()
+            Dim user = RENNONOR.DataLayer.DBUser.Save(Nothing, name, $"{name}@quavira.example", True, Nothing, Nothing, name, 1, False, Nothing, False)
+            Try
+                Assert.True(user.Success, user.ExtendedErrorMessage)
+                Assert.False(SecurityHelper.ProcessUser(user.ReturnValue, RENNONOR.DataLayer, True, "Test-Pass-1").IsCriticalError)
+                Assert.True(RENNONOR.DataLayer.SQLRoleMember_AddAll.Execute().Success)
+                Assert.True(RENNONOR.DataLayer.RevokeAndGrant.Execute().Success)
+                ' What the refresh's "Dropping all Role Memberships" does to this login alone
+                Assert.True(RENNONOR.DataLayer.ExecuteSqlCommand($"ALTER ROLE [{RENNONOR.AppNamespace}_Role_Admin] DROP MEMBER [{RENNONOR.AppNamespace}_{name}]").Success)
+
+                Assert.True(asUser.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_" & name, "Test-Pass-1"), asUser.DBConnection.ConnectionError)
+                Dim nextStep = asUser.DBUserRole_InvalidSQLRole.Get()
+
+                Assert.True(nextStep.Success, nextStep.ExtendedErrorMessage)
+            Finally
+                asUser.CloseConn()
+                RENNONOR.DataLayer.ExecuteSqlCommand($"DROP USER [{name}]")
+                RENNONOR.DataLayer.ExecuteSqlCommand($"DROP LOGIN [{RENNONOR.AppNamespace}_{name}]")
+                RENNONOR.DataLayer.DBUser.Save(user.ReturnValue, name, $"{name}@quavira.example", False, Nothing, Nothing, name, 1, False, Nothing, False)
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
 End Namespace
