@@ -189,7 +189,7 @@ UPDATE deliverycosttype SET isitemcost = deliverycosttypeid = 1, isbatchcost = d
   isbandcost = deliverycosttypeid = 3, isflatcost = deliverycosttypeid = 4 WHERE isitemcost IS NULL;
 UPDATE directdebitscheduletype SET isdirectdebit = directdebitscheduletypeid <> 5, isnotcomposite = true WHERE isdirectdebit IS NULL;
 UPDATE bondedpicklisttype SET hasclient = bondedpicklisttypeid IN (5, 6, 7, 8),
-  hastolocation = bondedpicklisttypeid IN (1, 5, 9) WHERE hasclient IS NULL;
+  hastolocation = bondedpicklisttypeid IN (1, 4, 5, 9) WHERE hasclient IS NULL;
 UPDATE purchaseorderstatus SET isuseroption = orderstatusid IN (1, 4, 8, 11);
 UPDATE vattype SET sortorder = vattypeid WHERE sortorder IS NULL;
 UPDATE producttype SET sortorder = producttypeid, isstockitem = producttypeid <> 4 WHERE sortorder IS NULL;

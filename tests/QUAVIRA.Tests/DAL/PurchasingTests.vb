@@ -285,7 +285,7 @@ Public Class PurchasingTests
         Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
         ' 5 duty paid in bond (BS Duty Payment), then those 5 taken out of bond to depot 3 (BS Duty Paid Redemption)
         For Each pickListType In {2, 4}
-            Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, Nothing, Nothing, Nothing).ReturnValue
+            Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing, Nothing).ReturnValue
             Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(5D, pickList, Nothing, Nothing, "PT-DPR1", Nothing, Nothing, productID, lineID, Nothing, Nothing, Nothing, Nothing, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing).Success)
             Dim processed = If(pickListType = 2, RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList), RENNONOR.DataLayer.BondedPickList_OurDutyPaidRedemption.Execute(pickList))
             Assert.True(processed.Success, processed.ExtendedErrorMessage)
@@ -568,7 +568,7 @@ Public Class PurchasingTests
         Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
         ' 5 duty paid in bond (BS Duty Payment), then 3 of them taken out of bond to depot 3 (BS Duty Paid Redemption)
         For Each pickListType In {2, 4}
-            Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, Nothing, Nothing, Nothing).ReturnValue
+            Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing, Nothing).ReturnValue
             Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(If(pickListType = 2, 5D, 3D), pickList, Nothing, Nothing, "PT-DPR2", Nothing, Nothing, productID, lineID, Nothing, Nothing, Nothing, Nothing, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing).Success)
             Dim processed = If(pickListType = 2, RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList), RENNONOR.DataLayer.BondedPickList_OurDutyPaidRedemption.Execute(pickList))
             Assert.True(processed.Success, processed.ExtendedErrorMessage)
@@ -585,6 +585,13 @@ Public Class PurchasingTests
         Assert.Contains(3, ids(4))
         Assert.DoesNotContain(127, ids(4))
         Assert.Contains(127, ids(1))
+    End Sub
+
+    <Fact>
+    Public Sub ABSDutyPaidRedemptionTakesAToDepot()
+        ' Add Bonded Stock Pick List locks To Depot for a pick list type without a to depot; a BS Duty Paid Redemption goes to a duty paid depot.
+        Dim type = RENNONOR.DataLayer.BondedPickListType.Get().Data.AsEnumerable.Single(Function(r) r.Field(Of Integer)(Silos.BondedPickListType.Fields.BONDEDPICKLISTTYPEID) = 4)
+        Assert.True(type.Field(Of Boolean)(Silos.BondedPickListType.Fields.HASTOLOCATION))
     End Sub
 
 End Class
