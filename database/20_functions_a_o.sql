@@ -425,8 +425,9 @@ BEGIN
   FOR i IN SELECT * FROM bondedpicklistitem WHERE bondedpicklistid = b.bondedpicklistid AND coalesce(actualitemqty, 0) <> 0 LOOP
     PERFORM fn_movement_add(28, i.productid, coalesce(i.fromstocklocationid, fn_location_stocklocationid(b.fromlocationid)), 1,
       -i.actualitemqty, NULL, i.fromrotationno, i.notes, p_purchaseorderlineid => i.purchaseorderlineid, p_bondedpicklistid => b.bondedpicklistid);
-    IF i.tostocklocationid IS NOT NULL THEN
-      PERFORM fn_movement_add(29, i.productid, i.tostocklocationid, 1, i.actualitemqty, NULL, i.torotationno, i.notes,
+    -- into the item's to stock location, or else the To Depot's default one
+    IF coalesce(i.tostocklocationid, fn_location_stocklocationid(b.tolocationid)) IS NOT NULL THEN
+      PERFORM fn_movement_add(29, i.productid, coalesce(i.tostocklocationid, fn_location_stocklocationid(b.tolocationid)), 1, i.actualitemqty, NULL, i.torotationno, i.notes,
         p_purchaseorderlineid => i.purchaseorderlineid, p_bondedpicklistid => b.bondedpicklistid);
     END IF;
     n := n + 1;

@@ -286,7 +286,7 @@ Public Class PurchasingTests
         ' 5 duty paid in bond (BS Duty Payment), then those 5 taken out of bond to depot 3 (BS Duty Paid Redemption)
         For Each pickListType In {2, 4}
             Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, pickListType, Nothing, 127, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing, Nothing).ReturnValue
-            Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(5D, pickList, Nothing, Nothing, "PT-DPR1", Nothing, Nothing, productID, lineID, Nothing, Nothing, Nothing, Nothing, If(pickListType = 4, 3, CType(Nothing, Integer?)), Nothing).Success)
+            Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(5D, pickList, Nothing, Nothing, "PT-DPR1", Nothing, Nothing, productID, lineID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
             Dim processed = If(pickListType = 2, RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList), RENNONOR.DataLayer.BondedPickList_OurDutyPaidRedemption.Execute(pickList))
             Assert.True(processed.Success, processed.ExtendedErrorMessage)
         Next
@@ -295,6 +295,8 @@ Public Class PurchasingTests
         Dim item = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=nextPickList, ProductID:=productID).Data.Rows(0)
         Assert.Equal(5D, item.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.DUTYPAIDITEMQTY))
         Assert.Equal(7D, item.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.DUTYUNPAIDITEMQTY))
+        ' the redeemed 5 are in stock at the To Depot (its item names no stock location, as the screens save it)
+        Assert.Equal(5D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", dbo.fn_location_stocklocationid(3)) AS qty").Field(Of Decimal)("qty"))
     End Sub
 
     <Fact>
