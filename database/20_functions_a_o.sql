@@ -718,7 +718,7 @@ BEGIN
     agecurrent = coalesce(x.agecurrent, 0) - coalesce(y.receipts, 0), age30days = coalesce(x.age30, 0),
     age60days = coalesce(x.age60, 0), age90days = coalesce(x.age90, 0), ageolderdays = coalesce(x.ageolder, 0),
     clienttypeid = k.clienttypeid, accountmanageruid = k.accountmanageruid, directdebitscheduletypeid = k.directdebitscheduletypeid,
-    lastsalelocationid = (SELECT s.salelocationid FROM salesorder s WHERE s.clientid = k.clientid ORDER BY s.salesorderid DESC LIMIT 1)
+    lastsalelocationid = (SELECT s.salelocationid FROM salesorder s WHERE s.clientid = k.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1)
   FROM client k,
     (SELECT sum(o.unallocatedamt) AS sales,
        sum(o.unallocatedamt) FILTER (WHERE v_date - s.invoicedate < 30) AS agecurrent,

@@ -1492,9 +1492,9 @@ LANGUAGE sql STABLE AS $$
     (coalesce((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0),
     false))::boolean, (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
     (coalesce(t.issentstatements, false))::boolean, (coalesce(t.iswwagency, false))::boolean,
-    ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid))::timestamp,
-    ((SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::int,
-    ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar,
+    ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL))::timestamp,
+    ((SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1))::int,
+    ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1))::varchar,
     ((SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0))::timestamp,
     (fn_sage_clientref(t.clientid))::varchar,
     (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
@@ -1504,7 +1504,7 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN clienttype cl980 ON cl980.clienttypeid = t.clienttypeid
   LEFT JOIN directdebitscheduletype di984 ON di984.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.clientid <> 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db978.displayname)::varchar, (t.clientname)::varchar, (cl980.clienttypename)::varchar, (di984.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db978.displayname)::varchar, (t.clientname)::varchar, (cl980.clienttypename)::varchar, (di984.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_lastunallocatedinvoicedatefrom IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) >= p_lastunallocatedinvoicedatefrom::date)
     AND (p_lastunallocatedinvoicedateto IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) <= p_lastunallocatedinvoicedateto::date)
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
@@ -1514,7 +1514,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isnotreconciled, false) OR coalesce((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0), false))
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (p_lastsalelocationid IS NULL OR (SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid ORDER BY s.salesorderid DESC LIMIT 1) = p_lastsalelocationid)
+    AND (p_lastsalelocationid IS NULL OR (SELECT s.salelocationid FROM salesorder s WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1) = p_lastsalelocationid)
   ORDER BY t.clientname
 $$;
 

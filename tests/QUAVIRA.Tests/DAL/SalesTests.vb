@@ -740,4 +740,20 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AClientsLastSaleDepotInClientBalancesLeavesOutWebOrders()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            ' A sale at Edin, then a web order (taken at the web sale depot, Unit).
+            Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 2, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 3, Nothing, Nothing, 1, 990000 + clientID, 990000 + clientID, Nothing, Nothing, Nothing, Nothing))
+
+            Dim balances = RENNONOR.DataLayer.ClientReceipt_BalanceList.Get(DBSearchText:="C" & clientID.ToString("0000000"))
+            Assert.Equal(CType(2, Integer?), balances.Data.AsEnumerable().Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt_BalanceList.Fields.CLIENTID) = clientID).Field(Of Integer?)(Silos.ClientReceipt_BalanceList.Fields.LASTSALELOCATIONID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
