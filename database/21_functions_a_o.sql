@@ -2937,7 +2937,8 @@ LANGUAGE sql STABLE AS $$
     ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND l.locationname NOT ILIKE '%%tilbury%%'))::numeric,
     ((SELECT coalesce(sum(c.stockqty),
-    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname NOT ILIKE '%%tilbury%%' AND l.locationname NOT ILIKE '%%boa%%' AND l.locationname NOT ILIKE '%%edin%%' AND l.locationname NOT ILIKE '%%inv%%'))::numeric,
+    0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname NOT ILIKE '%%tilbury%%' AND l.locationname NOT ILIKE '%%boa%%' AND l.locationname NOT ILIKE '%%edin%%' AND l.locationname NOT ILIKE '%%inv%%'
+    AND l.locationid IS DISTINCT FROM (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (t.producerid)::int, (t.productcategoryid)::int, (pr1577.productcategoryname)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productstrength)::numeric,

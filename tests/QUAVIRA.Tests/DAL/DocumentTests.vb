@@ -54,4 +54,27 @@ Public Class DocumentTests
         Return labels.Data.AsEnumerable().Select(Function(r) r.Field(Of Integer)(Silos.Product_LabelList.Fields.PRODUCTID)).ToList()
     End Function
 
+    <Fact>
+    Public Sub TheRetailStockListCountsTheUsersDepotOutOfOtherDutyPaid()
+        RENNONOR.DataLayer = New AppDBService()
+        Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+        Dim adminID = RENNONOR.DataLayer.DBUser_ByUserName.Get("admin").GetSingleValue(Of Integer?)(Silos.DBUser_ByUserName.Fields.DBUSERID)
+        Dim formerLocationID = RENNONOR.DataLayer.DBUser.Get(adminID, False).GetSingleValue(Of Integer?)(Silos.DBUser.Fields.CURRENTLOCATIONID)
+        Try
+            ' 12 duty paid at the user's depot (Unit, 3), which the list shows in its own column.
+            Assert.True(RENNONOR.DataLayer.DBUser_UpdateCurrentLocation.Execute(3, adminID).Success)
+            Dim added = RENNONOR.DataLayer.ExecuteSqlSelect("INSERT INTO product (productname, isactive) VALUES ('Retail stock test', true) RETURNING productid")
+            Assert.True(added.Success, added.ExtendedErrorMessage)
+            Dim productID = added.Data.Rows(0).Field(Of Integer)(0)
+            Assert.True(RENNONOR.DataLayer.ExecuteSqlSelect($"INSERT INTO currentstock (productid, stocklocationid, stocktypeid, stockqty) SELECT {productID}, min(stocklocationid), 1, 12 FROM stocklocation WHERE locationid = 3 RETURNING currentstockid").Success)
+
+            Dim row = RENNONOR.DataLayer.Movement_RetailStock.Get(ProductID:=productID).Data.Rows(0)
+            Assert.Equal(12D, row.Field(Of Decimal)(Silos.Movement_RetailStock.Fields.UNITNETSTOCKQTY))
+            Assert.Equal(0D, row.Field(Of Decimal)(Silos.Movement_RetailStock.Fields.OTHERDUTYPAIDNETSTOCKQTY))
+        Finally
+            RENNONOR.DataLayer.DBUser_UpdateCurrentLocation.Execute(formerLocationID, adminID)
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
