@@ -740,4 +740,21 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ACorporateClientsLineTakesTheTradePrice()
+        Open()
+        Try
+            ' Corporate is a kind of Trade (its parent client type); Product Details keeps Retail and Trade prices only.
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Retail, productID, Constants.Enums.StockType.DutyPaid, 20D, Nothing).Success)
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Trade, productID, Constants.Enums.StockType.DutyPaid, 15D, Nothing).Success)
+
+            Dim lookUp = RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, NewOrder(NewClient(4)))
+
+            Assert.Equal(CType(15D, Decimal?), lookUp.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMLISTPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
