@@ -1339,8 +1339,8 @@ LANGUAGE sql STABLE AS $$
     (fn_dayssincelastsale(t.productid))::int,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
-    0) <> 0 THEN round((t.itemprice - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
-    0)) / t.itemprice, 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
+    0) <> 0 THEN round((t.itemprice / (1 + fn_vatrate(pr919.vattypeid)) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0)) / (t.itemprice / (1 + fn_vatrate(pr919.vattypeid))), 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
     (t.productid)::int, (pr919.productname)::varchar, (pr919.productstrength)::numeric, (t.producttypeid)::int,
     (pr920.producttypename)::varchar
   FROM clientpricegroupprice t

@@ -171,4 +171,24 @@ Public Class PriceAndInvoiceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnExceptionGroupPricesMarginIsAFractionBeforeVATAsTheClientsExceptionPrices()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 15D, clientID)
+            Dim group = RENNONOR.DataLayer.ClientPriceGroup.Save(Nothing, "margin group " & Guid.NewGuid.ToString("N").Substring(0, 8))
+            Assert.True(group.Success, group.ExtendedErrorMessage)
+            ' The Sales Line editor writes its Item Price Inc VAT into the group's price.
+            Assert.True(RENNONOR.DataLayer.ClientPriceGroupPrice.Save(group.ReturnValue, Nothing, 20D, productID).Success)
+
+            Dim listed = RENNONOR.DataLayer.ClientPriceGroupPrice.Get(group.ReturnValue, Nothing, Nothing, Nothing, Nothing, Nothing)
+
+            Assert.True(listed.IsSingleRow, listed.ExtendedErrorMessage)
+            Assert.Equal(0.1D, listed.GetSingleValue(Of Decimal?)(Silos.ClientPriceGroupPrice.Fields.MARGIN).Value)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
