@@ -191,4 +191,27 @@ Public Class PriceAndInvoiceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AMixedCaseIsSoldAtTheCostOfItsItems()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim redID = NewWine(1, 5D, clientID)
+            Dim whiteID = NewWine(1, 7D, clientID)
+            Dim selection = RENNONOR.DataLayer.ProductSelection.Save(True, Nothing, Nothing, "mixed case " & Guid.NewGuid.ToString("N").Substring(0, 8), Nothing)
+            Assert.True(selection.Success, selection.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.ProductSelectionItem.Save(selection.ReturnValue, redID, 6).Success)
+            Assert.True(RENNONOR.DataLayer.ProductSelectionItem.Save(selection.ReturnValue, whiteID, 6).Success)
+            Dim order = RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(order.Success, order.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, Nothing, 120D, 1D, Nothing, selection.ReturnValue, order.ReturnValue, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+
+            ' Product Selections shows the case's cost as its items' (6 x 5.00 + 6 x 7.00).
+            Dim analysis = RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.Get(ClientID:=clientID)
+            Assert.Equal(72D, analysis.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_SalesAnalysis.Fields.ITEMCOSTPRICE).GetValueOrDefault)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
