@@ -219,7 +219,8 @@ CREATE FUNCTION usp_processsage_populateexportsalesinvoice()
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
 BEGIN
-  DELETE FROM sage_exporttransaction WHERE category = 'SalesInvoice' AND errortext IS NULL;
+  DELETE FROM sage_exporttransaction e WHERE category = 'SalesInvoice' AND (errortext IS NULL
+    OR EXISTS (SELECT 1 FROM sage_importtransaction i WHERE i.inv_ref = e.inv_ref AND i.type = e.type));
   INSERT INTO sage_exporttransaction (category, salesorderid, type, account_ref, transactiondate, inv_ref, details, net_amount,
     tax_amount, nominal_code, dept_number, tax_code)
   SELECT 'SalesInvoice', s.salesorderid, CASE WHEN s.nettotalexcvat < 0 THEN 2 ELSE 1 END, fn_sage_clientref(s.clientid),
@@ -240,7 +241,8 @@ CREATE FUNCTION usp_processsage_populateexportclientreceipt()
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
 BEGIN
-  DELETE FROM sage_exporttransaction WHERE category = 'ClientReceipt' AND errortext IS NULL;
+  DELETE FROM sage_exporttransaction e WHERE category = 'ClientReceipt' AND (errortext IS NULL
+    OR EXISTS (SELECT 1 FROM sage_importtransaction i WHERE i.internal_ref = e.internal_ref AND i.type = 3));
   INSERT INTO sage_exporttransaction (category, clientreceiptid, type, account_ref, transactiondate, bank_code, inv_ref,
     internal_ref, details, net_amount, nominal_code, dept_number, tax_code)
   SELECT 'ClientReceipt', r.clientreceiptid, 3, fn_sage_clientref(r.clientid), r.receiptdatetime::date, '1200',

@@ -264,6 +264,30 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub AReceiptThatFailedOnceIsPostedToSageOnlyOnceWhenItGoesThrough()
+            Open()
+            Try
+                Dim name As String = $"Test Client {Guid.NewGuid():N}".Substring(0, 24)
+                Dim saved = RENNONOR.DataLayer.Client.Save(Nothing, Nothing, name, Nothing, Nothing, 2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                                                           Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing)
+                Assert.True(saved.Success, saved.ExtendedErrorMessage)
+                Dim receiptID = SqlValue($"INSERT INTO dbo.clientreceipt (clientid, ispayment, receiptamt, receiptdatetime) " &
+                                         $"VALUES ({saved.ReturnValue}, false, 15, LOCALTIMESTAMP) RETURNING clientreceiptid")
+                Run(33) ' Sage Quick Sync stages the receipt
+                ' As an earlier export left it when Sage did not have the account yet.
+                SqlValue($"UPDATE dbo.sage_exporttransaction SET errortext = 'Sage returned false performing the update' WHERE clientreceiptid = {receiptID} RETURNING id")
+
+                Run(31) ' Sage Export sends the account and posts the receipt
+                Run(31) ' the next export has nothing of it left to post
+
+                Assert.Equal(1L, SqlValue($"SELECT count(*) FROM dbo.sage_importtransaction WHERE internal_ref = 'CR{receiptID}' AND type = 3"))
+                Assert.Equal(0L, SqlValue($"SELECT count(*) FROM dbo.sage_exporttransaction WHERE clientreceiptid = {receiptID}"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>
