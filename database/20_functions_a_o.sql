@@ -159,6 +159,15 @@ RETURNS int LANGUAGE sql STABLE AS $$
     fn_location_stocklocationid(p_locationid))
 $$;
 
+-- The rotation no. a product's stock of a kind (stock type, client) is held under at a stock location: the holding
+-- that covers the quantity first.
+CREATE OR REPLACE FUNCTION fn_stock_rotationno(p_productid int, p_stocklocationid int, p_stocktypeid int, p_clientid int, p_qty numeric)
+RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT rotationno FROM currentstock WHERE productid = p_productid AND stocklocationid = p_stocklocationid
+    AND stocktypeid = p_stocktypeid AND clientid IS NOT DISTINCT FROM p_clientid AND stockqty > 0
+  ORDER BY stockqty >= p_qty DESC, currentstockid LIMIT 1
+$$;
+
 -- The stock location a sales order line is dispatched from: its own, or where its stock lies in its dispatch depot.
 CREATE OR REPLACE FUNCTION fn_salesorderline_stocklocationid(p_salesorderlineid int) RETURNS int
 LANGUAGE sql STABLE AS $$
@@ -1121,9 +1130,7 @@ BEGIN
       BEGIN
         PERFORM fn_movement_add(22, l.productid, v_sl, l.st, -v_qty, CASE WHEN l.st IN (2, 5) THEN l.sellingclientid END,
           -- a broking line takes the selling client's duty paid stock under the rotation no. it is held under
-          coalesce(l.dispatchrotationno, (SELECT c.rotationno FROM currentstock c WHERE l.st = 2 AND c.clientid = l.sellingclientid
-            AND c.productid = l.productid AND c.stocklocationid = v_sl AND c.stocktypeid = 2 AND c.stockqty > 0
-            ORDER BY c.stockqty >= v_qty DESC, c.currentstockid LIMIT 1)), p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
+          coalesce(l.dispatchrotationno, CASE WHEN l.st = 2 THEN fn_stock_rotationno(l.productid, v_sl, 2, l.sellingclientid, v_qty) END), p_notes, p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid,
           p_purchaseorderlineid => l.relatedpurchaseorderlineid, p_allownegative => NOT coalesce(p_issaleprocess, false));
       EXCEPTION WHEN raise_exception THEN
         v_short := concat_ws(E'\n', v_short, SQLERRM);
@@ -1224,9 +1231,7 @@ BEGIN
     RAISE EXCEPTION '*A different To Stock Location is required';
   END IF;
   -- the stock moves under the rotation no. it is held under
-  SELECT rotationno INTO v_rotationno FROM currentstock WHERE productid = p_productid AND stocklocationid = p_fromstocklocationid
-    AND stocktypeid = coalesce(p_stocktypeid, 1) AND clientid IS NOT DISTINCT FROM p_clientid AND stockqty > 0
-  ORDER BY stockqty >= p_stockqty DESC, currentstockid LIMIT 1;
+  v_rotationno := fn_stock_rotationno(p_productid, p_fromstocklocationid, coalesce(p_stocktypeid, 1), p_clientid, p_stockqty);
   PERFORM fn_movement_add(2, p_productid, p_fromstocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, v_rotationno, p_notes);
   PERFORM fn_movement_add(1, p_productid, p_tostocklocationid, coalesce(p_stocktypeid, 1), p_stockqty, p_clientid, v_rotationno, p_notes);
   RAISE NOTICE '% moved', p_stockqty::numeric(19,2);
@@ -1239,9 +1244,7 @@ DECLARE v_rotationno varchar;
 BEGIN
   PERFORM fn_movement_check(p_productid, p_stocklocationid, p_stockqty);
   -- the stock is scrapped under the rotation no. it is held under
-  SELECT rotationno INTO v_rotationno FROM currentstock WHERE productid = p_productid AND stocklocationid = p_stocklocationid
-    AND stocktypeid = coalesce(p_stocktypeid, 1) AND clientid IS NOT DISTINCT FROM p_clientid AND stockqty > 0
-  ORDER BY stockqty >= p_stockqty DESC, currentstockid LIMIT 1;
+  v_rotationno := fn_stock_rotationno(p_productid, p_stocklocationid, coalesce(p_stocktypeid, 1), p_clientid, p_stockqty);
   PERFORM fn_movement_add(6, p_productid, p_stocklocationid, coalesce(p_stocktypeid, 1), -p_stockqty, p_clientid, v_rotationno, p_notes);
   RAISE NOTICE '% scrapped', p_stockqty::numeric(19,2);
 END $$;
