@@ -156,6 +156,11 @@ Friend Module Shop
                 End If
                 SetDefault(item, "role", "customer")
             Case "orders"
+                ' An order sent as paid is taken as paid for: processing, with its paid date.
+                If item("set_paid")?.GetValue(Of Boolean)() Then
+                    SetDefault(item, "status", "processing")
+                    item("date_paid") = now.ToString("s") : item("date_paid_gmt") = now.ToUniversalTime().ToString("s")
+                End If
                 SetDefault(item, "status", "pending") : SetDefault(item, "customer_id", 0) : SetDefault(item, "currency", "GBP")
                 item("number") = id.ToString()
                 PriceOrder(item)

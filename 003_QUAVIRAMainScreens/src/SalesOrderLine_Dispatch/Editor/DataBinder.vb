@@ -119,7 +119,7 @@ Namespace SalesOrderLine_Dispatch.Editor
         Public Function Main_Save() As Boolean
             With _cfg.Fields
                 ' The line ID becomes the value the dispatch returns.
-                Dim result = RENNONOR.DataLayer.Movement_SaleStockDispatch.Execute(.DispatchQtyTextBox.Value, , .IsSaleProcess.Value, .NotesTextBox.Value, .SalesOrderID, .SalesOrderLineID)
+                Dim result = RENNONOR.DataLayer.Movement_SaleStockDispatch.Execute(.DispatchQtyTextBox.Value, .DefaultDispatchStockLocationIDComboBox.SelectedValue, .IsSaleProcess.Value, .NotesTextBox.Value, .SalesOrderID, .SalesOrderLineID)
                 If result.Success Then
                     .SalesOrderLineID = result.ReturnValue
                     IsDirty = False
