@@ -162,6 +162,7 @@ Friend Module Shop
                     item("date_paid") = now.ToString("s") : item("date_paid_gmt") = now.ToUniversalTime().ToString("s")
                 End If
                 SetDefault(item, "status", "pending") : SetDefault(item, "customer_id", 0) : SetDefault(item, "currency", "GBP")
+                SetDefault(item, "billing", New JsonObject()) : SetDefault(item, "shipping", New JsonObject())
                 item("number") = id.ToString()
                 PriceOrder(item)
         End Select
