@@ -88,4 +88,28 @@ Public Class ComboBoxTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub EscapeInAnOpenListClosesTheListAndOnlyThenCancelsTheDialog()
+    ' Add New Purchase Order's Delivery Depot: under Mono the dialog's Cancel button took the Escape that closes the list.
+    Dim combo = NewCombo()
+    Using form As New System.Windows.Forms.Form(), cancel As New System.Windows.Forms.Button()
+      form.Controls.Add(combo)
+      form.Controls.Add(cancel)
+      form.CancelButton = cancel
+      Dim cancelled = 0
+      AddHandler cancel.Click, Sub(s, e) cancelled += 1
+      form.Show()
+      Dim inner = CType(GetType(ComboBox).GetField("_combo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(combo), System.Windows.Forms.ComboBox)
+      inner.DroppedDown = True
+      For Each isOpen In {True, False}
+        Dim escape = System.Windows.Forms.Message.Create(inner.Handle, &H100, New IntPtr(System.Windows.Forms.Keys.Escape), IntPtr.Zero)
+        If Not inner.PreProcessMessage(escape) Then
+          GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(inner, {escape})
+        End If
+        Assert.Equal(If(isOpen, 0, 1), cancelled)
+        Assert.False(inner.DroppedDown)
+      Next
+    End Using
+  End Sub
+
 End Class

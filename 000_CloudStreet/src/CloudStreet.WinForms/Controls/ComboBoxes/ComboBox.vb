@@ -167,6 +167,14 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
         e.Handled = True
       End Sub
 
+      ''' <summary>
+      ''' Escape in the open list closes only the list, as under .NET: Mono gave it to the dialog first, whose Cancel
+      ''' button closed the whole dialog. With the list closed Escape still cancels the dialog.
+      ''' </summary>
+      Protected Overrides Function IsInputKey(keyData As Keys) As Boolean
+        Return keyData = Keys.Escape AndAlso DroppedDown OrElse MyBase.IsInputKey(keyData)
+      End Function
+
     End Class
 
   End Class
