@@ -85,9 +85,19 @@ Public Class TextBoxTests
   <Fact>
   Public Sub ABoxShowsItsTextInTheColourItIsGiven()
     Dim box As New NonMaskedTextBox With {.Value = "12"}
+    box.ControlPermissions.RuntimePermissionType = PermissionType.ReadOnly
+    box.ControlPermissions.ApplyPermissionType()
     box.ForeColor = Color.White
     Assert.Equal(Color.White, box.Controls(0).ForeColor)
     box.ForeColor = Nothing
+    Assert.Equal(SystemColors.WindowText, box.Controls(0).ForeColor)
+  End Sub
+
+  <Fact>
+  Public Sub AnEditableBoxShowsALightsTextInTheNormalColour()
+    ' Purchase Details' Order Status for a full grant: designed ReadOnly, left editable, given the green light.
+    Dim box As New NonMaskedTextBox With {.Value = "Delivered", .ForeColor = Color.White, .ReadOnlyBackColor = Color.Green}
+    box.ControlPermissions.ApplyPermissionType()
     Assert.Equal(SystemColors.WindowText, box.Controls(0).ForeColor)
   End Sub
 

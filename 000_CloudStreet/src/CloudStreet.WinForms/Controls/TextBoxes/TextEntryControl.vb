@@ -12,6 +12,7 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
     Protected ReadOnly Box As New TextBox With {.Dock = DockStyle.Fill}
     Private _prevText As String = ""
     Private _readOnlyBackColor As Color = Color.Empty
+    Private _foreColor As Color = Color.Empty
 
     ''' <summary>Raised when the user presses Enter in the box.</summary>
     Public Event EnterKeyPressed(sender As Object, e As EventArgs)
@@ -51,13 +52,14 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
       End Set
     End Property
 
-    ''' <summary>The colour of the text (a traffic light's): the inner box's, which keeps its own otherwise. Nothing gives the default back.</summary>
+    ''' <summary>The colour of the text (a traffic light's, shown with ReadOnlyBackColor): the inner box's while it is read-only; an editable box keeps the default. Nothing gives the default back.</summary>
     Public Overrides Property ForeColor As Color
       Get
         Return Box.ForeColor
       End Get
       Set(value As Color)
-        Box.ForeColor = If(value.IsEmpty, SystemColors.WindowText, value)
+        _foreColor = value
+        Box.ForeColor = If(value.IsEmpty OrElse Not Box.ReadOnly, SystemColors.WindowText, value)
       End Set
     End Property
 
@@ -76,6 +78,7 @@ Namespace CloudStreet.WinForms.Controls.TextBoxes
     Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
       Box.ReadOnly = isReadOnly
       Box.BackColor = If(isReadOnly, If(_readOnlyBackColor.IsEmpty, SystemColors.Control, _readOnlyBackColor), SystemColors.Window)
+      Box.ForeColor = If(isReadOnly AndAlso Not _foreColor.IsEmpty, _foreColor, SystemColors.WindowText)
     End Sub
 
     Protected Overrides Sub OnTextChanged(e As EventArgs)
