@@ -353,6 +353,7 @@ BEGIN
     PERFORM usp_processsalesorderline_calctotals(p_salesorderid => p_salesorderid);
     PERFORM usp_processsalesorder_calctotals(p_salesorderid => p_salesorderid);
   END IF;
+  UPDATE client SET clientbalance = fn_client_balance(clientid) WHERE clientid = b.clientid;
   n := fn_bondedpicklist_move(b, 28, 5, 29, 2, true);
   RAISE NOTICE 'Bonded pick list % confirmed: % item(s) duty paid on sales order %', p_bondedpicklistid, n, p_salesorderid;
 END $$;

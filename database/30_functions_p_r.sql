@@ -1322,7 +1322,7 @@ LANGUAGE sql STABLE AS $$
     m.defaultdeliverystocklocationid::int,
     m.deliverylocationid::int,
     m_deliverylocationid.locationname::varchar,
-    m.deliveryqty::numeric,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid IN (8, 15)))::numeric,
     m.deliveryrotationno::varchar,
     (m.itemqty - coalesce(floor(m.itemqty / nullif(m.batchsize, 0)) * m.batchsize, 0))::numeric,
     coalesce(m_purchaseorderid.inbonddelivery, false)::boolean,
@@ -1532,7 +1532,7 @@ $$;
 CREATE FUNCTION usp_getpurchaseorderline_stockreturnlist(p_orderfromdate timestamp DEFAULT NULL, p_ordertodate timestamp DEFAULT NULL, p_purchaseorderno int DEFAULT NULL, p_supplierid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYQTY" numeric, "ITEMQTY" numeric, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENO" int, "PURCHASEORDERNO" int, "RETURNQTY" numeric, "STOCKTYPENAME" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m.deliveryqty::numeric,
+  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid IN (8, 15)))::numeric,
     m.itemqty::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
     m.purchaseorderid::int,

@@ -99,6 +99,17 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ReturnStockCountsAsDeliveredOnlyTheStockALineDelivered()
+        ' A line of 12 checked in with 9 delivered and 3 not delivered
+        Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=9D, NonDeliveryQty:=3D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Assert.Equal(Of Decimal?)(9D, RENNONOR.DataLayer.PurchaseOrderLine_StockReturnList.Get(PurchaseOrderNo:=orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_StockReturnList.Fields.DELIVERYQTY))
+        Assert.Equal(Of Decimal?)(9D, RENNONOR.DataLayer.PurchaseOrderLine.Get(lineID).GetSingleValue(Of Decimal?)(Silos.PurchaseOrderLine.Fields.DELIVERYQTY))
+    End Sub
+
+    <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
         Dim found = Function(text As String) RENNONOR.DataLayer.PurchaseOrder_Search.Get(text, Nothing, Nothing).Data.AsEnumerable.Any(Function(r) r.Field(Of Integer?)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERID) = orderID)
@@ -545,6 +556,7 @@ Public Class PurchasingTests
         Assert.True(processed.Success, processed.ExtendedErrorMessage)
 
         Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDINVOICEAMT))
+        Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(processed.ReturnValue).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.CLIENTBALANCE))
     End Sub
 
     <Fact>
