@@ -89,25 +89,30 @@ Public Class ComboBoxTests
   End Sub
 
   <Fact>
-  Public Sub EscapeInAnOpenListClosesTheListAndOnlyThenCancelsTheDialog()
-    ' Add New Purchase Order's Delivery Depot: under Mono the dialog's Cancel button took the Escape that closes the list.
+  Public Sub EscapeOrEnterInAnOpenListClosesTheListAndOnlyThenCancelsOrSavesTheDialog()
+    ' Add New Purchase Order's Delivery Depot: under Mono the dialog's Cancel button took the Escape that closes the list,
+    ' and Add Sales Order's Save the Enter that picks Sale By.
     Dim combo = NewCombo()
-    Using form As New System.Windows.Forms.Form(), cancel As New System.Windows.Forms.Button()
+    Using form As New System.Windows.Forms.Form(), button As New System.Windows.Forms.Button()
       form.Controls.Add(combo)
-      form.Controls.Add(cancel)
-      form.CancelButton = cancel
-      Dim cancelled = 0
-      AddHandler cancel.Click, Sub(s, e) cancelled += 1
+      form.Controls.Add(button)
+      form.CancelButton = button
+      form.AcceptButton = button
+      Dim clicked = 0
+      AddHandler button.Click, Sub(s, e) clicked += 1
       form.Show()
       Dim inner = CType(GetType(ComboBox).GetField("_combo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(combo), System.Windows.Forms.ComboBox)
-      inner.DroppedDown = True
-      For Each isOpen In {True, False}
-        Dim escape = System.Windows.Forms.Message.Create(inner.Handle, &H100, New IntPtr(System.Windows.Forms.Keys.Escape), IntPtr.Zero)
-        If Not inner.PreProcessMessage(escape) Then
-          GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(inner, {escape})
-        End If
-        Assert.Equal(If(isOpen, 0, 1), cancelled)
-        Assert.False(inner.DroppedDown)
+      For Each key In {System.Windows.Forms.Keys.Escape, System.Windows.Forms.Keys.Enter}
+        clicked = 0
+        inner.DroppedDown = True
+        For Each isOpen In {True, False}
+          Dim message = System.Windows.Forms.Message.Create(inner.Handle, &H100, New IntPtr(key), IntPtr.Zero)
+          If Not inner.PreProcessMessage(message) Then
+            GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(inner, {message})
+          End If
+          Assert.Equal(If(isOpen, 0, 1), clicked)
+          Assert.False(inner.DroppedDown)
+        Next
       Next
     End Using
   End Sub

@@ -168,11 +168,11 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
       End Sub
 
       ''' <summary>
-      ''' Escape in the open list closes only the list, as under .NET: Mono gave it to the dialog first, whose Cancel
-      ''' button closed the whole dialog. With the list closed Escape still cancels the dialog.
+      ''' Escape or Enter in the open list closes only the list, as under .NET: Mono gave them to the dialog first, whose
+      ''' Cancel button closed the whole dialog and whose Save button saved it. With the list closed they still do.
       ''' </summary>
       Protected Overrides Function IsInputKey(keyData As Keys) As Boolean
-        Return keyData = Keys.Escape AndAlso DroppedDown OrElse MyBase.IsInputKey(keyData)
+        Return (keyData = Keys.Escape OrElse keyData = Keys.Enter) AndAlso DroppedDown OrElse MyBase.IsInputKey(keyData)
       End Function
 
     End Class
