@@ -782,6 +782,66 @@ Public Class GridTests
     Next
   End Sub
 
+  Friend Structure Line_Columns
+    Public Shared Property ProductID As GridColumn
+    Public Shared Property ProductName As GridColumn
+    Public Shared Property Qty As GridColumn
+  End Structure
+
+  ''' <summary>
+  ''' F3 in Sales Order Details on an order with lines and on one without, then one click into another cell of the empty line
+  ''' opened for typing, or Tab, nothing typed, then F1: the line, which only the screen has filled (its order's id, written as the
+  ''' editor opens), is no change, so the screen stays clean, Main Details is chosen and no line is added.
+  ''' </summary>
+  <Fact>
+  Public Sub LeavingTheCellOfAnUntouchedInsertedRowLeavesTheScreenClean()
+    Line_Columns.ProductID = New GridColumn("PRODUCTID", ColumnType.Hidden)
+    Line_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Line_Columns.Qty = New GridColumn("QTY", ColumnType.Numeric, "Qty")
+    For Each way In {"Click 3", "Click 0", "Tab 0"}
+      Dim lineCount = CInt(way.Split(" "c)(1))
+      Dim data = NewData()
+      If lineCount = 0 Then data.Rows.Clear()
+      Dim lines As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "SalesOrderLine"}
+      Dim main As New CloudStreet.WinForms.Layout.Tabs.Tab With {.Name = "Main"}
+      Dim tabs As New CloudStreet.WinForms.Layout.Tabs.TabStrip(New List(Of CloudStreet.WinForms.Layout.Tabs.Tab) From {lines, main}, "SalesOrderLine")
+      Dim grid As New Grid("Grid", GetType(Line_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      AddHandler grid.GridChanged, Sub(sender, row) main.ControlPermissions.ModalPermissionType = If(grid.IsDirty, PermissionType.View, PermissionType.NotSet)
+      AddHandler grid.CellEditorInitialised, Sub(sender, column, row) If row.Value(Line_Columns.ProductID) Is Nothing Then row.Value(Line_Columns.ProductID) = 7
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        Dim field As New System.Windows.Forms.TextBox() With {.Dock = System.Windows.Forms.DockStyle.Bottom}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Controls.Add(field)
+        form.Controls.Add(tabs.TabDock)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        grid.Focus()
+        grid.InsertRow()
+        Dim view = grid.View
+        Dim bounds = view.GetCellDisplayRectangle(view.Columns("QTY").Index, view.NewRowIndex, False)
+        Dim click As New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, bounds.Left + bounds.Width \ 2, bounds.Top + bounds.Height \ 2, 0)
+        For Each handler In If(way.StartsWith("Tab"), {"ProcessDataGridViewKey"}, {"OnMouseDown", "OnMouseUp"})
+          GetType(System.Windows.Forms.DataGridView).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(view, {If(way.StartsWith("Tab"), New System.Windows.Forms.KeyEventArgs(System.Windows.Forms.Keys.Tab), CType(click, Object))})
+        Next
+        System.Windows.Forms.Application.DoEvents()
+        Assert.False(grid.IsDirty, way)
+
+        Grid.CommitEditOfFocusedGrid(form)
+        If tabs.IsTabEnabled("Main") Then
+          tabs.SelectTab("Main")
+          field.Focus()
+        End If
+
+        Assert.Equal("Main", tabs.SelectedTab)
+        Assert.False(grid.IsDirty, way)
+        Assert.Equal(lineCount, data.Rows.Count)
+      End Using
+    Next
+  End Sub
+
   <Fact>
   Public Sub ASaveThatSavedEveryRowCountsAsSavedSoTheScreenRecalculatesItsTotals()
     ' Sales Order Details recalculates the order's totals and line count after Save Lines only when

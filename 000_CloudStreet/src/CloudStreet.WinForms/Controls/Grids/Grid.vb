@@ -1189,7 +1189,9 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' Mono also commits the cell being edited before the click moves: the empty row opened for typing (F3 in
       ''' Sales Order Details) and left for another row untyped became a blank row. Its edit is cancelled first, as
       ''' Escape does, so the move drops the row, and the screen then checks its rows again without it (a name typed
-      ''' there and erased had left Save greyed).
+      ''' there and erased had left Save greyed). A click on another cell of that row, untyped, committed the edit too: the row
+      ''' became a blank line counted as typed (Sales Order Details dirty, F1 and Escape inert); its editor is closed without
+      ''' the commit, so the move stays in the row still being added, untouched.
       ''' Mono opens the editor of the current cell as soon as it is clicked, so the second click of a double-click
       ''' there went to the editor and the record never opened (a list's first cell, current when it loads). The edit
       ''' of a clicked current cell begins once the double-click time has passed without a second click.
@@ -1199,6 +1201,10 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim hit = HitTest(e.X, e.Y)
         Dim isRowDropped = hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow()
         If isRowDropped Then CancelEdit()
+        If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex = NewRowIndex AndAlso IsEditingUntypedNewRow() Then
+          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
+          CurrentCell.DetachEditingControl()
+        End If
         ClickEditTimer.Stop()
         Dim cell = CurrentCell
         _isClickOnCurrentCell = IsMono AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso cell IsNot Nothing AndAlso
@@ -1225,9 +1231,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' it, and the screen checks its rows again with that row current (not the empty row, which its check finds blank).
       ''' With no row above (F3 on an order without lines), Mono's Escape failed and ended the program: the row is dropped
       ''' as leaving the grid drops it. The grid then takes the focus the closed editor held, so the shortcuts (F1) work on.
+      ''' Tab there committed the edit, a blank line counted as typed: its editor is closed without the commit, as a click on
+      ''' another cell of the row closes it, and the grid takes the focus.
       ''' </summary>
       Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
         Dim above = NewRowIndex - 1
+        If e.KeyCode = Keys.Tab AndAlso IsEditingUntypedNewRow() Then
+          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
+          CurrentCell.DetachEditingControl()
+          Focus()
+        End If
         If e.KeyData <> Keys.Escape OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
         If above < 0 Then
           DropUntypedNewRow()
@@ -1252,10 +1265,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' editor is closed as Mono's CancelEdit closes it, without that CancelEdit, which drops the row and starts adding it
       ''' again at once and failed where it was the grid's only row (F1 right after F3 on an order without lines closed
       ''' Sales Order Details). The screen then checks its rows again without it, as after a click on another row (a name typed
-      ''' there and erased had left Save greyed).
+      ''' there and erased had left Save greyed). The row Mono began adding and left untyped without an editor (a click into
+      ''' its cell) is cancelled too: Mono's leaving ended it as a blank row in the data.
       ''' </summary>
       Protected Overrides Sub OnLeave(e As EventArgs)
-        If IsEditingUntypedNewRow() Then DropUntypedNewRow()
+        If IsEditingUntypedNewRow() Then
+          DropUntypedNewRow()
+        ElseIf IsMono AndAlso CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso CBool(NewRowEditingField.GetValue(Me)) AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing Then
+          CancelAddedRow()
+        End If
         MyBase.OnLeave(e)
       End Sub
 
