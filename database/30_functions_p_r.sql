@@ -1414,7 +1414,7 @@ LANGUAGE sql STABLE AS $$
   SELECT m.batchsize::int,
     ((SELECT sl.stocklocationname FROM stocklocation sl WHERE sl.stocklocationid = coalesce(m.defaultdeliverystocklocationid, fn_location_stocklocationid(coalesce(m.deliverylocationid, m_purchaseorderid.deliverylocationid)))))::varchar,
     m.deliverylocationid::int,
-    m.deliveryqty::numeric,
+    ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid IN (8, 15)))::numeric,
     ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
     ((SELECT coalesce(sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 15))::numeric,
     coalesce(m_productid.isorganic, false)::boolean,
@@ -1449,7 +1449,7 @@ $$;
 CREATE FUNCTION usp_getpurchaseorderline_deliverylist(p_deliverystatusid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL)
 RETURNS TABLE ("DELIVERYQTY" numeric, "DELIVERYSTATUSID" int, "DELIVERYSTATUSNAME" varchar, "FAULTYQTY" numeric, "ITEMQTY" numeric, "NONDELIVERYQTY" numeric, "OUTSTANDINGQTY" numeric, "PRODUCTCODE" varchar, "PRODUCTFULLNAME" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "REJECTQTY" numeric, "RETURNQTY" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT m.deliveryqty::numeric,
+  SELECT ((SELECT sum(mv.itemqty) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid IN (8, 15)))::numeric,
     (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)::int,
     ((SELECT s.deliverystatusname FROM deliverystatus s WHERE s.deliverystatusid = (CASE WHEN coalesce(m.deliveryqty, 0) = 0 THEN 1 WHEN m.deliveryqty < coalesce(m.itemqty, 0) THEN 4 WHEN m.deliveryqty = coalesce(m.itemqty, 0) THEN 2 ELSE 5 END)))::varchar,
     ((SELECT coalesce(sum(mv.itemqty), 0) FROM movement mv WHERE mv.purchaseorderlineid = m.purchaseorderlineid AND mv.movementtypeid = 15))::numeric,

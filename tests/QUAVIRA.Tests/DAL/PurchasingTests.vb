@@ -110,6 +110,17 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub DeliveriesAndDeliveryCheckInCountAsDeliveredOnlyTheStockALineDelivered()
+        ' A line of 12 checked in with 6 delivered, 2 faulty and 1 rejected; 3 are still to come
+        Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=6D, FaultyQty:=2D, RejectQty:=1D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Assert.Equal(Of Decimal?)(8D, RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.Get(Nothing, orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryList.Fields.DELIVERYQTY))
+        Assert.Equal(Of Decimal?)(8D, RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.Get(PurchaseOrderID:=orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryCheckInList.Fields.DELIVERYQTY))
+    End Sub
+
+    <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
         Dim found = Function(text As String) RENNONOR.DataLayer.PurchaseOrder_Search.Get(text, Nothing, Nothing).Data.AsEnumerable.Any(Function(r) r.Field(Of Integer?)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERID) = orderID)
