@@ -604,10 +604,11 @@ END $$;
 
 -- Pick lists, stock takes, tills ------------------------------------------------------------
 
--- Moves each item's actual quantity from the from location's stock location where it lies to the to location's default one.
+-- Moves each item's actual quantity from the from location's stock locations where it lies (the one holding the most
+-- first) to the to location's default one.
 CREATE FUNCTION usp_processpicklist_confirm(p_picklistid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
-DECLARE pl picklist; v_from int; v_to int; i record; n int := 0;
+DECLARE pl picklist; v_from int; v_to int; i record; s record; v_left numeric; n int := 0;
 BEGIN
   SELECT * INTO pl FROM picklist WHERE picklistid = p_picklistid;
   IF NOT FOUND THEN
@@ -623,8 +624,17 @@ BEGIN
     RAISE EXCEPTION '*Both locations need a default stock location';
   END IF;
   FOR i IN SELECT * FROM picklistitem WHERE picklistid = p_picklistid AND coalesce(actualitemqty, 0) > 0 LOOP
+    v_left := i.actualitemqty;
+    FOR s IN SELECT cs.stocklocationid, cs.rotationno, cs.stockqty FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+             WHERE cs.productid = i.productid AND sl.locationid = pl.fromlocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1)
+               AND cs.clientid IS NULL AND cs.stockqty > 0 ORDER BY cs.stockqty DESC, cs.currentstockid LOOP
+      PERFORM fn_stock_move(13, i.productid, s.stocklocationid, coalesce(pl.stocktypeid, 1), NULL, s.rotationno, -least(v_left, s.stockqty),
+        p_picklistid => p_picklistid, p_notes => i.notes);
+      v_left := v_left - least(v_left, s.stockqty);
+    END LOOP;
     v_from := fn_stock_stocklocationid(i.productid, pl.fromlocationid, coalesce(pl.stocktypeid, 1));
-    PERFORM fn_stock_move(13, i.productid, v_from, coalesce(pl.stocktypeid, 1), NULL, NULL, -i.actualitemqty,
+    -- more than the stock there is refused
+    PERFORM fn_stock_move(13, i.productid, v_from, coalesce(pl.stocktypeid, 1), NULL, NULL, -v_left,
       p_picklistid => p_picklistid, p_notes => i.notes);
     PERFORM fn_stock_move(12, i.productid, v_to, coalesce(pl.stocktypeid, 1), NULL, NULL, i.actualitemqty,
       p_picklistid => p_picklistid, p_notes => i.notes);

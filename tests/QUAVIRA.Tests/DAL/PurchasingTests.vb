@@ -415,6 +415,20 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub APickListTakesAnItemFromEveryStockLocationOfTheDepotWhereItsStockLies()
+        ' 8 in Unit Main and 4 in a bin at Unit, and a BoA stock target of 12: all 12 are suggested and moved.
+        Dim binID As Integer = RENNONOR.DataLayer.StockLocation.Save(3, Nothing, "PurchasingTests Bin").ReturnValue
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " INSERT INTO dbo.stocktarget (locationid, productid, minqty, maxqty) SELECT 1, productid, 6, 12 FROM p RETURNING productid").Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=3, StockQty:=8D, StockTypeID:=1).Success)
+        Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=binID, StockQty:=4D, StockTypeID:=1).Success)
+
+        Dim confirmed = RENNONOR.DataLayer.PickList_Confirm.Execute(RENNONOR.DataLayer.PickList.Save(3, Nothing, True, 1, 1, Nothing).ReturnValue)
+        Assert.True(confirmed.Success, confirmed.ExtendedErrorMessage)
+        Assert.Equal(12D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 1) AS boa").Field(Of Decimal)("boa"))
+    End Sub
+
+    <Fact>
     Public Sub ASuppliersSageRefIsTheAccountTheSageExportSends()
         Dim supplierID = AddSupplierAndOrder(1).Field(Of Integer)("supplierid")
 
