@@ -483,17 +483,18 @@ END $$;
 
 -- Products ----------------------------------------------------------------------------------
 
--- The average cost of a product (or of every product): the purchase price of the stock delivered, by
--- quantity, or of the confirmed purchase lines when nothing was delivered yet.
+-- The average cost of a product (or of every product): the purchase price in pounds (the order's price over its rate
+-- of foreign currency to the pound) of the stock delivered, by quantity, or of the confirmed purchase lines when nothing
+-- was delivered yet.
 CREATE FUNCTION usp_processproduct_calcavgcostprice(p_productid int DEFAULT NULL, p_isovernight boolean DEFAULT false)
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
 BEGIN
   UPDATE product p SET itemcostprice = c.cost
   FROM (SELECT pl.productid,
-          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * nullif(d.qty, 0))
+          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) / coalesce(nullif(po.exchangerate, 0), 1) * nullif(d.qty, 0))
                          / nullif(sum(nullif(d.qty, 0)), 0),
-                         sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
+                         sum(pl.batchprice / nullif(pl.batchsize, 0) / coalesce(nullif(po.exchangerate, 0), 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
         FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
         CROSS JOIN LATERAL (SELECT sum(m.itemqty) AS qty FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15, 18)) d
         WHERE po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
@@ -960,7 +961,7 @@ LANGUAGE sql STABLE AS $$
     ('PO' || x.purchaseorderid || '/' || x.purchaseorderlineid)::varchar, x.lastdelivery, x.currencycode, x.rate, x.itemqty,
     x.delivered, x.returned, x.delivered - x.returned, x.delivered - x.returned, x.price, round(x.pricecorrection, 4),
     round(x.delivery, 4), round(x.reds, 4), round(x.delivery + x.reds, 4), round(x.duty, 4), round(x.dutycorrection, 4), 0::numeric, 0::numeric,
-    1::numeric, round((x.price + x.pricecorrection) * x.rate + x.delivery + x.reds + x.duty + x.dutycorrection, 4),
+    1::numeric, round((x.price + x.pricecorrection) / x.rate + x.delivery + x.reds + x.duty + x.dutycorrection, 4),
     x.delivered - x.returned, x.delivered - x.returned, x.delivery + x.reds <> 0, x.duty <> 0,
     x.orderdate, x.orderdate, x.dutydate, x.dutydate
   FROM (SELECT pl.purchaseorderlineid, pl.productid, po.purchaseorderid, cu.currencycode, coalesce(nullif(po.exchangerate, 0), 1) AS rate,

@@ -507,6 +507,19 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub StockBoughtInEurosCostsItsPriceInPoundsAtTheOrdersExchangeRate()
+        ' 12 delivered at EUR 11.50 a bottle on an order at 1.15 euros to the pound: GBP 10.00 a bottle
+        Dim order = AddSupplierAndOrder(4)
+        Dim productID = order.Field(Of Integer)("productid")
+        Dim lineID = AddRows("UPDATE dbo.purchaseorder SET currencyid = 2, exchangerate = 1.15 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ";" &
+            " UPDATE dbo.purchaseorderline SET batchprice = 69 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & " RETURNING purchaseorderlineid").Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Assert.True(RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False).Success)
+        Assert.Equal(10D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
+    End Sub
+
+    <Fact>
     Public Sub AnAgencyClientsBondedStockIsListedUnderQUAVIRAAgenciesInTheClientStockOverview()
         ' An agency client's order sold from the Agencies depot, its stock held in bond at Inv
         Dim rows = AddRows(
