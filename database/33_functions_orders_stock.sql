@@ -483,17 +483,18 @@ END $$;
 
 -- Products ----------------------------------------------------------------------------------
 
--- The average cost of a product (or of every product): the purchase price of the stock delivered, by
--- quantity, or of the confirmed purchase lines when nothing was delivered yet.
+-- The average cost of a product (or of every product): the purchase price in pounds (the order's price over its rate
+-- of foreign currency to the pound) of the stock delivered, by quantity, or of the confirmed purchase lines when nothing
+-- was delivered yet.
 CREATE FUNCTION usp_processproduct_calcavgcostprice(p_productid int DEFAULT NULL, p_isovernight boolean DEFAULT false)
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
 BEGIN
   UPDATE product p SET itemcostprice = c.cost
   FROM (SELECT pl.productid,
-          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * nullif(d.qty, 0))
+          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) / coalesce(nullif(po.exchangerate, 0), 1) * nullif(d.qty, 0))
                          / nullif(sum(nullif(d.qty, 0)), 0),
-                         sum(pl.batchprice / nullif(pl.batchsize, 0) * coalesce(po.exchangerate, 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
+                         sum(pl.batchprice / nullif(pl.batchsize, 0) / coalesce(nullif(po.exchangerate, 0), 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
         FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
         CROSS JOIN LATERAL (SELECT sum(m.itemqty) AS qty FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15, 18)) d
         WHERE po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
@@ -604,10 +605,11 @@ END $$;
 
 -- Pick lists, stock takes, tills ------------------------------------------------------------
 
--- Moves each item's actual quantity from the from location's stock location where it lies to the to location's default one.
+-- Moves each item's actual quantity from the from location's stock locations where it lies (the one holding the most
+-- first) to the to location's default one.
 CREATE FUNCTION usp_processpicklist_confirm(p_picklistid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
-DECLARE pl picklist; v_from int; v_to int; i record; n int := 0;
+DECLARE pl picklist; v_from int; v_to int; i record; s record; v_left numeric; n int := 0;
 BEGIN
   SELECT * INTO pl FROM picklist WHERE picklistid = p_picklistid;
   IF NOT FOUND THEN
@@ -623,8 +625,17 @@ BEGIN
     RAISE EXCEPTION '*Both locations need a default stock location';
   END IF;
   FOR i IN SELECT * FROM picklistitem WHERE picklistid = p_picklistid AND coalesce(actualitemqty, 0) > 0 LOOP
+    v_left := i.actualitemqty;
+    FOR s IN SELECT cs.stocklocationid, cs.rotationno, cs.stockqty FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
+             WHERE cs.productid = i.productid AND sl.locationid = pl.fromlocationid AND cs.stocktypeid = coalesce(pl.stocktypeid, 1)
+               AND cs.clientid IS NULL AND cs.stockqty > 0 ORDER BY cs.stockqty DESC, cs.currentstockid LOOP
+      PERFORM fn_stock_move(13, i.productid, s.stocklocationid, coalesce(pl.stocktypeid, 1), NULL, s.rotationno, -least(v_left, s.stockqty),
+        p_picklistid => p_picklistid, p_notes => i.notes);
+      v_left := v_left - least(v_left, s.stockqty);
+    END LOOP;
     v_from := fn_stock_stocklocationid(i.productid, pl.fromlocationid, coalesce(pl.stocktypeid, 1));
-    PERFORM fn_stock_move(13, i.productid, v_from, coalesce(pl.stocktypeid, 1), NULL, NULL, -i.actualitemqty,
+    -- more than the stock there is refused
+    PERFORM fn_stock_move(13, i.productid, v_from, coalesce(pl.stocktypeid, 1), NULL, NULL, -v_left,
       p_picklistid => p_picklistid, p_notes => i.notes);
     PERFORM fn_stock_move(12, i.productid, v_to, coalesce(pl.stocktypeid, 1), NULL, NULL, i.actualitemqty,
       p_picklistid => p_picklistid, p_notes => i.notes);
@@ -950,7 +961,7 @@ LANGUAGE sql STABLE AS $$
     ('PO' || x.purchaseorderid || '/' || x.purchaseorderlineid)::varchar, x.lastdelivery, x.currencycode, x.rate, x.itemqty,
     x.delivered, x.returned, x.delivered - x.returned, x.delivered - x.returned, x.price, round(x.pricecorrection, 4),
     round(x.delivery, 4), round(x.reds, 4), round(x.delivery + x.reds, 4), round(x.duty, 4), round(x.dutycorrection, 4), 0::numeric, 0::numeric,
-    1::numeric, round((x.price + x.pricecorrection) * x.rate + x.delivery + x.reds + x.duty + x.dutycorrection, 4),
+    1::numeric, round((x.price + x.pricecorrection) / x.rate + x.delivery + x.reds + x.duty + x.dutycorrection, 4),
     x.delivered - x.returned, x.delivered - x.returned, x.delivery + x.reds <> 0, x.duty <> 0,
     x.orderdate, x.orderdate, x.dutydate, x.dutydate
   FROM (SELECT pl.purchaseorderlineid, pl.productid, po.purchaseorderid, cu.currencycode, coalesce(nullif(po.exchangerate, 0), 1) AS rate,

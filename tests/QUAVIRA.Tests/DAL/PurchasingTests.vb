@@ -110,6 +110,17 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub DeliveriesAndDeliveryCheckInCountAsDeliveredOnlyTheStockALineDelivered()
+        ' A line of 12 checked in with 6 delivered, 2 faulty and 1 rejected; 3 are still to come
+        Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=6D, FaultyQty:=2D, RejectQty:=1D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Assert.Equal(Of Decimal?)(8D, RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.Get(Nothing, orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryList.Fields.DELIVERYQTY))
+        Assert.Equal(Of Decimal?)(8D, RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.Get(PurchaseOrderID:=orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryCheckInList.Fields.DELIVERYQTY))
+    End Sub
+
+    <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
         Dim found = Function(text As String) RENNONOR.DataLayer.PurchaseOrder_Search.Get(text, Nothing, Nothing).Data.AsEnumerable.Any(Function(r) r.Field(Of Integer?)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERID) = orderID)
@@ -404,6 +415,20 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub APickListTakesAnItemFromEveryStockLocationOfTheDepotWhereItsStockLies()
+        ' 8 in Unit Main and 4 in a bin at Unit, and a BoA stock target of 12: all 12 are suggested and moved.
+        Dim binID As Integer = RENNONOR.DataLayer.StockLocation.Save(3, Nothing, "PurchasingTests Bin").ReturnValue
+        Dim productID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)" &
+            " INSERT INTO dbo.stocktarget (locationid, productid, minqty, maxqty) SELECT 1, productid, 6, 12 FROM p RETURNING productid").Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=3, StockQty:=8D, StockTypeID:=1).Success)
+        Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=binID, StockQty:=4D, StockTypeID:=1).Success)
+
+        Dim confirmed = RENNONOR.DataLayer.PickList_Confirm.Execute(RENNONOR.DataLayer.PickList.Save(3, Nothing, True, 1, 1, Nothing).ReturnValue)
+        Assert.True(confirmed.Success, confirmed.ExtendedErrorMessage)
+        Assert.Equal(12D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", 1) AS boa").Field(Of Decimal)("boa"))
+    End Sub
+
+    <Fact>
     Public Sub ASuppliersSageRefIsTheAccountTheSageExportSends()
         Dim supplierID = AddSupplierAndOrder(1).Field(Of Integer)("supplierid")
 
@@ -478,6 +503,19 @@ Public Class PurchasingTests
 
         Dim calculated = RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False)
         Assert.True(calculated.Success, calculated.ExtendedErrorMessage)
+        Assert.Equal(10D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
+    End Sub
+
+    <Fact>
+    Public Sub StockBoughtInEurosCostsItsPriceInPoundsAtTheOrdersExchangeRate()
+        ' 12 delivered at EUR 11.50 a bottle on an order at 1.15 euros to the pound: GBP 10.00 a bottle
+        Dim order = AddSupplierAndOrder(4)
+        Dim productID = order.Field(Of Integer)("productid")
+        Dim lineID = AddRows("UPDATE dbo.purchaseorder SET currencyid = 2, exchangerate = 1.15 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ";" &
+            " UPDATE dbo.purchaseorderline SET batchprice = 69 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & " RETURNING purchaseorderlineid").Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Assert.True(RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False).Success)
         Assert.Equal(10D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
     End Sub
 
