@@ -213,6 +213,39 @@ Public Class GridTests
     End Using
   End Sub
 
+  ''' <summary>
+  ''' Escape in a cell being edited (a name in Product Sub Categories) puts the value back and leaves the focus in the grid,
+  ''' as .NET does: under Mono no control had the focus then, and Alt+C (Cancel) or a letter typed next did nothing.
+  ''' </summary>
+  <Fact>
+  Public Sub EscapeInACellBeingEditedLeavesTheFocusInTheGrid()
+    Dim data = NewData()
+    Dim grid = NewGrid(data)
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      grid.Focus()
+      grid.View.CurrentCell = grid.View.Rows(1).Cells("qty")
+      grid.View.BeginEdit(True)
+      Dim editor = grid.View.EditingControl
+      editor.Focus()
+      editor.Text = "9"
+      grid.View.NotifyCurrentCellDirty(True)
+
+      ' Escape, as the message loop hands it to the focused editing control.
+      Dim message = System.Windows.Forms.Message.Create(editor.Handle, &H100, New IntPtr(CInt(System.Windows.Forms.Keys.Escape)), IntPtr.Zero)
+      If Not editor.PreProcessMessage(message) Then
+        GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(editor, {message})
+      End If
+      System.Windows.Forms.Application.DoEvents()
+
+      Assert.False(grid.View.IsCurrentCellInEditMode)
+      Assert.Equal(6, data.Rows(1).Field(Of Integer)("QTY"))
+      Assert.True(grid.View.Focused)
+    End Using
+  End Sub
+
   <Fact>
   Public Sub ADoubleClickThatOpensTheRecordOrAClickLeftUnchangedLeavesTheGridUnchanged()
     Dim data = NewData()

@@ -1225,9 +1225,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' it, and the screen checks its rows again with that row current (not the empty row, which its check finds blank).
       ''' With no row above (F3 on an order without lines), Mono's Escape failed and ended the program: the row is dropped
       ''' as leaving the grid drops it. The grid then takes the focus the closed editor held, so the shortcuts (F1) work on.
+      ''' Escape in any other cell being edited puts its value back as .NET does, but Mono left no control with the focus (Alt+C
+      ''' in Product Sub Categories, or a letter typed, did nothing): there too the grid takes the focus back.
       ''' </summary>
       Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
         Dim above = NewRowIndex - 1
+        If e.KeyData = Keys.Escape AndAlso IsCurrentCellInEditMode AndAlso Not IsEditingUntypedNewRow() Then
+          Dim isProcessed = MyBase.ProcessDataGridViewKey(e)
+          Focus()
+          Return isProcessed
+        End If
         If e.KeyData <> Keys.Escape OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
         If above < 0 Then
           DropUntypedNewRow()
