@@ -117,4 +117,25 @@ Public Class ComboBoxTests
     End Using
   End Sub
 
+  <Fact>
+  Public Sub EnterThatPicksFromAnOpenListRunsNoFilter()
+    ' Sales Orders' Sale Depot: under Mono the Enter that picked Inv from the open list also ran the filter.
+    Dim combo = NewCombo()
+    Dim filtered = 0
+    AddHandler combo.EnterKeyPressed, Sub(s, e) filtered += 1
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(combo)
+      form.Show()
+      Dim inner = CType(GetType(ComboBox).GetField("_combo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(combo), System.Windows.Forms.ComboBox)
+      inner.DroppedDown = True
+      For Each isOpen In {True, False}
+        Dim message = System.Windows.Forms.Message.Create(inner.Handle, &H100, New IntPtr(System.Windows.Forms.Keys.Enter), IntPtr.Zero)
+        If Not inner.PreProcessMessage(message) Then
+          GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(inner, {message})
+        End If
+        Assert.Equal(If(isOpen, 0, 1), filtered)
+      Next
+    End Using
+  End Sub
+
 End Class

@@ -138,7 +138,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
     End Sub
 
     Private Sub Combo_KeyDown(sender As Object, e As KeyEventArgs)
-      If e.KeyCode = Keys.Enter AndAlso Not _combo.DroppedDown Then
+      If e.KeyCode = Keys.Enter AndAlso Not _combo.WasDroppedDown Then
         e.SuppressKeyPress = True
         RaiseEvent EnterKeyPressed(Me, EventArgs.Empty)
       End If
@@ -154,6 +154,17 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
       Private Shared ReadOnly IsMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
       Private _typed As String = ""
       Private _typedAt As Date
+
+      ''' <summary>
+      ''' Whether the list was open as the key being handled came. Mono's own KeyDown handler closes the list on Enter before
+      ''' the box's handler sees it, so the Enter that picks an item in a filter list also ran the filter at once.
+      ''' </summary>
+      Friend Property WasDroppedDown As Boolean
+
+      Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+        WasDroppedDown = DroppedDown
+        MyBase.OnKeyDown(e)
+      End Sub
 
       Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
         If Not IsMono OrElse AutoCompleteMode = AutoCompleteMode.None OrElse Char.IsControl(e.KeyChar) Then
