@@ -247,6 +247,24 @@ Public Class GridTests
   End Sub
 
   <Fact>
+  Public Sub ADoubleClickOnARowsHeaderOpensTheRow()
+    ' Sales Orders: under Mono the order whose row header was double-clicked did not open.
+    Dim grid = NewGrid(NewData())
+    Dim opened As String = Nothing
+    AddHandler grid.RowDoubleClick, Sub(sender, row) opened = row.DataRow.Field(Of String)("PRODUCTNAME")
+    Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+      grid.Dock = System.Windows.Forms.DockStyle.Fill
+      form.Controls.Add(grid)
+      form.Show()
+      Dim header = grid.View.GetCellDisplayRectangle(-1, 1, False)
+      GetType(System.Windows.Forms.DataGridView).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+        Invoke(grid.View, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 2, header.Left + header.Width \ 2, header.Top + header.Height \ 2, 0)})
+
+      Assert.Equal("Rioja", opened)
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub ADoubleClickThatOpensTheRecordOrAClickLeftUnchangedLeavesTheGridUnchanged()
     Dim data = NewData()
     Dim grid = NewGrid(data)

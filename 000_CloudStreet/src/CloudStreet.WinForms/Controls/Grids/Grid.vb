@@ -1272,6 +1272,14 @@ Namespace CloudStreet.WinForms.Controls.Grids
         MyBase.OnMouseLeave(e)
       End Sub
 
+      ''' <summary>Mono raises CellDoubleClick only on a cell: a row's header double-clicked opened nothing. .NET raises it there too, and the row opens.</summary>
+      Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
+        MyBase.OnMouseDoubleClick(e)
+        Dim hit = HitTest(e.X, e.Y)
+        Dim grid = TryCast(Parent, Grid)
+        If IsMono AndAlso hit.Type = DataGridViewHitTestType.RowHeader AndAlso grid?.View Is Me Then grid.View_CellDoubleClick(Me, New DataGridViewCellEventArgs(-1, hit.RowIndex))
+      End Sub
+
       ''' <summary>Closes the editor of the untyped empty row and cancels the row, without Mono's CancelEdit (see OnLeave).</summary>
       Private Sub DropUntypedNewRow()
         SetIsInEditModeMethod.Invoke(CurrentCell, {False})
