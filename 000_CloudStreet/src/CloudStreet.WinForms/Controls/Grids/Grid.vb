@@ -1233,6 +1233,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ''' as leaving the grid drops it. The grid then takes the focus the closed editor held, so the shortcuts (F1) work on.
       ''' Tab there committed the edit, a blank line counted as typed: its editor is closed without the commit, as a click on
       ''' another cell of the row closes it, and the grid takes the focus.
+      ''' Escape in any other cell being edited puts its value back as .NET does, but Mono left no control with the focus (Alt+C
+      ''' in Product Sub Categories, or a letter typed, did nothing): there too the grid takes the focus back.
       ''' </summary>
       Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
         Dim above = NewRowIndex - 1
@@ -1240,6 +1242,11 @@ Namespace CloudStreet.WinForms.Controls.Grids
           SetIsInEditModeMethod.Invoke(CurrentCell, {False})
           CurrentCell.DetachEditingControl()
           Focus()
+        End If
+        If e.KeyData = Keys.Escape AndAlso IsCurrentCellInEditMode AndAlso Not IsEditingUntypedNewRow() Then
+          Dim isProcessed = MyBase.ProcessDataGridViewKey(e)
+          Focus()
+          Return isProcessed
         End If
         If e.KeyData <> Keys.Escape OrElse Not IsEditingUntypedNewRow() Then Return MyBase.ProcessDataGridViewKey(e)
         If above < 0 Then
@@ -1281,6 +1288,14 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Sub OnMouseLeave(e As EventArgs)
         If IsMono Then MouseLeftErrorIconMethod.Invoke(Me, {Nothing})
         MyBase.OnMouseLeave(e)
+      End Sub
+
+      ''' <summary>Mono raises CellDoubleClick only on a cell: a row's header double-clicked opened nothing. .NET raises it there too, and the row opens.</summary>
+      Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
+        MyBase.OnMouseDoubleClick(e)
+        Dim hit = HitTest(e.X, e.Y)
+        Dim grid = TryCast(Parent, Grid)
+        If IsMono AndAlso hit.Type = DataGridViewHitTestType.RowHeader AndAlso grid?.View Is Me Then grid.View_CellDoubleClick(Me, New DataGridViewCellEventArgs(-1, hit.RowIndex))
       End Sub
 
       ''' <summary>Closes the editor of the untyped empty row and cancels the row, without Mono's CancelEdit (see OnLeave).</summary>
