@@ -183,7 +183,7 @@ ON CONFLICT DO NOTHING;
 -- Flags of the fixed look-ups, and the first rows of the editable ones.
 UPDATE paymentmethod SET isnonvoucher = paymentmethodid <> 5,
   isinsertable = paymentmethodid NOT IN (6, 8),
-  isprocess = paymentmethodid IN (1, 2, 3, 4, 5, 7)
+  isprocess = paymentmethodid IN (1, 2, 3, 4, 7)
 WHERE isnonvoucher IS NULL;
 UPDATE deliverycosttype SET isitemcost = deliverycosttypeid = 1, isbatchcost = deliverycosttypeid = 2,
   isbandcost = deliverycosttypeid = 3, isflatcost = deliverycosttypeid = 4 WHERE isitemcost IS NULL;

@@ -283,6 +283,18 @@ Public Class SalesTests
         End Try
     End Sub
 
+
+    <Fact>
+    Public Sub ProcessOrderOffersNoGiftVoucherPaymentAsItCannotNameTheVoucher()
+        Open()
+        Try
+            ' Process Order's Payment In Full saves a receipt with no voucher no., so a voucher paid that way would keep its value.
+            Dim methods = RENNONOR.DataLayer.PaymentMethod.Get(False, False, True)
+            Assert.DoesNotContain(CType(Constants.Enums.PaymentMethod.GiftVoucher, Integer?), Ids(methods.Data, Silos.PaymentMethod.Fields.PAYMENTMETHODID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
     <Fact>
     Public Sub ALineSavedAsTheSalesLinesGridSavesItCountsInTheOrdersTotals()
         Open()
