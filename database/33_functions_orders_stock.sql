@@ -156,7 +156,7 @@ BEGIN
   RAISE NOTICE 'Sales order SO% confirmed', p_salesorderid;
 END $$;
 
--- Cancels an order that has not been confirmed.
+-- Cancels an order that has not been confirmed; receipts allocated to it (a paid web order's) are de-allocated.
 CREATE FUNCTION usp_processsalesorder_cancel(p_salesorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE v_status int;
@@ -169,6 +169,7 @@ BEGIN
   ELSIF v_status = 8 THEN
     RAISE EXCEPTION '*The sales order is already cancelled';
   END IF;
+  DELETE FROM clientreceiptreconciliation WHERE salesorderid = p_salesorderid;
   UPDATE salesorder SET orderstatusid = 8, cancelleddatetime = localtimestamp, cancelledbyuid = fn_currentdbuserid(),
     isfullypaid = false, isnotfullypaid = false
   WHERE salesorderid = p_salesorderid;

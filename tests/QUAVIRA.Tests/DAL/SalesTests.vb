@@ -641,6 +641,24 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub CancellingAnOpenOrderThatWasPaidForFreesItsReceiptToAllocateOrRefund()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim salesOrderID = NewOrder(clientID)
+            AddGiftVoucher(salesOrderID)
+            ' Paid before it is confirmed, as a web order is: the receipt is allocated to the open order.
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, False, Nothing, 2, Nothing, Nothing, salesOrderID, Nothing, Nothing))
+
+            ' Cancel Order warns that cancelling de-allocates the order's receipts.
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Cancel.Execute(salesOrderID).Success)
+            Assert.Equal(20D, RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDRECEIPTAMT).Value)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AProcessedReturnIsDispatchedAndLeavesTheSalesDispatchList()
         Open()
         Try
