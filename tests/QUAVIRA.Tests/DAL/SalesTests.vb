@@ -283,6 +283,18 @@ Public Class SalesTests
         End Try
     End Sub
 
+
+    <Fact>
+    Public Sub ProcessOrderOffersNoGiftVoucherPaymentAsItCannotNameTheVoucher()
+        Open()
+        Try
+            ' Process Order's Payment In Full saves a receipt with no voucher no., so a voucher paid that way would keep its value.
+            Dim methods = RENNONOR.DataLayer.PaymentMethod.Get(False, False, True)
+            Assert.DoesNotContain(CType(Constants.Enums.PaymentMethod.GiftVoucher, Integer?), Ids(methods.Data, Silos.PaymentMethod.Fields.PAYMENTMETHODID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
     <Fact>
     Public Sub ALineSavedAsTheSalesLinesGridSavesItCountsInTheOrdersTotals()
         Open()
@@ -623,6 +635,24 @@ Public Class SalesTests
             ' 50 paid on account, 20 of it refunded: Client Receipts/Refunds totals 30, and 30 is left to allocate.
             Assert.Equal(30D, RENNONOR.DataLayer.ClientReceipt.Get(ClientID:=clientID).Data.AsEnumerable().Sum(Function(row) row.Field(Of Decimal)(Silos.ClientReceipt.Fields.RECEIPTAMT)))
             Assert.Equal(30D, RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDRECEIPTAMT).Value)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CancellingAnOpenOrderThatWasPaidForFreesItsReceiptToAllocateOrRefund()
+        Open()
+        Try
+            Dim clientID = NewClient(2)
+            Dim salesOrderID = NewOrder(clientID)
+            AddGiftVoucher(salesOrderID)
+            ' Paid before it is confirmed, as a web order is: the receipt is allocated to the open order.
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, False, Nothing, 2, Nothing, Nothing, salesOrderID, Nothing, Nothing))
+
+            ' Cancel Order warns that cancelling de-allocates the order's receipts.
+            Assert.True(RENNONOR.DataLayer.SalesOrder_Cancel.Execute(salesOrderID).Success)
+            Assert.Equal(20D, RENNONOR.DataLayer.ClientReceipt_Balance.Get(clientID).GetSingleValue(Of Decimal?)(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDRECEIPTAMT).Value)
         Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
