@@ -890,10 +890,13 @@ Namespace Helpers.WooCommerce
               RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(salesOrderID)
 
               ' A receipt imported by an earlier attempt was allocated to the lines imported then; it pays the
-              ' lines imported since as well, as far as it goes.
+              ' lines imported since as well, as far as it goes (one that used up its receipt or the order is left as it is).
               If GeneralHelpers.SafeRows(lastLog, 0)?.Field(Of Boolean)(Silos.WooCommerceImport_LogRetryList.Fields.ISCLIENTRECEIPTSUCCESS) Then
                 For Each allocation As DataRow In RENNONOR.DataLayer.ClientReceiptReconciliation.Get(SalesOrderID:=salesOrderID).Data.Rows
-                  RENNONOR.DataLayer.ClientReceiptReconciliation.Save(allocation.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID), salesOrderID)
+                  Dim allocated = allocation.Field(Of Decimal?)(Silos.ClientReceiptReconciliation.Fields.ALLOCATEDAMT)
+                  If allocated < allocation.Field(Of Decimal?)(Silos.ClientReceiptReconciliation.Fields.RECEIPTAMT) AndAlso allocated < allocation.Field(Of Decimal?)(Silos.ClientReceiptReconciliation.Fields.NETTOTALINCVAT) Then
+                    RENNONOR.DataLayer.ClientReceiptReconciliation.Save(allocation.Field(Of Integer?)(Silos.ClientReceiptReconciliation.Fields.CLIENTRECEIPTID), salesOrderID)
+                  End If
                 Next
               End If
 
