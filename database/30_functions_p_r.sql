@@ -1129,8 +1129,8 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CURRENCYID" int, "GRNIVALUE" n
 LANGUAGE sql STABLE AS $$
   SELECT m_addedbyuid.displayname::varchar,
     m.currencyid::int,
-    (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN 0
-     ELSE coalesce((SELECT round(sum(mv.itemqty * coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0)), 2) FROM purchaseorderline pl JOIN movement mv ON mv.purchaseorderlineid = pl.purchaseorderlineid AND mv.movementtypeid IN (8, 15, 18) WHERE pl.purchaseorderid = m.purchaseorderid), 0) END)::numeric,
+    greatest(coalesce((SELECT round(sum(mv.itemqty * coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0)), 2) FROM purchaseorderline pl JOIN movement mv ON mv.purchaseorderlineid = pl.purchaseorderlineid AND mv.movementtypeid IN (8, 15, 18) WHERE pl.purchaseorderid = m.purchaseorderid), 0)
+     - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid), 0), 0)::numeric,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,

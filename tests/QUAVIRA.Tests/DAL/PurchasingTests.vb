@@ -478,6 +478,20 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub GRNIAnalysisValuesTheGoodsReceivedLessWhatTheOrdersInvoicesCover()
+        ' 12 delivered at 10.00 a bottle (120.00), matched with an invoice of 100.00: 20.00 received and not invoiced
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim invoice = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-GRNI", Nothing, supplierID, 100D, 120D, 20D)
+        Assert.True(RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(CInt(invoice.ReturnValue), orderID).Success)
+
+        Assert.Equal(20D, RENNONOR.DataLayer.PurchaseOrder_GRNIAnalysisList.Get(Nothing, supplierID, Nothing).Data.AsEnumerable.Single().Field(Of Decimal)(Silos.PurchaseOrder_GRNIAnalysisList.Fields.GRNIVALUE))
+    End Sub
+
+    <Fact>
     Public Sub DeletingAMatchedSupplierInvoiceLeavesItsOrderUnallocatedAgain()
         Dim order = AddSupplierAndOrder(4)
         Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
