@@ -492,6 +492,15 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub APurchaseOrdersDeliveryTotalIsAnAmount()
+        ' The printed order's delivery TOTAL takes the amount format, as the Delivery Price above it
+        Dim orderID = AddSupplierAndOrder(1).Field(Of Integer)("purchaseorderid")
+        Assert.True(RENNONOR.DataLayer.DeliveryOrderLine.Save(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1234.5D, Nothing, Nothing, Nothing, orderID, Nothing, Nothing, Nothing, Nothing).Success)
+
+        Assert.Equal(Of Decimal?)(1234.5D, RENNONOR.DataLayer.PurchaseOrder.Get(orderID).GetSingleValue(Of Decimal?)(Silos.PurchaseOrder.Fields.TOTALDELIVERYORDERLINE))
+    End Sub
+
+    <Fact>
     Public Sub DeletingAMatchedSupplierInvoiceLeavesItsOrderUnallocatedAgain()
         Dim order = AddSupplierAndOrder(4)
         Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
