@@ -1734,7 +1734,7 @@ RETURNS TABLE ("CLIENTSTATEMENTID" int, "INVOICEDATE" timestamp, "NETTOTALINCVAT
   "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "UNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientstatementid)::int, (sa1131.invoicedate)::timestamp, (sa1131.nettotalincvat)::numeric,
-    (t.salesorderid)::int, (t.salesorderid)::int, (t.salesorderid::varchar)::varchar,
+    (t.salesorderid)::int, (t.salesorderid)::int, ('SO' || t.salesorderid)::varchar,
     (st1154.stocktypename)::varchar, (t.unallocatedamt)::numeric
   FROM clientstatementsalesorder t
   LEFT JOIN salesorder sa1131 ON sa1131.salesorderid = t.salesorderid

@@ -208,6 +208,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub AStatementNamesEachInvoiceByTheNumberTheInvoiceCarries()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderLine_GiftVoucher.Save(12.5D, Nothing, salesOrderID, Nothing, Nothing))
+            Confirm(salesOrderID)
+            Dim statementID = Saved(RENNONOR.DataLayer.ClientStatement_Generate.Execute(clientID))
+
+            ' The printed invoice's Invoice No is SO<order>, as in the statement's Invoice No column.
+            Assert.Equal("SO" & salesOrderID, RENNONOR.DataLayer.ClientStatementSalesOrder.Get(statementID).GetSingleValue(Of String)(Silos.ClientStatementSalesOrder.Fields.SALESORDERNOTEXT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AStatementsPaymentsTotalTakesARefundOffAsItsPaymentsSummaryDoes()
         Open()
         Try
