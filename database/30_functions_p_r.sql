@@ -1027,7 +1027,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getpurchaseorder(p_purchaseorderid int DEFAULT NULL)
-RETURNS TABLE ("ADMINNOTE" varchar, "CONFIRMEDDATETIME" timestamp, "COUNTDELIVERYORDERLINE" int, "CREDITEXCVAT" numeric, "CURRENCYCODE" varchar, "CURRENCYID" int, "DELIVERYEXCVAT" numeric, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DUTYONLYPURCHASEORDERID" int, "DUTYONLYPURCHASEORDERNO" int, "DUTYONLYSUPPLIERID" int, "EXCHANGERATE" numeric, "GOODSEXCVAT" numeric, "HASLINEITEMS" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "INBONDDELIVERY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDELIVERED" boolean, "ISDRAFT" boolean, "ISNOTPENDING" boolean, "ISPENDING" boolean, "LASTDELIVERYDATETIME" timestamp, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "PURCHASEBYUID" int, "PURCHASEBYUSERDISPLAYNAME" varchar, "PURCHASEBYUSERINITIALS" varchar, "PURCHASEORDERCREDITLINECOUNT" int, "PURCHASEORDERDELIVERYADDRESSTEXT" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINECOUNT" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "PURCHASEORDERTOADDRESSTEXT" varchar, "REDSEXCVAT" numeric, "RELATEDBONDEDPICKLISTREF" varchar, "RELATEDPICKLISTID" int, "RELATEDSALESORDERID" int, "RELATEDSALESORDERNO" int, "SCHEDULEDDELIVERYDATE" date, "SENTDATETIME" timestamp, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "SUPPLIERCONTACTEMAIL" varchar, "SUPPLIERID" int, "SUPPLIERINVOICERECONCILIATIONCOUNT" int, "SUPPLIERNAME" varchar, "SUPPLIERNOTE" varchar, "TOTALCASEEQUIVALENTS" numeric, "TOTALCASES" numeric, "TOTALDELIVERYORDERLINE" varchar, "TOTALEXCVAT" numeric, "TOTALINCCREDITEXCVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int)
+RETURNS TABLE ("ADMINNOTE" varchar, "CONFIRMEDDATETIME" timestamp, "COUNTDELIVERYORDERLINE" int, "CREDITEXCVAT" numeric, "CURRENCYCODE" varchar, "CURRENCYID" int, "DELIVERYEXCVAT" numeric, "DELIVERYLOCATIONID" int, "DELIVERYLOCATIONNAME" varchar, "DUTYONLYPURCHASEORDERID" int, "DUTYONLYPURCHASEORDERNO" int, "DUTYONLYSUPPLIERID" int, "EXCHANGERATE" numeric, "GOODSEXCVAT" numeric, "HASLINEITEMS" boolean, "HASRELATEDBONDEDPICKLIST" boolean, "INBONDDELIVERY" boolean, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "ISDELIVERED" boolean, "ISDRAFT" boolean, "ISNOTPENDING" boolean, "ISPENDING" boolean, "LASTDELIVERYDATETIME" timestamp, "ORDERDATETIME" timestamp, "ORDERSTATUSID" int, "ORDERSTATUSNAME" varchar, "PURCHASEBYUID" int, "PURCHASEBYUSERDISPLAYNAME" varchar, "PURCHASEBYUSERINITIALS" varchar, "PURCHASEORDERCREDITLINECOUNT" int, "PURCHASEORDERDELIVERYADDRESSTEXT" varchar, "PURCHASEORDERID" int, "PURCHASEORDERLINECOUNT" int, "PURCHASEORDERNO" int, "PURCHASEORDERNOTEXT" varchar, "PURCHASEORDERTOADDRESSTEXT" varchar, "REDSEXCVAT" numeric, "RELATEDBONDEDPICKLISTREF" varchar, "RELATEDPICKLISTID" int, "RELATEDSALESORDERID" int, "RELATEDSALESORDERNO" int, "SCHEDULEDDELIVERYDATE" date, "SENTDATETIME" timestamp, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "SUBTITLETEXT" varchar, "SUPPLIERCONTACTEMAIL" varchar, "SUPPLIERID" int, "SUPPLIERINVOICERECONCILIATIONCOUNT" int, "SUPPLIERNAME" varchar, "SUPPLIERNOTE" varchar, "TOTALCASEEQUIVALENTS" numeric, "TOTALCASES" numeric, "TOTALDELIVERYORDERLINE" numeric, "TOTALEXCVAT" numeric, "TOTALINCCREDITEXCVAT" numeric, "TOTALVOLUME" numeric, "TOTALWEIGHT" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT m.adminnote::varchar,
     m.confirmeddatetime::timestamp,
@@ -1083,7 +1083,7 @@ LANGUAGE sql STABLE AS $$
     m.suppliernote::varchar,
     m.totalcaseequivalents::numeric,
     m.totalcases::numeric,
-    ((SELECT sum(d.lineprice) FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid))::varchar,
+    ((SELECT sum(d.lineprice) FROM deliveryorderline d WHERE d.purchaseorderid = m.purchaseorderid))::numeric,
     m.totalexcvat::numeric,
     m.totalinccreditexcvat::numeric,
     m.totalvolume::numeric,
@@ -1129,8 +1129,8 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CURRENCYID" int, "GRNIVALUE" n
 LANGUAGE sql STABLE AS $$
   SELECT m_addedbyuid.displayname::varchar,
     m.currencyid::int,
-    (CASE WHEN EXISTS (SELECT 1 FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid) THEN 0
-     ELSE coalesce((SELECT round(sum(mv.itemqty * coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0)), 2) FROM purchaseorderline pl JOIN movement mv ON mv.purchaseorderlineid = pl.purchaseorderlineid AND mv.movementtypeid IN (8, 15, 18) WHERE pl.purchaseorderid = m.purchaseorderid), 0) END)::numeric,
+    greatest(coalesce((SELECT round(sum(mv.itemqty * coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0)), 2) FROM purchaseorderline pl JOIN movement mv ON mv.purchaseorderlineid = pl.purchaseorderlineid AND mv.movementtypeid IN (8, 15, 18) WHERE pl.purchaseorderid = m.purchaseorderid), 0)
+     - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = m.purchaseorderid), 0), 0)::numeric,
     m.orderdatetime::timestamp,
     ((SELECT s.orderstatusname FROM purchaseorderstatus s WHERE s.orderstatusid = m.orderstatusid))::varchar,
     m.purchaseorderid::int,
