@@ -317,9 +317,9 @@ BEGIN
       notes = coalesce(p_notes, notes), errormessage = coalesce(p_errormessage, errormessage),
       enddatetime = CASE WHEN coalesce(p_eventstatusid, eventstatusid) NOT IN (1, 6) THEN localtimestamp END
     WHERE eventlogid = p_eventlogid;
-    -- a finished immediate run clears the job's request
+    -- a finished immediate run clears the job's request and its requester
     IF coalesce(p_eventstatusid, 1) NOT IN (1, 6) THEN
-      UPDATE dbschedulejob j SET isimmediate = false, immediatedatetime = NULL
+      UPDATE dbschedulejob j SET isimmediate = false, immediatedatetime = NULL, requestedbyuid = NULL
       FROM eventlog e WHERE e.eventlogid = p_eventlogid AND j.jobid = e.jobid AND e.eventtypeid = 2;
     END IF;
   END IF;

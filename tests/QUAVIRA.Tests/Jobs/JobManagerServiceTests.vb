@@ -37,6 +37,29 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub AScheduledRunAfterAnImmediateOneIsLoggedWithNoUser()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                Dim queued = RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing)
+                Assert.True(queued.Success, queued.ExtendedErrorMessage)
+                Assert.True(New JobManagerService.JobManagerService("Job Manager Service").Poll() >= 1)
+
+                ' The Login Session Overnight schedule (ScheduleID 3) runs it as the service does.
+                Dim result = Common.Jobs.JobManager.Execute(jobID:=1616, scheduleID:=3, schedulerID:=1, scheduleDateTime:=Date.Now,
+                    schedulerName:="Job Manager Service", scheduleName:="Login Session Overnight")
+                Assert.True(result.IsSuccess, result.NotesText)
+
+                Dim run As DataRow = LastRun()
+                Assert.Equal("Schedule", run.Field(Of String)(Fields.EVENTTYPENAME))
+                Assert.Null(run.Field(Of String)(Fields.USERNAME))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
         Private Shared Function LastRun() As DataRow
             Dim eventLog = RENNONOR.DataLayer.EventLog_List.Get()
             Assert.True(eventLog.Success, eventLog.ExtendedErrorMessage)
