@@ -51,6 +51,23 @@ Public Class ComboBoxTests
   End Sub
 
   <Fact>
+  Public Sub AClearChoosesNoItemWhoseTextIsEmpty()
+    Dim dt As New DataTable()
+    dt.Columns.Add("REMOTESERVERID", GetType(Integer))
+    dt.Columns.Add("USERNAME", GetType(String))
+    dt.Rows.Add(1, "quavira@quavira.example")
+    dt.Rows.Add(6, "")
+    Dim combo As New ComboBox()
+    combo.Initialize(dt, "REMOTESERVERID", "USERNAME")
+    Using form As New System.Windows.Forms.Form()
+      form.Controls.Add(combo)
+      form.Show()
+      combo.SelectedValue = Nothing
+      Assert.Null(combo.SelectedValue)
+    End Using
+  End Sub
+
+  <Fact>
   Public Sub ClearingAShownListRaisesOneChangeToNothing()
     Dim combo = NewCombo()
     Using form As New System.Windows.Forms.Form()

@@ -113,13 +113,14 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
     ''' <summary>Chooses nothing.</summary>
     Public Sub Clear()
       ' A list bound to data chooses its first row again after the first -1: the second -1 clears it.
-      ' That first row is never chosen, so one change is raised, once nothing is chosen.
+      ' That first row is never chosen, so one change is raised, once nothing is chosen. The empty text goes first: set
+      ' after, it chose an item whose text is empty (a Sender with no user name).
       Dim wasChosen = _combo.SelectedIndex >= 0
       _isClearing = True
+      _combo.Text = ""
       _combo.SelectedIndex = -1
       _combo.SelectedIndex = -1
       _isClearing = False
-      _combo.Text = ""
       If wasChosen AndAlso Not AreEventsSuppressed Then RaiseEvent SelectedValueChanged(Me, EventArgs.Empty)
     End Sub
 
