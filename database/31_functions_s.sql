@@ -789,7 +789,7 @@ CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p
 RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
 LANGUAGE sql STABLE AS $$
   -- One row for the product as it would be added to the order (it need not be on the order yet): the
-  -- client's price (or its exception group's), the list price for the order's client type (or else its parent type, Retail or Trade) and stock type, stock and open demand.
+  -- client's price (or its exception group's), the list price for the order's client type (or else its parent type, Retail or Trade) and stock type, stock and open demand (of a broking order, its selling client's).
   SELECT x.batchsize::int,
     x.brokingitemprice::numeric,
     x.clientpriceid::int,
@@ -808,9 +808,11 @@ LANGUAGE sql STABLE AS $$
           cp.clientpriceid, coalesce(cp.itemprice, gp.itemprice) AS clientitemprice,
           coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productid = p.productid AND pp.clienttypeid IN (s.clienttypeid, s.parentclienttypeid) AND pp.stocktypeid = s.stocktypeid ORDER BY pp.clienttypeid = s.clienttypeid DESC, pp.productpriceid DESC LIMIT 1),
             (SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = CASE WHEN s.stocktypeid IN (3, 5) THEN p.bondedproductpriceid ELSE p.retailproductpriceid END)) AS itemlistprice,
-          (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid AND cs.stocktypeid = s.stocktypeid) AS stockqty,
+          (SELECT sum(cs.stockqty) FROM currentstock cs WHERE cs.productid = p.productid AND cs.stocktypeid = s.stocktypeid
+             AND (s.stocktypeid NOT IN (2, 5) OR cs.clientid = s.sellingclientid)) AS stockqty,
           (SELECT sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid
-            WHERE l.productid = p.productid AND o.orderstatusid IN (4, 5) AND o.stocktypeid = s.stocktypeid) AS outstandingqty
+            WHERE l.productid = p.productid AND o.orderstatusid IN (4, 5) AND o.stocktypeid = s.stocktypeid
+              AND (s.stocktypeid NOT IN (2, 5) OR o.sellingclientid = s.sellingclientid)) AS outstandingqty
         FROM product p
         JOIN salesorder s ON s.salesorderid = p_salesorderid
         LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid

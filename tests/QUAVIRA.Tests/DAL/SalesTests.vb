@@ -478,6 +478,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ABrokingLinesLookUpCountsTheSellingClientsStock()
+        Open()
+        Try
+            Dim buyerID = NewClient(3), sellerID = NewClient(3), otherSellerID = NewClient(3)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' Broking stock at Unit: 4 of the order's selling client, 10 of another client.
+            Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(sellerID, Nothing, productID, 3, 4D, 2).Success)
+            Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(otherSellerID, Nothing, productID, 3, 10D, 2).Success)
+            Dim orderID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, sellingclientid, dispatchlocationid) VALUES (" & buyerID & ", 3, 2, 1, " & sellerID & ", 3) RETURNING salesorderid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+
+            Assert.Equal(CType(4, Integer?), RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, orderID).GetSingleValue(Of Integer?)(Silos.SalesOrderLine_LookUpInfo.Fields.STOCKQTY))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AClientsTownAndCountyGoToSagesTownAndCountyLines()
         Open()
         Try
