@@ -1293,9 +1293,9 @@ LANGUAGE sql STABLE AS $$
     r.actualitemqty / greatest(coalesce(pl.batchsize, 1), 1), pl.batchsize, p_bondedpicklistid, r.bondedpicklistitemid,
     r.bottlingcostexcvat, so.clientporef,
     -- duty paid: what a duty payment took out of bonded stock (a duty paid redemption moves duty paid stock and is not counted again)
-    (SELECT -coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = r.purchaseorderlineid AND m.movementtypeid = 28
+    (SELECT -coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = r.purchaseorderlineid AND m.productid = r.productid AND m.movementtypeid = 28
        AND m.stocktypeid IN (3, 5)),
-    (SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = r.purchaseorderlineid AND m.stocktypeid IN (3, 5)),
+    (SELECT coalesce(sum(m.itemqty), 0) FROM movement m WHERE m.purchaseorderlineid = r.purchaseorderlineid AND m.productid = r.productid AND m.stocktypeid IN (3, 5)),
     r.fromrotationno, r.fromstocklocationid, r.available > 0, coalesce(r.actualitemqty, 0) <> 0,
     coalesce(sl.itemprice, pl.batchprice / greatest(coalesce(pl.batchsize, 1), 1)), r.misccostexcvat, r.notes,
     p.producerid, fn_productfullname(r.productid), r.productid, p.productstrength, p.productvolume, r.purchaseorderlineid,

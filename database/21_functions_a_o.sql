@@ -449,10 +449,10 @@ LANGUAGE sql STABLE AS $$
   LEFT JOIN producer pr407 ON pr407.producerid = pr399.producerid
   LEFT JOIN producttype pr410 ON pr410.producttypeid = pr399.producttypeid
   LEFT JOIN supplier su403 ON su403.supplierid = t.supplierid
-  -- one row for each location and rotation number where the line's bonded stock lies now (transfers move
-  -- it); a line without stock shows its delivery location and rotation number
+  -- one row for each location and rotation number where the line's bonded stock of its wine (not what it was
+  -- bottled into) lies now (transfers move it); a line without stock shows its delivery location and rotation number
   LEFT JOIN LATERAL (SELECT m.locationid, m.rotationno, sum(m.itemqty) AS qty FROM movement m
-                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3
+                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.productid = t.productid AND m.stocktypeid = 3
                      GROUP BY m.locationid, m.rotationno HAVING sum(m.itemqty) <> 0) s ON true
   CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, pu400.deliverylocationid) ELSE s.locationid END AS locationid,
                         CASE WHEN s.qty IS NULL THEN t.deliveryrotationno ELSE s.rotationno END AS rotationno, coalesce(s.qty, 0) AS qty) h
@@ -496,7 +496,7 @@ LANGUAGE sql STABLE AS $$
   FROM purchaseorderline t
   -- where the line's bonded stock lies now, as in usp_getbondedstockpurchasesummary
   LEFT JOIN LATERAL (SELECT m.locationid, m.rotationno, sum(m.itemqty) AS qty FROM movement m
-                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 3
+                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.productid = t.productid AND m.stocktypeid = 3
                      GROUP BY m.locationid, m.rotationno HAVING sum(m.itemqty) <> 0) s ON true
   CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) ELSE s.locationid END AS locationid,
                         CASE WHEN s.qty IS NULL THEN t.deliveryrotationno ELSE s.rotationno END AS rotationno, coalesce(s.qty, 0) AS qty) h

@@ -631,6 +631,27 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub BondedStockBottledIntoAnotherProductIsNoLongerCountedAsTheWineOfItsPurchaseLine()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL1' FROM o, p" &
+            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
+        ' 6 of the 12 bottles bottled in bond into 3 magnums (BS Bottling)
+        Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickList, Nothing, Nothing, "PT-BTL1", Nothing, Nothing, productID, lineID, Nothing, 3D, rows.Field(Of Integer)("magnumid"), Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim overview = RENNONOR.DataLayer.BondedStockPurchaseSummary.Get(ProductID:=productID)
+        Assert.Equal(6D, overview.Data.AsEnumerable.Sum(Function(r) r.Field(Of Decimal)(Silos.BondedStockPurchaseSummary.Fields.CURRENTSTOCKQTY)))
+    End Sub
+
+    <Fact>
     Public Sub ABSDutyPaidRedemptionOffersTheDutyPaidDepotsAsToDepot()
         ' Add Bonded Pick List after a BS Duty Payment opens a BS Duty Paid Redemption to depot 3; a BS Transfer goes to a bond.
         Dim ids = Function(typeID As Integer) RENNONOR.DataLayer.Location_ByBondedPickListType.Get(typeID).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer?)(Silos.Location_ByBondedPickListType.Fields.LOCATIONID)).ToList
