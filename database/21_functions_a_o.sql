@@ -519,9 +519,10 @@ LANGUAGE sql STABLE AS $$
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
     (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (pl.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar, (t.salesorderid)::int,
-    (t.salesorderlineid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
+    ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar, (sl.salesorderid)::int,
+    (t.salesorderlineid)::int, ('SO' || sl.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
+  LEFT JOIN salesorderline sl ON sl.salesorderlineid = t.salesorderlineid
   LEFT JOIN client cl482 ON cl482.clientid = t.clientid
   LEFT JOIN location lo480 ON lo480.locationid = t.locationid
   LEFT JOIN movementtype mo477 ON mo477.movementtypeid = t.movementtypeid

@@ -556,6 +556,24 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AHoldingsStockMovementHistoryNamesItsSalesOrderOnThePickListsMoves()
+        ' 6 held in bond from a sale; 2 of them redeemed (CBS Bonded Redemption)
+        Dim rows = AddRows(
+            "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
+            " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 127, 127 FROM c RETURNING salesorderid)," &
+            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno) SELECT so.salesorderid, p.productid, 1, 6, 6, 10, 6, 'PT-SMH1' FROM so, p RETURNING salesorderid, salesorderlineid)" &
+            " SELECT p.productid, c.clientid, l.salesorderid, l.salesorderlineid, dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-SMH1', p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid) FROM p, c, l")
+        Dim value = Function(name As String) rows.Field(Of Integer)(name)
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 7, value("clientid"), 127, Nothing, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(2D, pickListID, Nothing, Nothing, "PT-SMH1", 4, Nothing, value("productid"), Nothing, value("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickList_ClientBondedRedemption.Execute(pickListID).Success)
+
+        Dim history = RENNONOR.DataLayer.BondedStockSaleDetails.Get(value("clientid"), Nothing, value("salesorderlineid")).Data.AsEnumerable
+        Assert.All(history, Sub(r) Assert.Equal("SO" & value("salesorderid") & "/" & value("salesorderlineid"), r.Field(Of String)(Silos.BondedStockSaleDetails.Fields.SALESORDERLINENOTEXT)))
+    End Sub
+
+    <Fact>
     Public Sub AHoldingsDutyOnlySalesListOnlyTheDutyPaidOnThatHolding()
         ' A client holds two wines bought in bond (each from its own purchase line); one CBS Duty Payment pays the duty on both
         Dim rows = AddRows(
