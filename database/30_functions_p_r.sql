@@ -827,7 +827,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getproductprice_invalidimport()
-RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTPRICEID" int, "PRODUCTTYPENAME" varchar, "ROWNO" int, "RRP" varchar, "STOCKTYPENAME" varchar)
+RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ITEMCOSTPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTPRICEID" int, "PRODUCTTYPENAME" varchar, "ROWNO" int, "RRP" numeric, "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m_productpriceid_clienttypeid.clienttypename::varchar,
     m.errormessage::varchar,
@@ -836,7 +836,7 @@ LANGUAGE sql STABLE AS $$
     m.productpriceid::int,
     ((SELECT t.producttypename FROM producttype t WHERE t.producttypeid = m_productpriceid_productid.producttypeid))::varchar,
     m.rowno::int,
-    ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
+    ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::numeric,
     m_productpriceid_stocktypeid.stocktypename::varchar
   FROM productpriceimport m
   LEFT JOIN productprice m_productpriceid ON m_productpriceid.productpriceid = m.productpriceid
@@ -849,7 +849,7 @@ $$;
 
 -- VAT is charged on duty paid and duty only prices, not on bonded or broking ones.
 CREATE FUNCTION usp_getproductprice_list(p_dbsearchtext varchar DEFAULT NULL, p_clienttypeid int DEFAULT NULL, p_isagency boolean DEFAULT NULL, p_isagencyorvindies boolean DEFAULT NULL, p_isbiodynamic boolean DEFAULT NULL, p_isfinewine boolean DEFAULT NULL, p_isnotagencyandnotvindies boolean DEFAULT NULL, p_isorganic boolean DEFAULT NULL, p_issparkling boolean DEFAULT NULL, p_isvegan boolean DEFAULT NULL, p_isvegetarian boolean DEFAULT NULL, p_isvindies boolean DEFAULT NULL, p_producerid int DEFAULT NULL, p_productcategoryid int DEFAULT NULL, p_productid int DEFAULT NULL, p_productsubcategoryid int DEFAULT NULL, p_producttypeid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_filtersupplierid int DEFAULT NULL, p_maxproductstrength numeric DEFAULT NULL, p_minproductstrength numeric DEFAULT NULL)
-RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "FILTERSUPPLIERID" int, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "MARGIN" numeric, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRICEEXCVAT" numeric, "PRICEINCVAT" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTPRICEID" int, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "RRP" varchar, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "VAT" numeric)
+RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "FILTERSUPPLIERID" int, "ISACTIVE" boolean, "ISAGENCY" boolean, "ISAGENCYORVINDIES" boolean, "ISBIODYNAMIC" boolean, "ISFINEWINE" boolean, "ISNOTAGENCYANDNOTVINDIES" boolean, "ISORGANIC" boolean, "ISSPARKLING" boolean, "ISVEGAN" boolean, "ISVEGETARIAN" boolean, "ISVINDIES" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "MARGIN" numeric, "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRICEEXCVAT" numeric, "PRICEINCVAT" numeric, "PRODUCERID" int, "PRODUCTCATEGORYID" int, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTPRICEID" int, "PRODUCTSTRENGTH" numeric, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar, "RRP" numeric, "STOCKTYPEID" int, "STOCKTYPENAME" varchar, "VAT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT m.clienttypeid::int,
     m_clienttypeid.clienttypename::varchar,
@@ -881,7 +881,7 @@ LANGUAGE sql STABLE AS $$
     m_productid.productsubcategoryid::int,
     m_productid.producttypeid::int,
     m_productid_producttypeid.producttypename::varchar,
-    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::varchar,
+    ((SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = m_productid.retailproductpriceid))::numeric,
     m.stocktypeid::int,
     m_stocktypeid.stocktypename::varchar,
     (m.itemprice - round(m.itemprice / (1 + fn_vatrate(CASE WHEN m.stocktypeid IN (1, 4) THEN m_productid.vattypeid END)), 2))::numeric
@@ -916,7 +916,7 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 CREATE FUNCTION usp_getproductprice_validimport()
-RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ISVALID" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTPRICEID" int, "PRODUCTTYPENAME" varchar, "ROWNO" int, "RRP" varchar, "STOCKTYPENAME" varchar)
+RETURNS TABLE ("CLIENTTYPENAME" varchar, "ERRORMESSAGE" varchar, "ISVALID" boolean, "ITEMCOSTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTFULLNAME" varchar, "PRODUCTPRICEID" int, "PRODUCTTYPENAME" varchar, "ROWNO" int, "RRP" numeric, "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT m_productpriceid_clienttypeid.clienttypename::varchar,
     m.errormessage::varchar,
@@ -927,7 +927,7 @@ LANGUAGE sql STABLE AS $$
     m.productpriceid::int,
     ((SELECT t.producttypename FROM producttype t WHERE t.producttypeid = m_productpriceid_productid.producttypeid))::varchar,
     m.rowno::int,
-    ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::varchar,
+    ((SELECT r.itemprice FROM productprice pp JOIN product p ON p.productid = pp.productid JOIN productprice r ON r.productpriceid = p.retailproductpriceid WHERE pp.productpriceid = m.productpriceid))::numeric,
     m_productpriceid_stocktypeid.stocktypename::varchar
   FROM productpriceimport m
   LEFT JOIN productprice m_productpriceid ON m_productpriceid.productpriceid = m.productpriceid

@@ -151,6 +151,22 @@ Public Class PriceAndInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub AProductPricesRRPIsAnAmount()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 7D, clientID)
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Retail, productID, Constants.Enums.StockType.DutyPaid, 18D, Nothing).Success)
+
+            Dim listed = RENNONOR.DataLayer.ProductPrice_List.Get(ProductID:=productID)
+
+            Assert.Equal(CType(18D, Decimal?), listed.GetSingleValue(Of Decimal?)(Silos.ProductPrice_List.Fields.RRP))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnOrdersSalesAnalysisLinesAddUpToItsNetTotalWithItsCreditAndDelivery()
         OpenAsAdmin()
         Try
