@@ -1299,7 +1299,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" 
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientpricegroupid)::int, (t.clientpricegroupname)::varchar
   FROM clientpricegroup t
-  WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
+  WHERE (p_clientid IS NULL OR EXISTS (SELECT 1 FROM client c WHERE c.clientid = p_clientid AND c.clientpricegroupid = t.clientpricegroupid))
     AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
   ORDER BY 1
 $$;

@@ -543,6 +543,22 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ExceptionGroupsFilteredByAClientListTheClientsGroup()
+        Open()
+        Try
+            Dim groupID = Saved(RENNONOR.DataLayer.ClientPriceGroup.Save(Nothing, "Sales test group " & Guid.NewGuid().ToString("N").Substring(0, 8)))
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), groupID, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+
+            Dim groups = RENNONOR.DataLayer.ClientPriceGroup.Get(clientID, Nothing)
+
+            Assert.Equal(CType(groupID, Integer?), groups.GetSingleValue(Of Integer?)(Silos.ClientPriceGroup.Fields.CLIENTPRICEGROUPID))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnOrderGeneratedFromExceptionPricesHasTheLinesOfAHandAddedLine()
         Open()
         Try
