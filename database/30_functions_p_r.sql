@@ -1710,12 +1710,16 @@ BEGIN
     END IF;
   END IF;
   -- The price of its kind becomes the product's, as Product Details edits them: Retail (client type 1, duty paid),
-  -- Trade (client type 3, duty paid) and Bonded (stock type 3).
+  -- Trade (client type 3, duty paid) and Bonded (stock type 3). A price changed to another kind or product gives way
+  -- to the product's latest price left of that kind.
   UPDATE product SET
-    retailproductpriceid = CASE WHEN p_stocktypeid = 1 AND p_clienttypeid = 1 THEN p_productpriceid ELSE retailproductpriceid END,
-    tradeproductpriceid = CASE WHEN p_stocktypeid = 1 AND p_clienttypeid = 3 THEN p_productpriceid ELSE tradeproductpriceid END,
-    bondedproductpriceid = CASE WHEN p_stocktypeid = 3 THEN p_productpriceid ELSE bondedproductpriceid END
-  WHERE productid = p_productid;
+    retailproductpriceid = CASE WHEN productid = p_productid AND p_stocktypeid = 1 AND p_clienttypeid = 1 THEN p_productpriceid
+      WHEN retailproductpriceid = p_productpriceid THEN (SELECT max(pp.productpriceid) FROM productprice pp WHERE pp.productid = product.productid AND pp.clienttypeid = 1 AND pp.stocktypeid = 1) ELSE retailproductpriceid END,
+    tradeproductpriceid = CASE WHEN productid = p_productid AND p_stocktypeid = 1 AND p_clienttypeid = 3 THEN p_productpriceid
+      WHEN tradeproductpriceid = p_productpriceid THEN (SELECT max(pp.productpriceid) FROM productprice pp WHERE pp.productid = product.productid AND pp.clienttypeid = 3 AND pp.stocktypeid = 1) ELSE tradeproductpriceid END,
+    bondedproductpriceid = CASE WHEN productid = p_productid AND p_stocktypeid = 3 THEN p_productpriceid
+      WHEN bondedproductpriceid = p_productpriceid THEN (SELECT max(pp.productpriceid) FROM productprice pp WHERE pp.productid = product.productid AND pp.stocktypeid = 3) ELSE bondedproductpriceid END
+  WHERE productid = p_productid OR p_productpriceid IN (retailproductpriceid, tradeproductpriceid, bondedproductpriceid);
 END $$;
 
 CREATE FUNCTION usp_saveproductpriceimport(p_isvalid boolean DEFAULT NULL, p_errormessage varchar DEFAULT NULL, p_rowno int DEFAULT NULL, p_itemprice numeric DEFAULT NULL, INOUT p_productpriceid int DEFAULT NULL)

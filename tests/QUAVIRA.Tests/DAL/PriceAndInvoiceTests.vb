@@ -47,6 +47,24 @@ Public Class PriceAndInvoiceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ATradePriceChangedToAnotherClientTypeIsNoLongerTheProductsTradePrice()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 7D, clientID)
+            Dim trade = RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Trade, productID, Constants.Enums.StockType.DutyPaid, 14.4D, Nothing)
+            Assert.True(trade.Success, trade.ExtendedErrorMessage)
+
+            ' Product Prices: the row's Client Type changed from Trade to Private.
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Private, productID, Constants.Enums.StockType.DutyPaid, 14.4D, trade.ReturnValue).Success)
+
+            Assert.Null(RENNONOR.DataLayer.Product.Get(productID).GetSingleValue(Of Decimal?)(Silos.Product.Fields.TRADEPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
     ''' <summary>An active wine of the given VAT type and item cost, and a client; returns the product.</summary>
     Private Shared Function NewWine(vatTypeID As Integer, itemCostPrice As Decimal, ByRef clientID As Integer) As Integer
         Dim client = RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "vat client " & Guid.NewGuid.ToString("N").Substring(0, 8), Nothing, Nothing, 2,
