@@ -693,6 +693,28 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ABSBottlingItemSavedWithoutAnItemQtyBottlesTheWholeHoldingOfItsRow()
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL2' FROM o, p" &
+            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid"), magnumID = rows.Field(Of Integer)("magnumid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
+        ' The item editor gives the holding of the row a To Product and To Item Qty, but no Item Qty: its 12 bottles go into 6 magnums.
+        Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
+        Dim stockLocationID = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=pickList, ProductID:=productID).GetSingleValue(Of Integer?)(Silos.BondedPickListItem_List.Fields.FROMSTOCKLOCATIONID)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(Nothing, pickList, Nothing, 0D, "PT-BTL2", stockLocationID, 0D, productID, lineID, Nothing, 6D, magnumID, Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim stock = AddRows("SELECT dbo.fn_stock_qty(" & productID & ", " & stockLocationID & ") AS wine, dbo.fn_stock_qty(" & magnumID & ", " & stockLocationID & ") AS magnum")
+        Assert.Equal({0D, 6D}, {stock.Field(Of Decimal)("wine"), stock.Field(Of Decimal)("magnum")})
+    End Sub
+
+    <Fact>
     Public Sub ABSDutyPaidRedemptionOffersTheDutyPaidDepotsAsToDepot()
         ' Add Bonded Pick List after a BS Duty Payment opens a BS Duty Paid Redemption to depot 3; a BS Transfer goes to a bond.
         Dim ids = Function(typeID As Integer) RENNONOR.DataLayer.Location_ByBondedPickListType.Get(typeID).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer?)(Silos.Location_ByBondedPickListType.Fields.LOCATIONID)).ToList
