@@ -256,8 +256,8 @@ BEGIN
   RAISE NOTICE '% client receipt(s) to post to Sage', n;
 END $$;
 
--- Supplier invoices that Sage does not have, as purchase invoices (type 6); a foreign currency invoice
--- carries its foreign amount and rate.
+-- Supplier invoices that Sage does not have, as purchase invoices (type 6) or, for a credit, purchase credits
+-- (type 7); a foreign currency invoice carries its foreign amount and rate.
 CREATE FUNCTION usp_processsage_populateexportsupplierinvoice()
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
@@ -265,18 +265,18 @@ BEGIN
   DELETE FROM sage_exporttransaction WHERE category = 'SupplierInvoice' AND errortext IS NULL;
   INSERT INTO sage_exporttransaction (category, supplierinvoiceid, type, account_ref, transactiondate, inv_ref, details,
     net_amount, tax_amount, currency, foreign_net_amount, foreign_rate, nominal_code, tax_code)
-  SELECT 'SupplierInvoice', si.supplierinvoiceid, 6, fn_sage_supplierref(si.supplierid), si.invoicedate,
+  SELECT 'SupplierInvoice', si.supplierinvoiceid, CASE WHEN si.totalexcvat < 0 THEN 7 ELSE 6 END, fn_sage_supplierref(si.supplierid), si.invoicedate,
     coalesce(si.invoiceno, 'SI' || si.supplierinvoiceid), left(coalesce(si.notes, 'Supplier invoice ' || si.invoiceno), 60),
-    round(coalesce(si.totalexcvat, 0) / coalesce(nullif(cu.exchangerate, 0), 1), 2),
-    round(coalesce(si.totalvat, 0) / coalesce(nullif(cu.exchangerate, 0), 1), 2),
-    coalesce(cu.sagecurrency, 0), CASE WHEN coalesce(cu.exchangerate, 1) <> 1 THEN si.totalexcvat END,
+    abs(round(coalesce(si.totalexcvat, 0) / coalesce(nullif(cu.exchangerate, 0), 1), 2)),
+    abs(round(coalesce(si.totalvat, 0) / coalesce(nullif(cu.exchangerate, 0), 1), 2)),
+    coalesce(cu.sagecurrency, 0), CASE WHEN coalesce(cu.exchangerate, 1) <> 1 THEN abs(si.totalexcvat) END,
     CASE WHEN coalesce(cu.exchangerate, 1) <> 1 THEN cu.exchangerate END, '5000',
     CASE WHEN coalesce(si.totalvat, 0) <> 0 THEN 'T1' ELSE 'T0' END
   FROM supplierinvoice si LEFT JOIN currency cu ON cu.currencyid = si.currencyid
-  WHERE coalesce(si.totalexcvat, 0) > 0
+  WHERE coalesce(si.totalexcvat, 0) <> 0
     AND NOT EXISTS (SELECT 1 FROM sage_exporttransaction e WHERE e.category = 'SupplierInvoice' AND e.supplierinvoiceid = si.supplierinvoiceid)
     AND NOT EXISTS (SELECT 1 FROM sage_importtransaction i WHERE i.inv_ref = coalesce(si.invoiceno, 'SI' || si.supplierinvoiceid)
-                    AND i.type = 6 AND i.account_ref = fn_sage_supplierref(si.supplierid));
+                    AND i.type IN (6, 7) AND i.account_ref = fn_sage_supplierref(si.supplierid));
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% supplier invoice(s) to post to Sage', n;
 END $$;

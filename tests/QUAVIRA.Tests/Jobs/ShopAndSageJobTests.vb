@@ -288,6 +288,23 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ASuppliersCreditNoteIsPostedToSageAsAPurchaseCredit()
+            Open()
+            Try
+                Dim invoiceNo As String = $"CN-{Guid.NewGuid():N}".Substring(0, 15)
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('Test Supplier {invoiceNo}', true, 1) RETURNING supplierid")
+                Dim saved = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, invoiceNo, Nothing, supplierID, -30D, -36D, -6D)
+                Assert.True(saved.Success, saved.ExtendedErrorMessage)
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends the supplier and posts it
+
+                Assert.Equal(1L, SqlValue($"SELECT count(*) FROM dbo.sage_importtransaction WHERE inv_ref = '{invoiceNo}' AND type = 7"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>
