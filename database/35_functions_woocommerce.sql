@@ -22,8 +22,8 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 -- What the shop should hold: every product listed for the web, duty paid and in bond, with its price and
--- the stock of the shop's duty paid or bonded location; the categories (product categories, then their
--- sub-categories) and the tags.
+-- the stock of the shop's duty paid or bonded location (in bond by the case, as its shop orders are imported);
+-- the categories (product categories, then their sub-categories) and the tags.
 CREATE FUNCTION usp_processwoocommerceexport_refresh()
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE v_dp int; v_ib int; n int;
@@ -47,15 +47,17 @@ BEGIN
     coalesce(nullif(p.productcode, ''), 'P' || p.productid) || CASE WHEN b.isbonded THEN '-IB' ELSE '' END,
     concat_ws(' ', pr.producername, p.productname, p.vintage::varchar) || CASE WHEN b.isbonded THEN ' (In Bond)' ELSE '' END,
     p.longtastingnote, p.shorttastingnote,
-    (SELECT pp.itemprice FROM productprice pp
+    (SELECT pp.itemprice * CASE WHEN b.isbonded THEN coalesce(pt.defaultclientbatchsize, 12) ELSE 1 END FROM productprice pp
      WHERE pp.productpriceid = CASE WHEN b.isbonded THEN p.bondedproductpriceid ELSE p.retailproductpriceid END),
     greatest(floor(coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
                              WHERE cs.productid = p.productid AND cs.clientid IS NULL AND sl.locationid = CASE WHEN b.isbonded THEN v_ib ELSE v_dp END
-                               AND cs.stocktypeid = CASE WHEN b.isbonded THEN 3 ELSE 1 END), 0)), 0)::int,
+                               AND cs.stocktypeid = CASE WHEN b.isbonded THEN 3 ELSE 1 END), 0)
+                   / CASE WHEN b.isbonded THEN coalesce(pt.defaultclientbatchsize, 12) ELSE 1 END), 0)::int,
     'publish', CASE WHEN b.isbonded THEN 'none' ELSE 'taxable' END, false
   FROM product p
   CROSS JOIN (VALUES (false), (true)) b (isbonded)
   LEFT JOIN producer pr ON pr.producerid = p.producerid
+  LEFT JOIN producttype pt ON pt.producttypeid = p.producttypeid
   WHERE CASE WHEN b.isbonded THEN coalesce(p.iswebbonded, false) ELSE coalesce(p.iswebdutypaid, false) END
      OR EXISTS (SELECT 1 FROM woocommerceexport_product x WHERE x.productid = p.productid AND x.isbonded = b.isbonded)
   ON CONFLICT (productid, isbonded) DO UPDATE SET sku = excluded.sku, name = excluded.name, description = excluded.description,

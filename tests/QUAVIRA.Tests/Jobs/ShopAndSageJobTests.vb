@@ -152,6 +152,29 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductInBondIsListedInTheShopByTheCaseAsItsOrdersAreImported()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebifstock) " &
+                                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
+                ' 10.00 a bottle in bond, and 24 bottles in bond at the shop's bonded location: two cases of 12.
+                SqlValue($"WITH pp AS (INSERT INTO dbo.productprice (productid, stocktypeid, itemprice) VALUES ({productID}, 3, 10) RETURNING productpriceid) " &
+                         $"UPDATE dbo.product SET bondedproductpriceid = (SELECT productpriceid FROM pp) WHERE productid = {productID} RETURNING productid")
+                SqlValue($"INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) SELECT {productID}, min(sl.stocklocationid), 3, 24 " &
+                         $"FROM dbo.config c JOIN dbo.stocklocation sl ON sl.locationid = c.woocommercebondedlocationid RETURNING currentstockid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+
+                ' The import takes a shop order's quantity of it as cases of its case size and its price as the case's.
+                Assert.Equal(12, SqlValue($"SELECT ""CASESIZE"" FROM dbo.usp_getwoocommerceexport_productbysku('{sku}-IB')"))
+                Assert.Equal("120.00|2", SqlValue($"SELECT regularprice::numeric(10, 2) || '|' || stockquantity FROM dbo.woocommerceexport_product WHERE sku = '{sku}-IB'"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnImportedShopOrderIsSoldByTheShopsUserTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
