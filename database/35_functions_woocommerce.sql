@@ -88,12 +88,15 @@ BEGIN
   RAISE NOTICE 'WooCommerce export refreshed: % product(s) listed', (SELECT count(*) FROM woocommerceexport_product WHERE isweb);
 END $$;
 
--- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID; a listed row
--- that the shop holds in another status (a removal leaves it draft) is sent again, and one that is no longer listed is
--- removed once, while the shop does not yet hold it as draft.
+-- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID, and one whose ID the
+-- shop no longer holds (none came back from it) is added again; a listed row that the shop holds in another status
+-- (a removal leaves it draft) is sent again, and one that is no longer listed is removed once, while the shop does not
+-- yet hold it as draft.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
+  UPDATE woocommerceexport_product e SET woocommerceproductid = NULL WHERE e.woocommerceproductid IS NOT NULL
+    AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid);
   UPDATE woocommerceexport_product e SET woocommerceproductid = i.woocommerceproductid, prevname = coalesce(e.prevname, i.name)
   FROM woocommerceimport_product i WHERE e.woocommerceproductid IS NULL AND i.sku = e.sku;
   UPDATE woocommerceexport_product e SET

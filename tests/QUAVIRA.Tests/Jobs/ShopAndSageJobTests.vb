@@ -175,6 +175,24 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AListedProductTheShopNoLongerHoldsIsAddedAgainNotUpdated()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                ' Sent once to a shop that no longer holds it (no product of that ID came back from the shop).
+                SqlValue($"WITH p AS (INSERT INTO dbo.product (productname, producttypeid, vattypeid, isactive) VALUES ('{sku}', 1, 1, true) RETURNING productid) " &
+                         $"INSERT INTO dbo.woocommerceexport_product (productid, isbonded, sku, name, regularprice, status, taxstatus, isweb, woocommerceproductid) " &
+                         $"SELECT productid, false, '{sku}', '{sku}', 12, 'publish', 'taxable', true, 2000000000 FROM p RETURNING exportproductid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal("true|false", SqlValue($"SELECT isadd || '|' || isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnImportedShopOrderIsSoldByTheShopsUserTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
