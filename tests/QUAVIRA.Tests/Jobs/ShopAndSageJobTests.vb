@@ -152,6 +152,47 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductInBondIsListedInTheShopByTheCaseAsItsOrdersAreImported()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebifstock) " &
+                                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
+                ' 10.00 a bottle in bond, and 24 bottles in bond at the shop's bonded location: two cases of 12.
+                SqlValue($"WITH pp AS (INSERT INTO dbo.productprice (productid, stocktypeid, itemprice) VALUES ({productID}, 3, 10) RETURNING productpriceid) " &
+                         $"UPDATE dbo.product SET bondedproductpriceid = (SELECT productpriceid FROM pp) WHERE productid = {productID} RETURNING productid")
+                SqlValue($"INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) SELECT {productID}, min(sl.stocklocationid), 3, 24 " &
+                         $"FROM dbo.config c JOIN dbo.stocklocation sl ON sl.locationid = c.woocommercebondedlocationid RETURNING currentstockid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+
+                ' The import takes a shop order's quantity of it as cases of its case size and its price as the case's.
+                Assert.Equal(12, SqlValue($"SELECT ""CASESIZE"" FROM dbo.usp_getwoocommerceexport_productbysku('{sku}-IB')"))
+                Assert.Equal("120.00|2", SqlValue($"SELECT regularprice::numeric(10, 2) || '|' || stockquantity FROM dbo.woocommerceexport_product WHERE sku = '{sku}-IB'"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AListedProductTheShopNoLongerHoldsIsAddedAgainNotUpdated()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                ' Sent once to a shop that no longer holds it (no product of that ID came back from the shop).
+                SqlValue($"WITH p AS (INSERT INTO dbo.product (productname, producttypeid, vattypeid, isactive) VALUES ('{sku}', 1, 1, true) RETURNING productid) " &
+                         $"INSERT INTO dbo.woocommerceexport_product (productid, isbonded, sku, name, regularprice, status, taxstatus, isweb, woocommerceproductid) " &
+                         $"SELECT productid, false, '{sku}', '{sku}', 12, 'publish', 'taxable', true, 2000000000 FROM p RETURNING exportproductid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal("true|false", SqlValue($"SELECT isadd || '|' || isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnImportedShopOrderIsSoldByTheShopsUserTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
@@ -283,6 +324,23 @@ Namespace Jobs
 
                 Assert.Equal(1L, SqlValue($"SELECT count(*) FROM dbo.sage_importtransaction WHERE internal_ref = 'CR{receiptID}' AND type = 3"))
                 Assert.Equal(0L, SqlValue($"SELECT count(*) FROM dbo.sage_exporttransaction WHERE clientreceiptid = {receiptID}"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ASuppliersCreditNoteIsPostedToSageAsAPurchaseCredit()
+            Open()
+            Try
+                Dim invoiceNo As String = $"CN-{Guid.NewGuid():N}".Substring(0, 15)
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('Test Supplier {invoiceNo}', true, 1) RETURNING supplierid")
+                Dim saved = RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, invoiceNo, Nothing, supplierID, -30D, -36D, -6D)
+                Assert.True(saved.Success, saved.ExtendedErrorMessage)
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends the supplier and posts it
+
+                Assert.Equal(1L, SqlValue($"SELECT count(*) FROM dbo.sage_importtransaction WHERE inv_ref = '{invoiceNo}' AND type = 7"))
             Finally
                 RENNONOR.DataLayer.CloseConn()
             End Try
