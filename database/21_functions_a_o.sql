@@ -2817,7 +2817,7 @@ LANGUAGE sql STABLE AS $$
   SELECT (pr1539.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (coalesce(t.stockqty > 0, false))::boolean, (coalesce(lo1538.isactive, false))::boolean,
+    (coalesce(t.stockqty > 0, false))::boolean, (coalesce(pr1539.isactive, false))::boolean,
     (coalesce(pr1539.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
     (coalesce(pr1539.isbiodynamic, false))::boolean, (coalesce(pr1539.isfinewine, false))::boolean,
@@ -2848,7 +2848,7 @@ LANGUAGE sql STABLE AS $$
     AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1538.locationname)::varchar, (pr1547.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR pr1539.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(t.stockqty > 0, false))
-    AND (NOT coalesce(p_isactive, false) OR coalesce(lo1538.isactive, false))
+    AND (NOT coalesce(p_isactive, false) OR coalesce(pr1539.isactive, false))
     AND (NOT coalesce(p_isagency, false) OR coalesce(pr1539.isagency, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1539.isbiodynamic, false))

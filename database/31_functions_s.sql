@@ -1420,10 +1420,10 @@ LANGUAGE sql STABLE AS $$
     (fn_productfullname(m_productid.productid))::varchar,
     m.productid::int,
     (90)::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid))::numeric,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid AND cs.clientid IS NULL))::numeric,
     m.stocktargetid::int,
     m_productid_supplierpriceid.supplierid::int,
-    (CASE WHEN coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid), 0) < coalesce(m.minqty, 0) THEN 3 ELSE 1 END)::int
+    (CASE WHEN coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid AND cs.clientid IS NULL), 0) < coalesce(m.minqty, 0) THEN 3 ELSE 1 END)::int
   FROM stocktarget m
   LEFT JOIN stocklocation m_defaultstocklocationid ON m_defaultstocklocationid.stocklocationid = m.defaultstocklocationid
   LEFT JOIN location m_locationid ON m_locationid.locationid = m.locationid

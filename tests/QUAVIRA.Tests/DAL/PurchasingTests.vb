@@ -651,6 +651,26 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AStockTargetsStockIsOurStockAtTheDepotNotAClientsBrokingStockThere()
+        Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
+        Dim clientID = AddRows("INSERT INTO dbo.client (clientname) VALUES ('PurchasingTests Client') RETURNING clientid").Field(Of Integer)("clientid")
+        AddRows("SELECT dbo.fn_movement_add(1, " & productID & ", 2, 1, 4), dbo.fn_movement_add(1, " & productID & ", 2, 2, 20, " & clientID & ")")
+        Assert.True(RENNONOR.DataLayer.StockTarget.Save(Nothing, 2, 24D, 6D, productID, Nothing, False, Nothing).Success)
+
+        Dim target = RENNONOR.DataLayer.StockTarget_List.Get(ProductID:=productID).Data.Rows(0)
+        Assert.Equal("4|3", CInt(target.Field(Of Decimal)(Silos.StockTarget_List.Fields.STOCKQTY)) & "|" & target.Field(Of Integer)(Silos.StockTarget_List.Fields.TRAFFICLIGHTID))
+    End Sub
+
+    <Fact>
+    Public Sub DepotStockActiveOnlyLeavesOutAProductNoLongerActive()
+        Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', false, 1) RETURNING productid").Field(Of Integer)("productid")
+        AddRows("SELECT dbo.fn_movement_add(1, " & productID & ", 2, 1, 6)")
+
+        Assert.Equal(1, RENNONOR.DataLayer.Movement_LocationStock_DutyPaidList.Get(ProductID:=productID).Data.Rows.Count)
+        Assert.Equal(0, RENNONOR.DataLayer.Movement_LocationStock_DutyPaidList.Get(IsActive:=True, ProductID:=productID).Data.Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub DutyPaidRedemptionsCountOnlyTheDutyPaidStockTakenOutOfBond()
         Dim rows = AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
