@@ -335,7 +335,8 @@ BEGIN
   INSERT INTO salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salebyuid, salelocationid, dispatchlocationid,
     relatedpicklistid, orderdatetime, invoiceaddressid, confirmeddatetime, confirmedbyuid, invoicedate, invoiceduedate)
   SELECT c.clientid, c.clienttypeid, 4, 4, fn_currentdbuserid(), b.fromlocationid, b.fromlocationid, NULL, localtimestamp,
-    fn_client_mainaddressid(c.clientid, false), localtimestamp, fn_currentdbuserid(), current_date, current_date + coalesce(c.creditdays, 0)
+    fn_client_mainaddressid(c.clientid, false), localtimestamp, fn_currentdbuserid(), current_date,
+    CASE WHEN c.creditfromtypeid = 2 THEN (date_trunc('month', current_date) + interval '1 month - 1 day')::date ELSE current_date END + coalesce(c.creditdays, 0)
   FROM client c WHERE c.clientid = b.clientid RETURNING salesorderid INTO p_salesorderid;
   INSERT INTO salesorderline (salesorderid, clientid, productid, producttypeid, itemqty, requestedqty, itemprice, itemlistprice,
     relatedpurchaseorderlineid, notes)

@@ -148,7 +148,7 @@ BEGIN
   END IF;
   UPDATE salesorder SET orderstatusid = 4, confirmeddatetime = localtimestamp, confirmedbyuid = fn_currentdbuserid(),
     invoicedate = current_date,
-    invoiceduedate = coalesce(invoiceduedate, current_date + coalesce((SELECT creditdays FROM client WHERE clientid = s.clientid), 0))
+    invoiceduedate = coalesce(invoiceduedate, (SELECT CASE WHEN creditfromtypeid = 2 THEN (date_trunc('month', current_date) + interval '1 month - 1 day')::date ELSE current_date END + coalesce(creditdays, 0) FROM client WHERE clientid = s.clientid))
   WHERE salesorderid = p_salesorderid;
   PERFORM usp_processsalesorderline_calctotals(p_salesorderid);
   PERFORM usp_processsalesorder_calctotals(p_salesorderid);

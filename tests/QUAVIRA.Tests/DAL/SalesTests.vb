@@ -225,6 +225,25 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub AMonthEndClientsInvoiceFallsDueItsCreditDaysAfterTheMonthEnd()
+        Open()
+        Try
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, 3,
+                30, Nothing, 2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim salesOrderID = NewOrder(clientID)
+            Confirm(salesOrderID)
+
+            ' Credit From Month End: 30 days from the end of the invoice's month.
+            Dim order = RENNONOR.DataLayer.SalesOrder.Get(salesOrderID)
+            Dim invoiceDate = order.GetSingleValue(Of Date)(Silos.SalesOrder.Fields.INVOICEDATE)
+            Dim monthEnd = New Date(invoiceDate.Year, invoiceDate.Month, 1).AddMonths(1).AddDays(-1)
+            Assert.Equal(monthEnd.AddDays(30), order.GetSingleValue(Of Date)(Silos.SalesOrder.Fields.INVOICEDUEDATE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AStatementsPaymentsTotalTakesARefundOffAsItsPaymentsSummaryDoes()
         Open()
         Try
