@@ -67,6 +67,21 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ANewOrderTakesItsClientsDefaultDiscount()
+        Open()
+        Try
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0.05D, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim salesOrderID = NewOrder(clientID)
+
+            ' The client's Discount 5% is the order's Default Disc Percent 5.00.
+            Assert.Equal(CType(5D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.DEFAULTDISCPERCENT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnOrderHoldingOnlyACreditLineHasALineItem()
         Open()
         Try
