@@ -67,6 +67,21 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ANewOrderTakesItsClientsDefaultDiscount()
+        Open()
+        Try
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, 3,
+                Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0.05D, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim salesOrderID = NewOrder(clientID)
+
+            ' The client's Discount 5% is the order's Default Disc Percent 5.00.
+            Assert.Equal(CType(5D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(salesOrderID).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.DEFAULTDISCPERCENT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnOrderHoldingOnlyACreditLineHasALineItem()
         Open()
         Try
@@ -219,6 +234,25 @@ Public Class SalesTests
 
             ' The printed invoice's Invoice No is SO<order>, as in the statement's Invoice No column.
             Assert.Equal("SO" & salesOrderID, RENNONOR.DataLayer.ClientStatementSalesOrder.Get(statementID).GetSingleValue(Of String)(Silos.ClientStatementSalesOrder.Fields.SALESORDERNOTEXT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AMonthEndClientsInvoiceFallsDueItsCreditDaysAfterTheMonthEnd()
+        Open()
+        Try
+            Dim clientID = Saved(RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "Sales test " & Guid.NewGuid().ToString("N").Substring(0, 8), Nothing, Nothing, 3,
+                30, Nothing, 2, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, True, True, False, Nothing, Nothing, Nothing, False, Nothing, Nothing))
+            Dim salesOrderID = NewOrder(clientID)
+            Confirm(salesOrderID)
+
+            ' Credit From Month End: 30 days from the end of the invoice's month.
+            Dim order = RENNONOR.DataLayer.SalesOrder.Get(salesOrderID)
+            Dim invoiceDate = order.GetSingleValue(Of Date)(Silos.SalesOrder.Fields.INVOICEDATE)
+            Dim monthEnd = New Date(invoiceDate.Year, invoiceDate.Month, 1).AddMonths(1).AddDays(-1)
+            Assert.Equal(monthEnd.AddDays(30), order.GetSingleValue(Of Date)(Silos.SalesOrder.Fields.INVOICEDUEDATE))
         Finally
             RENNONOR.DataLayer.CloseConn()
         End Try
