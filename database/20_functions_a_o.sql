@@ -1110,7 +1110,7 @@ LANGUAGE plpgsql AS $$
 DECLARE l record; v_qty numeric; v_sl int; n int := 0; v_short text;
 BEGIN
   FOR l IN SELECT sl.*, s.orderstatusid, coalesce(s.stocktypeid, 1) AS st, s.clientid AS soclientid, s.sellingclientid,
-                  coalesce(sl.dispatchlocationid, s.dispatchlocationid) AS loc
+                  coalesce(sl.dispatchlocationid, s.dispatchlocationid) AS loc, s.deliverylocationid
            FROM salesorderline sl JOIN salesorder s ON s.salesorderid = sl.salesorderid
            WHERE (p_salesorderlineid IS NOT NULL AND sl.salesorderlineid = p_salesorderlineid)
               OR (p_salesorderlineid IS NULL AND sl.salesorderid = p_salesorderid
@@ -1138,8 +1138,8 @@ BEGIN
         CONTINUE;
       END;
       IF l.st IN (3, 5) THEN
-        -- bonded stock sold in bond stays in bond as the buying client's stock
-        PERFORM fn_movement_add(25, l.productid, v_sl, 5, v_qty, l.soclientid, l.dispatchrotationno, p_notes,
+        -- bonded stock sold in bond stays in bond as the buying client's stock, at the order's delivery depot
+        PERFORM fn_movement_add(25, l.productid, coalesce(fn_location_stocklocationid(nullif(l.deliverylocationid, l.loc)), v_sl), 5, v_qty, l.soclientid, l.dispatchrotationno, p_notes,
           p_salesorderid => l.salesorderid, p_salesorderlineid => l.salesorderlineid, p_purchaseorderlineid => l.relatedpurchaseorderlineid);
       END IF;
     END IF;

@@ -709,6 +709,30 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ABondedSaleDispatchedFromOneBondIsHeldForTheClientAtItsDeliveryDepot()
+        Open()
+        Try
+            Dim newBond = Function() Saved(RENNONOR.DataLayer.Location.Save(Nothing, Nothing, Nothing, Nothing, True, Nothing, "Test bond " & Guid.NewGuid().ToString("N").Substring(0, 8), 3, Nothing, Nothing, Nothing))
+            Dim pickupID = newBond(), deliveryID = newBond()
+            Dim pickupMainID = Saved(RENNONOR.DataLayer.StockLocation.Save(pickupID, Nothing, "Main"))
+            Dim deliveryMainID = Saved(RENNONOR.DataLayer.StockLocation.Save(deliveryID, Nothing, "Main"))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.Movement_StockAdd.Execute(ProductID:=productID, StockLocationID:=pickupMainID, StockQty:=24D, StockTypeID:=3).Success)
+            ' A bonded order picked up at one bond and delivered to the other: 12 sold in bond.
+            Dim salesOrderID = Saved(RENNONOR.DataLayer.SalesOrder.Save(NewClient(3), Nothing, Nothing, deliveryID, pickupID, Nothing, Nothing, Nothing, Nothing, Nothing, 3, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrderLine_Bonded.Save(12, Nothing, Nothing, 8D, 8D, 12D, Nothing, productID, Nothing, salesOrderID, Nothing, 12D, Nothing))
+            Confirm(salesOrderID)
+
+            DispatchAll(salesOrderID)
+            Dim clientStock = Function(stockLocationID As Integer) CDec(New System.Data.SqlClient.SqlCommand("SELECT dbo.fn_stock_qty(" & productID & ", " & stockLocationID & ", 5)", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.Equal({0D, 12D}, {clientStock(pickupMainID), clientStock(deliveryMainID)})
+            Assert.Equal(12D, CDec(New System.Data.SqlClient.SqlCommand("SELECT dbo.fn_stock_qty(" & productID & ", " & pickupMainID & ", 3)", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar()))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AProcessedReturnIsDispatchedAndLeavesTheSalesDispatchList()
         Open()
         Try
