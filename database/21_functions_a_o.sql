@@ -316,13 +316,12 @@ BEGIN
   IF EXISTS (SELECT 1 FROM bondedpicklist WHERE bondedpicklistid = p_bondedpicklistid AND confirmeddatetime IS NOT NULL) THEN
     RAISE EXCEPTION '*A confirmed Bonded Pick List cannot be changed';
   END IF;
-  -- a BS Bottling item, given no Item Qty by its grid or editor, bottles the whole holding of its row
+  -- a BS Bottling item, given no Item Qty by its grid or editor, bottles the whole holding of its row (its Available)
   IF p_actualitemqty IS NULL THEN
-    SELECT sum(m.itemqty) INTO p_actualitemqty FROM bondedpicklist b
-    JOIN movement m ON m.stocklocationid = coalesce(p_fromstocklocationid, fn_location_stocklocationid(b.fromlocationid))
-    WHERE b.bondedpicklistid = p_bondedpicklistid AND b.bondedpicklisttypeid = 9 AND m.productid = p_productid AND m.stocktypeid = 3
-      AND m.clientid IS NULL AND m.rotationno IS NOT DISTINCT FROM nullif(p_fromrotationno, '')
-      AND m.purchaseorderlineid IS NOT DISTINCT FROM p_purchaseorderlineid;
+    SELECT x."AVAILABLEPICKQTY" INTO p_actualitemqty FROM bondedpicklist b CROSS JOIN usp_getbondedpicklistitem_list(p_bondedpicklistid => p_bondedpicklistid) x
+    WHERE b.bondedpicklistid = p_bondedpicklistid AND b.bondedpicklisttypeid = 9 AND x."PRODUCTID" = p_productid
+      AND x."FROMSTOCKLOCATIONID" = coalesce(p_fromstocklocationid, fn_location_stocklocationid(b.fromlocationid))
+      AND x."FROMROTATIONNO" IS NOT DISTINCT FROM nullif(p_fromrotationno, '') AND x."PURCHASEORDERLINEID" IS NOT DISTINCT FROM p_purchaseorderlineid;
   END IF;
   IF coalesce(p_bondedpicklistitemid, 0) = 0 OR NOT EXISTS (SELECT 1 FROM bondedpicklistitem WHERE bondedpicklistitemid = p_bondedpicklistitemid) THEN
     INSERT INTO bondedpicklistitem (actualitemqty, bondedpicklistid, bottlingcostexcvat, fromrotationno, fromstocklocationid, misccostexcvat,

@@ -1201,10 +1201,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
         Dim hit = HitTest(e.X, e.Y)
         Dim isRowDropped = hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso IsEditingUntypedNewRow()
         If isRowDropped Then CancelEdit()
-        If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex = NewRowIndex AndAlso IsEditingUntypedNewRow() Then
-          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
-          CurrentCell.DetachEditingControl()
-        End If
+        If hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex = NewRowIndex AndAlso IsEditingUntypedNewRow() Then CloseEditorUncommitted()
         ClickEditTimer.Stop()
         Dim cell = CurrentCell
         _isClickOnCurrentCell = IsMono AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso hit.RowIndex <> NewRowIndex AndAlso cell IsNot Nothing AndAlso
@@ -1239,8 +1236,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
         Dim above = NewRowIndex - 1
         If e.KeyCode = Keys.Tab AndAlso IsEditingUntypedNewRow() Then
-          SetIsInEditModeMethod.Invoke(CurrentCell, {False})
-          CurrentCell.DetachEditingControl()
+          CloseEditorUncommitted()
           Focus()
         End If
         If e.KeyData = Keys.Escape AndAlso IsCurrentCellInEditMode AndAlso Not IsEditingUntypedNewRow() Then
@@ -1300,10 +1296,15 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
       ''' <summary>Closes the editor of the untyped empty row and cancels the row, without Mono's CancelEdit (see OnLeave).</summary>
       Private Sub DropUntypedNewRow()
-        SetIsInEditModeMethod.Invoke(CurrentCell, {False})
-        CurrentCell.DetachEditingControl()
+        CloseEditorUncommitted()
         If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
         DirectCast(Parent, Grid).RaiseGridChanged()
+      End Sub
+
+      ''' <summary>Closes the current cell's editor without committing what it holds.</summary>
+      Private Sub CloseEditorUncommitted()
+        SetIsInEditModeMethod.Invoke(CurrentCell, {False})
+        CurrentCell.DetachEditingControl()
       End Sub
 
       ''' <summary>Cancels the row Mono began adding and shows the empty row again.</summary>
