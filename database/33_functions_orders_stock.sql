@@ -484,23 +484,19 @@ END $$;
 
 -- Products ----------------------------------------------------------------------------------
 
--- The average cost of a product (or of every product): the purchase price in pounds (the order's price over its rate
--- of foreign currency to the pound) of the stock delivered, by quantity, or of the confirmed purchase lines when nothing
--- was delivered yet.
+-- The average cost of a product (or of every product): the total weighted cost of its ACP Calculation over the total
+-- weighting quantity (usp_getproductitemcost_list), or, when nothing was delivered yet, the item full cost of its
+-- confirmed purchase lines by quantity.
 CREATE FUNCTION usp_processproduct_calcavgcostprice(p_productid int DEFAULT NULL, p_isovernight boolean DEFAULT false)
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE n int;
 BEGIN
   UPDATE product p SET itemcostprice = c.cost
-  FROM (SELECT pl.productid,
-          round(coalesce(sum(pl.batchprice / nullif(pl.batchsize, 0) / coalesce(nullif(po.exchangerate, 0), 1) * nullif(d.qty, 0))
-                         / nullif(sum(nullif(d.qty, 0)), 0),
-                         sum(pl.batchprice / nullif(pl.batchsize, 0) / coalesce(nullif(po.exchangerate, 0), 1) * pl.itemqty) / nullif(sum(pl.itemqty), 0)), 4) AS cost
-        FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
-        CROSS JOIN LATERAL (SELECT sum(m.itemqty) AS qty FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15, 18)) d
-        WHERE po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4
-          AND (p_productid IS NULL OR pl.productid = p_productid)
-        GROUP BY pl.productid) c
+  FROM (SELECT l."PRODUCTID" AS productid,
+          round(coalesce(sum(l."ITEMFULLCOST" * nullif(l."CALCQTY", 0)) / nullif(sum(nullif(l."CALCQTY", 0)), 0),
+                         sum(l."ITEMFULLCOST" * l."ITEMPURCHASEQTY") / nullif(sum(l."ITEMPURCHASEQTY"), 0)), 4) AS cost
+        FROM usp_getproductitemcost_list(p_productid) l
+        GROUP BY l."PRODUCTID") c
   WHERE p.productid = c.productid AND c.cost IS NOT NULL;
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE 'Average cost price calculated for % product(s)', n;
@@ -946,8 +942,11 @@ LANGUAGE sql STABLE AS $$
   ORDER BY p.productname
 $$;
 
--- How each purchase line delivered of a product builds up its cost: purchase price at the order's rate,
--- its share of the order's delivery and REDS charges and of its duty only order's price.
+-- How each purchase line delivered of a product (or of every product) builds up its cost: purchase price at the
+-- order's rate, its share of the order's delivery and REDS charges and of its duty only order's price. A product
+-- bottled in bond (BS Bottling) from a wine has a row under the wine's purchase line: the wine's item full cost
+-- times the wine's items per bottled item, plus the bottling and misc costs of the pick list items over the items
+-- bottled. Each row is weighted by its quantity; the Avg Cost Price is the weighted total over the quantity.
 CREATE FUNCTION usp_getproductitemcost_list(p_productid int DEFAULT NULL)
 RETURNS TABLE ("PRODUCTITEMCOSTID" int, "PRODUCTID" int, "PURCHASEORDERID" int, "PURCHASEORDERNO" int,
   "PURCHASEORDERLINEID" int, "PURCHASEORDERLINENOTEXT" varchar, "MOVEMENTDATETIME" timestamp, "CURRENCYCODE" varchar,
@@ -958,14 +957,8 @@ RETURNS TABLE ("PRODUCTITEMCOSTID" int, "PRODUCTID" int, "PURCHASEORDERID" int, 
   "ITEMCOSTWEIGHTING" numeric, "ITEMDELIVERYCOSTWEIGHTING" numeric, "HASDELIVERYCOST" boolean, "HASDUTYCOST" boolean,
   "MINDELIVERYORDERDATE" date, "MAXDELIVERYORDERDATE" date, "MINDUTYONLYORDERDATE" date, "MAXDUTYONLYORDERDATE" date)
 LANGUAGE sql STABLE AS $$
-  SELECT x.purchaseorderlineid, x.productid, x.purchaseorderid, x.purchaseorderid, x.purchaseorderlineid,
-    ('PO' || x.purchaseorderid || '/' || x.purchaseorderlineid)::varchar, x.lastdelivery, x.currencycode, x.rate, x.itemqty,
-    x.delivered, x.returned, x.delivered - x.returned, x.delivered - x.returned, x.price, round(x.pricecorrection, 4),
-    round(x.delivery, 4), round(x.reds, 4), round(x.delivery + x.reds, 4), round(x.duty, 4), round(x.dutycorrection, 4), 0::numeric, 0::numeric,
-    1::numeric, round((x.price + x.pricecorrection) / x.rate + x.delivery + x.reds + x.duty + x.dutycorrection, 4),
-    x.delivered - x.returned, x.delivered - x.returned, x.delivery + x.reds <> 0, x.duty <> 0,
-    x.orderdate, x.orderdate, x.dutydate, x.dutydate
-  FROM (SELECT pl.purchaseorderlineid, pl.productid, po.purchaseorderid, cu.currencycode, coalesce(nullif(po.exchangerate, 0), 1) AS rate,
+  WITH x AS (
+    SELECT pl.purchaseorderlineid, pl.productid, po.purchaseorderid, cu.currencycode, coalesce(nullif(po.exchangerate, 0), 1) AS rate,
           pl.itemqty, coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0) AS price,
           coalesce((SELECT sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15)), 0) AS delivered,
           coalesce((SELECT -sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid = 18), 0) AS returned,
@@ -984,9 +977,33 @@ LANGUAGE sql STABLE AS $$
           (SELECT d.orderdatetime::date FROM purchaseorder d WHERE d.purchaseorderid = po.dutyonlypurchaseorderid) AS dutydate
         FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
         LEFT JOIN currency cu ON cu.currencyid = po.currencyid
-        WHERE pl.productid = p_productid AND po.orderstatusid IN (4, 5, 6, 7, 10)
-          AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4) x
-  ORDER BY x.purchaseorderid DESC, x.purchaseorderlineid
+        WHERE po.orderstatusid IN (4, 5, 6, 7, 10) AND coalesce(pl.stocktypeid, po.stocktypeid) <> 4),
+  r AS (
+    SELECT x.*, x.productid AS costproductid, x.itemqty AS purchaseqty, x.delivered AS movedqty, x.returned AS returnedqty,
+      x.lastdelivery AS moveddatetime, 1::numeric AS multiplier, 0::numeric AS bottling, 0::numeric AS misc
+    FROM x
+    UNION ALL
+    SELECT x.*, b.toproductid, b.toqty, b.toqty, 0, b.bottleddatetime, b.fromqty / b.toqty, b.bottling / b.toqty, b.misc / b.toqty
+    FROM x JOIN (SELECT i.purchaseorderlineid, i.toproductid, sum(i.actualitemqty) AS fromqty, sum(i.toitemqty) AS toqty,
+                   sum(coalesce(i.bottlingcostexcvat, 0)) AS bottling, sum(coalesce(i.misccostexcvat, 0)) AS misc,
+                   max(bp.confirmeddatetime) AS bottleddatetime
+                 FROM bondedpicklistitem i JOIN bondedpicklist bp ON bp.bondedpicklistid = i.bondedpicklistid
+                 WHERE bp.bondedpicklisttypeid = 9 AND bp.confirmeddatetime IS NOT NULL AND coalesce(i.actualitemqty, 0) <> 0
+                   AND coalesce(i.toitemqty, 0) <> 0
+                 GROUP BY i.purchaseorderlineid, i.toproductid) b ON b.purchaseorderlineid = x.purchaseorderlineid),
+  c AS (
+    SELECT r.*, r.movedqty - r.returnedqty AS calcqty,
+      ((r.price + r.pricecorrection) / r.rate + r.delivery + r.reds + r.duty + r.dutycorrection) * r.multiplier + r.bottling + r.misc AS fullcost
+    FROM r WHERE p_productid IS NULL OR r.costproductid = p_productid)
+  SELECT c.purchaseorderlineid, c.costproductid, c.purchaseorderid, c.purchaseorderid, c.purchaseorderlineid,
+    ('PO' || c.purchaseorderid || '/' || c.purchaseorderlineid)::varchar, c.moveddatetime, c.currencycode, c.rate, c.purchaseqty,
+    c.movedqty, c.returnedqty, c.calcqty, c.calcqty, c.price, round(c.pricecorrection, 4),
+    round(c.delivery, 4), round(c.reds, 4), round(c.delivery + c.reds, 4), round(c.duty, 4), round(c.dutycorrection, 4),
+    round(c.bottling, 4), round(c.misc, 4), round(c.multiplier, 4), round(c.fullcost, 4),
+    round(c.fullcost * c.calcqty, 4), round((c.delivery + c.reds) * c.multiplier * c.calcqty, 4), c.delivery + c.reds <> 0, c.duty <> 0,
+    c.orderdate, c.orderdate, c.dutydate, c.dutydate
+  FROM c
+  ORDER BY c.purchaseorderid DESC, c.purchaseorderlineid
 $$;
 
 -- The order's own delivery or invoice address: an address row of the order (a client's address it pointed

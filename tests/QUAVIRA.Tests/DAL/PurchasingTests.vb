@@ -750,4 +750,57 @@ Public Class PurchasingTests
         Assert.True(type.Field(Of Boolean)(Silos.BondedPickListType.Fields.HASTOLOCATION))
     End Sub
 
+    <Fact>
+    Public Sub TheACPCalculationWeighsEachLinesFullCostAndDeliveryCostByItsQuantity()
+        ' 12 delivered at GBP 10.00 a bottle with GBP 12.00 of delivery on the order: GBP 11.00 a bottle
+        Dim order = AddSupplierAndOrder(4)
+        Dim lineID = AddRows("UPDATE dbo.purchaseorder SET deliveryexcvat = 12 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") &
+            " RETURNING (SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ")").Field(Of Integer)(0)
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Dim row = RENNONOR.DataLayer.ProductItemCost_List.Get(order.Field(Of Integer)("productid")).Data.Rows(0)
+        Assert.Equal(11D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMFULLCOST))
+        Assert.Equal(132D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMCOSTWEIGHTING))
+        Assert.Equal(12D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMDELIVERYCOSTWEIGHTING))
+    End Sub
+
+    <Fact>
+    Public Sub CalcAvgCostStoresTheACPCalculationsAverageFullCostWithItsDelivery()
+        ' 12 delivered at GBP 10.00 a bottle with GBP 12.00 of delivery on the order: GBP 11.00 a bottle
+        Dim order = AddSupplierAndOrder(4)
+        Dim productID = order.Field(Of Integer)("productid")
+        Dim lineID = AddRows("UPDATE dbo.purchaseorder SET deliveryexcvat = 12 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") &
+            " RETURNING (SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ")").Field(Of Integer)(0)
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+
+        Assert.True(RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False).Success)
+        Assert.Equal(11D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
+    End Sub
+
+    <Fact>
+    Public Sub AProductBottledInBondCostsTheWineItTakesPlusItsBottlingAndMiscCosts()
+        ' 12 bottles at GBP 10.00 with GBP 12.00 of delivery (GBP 11.00 a bottle) bottled into 6 magnums for GBP 30.00 of
+        ' bottling and GBP 6.00 of misc costs: 2 x 11.00 + 5.00 + 1.00 = GBP 28.00 a magnum
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid, deliveryexcvat) SELECT supplierid, 127, 3, 1, 4, 12 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL3' FROM o, p" &
+            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), magnumID = rows.Field(Of Integer)("magnumid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
+        Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(12D, pickList, Nothing, 30D, "PT-BTL3", Nothing, 6D, rows.Field(Of Integer)("productid"), lineID, Nothing, 6D, magnumID, Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim row = RENNONOR.DataLayer.ProductItemCost_List.Get(magnumID).Data.Rows(0)
+        Assert.Equal({2D, 5D, 1D, 28D, 6D}, {row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.BOTTLINGMULTIPLIER), row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.BOTTLINGITEMCOST),
+                     row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.BOTTLINGMISCITEMCOST), row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMFULLCOST),
+                     row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.CALCQTY)})
+        Assert.True(RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(magnumID, False).Success)
+        Assert.Equal(28D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & magnumID).Field(Of Decimal)("itemcostprice"))
+    End Sub
+
 End Class
