@@ -1,4 +1,5 @@
 Imports CloudStreet.WinForms.Controls.ComboBoxes
+Imports CloudStreet.WinForms.Security
 
 ''' <summary>The value of a look-up combo box: the key of the chosen row, Nothing when none is chosen.</summary>
 Public Class ComboBoxTests
@@ -154,5 +155,47 @@ Public Class ComboBoxTests
       Next
     End Using
   End Sub
+
+  <Fact>
+  Public Sub AListThatCannotBeChangedShowsItsChoiceAsAReadOnlyTextBoxDoesAndIsUsableAgainWhenGrantedReadWrite()
+    ' Supplier Details' Currency (read-only), a saved depot's Depot Type and Add Sales Order's Order Contact (disabled):
+    ' under Mono the box, disabled, drew its text pale blue on white (about 1.3:1).
+    Dim combo = NewCombo()
+    combo.Width = 160
+    Using form As New System.Windows.Forms.Form(), other As New System.Windows.Forms.TextBox()
+      form.Controls.Add(other)
+      form.Controls.Add(combo)
+      form.Show()
+      other.Focus()
+      combo.SelectedValue = 2
+      Dim inner = CType(GetType(ComboBox).GetField("_combo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(combo), System.Windows.Forms.ComboBox)
+      For Each shown In {(PermissionType.ReadOnly, SystemColors.Control), (PermissionType.Disabled, SystemColors.Control),
+                         (PermissionType.ReadWrite, SystemColors.Window)}
+        combo.ControlPermissions.RuntimePermissionType = shown.Item1
+        combo.ControlPermissions.ApplyPermissionType()
+
+        ' Not enabled it takes no mouse, key or wheel, so no list opens and nothing changes the choice.
+        Assert.Equal(shown.Item1 = PermissionType.ReadWrite, inner.Enabled)
+        Assert.Equal(2, combo.SelectedValue)
+        Using drawn As New Bitmap(inner.Width, inner.Height)
+          inner.DrawToBitmap(drawn, New Rectangle(0, 0, inner.Width, inner.Height))
+          ' The text area left of the arrow: its back colour after the text, and its darkest pixel, the text ("White"), in the
+          ' window text colour on the read-only back colour while the box cannot be changed, as a read-only text box shows it.
+          Dim back = drawn.GetPixel(inner.Width - 40, inner.Height \ 2)
+          Dim text = Enumerable.Range(4, 50).SelectMany(Function(x) Enumerable.Range(4, inner.Height - 8).Select(Function(y) drawn.GetPixel(x, y))).
+                                             OrderBy(AddressOf Luminance).First()
+          Dim contrast = (Luminance(back) + 0.05) / (Luminance(text) + 0.05)
+          Assert.True(contrast >= 7, $"{shown.Item1}: text {text} on {back}, contrast {contrast:0.0}:1")
+          Assert.Equal(shown.Item2.ToArgb(), back.ToArgb())
+        End Using
+      Next
+    End Using
+  End Sub
+
+  ''' <summary>The relative luminance of a colour (as the contrast ratio of WCAG reckons it).</summary>
+  Private Shared Function Luminance(c As Color) As Double
+    Dim linear = Function(v As Byte) If(v / 255 <= 0.03928, v / 255 / 12.92, ((v / 255 + 0.055) / 1.055) ^ 2.4)
+    Return 0.2126 * linear(c.R) + 0.7152 * linear(c.G) + 0.0722 * linear(c.B)
+  End Function
 
 End Class

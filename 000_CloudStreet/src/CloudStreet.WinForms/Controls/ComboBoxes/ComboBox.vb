@@ -26,6 +26,7 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
       _combo.BindingContext = New BindingContext()
       AddHandler _combo.SelectedIndexChanged, Sub(s, e) If Not AreEventsSuppressed AndAlso Not _isClearing Then RaiseEvent SelectedValueChanged(Me, e)
       AddHandler _combo.KeyDown, AddressOf Combo_KeyDown
+      AddHandler _combo.DrawItem, AddressOf Combo_DrawItem
     End Sub
 
     ''' <summary>The control belongs to a filter panel.</summary>
@@ -129,8 +130,31 @@ Namespace CloudStreet.WinForms.Controls.ComboBoxes
     End Sub
 
     Protected Overrides Sub ShowReadOnly(isReadOnly As Boolean)
-      ' A WinForms combo box cannot be read-only: it is disabled instead, keeping its text.
+      ' A WinForms combo box cannot be read-only: it is disabled instead, keeping its text, so no list opens and no key
+      ' or wheel changes it (see OnEnabledChanged for how it shows).
       If isReadOnly Then Enabled = False
+    End Sub
+
+    ''' <summary>
+    ''' A disabled box draws its text pale (under Mono pale blue on white, hardly legible), yet a box that cannot be changed
+    ''' still shows a value the screen counts on: while the box is not enabled it draws its text itself (Combo_DrawItem).
+    ''' </summary>
+    Protected Overrides Sub OnEnabledChanged(e As EventArgs)
+      MyBase.OnEnabledChanged(e)
+      _combo.DrawMode = If(Enabled, DrawMode.Normal, DrawMode.OwnerDrawFixed)
+      _combo.BackColor = If(Enabled, SystemColors.Window, SystemColors.Control)
+    End Sub
+
+    ''' <summary>
+    ''' Draws the chosen item of a box that is not enabled (the only box drawn here) as a read-only text box shows its text:
+    ''' in the window text colour on the read-only back colour.
+    ''' </summary>
+    Private Sub Combo_DrawItem(sender As Object, e As DrawItemEventArgs)
+      e.Graphics.FillRectangle(SystemBrushes.Control, e.Bounds)
+      If e.Index < 0 Then Return
+      Using format As New StringFormat With {.FormatFlags = StringFormatFlags.LineLimit}
+        e.Graphics.DrawString(_combo.GetItemText(_combo.Items(e.Index)), e.Font, SystemBrushes.WindowText, e.Bounds, format)
+      End Using
     End Sub
 
     Protected Overrides Sub OnEnter(e As EventArgs)
