@@ -493,7 +493,7 @@ DECLARE n int;
 BEGIN
   UPDATE product p SET itemcostprice = c.cost
   FROM (SELECT l."PRODUCTID" AS productid,
-          round(coalesce(sum(l."ITEMFULLCOST" * nullif(l."CALCQTY", 0)) / nullif(sum(nullif(l."CALCQTY", 0)), 0),
+          round(coalesce(sum(l."ITEMCOSTWEIGHTING") / nullif(sum(l."CALCQTY"), 0),
                          sum(l."ITEMFULLCOST" * l."ITEMPURCHASEQTY") / nullif(sum(l."ITEMPURCHASEQTY"), 0)), 4) AS cost
         FROM usp_getproductitemcost_list(p_productid) l
         GROUP BY l."PRODUCTID") c

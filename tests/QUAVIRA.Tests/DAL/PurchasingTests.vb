@@ -750,13 +750,18 @@ Public Class PurchasingTests
         Assert.True(type.Field(Of Boolean)(Silos.BondedPickListType.Fields.HASTOLOCATION))
     End Sub
 
-    <Fact>
-    Public Sub TheACPCalculationWeighsEachLinesFullCostAndDeliveryCostByItsQuantity()
-        ' 12 delivered at GBP 10.00 a bottle with GBP 12.00 of delivery on the order: GBP 11.00 a bottle
+    ''' <summary>An order (AddSupplierAndOrder) of 12 delivered at GBP 10.00 a bottle with GBP 12.00 of delivery on it: GBP 11.00 a bottle.</summary>
+    Private Shared Function AddDeliveredOrderWithDelivery() As DataRow
         Dim order = AddSupplierAndOrder(4)
         Dim lineID = AddRows("UPDATE dbo.purchaseorder SET deliveryexcvat = 12 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") &
             " RETURNING (SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ")").Field(Of Integer)(0)
         Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+        Return order
+    End Function
+
+    <Fact>
+    Public Sub TheACPCalculationWeighsEachLinesFullCostAndDeliveryCostByItsQuantity()
+        Dim order = AddDeliveredOrderWithDelivery()
 
         Dim row = RENNONOR.DataLayer.ProductItemCost_List.Get(order.Field(Of Integer)("productid")).Data.Rows(0)
         Assert.Equal(11D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMFULLCOST))
@@ -766,12 +771,7 @@ Public Class PurchasingTests
 
     <Fact>
     Public Sub CalcAvgCostStoresTheACPCalculationsAverageFullCostWithItsDelivery()
-        ' 12 delivered at GBP 10.00 a bottle with GBP 12.00 of delivery on the order: GBP 11.00 a bottle
-        Dim order = AddSupplierAndOrder(4)
-        Dim productID = order.Field(Of Integer)("productid")
-        Dim lineID = AddRows("UPDATE dbo.purchaseorder SET deliveryexcvat = 12 WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") &
-            " RETURNING (SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid") & ")").Field(Of Integer)(0)
-        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
+        Dim productID = AddDeliveredOrderWithDelivery().Field(Of Integer)("productid")
 
         Assert.True(RENNONOR.DataLayer.Product_CalcAvgCostPrice.Execute(productID, False).Success)
         Assert.Equal(11D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & productID).Field(Of Decimal)("itemcostprice"))
