@@ -552,9 +552,6 @@ BEGIN
   IF NOT v_job.isactive THEN
     RAISE EXCEPTION '*The job ''%'' is not active', v_job.jobdisplayname;
   END IF;
-  IF v_job.isimmediate THEN
-    RAISE EXCEPTION '*The job ''%'' is already queued', v_job.jobdisplayname;
-  END IF;
   UPDATE dbschedulejob SET isimmediate = true, immediatedatetime = localtimestamp, parametertext = coalesce(p_parametertext, parametertext),
     requestedbyuid = (SELECT dbuserid FROM dbuser WHERE lower('QUAVIRA_' || username) = lower(session_user))
   WHERE jobid = v_job.jobid;

@@ -60,6 +60,27 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub AJobAskedForTwiceBeforeItRunsIsQueuedOnce()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                Dim first = RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing)
+                Assert.True(first.Success, first.ExtendedErrorMessage)
+                Dim second = RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing)
+                Assert.True(second.Success, second.ExtendedErrorMessage)
+                Assert.Contains("has been queued", second.InformationString)
+
+                Dim job = RENNONOR.DataLayer.DBScheduleJob.Get(False, Nothing, 1616, Nothing)
+                Assert.True(job.Success, job.ExtendedErrorMessage)
+                Assert.True(job.Data.AsEnumerable().Single().Field(Of Boolean)(Common.DAL.Silos.DBScheduleJob.Fields.ISIMMEDIATE))
+            Finally
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
         Private Shared Function LastRun() As DataRow
             Dim eventLog = RENNONOR.DataLayer.EventLog_List.Get()
             Assert.True(eventLog.Success, eventLog.ExtendedErrorMessage)
