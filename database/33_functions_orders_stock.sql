@@ -962,7 +962,7 @@ LANGUAGE sql STABLE AS $$
           pl.itemqty, coalesce(pl.batchprice / nullif(pl.batchsize, 0), 0) AS price,
           coalesce((SELECT sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15)), 0) AS delivered,
           coalesce((SELECT -sum(m.itemqty) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid = 18), 0) AS returned,
-          (SELECT max(m.movementdatetime) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid) AS lastdelivery,
+          (SELECT max(m.movementdatetime) FROM movement m WHERE m.purchaseorderlineid = pl.purchaseorderlineid AND m.movementtypeid IN (8, 15)) AS lastdelivery,
           coalesce(po.deliveryexcvat, 0) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0) AS delivery,
           coalesce(po.redsexcvat, 0) / nullif((SELECT sum(l2.itemqty) FROM purchaseorderline l2 WHERE l2.purchaseorderid = po.purchaseorderid), 0) AS reds,
           coalesce((SELECT sum(d.batchprice / nullif(d.batchsize, 0) * d.itemqty) / nullif(sum(d.itemqty), 0) FROM purchaseorderline d

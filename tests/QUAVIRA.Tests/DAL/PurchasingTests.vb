@@ -762,11 +762,15 @@ Public Class PurchasingTests
     <Fact>
     Public Sub TheACPCalculationWeighsEachLinesFullCostAndDeliveryCostByItsQuantity()
         Dim order = AddDeliveredOrderWithDelivery()
+        ' 2 of the 12 returned after the delivery: the row weighs the 10 kept and shows when they were delivered
+        Dim delivery = AddRows("SELECT purchaseorderlineid, movementdatetime FROM dbo.movement WHERE movementtypeid = 8 AND purchaseorderid = " & order.Field(Of Integer)("purchaseorderid"))
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockReturn.Execute(Nothing, delivery.Field(Of Integer)("purchaseorderlineid"), 2D, 3).Success)
 
         Dim row = RENNONOR.DataLayer.ProductItemCost_List.Get(order.Field(Of Integer)("productid")).Data.Rows(0)
         Assert.Equal(11D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMFULLCOST))
-        Assert.Equal(132D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMCOSTWEIGHTING))
-        Assert.Equal(12D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMDELIVERYCOSTWEIGHTING))
+        Assert.Equal(110D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMCOSTWEIGHTING))
+        Assert.Equal(10D, row.Field(Of Decimal)(Silos.ProductItemCost_List.Fields.ITEMDELIVERYCOSTWEIGHTING))
+        Assert.Equal(delivery.Field(Of Date)("movementdatetime"), row.Field(Of Date)(Silos.ProductItemCost_List.Fields.MOVEMENTDATETIME))
     End Sub
 
     <Fact>
