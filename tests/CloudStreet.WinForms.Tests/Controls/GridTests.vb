@@ -893,6 +893,40 @@ Public Class GridTests
     Next
   End Sub
 
+  ''' <summary>
+  ''' F3 in Sales Order Details on an order with lines and on one without, then F9's Process, which refreshes the lines while the
+  ''' empty line opened for typing is untouched: the grid shows the lines read again, clean, and no line is added.
+  ''' </summary>
+  <Fact>
+  Public Sub RefreshingTheGridWhileAnUntouchedInsertedRowIsOpenShowsTheRowsReadAgain()
+    Line_Columns.ProductID = New GridColumn("PRODUCTID", ColumnType.Hidden)
+    Line_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    Line_Columns.Qty = New GridColumn("QTY", ColumnType.Numeric, "Qty")
+    For Each lineCount In {3, 0}
+      Dim data = NewData()
+      If lineCount = 0 Then data.Rows.Clear()
+      Dim grid As New Grid("Grid", GetType(Line_Columns), "PRODUCTNAME", PermissionType.Full, False, False, False, False, False, False, Nothing, True, Nothing, Nothing, Nothing, False, False)
+      AddHandler grid.CellEditorInitialised, Sub(sender, column, row) If row.Value(Line_Columns.ProductID) Is Nothing Then row.Value(Line_Columns.ProductID) = 7
+      Using form As New System.Windows.Forms.Form() With {.Size = New Size(600, 400)}
+        grid.Dock = System.Windows.Forms.DockStyle.Fill
+        form.Controls.Add(grid)
+        form.Show()
+        grid.Initialise()
+        grid.RefreshGrid(data, Nothing)
+        grid.Focus()
+        grid.InsertRow()
+
+        Dim readAgain = NewData()
+        If lineCount = 0 Then readAgain.Rows.Clear()
+        grid.RefreshGrid(readAgain, Nothing)
+
+        Assert.False(grid.IsDirty)
+        Assert.Equal(lineCount, readAgain.Rows.Count)
+        Assert.Equal(lineCount + 1, grid.View.Rows.Count)
+      End Using
+    Next
+  End Sub
+
   <Fact>
   Public Sub ASaveThatSavedEveryRowCountsAsSavedSoTheScreenRecalculatesItsTotals()
     ' Sales Order Details recalculates the order's totals and line count after Save Lines only when

@@ -218,11 +218,16 @@ Namespace CloudStreet.WinForms.Controls.Grids
       ControlPermissions.MarkBuilt()
     End Sub
 
-    ''' <summary>Shows the rows of data_MAIN (and, in a hierarchical grid, the child rows of childData).</summary>
+    ''' <summary>
+    ''' Shows the rows of data_MAIN (and, in a hierarchical grid, the child rows of childData). The empty row open for typing
+    ''' with nothing typed is dropped as leaving the grid drops it, without Mono's CancelEdit, which failed where it was the
+    ''' grid's only row (F9's Process right after F3 on an order without lines closed Sales Order Details).
+    ''' </summary>
     Public Sub RefreshGrid(data_MAIN As DataTable, Optional childData As DataTable = Nothing)
       If Not IsInitialised Then Initialise()
       _isBinding = True
       Try
+        If DirectCast(View, GridView).IsEditingUntypedNewRow() Then DirectCast(View, GridView).DropUntypedNewRow()
         If View.IsCurrentCellInEditMode Then View.CancelEdit()
         View.DataSource = Nothing
         DirectCast(View, GridView).ForgetRowBeingAdded()
@@ -1258,7 +1263,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       End Function
 
       ''' <summary>Whether the cell being edited is on the empty row with nothing typed (Mono began adding the row on entry).</summary>
-      Private Function IsEditingUntypedNewRow() As Boolean
+      Friend Function IsEditingUntypedNewRow() As Boolean
         Return IsMono AndAlso IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = NewRowIndex AndAlso DirectCast(Parent, Grid).CurrentRow() Is Nothing
       End Function
 
@@ -1295,7 +1300,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
       End Sub
 
       ''' <summary>Closes the editor of the untyped empty row and cancels the row, without Mono's CancelEdit (see OnLeave).</summary>
-      Private Sub DropUntypedNewRow()
+      Friend Sub DropUntypedNewRow()
         CloseEditorUncommitted()
         If CBool(NewRowEditingField.GetValue(Me)) Then CancelAddedRow()
         DirectCast(Parent, Grid).RaiseGridChanged()
