@@ -498,19 +498,22 @@ RETURNS TABLE ("CURRENTSTOCKQTY" numeric, "DUTYUNPAIDQTY" numeric, "LOCATIONID" 
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (h.qty)::numeric, (h.qty)::numeric, (h.locationid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.purchaseorderlineid)::int,
+    (fn_productfullname(p.productid))::varchar, (p.productid)::int, (t.purchaseorderlineid)::int,
     ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, ('Bonded')::varchar
   FROM purchaseorderline t
+  -- the line's product, and each product bottled from it in bond (BS Bottling), whose stock lies under the line
+  CROSS JOIN LATERAL (SELECT t.productid UNION SELECT b.productid FROM movement b WHERE b.purchaseorderlineid = t.purchaseorderlineid AND b.movementtypeid = 32) p
   -- where the line's bonded stock lies now, as in usp_getbondedstockpurchasesummary
   LEFT JOIN LATERAL (SELECT m.locationid, m.rotationno, sum(m.itemqty) AS qty FROM movement m
-                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.productid = t.productid AND m.stocktypeid = 3
+                     WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.productid = p.productid AND m.stocktypeid = 3
                      GROUP BY m.locationid, m.rotationno HAVING sum(m.itemqty) <> 0) s ON true
   CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, (SELECT deliverylocationid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) ELSE s.locationid END AS locationid,
                         CASE WHEN s.qty IS NULL THEN t.deliveryrotationno ELSE s.rotationno END AS rotationno, coalesce(s.qty, 0) AS qty) h
   WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, ('Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p.productid = t.productid OR s.qty IS NOT NULL)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(p.productid))::varchar, ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, ('Bonded')::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_locationid IS NULL OR h.locationid = p_locationid)
-    AND (p_productid IS NULL OR t.productid = p_productid)
+    AND (p_productid IS NULL OR p.productid = p_productid)
     AND (p_purchaseorderlineid IS NULL OR t.purchaseorderlineid = p_purchaseorderlineid)
   ORDER BY t.purchaseorderlineid DESC, h.rotationno
 $$;

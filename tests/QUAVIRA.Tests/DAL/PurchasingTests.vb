@@ -803,4 +803,26 @@ Public Class PurchasingTests
         Assert.Equal(28D, AddRows("SELECT itemcostprice FROM dbo.product WHERE productid = " & magnumID).Field(Of Decimal)("itemcostprice"))
     End Sub
 
+    <Fact>
+    Public Sub ABondedSalesLineOffersAProductBottledInBondFromItsHoldingUnderTheWinesLine()
+        ' 12 bottles bottled in bond into 6 magnums (BS Bottling, rotation PT-MAG4): a bonded sales line's Rotation/Order No >>
+        ' for the magnum lists their holding under the wine's purchase order line
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL4' FROM o, p" &
+            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), magnumID = rows.Field(Of Integer)("magnumid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
+        Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(12D, pickList, Nothing, Nothing, "PT-BTL4", Nothing, Nothing, rows.Field(Of Integer)("productid"), lineID, Nothing, 6D, magnumID, "PT-MAG4", Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList).Success)
+
+        Dim holdings = RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.Get(Nothing, 127, magnumID, Nothing).Data.AsEnumerable.Select(Function(r) String.Join(" ", r.Field(Of Integer)(Silos.BondedStockPurchaseSummary_Search.Fields.PURCHASEORDERLINEID),
+            r.Field(Of String)(Silos.BondedStockPurchaseSummary_Search.Fields.ROTATIONNO), r.Field(Of Decimal)(Silos.BondedStockPurchaseSummary_Search.Fields.CURRENTSTOCKQTY).ToString("0")))
+        Assert.Equal({lineID & " PT-MAG4 6"}, holdings)
+    End Sub
+
 End Class

@@ -222,7 +222,7 @@ Public Class CustomMethods
         .DispatchRotationNoTextBox.Value = dialogFields.RotationNo
         .RelatedPurchaseOrderLineID = dialogFields.PurchaseOrderLineID
 
-        Dim result = RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.Get(Nothing, Nothing, Nothing, .RelatedPurchaseOrderLineID)
+        Dim result = RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.Get(Nothing, Nothing, .ProductIDComboBox.SelectedValue, .RelatedPurchaseOrderLineID)
 
         If Not result.Success Then
           Return New CustomMethodError(result)
