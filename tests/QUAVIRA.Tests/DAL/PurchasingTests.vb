@@ -691,20 +691,26 @@ Public Class PurchasingTests
         Assert.Equal(3D, overview.Data.AsEnumerable.Sum(Function(r) r.Field(Of Decimal)(Silos.BondedStockPurchaseSummary.Fields.DUTYPAIDREDEMPTIONQTY)))
     End Sub
 
-    <Fact>
-    Public Sub BondedStockBottledIntoAnotherProductIsNoLongerCountedAsTheWineOfItsPurchaseLine()
+    ''' <summary>12 bottles of a wine bought in bond (rotation PT-BTL) at GBP 10.00 with GBP 12.00 of delivery, delivered to Inv, and a magnum to bottle them into.</summary>
+    Private Shared Function AddDeliveredBondedWineAndMagnum() As DataRow
         Dim rows = AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
             " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
             " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
-            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
-            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL1' FROM o, p" &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid, deliveryexcvat) SELECT supplierid, 127, 3, 1, 4, 12 FROM s RETURNING purchaseorderid, supplierid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL' FROM o, p" &
             " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=rows.Field(Of Integer)("purchaseorderlineid")).Success)
+        Return rows
+    End Function
+
+    <Fact>
+    Public Sub BondedStockBottledIntoAnotherProductIsNoLongerCountedAsTheWineOfItsPurchaseLine()
+        Dim rows = AddDeliveredBondedWineAndMagnum()
         Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid")
-        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
         ' 6 of the 12 bottles bottled in bond into 3 magnums (BS Bottling)
         Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
-        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickList, Nothing, Nothing, "PT-BTL1", Nothing, Nothing, productID, lineID, Nothing, 3D, rows.Field(Of Integer)("magnumid"), Nothing, Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, pickList, Nothing, Nothing, "PT-BTL", Nothing, Nothing, productID, lineID, Nothing, 3D, rows.Field(Of Integer)("magnumid"), Nothing, Nothing, Nothing).Success)
         Dim processed = RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList)
         Assert.True(processed.Success, processed.ExtendedErrorMessage)
 
@@ -714,19 +720,12 @@ Public Class PurchasingTests
 
     <Fact>
     Public Sub ABSBottlingItemSavedWithoutAnItemQtyBottlesTheWholeHoldingOfItsRow()
-        Dim rows = AddRows(
-            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
-            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
-            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
-            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
-            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL2' FROM o, p" &
-            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim rows = AddDeliveredBondedWineAndMagnum()
         Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), productID = rows.Field(Of Integer)("productid"), magnumID = rows.Field(Of Integer)("magnumid")
-        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
         ' The item editor gives the holding of the row a To Product and To Item Qty, but no Item Qty: its 12 bottles go into 6 magnums.
         Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
         Dim stockLocationID = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=pickList, ProductID:=productID).GetSingleValue(Of Integer?)(Silos.BondedPickListItem_List.Fields.FROMSTOCKLOCATIONID)
-        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(Nothing, pickList, Nothing, 0D, "PT-BTL2", stockLocationID, 0D, productID, lineID, Nothing, 6D, magnumID, Nothing, Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(Nothing, pickList, Nothing, 0D, "PT-BTL", stockLocationID, 0D, productID, lineID, Nothing, 6D, magnumID, Nothing, Nothing, Nothing).Success)
         Dim processed = RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList)
         Assert.True(processed.Success, processed.ExtendedErrorMessage)
 
@@ -785,17 +784,10 @@ Public Class PurchasingTests
     Public Sub AProductBottledInBondCostsTheWineItTakesPlusItsBottlingAndMiscCosts()
         ' 12 bottles at GBP 10.00 with GBP 12.00 of delivery (GBP 11.00 a bottle) bottled into 6 magnums for GBP 30.00 of
         ' bottling and GBP 6.00 of misc costs: 2 x 11.00 + 5.00 + 1.00 = GBP 28.00 a magnum
-        Dim rows = AddRows(
-            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
-            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
-            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
-            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid, deliveryexcvat) SELECT supplierid, 127, 3, 1, 4, 12 FROM s RETURNING purchaseorderid, supplierid)" &
-            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL3' FROM o, p" &
-            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim rows = AddDeliveredBondedWineAndMagnum()
         Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), magnumID = rows.Field(Of Integer)("magnumid")
-        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
         Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
-        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(12D, pickList, Nothing, 30D, "PT-BTL3", Nothing, 6D, rows.Field(Of Integer)("productid"), lineID, Nothing, 6D, magnumID, Nothing, Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(12D, pickList, Nothing, 30D, "PT-BTL", Nothing, 6D, rows.Field(Of Integer)("productid"), lineID, Nothing, 6D, magnumID, Nothing, Nothing, Nothing).Success)
         Dim processed = RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList)
         Assert.True(processed.Success, processed.ExtendedErrorMessage)
 
@@ -811,17 +803,10 @@ Public Class PurchasingTests
     Public Sub ABondedSalesLineOffersAProductBottledInBondFromItsHoldingUnderTheWinesLine()
         ' 12 bottles bottled in bond into 6 magnums (BS Bottling, rotation PT-MAG4): a bonded sales line's Rotation/Order No >>
         ' for the magnum lists their holding under the wine's purchase order line
-        Dim rows = AddRows(
-            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
-            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
-            " m AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Magnum', true, 1) RETURNING productid)," &
-            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)" &
-            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-BTL4' FROM o, p" &
-            " RETURNING purchaseorderlineid, productid, (SELECT productid FROM m) AS magnumid")
+        Dim rows = AddDeliveredBondedWineAndMagnum()
         Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), magnumID = rows.Field(Of Integer)("magnumid")
-        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID).Success)
         Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 9, Nothing, 127, 127, Nothing, Nothing).ReturnValue
-        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(12D, pickList, Nothing, Nothing, "PT-BTL4", Nothing, Nothing, rows.Field(Of Integer)("productid"), lineID, Nothing, 6D, magnumID, "PT-MAG4", Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(12D, pickList, Nothing, Nothing, "PT-BTL", Nothing, Nothing, rows.Field(Of Integer)("productid"), lineID, Nothing, 6D, magnumID, "PT-MAG4", Nothing, Nothing).Success)
         Assert.True(RENNONOR.DataLayer.BondedPickList_OurBottling.Execute(pickList).Success)
 
         Dim holdings = RENNONOR.DataLayer.BondedStockPurchaseSummary_Search.Get(Nothing, 127, magnumID, Nothing).Data.AsEnumerable.Select(Function(r) String.Join(" ", r.Field(Of Integer)(Silos.BondedStockPurchaseSummary_Search.Fields.PURCHASEORDERLINEID),

@@ -220,8 +220,8 @@ Namespace CloudStreet.WinForms.Controls.Grids
 
     ''' <summary>
     ''' Shows the rows of data_MAIN (and, in a hierarchical grid, the child rows of childData). The empty row open for typing
-    ''' with nothing typed is dropped as leaving the grid drops it, without Mono's CancelEdit, which failed where it was the
-    ''' grid's only row (F9's Process right after F3 on an order without lines closed Sales Order Details).
+    ''' with nothing typed is dropped as leaving the grid drops it, without Mono's CancelEdit, which fails where it is the
+    ''' grid's only row.
     ''' </summary>
     Public Sub RefreshGrid(data_MAIN As DataTable, Optional childData As DataTable = Nothing)
       If Not IsInitialised Then Initialise()
