@@ -317,10 +317,11 @@ BEGIN
       notes = coalesce(p_notes, notes), errormessage = coalesce(p_errormessage, errormessage),
       enddatetime = CASE WHEN coalesce(p_eventstatusid, eventstatusid) NOT IN (1, 6) THEN localtimestamp END
     WHERE eventlogid = p_eventlogid;
-    -- a finished immediate run clears the job's request and its requester
+    -- a finished immediate run clears the job's request and its requester, unless it was asked for again after it started
     IF coalesce(p_eventstatusid, 1) NOT IN (1, 6) THEN
       UPDATE dbschedulejob j SET isimmediate = false, immediatedatetime = NULL, requestedbyuid = NULL
-      FROM eventlog e WHERE e.eventlogid = p_eventlogid AND j.jobid = e.jobid AND e.eventtypeid = 2;
+      FROM eventlog e WHERE e.eventlogid = p_eventlogid AND j.jobid = e.jobid AND e.eventtypeid = 2
+        AND NOT coalesce(j.immediatedatetime > e.startdatetime, false);
     END IF;
   END IF;
 END $$;

@@ -1292,7 +1292,7 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m_purchaseorderlineid.purchaseorderid || '/' || m_purchaseorderlineid.purchaseorderlineid)::varchar,
-    (left(m_productid_producerid.notes, 50))::varchar,
+    (left(m.notes, 50))::varchar,
     m.stocktypeid::int,
     ('PO' || m_purchaseorderid.purchaseorderid || coalesce(' - ' || (SELECT s.suppliername FROM supplier s WHERE s.supplierid = m_purchaseorderid.supplierid), ''))::varchar,
     m.supplierid::int,
@@ -1300,7 +1300,6 @@ LANGUAGE sql STABLE AS $$
   FROM purchaseordercreditline m
   LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN purchaseorderline m_purchaseorderlineid ON m_purchaseorderlineid.purchaseorderlineid = m.purchaseorderlineid
@@ -1429,12 +1428,11 @@ LANGUAGE sql STABLE AS $$
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
     (m_purchaseorderid.purchaseorderid)::int,
     ((SELECT coalesce(sum(c.credititemqty), 0) FROM purchaseordercreditline c WHERE c.purchaseorderlineid = m.purchaseorderlineid AND c.credittypeid = 1))::numeric,
-    (left(m_productid_producerid.notes, 50))::varchar,
+    (left(m.notes, 50))::varchar,
     m.supplierid::int,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   WHERE (p_deliverylocationid IS NULL OR m.deliverylocationid = p_deliverylocationid)
     AND (p_purchaseorderid IS NULL OR m.purchaseorderid = p_purchaseorderid)
@@ -1487,14 +1485,13 @@ LANGUAGE sql STABLE AS $$
     m.purchaseorderid::int,
     m.purchaseorderlineid::int,
     ('PO' || m.purchaseorderid || '/' || m.purchaseorderlineid)::varchar,
-    (left(m_productid_producerid.notes, 50))::varchar,
+    (left(m.notes, 50))::varchar,
     m_stocktypeid.stocktypename::varchar,
     m_supplierquoteid.supplierquotename::varchar,
     (CASE WHEN m_purchaseorderid.orderstatusid = 8 THEN 3 WHEN m_purchaseorderid.orderstatusid IN (1, 11) THEN 2 ELSE 1 END)::int
   FROM purchaseorderline m
   LEFT JOIN location m_deliverylocationid ON m_deliverylocationid.locationid = m.deliverylocationid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
-  LEFT JOIN producer m_productid_producerid ON m_productid_producerid.producerid = m_productid.producerid
   LEFT JOIN purchaseorder m_purchaseorderid ON m_purchaseorderid.purchaseorderid = m.purchaseorderid
   LEFT JOIN currency m_purchaseorderid_currencyid ON m_purchaseorderid_currencyid.currencyid = m_purchaseorderid.currencyid
   LEFT JOIN stocktype m_stocktypeid ON m_stocktypeid.stocktypeid = m.stocktypeid

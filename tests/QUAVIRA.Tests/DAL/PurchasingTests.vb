@@ -113,11 +113,22 @@ Public Class PurchasingTests
     Public Sub DeliveriesAndDeliveryCheckInCountAsDeliveredOnlyTheStockALineDelivered()
         ' A line of 12 checked in with 6 delivered, 2 faulty and 1 rejected; 3 are still to come
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
-        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        ' The line has its own note; its wine's producer has another
+        Dim lineID = AddRows("WITH r AS (INSERT INTO dbo.producer (producername, notes, isactive) VALUES ('PurchasingTests Producer', 'PurchasingTests producer note', true) RETURNING producerid)," &
+            " l AS (UPDATE dbo.purchaseorderline SET notes = 'PurchasingTests line note' WHERE purchaseorderid = " & orderID & " RETURNING purchaseorderlineid, productid)," &
+            " p AS (UPDATE dbo.product SET producerid = r.producerid FROM r, l WHERE product.productid = l.productid)" &
+            " SELECT purchaseorderlineid FROM l").Field(Of Integer)("purchaseorderlineid")
         Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=6D, FaultyQty:=2D, RejectQty:=1D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=3).Success)
 
         Assert.Equal(Of Decimal?)(8D, RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.Get(Nothing, orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryList.Fields.DELIVERYQTY))
-        Assert.Equal(Of Decimal?)(8D, RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.Get(PurchaseOrderID:=orderID).Data.Rows(0).Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryCheckInList.Fields.DELIVERYQTY))
+        Dim checkIn = RENNONOR.DataLayer.PurchaseOrderLine_DeliveryCheckInList.Get(PurchaseOrderID:=orderID).Data.Rows(0)
+        Assert.Equal(Of Decimal?)(8D, checkIn.Field(Of Decimal?)(Silos.PurchaseOrderLine_DeliveryCheckInList.Fields.DELIVERYQTY))
+        ' Each purchase line list's Notes column is the line's own note, not its producer's
+        Assert.Equal("PurchasingTests line note", checkIn.Field(Of String)(Silos.PurchaseOrderLine_DeliveryCheckInList.Fields.SHORTNOTES))
+        Assert.Equal("PurchasingTests line note", RENNONOR.DataLayer.PurchaseOrderLine_List.Get(orderID).Data.Rows(0).Field(Of String)(Silos.PurchaseOrderLine_List.Fields.SHORTNOTES))
+        Dim credit = RENNONOR.DataLayer.PurchaseOrderCreditLine.Save(1D, 1D, 1D, 5, "PurchasingTests credit note", Nothing, Nothing, orderID, lineID, Nothing)
+        Assert.True(credit.Success, credit.ExtendedErrorMessage)
+        Assert.Equal("PurchasingTests credit note", RENNONOR.DataLayer.PurchaseOrderCreditLine.Get(CInt(credit.ReturnValue)).Data.Rows(0).Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.SHORTNOTES))
     End Sub
 
     <Fact>

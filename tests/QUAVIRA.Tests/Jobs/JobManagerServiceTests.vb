@@ -2,6 +2,7 @@ Imports QUAVIRA.Common.DAL
 Imports QUAVIRA.Common.Helpers
 Imports QUAVIRA.JobManagerService
 Imports EventStatus = QUAVIRA.Common.DAL.Constants.Enums.EventStatus
+Imports EventType = QUAVIRA.Common.DAL.Constants.Enums.EventType
 Imports Fields = QUAVIRA.Common.DAL.Silos.EventLog_List.Fields
 
 Namespace Jobs
@@ -75,6 +76,30 @@ Namespace Jobs
                 Dim job = RENNONOR.DataLayer.DBScheduleJob.Get(False, Nothing, 1616, Nothing)
                 Assert.True(job.Success, job.ExtendedErrorMessage)
                 Assert.True(job.Data.AsEnumerable().Single().Field(Of Boolean)(Common.DAL.Silos.DBScheduleJob.Fields.ISIMMEDIATE))
+            Finally
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AJobAskedForWhileItRunsStaysQueuedWhenTheRunEndsAndARunNotAskedForAgainClearsTheRequest()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                Dim isQueued = Function() RENNONOR.DataLayer.DBScheduleJob.Get(False, Nothing, 1616, Nothing).Data.AsEnumerable().Single().Field(Of Boolean)(Common.DAL.Silos.DBScheduleJob.Fields.ISIMMEDIATE)
+                ' A run as the service starts one: asked for, its event logged in progress, then completed.
+                Dim runAskedForAgain = Function(again As Boolean)
+                                           Assert.True(RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing).Success)
+                                           Dim started = RENNONOR.DataLayer.EventLog.Save(1616, EventType.Immediate, EventStatus.InProgress)
+                                           Assert.True(started.Success, started.ExtendedErrorMessage)
+                                           If again Then Assert.True(RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing).Success)
+                                           Assert.True(RENNONOR.DataLayer.EventLog_Complete.Execute(CInt(started.ReturnValue), EventStatus.Completed, Nothing, Nothing).Success)
+                                           Return isQueued()
+                                       End Function
+                Assert.True(runAskedForAgain(True))
+                Assert.False(runAskedForAgain(False))
             Finally
                 RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
                 RENNONOR.DataLayer.CloseConn()
