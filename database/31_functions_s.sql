@@ -609,7 +609,7 @@ LANGUAGE sql STABLE AS $$
     m.salesordercreditlineid::int,
     m.salesorderid::int,
     ('SO' || m_salesorderlineid.salesorderid || '/' || m_salesorderlineid.salesorderlineid)::varchar,
-    (left(m_salesorderlineid.notes, 50))::varchar
+    (left(m.notes, 50))::varchar
   FROM salesordercreditline m
   LEFT JOIN credittype m_credittypeid ON m_credittypeid.credittypeid = m.credittypeid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid

@@ -99,6 +99,22 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ACreditLinesShortNotesInSalesOrderDetailsAreItsOwnNotes()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(1, 15D, 15D, 2D, "SalesTests line note", productID, salesOrderID, Nothing, 2D, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(15D, 2D, 25D, 30D, 5D, 5, "SalesTests credit note", Nothing, productID, Nothing, Nothing, salesOrderID, lineID))
+
+            Dim credits = RENNONOR.DataLayer.SalesOrderCreditLine_GridLIst.Get(salesOrderID).Data
+            Assert.Equal("SalesTests credit note", credits.Rows(0).Field(Of String)(Silos.SalesOrderCreditLine_GridLIst.Fields.SHORTNOTES))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DispatchingAllOfAReturnWithNoSalesLinesIsNoError()
         Open()
         Try
