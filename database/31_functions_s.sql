@@ -557,7 +557,7 @@ $$;
 CREATE FUNCTION usp_getsalesordercreditline(p_clientinvoicesummaryid int DEFAULT NULL, p_credittypeid int DEFAULT NULL, p_salesordercreditlineid int DEFAULT NULL, p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("CLIENTID" int, "CLIENTINVOICESUMMARYID" int, "CLIENTNAME" varchar, "CREDITITEMPRICE" numeric, "CREDITITEMQTY" numeric, "CREDITITEMSUMMARYTEXT" varchar, "CREDITLINEPRICEEXCVAT" numeric, "CREDITLINEPRICEINCVAT" numeric, "CREDITLINEPRICEVAT" numeric, "CREDITTYPEID" int, "DISPATCHLOCATIONID" int, "ISCANCELLED" boolean, "ISCONFIRMED" boolean, "NOTES" varchar, "ORDERDATETIME" timestamp, "PRICEHASVAT" boolean, "PRIVATENOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "ROTATIONNO" varchar, "SALESORDERCREDITLINEID" int, "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPEID" int, "VATRATE" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT m.clientid::int,
+  SELECT coalesce(m.clientid, m_salesorderid.clientid)::int,
     m.clientinvoicesummaryid::int,
     m_clientid.clientname::varchar,
     m.credititemprice::numeric,
@@ -585,9 +585,9 @@ LANGUAGE sql STABLE AS $$
     m.stocktypeid::int,
     m_salesorderlineid.vatrate::numeric
   FROM salesordercreditline m
-  LEFT JOIN client m_clientid ON m_clientid.clientid = m.clientid
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
   LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
+  LEFT JOIN client m_clientid ON m_clientid.clientid = coalesce(m.clientid, m_salesorderid.clientid)
   LEFT JOIN salesorderline m_salesorderlineid ON m_salesorderlineid.salesorderlineid = m.salesorderlineid
   WHERE (p_clientinvoicesummaryid IS NULL OR m.clientinvoicesummaryid = p_clientinvoicesummaryid)
     AND (p_credittypeid IS NULL OR m.credittypeid = p_credittypeid)

@@ -115,6 +115,25 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ASavedCreditLineGivesItsEditorTheOrdersClient()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim returnOrderID = NewOrder(clientID)
+            Dim creditLineID = Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, returnOrderID, voucherLineID))
+
+            ' The Credit Line editor shows a saved line's Client Name and Client from the line's Get: the order's client.
+            Dim creditLine = RENNONOR.DataLayer.SalesOrderCreditLine.Get(SalesOrderCreditLineID:=creditLineID)
+            Assert.Equal(CType(clientID, Integer?), creditLine.GetSingleValue(Of Integer?)(Silos.SalesOrderCreditLine.Fields.CLIENTID))
+            Assert.Equal(RENNONOR.DataLayer.SalesOrder.Get(returnOrderID).GetSingleValue(Of String)(Silos.SalesOrder.Fields.CLIENTNAME),
+                creditLine.GetSingleValue(Of String)(Silos.SalesOrderCreditLine.Fields.CLIENTNAME))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DispatchingAllOfAReturnWithNoSalesLinesIsNoError()
         Open()
         Try
