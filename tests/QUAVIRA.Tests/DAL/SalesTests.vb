@@ -99,6 +99,41 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ACreditLinesShortNotesInSalesOrderDetailsAreItsOwnNotes()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim lineID = Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(1, 15D, 15D, 2D, "SalesTests line note", productID, salesOrderID, Nothing, 2D, Nothing, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(15D, 2D, 25D, 30D, 5D, 5, "SalesTests credit note", Nothing, productID, Nothing, Nothing, salesOrderID, lineID))
+
+            Dim credits = RENNONOR.DataLayer.SalesOrderCreditLine_GridLIst.Get(salesOrderID).Data
+            Assert.Equal("SalesTests credit note", credits.Rows(0).Field(Of String)(Silos.SalesOrderCreditLine_GridLIst.Fields.SHORTNOTES))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ASavedCreditLineGivesItsEditorTheOrdersClient()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim returnOrderID = NewOrder(clientID)
+            Dim creditLineID = Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 4, Nothing, Nothing, Nothing, Nothing, Nothing, returnOrderID, voucherLineID))
+
+            ' The Credit Line editor shows a saved line's Client Name and Client from the line's Get: the order's client.
+            Dim creditLine = RENNONOR.DataLayer.SalesOrderCreditLine.Get(SalesOrderCreditLineID:=creditLineID)
+            Assert.Equal(CType(clientID, Integer?), creditLine.GetSingleValue(Of Integer?)(Silos.SalesOrderCreditLine.Fields.CLIENTID))
+            Assert.Equal(RENNONOR.DataLayer.SalesOrder.Get(returnOrderID).GetSingleValue(Of String)(Silos.SalesOrder.Fields.CLIENTNAME),
+                creditLine.GetSingleValue(Of String)(Silos.SalesOrderCreditLine.Fields.CLIENTNAME))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DispatchingAllOfAReturnWithNoSalesLinesIsNoError()
         Open()
         Try
