@@ -209,6 +209,8 @@ Public Class CustomMethods
 				If Not Result.Success Then
 					Return New CustomMethodError(Result)
 				End If
+				' The order is now paid in full: a Process tried again after a later step failed takes no second receipt.
+				.IsFullyPaid = True
 
 			End If
 
