@@ -585,7 +585,7 @@ DECLARE n int;
 BEGIN
   UPDATE eventlog SET eventstatusid = 5, enddatetime = localtimestamp WHERE jobid = p_jobid AND eventstatusid IN (1, 6);
   GET DIAGNOSTICS n = ROW_COUNT;
-  UPDATE dbschedulejob SET isimmediate = false, immediatedatetime = NULL, blockeduntildatetime = NULL WHERE jobid = p_jobid;
+  UPDATE dbschedulejob SET isimmediate = false, immediatedatetime = NULL, requestedbyuid = NULL, blockeduntildatetime = NULL WHERE jobid = p_jobid;
   RAISE NOTICE 'Job % reset (% open run(s) closed)', p_jobid, n;
 END $$;
 

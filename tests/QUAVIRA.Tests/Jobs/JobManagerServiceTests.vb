@@ -62,6 +62,26 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AScheduledRunAfterARequestCancelledFromTheEventLogIsLoggedWithNoUser()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                Assert.True(RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing).Success)
+                ' Its run left in progress, then the Event Log's Cancel.
+                Assert.True(RENNONOR.DataLayer.EventLog.Save(1616, EventType.Immediate, EventStatus.InProgress).Success)
+                Assert.True(RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616).Success)
+
+                Dim result = Common.Jobs.JobManager.Execute(jobID:=1616, scheduleID:=3, schedulerID:=1, scheduleDateTime:=Date.Now,
+                    schedulerName:="Job Manager Service", scheduleName:="Login Session Overnight")
+                Assert.True(result.IsSuccess, result.NotesText)
+                Assert.Null(LastRun().Field(Of String)(Fields.USERNAME))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AJobAskedForTwiceBeforeItRunsIsQueuedOnce()
             RENNONOR.DataLayer = New AppDBService()
             Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
