@@ -312,6 +312,8 @@ BEGIN
       p_schedulename, p_scheduledatetime, p_requestedbyuid, p_parametertext, p_notes, p_errormessage)
     RETURNING eventlogid INTO p_eventlogid;
     UPDATE dbschedulejob SET lastrundatetime = localtimestamp WHERE jobid = p_jobid;
+    -- an immediate run takes the place of the job's queued request
+    DELETE FROM eventlog WHERE jobid = p_jobid AND eventstatusid = 6 AND p_eventtypeid = 2;
   ELSE
     UPDATE eventlog SET eventstatusid = coalesce(p_eventstatusid, eventstatusid),
       notes = coalesce(p_notes, notes), errormessage = coalesce(p_errormessage, errormessage),
@@ -556,6 +558,9 @@ BEGIN
   UPDATE dbschedulejob SET isimmediate = true, immediatedatetime = localtimestamp, parametertext = coalesce(p_parametertext, parametertext),
     requestedbyuid = (SELECT dbuserid FROM dbuser WHERE lower('QUAVIRA_' || username) = lower(session_user))
   WHERE jobid = v_job.jobid;
+  INSERT INTO eventlog (eventtypeid, eventstatusid, jobid, scheduledatetime, requestedbyuid, parametertext)
+  SELECT 2, 6, jobid, immediatedatetime, requestedbyuid, parametertext FROM dbschedulejob
+  WHERE jobid = v_job.jobid AND NOT EXISTS (SELECT 1 FROM eventlog WHERE jobid = v_job.jobid AND eventstatusid = 6);
   RAISE NOTICE 'The job ''%'' has been queued', v_job.jobdisplayname;
 END $$;
 

@@ -62,6 +62,24 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AQueuedRequestIsListedUntilItsRunTakesItsPlace()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Try
+                RENNONOR.DataLayer.DBScheduleJob_Reset.Execute(1616)
+                Assert.True(RENNONOR.DataLayer.DBSchedule_Immediate.Execute(278, Nothing).Success)
+                Assert.Equal("Queued", LastRun().Field(Of String)(Fields.COMPOSITEEVENTSTATUSNAME))
+                Assert.Equal("admin", LastRun().Field(Of String)(Fields.USERNAME))
+
+                Assert.True(New JobManagerService.JobManagerService("Job Manager Service").Poll() >= 1)
+                Assert.Equal("Completed", LastRun().Field(Of String)(Fields.COMPOSITEEVENTSTATUSNAME))
+                Assert.DoesNotContain(RENNONOR.DataLayer.EventLog_List.Get().Data.AsEnumerable(), Function(r) r.Field(Of Integer?)(Fields.JOBID) = 1616 AndAlso r.Field(Of Integer?)(Fields.FILTEREVENTSTATUSID) = EventStatus.Queued)
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AScheduledRunAfterARequestCancelledFromTheEventLogIsLoggedWithNoUser()
             RENNONOR.DataLayer = New AppDBService()
             Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
