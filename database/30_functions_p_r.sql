@@ -1843,6 +1843,8 @@ BEGIN
       RAISE EXCEPTION '*The purchase order credit line no longer exists';
     END IF;
   END IF;
+  UPDATE purchaseordercreditline c SET supplierid = o.supplierid
+  FROM purchaseorder o WHERE c.purchaseordercreditlineid = p_purchaseordercreditlineid AND o.purchaseorderid = c.purchaseorderid;
 END $$;
 
 CREATE FUNCTION usp_savepurchaseorderline(p_batchprice numeric DEFAULT NULL, p_batchsize int DEFAULT NULL, p_deliverylocationid int DEFAULT NULL, p_deliveryrotationno varchar DEFAULT NULL, p_itemqty numeric DEFAULT NULL, p_notes varchar DEFAULT NULL, p_productid int DEFAULT NULL, p_purchaseorderid int DEFAULT NULL, INOUT p_purchaseorderlineid int DEFAULT NULL, p_stocktypeid int DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)

@@ -131,6 +131,18 @@ Public Class PurchasingTests
         Assert.Equal("PurchasingTests credit note", RENNONOR.DataLayer.PurchaseOrderCreditLine.Get(CInt(credit.ReturnValue)).Data.Rows(0).Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.SHORTNOTES))
     End Sub
 
+    ''' <summary>A Not Stock Related credit request (no order line) of 15.00 added as the Credit Item editor saves it; returns the credit as it reads it back.</summary>
+    Private Shared Function AddNotStockRelatedCredit() As DataRow
+        Dim credit = RENNONOR.DataLayer.PurchaseOrderCreditLine.Save(15D, 1D, 15D, 4, Nothing, Nothing, Nothing, AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid"), Nothing, 1)
+        Assert.True(credit.Success, credit.ExtendedErrorMessage)
+        Return RENNONOR.DataLayer.PurchaseOrderCreditLine.Get(CInt(credit.ReturnValue)).Data.Rows(0)
+    End Function
+
+    <Fact>
+    Public Sub ACreditRequestAddedInTheCreditItemEditorKeepsItsOrdersSupplier()
+        Assert.Equal("PurchasingTests Supplier", AddNotStockRelatedCredit().Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.SUPPLIERNAME))
+    End Sub
+
     <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
