@@ -1286,7 +1286,7 @@ LANGUAGE sql STABLE AS $$
     coalesce(m_productid.ispending, false)::boolean,
     m.notes::varchar,
     m_purchaseorderlineid_po.orderdatetime::timestamp,
-    (concat('PO', m_purchaseorderlineid.purchaseorderid, '/', m_purchaseorderlineid.purchaseorderlineid, ': ', fn_productfullname(m_purchaseorderlineid.productid), ', ', to_char(m_purchaseorderlineid.itemqty, 'FM999999990.##'), ' x ', to_char(m_purchaseorderlineid.batchprice / nullif(m_purchaseorderlineid.batchsize, 0), 'FM999999990.00')))::varchar,
+    (CASE WHEN m.purchaseorderlineid IS NOT NULL THEN concat('PO', m_purchaseorderlineid.purchaseorderid, '/', m_purchaseorderlineid.purchaseorderlineid, ': ', fn_productfullname(m_purchaseorderlineid.productid), ', ', to_char(m_purchaseorderlineid.itemqty, 'FM999999990.##'), ' x ', to_char(m_purchaseorderlineid.batchprice / nullif(m_purchaseorderlineid.batchsize, 0), 'FM999999990.00')) END)::varchar,
     m.productid::int,
     m.purchaseordercreditlineid::int,
     m.purchaseorderid::int,

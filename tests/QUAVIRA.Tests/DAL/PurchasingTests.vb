@@ -144,6 +144,11 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ACreditRequestForNoOrderLineHasNoLineSummary()
+        Assert.Null(AddNotStockRelatedCredit().Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.ORDERLINESUMMARY))
+    End Sub
+
+    <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
         Dim found = Function(text As String) RENNONOR.DataLayer.PurchaseOrder_Search.Get(text, Nothing, Nothing).Data.AsEnumerable.Any(Function(r) r.Field(Of Integer?)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERID) = orderID)
