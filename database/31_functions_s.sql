@@ -1979,10 +1979,11 @@ BEGIN
   IF p_purchaseorderid IS NULL THEN
     RAISE EXCEPTION '*Please select the purchase order';
   END IF;
-  PERFORM 1 FROM supplierinvoicereconciliation WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
+  v_invoiceamt := (SELECT coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0) FROM supplierinvoice si WHERE si.invoiceid = p_invoiceid);
+  v_orderamt := (SELECT coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0) FROM purchaseorder o WHERE o.purchaseorderid = p_purchaseorderid);
+  UPDATE supplierinvoicereconciliation SET allocatedamt = allocatedamt + CASE WHEN abs(v_invoiceamt) < abs(v_orderamt) THEN v_invoiceamt ELSE v_orderamt END
+  WHERE invoiceid = p_invoiceid AND purchaseorderid = p_purchaseorderid;
   IF NOT FOUND THEN
-    v_invoiceamt := (SELECT coalesce(si.totalexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.invoiceid = si.invoiceid), 0) FROM supplierinvoice si WHERE si.invoiceid = p_invoiceid);
-    v_orderamt := (SELECT coalesce(o.totalinccreditexcvat, 0) - coalesce((SELECT sum(r.allocatedamt) FROM supplierinvoicereconciliation r WHERE r.purchaseorderid = o.purchaseorderid), 0) FROM purchaseorder o WHERE o.purchaseorderid = p_purchaseorderid);
     INSERT INTO supplierinvoicereconciliation (invoiceid, purchaseorderid, supplierid, allocatedamt)
     VALUES (p_invoiceid, p_purchaseorderid, (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid),
       CASE WHEN abs(v_invoiceamt) < abs(v_orderamt) THEN v_invoiceamt ELSE v_orderamt END);

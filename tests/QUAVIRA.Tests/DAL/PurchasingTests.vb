@@ -193,6 +193,23 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub MatchingAnInvoiceWithItsOrderAgainAllocatesWhatTheOrderGainedSinceTheFirstMatch()
+        ' An order of 120 less a credit request of 20 is matched with an invoice of 120: 100 allocated, 20 left on the invoice
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
+        Dim credit = RENNONOR.DataLayer.PurchaseOrderCreditLine.Save(20D, 1D, 20D, 4, Nothing, Nothing, Nothing, orderID, Nothing, 1)
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim invoiceID = CInt(RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-120", Nothing, supplierID, 120D, 144D, 24D).ReturnValue)
+        Assert.True(RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(invoiceID, orderID).Success)
+        ' The supplier turns the credit down: it is deleted and the order is 120 again; the invoice and the order are matched again
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderCreditLine.Delete(CInt(credit.ReturnValue)).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim saved = RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(invoiceID, orderID)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Assert.Equal(120D, RENNONOR.DataLayer.SupplierInvoiceReconciliation.Get(Nothing, Nothing, orderID).Data.Rows(0).Field(Of Decimal)(Silos.SupplierInvoiceReconciliation.Fields.ALLOCATEDAMT))
+    End Sub
+
+    <Fact>
     Public Sub DiscardingAStockTakeRemovesItAndItsItems()
         Dim stockTakeID = AddRows("WITH t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 1) RETURNING stocktakeid)" &
             " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, actualitemqty) SELECT stocktakeid, 3, 5 FROM t RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
