@@ -131,6 +131,23 @@ Public Class PurchasingTests
         Assert.Equal("PurchasingTests credit note", RENNONOR.DataLayer.PurchaseOrderCreditLine.Get(CInt(credit.ReturnValue)).Data.Rows(0).Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.SHORTNOTES))
     End Sub
 
+    ''' <summary>A Not Stock Related credit request (no order line) of 15.00 added as the Credit Item editor saves it; returns the credit as it reads it back.</summary>
+    Private Shared Function AddNotStockRelatedCredit() As DataRow
+        Dim credit = RENNONOR.DataLayer.PurchaseOrderCreditLine.Save(15D, 1D, 15D, 4, Nothing, Nothing, Nothing, AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid"), Nothing, 1)
+        Assert.True(credit.Success, credit.ExtendedErrorMessage)
+        Return RENNONOR.DataLayer.PurchaseOrderCreditLine.Get(CInt(credit.ReturnValue)).Data.Rows(0)
+    End Function
+
+    <Fact>
+    Public Sub ACreditRequestAddedInTheCreditItemEditorKeepsItsOrdersSupplier()
+        Assert.Equal("PurchasingTests Supplier", AddNotStockRelatedCredit().Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.SUPPLIERNAME))
+    End Sub
+
+    <Fact>
+    Public Sub ACreditRequestForNoOrderLineHasNoLineSummary()
+        Assert.Null(AddNotStockRelatedCredit().Field(Of String)(Silos.PurchaseOrderCreditLine.Fields.ORDERLINESUMMARY))
+    End Sub
+
     <Fact>
     Public Sub ThePurchaseOrderSelectorFindsTheOrderNumberAndListsAllOnAnEmptySearch()
         Dim orderID = AddSupplierAndOrder(4).Field(Of Integer)("purchaseorderid")
@@ -173,6 +190,23 @@ Public Class PurchasingTests
         Assert.Equal(100D, RENNONOR.DataLayer.SupplierInvoiceReconciliation.Get(Nothing, Nothing, orderID).Data.Rows(0).Field(Of Decimal)(Silos.SupplierInvoiceReconciliation.Fields.ALLOCATEDAMT))
         Assert.Equal(20D, RENNONOR.DataLayer.PurchaseOrder_Unallocated.Get(supplierID).Data.Rows(0).Field(Of Decimal)(Silos.PurchaseOrder_Unallocated.Fields.TOTALUNALLOCATEDAMT))
         Assert.Equal(50D, RENNONOR.DataLayer.SupplierInvoice_Balance.Get(SupplierID:=supplierID).Data.Rows(0).Field(Of Decimal)(Silos.SupplierInvoice_Balance.Fields.UNALLOCATEDINVOICEAMT))
+    End Sub
+
+    <Fact>
+    Public Sub MatchingAnInvoiceWithItsOrderAgainAllocatesWhatTheOrderGainedSinceTheFirstMatch()
+        ' An order of 120 less a credit request of 20 is matched with an invoice of 120: 100 allocated, 20 left on the invoice
+        Dim order = AddSupplierAndOrder(4)
+        Dim supplierID = order.Field(Of Integer)("supplierid"), orderID = order.Field(Of Integer)("purchaseorderid")
+        Dim credit = RENNONOR.DataLayer.PurchaseOrderCreditLine.Save(20D, 1D, 20D, 4, Nothing, Nothing, Nothing, orderID, Nothing, 1)
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim invoiceID = CInt(RENNONOR.DataLayer.SupplierInvoice.Save(1, Date.Today, Nothing, "PT-INV-120", Nothing, supplierID, 120D, 144D, 24D).ReturnValue)
+        Assert.True(RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(invoiceID, orderID).Success)
+        ' The supplier turns the credit down: it is deleted and the order is 120 again; the invoice and the order are matched again
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderCreditLine.Delete(CInt(credit.ReturnValue)).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID).Success)
+        Dim saved = RENNONOR.DataLayer.SupplierInvoiceReconciliation.Save(invoiceID, orderID)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Assert.Equal(120D, RENNONOR.DataLayer.SupplierInvoiceReconciliation.Get(Nothing, Nothing, orderID).Data.Rows(0).Field(Of Decimal)(Silos.SupplierInvoiceReconciliation.Fields.ALLOCATEDAMT))
     End Sub
 
     <Fact>
