@@ -178,7 +178,7 @@ Namespace CloudStreet.Reporting.Sections
         End Sub
     End Class
 
-    ''' <summary>Key/value blocks ("Invoice To:", "Order No:" ...) side by side, read from row 0 of Data.</summary>
+    ''' <summary>Key/value blocks ("Invoice To:", "Order No:" ...) side by side, one block for each row of Data.</summary>
     Public Class ListSection
         Inherits ReportSection
 
@@ -222,7 +222,7 @@ Namespace CloudStreet.Reporting.Sections
     ''' <summary>One label/value item of a list column.</summary>
     Friend Class ListItem
         Friend Label As String
-        Friend Value As String
+        Friend Values As List(Of String)
         Friend LabelAlignment As AlignmentH?
         Friend ValueAlignment As AlignmentH?
         Friend Bold As Boolean
@@ -240,7 +240,7 @@ Namespace CloudStreet.Reporting.Sections
             _owner = owner
         End Sub
 
-        ''' <summary>Adds a label with the value of fieldName in row 0 of the section's data, or the literal value.</summary>
+        ''' <summary>Adds a label with the value of fieldName in each row of the section's data, or the literal value.</summary>
         Public Sub AddItem(Optional label As String = Nothing, Optional fieldName As String = Nothing,
                            Optional value As String = Nothing, Optional p4 As Object = Nothing,
                            Optional formatString As String = Nothing, Optional p6 As Object = Nothing,
@@ -254,16 +254,16 @@ Namespace CloudStreet.Reporting.Sections
                            Optional format As String = Nothing, Optional FieldFormatString As String = Nothing,
                            Optional addBlankLineBefore As Boolean? = Nothing, Optional IsMultiLine As Boolean? = Nothing,
                            Optional Wrap As Boolean? = Nothing)
-            Dim text As String = value
+            Dim texts As New List(Of String) From {value}
             If fieldName IsNot Nothing Then
                 Dim data = _owner.Data
                 If data IsNot Nothing AndAlso data.Rows.Count > 0 AndAlso data.Columns.Contains(fieldName) Then
-                    text = ReportValues.FormatValue(data.Rows(0)(fieldName), ReportValues.FirstText(formatString, format, FieldFormatString))
+                    texts = data.Rows.Cast(Of DataRow).Select(Function(row) ReportValues.FormatValue(row(fieldName), ReportValues.FirstText(formatString, format, FieldFormatString))).ToList()
                 Else
-                    text = ""
+                    texts(0) = ""
                 End If
             End If
-            Items.Add(New ListItem With {.Label = label, .Value = text,
+            Items.Add(New ListItem With {.Label = label, .Values = texts,
                                          .LabelAlignment = ReportValues.ToAlignment(labelAlignH),
                                          .ValueAlignment = ReportValues.ToAlignment(valueAlignH),
                                          .Bold = If(isBold, False),

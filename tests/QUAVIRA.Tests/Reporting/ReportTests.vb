@@ -13,6 +13,7 @@ Imports so = QUAVIRA.Common.DAL.Silos.SalesOrder_Report.Fields
 Imports tn = QUAVIRA.Common.DAL.Silos.SalesOrder_TastingNotes.Fields
 Imports sq = QUAVIRA.Common.DAL.Silos.ErrorLog_SQLTimeoutList.Fields
 Imports po = QUAVIRA.Common.DAL.Silos.PurchaseOrderLine_List.Fields
+Imports dl = QUAVIRA.Common.DAL.Silos.DeliveryOrderLine_List.Fields
 
 Namespace Reporting
 
@@ -179,6 +180,23 @@ Namespace Reporting
 
             Dim words = PdfWords(New ReportHelper(New Laid(layout)).GetPDFBytes())
             Assert.Contains("Pouilly Fume 2022 12 2 3 155.25 310.50 Total 1,030.50", words)
+        End Sub
+
+        <Fact>
+        Public Sub PurchaseOrderShowsEveryDeliveryItemItsTotalAddsUp()
+            CultureInfo.CurrentCulture = New CultureInfo("en-GB")
+            Dim deliveries = Table({(dl.COLLECTIONLOCATION, GetType(String)), (dl.LINEPRICE, GetType(Decimal))},
+                                   {"Chateau cellar", 45D}, {"Bordeaux port", 30D})
+            Dim report = WithFields(Of QUAVIRA.Common.Reports.PurchaseOrder.Custom.Report)(
+                ("_deliveryOrderLine_ListCacheItem", New CacheItem(deliveries)), ("_report", New CloudStreetReport(PageTypes.A4_Portrait, deliveries)))
+            report.GetType().GetMethod("DeliveryOrderLineSection", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(report, Nothing)
+            Dim layout = DirectCast(report.GetType().GetField("_report", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(report), CloudStreetReport)
+
+            Dim words = PdfWords(New ReportHelper(New Laid(layout)).GetPDFBytes())
+            Assert.Contains("Collection Location: Chateau cellar", words)
+            Assert.Contains("Delivery Price: 45.00", words)
+            Assert.Contains("Collection Location: Bordeaux port", words)
+            Assert.Contains("Delivery Price: 30.00", words)
         End Sub
 
     End Class

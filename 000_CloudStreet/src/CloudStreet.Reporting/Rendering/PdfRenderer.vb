@@ -334,12 +334,14 @@ Namespace CloudStreet.Reporting.Rendering
                 t.AddColumn(Unit.FromPoint(share - labelWidth))
             Next
             Dim rows = list.Columns.Max(Function(c) c.Items.Count)
-            For r = 0 To rows - 1
+            Dim blocks = list.Columns.SelectMany(Function(c) c.Items).Select(Function(i) i.Values.Count).DefaultIfEmpty(1).Max()
+            For r = 0 To rows * blocks - 1
                 Dim row = t.AddRow()
                 For ci = 0 To list.Columns.Count - 1
                     Dim items = list.Columns(ci).Items
-                    If r >= items.Count Then Continue For
-                    Dim item = items(r)
+                    If r Mod rows >= items.Count Then Continue For
+                    Dim item = items(r Mod rows)
+                    Dim text = item.Values(Math.Min(r \ rows, item.Values.Count - 1))
                     Dim labelCell = row.Cells(ci * 2)
                     Dim valueCell = row.Cells(ci * 2 + 1)
                     If item.BlankLineBefore Then row.TopPadding = Unit.FromPoint(list.FontSize)
@@ -352,7 +354,7 @@ Namespace CloudStreet.Reporting.Rendering
                         valueCell.Shading.Color = ToColour(item.BackColour.Value)
                     End If
                     If item.ForeColour.HasValue Then label.Format.Font.Color = ToColour(item.ForeColour.Value)
-                    If String.IsNullOrEmpty(item.Value) AndAlso item.BackColour.HasValue Then
+                    If String.IsNullOrEmpty(text) AndAlso item.BackColour.HasValue Then
                         labelCell.MergeRight = 1
                         Continue For
                     End If
@@ -360,7 +362,7 @@ Namespace CloudStreet.Reporting.Rendering
                     value.Format.Alignment = ToAlign(item.ValueAlignment)
                     If item.Bold Then value.Format.Font.Bold = True
                     If item.ForeColour.HasValue Then value.Format.Font.Color = ToColour(item.ForeColour.Value)
-                    AddLines(value, item.Value)
+                    AddLines(value, text)
                 Next
             Next
         End Sub
