@@ -1214,7 +1214,7 @@ $$;
 CREATE FUNCTION usp_getsalesorderline_vcislist(p_salesorderid int DEFAULT NULL)
 RETURNS TABLE ("CASEPRICEEXCVAT" numeric, "DISPATCHROTATIONNO" varchar, "ITEMQTY" numeric, "PRODUCTFULLNAME" varchar, "SALESORDERID" int, "SALESORDERLINEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (m.itemprice * m.batchsize)::numeric,
+  SELECT (round(m.itemprice * m.batchsize / CASE WHEN m_salesorderid.stocktypeid = 1 THEN 1 + coalesce(m.vatrate, 0) ELSE 1 END, 2))::numeric,
     m.dispatchrotationno::varchar,
     m.itemqty::numeric,
     (fn_productfullname(m_productid.productid))::varchar,
@@ -1222,6 +1222,7 @@ LANGUAGE sql STABLE AS $$
     m.salesorderlineid::int
   FROM salesorderline m
   LEFT JOIN product m_productid ON m_productid.productid = m.productid
+  LEFT JOIN salesorder m_salesorderid ON m_salesorderid.salesorderid = m.salesorderid
   WHERE (p_salesorderid IS NULL OR m.salesorderid = p_salesorderid)
   ORDER BY m.salesorderlineid DESC
 $$;

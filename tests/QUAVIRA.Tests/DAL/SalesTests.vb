@@ -397,6 +397,22 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TheVCISCasePriceOfADutyPaidLineIsExcVAT()
+        Open()
+        Try
+            Dim salesOrderID = NewOrder(NewClient(2))
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' A case of 6 at 12.00 inc VAT (the duty paid price) is 72.00 inc VAT, 60.00 exc VAT.
+            Saved(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(6, 12D, 12D, 6D, Nothing, productID, salesOrderID, Nothing, 6D, Nothing, Nothing, Nothing))
+
+            Dim lines = RENNONOR.DataLayer.SalesOrderLine_VCISList.Get(salesOrderID)
+            Assert.Equal(CType(60D, Decimal?), lines.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_VCISList.Fields.CASEPRICEEXCVAT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ASavedLineGivesTheLineEditorsItsWholeCasesAndLooseItems()
         Open()
         Try
