@@ -789,7 +789,7 @@ CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p
 RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
 LANGUAGE sql STABLE AS $$
   -- One row for the product as it would be added to the order (it need not be on the order yet): the
-  -- client's price (or its exception group's), the list price for the order's client type (or else its parent type, Retail or Trade) and stock type, stock and open demand (of a broking order, its selling client's).
+  -- client's price (or its exception group's; a duty paid price inc VAT, so for a duty paid order only), the list price for the order's client type (or else its parent type, Retail or Trade) and stock type, stock and open demand (of a broking order, its selling client's).
   SELECT x.batchsize::int,
     x.brokingitemprice::numeric,
     x.clientpriceid::int,
@@ -815,10 +815,10 @@ LANGUAGE sql STABLE AS $$
               AND (s.stocktypeid NOT IN (2, 5) OR o.sellingclientid = s.sellingclientid)) AS outstandingqty
         FROM product p
         JOIN salesorder s ON s.salesorderid = p_salesorderid
-        LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid
+        LEFT JOIN LATERAL (SELECT c.clientpriceid, c.itemprice FROM clientprice c WHERE c.clientid = s.clientid AND c.productid = p.productid AND s.stocktypeid = 1
                            ORDER BY c.clientpriceid DESC LIMIT 1) cp ON true
         LEFT JOIN LATERAL (SELECT g.itemprice FROM clientpricegroupprice g JOIN client k ON k.clientpricegroupid = g.clientpricegroupid
-                           WHERE k.clientid = s.clientid AND g.productid = p.productid ORDER BY g.clientpricegrouppriceid DESC LIMIT 1) gp ON true
+                           WHERE k.clientid = s.clientid AND g.productid = p.productid AND s.stocktypeid = 1 ORDER BY g.clientpricegrouppriceid DESC LIMIT 1) gp ON true
         WHERE p.productid = p_productid) x
 $$;
 

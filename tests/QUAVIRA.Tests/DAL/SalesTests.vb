@@ -946,4 +946,24 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ABondedLineTakesTheBondedPriceNotTheClientsDutyPaidExceptionPrice()
+        Open()
+        Try
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Assert.True(RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Retail, productID, Constants.Enums.StockType.Bonded, 10D, Nothing).Success)
+            Dim clientID = NewClient(3)
+            ' An exception price is a duty paid price inc VAT (Exception Prices; the Duty Paid line editor writes it).
+            Saved(RENNONOR.DataLayer.ClientPrice.Save(clientID, Nothing, Nothing, 13.2D, productID, Nothing))
+            Dim bondedOrderID = Saved(RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Constants.Enums.StockType.Bonded, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+
+            Dim lookUp = RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, bondedOrderID)
+
+            Assert.Equal(CType(10D, Decimal?), lookUp.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMPRICE))
+            Assert.Equal(CType(13.2D, Decimal?), RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, NewOrder(clientID)).GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
