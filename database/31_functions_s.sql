@@ -2062,6 +2062,8 @@ BEGIN
     IF NOT FOUND THEN
       RAISE EXCEPTION '*The supplier quote no longer exists';
     END IF;
+    -- Its prices take the quote's stock type and supplier, as usp_savesupplierprice gives them.
+    UPDATE supplierprice SET stocktypeid = p_stocktypeid, supplierid = p_supplierid WHERE supplierquoteid = p_supplierquoteid;
   END IF;
 END $$;
 

@@ -394,6 +394,19 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AQuotesPricesTakeTheStockTypeTheQuoteIsChangedTo()
+        Dim rows = AddSupplierAndOrder(1)
+        Dim quoteID = rows.Field(Of Integer)("supplierquoteid")
+        Assert.True(RENNONOR.DataLayer.SupplierPrice.Save(90D, 6, rows.Field(Of Integer)("productid"), Nothing, quoteID).Success)
+
+        ' Supplier Quotes, the quote's editor: Stock Type Bonded -> Duty Paid, Save.
+        Dim changed = RENNONOR.DataLayer.SupplierQuote.Save(True, 1, rows.Field(Of Integer)("supplierid"), quoteID, "PurchasingTests Quote")
+        Assert.True(changed.Success, changed.ExtendedErrorMessage)
+
+        Assert.Equal(1, RENNONOR.DataLayer.SupplierPrice_List.Get(stockTypeID:=1, supplierQuoteID:=quoteID).Data.Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub DutyPaidBrokingStockMovedToAnotherDepotIsSoldFromTheSellersStockThere()
         Dim rows = AddRows(
             "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
