@@ -132,19 +132,17 @@ END $$;
 CREATE FUNCTION usp_deleteproductprice(p_productpriceid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM product WHERE bondedproductpriceid = p_productpriceid) THEN
-    RAISE EXCEPTION '*This product price is used by product records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM product WHERE retailproductpriceid = p_productpriceid) THEN
-    RAISE EXCEPTION '*This product price is used by product records and cannot be deleted';
-  END IF;
-  IF EXISTS (SELECT 1 FROM product WHERE tradeproductpriceid = p_productpriceid) THEN
-    RAISE EXCEPTION '*This product price is used by product records and cannot be deleted';
-  END IF;
   IF EXISTS (SELECT 1 FROM productpriceimport WHERE productpriceid = p_productpriceid) THEN
     RAISE EXCEPTION '*This product price is used by product price import records and cannot be deleted';
   END IF;
   DELETE FROM productprice WHERE productpriceid = p_productpriceid;
+  -- The product's Retail, Trade or Bonded price deleted (its editor in Product Details offers Delete) gives way
+  -- to the product's latest price left of that kind, as usp_saveproductprice does for a price moved off its kind.
+  UPDATE product SET
+    retailproductpriceid = CASE WHEN retailproductpriceid = p_productpriceid THEN (SELECT max(pp.productpriceid) FROM productprice pp WHERE pp.productid = product.productid AND pp.clienttypeid = 1 AND pp.stocktypeid = 1) ELSE retailproductpriceid END,
+    tradeproductpriceid = CASE WHEN tradeproductpriceid = p_productpriceid THEN (SELECT max(pp.productpriceid) FROM productprice pp WHERE pp.productid = product.productid AND pp.clienttypeid = 3 AND pp.stocktypeid = 1) ELSE tradeproductpriceid END,
+    bondedproductpriceid = CASE WHEN bondedproductpriceid = p_productpriceid THEN (SELECT max(pp.productpriceid) FROM productprice pp WHERE pp.productid = product.productid AND pp.stocktypeid = 3) ELSE bondedproductpriceid END
+  WHERE p_productpriceid IN (retailproductpriceid, tradeproductpriceid, bondedproductpriceid);
 END $$;
 
 CREATE FUNCTION usp_deleteproductselectionitem(p_parentproductid int DEFAULT NULL, p_productid int DEFAULT NULL)

@@ -65,6 +65,25 @@ Public Class PriceAndInvoiceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AProductsBondedPriceCanBeDeletedInItsEditor()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 7D, clientID)
+            Dim bonded = RENNONOR.DataLayer.ProductPrice.Save(Constants.Enums.ClientType.Retail, productID, Constants.Enums.StockType.Bonded, 10D, Nothing)
+            Assert.True(bonded.Success, bonded.ExtendedErrorMessage)
+
+            ' Product Details, Bonded Price >>, Delete.
+            Dim deleted = RENNONOR.DataLayer.ProductPrice.Delete(bonded.ReturnValue)
+
+            Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+            Assert.Null(RENNONOR.DataLayer.Product.Get(productID).GetSingleValue(Of Decimal?)(Silos.Product.Fields.BONDEDPRICE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
     ''' <summary>An active wine of the given VAT type and item cost, and a client; returns the product.</summary>
     Private Shared Function NewWine(vatTypeID As Integer, itemCostPrice As Decimal, ByRef clientID As Integer) As Integer
         Dim client = RENNONOR.DataLayer.Client.Save(Nothing, Nothing, "vat client " & Guid.NewGuid.ToString("N").Substring(0, 8), Nothing, Nothing, 2,
