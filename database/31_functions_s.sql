@@ -136,13 +136,13 @@ END $$;
 CREATE FUNCTION usp_deletesupplierprice(p_supplierpriceid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
-  IF EXISTS (SELECT 1 FROM product WHERE supplierpriceid = p_supplierpriceid) THEN
-    RAISE EXCEPTION '*This supplier price is used by product records and cannot be deleted';
-  END IF;
   IF EXISTS (SELECT 1 FROM supplierpriceimport WHERE supplierpriceid = p_supplierpriceid) THEN
     RAISE EXCEPTION '*This supplier price is used by supplier price import records and cannot be deleted';
   END IF;
   DELETE FROM supplierprice WHERE supplierpriceid = p_supplierpriceid;
+  -- The product's supplier price deleted (its editor in Product Details offers Delete) gives way to its latest one left.
+  UPDATE product p SET supplierpriceid = (SELECT max(s.supplierpriceid) FROM supplierprice s WHERE s.productid = p.productid)
+  WHERE p.supplierpriceid = p_supplierpriceid;
 END $$;
 
 CREATE FUNCTION usp_deletesupplierquote(p_supplierquoteid int DEFAULT NULL)

@@ -407,6 +407,20 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AProductsSupplierPriceCanBeDeletedInItsEditor()
+        Dim rows = AddSupplierAndOrder(1)
+        Dim productID = rows.Field(Of Integer)("productid")
+        Dim saved = RENNONOR.DataLayer.SupplierPrice.Save(90D, 6, productID, Nothing, rows.Field(Of Integer)("supplierquoteid"))
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        ' Product Details, Supplier Price >>, Delete.
+        Dim deleted = RENNONOR.DataLayer.SupplierPrice.Delete(saved.ReturnValue)
+
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+        Assert.Null(RENNONOR.DataLayer.Product.Get(productID).GetSingleValue(Of String)(Silos.Product.Fields.SUPPLIERITEMPRICETEXT))
+    End Sub
+
+    <Fact>
     Public Sub DutyPaidBrokingStockMovedToAnotherDepotIsSoldFromTheSellersStockThere()
         Dim rows = AddRows(
             "WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
