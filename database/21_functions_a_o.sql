@@ -1568,7 +1568,8 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (coalesce(cl1023.iswwagency, false))::boolean, (t.locationid)::int, (sa1027.nettotalincvat)::numeric,
-    (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar, (cl1024.receiptamt)::numeric,
+    (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar,
+    (CASE WHEN coalesce(cl1024.ispayment, false) THEN -cl1024.receiptamt ELSE cl1024.receiptamt END)::numeric,
     (cl1024.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1024.voucherno)::int
   FROM clientreceiptreconciliation t
   LEFT JOIN client cl1023 ON cl1023.clientid = t.clientid

@@ -870,6 +870,25 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ARefundMatchedWithACreditNoteCountsAgainstTheReceiptsInTheAllocations()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim creditNoteID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 5, Nothing, Nothing, Nothing, Nothing, Nothing, creditNoteID, voucherLineID))
+            Confirm(creditNoteID)
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, True, Nothing, 2, Nothing, Nothing, creditNoteID, Nothing, Nothing))
+
+            ' Client Receipt Allocations and the order's receipts give the refund as Client Receipts/Refunds does: -20.
+            Dim allocations = RENNONOR.DataLayer.ClientReceiptReconciliation.Get(SalesOrderID:=creditNoteID)
+            Assert.Equal(CType(-20D, Decimal?), allocations.GetSingleValue(Of Decimal?)(Silos.ClientReceiptReconciliation.Fields.RECEIPTAMT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AShortItemIsFoundByItsOrdersScheduledDispatchDate()
         Open()
         Try
