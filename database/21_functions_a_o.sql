@@ -57,8 +57,7 @@ CREATE FUNCTION usp_getaddress_list(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("ADDRESSID" int, "CLIENTID" int, "FULLADDRESS" varchar, "ISMAINDELIVERYADDRESS" boolean,
   "ISMAININVOICEADDRESS" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.addressid)::int, (t.clientid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.address2, ''),
-    nullif(t.town, ''), nullif(t.county, ''), nullif(t.postcode, '')))::varchar,
+  SELECT (t.addressid)::int, (t.clientid)::int, (fn_addresstext(t.addressid))::varchar,
     (coalesce(t.ismaindeliveryaddress, false))::boolean, (coalesce(t.ismaininvoiceaddress, false))::boolean
   FROM address t
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)

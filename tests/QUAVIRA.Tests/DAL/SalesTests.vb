@@ -889,6 +889,20 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub TheClientsAddressListShowsTheAddressesThirdLine()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Saved(RENNONOR.DataLayer.Address.Save("2 Invoice Road", Nothing, "Unit 3", Nothing, Nothing, Nothing, "YO1 1AA", "York", clientID, True, True))
+
+            ' Client Details' Addresses tab lists each address in full, as the statements and pick lists print it.
+            Assert.Equal("2 Invoice Road, Unit 3, York, YO1 1AA", RENNONOR.DataLayer.Address_List.Get(clientID).GetSingleValue(Of String)(Silos.Address_List.Fields.FULLADDRESS))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AShortItemIsFoundByItsOrdersScheduledDispatchDate()
         Open()
         Try
