@@ -1404,8 +1404,8 @@ LANGUAGE sql STABLE AS $$
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
     (pa935.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -t.receiptamt ELSE t.receiptamt END)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
-    (t.salesorderid)::int, (t.salesorderid::varchar)::varchar, (t.voucherno)::int,
-    (t.voucherno::varchar)::varchar, (t.woocommercetransactionid)::varchar
+    (t.salesorderid)::int, ('SO' || t.salesorderid)::varchar, (t.voucherno)::int,
+    ('GV' || t.voucherno)::varchar, (t.woocommercetransactionid)::varchar
   FROM clientreceipt t
   LEFT JOIN dbuser db937 ON db937.dbuserid = t.addedbyuid
   LEFT JOIN client cl933 ON cl933.clientid = t.clientid

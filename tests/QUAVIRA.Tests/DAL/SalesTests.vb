@@ -903,6 +903,26 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ClientReceiptsNameTheOrderAndVoucherByTheNumbersTheyCarry()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Dim voucherNo = AddGiftVoucher(salesOrderID)
+            Confirm(salesOrderID)
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, False, Nothing, 2, Nothing, Nothing, salesOrderID, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, False, Nothing, 5, 5D, Nothing, Nothing, voucherNo, Nothing))
+
+            ' Related Sales Order No as the invoice prints it (SOn), Voucher No as the voucher picker gives it (GVn).
+            Dim receipts = RENNONOR.DataLayer.ClientReceipt.Get(ClientID:=clientID).Data.AsEnumerable()
+            Assert.Equal({"SO" & salesOrderID, "GV" & voucherNo}, {receipts.Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt.Fields.SALESORDERID).HasValue).Field(Of String)(Silos.ClientReceipt.Fields.SALESORDERNOTEXT),
+                receipts.Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt.Fields.VOUCHERNO).HasValue).Field(Of String)(Silos.ClientReceipt.Fields.VOUCHERNOTEXT)})
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AShortItemIsFoundByItsOrdersScheduledDispatchDate()
         Open()
         Try
