@@ -57,8 +57,7 @@ CREATE FUNCTION usp_getaddress_list(p_clientid int DEFAULT NULL)
 RETURNS TABLE ("ADDRESSID" int, "CLIENTID" int, "FULLADDRESS" varchar, "ISMAINDELIVERYADDRESS" boolean,
   "ISMAININVOICEADDRESS" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.addressid)::int, (t.clientid)::int, (concat_ws(', ', nullif(t.address1, ''), nullif(t.address2, ''),
-    nullif(t.town, ''), nullif(t.county, ''), nullif(t.postcode, '')))::varchar,
+  SELECT (t.addressid)::int, (t.clientid)::int, (fn_addresstext(t.addressid))::varchar,
     (coalesce(t.ismaindeliveryaddress, false))::boolean, (coalesce(t.ismaininvoiceaddress, false))::boolean
   FROM address t
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1405,8 +1404,8 @@ LANGUAGE sql STABLE AS $$
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
     (pa935.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -t.receiptamt ELSE t.receiptamt END)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
-    (t.salesorderid)::int, (t.salesorderid::varchar)::varchar, (t.voucherno)::int,
-    (t.voucherno::varchar)::varchar, (t.woocommercetransactionid)::varchar
+    (t.salesorderid)::int, ('SO' || t.salesorderid)::varchar, (t.voucherno)::int,
+    ('GV' || t.voucherno)::varchar, (t.woocommercetransactionid)::varchar
   FROM clientreceipt t
   LEFT JOIN dbuser db937 ON db937.dbuserid = t.addedbyuid
   LEFT JOIN client cl933 ON cl933.clientid = t.clientid
@@ -1568,7 +1567,8 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (coalesce(cl1023.iswwagency, false))::boolean, (t.locationid)::int, (sa1027.nettotalincvat)::numeric,
-    (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar, (cl1024.receiptamt)::numeric,
+    (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar,
+    (CASE WHEN coalesce(cl1024.ispayment, false) THEN -cl1024.receiptamt ELSE cl1024.receiptamt END)::numeric,
     (cl1024.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1024.voucherno)::int
   FROM clientreceiptreconciliation t
   LEFT JOIN client cl1023 ON cl1023.clientid = t.clientid

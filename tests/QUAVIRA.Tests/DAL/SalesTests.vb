@@ -886,6 +886,59 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ARefundMatchedWithACreditNoteCountsAgainstTheReceiptsInTheAllocations()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim voucherLineID = AddGiftVoucher(NewOrder(clientID))
+            Dim creditNoteID = NewOrder(clientID)
+            Saved(RENNONOR.DataLayer.SalesOrderCreditLine.Save(20D, 1D, 16.67D, 20D, 3.33D, 5, Nothing, Nothing, Nothing, Nothing, Nothing, creditNoteID, voucherLineID))
+            Confirm(creditNoteID)
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, True, Nothing, 2, Nothing, Nothing, creditNoteID, Nothing, Nothing))
+
+            ' Client Receipt Allocations and the order's receipts give the refund as Client Receipts/Refunds does: -20.
+            Dim allocations = RENNONOR.DataLayer.ClientReceiptReconciliation.Get(SalesOrderID:=creditNoteID)
+            Assert.Equal(CType(-20D, Decimal?), allocations.GetSingleValue(Of Decimal?)(Silos.ClientReceiptReconciliation.Fields.RECEIPTAMT))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheClientsAddressListShowsTheAddressesThirdLine()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Saved(RENNONOR.DataLayer.Address.Save("2 Invoice Road", Nothing, "Unit 3", Nothing, Nothing, Nothing, "YO1 1AA", "York", clientID, True, True))
+
+            ' Client Details' Addresses tab lists each address in full, as the statements and pick lists print it.
+            Assert.Equal("2 Invoice Road, Unit 3, York, YO1 1AA", RENNONOR.DataLayer.Address_List.Get(clientID).GetSingleValue(Of String)(Silos.Address_List.Fields.FULLADDRESS))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ClientReceiptsNameTheOrderAndVoucherByTheNumbersTheyCarry()
+        Open()
+        Try
+            Dim clientID = NewClient(3)
+            Dim salesOrderID = NewOrder(clientID)
+            Dim voucherNo = AddGiftVoucher(salesOrderID)
+            Confirm(salesOrderID)
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(Nothing, Nothing, False, Nothing, 2, Nothing, Nothing, salesOrderID, Nothing, Nothing))
+            Saved(RENNONOR.DataLayer.ClientReceipt.Save(clientID, Nothing, False, Nothing, 5, 5D, Nothing, Nothing, voucherNo, Nothing))
+
+            ' Related Sales Order No as the invoice prints it (SOn), Voucher No as the voucher picker gives it (GVn).
+            Dim receipts = RENNONOR.DataLayer.ClientReceipt.Get(ClientID:=clientID).Data.AsEnumerable()
+            Assert.Equal({"SO" & salesOrderID, "GV" & voucherNo}, {receipts.Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt.Fields.SALESORDERID).HasValue).Field(Of String)(Silos.ClientReceipt.Fields.SALESORDERNOTEXT),
+                receipts.Single(Function(row) row.Field(Of Integer?)(Silos.ClientReceipt.Fields.VOUCHERNO).HasValue).Field(Of String)(Silos.ClientReceipt.Fields.VOUCHERNOTEXT)})
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AShortItemIsFoundByItsOrdersScheduledDispatchDate()
         Open()
         Try
