@@ -1290,7 +1290,7 @@ LANGUAGE sql STABLE AS $$
     FULL JOIN h ON h.productid = i.productid AND h.stocklocationid = i.fromstocklocationid
       AND h.rotationno IS NOT DISTINCT FROM i.fromrotationno AND h.purchaseorderlineid IS NOT DISTINCT FROM i.purchaseorderlineid
       AND h.salesorderlineid IS NOT DISTINCT FROM i.salesorderlineid)
-  SELECT r.actualitemqty, r.available, pl.batchprice,
+  SELECT r.actualitemqty, r.available, coalesce(sl.itemprice * greatest(coalesce(pl.batchsize, 1), 1), pl.batchprice),
     r.actualitemqty / greatest(coalesce(pl.batchsize, 1), 1), pl.batchsize, p_bondedpicklistid, r.bondedpicklistitemid,
     r.bottlingcostexcvat, so.clientporef,
     -- duty paid: what a duty payment took out of bonded stock (a duty paid redemption moves duty paid stock and is not counted again)

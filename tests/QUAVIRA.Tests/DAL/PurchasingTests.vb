@@ -603,24 +603,39 @@ Public Class PurchasingTests
         Assert.Equal(0, RENNONOR.DataLayer.BondedStockSaleSummary_List.Get(ClientID:=clientID, IsNotWWAgency:=True).Data.Rows.Count)
     End Sub
 
-    <Fact>
-    Public Sub ABondedPickListNamesTheSalesAndPurchaseOrderOfEachClientHolding()
-        Dim rows = AddRows(
+    ''' <summary>A client's holding of 6 in bond at Inv, sold at the given price a bottle from a purchase line of 6 at 60.00 a case.</summary>
+    Private Shared Function AddClientHoldingFromAPurchaseLine(itemPrice As Integer) As DataRow
+        Return AddRows(
             "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
             " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
             " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, 127, 3, 1, 4 FROM s RETURNING purchaseorderid, supplierid)," &
             " pl AS (INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 6, 6, 60 FROM o, p RETURNING purchaseorderid, purchaseorderlineid)," &
             " c AS (INSERT INTO dbo.client (clientname, clienttypeid, isactive) VALUES ('PurchasingTests Client', 3, true) RETURNING clientid)," &
             " so AS (INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, salelocationid, dispatchlocationid) SELECT clientid, 3, 3, 6, 127, 127 FROM c RETURNING salesorderid)," &
-            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno, relatedpurchaseorderlineid) SELECT so.salesorderid, p.productid, 1, 6, 6, 10, 6, 'PT-BPN1', pl.purchaseorderlineid FROM so, p, pl RETURNING salesorderid, salesorderlineid)" &
+            " l AS (INSERT INTO dbo.salesorderline (salesorderid, productid, producttypeid, itemqty, dispatchedqty, itemprice, batchsize, dispatchrotationno, relatedpurchaseorderlineid) SELECT so.salesorderid, p.productid, 1, 6, 6, " & itemPrice & ", 6, 'PT-BPN1', pl.purchaseorderlineid FROM so, p, pl RETURNING salesorderid, salesorderlineid)" &
             " SELECT c.clientid, l.salesorderid, l.salesorderlineid, pl.purchaseorderid, pl.purchaseorderlineid," &
             " dbo.fn_movement_add(25, p.productid, 4, 5, 6, c.clientid, 'PT-BPN1', p_salesorderlineid => l.salesorderlineid, p_purchaseorderlineid => pl.purchaseorderlineid) FROM p, c, l, pl")
+    End Function
+
+    <Fact>
+    Public Sub ABondedPickListNamesTheSalesAndPurchaseOrderOfEachClientHolding()
+        Dim rows = AddClientHoldingFromAPurchaseLine(10)
         Dim value = Function(name As String) rows.Field(Of Integer)(name)
         Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, value("clientid"), 127, Nothing, Nothing, Nothing).ReturnValue
 
         Dim item = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=pickListID).Data.Rows(0)
         Assert.Equal("SO" & value("salesorderid") & "/" & value("salesorderlineid"), item.Field(Of String)(Silos.BondedPickListItem_List.Fields.SALESORDERLINENOTEXT))
         Assert.Equal("PO" & value("purchaseorderid") & "/" & value("purchaseorderlineid"), item.Field(Of String)(Silos.BondedPickListItem_List.Fields.PURCHASEORDERLINENOTEXT))
+    End Sub
+
+    <Fact>
+    Public Sub ABondedPickListPricesAClientHoldingsCaseAtItsSalePrice()
+        ' sold at 15.00 a bottle from a purchase line costing 60.00 a case of 6
+        Dim rows = AddClientHoldingFromAPurchaseLine(15)
+        Dim pickListID = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 7, rows.Field(Of Integer)("clientid"), 127, Nothing, Nothing, Nothing).ReturnValue
+
+        Dim item = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=pickListID).Data.Rows(0)
+        Assert.Equal(90D, item.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.BATCHPRICE))
     End Sub
 
     <Fact>
