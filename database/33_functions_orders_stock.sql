@@ -646,7 +646,7 @@ END $$;
 -- and keeps the expected quantity and cost on the item.
 CREATE FUNCTION usp_processstocktake_confirm(p_stocktakeid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
-DECLARE st stocktake; i record; v_expected numeric; v_type int; n int := 0;
+DECLARE st stocktake; i record; v_expected numeric; v_type int; v_rotationno varchar; n int := 0;
 BEGIN
   SELECT * INTO st FROM stocktake WHERE stocktakeid = p_stocktakeid;
   IF NOT FOUND THEN
@@ -655,10 +655,12 @@ BEGIN
     RAISE EXCEPTION '*The stock take is already confirmed';
   END IF;
   FOR i IN SELECT * FROM stocktakeitem WHERE stocktakeid = p_stocktakeid AND actualitemqty IS NOT NULL LOOP
-    SELECT coalesce((SELECT stocktypeid FROM currentstock WHERE productid = i.productid AND stocklocationid = i.stocklocationid
-                     AND clientid IS NULL ORDER BY stockqty DESC LIMIT 1), 1) INTO v_type;
+    -- the stock is corrected under the rotation no. it is held under
+    SELECT stocktypeid, rotationno INTO v_type, v_rotationno FROM currentstock WHERE productid = i.productid
+      AND stocklocationid = i.stocklocationid AND clientid IS NULL ORDER BY stockqty DESC, currentstockid LIMIT 1;
+    v_type := coalesce(v_type, 1);
     v_expected := fn_stock_qty(i.productid, i.stocklocationid, v_type);
-    PERFORM fn_stock_move(10, i.productid, i.stocklocationid, v_type, NULL, NULL, i.actualitemqty - v_expected,
+    PERFORM fn_stock_move(10, i.productid, i.stocklocationid, v_type, NULL, v_rotationno, i.actualitemqty - v_expected,
       p_stocktakeid => p_stocktakeid, p_notes => 'Stock take ST' || p_stocktakeid);
     UPDATE stocktakeitem SET expecteditemqty = v_expected, itemcostprice = (SELECT itemcostprice FROM product WHERE productid = i.productid)
     WHERE stocktakeitemid = i.stocktakeitemid;

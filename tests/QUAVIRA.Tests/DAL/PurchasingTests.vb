@@ -538,6 +538,20 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AStockTakeCorrectsStockHeldUnderARotationNoInThatHolding()
+        ' 12 held under PT-R1 in Unit Main, counted 10 in a stock take of Unit: one holding of 10 is left.
+        Dim stockTakeID = AddRows("WITH p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " t AS (INSERT INTO dbo.stocktake (locationid, stocktaketypeid) VALUES (3, 1) RETURNING stocktakeid)" &
+            " INSERT INTO dbo.stocktakeitem (stocktakeid, locationid, productid, stocklocationid, actualitemqty) SELECT t.stocktakeid, 3, p.productid, 3, 10 FROM t, p" &
+            " WHERE dbo.fn_movement_add(29, p.productid, 3, 1, 12, NULL, 'PT-R1') > 0 RETURNING stocktakeid").Field(Of Integer)("stocktakeid")
+
+        Dim confirmed = RENNONOR.DataLayer.StockTake_Confirm.Execute(stockTakeID)
+        Assert.True(confirmed.Success, confirmed.ExtendedErrorMessage)
+        Assert.Equal("PT-R1 10", AddRows("SELECT string_agg(concat_ws(' ', c.rotationno, c.stockqty::int), ', ') AS holdings FROM dbo.currentstock c" &
+            " JOIN dbo.stocktakeitem i ON i.productid = c.productid WHERE i.stocktakeid = " & stockTakeID & " AND c.stockqty <> 0").Field(Of String)("holdings"))
+    End Sub
+
+    <Fact>
     Public Sub ReturningMoreThanWasDeliveredWarnsBeforeTheReturnIsConfirmed()
         Dim order = AddSupplierAndOrder(4)
         Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & order.Field(Of Integer)("purchaseorderid")).Field(Of Integer)("purchaseorderlineid")
