@@ -1399,7 +1399,7 @@ LANGUAGE sql STABLE AS $$
     m.productid::int,
     m.rowversionid::bigint,
     (90)::int,
-    ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid))::numeric,
+    ((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid WHERE cs.productid = m.productid AND sl.locationid = m.locationid AND cs.clientid IS NULL))::numeric,
     m.stocktargetid::int
   FROM stocktarget m
   WHERE (p_stocktargetid IS NULL OR m.stocktargetid = p_stocktargetid)

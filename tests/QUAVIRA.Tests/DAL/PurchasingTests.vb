@@ -763,6 +763,16 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AStockTargetsEditorShowsOurStockAtTheDepotNotAClientsBrokingStockThere()
+        Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
+        Dim clientID = AddRows("INSERT INTO dbo.client (clientname) VALUES ('PurchasingTests Client') RETURNING clientid").Field(Of Integer)("clientid")
+        AddRows("SELECT dbo.fn_movement_add(1, " & productID & ", 2, 1, 4), dbo.fn_movement_add(1, " & productID & ", 2, 2, 20, " & clientID & ")")
+        Dim saved = RENNONOR.DataLayer.StockTarget.Save(Nothing, 2, 24D, 6D, productID, Nothing, False, Nothing)
+
+        Assert.Equal(4, CInt(RENNONOR.DataLayer.StockTarget.Get(saved.ReturnValue).GetSingleValue(Of Decimal?)(Silos.StockTarget.Fields.STOCKQTY)))
+    End Sub
+
+    <Fact>
     Public Sub DepotStockActiveOnlyLeavesOutAProductNoLongerActive()
         Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', false, 1) RETURNING productid").Field(Of Integer)("productid")
         AddRows("SELECT dbo.fn_movement_add(1, " & productID & ", 2, 1, 6)")
