@@ -243,6 +243,11 @@ BEGIN
     INSERT INTO bondedpicklist (bondedpicklisttypeid, clientid, fromlocationid, tolocationid, notes, relatedbondedpicklistid, addedbyuid)
     VALUES (p_bondedpicklisttypeid, p_clientid, p_fromlocationid, p_tolocationid, p_notes, p_relatedbondedpicklistid,
       fn_currentdbuserid()) RETURNING bondedpicklistid INTO p_bondedpicklistid;
+    -- a new list for a related list (the redemption of a duty payment) takes the stock that list moved in, as its items
+    INSERT INTO bondedpicklistitem (actualitemqty, bondedpicklistid, fromrotationno, fromstocklocationid, productid, purchaseorderlineid, salesorderlineid, producttypeid)
+    SELECT m.itemqty, p_bondedpicklistid, m.rotationno, m.stocklocationid, m.productid, m.purchaseorderlineid, m.salesorderlineid,
+      (SELECT producttypeid FROM product WHERE productid = m.productid)
+    FROM movement m WHERE m.bondedpicklistid = p_relatedbondedpicklistid AND m.itemqty > 0;
   ELSE
     UPDATE bondedpicklist SET bondedpicklisttypeid = p_bondedpicklisttypeid, clientid = p_clientid, fromlocationid = p_fromlocationid,
       tolocationid = p_tolocationid, notes = p_notes, relatedbondedpicklistid = p_relatedbondedpicklistid

@@ -726,6 +726,21 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ARedemptionPickListAddedForADutyPaymentTakesTheStockItMadeDutyPaid()
+        ' a client's holding of 6 made duty paid by a CBS Duty Payment; Add Redemption makes a CBS Duty Paid Redemption related to it
+        Dim rows = AddClientHoldingFromAPurchaseLine(10)
+        Dim clientID = rows.Field(Of Integer)("clientid")
+        Dim dutyPayment = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, clientID, 127, Nothing, Nothing, Nothing).ReturnValue
+        Dim productID = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=dutyPayment).Data.Rows(0).Field(Of Integer)(Silos.BondedPickListItem_List.Fields.PRODUCTID)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, dutyPayment, Nothing, Nothing, "PT-BPN1", 4, Nothing, productID, rows.Field(Of Integer)("purchaseorderlineid"), rows.Field(Of Integer)("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(dutyPayment).Success)
+
+        Dim redemption = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 8, clientID, 127, Nothing, Nothing, dutyPayment).ReturnValue
+        Dim items = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=redemption, IsNotZero:=True).Data.AsEnumerable
+        Assert.Equal({"6|6"}, items.Select(Function(r) CInt(r.Field(Of Decimal?)(Silos.BondedPickListItem_List.Fields.ACTUALITEMQTY)) & "|" & CInt(r.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.AVAILABLEPICKQTY))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub TheStockTargetsSupplierFilterFindsTheTargetsOfTheProductsSupplier()
         Dim rows = AddSupplierAndOrder(1)
         Dim supplierID = rows.Field(Of Integer)("supplierid"), productID = rows.Field(Of Integer)("productid")

@@ -220,6 +220,13 @@ Public Class Configuration
             ' Check for changes in screen paramters by rebinding the controls.
             If Not (Me.IsInitialised AndAlso Not _dataBinder.IsDirty) OrElse Not FILTER_PANEL_DATA.IsValid(Fields) Then _dataBinder.RefreshMainFilters()
 
+            ' Custom post initialise (the filters' defaults, and the depot and movement type Stock
+            ' History shows), only on the first refresh.
+            If Not Me.IsInitialised Then
+                Me.CustomMethodResult = _customMethods.PostInitialise()
+                If Me.CustomMethodResult.HasMessage Then Throw New ScreenDataException(Me.CustomMethodResult)
+            End If
+
             ' Check for changes in screen filters.
             If Not _dataBinder.Filters_IsValid() Then
                 ' Invalid filters hide the content, so the tab branches below skip grid and report

@@ -174,7 +174,11 @@ Public Class CustomMethods
         If Not result.Success Then Return New CustomMethodError(result)
       End If
 
-      ' Reload the screen before showing the message, so it already shows the confirmed state.
+      ' Reload the screen before showing the message, so it already shows the confirmed state:
+      ' as PostInitialise does for a confirmed list, all rows unfiltered.
+      .HasStockFilterCheckBox.IsChecked = False
+      .IsNotZeroFilterCheckBox.IsChecked = False
+      _cfg.IsFilterButtonClicked = True
       _cfg.Refresh()
 
       ' With no extra text this shows "The Pick List has been confirmed". With extra text it adds
