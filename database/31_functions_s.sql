@@ -789,13 +789,13 @@ CREATE FUNCTION usp_getsalesorderline_lookupinfo(p_productid int DEFAULT NULL, p
 RETURNS TABLE ("BATCHSIZE" int, "BROKINGITEMPRICE" numeric, "CLIENTPRICEID" int, "DEFAULTDISCPERCENT" numeric, "ITEMLISTPRICE" numeric, "ITEMPRICE" numeric, "PRODUCTID" int, "SALESORDERID" int, "STOCKQTY" int, "STOCKQTYTRAFFICLIGHTID" int, "TOTALOUTSTANDINGQTY" int)
 LANGUAGE sql STABLE AS $$
   -- One row for the product as it would be added to the order (it need not be on the order yet): the
-  -- client's price (or its exception group's; a duty paid price inc VAT, so for a duty paid order only), the list price for the order's client type (or else its parent type, Retail or Trade) and stock type, stock and open demand (of a broking order, its selling client's).
+  -- client's price (or its exception group's; a duty paid price inc VAT, so for a duty paid order only) or of a broking order the selling client's commission, the list price for the order's client type (or else its parent type, Retail or Trade) and stock type, stock and open demand (of a broking order, its selling client's).
   SELECT x.batchsize::int,
     x.brokingitemprice::numeric,
     x.clientpriceid::int,
     (x.defaultdiscpercent / 100)::numeric,
     x.itemlistprice::numeric,
-    (coalesce(x.clientitemprice, round(x.itemlistprice * (100 - coalesce(x.defaultdiscpercent, 0)) / 100, 2)))::numeric,
+    (coalesce(x.clientitemprice, x.brokingcommission, round(x.itemlistprice * (100 - coalesce(x.defaultdiscpercent, 0)) / 100, 2)))::numeric,
     x.productid::int,
     x.salesorderid::int,
     x.stockqty::int,
@@ -805,6 +805,8 @@ LANGUAGE sql STABLE AS $$
           coalesce((SELECT sp.batchsize FROM supplierprice sp WHERE sp.supplierpriceid = p.supplierpriceid), 12) AS batchsize,
           (SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = p.productid AND b.sellingclientid = s.sellingclientid
              AND (b.stocktypeid IS NULL OR b.stocktypeid = s.stocktypeid) ORDER BY b.brokingclientpriceid DESC LIMIT 1) AS brokingitemprice,
+          (SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = p.productid AND b.sellingclientid = s.sellingclientid
+             AND (b.stocktypeid IS NULL OR b.stocktypeid = s.stocktypeid) ORDER BY b.brokingclientpriceid DESC LIMIT 1) AS brokingcommission,
           cp.clientpriceid, coalesce(cp.itemprice, gp.itemprice) AS clientitemprice,
           coalesce((SELECT pp.itemprice FROM productprice pp WHERE pp.productid = p.productid AND pp.clienttypeid IN (s.clienttypeid, s.parentclienttypeid) AND pp.stocktypeid = s.stocktypeid ORDER BY pp.clienttypeid = s.clienttypeid DESC, pp.productpriceid DESC LIMIT 1),
             (SELECT pp.itemprice FROM productprice pp WHERE pp.productpriceid = CASE WHEN s.stocktypeid IN (3, 5) THEN p.bondedproductpriceid ELSE p.retailproductpriceid END)) AS itemlistprice,

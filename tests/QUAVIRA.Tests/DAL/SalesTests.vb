@@ -609,6 +609,24 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ABrokingLineTakesTheSellingClientsCommissionAsItsCommission()
+        Open()
+        Try
+            Dim buyerID = NewClient(3), sellerID = NewClient(3)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid) VALUES ('SalesTests Wine', true, 1, 1) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim priceID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.productprice (productid, clienttypeid, stocktypeid, itemprice) VALUES (" & productID & ", 1, 1, 15) RETURNING productpriceid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Call New System.Data.SqlClient.SqlCommand("UPDATE dbo.product SET retailproductpriceid = " & priceID & " WHERE productid = " & productID, RENNONOR.DataLayer.DBConnection.Conn).ExecuteNonQuery()
+            Assert.True(RENNONOR.DataLayer.BrokingClientPrice.Save(2D, 20D, productID, sellerID).Success)
+            Dim orderID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, sellingclientid, dispatchlocationid) VALUES (" & buyerID & ", 3, 2, 1, " & sellerID & ", 3) RETURNING salesorderid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+
+            Dim lookUp = RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(productID, orderID)
+            Assert.Equal(New Decimal?() {20D, 2D}, {lookUp.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.BROKINGITEMPRICE), lookUp.GetSingleValue(Of Decimal?)(Silos.SalesOrderLine_LookUpInfo.Fields.ITEMPRICE)})
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AClientsTownAndCountyGoToSagesTownAndCountyLines()
         Open()
         Try
