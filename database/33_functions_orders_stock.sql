@@ -41,14 +41,15 @@ $$;
 -- not on bonded or broking ones. A duty paid line's item price includes VAT (the price the customer pays, as
 -- the retail price and the shop's price do; the line editor shows it as "Inc VAT"), so its VAT is taken out
 -- of the line price; other lines' prices are before VAT. The discount is a fraction of the list price (0.1
--- for 10 %), as the line editors take it. A selection costs its items. A confirmed order's lines keep the cost they were sold at. (The
+-- for 10 %), as the line editors take it. A selection costs its items; a broking line costs nothing (the goods are the selling
+-- client's, the line's price is the commission). A confirmed order's lines keep the cost they were sold at. (The
 -- dispatched quantity is kept by the Movement dispatch procedures.)
 CREATE FUNCTION usp_processsalesorderline_calctotals(p_salesorderid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   UPDATE salesorderline l SET
     vatrate = CASE WHEN s.stocktypeid IN (1, 4) THEN fn_vatrate(p.vattypeid, coalesce(s.invoicedate, current_date)) ELSE 0 END,
-    itemcostprice = CASE WHEN s.orderstatusid IN (4, 5, 6, 7) AND l.itemcostprice IS NOT NULL THEN l.itemcostprice ELSE coalesce(p.itemcostprice,
+    itemcostprice = CASE WHEN s.stocktypeid IN (2, 5) THEN 0 WHEN s.orderstatusid IN (4, 5, 6, 7) AND l.itemcostprice IS NOT NULL THEN l.itemcostprice ELSE coalesce(p.itemcostprice,
       (SELECT sum(i.quantity * c.itemcostprice) FROM productselectionitem i JOIN product c ON c.productid = i.productid WHERE i.parentproductid = p.productid)) END,
     discpercent = CASE WHEN coalesce(l.itemlistprice, 0) <> 0
                        THEN round((l.itemlistprice - coalesce(l.itemprice, 0)) / l.itemlistprice, 6) ELSE 0 END

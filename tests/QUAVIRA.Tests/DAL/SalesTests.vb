@@ -627,6 +627,23 @@ Public Class SalesTests
     End Sub
 
     <Fact>
+    Public Sub ABrokingLineEarningItsCommissionHasNoNegativeMargin()
+        Open()
+        Try
+            Dim buyerID = NewClient(3), sellerID = NewClient(3)
+            Dim productID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.product (productname, isactive, producttypeid, vattypeid, itemcostprice) VALUES ('SalesTests Wine', true, 1, 1, 8) RETURNING productid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            Dim orderID = CInt(New System.Data.SqlClient.SqlCommand("INSERT INTO dbo.salesorder (clientid, clienttypeid, stocktypeid, orderstatusid, sellingclientid, dispatchlocationid) VALUES (" & buyerID & ", 3, 2, 1, " & sellerID & ", 3) RETURNING salesorderid", RENNONOR.DataLayer.DBConnection.Conn).ExecuteScalar())
+            ' 3 of the seller's bottles at 20.00, our commission 2.00 each.
+            Saved(RENNONOR.DataLayer.SalesOrderLine_Broking.Save(12, 20D, 2D, 3D, Nothing, productID, orderID, Nothing))
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_CalcTotals.Execute(orderID).Success)
+
+            Assert.False(RENNONOR.DataLayer.SalesOrder.Get(orderID).GetSingleValue(Of Boolean)(Silos.SalesOrder.Fields.HASNEGATIVEMARGINLINE))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AClientsTownAndCountyGoToSagesTownAndCountyLines()
         Open()
         Try
