@@ -250,6 +250,9 @@ BEGIN
   IF EXISTS (SELECT 1 FROM product WHERE regionid = p_regionid) THEN
     RAISE EXCEPTION '*This region is used by product records and cannot be deleted';
   END IF;
+  IF EXISTS (SELECT 1 FROM region WHERE parentregionid = p_regionid) THEN
+    RAISE EXCEPTION '*This region is used by region records and cannot be deleted';
+  END IF;
   DELETE FROM region WHERE regionid = p_regionid;
 END $$;
 

@@ -162,6 +162,21 @@ Public Class AdminFunctionTests
     End Sub
 
     <Fact>
+    Public Sub ARegionThatIsAnothersParentIsNotDeleted()
+        OpenAsAdmin()
+        Try
+            Dim parentID = RENNONOR.DataLayer.Region.Save(Nothing, Nothing, Nothing, "Test continent " & Guid.NewGuid.ToString("N").Substring(0, 8), 2).ReturnValue
+            Assert.True(RENNONOR.DataLayer.Region.Save(parentID, Nothing, Nothing, "Test country " & Guid.NewGuid.ToString("N").Substring(0, 8), 3).Success)
+
+            Dim deleted = RENNONOR.DataLayer.Region.Delete(parentID)
+
+            Assert.Equal(Constants.Enums.ErrorType.SQLValidation, deleted.ErrorTypeID)
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AProceduresValidationMessageIsGivenOnce()
         OpenAsAdmin()
         Try
