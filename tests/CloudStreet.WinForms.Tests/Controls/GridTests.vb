@@ -698,6 +698,17 @@ Public Class GridTests
     Assert.IsType(Of System.Windows.Forms.DataGridViewButtonColumn)(grid.View.Columns("GridDropdownButton"))
   End Sub
 
+  <Fact>
+  Public Sub AHyperlinkColumnIsAButton()
+    Related_Columns.ProductName = New GridColumn("PRODUCTNAME", ColumnType.String, "Product")
+    ' As Product Categories' Sub Categories >> is written.
+    Related_Columns.RelatedButton = New GridColumn("GRID_VIEWPRODUCTSUBCATEGORYBUTTON", ColumnType.Hyperlink, "Sub Categories >>")
+    Dim grid As New Grid("Grid", GetType(Related_Columns), "PRODUCTNAME", PermissionType.Full)
+    grid.RefreshGrid(NewData())
+
+    Assert.IsType(Of System.Windows.Forms.DataGridViewButtonColumn)(grid.View.Columns("GRID_VIEWPRODUCTSUBCATEGORYBUTTON"))
+  End Sub
+
   Friend Structure Wide_Columns
     Public Shared Property A As GridColumn
     Public Shared Property B As GridColumn

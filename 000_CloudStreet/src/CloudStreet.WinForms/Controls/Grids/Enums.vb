@@ -29,7 +29,6 @@ Namespace CloudStreet.WinForms.Controls.Grids
     Virtual = 0
     Ignore = 0
     NonUserSelect = 0
-    Hyperlink = 0
     Blank = 0
     ID = 0
     DBKey_NotReassiged = 0
@@ -71,6 +70,7 @@ Namespace CloudStreet.WinForms.Controls.Grids
     ActionColumn = 3
     DeleteButton = 3
     SelectButton = 3
+    Hyperlink = 3
     ' DropDownButton
     DropDownButton = 4
     DropDown_Button = 4
