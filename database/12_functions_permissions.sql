@@ -51,7 +51,7 @@ LANGUAGE sql STABLE AS $$
     CASE WHEN NOT u.isactive THEN 12 WHEN u.islocked OR u.isunauthorised THEN 3
          WHEN u.ispasswordresetemailpending OR u.isverifyemailpending THEN 2 ELSE 1 END,
     u.lastlogindatetime, u.isactive AND NOT u.islocked AND NOT u.isunauthorised, r.isnotsystem,
-    u.iswebuser OR r.iswebuser, u.istestsystemuser, u.islocked AND u.isunauthorised,
+    u.iswebuser OR r.iswebuser, u.istestsystemuser, u.islocked OR u.isunauthorised,
     u.isactive AND u.emailaddress IS NOT NULL, true
   FROM dbuser u JOIN dbuserrole r ON r.userroleid = u.userroleid
   LEFT JOIN dbuserstatus st ON st.userstatusid = CASE WHEN NOT u.isactive THEN 12 WHEN u.isunauthorised THEN 11

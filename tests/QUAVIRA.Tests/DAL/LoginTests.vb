@@ -81,4 +81,22 @@ Public Class LoginTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AnUnauthorisedUserShowsLockedInTheUsersList()
+        RENNONOR.DataLayer = New AppDBService()
+        Assert.True(RENNONOR.DataLayer.OpenConn(SERVER, "QUAVIRA", RENNONOR.AppNamespace & "_" & USER_NAME, PASSWORD), RENNONOR.DataLayer.DBConnection.ConnectionError)
+        Try
+            Dim name As String = "Test" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Dim user = RENNONOR.DataLayer.DBUser.Save(Nothing, name, $"{name}@quavira.example", True, Nothing, Nothing, name, 1, False, Nothing, False)
+            Assert.True(user.Success, user.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.DBUser_Unauthorised.Execute(user.ReturnValue).Success)
+
+            Dim list = RENNONOR.DataLayer.DBUser_List.Get(name)
+
+            Assert.True(list.GetSingleValue(Of Boolean)(Silos.DBUser_List.Fields.ISALLLOCKED))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
