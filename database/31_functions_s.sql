@@ -909,7 +909,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_salesorderid.stocktypeid IN (2, 5) AND m.salesorderlineid IS NOT NULL), false)::boolean,
     m.iscredit::boolean,
     m.isdelivery::boolean,
-    coalesce(m_salesorderid.isdutypaid AND m.salesorderlineid IS NOT NULL, false)::boolean,
+    coalesce((m_salesorderid.stocktypeid = 1 AND m.salesorderlineid IS NOT NULL), false)::boolean,
     coalesce(m_productid.isfinewine, false)::boolean,
     coalesce((NOT coalesce(m_productid.isagency, false) AND NOT coalesce(m_productid.isvindies, false)), false)::boolean,
     (NOT m.isdelivery)::boolean,

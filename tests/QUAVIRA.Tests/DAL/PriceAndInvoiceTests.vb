@@ -147,6 +147,24 @@ Public Class PriceAndInvoiceTests
     End Sub
 
     <Fact>
+    Public Sub ADutyPaidSaleOffersItsDutyPaidLineInTheSalesAnalysis()
+        OpenAsAdmin()
+        Try
+            Dim clientID As Integer
+            Dim productID = NewWine(1, 5D, clientID)
+            Dim order = RENNONOR.DataLayer.SalesOrder.Save(clientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Assert.True(order.Success, order.ExtendedErrorMessage)
+            Assert.True(RENNONOR.DataLayer.SalesOrderLine_DutyPaid.Save(Nothing, Nothing, 12D, 1D, Nothing, productID, order.ReturnValue, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+
+            ' View Related > Duty Paid Line >> is offered where IsDutyPaid is set.
+            Dim analysis = RENNONOR.DataLayer.SalesOrderLine_SalesAnalysis.Get(ClientID:=clientID)
+            Assert.True(CBool(analysis.Data.Rows(0)(Silos.SalesOrderLine_SalesAnalysis.Fields.ISDUTYPAID)))
+        Finally
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnExceptionPriceIsItsIncVATPriceAndItsMarginIsAFractionBeforeVAT()
         OpenAsAdmin()
         Try
