@@ -9,10 +9,10 @@ LANGUAGE sql STABLE AS $$
   WHERE actionbyuid = fn_currentdbuserid() AND completeddatetime IS NULL AND actiondate <= current_date
 $$;
 
--- WooCommerce import log entries not yet dealt with.
+-- Shop orders whose last import log entry is not yet dealt with.
 CREATE FUNCTION usp_getwoocommerceimport_logcount()
 RETURNS TABLE ("RETRYCOUNT" int)
-LANGUAGE sql STABLE AS $$ SELECT count(*)::int FROM woocommerceimport_log WHERE NOT isread $$;
+LANGUAGE sql STABLE AS $$ SELECT count(*)::int FROM vw_woocommerceimport_lastlog WHERE NOT isread $$;
 
 -- The event log of the jobs of some job definitions, newest first.
 CREATE OR REPLACE FUNCTION fn_eventlog_jobs(p_jobdefids int[])

@@ -1070,4 +1070,26 @@ Public Class SalesTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AShopOrderImportedOnRetryNoLongerCountsOnTheWooCommerceImportMenu()
+        Open()
+        Dim shopOrderID = -New Random().Next(1, Integer.MaxValue)
+        Try
+            Dim count = Function() RENNONOR.DataLayer.WooCommerceImport_LogCount.Get().Data.Rows(0).Field(Of Integer?)(Silos.WooCommerceImport_LogCount.Fields.RETRYCOUNT)
+            Dim before = count()
+            ' The first attempt fails after the client; the retry imports the whole order.
+            Dim failed = RENNONOR.DataLayer.WooCommerceImport_Log.Execute(Nothing, Nothing, False, True, False, False, False, Nothing, shopOrderID, shopOrderID, Now, Nothing)
+            Assert.True(RENNONOR.DataLayer.WooCommerceImport_Log.Execute(Nothing, "SalesTests failed", False, False, False, False, False, CInt(failed.ReturnValue)).Success)
+            Dim retried = RENNONOR.DataLayer.WooCommerceImport_Log.Execute(Nothing, Nothing, False, False, False, False, False, Nothing, shopOrderID, shopOrderID, Now, Nothing)
+            Assert.True(RENNONOR.DataLayer.WooCommerceImport_Log.Execute(Nothing, Nothing, True, True, True, True, True, CInt(retried.ReturnValue)).Success)
+
+            Assert.Equal(before, count())
+        Finally
+            Using command As New SqlClient.SqlCommand("DELETE FROM dbo.woocommerceimport_log WHERE salesorderwoocommerceid = " & shopOrderID, RENNONOR.DataLayer.DBConnection.Conn)
+                command.ExecuteNonQuery()
+            End Using
+            RENNONOR.DataLayer.CloseConn()
+        End Try
+    End Sub
+
 End Class
