@@ -2537,7 +2537,7 @@ LANGUAGE sql STABLE AS $$
     false))::boolean, (coalesce(t.isactive, false))::boolean, (t.locationid)::int, (t.locationname)::varchar,
     (p_stocktypeid)::int
   FROM location t
-  WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR (coalesce(p_candutypaiddispatchfrombond, false) AND coalesce(t.candutypaiddispatchfrombond, false)) END)
+  WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5, -1) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR (coalesce(p_candutypaiddispatchfrombond, false) AND coalesce(t.candutypaiddispatchfrombond, false)) END)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     -- stock is delivered to and dispatched from a depot that holds stock, never the agency depot
     AND NOT coalesce(t.iswwagency, false)

@@ -1819,6 +1819,10 @@ BEGIN
   IF p_supplierid IS NULL THEN
     RAISE EXCEPTION '*Please select a supplier';
   END IF;
+  -- Bonded In Bond Delivery (-1) is a bonded order delivered in bond
+  IF p_stocktypeid = -1 THEN
+    p_stocktypeid := 3; p_inbonddelivery := true;
+  END IF;
   IF coalesce(p_purchaseorderid, 0) = 0 THEN
     INSERT INTO purchaseorder (adminnote, currencyid, deliverylocationid, exchangerate, inbonddelivery, purchasebyuid, scheduleddeliverydate, stocktypeid, supplierid, suppliernote, addedbyuid)
     VALUES (p_adminnote, p_currencyid, p_deliverylocationid, p_exchangerate, p_inbonddelivery, p_purchasebyuid, p_scheduleddeliverydate::date, p_stocktypeid, p_supplierid, p_suppliernote, fn_currentdbuserid()) RETURNING purchaseorderid INTO p_purchaseorderid;

@@ -56,6 +56,19 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderAddedAsBondedInBondDeliveryIsABondedOrderDeliveredInBondToABond()
+        ' Add Purchase offers Bonded In Bond Delivery (-1) among its stock types, and its depots for it
+        Dim depots = RENNONOR.DataLayer.Location_ByStockType.Get(False, -1, True, False).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer)(Silos.Location_ByStockType.Fields.LOCATIONID))
+        Assert.Contains(127, depots)
+        Assert.DoesNotContain(3, depots)
+        Dim saved = RENNONOR.DataLayer.PurchaseOrder.Save(Nothing, 1, 127, 1D, False, Nothing, Nothing, Date.Today, -1, AddSupplierAndOrder(1).Field(Of Integer)("supplierid"), Nothing)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Dim order = RENNONOR.DataLayer.PurchaseOrder.Get(saved.ReturnValue).Data.Rows(0)
+        Assert.Equal("3 True", order.Field(Of Integer?)(Silos.PurchaseOrder.Fields.STOCKTYPEID) & " " & order.Field(Of Boolean)(Silos.PurchaseOrder.Fields.INBONDDELIVERY))
+    End Sub
+
+    <Fact>
     Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
         For Each locationID In {1, 2, 3, 127}
             Assert.True(RENNONOR.DataLayer.Location.Get(False, False, locationID, False).IsSingleRow, "depot " & locationID)
