@@ -411,7 +411,7 @@ BEGIN
 END $$;
 
 -- A new purchase order for the supplier quote's supplier, with a line for each quoted product whose stock
--- at the delivery location (with what is on order) is below its stock target's minimum, ordered up to
+-- (ours, not clients') at the delivery location (with what is on order) is below its stock target's minimum, ordered up to
 -- the maximum in whole cases.
 CREATE FUNCTION usp_processpurchaseorder_generate(p_deliverylocationid int DEFAULT NULL, p_purchasebyuid int DEFAULT NULL,
   INOUT p_purchaseorderid int DEFAULT NULL, p_scheduleddeliverydate timestamp DEFAULT NULL, p_supplierquoteid int DEFAULT NULL)
@@ -441,7 +441,7 @@ BEGIN
   JOIN location l ON l.locationid = p_deliverylocationid
   CROSS JOIN LATERAL (SELECT
       coalesce((SELECT sum(cs.stockqty) FROM currentstock cs JOIN stocklocation s ON s.stocklocationid = cs.stocklocationid
-                WHERE cs.productid = sp.productid AND s.locationid = p_deliverylocationid), 0)
+                WHERE cs.productid = sp.productid AND s.locationid = p_deliverylocationid AND cs.clientid IS NULL), 0)
     + coalesce((SELECT sum(pl.itemqty - coalesce(pl.deliveryqty, 0)) FROM purchaseorderline pl JOIN purchaseorder po ON po.purchaseorderid = pl.purchaseorderid
                 WHERE pl.productid = sp.productid AND pl.deliverylocationid = p_deliverylocationid AND po.orderstatusid IN (1, 4, 5, 11)), 0) AS qty) n
   WHERE sp.supplierquoteid = p_supplierquoteid AND n.qty < coalesce(t.minqty, 0) AND coalesce(t.maxqty, 0) > n.qty;

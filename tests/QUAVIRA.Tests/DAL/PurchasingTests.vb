@@ -69,6 +69,21 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AGeneratedOrderBuysUpToTheTargetWhenOnlyAClientsBrokingStockIsAtTheDepot()
+        ' Target 12 to 24 at depot 3, where none of our stock is but 20 of a client's broking stock
+        Dim rows = AddSupplierAndOrder(1)
+        Dim productID = rows.Field(Of Integer)("productid"), quoteID = rows.Field(Of Integer)("supplierquoteid")
+        AddRows("INSERT INTO dbo.supplierprice (supplierid, supplierquoteid, productid, stocktypeid, batchsize, batchprice) VALUES (" & rows.Field(Of Integer)("supplierid") & ", " & quoteID & ", " & productID & ", 3, 6, 60);" &
+            " INSERT INTO dbo.stocktarget (productid, locationid, minqty, maxqty) VALUES (" & productID & ", 3, 12, 24);" &
+            " INSERT INTO dbo.currentstock (clientid, productid, stocklocationid, stocktypeid, stockqty) SELECT 1, " & productID & ", dbo.fn_location_stocklocationid(3), 2, 20 RETURNING currentstockid")
+        Dim generated = RENNONOR.DataLayer.PurchaseOrder_Generate.Execute(3, Nothing, Nothing, Date.Today, quoteID)
+        Assert.True(generated.Success, generated.ExtendedErrorMessage)
+
+        Dim lines = RENNONOR.DataLayer.PurchaseOrderLine_List.Get(CInt(generated.ReturnValue)).Data.AsEnumerable.Select(Function(r) r.Field(Of String)(Silos.PurchaseOrderLine_List.Fields.PRODUCTFULLNAME) & " " & r.Field(Of Decimal)(Silos.PurchaseOrderLine_List.Fields.BATCHQTY))
+        Assert.Equal({"PurchasingTests Wine 4"}, lines)
+    End Sub
+
+    <Fact>
     Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
         For Each locationID In {1, 2, 3, 127}
             Assert.True(RENNONOR.DataLayer.Location.Get(False, False, locationID, False).IsSingleRow, "depot " & locationID)
