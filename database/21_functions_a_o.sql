@@ -2323,7 +2323,7 @@ LANGUAGE sql STABLE AS $$
     false))::boolean,
     (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6,
     7, 10), false))::boolean,
-    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (1, 11),
+    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 11,
     false))::boolean, (t.lineprice)::numeric, (t.noofcases)::int, (t.noofpallets)::int, (t.note)::varchar,
     (t.purchaseorderid)::int, (t.redsexcvat)::numeric, (t.relatedpurchaseorderid)::int,
     (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,

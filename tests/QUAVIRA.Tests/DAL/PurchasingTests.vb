@@ -83,6 +83,22 @@ Public Class PurchasingTests
         Assert.Equal({"PurchasingTests Wine 4"}, lines)
     End Sub
 
+    ''' <summary>An open order with a Delivery Order Line of 20.00 delivery and 6.00 reds, its totals recalculated; returns the order and the line.</summary>
+    Private Shared Function AddOpenOrderWithDeliveryOrderLine() As (OrderID As Integer, LineID As Integer)
+        Dim orderID = AddSupplierAndOrder(1).Field(Of Integer)("purchaseorderid")
+        Dim saved = RENNONOR.DataLayer.DeliveryOrderLine.Save(Nothing, Nothing, "PurchasingTests Supplier", "Unit", Nothing, Nothing, 20D, 2, Nothing, Nothing, orderID, 6D, Nothing, Nothing, Date.Today)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID, Nothing).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID, Nothing).Success)
+        Return (orderID, CInt(saved.ReturnValue))
+    End Function
+
+    <Fact>
+    Public Sub ADeliveryOrderLineOfAnOpenOrderIsNotPending()
+        ' Its editor locks every field, Save and Delete for a line of a pending order
+        Dim line = RENNONOR.DataLayer.DeliveryOrderLine.Get(AddOpenOrderWithDeliveryOrderLine().LineID).Data.Rows(0)
+        Assert.False(line.Field(Of Boolean)(Silos.DeliveryOrderLine.Fields.ISPENDING))
+    End Sub
+
     <Fact>
     Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
         For Each locationID In {1, 2, 3, 127}
