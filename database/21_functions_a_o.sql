@@ -2305,8 +2305,11 @@ $$;
 -- Deletes the Delivery Order Line; refused while other records use it.
 CREATE FUNCTION usp_deletedeliveryorderline(p_deliveryorderlineid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_po int;
 BEGIN
-  DELETE FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid;
+  DELETE FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid RETURNING purchaseorderid INTO v_po;
+  -- the order's Delivery and Reds no longer count the line (its editor recalculates only after a save)
+  PERFORM usp_processpurchaseorder_calctotals(v_po, NULL);
 END $$;
 
 CREATE FUNCTION usp_getdeliveryorderline(p_deliveryorderlineid int DEFAULT NULL)

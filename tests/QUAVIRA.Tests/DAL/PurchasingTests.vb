@@ -100,6 +100,16 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ADeletedDeliveryOrderLineNoLongerCountsInTheOrdersDeliveryAndTotal()
+        Dim order = AddOpenOrderWithDeliveryOrderLine()
+        Dim deleted = RENNONOR.DataLayer.DeliveryOrderLine.Delete(order.LineID)
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+
+        Dim totals = AddRows("SELECT deliveryexcvat, redsexcvat, totalexcvat FROM dbo.purchaseorder WHERE purchaseorderid = " & order.OrderID)
+        Assert.Equal({0D, 0D, 120D}, {totals.Field(Of Decimal)("deliveryexcvat"), totals.Field(Of Decimal)("redsexcvat"), totals.Field(Of Decimal)("totalexcvat")})
+    End Sub
+
+    <Fact>
     Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
         For Each locationID In {1, 2, 3, 127}
             Assert.True(RENNONOR.DataLayer.Location.Get(False, False, locationID, False).IsSingleRow, "depot " & locationID)
