@@ -1330,7 +1330,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
     coalesce((m_purchaseorderid.orderstatusid IN (6, 7, 10)), false)::boolean,
     coalesce(m.isdutypaid, false)::boolean,
-    coalesce(m_productid.ispending, false)::boolean,
+    coalesce((m_purchaseorderid.orderstatusid = 11), false)::boolean,
     (m.batchprice / nullif(m.batchsize, 0))::numeric,
     m.itemqty::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,

@@ -110,6 +110,14 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub APurchaseOrderLineIsPendingWithItsPendingOrder()
+        ' The line editor locks quantities and prices of a line while its order is pending
+        Dim orderID = AddSupplierAndOrder(11).Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine.Get(lineID).GetSingleValue(Of Boolean)(Silos.PurchaseOrderLine.Fields.ISPENDING, True))
+    End Sub
+
+    <Fact>
     Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
         For Each locationID In {1, 2, 3, 127}
             Assert.True(RENNONOR.DataLayer.Location.Get(False, False, locationID, False).IsSingleRow, "depot " & locationID)
