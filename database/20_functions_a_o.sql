@@ -408,10 +408,10 @@ BEGIN
   FROM (SELECT b.fromlocationid) x LEFT JOIN location l ON l.locationid = x.fromlocationid
   RETURNING purchaseorderid INTO p_purchaseorderid;
   INSERT INTO purchaseorderline (purchaseorderid, productid, itemqty, batchsize, batchprice, stocktypeid, isdutypaid, notes,
-    deliverylocationid)
+    deliverylocationid, supplierid)
   SELECT p_purchaseorderid, i.productid, i.actualitemqty, 1,
     round(coalesce(e.exciserate, 0) * coalesce(p.productvolume, 0) * coalesce(p.productstrength, 0), 2), 4, true,
-    'Bonded pick list ' || b.bondedpicklistid, b.fromlocationid
+    'Bonded pick list ' || b.bondedpicklistid, b.fromlocationid, (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = p_purchaseorderid)
   FROM bondedpicklistitem i JOIN product p ON p.productid = i.productid
   LEFT JOIN LATERAL (SELECT x.exciserate FROM excisecode x WHERE x.producttypeid = p.producttypeid
                      AND (x.productcategoryid IS NULL OR x.productcategoryid = p.productcategoryid)

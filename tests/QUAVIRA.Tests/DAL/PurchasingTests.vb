@@ -429,6 +429,28 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub ABSDutyPaymentsDutyOnlyOrderLinesAreTheDutySuppliersAsTheOrderIs()
+        ' A bond whose duty supplier is the test supplier, and 12 bottles bought in bond and delivered there
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " b AS (INSERT INTO dbo.location (locationname, locationtypeid, supplierid, isactive) SELECT 'PurchasingTests Bond', 3, supplierid, true FROM s RETURNING locationid, supplierid)," &
+            " sl AS (INSERT INTO dbo.stocklocation (locationid, stocklocationname) SELECT locationid, 'PurchasingTests Bond Main' FROM b RETURNING stocklocationid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, locationid, 3, 1, 4 FROM b RETURNING purchaseorderid, supplierid, deliverylocationid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-DUTY1' FROM o, p RETURNING purchaseorderlineid, productid, (SELECT deliverylocationid FROM o) AS bondid, (SELECT stocklocationid FROM sl)")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), bondID = rows.Field(Of Integer)("bondid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=rows.Field(Of Integer)("stocklocationid")).Success)
+        Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 2, Nothing, bondID, Nothing, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(5D, pickList, Nothing, Nothing, "PT-DUTY1", Nothing, Nothing, rows.Field(Of Integer)("productid"), lineID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim dutyOrderID = AddRows("SELECT relatedpurchaseorderid FROM dbo.bondedpicklist WHERE bondedpicklistid = " & pickList).Field(Of Integer)("relatedpurchaseorderid")
+        Dim line = RENNONOR.DataLayer.PurchaseOrderLine_AnalysisList.Get(PurchaseOrderNo:=dutyOrderID).Data.Rows(0)
+        Assert.Equal("PurchasingTests Supplier", line.Field(Of String)(Silos.PurchaseOrderLine_AnalysisList.Fields.SUPPLIERNAME))
+    End Sub
+
+    <Fact>
     Public Sub AgedStockSplitsTheStockHeldByTheAgeOfTheReceiptsItCameFrom()
         Dim productID = AddRows("INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid").Field(Of Integer)("productid")
         For Each move In {"8, " & productID & ", 3, 1, 36", "10, " & productID & ", 3, 1, -10", "8, " & productID & ", 4, 3, 20"}
