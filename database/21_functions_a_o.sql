@@ -2305,8 +2305,11 @@ $$;
 -- Deletes the Delivery Order Line; refused while other records use it.
 CREATE FUNCTION usp_deletedeliveryorderline(p_deliveryorderlineid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_po int;
 BEGIN
-  DELETE FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid;
+  DELETE FROM deliveryorderline WHERE deliveryorderlineid = p_deliveryorderlineid RETURNING purchaseorderid INTO v_po;
+  -- the order's Delivery and Reds no longer count the line (its editor recalculates only after a save)
+  PERFORM usp_processpurchaseorder_calctotals(v_po, NULL);
 END $$;
 
 CREATE FUNCTION usp_getdeliveryorderline(p_deliveryorderlineid int DEFAULT NULL)
@@ -2323,7 +2326,7 @@ LANGUAGE sql STABLE AS $$
     false))::boolean,
     (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (4, 5, 6,
     7, 10), false))::boolean,
-    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) IN (1, 11),
+    (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 11,
     false))::boolean, (t.lineprice)::numeric, (t.noofcases)::int, (t.noofpallets)::int, (t.note)::varchar,
     (t.purchaseorderid)::int, (t.redsexcvat)::numeric, (t.relatedpurchaseorderid)::int,
     (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
@@ -2537,7 +2540,7 @@ LANGUAGE sql STABLE AS $$
     false))::boolean, (coalesce(t.isactive, false))::boolean, (t.locationid)::int, (t.locationname)::varchar,
     (p_stocktypeid)::int
   FROM location t
-  WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR (coalesce(p_candutypaiddispatchfrombond, false) AND coalesce(t.candutypaiddispatchfrombond, false)) END)
+  WHERE (p_stocktypeid IS NULL OR CASE WHEN p_stocktypeid IN (3, 5, -1) OR coalesce(p_inbonddelivery, false) THEN t.locationtypeid IN (3, 4) ELSE t.locationtypeid <> 3 OR (coalesce(p_candutypaiddispatchfrombond, false) AND coalesce(t.candutypaiddispatchfrombond, false)) END)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     -- stock is delivered to and dispatched from a depot that holds stock, never the agency depot
     AND NOT coalesce(t.iswwagency, false)

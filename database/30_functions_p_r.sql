@@ -1330,7 +1330,7 @@ LANGUAGE sql STABLE AS $$
     coalesce((m_purchaseorderid.orderstatusid IN (4, 5, 6, 7, 10)), false)::boolean,
     coalesce((m_purchaseorderid.orderstatusid IN (6, 7, 10)), false)::boolean,
     coalesce(m.isdutypaid, false)::boolean,
-    coalesce(m_productid.ispending, false)::boolean,
+    coalesce((m_purchaseorderid.orderstatusid = 11), false)::boolean,
     (m.batchprice / nullif(m.batchsize, 0))::numeric,
     m.itemqty::numeric,
     (round(m.batchprice * m.itemqty / nullif(m.batchsize, 0), 2))::numeric,
@@ -1818,6 +1818,10 @@ LANGUAGE plpgsql AS $$
 BEGIN
   IF p_supplierid IS NULL THEN
     RAISE EXCEPTION '*Please select a supplier';
+  END IF;
+  -- Bonded In Bond Delivery (-1) is a bonded order delivered in bond
+  IF p_stocktypeid = -1 THEN
+    p_stocktypeid := 3; p_inbonddelivery := true;
   END IF;
   IF coalesce(p_purchaseorderid, 0) = 0 THEN
     INSERT INTO purchaseorder (adminnote, currencyid, deliverylocationid, exchangerate, inbonddelivery, purchasebyuid, scheduleddeliverydate, stocktypeid, supplierid, suppliernote, addedbyuid)

@@ -56,6 +56,68 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderAddedAsBondedInBondDeliveryIsABondedOrderDeliveredInBondToABond()
+        ' Add Purchase offers Bonded In Bond Delivery (-1) among its stock types, and its depots for it
+        Dim depots = RENNONOR.DataLayer.Location_ByStockType.Get(False, -1, True, False).Data.AsEnumerable.Select(Function(r) r.Field(Of Integer)(Silos.Location_ByStockType.Fields.LOCATIONID))
+        Assert.Contains(127, depots)
+        Assert.DoesNotContain(3, depots)
+        Dim saved = RENNONOR.DataLayer.PurchaseOrder.Save(Nothing, 1, 127, 1D, False, Nothing, Nothing, Date.Today, -1, AddSupplierAndOrder(1).Field(Of Integer)("supplierid"), Nothing)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+
+        Dim order = RENNONOR.DataLayer.PurchaseOrder.Get(saved.ReturnValue).Data.Rows(0)
+        Assert.Equal("3 True", order.Field(Of Integer?)(Silos.PurchaseOrder.Fields.STOCKTYPEID) & " " & order.Field(Of Boolean)(Silos.PurchaseOrder.Fields.INBONDDELIVERY))
+    End Sub
+
+    <Fact>
+    Public Sub AGeneratedOrderBuysUpToTheTargetWhenOnlyAClientsBrokingStockIsAtTheDepot()
+        ' Target 12 to 24 at depot 3, where none of our stock is but 20 of a client's broking stock
+        Dim rows = AddSupplierAndOrder(1)
+        Dim productID = rows.Field(Of Integer)("productid"), quoteID = rows.Field(Of Integer)("supplierquoteid")
+        AddRows("INSERT INTO dbo.supplierprice (supplierid, supplierquoteid, productid, stocktypeid, batchsize, batchprice) VALUES (" & rows.Field(Of Integer)("supplierid") & ", " & quoteID & ", " & productID & ", 3, 6, 60);" &
+            " INSERT INTO dbo.stocktarget (productid, locationid, minqty, maxqty) VALUES (" & productID & ", 3, 12, 24);" &
+            " INSERT INTO dbo.currentstock (clientid, productid, stocklocationid, stocktypeid, stockqty) SELECT 1, " & productID & ", dbo.fn_location_stocklocationid(3), 2, 20 RETURNING currentstockid")
+        Dim generated = RENNONOR.DataLayer.PurchaseOrder_Generate.Execute(3, Nothing, Nothing, Date.Today, quoteID)
+        Assert.True(generated.Success, generated.ExtendedErrorMessage)
+
+        Dim lines = RENNONOR.DataLayer.PurchaseOrderLine_List.Get(CInt(generated.ReturnValue)).Data.AsEnumerable.Select(Function(r) r.Field(Of String)(Silos.PurchaseOrderLine_List.Fields.PRODUCTFULLNAME) & " " & r.Field(Of Decimal)(Silos.PurchaseOrderLine_List.Fields.BATCHQTY))
+        Assert.Equal({"PurchasingTests Wine 4"}, lines)
+    End Sub
+
+    ''' <summary>An open order with a Delivery Order Line of 20.00 delivery and 6.00 reds, its totals recalculated; returns the order and the line.</summary>
+    Private Shared Function AddOpenOrderWithDeliveryOrderLine() As (OrderID As Integer, LineID As Integer)
+        Dim orderID = AddSupplierAndOrder(1).Field(Of Integer)("purchaseorderid")
+        Dim saved = RENNONOR.DataLayer.DeliveryOrderLine.Save(Nothing, Nothing, "PurchasingTests Supplier", "Unit", Nothing, Nothing, 20D, 2, Nothing, Nothing, orderID, 6D, Nothing, Nothing, Date.Today)
+        Assert.True(saved.Success, saved.ExtendedErrorMessage)
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine_CalcTotals.Execute(orderID, Nothing).Success AndAlso RENNONOR.DataLayer.PurchaseOrder_CalcTotals.Execute(orderID, Nothing).Success)
+        Return (orderID, CInt(saved.ReturnValue))
+    End Function
+
+    <Fact>
+    Public Sub ADeliveryOrderLineOfAnOpenOrderIsNotPending()
+        ' Its editor locks every field, Save and Delete for a line of a pending order
+        Dim line = RENNONOR.DataLayer.DeliveryOrderLine.Get(AddOpenOrderWithDeliveryOrderLine().LineID).Data.Rows(0)
+        Assert.False(line.Field(Of Boolean)(Silos.DeliveryOrderLine.Fields.ISPENDING))
+    End Sub
+
+    <Fact>
+    Public Sub ADeletedDeliveryOrderLineNoLongerCountsInTheOrdersDeliveryAndTotal()
+        Dim order = AddOpenOrderWithDeliveryOrderLine()
+        Dim deleted = RENNONOR.DataLayer.DeliveryOrderLine.Delete(order.LineID)
+        Assert.True(deleted.Success, deleted.ExtendedErrorMessage)
+
+        Dim totals = AddRows("SELECT deliveryexcvat, redsexcvat, totalexcvat FROM dbo.purchaseorder WHERE purchaseorderid = " & order.OrderID)
+        Assert.Equal({0D, 0D, 120D}, {totals.Field(Of Decimal)("deliveryexcvat"), totals.Field(Of Decimal)("redsexcvat"), totals.Field(Of Decimal)("totalexcvat")})
+    End Sub
+
+    <Fact>
+    Public Sub APurchaseOrderLineIsPendingWithItsPendingOrder()
+        ' The line editor locks quantities and prices of a line while its order is pending
+        Dim orderID = AddSupplierAndOrder(11).Field(Of Integer)("purchaseorderid")
+        Dim lineID = AddRows("SELECT purchaseorderlineid FROM dbo.purchaseorderline WHERE purchaseorderid = " & orderID).Field(Of Integer)("purchaseorderlineid")
+        Assert.True(RENNONOR.DataLayer.PurchaseOrderLine.Get(lineID).GetSingleValue(Of Boolean)(Silos.PurchaseOrderLine.Fields.ISPENDING, True))
+    End Sub
+
+    <Fact>
     Public Sub TheDepotsTheCodeNamesAreSeededAndTheWooCommerceSaleDepotIsOne()
         For Each locationID In {1, 2, 3, 127}
             Assert.True(RENNONOR.DataLayer.Location.Get(False, False, locationID, False).IsSingleRow, "depot " & locationID)
@@ -364,6 +426,28 @@ Public Class PurchasingTests
         Assert.Equal(7D, item.Field(Of Decimal)(Silos.BondedPickListItem_List.Fields.DUTYUNPAIDITEMQTY))
         ' the redeemed 5 are in stock at the To Depot (its item names no stock location, as the screens save it)
         Assert.Equal(5D, AddRows("SELECT dbo.fn_stock_qty(" & productID & ", dbo.fn_location_stocklocationid(3)) AS qty").Field(Of Decimal)("qty"))
+    End Sub
+
+    <Fact>
+    Public Sub ABSDutyPaymentsDutyOnlyOrderLinesAreTheDutySuppliersAsTheOrderIs()
+        ' A bond whose duty supplier is the test supplier, and 12 bottles bought in bond and delivered there
+        Dim rows = AddRows(
+            "WITH s AS (INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('PurchasingTests Supplier', true, 1) RETURNING supplierid)," &
+            " b AS (INSERT INTO dbo.location (locationname, locationtypeid, supplierid, isactive) SELECT 'PurchasingTests Bond', 3, supplierid, true FROM s RETURNING locationid, supplierid)," &
+            " sl AS (INSERT INTO dbo.stocklocation (locationid, stocklocationname) SELECT locationid, 'PurchasingTests Bond Main' FROM b RETURNING stocklocationid)," &
+            " p AS (INSERT INTO dbo.product (productname, isactive, producttypeid) VALUES ('PurchasingTests Wine', true, 1) RETURNING productid)," &
+            " o AS (INSERT INTO dbo.purchaseorder (supplierid, deliverylocationid, stocktypeid, currencyid, orderstatusid) SELECT supplierid, locationid, 3, 1, 4 FROM b RETURNING purchaseorderid, supplierid, deliverylocationid)" &
+            " INSERT INTO dbo.purchaseorderline (purchaseorderid, supplierid, productid, stocktypeid, itemqty, batchsize, batchprice, deliveryrotationno) SELECT o.purchaseorderid, o.supplierid, p.productid, 3, 12, 6, 60, 'PT-DUTY1' FROM o, p RETURNING purchaseorderlineid, productid, (SELECT deliverylocationid FROM o) AS bondid, (SELECT stocklocationid FROM sl)")
+        Dim lineID = rows.Field(Of Integer)("purchaseorderlineid"), bondID = rows.Field(Of Integer)("bondid")
+        Assert.True(RENNONOR.DataLayer.Movement_PurchaseStockDelivery.Execute(DeliveryQty:=12D, PurchaseOrderLineID:=lineID, DeliveryStockLocationID:=rows.Field(Of Integer)("stocklocationid")).Success)
+        Dim pickList = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 2, Nothing, bondID, Nothing, Nothing, Nothing).ReturnValue
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(5D, pickList, Nothing, Nothing, "PT-DUTY1", Nothing, Nothing, rows.Field(Of Integer)("productid"), lineID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Dim processed = RENNONOR.DataLayer.BondedPickList_OurDutyOnlyPurchase.Execute(pickList)
+        Assert.True(processed.Success, processed.ExtendedErrorMessage)
+
+        Dim dutyOrderID = AddRows("SELECT relatedpurchaseorderid FROM dbo.bondedpicklist WHERE bondedpicklistid = " & pickList).Field(Of Integer)("relatedpurchaseorderid")
+        Dim line = RENNONOR.DataLayer.PurchaseOrderLine_AnalysisList.Get(PurchaseOrderNo:=dutyOrderID).Data.Rows(0)
+        Assert.Equal("PurchasingTests Supplier", line.Field(Of String)(Silos.PurchaseOrderLine_AnalysisList.Fields.SUPPLIERNAME))
     End Sub
 
     <Fact>
