@@ -12,13 +12,17 @@ RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_category $$;
 CREATE FUNCTION usp_processwoocommerceimport_clearproduct()
 RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_product $$;
 
--- The content of an export product that the shop shows, its categories and tags among it; a change means the
--- product needs an update.
+-- The content of an export product that the shop shows, its categories and tags among it (with the shop's IDs of
+-- them); a change means the product needs an update.
 CREATE OR REPLACE FUNCTION fn_woocommerce_producthash(e woocommerceexport_product) RETURNS varchar
 LANGUAGE sql STABLE AS $$
   SELECT md5(concat_ws('|', e.sku, e.name, e.description, e.shortdescription, e.regularprice, e.stockquantity, e.status,
     e.taxstatus, (SELECT concat_ws('/', p.productcategoryid, p.productsubcategoryid) FROM product p WHERE p.productid = e.productid),
-    (SELECT string_agg(i.producttagid::varchar, ',' ORDER BY i.producttagid) FROM producttagitem i WHERE i.productid = e.productid)))::varchar
+    (SELECT string_agg(c.woocommercecategoryid::varchar, ',' ORDER BY c.levelno) FROM product p JOIN woocommerceexport_category c
+       ON (c.levelno = 1 AND c.productcategoryid = p.productcategoryid) OR (c.levelno = 2 AND c.productsubcategoryid = p.productsubcategoryid)
+     WHERE p.productid = e.productid),
+    (SELECT string_agg(i.producttagid || ':' || coalesce(t.woocommercetagid::varchar, ''), ',' ORDER BY i.producttagid) FROM producttagitem i
+     LEFT JOIN woocommerceexport_producttag t ON t.producttagid = i.producttagid WHERE i.productid = e.productid)))::varchar
 $$;
 
 -- What the shop should hold: every product listed for the web, duty paid and in bond, with its price and
@@ -89,7 +93,7 @@ BEGIN
 END $$;
 
 -- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID, and one whose ID the
--- shop no longer holds (none came back from it) is added again; a listed row that the shop holds in another status
+-- shop no longer holds (none came back from it) is added again, a product, category or tag alike; a listed row that the shop holds in another status
 -- (a removal leaves it draft) is sent again, and one that is no longer listed is removed once, while the shop does not
 -- yet hold it as draft.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
@@ -97,6 +101,10 @@ RETURNS void LANGUAGE plpgsql AS $$
 BEGIN
   UPDATE woocommerceexport_product e SET woocommerceproductid = NULL WHERE e.woocommerceproductid IS NOT NULL
     AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid);
+  UPDATE woocommerceexport_category e SET woocommercecategoryid = NULL WHERE e.woocommercecategoryid IS NOT NULL
+    AND NOT EXISTS (SELECT 1 FROM woocommerceimport_category i WHERE i.woocommercecategoryid = e.woocommercecategoryid);
+  UPDATE woocommerceexport_producttag e SET woocommercetagid = NULL WHERE e.woocommercetagid IS NOT NULL
+    AND NOT EXISTS (SELECT 1 FROM woocommerceimport_tag i WHERE i.woocommercetagid = e.woocommercetagid);
   UPDATE woocommerceexport_product e SET woocommerceproductid = i.woocommerceproductid, prevname = coalesce(e.prevname, i.name)
   FROM woocommerceimport_product i WHERE e.woocommerceproductid IS NULL AND i.sku = e.sku;
   UPDATE woocommerceexport_product e SET

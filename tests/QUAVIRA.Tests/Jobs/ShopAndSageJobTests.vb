@@ -193,6 +193,32 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub ACategoryTheShopNoLongerHoldsIsAddedAgainAndItsProductsUpdated()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                Assert.True(RENNONOR.DataLayer.ProductCategory.Save(Nothing, sku, 1).Success)
+                SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways, productcategoryid) " &
+                         $"SELECT '{sku}', '{sku}', 1, 1, true, true, productcategoryid FROM dbo.productcategory WHERE productcategoryname = '{sku}' RETURNING productid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                ' Category and product sent to a shop that still holds the product but no longer the category.
+                SqlValue($"UPDATE dbo.woocommerceexport_category SET woocommercecategoryid = 2000000000, prevcategoryname = categoryname WHERE categoryname = '{sku}' RETURNING categoryid")
+                SqlValue($"INSERT INTO dbo.woocommerceimport_product (name, sku, status, woocommerceproductid) VALUES ('{sku}', '{sku}', 'publish', 2000000001) RETURNING woocommerceproductid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_ProductSent.Execute(CInt(SqlValue($"SELECT exportproductid FROM dbo.woocommerceexport_product WHERE sku = '{sku}'")), 2000000001).Success)
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal("true|true", SqlValue($"SELECT coalesce((SELECT ""ISADD"" FROM dbo.usp_getwoocommerceexport_category(1) WHERE ""CATEGORYNAME"" = '{sku}'), false) " &
+                                                   $"|| '|' || isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceexport_product WHERE sku = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceimport_product WHERE sku = '{sku}' RETURNING woocommerceproductid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnImportedShopOrderIsSoldByTheShopsUserTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
