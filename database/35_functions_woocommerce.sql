@@ -13,7 +13,7 @@ CREATE FUNCTION usp_processwoocommerceimport_clearproduct()
 RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_product $$;
 
 -- The content of an export product that the shop shows, its categories and tags among it (with the shop's IDs of
--- them); a change means the product needs an update.
+-- them) and its attributes; a change means the product needs an update.
 CREATE OR REPLACE FUNCTION fn_woocommerce_producthash(e woocommerceexport_product) RETURNS varchar
 LANGUAGE sql STABLE AS $$
   SELECT md5(concat_ws('|', e.sku, e.name, e.description, e.shortdescription, e.regularprice, e.stockquantity, e.status,
@@ -22,7 +22,8 @@ LANGUAGE sql STABLE AS $$
        ON (c.levelno = 1 AND c.productcategoryid = p.productcategoryid) OR (c.levelno = 2 AND c.productsubcategoryid = p.productsubcategoryid)
      WHERE p.productid = e.productid),
     (SELECT string_agg(i.producttagid || ':' || coalesce(t.woocommercetagid::varchar, ''), ',' ORDER BY i.producttagid) FROM producttagitem i
-     LEFT JOIN woocommerceexport_producttag t ON t.producttagid = i.producttagid WHERE i.productid = e.productid)))::varchar
+     LEFT JOIN woocommerceexport_producttag t ON t.producttagid = i.producttagid WHERE i.productid = e.productid),
+    (SELECT string_agg(a."ATTRIBUTENAME" || '=' || a."ATTRIBUTEVALUE", ',') FROM usp_getwoocommerceexport_productattribute(e.exportproductid) a)))::varchar
 $$;
 
 -- What the shop should hold: every product listed for the web, duty paid and in bond, with its price and

@@ -219,6 +219,31 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductWhoseStrengthChangesIsUpdatedInTheShop()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways, productstrength) " &
+                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true, 0.135) RETURNING productid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                ' Sent with Strength 13.5%, and the shop holds it.
+                SqlValue($"INSERT INTO dbo.woocommerceimport_product (name, sku, status, woocommerceproductid) VALUES ('{sku}', '{sku}', 'publish', 2000000002) RETURNING woocommerceproductid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_ProductSent.Execute(CInt(SqlValue($"SELECT exportproductid FROM dbo.woocommerceexport_product WHERE sku = '{sku}'")), 2000000002).Success)
+                SqlValue($"UPDATE dbo.product SET productstrength = 0.14 WHERE productcode = '{sku}' RETURNING productid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal(True, SqlValue($"SELECT isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceexport_product WHERE sku = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceimport_product WHERE sku = '{sku}' RETURNING woocommerceproductid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AnImportedShopOrderIsSoldByTheShopsUserTotalsWhatTheShopTookAndItsReceiptPaysIt()
             Open()
             Try
