@@ -99,6 +99,7 @@ END $$;
 -- yet hold it as draft.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
 RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_levelno int;
 BEGIN
   UPDATE woocommerceexport_product e SET woocommerceproductid = NULL WHERE e.woocommerceproductid IS NOT NULL
     AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid);
@@ -114,11 +115,14 @@ BEGIN
       OR EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status <> e.status)),
     isremove = NOT e.isweb AND e.woocommerceproductid IS NOT NULL
       AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status = 'draft');
+  -- Level by level, so a sub-category is matched under the parent matched just before.
+  FOR v_levelno IN SELECT DISTINCT levelno FROM woocommerceexport_category ORDER BY 1 LOOP
   UPDATE woocommerceexport_category e SET woocommercecategoryid = i.woocommercecategoryid, prevcategoryname = coalesce(e.prevcategoryname, i.categoryname),
     prevparentwoocommercecategoryid = i.parentwoocommercecategoryid
-  FROM woocommerceimport_category i WHERE e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
+  FROM woocommerceimport_category i WHERE e.levelno = v_levelno AND e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
     AND coalesce(i.parentwoocommercecategoryid, 0) = coalesce((SELECT p.woocommercecategoryid FROM woocommerceexport_category p
                                                               WHERE p.categoryid = e.parentcategoryid), 0);
+  END LOOP;
   UPDATE woocommerceexport_producttag e SET woocommercetagid = i.woocommercetagid, prevtagname = coalesce(e.prevtagname, i.tagname)
   FROM woocommerceimport_tag i WHERE e.woocommercetagid IS NULL AND lower(i.tagname) = lower(e.tagname);
   RAISE NOTICE 'WooCommerce export: % product(s) to add, % to update, % to remove',

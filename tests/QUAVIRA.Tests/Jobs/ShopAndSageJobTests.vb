@@ -219,6 +219,26 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub ASubCategoryTheShopHoldsUnderAParentItHoldsIsMatchedNotAddedAgain()
+            Open()
+            Dim name As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                Assert.True(RENNONOR.DataLayer.ProductCategory.Save(Nothing, name, 1).Success)
+                SqlValue($"INSERT INTO dbo.productsubcategory (productcategoryid, productsubcategoryname) SELECT productcategoryid, '{name} Sub' FROM dbo.productcategory WHERE productcategoryname = '{name}' RETURNING productsubcategoryid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                ' The shop holds both, the sub-category under the category, by IDs that the export does not know.
+                SqlValue($"INSERT INTO dbo.woocommerceimport_category (categoryname, parentwoocommercecategoryid, woocommercecategoryid) VALUES ('{name}', 0, 2000000003), ('{name} Sub', 2000000003, 2000000004) RETURNING woocommercecategoryid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal("2000000003|2000000004", SqlValue($"SELECT string_agg(woocommercecategoryid::varchar, '|' ORDER BY levelno) FROM dbo.woocommerceexport_category WHERE categoryname LIKE '{name}%'"))
+            Finally
+                SqlValue($"DELETE FROM dbo.woocommerceimport_category WHERE categoryname LIKE '{name}%' RETURNING woocommercecategoryid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AProductWhoseStrengthChangesIsUpdatedInTheShop()
             Open()
             Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
