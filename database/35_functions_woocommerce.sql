@@ -35,13 +35,14 @@ DECLARE v_dp int; v_ib int; n int;
 BEGIN
   SELECT woocommercedutypaidlocationid, woocommercebondedlocationid INTO v_dp, v_ib FROM config ORDER BY configid LIMIT 1;
   -- Duty Paid Web List? when listed always, or listed while in stock and the duty paid location holds some; Bonded Web
-  -- List? when listed either way and the bonded location holds some in bond (stock the shop would show, as below).
+  -- List? when listed either way and the bonded location holds a case or more in bond (stock the shop would show, as below).
   UPDATE product p SET iswebdutypaid = w.isdutypaid, iswebbonded = w.isbonded
   FROM (SELECT x.productid,
           coalesce(x.iswebalways, false) OR coalesce(x.iswebifstock, false)
             AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_dp AND cs.stocktypeid = 1), 0) >= 1 AS isdutypaid,
           (coalesce(x.iswebalways, false) OR coalesce(x.iswebifstock, false))
-            AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_ib AND cs.stocktypeid = 3), 0) >= 1 AS isbonded
+            AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_ib AND cs.stocktypeid = 3), 0)
+              >= coalesce((SELECT pt.defaultclientbatchsize FROM producttype pt WHERE pt.producttypeid = x.producttypeid), 12) AS isbonded
         FROM product x LEFT JOIN currentstock cs ON cs.productid = x.productid AND cs.clientid IS NULL
         LEFT JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
         GROUP BY x.productid) w

@@ -175,6 +175,25 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductWithLessThanACaseInBondIsNotListedInBond()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebifstock) " &
+                                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
+                ' 6 bottles in bond at the shop's bonded location: half a case of 12, no case for the shop to sell.
+                SqlValue($"INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) SELECT {productID}, min(sl.stocklocationid), 3, 6 " &
+                         $"FROM dbo.config c JOIN dbo.stocklocation sl ON sl.locationid = c.woocommercebondedlocationid RETURNING currentstockid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+
+                Assert.Equal(False, SqlValue($"SELECT iswebbonded FROM dbo.product WHERE productid = {productID}"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AListedProductTheShopNoLongerHoldsIsAddedAgainNotUpdated()
             Open()
             Try
