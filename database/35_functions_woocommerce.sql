@@ -27,7 +27,8 @@ LANGUAGE sql STABLE AS $$
 $$;
 
 -- What the shop should hold: every product listed for the web, duty paid and in bond, with its price and
--- the stock of the shop's duty paid or bonded location (in bond by the case, as its shop orders are imported);
+-- the stock of the shop's duty paid or bonded location (in bond by the case, as its shop orders are imported),
+-- taxed duty paid at the product's VAT rate;
 -- the categories (product categories, then their sub-categories) and the tags.
 CREATE FUNCTION usp_processwoocommerceexport_refresh()
 RETURNS void LANGUAGE plpgsql AS $$
@@ -59,7 +60,7 @@ BEGIN
                              WHERE cs.productid = p.productid AND cs.clientid IS NULL AND sl.locationid = CASE WHEN b.isbonded THEN v_ib ELSE v_dp END
                                AND cs.stocktypeid = CASE WHEN b.isbonded THEN 3 ELSE 1 END), 0)
                    / CASE WHEN b.isbonded THEN coalesce(pt.defaultclientbatchsize, 12) ELSE 1 END), 0)::int,
-    'publish', CASE WHEN b.isbonded THEN 'none' ELSE 'taxable' END, false
+    'publish', CASE WHEN b.isbonded OR fn_vatrate(p.vattypeid) = 0 THEN 'none' ELSE 'taxable' END, false
   FROM product p
   CROSS JOIN (VALUES (false), (true)) b (isbonded)
   LEFT JOIN producer pr ON pr.producerid = p.producerid

@@ -194,6 +194,23 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AZeroRatedProductIsListedDutyPaidWithoutTax()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways) " &
+                         $"VALUES ('{sku}', '{sku}', 1, 2, true, true) RETURNING productid") ' VAT type Zero
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+
+                Assert.Equal("none", SqlValue($"SELECT taxstatus FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AListedProductTheShopNoLongerHoldsIsAddedAgainNotUpdated()
             Open()
             Try
