@@ -12,17 +12,23 @@ RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_category $$;
 CREATE FUNCTION usp_processwoocommerceimport_clearproduct()
 RETURNS void LANGUAGE sql AS $$ DELETE FROM woocommerceimport_product $$;
 
--- The content of an export product that the shop shows, its categories and tags among it; a change means the
--- product needs an update.
+-- The content of an export product that the shop shows, its categories and tags among it (with the shop's IDs of
+-- them) and its attributes; a change means the product needs an update.
 CREATE OR REPLACE FUNCTION fn_woocommerce_producthash(e woocommerceexport_product) RETURNS varchar
 LANGUAGE sql STABLE AS $$
   SELECT md5(concat_ws('|', e.sku, e.name, e.description, e.shortdescription, e.regularprice, e.stockquantity, e.status,
     e.taxstatus, (SELECT concat_ws('/', p.productcategoryid, p.productsubcategoryid) FROM product p WHERE p.productid = e.productid),
-    (SELECT string_agg(i.producttagid::varchar, ',' ORDER BY i.producttagid) FROM producttagitem i WHERE i.productid = e.productid)))::varchar
+    (SELECT string_agg(c.woocommercecategoryid::varchar, ',' ORDER BY c.levelno) FROM product p JOIN woocommerceexport_category c
+       ON (c.levelno = 1 AND c.productcategoryid = p.productcategoryid) OR (c.levelno = 2 AND c.productsubcategoryid = p.productsubcategoryid)
+     WHERE p.productid = e.productid),
+    (SELECT string_agg(i.producttagid || ':' || coalesce(t.woocommercetagid::varchar, ''), ',' ORDER BY i.producttagid) FROM producttagitem i
+     LEFT JOIN woocommerceexport_producttag t ON t.producttagid = i.producttagid WHERE i.productid = e.productid),
+    (SELECT string_agg(a."ATTRIBUTENAME" || '=' || a."ATTRIBUTEVALUE", ',') FROM usp_getwoocommerceexport_productattribute(e.exportproductid) a)))::varchar
 $$;
 
 -- What the shop should hold: every product listed for the web, duty paid and in bond, with its price and
--- the stock of the shop's duty paid or bonded location (in bond by the case, as its shop orders are imported);
+-- the stock of the shop's duty paid or bonded location (in bond by the case, as its shop orders are imported),
+-- taxed duty paid at the product's VAT rate;
 -- the categories (product categories, then their sub-categories) and the tags.
 CREATE FUNCTION usp_processwoocommerceexport_refresh()
 RETURNS void LANGUAGE plpgsql AS $$
@@ -30,13 +36,14 @@ DECLARE v_dp int; v_ib int; n int;
 BEGIN
   SELECT woocommercedutypaidlocationid, woocommercebondedlocationid INTO v_dp, v_ib FROM config ORDER BY configid LIMIT 1;
   -- Duty Paid Web List? when listed always, or listed while in stock and the duty paid location holds some; Bonded Web
-  -- List? when listed either way and the bonded location holds some in bond (stock the shop would show, as below).
+  -- List? when listed either way and the bonded location holds a case or more in bond (stock the shop would show, as below).
   UPDATE product p SET iswebdutypaid = w.isdutypaid, iswebbonded = w.isbonded
   FROM (SELECT x.productid,
           coalesce(x.iswebalways, false) OR coalesce(x.iswebifstock, false)
             AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_dp AND cs.stocktypeid = 1), 0) >= 1 AS isdutypaid,
           (coalesce(x.iswebalways, false) OR coalesce(x.iswebifstock, false))
-            AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_ib AND cs.stocktypeid = 3), 0) >= 1 AS isbonded
+            AND coalesce(sum(cs.stockqty) FILTER (WHERE sl.locationid = v_ib AND cs.stocktypeid = 3), 0)
+              >= coalesce((SELECT pt.defaultclientbatchsize FROM producttype pt WHERE pt.producttypeid = x.producttypeid), 12) AS isbonded
         FROM product x LEFT JOIN currentstock cs ON cs.productid = x.productid AND cs.clientid IS NULL
         LEFT JOIN stocklocation sl ON sl.stocklocationid = cs.stocklocationid
         GROUP BY x.productid) w
@@ -53,7 +60,7 @@ BEGIN
                              WHERE cs.productid = p.productid AND cs.clientid IS NULL AND sl.locationid = CASE WHEN b.isbonded THEN v_ib ELSE v_dp END
                                AND cs.stocktypeid = CASE WHEN b.isbonded THEN 3 ELSE 1 END), 0)
                    / CASE WHEN b.isbonded THEN coalesce(pt.defaultclientbatchsize, 12) ELSE 1 END), 0)::int,
-    'publish', CASE WHEN b.isbonded THEN 'none' ELSE 'taxable' END, false
+    'publish', CASE WHEN b.isbonded OR fn_vatrate(p.vattypeid) = 0 THEN 'none' ELSE 'taxable' END, false
   FROM product p
   CROSS JOIN (VALUES (false), (true)) b (isbonded)
   LEFT JOIN producer pr ON pr.producerid = p.producerid
@@ -89,14 +96,19 @@ BEGIN
 END $$;
 
 -- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID, and one whose ID the
--- shop no longer holds (none came back from it) is added again; a listed row that the shop holds in another status
+-- shop no longer holds (none came back from it) is added again, a product, category or tag alike; a listed row that the shop holds in another status
 -- (a removal leaves it draft) is sent again, and one that is no longer listed is removed once, while the shop does not
 -- yet hold it as draft.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
 RETURNS void LANGUAGE plpgsql AS $$
+DECLARE v_levelno int;
 BEGIN
   UPDATE woocommerceexport_product e SET woocommerceproductid = NULL WHERE e.woocommerceproductid IS NOT NULL
     AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid);
+  UPDATE woocommerceexport_category e SET woocommercecategoryid = NULL WHERE e.woocommercecategoryid IS NOT NULL
+    AND NOT EXISTS (SELECT 1 FROM woocommerceimport_category i WHERE i.woocommercecategoryid = e.woocommercecategoryid);
+  UPDATE woocommerceexport_producttag e SET woocommercetagid = NULL WHERE e.woocommercetagid IS NOT NULL
+    AND NOT EXISTS (SELECT 1 FROM woocommerceimport_tag i WHERE i.woocommercetagid = e.woocommercetagid);
   UPDATE woocommerceexport_product e SET woocommerceproductid = i.woocommerceproductid, prevname = coalesce(e.prevname, i.name)
   FROM woocommerceimport_product i WHERE e.woocommerceproductid IS NULL AND i.sku = e.sku;
   UPDATE woocommerceexport_product e SET
@@ -105,11 +117,14 @@ BEGIN
       OR EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status <> e.status)),
     isremove = NOT e.isweb AND e.woocommerceproductid IS NOT NULL
       AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status = 'draft');
+  -- Level by level, so a sub-category is matched under the parent matched just before.
+  FOR v_levelno IN SELECT DISTINCT levelno FROM woocommerceexport_category ORDER BY 1 LOOP
   UPDATE woocommerceexport_category e SET woocommercecategoryid = i.woocommercecategoryid, prevcategoryname = coalesce(e.prevcategoryname, i.categoryname),
     prevparentwoocommercecategoryid = i.parentwoocommercecategoryid
-  FROM woocommerceimport_category i WHERE e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
+  FROM woocommerceimport_category i WHERE e.levelno = v_levelno AND e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
     AND coalesce(i.parentwoocommercecategoryid, 0) = coalesce((SELECT p.woocommercecategoryid FROM woocommerceexport_category p
                                                               WHERE p.categoryid = e.parentcategoryid), 0);
+  END LOOP;
   UPDATE woocommerceexport_producttag e SET woocommercetagid = i.woocommercetagid, prevtagname = coalesce(e.prevtagname, i.tagname)
   FROM woocommerceimport_tag i WHERE e.woocommercetagid IS NULL AND lower(i.tagname) = lower(e.tagname);
   RAISE NOTICE 'WooCommerce export: % product(s) to add, % to update, % to remove',

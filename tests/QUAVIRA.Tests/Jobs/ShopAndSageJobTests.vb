@@ -175,6 +175,42 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub AProductWithLessThanACaseInBondIsNotListedInBond()
+            Open()
+            Try
+                Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+                Dim productID = SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebifstock) " &
+                                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true) RETURNING productid")
+                ' 6 bottles in bond at the shop's bonded location: half a case of 12, no case for the shop to sell.
+                SqlValue($"INSERT INTO dbo.currentstock (productid, stocklocationid, stocktypeid, stockqty) SELECT {productID}, min(sl.stocklocationid), 3, 6 " &
+                         $"FROM dbo.config c JOIN dbo.stocklocation sl ON sl.locationid = c.woocommercebondedlocationid RETURNING currentstockid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+
+                Assert.Equal(False, SqlValue($"SELECT iswebbonded FROM dbo.product WHERE productid = {productID}"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AZeroRatedProductIsListedDutyPaidWithoutTax()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways) " &
+                         $"VALUES ('{sku}', '{sku}', 1, 2, true, true) RETURNING productid") ' VAT type Zero
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+
+                Assert.Equal("none", SqlValue($"SELECT taxstatus FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AListedProductTheShopNoLongerHoldsIsAddedAgainNotUpdated()
             Open()
             Try
@@ -188,6 +224,77 @@ Namespace Jobs
 
                 Assert.Equal("true|false", SqlValue($"SELECT isadd || '|' || isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
             Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ACategoryTheShopNoLongerHoldsIsAddedAgainAndItsProductsUpdated()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                Assert.True(RENNONOR.DataLayer.ProductCategory.Save(Nothing, sku, 1).Success)
+                SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways, productcategoryid) " &
+                         $"SELECT '{sku}', '{sku}', 1, 1, true, true, productcategoryid FROM dbo.productcategory WHERE productcategoryname = '{sku}' RETURNING productid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                ' Category and product sent to a shop that still holds the product but no longer the category.
+                SqlValue($"UPDATE dbo.woocommerceexport_category SET woocommercecategoryid = 2000000000, prevcategoryname = categoryname WHERE categoryname = '{sku}' RETURNING categoryid")
+                SqlValue($"INSERT INTO dbo.woocommerceimport_product (name, sku, status, woocommerceproductid) VALUES ('{sku}', '{sku}', 'publish', 2000000001) RETURNING woocommerceproductid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_ProductSent.Execute(CInt(SqlValue($"SELECT exportproductid FROM dbo.woocommerceexport_product WHERE sku = '{sku}'")), 2000000001).Success)
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal("true|true", SqlValue($"SELECT coalesce((SELECT ""ISADD"" FROM dbo.usp_getwoocommerceexport_category(1) WHERE ""CATEGORYNAME"" = '{sku}'), false) " &
+                                                   $"|| '|' || isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceexport_product WHERE sku = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceimport_product WHERE sku = '{sku}' RETURNING woocommerceproductid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ASubCategoryTheShopHoldsUnderAParentItHoldsIsMatchedNotAddedAgain()
+            Open()
+            Dim name As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                Assert.True(RENNONOR.DataLayer.ProductCategory.Save(Nothing, name, 1).Success)
+                SqlValue($"INSERT INTO dbo.productsubcategory (productcategoryid, productsubcategoryname) SELECT productcategoryid, '{name} Sub' FROM dbo.productcategory WHERE productcategoryname = '{name}' RETURNING productsubcategoryid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                ' The shop holds both, the sub-category under the category, by IDs that the export does not know.
+                SqlValue($"INSERT INTO dbo.woocommerceimport_category (categoryname, parentwoocommercecategoryid, woocommercecategoryid) VALUES ('{name}', 0, 2000000003), ('{name} Sub', 2000000003, 2000000004) RETURNING woocommercecategoryid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal("2000000003|2000000004", SqlValue($"SELECT string_agg(woocommercecategoryid::varchar, '|' ORDER BY levelno) FROM dbo.woocommerceexport_category WHERE categoryname LIKE '{name}%'"))
+            Finally
+                SqlValue($"DELETE FROM dbo.woocommerceimport_category WHERE categoryname LIKE '{name}%' RETURNING woocommercecategoryid")
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AProductWhoseStrengthChangesIsUpdatedInTheShop()
+            Open()
+            Dim sku As String = $"T{Guid.NewGuid():N}".Substring(0, 12)
+            Try
+                SqlValue($"INSERT INTO dbo.product (productname, productcode, producttypeid, vattypeid, isactive, iswebalways, productstrength) " &
+                         $"VALUES ('{sku}', '{sku}', 1, 1, true, true, 0.135) RETURNING productid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                ' Sent with Strength 13.5%, and the shop holds it.
+                SqlValue($"INSERT INTO dbo.woocommerceimport_product (name, sku, status, woocommerceproductid) VALUES ('{sku}', '{sku}', 'publish', 2000000002) RETURNING woocommerceproductid")
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_ProductSent.Execute(CInt(SqlValue($"SELECT exportproductid FROM dbo.woocommerceexport_product WHERE sku = '{sku}'")), 2000000002).Success)
+                SqlValue($"UPDATE dbo.product SET productstrength = 0.14 WHERE productcode = '{sku}' RETURNING productid")
+
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Refresh.Execute().Success)
+                Assert.True(RENNONOR.DataLayer.WooCommerceExport_Calc.Execute().Success)
+
+                Assert.Equal(True, SqlValue($"SELECT isupdate FROM dbo.woocommerceexport_product WHERE sku = '{sku}'"))
+            Finally
+                SqlValue($"UPDATE dbo.product SET iswebalways = false WHERE productcode = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceexport_product WHERE sku = '{sku}' RETURNING productid")
+                SqlValue($"DELETE FROM dbo.woocommerceimport_product WHERE sku = '{sku}' RETURNING woocommerceproductid")
                 RENNONOR.DataLayer.CloseConn()
             End Try
         End Sub
