@@ -346,6 +346,21 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ASupplierSentToSageHasItsTermsAsTermsAndNoFax()
+            Open()
+            Try
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('Test Supplier {Guid.NewGuid():N}', true, 1) RETURNING supplierid")
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends it
+                Run(32) ' Sage Import reads it back as Sage has it
+
+                Assert.Equal("30 days|", SqlValue($"SELECT terms || '|' || coalesce(fax, '') FROM dbo.sage_importsupplier WHERE account_ref = dbo.fn_sage_supplierref({supplierID})"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>
