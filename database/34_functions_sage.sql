@@ -352,11 +352,12 @@ $$;
 CREATE FUNCTION usp_getsage_exportsupplierinvoice()
 RETURNS TABLE ("ID" int, "TYPE" int, "ACCOUNT_REF" varchar, "INVOICEDATE" date, "DATE" date, "INV_REF" varchar,
   "DETAILS" varchar, "NET_AMOUNT" numeric, "TAX_AMOUNT" numeric, "CURRENCY" smallint, "FOREIGN_NET_AMOUNT" numeric,
-  "FOREIGN_RATE" numeric, "NOMINAL_CODE" varchar, "TAX_CODE" varchar)
+  "FOREIGN_TAX_AMOUNT" numeric, "FOREIGN_RATE" numeric, "NOMINAL_CODE" varchar, "TAX_CODE" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT id, type, account_ref, transactiondate, transactiondate, inv_ref, details, net_amount, tax_amount, currency,
-    foreign_net_amount, foreign_rate, nominal_code, tax_code
-  FROM sage_exporttransaction WHERE category = 'SupplierInvoice' ORDER BY id
+    foreign_net_amount, CASE WHEN foreign_rate IS NOT NULL THEN (SELECT abs(si.totalvat) FROM supplierinvoice si
+      WHERE si.supplierinvoiceid = e.supplierinvoiceid) END, foreign_rate, nominal_code, tax_code
+  FROM sage_exporttransaction e WHERE category = 'SupplierInvoice' ORDER BY id
 $$;
 
 CREATE FUNCTION usp_getsage_exportjournal()

@@ -361,6 +361,26 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub AForeignSupplierInvoiceReachesSageWithItsForeignNetAndVat()
+            Open()
+            Try
+                Dim invoiceNo As String = $"FX-{Guid.NewGuid():N}".Substring(0, 15)
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('Test Supplier {invoiceNo}', true, 2) RETURNING supplierid")
+                Dim saved = RENNONOR.DataLayer.SupplierInvoice.Save(2, Date.Today, Nothing, invoiceNo, Nothing, supplierID, 115D, 138D, 23D)
+                Assert.True(saved.Success, saved.ExtendedErrorMessage)
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends the supplier and posts it
+
+                Dim headers As New DataSet()
+                headers.ReadXml(IO.Path.Combine(_own.Folder, "sage", CStr(SqlValue("SELECT sagecompanyname FROM dbo.config")), "HEADER.xml"))
+                Dim header = headers.Tables(0).AsEnumerable().Single(Function(r) r.Field(Of String)("INV_REF") = invoiceNo)
+                Assert.Equal("115|23", $"{header("FOREIGN_NET_AMOUNT")}|{header("FOREIGN_TAX_AMOUNT")}")
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>
