@@ -205,10 +205,9 @@ BEGIN
   WHERE i.account_ref IS NULL
      -- Sage gives an empty field as '', the business data as NULL: the same to Sage.
      OR (nullif(i.name, ''), nullif(i.address_1, ''), nullif(i.address_2, ''), nullif(i.address_3, ''), nullif(i.address_4, ''),
-         nullif(i.address_5, ''), nullif(i.vat_reg_number, ''), nullif(i.bank_account_number, ''), nullif(i.bank_sort_code, ''))
+         nullif(i.address_5, ''), nullif(i.vat_reg_number, ''))
         IS DISTINCT FROM (nullif(x.name, ''), nullif(x.address_1, ''), nullif(x.address_2, ''), nullif(x.address_3, ''),
-                          nullif(x.address_4, ''), nullif(x.address_5, ''), nullif(x.vat_reg_number, ''),
-                          nullif(x.bank_account_number, ''), nullif(x.bank_sort_code, ''));
+                          nullif(x.address_4, ''), nullif(x.address_5, ''), nullif(x.vat_reg_number, ''));
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% supplier(s) to send to Sage', n;
 END $$;

@@ -362,6 +362,22 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub ASupplierWithBankDetailsSentToSageIsNotSentAgainAfterAnImport()
+            Open()
+            Try
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid, bankname, bankaccountno, banksortcode) " &
+                                          $"VALUES ('Test Supplier {Guid.NewGuid():N}', true, 1, 'Test Bank', '12345678', '30-00-01') RETURNING supplierid")
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends it
+                Run(32) ' Sage Import reads it back and stages what is still to send
+
+                Assert.Equal(0L, SqlValue($"SELECT count(*) FROM dbo.sage_exportaccount WHERE supplierid = {supplierID}"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AForeignSupplierInvoiceReachesSageWithItsForeignNetAndVat()
             Open()
             Try
