@@ -205,10 +205,9 @@ BEGIN
   WHERE i.account_ref IS NULL
      -- Sage gives an empty field as '', the business data as NULL: the same to Sage.
      OR (nullif(i.name, ''), nullif(i.address_1, ''), nullif(i.address_2, ''), nullif(i.address_3, ''), nullif(i.address_4, ''),
-         nullif(i.address_5, ''), nullif(i.vat_reg_number, ''), nullif(i.bank_account_number, ''), nullif(i.bank_sort_code, ''))
+         nullif(i.address_5, ''), nullif(i.vat_reg_number, ''))
         IS DISTINCT FROM (nullif(x.name, ''), nullif(x.address_1, ''), nullif(x.address_2, ''), nullif(x.address_3, ''),
-                          nullif(x.address_4, ''), nullif(x.address_5, ''), nullif(x.vat_reg_number, ''),
-                          nullif(x.bank_account_number, ''), nullif(x.bank_sort_code, ''));
+                          nullif(x.address_4, ''), nullif(x.address_5, ''), nullif(x.vat_reg_number, ''));
   GET DIAGNOSTICS n = ROW_COUNT;
   RAISE NOTICE '% supplier(s) to send to Sage', n;
 END $$;
@@ -352,11 +351,12 @@ $$;
 CREATE FUNCTION usp_getsage_exportsupplierinvoice()
 RETURNS TABLE ("ID" int, "TYPE" int, "ACCOUNT_REF" varchar, "INVOICEDATE" date, "DATE" date, "INV_REF" varchar,
   "DETAILS" varchar, "NET_AMOUNT" numeric, "TAX_AMOUNT" numeric, "CURRENCY" smallint, "FOREIGN_NET_AMOUNT" numeric,
-  "FOREIGN_RATE" numeric, "NOMINAL_CODE" varchar, "TAX_CODE" varchar)
+  "FOREIGN_TAX_AMOUNT" numeric, "FOREIGN_RATE" numeric, "NOMINAL_CODE" varchar, "TAX_CODE" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT id, type, account_ref, transactiondate, transactiondate, inv_ref, details, net_amount, tax_amount, currency,
-    foreign_net_amount, foreign_rate, nominal_code, tax_code
-  FROM sage_exporttransaction WHERE category = 'SupplierInvoice' ORDER BY id
+    foreign_net_amount, CASE WHEN foreign_rate IS NOT NULL THEN (SELECT abs(si.totalvat) FROM supplierinvoice si
+      WHERE si.supplierinvoiceid = e.supplierinvoiceid) END, foreign_rate, nominal_code, tax_code
+  FROM sage_exporttransaction e WHERE category = 'SupplierInvoice' ORDER BY id
 $$;
 
 CREATE FUNCTION usp_getsage_exportjournal()

@@ -453,6 +453,57 @@ Namespace Jobs
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ASupplierSentToSageHasItsTermsAsTermsAndNoFax()
+            Open()
+            Try
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('Test Supplier {Guid.NewGuid():N}', true, 1) RETURNING supplierid")
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends it
+                Run(32) ' Sage Import reads it back as Sage has it
+
+                Assert.Equal("30 days|", SqlValue($"SELECT terms || '|' || coalesce(fax, '') FROM dbo.sage_importsupplier WHERE account_ref = dbo.fn_sage_supplierref({supplierID})"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub ASupplierWithBankDetailsSentToSageIsNotSentAgainAfterAnImport()
+            Open()
+            Try
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid, bankname, bankaccountno, banksortcode) " &
+                                          $"VALUES ('Test Supplier {Guid.NewGuid():N}', true, 1, 'Test Bank', '12345678', '30-00-01') RETURNING supplierid")
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends it
+                Run(32) ' Sage Import reads it back and stages what is still to send
+
+                Assert.Equal(0L, SqlValue($"SELECT count(*) FROM dbo.sage_exportaccount WHERE supplierid = {supplierID}"))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub AForeignSupplierInvoiceReachesSageWithItsForeignNetAndVat()
+            Open()
+            Try
+                Dim invoiceNo As String = $"FX-{Guid.NewGuid():N}".Substring(0, 15)
+                Dim supplierID = SqlValue($"INSERT INTO dbo.supplier (suppliername, isactive, currencyid) VALUES ('Test Supplier {invoiceNo}', true, 2) RETURNING supplierid")
+                Dim saved = RENNONOR.DataLayer.SupplierInvoice.Save(2, Date.Today, Nothing, invoiceNo, Nothing, supplierID, 115D, 138D, 23D)
+                Assert.True(saved.Success, saved.ExtendedErrorMessage)
+                Run(33) ' Sage Quick Sync stages it
+                Run(31) ' Sage Export sends the supplier and posts it
+
+                Dim headers As New DataSet()
+                headers.ReadXml(IO.Path.Combine(_own.Folder, "sage", CStr(SqlValue("SELECT sagecompanyname FROM dbo.config")), "HEADER.xml"))
+                Dim header = headers.Tables(0).AsEnumerable().Single(Function(r) r.Field(Of String)("INV_REF") = invoiceNo)
+                Assert.Equal("115|23", $"{header("FOREIGN_NET_AMOUNT")}|{header("FOREIGN_TAX_AMOUNT")}")
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+            End Try
+        End Sub
+
     End Class
 
     ''' <summary>
