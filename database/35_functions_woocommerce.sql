@@ -96,9 +96,9 @@ BEGIN
 END $$;
 
 -- The add, update and remove flags: a row the shop already has (by SKU, name) takes the shop's ID, and one whose ID the
--- shop no longer holds (none came back from it) is added again, a product, category or tag alike; a listed row that the shop holds in another status
--- (a removal leaves it draft) is sent again, and one that is no longer listed is removed once, while the shop does not
--- yet hold it as draft.
+-- shop no longer holds (none came back from it) is added again, a product, category or tag alike; a listed row that
+-- the shop holds in another status (a removal leaves it draft) is sent again, and one that is no longer listed is
+-- removed once, while the shop does not yet hold it as draft.
 CREATE FUNCTION usp_processwoocommerceexport_calc()
 RETURNS void LANGUAGE plpgsql AS $$
 DECLARE v_levelno int;
@@ -119,11 +119,11 @@ BEGIN
       AND NOT EXISTS (SELECT 1 FROM woocommerceimport_product i WHERE i.woocommerceproductid = e.woocommerceproductid AND i.status = 'draft');
   -- Level by level, so a sub-category is matched under the parent matched just before.
   FOR v_levelno IN SELECT DISTINCT levelno FROM woocommerceexport_category ORDER BY 1 LOOP
-  UPDATE woocommerceexport_category e SET woocommercecategoryid = i.woocommercecategoryid, prevcategoryname = coalesce(e.prevcategoryname, i.categoryname),
-    prevparentwoocommercecategoryid = i.parentwoocommercecategoryid
-  FROM woocommerceimport_category i WHERE e.levelno = v_levelno AND e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
-    AND coalesce(i.parentwoocommercecategoryid, 0) = coalesce((SELECT p.woocommercecategoryid FROM woocommerceexport_category p
-                                                              WHERE p.categoryid = e.parentcategoryid), 0);
+    UPDATE woocommerceexport_category e SET woocommercecategoryid = i.woocommercecategoryid, prevcategoryname = coalesce(e.prevcategoryname, i.categoryname),
+      prevparentwoocommercecategoryid = i.parentwoocommercecategoryid
+    FROM woocommerceimport_category i WHERE e.levelno = v_levelno AND e.woocommercecategoryid IS NULL AND lower(i.categoryname) = lower(e.categoryname)
+      AND coalesce(i.parentwoocommercecategoryid, 0) = coalesce((SELECT p.woocommercecategoryid FROM woocommerceexport_category p
+                                                                WHERE p.categoryid = e.parentcategoryid), 0);
   END LOOP;
   UPDATE woocommerceexport_producttag e SET woocommercetagid = i.woocommercetagid, prevtagname = coalesce(e.prevtagname, i.tagname)
   FROM woocommerceimport_tag i WHERE e.woocommercetagid IS NULL AND lower(i.tagname) = lower(e.tagname);

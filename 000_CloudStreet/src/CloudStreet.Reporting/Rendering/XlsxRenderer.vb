@@ -44,14 +44,14 @@ Namespace CloudStreet.Reporting.Rendering
                     ElseIf TypeOf s Is ListSection Then
                         Dim blocks = DirectCast(s, ListSection).Columns.SelectMany(Function(c) c.Items).Select(Function(i) i.Values.Count).DefaultIfEmpty(1).Max()
                         For b = 0 To blocks - 1
-                        For Each col In DirectCast(s, ListSection).Columns
-                            For Each li In col.Items
-                                ws.Cells(r, 1).Value = li.Label
-                                ws.Cells(r, 1).Style.Font.Bold = True
-                                ws.Cells(r, 2).Value = li.Values(Math.Min(b, li.Values.Count - 1))
-                                r += 1
+                            For Each col In DirectCast(s, ListSection).Columns
+                                For Each li In col.Items
+                                    ws.Cells(r, 1).Value = li.Label
+                                    ws.Cells(r, 1).Style.Font.Bold = True
+                                    ws.Cells(r, 2).Value = li.Values(Math.Min(b, li.Values.Count - 1))
+                                    r += 1
+                                Next
                             Next
-                        Next
                         Next
                         r += 1
                     ElseIf TypeOf s Is TextSection Then
