@@ -207,7 +207,10 @@ LANGUAGE sql STABLE AS $$
     (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar, (t.clientid)::int,
     (cl176.clientname)::varchar, (t.confirmedbyuid)::int, (t.confirmeddatetime)::timestamp,
     (t.fromlocationid)::int, (coalesce(bo175.hasclient, false))::boolean,
-    (coalesce((t.relatedbondedpicklistid IS NOT NULL), false))::boolean, (coalesce(t.bondedpicklisttypeid = 7,
+    -- a list made for another, or one another list was made for (a duty payment's redemption)
+    (coalesce(t.relatedbondedpicklistid IS NOT NULL
+      OR EXISTS (SELECT 1 FROM bondedpicklist r WHERE r.relatedbondedpicklistid = t.bondedpicklistid), false))::boolean,
+    (coalesce(t.bondedpicklisttypeid = 7,
     false))::boolean, (coalesce((t.bondedpicklisttypeid IN (2, 6) AND t.confirmeddatetime IS NOT NULL),
     false))::boolean, (coalesce(t.tolocationid IS NULL, false))::boolean, (t.notes)::varchar,
     (t.relatedbondedpicklistid)::int, (t.relatedpurchaseorderid)::int, (t.relatedsalesorderid)::int,

@@ -839,6 +839,23 @@ Public Class PurchasingTests
     End Sub
 
     <Fact>
+    Public Sub AConfirmedDutyPaymentOffersAddRedemptionOnlyUntilItsRedemptionIsSaved()
+        ' Bonded Pick List Details greys Add Redemption when HASRELATEDBONDEDPICKLIST is true
+        Dim rows = AddClientHoldingFromAPurchaseLine(10)
+        Dim clientID = rows.Field(Of Integer)("clientid")
+        Dim dutyPayment = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, clientID, 127, Nothing, Nothing, Nothing).ReturnValue
+        Dim productID = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=dutyPayment).Data.Rows(0).Field(Of Integer)(Silos.BondedPickListItem_List.Fields.PRODUCTID)
+        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, dutyPayment, Nothing, Nothing, "PT-BPN1", 4, Nothing, productID, rows.Field(Of Integer)("purchaseorderlineid"), rows.Field(Of Integer)("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
+        Assert.True(RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(dutyPayment).Success)
+        Dim hasRelated = Function(id As Integer) RENNONOR.DataLayer.BondedPickList.Get(id).GetSingleValue(Of Boolean)(Silos.BondedPickList.Fields.HASRELATEDBONDEDPICKLIST)
+        Assert.False(hasRelated(dutyPayment))
+
+        Dim redemption = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 8, clientID, 127, Nothing, Nothing, dutyPayment).ReturnValue
+        Assert.True(hasRelated(dutyPayment))
+        Assert.True(hasRelated(redemption))
+    End Sub
+
+    <Fact>
     Public Sub TheStockTargetsSupplierFilterFindsTheTargetsOfTheProductsSupplier()
         Dim rows = AddSupplierAndOrder(1)
         Dim supplierID = rows.Field(Of Integer)("supplierid"), productID = rows.Field(Of Integer)("productid")
