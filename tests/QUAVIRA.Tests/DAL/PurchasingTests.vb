@@ -823,15 +823,22 @@ Public Class PurchasingTests
         Assert.Equal(CType(15.54D, Decimal?), RENNONOR.DataLayer.SalesOrder.Get(processed.ReturnValue).GetSingleValue(Of Decimal?)(Silos.SalesOrder.Fields.CLIENTBALANCE))
     End Sub
 
-    <Fact>
-    Public Sub ARedemptionPickListAddedForADutyPaymentTakesTheStockItMadeDutyPaid()
-        ' a client's holding of 6 made duty paid by a CBS Duty Payment; Add Redemption makes a CBS Duty Paid Redemption related to it
+    ''' <summary>A client's holding of 6 made duty paid by a confirmed CBS Duty Payment; returns the client and the duty payment.</summary>
+    Private Shared Function AddConfirmedClientDutyPayment() As (ClientID As Integer, DutyPayment As Integer)
         Dim rows = AddClientHoldingFromAPurchaseLine(10)
         Dim clientID = rows.Field(Of Integer)("clientid")
         Dim dutyPayment = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, clientID, 127, Nothing, Nothing, Nothing).ReturnValue
         Dim productID = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=dutyPayment).Data.Rows(0).Field(Of Integer)(Silos.BondedPickListItem_List.Fields.PRODUCTID)
         Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, dutyPayment, Nothing, Nothing, "PT-BPN1", 4, Nothing, productID, rows.Field(Of Integer)("purchaseorderlineid"), rows.Field(Of Integer)("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
         Assert.True(RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(dutyPayment).Success)
+        Return (clientID, dutyPayment)
+    End Function
+
+    <Fact>
+    Public Sub ARedemptionPickListAddedForADutyPaymentTakesTheStockItMadeDutyPaid()
+        ' a client's holding of 6 made duty paid by a CBS Duty Payment; Add Redemption makes a CBS Duty Paid Redemption related to it
+        Dim added = AddConfirmedClientDutyPayment()
+        Dim clientID = added.ClientID, dutyPayment = added.DutyPayment
 
         Dim redemption = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 8, clientID, 127, Nothing, Nothing, dutyPayment).ReturnValue
         Dim items = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=redemption, IsNotZero:=True).Data.AsEnumerable
@@ -841,12 +848,8 @@ Public Class PurchasingTests
     <Fact>
     Public Sub AConfirmedDutyPaymentOffersAddRedemptionOnlyUntilItsRedemptionIsSaved()
         ' Bonded Pick List Details greys Add Redemption when HASRELATEDBONDEDPICKLIST is true
-        Dim rows = AddClientHoldingFromAPurchaseLine(10)
-        Dim clientID = rows.Field(Of Integer)("clientid")
-        Dim dutyPayment = RENNONOR.DataLayer.BondedPickList.Save(Nothing, 6, clientID, 127, Nothing, Nothing, Nothing).ReturnValue
-        Dim productID = RENNONOR.DataLayer.BondedPickListItem_List.Get(BondedPickListID:=dutyPayment).Data.Rows(0).Field(Of Integer)(Silos.BondedPickListItem_List.Fields.PRODUCTID)
-        Assert.True(RENNONOR.DataLayer.BondedPickListItem.Save(6D, dutyPayment, Nothing, Nothing, "PT-BPN1", 4, Nothing, productID, rows.Field(Of Integer)("purchaseorderlineid"), rows.Field(Of Integer)("salesorderlineid"), Nothing, Nothing, Nothing, Nothing, Nothing).Success)
-        Assert.True(RENNONOR.DataLayer.BondedPickList_ClientDutyOnlySale.Execute(dutyPayment).Success)
+        Dim added = AddConfirmedClientDutyPayment()
+        Dim clientID = added.ClientID, dutyPayment = added.DutyPayment
         Dim hasRelated = Function(id As Integer) RENNONOR.DataLayer.BondedPickList.Get(id).GetSingleValue(Of Boolean)(Silos.BondedPickList.Fields.HASRELATEDBONDEDPICKLIST)
         Assert.False(hasRelated(dutyPayment))
 
