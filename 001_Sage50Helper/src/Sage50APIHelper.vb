@@ -17,7 +17,8 @@ Public Class Sage50APIHelper
     Public Const API_ADDRESS As String = "net.tcp://localhost:5000/Sage50API"
     ''' <summary>
     ''' Every Get and Post call compares its key to this value. Each successful OpenConnection
-    ''' replaces it, so older keys stop matching.
+    ''' replaces it, so older keys stop matching. CloseConnection clears it, and while it is
+    ''' Nothing every call is refused, whatever key it brings.
     ''' </summary>
     Private Shared _key As String
 
@@ -43,6 +44,7 @@ Public Class Sage50APIHelper
 
             _sageWorkSpace = Nothing
             _sageDataObject = Nothing
+            _key = Nothing
         End If
 
     End Function
@@ -111,7 +113,7 @@ Public Class Sage50APIHelper
 
 
     Public Shared Function GetSuppliers(key As String) As SageAPIResult
-        If key <> _key Then Return New SageAPIResult With
+        If _key Is Nothing OrElse key <> _key Then Return New SageAPIResult With
                 {.CriticalErrorMessage = INVALID_SECURITY_KEY}
 
         Try
@@ -207,7 +209,7 @@ Public Class Sage50APIHelper
     ''' This is the same layout as GetSuppliers, minus the TERMS column.
     ''' </summary>
     Public Shared Function GetCustomers(key As String) As SageAPIResult
-        If key <> _key Then Return New SageAPIResult With
+        If _key Is Nothing OrElse key <> _key Then Return New SageAPIResult With
                 {.CriticalErrorMessage = INVALID_SECURITY_KEY}
 
         Try
@@ -297,7 +299,7 @@ Public Class Sage50APIHelper
     ''' none.
     ''' </summary>
     Public Shared Function GetTransactions(key As String) As SageAPIResult
-        If key <> _key Then Return New SageAPIResult With
+        If _key Is Nothing OrElse key <> _key Then Return New SageAPIResult With
                 {.CriticalErrorMessage = INVALID_SECURITY_KEY}
 
         Try
@@ -387,7 +389,7 @@ Public Class Sage50APIHelper
                                         creditLimit As Double?,
                                         termsAgreedFlag As Integer?
                                         ) As SageAPIResult
-        If key <> _key Then Return New SageAPIResult With
+        If _key Is Nothing OrElse key <> _key Then Return New SageAPIResult With
                 {.CriticalErrorMessage = INVALID_SECURITY_KEY}
 
         Try
@@ -463,7 +465,7 @@ Public Class Sage50APIHelper
                                         creditLimit As Double?,
                                         termsAgreedFlag As Integer?
                                         ) As SageAPIResult
-        If key <> _key Then Return New SageAPIResult With
+        If _key Is Nothing OrElse key <> _key Then Return New SageAPIResult With
                 {.CriticalErrorMessage = INVALID_SECURITY_KEY}
 
         Try
@@ -522,7 +524,7 @@ Public Class Sage50APIHelper
                                            Optional logTransaction As Boolean = False
                                            ) As SageAPIResult
 
-        If key <> _key Then Return New SageAPIResult With
+        If _key Is Nothing OrElse key <> _key Then Return New SageAPIResult With
                 {.CriticalErrorMessage = INVALID_SECURITY_KEY}
 
         Dim linkColumns As List(Of String) = New List(Of String) From
@@ -631,6 +633,7 @@ Public Class Sage50APIHelper
                 End If
             Next
         Catch ex As Exception
+            If System.Runtime.InteropServices.Marshal.IsComObject(transactionDocument) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(transactionDocument)
             Return New SageAPIResult With
                 {.CriticalErrorMessage = $"An error occurred while populating header fields:{vbNewLine}{vbNewLine}{ex.Message}"}
         End Try
@@ -661,10 +664,17 @@ Public Class Sage50APIHelper
         hasSufficientDetailsForForeignAmount = (headerColumns.Contains("FOREIGN_NET_AMOUNT") AndAlso
                                                         Not String.IsNullOrEmpty(itemArray(headerColumns.IndexOf("FOREIGN_NET_AMOUNT"))))
 
-        ' A non-numeric amount throws here, outside any Try, so it reaches the caller as an
-        ' exception rather than as a SageAPIResult.
-        If hasSufficientDetailsForNetAmount Then netAmount = Convert.ToDecimal(itemArray(headerColumns.IndexOf("NET_AMOUNT")))
-        If hasSufficientDetailsForForeignAmount Then foreignNetAmount = Convert.ToDecimal(itemArray(headerColumns.IndexOf("FOREIGN_NET_AMOUNT")))
+        ' A non-numeric amount throws here and reaches the caller as a SageAPIResult with an
+        ' error message.
+        Try
+            If hasSufficientDetailsForNetAmount Then netAmount = Convert.ToDecimal(itemArray(headerColumns.IndexOf("NET_AMOUNT")))
+            If hasSufficientDetailsForForeignAmount Then foreignNetAmount = Convert.ToDecimal(itemArray(headerColumns.IndexOf("FOREIGN_NET_AMOUNT")))
+        Catch ex As Exception
+            If System.Runtime.InteropServices.Marshal.IsComObject(transactionDocument) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(transactionDocument)
+            If System.Runtime.InteropServices.Marshal.IsComObject(splitRecord) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(splitRecord)
+            Return New SageAPIResult With
+                {.CriticalErrorMessage = $"An error occurred while reading amounts:{vbNewLine}{vbNewLine}{ex.Message}"}
+        End Try
 
         ' Comparing a Nullable with a lifted > yields Nothing when the amount is absent, and If
         ' treats that as False. Nothing is posted unless one amount is strictly positive, so "0",
@@ -727,6 +737,9 @@ Public Class Sage50APIHelper
 
             End Try
 
+        Else
+            If System.Runtime.InteropServices.Marshal.IsComObject(transactionDocument) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(transactionDocument)
+            If System.Runtime.InteropServices.Marshal.IsComObject(splitRecord) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(splitRecord)
         End If
 
         ' newTransaction is filled only when logTransaction is set and the read-back succeeded.
