@@ -61,9 +61,10 @@ Namespace DAL
 			Try
 				' The added CRLF lets a final GO with no line break still act as a separator.
 				sql = sql & vbCrLf
-				' Batches are split on GO followed directly by CRLF, case-sensitive, and GO is
-				' dropped. "A\r\nGO\r\nB" plus the added CRLF gives "A\r\n" and "B\r\n".
-				Dim sqlList() As String = System.Text.RegularExpressions.Regex.Split(sql, "GO\r\n")
+				' Batches are split on a line that holds only GO, after any spaces or tabs, followed
+				' directly by CRLF, case-sensitive, and GO is dropped. "A\r\nGO\r\nB" plus the added
+				' CRLF gives "A\r\n" and "B\r\n".
+				Dim sqlList() As String = System.Text.RegularExpressions.Regex.Split(sql, "(?m)^[ \t]*GO\r\n")
 				For Each sqlItem As String In sqlList
 
 					'skip empty statements
