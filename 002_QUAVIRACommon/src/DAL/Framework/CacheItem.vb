@@ -211,10 +211,10 @@ Namespace DAL.Framework
             End Get
             Set(ByVal value As Integer?)
 
-                ' Any value, including 0, sets ExpiryDateTime to now plus that many seconds.
+                ' Any value, including 0, sets ExpiryDateTime to now plus that many minutes.
                 ' Nothing leaves ExpiryDateTime unchanged.
                 If value.HasValue Then
-                    ExpiryDateTime = Date.Now.AddSeconds(value.Value)
+                    ExpiryDateTime = Date.Now.AddMinutes(value.Value)
                 End If
                 _cacheExpiryMins = value
 
