@@ -68,8 +68,9 @@ Namespace DAL.Silos.Address
 
 
                 'Read cache, Expire stale and remove out of date!
-                For Each result In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(result)
+                For pass As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
 
@@ -158,9 +159,9 @@ Namespace DAL.Silos.Address
                             ' sets IsMaxRows.
                             If dt.Rows.Count > requiredCacheItem.MaxRows Then
                                 requiredCacheItem.IsMaxRows = True
-                                ' With MaxRows of zero or less, Take yields no rows and
-                                ' CopyToDataTable throws, which the general Catch records.
-                                dt = dt.AsEnumerable().Take(requiredCacheItem.MaxRows).CopyToDataTable()
+                                ' With MaxRows of zero or less, an empty table with the same
+                                ' columns is kept.
+                                dt = If(requiredCacheItem.MaxRows > 0, dt.AsEnumerable().Take(requiredCacheItem.MaxRows).CopyToDataTable(), dt.Clone())
                             End If
 
                         End With
