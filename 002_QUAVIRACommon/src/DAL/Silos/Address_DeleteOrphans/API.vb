@@ -62,6 +62,9 @@ Public Class API
             Dim cm As New SqlClient.SqlCommand()
             Dim startTicks As Long = DateTime.Now.Ticks
 
+            ' Reset per call so Information holds only this run's messages.
+            _infoMessage = New StringBuilder
+
             Try
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
 
@@ -71,9 +74,6 @@ Public Class API
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10398)
                     .CommandText = pr.ProcName
                     .Parameters.AddRange(procParameters.ToArray)
-
-                    ' Reset per call so Information holds only this run's messages.
-                    _infoMessage = New StringBuilder
 
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
