@@ -54,9 +54,7 @@ Public Class API
         Try 'manage the hour glass cursor.
 
             'Expire unwanted cache.
-            For Each item In From i In CacheItemList Where i.ExpiryDateTime <= Now
-                CacheItemList.TryTake(item)
-            Next
+            CacheItemList = New BlockingCollection(Of CacheItem)(New ConcurrentQueue(Of CacheItem)(From i In CacheItemList Where i.ExpiryDateTime > Now))
 
             'does cache exist?
             For Each item In From i In CacheItemList Order By i.ExpiryDateTime Descending
@@ -130,7 +128,7 @@ Public Class API
                         cachedItem.IsMaxRows = True
                         ' Example: 1200 rows with MaxRows 1000 keeps the first 1000 in procedure
                         ' order and flags the item. Exactly MaxRows rows is not flagged.
-                        dataTable = dataTable.AsEnumerable.Take(cachedItem.MaxRows).CopyToDataTable
+                        dataTable = If(cachedItem.MaxRows > 0, dataTable.AsEnumerable.Take(cachedItem.MaxRows).CopyToDataTable, dataTable.Clone())
                     End If
 
                     'assign output table.
