@@ -40,8 +40,13 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
             Dim userUID As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
-                For Each item In (From ci In CacheItemList
-                                  Where ci.ExpiryDateTime <= (Now)) : CacheItemList.TryTake(item) : Next
+                If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= (Now)) Then
+                    Dim n As Integer = CacheItemList.Count
+                    For i As Integer = 1 To n
+                        Dim taken As CacheItem = Nothing
+                        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > (Now) Then CacheItemList.Add(taken)
+                    Next
+                End If
                 ' The match with the latest expiry wins. A capped item is reused like a complete
                 ' one until it leaves the cache.
                 For Each item In (From ci In CacheItemList
@@ -93,7 +98,7 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                         ' with a MaxRows of 1 and 3 rows returned, only the first row is kept.
                         If v > ret.MaxRows Then
                             ret.IsMaxRows = True
-                            DT = DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable
+                            DT = If(ret.MaxRows > 0, DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable, DT.Clone())
                         End If
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
