@@ -41,8 +41,9 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
             Dim userUID As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
-                For Each item In (From ci In CacheItemList
-                                  Where ci.ExpiryDateTime <= (Now)) : CacheItemList.TryTake(item) : Next
+                Dim liveItems = (From ci In CacheItemList
+                                 Where ci.ExpiryDateTime > (Now)).ToList()
+                If liveItems.Count < CacheItemList.Count Then CacheItemList = New BlockingCollection(Of CacheItem)(New ConcurrentQueue(Of CacheItem)(liveItems))
                 ' The match with the latest expiry wins. A capped item is reused like a complete
                 ' one, so a truncated list stays truncated until it leaves the cache.
                 For Each item In (From ci In CacheItemList
@@ -94,7 +95,7 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                         ' with a MaxRows of 500 and 620 rows returned, the first 500 are kept.
                         If v > ret.MaxRows Then
                             ret.IsMaxRows = True
-                            DT = DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable
+                            DT = If(ret.MaxRows > 0, DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable, DT.Clone())
                         End If
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
