@@ -30,9 +30,15 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
 
         '-------------------------------------------------------------------------------
         '-> Clear any expired cache entries in this cache list.
-        For Each cachedItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          ' Expired entries leave only here, so CacheExists still counts them until the next Get.
-          CacheItemList.TryTake(cachedItem)
+        Dim liveItems As New List(Of CacheItem)
+        Dim cachedItem As CacheItem = Nothing
+        Dim expiryCutOff As Date = Date.Now
+        ' Expired entries leave only here, so CacheExists still counts them until the next Get.
+        Do While CacheItemList.TryTake(cachedItem)
+          If cachedItem.ExpiryDateTime > expiryCutOff Then liveItems.Add(cachedItem)
+        Loop
+        For Each liveItem In liveItems
+          CacheItemList.Add(liveItem)
         Next
         '-------------------------------------------------------------------------------
 
@@ -89,11 +95,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
               sqlDA.Fill(dt)
               dt.EndLoadData()
               ' Every row is fetched before the cap applies. With MaxRows 500 and 620 rows,
-              ' IsMaxRows is set and the first 500 are kept. A MaxRows of 0 makes CopyToDataTable
-              ' throw, which fails the load.
+              ' IsMaxRows is set and the first 500 are kept. A MaxRows of 0 keeps an empty table
+              ' with the same columns.
               If dt.Rows.Count > resultItem.MaxRows Then
                 resultItem.IsMaxRows = True
-                dt = dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable
+                dt = If(resultItem.MaxRows > 0, dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable, dt.Clone())
               End If
               resultItem.MasterData = dt
               ' Only a completed load gets here, so failed loads are never cached.
