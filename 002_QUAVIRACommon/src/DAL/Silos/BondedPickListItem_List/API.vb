@@ -54,11 +54,16 @@ Public Class API
 
             ' Remove any expired cache items
             ' MOD START 128044
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+            Dim keptItems As New List(Of CacheItem)
+            Dim takenItem As CacheItem = Nothing
+            While CacheItemList.TryTake(takenItem)
                 ' An entry counts as expired once its ExpiryDateTime is at or before the current
                 ' time.
-                CacheItemList.TryTake(expiredItem)
-            Next 'expiredItem
+                If takenItem.ExpiryDateTime > Date.Now Then keptItems.Add(takenItem)
+            End While
+            For Each keptItem In keptItems
+                CacheItemList.Add(keptItem)
+            Next 'keptItem
             ' MOD END 128044
 
             ' Check the cache for a stored result
@@ -129,7 +134,7 @@ Public Class API
                         ' match.
                         If lngRowCount > searchCacheItem.MaxRows Then
                             searchCacheItem.IsMaxRows = True
-                            objDataTable = objDataTable.AsEnumerable.Take(searchCacheItem.MaxRows.Value).CopyToDataTable
+                            objDataTable = If(searchCacheItem.MaxRows.Value > 0, objDataTable.AsEnumerable.Take(searchCacheItem.MaxRows.Value).CopyToDataTable, objDataTable.Clone())
                         End If
 
                         ' Add the new info to the cache, return the CACHE_ITEM object
