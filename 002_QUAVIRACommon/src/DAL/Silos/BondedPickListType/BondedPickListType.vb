@@ -81,9 +81,16 @@ Public Class API
             'Remove any cache items that has expired
             Dim toDelete = From item In CacheItemList
                            Where item.ExpiryDateTime <= Date.Now
-            For Each dItem In toDelete
-                CacheItemList.TryTake(dItem)
-            Next
+            If toDelete.Any() Then
+                Dim keepItems As New List(Of CacheItem)
+                Dim takenItem As CacheItem = Nothing
+                While CacheItemList.TryTake(takenItem)
+                    If takenItem.ExpiryDateTime > Date.Now Then keepItems.Add(takenItem)
+                End While
+                For Each kItem In keepItems
+                    CacheItemList.Add(kItem)
+                Next
+            End If
 
             'Get the first successful cache item ordered by ExpiryDateTime, ensuring succesful caches take preference
             Dim cacheItems = From item In CacheItemList
@@ -134,7 +141,7 @@ Public Class API
                     'Check if too many rows are being returned, and if so, don't return all rows, just the allowable amount
                     If rowCount > masterCacheItem.MaxRows Then
                         masterCacheItem.IsMaxRows = True
-                        tblDB = tblDB.AsEnumerable.Take(masterCacheItem.MaxRows).CopyToDataTable
+                        tblDB = If(masterCacheItem.MaxRows > 0, tblDB.AsEnumerable.Take(masterCacheItem.MaxRows).CopyToDataTable, tblDB.Clone())
                     End If
 
                     ' Only a completed Fill reaches here, so a failed load is never added to the
