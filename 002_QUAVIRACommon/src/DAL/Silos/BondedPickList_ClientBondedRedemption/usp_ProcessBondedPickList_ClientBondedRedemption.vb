@@ -82,6 +82,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                 ' Taken before the connection opens, so the timing passed to Finalise includes
                 ' connect time. Ticks are 100 ns units: 10,000,000 ticks is one second.
                 Dim startDartTime As Int64 = DateTime.Now.Ticks
+                _infoMessage = New StringBuilder
 
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -98,7 +99,6 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                         .Parameters.AddRange(inputParameters.ToArray())
 
                         ' Attach Proc_InfoMessage event to capture the debug messages from the stored procedure
-                        _infoMessage = New StringBuilder
                         ' Attached before ExecuteNonQuery so that PRINT output sent during
                         ' execution is captured. The handler sits on the connection, not the
                         ' command, so it must be removed in Finally.
