@@ -54,8 +54,14 @@ Namespace DAL.Silos.BondedPickList_List
 			Try
 
 				'1. Expire out of data date cached items
-				For Each Expired In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(Expired)
+				Dim CheckTime As Date = Date.Now
+				Dim Kept As New List(Of CacheItem)
+				Dim Taken As CacheItem = Nothing
+				While CacheItemList.TryTake(Taken)
+					If Taken.ExpiryDateTime > CheckTime Then Kept.Add(Taken)
+				End While
+				For Each Fresh In Kept
+					CacheItemList.Add(Fresh)
 				Next
 
 				'2. Send existing cached data in reverse order (latest first)
@@ -159,7 +165,7 @@ Namespace DAL.Silos.BondedPickList_List
 							' flagged. Exactly 500 rows are not flagged.
 							If RowCount > oWhere.MaxRows Then
 								oWhere.IsMaxRows = True
-								dtData = dtData.AsEnumerable().Take(oWhere.MaxRows).CopyToDataTable()
+								dtData = If(oWhere.MaxRows > 0, dtData.AsEnumerable().Take(oWhere.MaxRows).CopyToDataTable(), dtData.Clone())
 							End If
 
 							oWhere.MasterData = dtData
