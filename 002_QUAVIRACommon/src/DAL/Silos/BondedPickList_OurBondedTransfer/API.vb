@@ -48,6 +48,9 @@ Public Class API
             Dim conn As New Connection()
             Dim cmd As New SqlClient.SqlCommand
             Dim nowTicks As Long = Date.Now.Ticks
+            ' A new builder is created before the handler is attached, so the messages
+            ' belong to this run only.
+            _infoMessage = New StringBuilder
             Try
                 If _
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
@@ -57,9 +60,6 @@ Public Class API
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(599)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
-                    ' A new builder is created before the handler is attached, so the messages
-                    ' belong to this run only.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
                     result.Finalise(queryCacheExpiry, nowTicks)
