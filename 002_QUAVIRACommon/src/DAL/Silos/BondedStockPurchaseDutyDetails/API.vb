@@ -69,9 +69,9 @@ Public Class API
 #Region " Evict Expired Data "
 
             ' Eviction runs first, so the lookup below skips items that have already expired.
-            For Each item As CacheItem In (From item1 As CacheItem In CacheItemList
-                Where item1.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
 #End Region
