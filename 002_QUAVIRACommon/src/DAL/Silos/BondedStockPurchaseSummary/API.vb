@@ -69,9 +69,10 @@ Public Class API
 #Region " Evict Expired Data "
 
             ' Eviction runs first, so the lookup below skips items that have already expired.
-            For Each item As CacheItem In (From item1 As CacheItem In CacheItemList
-                Where item1.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If Not CacheItemList.TryTake(item) Then Exit For
+                If item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
 
 #End Region
