@@ -281,6 +281,7 @@ Public Class CacheItem
                         (Not res.IsNotAgencyAndNotVindies OrElse (res.IsNotAgencyAndNotVindies AndAlso row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES))) AndAlso
                         (Not res.IsNonZeroStock OrElse (res.IsNonZeroStock AndAlso row.Field(Of Boolean)(Fields.ISNONZEROSTOCK)))
                     Select row
+                filteredRows = filteredRows.ToList()
             Catch ex As Exception
 
                 ' Wraps the original exception as the inner exception and names the silo, so the
