@@ -51,10 +51,13 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'ALWAYS remove expired objects from cache
-                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                    Dim removeItem As CacheItem = Nothing
-                    CacheItemList.TryTake(removeItem)
-                Next
+                If CacheItemList.Any(Function(item) item.ExpiryDateTime <= Date.Now) Then
+                    For i As Integer = 1 To CacheItemList.Count
+                        Dim removeItem As CacheItem = Nothing
+                        If Not CacheItemList.TryTake(removeItem) Then Exit For
+                        If removeItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(removeItem)
+                    Next
+                End If
 
                 'Try to find cache item with same parameters in our cache
                 For Each cachedItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
@@ -111,7 +114,7 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                             result.IsMaxRows = True
                             ' Example: with MaxRows 500 and 620 rows returned, the flag is set and
                             ' the first 500 rows are kept. A Nothing MaxRows never trims.
-                            dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                            dt = If(result.MaxRows.Value > 0, dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable, dt.Clone())
                         End If
                         result.MasterData = dt
                         ' Reached only after a fill without an exception, so a failed load is
