@@ -59,8 +59,11 @@ Namespace DAL.Silos.BondedStockSaleDetails
             Try
 
                 'purge expired items
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                Dim purgeCount As Integer = CacheItemList.Count
+                For purgeIndex As Integer = 1 To purgeCount
+                    Dim queuedItem As CacheItem = Nothing
+                    If Not CacheItemList.TryTake(queuedItem) Then Exit For
+                    If queuedItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(queuedItem)
                 Next
 
                 'find any potential matches
@@ -140,9 +143,8 @@ Namespace DAL.Silos.BondedStockSaleDetails
                             ' rows in procedure order are kept.
                             If rows > result.MaxRows Then
                                 result.IsMaxRows = True
-                                ' If MaxRows is 0, Take yields no rows and CopyToDataTable throws.
-                                ' The general catch below then records that exception.
-                                dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                                ' If MaxRows is 0, an empty table with the same columns is kept.
+                                dt = If(result.MaxRows.Value > 0, dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable, dt.Clone())
                             End If
 
                             result.MasterData = dt
