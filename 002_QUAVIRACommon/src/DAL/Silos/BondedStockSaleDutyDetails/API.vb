@@ -57,8 +57,10 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
             Try
 
                 'purge expired items
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                Dim takenItem As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If Not CacheItemList.TryTake(takenItem) Then Exit For
+                    If takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 'find any potential matches
@@ -122,10 +124,10 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
                             'strip out excess rows if MaxRows specified
                             Dim rows As Integer = dt.Rows.Count
                             ' A MaxRows of Nothing leaves the result uncapped. A MaxRows of 0 with
-                            ' any rows makes CopyToDataTable throw into the general catch.
+                            ' any rows keeps an empty table with the same columns.
                             If rows > result.MaxRows Then
                                 result.IsMaxRows = True
-                                dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                                dt = If(result.MaxRows.Value > 0, dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable, dt.Clone())
                             End If
 
                             result.MasterData = dt
