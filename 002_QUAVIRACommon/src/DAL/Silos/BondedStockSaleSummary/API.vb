@@ -40,8 +40,12 @@ Public Class API
         Try
 
             'Cache disposal
-            For Each cacheitem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(cacheitem)
+            Dim purgeNow As Date = Date.Now
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > purgeNow Then
+                    CacheItemList.Add(taken)
+                End If
             Next
 
             'Cache examination
