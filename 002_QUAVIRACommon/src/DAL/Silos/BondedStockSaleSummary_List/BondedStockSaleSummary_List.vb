@@ -47,10 +47,10 @@ Public Class API
         Try
 
             'remove expired cache items
-            Dim expiredItems = From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-            For Each oldCache In expiredItems
-                CacheItemList.TryTake(oldCache)
-            Next
+            Dim expiredItems = (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now).ToList
+            If expiredItems.Count > 0 Then
+                CacheItemList = New Concurrent.BlockingCollection(Of CacheItem)(New Concurrent.ConcurrentQueue(Of CacheItem)(CacheItemList.Except(expiredItems)))
+            End If
 
             ' Newest expiry first, so the most recently loaded matching entry wins.
             For Each item As CacheItem In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
@@ -265,7 +265,7 @@ Public Class API
                     ' is True.
                     If sqlRows > result.MaxRows Then
                         result.IsMaxRows = True
-                        rowData = rowData.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+                        rowData = If(result.MaxRows > 0, rowData.AsEnumerable.Take(result.MaxRows).CopyToDataTable, rowData.Clone())
                     End If
 
                     result.MasterData = rowData
