@@ -45,6 +45,8 @@ Partial Public Class API
       Dim dbConn As New Connection
       Dim sqlComm As New SqlClient.SqlCommand
       Dim iStart As Long = Date.Now.Ticks
+      ' A new builder each call, so messages from an earlier call are not carried over.
+      _infoMessage = New StringBuilder
 
       Try
 
@@ -60,8 +62,6 @@ Partial Public Class API
         End With
 
         sqlComm.Parameters.AddRange(cList.ToArray)
-        ' A new builder each call, so messages from an earlier call are not carried over.
-        _infoMessage = New StringBuilder
         ' PRINT and low-severity server messages arrive through this event. The handler must come
         ' off the connection again in Finally.
         AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
