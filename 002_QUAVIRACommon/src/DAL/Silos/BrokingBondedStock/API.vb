@@ -46,9 +46,10 @@ Namespace DAL.Silos.BrokingBondedStock
             Dim ErrorMessage As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
-                Dim itemX As CacheItem
-                For Each itemX In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(itemX)
+                Dim itemX As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If Not CacheItemList.TryTake(itemX) Then Exit For
+                    If itemX.ExpiryDateTime > Date.Now Then CacheItemList.Add(itemX)
                 Next
 
                 Dim use As CacheItem
@@ -128,7 +129,7 @@ Namespace DAL.Silos.BrokingBondedStock
                             ' are kept and the entry is flagged as truncated.
                             If proxyData.Rows.Count > cacheResult.MaxRows Then
                                 cacheResult.IsMaxRows = True
-                                proxyData = proxyData.AsEnumerable.Take(cacheResult.MaxRows).CopyToDataTable
+                                proxyData = If(cacheResult.MaxRows > 0, proxyData.AsEnumerable.Take(cacheResult.MaxRows).CopyToDataTable, proxyData.Clone())
                             End If
 
                             ' An entry is cached only after Fill succeeds; a failed query leaves
