@@ -54,6 +54,8 @@ Public Class API
       Dim cnn As New Connection
       Dim cmd As New SqlClient.SqlCommand
       Dim StartTicks As Long = Date.Now.Ticks
+      ' A fresh builder per call keeps server messages from an earlier run out of this result.
+      _infoMessage = New StringBuilder
       Try
         If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials _
                             .Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then _
@@ -63,8 +65,6 @@ Public Class API
         cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10345)
         cmd.CommandText = ProcResult.ProcName
         cmd.Parameters.AddRange(params.ToArray)
-        ' A fresh builder per call keeps server messages from an earlier run out of this result.
-        _infoMessage = New StringBuilder
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
         ProcResult.Finalise(cnnErr, StartTicks)
