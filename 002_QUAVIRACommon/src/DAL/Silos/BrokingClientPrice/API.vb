@@ -69,7 +69,13 @@ Public Class API
     Dim cnnErr As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      For Each item In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now) : CacheItemList.TryTake(item) : Next
+      If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= Date.Now) Then
+        Dim kept As New List(Of CacheItem), taken As CacheItem = Nothing
+        While CacheItemList.TryTake(taken)
+          If taken.ExpiryDateTime > Date.Now Then kept.Add(taken)
+        End While
+        For Each k In kept : CacheItemList.Add(k) : Next
+      End If
 
       ' The entry with the latest expiry is tried first, and the first acceptable one wins.
       For Each item In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
@@ -136,7 +142,7 @@ Public Class API
           ' A Nothing MaxRows makes the comparison Nothing, so no cap applies.
           If dt.Rows.Count > CacheItem.MaxRows Then
             CacheItem.IsMaxRows = True
-            dt = dt.AsEnumerable().Take(CacheItem.MaxRows.Value).CopyToDataTable()
+            dt = If(CacheItem.MaxRows.Value > 0, dt.AsEnumerable().Take(CacheItem.MaxRows.Value).CopyToDataTable(), dt.Clone())
           End If
           CacheItem.MasterData = dt
           ' Only reached when the fill succeeded, so failed queries are never cached.
