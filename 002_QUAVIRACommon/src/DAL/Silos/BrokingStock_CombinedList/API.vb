@@ -56,8 +56,13 @@ Namespace DAL.Silos.BrokingStock_CombinedList
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                ' Takes each queued entry from the head once and queues it again only if it is
+                ' still valid, so just the expired entries are dropped and the order is kept.
+                Dim queuedCount As Integer = CacheItemList.Count
+                For i As Integer = 1 To queuedCount
+                    Dim queuedItem As CacheItem = Nothing
+                    If Not CacheItemList.TryTake(queuedItem) Then Exit For
+                    If queuedItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(queuedItem)
                 Next
 
                 ' Newest expiry first, so the most recently fetched usable entry wins.
@@ -287,12 +292,12 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                                   If(CacheItem.ProductID Is Nothing, True, row.Field(Of Integer?)(Fields.PRODUCTID) = CacheItem.ProductID) And
                                   If(CacheItem.Vintage Is Nothing, True, row.Field(Of Integer?)(Fields.VINTAGE) = CacheItem.Vintage)
                             Select row
+                    query = query.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for BrokingStock_CombinedList", ex)
                 End Try
 
-                ' The query is deferred: Count runs it and CopyToDataTable runs it again.
                 ' CopyToDataTable throws on an empty sequence, hence the separate empty branch.
                 If Not query Is Nothing AndAlso query.Count > 0 Then
                     CacheItem.MasterData = query.CopyToDataTable()
