@@ -50,9 +50,11 @@ Public Class API
         Try
 
             'Purge cache of expired items
-            For Each item In Me.CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                'Remove the cache item
-                Me.CacheItemList.TryTake(item)
+            For i As Integer = 1 To Me.CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If Not Me.CacheItemList.TryTake(item) Then Exit For
+                'Put the cache item back unless it has expired
+                If item.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(item)
             Next
 
             'Check if the data is available in cache
@@ -122,9 +124,8 @@ Public Class API
                             ' MaxRows is nullable, so if it is Nothing the comparison above is not
                             ' True and nothing is trimmed. Example: MaxRows 500 with 520 rows
                             ' fetched keeps the first 500 and flags IsMaxRows. A MaxRows of 0
-                            ' makes Take yield no rows, so CopyToDataTable throws, which the
-                            ' general handler below turns into a failed result.
-                            DT = DT.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable()
+                            ' keeps an empty table with the same columns.
+                            DT = If(CacheItem.MaxRows.Value > 0, DT.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable(), DT.Clone())
                         End If
 
                         ' Setting MasterData is what marks this item as a cache hit for later
