@@ -41,8 +41,9 @@ Public Class API
         Try
 
             ' Expire those entries whose cache item lives have expired.
-            For Each expiredItem In CacheItemList.Where(Function(datedItem) datedItem.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For pass = 1 To CacheItemList.Count
+                Dim queuedItem As CacheItem = Nothing
+                If CacheItemList.TryTake(queuedItem) AndAlso queuedItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(queuedItem)
             Next
 
             ' Find an item (if any) in the cache that matches the passed parameters.
@@ -133,7 +134,7 @@ Public Class API
                     ' IsMaxRows.
                     If actualRowCount > item.MaxRows Then
                         item.IsMaxRows = True
-                        table = table.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable()
+                        table = If(item.MaxRows.Value > 0, table.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable(), table.Clone())
                     End If
 
                     ' Set the master data for the last fetch.
