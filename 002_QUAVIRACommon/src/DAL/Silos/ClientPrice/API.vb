@@ -38,7 +38,7 @@ Namespace DAL.Silos.ClientPrice
             Try
                 'Step 2) Expire/remove outdated cache
                 For Each item As CacheItem In (From item1 As CacheItem In Me.CacheItemList Where item1.ExpiryDateTime <= DateTime.Now)
-                    Me.CacheItemList.TryTake(item)
+                    Me.CacheItemList = New BlockingCollection(Of CacheItem)(New ConcurrentQueue(Of CacheItem)(From item2 As CacheItem In Me.CacheItemList Where item2 IsNot item))
                 Next
 
                 'Step 3) Determine if cache exists
