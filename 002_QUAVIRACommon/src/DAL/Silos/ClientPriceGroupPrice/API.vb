@@ -48,8 +48,10 @@ Public Class API
     RENNONOR.LastActivityDateTime = Date.Now
     Try
     'First expire the cache items that have expired
-    For Each expiredItem As CacheItem In (From CacheItems In CacheItemList Where CacheItems.ExpiryDateTime <= Date.Now)
-      CacheItemList.TryTake(expiredItem)
+    For i As Integer = 1 To CacheItemList.Count
+      Dim takenItem As CacheItem = Nothing
+      If Not CacheItemList.TryTake(takenItem) Then Exit For
+      If takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
     Next
 
     'Then look through the cache for a matching item (make sure you get the highest expiry datetime first - the first match will be the freshest item)
