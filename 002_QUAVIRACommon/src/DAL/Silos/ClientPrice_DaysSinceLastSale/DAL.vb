@@ -53,6 +53,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
                 ' Taken before the connection opens, so the recorded duration includes connecting.
                 Dim ExecutionStartTick As Long = Date.Now.Ticks
+                _infoMessage = New StringBuilder
 
                 Try
 
@@ -72,11 +73,6 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
                         .CommandText = _procResult.ProcName
 
                         .Parameters.AddRange(ProcParameters.ToArray)
-
-                        ' Replaced on each run that reaches here, before the handler is attached,
-                        ' so messages start empty. If the open fails, this line is not reached.
-                        _infoMessage = New StringBuilder
-
 
                         'Set up the event handler
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
