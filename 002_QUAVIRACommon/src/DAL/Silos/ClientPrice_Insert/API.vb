@@ -71,6 +71,11 @@ Namespace DAL.Silos.ClientPrice_Insert
                 ' any interval measured from it includes the connect time.
                 Dim intStart As Long = DateTime.Now.Ticks
 
+                ' A new builder for each call keeps server messages from earlier calls out of
+                ' this result. It must exist before the handler is attached, because the
+                ' handler appends to it.
+                _infoMessage = New Text.StringBuilder
+
                 Try
 
                     If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
@@ -86,10 +91,6 @@ Namespace DAL.Silos.ClientPrice_Insert
                     sqlComm.CommandText = result.ProcName
                     sqlComm.Parameters.AddRange(parameters.ToArray)
 
-                    ' A new builder for each call keeps server messages from earlier calls out of
-                    ' this result. It must exist before the handler is attached, because the
-                    ' handler appends to it.
-                    _infoMessage = New Text.StringBuilder
                     AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     sqlComm.ExecuteNonQuery()
