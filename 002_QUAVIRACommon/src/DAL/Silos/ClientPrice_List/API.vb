@@ -89,10 +89,10 @@ Namespace DAL.Silos.ClientPrice_List
                 Dim cacheItemDisposable As CacheItem
                 ' Expiry is measured against local Date.Now, and an entry whose expiry time equals
                 ' now counts as expired.
-                For Each cacheItemDisposable In (
-                        From item In CacheItemList 
-                        Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(cacheItemDisposable)
+                For pending As Integer = CacheItemList.Count To 1 Step -1
+                    If CacheItemList.TryTake(cacheItemDisposable) AndAlso Not cacheItemDisposable.ExpiryDateTime <= Date.Now Then
+                        CacheItemList.Add(cacheItemDisposable)
+                    End If
                 Next
 
                 ' Entries are tried latest expiry first, so when several match, the most recently
@@ -250,7 +250,7 @@ Namespace DAL.Silos.ClientPrice_List
                                 ' nothing is cut.
                                 If sqlDataTable.Rows.Count > result.MaxRows Then
                                     result.IsMaxRows = True
-                                    sqlDataTable = sqlDataTable.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                                    sqlDataTable = If(result.MaxRows.Value > 0, sqlDataTable.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable, sqlDataTable.Clone())
                                 End If
 
                                 result.MasterData = sqlDataTable
