@@ -88,8 +88,15 @@ Public Class API
             
             Dim cleanUp As CacheItem = Nothing
             
-            For Each cleanUp In (From item In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                Me.CacheItemList.TryTake(cleanUp)
+            Dim expiryCheck As Date = Date.Now
+            Dim keptItems As New List(Of CacheItem)
+
+            While Me.CacheItemList.TryTake(cleanUp)
+                If cleanUp.ExpiryDateTime > expiryCheck Then keptItems.Add(cleanUp)
+            End While
+
+            For Each cleanUp In keptItems
+                Me.CacheItemList.Add(cleanUp)
             Next
 
             '================================================================================================================================================================
