@@ -62,9 +62,16 @@ IsWWAgency
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove expired items
-                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
-                Next
+                If CacheItemList.Any(Function(item) item.ExpiryDateTime <= DateTime.Now) Then
+                    Dim keptItems As New List(Of CacheItem)
+                    Dim takenItem As CacheItem = Nothing
+                    While CacheItemList.TryTake(takenItem)
+                        If takenItem.ExpiryDateTime > DateTime.Now Then keptItems.Add(takenItem)
+                    End While
+                    For Each keptItem In keptItems
+                        CacheItemList.Add(keptItem)
+                    Next
+                End If
 
                 ' Get any matching and non-expired cache item ordered by the latest created item first then get its MasterData.
                 For Each item In (From cacheItem In CacheItemList Order By cacheItem.ExpiryDateTime Descending)
@@ -122,7 +129,7 @@ IsWWAgency
                         ' Get MaxRows
                         If rowCount > i.MaxRows Then
                             i.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(i.MaxRows).CopyToDataTable
+                            dt = If(i.MaxRows > 0, dt.AsEnumerable.Take(i.MaxRows).CopyToDataTable, dt.Clone())
                         End If
                         i.MasterData = dt
                         ' The item is cached only after the fill succeeds. A failed query leaves
