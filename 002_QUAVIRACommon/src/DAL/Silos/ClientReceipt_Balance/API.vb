@@ -47,8 +47,12 @@ Public Class API
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
       ' First remove any expired items
-      For Each i As CacheItem In Me.CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-        Me.CacheItemList.TryTake(i)
+      For n As Integer = 1 To Me.CacheItemList.Count
+        Dim i As CacheItem = Nothing
+        If Not Me.CacheItemList.TryTake(i) Then Exit For
+        If i.ExpiryDateTime > DateTime.Now Then
+          Me.CacheItemList.Add(i)
+        End If
       Next
 
       ' Now try and find an unexpired cache that exactly matches the incoming parameters
