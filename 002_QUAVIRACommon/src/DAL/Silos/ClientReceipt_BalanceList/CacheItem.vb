@@ -123,6 +123,7 @@ Public Class CacheItem
             AndAlso (item.IsWWAgency = False OrElse (item.IsWWAgency = True AndAlso row.Field(Of Boolean)(Fields.ISWWAGENCY) = item.IsWWAgency)) _
             AndAlso (IsNothing(item.LastSaleLocationID) OrElse (Not IsNothing(item.LastSaleLocationID) AndAlso Not IsNothing(item.LastSaleLocationID) AndAlso row.Field(Of Integer?)(Fields.LASTSALELOCATIONID) = item.LastSaleLocationID))
                Select row
+        rows = rows.ToList()
       Catch ex As Exception
         ' Wrap the error with the cache name so the failing silo can be identified.
         Throw New Exception("Linq filtering exception for ClientReceipt_BalanceList", ex)
