@@ -41,8 +41,10 @@ Public Class API
 
     Try
 
-      For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Now)
-        CacheItemList.TryTake(item)
+      ' TryTake removes the head, so each entry is taken once and only unexpired ones are re-added.
+      For i = 1 To CacheItemList.Count
+        Dim item As DAL.Silos.ClientStatement.CacheItem = Nothing
+        If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Now Then CacheItemList.Add(item)
       Next
 
       ' Newest expiry first, so when several entries share a key the latest load is reused.
@@ -90,11 +92,10 @@ Public Class API
           dt.EndLoadData()
 
           ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags the item.
-          ' With MaxRows 0, Take yields no rows and CopyToDataTable throws, so the load ends in
-          ' the generic catch.
+          ' With MaxRows 0, an empty table with the same columns is kept.
           If dt.Rows.Count > cacheItem.MaxRows Then
             cacheItem.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+            dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
           End If
 
           cacheItem.MasterData = dt
