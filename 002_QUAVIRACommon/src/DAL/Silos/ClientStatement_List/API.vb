@@ -57,9 +57,10 @@ Public Class API
 
         Try
             ' Clear any expired cache items from the cache list.
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                Dim removedItem As CacheItem
-                CacheItemList.TryTake(removedItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim removedItem As CacheItem = Nothing
+                If Not CacheItemList.TryTake(removedItem) Then Exit For
+                If removedItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(removedItem)
             Next
 
             For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
@@ -185,7 +186,7 @@ Public Class API
                     ' E.g. 1200 rows with MaxRows 1000 keeps the first 1000 and sets IsMaxRows.
                     If dt.Rows.Count > currentCacheItem.MaxRows Then
                         currentCacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(currentCacheItem.MaxRows).CopyToDataTable
+                        dt = If(currentCacheItem.MaxRows > 0, dt.AsEnumerable.Take(currentCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                     End If
 
                     ' Set only after Fill succeeds; a failed load is never added to the cache.
