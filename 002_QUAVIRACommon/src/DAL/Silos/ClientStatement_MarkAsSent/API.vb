@@ -48,6 +48,9 @@ Public Class API
       Dim _cm As New SqlCommand
       ' Start time in ticks, which Finalise receives for timing.
       Dim _ticks As Long = Date.Now.Ticks
+      ' Server info messages for this call are collected here and attached to the result as
+      ' Information.
+      _infoMessage = New StringBuilder
 
       Try
         If Not _cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -58,9 +61,6 @@ Public Class API
           _cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(216)
           _cm.CommandText = _result.ProcName
           _cm.Parameters.AddRange(_plist.ToArray)
-          ' Server info messages for this call are collected here and attached to the result as
-          ' Information.
-          _infoMessage = New StringBuilder
           ' Attached before ExecuteNonQuery so that messages raised by the procedure are captured.
           ' It is removed in Finally.
           AddHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
