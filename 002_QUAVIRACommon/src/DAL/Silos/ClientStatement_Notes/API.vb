@@ -48,6 +48,9 @@ Public Class API
 			Dim ticksStart As Long = Date.Now.Ticks
 
 			Try
+				' Each call starts a new buffer, so server messages from an earlier call are not
+				' reported again.
+				_infoMessage = new Text.StringBuilder
 				If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
 										_appDbCredentials.UserName, _appDbCredentials.Password) = False Then
 					Throw New Exception(thisConnection.ConnectionError)
@@ -59,9 +62,6 @@ Public Class API
 				sqlCmd.CommandText = procResult.ProcName
 				sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
 
-				' Each call starts a new buffer, so server messages from an earlier call are not
-				' reported again.
-				_infoMessage = new Text.StringBuilder
 				' The handler is attached before execution so that messages raised while the
 				' procedure runs are captured.
 				AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
