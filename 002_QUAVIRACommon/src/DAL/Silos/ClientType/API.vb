@@ -38,8 +38,8 @@ Public Class API
 
 			'Remove expired cache based on CacheExpiryMins
 			Dim removedItem As CacheItem
-			For Each removedItem In CacheItemList.Where (Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(removedItem)
+			For i As Integer = 1 To CacheItemList.Count
+				If CacheItemList.TryTake(removedItem) AndAlso removedItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(removedItem)
 			Next
 			
 			'Find a cache match: Fresh item in the cache for that CacheKey
@@ -102,12 +102,12 @@ Public Class API
 					'Check if maxRows has been exceeded; if so, mark as IsMaxRows and save MaxRows number of records to MasterData
 					Dim grossRowCount = dataTable.Rows.Count
 					' For example, with MaxRows 500 and 620 rows returned, IsMaxRows is set and
-					' the first 500 rows are kept. With MaxRows 0, CopyToDataTable throws on the
-					' empty sequence, and the load ends in the generic Catch.
+					' the first 500 rows are kept. With MaxRows 0, an empty table with the same
+					' columns is kept.
 					If grossRowCount > cacheItem.MaxRows Then
 						cacheItem.IsMaxRows = true
 						'Remove excess rows from dataset
-						dataTable = dataTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+						dataTable = If(cacheItem.MaxRows > 0, dataTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dataTable.Clone())
 					End If
 
 					cacheItem.MasterData = dataTable
