@@ -105,6 +105,7 @@ Namespace DAL.Silos.Client_Add
                 ' The start time in ticks is passed to every Finalise call, including the error
                 ' paths.
                 Dim startedAt As Long = DateTime.Now.Ticks
+                _infoMessage = New Text.StringBuilder()
 
                 Try
                     ' A failed open becomes an exception, so it is recorded by the general catch
@@ -120,7 +121,6 @@ Namespace DAL.Silos.Client_Add
                     cmd.Parameters.AddRange(parameters.ToArray)
                     ' A new builder is created before the handler is attached, so the handler
                     ' always has a target.
-                    _infoMessage = New Text.StringBuilder()
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
