@@ -48,6 +48,7 @@ Namespace DAL.Silos.Client_CalcBalance
 				Dim conn As New Connection
 				Dim cmd As New SqlCommand
 				Dim swStartTicks As Long = DateTime.Now.Ticks
+				_infoMessage = New System.Text.StringBuilder
 				Try
 					' A failed open becomes an exception so it is finalised into the result like
 					' other errors.
@@ -61,7 +62,6 @@ Namespace DAL.Silos.Client_CalcBalance
 					cmd.CommandText = result.ProcName
 					cmd.Parameters.AddRange(paramList.ToArray())
 
-					_infoMessage = New System.Text.StringBuilder
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
