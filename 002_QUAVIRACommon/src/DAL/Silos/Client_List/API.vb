@@ -56,10 +56,12 @@ Public Class API
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
-            For Each cacheItemListItem In (From item In Me.CacheItemList
-                                       Where item.ExpiryDateTime <= DateTime.Now)
-                Dim cacheItemRemoved As CacheItem
-                Me.CacheItemList.TryTake(cacheItemRemoved)
+            For Each cacheItemListItem In Me.CacheItemList.ToArray()
+                Dim cacheItemRemoved As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(cacheItemRemoved) AndAlso
+                    cacheItemRemoved.ExpiryDateTime > DateTime.Now Then
+                    Me.CacheItemList.Add(cacheItemRemoved)
+                End If
             Next
 
             ' Latest expiry first, so the most recently loaded matching entry is reused.
