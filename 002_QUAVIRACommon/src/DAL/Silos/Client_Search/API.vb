@@ -64,9 +64,9 @@ Namespace DAL.Silos.Client_Search
             Try
 
                 'Remove any cacheItems that have expired.
-                For Each expiredItem In (From item In CacheItemList
-                                         Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                Dim heldItem As Client_Search.CacheItem = Nothing
+                For remaining As Integer = CacheItemList.Count To 1 Step -1
+                    If CacheItemList.TryTake(heldItem) AndAlso heldItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(heldItem)
                 Next
 
 
@@ -188,7 +188,7 @@ Namespace DAL.Silos.Client_Search
                             ' does not set the flag.
                             If cacheItem.MaxRows IsNot Nothing AndAlso returnedRowCount > cacheItem.MaxRows Then
                                 cacheItem.IsMaxRows = True
-                                dtResults = dtResults.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable()
+                                dtResults = If(cacheItem.MaxRows.Value > 0, dtResults.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable(), dtResults.Clone())
                             End If
 
                             cacheItem.MasterData = dtResults
@@ -353,13 +353,13 @@ Namespace DAL.Silos.Client_Search
                         AndAlso (Not newCacheItem.IsWWAgency OrElse newCacheItem.IsWWAgency = True AndAlso row.Field(Of Boolean)(Fields.ISWWAGENCY) = True) _
                         AndAlso (newCacheItem.ParentClientTypeID Is Nothing OrElse newCacheItem.ParentClientTypeID IsNot Nothing AndAlso row.Field(Of System.Nullable(Of Int32))(Fields.PARENTCLIENTTYPEID) = newCacheItem.ParentClientTypeID) _
                         Select row)
+                    linqedResults = linqedResults.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for Client_Search", ex)
 
                 End Try
 
-                ' The query is deferred, so Count and CopyToDataTable each enumerate it.
                 If linqedResults IsNot Nothing AndAlso linqedResults.Count > 0 Then
                     newCacheItem.MasterData = linqedResults.CopyToDataTable
                 Else
