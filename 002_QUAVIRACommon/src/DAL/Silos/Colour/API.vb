@@ -41,8 +41,9 @@ Public Class API
         Try
 
             'loop through cache items and remove older versions AND originals > ExpiryMins
-            For Each objItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(objItem)
+            Dim objTakenItem As CacheItem = Nothing
+            For intPass As Integer = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(objTakenItem) AndAlso objTakenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(objTakenItem)
             Next
 
             'find if there is a cache item for this query
@@ -93,7 +94,7 @@ Public Class API
                     ' 1,000 and sets IsMaxRows.
                     If NumberOfRows > objCacheItem.MaxRows Then
                         objCacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(objCacheItem.MaxRows.Value).CopyToDataTable 'ok this limits the rows to the max
+                        dt = If(objCacheItem.MaxRows.Value > 0, dt.AsEnumerable.Take(objCacheItem.MaxRows.Value).CopyToDataTable, dt.Clone()) 'ok this limits the rows to the max
                     End If
                     objCacheItem.MasterData = dt
                     ' This is reached only when the fill succeeds. A failed query is never cached,
