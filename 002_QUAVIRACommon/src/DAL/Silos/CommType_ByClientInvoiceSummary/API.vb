@@ -49,9 +49,10 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 			' The outer Finally runs on every exit. An expiry equal to now counts as expired.
 			Try
 				'delete all items from the cache where expiry date is < now
-				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-					Dim removeditem As CacheItem = item
-					CacheItemList.TryTake(removeditem)
+				For n As Integer = 1 To CacheItemList.Count
+					Dim removeditem As CacheItem = Nothing
+					If Not CacheItemList.TryTake(removeditem) Then Exit For
+					If removeditem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(removeditem)
 				Next
 
 				'find the latest (in date) cache item not deleted above
@@ -118,8 +119,8 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 						If recordCount > cacheitem.MaxRows Then
 							cacheitem.IsMaxRows = True
 							' 1,500 rows with MaxRows 1,000 keeps the first 1,000. MaxRows of 0 or
-							' less leaves no rows, and CopyToDataTable throws.
-							dataTable = dataTable.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable
+							' less keeps an empty table with the same columns.
+							dataTable = If(cacheitem.MaxRows.Value > 0, dataTable.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable, dataTable.Clone())
 						End If
 						cacheitem.MasterData = dataTable
 						' Reached only after a fill and trim succeed, so failed loads are never
