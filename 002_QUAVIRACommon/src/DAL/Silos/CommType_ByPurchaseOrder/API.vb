@@ -49,9 +49,11 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 			' The outer Finally runs on every exit. An expiry equal to now counts as expired.
 			Try
 				'delete all items from the cache where expiry date is < now
-				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-					Dim removeditem As CacheItem = item
-					CacheItemList.TryTake(removeditem)
+				Dim purgeCount As Integer = CacheItemList.Count
+				For purgeIndex As Integer = 1 To purgeCount
+					Dim removeditem As CacheItem = Nothing
+					If Not CacheItemList.TryTake(removeditem) Then Exit For
+					If removeditem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(removeditem)
 				Next
 
 				'find the latest (in date) cache item not deleted above
@@ -118,8 +120,8 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 						If recordCount > cacheitem.MaxRows Then
 							cacheitem.IsMaxRows = True
 							' 1,500 rows with MaxRows 1,000 keeps the first 1,000. MaxRows of 0 or
-							' less leaves no rows, and CopyToDataTable throws.
-							dataTable = dataTable.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable
+							' less keeps an empty table with the same columns.
+							dataTable = If(cacheitem.MaxRows.Value > 0, dataTable.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable, dataTable.Clone())
 						End If
 						cacheitem.MasterData = dataTable
 						' Reached only after a fill and trim succeed, so failed loads are never
