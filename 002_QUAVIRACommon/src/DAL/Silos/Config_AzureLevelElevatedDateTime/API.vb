@@ -68,6 +68,9 @@ Public Class API
 
             Try
 
+                'Initialise info message capture
+                _infoMessage = New StringBuilder
+
                 If _connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                     ' Throwing here sends a failed connection to the general Catch, so the error
                     ' is stored in the result instead of reaching the caller.
@@ -81,8 +84,6 @@ Public Class API
 
                 _command.Parameters.AddRange(_parameters.ToArray)
 
-                'Initialise info message capture
-                _infoMessage = New StringBuilder
                 ' The handler must be attached before the command runs, or messages the server
                 ' sends during execution are lost.
                 AddHandler _command.Connection.InfoMessage, AddressOf Proc_InfoMessage
