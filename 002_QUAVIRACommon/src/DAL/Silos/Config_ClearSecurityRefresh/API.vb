@@ -40,6 +40,7 @@ Namespace DAL.Silos.Config_ClearSecurityRefresh
                 ' Timing starts before the connection opens, so the elapsed ticks include connect
                 ' time. For example, 10,000,000 ticks is one second.
                 Dim startTicks As Long = DateTime.Now.Ticks
+                _infoMessage = New StringBuilder
                 Try
                     ' A failed open is thrown so that the general catch records it in the result
                     ' instead of letting it escape.
@@ -53,7 +54,6 @@ Namespace DAL.Silos.Config_ClearSecurityRefresh
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
-                    _infoMessage = New StringBuilder
                     ' Attached before execution so that server messages raised while the procedure
                     ' runs are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
