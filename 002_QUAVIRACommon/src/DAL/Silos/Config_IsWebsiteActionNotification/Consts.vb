@@ -72,6 +72,10 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
         ' Taken before the connection opens, so the elapsed time passed to Finalise includes
         ' connecting as well as running the proc.
         Dim lngStartTicks As Long = DateTime.Now.Ticks
+        ' Created before the handler is attached, so Proc_InfoMessage never appends to
+        ' Nothing. It is reset on every call so that one call's messages do not carry into the
+        ' next.
+        _infoMessage = New Text.StringBuilder()
 
         Try
 
@@ -90,10 +94,6 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
             .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19785)
             .CommandText = oProcResult.ProcName
             .Parameters.AddRange(oParams.ToArray)
-            ' Created before the handler is attached, so Proc_InfoMessage never appends to
-            ' Nothing. It is reset on every call so that one call's messages do not carry into the
-            ' next.
-            _infoMessage = New Text.StringBuilder()
             ' Attached only after the connection is open, so only messages raised while the proc
             ' runs are collected.
             AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
