@@ -68,6 +68,10 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 				Try
 
+					' A new builder for each run keeps server messages from one call apart
+					' from the next.
+					_infoMessage = New StringBuilder
+
 					If wwConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						cmd.Connection = wwConn.Conn
 						cmd.CommandType = CommandType.StoredProcedure
@@ -75,10 +79,6 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 						cmd.CommandText = procResult.ProcName
 
 						cmd.Parameters.AddRange(procParams.ToArray())
-
-						' A new builder for each run keeps server messages from one call apart
-						' from the next.
-						_infoMessage = New StringBuilder
 
 						' The handler is attached before the procedure runs so that messages
 						' printed during execution are captured.
