@@ -49,9 +49,18 @@ Public Class API
 
         Try
             'Locate and eliminate RowIDs that have expired:
-            For Each ExpiredRowIDItem As CacheItem In From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-                CacheItemList.TryTake(ExpiredRowIDItem)
-            Next
+            If CacheItemList.Any(Function(item) item.ExpiryDateTime <= DateTime.Now) Then
+                Dim takenItem As CacheItem = Nothing
+                Dim keptItems As New List(Of CacheItem)
+                While CacheItemList.TryTake(takenItem)
+                    If takenItem.ExpiryDateTime > DateTime.Now Then
+                        keptItems.Add(takenItem)
+                    End If
+                End While
+                For Each keptItem As CacheItem In keptItems
+                    CacheItemList.Add(keptItem)
+                Next
+            End If
 
             ' Find the nearest match:
             ' Get the newest item that satisfies the request:
