@@ -39,8 +39,13 @@ Namespace DAL.Silos.ContactLog
             Try
                 'First remove all expired cache items
 
-                For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Now)
-                    CacheItemList.TryTake(item)
+                Dim keptItems As New List(Of CacheItem)
+                Dim takenItem As CacheItem = Nothing
+                While CacheItemList.TryTake(takenItem)
+                    If takenItem.ExpiryDateTime > Now Then keptItems.Add(takenItem)
+                End While
+                For Each item As CacheItem In keptItems
+                    CacheItemList.Add(item)
                 Next
 
                 ' Newest expiry first, so the most recently loaded matching item wins.
@@ -104,7 +109,7 @@ Namespace DAL.Silos.ContactLog
                         ' sets IsMaxRows.
                         If CountFromSQL > Result.MaxRows Then
                             Result.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(Result.MaxRows).CopyToDataTable
+                            dt = If(Result.MaxRows > 0, dt.AsEnumerable.Take(Result.MaxRows).CopyToDataTable, dt.Clone())
                         End If
                         Result.MasterData = dt
                         ' The item is cached before Finalise, so an exception raised before this
