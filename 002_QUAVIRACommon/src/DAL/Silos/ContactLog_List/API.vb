@@ -44,8 +44,10 @@ Public Class API
 
     Try
       ' Expired items go before the search below, so an item past its expiry time is never reused.
-      For Each CacheItemToClean In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(CacheItemToClean)
+      For Each CacheItemToClean In CacheItemList.ToArray()
+        If CacheItemList.TryTake(CacheItemToClean) AndAlso CacheItemToClean.ExpiryDateTime > Date.Now Then
+          CacheItemList.Add(CacheItemToClean)
+        End If
       Next
 
       ' Latest expiry first, so the most recently loaded match wins.
@@ -143,7 +145,7 @@ Public Class API
           ' With MaxRows 500 and 620 rows returned, the first 500 are kept and IsMaxRows is set.
           If dt.Rows.Count > CacheItem.MaxRows Then
             CacheItem.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(CacheItem.MaxRows).CopyToDataTable()
+            dt = If(CacheItem.MaxRows > 0, dt.AsEnumerable.Take(CacheItem.MaxRows).CopyToDataTable(), dt.Clone())
           End If
 
           CacheItem.MasterData = dt
