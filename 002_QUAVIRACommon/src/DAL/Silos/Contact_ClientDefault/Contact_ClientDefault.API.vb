@@ -41,9 +41,13 @@ Public Class API
 
     Try
       '*clear cache items that have expired
-      For Each item In (From cached In Me.CacheItemList
-                       Where cached.ExpiryDateTime <= DateTime.Now)
-        Me.CacheItemList.TryTake(item)
+      Dim liveItems As New List(Of CacheItem)
+      Dim takenItem As CacheItem = Nothing
+      While Me.CacheItemList.TryTake(takenItem)
+        If takenItem.ExpiryDateTime > DateTime.Now Then liveItems.Add(takenItem)
+      End While
+      For Each item In liveItems
+        Me.CacheItemList.Add(item)
       Next
 
       '*look for a cache object in the cache
