@@ -39,9 +39,11 @@ Public Class API
 
     Try
       '*clear cache items that have expired
-      For Each item In (From cached In Me.CacheItemList
-                       Where cached.ExpiryDateTime <= DateTime.Now)
-        Me.CacheItemList.TryTake(item)
+      For pass As Integer = 1 To Me.CacheItemList.Count
+        Dim item As CacheItem = Nothing
+        If Me.CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then
+          Me.CacheItemList.Add(item)
+        End If
       Next
 
       '*look for a cache object in the cache
