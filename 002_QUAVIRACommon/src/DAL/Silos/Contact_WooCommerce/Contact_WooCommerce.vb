@@ -66,6 +66,8 @@ Namespace DAL.Silos.Contact_WooCommerce
 				' Taken before the connection opens, so the time passed to Finalise includes
 				' opening the connection.
 				Dim execTicks = DateTime.Now.Ticks
+				' A new builder for each call, so only this run's server messages are collected.
+				_infoMessage = New StringBuilder
 
 				Try
 					' An open failure becomes an exception so it reaches the general Catch and is
@@ -81,9 +83,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 						.Parameters.AddRange(params.ToArray)
 					End With
 
-					' A new builder for each call, attached before execution, so only this run's
-					' server messages are collected.
-					_infoMessage = New StringBuilder
+					' Attached before execution, so this run's server messages are collected.
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
