@@ -54,9 +54,10 @@ Public Class API
 
 		RENNONOR.LastActivityDateTime = Date.Now()
 		Try
-			For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now())
-				Dim tmp_item As CacheItem
-				CacheItemList.TryTake(tmp_item)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim tmp_item As CacheItem = Nothing
+				If Not CacheItemList.TryTake(tmp_item) Then Exit For
+				If tmp_item.ExpiryDateTime > Date.Now() Then CacheItemList.Add(tmp_item)
 			Next
 			' Takes the item with the latest ExpiryDateTime and stops. If the list is empty,
 			' cacheItem keeps MasterData Nothing, which triggers the load below.
@@ -87,11 +88,11 @@ Public Class API
 					dt.EndLoadData()
 					rowCount = dt.Rows.Count
 					' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept
-					' and IsMaxRows is set. With MaxRows 0, CopyToDataTable throws on the empty
-					' sequence and the general catch records the failure.
+					' and IsMaxRows is set. With MaxRows 0, an empty table with the same columns is
+					' kept.
 					If rowCount > cacheItem.MaxRows Then
 						cacheItem.IsMaxRows = True
-						dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+						dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
 					End If
 					cacheItem.MasterData = dt
 					' Any exception above skips this line, so only a fully loaded table enters the
