@@ -53,6 +53,7 @@ Public Class CacheItem
 		If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
 			Try
 				rows = From row As DataRow In Me.MasterData Where (item.IsActive = False OrElse (item.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) Select row
+				rows = rows.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for CreditType_PurchaseOrderAction", ex)
 			End Try
@@ -98,9 +99,10 @@ Public Class API
 
 		RENNONOR.LastActivityDateTime = Date.Now()
 		Try
-			For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now())
-				Dim tmp_item As CacheItem
-				CacheItemList.TryTake(tmp_item)
+			For i As Int32 = 1 To CacheItemList.Count
+				Dim tmp_item As CacheItem = Nothing
+				If Not CacheItemList.TryTake(tmp_item) Then Exit For
+				If tmp_item.ExpiryDateTime > Date.Now() Then CacheItemList.Add(tmp_item)
 			Next
 			' Newest first. A truncated item is reused only when its IsActive matches, since the
 			' cut-off rows depend on the filter used for the load.
@@ -144,7 +146,7 @@ Public Class API
 					rowCount = dt.Rows.Count
 					If rowCount > cacheItem.MaxRows Then
 						cacheItem.IsMaxRows = True
-						dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+						dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
 					End If
 					cacheItem.MasterData = dt
 					CacheItemList.Add(cacheItem)
