@@ -55,9 +55,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Expire all the out of date cache items
-            Dim removeCacheItem As CacheItem
-            For Each removeCacheItem In (From item In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                Me.CacheItemList.TryTake(removeCacheItem)
+            For i As Integer = 1 To Me.CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(takenItem)
             Next
 
             'If the current procedure returns a cache item by default it is assumed that caching is allowed and the following code looks in the cache
@@ -126,7 +126,7 @@ Public Class API
                     ' set.
                     If rowCount > o.MaxRows Then
                         o.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(o.MaxRows.Value).CopyToDataTable
+                        dt = If(o.MaxRows.Value > 0, dt.AsEnumerable.Take(o.MaxRows.Value).CopyToDataTable, dt.Clone())
                     End If
                     o.MasterData = dt
 
