@@ -35,9 +35,9 @@ Namespace DAL.Silos.DBScheduler_List
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                For Each item As CacheItem In CacheItemList.Where(Function(i) Date.Compare(i.ExpiryDateTime, Date.Now) <= 0)
-                    Dim RemovedItem As CacheItem
-                    CacheItemList.TryTake(RemovedItem)
+                For n As Integer = 1 To CacheItemList.Count
+                    Dim RemovedItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(RemovedItem) AndAlso Date.Compare(RemovedItem.ExpiryDateTime, Date.Now) > 0 Then CacheItemList.Add(RemovedItem)
                 Next
 
                 ' The procedure takes no parameters, so any unexpired item serves every call; the
@@ -89,7 +89,7 @@ Namespace DAL.Silos.DBScheduler_List
                             ' otherwise rows past MaxRows are dropped and IsMaxRows is set.
                             If LoadedRows > CacheItem.MaxRows Then
                                 CacheItem.IsMaxRows = True
-                                Datatable = Datatable.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable
+                                Datatable = If(CacheItem.MaxRows.Value > 0, Datatable.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable, Datatable.Clone())
                             End If
                             CacheItem.MasterData = Datatable
 
