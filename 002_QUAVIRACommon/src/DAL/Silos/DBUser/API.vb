@@ -31,8 +31,11 @@ Namespace DAL.Silos.DBUser
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 'Clean up expired cache in CacheItemList
-                For Each item In From item2 In CacheItemList Where item2.ExpiryDateTime <= DateTime.Now
-                    CacheItemList.TryTake(item)
+                Dim cutoff As DateTime = DateTime.Now
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If Not CacheItemList.TryTake(taken) Then Exit For
+                    If taken.ExpiryDateTime > cutoff Then CacheItemList.Add(taken)
                 Next
                 'CacheItemList may have more than one entry for same ID.
                 'We want the cacheItem with the LATEST expiry date 
