@@ -164,12 +164,14 @@ Public Class CacheExpiry
         RENNONOR.DataLayer.DBUserPermission.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.LoginSession.CacheItemList.Clear()
         RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
         RENNONOR.DataLayer.Permissions_Web.CacheItemList.Clear()
         RENNONOR.DataLayer.SQLUser_Invalid.CacheItemList.Clear()
         RENNONOR.DataLayer.SQLUser_Missing.CacheItemList.Clear()
-        ' LoginSession and TwoFactorDevice are not in this user block, so a save leaves their
-        ' caches as they are. Only ExpireDeleteRelatedCache empties them.
+        ' LoginSession and TwoFactorDevice are in this user block, so a save empties their
+        ' caches as ExpireDeleteRelatedCache does.
+        RENNONOR.DataLayer.TwoFactorDevice.CacheItemList.Clear()
         RENNONOR.DataLayer.UnauthorisedSession.CacheItemList.Clear()
 
         ' Configuration, schedule, error log and website action caches come last. They are emptied
@@ -189,9 +191,8 @@ Public Class CacheExpiry
     ''' </summary>
     Public Shared Sub ExpireDeleteRelatedCache()
         ' Runs after data is deleted. This is the same list in the same order as
-        ' ExpireSaveRelatedCache, plus LoginSession and TwoFactorDevice in the user block. When a
-        ' cache is added to or removed from one routine, check the other too. A cache missing from
-        ' either one stays filled after that operation.
+        ' ExpireSaveRelatedCache. When a cache is added to or removed from one routine, check the
+        ' other too. A cache missing from either one stays filled after that operation.
         RENNONOR.DataLayer.BondedPickList.CacheItemList.Clear()
         RENNONOR.DataLayer.BondedPickList_List.CacheItemList.Clear()
         RENNONOR.DataLayer.BondedPickListItem.CacheItemList.Clear()
@@ -334,15 +335,13 @@ Public Class CacheExpiry
         RENNONOR.DataLayer.DBUserPermission.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
         RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
-        ' Cleared only here, so cached login sessions are dropped by a delete but kept across a
-        ' save.
+        ' Cleared here and on save, so cached login sessions are dropped by both.
         RENNONOR.DataLayer.LoginSession.CacheItemList.Clear()
         RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
         RENNONOR.DataLayer.Permissions_Web.CacheItemList.Clear()
         RENNONOR.DataLayer.SQLUser_Invalid.CacheItemList.Clear()
         RENNONOR.DataLayer.SQLUser_Missing.CacheItemList.Clear()
-        ' Cleared only on delete, like LoginSession, so cached two-factor devices also survive a
-        ' save.
+        ' Cleared on delete and on save, like LoginSession.
         RENNONOR.DataLayer.TwoFactorDevice.CacheItemList.Clear()
         RENNONOR.DataLayer.UnauthorisedSession.CacheItemList.Clear()
 
