@@ -53,15 +53,15 @@ Public Class API
             Dim sqlCommand As New SqlClient.SqlCommand
             Dim startTicks As Int64 = Date.Now.Ticks
             Try
+                ' A new buffer for each call, so server info messages from this run are not mixed
+                ' with those of an earlier run.
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
                 sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21359)
                 sqlCommand.CommandText = ProcResult.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
-                ' A new buffer for each call, so server info messages from this run are not mixed
-                ' with those of an earlier run.
-                _infoMessage = New Text.StringBuilder
                 ' The handler must be attached before ExecuteNonQuery, because info messages
                 ' arrive while the procedure runs. It is detached again in Finally.
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
