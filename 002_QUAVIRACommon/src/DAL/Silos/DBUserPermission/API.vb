@@ -47,8 +47,10 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             ' Clear out expired CacheItems
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            Dim itemCount As Integer = CacheItemList.Count
+            For i As Integer = 1 To itemCount
+                Dim takenItem As CacheItem = Nothing
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
             Next
 
             ' Get the newest related CacheItem (match criteria last)
@@ -99,7 +101,7 @@ Public Class API
                     ' and IsMaxRows is set.
                     If rowCount > objCacheItem.MaxRows Then
                         objCacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(objCacheItem.MaxRows).CopyToDataTable
+                        dt = If(objCacheItem.MaxRows > 0, dt.AsEnumerable.Take(objCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                     End If
                     objCacheItem.MasterData = dt
                     ' Reached only after a successful fill, so a failed load is never cached.
