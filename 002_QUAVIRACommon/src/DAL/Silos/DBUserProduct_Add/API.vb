@@ -60,14 +60,14 @@ Public Class API
             Dim sqlCommand As New SqlClient.SqlCommand
             Dim startTicks As Int64 = Date.Now.Ticks
             Try
+                ' Reset for each call so only this run's server messages end up in Information.
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
                 sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17913)
                 sqlCommand.CommandText = ProcResult.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
-                ' Reset for each call so only this run's server messages end up in Information.
-                _infoMessage = New Text.StringBuilder
                 ' Attached before execution because messages arrive while the procedure runs. It
                 ' is detached in Finally.
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
