@@ -126,6 +126,7 @@ Namespace DAL.Silos.DBUserRole
             RENNONOR.DataLayer.DBUserRole_InvalidSQLRole.CacheItemList.Clear
             RENNONOR.DataLayer.DBUserRole_MissingSQLRole.CacheItemList.Clear
             RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear
+            RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.CacheItemList.Clear
             RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear
             RENNONOR.DataLayer.Permissions.CacheItemList.Clear
             RENNONOR.DataLayer.Permissions_Web.CacheItemList.Clear
@@ -148,9 +149,8 @@ Namespace DAL.Silos.DBUserRole
         '''     Expire all related cache items that should be updated when any delete methods are called
         ''' </summary>
         Public Shared Sub ExpireDeleteRelatedCache()
-            ' This is the same list as ExpireSaveRelatedCache, in the same order, plus
-            ' DBUserRoleSecurity_IsFullAccess, which only this sub clears. When adding or removing
-            ' a cached type, edit both subs and compare them entry by entry.
+            ' This is the same list as ExpireSaveRelatedCache, in the same order. When adding or
+            ' removing a cached type, edit both subs and compare them entry by entry.
             RENNONOR.DataLayer.BondedPickListItem.CacheItemList.Clear
             RENNONOR.DataLayer.BondedPickListItem_List.CacheItemList.Clear
             RENNONOR.DataLayer.BondedStockPurchaseDetails.CacheItemList.Clear
@@ -258,8 +258,8 @@ Namespace DAL.Silos.DBUserRole
             RENNONOR.DataLayer.DBUserRole_InvalidSQLRole.CacheItemList.Clear
             RENNONOR.DataLayer.DBUserRole_MissingSQLRole.CacheItemList.Clear
             RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear
-            ' This list is cleared on delete only. ExpireSaveRelatedCache does not touch it, so
-            ' after a save it keeps whatever entries it already had.
+            ' This list is cleared on delete and on save, so full-access answers are re-read
+            ' after either.
             RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.CacheItemList.Clear
             RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear
             RENNONOR.DataLayer.Permissions.CacheItemList.Clear
