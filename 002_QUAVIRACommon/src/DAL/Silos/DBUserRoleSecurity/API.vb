@@ -40,8 +40,9 @@ Namespace DAL.Silos.DBUserRoleSecurity
             Try
 
                 ' Clear down expired cache
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                Dim takenItem As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 '****************************************
@@ -134,11 +135,10 @@ Namespace DAL.Silos.DBUserRoleSecurity
 
                             ' If MaxRows is Nothing, the count comparison above is not True, so
                             ' nothing is cut. Example: MaxRows 500 with 750 rows keeps the first
-                            ' 500 and flags IsMaxRows. MaxRows 0 leaves no rows, and
-                            ' CopyToDataTable throws on an empty sequence, which the general Catch
-                            ' records as a failure.
+                            ' 500 and flags IsMaxRows. MaxRows 0 keeps an empty table with the
+                            ' same columns.
                             useFromCache.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(useFromCache.MaxRows.Value).CopyToDataTable()
+                            dt = If(useFromCache.MaxRows.Value > 0, dt.AsEnumerable.Take(useFromCache.MaxRows.Value).CopyToDataTable(), dt.Clone())
 
                         End If
 
