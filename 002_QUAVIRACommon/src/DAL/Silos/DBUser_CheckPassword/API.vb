@@ -45,6 +45,9 @@ Namespace DAL.Silos.DBUser_CheckPassword
 				Dim cmd As New SqlClient.SqlCommand
 				Dim startedDateTime As Long = Date.Now.Ticks
 				Try
+					' A new builder on each call keeps server messages from earlier calls out of
+					' this result.
+					_infoMessage = New System.Text.StringBuilder
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						Throw (New Exception(conn.ConnectionError))
 					End If
@@ -53,9 +56,6 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18262)
 					cmd.CommandText = processCacheItem.ProcName
 					cmd.Parameters.AddRange(parameterList.ToArray)
-					' A new builder on each call keeps server messages from earlier calls out of
-					' this result.
-					_infoMessage = New System.Text.StringBuilder
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					cmd.ExecuteNonQuery()
 					' A null ID from the procedure gives a ReturnValue of Nothing.
