@@ -45,8 +45,9 @@ Public Class API
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Remove cache items beyond their expiry time as soon as possible so as not to consume memory
-            For Each expiredItem In (From _item In CacheItemList Where _item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            Dim takenItem As CacheItem = Nothing
+            For i As Integer = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
             Next
 
             'Look for existing cache item to re-use
@@ -111,7 +112,7 @@ Public Class API
                     ' and IsMaxRows limits later reuse to exact flag matches.
                     If DataTableRowCount > item.MaxRows Then
                         item.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+                        dt = If(item.MaxRows.Value > 0, dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable, dt.Clone())
                     End If
                     item.MasterData = dt
                     ' Only a successful fill reaches this line, so a failed query never enters the
