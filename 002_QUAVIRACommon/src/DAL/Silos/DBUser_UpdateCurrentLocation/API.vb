@@ -54,6 +54,10 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
 
                 Try
 
+                    ' A fresh builder per call keeps messages from earlier calls out of this
+                    ' result.
+                    _infoMessage = New Text.StringBuilder()
+
                     'establish db connection
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
@@ -63,9 +67,6 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
                     cmd.CommandText = Result.ProcName
                     cmd.Parameters.AddRange(Parameters.ToArray)
 
-                    ' A fresh builder per call keeps messages from earlier calls out of this
-                    ' result.
-                    _infoMessage = New Text.StringBuilder()
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
