@@ -55,9 +55,9 @@ Public Class API
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			For Each cacheitem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(cacheitem)
-			Next
+			If CacheItemList.Any(Function(item) item.ExpiryDateTime <= Date.Now) Then
+				CacheItemList = New BlockingCollection(Of DBWebCacheExpiry.CacheItem)(New ConcurrentQueue(Of DBWebCacheExpiry.CacheItem)(CacheItemList.Where(Function(item) item.ExpiryDateTime > Date.Now)))
+			End If
 			' This read takes no parameters, so any cached item that is still held can answer it.
 			For Each cacheitem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
 				newCacheItem = cacheitem
@@ -112,12 +112,14 @@ Public Class API
 					Dim RowCount As Integer = dbTable.Rows.Count
 
 					' For example, with MaxRows 500 and 620 rows back, the first 500 rows are kept
-					' and IsMaxRows is set. With MaxRows 0 and any rows back, CopyToDataTable has
-					' no rows to copy and throws into the general catch.
+					' and IsMaxRows is set. With MaxRows 0 and any rows back, an empty table with
+					' the same columns is kept and IsMaxRows is set.
 					If RowCount > newCacheItem.MaxRows Then
 						'We have more rows than max! Extract the max no. rows and set Ismaxrows flag
 						newCacheItem.IsMaxRows = True
-						dbTable = (From row In dbTable.AsEnumerable.Take(newCacheItem.MaxRows)).CopyToDataTable
+						Dim limitedTable As DataTable = dbTable.Clone()
+						dbTable.AsEnumerable.Take(newCacheItem.MaxRows).CopyToDataTable(limitedTable, LoadOption.OverwriteChanges)
+						dbTable = limitedTable
 					End If
 
 					newCacheItem.MasterData = dbTable
