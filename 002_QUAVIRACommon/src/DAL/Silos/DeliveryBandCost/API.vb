@@ -55,9 +55,9 @@ Public Class API
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			For Each cacheitem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(cacheitem)
-			Next
+			If CacheItemList.Any(Function(item) item.ExpiryDateTime <= Date.Now) Then
+				CacheItemList = New BlockingCollection(Of DeliveryBandCost.CacheItem)(New ConcurrentQueue(Of DeliveryBandCost.CacheItem)(CacheItemList.Where(Function(item) item.ExpiryDateTime > Date.Now)))
+			End If
 			' Both branches apply the same ExactMatch test, so truncated and complete results are
 			' reused alike. Only a result whose DeliveryMethodID matches the request is taken.
 			For Each cacheitem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -121,12 +121,12 @@ Public Class API
 					Dim RowCount As Integer = dbTable.Rows.Count
 
 					' For example, with MaxRows 500 and 620 rows back, the first 500 rows are kept
-					' and IsMaxRows is set. With MaxRows 0 and any rows back, CopyToDataTable
-					' throws into the general catch.
+					' and IsMaxRows is set. With MaxRows 0 and any rows back, an empty table with
+					' the same columns is kept.
 					If RowCount > newCacheItem.MaxRows Then
 						'We have more rows than max! Extract the max no. rows and set Ismaxrows flag
 						newCacheItem.IsMaxRows = True
-						dbTable = (From row In dbTable.AsEnumerable.Take(newCacheItem.MaxRows)).CopyToDataTable
+						dbTable = If(newCacheItem.MaxRows > 0, (From row In dbTable.AsEnumerable.Take(newCacheItem.MaxRows)).CopyToDataTable, dbTable.Clone())
 					End If
 
 					newCacheItem.MasterData = dbTable
