@@ -41,8 +41,13 @@ Namespace DAL.Silos.DeliveryCostType
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                For Each item In From x In CacheItemList Where x.ExpiryDateTime <= DateTime.Now
-                    CacheItemList.TryTake(item)
+                Dim liveItems As New List(Of CacheItem)
+                Dim takenItem As CacheItem = Nothing
+                While CacheItemList.TryTake(takenItem)
+                    If takenItem.ExpiryDateTime > DateTime.Now Then liveItems.Add(takenItem)
+                End While
+                For Each liveItem In liveItems
+                    CacheItemList.Add(liveItem)
                 Next
                 ' The procedure takes no parameters, so any unexpired entry will serve; the one
                 ' with the latest expiry is taken.
