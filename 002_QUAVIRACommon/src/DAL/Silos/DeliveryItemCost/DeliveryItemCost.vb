@@ -43,8 +43,9 @@ Namespace DAL.Silos.DeliveryItemCost
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                For Each item In From x In CacheItemList Where x.ExpiryDateTime <= DateTime.Now
-                    CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Latest expiry first, so the most recently fetched matching entry wins.
                 For Each item In From x In CacheItemList Order By x.ExpiryDateTime Descending
