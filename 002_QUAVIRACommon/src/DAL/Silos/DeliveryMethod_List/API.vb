@@ -62,9 +62,12 @@ Namespace DAL.Silos.DeliveryMethod_List
 
       Try
         'clean any expired items
-        For Each item In (From x In CacheItemList
-                          Where x.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake( item )
+        Dim PendingCount As Integer = CacheItemList.Count
+        For i As Integer = 1 To PendingCount
+          Dim TakenItem As CacheItem = Nothing
+          If Not CacheItemList.TryTake( TakenItem ) Then Exit For
+          If TakenItem.ExpiryDateTime <= DateTime.Now Then Continue For
+          CacheItemList.Add( TakenItem )
         Next
 
         'they could be more than one entry, but the specified one or the max rows one
@@ -139,7 +142,7 @@ Namespace DAL.Silos.DeliveryMethod_List
               ' False, so nothing is truncated. Example: 1,200 rows with MaxRows 1,000 keeps the
               ' first 1,000 rows and marks the entry as truncated.
               CacheItem.IsMaxRows = True
-              DT = DT.AsEnumerable.Take( CacheItem.MaxRows.Value ).CopyToDataTable
+              DT = If(CacheItem.MaxRows.Value > 0, DT.AsEnumerable.Take( CacheItem.MaxRows.Value ).CopyToDataTable, DT.Clone())
             End If
 
             'copy the dt to the cache item
