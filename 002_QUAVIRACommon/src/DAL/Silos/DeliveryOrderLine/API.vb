@@ -44,8 +44,11 @@ Namespace DAL.Silos.DeliveryOrderLine
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         'Expire cache items
-        For Each cI In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          Me.CacheItemList.TryTake(cI)
+        For i As Integer = 1 To Me.CacheItemList.Count
+          Dim cI As CacheItem = Nothing
+          If Me.CacheItemList.TryTake(cI) AndAlso cI.ExpiryDateTime > DateTime.Now Then
+            Me.CacheItemList.Add(cI)
+          End If
         Next
 
         ' Latest expiry first, so when several items match, the newest copy is used.
