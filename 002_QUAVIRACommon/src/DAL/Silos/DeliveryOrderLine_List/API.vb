@@ -59,9 +59,11 @@ Public Class API
 
             ' Expired entries are removed first so the search below can only return a live item.
             ' An entry that expires exactly now counts as expired.
-            For Each item In (From i In Me.CacheItemList Where DateTime.Compare(i.ExpiryDateTime, DateTime.Now) <= 0)
-                Me.CacheItemList.TryTake(item)
+            Dim l_LiveItems As New BlockingCollection(Of CacheItem)()
+            For Each item In (From i In Me.CacheItemList Where DateTime.Compare(i.ExpiryDateTime, DateTime.Now) > 0)
+                l_LiveItems.Add(item)
             Next
+            Me.CacheItemList = l_LiveItems
 
             '   By Fieldname parameters
             '   Check all Cache entries until we find a match, or have searched all entries.
@@ -135,7 +137,7 @@ Public Class API
                     ' returned, the first 500 are kept and IsMaxRows is set.
                     If l_CacheItem.MaxRows.HasValue AndAlso l_RecordCount > l_CacheItem.MaxRows Then
                         l_CacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(l_CacheItem.MaxRows).CopyToDataTable
+                        dt = If(l_CacheItem.MaxRows > 0, dt.AsEnumerable.Take(l_CacheItem.MaxRows).CopyToDataTable, dt.Clone())
                     End If
 
                     l_CacheItem.MasterData = dt
