@@ -36,8 +36,9 @@ Namespace DAL.Silos.DeliveryServiceLevel
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                Dim takenItem As CacheItem = Nothing
+                For takeCount = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 ' Only the item with the latest expiry is used; the loop exits after the first.
@@ -94,7 +95,7 @@ Namespace DAL.Silos.DeliveryServiceLevel
                         ' IsMaxRows; exactly 200 rows stay as they are.
                         If iRows > newCacheItem.MaxRows Then
                             newCacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable
+                            dt = If(newCacheItem.MaxRows > 0, dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         newCacheItem.MasterData = dt
