@@ -36,8 +36,13 @@ Namespace DAL.Silos.DeliveryStatus
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                Dim keptItems As New List(Of CacheItem)
+                Dim expiredItem As CacheItem = Nothing
+                Do While CacheItemList.TryTake(expiredItem)
+                    If expiredItem.ExpiryDateTime > Date.Now Then keptItems.Add(expiredItem)
+                Loop
+                For Each keptItem In keptItems
+                    CacheItemList.Add(keptItem)
                 Next
 
                 ' Only the item with the latest expiry is used; the loop exits after the first.
@@ -94,7 +99,7 @@ Namespace DAL.Silos.DeliveryStatus
                         ' IsMaxRows; exactly 200 rows stay as they are.
                         If iRows > newCacheItem.MaxRows Then
                             newCacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable
+                            dt = If(newCacheItem.MaxRows > 0, dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         newCacheItem.MasterData = dt
