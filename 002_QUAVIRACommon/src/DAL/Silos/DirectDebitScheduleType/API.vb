@@ -31,8 +31,9 @@ Namespace DAL.Silos.DirectDebitScheduleType
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For i = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -100,7 +101,7 @@ Namespace DAL.Silos.DirectDebitScheduleType
                         ' IsMaxRows.
                         If iRows > newCacheItem.MaxRows Then
                             newCacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable
+                            dt = If(newCacheItem.MaxRows > 0, dt.AsEnumerable().Take(newCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         newCacheItem.MasterData = dt
