@@ -41,6 +41,8 @@ Namespace DAL.Silos.DropAllFunctions
         Dim MyCommand As New SqlCommand
         Dim ExecutionTicks = DateTime.Now.Ticks
         Try
+          ' A fresh buffer per call keeps messages from an earlier run out of this result.
+          _infoMessage = New Text.StringBuilder
           If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(MyConnection.ConnectionError)
           End If
@@ -49,10 +51,8 @@ Namespace DAL.Silos.DropAllFunctions
           MyCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17301)
           MyCommand.CommandText = tmpProcResult.ProcName
           MyCommand.Parameters.AddRange(ParamList.ToArray)
-          ' A fresh buffer per call keeps messages from an earlier run out of this result. The
-          ' handler is attached before ExecuteNonQuery so that server messages raised by the
+          ' The handler is attached before ExecuteNonQuery so that server messages raised by the
           ' procedure are captured.
-          _infoMessage = New Text.StringBuilder
           AddHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
           MyCommand.ExecuteNonQuery()
           'Check for success
