@@ -42,8 +42,9 @@ Namespace DAL.Silos.ErrorLog
 
       Try
         'Remove all expired cacheitems
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(expiredItem)
+        For i = 1 To CacheItemList.Count
+          Dim takenItem As CacheItem = Nothing
+          If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
         Next
 
         'Get most recent cache of this process (sort desc by expirydatetime) & return first hit
@@ -138,7 +139,7 @@ Namespace DAL.Silos.ErrorLog
             ' is flagged and keeps the first 500 rows.
             If RowCount > tmpCacheItem.MaxRows Then
               tmpCacheItem.IsMaxRows = True
-              tmpMasterDataTable = tmpMasterDataTable.AsEnumerable.Take(tmpCacheItem.MaxRows.Value).CopyToDataTable
+              tmpMasterDataTable = If(tmpCacheItem.MaxRows.Value > 0, tmpMasterDataTable.AsEnumerable.Take(tmpCacheItem.MaxRows.Value).CopyToDataTable, tmpMasterDataTable.Clone())
             End If
             tmpCacheItem.MasterData = tmpMasterDataTable
             ' Only a completed fetch is cached, so failed runs never enter the list.
