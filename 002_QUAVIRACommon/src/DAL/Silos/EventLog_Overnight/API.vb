@@ -59,6 +59,9 @@ Namespace DAL.Silos.EventLog_Overnight
                 ' Start ticks are taken before the connection opens, so the duration passed to
                 ' Finalise includes connect time.
                 Dim exeDuration = DateTime.Now.Ticks
+                ' The buffer exists before the handler is attached, so the first message
+                ' raised during the run has somewhere to go.
+                _infoMessage = New StringBuilder
                 Try
 
                     If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
@@ -67,9 +70,6 @@ Namespace DAL.Silos.EventLog_Overnight
                     sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20076)
                     sqlCmd.CommandText = processrslt.ProcName
                     sqlCmd.Parameters.AddRange(sParams.ToArray)
-                    ' The buffer exists before the handler is attached, so the first message
-                    ' raised during the run has somewhere to go.
-                    _infoMessage = New StringBuilder
                     AddHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
                     sqlCmd.ExecuteNonQuery()
                     processrslt.Finalise(exemessage, exeDuration, , , , False)
