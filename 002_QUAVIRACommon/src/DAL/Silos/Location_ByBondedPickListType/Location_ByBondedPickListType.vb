@@ -59,9 +59,9 @@ Namespace DAL.Silos.Location_ByBondedPickListType
 
             Try
 
-                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                    Dim discard As CacheItem
-                    CacheItemList.TryTake(discard)
+                For attempt As Integer = 1 To CacheItemList.Count
+                    Dim discard As CacheItem = Nothing
+                    If CacheItemList.TryTake(discard) AndAlso discard.ExpiryDateTime > Date.Now Then CacheItemList.Add(discard)
                 Next
 
                 ' Latest expiry first, so the most recently fetched matching entry is the one
@@ -131,7 +131,11 @@ Namespace DAL.Silos.Location_ByBondedPickListType
                             ' is Nothing the comparison is not True, so nothing is cut.
                             If rowCount > result.MaxRows Then
                                 result.IsMaxRows = True
-                                dt = dt.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                                Dim capped As DataTable = dt.Clone()
+                                For Each row In dt.AsEnumerable().Take(result.MaxRows.Value)
+                                    capped.ImportRow(row)
+                                Next
+                                dt = capped
                             End If
 
                             result.MasterData = dt
