@@ -51,9 +51,9 @@ Namespace DAL.Silos.Location_ByStockType
 
             Try
 
-                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                    Dim discard As CacheItem
-                    CacheItemList.TryTake(discard)
+                For attempt As Integer = 1 To CacheItemList.Count
+                    Dim discard As CacheItem = Nothing
+                    If CacheItemList.TryTake(discard) AndAlso discard.ExpiryDateTime > Date.Now Then CacheItemList.Add(discard)
                 Next
 
                 ' Latest expiry first, so the newest usable entry wins.
@@ -127,7 +127,7 @@ Namespace DAL.Silos.Location_ByStockType
                             ' and IsMaxRows is set. A Nothing MaxRows never cuts rows.
                             If rowCount > result.MaxRows Then
                                 result.IsMaxRows = True
-                                dt = dt.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                                dt = If(result.MaxRows.Value > 0, dt.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable(), dt.Clone())
                             End If
 
                             result.MasterData = dt
