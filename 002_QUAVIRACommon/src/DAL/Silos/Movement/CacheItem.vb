@@ -140,8 +140,8 @@ Namespace DAL.Silos.Movement
                 Dim rows As IEnumerable(Of DataRow)
 
                 Try
-                    ' The query is deferred. It runs when Count reads it below and again inside
-                    ' CopyToDataTable. Each ID column is compared as Integer?, so a row holding
+                    ' ToList runs the query here, so a filter error is wrapped by the Catch below.
+                    ' Each ID column is compared as Integer?, so a row holding
                     ' DBNull there gives Nothing and is dropped once that criterion is set.
                     ' Example: ClientID = 7 keeps CLIENTID 7 and drops both 8 and null. Field(Of
                     ' Boolean) throws on DBNull, but only when the matching flag is True.
@@ -159,6 +159,7 @@ Namespace DAL.Silos.Movement
                     AndAlso (If(copiedCacheItem.PurchaseOrderNo Is Nothing, True, If(copiedCacheItem.PurchaseOrderNo Is Nothing, False, row.Field(Of Integer?)(Fields.PURCHASEORDERNO) = copiedCacheItem.PurchaseOrderNo))) _
                     AndAlso (If(copiedCacheItem.ProductTypeID Is Nothing, True, If(copiedCacheItem.ProductTypeID Is Nothing, False, row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = copiedCacheItem.ProductTypeID))) _
                 Select row
+                    rows = rows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for Movement", ex)
                 End Try
