@@ -50,9 +50,9 @@ Namespace DAL.Silos.MovementType
 
 
       Try
-        For Each item In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= Date.Now)
-          Dim outItem As CacheItem
-          CacheItemList.TryTake(outItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim outItem As CacheItem = Nothing
+          If CacheItemList.TryTake(outItem) AndAlso outItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(outItem)
         Next
         ' Entries are checked latest expiry first, so the freshest live entry is taken.
         For Each item In CacheItemList.OrderByDescending(Function(i As CacheItem) i.ExpiryDateTime)
