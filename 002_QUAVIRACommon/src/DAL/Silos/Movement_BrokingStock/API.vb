@@ -47,8 +47,14 @@ Public Class API
         Try
 
             'Clean cache entries that have expired through time
-            For Each expiredItem As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            Dim cleanNow As Date = Date.Now
+            Dim takenItem As CacheItem = Nothing
+            Dim liveItems As New List(Of CacheItem)
+            While CacheItemList.TryTake(takenItem)
+                If takenItem.ExpiryDateTime > cleanNow Then liveItems.Add(takenItem)
+            End While
+            For Each liveItem As CacheItem In liveItems
+                CacheItemList.Add(liveItem)
             Next
 
             'Find cached items (within time) starting from most recent
