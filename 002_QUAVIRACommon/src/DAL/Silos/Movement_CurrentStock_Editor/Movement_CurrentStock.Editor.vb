@@ -32,8 +32,9 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-        For Each item In From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now
-			  CacheItemList.TryTake(item)
+        Dim queuedItem As CacheItem = Nothing
+        For i As Integer = 1 To CacheItemList.Count
+			  If CacheItemList.TryTake(queuedItem) AndAlso queuedItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(queuedItem)
 	   Next
       ' Latest expiry first, so the most recently loaded matching entry is reused.
       For Each item In From ci In CacheItemList Order By ci.ExpiryDateTime Descending
@@ -87,11 +88,10 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
             da.Fill(dt)
             dt.EndLoadData()
             ' With MaxRows 1000 and 1200 rows returned, the first 1000 are kept and the item is
-            ' flagged. If MaxRows is 0, CopyToDataTable gets no rows and throws, so the load is
-            ' reported as failed.
+            ' flagged. If MaxRows is 0, an empty table with the same columns is kept.
             If dt.Rows.Count > cacheItemToReturn.MaxRows Then
               cacheItemToReturn.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cacheItemToReturn.MaxRows).CopyToDataTable
+              dt = If(cacheItemToReturn.MaxRows > 0, dt.AsEnumerable.Take(cacheItemToReturn.MaxRows).CopyToDataTable, dt.Clone())
             End If
             cacheItemToReturn.MasterData = dt
 
