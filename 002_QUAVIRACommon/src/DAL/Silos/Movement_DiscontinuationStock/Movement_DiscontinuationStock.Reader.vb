@@ -34,8 +34,9 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-        For Each item In From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now
-			  CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+			  Dim takenItem As CacheItem = Nothing
+			  If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
 		   Next
       ' A truncated entry is reused only when all sixteen filters match exactly, because its
       ' missing rows may belong to a different request.
@@ -137,11 +138,11 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
             dt.BeginLoadData()
             da.Fill(dt)
             dt.EndLoadData()
-            ' Rows beyond MaxRows are dropped and the item is flagged. A MaxRows of 0 makes
-            ' CopyToDataTable throw, which is reported as a failed load.
+            ' Rows beyond MaxRows are dropped and the item is flagged. A MaxRows of 0 keeps
+            ' an empty table with the same columns.
             If dt.Rows.Count > cacheItemToReturn.MaxRows Then
               cacheItemToReturn.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cacheItemToReturn.MaxRows).CopyToDataTable
+              dt = If(cacheItemToReturn.MaxRows > 0, dt.AsEnumerable.Take(cacheItemToReturn.MaxRows).CopyToDataTable, dt.Clone())
             End If
             cacheItemToReturn.MasterData = dt
 
