@@ -43,9 +43,13 @@ Public Class API
 
     Try
       ' Evict expired cache items.
-      For Each item In CacheItemList.Where(Function(city) city.ExpiryDateTime <= DateTime.Now)
+      Dim pendingCount As Integer = CacheItemList.Count
+      For i As Integer = 1 To pendingCount
         Dim expiredItem As CacheItem = Nothing
-        CacheItemList.TryTake(expiredItem)
+        If Not CacheItemList.TryTake(expiredItem) Then Exit For
+        If expiredItem.ExpiryDateTime > DateTime.Now Then
+          CacheItemList.Add(expiredItem)
+        End If
       Next
 
       ' Attempt to retrieve existing latest cache item.
@@ -108,7 +112,7 @@ Public Class API
             ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!
             If dt.Rows.Count > result.MaxRows Then
               result.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+              dt = If(result.MaxRows > 0, dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable, dt.Clone())
             End If
 
             result.MasterData = dt
