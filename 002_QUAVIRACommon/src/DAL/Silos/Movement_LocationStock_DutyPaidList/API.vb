@@ -40,9 +40,11 @@ Public Class API
 
     Try
       ' Evict expired cache items.
-      For Each item In CacheItemList.Where(Function(city) city.ExpiryDateTime <= DateTime.Now)
+      For i As Integer = 1 To CacheItemList.Count
         Dim expiredItem As CacheItem = Nothing
-        CacheItemList.TryTake(expiredItem)
+        If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > DateTime.Now Then
+          CacheItemList.Add(expiredItem)
+        End If
       Next
 
       ' Attempt to retrieve existing latest cache item.
@@ -78,7 +80,7 @@ Public Class API
           ) Then
           result = item
           Exit For
-        Else
+        ElseIf Not item.IsMaxRows Then
           ' An untrimmed item may serve a narrower request. The search text must be equal, and any
           ' filter set on the cached item must match the request. For example, cached LocationID
           ' Nothing and requested 5 is reused; cached 3 and requested 5 is skipped.
@@ -206,7 +208,7 @@ Public Class API
             ' Trim the number of rows to the maximum specified, otherwise the system could run out of memory!
             If dt.Rows.Count > result.MaxRows Then
               result.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+              dt = If(result.MaxRows > 0, dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable, dt.Clone())
             End If
 
             result.MasterData = dt
