@@ -107,9 +107,11 @@ Public Class API
         Try
 
             ' Remove all that has expired
-            For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                Dim removedCacheItem As CacheItem
-                Me.CacheItemList.TryTake(removedCacheItem)
+            For itemIndex As Integer = 1 To Me.CacheItemList.Count
+                Dim takenCacheItem As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(takenCacheItem) AndAlso takenCacheItem.ExpiryDateTime > Date.Now Then
+                    Me.CacheItemList.Add(takenCacheItem)
+                End If
             Next
 
 
@@ -321,7 +323,7 @@ Public Class API
                     ' Max rows check
                     If actualRows > dbCacheItem.MaxRows Then
                         dbCacheItem.IsMaxRows = True
-                        dbData = dbData.AsEnumerable().Take(dbCacheItem.MaxRows).CopyToDataTable()
+                        dbData = If(dbCacheItem.MaxRows > 0, dbData.AsEnumerable().Take(dbCacheItem.MaxRows).CopyToDataTable(), dbData.Clone())
                     End If
 
                     ' Return the table we are specifically interested in
