@@ -51,6 +51,7 @@ Public Class API
 			Dim client As New Framework.Connection
 			Dim cmd As New SqlClient.SqlCommand
 			Dim requestStart As Long = DateTime.Now.Ticks
+			_infoMessage = New StringBuilder
 			Try
 				' A failed open throws here so the general Catch records the connection error.
 				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
@@ -59,7 +60,6 @@ Public Class API
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(228)
 				cmd.CommandText = Result.ProcName
 				cmd.Parameters.AddRange(Parameters.ToArray)
-				_infoMessage = New StringBuilder
 				' Attached before execution so PRINT and low-severity messages raised by the
 				' procedure are gathered into the result.
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
