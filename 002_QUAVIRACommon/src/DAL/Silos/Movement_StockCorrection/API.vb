@@ -51,13 +51,13 @@ Public Class API
 			Dim cmd As New SqlClient.SqlCommand
 			Dim requestStart As Long = DateTime.Now.Ticks
 			Try
+				_infoMessage = New StringBuilder
 				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
 				cmd.Connection = client.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(229)
 				cmd.CommandText = Result.ProcName
 				cmd.Parameters.AddRange(Parameters.ToArray)
-				_infoMessage = New StringBuilder
 				' Registered before execution so messages printed by the procedure during the
 				' correction land in Result.Information.
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
