@@ -44,11 +44,10 @@ Public Class API
 
             ' Entries whose ExpiryDateTime is at or before now are removed before the lookup, so
             ' an expired entry is never reused.
-            For Each item As CacheItem In (From item1 As CacheItem In
-                                               CacheItemList
-                                           Where item1.ExpiryDateTime <= Date.Now
-                                           )
-                CacheItemList.TryTake(item)
+            Dim expiryCutoff As Date = Date.Now
+            For itemIndex As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > expiryCutoff Then CacheItemList.Add(item)
             Next
 
             ' Latest expiry first, so the most recently stored candidate wins when several could
@@ -119,11 +118,10 @@ Public Class API
 
                     ' Only the first MaxRows rows are kept, and the entry is flagged. For example,
                     ' with MaxRows 500 and 620 rows returned, 500 are kept and IsMaxRows is True.
-                    ' With MaxRows 0 and any rows, CopyToDataTable gets an empty sequence and
-                    ' throws into the general catch.
+                    ' With MaxRows 0 and any rows, an empty table with the same columns is kept.
                     If rowCount > requestCacheItem.MaxRows Then
                         requestCacheItem.IsMaxRows = True
-                        responseDataTable = responseDataTable.AsEnumerable.Take(requestCacheItem.MaxRows).CopyToDataTable
+                        responseDataTable = If(requestCacheItem.MaxRows > 0, responseDataTable.AsEnumerable.Take(requestCacheItem.MaxRows).CopyToDataTable, responseDataTable.Clone())
                     End If
 
                     ' MasterData must be set before Add, because the lookup at 73 treats an entry
