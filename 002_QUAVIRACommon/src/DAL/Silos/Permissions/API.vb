@@ -41,11 +41,10 @@ Public Class API
         Try
 
             ' Entries whose ExpiryDateTime is at or before now are removed before the lookup.
-            For Each item As CacheItem In (From item1 As CacheItem In
-                                               CacheItemList
-                                           Where item1.ExpiryDateTime <= Date.Now
-                                           )
-                CacheItemList.TryTake(item)
+            For pass As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If Not CacheItemList.TryTake(item) Then Exit For
+                If item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
             Next
 
             ' Latest expiry first, so the most recently stored candidate wins.
@@ -106,7 +105,7 @@ Public Class API
                     ' MaxRows 500 and 620 rows leaves 500.
                     If rowCount > requestCacheItem.MaxRows Then
                         requestCacheItem.IsMaxRows = True
-                        responseDataTable = responseDataTable.AsEnumerable.Take(requestCacheItem.MaxRows).CopyToDataTable
+                        responseDataTable = If(requestCacheItem.MaxRows > 0, responseDataTable.AsEnumerable.Take(requestCacheItem.MaxRows).CopyToDataTable, responseDataTable.Clone())
                     End If
 
                     ' MasterData must be set before Add, because the lookup at 327 relies on it.
