@@ -59,9 +59,7 @@ Public Class API
 
     Try
 
-      For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(expiredItem)
-      Next
+      CacheItemList = New Concurrent.BlockingCollection(Of CacheItem)(New Concurrent.ConcurrentQueue(Of CacheItem)(CacheItemList.Where(Function(item) item.ExpiryDateTime > DateTime.Now)))
       ' Entries with the latest expiry are checked first, so the newest matching result is reused.
       For Each cachedItem As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
         ' A truncated result holds only the first MaxRows rows, so it is reused only when every
@@ -153,7 +151,7 @@ Public Class API
           ' 1000 and 1200 rows returned, the first 1000 are kept and the entry is flagged.
           If rowCount > NewItem.MaxRows Then
             NewItem.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(NewItem.MaxRows.Value).CopyToDataTable
+            dt = If(NewItem.MaxRows.Value > 0, dt.AsEnumerable.Take(NewItem.MaxRows.Value).CopyToDataTable, dt.Clone())
           End If
 
           NewItem.MasterData = dt
