@@ -45,9 +45,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Remove expired items from the cache 
-            For Each obj In (From item1 In CacheItemList Where item1.ExpiryDateTime <= Date.Now)
+            For i As Integer = 1 To CacheItemList.Count
                 Dim x As CacheItem = Nothing
-                CacheItemList.TryTake(x)
+                If CacheItemList.TryTake(x) AndAlso x.ExpiryDateTime > Date.Now Then CacheItemList.Add(x)
             Next
 
             'Try to get this item from the cache
