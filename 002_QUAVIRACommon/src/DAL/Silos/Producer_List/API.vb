@@ -31,9 +31,12 @@ Namespace DAL.Silos.Producer_List
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+        ' Take each item once and put back only those that have not expired.
+        Dim PurgeNow As DateTime = DateTime.Now
+        For i As Integer = 1 To CacheItemList.Count
           Dim oCacheItemRemovingItem As CacheItem = Nothing
-          CacheItemList.TryTake(oCacheItemRemovingItem)
+          If Not CacheItemList.TryTake(oCacheItemRemovingItem) Then Exit For
+          If oCacheItemRemovingItem.ExpiryDateTime > PurgeNow Then CacheItemList.Add(oCacheItemRemovingItem)
         Next
 
         ' Newest expiry first, so the most recent matching load wins.
@@ -95,7 +98,7 @@ Namespace DAL.Silos.Producer_List
             ' MaxRows of Nothing makes the comparison Nothing, so nothing is truncated.
             If RowCount > oCacheItem.MaxRows Then
               oCacheItem.IsMaxRows = True
-              oDT = oDT.AsEnumerable.Take(oCacheItem.MaxRows.Value).CopyToDataTable
+              oDT = If(oCacheItem.MaxRows.Value > 0, oDT.AsEnumerable.Take(oCacheItem.MaxRows.Value).CopyToDataTable, oDT.Clone())
             End If
 
             oCacheItem.MasterData = oDT  'master data has the full list of items
