@@ -66,7 +66,7 @@ Namespace DAL.Silos.Producer_List
           oEmployeesLinq = (From row In Me.MasterData
                             Where (oCacheItem.IsActive = False OrElse (oCacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))
                             )
-                            Select row)
+                            Select row).ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for Producer_List", ex)
         End Try
