@@ -42,8 +42,10 @@ Public Class API
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			For Each item In CacheItemList.Where(Function(c) c.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(item)
+			Dim taken As CacheItem = Nothing
+			For i As Integer = CacheItemList.Count To 1 Step -1
+				If Not CacheItemList.TryTake(taken) Then Exit For
+				If taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Newest expiry first, so the most recently cached match for this ProductID wins. Both
@@ -103,11 +105,10 @@ Public Class API
 
 					' Rows beyond MaxRows are dropped and IsMaxRows is set. For example, with
 					' MaxRows 500 and 650 rows returned, the first 500 are kept. If MaxRows is 0
-					' or less, Take yields no rows and CopyToDataTable throws, which lands in the
-					' general catch.
+					' or less, an empty table with the same columns is kept.
 					If rowsReturned > nci.MaxRows Then
 						nci.IsMaxRows = True
-						dt = dt.AsEnumerable.Take(nci.MaxRows).CopyToDataTable
+						dt = If(nci.MaxRows > 0, dt.AsEnumerable.Take(nci.MaxRows).CopyToDataTable, dt.Clone())
 					End If
 
 					nci.MasterData = dt
