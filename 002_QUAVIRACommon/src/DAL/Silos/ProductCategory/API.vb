@@ -44,10 +44,11 @@ Namespace DAL.Silos.ProductCategory
 			Try
 
 				' Remove all expired cache items
-				Dim expiredItem As CacheItem
-				For Each expiredItem In (From item In CacheItemList
-												 Where item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				Dim expiredItem As CacheItem = Nothing
+				For itemIndex As Integer = 1 To CacheItemList.Count
+					If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then
+						CacheItemList.Add(expiredItem)
+					End If
 				Next
 
 				Dim dataItem As CacheItem
@@ -135,7 +136,7 @@ Namespace DAL.Silos.ProductCategory
 						' 1000 rows are kept and IsMaxRows is set.
 						If totRows > ci.MaxRows Then
 							ci.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable
+							dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable, dt.Clone())
 						End If
 
 						ci.MasterData = dt
