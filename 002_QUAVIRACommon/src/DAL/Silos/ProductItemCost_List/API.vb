@@ -41,9 +41,15 @@ Namespace DAL.Silos.ProductItemCost_List
 
             Try
 
-                For Each item As DAL.Silos.ProductItemCost_List.CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
-                Next
+                Dim evictNow As Date = Date.Now
+                If CacheItemList.Any(Function(cached) cached.ExpiryDateTime <= evictNow) Then
+                    Dim evictCount As Integer = CacheItemList.Count
+                    Dim taken As DAL.Silos.ProductItemCost_List.CacheItem = Nothing
+                    For i As Integer = 1 To evictCount
+                        If Not CacheItemList.TryTake(taken) Then Exit For
+                        If taken.ExpiryDateTime > evictNow Then CacheItemList.Add(taken)
+                    Next
+                End If
 
                 ' Latest expiry first, so the most recently cached match for this ProductID wins.
                 For Each item As DAL.Silos.ProductItemCost_List.CacheItem In CacheItemList.OrderByDescending(Function(cached) cached.ExpiryDateTime)
@@ -116,7 +122,7 @@ Namespace DAL.Silos.ProductItemCost_List
                         ' 500 and 520 rows returned, the first 500 are kept and IsMaxRows is set.
                         If rowCount > cacheItem.MaxRows Then
                             cacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                            dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         cacheItem.MasterData = dt
