@@ -51,6 +51,9 @@ Namespace DAL.Silos.ProductLocation_Populate
                 Dim conn As Connection = New Connection
                 Dim cmd As SqlCommand = New SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
+                ' A new buffer for each call, so messages from an earlier run are not carried
+                ' over.
+                _infoMessage = New Text.StringBuilder
 
                 Try
                     If conn.OpenConn(_appDbCredentials.Server,
@@ -65,9 +68,6 @@ Namespace DAL.Silos.ProductLocation_Populate
                     cmd.CommandText = Execute.ProcName
                     cmd.Parameters.AddRange(sqlParameters.ToArray)
 
-                    ' A new buffer for each call, so messages from an earlier run are not carried
-                    ' over.
-                    _infoMessage = New Text.StringBuilder
                     ' Attached before ExecuteNonQuery so that PRINT and low-severity RAISERROR
                     ' output from the procedure is collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
