@@ -50,8 +50,9 @@ Namespace DAL.Silos.ProductPrice_List
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'remove expired items from the cache list
-        For Each expireditem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          Dim cacheitem2 As CacheItem : CacheItemList.TryTake(cacheitem2)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim cacheitem2 As CacheItem = Nothing
+          If CacheItemList.TryTake(cacheitem2) AndAlso cacheitem2.ExpiryDateTime > Date.Now Then CacheItemList.Add(cacheitem2)
         Next
         'retrieve corresponding item from CacheItems
         For Each cache As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -161,7 +162,7 @@ Namespace DAL.Silos.ProductPrice_List
             ' item.
             If rowcount > cacheitem.MaxRows Then
               cacheitem.IsMaxRows = True
-              dtbl = dtbl.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable
+              dtbl = If(cacheitem.MaxRows.Value > 0, dtbl.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable, dtbl.Clone())
             End If
             cacheitem.MasterData = dtbl
             ' The item is added only after a successful fill, so a failure leaves the cache
