@@ -1,4 +1,5 @@
 Imports System.Collections.Concurrent
+Imports System.Collections.Generic
 Imports System.ComponentModel
 Imports System.Data
 Imports System.Data.SqlClient
@@ -98,9 +99,17 @@ Public Class API
                 REM -------------------------------------
                 REM =====================================
 
-                For Each item In CacheItemList.Where(Function(expired) (expired.ExpiryDateTime <= Date.Now)).ToList
+                Dim cleanupNow As Date = Date.Now
+                Dim keepItems As New List(Of CacheItem)
+                Dim takenItem As CacheItem = Nothing
 
-                    CacheItemList.TryTake(item)
+                While CacheItemList.TryTake(takenItem)
+                    If takenItem.ExpiryDateTime > cleanupNow Then keepItems.Add(takenItem)
+                End While
+
+                For Each item In keepItems
+
+                    CacheItemList.Add(item)
 
                 Next
 
@@ -246,11 +255,11 @@ Public Class API
 
                         ' The whole result is read before the limit applies. With MaxRows 500 and
                         ' 620 rows returned, the first 500 are kept and IsMaxRows is set. A
-                        ' MaxRows of zero or less with any rows leaves Take empty, CopyToDataTable
-                        ' throws for lack of rows, and the load fails.
+                        ' MaxRows of zero or less with any rows keeps an empty table with the same
+                        ' columns.
                         If rowCount > _CacheItem.MaxRows Then
                             _CacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(_CacheItem.MaxRows).CopyToDataTable
+                            dt = If(_CacheItem.MaxRows > 0, dt.AsEnumerable.Take(_CacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         REM =====================================
