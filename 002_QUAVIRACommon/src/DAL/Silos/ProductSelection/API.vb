@@ -50,9 +50,15 @@ Namespace DAL.Silos.ProductSelection
 
                 '///////////////////////////////////////////////////////////////////////////////////////////////
                 '  remove all expired items from the cache
-                For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
-                Next
+                Dim expiredItems = CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= Date.Now).ToList()
+                If expiredItems.Count > 0 Then
+                    For i As Integer = 1 To CacheItemList.Count
+                        Dim taken As CacheItem = Nothing
+                        If CacheItemList.TryTake(taken) AndAlso Not expiredItems.Contains(taken) Then
+                            CacheItemList.Add(taken)
+                        End If
+                    Next
+                End If
 
                 '///////////////////////////////////////////////////////////////////////////////////////////////
                 '  TASK: see if this cacheItemFromGet already exist in the cache and, if so, get it
@@ -158,10 +164,10 @@ Namespace DAL.Silos.ProductSelection
                         ' if row count>maxrows then return only maxrows
                         If dbDataTable.Rows.Count > cacheItemFromGet.MaxRows Then
                             ' With MaxRows 500 and 620 rows returned, the first 500 are kept and
-                            ' the item is flagged. If MaxRows is 0, Take yields nothing and
-                            ' CopyToDataTable throws. That error is caught below.
+                            ' the item is flagged. If MaxRows is 0, an empty table with the same
+                            ' columns is kept.
                             cacheItemFromGet.IsMaxRows = True
-                            dbDataTable = dbDataTable.AsEnumerable.Take(cacheItemFromGet.MaxRows).CopyToDataTable
+                            dbDataTable = If(cacheItemFromGet.MaxRows > 0, dbDataTable.AsEnumerable.Take(cacheItemFromGet.MaxRows).CopyToDataTable, dbDataTable.Clone())
                         End If
 
                         ' add to cache
