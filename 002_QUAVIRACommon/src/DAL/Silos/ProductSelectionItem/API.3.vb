@@ -95,11 +95,22 @@ Namespace DAL.Silos.ProductSelectionItem
                 REM -------------------------------------
                 REM =====================================
 
-                For Each item In CacheItemList.Where(Function(expired) (expired.ExpiryDateTime <= Date.Now)).ToList
+                If CacheItemList.Any(Function(expired) (expired.ExpiryDateTime <= Date.Now)) Then
 
-                    CacheItemList.TryTake(item)
+                    Dim keptItems As New List(Of CacheItem)
+                    Dim takenItem As CacheItem = Nothing
 
-                Next
+                    While CacheItemList.TryTake(takenItem)
+                        If takenItem.ExpiryDateTime > Date.Now Then keptItems.Add(takenItem)
+                    End While
+
+                    For Each item In keptItems
+
+                        CacheItemList.Add(item)
+
+                    Next
+
+                End If
 
                 REM =====================================
                 REM RETRIEVE CACHE IF EXISTS
@@ -270,11 +281,11 @@ Namespace DAL.Silos.ProductSelectionItem
 
                         ' The whole result is read before the limit applies. With MaxRows 200 and
                         ' 350 rows returned, the first 200 are kept and IsMaxRows is set. A
-                        ' MaxRows of zero or less with any rows leaves Take empty, CopyToDataTable
-                        ' throws for lack of rows, and the load fails.
+                        ' MaxRows of zero or less with any rows keeps an empty table with the same
+                        ' columns.
                         If rowCount > _CacheItem.MaxRows Then
                             _CacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(_CacheItem.MaxRows).CopyToDataTable
+                            dt = If(_CacheItem.MaxRows > 0, dt.AsEnumerable.Take(_CacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         REM =====================================
