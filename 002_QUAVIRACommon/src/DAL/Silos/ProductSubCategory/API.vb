@@ -49,10 +49,12 @@ Namespace DAL.Silos.ProductSubCategory
 
                 'Clean expired items
                 expiredItems = (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now).GetEnumerator
-                While expiredItems.MoveNext
-                    item = expiredItems.Current
-                    CacheItemList.TryTake(item)
-                End While
+                If expiredItems.MoveNext Then
+                    For n As Integer = 1 To CacheItemList.Count
+                        If Not CacheItemList.TryTake(item) Then Exit For
+                        If item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
+                    Next
+                End If
 
                 ' The item with the latest expiry is checked first, so the newest matching cached
                 ' result wins.
@@ -121,9 +123,8 @@ Namespace DAL.Silos.ProductSubCategory
                             ' the first 500 rows are kept and the item is flagged IsMaxRows.
                             If rowCount > cacheItem.MaxRows Then
                                 cacheItem.IsMaxRows = True
-                                ' If MaxRows is 0, Take yields no rows and CopyToDataTable throws.
-                                ' The general Catch then reports this as a failed call.
-                                dt = dt.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable
+                                ' If MaxRows is 0, an empty table with the same columns is kept.
+                                dt = If(cacheItem.MaxRows.Value > 0, dt.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable, dt.Clone())
                             End If
 
                             cacheItem.MasterData = dt
@@ -312,9 +313,9 @@ Namespace DAL.Silos.ProductSubCategory
 
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' This is True only when exactly one item has the ID, so two items created on the
-                ' same tick both report False.
-                Return (From i In CacheItemList Where i.CacheItemID = id).Count = 1
+                ' This is True when at least one item has the ID, including items created on the
+                ' same tick.
+                Return (From i In CacheItemList Where i.CacheItemID = id).Any()
             End Get
         End Property
 
