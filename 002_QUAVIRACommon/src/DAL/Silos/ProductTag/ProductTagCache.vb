@@ -66,8 +66,11 @@ Namespace DAL.Silos.ProductTag
             ' matching show.
             Try
                 'Remove expired cache list items
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                Dim takenItem As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then
+                        CacheItemList.Add(takenItem)
+                    End If
                 Next
 
                 ' Find most recent cache item for request in list
@@ -127,12 +130,11 @@ Namespace DAL.Silos.ProductTag
                         'Check if rows returned exceeds maximum allowed
                         Dim rowCount As Integer = dt.Rows.Count
                         ' With MaxRows 500 and 620 rows returned, only the first 500 are kept and
-                        ' IsMaxRows is set. If MaxRows is zero or less and rows come back, Take
-                        ' yields nothing and CopyToDataTable throws on an empty sequence, which
-                        ' ends in the generic catch.
+                        ' IsMaxRows is set. If MaxRows is zero or less and rows come back, an empty
+                        ' table with the same columns is kept.
                         If rowCount > cacheItem.MaxRows Then
                             cacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                            dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         'Save data
