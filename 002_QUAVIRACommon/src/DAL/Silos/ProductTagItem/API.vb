@@ -60,7 +60,10 @@ Public Class API
 		Try
 			'Get data from cache if it exists, else from the database, then add to the cache
 			'Delete any expired cached data in this silo
-			For Each ci As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now) : CacheItemList.TryTake(ci) : Next
+			For n As Integer = CacheItemList.Count To 1 Step -1
+				Dim ci As CacheItem = Nothing
+				If CacheItemList.TryTake(ci) AndAlso ci.ExpiryDateTime > Date.Now Then CacheItemList.Add(ci)
+			Next
 
 			'Check for matching cache data
 			For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
