@@ -48,9 +48,10 @@ Namespace DAL.Silos.ProductType
             Try
 
                 '' expire cache
-                Dim itemToRemove As CacheItem
-                For Each itemToRemove In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(itemToRemove)
+                Dim itemToRemove As CacheItem = Nothing
+                For pass As Integer = 1 To CacheItemList.Count
+                    If Not CacheItemList.TryTake(itemToRemove) Then Exit For
+                    If itemToRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(itemToRemove)
                 Next
 
                 ' check if this request matches any existing cache item that hasn't yet expired
@@ -111,7 +112,7 @@ Namespace DAL.Silos.ProductType
                         ' 620 rows returned, the first 500 are kept and IsMaxRows is set.
                         If dt.Rows.Count > item.MaxRows Then
                             item.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+                            dt = If(item.MaxRows.Value > 0, dt.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable, dt.Clone())
                         End If
 
                         item.MasterData = dt
