@@ -52,8 +52,9 @@ Public Class API
     Try
 
       'ensure any/all cache items are removed if expired regardless of the incoming parameters
-      For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(item)
+      For n As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       'use the first cached item that meets the parameters (in most recent order) 
@@ -126,7 +127,7 @@ Public Class API
             ' .Value below is read only when set.
             cacheItem.IsMaxRows = True
             ' E.g. MaxRows 200 with 260 rows fetched keeps the first 200.
-            DT = DT.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable
+            DT = If(cacheItem.MaxRows.Value > 0, DT.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable, DT.Clone())
           End If
 
           'add to the cache
