@@ -63,8 +63,9 @@ Public Class API
 		Try
 
 			'Clean the cache for the expired items
-			For Each x In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(x)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim x As CacheItem = Nothing
+				If CacheItemList.TryTake(x) AndAlso x.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(x)
 			Next
 
 			'Try and find a cache item that has the master data. This could potentially be a different cache.
@@ -200,7 +201,7 @@ Public Class API
 					' rows are not flagged.
 					If rowCount > result.MaxRows Then
 						result.IsMaxRows = True
-						dt = dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable
+						dt = If(result.MaxRows > 0, dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable, dt.Clone())
 					End If
 					result.MasterData = dt
 
