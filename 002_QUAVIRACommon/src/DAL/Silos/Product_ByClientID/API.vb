@@ -63,8 +63,11 @@ Namespace DAL.Silos.Product_ByClientID
             ' never shown.
             Try
                 'First remove all expired caches
-                For Each item In Me.CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                    Me.CacheItemList.TryTake(item)
+                Dim purgeCount As Integer = Me.CacheItemList.Count
+                For purgeIndex As Integer = 1 To purgeCount
+                    Dim takenItem As CacheItem = Nothing
+                    If Not Me.CacheItemList.TryTake(takenItem) Then Exit For
+                    If takenItem.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(takenItem)
                 Next
 
 
@@ -135,7 +138,7 @@ Namespace DAL.Silos.Product_ByClientID
                         ' IsMaxRows.
                         If tempCacheItem.MaxRows IsNot Nothing AndAlso dt.Rows.Count > tempCacheItem.MaxRows Then
                             tempCacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(tempCacheItem.MaxRows.Value).CopyToDataTable
+                            dt = If(tempCacheItem.MaxRows.Value > 0, dt.AsEnumerable.Take(tempCacheItem.MaxRows.Value).CopyToDataTable, dt.Clone())
                         End If
                         tempCacheItem.MasterData = dt
                         ' Reached only after Fill succeeds, so a failed load is never cached.
