@@ -30,8 +30,10 @@ Namespace DAL.Silos.Product_BySalesOrder
 
       Try
         'Purge expired items
-        For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For purgeIndex As Integer = 1 To CacheItemList.Count
+          Dim cached As CacheItem = Nothing
+          If Not CacheItemList.TryTake(cached) Then Exit For
+          If cached.ExpiryDateTime > Date.Now Then CacheItemList.Add(cached)
         Next
 
         'Find the best match from the cache (if any)
@@ -91,11 +93,11 @@ Namespace DAL.Silos.Product_BySalesOrder
             dataAdapter.Fill(dataTable)
             dataTable.EndLoadData()
             ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept and
-            ' IsMaxRows is set. With MaxRows 0, any non-empty result fails, because
-            ' CopyToDataTable throws on an empty sequence and the catch below records it.
+            ' IsMaxRows is set. With MaxRows 0, any non-empty result keeps an empty table
+            ' with the same columns.
             If dataTable.Rows.Count > result.MaxRows Then
               result.IsMaxRows = True
-              dataTable = dataTable.AsEnumerable().Take(result.MaxRows).CopyToDataTable
+              dataTable = If(result.MaxRows > 0, dataTable.AsEnumerable().Take(result.MaxRows).CopyToDataTable, dataTable.Clone())
             End If
             result.MasterData = dataTable
             ' Added only after Fill succeeds, so a failed query never enters the cache.
