@@ -77,6 +77,7 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
           If dbConn IsNot Nothing Then dbConn.CloseConn()
           dbConn.Dispose()
+          command.Dispose()
         End Try
         Return result
       Finally
