@@ -77,9 +77,10 @@ Public Class API
 #Region "Delete Expired CacheItems"
 
       ' Remove all expired items
-      Dim expired = CacheItemList.Where(Function(c) c.ExpiryDateTime <= Date.Now)
-      For Each e In expired
-        CacheItemList.TryTake(e)
+      Dim expiryCheckTime As DateTime = Date.Now
+      For i As Integer = 1 To CacheItemList.Count
+        Dim e As CacheItem = Nothing
+        If CacheItemList.TryTake(e) AndAlso e.ExpiryDateTime > expiryCheckTime Then CacheItemList.Add(e)
       Next
 
 #End Region
