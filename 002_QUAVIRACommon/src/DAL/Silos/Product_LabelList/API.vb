@@ -42,8 +42,9 @@ Public Class API
       Try
 
         ' Expired items are dropped first, so the lookup below can never return stale data.
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Takes the item with the latest expiry and stops. With no items left, the new empty item
@@ -92,7 +93,7 @@ Public Class API
             ' With MaxRows 500 and 650 rows returned, the first 500 are kept and IsMaxRows is set.
             If dt.Rows.Count > cacheItem.MaxRows Then
               cacheItem.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+              dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
             End If
 
             cacheItem.MasterData = dt
