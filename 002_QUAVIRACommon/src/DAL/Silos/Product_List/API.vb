@@ -79,8 +79,11 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
       Try
 
         ' Expired items are dropped first, so the lookup below can never return stale data.
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        Dim taken As CacheItem = Nothing
+        For i As Integer = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(taken) Then
+            If taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
+          End If
         Next
 
         ' Latest expiry is checked first, so the freshest matching item wins. The loop stops at
@@ -212,7 +215,7 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
             ' That flag then restricts this item to exact-match reuse.
             If dt.Rows.Count > cacheItem.MaxRows Then
               cacheItem.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+              dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
             End If
 
             cacheItem.MasterData = dt
