@@ -83,9 +83,10 @@ Namespace DAL.Silos.Product_Search
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 'remove expired cache items
-                For Each ExpiredItem As CacheItem In CacheItemList.Where(
-                   Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(ExpiredItem)
+                For TakeCount As Integer = 1 To CacheItemList.Count
+                    Dim TakenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(TakenItem) AndAlso
+                       TakenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(TakenItem)
                 Next
 
                 'get latest unexpired cache item
