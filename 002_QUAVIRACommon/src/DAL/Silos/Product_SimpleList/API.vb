@@ -54,9 +54,11 @@ Public Class API
 
             'expired Cache (based soely on expiration date, without considering LINQ). 
             'This prevents the cache from infinitely growing in size.
-            For Each expired As CacheItem In (From item In CacheItemList
-                                              Where item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expired)
+            Dim pending As Integer = CacheItemList.Count
+            For i As Integer = 1 To pending
+                Dim taken As CacheItem = Nothing
+                If Not CacheItemList.TryTake(taken) Then Exit For
+                If taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'unexpired cache
@@ -128,7 +130,7 @@ Public Class API
                     ' is flagged, so it is reused only for identical filters.
                     If count > cacheEntry.MaxRows Then
                         cacheEntry.IsMaxRows = True
-                        dt = dt.AsEnumerable().Take(CType(cacheEntry.MaxRows, Integer)).CopyToDataTable()
+                        dt = If(CType(cacheEntry.MaxRows, Integer) > 0, dt.AsEnumerable().Take(CType(cacheEntry.MaxRows, Integer)).CopyToDataTable(), dt.Clone())
                     End If
 
                     cacheEntry.MasterData = dt
