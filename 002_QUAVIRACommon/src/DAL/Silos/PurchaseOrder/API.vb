@@ -51,8 +51,9 @@ Public Class API
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
 
-      For Each itemToFlush In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(itemToFlush)
+      For flushIndex As Integer = 1 To CacheItemList.Count
+        Dim itemToFlush As CacheItem = Nothing
+        If CacheItemList.TryTake(itemToFlush) AndAlso itemToFlush.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(itemToFlush)
       Next
 
       '-----------------------------------------------------------
