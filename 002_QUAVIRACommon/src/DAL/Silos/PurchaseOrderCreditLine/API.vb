@@ -50,9 +50,10 @@ Public Class API
 		LastActivityDateTime = Now
 		Try
 
-			For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Now)
+			For n As Integer = CacheItemList.Count To 1 Step -1
 				Dim takenItem As CacheItem = Nothing
-				CacheItemList.TryTake(takenItem)
+				If Not CacheItemList.TryTake(takenItem) Then Exit For
+				If takenItem.ExpiryDateTime > Now Then CacheItemList.Add(takenItem)
 			Next
 
 			' Items with the latest expiry are checked first, so the most recently fetched match
@@ -120,7 +121,7 @@ Public Class API
 					' the first 1,000 and sets IsMaxRows.
 					If dtRowCount > ci.MaxRows Then
 						ci.IsMaxRows = True
-						dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable()
+						dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable(), dt.Clone())
 					End If
 
 					ci.MasterData = dt
