@@ -59,9 +59,17 @@ Partial Public Class API
         Try
 
             ' delete expired data
-            For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
-            Next
+            Dim purgeTime As DateTime = DateTime.Now
+            If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= purgeTime) Then
+                Dim liveItems As New List(Of CacheItem)
+                Dim taken As CacheItem = Nothing
+                While CacheItemList.TryTake(taken)
+                    If taken.ExpiryDateTime > purgeTime Then liveItems.Add(taken)
+                End While
+                For Each liveItem As CacheItem In liveItems
+                    CacheItemList.Add(liveItem)
+                Next
+            End If
 
             ' check for cached data
             For Each item As CacheItem In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
@@ -132,7 +140,7 @@ Partial Public Class API
                         ' Example: MaxRows 500 with 620 rows returned caches 500 rows, and
                         ' HandleDALIsMaxRows is invoked before returning.
                         CacheItem.IsMaxRows = True
-                        data = data.AsEnumerable().Take(CacheItem.MaxRows).CopyToDataTable
+                        data = If(CacheItem.MaxRows > 0, data.AsEnumerable().Take(CacheItem.MaxRows).CopyToDataTable, data.Clone())
                     End If
 
                     ' set data
