@@ -44,8 +44,12 @@ Public Class API
 
 
             ' Expired items are removed before the lookup, so a stale item can never be matched.
-            For Each itemCache In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(itemCache)
+            Dim expiryCheckTime = DateTime.Now
+            For takeCount = 1 To CacheItemList.Count
+                Dim itemCache As CacheItem = Nothing
+                If CacheItemList.TryTake(itemCache) AndAlso itemCache.ExpiryDateTime > expiryCheckTime Then
+                    CacheItemList.Add(itemCache)
+                End If
             Next
 
             ' Items with the latest expiry are tried first, so the newest matching load wins.
@@ -123,7 +127,7 @@ Public Class API
                         ' IsMaxRows.
                         If rowCount > cacheItemInstance.MaxRows Then
                             cacheItemInstance.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(cacheItemInstance.MaxRows.Value).CopyToDataTable
+                            dt = If(cacheItemInstance.MaxRows.Value > 0, dt.AsEnumerable.Take(cacheItemInstance.MaxRows.Value).CopyToDataTable, dt.Clone())
                         End If
 
                         cacheItemInstance.MasterData = dt
