@@ -62,6 +62,9 @@ Public Class API
       ' the caches are still expired.
       Try
 
+        'clear information messages
+        _infoMessage = New System.Text.StringBuilder
+
         'open the connection
         If Not _let.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(_let.ConnectionError)
 
@@ -73,9 +76,6 @@ Public Class API
 
         'add parameters and execute stored proc
         sqlCmd.Parameters.AddRange(cmdParms.ToArray)
-
-        'clear information messages
-        _infoMessage = New System.Text.StringBuilder
 
         'add event to capture print statement information messages
         AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
