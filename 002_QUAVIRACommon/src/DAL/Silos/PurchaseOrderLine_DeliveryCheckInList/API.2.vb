@@ -25,7 +25,7 @@ Public Class API
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return GetCache(id) IsNot Nothing
+			Return CacheItemList.Any(Function(item) item.CacheItemID = id)
 		End Get
 	End Property
 
@@ -51,8 +51,8 @@ Public Class API
 	''' Return cacheItem for specific ID
 	''' </summary>
 	Private Function GetCache(ByVal id As Long) As CacheItem
-		' Single throws when no entry or more than one entry has the ID, so every property above
-		' throws in those cases too.
+		' Single throws when no entry or more than one entry has the ID, so CacheExpires and
+		' CacheAge throw in those cases too.
 		Return CacheItemList.Where(Function(item) item.CacheItemID = id).Single
 	End Function
 End Class
