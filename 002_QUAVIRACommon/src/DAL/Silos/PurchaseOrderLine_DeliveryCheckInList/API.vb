@@ -45,8 +45,9 @@ Public Class API
     Try
 
       'clear any old items from the cache
-      For Each item As CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= System.DateTime.Now)
-        CacheItemList.TryTake(item)
+      For pass As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(taken)
       Next
       ' Newest expiry first, so when several cached items fit the request, the most recently
       ' fetched one is reused.
@@ -110,7 +111,7 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
           ' first 500 rows are kept and cached.
           If totalRows > result.MaxRows Then
             result.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+            dt = If(result.MaxRows > 0, dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable, dt.Clone())
           End If
 
           'update the result
