@@ -46,9 +46,9 @@ Public Class API
 
 		Try
 			' Remove expired cache items
-			Dim expiredItem As CacheItem
-			For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Now)
-				CacheItemList.TryTake(expiredItem)
+			Dim expiredItem As CacheItem = Nothing
+			For itemIndex As Integer = 1 To CacheItemList.Count
+				If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Now Then CacheItemList.Add(expiredItem)
 			Next
 
 			' Look for a matching cache item
@@ -115,7 +115,7 @@ Public Class API
 						' is truncated.
 						If dataTable.Rows.Count > resultItem.MaxRows Then
 							resultItem.IsMaxRows = True
-							dataTable = dataTable.AsEnumerable.Take(resultItem.MaxRows.Value).CopyToDataTable
+							dataTable = If(resultItem.MaxRows.Value > 0, dataTable.AsEnumerable.Take(resultItem.MaxRows.Value).CopyToDataTable, dataTable.Clone())
 						End If
 
 						resultItem.MasterData = dataTable
