@@ -54,8 +54,11 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
 
       Try
         'Remove any expired cacheItems ---------------------------------
-        For Each expiredItem In (From item In CacheItemList Where (item.ExpiryDateTime <= Date.Now))
-          CacheItemList.TryTake(expiredItem)
+        For takeIndex = 1 To CacheItemList.Count
+          Dim takenItem As CacheItem = Nothing
+          If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then
+            CacheItemList.Add(takenItem)
+          End If
         Next
 
         'Look for cached values matching parameters --------------------
@@ -141,7 +144,7 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
             ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and sets IsMaxRows.
             If rowCount > cacheEntry.MaxRows Then
               cacheEntry.IsMaxRows = True
-              DT = DT.AsEnumerable.Take(cacheEntry.MaxRows).CopyToDataTable
+              DT = If(cacheEntry.MaxRows > 0, DT.AsEnumerable.Take(cacheEntry.MaxRows).CopyToDataTable, DT.Clone())
             End If
             cacheEntry.MasterData = DT
 
@@ -275,15 +278,16 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
 
         Try
           With newCacheItem
-            ' The query is deferred, so errors in reading rows, such as a missing column, are
-            ' raised by Count or CopyToDataTable below and not caught here. A filter left as
-            ' Nothing passes every row. A row whose column is DBNull never matches a set filter.
+            ' ToList runs the query inside the Try, so errors in reading rows, such as a missing
+            ' column, are wrapped there. A filter left as Nothing passes every row. A row whose
+            ' column is DBNull never matches a set filter.
             lCollection = From row As DataRow In Me.MasterData
                           Where If(.PurchaseOrderNo.HasValue, .PurchaseOrderNo.HasValue AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERNO) = .PurchaseOrderNo, True) _
                             AndAlso If(.SupplierID.HasValue, .SupplierID.HasValue AndAlso row.Field(Of Integer?)(Fields.SUPPLIERID) = .SupplierID, True)
                           Select row
 
           End With
+            lCollection = lCollection.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for PurchaseOrderLine_StockReturnList", ex)
         End Try
