@@ -44,8 +44,10 @@ Public Class API
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
 
-      For Each itemToFlush In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(itemToFlush)
+      For flushIndex As Integer = 1 To CacheItemList.Count
+        Dim itemToFlush As CacheItem = Nothing
+        If Not CacheItemList.TryTake(itemToFlush) Then Exit For
+        If itemToFlush.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(itemToFlush)
       Next
 
       '-----------------------------------------------------------
