@@ -64,6 +64,8 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
         Try
 
+          _infoMessage = New StringBuilder
+
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
             ' Caught by the general handler below, so a connection failure is returned in the
@@ -77,8 +79,6 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(244)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
-
-          _infoMessage = New StringBuilder
 
           ' Attached before ExecuteNonQuery so informational messages the procedure sends while it
           ' runs are collected.
