@@ -54,6 +54,10 @@ Public Class API
                 Dim cmdObj As New SqlClient.SqlCommand
                 Dim _startTime As Long = Date.Now.Ticks
 
+                ' Assigned before the handler is attached, so messages raised during
+                ' ExecuteNonQuery have a builder to go into.
+                _infoMessage = New Text.StringBuilder
+
                 Try
                 
                     If Not ConnObj.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -67,10 +71,6 @@ Public Class API
                         cmdObj.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13371)
                         cmdObj.CommandText = .ProcName
                         cmdObj.Parameters.AddRange(_fiParameters.ToArray)
-                    
-                        ' Assigned before the handler is attached, so messages raised during
-                        ' ExecuteNonQuery have a builder to go into.
-                        _infoMessage = New Text.StringBuilder
                 
                         AddHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     
