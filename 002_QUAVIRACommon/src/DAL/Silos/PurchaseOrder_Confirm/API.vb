@@ -65,6 +65,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
         Dim cmd As New SqlClient.SqlCommand
         ' Captured before connecting, so the time passed to Finalise includes connection setup.
         Dim tick As Long = Now.Ticks
+        _infoMessage = New Text.StringBuilder
         Try
 
           ' A failed open becomes an exception so the general Catch records it in the result like
@@ -80,7 +81,6 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
           cmd.CommandText = ProcResult.ProcName
           cmd.Parameters.AddRange(params.ToArray)
 
-          _infoMessage = New Text.StringBuilder
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
           ProcResult.Finalise(result, tick, Nothing, Nothing, Nothing, False)
