@@ -81,9 +81,9 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove expired items
-                Dim toDrop As CacheItem
-                For Each item In (From item1 In CacheItemList Where item1.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(toDrop)
+                Dim toDrop As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(toDrop) AndAlso toDrop.ExpiryDateTime > Date.Now Then CacheItemList.Add(toDrop)
                 Next
 
                 ' Get the requested item from the local cache, if present, otherwise from the database
@@ -194,8 +194,7 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                             ' For example, with MaxRows 500 a read of 620 rows keeps the first 500
                             ' and flags the item; exactly 500 rows is not flagged. A MaxRows of
                             ' Nothing makes this test False, so nothing is trimmed. With MaxRows
-                            ' 0, any rows leave Take with nothing to copy, and CopyToDataTable
-                            ' then throws.
+                            ' 0, any rows leave an empty table with the same columns.
                             If rowCount > newCacheItem.MaxRows Then
                                 ' Yes
 
@@ -203,7 +202,7 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                                 newCacheItem.IsMaxRows = True
 
                                 ' Trim the data table down to the max length
-                                dt = dt.AsEnumerable.Take(newCacheItem.MaxRows.Value).CopyToDataTable
+                                dt = If(newCacheItem.MaxRows.Value > 0, dt.AsEnumerable.Take(newCacheItem.MaxRows.Value).CopyToDataTable, dt.Clone())
 
                             End If
 
