@@ -38,10 +38,11 @@ Public Class API
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Clear out any expired cache items
-            For Each item In (From cached In CacheItemList Where Date.Compare(cached.ExpiryDateTime, DateTime.Now) <= 0)
+            For i As Integer = 1 To CacheItemList.Count
                 ' An entry whose expiry equals the current time already counts as expired, since
                 ' Compare returns 0.
-                CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso Date.Compare(taken.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(taken)
             Next
 
             'Find a match on cache items order by Latest First
@@ -126,7 +127,7 @@ Public Class API
                         'Maximum number of rows exceeded
                         If iTable.Rows.Count > r.MaxRows Then
                             r.IsMaxRows = True
-                            iTable = iTable.AsEnumerable.Take(r.MaxRows).CopyToDataTable
+                            iTable = If(r.MaxRows > 0, iTable.AsEnumerable.Take(r.MaxRows).CopyToDataTable, iTable.Clone())
                         End If
 
                         r.MasterData = iTable
