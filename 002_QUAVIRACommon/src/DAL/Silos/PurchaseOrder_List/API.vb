@@ -68,8 +68,8 @@ Namespace DAL.Silos.PurchaseOrder_List
       Try
         ' Remove stale cache records
         Dim RemoveCache As CacheItem
-        For Each item In Me.CacheItemList.Where(Function(cacheEntry) cacheEntry.ExpiryDateTime <= Date.Now())
-          Me.CacheItemList.TryTake(RemoveCache)
+        For i = 1 To Me.CacheItemList.Count
+          If Me.CacheItemList.TryTake(RemoveCache) AndAlso RemoveCache.ExpiryDateTime > Date.Now() Then Me.CacheItemList.Add(RemoveCache)
         Next
 
         ' Search all cache for a potential match
@@ -173,7 +173,7 @@ Namespace DAL.Silos.PurchaseOrder_List
               ' the first 500 are kept in procedure order and the item is flagged.
               If CacheItem.MaxRows IsNot Nothing AndAlso DTRowCount > CacheItem.MaxRows Then
                 CacheItem.IsMaxRows = True
-                MSMasterData = MSMasterData.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable
+                MSMasterData = If(CacheItem.MaxRows.Value > 0, MSMasterData.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable, MSMasterData.Clone())
               End If
               CacheItem.MasterData = MSMasterData
 
