@@ -55,6 +55,7 @@ Public Class API
             Dim myCmd As New SqlCommand
 
             Dim startTicks As Int64 = Date.Now.Ticks
+            _infoMessage = New Text.StringBuilder
 
             Try
 
@@ -73,7 +74,6 @@ Public Class API
 
                 ' The handler is attached before ExecuteNonQuery, so low-severity server messages
                 ' such as PRINT output raised during the procedure are collected.
-                _infoMessage = New Text.StringBuilder
                 AddHandler myCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 '### Now perform the Execution of the Proc
