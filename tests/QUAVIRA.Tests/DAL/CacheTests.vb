@@ -46,4 +46,18 @@ Public Class CacheTests
         Assert.Empty(dataLayer.Config.CacheItemList)
     End Sub
 
+    <Fact>
+    Public Sub AnExpiredItemBehindALiveOneIsPurgedAndTheLiveOneServed()
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+        Dim table As New DataTable
+        dataLayer.Address.CacheItemList.Add(New Common.DAL.Silos.Address.CacheItem(1) With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = 600})
+        dataLayer.Address.CacheItemList.Add(New Common.DAL.Silos.Address.CacheItem(2) With {.MasterData = table, .CacheItemID = 2, .CacheExpiryMins = 0})
+
+        Dim result = dataLayer.Address.Get(1)
+
+        Assert.True(result.Success)
+        Assert.Equal(1L, result.CacheItemID)
+        Assert.Equal(1L, Assert.Single(dataLayer.Address.CacheItemList).CacheItemID)
+    End Sub
+
 End Class
