@@ -43,9 +43,9 @@ Namespace DAL.Silos.ActionFilter
 			' was never shown.
 			Try
 				' Remove expired items
-				For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-					Dim removed As CacheItem = Nothing
-					CacheItemList.TryTake(removed)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Get current data in descending order by ExpiryDateTime
@@ -84,7 +84,7 @@ Namespace DAL.Silos.ActionFilter
 						' of 500 keep the first 500 and set IsMaxRows.
 						If dt.Rows.Count > result.MaxRows Then
 							result.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+							dt = If(result.MaxRows > 0, dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable, dt.Clone())
 						End If
 						result.MasterData = dt
 
