@@ -41,9 +41,9 @@ Namespace DAL.Silos.ActionPriority
 			' the cache.
 			Try
 				' Remove expired items
-				For Each item In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-					Dim removed As CacheItem = Nothing
-					CacheItemList.TryTake(removed)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 				Next
 
 				' Get current data in descending order by ExpiryDateTime
@@ -82,7 +82,7 @@ Namespace DAL.Silos.ActionPriority
 						' 200 keep 200 and set IsMaxRows for the handler.
 						If dt.Rows.Count > result.MaxRows Then
 							result.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable
+							dt = If(result.MaxRows > 0, dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable, dt.Clone())
 						End If
 						result.MasterData = dt
 
