@@ -39,8 +39,10 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
             Dim userUID As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
-                For Each item In (From ci In CacheItemList
-                                  Where ci.ExpiryDateTime <= (Now)) : CacheItemList.TryTake(item) : Next
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
+                Next
                 ' The match with the latest expiry wins. Capped items are reused as they are.
                 For Each item In (From ci In CacheItemList
                                   Order By ci.ExpiryDateTime Descending)
@@ -90,7 +92,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
                         ' with a MaxRows of 200 and 250 rows, 200 are kept.
                         If v > ret.MaxRows Then
                             ret.IsMaxRows = True
-                            DT = DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable
+                            DT = If(ret.MaxRows > 0, DT.AsEnumerable.Take(ret.MaxRows).CopyToDataTable, DT.Clone())
                         End If
                         ret.MasterData = DT
                         CacheItemList.Add(ret)
