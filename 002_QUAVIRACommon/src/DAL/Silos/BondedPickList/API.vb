@@ -61,10 +61,9 @@ Public Class API
         Try
 
             'Remove any cache items that has expired
-            Dim toDelete = From item In CacheItemList
-                           Where item.ExpiryDateTime <= Date.Now
-            For Each dItem In toDelete
-                CacheItemList.TryTake(dItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Get the first successful cache item ordered by ExpiryDateTime, ensuring succesful caches take preference
@@ -124,10 +123,9 @@ Public Class API
                     'Check if too many rows are being returned, and if so, don't return all rows, just the allowable amount
                     If rowCount > masterCacheItem.MaxRows Then
                         ' Example: MaxRows 500 with 750 rows fetched keeps the first 500. A
-                        ' MaxRows of zero or less leaves no rows, and CopyToDataTable then throws,
-                        ' failing the load.
+                        ' MaxRows of zero or less keeps an empty table with the same columns.
                         masterCacheItem.IsMaxRows = True
-                        tblDB = tblDB.AsEnumerable.Take(masterCacheItem.MaxRows).CopyToDataTable
+                        tblDB = If(masterCacheItem.MaxRows > 0, tblDB.AsEnumerable.Take(masterCacheItem.MaxRows).CopyToDataTable, tblDB.Clone())
                     End If
 
                     ' Only a completed Fill reaches here, so a failed load is never added to the
