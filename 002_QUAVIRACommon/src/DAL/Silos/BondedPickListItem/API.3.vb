@@ -29,9 +29,10 @@ Namespace DAL.Silos.BondedPickListItem
 
         '-------------------------------------------------------------------------------
         '-> Clear any expired cache entries in this cache list.
-        For Each cachedItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+        For i As Integer = 1 To CacheItemList.Count
           ' Expired entries leave only here, so CacheExists still counts them until the next Get.
-          CacheItemList.TryTake(cachedItem)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         '-------------------------------------------------------------------------------
 
@@ -86,11 +87,11 @@ Namespace DAL.Silos.BondedPickListItem
               sqlDA.Fill(dt)
               dt.EndLoadData()
               ' Every row is fetched before the cap applies. With MaxRows 500 and 620 rows, only
-              ' the first 500 are kept and IsMaxRows is set. A MaxRows of 0 makes CopyToDataTable
-              ' throw.
+              ' the first 500 are kept and IsMaxRows is set. A MaxRows of 0 keeps an empty table
+              ' with the same columns.
               If dt.Rows.Count > resultItem.MaxRows Then
                 resultItem.IsMaxRows = True
-                dt = dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable
+                dt = If(resultItem.MaxRows > 0, dt.AsEnumerable.Take(resultItem.MaxRows).CopyToDataTable, dt.Clone())
               End If
               resultItem.MasterData = dt
               ' Only a completed load gets here, so failed loads are never cached.
