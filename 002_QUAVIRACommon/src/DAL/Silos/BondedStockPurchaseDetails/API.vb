@@ -46,8 +46,9 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
             Try
 
                 'Remove anything which has expired first
-                For Each itemToRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(itemToRemove)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As BondedStockPurchaseDetails.CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so when several cached items match, the one that lasts
@@ -133,7 +134,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                         If rowCount > cacheItem.MaxRows Then
                             cacheItem.IsMaxRows = True
 
-                            dataTable = (From row In dataTable.AsEnumerable.Take(cacheItem.MaxRows)).CopyToDataTable
+                            dataTable = If(cacheItem.MaxRows > 0, (From row In dataTable.AsEnumerable.Take(cacheItem.MaxRows)).CopyToDataTable, dataTable.Clone())
                         End If
 
                         cacheItem.MasterData = dataTable
@@ -238,6 +239,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                            Where
                                (If(cacheItem.LocationID IsNot Nothing, row.Field(Of Integer?)(Fields.LOCATIONID) = cacheItem.LocationID, True))
                            Select row
+                    rows = rows.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for BondedStockPurchaseDetails", ex)
