@@ -67,9 +67,9 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
             Try
 
                 ' Remove all expired cache items
-                For Each item In (From item1 In CacheItemList Where item1.ExpiryDateTime <= DateTime.Now)
-                    ' Try to remove an item from the list for each expired item
-                    Dim removedItem As CacheItem = Nothing : CacheItemList.TryTake(removedItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Check if existing item is in cache list, if not Fetch the data...
@@ -180,7 +180,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         ' 500 in procedure order.
                         If rows > cacheItem.MaxRows Then
                             cacheItem.IsMaxRows = True
-                            dt = (From row In dt).Take(cacheItem.MaxRows).CopyToDataTable
+                            dt = If(cacheItem.MaxRows > 0, (From row In dt).Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         ' Set the fetched data as the Master Data
