@@ -32,8 +32,9 @@ Namespace DAL.Silos.BondedStockSummary
       Try
 
         ' clean out any expired cache items
-        For Each oItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(oItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' Latest expiry first, so the most recently loaded entry wins when several match.
@@ -113,7 +114,7 @@ Namespace DAL.Silos.BondedStockSummary
             ' and keeps the first 500; exactly 500 rows is not flagged.
             If rowCount > _cacheItem.MaxRows Then
               _cacheItem.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(_cacheItem.MaxRows).CopyToDataTable
+              dt = If(_cacheItem.MaxRows > 0, dt.AsEnumerable.Take(_cacheItem.MaxRows).CopyToDataTable, dt.Clone())
             End If
 
             ' set the masterdata property of the cacheitem which also caches it for future use
