@@ -41,8 +41,9 @@ Public Class API
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Cache cleanup - expired items:
-            For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Cache lookup:
@@ -95,11 +96,11 @@ Public Class API
                     dt.EndLoadData()
                     Dim rowCount As Integer = dt.Rows.Count
                     ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept
-                    ' and IsMaxRows is set. If MaxRows is 0 or less, Take yields nothing,
-                    ' CopyToDataTable throws, and the general catch records the failure.
+                    ' and IsMaxRows is set. If MaxRows is 0 or less, an empty table with the
+                    ' same columns is kept.
                     If rowCount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                        dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
                     End If
                     cacheItem.MasterData = dt
                     ' The item is cached only after the fill succeeds, so a failed query is
