@@ -37,8 +37,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now()
         Try
             'Remove old entries from the cache
-            For Each oldItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                Me.CacheItemList.TryTake(oldItem)
+            For i As Integer = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
             Next
             'Check in-memory
             For Each oldItem In Me.CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -87,11 +88,10 @@ Public Class API
                     adp.Fill(dt)
                     dt.EndLoadData()
                     ' With MaxRows 500 and 520 rows, the first 500 are kept. With MaxRows 0 and
-                    ' any rows, CopyToDataTable throws on the empty result, and the Catch records
-                    ' it.
+                    ' any rows, an empty table with the same columns is kept.
                     If (dt.Rows.Count > sqlItem.MaxRows) Then
                         sqlItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(CInt(sqlItem.MaxRows)).CopyToDataTable
+                        dt = If(CInt(sqlItem.MaxRows) > 0, dt.AsEnumerable.Take(CInt(sqlItem.MaxRows)).CopyToDataTable, dt.Clone())
                     End If
 
                     'Add data to the latest approach object
