@@ -48,9 +48,9 @@ Public Class API
 
         Try
             ' Clear any expired cache items from the cache list.
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                Dim removedItem As CacheItem
-                CacheItemList.TryTake(removedItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Latest expiry first, so the most recently loaded match wins.
@@ -114,7 +114,7 @@ Public Class API
                     ' 1200 rows with MaxRows 1000 keeps the first 1000 and sets IsMaxRows.
                     If dt.Rows.Count > currentCacheItem.MaxRows Then
                         currentCacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(currentCacheItem.MaxRows).CopyToDataTable
+                        dt = If(currentCacheItem.MaxRows > 0, dt.AsEnumerable.Take(currentCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                     End If
 
                     currentCacheItem.MasterData = dt
