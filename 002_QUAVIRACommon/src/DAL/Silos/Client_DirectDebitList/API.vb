@@ -35,9 +35,9 @@ Namespace DAL.Silos.Client_DirectDebitList
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove old cache entries
-                For Each i In CacheItemList.Where(Function(s) s.ExpiryDateTime <= DateTime.Now)
-                    Dim x As CacheItem
-                    CacheItemList.TryTake(x)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Find first valid cached item
@@ -108,11 +108,10 @@ Namespace DAL.Silos.Client_DirectDebitList
 
                         Dim totalRows = dt.Rows.Count
                         ' E.g. MaxRows 500 and 620 rows: the first 500 are kept and IsMaxRows is
-                        ' set. With MaxRows 0, CopyToDataTable gets no rows and throws into the
-                        ' general catch.
+                        ' set. With MaxRows 0, an empty table with the same columns is kept.
                         If totalRows > item.MaxRows Then
                             item.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+                            dt = If(item.MaxRows > 0, dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable, dt.Clone())
                         End If
                         item.MasterData = dt
 
