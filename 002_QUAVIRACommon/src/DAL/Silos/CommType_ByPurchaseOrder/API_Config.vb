@@ -92,10 +92,9 @@ Namespace DAL.Silos.Config
             Try
 
                 ' remove any expired items
-                For Each item In (From item1 As CacheItem In CacheItemList
-                                  Where item1.ExpiryDateTime <= DateTime.Now)
-                    Dim removedItem As CacheItem = Nothing
-                    CacheItemList.TryTake(removedItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Takes the item with the latest expiry. When the list is empty, cacheItem stays
@@ -156,7 +155,7 @@ Namespace DAL.Silos.Config
                         ' keeps rows 1 to 500.
                         If cacheItem.MaxRows IsNot Nothing AndAlso dtRowCount > cacheItem.MaxRows Then
                             cacheItem.IsMaxRows = True
-                            dt = dt.AsEnumerable().Take(cacheItem.MaxRows).CopyToDataTable
+                            dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable().Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         ' The item is added to the cache only after a successful fill. A failed
