@@ -39,8 +39,9 @@ Namespace DAL.Silos.ContactLogStatus
             Try
                 'First remove all expired cache items
 
-                For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Now)
-                    CacheItemList.TryTake(item)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Takes the item with the latest expiry, which is the most recently loaded one.
@@ -81,7 +82,7 @@ Namespace DAL.Silos.ContactLogStatus
                         ' rows with MaxRows 1,000 leaves 1,000 rows and IsMaxRows True.
                         If CountFromSQL > Result.MaxRows Then
                             Result.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(Result.MaxRows).CopyToDataTable
+                            dt = If(Result.MaxRows > 0, dt.AsEnumerable.Take(Result.MaxRows).CopyToDataTable, dt.Clone())
                         End If
                         Result.MasterData = dt
                         ' The item is cached before Finalise, so an exception raised before this
