@@ -54,6 +54,7 @@ Public Class CacheItem
 		If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
 			Try
 				rows = From row As DataRow In Me.MasterData Where (item.IsActive = False OrElse (item.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) Select row
+				rows = rows.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for CreditType_SalesOrderAction", ex)
 			End Try
@@ -99,9 +100,9 @@ Public Class API
 
 		RENNONOR.LastActivityDateTime = Date.Now()
 		Try
-			For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now())
-				Dim tmp_item As CacheItem
-				CacheItemList.TryTake(tmp_item)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then CacheItemList.Add(taken)
 			Next
 			' Newest first. A truncated item is reused only when its IsActive matches, since the
 			' cut-off rows depend on the filter used for the load.
@@ -149,7 +150,7 @@ Public Class API
 					' value.
 					If rowCount > cacheItem.MaxRows Then
 						cacheItem.IsMaxRows = True
-						dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+						dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
 					End If
 					cacheItem.MasterData = dt
 					' Any exception above skips this line, so only a fully loaded table enters the
