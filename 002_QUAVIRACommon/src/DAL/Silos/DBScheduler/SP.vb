@@ -37,9 +37,9 @@ Namespace DAL.Silos.DBScheduler
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                For Each item As CacheItem In CacheItemList.Where(Function(i) Date.Compare(i.ExpiryDateTime, Date.Now) <= 0)
-                    Dim RemovedItem As CacheItem
-                    CacheItemList.TryTake(RemovedItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso Date.Compare(taken.ExpiryDateTime, Date.Now) > 0 Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so when several items match, the one that expires last is
@@ -107,7 +107,7 @@ Namespace DAL.Silos.DBScheduler
                             ' IsMaxRows is set.
                             If LoadedRows > CacheItem.MaxRows Then
                                 CacheItem.IsMaxRows = True
-                                Datatable = Datatable.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable
+                                Datatable = If(CacheItem.MaxRows.Value > 0, Datatable.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable, Datatable.Clone())
                             End If
                             CacheItem.MasterData = Datatable
 
