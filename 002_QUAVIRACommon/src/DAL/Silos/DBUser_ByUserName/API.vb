@@ -34,9 +34,9 @@ Namespace DAL.Silos.DBUser_ByUserName
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				' Delete expired cache items
-				For Each item As CacheItem In (From item_ As CacheItem In Me.CacheItemList _
-												Where item_.ExpiryDateTime <= Date.Now)
-					Me.CacheItemList.TryTake(item)
+				For i As Integer = 1 To Me.CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
 				Next
 				' Find most recent match
 				For Each userCI As CacheItem In (From userCI_ As CacheItem In Me.CacheItemList _
