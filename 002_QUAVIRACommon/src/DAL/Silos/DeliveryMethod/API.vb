@@ -69,14 +69,10 @@ Public Class API
 
         Try
 
-            ' The comparison is <=, so an entry whose expiry equals the current time counts as
-            ' expired.
-            For Each cacheItemtoDelete In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= DateTime.Now)
-
-                Dim x As CacheItem = Nothing
-
-                CacheItemList.TryTake(x)
-
+            ' An entry whose expiry equals the current time counts as expired.
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Entries are searched latest expiry first, so when several entries match, the most
@@ -167,9 +163,9 @@ Public Class API
 
                         item.IsMaxRows = True
 
-                        ' CopyToDataTable throws on an empty sequence, so if MaxRows is zero or
-                        ' less and any rows came back, the fetch ends in the general Catch.
-                        masterTable = masterTable.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+                        ' If MaxRows is zero or less and any rows came back, an empty table
+                        ' with the same columns is kept.
+                        masterTable = If(item.MaxRows > 0, masterTable.AsEnumerable.Take(item.MaxRows).CopyToDataTable, masterTable.Clone())
 
                     End If
 
