@@ -46,8 +46,9 @@ Namespace DAL.Silos.EventLog_Sage
             Try
 
                 ' An item whose ExpiryDateTime equals the current time already counts as expired.
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Picks the item that expires last. With an empty list the new item keeps
                 ' MasterData Nothing and the database is queried.
@@ -86,12 +87,11 @@ Namespace DAL.Silos.EventLog_Sage
                         sqlDT.EndLoadData()
                         Dim _actualrows = sqlDT.Rows.Count
                         ' Keeps the first MaxRows rows and flags truncation, e.g. 1,200 rows with
-                        ' MaxRows 1,000 caches rows 1 to 1,000. A MaxRows below one leaves Take
-                        ' empty, and CopyToDataTable throws on an empty sequence, ending in the
-                        ' general exception branch.
+                        ' MaxRows 1,000 caches rows 1 to 1,000. A MaxRows below one keeps an
+                        ' empty table with the same columns.
                         If _actualrows > processrslt.MaxRows Then
                             processrslt.IsMaxRows = True
-                            sqlDT = sqlDT.AsEnumerable.Take(processrslt.MaxRows).CopyToDataTable
+                            sqlDT = If(processrslt.MaxRows > 0, sqlDT.AsEnumerable.Take(processrslt.MaxRows).CopyToDataTable, sqlDT.Clone())
                         End If
                         processrslt.MasterData = sqlDT
                         ' Reached only after a successful fill, so failed loads never enter the
