@@ -41,8 +41,9 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
             Try
 
                 ' An item whose ExpiryDateTime equals the current time already counts as expired.
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
                 ' Takes the item that expires last; with none left, MasterData stays Nothing and
                 ' the database is queried.
@@ -79,10 +80,10 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                         sqlDT.EndLoadData()
                         Dim _actualrows = sqlDT.Rows.Count
                         ' E.g. 500 rows with MaxRows 200 keeps the first 200 and sets IsMaxRows. A
-                        ' MaxRows below one makes CopyToDataTable throw on the empty sequence.
+                        ' MaxRows below one keeps an empty table with the same columns.
                         If _actualrows > processrslt.MaxRows Then
                             processrslt.IsMaxRows = True
-                            sqlDT = sqlDT.AsEnumerable.Take(processrslt.MaxRows).CopyToDataTable
+                            sqlDT = If(processrslt.MaxRows > 0, sqlDT.AsEnumerable.Take(processrslt.MaxRows).CopyToDataTable, sqlDT.Clone())
                         End If
                         processrslt.MasterData = sqlDT
                         ' Only a successful fill is cached.
