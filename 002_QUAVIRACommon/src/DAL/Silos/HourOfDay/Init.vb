@@ -42,9 +42,9 @@ Public Class API
 
 
             'Remove any expired cacheID's
-            For Each expiredItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                Dim temp As CacheItem = Nothing
-                CacheItemList.TryTake(temp)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
 
@@ -99,7 +99,7 @@ Public Class API
                     ' nothing is trimmed.
                     If rowCnt > returnData.MaxRows Then
                         returnData.IsMaxRows = True
-                        dt = dt.AsEnumerable().Take(returnData.MaxRows.Value).CopyToDataTable()
+                        dt = If(returnData.MaxRows.Value > 0, dt.AsEnumerable().Take(returnData.MaxRows.Value).CopyToDataTable(), dt.Clone())
                     End If
 
                     returnData.MasterData = dt
