@@ -32,9 +32,9 @@ Namespace DAL.Silos.Location
       Try
 
         ' ### remove expired cache items
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          Dim tempItem As CacheItem = Nothing
-          CacheItemList.TryTake(tempItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         ' ### try getting a result from the cache
@@ -110,9 +110,8 @@ Namespace DAL.Silos.Location
             ' 500 and set IsMaxRows.
             If rows > cacheItem.MaxRows Then
               cacheItem.IsMaxRows = True
-              ' CopyToDataTable throws on an empty sequence, so a MaxRows of 0 with any rows ends
-              ' in the general catch as a failed lookup.
-              dstSQL = dstSQL.AsEnumerable().Take(cacheItem.MaxRows.Value).CopyToDataTable()
+              ' A MaxRows of 0 with any rows keeps an empty table with the same columns.
+              dstSQL = If(cacheItem.MaxRows.Value > 0, dstSQL.AsEnumerable().Take(cacheItem.MaxRows.Value).CopyToDataTable(), dstSQL.Clone())
             End If
 
             ' associate the results with the cache item
