@@ -35,8 +35,9 @@ Namespace DAL.Silos.Location_List
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'Handle any expired results
-        For Each itemRemoving As CacheItem In (From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(itemRemoving)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         'Search for any match returning the most recent one first
         For Each item As CacheItem In (From ci As CacheItem In CacheItemList Order By ci.ExpiryDateTime Descending)
