@@ -45,9 +45,9 @@ Namespace DAL.Silos.Movement
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
       Try
-        For Each item In CacheItemList.Where(Function(i As CacheItem) i.ExpiryDateTime <= Date.Now)
-          Dim outItem As CacheItem
-          CacheItemList.TryTake(outItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' Live entries are checked latest expiry first, and the first entry that passes is used.
         For Each item In CacheItemList.OrderByDescending(Function(i As CacheItem) i.ExpiryDateTime)
