@@ -96,8 +96,9 @@ Public Class API
     Try
 
       'First remove any expired
-      For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(item)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
       Next
 
       'See if this query (including parameters) has already been run and cached
@@ -220,7 +221,7 @@ Public Class API
             If rowcount > .MaxRows Then
               .IsMaxRows = True
               'We have more rows than we want to return, so return only rows up to the max
-              dt = dt.AsEnumerable.Take(.MaxRows).CopyToDataTable()
+              dt = If(.MaxRows > 0, dt.AsEnumerable.Take(.MaxRows).CopyToDataTable(), dt.Clone())
             End If
 
             ' Set before caching, so every cached entry has data and is never refetched by the
