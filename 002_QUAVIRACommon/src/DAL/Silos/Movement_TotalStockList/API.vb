@@ -44,8 +44,9 @@ Public Class API
         Try
 
             'Delete obsolete caches
-            For Each item In CacheItemList.Where(Function(_item) _item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Get most recent matching cache
@@ -154,7 +155,7 @@ Public Class API
                     ' set.
                     If NewMaxRows > NewCache.MaxRows Then
                         NewCache.IsMaxRows = True
-                        DT = DT.AsEnumerable.Take(NewCache.MaxRows).CopyToDataTable
+                        DT = If(NewCache.MaxRows > 0, DT.AsEnumerable.Take(NewCache.MaxRows).CopyToDataTable, DT.Clone())
                     End If
                     NewCache.MasterData = DT
 
