@@ -59,9 +59,9 @@ Namespace DAL.Silos.PickList
 
                 'Check for and remove expired entries
                 '-------------------------------------
-                For Each item In (From cacheEntry In CacheItemList Where CDate(cacheEntry.ExpiryDateTime) <= Date.Now)
-                    Dim removeItem As CacheItem
-                    CacheItemList.TryTake(removeItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso CDate(taken.ExpiryDateTime) > Date.Now Then CacheItemList.Add(taken)
                 Next
 
 
@@ -127,10 +127,10 @@ Namespace DAL.Silos.PickList
                         '-----------------------------------------------------------------------------------------------------
                         If dt.Rows.Count > itemCache.MaxRows Then
                             ' For example, with MaxRows 500 and 620 rows returned, 500 rows are
-                            ' kept and IsMaxRows is set. With MaxRows 0, Take yields nothing and
-                            ' CopyToDataTable throws, which the generic Catch records.
+                            ' kept and IsMaxRows is set. With MaxRows 0, an empty table with the
+                            ' same columns is kept.
                             itemCache.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(itemCache.MaxRows).CopyToDataTable
+                            dt = If(itemCache.MaxRows > 0, dt.AsEnumerable.Take(itemCache.MaxRows).CopyToDataTable, dt.Clone())
                         End If
 
                         ' MasterData is set before the item is added, so another caller never
