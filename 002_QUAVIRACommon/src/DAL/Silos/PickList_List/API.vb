@@ -46,9 +46,9 @@ Namespace DAL.Silos.PickList_List
 
             Try
                 'flush any old cache
-                For Each oldCacheItem In CacheItemList.Where(Function(itm) itm.ExpiryDateTime <= Now)
-                    Dim pOldCacheItem As CacheItem = Nothing
-                    CacheItemList.TryTake(pOldCacheItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Is there a cached version (like a "poor mans" DAL), get the newest to the oldest until found or exhuasted
@@ -129,7 +129,7 @@ Namespace DAL.Silos.PickList_List
                         'check for maxrows condition
                         If dt.Rows.Count > item.MaxRows Then
                             item.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable()
+                            dt = If(item.MaxRows > 0, dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable(), dt.Clone())
                         End If
 
                         item.MasterData = dt
