@@ -59,8 +59,9 @@ Public Class API
         Try
 
             'remove expired cached items
-            For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'find most recent cache data, if not exists, create.
@@ -116,11 +117,10 @@ Public Class API
                     Dim rowCount As Integer = dt.Rows.Count
                     ' Keeps at most MaxRows rows and flags the truncation. For example, with
                     ' MaxRows 500 and 812 rows returned, the first 500 are kept and IsMaxRows is
-                    ' True. With MaxRows 0, Take returns no rows, CopyToDataTable throws and the
-                    ' load ends as a failure.
+                    ' True. With MaxRows 0, an empty table with the same columns is kept.
                     If (rowCount > CacheItem.MaxRows) Then
                         CacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable().Take(CacheItem.MaxRows).CopyToDataTable()
+                        dt = If(CacheItem.MaxRows > 0, dt.AsEnumerable().Take(CacheItem.MaxRows).CopyToDataTable(), dt.Clone())
                     End If
 
                     CacheItem.MasterData = dt
