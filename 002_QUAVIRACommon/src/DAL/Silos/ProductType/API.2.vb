@@ -53,8 +53,9 @@ Partial Public Class API
     Try
 
       'ensure any/all cache items are removed if expired regardless of the incoming parameters
-      For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(item)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       Dim CacheData As Boolean = False
@@ -135,7 +136,7 @@ Partial Public Class API
               ' HandleDALIsMaxRows fires on each return.
               cacheItem.IsMaxRows = True
               ' E.g. MaxRows 500 with 620 rows fetched keeps the first 500.
-              DT = DT.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+              DT = If(cacheItem.MaxRows > 0, DT.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, DT.Clone())
             End If
 
             'add to the cache
