@@ -50,10 +50,10 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
             ' Set on every call, including calls served from the cache.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
-                'remove old items... remove returns void so use tryremove
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    Dim x As CacheItem
-                    CacheItemList.TryTake(x)
+                'remove old items
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 'return the first in the list?
@@ -119,7 +119,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                             Dim RowCount As Integer = MasterData.Rows.Count
                             If RowCount > outputItem.MaxRows Then
                                 outputItem.IsMaxRows = True
-                                MasterData = MasterData.AsEnumerable().Take(outputItem.MaxRows).CopyToDataTable()
+                                MasterData = If(outputItem.MaxRows > 0, MasterData.AsEnumerable().Take(outputItem.MaxRows).CopyToDataTable(), MasterData.Clone())
                             End If
                             outputItem.MasterData = MasterData
                             ' Only a load that got this far is cached; failed loads are never
