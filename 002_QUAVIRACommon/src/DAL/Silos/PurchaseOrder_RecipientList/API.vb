@@ -58,8 +58,9 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
             Try
 
                 REM Clean up obsolete cache items
-                For Each lExpiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(lExpiredItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 REM Search the cache
@@ -124,7 +125,7 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                         ' 4000 rows are kept.
                         If lRows > lCacheItem.MaxRows Then
                             lCacheItem.IsMaxRows = True
-                            lDataTable = lDataTable.AsEnumerable.Take(lCacheItem.MaxRows.Value).CopyToDataTable
+                            lDataTable = If(lCacheItem.MaxRows.Value > 0, lDataTable.AsEnumerable.Take(lCacheItem.MaxRows.Value).CopyToDataTable, lDataTable.Clone())
                         End If
                         lCacheItem.MasterData = lDataTable
                         ' Reached only when the fill succeeded, so a failed load is never cached
