@@ -47,9 +47,9 @@ Namespace DAL.Silos.PurchaseOrder_Search
             Try
 
                 ' Expire 'old' Cache Items
-                For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now).ToArray
-                    Dim takenItem As CacheItem
-                    CacheItemList.TryTake(takenItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Check whether any existing Cache Items match the current query
@@ -131,7 +131,7 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         ' kept and IsMaxRows is set, which limits reuse to exact repeats.
                         If rowCount > results.MaxRows Then
                             results.IsMaxRows = True
-                            sqlDt = sqlDt.AsEnumerable.Take(results.MaxRows).CopyToDataTable
+                            sqlDt = If(results.MaxRows > 0, sqlDt.AsEnumerable.Take(results.MaxRows).CopyToDataTable, sqlDt.Clone())
                         End If
 
                         results.MasterData = sqlDt
