@@ -72,8 +72,9 @@ Public Class API
             '------------------------------------------------------------------------------------------------------------------------
             '   Remove all the cache items that have expired from the cache
             '------------------------------------------------------------------------------------------------------------------------
-            For Each item In (From cacheitm In CacheItemList Where cacheitm.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             '------------------------------------------------------------------------------------------------------------------------
@@ -166,9 +167,8 @@ Public Class API
                     If tbl.Rows.Count > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
                         ' For example, with MaxRows 500 and 800 rows returned, the first 500 are
-                        ' kept. If MaxRows is 0, Take yields no rows and CopyToDataTable throws,
-                        ' so the fetch fails.
-                        tbl = tbl.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable
+                        ' kept. If MaxRows is 0, an empty table with the same columns is kept.
+                        tbl = If(cacheItem.MaxRows.Value > 0, tbl.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable, tbl.Clone())
                     End If
 
                     '------------------------------------------------------------------------------------------------------------------------
