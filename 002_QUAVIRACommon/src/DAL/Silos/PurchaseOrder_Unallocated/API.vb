@@ -49,8 +49,9 @@ Public Class API
         ' The outer Finally hides the hour glass on every return path, including cache hits.
         Try
             REM Remove expired cache items
-            For Each expired As CacheItem In CacheItemList.Where(Function(item) Date.Compare(item.ExpiryDateTime, Date.Now) <= 0)
-                CacheItemList.TryTake(expired)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso Date.Compare(taken.ExpiryDateTime, Date.Now) > 0 Then CacheItemList.Add(taken)
             Next
             REM Look for the most recent cache item with matching parameters
             For Each cached As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -97,7 +98,7 @@ Public Class API
                     REM Cap the data at max rows
                     If dt.Rows.Count > result.MaxRows Then
                         result.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+                        dt = If(result.MaxRows.Value > 0, dt.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable, dt.Clone())
                     End If
                     result.MasterData = dt
                     ' Only a successful fill is cached, so after a failure the next call queries
