@@ -50,8 +50,9 @@ Namespace DAL.Silos.Region
 
 #Region " - Cache Expiry - "
         'remove expired items
-        For Each item In CacheItemList.Where(Function(entry) (entry.ExpiryDateTime <= Date.Now))
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 #End Region
 
