@@ -43,8 +43,9 @@ Namespace DAL.Silos.Region_SimpleList
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                    Dim orphan As CacheItem : CacheItemList.TryTake(orphan)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently loaded matching item wins.
@@ -114,7 +115,7 @@ Namespace DAL.Silos.Region_SimpleList
                                 ' keeps the first 1000 rows in the order returned.
                                 If dataTableRowCount > cacheItem.MaxRows Then
                                     cacheItem.IsMaxRows = True
-                                    dataTable = dataTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                                    dataTable = If(cacheItem.MaxRows > 0, dataTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dataTable.Clone())
                                 End If
 
                                 cacheItem.MasterData = dataTable
