@@ -66,9 +66,9 @@ Public Class API
         Try
 
             ' REMOVE EXPIRED CACHE ITEMS
-            For Each cacheItem In From item In CacheItemList Where item.ExpiryDateTime <= System.DateTime.Now
-                ' expired
-                CacheItemList.TryTake(cacheItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             For Each previousCacheItem In From item In CacheItemList Order By item.ExpiryDateTime Descending
@@ -115,11 +115,11 @@ Public Class API
                     dt.EndLoadData()
                     Dim rowcount As Integer = dt.Rows.Count
                     ' For example, with MaxRows 500 and 620 rows, the first 500 are kept and
-                    ' IsMaxRows is set. With MaxRows 0 and any rows, CopyToDataTable throws and
-                    ' the general Catch handles it.
+                    ' IsMaxRows is set. With MaxRows 0 and any rows, an empty table with the
+                    ' same columns is kept.
                     If rowcount > CurrentCacheItem.MaxRows Then
                         CurrentCacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable().Take(CurrentCacheItem.MaxRows).CopyToDataTable()
+                        dt = If(CurrentCacheItem.MaxRows > 0, dt.AsEnumerable().Take(CurrentCacheItem.MaxRows).CopyToDataTable(), dt.Clone())
                     End If
 
                     ' Only a load that reaches this point is added to the cache.
