@@ -59,8 +59,9 @@ Public Class API
         Try
 #Region "Get object from cache if exists and valid"
             'Expire Items in the future cache collection.
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Find newest item
@@ -111,11 +112,11 @@ Public Class API
                     Dim totalRows As Integer = SQLDataTable.Rows.Count
                     ' If MaxRows is Nothing, the comparison is Nothing and no rows are trimmed.
                     ' For example, 1,200 rows with a MaxRows of 1,000 keeps the first 1,000 rows
-                    ' and sets IsMaxRows. A MaxRows of 0 makes Take empty, and CopyToDataTable
-                    ' throws on an empty sequence.
+                    ' and sets IsMaxRows. A MaxRows of 0 keeps an empty table with the same
+                    ' columns.
                     If totalRows > result.MaxRows Then
                         result.IsMaxRows = True
-                        SQLDataTable = SQLDataTable.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                        SQLDataTable = If(result.MaxRows.Value > 0, SQLDataTable.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable(), SQLDataTable.Clone())
                     End If
                     result.MasterData = SQLDataTable
                     ' The item is added only after Fill succeeds, so a failed query is never
