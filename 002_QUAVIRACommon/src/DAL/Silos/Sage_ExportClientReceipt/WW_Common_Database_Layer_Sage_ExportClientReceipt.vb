@@ -58,8 +58,9 @@ Public Class API
         Try
 #Region "Get object from cache if exists and valid"
             'Expire Items in the future cache collection.
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'Find newest item
@@ -108,11 +109,10 @@ Public Class API
                     Dim totalRows As Integer = SQLDataTable.Rows.Count
                     ' A Nothing MaxRows compares as Nothing and trims nothing. For example, 5,000
                     ' rows with a MaxRows of 2,000 keeps the first 2,000 rows and sets IsMaxRows.
-                    ' With a MaxRows of 0, Take yields nothing and CopyToDataTable throws, which
-                    ' ends up in the general Catch.
+                    ' With a MaxRows of 0, an empty table with the same columns is kept.
                     If totalRows > result.MaxRows Then
                         result.IsMaxRows = True
-                        SQLDataTable = SQLDataTable.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+                        SQLDataTable = If(result.MaxRows.Value > 0, SQLDataTable.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable(), SQLDataTable.Clone())
                     End If
                     result.MasterData = SQLDataTable
                     ' Only a completed Fill reaches this line, so failures are never cached and
