@@ -45,8 +45,9 @@ Namespace DAL.Silos.Sage_ExportJournal
 			' never shown.
 			Try
 				'# remove expired cache 
-				For Each expiredItem As CacheItem In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 
 				'# get latest cache in case nothing is returned yet (so it doesn't attempt to hit DAL above again)
@@ -102,7 +103,7 @@ Namespace DAL.Silos.Sage_ExportJournal
 						' and IsMaxRows is set.
 						If rowCount > item.MaxRows Then
 							item.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+							dt = If(item.MaxRows > 0, dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable, dt.Clone())
 						End If
 
 						' set the master table of the item
