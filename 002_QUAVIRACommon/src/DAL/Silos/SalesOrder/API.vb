@@ -42,8 +42,9 @@ Public Class API
         Try
 
             'Kill Old Schmoes out of the cache....This is just in case the cache is not played with for a period of time. I want to make sure all old crap is gone
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             ' Latest expiry first, so the most recently loaded match wins.
             For Each cItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -94,11 +95,11 @@ Public Class API
                         adapter.Fill(ListData)
                         ListData.EndLoadData()
                         ' Example: MaxRows 500 and 620 rows returned keeps the first 500 and flags
-                        ' IsMaxRows. If MaxRows is 0, Take yields nothing and CopyToDataTable
-                        ' throws, so the load fails in the general catch.
+                        ' IsMaxRows. If MaxRows is 0, an empty table with the same columns is
+                        ' kept.
                         If ListData.Rows.Count > ReturnItem.MaxRows Then
                             ReturnItem.IsMaxRows = True
-                            ListData = ListData.AsEnumerable.Take(ReturnItem.MaxRows).CopyToDataTable
+                            ListData = If(ReturnItem.MaxRows > 0, ListData.AsEnumerable.Take(ReturnItem.MaxRows).CopyToDataTable, ListData.Clone())
                         End If
                         ReturnItem.MasterData = ListData
                         ' Only a successful fill reaches here, so failed loads are never cached.
