@@ -28,8 +28,9 @@ Partial Public Class API
 
     Try
       ' Remove any expired cache
-      For Each item As CacheItem In Me.CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-        Me.CacheItemList.TryTake(item)
+      For i As Integer = 1 To Me.CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
       Next
 
       ' Use freshest cache that satisfies request
@@ -107,7 +108,7 @@ Partial Public Class API
           ' IsMaxRows and keep the first 500.
           If numRows > cacheItem.MaxRows Then
             cacheItem.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+            dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
           End If
           cacheItem.MasterData = dt
           ' Added only after the fill succeeds, so a failed call leaves nothing in the cache.
