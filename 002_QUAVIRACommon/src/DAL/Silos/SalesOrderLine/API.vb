@@ -27,9 +27,9 @@ Public Class API
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
-			For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				Dim buffer As CacheItem
-				CacheItemList.TryTake(buffer)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -86,7 +86,7 @@ Public Class API
 					' first MaxRows rows.
 					If dbDataTbl.Rows.Count > res.MaxRows Then
 						res.IsMaxRows = True
-						dbDataTbl = dbDataTbl.AsEnumerable.Take(res.MaxRows).CopyToDataTable
+						dbDataTbl = If(res.MaxRows > 0, dbDataTbl.AsEnumerable.Take(res.MaxRows).CopyToDataTable, dbDataTbl.Clone())
 					End If
 
 					res.MasterData = dbDataTbl
