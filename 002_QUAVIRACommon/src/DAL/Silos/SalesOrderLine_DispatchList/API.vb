@@ -47,9 +47,9 @@ Public Class API
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			' Remove outdated...
-			For Each outdated In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-				Dim dummy As CacheItem
-				CacheItemList.TryTake(dummy)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Look for any MaxRows...
@@ -107,7 +107,7 @@ Public Class API
 					' comparison Nothing, which If treats as False, so nothing is cut.
 					If Dt.Rows.Count > cacheitem.MaxRows Then
 						cacheitem.IsMaxRows = True
-						Dt = (From x In Dt).Take(cacheitem.MaxRows.Value).CopyToDataTable
+						Dt = If(cacheitem.MaxRows.Value > 0, (From x In Dt).Take(cacheitem.MaxRows.Value).CopyToDataTable, Dt.Clone())
 					End If
 
 					cacheitem.MasterData = Dt
