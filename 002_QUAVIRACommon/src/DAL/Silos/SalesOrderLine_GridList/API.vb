@@ -30,9 +30,9 @@ Public Class API
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Expire any old cache
-                For Each expiredItem In CacheItemList _
-                                                .Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                    CacheItemList.TryTake(expiredItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso DateTime.Compare(taken.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(taken)
                 Next
 
                 ' Check for match
@@ -93,11 +93,11 @@ Public Class API
                             Dim RowsCount As Integer = dt.Rows.Count
                             ' For example, with MaxRows 500 and 620 rows returned, IsMaxRows is
                             ' set and only the first 500 are kept. Exactly 500 rows are not
-                            ' capped. If MaxRows is 0 or less, Take yields no rows and
-                            ' CopyToDataTable throws, which is recorded as a failure.
+                            ' capped. If MaxRows is 0 or less, an empty table with the same
+                            ' columns is kept.
                             If RowsCount > result.MaxRows Then
                                 result.IsMaxRows = True
-                                dt = dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable()
+                                dt = If(result.MaxRows > 0, dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable(), dt.Clone())
                             End If
 
                             result.MasterData = dt
