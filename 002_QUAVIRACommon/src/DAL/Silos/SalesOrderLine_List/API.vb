@@ -62,10 +62,10 @@ Public Class API
         Try
 
             'Remove any expired items from the collection
-            Dim itemToRemove As CacheItem
             ' An entry counts as expired once its ExpiryDateTime is at or before now.
-            For Each itemToRemove In From item1 In CacheItemList Where item1.ExpiryDateTime <= DateTime.Now
-                CacheItemList.TryTake(itemToRemove)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'Look for the latest unexpired cache item
@@ -186,7 +186,7 @@ Public Class API
                     ' identical requests.
                     If rowCount > cacheItem.MaxRows Then
                         cacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+                        dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
                     End If
 
                     'Populate the data table
