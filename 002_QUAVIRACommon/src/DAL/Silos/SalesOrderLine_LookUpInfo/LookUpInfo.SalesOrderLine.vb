@@ -33,9 +33,9 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
       ' Stamped on every call, cache hits included.
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
-        Dim expired As CacheItem
-        For Each expired In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-          CacheItemList.TryTake(expired)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso DateTime.Compare(taken.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(taken)
         Next
 
         ' Latest expiry first, so when several loads match, the most recent one is served.
@@ -85,7 +85,7 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
             ' Nothing, which If treats as False, so nothing is cut.
             If table.Rows.Count > result.MaxRows Then
               result.IsMaxRows = True
-              table = table.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+              table = If(result.MaxRows.Value > 0, table.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable(), table.Clone())
             End If
             result.MasterData = table
             ' Only successful loads are cached, so a failed load is retried on the next call.
