@@ -32,9 +32,9 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
       Dim message As String = Nothing
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
-        Dim expired As CacheItem
-        For Each expired In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-          CacheItemList.TryTake(expired)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso DateTime.Compare(taken.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(taken)
         Next
 
         ' Latest expiry first, so the most recent covering load is used.
@@ -87,7 +87,7 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
             ' False, so nothing is cut.
             If table.Rows.Count > result.MaxRows Then
               result.IsMaxRows = True
-              table = table.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable()
+              table = If(result.MaxRows.Value > 0, table.AsEnumerable().Take(result.MaxRows.Value).CopyToDataTable(), table.Clone())
             End If
             result.MasterData = table
             ' Cached only on success; a failure is reloaded on the next call.
