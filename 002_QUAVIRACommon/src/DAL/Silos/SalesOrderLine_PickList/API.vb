@@ -51,9 +51,9 @@ Public Class API
         ' check cache everytime a cached item is requested, remove any expired item(s)
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
-            For Each cacheItem As CacheItem In (CacheItemList.Where(Function(c) c.ExpiryDateTime <= DateTime.Now))
-                Dim removeItem As CacheItem = Nothing
-                CacheItemList.TryTake(removeItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Latest expiry first, so the most recently loaded match is reused.
@@ -117,7 +117,7 @@ Public Class API
                     ' trim to max rows
                     If dt.Rows.Count > item.MaxRows Then
                         item.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(CInt(item.MaxRows)).CopyToDataTable
+                        dt = If(CInt(item.MaxRows) > 0, dt.AsEnumerable.Take(CInt(item.MaxRows)).CopyToDataTable, dt.Clone())
                     End If
                     item.MasterData = dt
 
