@@ -84,9 +84,9 @@ Public Class API
 
         Try
             '  remove expired cache items
-            Dim remove As CacheItem
-            For Each remove In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                Me.CacheItemList.TryTake(remove)
+            For i As Integer = 1 To Me.CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
             Next
 
             '' see if there is already a cacheitem suitable - could be sub-filtered?
@@ -243,11 +243,10 @@ Public Class API
 
                     ' For example, with MaxRows 5000 and 5200 rows returned, the first 5000 are
                     ' kept and IsMaxRows marks the set for exact-match reuse only. If MaxRows is
-                    ' 0, Take yields nothing and CopyToDataTable throws, which ends in the general
-                    ' Catch.
+                    ' 0, an empty table with the same columns is kept.
                     If dt.Rows.Count > ci.MaxRows Then
                         ci.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(ci.MaxRows).CopyToDataTable
+                        dt = If(ci.MaxRows > 0, dt.AsEnumerable.Take(ci.MaxRows).CopyToDataTable, dt.Clone())
                     End If
 
                     ci.MasterData = dt
