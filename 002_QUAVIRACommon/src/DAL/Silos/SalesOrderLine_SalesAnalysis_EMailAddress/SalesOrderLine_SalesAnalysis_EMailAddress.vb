@@ -127,8 +127,9 @@ Public Class API
 		Dim _userName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(item)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			' Newest expiry first, so when two entries match, the most recently fetched one is
