@@ -34,8 +34,9 @@ Namespace DAL.Silos.SalesOrderLine_Search
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                For Each removedCacheItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(removedCacheItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Latest expiry first, so the most recently fetched matching entry wins.
@@ -119,7 +120,7 @@ Namespace DAL.Silos.SalesOrderLine_Search
                                 searchItem.IsMaxRows = True
                                 ' For example, with MaxRows 500 and 612 rows returned, the first
                                 ' 500 are kept and IsMaxRows is set.
-                                dataTable = dataTable.AsEnumerable.Take(searchItem.MaxRows).CopyToDataTable
+                                dataTable = If(searchItem.MaxRows > 0, dataTable.AsEnumerable.Take(searchItem.MaxRows).CopyToDataTable, dataTable.Clone())
                             End If
                         End If
 
