@@ -43,8 +43,9 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
 
             Try
                 'Invalidate cache items set to expire
-                For Each x As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(x)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'get latest exact cacheitem that hasn't expired
@@ -144,7 +145,7 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                         ' only reused for identical filters.
                         If fullRowCount > c.MaxRows Then
                             c.IsMaxRows = True
-                            da = da.AsEnumerable().Take(c.MaxRows.Value).CopyToDataTable
+                            da = If(c.MaxRows.Value > 0, da.AsEnumerable().Take(c.MaxRows.Value).CopyToDataTable, da.Clone())
                         End If
                         c.MasterData = da
 
