@@ -106,8 +106,9 @@ Public Class API
         Try
 
             ' Remove all the expired cache items
-            For Each ExpiredItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(ExpiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' If we already own a matching data set, then apply the filters to it and return it immediately.
@@ -265,9 +266,8 @@ Public Class API
                         Item.IsMaxRows = True
                         ' The stored table is the truncated one. Example: MaxRows 5000 and 7200
                         ' rows fetched leaves the first 5000 rows and IsMaxRows True. With a
-                        ' MaxRows of 0, CopyToDataTable throws on the empty sequence, the general
-                        ' catch handles it, and nothing is cached.
-                        dt = dt.AsEnumerable.Take(Item.MaxRows.Value).CopyToDataTable
+                        ' MaxRows of 0, an empty table with the same columns is kept.
+                        dt = If(Item.MaxRows.Value > 0, dt.AsEnumerable.Take(Item.MaxRows.Value).CopyToDataTable, dt.Clone())
                     End If
 
                     ' Store the master data into the cache object
