@@ -32,9 +32,9 @@ Public Class API
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Clear expired cache items
-            For Each ci In CacheItemList.Where(Function(item) Date.Compare(item.ExpiryDateTime,DateTime.Now) <= 0)
-                Dim tmpCachItem As CacheItem
-                CacheItemList.TryTake(tmpCachItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso Date.Compare(taken.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(taken)
             Next
 
             'Order by expiry date descending so we get the latest version in the cache
@@ -100,7 +100,7 @@ Public Class API
                     ' nothing is cut.
                     If RowCount > bm_OutputCacheItem.MaxRows Then
                         bm_OutputCacheItem.IsMaxRows = True
-                        bm_Data = bm_Data.AsEnumerable.Take(bm_OutputCacheItem.MaxRows.Value).CopyToDataTable()
+                        bm_Data = If(bm_OutputCacheItem.MaxRows.Value > 0, bm_Data.AsEnumerable.Take(bm_OutputCacheItem.MaxRows.Value).CopyToDataTable(), bm_Data.Clone())
                     End If
                     bm_OutputCacheItem.MasterData = bm_Data
                     ' Only a fill that got this far is cached. Failed fetches are finalised with
