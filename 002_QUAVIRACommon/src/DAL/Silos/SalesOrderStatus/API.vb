@@ -28,9 +28,9 @@ Public Class API
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Clear expired cache items
-            For Each ci In CacheItemList.Where(Function(item) Date.Compare(item.ExpiryDateTime,DateTime.Now) <= 0)
-                Dim tmpCachItem As CacheItem
-                CacheItemList.TryTake(tmpCachItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso Date.Compare(taken.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(taken)
             Next
 
             'Order by expiry date descending so we get the latest version in the cache
@@ -83,7 +83,7 @@ Public Class API
                     ' IsMaxRows is set. A Nothing cap leaves the table whole.
                     If RowCount > bm_OutputCacheItem.MaxRows Then
                         bm_OutputCacheItem.IsMaxRows = True
-                        bm_Data = bm_Data.AsEnumerable.Take(bm_OutputCacheItem.MaxRows.Value).CopyToDataTable()
+                        bm_Data = If(bm_OutputCacheItem.MaxRows.Value > 0, bm_Data.AsEnumerable.Take(bm_OutputCacheItem.MaxRows.Value).CopyToDataTable(), bm_Data.Clone())
                     End If
                     bm_OutputCacheItem.MasterData = bm_Data
                     CacheItemList.Add(bm_OutputCacheItem)
