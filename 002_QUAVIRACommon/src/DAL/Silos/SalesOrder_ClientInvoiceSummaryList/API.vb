@@ -46,8 +46,9 @@ Public Class API
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
     Try
       ' remove expired cache items
-      For Each item As CacheItem In (CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now))
-        CacheItemList.TryTake(item)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' get most recent matching cache item
@@ -127,7 +128,7 @@ Public Class API
           ' Example: MaxRows 500 and 812 rows keep the first 500 and set IsMaxRows.
           If RowCount > currentCacheItem.MaxRows Then
             currentCacheItem.IsMaxRows = True
-            MasterDataTable = MasterDataTable.AsEnumerable.Take(currentCacheItem.MaxRows.Value).CopyToDataTable
+            MasterDataTable = If(currentCacheItem.MaxRows.Value > 0, MasterDataTable.AsEnumerable.Take(currentCacheItem.MaxRows.Value).CopyToDataTable, MasterDataTable.Clone())
           End If
           currentCacheItem.MasterData = MasterDataTable
 
