@@ -42,10 +42,9 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
 
         ' Expired items are dropped before the lookup. The lookup then checks items from latest
         ' expiry to earliest.
-        For Each item In CacheItemList.Where(Function(x)
-                                               Return x.ExpiryDateTime <= Date.Now
-                                             End Function)
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Both branches accept an item only on an exact ID match. A hit leaves MasterData set,
@@ -103,7 +102,7 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
             ' IsMaxRows is set.
             If totalRowsReturned > resultItem.MaxRows Then
               resultItem.IsMaxRows = True
-              sqlDT = sqlDT.AsEnumerable().Take(resultItem.MaxRows).CopyToDataTable()
+              sqlDT = If(resultItem.MaxRows > 0, sqlDT.AsEnumerable().Take(resultItem.MaxRows).CopyToDataTable(), sqlDT.Clone())
             End If
 
             resultItem.MasterData = sqlDT
