@@ -67,8 +67,9 @@ Namespace DAL.Silos.SalesOrder_DispatchList
       LastActivityDateTime = Date.Now
       Try
         'Remove expired cache
-        For Each cachedItem In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(cachedItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'Look for Master Items from Cache before request from server
