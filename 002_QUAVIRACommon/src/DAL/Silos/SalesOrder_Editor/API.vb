@@ -48,9 +48,9 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
         'loop through the cache items and remove expired items from the BlockingCollection
-        For Each item In From i In CacheItemList Where i.ExpiryDateTime <= DateTime.Now
-            Dim removedItem As CacheItem = Nothing
-            CacheItemList.TryTake(removedItem)
+        For i As Integer = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         'loop through the cache items and take the first one that matches the supplied
         'optional parameters.  If max rows is set then the parameters value much match
@@ -101,7 +101,7 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
                     cacheItem.IsMaxRows = True
                     ' For example, with MaxRows 500 and 742 rows returned, the first 500 are kept
                     ' and IsMaxRows is set.
-                    Dt = Dt.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable
+                    Dt = If(cacheItem.MaxRows.Value > 0, Dt.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable, Dt.Clone())
                 End If
                 cacheItem.MasterData = Dt
                 ' Added only after a successful fill, so a failed query never enters the cache.
