@@ -50,8 +50,9 @@ Public Function [Get](
 	Dim errorMessage As String = Nothing
 	RENNONOR.LastActivityDateTime = System.DateTime.Now
 	Try
-		For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= System.DateTime.Now)
-			CacheItemList.TryTake(item)
+		For i As Integer = 1 To CacheItemList.Count
+			Dim taken As CacheItem = Nothing
+			If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(taken)
 		Next
 		' Newest expiry first, so the latest matching fetch wins.
 		For Each item As CacheItem In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
@@ -97,7 +98,7 @@ Public Function [Get](
 					' Example: MaxRows 500 with 620 rows keeps the first 500.
 					If rowCount > DALCache.MaxRows Then
 						DALCache.IsMaxRows = True
-						DT = DT.AsEnumerable.Take(DALCache.MaxRows.Value).CopyToDataTable
+						DT = If(DALCache.MaxRows.Value > 0, DT.AsEnumerable.Take(DALCache.MaxRows.Value).CopyToDataTable, DT.Clone())
 					End If
 					DALCache.MasterData = DT
 					' Only successful fills are cached, so a failed query is retried on the next
