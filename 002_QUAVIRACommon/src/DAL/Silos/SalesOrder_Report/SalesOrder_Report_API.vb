@@ -105,9 +105,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Purge elapsed items from list
-            For Each item In CacheItemList.Where(Function(cacheEntry) cacheEntry.ExpiryDateTime <= Date.Now)
-                Dim temp As CacheItem
-                CacheItemList.TryTake(temp)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Entries are scanned latest expiry first, so the first match taken is the entry that
@@ -169,7 +169,7 @@ Public Class API
                     ' flags IsMaxRows.
                     If dataTable.Rows.Count > response.MaxRows Then
                         response.IsMaxRows = True
-                        dataTable = dataTable.AsEnumerable.Take(response.MaxRows.Value).CopyToDataTable
+                        dataTable = If(response.MaxRows.Value > 0, dataTable.AsEnumerable.Take(response.MaxRows.Value).CopyToDataTable, dataTable.Clone())
                     End If
                     ' The item is cached only after a complete fill. A failed load never enters
                     ' the cache, so the next call queries again.
