@@ -108,9 +108,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Purge elapsed items from list
-            For Each item In CacheItemList.Where(Function(cacheEntry) cacheEntry.ExpiryDateTime <= Date.Now)
-                Dim temp As CacheItem
-                CacheItemList.TryTake(temp)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Ordering by latest expiry means the first matching entry is the one that remains
@@ -169,7 +169,7 @@ Public Class API
                     ' rows with a cap of 500 keeps rows 1 to 500 and sets IsMaxRows.
                     If dataTable.Rows.Count > response.MaxRows Then
                         response.IsMaxRows = True
-                        dataTable = dataTable.AsEnumerable.Take(response.MaxRows.Value).CopyToDataTable
+                        dataTable = If(response.MaxRows.Value > 0, dataTable.AsEnumerable.Take(response.MaxRows.Value).CopyToDataTable, dataTable.Clone())
                     End If
                     ' Caching happens only after a successful fill, so errors are never cached and
                     ' the next call retries.
