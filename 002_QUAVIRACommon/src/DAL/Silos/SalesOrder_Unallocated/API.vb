@@ -41,8 +41,9 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
 
     ' Entries whose expiry time has passed are dropped before the lookup, so a stale result is not
     ' returned from this list.
-    For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(item)
+    For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
     Next
 
     ' Entries are checked newest expiry first. One is reused only when its ClientID matches
@@ -108,7 +109,7 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
             ' and the item is flagged.
             If resultsTable.Rows.Count > cacheItem.MaxRows Then
                 cacheItem.IsMaxRows = True
-                resultsTable = resultsTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable()
+                resultsTable = If(cacheItem.MaxRows > 0, resultsTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable(), resultsTable.Clone())
             End If
 
             cacheItem.MasterData = resultsTable
