@@ -39,8 +39,9 @@ Public Function [Get]() As CacheItem
     Try
 
     ' Expired entries are dropped first, so only unexpired results can be reused.
-    For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(item)
+    For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
     Next
 
     ' No parameter tells entries apart, so the newest-expiring entry, if any, is reused as it is.
@@ -91,11 +92,11 @@ Public Function [Get]() As CacheItem
             da.Fill(resultsTable)
             resultsTable.EndLoadData()
 
-            ' Rows beyond MaxRows are cut. If MaxRows is 0 and any rows come back, CopyToDataTable
-            ' throws, and the general handler records the failure.
+            ' Rows beyond MaxRows are cut. If MaxRows is 0 and any rows come back, an empty table
+            ' with the same columns is kept.
             If resultsTable.Rows.Count > cacheItem.MaxRows Then
                 cacheItem.IsMaxRows = True
-                resultsTable = resultsTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable()
+                resultsTable = If(cacheItem.MaxRows > 0, resultsTable.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable(), resultsTable.Clone())
             End If
 
             cacheItem.MasterData = resultsTable
