@@ -53,9 +53,10 @@ Namespace DAL.Silos.StockLocation
       Try
 
         'purge expired cache
-        For Each item In CacheItemList.Where(Function(expired) expired.ExpiryDateTime <= Date.Now)
+        For i As Integer = 1 To CacheItemList.Count
           ' Expired items are removed first, so the search below only sees live entries.
-          CacheItemList.TryTake(item)
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         'try to get cache with most recent expiry
@@ -132,9 +133,8 @@ Namespace DAL.Silos.StockLocation
               ' and the first 500 rows are kept.
               If rowCount > ci.MaxRows Then
                 ci.IsMaxRows = True
-                ' CopyToDataTable throws on an empty sequence, so a MaxRows of 0 makes this fetch
-                ' end as a failure.
-                dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable()
+                ' A MaxRows of 0 keeps an empty table with the same columns.
+                dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable(), dt.Clone())
               End If
 
               'get the data into our cache object
