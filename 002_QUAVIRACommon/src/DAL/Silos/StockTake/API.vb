@@ -60,8 +60,9 @@ Namespace DAL.Silos.StockTake
 				'Perform expire first
 				'Find all Invalid items and remove/invalidate them
 				'See if we have any old cache 
-				For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 				'Try and get a valid Entry 
 				For Each ci As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -133,12 +134,11 @@ Namespace DAL.Silos.StockTake
 						Dim rowCount As Integer = dt.Rows.Count
 						' Fill reads every row and the cap is applied afterwards. With MaxRows 500
 						' and 620 rows, the first 500 are kept and IsMaxRows is set. With MaxRows
-						' 0, Take yields nothing and CopyToDataTable throws, which ends up in the
-						' general Catch.
+						' 0, an empty table with the same columns is kept.
 						If rowCount > ciStockTake.MaxRows Then
 							ciStockTake.IsMaxRows = True
 							'Change the contents of dt to reduce size
-							dt = dt.AsEnumerable.Take(ciStockTake.MaxRows).CopyToDataTable
+							dt = If(ciStockTake.MaxRows > 0, dt.AsEnumerable.Take(ciStockTake.MaxRows).CopyToDataTable, dt.Clone())
 						End If
 						'Save the datatable against cache object 
 						ciStockTake.MasterData = dt
