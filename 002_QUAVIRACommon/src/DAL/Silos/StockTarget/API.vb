@@ -50,8 +50,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'clean up the cache, remove expired items
-            For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'first check if the cached item exists
