@@ -37,10 +37,10 @@ Public Class API
 
         Try
             'Remove cache items whose lifespan is reached.
-            Dim expiredCacheItem As CacheItem
             ' Expired items are dropped before the lookup so they can never be returned.
-            For Each ci In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredCacheItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             'First, look for cache with MaxRows=True
@@ -114,7 +114,7 @@ Public Class API
                     ' cut.
                     If dbResults.Rows.Count > cacheitem.MaxRows Then
                         cacheitem.IsMaxRows = True
-                        dbResults = dbResults.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable
+                        dbResults = If(cacheitem.MaxRows.Value > 0, dbResults.AsEnumerable.Take(cacheitem.MaxRows.Value).CopyToDataTable, dbResults.Clone())
                     End If
 
                     'Populate cache object
