@@ -52,8 +52,9 @@ Public Class API
     Try
 
       ' start with removing all expired items from the cache
-      For Each oldItem In CacheItemList.Where(Function(ByVal entry) entry.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(oldItem)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
       ' we need to check if we already have one that isn't expired
       ' loop through starting with latest expiring items
@@ -120,7 +121,7 @@ Public Class API
           ' first 500 and marks the item as truncated.
           If dtable.Rows.Count() > item.MaxRows Then
             item.IsMaxRows = True
-            dtable = dtable.AsEnumerable.Take(item.MaxRows).CopyToDataTable
+            dtable = If(item.MaxRows > 0, dtable.AsEnumerable.Take(item.MaxRows).CopyToDataTable, dtable.Clone())
           End If
           item.MasterData = dtable
 
