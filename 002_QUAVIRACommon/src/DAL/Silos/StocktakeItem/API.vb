@@ -48,8 +48,9 @@ Namespace DAL.Silos.StocktakeItem
             Try
 
                 ' Expire dead items from the cache....
-                For Each deadItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(deadItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Check for an exact match 
@@ -97,9 +98,8 @@ Namespace DAL.Silos.StocktakeItem
                             iItemResult.IsMaxRows = True
                             ' Keeps the first MaxRows rows. With MaxRows 500 and 620 rows
                             ' returned, 500 are kept and the item is flagged. With MaxRows 0, any
-                            ' non-empty result leaves Take empty, so CopyToDataTable throws and
-                            ' the call is finalised with that exception.
-                            dtblResult = dtblResult.AsEnumerable.Take(iItemResult.MaxRows).CopyToDataTable
+                            ' non-empty result gives an empty table with the same columns.
+                            dtblResult = If(iItemResult.MaxRows > 0, dtblResult.AsEnumerable.Take(iItemResult.MaxRows).CopyToDataTable, dtblResult.Clone())
                         End If
                         iItemResult.MasterData = dtblResult
                         ' Reached only after the fill succeeds, so a failed fetch is never cached.
