@@ -74,9 +74,9 @@ Namespace DAL.Silos.StocktakeItem_List
                 ' ----------------------------------------------------------------
                 ' remove expired CacheItems
                 ' ----------------------------------------------------------------
-                For Each cacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    Dim tmp As CacheItem = Nothing
-                    CacheItemList.TryTake(tmp)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' ----------------------------------------------------------------
@@ -177,7 +177,7 @@ Namespace DAL.Silos.StocktakeItem_List
                                 ' order.
                                 If resultRowsReturned > result.MaxRows Then
                                     result.IsMaxRows = True
-                                    dt = dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable
+                                    dt = If(result.MaxRows > 0, dt.AsEnumerable().Take(result.MaxRows).CopyToDataTable, dt.Clone())
                                 End If
                                 result.MasterData = dt
 
