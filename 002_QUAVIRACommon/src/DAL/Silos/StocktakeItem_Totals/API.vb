@@ -46,9 +46,9 @@ Namespace DAL.Silos.StocktakeItem_Totals
 
       Try
         ' Delete expired cache items from global cache list.
-        For Each ex As CacheItem In (From item In CacheItemList
-                                       Where item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(ex)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         '       Get list (of the DAL object and as a DataTable) from cache if already loaded (and not expired)
         For Each cci As CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
