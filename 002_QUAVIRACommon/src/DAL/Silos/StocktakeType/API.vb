@@ -43,8 +43,9 @@ Public Class API
 		' Set before the cache lookup, so cache hits also count as activity.
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			For Each expiredItem In (From item In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now)
-				Me.CacheItemList.TryTake(expiredItem)
+			For i As Integer = 1 To Me.CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
 			Next
 			' Reuses the entry that expires last and ignores the rest.
 			For Each cachedItem In (From item In Me.CacheItemList Order By item.ExpiryDateTime Descending)
