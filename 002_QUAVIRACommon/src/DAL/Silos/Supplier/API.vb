@@ -44,8 +44,9 @@ Public Class API
 
         Try
             ''STEP 1. Expire cache.
-            For Each expireCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expireCacheItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ''STEP 2. Check if there exists a valid match.
@@ -111,9 +112,8 @@ Public Class API
                     Dim actualRowCount As Int32 = tmpDataTable.Rows.Count()
                     If (actualRowCount > cacheItemToLoad.MaxRows) Then
                         cacheItemToLoad.IsMaxRows = True
-                        ' A MaxRows of 0 leaves an empty sequence, and CopyToDataTable throws on
-                        ' that. The general Catch records it as a failure.
-                        tmpDataTable = tmpDataTable.AsEnumerable.Take(cacheItemToLoad.MaxRows.Value).CopyToDataTable()
+                        ' A MaxRows of 0 keeps an empty table with the same columns.
+                        tmpDataTable = If(cacheItemToLoad.MaxRows.Value > 0, tmpDataTable.AsEnumerable.Take(cacheItemToLoad.MaxRows.Value).CopyToDataTable(), tmpDataTable.Clone())
                     End If
 
                     cacheItemToLoad.MasterData = tmpDataTable
