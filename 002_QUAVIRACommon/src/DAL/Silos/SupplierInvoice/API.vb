@@ -37,9 +37,9 @@ Namespace DAL.Silos.SupplierInvoice
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'clear out all the expired cache items
-                For Each i As QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    Dim x As Common.DAL.Silos.SupplierInvoice.CacheItem
-                    Me.CacheItemList.TryTake(x)
+                For i As Integer = 1 To Me.CacheItemList.Count
+                    Dim taken As QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
                 Next
 
                 'look for reusable cached items
@@ -121,7 +121,7 @@ Namespace DAL.Silos.SupplierInvoice
                         If dt.Rows.Count > result.MaxRows Then
                             'need to remove any excess rows from the fully loaded cache 
                             result.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable()
+                            dt = If(result.MaxRows > 0, dt.AsEnumerable.Take(result.MaxRows).CopyToDataTable(), dt.Clone())
                         End If
                         'attach the data table to the cache item
                         result.MasterData = dt
