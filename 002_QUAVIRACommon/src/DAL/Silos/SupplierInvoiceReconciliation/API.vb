@@ -48,9 +48,9 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 			Try
 
 				' Expired items are dropped before the lookup so it never reuses them.
-				For Each expiredCacheItem In Me.CacheItemList.Where(Function([item]) [item].ExpiryDateTime <= Date.Now)
-					Dim removedExpiredCacheItem As QUAVIRA.Common.DAL.Silos.SupplierInvoiceReconciliation.CacheItem
-					Me.CacheItemList.TryTake(removedExpiredCacheItem)
+				For i As Integer = 1 To Me.CacheItemList.Count
+					Dim taken As QUAVIRA.Common.DAL.Silos.SupplierInvoiceReconciliation.CacheItem = Nothing
+					If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(taken)
 				Next
 
 				' Latest expiry first, so the most recent matching fetch wins.
@@ -110,11 +110,11 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						dt.EndLoadData()
 						Dim rowCount As Integer = dt.Rows.Count
 						' For example, MaxRows 1000 with 1500 rows returned keeps the first 1000
-						' and sets IsMaxRows. With MaxRows 0 and any rows returned, Take yields
-						' nothing and CopyToDataTable throws, so the fetch fails.
+						' and sets IsMaxRows. With MaxRows 0 and any rows returned, an empty table
+						' with the same columns is kept.
 						If rowCount > ci.MaxRows Then
 							ci.IsMaxRows = True
-							dt = dt.AsEnumerable.Take(ci.MaxRows).CopyToDataTable 'Truncate the data table based on MaxRows
+							dt = If(ci.MaxRows > 0, dt.AsEnumerable.Take(ci.MaxRows).CopyToDataTable, dt.Clone()) 'Truncate the data table based on MaxRows
 						End If
 						ci.MasterData = dt
 						' Only a filled table is cached, so a failed fetch never enters the list.
