@@ -38,8 +38,9 @@ Public Class API
 
     Try
       ' Drops expired items first, so the search below only considers current results.
-      For Each expiredItem As CacheItem In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(expiredItem)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       ' Newest expiry first, so the most recently loaded match wins.
@@ -95,7 +96,7 @@ Public Class API
             ' trimmed.
             If rowCount > ci.MaxRows Then
               ci.IsMaxRows = True
-              dt = dt.AsEnumerable().Take(ci.MaxRows.Value).CopyToDataTable()
+              dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable().Take(ci.MaxRows.Value).CopyToDataTable(), dt.Clone())
             End If
             ci.MasterData = dt
             ' Only a fill that completes without an exception reaches the cache.
