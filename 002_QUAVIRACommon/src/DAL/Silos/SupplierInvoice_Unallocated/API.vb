@@ -53,10 +53,9 @@ Public Class API
     Try
 
       'Check to see if any invalid cache items exist and remove them.
-      For Each item In Me.CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-        If Me.CacheItemList.TryTake(item) Then
-          'Item removed from cache, satisfy code analysis warning by doing nothing with the bool value
-        End If
+      For i As Integer = 1 To Me.CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If Me.CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(taken)
       Next
 
       'Try to return the most recent cache item which can satisfy the request
@@ -119,11 +118,11 @@ Public Class API
 
             Dim rowCount As Integer = dt.Rows.Count
             ' Extra rows are dropped and IsMaxRows is set. For example, with MaxRows 500 and 620
-            ' rows back, the item keeps 500 rows. With MaxRows 0 and any rows, CopyToDataTable
-            ' throws on the empty sequence, and the general catch handles it.
+            ' rows back, the item keeps 500 rows. With MaxRows 0 and any rows, an empty table
+            ' with the same columns is kept.
             If (rowCount > ret.MaxRows) Then
               ret.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(ret.MaxRows).CopyToDataTable
+              dt = If(ret.MaxRows > 0, dt.AsEnumerable.Take(ret.MaxRows).CopyToDataTable, dt.Clone())
             End If
 
             'Set masterdata
