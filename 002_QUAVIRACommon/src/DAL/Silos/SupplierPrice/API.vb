@@ -55,8 +55,9 @@ Namespace DAL.Silos.SupplierPrice
             Try
 
                 '' Remove Expired Results from the cache:-
-                For Each item In CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 '' Now check whether we already have this item in the cache and is it acceptable i.e. not a Max Rows item and parameters match?:-
@@ -134,9 +135,9 @@ Namespace DAL.Silos.SupplierPrice
                             _Result.IsMaxRows = True
                             ' This keeps the first MaxRows rows in the order the proc returned
                             ' them. For example, 1,250 rows with MaxRows 1,000 leaves rows 1 to
-                            ' 1,000. A limit of zero or less yields no rows, and CopyToDataTable
-                            ' throws on an empty sequence, which the general Catch records.
-                            _DataTable = _DataTable.AsEnumerable.Take(_Result.MaxRows).CopyToDataTable
+                            ' 1,000. A limit of zero or less keeps an empty table with the same
+                            ' columns.
+                            _DataTable = If(_Result.MaxRows > 0, _DataTable.AsEnumerable.Take(_Result.MaxRows).CopyToDataTable, _DataTable.Clone())
                         End If
 
                         ' This is reached only when the fill succeeded, so failed loads are never
