@@ -47,8 +47,9 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         ' Expired entries are removed first, so the lookup below can only pick a live result.
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' With no parameters, any remaining entry answers the call; the one that expires last is
         ' used.
@@ -87,7 +88,7 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
             ' 10,000 keeps the first 10,000 and sets IsMaxRows.
             If dt.Rows.Count > cacheItem.MaxRows Then
               cacheItem.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+              dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
             End If
             cacheItem.MasterData = dt
             ' Only a fully loaded table is cached; a failed load is reported through Finalise and
