@@ -52,8 +52,9 @@ Namespace DAL.Silos.SupplierPrice_List
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
       Try
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(item)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
         ' Entries that expire last are tried first, so the freshest matching result wins.
         For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
@@ -131,7 +132,7 @@ Namespace DAL.Silos.SupplierPrice_List
             ' filters.
             If dt.Rows.Count > cacheItem.MaxRows Then
               cacheItem.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+              dt = If(cacheItem.MaxRows > 0, dt.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dt.Clone())
             End If
             cacheItem.MasterData = dt
             ' Only a successful load is cached; failures go through Finalise.
