@@ -39,8 +39,9 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 ' Remove expired caches
-                For Each val As CacheItem In (From ci In CacheItemList Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(val)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
                 ' Search for the first matching cache, if any
                 For Each val As CacheItem In (From ci In CacheItemList Order By ci.ExpiryDateTime Descending)
@@ -112,7 +113,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                         ' match.
                         If resultsCount > Item.MaxRows Then
                             Item.IsMaxRows = True
-                            dt = dt.AsEnumerable.Take(Item.MaxRows).CopyToDataTable()
+                            dt = If(Item.MaxRows > 0, dt.AsEnumerable.Take(Item.MaxRows).CopyToDataTable(), dt.Clone())
                         End If
                         ' Set the datatable
                         Item.MasterData = dt
