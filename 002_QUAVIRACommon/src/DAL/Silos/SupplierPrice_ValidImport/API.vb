@@ -50,8 +50,9 @@ Public Class API
 
         Try
             ' Flush out any old cache entries
-            For Each cacheItemToDel As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(cacheItemToDel)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             ' Find the most recent cache entry
@@ -116,7 +117,7 @@ Public Class API
                     ' and IsMaxRows is set.
                     If rowCount > ci.MaxRows Then
                         ci.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable
+                        dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable, dt.Clone())
                     End If
 
                     ' Set the cache data
