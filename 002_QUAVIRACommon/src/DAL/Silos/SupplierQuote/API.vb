@@ -69,9 +69,9 @@ Namespace DAL.Silos.SupplierQuote
 
                 'Expire any expired cache items (while more than one thread could attempt to remove/expire a cache item (and
                 'therefore use TryTake during the item removal), the TryTake method is guaranteed to be threadsafe)
-                Dim r As CacheItem
-                For Each r In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(r)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 'Iterate through the cache items (starting with the latest expired - if any)
@@ -214,7 +214,7 @@ Namespace DAL.Silos.SupplierQuote
                             CacheItem.IsMaxRows = True
 
                             'Only keep the first rows up to the Max Rows setting
-                            DT = DT.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable
+                            DT = If(CacheItem.MaxRows.Value > 0, DT.AsEnumerable.Take(CacheItem.MaxRows.Value).CopyToDataTable, DT.Clone())
                         End If
 
                         'Set the current result set into the cache item
