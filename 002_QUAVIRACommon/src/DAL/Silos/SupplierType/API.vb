@@ -36,7 +36,10 @@ Public Class API
         Try
 
             'Remove out of date cache items
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now()) : CacheItemList.TryTake(item) : Next
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then CacheItemList.Add(taken)
+            Next
 
             'Get the most recent valid CacheItem from the list
             For Each CacheItem As SupplierType.CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -76,11 +79,11 @@ Public Class API
                     DT.EndLoadData()
 
                     ' Example: MaxRows 500 and 650 rows returned keeps the first 500 and sets
-                    ' IsMaxRows. With MaxRows 0 and any row returned, CopyToDataTable throws on
-                    ' the empty take, and the call ends through the general Catch.
+                    ' IsMaxRows. With MaxRows 0 and any row returned, an empty table with the
+                    ' same columns is kept.
                     If DT.Rows.Count > Result.MaxRows Then
                         Result.IsMaxRows = True
-                        DT = DT.AsEnumerable.Take(Result.MaxRows).CopyToDataTable
+                        DT = If(Result.MaxRows > 0, DT.AsEnumerable.Take(Result.MaxRows).CopyToDataTable, DT.Clone())
                     End If
                     Result.MasterData = DT
 
