@@ -45,9 +45,9 @@ Namespace DAL.Silos.Supplier_List
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
 
-        For Each item As CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now)
-          Dim oldItem As CacheItem
-          CacheItemList.TryTake(oldItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
 
         'Check that the cache item we want hasn't just been added by another user.
