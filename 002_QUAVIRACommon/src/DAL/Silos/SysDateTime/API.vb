@@ -40,10 +40,10 @@ Public Class API
         Try
 
 
-            ' Expired entries are cleared before a cached result is chosen. One entry is taken for
-            ' each expired entry seen.
-            For Each CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(CacheItem)
+            ' Expired entries are cleared before a cached result is chosen.
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next
 
             ' Serves the entry that expires last. If none is left, the new item keeps MasterData
@@ -99,12 +99,12 @@ Public Class API
                     Dim rowCount = _MasterDT.Rows.Count
 
                     ' Keeps only the first MaxRows rows, e.g. MaxRows 100 with 150 rows gives 100
-                    ' and sets IsMaxRows. With MaxRows 0, CopyToDataTable throws on the empty
-                    ' sequence.
+                    ' and sets IsMaxRows. With MaxRows 0, an empty table with the same columns is
+                    ' kept.
                     Dim MaxRowsExceeded = rowCount > CacheData.MaxRows
                     If MaxRowsExceeded Then
                         CacheData.IsMaxRows = True
-                        _MasterDT = _MasterDT.AsEnumerable().Take(CacheData.MaxRows).CopyToDataTable()
+                        _MasterDT = If(CacheData.MaxRows > 0, _MasterDT.AsEnumerable().Take(CacheData.MaxRows).CopyToDataTable(), _MasterDT.Clone())
                     End If
 
                     CacheData.MasterData = _MasterDT
