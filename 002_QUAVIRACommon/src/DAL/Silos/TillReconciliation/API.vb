@@ -67,8 +67,9 @@ Namespace DAL.Silos.TillReconciliation
 
         ' Expire items in cache that have passed their expiry time
 
-        For Each ceiItem In From item In Me.CacheItemList Where item.ExpiryDateTime <= Date.Now
-          CacheItemList.TryTake(ceiItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
 
