@@ -39,8 +39,9 @@ Namespace DAL.Silos.TillReconciliation_List
 
             Try
 
-                For Each lItem As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(lItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Newest expiry first, so the most recently loaded matching entry is reused.
@@ -116,7 +117,7 @@ Namespace DAL.Silos.TillReconciliation_List
                         If numRows > tmpCacheItem.MaxRows Then
                             tmpCacheItem.IsMaxRows = True
 
-                            dt = dt.AsEnumerable.Take(tmpCacheItem.MaxRows.Value).CopyToDataTable
+                            dt = If(tmpCacheItem.MaxRows.Value > 0, dt.AsEnumerable.Take(tmpCacheItem.MaxRows.Value).CopyToDataTable, dt.Clone())
                         End If
 
                         tmpCacheItem.MasterData = dt
@@ -230,6 +231,7 @@ Namespace DAL.Silos.TillReconciliation_List
                     ' equals a requested id, so it is dropped.
                     tmpResult = (From row In Me.MasterData
                                  Where Not newItem.LocationID.HasValue OrElse (newItem.LocationID.HasValue AndAlso row.Field(Of Integer?)(Fields.LOCATIONID) = newItem.LocationID)).Select(Function(row) row)
+                    tmpResult = tmpResult.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for TillReconciliation_List", ex)
                 End Try
