@@ -22,8 +22,9 @@ Namespace DAL.Silos.TrafficLight
 			Dim callingMethod As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
-				For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 				' The table is cached unfiltered, so the newest unexpired item serves every
 				' TrafficLightID. The id filter is applied afterwards by ApplyLinq.
@@ -65,11 +66,11 @@ Namespace DAL.Silos.TrafficLight
 						DT.EndLoadData()
 						Dim totalRows As Integer = DT.Rows.Count
 						' For example, MaxRows 500 with 620 rows returned keeps the first 500 and
-						' sets IsMaxRows. If MaxRows is 0, Take yields nothing and CopyToDataTable
-						' throws, which the general Catch then handles.
+						' sets IsMaxRows. If MaxRows is 0, an empty table with the same columns is
+						' kept.
 						If totalRows > newItem.MaxRows Then
 							newItem.IsMaxRows = True
-							DT = DT.AsEnumerable.Take(newItem.MaxRows).CopyToDataTable
+							DT = If(newItem.MaxRows > 0, DT.AsEnumerable.Take(newItem.MaxRows).CopyToDataTable, DT.Clone())
 						End If
 						newItem.MasterData = DT
 						' The item is cached only after a successful fill, so a failed load is
@@ -134,6 +135,7 @@ Namespace DAL.Silos.TrafficLight
 					' A Nothing id keeps every row. A row whose id is DBNull never matches a given
 					' id.
 					LinqResult = MasterData.AsEnumerable.Where(Function(row As DataRow) (TrafficLightID Is Nothing OrElse row.Field(Of Integer?)(Fields.TRAFFICLIGHTID) = TrafficLightID)).Select(Function(row As DataRow) row)
+					LinqResult = LinqResult.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for TrafficLight", ex)
 				End Try
