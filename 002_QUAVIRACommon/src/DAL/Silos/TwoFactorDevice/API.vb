@@ -22,8 +22,9 @@ Namespace DAL.Silos.TwoFactorDevice
 			Dim callingMethod As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
-				For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(expiredItem)
+				For i As Integer = 1 To CacheItemList.Count
+					Dim taken As CacheItem = Nothing
+					If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 				Next
 				' A truncated entry is reused only when both arguments ExactMatch. Otherwise
 				' DeviceName is compared with VB "=", which treats Nothing and "" as equal.
@@ -69,10 +70,10 @@ Namespace DAL.Silos.TwoFactorDevice
 						DT.EndLoadData()
 						Dim totalRows As Integer = DT.Rows.Count
 						' For example, MaxRows 50 with 80 rows keeps 50 and sets IsMaxRows.
-						' MaxRows 0 makes CopyToDataTable throw on the empty result.
+						' MaxRows 0 keeps an empty table with the same columns.
 						If totalRows > newItem.MaxRows Then
 							newItem.IsMaxRows = True
-							DT = DT.AsEnumerable.Take(newItem.MaxRows).CopyToDataTable
+							DT = If(newItem.MaxRows > 0, DT.AsEnumerable.Take(newItem.MaxRows).CopyToDataTable, DT.Clone())
 						End If
 						newItem.MasterData = DT
 						' Only successful loads are cached, so a failure is retried on the next
