@@ -61,8 +61,9 @@ Public Class API
 #Region " Clear Expired Cache Items "
 
       ' An item whose expiry equals the current time counts as expired.
-      For Each item In (From cacheItem1 As CacheItem In CacheItemList Where cacheItem1.ExpiryDateTime <= Date.Now)
-        CacheItemList.TryTake(item)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
 #End Region 'Clear Expired Cache Items
@@ -145,11 +146,11 @@ Public Class API
             'Strip out any rows in excess of MaxRows returned by the DB.
             Dim rowCount As Integer = dtResult.Rows.Count
             ' For example, with MaxRows 500 and 620 rows returned, the first 500 are kept and
-            ' IsMaxRows is set. With MaxRows 0 or less and any rows returned, Take yields nothing
-            ' and CopyToDataTable throws, which the Catch below records as a failure.
+            ' IsMaxRows is set. With MaxRows 0 or less and any rows returned, an empty table with
+            ' the same columns is kept.
             If rowCount > cacheItem.MaxRows Then
               cacheItem.IsMaxRows = True
-              dtResult = dtResult.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable
+              dtResult = If(cacheItem.MaxRows > 0, dtResult.AsEnumerable.Take(cacheItem.MaxRows).CopyToDataTable, dtResult.Clone())
             End If
 
             cacheItem.MasterData = dtResult
