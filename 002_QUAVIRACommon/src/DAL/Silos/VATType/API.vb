@@ -43,8 +43,9 @@ Public Class API
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
             Next 'Clean Up
             ' Only the item with the latest expiry is used. Older unexpired items stay in the
             ' list.
@@ -97,9 +98,8 @@ Public Class API
                     ' 500 are kept and IsMaxRows is set.
                     If rowCount > lookforcacheitem.MaxRows Then
                         lookforcacheitem.IsMaxRows = True
-                        ' A MaxRows of 0 gives an empty sequence, which CopyToDataTable rejects,
-                        ' so the fetch ends in the general catch.
-                        dtFetched = dtFetched.AsEnumerable().Take(lookforcacheitem.MaxRows).CopyToDataTable()
+                        ' A MaxRows of 0 keeps an empty table with the same columns.
+                        dtFetched = If(lookforcacheitem.MaxRows > 0, dtFetched.AsEnumerable().Take(lookforcacheitem.MaxRows).CopyToDataTable(), dtFetched.Clone())
                     End If
 
                     ' Only a completed fill reaches the cache. Any failure before this line leaves
