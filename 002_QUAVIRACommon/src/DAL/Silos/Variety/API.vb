@@ -37,9 +37,9 @@ Public Class API
         Try
             ' Expiry is checked on each read rather than by a timer, so stale items stay in the
             ' list until the next Get.
-            For Each tmpCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now()).ToList
-                Dim tmp As CacheItem = Nothing
-                CacheItemList.TryTake(tmp)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now() Then CacheItemList.Add(taken)
             Next
 
             ' Newest expiry first, so the most recently cached matching item wins.
@@ -109,11 +109,11 @@ Public Class API
                     SqlDataTable.EndLoadData()
 
                     ' Example: MaxRows 500 and 730 rows returned keeps the first 500 and sets
-                    ' IsMaxRows. A MaxRows of 0 with any rows makes CopyToDataTable throw on the
-                    ' empty sequence, which lands in the generic catch.
+                    ' IsMaxRows. A MaxRows of 0 with any rows keeps an empty table with the same
+                    ' columns.
                     If SqlDataTable.Rows.Count > newCacheItem.MaxRows Then
                         newCacheItem.IsMaxRows = True
-                        SqlDataTable = SqlDataTable.AsEnumerable.Take(newCacheItem.MaxRows).CopyToDataTable
+                        SqlDataTable = If(newCacheItem.MaxRows > 0, SqlDataTable.AsEnumerable.Take(newCacheItem.MaxRows).CopyToDataTable, SqlDataTable.Clone())
                     End If
 
                     newCacheItem.MasterData = SqlDataTable
