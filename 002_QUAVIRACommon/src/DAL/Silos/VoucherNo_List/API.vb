@@ -43,9 +43,9 @@ Public Class API
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       '  Remove cache items that have expired and find the cache item which matches requirements
-      For Each Cache As CacheItem In CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= Date.Now)
-        Dim PopOut As CacheItem = Nothing
-        CacheItemList.TryTake(PopOut)
+      For i As Integer = 1 To CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
       Next
 
       '  Start with the newest cache item and find the first cache item that matches requirements
@@ -141,7 +141,7 @@ Public Class API
           If rows > item.MaxRows Then
             '  exceeded maxrows so set maxrows flag and prune dt
             item.IsMaxRows = True
-            dt = dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable()
+            dt = If(item.MaxRows > 0, dt.AsEnumerable.Take(item.MaxRows).CopyToDataTable(), dt.Clone())
 
           End If
 
