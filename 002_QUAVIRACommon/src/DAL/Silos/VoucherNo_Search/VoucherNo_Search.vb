@@ -49,8 +49,9 @@ Namespace DAL.Silos.VoucherNo_Search
       Try
 
         ' Remove any cache items that have expired
-        For Each cachedItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(cachedItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' The match test is the same as the cache item keys
@@ -137,7 +138,7 @@ Namespace DAL.Silos.VoucherNo_Search
             ' treats as False, so nothing is cut.
             If rowCount > ci.MaxRows Then
               ci.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable
+              dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable, dt.Clone())
             End If
 
             ' Set up the cache item
