@@ -49,8 +49,9 @@ Namespace DAL.Silos.WebsiteAction
       Try
 
         ' Remove any cache items that have expired
-        For Each cachedItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(cachedItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Only one cache item should exist here.
@@ -119,7 +120,7 @@ Namespace DAL.Silos.WebsiteAction
             ' nothing is cut.
             If rowCount > ci.MaxRows Then
               ci.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable
+              dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable.Take(ci.MaxRows.Value).CopyToDataTable, dt.Clone())
             End If
 
             ' Set up the cache item
