@@ -97,11 +97,9 @@ Public Class API
 		Dim ExceptionMessage As String = Nothing
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
-			For Each CacheItem_ As CacheItem In CacheItemList.Where(Function(ByVal _item As CacheItem) As Boolean
-				 Return _item.ExpiryDateTime <= DateTime.Now
-			End Function)
-				Dim result As CacheItem = Nothing
-				CacheItemList.TryTake(result)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 			
 			' Descending expiry puts the latest load first, so it wins when several entries share
@@ -150,11 +148,10 @@ Public Class API
 					DA.Fill(DT)
 					DT.EndLoadData()
 					' Example: MaxRows 200 with 350 rows keeps 200 and sets IsMaxRows. With
-					' MaxRows 0, Take yields nothing and CopyToDataTable throws, so the general
-					' catch finalises the item.
+					' MaxRows 0, an empty table with the same columns is kept.
 					If item.MaxRows.HasValue AndAlso DT.Rows.Count > item.MaxRows Then
 						item.IsMaxRows = True
-						DT = DT.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+						DT = If(item.MaxRows.Value > 0, DT.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable, DT.Clone())
 					End If
 					item.MasterData = DT
 					' Cached only once the fill has worked; query failures add nothing.
