@@ -53,9 +53,9 @@ Public Class API
         ' Updated on each call, cache hit or not.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            For Each item In (From I In CacheItemList Where I.ExpiryDateTime <= Date.Now)
-                Dim ignoreout As CacheItem = Nothing
-                CacheItemList.TryTake(ignoreout)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             '    Take the latest object matching the cache identifier
             For Each item In (From I In CacheItemList Order By I.ExpiryDateTime Descending)
@@ -98,10 +98,11 @@ Public Class API
                         p_Table.EndLoadData()
                         Dim rowCount As Integer = p_Table.Rows.Count
                         ' A Nothing cap never truncates. Example: MaxRows 1000 with 1500 rows
-                        ' keeps 1000 and flags IsMaxRows; a cap of 0 makes CopyToDataTable throw.
+                        ' keeps 1000 and flags IsMaxRows; a cap of 0 keeps an empty table with
+                        ' the same columns.
                         If rowCount > _Item.MaxRows Then
                             _Item.IsMaxRows = True
-                            p_Table = p_Table.AsEnumerable.Take(_Item.MaxRows.Value).CopyToDataTable
+                            p_Table = If(_Item.MaxRows.Value > 0, p_Table.AsEnumerable.Take(_Item.MaxRows.Value).CopyToDataTable, p_Table.Clone())
                         End If
                         _Item.MasterData = p_Table
                         ' Cached only after the fill completes, so a failed load is retried on the
