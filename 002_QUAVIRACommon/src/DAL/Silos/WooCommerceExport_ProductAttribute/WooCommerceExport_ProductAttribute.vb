@@ -80,11 +80,9 @@ Public Class API
 		Dim ExceptionMessage As String = Nothing
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
-			For Each CacheItem_ As CacheItem In CacheItemList.Where(Function(ByVal _item As CacheItem) As Boolean
-				 Return _item.ExpiryDateTime <= DateTime.Now
-			End Function)
-				Dim result As CacheItem = Nothing
-				CacheItemList.TryTake(result)
+			For i As Integer = 1 To CacheItemList.Count
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
 			Next
 			
 			' Newest expiry first, so among entries with the same key the most recently loaded one
@@ -132,11 +130,10 @@ Public Class API
 					DA.Fill(DT)
 					DT.EndLoadData()
 					' Example: MaxRows 500 with 620 rows returned keeps the first 500 and sets
-					' IsMaxRows. A MaxRows of 0 makes Take yield no rows, and CopyToDataTable
-					' throws on an empty sequence, so the call ends in the general catch.
+					' IsMaxRows. A MaxRows of 0 keeps an empty table with the same columns.
 					If item.MaxRows.HasValue AndAlso DT.Rows.Count > item.MaxRows Then
 						item.IsMaxRows = True
-						DT = DT.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable
+						DT = If(item.MaxRows.Value > 0, DT.AsEnumerable.Take(item.MaxRows.Value).CopyToDataTable, DT.Clone())
 					End If
 					item.MasterData = DT
 					' Added only after a successful fill, so a failed query adds nothing to the
