@@ -29,10 +29,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductCategory
       RENNONOR.LastActivityDateTime = Date.Now
 
       Try
-        For Each expiredItem In _
-          CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          Dim discard As CacheItem = Nothing
-          CacheItemList.TryTake(discard)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
         Next
 
         ' Latest expiry first, so when several items match, the most recently cached one is
@@ -90,7 +89,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductCategory
             ' first 200 and sets IsMaxRows.
             If dt.Rows.Count > returnValue.MaxRows Then
               returnValue.IsMaxRows = True
-              dt = dt.AsEnumerable.Take(returnValue.MaxRows.Value).CopyToDataTable
+              dt = If(returnValue.MaxRows.Value > 0, dt.AsEnumerable.Take(returnValue.MaxRows.Value).CopyToDataTable, dt.Clone())
             End If
 
             returnValue.MasterData = dt
