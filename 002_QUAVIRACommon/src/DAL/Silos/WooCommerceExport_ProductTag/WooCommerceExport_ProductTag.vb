@@ -39,9 +39,9 @@ Public Class API
         ' Stamped on every call, whether or not the cache answers it.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            For Each item In (From I In CacheItemList Where I.ExpiryDateTime <= Date.Now)
-                Dim ignoreout As CacheItem = Nothing
-                CacheItemList.TryTake(ignoreout)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             '    Take the latest object matching the cache identifier
             For Each item In (From I In CacheItemList Order By I.ExpiryDateTime Descending)
@@ -97,9 +97,8 @@ Public Class API
                         ' IsMaxRows.
                         If rowCount > _Item.MaxRows Then
                             _Item.IsMaxRows = True
-                            ' A cap of 0 gives an empty sequence, which CopyToDataTable rejects
-                            ' with an exception, so the load ends in the general Catch.
-                            p_Table = p_Table.AsEnumerable.Take(_Item.MaxRows.Value).CopyToDataTable
+                            ' A cap of 0 keeps an empty table with the same columns.
+                            p_Table = If(_Item.MaxRows.Value > 0, p_Table.AsEnumerable.Take(_Item.MaxRows.Value).CopyToDataTable, p_Table.Clone())
                         End If
                         _Item.MasterData = p_Table
                         ' Added only after a completed fill; a failed load is returned uncached
