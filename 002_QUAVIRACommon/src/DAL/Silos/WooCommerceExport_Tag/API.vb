@@ -32,9 +32,9 @@ Namespace DAL.Silos.WooCommerceExport_Tag
       ' including cache hits.
       Try
 
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          Dim removedItem As CacheItem = Nothing
-          CacheItemList.TryTake(removedItem)
+        For i As Integer = 1 To CacheItemList.Count
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
         Next
         ' Takes the entry with the latest expiry. The loop exits after the first item.
         For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
@@ -86,7 +86,7 @@ Namespace DAL.Silos.WooCommerceExport_Tag
             ' If MaxRows is Nothing, the comparison is not True, so nothing is trimmed.
             If dataTable.Rows.Count > result.MaxRows Then
               result.IsMaxRows = True
-              dataTable = dataTable.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable
+              dataTable = If(result.MaxRows.Value > 0, dataTable.AsEnumerable.Take(result.MaxRows.Value).CopyToDataTable, dataTable.Clone())
             End If
             result.MasterData = dataTable
             ' Only a load that got this far is cached. A failed query never leaves an entry.
