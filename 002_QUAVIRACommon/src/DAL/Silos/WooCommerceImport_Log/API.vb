@@ -53,8 +53,9 @@ Public Class API
 
         Try
             '//remove expired cache
-            For Each item In (From c In CacheItemList Where c.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Now Then CacheItemList.Add(taken)
             Next
 
             '//is cache item already in the list and not expired
@@ -126,7 +127,7 @@ Public Class API
                     ' nothing is cut.
                     If dtReturn.Rows.Count > currentItem.MaxRows Then
                         currentItem.IsMaxRows = True
-                        dtReturn = dtReturn.AsEnumerable.Take(currentItem.MaxRows.Value).CopyToDataTable
+                        dtReturn = If(currentItem.MaxRows.Value > 0, dtReturn.AsEnumerable.Take(currentItem.MaxRows.Value).CopyToDataTable, dtReturn.Clone())
                     End If
 
                     currentItem.MasterData = dtReturn
@@ -215,6 +216,9 @@ Public Class API
             Dim sourceStartTicks As Long = Now.Ticks
 
             Try
+                ' Reset on each call. Being an instance field, it is shared by all calls on this
+                ' instance.
+                _infoMessage = New StringBuilder()
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(cn.ConnectionError)
                 End If
@@ -224,9 +228,6 @@ Public Class API
                 command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_Log)
                 command.CommandText = result.ProcName
                 command.Parameters.AddRange(parameters.ToArray)
-                ' Reset on each call. Being an instance field, it is shared by all calls on this
-                ' instance.
-                _infoMessage = New StringBuilder()
                 ' Attached before executing so that messages printed by the procedure are
                 ' collected. It is detached in Finally on every path.
                 AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
