@@ -43,8 +43,9 @@ Public Class API
         Try
 
             'loop through cache items and remove originals > ExpiryMins
-            For Each objItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(objItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'find if there is a cache item for this query
@@ -87,7 +88,7 @@ Public Class API
                     dt.EndLoadData()
                     If dt.Rows.Count > objCacheItem.MaxRows Then
                         objCacheItem.IsMaxRows = True
-                        dt = dt.AsEnumerable.Take(objCacheItem.MaxRows.Value).CopyToDataTable
+                        dt = If(objCacheItem.MaxRows.Value > 0, dt.AsEnumerable.Take(objCacheItem.MaxRows.Value).CopyToDataTable, dt.Clone())
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
