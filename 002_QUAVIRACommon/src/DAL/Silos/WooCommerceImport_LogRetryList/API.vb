@@ -40,9 +40,9 @@ Public Class API
 
         Try
             'remove expired items
-            For Each expiredItem In From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                Dim dummy As CacheItem = Nothing
-                CacheItemList.TryTake(dummy)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
 
             'find cache item
@@ -113,7 +113,7 @@ Public Class API
                             ' MaxRows 500 with 620 rows keeps the first 500.
                             If rowCount > inputCacheItem.MaxRows Then
                                 inputCacheItem.IsMaxRows = True
-                                dt = dt.AsEnumerable.Take(inputCacheItem.MaxRows).CopyToDataTable
+                                dt = If(inputCacheItem.MaxRows > 0, dt.AsEnumerable.Take(inputCacheItem.MaxRows).CopyToDataTable, dt.Clone())
                             End If
                             inputCacheItem.MasterData = dt
                             ' Only a completed fill is cached. A failed fetch leaves the list
