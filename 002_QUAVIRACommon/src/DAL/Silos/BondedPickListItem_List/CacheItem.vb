@@ -128,6 +128,7 @@ Public Class CacheItem
                          AndAlso If(linqCacheItem.PurchaseOrderNo IsNot Nothing, If(linqCacheItem.PurchaseOrderNo Is Nothing, False, row.Field(Of Integer?)(Fields.PURCHASEORDERNO) = linqCacheItem.PurchaseOrderNo), True) _
                          AndAlso If(linqCacheItem.SupplierID IsNot Nothing, If(linqCacheItem.SupplierID Is Nothing, False, row.Field(Of Integer?)(Fields.SUPPLIERID) = linqCacheItem.SupplierID), True)
                          Select row
+                result = result.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for BondedPickListItem_List", ex)
             End Try
