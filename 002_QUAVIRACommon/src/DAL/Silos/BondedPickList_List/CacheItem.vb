@@ -98,6 +98,7 @@ Public Class CacheItem
                            ((result.BondedPickListRef Is Nothing) OrElse (If(row.Field(Of String)(Fields.BONDEDPICKLISTREF), "").ToUpper = result.BondedPickListRef.ToUpper))
                        )
                        Select (row)
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for BondedPickList_List", ex)
             End Try
