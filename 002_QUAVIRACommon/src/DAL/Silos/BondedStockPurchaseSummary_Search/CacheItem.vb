@@ -70,12 +70,12 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
             If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
                 Dim filteredData As IEnumerable(Of DataRow)
                 Try
-                    ' A row whose ID column is null does not match a set filter. Where is
-                    ' deferred, so this predicate runs at filteredData.Count below, not inside
-                    ' this Try.
+                    ' A row whose ID column is null does not match a set filter. ToList runs
+                    ' the predicate inside this Try, so a filter error is wrapped.
                     filteredData = MasterData.AsEnumerable.Where(Function(row) (Not item.LocationID.HasValue OrElse (item.LocationID.HasValue AndAlso row.Field(Of Integer?)(Fields.LOCATIONID) = item.LocationID)) AndAlso
                                                                                (Not item.ProductID.HasValue OrElse (item.ProductID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCTID) = item.ProductID)) AndAlso
                                                                                (Not item.PurchaseOrderLineID.HasValue OrElse (item.PurchaseOrderLineID.HasValue AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERLINEID) = item.PurchaseOrderLineID))).Select(Function(row) row)
+                    filteredData = filteredData.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for BondedStockPurchaseSummary_Search", ex)
                 End Try
