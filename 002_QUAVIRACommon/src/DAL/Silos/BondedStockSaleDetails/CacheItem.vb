@@ -84,6 +84,7 @@ Public Property SalesOrderLineID As Integer?
     If(Not result.LocationID Is Nothing, row.Field(Of Integer?)(Fields.LOCATIONID) = result.LocationID, True)
                        )
     Select row
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for BondedStockSaleDetails", ex)
             End Try
