@@ -73,13 +73,14 @@ Public Class CacheItem
             Try
 
                 ' Rows with a null LOCATIONID or SALESORDERLINEID never match a requested value.
-                ' The query is deferred and runs at Count and CopyToDataTable below.
+                ' ToList runs the query inside the Try.
                 linqFiltered = From row As DataRow In Me.MasterData
                                Where _
                (clone.LocationID Is Nothing OrElse (Not clone.LocationID Is Nothing AndAlso row.Field(Of Integer?)(Fields.LOCATIONID) = clone.LocationID)) AndAlso _
                (clone.SalesOrderLineID Is Nothing OrElse (Not clone.SalesOrderLineID Is Nothing AndAlso row.Field(Of Integer?)(Fields.SALESORDERLINEID) = clone.SalesOrderLineID)) AndAlso _
                (Not clone.HasStock OrElse clone.HasStock = row.Field(Of Boolean)(Fields.HASSTOCK))
                                Select row
+                linqFiltered = linqFiltered.ToList()
 
             Catch ex As Exception
 
