@@ -216,13 +216,13 @@ Namespace DAL.Silos.BondedStockSaleSummary_List
                                                                 AndAlso (result.IsWooCommerce = False OrElse (result.IsWooCommerce AndAlso row.Field(Of Boolean)(Fields.ISWOOCOMMERCE))) _
                                                                 AndAlso (result.IsNonZeroStock = False OrElse (result.IsNonZeroStock AndAlso row.Field(Of Boolean)(Fields.ISNONZEROSTOCK))) _
                                                                    ).Select(Function(row) row)
+                        rows = rows.ToList()
                     Catch ex As Exception
                         ' Errors raised while building the filter are rethrown with the listing
                         ' name, and the original is kept as InnerException.
                         Throw New Exception("Linq filtering exception for BondedStockSaleSummary_List", ex)
                     End Try
-                    ' The query is deferred. Count runs the filter over MasterData, and
-                    ' CopyToDataTable runs it again.
+                    ' ToList ran the filter once, inside the Try above.
                     If rows IsNot Nothing AndAlso rows.Count > 0 Then
                         ' Only the matching rows are copied into a new table, and the cached
                         ' MasterData is left as it was.
