@@ -108,6 +108,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                             ((cacheItem.LocationID Is Nothing OrElse (row.Field(Of Integer?)(Fields.LOCATIONID) = cacheItem.LocationID))) AndAlso
                             ((cacheItem.ProductID Is Nothing OrElse (row.Field(Of Integer?)(Fields.PRODUCTID) = cacheItem.ProductID))) AndAlso
                             ((cacheItem.SalesOrderLineID Is Nothing OrElse (row.Field(Of Integer?)(Fields.SALESORDERLINEID) = cacheItem.SalesOrderLineID)))) Select row
+                    ROWS = ROWS.ToList()
 
                 Catch ex As Exception
 
