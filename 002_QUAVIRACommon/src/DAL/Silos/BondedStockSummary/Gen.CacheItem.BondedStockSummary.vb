@@ -64,6 +64,7 @@ Namespace DAL.Silos.BondedStockSummary
           rows = From row In MasterData.AsEnumerable
                  Where If(linqItem.ProductID.HasValue, linqItem.ProductID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCTID) = linqItem.ProductID, True)
                  Select row
+          rows = rows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for BondedStockSummary", ex)
         End Try
