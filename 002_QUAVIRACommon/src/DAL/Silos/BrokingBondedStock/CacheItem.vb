@@ -93,6 +93,7 @@ Namespace DAL.Silos.BrokingBondedStock
                                                                        (If(item.ClientID IsNot Nothing, item.ClientID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.CLIENTID) = item.ClientID, True)) AndAlso
                                                                        (If(item.LocationID IsNot Nothing, item.LocationID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.LOCATIONID) = item.LocationID, True)) AndAlso
                                                                        (If(item.ProductID IsNot Nothing, item.ProductID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.PRODUCTID) = item.ProductID, True))).Select(Function(row) row)
+                    Rows = Rows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for BrokingBondedStock", ex)
                 End Try
