@@ -151,8 +151,8 @@ Public Class CacheItem
                 ' so rows where a flag is False cannot be requested alone. A Nothing ID skips its
                 ' filter. A set ID drops rows whose column is null, because the nullable
                 ' comparison yields Nothing and Where treats that as False. Field(Of Boolean)
-                ' throws on a null flag column. The query is deferred, so rows are read only when
-                ' Count and CopyToDataTable enumerate it below, outside this Try.
+                ' throws on a null flag column. ToList reads the rows inside this Try, so that
+                ' error is wrapped.
                 result = From row In MasterData
                          Where (item.IsBiodynamic = False OrElse (item.IsBiodynamic = True AndAlso row.Field(Of Boolean)(Fields.ISBIODYNAMIC)))
                          Where (item.IsFineWine = False OrElse (item.IsFineWine = True AndAlso row.Field(Of Boolean)(Fields.ISFINEWINE)))
@@ -167,14 +167,14 @@ Public Class CacheItem
                          Where (If(item.IsVegan = False, True, If(item.IsVegan = True AndAlso row.Field(Of Boolean)(Fields.ISVEGAN), True, False)))
                          Where (If(item.IsVegetarian = False, True, If(item.IsVegetarian = True AndAlso row.Field(Of Boolean)(Fields.ISVEGETARIAN), True, False)))
                          Select row
+                result = result.ToList()
 
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for BrokingClientPrice", ex)
             End Try
 
             ' CopyToDataTable throws on an empty sequence, so an empty result falls back to Clone,
-            ' which keeps the columns with no rows. The query is enumerated twice here: once for
-            ' Count and once for the copy.
+            ' which keeps the columns with no rows.
             If result IsNot Nothing AndAlso result.Count > 0 Then
                 item.MasterData = result.CopyToDataTable
             Else
