@@ -98,6 +98,7 @@ Namespace DAL.Silos.ClientInvoiceSummary
                                      AndAlso (Not (.IsNotWWAgency AndAlso ((Not .IsNotWWAgency OrElse Not row.Field(Of Boolean)(Fields.ISNOTWWAGENCY))))) _
                                      AndAlso (Not (.IsWWAgency AndAlso ((Not .IsWWAgency OrElse Not row.Field(Of Boolean)(Fields.ISWWAGENCY)))))
                                    Select row
+                    filteredData = filteredData.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for ClientInvoiceSummary",ex)
                 End Try
