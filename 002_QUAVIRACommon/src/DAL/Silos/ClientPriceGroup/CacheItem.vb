@@ -59,6 +59,7 @@ Namespace DAL.Silos.ClientPriceGroup
                     ' never True, so rows with no group ID drop out whenever a group ID is given.
                     ' A Nothing filter keeps every row.
                     results = (From row In MasterData Where (newCacheItem.ClientPriceGroupID.HasValue = False OrElse row.Field(Of Integer?)(Fields.CLIENTPRICEGROUPID) = newCacheItem.ClientPriceGroupID) Select row)
+                    results = results.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for ClientPriceGroup", ex)
                 End Try
