@@ -80,12 +80,13 @@ Public Class CacheItem
                     (CacheItem.ProductID Is Nothing OrElse CacheItem.ProductID = row.Field(Of Integer?)(Fields.PRODUCTID)) AndAlso
                     (CacheItem.ProductTypeID Is Nothing OrElse CacheItem.ProductTypeID = row.Field(Of Integer?)(Fields.PRODUCTTYPEID))
                     Select row
+                dr = dr.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for ClientPriceGroupPrice", ex)
             End Try
 
-            ' The query runs lazily, so errors in row evaluation, such as a missing column,
-            ' surface here rather than in the Try above. CopyToDataTable throws on an empty
+            ' ToList ran the query inside the Try above, so errors in row evaluation, such
+            ' as a missing column, are wrapped there. CopyToDataTable throws on an empty
             ' sequence, hence the Clone branch.
             If dr IsNot Nothing AndAlso dr.Count > 0 Then
                 CacheItem.MasterData = dr.CopyToDataTable
