@@ -252,6 +252,7 @@ Inherits QUAVIRA.Common.DAL.Framework.CacheItem
                           (item.IsNotAgencyAndNotVindies = False OrElse (row.Field(Of Boolean)(Fields.IsNotAgencyAndNotVindies))) AndAlso _
                           (item.ClientPriceGroupID Is Nothing OrElse If(item.ClientPriceGroupID Is Nothing, Nothing, row.Field(Of Integer?)(Fields.ClientPriceGroupID)) = item.ClientPriceGroupID)
                       Select row
+                query = query.ToList()
 
             ' There is likely a syntax error in the supplied filter parameters.
             Catch ex As Exception
@@ -262,8 +263,7 @@ Inherits QUAVIRA.Common.DAL.Framework.CacheItem
 
             ' If we found rows, then place them in the item master data.
             If Not query Is Nothing AndAlso query.Count > 0 Then
-                ' CopyToDataTable fails on an empty sequence, hence the Count check. Count runs
-                ' the filter once and CopyToDataTable runs it again.
+                ' CopyToDataTable fails on an empty sequence, hence the Count check.
                 item.MasterData = query.CopyToDataTable
             Else
                 ' Clone gives an empty table with the same columns, so callers still get the
