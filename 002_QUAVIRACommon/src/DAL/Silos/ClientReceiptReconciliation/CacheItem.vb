@@ -92,12 +92,13 @@ Namespace DAL.Silos.ClientReceiptReconciliation
                                                                                                                 AndAlso (If(newCacheItem.IsNotWWAgency = True, If(newCacheItem.IsNotWWAgency = True, row.Field(Of Boolean)(Fields.ISNOTWWAGENCY), False), True)) _
                                                                                                                 AndAlso (If(newCacheItem.IsWWAgency = True, If(newCacheItem.IsWWAgency = True, row.Field(Of Boolean)(Fields.ISWWAGENCY), False), True))
                           Select row)
+          rows = rows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for ClientReceiptReconciliation", ex)
         End Try
 
-        ' The query is deferred and only runs here. CopyToDataTable throws on an empty sequence,
-        ' so no matches give Clone instead: the same columns with no rows.
+        ' CopyToDataTable throws on an empty sequence, so no matches give Clone instead: the
+        ' same columns with no rows.
         If rows IsNot Nothing AndAlso rows.Count > 0 Then
           newCacheItem.MasterData = rows.CopyToDataTable
         Else
