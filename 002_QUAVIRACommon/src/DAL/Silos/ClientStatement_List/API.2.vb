@@ -118,6 +118,7 @@ Public Class CacheItem
                 If(_ci.HasPositiveStatementBalance AndAlso (Not _ci.HasPositiveStatementBalance OrElse Not row.Field(Of Boolean)(Fields.HASPOSITIVESTATEMENTBALANCE)), False, True) AndAlso
                 If(_ci.HasStatementContact AndAlso (Not _ci.HasStatementContact OrElse Not row.Field(Of Boolean)(Fields.HASSTATEMENTCONTACT)), False, True)
       Select row
+        rows = rows.ToList()
       Catch _ex As Exception
         Throw New Exception("Linq filtering exception for ClientStatement_List", _ex)
       End Try
