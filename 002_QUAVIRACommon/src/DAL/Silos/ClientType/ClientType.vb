@@ -65,12 +65,13 @@ Public Class CacheItem : Inherits QUAVIRA.Common.DAL.Framework.CacheItem
         If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
             Dim results As IEnumerable(Of DataRow)
             Try
-                ' The query runs lazily, when Count and CopyToDataTable enumerate it below. A row
-                ' whose CLIENTTYPEID is null compares as Nothing, which Where treats as False, so
-                ' such rows drop out whenever a filter is given.
+                ' ToList runs the query inside the Try. A row whose CLIENTTYPEID is null compares
+                ' as Nothing, which Where treats as False, so such rows drop out whenever a
+                ' filter is given.
                 results = From row In Me.MasterData
                 Where (_cacheItem.ClientTypeID Is Nothing OrElse (_cacheItem.ClientTypeID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.CLIENTTYPEID) = _cacheItem.ClientTypeID))
                 Select row
+                results = results.ToList()
             Catch ex As Exception
                 'an exception in LINQ filtering would mean a compile error.  However, the LINQ parameters are dynamically generate
                 'as such it is necessary to catch any exception and rethrow as a more meaningful message before passing back up the
