@@ -108,6 +108,7 @@ Public Class CacheItem
                                AndAlso (Not cacheItem.IsNotWWAgency OrElse (cacheItem.IsNotWWAgency AndAlso row.Field(Of Boolean)(Fields.ISNOTWWAGENCY))) _
                                AndAlso (Not cacheItem.IsWWAgency OrElse (cacheItem.IsWWAgency AndAlso row.Field(Of Boolean)(Fields.ISWWAGENCY)))
                                Select row
+                filteredData = filteredData.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Client_DirectDebitList", ex)
             End Try
