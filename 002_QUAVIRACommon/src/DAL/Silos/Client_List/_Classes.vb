@@ -216,13 +216,13 @@ Namespace DAL.Silos.Client_List
                   AndAlso If(obj.IsWooCommerce, row.Field(Of Boolean)(Fields.ISWOOCOMMERCE) = True, True) _
                   AndAlso If(obj.IsNotWooCommerce, row.Field(Of Boolean)(Fields.ISNOTWOOCOMMERCE) = True, True) _
                   Select row
+          rows = rows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for Client_List", ex)
         End Try
        
-        ' Count runs the deferred query and CopyToDataTable runs it again. CopyToDataTable throws
-        ' on an empty sequence, so an empty result instead takes the schema-only Clone of the
-        ' master table.
+        ' CopyToDataTable throws on an empty sequence, so an empty result instead takes the
+        ' schema-only Clone of the master table.
         If Not rows Is Nothing AndAlso rows.Count > 0 Then
           obj.MasterData = rows.CopyToDataTable
         Else
