@@ -57,10 +57,11 @@ Public Class CacheItem
 		If Not (LinqParameters Is Nothing OrElse LinqParameters.Count = 0) Then
 			Dim rows As IEnumerable(Of DataRow)
 			Try
-				' The query is deferred, so it first runs at rows.Count below, outside this Try.
+				' ToList runs the query inside this Try, so a filter error is wrapped.
 				rows = From row In MasterData
 				  Where (bll.ConfigID Is Nothing OrElse row.Field(Of Nullable(Of Integer))(Fields.CONFIGID) = bll.ConfigID)
 				  Select row
+				rows = rows.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for Config", ex)
 			End Try
