@@ -95,12 +95,12 @@ Public Class CacheItem
                     And (Not result.IsActive OrElse (result.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) _
                     And (result.SupplierID Is Nothing OrElse (result.SupplierID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.SUPPLIERID) = result.SupplierID))
             Select row
+        bag = bag.ToList()
       Catch ex As Exception
         Throw New System.Exception("Linq filtering exception for Contact", ex)
       End Try
 
-      ' The query is deferred, so rows are read here and again in CopyToDataTable. The check is
-      ' needed because CopyToDataTable throws on an empty sequence.
+      ' The check is needed because CopyToDataTable throws on an empty sequence.
       If bag IsNot Nothing AndAlso bag.Count > 0 Then
         result.MasterData = bag.CopyToDataTable
       Else
