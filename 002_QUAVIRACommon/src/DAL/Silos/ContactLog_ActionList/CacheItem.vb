@@ -84,6 +84,7 @@ Namespace DAL.Silos.ContactLog_ActionList
                               AndAlso If(item.ClientID Is Nothing, True, row.Field(Of Integer?)(Fields.CLIENTID) = item.ClientID) _
                               AndAlso If(item.SupplierID Is Nothing, True, row.Field(Of Integer?)(Fields.SUPPLIERID) = item.SupplierID)
                               Select row
+                    results = results.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for ContactLog_ActionList", ex)
