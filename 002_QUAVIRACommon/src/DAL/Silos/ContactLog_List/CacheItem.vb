@@ -140,6 +140,7 @@ Public Class CacheItem
                (Not CacheItem.SupplierID.HasValue OrElse row.Field(Of Integer?)(Fields.SUPPLIERID) = CacheItem.SupplierID)
            Select row
            )
+        result = result.ToList()
       Catch ex As Exception
         Throw New Exception( _
             "Linq filtering exception for ContactLog_List" _
