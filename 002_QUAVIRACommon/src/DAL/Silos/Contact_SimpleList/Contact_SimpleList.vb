@@ -84,6 +84,7 @@ Namespace DAL.Silos.Contact_SimpleList
                                        (Not cp.IsActive OrElse (cp.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
                                        (Not cp.IsInvoiceContact OrElse (cp.IsInvoiceContact AndAlso row.Field(Of Boolean)(Fields.ISINVOICECONTACT)))
                                  Select row
+                    linqResult = linqResult.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for Contact_SimpleList", ex)
                 End Try
