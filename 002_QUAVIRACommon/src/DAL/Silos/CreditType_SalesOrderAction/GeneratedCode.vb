@@ -55,12 +55,13 @@ Public Class CacheItem
             Try
                 innerJoin = Me.MasterData.AsEnumerable().Where(Function(row As DataRow)
                                                                    ' False keeps every row; True keeps only rows whose
-                                                                   ' ISACTIVE is True. The query is deferred, so rows
-                                                                   ' are read by Count and CopyToDataTable below.
+                                                                   ' ISACTIVE is True. ToList below runs the query
+                                                                   ' inside the Try.
                                                                    Return (Not o.IsActive OrElse (o.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))
                                                                End Function).Select(Function(row As DataRow)
                                                                                         Return row
                                                                                     End Function)
+                innerJoin = innerJoin.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for CreditType_SalesOrderAction", ex)
             End Try
