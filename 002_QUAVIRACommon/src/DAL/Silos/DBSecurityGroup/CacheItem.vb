@@ -86,6 +86,7 @@ Public Class CacheItem
                         (.IsUserConfigurable = False) OrElse
                         (.IsUserConfigurable = True AndAlso row.Field(Of Boolean)(Fields.ISUSERCONFIGURABLE))
                                   Select row
+                    linqResults = linqResults.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for DBSecurityGroup", ex)
                 End Try
