@@ -62,6 +62,7 @@ Namespace DAL.Silos.DBUser
 					qResults = From row As DataRow In MyBase.MasterData _
 						Where Not newCacheItem.IsAccountManager OrElse (newCacheItem.IsAccountManager AndAlso row.Field(Of Boolean)(Fields.ISACCOUNTMANAGER)) _
 						Select row
+					qResults = qResults.ToList()
 				Catch exLinq As Exception
 					Throw New Exception("Linq filtering exception for " & "DBUser", exLinq)
 				End Try
