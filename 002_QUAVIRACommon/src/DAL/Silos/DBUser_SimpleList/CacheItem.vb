@@ -66,6 +66,7 @@ Public Class CacheItem
                            Where (Not cacheItemFiltered.IsAccountManager OrElse (cacheItemFiltered.IsAccountManager AndAlso row.Field(Of Boolean)(Fields.ISACCOUNTMANAGER))) AndAlso
                                  (Not cacheItemFiltered.IsActive OrElse (cacheItemFiltered.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))
                            Select row
+                viewData = viewData.ToList()
             Catch exp As Exception
                 Throw New Exception("Linq filtering exception for DBUser_SimpleList", exp)
             End Try
