@@ -73,6 +73,7 @@ Namespace DAL.Silos.DeliveryMethod_List
           results = From row In Me.MasterData Where _
              (Not cfg.IsActive OrElse (cfg.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))
              Select row
+          results = results.ToList()
 
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for DeliveryMethod_List", ex)
