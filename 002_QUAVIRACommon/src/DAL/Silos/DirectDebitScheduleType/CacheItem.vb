@@ -77,6 +77,7 @@ Namespace DAL.Silos.DirectDebitScheduleType
                        Where (Not tmp.IsDirectDebit OrElse tmp.IsDirectDebit AndAlso row.Field(Of Boolean)(Fields.ISDIRECTDEBIT)) AndAlso
                              (Not tmp.IsNotComposite OrElse tmp.IsNotComposite AndAlso row.Field(Of Boolean)(Fields.ISNOTCOMPOSITE))
                        Select row
+          linqResult = linqResult.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for DirectDebitScheduleType", ex)
         End Try
