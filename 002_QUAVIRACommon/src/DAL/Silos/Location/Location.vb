@@ -103,6 +103,7 @@ Namespace DAL.Silos.Location
 									   (Not result.LocationID.HasValue OrElse (result.LocationID.HasValue AndAlso row.Field(Of Integer?)(Fields.LOCATIONID) = result.LocationID)) AndAlso
 									   (Not result.IsWWAgency OrElse (result.IsWWAgency AndAlso row.Field(Of Boolean)(Fields.ISWWAGENCY)))
 								 Select row
+					masterRows = masterRows.ToList()
 
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for Location", ex)
