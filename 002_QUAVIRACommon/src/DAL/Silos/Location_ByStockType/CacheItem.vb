@@ -65,6 +65,7 @@ Namespace DAL.Silos.Location_ByStockType
           ' With IsActive False every row passes. With True only rows whose ISACTIVE column is
           ' True pass.
           rows = From row In Me.MasterData Where (Not lci.IsActive OrElse (lci.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))) Select row
+          rows = rows.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for Location_ByStockType", ex)
         End Try
