@@ -72,8 +72,7 @@ Public Class CacheItem
         If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
             Dim qry As IEnumerable(Of DataRow)
             Try
-                ' The query is deferred, so rows are read at qry.Count below and not inside this
-                ' Try.
+                ' ToList runs the query inside this Try, so a filter error is wrapped.
                 qry = From row In MasterData Where
                                 (Not result.ClientID.HasValue OrElse row.Field(Of Integer?)(Fields.CLIENTID) = result.ClientID) _
                  AndAlso
@@ -81,6 +80,7 @@ Public Class CacheItem
                  AndAlso
                                 (Not result.ProductID.HasValue OrElse row.Field(Of Integer?)(Fields.PRODUCTID) = result.ProductID)
                 Select row
+                qry = qry.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Movement_BrokingStock", ex)
             End Try
