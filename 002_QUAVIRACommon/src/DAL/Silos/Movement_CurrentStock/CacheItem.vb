@@ -140,8 +140,8 @@ Namespace DAL.Silos.Movement_CurrentStock
                     ' A False flag or an ID with no value means no filter on that column, not a
                     ' match on False or DBNull. For example, IsOrganic = False keeps organic and
                     ' non-organic rows alike. Boolean columns are read with Field(Of Boolean),
-                    ' which throws on DBNull. The query is deferred and only runs when Count and
-                    ' CopyToDataTable enumerate it.
+                    ' which throws on DBNull. ToList runs the query inside this Try, so that
+                    ' error is wrapped.
                     filteredRows = From row In Me.MasterData Where (
                         If(_CacheItem.IsActive, _CacheItem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE), True) AndAlso
                         If(_CacheItem.IsBiodynamic, _CacheItem.IsBiodynamic AndAlso row.Field(Of Boolean)(Fields.ISBIODYNAMIC), True) AndAlso
@@ -159,6 +159,7 @@ Namespace DAL.Silos.Movement_CurrentStock
                         If(_CacheItem.IsVegan, _CacheItem.IsVegan AndAlso row.Field(Of Boolean)(Fields.ISVEGAN), True) AndAlso
                         If(_CacheItem.IsVegetarian, _CacheItem.IsVegetarian AndAlso row.Field(Of Boolean)(Fields.ISVEGETARIAN), True))
                   Select row
+                    filteredRows = filteredRows.ToList()
                 Catch ex2 As Exception
                     Throw New Exception("Linq filtering exception for Movement_CurrentStock", ex2)
                 End Try
