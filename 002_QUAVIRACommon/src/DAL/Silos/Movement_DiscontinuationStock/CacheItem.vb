@@ -134,11 +134,11 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
       If (Not Me.LinqParameters Is Nothing) AndAlso Me.LinqParameters.Count > 0 Then
         Dim query As IEnumerable(Of DataRow) = Nothing
         Try
-          ' The query runs lazily, so rows are read only when Count and CopyToDataTable below
-          ' enumerate it. A False flag keeps every row, and True keeps only rows whose column is
-          ' True, so no filter can select rows where a flag is False. A flag's column is read only
-          ' while that flag is True, and then it must not hold DBNull, because Field(Of Boolean)
-          ' cannot return a null. A Nothing ID or Vintage skips that condition entirely.
+          ' ToList runs the query inside this Try. A False flag keeps every row, and True keeps
+          ' only rows whose column is True, so no filter can select rows where a flag is False. A
+          ' flag's column is read only while that flag is True, and then it must not hold DBNull,
+          ' because Field(Of Boolean) cannot return a null. A Nothing ID or Vintage skips that
+          ' condition entirely.
           query = From row In MasterData
                        Where If(newCache.ColourID Is Nothing, True, If(newCache.ColourID Is Nothing, False, row.Field(Of Nullable(Of Int32))(Fields.COLOURID) = newCache.ColourID)) _
                        AndAlso If(newCache.IsBiodynamic = False, True, If(newCache.IsBiodynamic, row.Field(Of Boolean)(Fields.ISBIODYNAMIC) = True, row.Field(Of Boolean)(Fields.ISBIODYNAMIC) = False)) _
@@ -153,6 +153,7 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
                        AndAlso If(newCache.IsVegan = False, True, If(newCache.IsVegan, row.Field(Of Boolean)(Fields.ISVEGAN) = True, row.Field(Of Boolean)(Fields.ISVEGAN) = False)) _
                        AndAlso If(newCache.IsVegetarian = False, True, If(newCache.IsVegetarian, row.Field(Of Boolean)(Fields.ISVEGETARIAN) = True, row.Field(Of Boolean)(Fields.ISVEGETARIAN) = False)) _
                        Select row
+          query = query.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for Movement_DiscontinuationStock", ex)
         End Try
