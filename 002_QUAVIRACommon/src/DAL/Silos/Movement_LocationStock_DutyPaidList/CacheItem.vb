@@ -231,10 +231,9 @@ Public Class CacheItem
             '#14893 changed to maintain original row order, to preserve the latest record being at the start of the table
             Dim FilteredRows As IEnumerable(Of DataRow) = Nothing
             Try
-                ' The query is deferred and runs only when it is enumerated at Count and
-                ' CopyToDataTable below. Errors from row.Field therefore surface there, not inside
-                ' this Try. row.Field(Of Boolean) fails on a null column, and ID comparison uses
-                ' Int32? so null IDs do not fail.
+                ' ToList runs the query inside this Try, so errors from row.Field are wrapped.
+                ' row.Field(Of Boolean) fails on a null column, and ID comparison uses Int32? so
+                ' null IDs do not fail.
                 FilteredRows = From row In Me.MasterData
                                Where (Not FilteredCacheItem.ColourID.HasValue OrElse (FilteredCacheItem.ColourID.HasValue AndAlso row.Field(Of Int32?)(Fields.COLOURID) = FilteredCacheItem.ColourID)) AndAlso
                                (Not FilteredCacheItem.HasStock OrElse (FilteredCacheItem.HasStock AndAlso row.Field(Of Boolean)(Fields.HASSTOCK))) AndAlso
@@ -256,13 +255,13 @@ Public Class CacheItem
                                (Not FilteredCacheItem.ProductTypeID.HasValue OrElse (FilteredCacheItem.ProductTypeID.HasValue AndAlso row.Field(Of Int32?)(Fields.PRODUCTTYPEID) = FilteredCacheItem.ProductTypeID)) AndAlso
                                (Not FilteredCacheItem.ProducerID.HasValue OrElse (FilteredCacheItem.ProducerID.HasValue AndAlso row.Field(Of Int32?)(Fields.PRODUCERID) = FilteredCacheItem.ProducerID))
                                Select row
+                FilteredRows = FilteredRows.ToList()
             Catch ex As Exception
                 ' The original exception is kept as the inner exception.
                 Throw New Exception("Linq filtering exception for Movement_LocationStock_DutyPaidList", ex)
             End Try
 
             ' CopyToDataTable throws on an empty sequence, which is why Count is checked first.
-            ' Count runs the whole filter, and CopyToDataTable runs it again.
             If (FilteredRows IsNot Nothing AndAlso FilteredRows.Count > 0) Then
                 ' Where keeps the source order, so row order matches MasterData.
                 FilteredCacheItem.MasterData = FilteredRows.CopyToDataTable
