@@ -230,12 +230,13 @@ Public Class CacheItem
                                    AndAlso _
                                    (Not retVal.IsNotAgencyAndNotVindies OrElse (retVal.IsNotAgencyAndNotVindies = True AndAlso retVal.IsNotAgencyAndNotVindies = row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES))) _
                                Select row
+                filteredRows = filteredRows.ToList()
             Catch ex As Exception
                 ' The original exception is kept as InnerException.
                 Throw New Exception("Linq filtering exception for Movement_RetailStock", ex)
             End Try
             ' CopyToDataTable throws on an empty sequence, so an empty result must take the Clone
-            ' branch. Count runs the filter once, and CopyToDataTable runs it again.
+            ' branch.
             If Not filteredRows Is Nothing AndAlso filteredRows.Count > 0 Then
                 retVal.MasterData = filteredRows.CopyToDataTable
             Else
