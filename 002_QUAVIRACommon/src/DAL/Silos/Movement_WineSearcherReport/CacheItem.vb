@@ -154,11 +154,10 @@ Namespace DAL.Silos.Movement_WineSearcherReport
                            AndAlso (Not cacheItem.IsVegan OrElse (cacheItem.IsVegan AndAlso row.Field(Of Boolean)(Fields.ISVEGAN) = True)) _
                            AndAlso (Not cacheItem.IsVegetarian OrElse (cacheItem.IsVegetarian AndAlso row.Field(Of Boolean)(Fields.ISVEGETARIAN) = True)) _
                            Select row
+                    rows = rows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for Movement_WineSearcherReport", ex)
                 End Try
-                ' The query is deferred, so Count and CopyToDataTable each run the filter over
-                ' MasterData.
                 If rows IsNot Nothing AndAlso rows.Count > 0 Then
                     ' CopyToDataTable builds a new table, so the report does not share rows with
                     ' the master table.
