@@ -83,19 +83,20 @@ Public Class CacheItem
             Try
                 ' Each False request flag passes every row; each True flag keeps only rows whose
                 ' column is true. For example, a request for (True, False, True) keeps rows where
-                ' both ISINSERTABLE and ISPROCESS are true. The query is deferred: row.Field runs
-                ' when 238 enumerates it, not inside this Try.
+                ' both ISINSERTABLE and ISPROCESS are true. ToList runs the query inside this
+                ' Try.
                 query = From row In MasterData
                         Where If(Not requestCacheItem.IsInsertable OrElse (requestCacheItem.IsInsertable AndAlso row.Field(Of Boolean)(Fields.ISINSERTABLE)), True, False) AndAlso
                               If(Not requestCacheItem.IsNonVoucher OrElse (requestCacheItem.IsNonVoucher AndAlso row.Field(Of Boolean)(Fields.ISNONVOUCHER)), True, False) AndAlso
                               If(Not requestCacheItem.IsProcess OrElse (requestCacheItem.IsProcess AndAlso row.Field(Of Boolean)(Fields.ISPROCESS)), True, False)
                         Select row
+                query = query.ToList()
             Catch logicException As Exception
                 Throw New Exception("Linq filtering exception for PaymentMethod", logicException)
             End Try
 
-            ' Count and CopyToDataTable each enumerate the query. CopyToDataTable throws on an
-            ' empty sequence, so an empty result becomes a Clone: the same columns with no rows.
+            ' CopyToDataTable throws on an empty sequence, so an empty result becomes a Clone:
+            ' the same columns with no rows.
             If query IsNot Nothing AndAlso query.Count > 0 Then
                 requestCacheItem.MasterData = query.CopyToDataTable
             Else
