@@ -59,11 +59,12 @@ Public Class CacheItem
             Dim query As IEnumerable(Of DataRow)
             Try
                 ' A Nothing role keeps every row. Otherwise, a row with a null USERROLEID gives a
-                ' Nothing comparison, which If treats as False, so that row is dropped. The query
-                ' is deferred until 473.
+                ' Nothing comparison, which If treats as False, so that row is dropped. ToList
+                ' runs the query inside this Try.
                 query = From row In MasterData
                         Where If(requestCacheItem.UserRoleID Is Nothing OrElse (requestCacheItem.UserRoleID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.USERROLEID) = requestCacheItem.UserRoleID), True, False)
                         Select row
+                query = query.ToList()
             Catch logicException As Exception
                 Throw New Exception("Linq filtering exception for Permissions", logicException)
             End Try
