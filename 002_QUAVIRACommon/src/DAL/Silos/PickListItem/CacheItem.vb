@@ -142,10 +142,9 @@ Namespace DAL.Silos.PickListItem
                 Dim query As IEnumerable(Of DataRow)
 
                 Try
-                    ' Row values are read only when the query is enumerated below by Count and
-                    ' CopyToDataTable. A Boolean column holding DBNull makes Field(Of Boolean)
-                    ' throw. With an ID filter set, a row whose ID is DBNull compares as Nothing
-                    ' and is dropped.
+                    ' ToList reads the row values inside this Try. A Boolean column holding
+                    ' DBNull makes Field(Of Boolean) throw. With an ID filter set, a row whose
+                    ' ID is DBNull compares as Nothing and is dropped.
                     query = From row In Me.MasterData.AsEnumerable()
                             Where (Not ci.HasStock OrElse (ci.HasStock AndAlso row.Field(Of Boolean)(Fields.HASSTOCK))) AndAlso
                                   (Not ci.IsBiodynamic OrElse (ci.IsBiodynamic AndAlso row.Field(Of Boolean)(Fields.ISBIODYNAMIC))) AndAlso
@@ -161,6 +160,7 @@ Namespace DAL.Silos.PickListItem
                                   (Not ci.IsVegan OrElse (ci.IsVegan AndAlso row.Field(Of Boolean)(Fields.ISVEGAN))) AndAlso
                                   (Not ci.IsVegetarian OrElse (ci.IsVegetarian AndAlso row.Field(Of Boolean)(Fields.ISVEGETARIAN)))
                             Select row
+                    query = query.ToList()
                 Catch ex As Exception
                     ' The original error is kept as the InnerException.
                     Throw New Exception("Linq filtering exception for PickListItem", ex)
