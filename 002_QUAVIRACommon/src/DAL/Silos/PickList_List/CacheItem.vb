@@ -97,6 +97,7 @@ Public Class CacheItem
                                     AndAlso ((cacheItem.ToLocationID Is Nothing OrElse (row.Field(Of Int32?)(Fields.TOLOCATIONID) = cacheItem.ToLocationID))) _
                                 )
                                 Select row)
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for PickList_List", ex)
             End Try
