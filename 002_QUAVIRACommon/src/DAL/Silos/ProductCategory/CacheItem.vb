@@ -53,11 +53,12 @@ Namespace DAL.Silos.ProductCategory
                     ' A DBNull column reads as Nothing, and its comparison is not True, so such
                     ' rows never match a non-Nothing filter.
                     filteredRows = From row As DataRow In MasterData.AsEnumerable() Where (ci.ProductCategoryID Is Nothing OrElse (Not ci.ProductCategoryID Is Nothing AndAlso row.Field(Of Integer?)(ProductCategory.Fields.PRODUCTCATEGORYID) = ci.ProductCategoryID)) AndAlso (ci.ProductTypeID Is Nothing OrElse (Not ci.ProductTypeID Is Nothing AndAlso row.Field(Of Integer?)(ProductCategory.Fields.PRODUCTTYPEID) = ci.ProductTypeID)) Select row
+                    filteredRows = filteredRows.ToList()
                 Catch ex As Exception
                     Throw (New Exception("Linq filtering exception for ProductCategory", ex))
                 End Try
-                ' Count runs the deferred query. CopyToDataTable throws on an empty sequence, so
-                ' Clone is used instead to return the column schema with zero rows.
+                ' CopyToDataTable throws on an empty sequence, so Clone is used instead to
+                ' return the column schema with zero rows.
                 If Not filteredRows Is Nothing AndAlso filteredRows.Count > 0 Then
                     ci.MasterData = filteredRows.CopyToDataTable()
                 Else
