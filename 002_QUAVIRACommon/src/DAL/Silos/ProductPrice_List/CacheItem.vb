@@ -288,8 +288,7 @@ Public Class CacheItem
         If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
             Dim rs As IEnumerable(Of DataRow)
             Try
-                ' The query is deferred: rows are only read when rs.Count and CopyToDataTable
-                ' enumerate it below, after this Try block has ended.
+                ' ToList reads the rows inside this Try, so a filter error is wrapped.
                 rs = From row In MasterData
                      Where (cac.ClientTypeID Is Nothing OrElse (row.Field(Of Integer?)(Fields.CLIENTTYPEID) = cac.ClientTypeID)) AndAlso
                          (Not cac.IsAgency OrElse row.Field(Of Boolean)(Fields.ISAGENCY)) AndAlso
@@ -309,6 +308,7 @@ Public Class CacheItem
                          (cac.ProductTypeID Is Nothing OrElse (row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = cac.ProductTypeID)) AndAlso
                          (cac.StockTypeID Is Nothing OrElse (row.Field(Of Integer?)(Fields.STOCKTYPEID) = cac.StockTypeID))
                      Select row
+                rs = rs.ToList()
             Catch ex As Exception
                 ' Wraps errors raised while the query is built, keeping the original as the inner
                 ' exception.
