@@ -65,6 +65,7 @@ Namespace DAL.Silos.ProductSelection
 								   If(newcacheitem.IsActive, newcacheitem.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE), True) AndAlso
 								   If(newcacheitem.ProductID IsNot Nothing, If(newcacheitem.ProductID IsNot Nothing, row.Field(Of Integer?)(Fields.PRODUCTID) = newcacheitem.ProductID, False), True)
 							Select row
+					qry = qry.ToList()
 
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for ProductSelection", ex)
