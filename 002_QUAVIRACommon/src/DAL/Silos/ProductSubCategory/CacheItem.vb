@@ -77,6 +77,7 @@ Public Class CacheItem
 						(item.ProductSubCategoryID Is Nothing OrElse (item.ProductSubCategoryID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.PRODUCTSUBCATEGORYID) = item.ProductSubCategoryID))
 					Select row
 				)
+				rows = rows.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for ProductSubCategory", ex)
 			End Try
