@@ -72,11 +72,11 @@ Public Class CacheItem
       Dim rows As IEnumerable(Of DataRow)
       Try
 
-        ' Nothing keeps every row. The query is deferred, so row reads run at Count and
-        ' CopyToDataTable below, outside this Try.
+        ' Nothing keeps every row. ToList runs the row reads inside this Try.
         rows = MasterData.AsEnumerable.Where(Function(row) (Nothing Is newcacheItem.ProductTypeID OrElse
     (row.Field(Of Int32?)(Fields.PRODUCTTYPEID) = newcacheItem.ProductTypeID)) _
    ).Select(Function(row) row)
+        rows = rows.ToList()
 
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for ProductType", ex)
