@@ -77,6 +77,7 @@ Public Class CacheItem
         rows = MasterData.AsEnumerable.Where(Function(row) (Not newcacheItem.IsNotSelection _
      OrElse (newcacheItem.IsNotSelection _
      AndAlso row.Field(Of Boolean)(Fields.ISNOTSELECTION)))).Select(Function(row) row)
+        rows = rows.ToList()
 
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for ProductType_SimpleList", ex)
