@@ -220,6 +220,7 @@ Namespace DAL.Silos.Product_AgedStockReport
                                   (Not cacheItemToReturn.IsVegan OrElse (cacheItemToReturn.IsVegan AndAlso row.Field(Of Boolean)(Fields.ISVEGAN) = True)) AndAlso
                                   (Not cacheItemToReturn.IsVegetarian OrElse (cacheItemToReturn.IsVegetarian AndAlso row.Field(Of Boolean)(Fields.ISVEGETARIAN) = True)))
                            Select row
+                    rows = rows.ToList()
 
 
                 Catch ex As Exception
