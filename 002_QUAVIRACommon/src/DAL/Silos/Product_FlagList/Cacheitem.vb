@@ -266,8 +266,8 @@ Namespace DAL.Silos.Product_FlagList
 
             ' Do the linq filtering
             If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
-                ' The query is deferred. Rows are read only when Count and CopyToDataTable
-                ' enumerate it below, and each of those calls runs the whole filter again.
+                ' ToList reads the rows once, inside the Try, before Count and
+                ' CopyToDataTable use them.
                 Dim filteredQuery As IEnumerable(Of DataRow)
 
                 Try
@@ -304,6 +304,7 @@ Namespace DAL.Silos.Product_FlagList
                            (If(result.ProductTypeID.HasValue = False, True, If(result.ProductTypeID Is Nothing, False, row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = result.ProductTypeID))) And _
                            (If(result.Vintage.HasValue = False, True, If(result.Vintage Is Nothing, False, row.Field(Of Integer?)(Fields.VINTAGE) = result.Vintage))) _
                            Select row
+                    filteredQuery = filteredQuery.ToList()
                 Catch ex As Exception
                     ' Wraps the failure with the list name and keeps the cause as InnerException.
                     Throw New Exception("Linq filtering exception for Product_FlagList", ex)
