@@ -215,9 +215,8 @@ Namespace DAL.Silos.Product_List
 
 			If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
 				' An ID filter with no value is skipped. With a value, a row whose column is null
-				' makes the comparison give Nothing, so that row is dropped. The query is
-				' deferred: rows are read only when dL.Count and CopyToDataTable run below, and
-				' each of them walks MasterData again.
+				' makes the comparison give Nothing, so that row is dropped. ToList reads the
+				' rows inside the Try below.
 				Dim dL As IEnumerable(Of DataRow)
 				' Flag filters only narrow. A flag set True keeps rows whose column is True, while
 				' False means no filter at all, so no flag can select rows where that column is
@@ -251,6 +250,7 @@ Namespace DAL.Silos.Product_List
 						 AndAlso If(oItem.IsWebDutyPaid, CType(row.Field(Of Boolean)(Fields.ISWEBDUTYPAID), Boolean), True) _
 						 AndAlso If(oItem.IsUserProduct, CType(row.Field(Of Boolean)(Fields.ISUSERPRODUCT), Boolean), True) _
 						 Select row
+					dL = dL.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for Product_List", ex)
 				End Try
