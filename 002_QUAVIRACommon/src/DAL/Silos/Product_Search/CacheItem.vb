@@ -145,10 +145,9 @@ Namespace DAL.Silos.Product_Search
       If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
         Dim oResult As IEnumerable(Of DataRow)
         Try
-          ' The query is deferred: the Where runs when Count is called below and again inside
-          ' CopyToDataTable. A flag column is read only when its flag is set, and Field(Of
-          ' Boolean) throws on DBNull. A row with a null ID column never matches a set ID, because
-          ' the nullable comparison gives Nothing, which Where treats as False.
+          ' ToList runs the Where inside this Try. A flag column is read only when its flag is
+          ' set, and Field(Of Boolean) throws on DBNull. A row with a null ID column never matches
+          ' a set ID, because the nullable comparison gives Nothing, which Where treats as False.
           oResult = From Data In Me.MasterData
                     Where
                     (Not oCacheItem.IsActive OrElse (oCacheItem.IsActive AndAlso Data.Field(Of Boolean)(Fields.ISACTIVE))) AndAlso
@@ -169,6 +168,7 @@ Namespace DAL.Silos.Product_Search
                     (Not oCacheItem.IsAgency OrElse (oCacheItem.IsAgency AndAlso Data.Field(Of Boolean)(Fields.ISAGENCY))) AndAlso
                     (Not oCacheItem.IsVindies OrElse (oCacheItem.IsVindies AndAlso Data.Field(Of Boolean)(Fields.ISVINDIES)))
                     Select Data
+          oResult = oResult.ToList()
         Catch ex As Exception
           ' Wraps any failure while building the query and keeps the original as the inner
           ' exception.
