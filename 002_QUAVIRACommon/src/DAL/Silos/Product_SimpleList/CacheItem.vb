@@ -86,6 +86,7 @@ Public Class CacheItem
                           Where (Not filteredItem.IsNotSelection OrElse (filteredItem.IsNotSelection AndAlso row.Field(Of Boolean)(Fields.ISNOTSELECTION))) AndAlso
                                 ((filteredItem.ProductTypeID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = filteredItem.ProductTypeID) OrElse filteredItem.ProductTypeID Is Nothing)
                           Select row
+                results = results.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for Product_SimpleList", ex)
             End Try
