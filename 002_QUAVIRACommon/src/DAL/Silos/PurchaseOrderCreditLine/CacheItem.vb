@@ -66,11 +66,12 @@ Public Class CacheItem
                    .Where(Function(row) (obj.PurchaseOrderCreditLineID Is Nothing OrElse (obj.PurchaseOrderCreditLineID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERCREDITLINEID) = obj.PurchaseOrderCreditLineID)) _
                                       AndAlso (obj.PurchaseOrderID Is Nothing OrElse (obj.PurchaseOrderID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERID) = obj.PurchaseOrderID))) _
                    .Select(Function(row) row)
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for PurchaseOrderCreditLine", ex)
             End Try
-            ' The query is evaluated here by Count. CopyToDataTable throws on an empty sequence,
-            ' so no match yields an empty Clone with the same columns.
+            ' CopyToDataTable throws on an empty sequence, so no match yields an empty Clone
+            ' with the same columns.
             If Not rows Is Nothing AndAlso rows.Count > 0 Then
                 obj.MasterData = rows.CopyToDataTable()
             Else
