@@ -72,14 +72,14 @@ Public Class CacheItem
 
             Try
                 ' A Nothing filter matches every row. A row whose filtered column is null compares
-                ' as Nothing and is excluded. The query is deferred, so rows are read when Count
-                ' and CopyToDataTable run below.
+                ' as Nothing and is excluded. ToList runs the query inside this Try.
                 linqQuery = From row In Me.MasterData
                              Where (If(cacheLinq.PurchaseOrderNo Is Nothing, True, If(row.Field(Of Integer?)(Fields.PURCHASEORDERNO) = cacheLinq.PurchaseOrderNo, True, False))) _
                                    AndAlso (If(cacheLinq.ProductID Is Nothing, True, If(row.Field(Of Integer?)(Fields.PRODUCTID) = cacheLinq.ProductID, True, False))) _
                                    AndAlso (If(cacheLinq.OrderStatusID Is Nothing, True, If(row.Field(Of Integer?)(Fields.ORDERSTATUSID) = cacheLinq.OrderStatusID, True, False))) _
                                    AndAlso (If(cacheLinq.ProducerID Is Nothing, True, If(row.Field(Of Integer?)(Fields.PRODUCERID) = cacheLinq.ProducerID, True, False)))
                              Select row
+                linqQuery = linqQuery.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for PurchaseOrderLine_AnalysisList", ex)
             End Try
