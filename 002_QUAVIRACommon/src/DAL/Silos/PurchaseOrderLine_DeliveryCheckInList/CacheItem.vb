@@ -122,6 +122,7 @@ Public Class CacheItem
 							AndAlso (PurchaseOrderNo Is Nothing OrElse row.Field(Of Integer?)(Fields.PURCHASEORDERNO) = PurchaseOrderNo) _
 							AndAlso (SupplierID Is Nothing OrElse row.Field(Of Integer?)(Fields.SUPPLIERID) = SupplierID)
 				Select row
+				rows = rows.ToList()
 
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for PurchaseOrderLine_DeliveryCheckInList", ex)
