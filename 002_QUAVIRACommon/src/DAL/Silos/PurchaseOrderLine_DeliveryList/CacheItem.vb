@@ -91,6 +91,7 @@ Public Class CacheItem
 				rows = From row In MasterData
 				Where (DeliveryStatusID Is Nothing OrElse row.Field(Of Integer?)(Fields.DELIVERYSTATUSID) = DeliveryStatusID)
 				Select row
+				rows = rows.ToList()
 
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for PurchaseOrderLine_DeliveryList", ex)
