@@ -89,9 +89,9 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
 
         Try
           With newCacheItem
-            ' The query is deferred, so errors in reading rows, such as a missing column, are
-            ' raised by Count or CopyToDataTable below and not caught here. An id left as Nothing
-            ' passes every row. A row whose column is DBNull never matches a set id.
+            ' ToList runs the query inside the Try, so errors in reading rows, such as a missing
+            ' column, are wrapped there. An id left as Nothing passes every row. A row whose
+            ' column is DBNull never matches a set id.
             lCollection = From row As DataRow In Me.MasterData
                           Where If(.PurchaseOrderID.HasValue, .PurchaseOrderID.HasValue AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERID) = .PurchaseOrderID, True) _
                             AndAlso If(.PurchaseOrderLineID.HasValue, .PurchaseOrderLineID.HasValue AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERLINEID) = .PurchaseOrderLineID, True) _
@@ -99,6 +99,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                           Select row
 
           End With
+            lCollection = lCollection.ToList()
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for PurchaseOrderLine_Search", ex)
         End Try
