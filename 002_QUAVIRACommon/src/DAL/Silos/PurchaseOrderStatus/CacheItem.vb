@@ -96,6 +96,7 @@ Public Class CacheItem
                Where (Not ci.IsUserOption _
                       OrElse (ci.IsUserOption AndAlso row.Field(Of Boolean)(Fields.ISUSEROPTION)))
                Select row)
+        qry = qry.ToList()
 
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for PurchaseOrderStatus", ex)
