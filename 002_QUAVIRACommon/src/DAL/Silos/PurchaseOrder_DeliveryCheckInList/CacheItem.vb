@@ -72,11 +72,12 @@ Public Class CacheItem
 			Dim newResultRows As IEnumerable(Of DataRow)
 			Try
 				' A row whose column is DBNull compares as Nothing, which Where treats as False,
-				' so it is dropped whenever that filter is set. The query is deferred and only
-				' runs at Count below, outside this Try.
+				' so it is dropped whenever that filter is set. ToList runs the query inside
+				' this Try.
 				newResultRows = From row In Me.MasterData _
 								Where ((Not sourceCacheItem.DeliveryLocationID.HasValue OrElse (row.Field(Of Integer?)(Fields.DELIVERYLOCATIONID) = sourceCacheItem.DeliveryLocationID)) AndAlso (Not sourceCacheItem.PurchaseOrderNo.HasValue OrElse (row.Field(Of Integer?)(Fields.PURCHASEORDERNO) = sourceCacheItem.PurchaseOrderNo)) AndAlso (Not sourceCacheItem.SupplierID.HasValue OrElse (row.Field(Of Integer?)(Fields.SUPPLIERID) = sourceCacheItem.SupplierID))) _
 								Select row
+				newResultRows = newResultRows.ToList()
 			Catch ex As Exception
 				Throw New Exception("Linq filtering exception for PurchaseOrder_DeliveryCheckInList", ex)
 			End Try
