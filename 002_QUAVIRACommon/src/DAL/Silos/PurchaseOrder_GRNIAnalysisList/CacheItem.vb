@@ -70,11 +70,11 @@ Namespace DAL.Silos.PurchaseOrder_GRNIAnalysisList
 				Dim LinqResult As IEnumerable(Of DataRow)
 				Try
 					' A Nothing argument keeps every row; a set argument drops rows whose column
-					' is null. The query is deferred, so rows are read only when Count and
-					' CopyToDataTable run below.
+					' is null. ToList runs the query inside this Try.
 					LinqResult = From row In Me.MasterData
 												 Where (If(LinqCacheItem.CurrencyID Is Nothing, True, If(row.Field(Of Integer?)(Fields.CURRENCYID) Is Nothing, False, row.Field(Of Integer?)(Fields.CURRENCYID) = LinqCacheItem.CurrencyID)) AndAlso If(LinqCacheItem.SupplierID Is Nothing, True, If(row.Field(Of Integer?)(Fields.SUPPLIERID) Is Nothing, False, row.Field(Of Integer?)(Fields.SUPPLIERID) = LinqCacheItem.SupplierID)))
 												 Select row
+					LinqResult = LinqResult.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for PurchaseOrder_GRNIAnalysisList", ex)
 				End Try
