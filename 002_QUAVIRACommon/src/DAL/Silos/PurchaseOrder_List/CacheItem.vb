@@ -123,8 +123,8 @@ Namespace DAL.Silos.PurchaseOrder_List
             If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
                 Dim dataRows As IEnumerable(Of DataRow)
                 Try
-                    ' The query is deferred: rows are only read when counted and copied below.
-                    ' Rows come from this item's MasterData, not from itm.
+                    ' ToList reads the rows inside this Try. Rows come from this item's
+                    ' MasterData, not from itm.
                     dataRows = (From row In MasterData
                                 Where (If(itm.CurrencyID.HasValue, itm.CurrencyID.HasValue AndAlso (row.Field(Of Integer?)(Fields.CURRENCYID) = itm.CurrencyID), True) _
                                     AndAlso If(itm.DeliveryLocationID.HasValue, itm.DeliveryLocationID.HasValue AndAlso (row.Field(Of Integer?)(Fields.DELIVERYLOCATIONID) = itm.DeliveryLocationID), True) _
@@ -134,6 +134,7 @@ Namespace DAL.Silos.PurchaseOrder_List
                                     AndAlso If(itm.RelatedSalesOrderNo.HasValue, itm.RelatedSalesOrderNo.HasValue AndAlso (row.Field(Of Integer?)(Fields.RELATEDSALESORDERNO) = itm.RelatedSalesOrderNo), True) _
                                     AndAlso (Not itm.IsDeliveryCheckIn OrElse (itm.IsDeliveryCheckIn AndAlso row.Field(Of Boolean)(Fields.ISDELIVERYCHECKIN))))
                                 Select row)
+                    dataRows = dataRows.ToList()
 
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for PurchaseOrder_List", ex)
