@@ -81,6 +81,7 @@ Namespace DAL.Silos.PurchaseOrder_Search
                     r = (From row As DataRow In Me.MasterData
                          Where (SupplierID Is Nothing OrElse row.Field(Of Integer?)(Fields.SUPPLIERID) = SupplierID)
                          Select row)
+                    r = r.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for PurchaseOrder_Search", ex)
                 End Try
