@@ -104,6 +104,7 @@ Public Class CacheItem
                 REM To do this, we just apply the "AsEnumerable.Where" to create a row collection and then "Select" the row for no change to the collection result
                 REM A filter without a value matches every row
                 rows = From row In MasterData.AsEnumerable Where (Not cl.PurchaseOrderNo.HasValue OrElse row.Field(Of Nullable(Of Integer))(Fields.PURCHASEORDERNO) = cl.PurchaseOrderNo) AndAlso (Not cl.SupplierID.HasValue OrElse row.Field(Of Nullable(Of Integer))(Fields.SUPPLIERID) = cl.SupplierID) Select row
+                rows = rows.ToList()
             Catch ex As Exception
                 REM Reliant on calling method to implement a catch and finalise
                 Throw New Exception("Linq filtering exception for PurchaseOrder_StockReturnList", ex)
