@@ -133,6 +133,7 @@ Public Class CacheItem
         AndAlso If(RegionRegionID Is Nothing, True, If(row.Field(Of Integer?)(Fields.REGIONREGIONID) = RegionRegionID, False)) _
         AndAlso If(SubRegionRegionID Is Nothing, True, If(row.Field(Of Integer?)(Fields.SUBREGIONREGIONID) = SubRegionRegionID, False))
                                Select row)
+        linqResults = linqResults.ToList()
             Catch ex As Exception
             Throw New Exception("Linq filtering exception for Region", ex)
         End Try
