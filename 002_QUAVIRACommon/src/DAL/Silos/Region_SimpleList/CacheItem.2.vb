@@ -94,6 +94,7 @@ Public Class CacheItem
                                                                     AndAlso (If(oNewCacheItem.RegionTypeID IsNot Nothing AndAlso oNewCacheItem.RegionTypeID.HasValue = True, row.Field(Of Integer?)(Fields.REGIONTYPEID) = oNewCacheItem.RegionTypeID, True))
                                                                    )
                                                            End Function).Select(Function(row) row)
+                LinqData = LinqData.ToList()
                 ' end of hack
             Catch ex As System.Exception
                 Throw New System.Exception("Linq filtering exception for Region_SimpleList", ex)
