@@ -31,6 +31,7 @@ Namespace DAL.Silos.Region_SimpleList
                                    If(ParentRegionID Is Nothing, True, If(row.Field(Of Integer?)(Fields.PARENTREGIONID) = ParentRegionID, False)) AndAlso
                                    If(RegionTypeID Is Nothing, True, If(row.Field(Of Integer?)(Fields.REGIONTYPEID) = RegionTypeID, False))
                                    Select row)
+                    linqResults = linqResults.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for Region_SimpleList", ex)
                 End Try
