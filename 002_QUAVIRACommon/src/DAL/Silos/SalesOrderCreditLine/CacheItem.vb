@@ -84,12 +84,11 @@ Public Class CacheItem
                         (RetCacheItem.SalesOrderCreditLineID Is Nothing OrElse (Not RetCacheItem.SalesOrderCreditLineID Is Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.SALESORDERCREDITLINEID) = RetCacheItem.SalesOrderCreditLineID)) AndAlso _
                         (RetCacheItem.SalesOrderID Is Nothing OrElse (Not RetCacheItem.SalesOrderID Is Nothing AndAlso row.Field(Of Nullable(Of Integer))(Fields.SALESORDERID) = RetCacheItem.SalesOrderID))
                         Select row
+                query = query.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for SalesOrderCreditLine", ex)
             End Try
 
-            ' The query is enumerated here. Count and CopyToDataTable each run through MasterData
-            ' again.
             If Not query Is Nothing AndAlso query.Count > 0 Then
                 RetCacheItem.MasterData = query.CopyToDataTable
             Else
