@@ -168,6 +168,7 @@ Namespace DAL.Silos.SalesOrderLine
                                                AndAlso If(clonedClass.SalesOrderLineID.HasValue, If(Not clonedClass.SalesOrderLineID.HasValue, False, row.Field(Of Integer?)(Fields.SALESORDERLINEID) = clonedClass.SalesOrderLineID), True) _
                                                AndAlso If(clonedClass.HasRequestedOrItemQty, If(Not clonedClass.HasRequestedOrItemQty, False, row.Field(Of Boolean)(Fields.HASREQUESTEDORITEMQTY) = clonedClass.HasRequestedOrItemQty), True)
                                                Select row)
+                    filteredData = filteredData.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for SalesOrderLine", ex)
                 End Try
