@@ -127,8 +127,8 @@ Public Class CacheItem
         If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
 
             Dim results As IEnumerable(Of DataRow)
-            ' The query is deferred and runs when it is counted and copied below. A null or False
-            ' request value leaves that field unfiltered.
+            ' ToList runs the query inside the Try. A null or False request value leaves that
+            ' field unfiltered.
             Try
                 'Filter using Linq
                 results = From row In Me.MasterData
@@ -141,6 +141,7 @@ Public Class CacheItem
                             AndAlso (If(cacheitem.SalesOrderID Is Nothing, True, If(cacheitem.SalesOrderID Is Nothing, False, row.Field(Of Integer?)(Fields.SALESORDERID) = cacheitem.SalesOrderID))) _
                             AndAlso (If(cacheitem.SalesOrderNo Is Nothing, True, If(cacheitem.SalesOrderNo Is Nothing, False, row.Field(Of Integer?)(Fields.SALESORDERNO) = cacheitem.SalesOrderNo))) _
                             Select row
+                results = results.ToList()
             Catch ex As Exception
                 Throw New Exception($"Linq filtering exception for SalesOrderLine_List", ex)
             End Try
