@@ -104,6 +104,7 @@ Public Class CacheItem
                              If(newItem.SaleByUID.HasValue, newItem.SaleByUID.HasValue AndAlso row.Field(Of Integer?)(Fields.SALEBYUID) = newItem.SaleByUID, True) AndAlso
                              If(newItem.SaleLocationID.HasValue, newItem.SaleLocationID.HasValue AndAlso row.Field(Of Integer?)(Fields.SALELOCATIONID) = newItem.SaleLocationID, True)
                        Select row
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for SalesOrderLine_PendingList", ex)
             End Try
