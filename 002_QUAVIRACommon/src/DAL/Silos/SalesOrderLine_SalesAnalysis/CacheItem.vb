@@ -405,6 +405,7 @@ Namespace DAL.Silos.SalesOrderLine_SalesAnalysis
             (ci.DispatchLocationID Is Nothing OrElse (ci.DispatchLocationID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.DISPATCHLOCATIONID) = ci.DispatchLocationID)) AndAlso
             (If(ci.IsTilburyDispatch = True, row.Field(Of Boolean)(Fields.ISTILBURYDISPATCH) = True, True))
           Select row
+          results = results.ToList()
 
         Catch ex As Exception
           ' The original exception is kept as the inner exception, and the message names this
@@ -412,7 +413,6 @@ Namespace DAL.Silos.SalesOrderLine_SalesAnalysis
           Throw New Exception("Linq filtering exception for SalesOrderLine_SalesAnalysis", ex)
         End Try
 
-        ' The query is deferred, so Count and CopyToDataTable each run the filter over MasterData.
         ' CopyToDataTable throws when the sequence is empty. An empty match therefore uses Clone
         ' instead, which gives the same columns and no rows.
         If results Is Nothing OrElse results.Count < 1 Then
