@@ -73,7 +73,7 @@ Public Class CacheItem
             '---
             Dim dataRows As IEnumerable(Of DataRow)
             Try
-                ' The query is deferred and runs at Count and CopyToDataTable below.
+                ' ToList runs the query inside this Try.
                 dataRows = From row In Me.MasterData
                            Where (fcCacheItem.ClientID Is Nothing OrElse
                                  (fcCacheItem.ClientID IsNot Nothing AndAlso (CType(row.Field(Of Integer?)(Fields.CLIENTID), Integer?) = fcCacheItem.ClientID))) AndAlso
@@ -82,6 +82,7 @@ Public Class CacheItem
                                  (fcCacheItem.StockTypeID Is Nothing OrElse
                                  (fcCacheItem.StockTypeID IsNot Nothing AndAlso (CType(row.Field(Of Integer?)(Fields.STOCKTYPEID), Integer?) = fcCacheItem.StockTypeID)))
                            Select row
+                dataRows = dataRows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for SalesOrderLine_Search", ex)
             End Try
