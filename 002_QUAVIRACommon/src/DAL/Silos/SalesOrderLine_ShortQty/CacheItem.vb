@@ -140,12 +140,11 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                       If(_CacheItem.ProductCategoryID.HasValue = True, _CacheItem.ProductCategoryID.HasValue And row.Field(Of Integer?)(Fields.PRODUCTCATEGORYID) = _CacheItem.ProductCategoryID, True) AndAlso
                       If(_CacheItem.ProductTypeID.HasValue = True, _CacheItem.ProductTypeID.HasValue And row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = _CacheItem.ProductTypeID, True)
                       Select row
+                    Results = Results.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for SalesOrderLine_ShortQty", ex)
                 End Try
 
-                ' The query is deferred. Count runs it here and CopyToDataTable runs it again, so
-                ' errors from reading row fields can surface on these lines.
                 If Results IsNot Nothing AndAlso Results.Count > 0 Then
                     _CacheItem.MasterData = Results.CopyToDataTable
                 Else
