@@ -202,11 +202,10 @@ Public Class CacheItem
         If Not LinqParameters Is Nothing AndAlso LinqParameters.Count > 0 Then
             Dim Rows As IEnumerable(Of DataRow)
             Try
-                ' The query is deferred, so rows are read only when Rows.Count and CopyToDataTable
-                ' enumerate it, once each. A null or unset filter passes every row, and a False
-                ' flag never excludes a row; flags can only narrow. When an ID filter is set, rows
-                ' whose column is null compare to Nothing and are dropped. Field(Of Boolean)
-                ' throws on a DBNull flag column.
+                ' ToList reads the rows once, inside this Try. A null or unset filter passes every
+                ' row, and a False flag never excludes a row; flags can only narrow. When an ID
+                ' filter is set, rows whose column is null compare to Nothing and are dropped.
+                ' Field(Of Boolean) throws on a DBNull flag column.
                 Rows = From row In MasterData
                   Where (Not ToReturn.AccountManagerUID.HasValue OrElse (ToReturn.AccountManagerUID.HasValue AndAlso row.Field(Of Integer?)(Fields.ACCOUNTMANAGERUID) = ToReturn.AccountManagerUID)) AndAlso
                         (Not ToReturn.ClientID.HasValue OrElse (ToReturn.ClientID.HasValue AndAlso row.Field(Of Integer?)(Fields.CLIENTID) = ToReturn.ClientID)) AndAlso
@@ -227,6 +226,7 @@ Public Class CacheItem
                         (Not ToReturn.IsAgencyOrVindies OrElse (ToReturn.IsAgencyOrVindies AndAlso row.Field(Of Boolean)(Fields.ISAGENCYORVINDIES))) AndAlso
                         (Not ToReturn.IsNotAgencyAndNotVindies OrElse (ToReturn.IsNotAgencyAndNotVindies AndAlso row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES)))
                   Select row
+                Rows = Rows.ToList()
             Catch ex As Exception
                 ' Wraps the error with the report name and keeps the original as the inner
                 ' exception.
