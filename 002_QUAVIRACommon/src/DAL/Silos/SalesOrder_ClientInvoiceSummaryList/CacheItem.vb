@@ -92,6 +92,7 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryList
                  (If(newCacheItem.SaleByUID Is Nothing, True, row.Field(Of Integer?)(Fields.SALEBYUID) = newCacheItem.SaleByUID)) AndAlso _
                  (If(newCacheItem.SalesOrderNo Is Nothing, True, row.Field(Of Integer?)(Fields.SALESORDERNO) = newCacheItem.SalesOrderNo))
                  Select row
+          rows = rows.ToList()
         Catch ex As System.Exception
           Throw New System.Exception("Linq filtering exception for SalesOrder_ClientInvoiceSummaryList", ex)
         End Try
