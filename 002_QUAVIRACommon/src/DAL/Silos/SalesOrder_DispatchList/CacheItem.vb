@@ -102,6 +102,7 @@ Public Function ApplyLinq(ByVal ClientID As Integer?, DeliveryLocationID As Inte
                          (cachedItem.SalesOrderNo Is Nothing OrElse (cachedItem.SalesOrderNo IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.SALESORDERNO) = cachedItem.SalesOrderNo)) AndAlso
                          (cachedItem.DeliveryMethodID Is Nothing OrElse (cachedItem.DeliveryMethodID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.DELIVERYMETHODID) = cachedItem.DeliveryMethodID))
                    Select row
+            rows = rows.ToList()
         Catch ex As Exception
             Throw New Exception("Linq filtering exception for SalesOrder_DispatchList", ex)
         End Try
