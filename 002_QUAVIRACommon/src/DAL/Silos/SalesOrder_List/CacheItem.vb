@@ -153,13 +153,13 @@ Public Class CacheItem
 
             Try
 
-                ' Deferred LINQ query. A Boolean flag set to False means "no filter", not "match
-                ' False rows". A set Integer? filter drops rows whose column is null, because the
-                ' lifted comparison gives Nothing and Where treats that as False. When a Boolean
-                ' flag is True, its column is read as a non-nullable Boolean, so a null in that
-                ' column makes Field throw. ClientPORef matches the whole value, ignoring case,
-                ' and a null column counts as "". So a filter of "" keeps only rows whose ref is
-                ' null or empty.
+                ' LINQ query, run by ToList inside this Try. A Boolean flag set to False means
+                ' "no filter", not "match False rows". A set Integer? filter drops rows whose
+                ' column is null, because the lifted comparison gives Nothing and Where treats
+                ' that as False. When a Boolean flag is True, its column is read as a
+                ' non-nullable Boolean, so a null in that column makes Field throw. ClientPORef
+                ' matches the whole value, ignoring case, and a null column counts as "". So a
+                ' filter of "" keeps only rows whose ref is null or empty.
                 results = From row In MasterData
                      Where (cacheitem.AccountManagerUID Is Nothing OrElse (cacheitem.AccountManagerUID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.ACCOUNTMANAGERUID) = cacheitem.AccountManagerUID)) AndAlso
                              (cacheitem.ClientID Is Nothing OrElse (cacheitem.ClientID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.CLIENTID) = cacheitem.ClientID)) AndAlso
@@ -174,6 +174,7 @@ Public Class CacheItem
                              (cacheitem.WooCommerceNo Is Nothing OrElse (cacheitem.WooCommerceNo IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.WOOCOMMERCENO) = cacheitem.WooCommerceNo)) AndAlso
                              ((cacheitem.ClientPORef Is Nothing) OrElse ((cacheitem.ClientPORef IsNot Nothing) AndAlso If(row.Field(Of String)(Fields.CLIENTPOREF), "").ToUpper = cacheitem.ClientPORef.ToUpper))
              Select row
+                results = results.ToList()
 
             Catch ex As Exception
                 ' This wraps the error with the proc name so the failing silo can be identified.
