@@ -64,6 +64,7 @@ Namespace DAL.Silos.StockLocation
                               Where (iKitem.DispatchLocationID Is Nothing OrElse row.Field(Of Integer?)(Fields.DISPATCHLOCATIONID) = iKitem.DispatchLocationID) _
                                     AndAlso (iKitem.LocationID Is Nothing OrElse row.Field(Of Integer?)(Fields.LOCATIONID) = iKitem.LocationID)
                               Select row
+                    colRows = colRows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for StockLocation", ex)
                 End Try
