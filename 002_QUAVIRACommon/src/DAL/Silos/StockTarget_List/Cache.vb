@@ -88,10 +88,11 @@ Public Class CacheItem
                         (Not newCacheitem.ProducerID.HasValue OrElse row.Field(Of Integer?)(Fields.PRODUCERID) = newCacheitem.ProducerID) AndAlso _
                         (Not newCacheitem.ProductID.HasValue OrElse row.Field(Of Integer?)(Fields.PRODUCTID) = newCacheitem.ProductID)
                        Select row)
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for StockTarget_List", ex)
             End Try
-            ' Count runs the query. CopyToDataTable throws on an empty sequence, so the empty case
+            ' CopyToDataTable throws on an empty sequence, so the empty case
             ' takes the other branch.
             If rows IsNot Nothing AndAlso rows.Count > 0 Then
                 newCacheitem.MasterData = rows.CopyToDataTable
