@@ -84,14 +84,14 @@ Public Class CacheItem
       ' ok now that we have some parameters we can use memory to load from the cache
       Dim data As IEnumerable(Of DataRow)
       Try
-        ' Where is deferred, so rows are read and field errors raised only when Count and
-        ' CopyToDataTable run below.
+        ' ToList reads the rows inside the Try, so field errors are wrapped.
         data = Me.MasterData.AsEnumerable.Where(Function(row) (Not item.IsNotBrokingBonded OrElse (item.IsNotBrokingBonded AndAlso row.Field(Of Boolean)(Fields.ISNOTBROKINGBONDED))) AndAlso
                                                                             (Not item.IsNotDutyOnly OrElse (item.IsNotDutyOnly AndAlso row.Field(Of Boolean)(Fields.ISNOTDUTYONLY))) AndAlso
                                                                             (Not item.IsPurchaseOrder OrElse (item.IsPurchaseOrder AndAlso row.Field(Of Boolean)(Fields.ISPURCHASEORDER))) AndAlso
                                                                         (If(item.StockTypeID Is Nothing, True, (Not item.StockTypeID Is Nothing AndAlso row.Field(Of Integer?)(Fields.STOCKTYPEID) = item.StockTypeID))) AndAlso
                                                                             (Not item.IsNotBondedInBondDelivery OrElse (item.IsNotBondedInBondDelivery AndAlso row.Field(Of Boolean)(Fields.ISNOTBONDEDINBONDDELIVERY))) AndAlso
                                                                             (Not item.IsDutyPaidOrBonded OrElse (item.IsDutyPaidOrBonded AndAlso row.Field(Of Boolean)(Fields.ISDUTYPAIDORBONDED))))
+        data = data.ToList()
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for StockType", ex)
       End Try
