@@ -87,6 +87,7 @@ Namespace DAL.Silos.StocktakeItem_InvalidCorrectionList
                                    Return (result.ProductID Is Nothing OrElse (result.ProductID IsNot Nothing AndAlso row.Field(Of Integer?)(Fields.PRODUCTID) = result.ProductID))
                                End Function) _
                         .Select(Function(row) row)
+                    rowCollection = rowCollection.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for StocktakeItem_InvalidCorrectionList", ex)
                 End Try
