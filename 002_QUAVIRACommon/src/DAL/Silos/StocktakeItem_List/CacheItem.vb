@@ -109,6 +109,7 @@ Namespace DAL.Silos.StocktakeItem_List
                                    Return (Me.ProductID Is Nothing OrElse ExactMatch((row.Field(Of Integer?)(Fields.PRODUCTID)), Me.ProductID))
                                End Function) _
                         .Select(Function(row) row)
+                    rowCollection = rowCollection.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for StocktakeItem_List", ex)
                 End Try
