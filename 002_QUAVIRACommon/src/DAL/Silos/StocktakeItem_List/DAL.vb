@@ -105,8 +105,7 @@ Namespace DAL.Silos.StocktakeItem_List
 
           ' Nothing or False means no filter on that column, so rows with a flag False cannot be
           ' selected on their own. A row whose column is NULL fails a set integer filter, because
-          ' the nullable comparison yields Nothing. The query is deferred and only runs when it is
-          ' counted below.
+          ' the nullable comparison yields Nothing. ToList runs the query inside this Try.
           dr = From row In MasterData
                Where (p.CountByUID Is Nothing OrElse row.Field(Of Integer?)(Fields.COUNTBYUID) = p.CountByUID) _
                  AndAlso (p.IsNotAsPlanned = False OrElse row.Field(Of Boolean)(Fields.ISNOTASPLANNED) = p.IsNotAsPlanned) _
@@ -114,6 +113,7 @@ Namespace DAL.Silos.StocktakeItem_List
                  AndAlso (p.ProductID Is Nothing OrElse row.Field(Of Integer?)(Fields.PRODUCTID) = p.ProductID) _
                  AndAlso (p.StockLocationID Is Nothing OrElse row.Field(Of Integer?)(Fields.STOCKLOCATIONID) = p.StockLocationID)
                Select row
+          dr = dr.ToList()
 
         Catch ex As Exception
 
