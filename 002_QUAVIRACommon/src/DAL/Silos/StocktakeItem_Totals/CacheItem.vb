@@ -83,6 +83,7 @@ Public Class CacheItem
 					' rows with ISNOTASPLANNED true and PRODUCTID 7, whatever the location. With a
 					' product filter set, rows whose PRODUCTID is null are dropped.
 					rowsTable = (From row In Me.MasterData Where (((((Not .IsNotAsPlanned = True) OrElse ((.IsNotAsPlanned = True) AndAlso (row.Field(Of Boolean)(Fields.ISNOTASPLANNED) = True))) AndAlso ((Not .IsNotEmptyLocation = True) OrElse ((.IsNotEmptyLocation = True) AndAlso (row.Field(Of Boolean)(Fields.ISNOTEMPTYLOCATION) = True)))) AndAlso ((Not .ProductID.HasValue) OrElse ((.ProductID.HasValue) AndAlso (row.Field(Of System.Nullable(Of Integer))(Fields.PRODUCTID) = .ProductID))))) Select row)
+					rowsTable = rowsTable.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for StocktakeItem_Totals", ex)
 				End Try
