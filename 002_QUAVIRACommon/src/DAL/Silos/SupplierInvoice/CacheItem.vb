@@ -88,6 +88,7 @@ Public Class CacheItem
                (If(ci.InvoiceID Is Nothing, True, ci.InvoiceID.HasValue AndAlso (row.Field(Of Integer?)(Fields.INVOICEID) = ci.InvoiceID))) AndAlso
                (If(ci.SupplierID Is Nothing, True, ci.SupplierID.HasValue AndAlso (row.Field(Of Integer?)(Fields.SUPPLIERID) = ci.SupplierID)))
                Select row
+        rows = rows.ToList()
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for SupplierInvoice", ex)
       End Try
