@@ -75,9 +75,10 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 				Dim rows As IEnumerable(Of System.Data.DataRow)
 				Try
 					' Field(Of Integer?) reads DBNull as Nothing, so a row with a null column
-					' never matches a filter that has a value. The query is deferred and only runs
-					' at the Count below.
+					' never matches a filter that has a value. ToList runs the query inside this
+					' Try.
 					rows = From row In Me.MasterData Where If(filteredci.PurchaseOrderID.HasValue, filteredci.PurchaseOrderID.HasValue AndAlso row.Field(Of Integer?)(Fields.PURCHASEORDERID) = filteredci.PurchaseOrderID, True) AndAlso If(filteredci.SupplierID.HasValue, filteredci.SupplierID.HasValue AndAlso row.Field(Of Integer?)(Fields.SUPPLIERID) = filteredci.SupplierID, True) Select row
+					rows = rows.ToList()
 				Catch ex As Exception
 					Throw New Exception("Linq filtering exception for SupplierInvoiceReconciliation", ex)
 				End Try
