@@ -99,6 +99,7 @@ Public Class CacheItem
                  AndAlso ((Not (ret.SupplierTypeID IsNot Nothing) OrElse (Not (ret.SupplierTypeID Is Nothing) AndAlso row.Field(Of Integer?)(Fields.SUPPLIERTYPEID) = ret.SupplierTypeID))) _
                  AndAlso (Not (ret.IsActive = True AndAlso row.Field(Of Boolean)(Fields.ISACTIVE) = False))
                Select row
+        rows = rows.ToList()
       Catch ex As Exception
         Throw New Exception("Linq filtering exception for SupplierInvoice_Balance", ex)
       End Try
