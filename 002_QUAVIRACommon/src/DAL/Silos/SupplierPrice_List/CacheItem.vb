@@ -113,6 +113,7 @@ Namespace DAL.Silos.SupplierPrice_List
                         (If(item.SupplierQuoteID IsNot Nothing, row.Field(Of Integer?)(Fields.SUPPLIERQUOTEID) = item.SupplierQuoteID, True)) _
                         Select row
                     filteredRows = results
+                    filteredRows = filteredRows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for SupplierPrice_List", ex)
                 End Try
