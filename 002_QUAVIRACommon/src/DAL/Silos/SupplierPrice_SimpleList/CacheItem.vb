@@ -95,8 +95,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                 Dim filterRows As IEnumerable(Of DataRow)
 
                 Try
-                    ' The query is deferred, so rows are read only when Count and CopyToDataTable
-                    ' run below.
+                    ' ToList reads the rows inside this Try.
                     filterRows = From row In Me.MasterData
                                  Where If(newItem.IsActive, If(newItem.IsActive, row.Field(Of Boolean)(Fields.ISACTIVE), False), True) _
                                    AndAlso If(newItem.ProductID Is Nothing, True, If(newItem.ProductID Is Nothing,
@@ -106,6 +105,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                                    AndAlso If(newItem.SupplierID Is Nothing, True, If(newItem.SupplierID Is Nothing,
                                                False, row.Field(Of Int32?)(Fields.SUPPLIERID) = newItem.SupplierID))
                                  Select row
+                    filterRows = filterRows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for SupplierPrice_SimpleList", ex)
                 End Try
