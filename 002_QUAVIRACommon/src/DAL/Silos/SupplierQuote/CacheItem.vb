@@ -87,6 +87,7 @@ Public Class CacheItem : Inherits Framework.CacheItem
                                                                              (Not Result.SupplierID.HasValue OrElse (Result.SupplierID.HasValue AndAlso row.Field(Of Integer?)(Fields.SUPPLIERID) = Result.SupplierID)) AndAlso
                                                                              (Not Result.SupplierQuoteID.HasValue OrElse (Result.SupplierQuoteID.HasValue AndAlso row.Field(Of Integer?)(Fields.SUPPLIERQUOTEID) = Result.SupplierQuoteID))
                                                                   End Function).Select(Function(row) row)
+                FilteredDataTable = FilteredDataTable.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for SupplierQuote", ex)
             End Try
