@@ -83,6 +83,7 @@ Namespace DAL.Silos.Supplier_List
                        AndAlso (newCacheItem.SupplierTypeID Is Nothing OrElse newCacheItem.SupplierTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.SUPPLIERTYPEID) = newCacheItem.SupplierTypeID) _
                        AndAlso (newCacheItem.CurrencyID Is Nothing OrElse newCacheItem.CurrencyID.HasValue AndAlso row.Field(Of Integer?)(Fields.CURRENCYID) = newCacheItem.CurrencyID)
                  Select row
+          rows = rows.ToList()
 
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for Supplier_List", ex)
