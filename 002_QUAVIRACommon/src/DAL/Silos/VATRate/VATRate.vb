@@ -100,8 +100,7 @@ Public Class CacheItem
         If Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0 Then
 
             Dim rows As IEnumerable(Of DataRow)
-            ' Where is deferred. The predicate runs when rows.Count is read below, outside this
-            ' Try.
+            ' ToList runs the predicate inside the Try below, so a filter error is wrapped.
             Try
 
                 rows = Me.MasterData.AsEnumerable().Where(Function(row)
@@ -134,6 +133,7 @@ Public Class CacheItem
                                                               Return True
 
                                                           End Function).Select(Function(row) row)
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for VATRate", ex)
             End Try
