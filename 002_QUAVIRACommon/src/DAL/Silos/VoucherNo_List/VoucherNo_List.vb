@@ -119,12 +119,12 @@ Namespace DAL.Silos.VoucherNo_List
                     (Not item.IsDispatched OrElse (item.IsDispatched AndAlso row.Field(Of Boolean)(Fields.ISDISPATCHED) = True)) AndAlso
                     (Not item.VoucherNo.HasValue OrElse (item.VoucherNo.HasValue AndAlso row.Field(Of Int32?)(Fields.VOUCHERNO) = item.VoucherNo))
                     Select row
+          results = results.ToList()
 
         Catch ex As Exception
           Throw New Exception("Linq filtering exception for VoucherNo_List", ex)
         End Try
 
-        ' The query is deferred, so the rows are read here by Count and again by CopyToDataTable.
         If Not (results Is Nothing) AndAlso results.Count > 0 Then
           item.MasterData = results.CopyToDataTable()
         Else
