@@ -78,10 +78,9 @@ Namespace DAL.Silos.WooCommerceImport_Log
             If Not Me.LinqParameters Is Nothing AndAlso Me.LinqParameters.Count > 0 Then
                 Dim rows As IEnumerable(Of DataRow)
                 Try
-                    ' Where is lazy, so the rows are evaluated at Count and CopyToDataTable. With
-                    ' IsCurrentError set, ISCURRENTERROR must be non-null, because Field(Of
-                    ' Boolean) throws on DBNull. A Nothing SalesOrderWooCommerceNo keeps every
-                    ' row.
+                    ' ToList evaluates the rows inside this Try. With IsCurrentError set,
+                    ' ISCURRENTERROR must be non-null, because Field(Of Boolean) throws on
+                    ' DBNull. A Nothing SalesOrderWooCommerceNo keeps every row.
                     rows = MasterData.AsEnumerable().Where( _
                             Function(row As DataRow) _
                             ( _
@@ -89,6 +88,7 @@ Namespace DAL.Silos.WooCommerceImport_Log
                              AndAlso (If(item.SalesOrderWooCommerceNo Is Nothing, True, If(item.SalesOrderWooCommerceNo Is Nothing, False, row.Field(Of Integer?)(Fields.SALESORDERWOOCOMMERCENO) = item.SalesOrderWooCommerceNo))) _
                             )
                         ).Select(Function(row As DataRow) row)
+                    rows = rows.ToList()
                 Catch ex As Exception
                     Throw New Exception("Linq filtering exception for WooCommerceImport_Log", ex)
                 End Try
