@@ -63,6 +63,7 @@ Public Class CacheItem
                         row.Field(Of Integer?)(Fields.SALESORDERWOOCOMMERCEID) = linqItem.SalesOrderWooCommerceID)
                     )
                     Select row
+                rows = rows.ToList()
             Catch ex As Exception
                 Throw New Exception("Linq filtering exception for WooCommerceImport_LogRetryList", ex)
             End Try
