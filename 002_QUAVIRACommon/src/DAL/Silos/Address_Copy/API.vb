@@ -64,6 +64,7 @@ Public Class API
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
+                _infoMessage = New StringBuilder
                 ' A failed connect throws into the general catch below and is recorded like any
                 ' other error.
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
@@ -74,8 +75,6 @@ Public Class API
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20024)
                     .CommandText = pr.ProcName
                     .Parameters.AddRange(procParameters.ToArray)
-
-                    _infoMessage = New StringBuilder
 
                     ' Attached before executing so server messages raised by the procedure end up
                     ' in pr.Information.
