@@ -79,6 +79,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                 Dim startDartTime As Int64 = DateTime.Now.Ticks
 
                 Try
+                    _infoMessage = New StringBuilder
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
                     End If
@@ -91,7 +92,6 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                         .Parameters.AddRange(inputParameters.ToArray())
 
                         ' Attach Proc_InfoMessage event to capture the debug messages from the stored procedure
-                        _infoMessage = New StringBuilder
                         ' Must be attached before ExecuteNonQuery to catch PRINT output. It must
                         ' also be removed in Finally because it hangs on the connection.
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
