@@ -56,6 +56,9 @@ Public Class API
             Dim conn As New Connection, sc As New SqlCommand
             Dim started = Date.Now.Ticks
             Try
+                ' A fresh builder on each call, so messages from an earlier run are not carried
+                ' over.
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 sc.Connection = conn.Conn
@@ -64,9 +67,6 @@ Public Class API
 
                 sc.CommandText = procResultInstance.ProcName
                 sc.Parameters.AddRange(ParameterList.ToArray)
-                ' A fresh builder on each call, so messages from an earlier run are not carried
-                ' over.
-                _infoMessage = New Text.StringBuilder
                 ' Attached before execution so that messages the procedure prints while running
                 ' are collected.
                 AddHandler sc.Connection.InfoMessage, AddressOf Proc_InfoMessage
