@@ -56,6 +56,9 @@ Public Class API
 
             Try
 
+                ' The builder is an instance field, so overlapping Execute calls on one instance
+                ' share it.
+                _infoMessage = New Text.StringBuilder
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     ' Turns an open failure into an exception so the general Catch records it in
                     ' the result.
@@ -69,9 +72,6 @@ Public Class API
 
                 sqlCommand.Parameters.AddRange(arParameters.ToArray())
 
-                ' The builder is an instance field, so overlapping Execute calls on one instance
-                ' share it.
-                _infoMessage = New Text.StringBuilder
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 sqlCommand.ExecuteNonQuery()
