@@ -49,6 +49,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
                 ' before connecting, so the time passed on includes opening the connection.
                 Dim callDateEpoch As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New StringBuilder
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' The general handler below catches this, so a failed open is recorded in
                         ' the result instead of escaping.
@@ -61,7 +62,6 @@ Namespace DAL.Silos.BondedPickList_OurBottling
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray())
 
-                    _infoMessage = New StringBuilder
                     ' Attached before execution so that PRINT output and low-severity messages
                     ' from the procedure are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
