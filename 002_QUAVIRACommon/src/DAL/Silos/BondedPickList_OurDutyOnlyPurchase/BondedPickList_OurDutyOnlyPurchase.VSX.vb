@@ -58,6 +58,9 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 				Dim startTicks As Long = DateTime.Now.Ticks
 
 				Try
+					' A new builder is made for each call and the handler is attached before
+					' execution, so messages raised while the procedure runs are captured.
+					_infoMessage = New Text.StringBuilder
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						Throw New Exception(conn.ConnectionError)
 					End If
@@ -69,9 +72,6 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 
 					sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
 
-					' A new builder is made for each call and the handler is attached before
-					' execution, so messages raised while the procedure runs are captured.
-					_infoMessage = New Text.StringBuilder
 					AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					sqlCmd.ExecuteNonQuery()
