@@ -52,6 +52,9 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                 Dim cmd As New SqlClient.SqlCommand
                 Dim timeStamp As Long = Date.Now.Ticks
                 Try
+                    ' A new buffer is created before the handler is attached, so Information holds
+                    ' only this call's server messages.
+                    _infoMessage = New StringBuilder
                     ' A failure to open is thrown here so the general handler records it in the
                     ' result instead of letting it escape.
                     If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
@@ -61,9 +64,6 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                     'set the procedure name and parameters 
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(paramCol.ToArray)
-                    ' A new buffer is created before the handler is attached, so Information holds
-                    ' only this call's server messages.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage ' Register to receive InfoMessage events (PRINT statements from the DB)
                     cmd.ExecuteNonQuery()
                     result.Finalise(postProcessCall, timeStamp, Nothing, Nothing, Nothing, False)
