@@ -80,6 +80,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                 ' Execute returns a result in every case.
                 Try
 
+                    _infoMessage = New StringBuilder
                     ' Open the Connection
                     If Not connection.OpenConn(_appDbCredentials.Server,
                                                _appDbCredentials.Database,
@@ -103,7 +104,6 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
 
 
                     ' Setup the Info Message event
-                    _infoMessage = New StringBuilder
                     ' Attached before ExecuteNonQuery so that messages raised during the run are
                     ' captured.
                     AddHandler command.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
