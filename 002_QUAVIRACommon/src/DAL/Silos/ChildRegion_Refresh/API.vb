@@ -53,6 +53,8 @@ Namespace DAL.Silos.ChildRegion_Refresh
 
                 Try
 
+                    ' A new builder per run keeps messages from earlier runs out of this result.
+                    _infoMessage = New StringBuilder
                     If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
                     command.Connection = connection.Conn
@@ -62,8 +64,6 @@ Namespace DAL.Silos.ChildRegion_Refresh
 
                     command.Parameters.AddRange(params.ToArray)
 
-                    ' A new builder per run keeps messages from earlier runs out of this result.
-                    _infoMessage = New StringBuilder
                     ' Attached before execution so messages printed during the procedure are
                     ' collected.
                     AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
