@@ -40,6 +40,10 @@ Public Class API
             Dim l_cmd As New SqlCommand
             Dim l_Start As Long = Date.Now.Ticks
             Try
+                ' A fresh buffer on each call keeps server messages from different executions
+                ' apart. The handler is attached before execution so that messages raised
+                ' during it are caught.
+                Me._infoMessage = New StringBuilder
                 If Not l_conn.OpenConn(Me._appDbCredentials.Server,Me._appDbCredentials.Database,
                                        Me._appDbCredentials.UserName,Me._appDbCredentials.Password) Then
                     Throw New Exception(l_conn.ConnectionError)
@@ -49,10 +53,6 @@ Public Class API
                     l_cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(565)
                     l_cmd.CommandText = x_res.ProcName
                     l_cmd.Parameters.AddRange(l_Params.ToArray)
-                    ' A fresh buffer on each call keeps server messages from different executions
-                    ' apart. The handler is attached before execution so that messages raised
-                    ' during it are caught.
-                    Me._infoMessage = New StringBuilder
                     AddHandler l_cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     l_cmd.ExecuteNonQuery()
                     ' Finalise takes a SQL error and any other error in separate slots, so each
