@@ -70,6 +70,8 @@ Public Class API
             Dim startOfProc As Long = DateTime.Now.Ticks
 
             Try
+                ' Reset before the handler is attached, so a call reports only its own messages.
+                _infoMessage = New System.Text.StringBuilder()
                 ' Call the procedure on the database.
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 cmd.Connection = conn.Conn
@@ -79,8 +81,6 @@ Public Class API
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
 
-                ' Reset before the handler is attached, so a call reports only its own messages.
-                _infoMessage = New System.Text.StringBuilder()
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
