@@ -74,6 +74,7 @@ Namespace DAL.Silos.Config_MaskData
                 Dim sproc_StartTime As Long = DateTime.Now.Ticks
 
                 Try
+                    _infoMessage = New System.Text.StringBuilder
                     ' OpenConn reports failure by returning False, not by throwing; its
                     ' ConnectionError text becomes a plain Exception, so the general catch records
                     ' it as a non-SQL error.
@@ -83,7 +84,6 @@ Namespace DAL.Silos.Config_MaskData
                     dbCmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19947)
                     dbCmd.CommandText = procResult.ProcName
                     dbCmd.Parameters.AddRange(sqlParamList.ToArray)
-                    _infoMessage = New System.Text.StringBuilder
                     ' The handler is attached after the builder is created so that server messages
                     ' arriving during ExecuteNonQuery never append to a null builder.
                     AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -103,9 +103,6 @@ Namespace DAL.Silos.Config_MaskData
                     procResult.Finalise(procRawData, sproc_StartTime, Nothing, ex, Nothing, False)
 
                 Finally
-                    ' _infoMessage is only replaced once the connection is open, so if OpenConn
-                    ' fails, Information carries the builder left by the previous Execute on this
-                    ' instance, or Nothing on the first call.
                     procResult.Information = _infoMessage
                     ' Connection stays Nothing when OpenConn failed before the assignment above,
                     ' so the guard avoids a null reference here.
