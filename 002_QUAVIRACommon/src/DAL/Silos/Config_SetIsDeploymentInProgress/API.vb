@@ -54,6 +54,10 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
         Try
 
+          ' A fresh builder is made for each call so that messages from an earlier run are not
+          ' carried over. The handler is attached before ExecuteNonQuery so that messages raised
+          ' while the procedure runs are caught.
+          _infoMessage = New Text.StringBuilder
           If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
 
           cmd.Connection = c.Conn
@@ -62,10 +66,6 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
           cmd.CommandText = r.ProcName
           cmd.Parameters.AddRange(parList.ToArray)
 
-          ' A fresh builder is made for each call so that messages from an earlier run are not
-          ' carried over. The handler is attached before ExecuteNonQuery so that messages raised
-          ' while the procedure runs are caught.
-          _infoMessage = New Text.StringBuilder
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
