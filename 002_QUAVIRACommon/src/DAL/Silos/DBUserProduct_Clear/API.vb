@@ -54,6 +54,9 @@ Namespace DAL.Silos.DBUserProduct_Clear
                 Dim startTime = Date.Now.Ticks
                 Try
 
+                    ' A new builder for each call, created before the handler is attached, so
+                    ' Information holds only this call's server messages.
+                    _infoMessage = New Text.StringBuilder()
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     'onto processing
@@ -63,9 +66,6 @@ Namespace DAL.Silos.DBUserProduct_Clear
                     dbComm.CommandText = procResult.ProcName
                     dbComm.Parameters.AddRange(sqlParams.ToArray)
 
-                    ' A new builder for each call, created before the handler is attached, so
-                    ' Information holds only this call's server messages.
-                    _infoMessage = New Text.StringBuilder()
                     AddHandler dbComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     dbComm.ExecuteNonQuery()
