@@ -46,15 +46,15 @@ Public Class API
             Dim sqlComm As New SqlClient.SqlCommand
             Dim timeStarted As Long = Date.Now.Ticks
             Try
+                ' A fresh builder for each call. The handler appends the server's informational
+                ' messages raised during ExecuteNonQuery.
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 sqlComm.Connection = conn.Conn
                 sqlComm.CommandType = CommandType.StoredProcedure
                 sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18269)
                 sqlComm.CommandText = result.ProcName
                 sqlComm.Parameters.AddRange(parms.ToArray)
-                ' A fresh builder for each call. The handler appends the server's informational
-                ' messages raised during ExecuteNonQuery.
-                _infoMessage = New Text.StringBuilder
                 AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sqlComm.ExecuteNonQuery()
                 result.Finalise(infoMessage, timeStarted, Nothing, Nothing, Nothing, False)
