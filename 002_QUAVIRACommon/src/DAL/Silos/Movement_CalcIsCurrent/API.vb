@@ -53,6 +53,9 @@ Public Class API
 
             Try
 
+                ' Messages the procedure prints while it runs are collected here and returned as
+                ' result.Information.
+                _infoMessage = New StringBuilder
                 If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
 
                 cmd.Connection = db.Conn
@@ -60,9 +63,6 @@ Public Class API
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(220)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
-                ' Messages the procedure prints while it runs are collected here and returned as
-                ' result.Information.
-                _infoMessage = New StringBuilder
                 ' The handler is attached before execution so that every message raised during the
                 ' run is captured.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
