@@ -82,6 +82,7 @@ Public Class API
             Dim startTime As Long = DateTime.Now.Ticks
 
             Try
+                _infoMessage = New StringBuilder()
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 cmd.Connection = conn.Conn
@@ -90,7 +91,6 @@ Public Class API
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray())
 
-                _infoMessage = New StringBuilder()
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 ' Execute the command
