@@ -70,6 +70,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
 
         Try
 
+          _infoMessage = New StringBuilder()
           If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(oConn.ConnectionError)
           End If
@@ -82,7 +83,6 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
 
           'add the parameters to the params collection
           oComm.Parameters.AddRange(sqlparams.ToArray)
-          _infoMessage = New StringBuilder()
           ' Attached before executing so that every info message the procedure raises is
           ' collected, one line each.
           AddHandler oComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
