@@ -88,6 +88,8 @@ Public Class API
             Dim timeStart As Long = DateTime.Now.Ticks
 
             Try
+                ' Read all of the external SP's text:* messages
+                _infoMessage = New StringBuilder()
                 If dbAccess.OpenConn(_appDbCredentials.Server,
                                      _appDbCredentials.Database,
                                      _appDbCredentials.UserName,
@@ -103,9 +105,6 @@ Public Class API
                 sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20941)
                 sqlComm.CommandText = result.ProcName
                 sqlComm.Parameters.AddRange(paramList.ToArray())
-
-                ' Read all of the external SP's text:* messages
-                _infoMessage = New StringBuilder()
 
                 ' The handler must be attached before ExecuteNonQuery or the procedure's messages
                 ' are lost. _infoMessage is an instance field replaced on every call, so one API
