@@ -67,6 +67,9 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 				Dim SQLCmd As New SqlCommand
 				Dim DateTimeStartTicks As Long = DateTime.Now.Ticks
 				Try
+					' A fresh buffer on each call keeps one call's server messages out of the next
+					' call's result.
+					_infoMessage = New StringBuilder()
 					Dim isConnected As Boolean = DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 					If Not isConnected Then
 						Throw New Exception(DBConn.ConnectionError)
@@ -76,9 +79,6 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 					SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(226)
 					SQLCmd.CommandText = result.ProcName
 					SQLCmd.Parameters.AddRange(pList.ToArray)
-					' A fresh buffer on each call keeps one call's server messages out of the next
-					' call's result.
-					_infoMessage = New StringBuilder()
 					AddHandler SQLCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					SQLCmd.ExecuteNonQuery()
