@@ -61,6 +61,8 @@ Namespace DAL.Silos.Movement_SaleStockReturn
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
+                    ' A new buffer for each call, so the result only holds messages from this run.
+                    _infoMessage = New StringBuilder
                     If connection.OpenConn( _
                         _appDbCredentials.Server, _
                         _appDbCredentials.Database, _
@@ -74,8 +76,6 @@ Namespace DAL.Silos.Movement_SaleStockReturn
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
-                    ' A new buffer for each call, so the result only holds messages from this run.
-                    _infoMessage = New StringBuilder
                     ' Attached before the command runs so that messages the procedure raises are
                     ' collected.
                     AddHandler CType(cmd.Connection, System.Data.SqlClient.SqlConnection).InfoMessage, AddressOf Proc_InfoMessage
