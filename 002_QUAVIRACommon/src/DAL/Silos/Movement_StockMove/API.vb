@@ -78,6 +78,7 @@ Public Class API
 
 			Try
 
+				_infoMessage = New StringBuilder
 				'Try opening the connection...
 				If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Turns an open failure into an exception so the general catch records the
@@ -95,7 +96,6 @@ Public Class API
 				oDBComm.Parameters.AddRange(Parameters.ToArray())
 
 				'Add the info message delegate...
-				_infoMessage = New StringBuilder
 				' The handler writes to an instance field, so two calls on the same instance must
 				' not overlap.
 				AddHandler oDBComm.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
