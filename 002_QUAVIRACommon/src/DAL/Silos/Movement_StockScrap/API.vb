@@ -75,6 +75,7 @@ Public Class API
 
 			Try
 
+				_infoMessage = New StringBuilder
 				'Try opening the connection...
 				If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Throwing sends an open failure to the general catch, which records it in the
@@ -92,7 +93,6 @@ Public Class API
 				oDBComm.Parameters.AddRange(Parameters.ToArray())
 
 				'Add the info message delegate...
-				_infoMessage = New StringBuilder
 				' Messages go into an instance field, so one instance must not run two calls at
 				' once.
 				AddHandler oDBComm.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
