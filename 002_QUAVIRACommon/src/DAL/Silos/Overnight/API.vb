@@ -57,6 +57,8 @@ Namespace DAL.Silos.Overnight
 
             Dim a_StartTicks As Long = DateTime.Now.Ticks
             Try
+               ' Initialise the StringBuilder so we collect any InfoMessages, then hook up a method to handle the event
+               _infoMessage = New StringBuilder()
                If Not a_I_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                   ' A failed open is raised as a plain Exception, so it reaches the general
                   ' handler carrying the connection error text.
@@ -69,8 +71,6 @@ Namespace DAL.Silos.Overnight
                objComm.CommandText = a_ProcResult.ProcName
                objComm.Parameters.AddRange(SqlParameterList.ToArray())
 
-               ' Initialise the StringBuilder so we collect any InfoMessages, then hook up a method to handle the event
-               _infoMessage = New StringBuilder()
                ' The handler is attached before ExecuteNonQuery so that messages raised during the
                ' run are captured. The builder is created fresh on each run.
                AddHandler objComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
