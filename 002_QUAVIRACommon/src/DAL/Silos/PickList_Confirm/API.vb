@@ -65,6 +65,7 @@ Namespace DAL.Silos.PickList_Confirm
                 Dim cmd As New SqlCommand
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New StringBuilder()
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
@@ -73,7 +74,6 @@ Namespace DAL.Silos.PickList_Confirm
                     cmd.Parameters.AddRange(ParamList.ToArray)
 
                     'Handler needs to go where cmd Is instantiated
-                    _infoMessage = New StringBuilder()
                     ' SqlConnection raises InfoMessage for PRINT and low-severity messages. The
                     ' handler must be attached before ExecuteNonQuery to catch output produced
                     ' during execution.
