@@ -59,6 +59,10 @@ Public Class API
             Dim cmd As New SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
+                ' Each run starts a new buffer so messages from an earlier call are not carried
+                ' into this result. It must exist before the handler is attached, because the
+                ' handler appends to it.
+                _infoMessage = New StringBuilder
                 ' A failed open is thrown so it is reported through the same Finalise path as SQL
                 ' errors.
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -69,10 +73,6 @@ Public Class API
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(243)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(SQLParameters.ToArray())
-                ' Each run starts a new buffer so messages from an earlier call are not carried
-                ' into this result. It must exist before the handler is attached, because the
-                ' handler appends to it.
-                _infoMessage = New StringBuilder
                 ' The server's PRINT and low-severity messages arrive through the connection's
                 ' InfoMessage event rather than as results, so they are collected here.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
