@@ -63,6 +63,7 @@ Namespace DAL.Silos.ProductPrice_Commit
         ' opening it.
         Dim ticks As Long = Date.Now.Ticks
         Try
+          _infoMessage = New Text.StringBuilder
           ' open the connection
           If Not (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
             ' Caught by the general catch below, so a failed open comes back inside the result
@@ -75,7 +76,6 @@ Namespace DAL.Silos.ProductPrice_Commit
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(242)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(SQLParameters.ToArray)
-          _infoMessage = New Text.StringBuilder
           ' Attached before the proc runs, so every server message it raises ends up in
           ' Information.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
