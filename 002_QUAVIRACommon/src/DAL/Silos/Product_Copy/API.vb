@@ -40,6 +40,7 @@ Namespace DAL.Silos.Product_Copy
                 ' spent opening the connection.
                 Dim timeTick As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New System.Text.StringBuilder
                     If Not con.OpenConn(_appDbCredentials.Server,
                                         _appDbCredentials.Database,
                                         _appDbCredentials.UserName,
@@ -52,7 +53,6 @@ Namespace DAL.Silos.Product_Copy
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(241)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(cmdParameters.ToArray)
-                    _infoMessage = New System.Text.StringBuilder
                     ' Attached before the call so messages raised while the procedure runs are
                     ' collected; the Finally block detaches it again so the connection stops
                     ' calling into this instance.
