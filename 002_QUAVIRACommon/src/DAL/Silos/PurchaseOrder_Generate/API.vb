@@ -78,6 +78,9 @@ Public Class API
 			Dim cmdQuery As New SqlCommand()
 			Dim startDateTime = DateTime.Now.Ticks
 			Try
+				' The buffer is an instance field, so each call replaces the one from the
+				' previous call.
+				_infoMessage = New System.Text.StringBuilder
 				If Not scope.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					Throw New Exception(scope.ConnectionError)
 				Else
@@ -86,9 +89,6 @@ Public Class API
 					cmdQuery.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(614)
 					cmdQuery.CommandText = procResult.ProcName
 					cmdQuery.Parameters.AddRange(pList.ToArray)
-					' The buffer is an instance field, so each call replaces the one from the
-					' previous call.
-					_infoMessage = New System.Text.StringBuilder
 					' Attached before execution so PRINT messages raised during the procedure are
 					' collected.
 					AddHandler cmdQuery.Connection.InfoMessage, AddressOf Proc_InfoMessage
