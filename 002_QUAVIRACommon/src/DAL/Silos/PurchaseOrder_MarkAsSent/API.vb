@@ -41,6 +41,7 @@ Public Class API
             Dim cmd As New SqlClient.SqlCommand
             Dim msStart As Long = Date.Now.Ticks
             Try
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     ' Thrown so that the general Catch below records the connection error in the
                     ' result.
@@ -52,7 +53,6 @@ Public Class API
                 cmd.CommandText = res.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
-                _infoMessage = New Text.StringBuilder
                 ' Collects the informational messages the procedure raises. They are returned in
                 ' res.Information.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
