@@ -42,6 +42,7 @@ Public Class API
             Dim cmd As New SqlClient.SqlCommand
             Dim msStart As Long = Date.Now.Ticks
             Try
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(conn.ConnectionError)
                 End If
@@ -51,7 +52,6 @@ Public Class API
                 cmd.CommandText = res.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 
-                _infoMessage = New Text.StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
