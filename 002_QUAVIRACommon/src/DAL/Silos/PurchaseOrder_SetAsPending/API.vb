@@ -58,6 +58,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 Dim startTime As Long = Date.Now.Ticks
                 Try
 
+                    _infoMessage = New Text.StringBuilder
                     ' Open the database connection using the specified server/database
                     ' and with default SQL security
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -78,7 +79,6 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                         .Parameters.AddRange(paramList.ToArray)
 
                         ' Execute the stored proc
-                        _infoMessage = New Text.StringBuilder
                         ' Attached before ExecuteNonQuery so that PRINT and low-severity messages
                         ' raised during the call are collected.
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
