@@ -66,6 +66,7 @@ Public Class API
             REM Set the current time for cache item, query start time, process result and query duration for handling response
             Dim queryStartTime As Long = Date.Now.Ticks
             Try
+                _infoMessage = New StringBuilder
                 REM Open the Connection (using passed credentials and connection string)
                 If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
                 REM Initialise the command using the connection and set the procedure 
@@ -75,9 +76,6 @@ Public Class API
                 cmd.CommandText = result.ProcName
                 REM Add the Parameters to the command
                 cmd.Parameters.AddRange(parameters.ToArray)
-                ' If the connection fails to open, this line is skipped and Information keeps the
-                ' previous builder, or Nothing on first use.
-                _infoMessage = New StringBuilder
                 ' InfoMessage carries server messages of severity 10 or lower, such as PRINT
                 ' output, which are collected rather than raised as errors.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
