@@ -60,6 +60,7 @@ Namespace DAL.Silos.RefreshViews
         Dim starTicks As Int64 = Date.Now.Ticks
 
         Try
+          _infoMessage = New System.Text.StringBuilder
           ' OpenConn reports failure through its return value rather than by throwing, so the
           ' error is rethrown here for the generic Catch to record in the result.
           If Not cnnDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -74,7 +75,6 @@ Namespace DAL.Silos.RefreshViews
           cmdInsert.Parameters.AddRange(sqlParameters.ToArray)
 
           'handle the process info message
-          _infoMessage = New System.Text.StringBuilder
           ' The handler must be attached before execution; each server message raised during the
           ' call is appended to _infoMessage.
           AddHandler cmdInsert.Connection.InfoMessage, AddressOf Proc_InfoMessage
