@@ -79,6 +79,10 @@ Public Class API
             Dim SQLCommand As New SqlClient.SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
+                ' A new builder is created on each call and subscribed after the connection opens
+                ' and before ExecuteNonQuery. InfoMessage carries PRINT output and low-severity
+                ' messages, while errors still surface as SqlException.
+                _infoMessage = New System.Text.StringBuilder
                 ' A False return is turned into an exception so that Finalise records
                 ' ConnectionError like any other failure.
                 If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -89,10 +93,6 @@ Public Class API
                 SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14451)
                 SQLCommand.CommandText = processResult.ProcName
                 SQLCommand.Parameters.AddRange(SQLParameters.ToArray)
-                ' A new builder is created on each call and subscribed after the connection opens
-                ' and before ExecuteNonQuery. InfoMessage carries PRINT output and low-severity
-                ' messages, while errors still surface as SqlException.
-                _infoMessage = New System.Text.StringBuilder
                 AddHandler SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 SQLCommand.ExecuteNonQuery()
                 processResult.Finalise(ErrorText, startTicks)
