@@ -58,6 +58,9 @@ Public Function Execute() As ProcResult
 
         Try
 
+            ' Reset before the connection opens, so this run collects only its own
+            ' messages.
+            _infoMessage = New StringBuilder
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                 Throw New Exception(conn.ConnectionError)
             End If
@@ -67,9 +70,6 @@ Public Function Execute() As ProcResult
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(2100)
             cmd.CommandText = result.ProcName
             cmd.Parameters.AddRange(parameters.ToArray)
-            ' Reset just before the handler is attached, so this run collects only its own
-            ' messages.
-            _infoMessage = New StringBuilder
             ' Attached before execution so messages raised while the proc runs are captured.
             AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
             cmd.ExecuteNonQuery()
