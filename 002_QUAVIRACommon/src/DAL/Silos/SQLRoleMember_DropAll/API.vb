@@ -58,6 +58,8 @@ Public Function Execute() As ProcResult
 
         Try
 
+            ' A new builder for each run, created before the handler is attached.
+            _infoMessage = New StringBuilder
             If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                 Throw New Exception(conn.ConnectionError)
             End If
@@ -67,8 +69,6 @@ Public Function Execute() As ProcResult
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(2101)
             cmd.CommandText = result.ProcName
             cmd.Parameters.AddRange(parameters.ToArray)
-            ' A new builder for each run, created before the handler is attached.
-            _infoMessage = New StringBuilder
             ' Attached before execution so messages raised while the proc runs are collected.
             AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
             cmd.ExecuteNonQuery()
