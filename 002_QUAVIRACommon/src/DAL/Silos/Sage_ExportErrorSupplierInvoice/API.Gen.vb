@@ -71,6 +71,9 @@ Namespace DAL.Silos.Sage_ExportErrorSupplierInvoice
 				' Errors are not rethrown but recorded on the returned ProcResult through
 				' Finalise, so callers must check the result.
 				Try
+					' A new buffer per call collects server info messages raised while the
+					' procedure runs.
+					_infoMessage = New StringBuilder
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						Throw New Exception(conn.ConnectionError)
 					End If
@@ -83,9 +86,6 @@ Namespace DAL.Silos.Sage_ExportErrorSupplierInvoice
 					cmd.CommandText = procResult.ProcName
 					cmd.Parameters.AddRange(parametersList.ToArray)
 
-					' A new buffer per call collects server info messages raised while the
-					' procedure runs.
-					_infoMessage = New StringBuilder
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
