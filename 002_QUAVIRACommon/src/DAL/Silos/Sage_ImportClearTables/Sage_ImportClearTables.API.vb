@@ -72,6 +72,8 @@ Namespace DAL.Silos.Sage_ImportClearTables
                 ' connecting. Ticks are 100 ns, so one second is 10,000,000 ticks.
                 Dim activityStartTicks As Long = Date.Now.Ticks
                 Try
+                    'Initialise info message handler
+                    _infoMessage = New System.Text.StringBuilder
                     ' A failed open is turned into an exception so the general Catch records the
                     ' connection error in the result like any other failure.
                     If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -84,8 +86,6 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(Parameters.ToArray)
 
-                    'Initialise info message handler
-                    _infoMessage = New System.Text.StringBuilder
                     ' Attached only after the builder is replaced, so this call's messages are
                     ' never appended to text from an earlier call.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
