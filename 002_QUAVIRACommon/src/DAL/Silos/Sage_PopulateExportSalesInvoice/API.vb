@@ -60,6 +60,8 @@ Public Class API
 				Dim ticks As Long = Date.Now.Ticks
 
 				Try
+					' A fresh buffer per run keeps earlier runs' messages out of Information.
+					_infoMessage = New System.Text.StringBuilder
 					If Not (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then Throw New Exception(conn.ConnectionError)
 
 					cmd.Connection = conn.Conn
@@ -68,8 +70,6 @@ Public Class API
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray())
 
-                    ' A fresh buffer per run keeps earlier runs' messages out of Information.
-                    _infoMessage = New System.Text.StringBuilder
                     ' Collects PRINT output and other informational server messages, which raise
                     ' no exception.
                     AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -87,8 +87,6 @@ Public Class API
                     procResult.Finalise(resultId, ticks, Nothing, ex, Nothing, False)
 
                 Finally
-                    ' If the connection failed to open, the buffer was not reset. This then holds
-                    ' the previous run's messages, or Nothing on the first run.
                     procResult.Information = _infoMessage
 
                     '
