@@ -53,6 +53,7 @@ Public Class API
             ' Taken before the connection opens, so the recorded duration includes connecting.
             Dim startedOn = Date.Now.Ticks
             Try
+                _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     ' A failed open becomes a plain Exception so the general Catch records it with
                     ' the connection's error text.
@@ -65,7 +66,6 @@ Public Class API
                 cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(273)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray())
-                _infoMessage = New Text.StringBuilder
                 ' Attached before execution so PRINT output and low-severity server messages
                 ' raised during the run are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
