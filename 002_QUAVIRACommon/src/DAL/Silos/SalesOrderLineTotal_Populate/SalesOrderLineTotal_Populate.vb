@@ -35,6 +35,8 @@ Public Class API
 
 			Try
 
+				' A new builder on each run, so messages from an earlier run are not carried over.
+				_infoMessage = New System.Text.StringBuilder
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
 
 				dbCmd.Connection = dbConnection.Conn
@@ -43,8 +45,6 @@ Public Class API
 				dbCmd.CommandText = res.ProcName
 				dbCmd.Parameters.AddRange(params.ToArray)
 
-				' A new builder on each run, so messages from an earlier run are not carried over.
-				_infoMessage = New System.Text.StringBuilder
 				' SqlClient raises InfoMessage for server messages below error severity, such as
 				' PRINT output. They are collected for the result.
 				AddHandler dbCmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
