@@ -44,6 +44,9 @@ Public Class API
 				Dim cmd As New SqlCommand
 				Dim debugTicks As Long = Date.Now.Ticks
 				Try
+					' Builder is an instance field, replaced on each run so messages from an
+					' earlier call are not carried over.
+					_infoMessage = New Text.StringBuilder()
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
@@ -51,9 +54,6 @@ Public Class API
 					cmd.CommandText = procRes.ProcName
 					cmd.Parameters.AddRange(params.ToArray)
 
-					' Builder is an instance field, replaced on each run so messages from an
-					' earlier call are not carried over.
-					_infoMessage = New Text.StringBuilder()
 					' Attached before execution so messages raised while the procedure runs are
 					' captured.
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
