@@ -80,6 +80,9 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
 
         Try
 
+          ' A fresh buffer per call, created before the handler is attached, so messages from an
+          ' earlier call are not carried into this result.
+          _infoMessage = New StringBuilder
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(conn.ConnectionError)
           End If
@@ -90,9 +93,6 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
           command.CommandText = result.ProcName
           command.Parameters.AddRange(parameters.ToArray)
 
-          ' A fresh buffer per call, created before the handler is attached, so messages from an
-          ' earlier call are not carried into this result.
-          _infoMessage = New StringBuilder
           AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
           command.ExecuteNonQuery()
 
