@@ -70,6 +70,9 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
 
         Try
 
+          ' A new buffer each call, set before the handler is attached, so only this call's server
+          ' messages are collected.
+          _infoMessage = New StringBuilder
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(conn.ConnectionError)
           End If
@@ -80,9 +83,6 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
           command.CommandText = result.ProcName
           command.Parameters.AddRange(parameters.ToArray)
 
-          ' A new buffer each call, set before the handler is attached, so only this call's server
-          ' messages are collected.
-          _infoMessage = New StringBuilder
           AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
           command.ExecuteNonQuery()
 
