@@ -73,6 +73,7 @@ Public Class API
 
             Try
 
+                _infoMessage = New StringBuilder
                 'Open connection
                 If Not conn.OpenConn(_appDbCredentials.Server,
                                      _appDbCredentials.Database,
@@ -93,7 +94,6 @@ Public Class API
                     .Parameters.AddRange(Parameters.ToArray)
 
                     'Open info messages handler
-                    _infoMessage = New StringBuilder
                     ' Attached before execution so messages printed while the procedure runs are
                     ' captured; the buffer starts empty on each call.
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
