@@ -72,6 +72,8 @@ Public Class API
             Dim started As Int64 = DateTime.Now.Ticks
             Try
 
+                ' Reset on each call; as a field it is shared by every call on this instance.
+                _infoMessage = New Text.StringBuilder
                 ' A failed open throws into the general Catch, so the connection error ends up on
                 ' the ProcResult.
                 If Not (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
@@ -85,8 +87,6 @@ Public Class API
                 cmd.CommandText = proc.ProcName
                 cmd.Parameters.AddRange(inputParamList.ToArray)
 
-                ' Reset on each call; as a field it is shared by every call on this instance.
-                _infoMessage = New Text.StringBuilder
                 ' Attached before execution so server messages raised during the run are
                 ' collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
