@@ -62,6 +62,9 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
                 Dim ms As Long = DateTime.Now.Ticks
 
                 Try
+                    ' A fresh buffer for each call keeps messages from earlier calls out of this
+                    ' result.
+                    _infoMessage = New System.Text.StringBuilder
                     ' OpenConn reports failure by returning False, so its message is rethrown here
                     ' to be caught and recorded below.
                     If Not oSQLConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -75,9 +78,6 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
 
                     oSQLComm.Parameters.AddRange(plParams.ToArray)
 
-                    ' A fresh buffer for each call keeps messages from earlier calls out of this
-                    ' result.
-                    _infoMessage = New System.Text.StringBuilder
                     ' Attached before executing, so messages raised while the procedure runs are
                     ' captured.
                     AddHandler oSQLComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
