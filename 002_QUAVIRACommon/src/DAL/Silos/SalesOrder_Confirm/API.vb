@@ -46,6 +46,9 @@ Namespace DAL.Silos.SalesOrder_Confirm
         Dim startTicks As Long = System.DateTime.Now.Ticks
 
         Try
+          ' A new builder is made for each call, so messages from an earlier call are not carried
+          ' over.
+          _infoMessage = New StringBuilder
           If Not dal.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
             Throw New System.Exception(dal.ConnectionError)
           End If
@@ -56,9 +59,6 @@ Namespace DAL.Silos.SalesOrder_Confirm
           sqlCmd.CommandText = result.ProcName
 
           sqlCmd.Parameters.AddRange(sqlParams.ToArray())
-          ' A new builder is made for each call, so messages from an earlier call are not carried
-          ' over.
-          _infoMessage = New StringBuilder
           ' Server messages below error severity, such as PRINT output, arrive through InfoMessage
           ' instead of as exceptions. The handler collects them for Information.
           AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
