@@ -156,6 +156,7 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                 ' Finalise uses this start value to time the call.
                 Dim timerStart As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New StringBuilder
                     ' OpenConn reports failure by returning False. Throwing here sends that
                     ' failure to the generic Exception handler below, so it is finalised like any
                     ' other error.
@@ -166,7 +167,6 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(277)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(paramList.ToArray)
-                    _infoMessage = New StringBuilder
                     ' The handler must be attached before ExecuteNonQuery, so that messages the
                     ' procedure raises while running are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
