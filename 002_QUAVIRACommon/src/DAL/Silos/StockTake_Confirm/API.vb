@@ -65,6 +65,7 @@ Namespace DAL.Silos.StockTake_Confirm
 				Dim comm As New SqlCommand
 				Dim startTicks As Long = Date.Now.Ticks
 				Try
+					_infoMessage = New System.Text.StringBuilder
 					'Open DB connection 
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						'Failed to open the connection
@@ -79,7 +80,6 @@ Namespace DAL.Silos.StockTake_Confirm
 					comm.Parameters.AddRange(params.ToArray)
 
 					'get the printed output message from the Stored Procedure
-					_infoMessage = New System.Text.StringBuilder
 					' Must be attached before ExecuteNonQuery so that messages raised during
 					' execution are captured. By default SqlClient delivers PRINT and low-severity
 					' messages through InfoMessage.
