@@ -59,6 +59,9 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                 Try
 
+                    ' The builder is reset before the handler is attached so messages from earlier
+                    ' calls are not carried over.
+                    _infoMessage = New Text.StringBuilder
                     If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(_Conn.ConnectionError)
                     End If
@@ -69,9 +72,6 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
                     _Command.CommandText = _Result.ProcName
                     _Command.Parameters.AddRange(_Parameters.ToArray)
 
-                    ' The builder is reset before the handler is attached so messages from earlier
-                    ' calls are not carried over.
-                    _infoMessage = New Text.StringBuilder
                     ' InfoMessage delivers PRINT output and low-severity messages, which
                     ' ExecuteNonQuery would otherwise discard.
                     AddHandler _Command.Connection.InfoMessage, AddressOf Proc_InfoMessage
