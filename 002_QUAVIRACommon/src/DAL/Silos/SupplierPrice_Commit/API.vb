@@ -46,6 +46,7 @@ Namespace DAL.Silos.SupplierPrice_Commit
                 Dim startTicks As Long = Date.Now.Ticks
 
                 Try
+                    _infoMessage = New System.Text.StringBuilder
                     If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' Raised so the general Catch records the open failure through Finalise.
                         Throw (New Exception(Conn.ConnectionError))
@@ -56,7 +57,6 @@ Namespace DAL.Silos.SupplierPrice_Commit
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(280)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(procParameters.ToArray)
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
