@@ -63,6 +63,9 @@ Namespace DAL.Silos.TillReconciliation_Add
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
+          ' A fresh builder for each call. It has to exist before the handler is attached, because
+          ' messages arrive during ExecuteNonQuery.
+          _infoMessage = New Text.StringBuilder
           If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                        _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
@@ -76,9 +79,6 @@ Namespace DAL.Silos.TillReconciliation_Add
           ClientSQLConnection.CommandText = l_ProcResult.ProcName
           ClientSQLConnection.Parameters.AddRange(l_LinqParameters.ToArray)
 
-          ' A fresh builder for each call. It has to exist before the handler is attached, because
-          ' messages arrive during ExecuteNonQuery.
-          _infoMessage = New Text.StringBuilder
           ' InfoMessage carries PRINT output and low-severity messages raised by the procedure,
           ' which would otherwise be lost.
           AddHandler ClientSQLConnection.Connection.InfoMessage, AddressOf Proc_InfoMessage
