@@ -58,6 +58,9 @@ Namespace DAL.Silos.TillReconciliation_Confirm
 
                 Try
 
+                    ' A fresh builder each call, so server messages from an earlier call are not
+                    ' returned again.
+                    _infoMessage = New StringBuilder
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     _sqlCommand.Connection = conn.Conn
@@ -66,9 +69,6 @@ Namespace DAL.Silos.TillReconciliation_Confirm
                     _sqlCommand.CommandText = result.ProcName
                     _sqlCommand.Parameters.AddRange(paramCollection.ToArray)
 
-                    ' A fresh builder each call, so server messages from an earlier call are not
-                    ' returned again.
-                    _infoMessage = New StringBuilder
                     AddHandler _sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     _sqlCommand.ExecuteNonQuery()
 
