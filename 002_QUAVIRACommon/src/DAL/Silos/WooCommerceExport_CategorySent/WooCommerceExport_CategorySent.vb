@@ -52,6 +52,9 @@ Public Class API
 			Dim command As SqlClient.SqlCommand = New SqlClient.SqlCommand
 			Dim BeginTicks As Long = DateTime.Now.Ticks
 			Try
+				' A fresh builder for each call collects the informational messages (PRINT output
+				' and low-severity RAISERROR) raised during this execution.
+				_infoMessage = New Text.StringBuilder
 				If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					Throw New Exception(dc.ConnectionError)
 				End If
@@ -61,9 +64,6 @@ Public Class API
 				command.CommandText = Proc.ProcName
 				command.Parameters.AddRange(SqlParameters.ToArray)
 				
-				' A fresh builder for each call collects the informational messages (PRINT output
-				' and low-severity RAISERROR) raised during this execution.
-				_infoMessage = New Text.StringBuilder
 				AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				command.ExecuteNonQuery()
 				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
