@@ -46,6 +46,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
+          ' A fresh builder is created before the handler is attached, so only this run's server
+          ' messages are collected.
+          _infoMessage = New StringBuilder
           If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(db.ConnectionError)
           End If
@@ -56,9 +59,6 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           cmd.CommandText = returnValue.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 
-          ' A fresh builder is created before the handler is attached, so only this run's server
-          ' messages are collected.
-          _infoMessage = New StringBuilder
           ' SqlConnection raises InfoMessage for messages the server sends alongside results, such
           ' as PRINT output.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
