@@ -42,6 +42,7 @@ Public Class API
             Dim p_SQLCommand As New SqlCommand
             Dim SProcStartTime = Date.Now.Ticks
             Try
+                _infoMessage = New StringBuilder
                 If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                     Throw New Exception(p_DBConnection.ConnectionError)
                 Else
@@ -51,7 +52,6 @@ Public Class API
                     p_SQLCommand.CommandText = response.ProcName
                     p_SQLCommand.Parameters.AddRange(_Parameters.ToArray())
                     '    Attach the info message event handler
-                    _infoMessage = New StringBuilder
                     ' SQL Server delivers PRINT output and low-severity RAISERROR messages through
                     ' InfoMessage instead of raising them as errors.
                     AddHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -63,8 +63,6 @@ Public Class API
             Catch ex As Exception
                 response.Finalise(ErrorMsg, SProcStartTime, , ex)
             Finally
-                ' If opening the connection fails, this holds whatever the previous Execute left,
-                ' or Nothing on the first call.
                 response.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this builder.
                 If p_SQLCommand.Connection IsNot Nothing Then RemoveHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
