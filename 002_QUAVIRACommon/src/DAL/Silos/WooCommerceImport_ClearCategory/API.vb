@@ -41,6 +41,9 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
         Dim cmd As New SqlCommand
         Dim queryStartTicks As Long = DateTime.Now.Ticks
         Try
+          ' A new buffer is made for each run, so print output from an earlier run never shows up
+          ' in this result.
+          _infoMessage = New Text.StringBuilder
           If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                  _appDbCredentials.Password) Then _
             Throw New Exception(dbConn.ConnectionError)
@@ -51,9 +54,6 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
           cmd.CommandText = Execute.ProcName
           cmd.Parameters.AddRange(procParams.ToArray)
 
-          ' A new buffer is made for each run, so print output from an earlier run never shows up
-          ' in this result.
-          _infoMessage = New Text.StringBuilder
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
