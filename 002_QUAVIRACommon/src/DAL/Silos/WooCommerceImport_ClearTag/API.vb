@@ -49,6 +49,8 @@ Public Class API
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
+                ' Reset per call so Information holds only this run's messages.
+                _infoMessage = New StringBuilder
                 If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(objConn.ConnectionError)
                 End If
@@ -59,8 +61,6 @@ Public Class API
                     .CommandText = objResult.ProcName
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
-                ' Reset per call so Information holds only this run's messages.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 objResult.Finalise(ErrorMessage, StartTicks)
