@@ -62,6 +62,9 @@ Public Class API
                     Dim start As Long = DateTime.Now.Ticks
 
                     Try
+                        ' A new builder is made for each call before the handler is attached, so
+                        ' server messages from this run don't mix with an earlier run's.
+                        _infoMessage = New StringBuilder
                         If Not conn.OpenConn(
                             _appDbCredentials.Server,
                             _appDbCredentials.Database,
@@ -75,9 +78,6 @@ Public Class API
                         cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_LogRetry)
                         cmd.CommandText = procResult.ProcName
                         cmd.Parameters.AddRange(parameters.ToArray)
-                        ' A new builder is made for each call before the handler is attached, so
-                        ' server messages from this run don't mix with an earlier run's.
-                        _infoMessage = New StringBuilder
                         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                         cmd.ExecuteNonQuery()
 
