@@ -169,9 +169,8 @@ Public Class API
                         ' first 5000, while exactly 5000 keep all and are not flagged.
                         If tableRows > setting Then
                             ci.IsMaxRows = True
-                            ' A limit of 0 leaves Take empty, and CopyToDataTable throws on an
-                            ' empty source, which the general Catch records.
-                            dt = dt.AsEnumerable().Take(ci.MaxRows.Value).CopyToDataTable()
+                            ' A limit of 0 keeps an empty table with the same columns.
+                            dt = If(ci.MaxRows.Value > 0, dt.AsEnumerable().Take(ci.MaxRows.Value).CopyToDataTable(), dt.Clone())
                         End If
                         'Save the result in the Cache Item & add to the Cache Item List.
                         ci.MasterData = dt
