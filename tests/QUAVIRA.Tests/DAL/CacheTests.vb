@@ -11,15 +11,15 @@ Imports QUAVIRA.Common.Helpers
 <Collection("RENNONOR.DataLayer")>
 Public Class CacheTests
 
-    Private Shared Function DataLayerWithCachedConfig(expirySeconds As Integer) As AppDBService
+    Private Shared Function DataLayerWithCachedConfig(expiryMins As Integer) As AppDBService
         Dim dataLayer As New AppDBService(New AppDBCredentials With {.Database = "QUAVIRA", .UserName = "QUAVIRA_test", .Password = "-"})
         RENNONOR.DataLayer = dataLayer
 
         Dim table As New DataTable
         table.Columns.Add(Common.DAL.Silos.Config.Fields.ISLIVEDATABASE, GetType(Boolean))
         table.Rows.Add(True)
-        ' CacheExpiryMins sets the expiry to now plus that many seconds.
-        Dim cached As New Common.DAL.Silos.Config.CacheItem With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = expirySeconds}
+        ' CacheExpiryMins sets the expiry to now plus that many minutes.
+        Dim cached As New Common.DAL.Silos.Config.CacheItem With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = expiryMins}
         dataLayer.Config.CacheItemList.Add(cached)
         Return dataLayer
     End Function
