@@ -25,4 +25,23 @@ Public Class Sage50APIHelperTests
         Assert.Equal(before, Sage50APIHelper.LastActivity)
     End Sub
 
+    <Fact>
+    Public Sub APostAfterTheConnectionIsClosedIsRefusedForItsKey()
+        ' As a successful OpenConnection leaves it (this 64-bit process cannot open one): a key, and
+        ' an engine and workspace, here of the Sage stand-in.
+        Dim helperType = GetType(Sage50APIHelper)
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        For Each name In {"_sageDataObject", "_sageWorkSpace"}
+            Dim field = helperType.GetField(name, flags)
+            field.SetValue(Nothing, Activator.CreateInstance(field.FieldType))
+        Next
+        helperType.GetField("_key", flags).SetValue(Nothing, "closedkey")
+        Sage50APIHelper.CloseConnection()
+
+        Dim result = Sage50APIHelper.PostTransaction("closedkey", New List(Of String) From {"ID", "NET_AMOUNT"}, New List(Of String) From {"1", "10"},
+                                                     SageConstants.TransactionCategory.SalesInvoice)
+
+        Assert.Equal("Invalid security key", result.CriticalErrorMessage)
+    End Sub
+
 End Class
