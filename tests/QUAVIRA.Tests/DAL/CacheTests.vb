@@ -60,4 +60,15 @@ Public Class CacheTests
         Assert.Equal(1L, Assert.Single(dataLayer.Address.CacheItemList).CacheItemID)
     End Sub
 
+    <Fact>
+    Public Sub AGetAfterMoreThanOneSecondOfAOneMinuteExpiryIsServedFromTheCache()
+        Dim dataLayer = DataLayerWithCachedConfig(1)
+        Threading.Thread.Sleep(1500)
+
+        Dim result = dataLayer.Config.Get(Nothing)
+
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+        Assert.Equal(1L, result.CacheItemID)
+    End Sub
+
 End Class
