@@ -11,15 +11,15 @@ Imports QUAVIRA.Common.Helpers
 <Collection("RENNONOR.DataLayer")>
 Public Class CacheTests
 
-    Private Shared Function DataLayerWithCachedConfig(expirySeconds As Integer) As AppDBService
+    Private Shared Function DataLayerWithCachedConfig(expiryMins As Integer) As AppDBService
         Dim dataLayer As New AppDBService(New AppDBCredentials With {.Database = "QUAVIRA", .UserName = "QUAVIRA_test", .Password = "-"})
         RENNONOR.DataLayer = dataLayer
 
         Dim table As New DataTable
         table.Columns.Add(Common.DAL.Silos.Config.Fields.ISLIVEDATABASE, GetType(Boolean))
         table.Rows.Add(True)
-        ' CacheExpiryMins sets the expiry to now plus that many seconds.
-        Dim cached As New Common.DAL.Silos.Config.CacheItem With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = expirySeconds}
+        ' CacheExpiryMins sets the expiry to now plus that many minutes.
+        Dim cached As New Common.DAL.Silos.Config.CacheItem With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = expiryMins}
         dataLayer.Config.CacheItemList.Add(cached)
         Return dataLayer
     End Function
@@ -44,6 +44,31 @@ Public Class CacheTests
         Assert.False(result.Success)
         Assert.Contains("Database Server cannot be NULL", result.ExtendedErrorMessage)
         Assert.Empty(dataLayer.Config.CacheItemList)
+    End Sub
+
+    <Fact>
+    Public Sub AnExpiredItemBehindALiveOneIsPurgedAndTheLiveOneServed()
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+        Dim table As New DataTable
+        dataLayer.Address.CacheItemList.Add(New Common.DAL.Silos.Address.CacheItem(1) With {.MasterData = table, .CacheItemID = 1, .CacheExpiryMins = 600})
+        dataLayer.Address.CacheItemList.Add(New Common.DAL.Silos.Address.CacheItem(2) With {.MasterData = table, .CacheItemID = 2, .CacheExpiryMins = 0})
+
+        Dim result = dataLayer.Address.Get(1)
+
+        Assert.True(result.Success)
+        Assert.Equal(1L, result.CacheItemID)
+        Assert.Equal(1L, Assert.Single(dataLayer.Address.CacheItemList).CacheItemID)
+    End Sub
+
+    <Fact>
+    Public Sub AGetAfterMoreThanOneSecondOfAOneMinuteExpiryIsServedFromTheCache()
+        Dim dataLayer = DataLayerWithCachedConfig(1)
+        Threading.Thread.Sleep(1500)
+
+        Dim result = dataLayer.Config.Get(Nothing)
+
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+        Assert.Equal(1L, result.CacheItemID)
     End Sub
 
 End Class
