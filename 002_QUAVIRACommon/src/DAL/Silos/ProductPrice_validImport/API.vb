@@ -1,5 +1,4 @@
 Imports System.Collections.Concurrent
-Imports System.Collections.Generic
 Imports System.ComponentModel
 Imports System.Data
 Imports System.Data.SqlClient

@@ -50,7 +50,6 @@ Public Class API
 
 
         Dim CurrentCacheItem As New CacheItem
-        Dim cacheItem As CacheItem
 
 
         CurrentCacheItem.ProcName = "usp_System_GetRemoteServerType"
