@@ -43,9 +43,9 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' This is True only when exactly one item has this ID, so a duplicated ID reports
-            ' False.
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            ' This is True when at least one item has this ID, so a duplicated ID also reports
+            ' True.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
