@@ -103,10 +103,13 @@ Namespace DAL.Silos.StocktakeItem_List
                 Try
                     rowCollection = MasterData.AsEnumerable _
                         .Where(Function(row)
-                                   ' Rows are filtered by this cached item's own ProductID, and
-                                   ' Nothing keeps every row. No other criterion is applied to the
-                                   ' rows here.
-                                   Return (Me.ProductID Is Nothing OrElse ExactMatch((row.Field(Of Integer?)(Fields.PRODUCTID)), Me.ProductID))
+                                   ' Rows are filtered by the requested criteria, and Nothing or False keeps
+                                   ' every row for that criterion.
+                                   Return (ProductID Is Nothing OrElse ExactMatch((row.Field(Of Integer?)(Fields.PRODUCTID)), ProductID)) AndAlso
+                                          (StockLocationID Is Nothing OrElse ExactMatch((row.Field(Of Integer?)(Fields.STOCKLOCATIONID)), StockLocationID)) AndAlso
+                                          (CountByUID Is Nothing OrElse ExactMatch((row.Field(Of Integer?)(Fields.COUNTBYUID)), CountByUID)) AndAlso
+                                          (IsNotAsPlanned = False OrElse row.Field(Of Boolean)(Fields.ISNOTASPLANNED)) AndAlso
+                                          (IsNotEmptyLocation = False OrElse row.Field(Of Boolean)(Fields.ISNOTEMPTYLOCATION))
                                End Function) _
                         .Select(Function(row) row)
                     rowCollection = rowCollection.ToList()
