@@ -342,10 +342,12 @@ Namespace Helpers
 				If result.IsCriticalError Then Return result
 
 				' Upload the new file
-				result = UploadFile(blobName, result.Information, metadataItems:=metadataItems, deleteSourceFile:=True)
+				Dim tempFilePath As String = CStr(result.Information)
+				result = UploadFile(blobName, tempFilePath, metadataItems:=metadataItems, deleteSourceFile:=True)
+				If tempFilePath IsNot Nothing AndAlso File.Exists(tempFilePath) Then File.Delete(tempFilePath)
 				If result.IsCriticalError Then Return result
 
-				Return New JobHelperResult(Nothing, Nothing, False, UploadStatus.Success)
+				Return result
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while copying the file"
 				GeneralHelpers.LogError("Blob File Copy Error", 30, errorMessage, Nothing, $"Source Blob: '{sourceBlobName}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
