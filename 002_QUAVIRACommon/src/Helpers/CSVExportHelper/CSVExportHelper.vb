@@ -140,9 +140,10 @@ Namespace Helpers.CSVExportHelper
                                     fieldValue = $"{Math.Round(CDec(row(col.FieldName)) * 100, 2)}%"
                                 Case Else
                                     fieldValue = row(col.FieldName).ToString
-                                    ' Only CR LF pairs are replaced; a lone LF or CR stays in the
-                                    ' text.
+                                    ' CR LF pairs, then any lone LF or CR, are replaced.
                                     fieldValue = fieldValue.Replace(vbNewLine, col.NewLineReplacementChar)
+                                    fieldValue = fieldValue.Replace(vbLf, col.NewLineReplacementChar)
+                                    fieldValue = fieldValue.Replace(vbCr, col.NewLineReplacementChar)
                                     fieldValue = fieldValue.Replace(","c, "٬"c)
                                     ' The value is wrapped as a formula string so the spreadsheet
                                     ' keeps it as text, with quotes doubled. For example, 5,0
@@ -183,10 +184,9 @@ Namespace Helpers.CSVExportHelper
             Try
                 ' The file is overwritten rather than appended. Encoding.UTF8 writes a byte order
                 ' mark so £ and non-ASCII characters are read as UTF-8.
-                Dim sw As New IO.StreamWriter(FileFullName, False, Encoding.UTF8)
-                sw.Write(GeneralHelpers.TrimIfLast(_csvBuilder.ToString, vbNewLine))
-                sw.Close()
-                sw = Nothing
+                Using sw As New IO.StreamWriter(FileFullName, False, Encoding.UTF8)
+                    sw.Write(GeneralHelpers.TrimIfLast(_csvBuilder.ToString, vbNewLine))
+                End Using
             Catch ex As Exception
                 blnSuccess = False
                 _errorMessage = ex.Message
