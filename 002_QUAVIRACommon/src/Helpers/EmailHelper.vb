@@ -330,7 +330,7 @@ Namespace Helpers
         sBCC = ""
         For Each ea As Net.Mail.MailAddress In _bccList
           If sBCC = "" Then
-            sBCC = "cc="
+            sBCC = "&bcc="
           Else
             sBCC += ";"
           End If
@@ -349,10 +349,11 @@ Namespace Helpers
           End If
           TestWarningText += $"{vbCrLf}This email has only been sent to: " & testEmail.Address
 
-          ' Turns the built fragments into a readable list for the body. "?" and "cc=" are
-          ' removed, and a space is added after each ";".
+          ' Turns the built fragments into a readable list for the body. "?", "&bcc=" and "cc="
+          ' are removed, and a space is added after each ";".
           TestWarningText = TestWarningText.Replace(";", ";%20")
           TestWarningText = TestWarningText.Replace("?", "")
+          TestWarningText = TestWarningText.Replace("&bcc=", "")
           TestWarningText = TestWarningText.Replace("cc=", "")
           sBody += TestWarningText
         End If
