@@ -137,7 +137,7 @@ Namespace Helpers.FileImportHelper
                                     If Not String.IsNullOrEmpty(strColData) Then
                                         Select Case importCol.Type
                                             Case GetType(Decimal)
-                                                If strColData.IsNumeric(Globalization.NumberStyles.AllowDecimalPoint) Then
+                                                If strColData.IsNumeric(Globalization.NumberStyles.Float) Then
                                                     dtRow(colName) = CDec(strColData)
                                                 ElseIf Not String.IsNullOrEmpty(strColData) Then
                                                     If strCellText <> "" Then
