@@ -181,12 +181,12 @@ Namespace Helpers
                 ' still returns success once the backup itself succeeded.
                 If compressFile_JobHelperResult.IsCriticalError Then
                     AddInfo.Invoke(compressFile_JobHelperResult.CriticalErrorMessage, False)
-                End If
+                Else
+                    Dim deleteFile_JobHelperResult As JobHelperResult = DeleteFile(backupFilePath)
 
-                Dim deleteFile_JobHelperResult As JobHelperResult = DeleteFile(backupFilePath)
-
-                If deleteFile_JobHelperResult.IsCriticalError Then
-                    AddInfo.Invoke(deleteFile_JobHelperResult.CriticalErrorMessage, False)
+                    If deleteFile_JobHelperResult.IsCriticalError Then
+                        AddInfo.Invoke(deleteFile_JobHelperResult.CriticalErrorMessage, False)
+                    End If
                 End If
             End If
 
@@ -514,10 +514,10 @@ Namespace Helpers
             Dim result As JobHelperResult
 
             Try
-                ' The .gz name is the full path with every space replaced by an underscore plus
-                ' ".gz", so "Sales DB.bak" is written as "Sales_DB.bak.gz". An existing file of
-                ' that name is overwritten by File.Create.
-                Dim fileCopy As String = fi.FullName.Replace(" ", "_")
+                ' The .gz name is the file name, in the same folder, with every space replaced by
+                ' an underscore plus ".gz", so "Sales DB.bak" is written as "Sales_DB.bak.gz". An
+                ' existing file of that name is overwritten by File.Create.
+                Dim fileCopy As String = Path.Combine(fi.DirectoryName, fi.Name.Replace(" ", "_"))
 
                 Using originalFileStream As FileStream = fi.OpenRead()
                     ' Not applies to the attribute bits before And, so this is true only for files
