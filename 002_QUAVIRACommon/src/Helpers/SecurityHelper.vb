@@ -818,7 +818,7 @@ Namespace Helpers
             ' False, so it lands in the Else branch.
             If twoFactorTypeID = DAL.Constants.Enums.TwoFactorType.AuthenticatorApp Then
                 Dim twoFactorSecretKey As String = GetTwoFactorSecretKey(dbUserID)
-                If twoFactorSecretKey Is Nothing Then Return Nothing
+                If twoFactorSecretKey Is Nothing Then Return New JobHelperResult(genericErrorMessage)
                 Dim twoFactorAuthenticator As New Google.Authenticator.TwoFactorAuthenticator()
                 ' Spaces are removed so a code typed as "123 456" is accepted. False again means
                 ' the secret key is not Base32.
