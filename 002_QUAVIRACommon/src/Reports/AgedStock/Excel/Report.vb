@@ -85,7 +85,7 @@ Namespace Reports.AgedStock.Excel
                 ' 1234.5 shows as "1,234.5" and 12 as "12". Fractional stock stays visible, unlike
                 ' in the n0 band columns.
                 gridSection.AddColumn(Product_AgedStockReport.Fields.STOCKQTY, ColumnType.Int, ColumnSummaryType.Sum, AlignmentH.Right, "Total Stock", width:=90, format:="{0:###,0.###}")
-                gridSection.AddColumn(Product_AgedStockReport.Fields.ITEMCOSTPRICE, ColumnType.Int, ColumnSummaryType.Sum, AlignmentH.Right, "Avg Cost Price", width:=90, format:="{0:c2}")
+                gridSection.AddColumn(Product_AgedStockReport.Fields.ITEMCOSTPRICE, ColumnType.Int, alignment:=AlignmentH.Right, header:="Avg Cost Price", width:=90, format:="{0:c2}")
                 ' The c2 format uses the current culture's currency symbol and separators.
                 gridSection.AddColumn(Product_AgedStockReport.Fields.TOTALVALUE, ColumnType.Int, ColumnSummaryType.Sum, AlignmentH.Right, "Total Value", width:=90, format:="{0:c2}")
                 .AddSection(gridSection, SpacerType.Large)
