@@ -108,7 +108,8 @@ Public Class SageHelper
     ''' <summary>
     ''' If the bridge is already running, its existing connection is closed first so a new one is
     ''' opened. Otherwise the bridge is started. Either way, _key is replaced by the key from this
-    ''' call. Exceptions are caught and returned as the result's message.
+    ''' call once the open succeeds; a failed open is returned as the result's message. Exceptions
+    ''' are caught and returned the same way.
     ''' </summary>
     Public Function OpenConnection() As Structures.JobHelperResult
 
@@ -164,6 +165,10 @@ Public Class SageHelper
                                                  SageCompanyName,
                                                  configurationResult.Data.Rows(0).Field(Of String)(DAL.Silos.Config.Fields.SAGELOGINUSERNAME),
                                                  configurationResult.Data.Rows(0).Field(Of String)(DAL.Silos.Config.Fields.SAGELOGINPASSWORD))
+
+            If (sageResult.IsCriticalError) Then
+                Return New Structures.JobHelperResult(sageResult.CriticalErrorMessage, Nothing, Nothing, Nothing, Nothing)
+            End If
 
             ' Returns POST key - use in further calls to Interop
             _key = sageResult.Key
