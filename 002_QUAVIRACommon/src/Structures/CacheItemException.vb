@@ -30,6 +30,7 @@ Namespace Structures
                 End If
             End If
             ParameterText = cacheItem.ParameterText
+            Me.CacheItem = cacheItem
             Me.IsSingleRowDataError = isSingleRowDataError
             Me.IsEmptyDataError = isEmptyDataError
         End Sub
