@@ -120,6 +120,7 @@ Namespace Action.List
             ' Suppresses change events while the combo boxes are filled and reset, so each
             ' assignment does not trigger a reload.
             IsSuppressEvents = True
+            Try
             ' Filters are cleared only on first load. Later calls keep the user's selections.
             If Not _cfg.IsInitialised Then
                 fields.ActionFilterIDFilterComboBox.SelectedValue = Nothing
@@ -155,7 +156,9 @@ Namespace Action.List
             ClientIDFilterSelector_SetDisplayValue()
             SupplierIDFilterSelector_SetDisplayValue()
 
+            Finally
             IsSuppressEvents = False
+            End Try
 
             ' The filter button is hidden until an action filter is chosen.
             If _cfg.DataBinder.Filters_IsValid Then
@@ -187,7 +190,9 @@ Namespace Action.List
         Public Sub ClientIDFilterSelector_SetDisplayValue()
             Dim fields As Fields = _cfg.Fields
             If fields.ClientID IsNot Nothing Then
-                Dim clientData As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, fields.ClientID, Nothing, False, False, False, False, Nothing).Data
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, fields.ClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim clientData As DataTable = searchResult.Data
                 If GeneralHelpers.IsNotEmpty(clientData) Then
                     fields.ClientIDFilterSelector.Value = clientData.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
                 Else
@@ -205,7 +210,9 @@ Namespace Action.List
         Public Sub SupplierIDFilterSelector_SetDisplayValue()
             Dim fields As Fields = _cfg.Fields
             If fields.SupplierID IsNot Nothing Then
-                Dim supplierData As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID).Data
+                Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim supplierData As DataTable = searchResult.Data
                 If GeneralHelpers.IsNotEmpty(supplierData) Then
                     fields.SupplierIDFilterSelector.Value = supplierData.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString
                 Else
