@@ -363,6 +363,7 @@ Namespace BondedPickList.Editor
                 ' does not run the change handlers. Every normal exit from this method must turn
                 ' them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Set control start values for constants only
                 If Not (_cfg.IsInitialised) Then
@@ -481,6 +482,10 @@ Namespace BondedPickList.Editor
                 ' all of them are set.
                 Me.IsDirty = False
 
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
+
             End With
 
         End Sub
@@ -495,6 +500,7 @@ Namespace BondedPickList.Editor
 
                 If .ClientID IsNot Nothing Then
                     Dim cItem As DAL.Framework.CacheItem = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not cItem.Success Then Throw New ScreenDataException(cItem)
                     ' If the client search returns no rows, the selector is cleared instead of
                     ' showing a stale name.
                     If GeneralHelpers.IsNotEmpty(cItem.Data) Then
