@@ -139,6 +139,9 @@ Public Class BusinessLogic
                     .RelatedBondedPickListSubtitleTextTextBox.Value = Nothing
                 End If
 
+                ' State
+                RefreshState()
+
             End With
 
         Catch ex As ScreenDataException
