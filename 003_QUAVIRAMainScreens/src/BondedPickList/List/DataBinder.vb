@@ -126,6 +126,7 @@ Public Class DataBinder
       ' Events are suppressed while filter values are set in code, so handlers do not fire for
       ' each change.
       WinForms.Settings.WFSV.IsSuppressEvents = True
+      Try
 
       ' Filters are reset only on first load; later refreshes keep what the user chose.
       If Not _cfg.IsInitialised Then
@@ -199,7 +200,9 @@ Public Class DataBinder
       End If
 
       ClientIDFilterSelector_SetDisplayValue()
-      WinForms.Settings.WFSV.IsSuppressEvents = False
+      Finally
+        WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
 
       If _cfg.DataBinder.Filters_IsValid() Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = WinForms.Security.PermissionType.Editable
@@ -230,7 +233,11 @@ Public Class DataBinder
     With _cfg.Fields
       If .ClientID.HasValue Then
         ' An ID with no match in the client search clears the display value instead of failing.
-        Dim dsData = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim clientResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not clientResult.Success Then
+          Throw New QUAVIRA.Common.Structures.ScreenDataException(clientResult, False, False)
+        End If
+        Dim dsData = clientResult.Data
         If GeneralHelpers.IsNotEmpty(dsData) Then
           .ClientIDFilterSelector.Value = dsData.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString()
         Else
