@@ -131,6 +131,7 @@ Namespace BondedPickListItem.Editor
 
                     ' Prevent the Product Selector button from being pressed if the <Product Type> is blank
                     If .ProductTypeID.HasValue Then .ToProductIDSelector_Button.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.Full Else .ToProductIDSelector_Button.ControlPermissions.DependencyPermissionType = WinForms.Security.PermissionType.ViewOnly
+                    .ToProductIDSelector_Button.ControlPermissions.ApplyPermissionType()
                 End With
 
             Catch e2 As QUAVIRA.Common.Structures.ScreenDataException
