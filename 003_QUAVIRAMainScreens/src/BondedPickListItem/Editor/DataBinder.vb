@@ -44,6 +44,7 @@ Namespace BondedPickListItem.Editor
                 ' Stops the TextChanged handlers wired in Controller from running while values are
                 ' loaded. Every exit path must turn this back off.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load clears the hidden fields and controls. Later loads keep the
                 ' current ID, for example the one set by a successful save.
@@ -119,7 +120,9 @@ Namespace BondedPickListItem.Editor
                 If (.BondedPickListItemID) IsNot Nothing Then .ToProductID = SCREENDATA.CacheItem.GetSingleValue(Of Int32?)(QUAVIRA.Common.DAL.Silos.BondedPickListItem.Fields.TOPRODUCTID, True)
                 ToProductIDSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 IsDirty = False
             End With
         End Sub
@@ -136,6 +139,7 @@ Namespace BondedPickListItem.Editor
             With _cfg.Fields
                 If .ToProductID IsNot Nothing Then
                     Dim c As CacheItem = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ToProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                    If Not c.Success Then Throw New ScreenDataException(c)
                     Dim dt As DataTable = c.Data
                     If GeneralHelpers.IsNotEmpty(dt) Then
                         .ToProductIDSelector.Value = dt.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString()
