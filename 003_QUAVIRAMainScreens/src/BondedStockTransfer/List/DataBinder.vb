@@ -141,6 +141,7 @@ Namespace BondedStockTransfer.List
 			' Events are suppressed while the filters are set, so change handlers do not fire part
 			' way through.
 			WFSV.IsSuppressEvents = True
+			Try
 			' /RESET THE FILTERS TO THEIR DEFAULTS\
 			If Not _cfg.IsInitialised Then
 				f.PurchaseOrderID = Nothing
@@ -157,7 +158,9 @@ Namespace BondedStockTransfer.List
 
 
 
-			WFSV.IsSuppressEvents = False
+			Finally
+				WFSV.IsSuppressEvents = False
+			End Try
 
 
 			If _cfg.DataBinder.Filters_IsValid Then
@@ -183,7 +186,9 @@ Namespace BondedStockTransfer.List
 
 			' / UPDATE THE PurchaseOrderIDFilterSelector WITH THE NEW DisplayValue \
 			If f.PurchaseOrderID IsNot Nothing Then
-				Dim dt = RENNONOR.DataLayer.PurchaseOrder_Search.Get(Nothing, f.PurchaseOrderID, Nothing).Data
+				Dim searchResult = RENNONOR.DataLayer.PurchaseOrder_Search.Get(Nothing, f.PurchaseOrderID, Nothing)
+				If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+				Dim dt = searchResult.Data
 
 				' If no purchase order matches the ID, the selector is cleared.
 				If GeneralHelpers.IsNotEmpty(dt) Then
