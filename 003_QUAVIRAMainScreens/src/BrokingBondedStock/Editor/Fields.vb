@@ -118,7 +118,7 @@ Public Class Fields
                                                                     .MinValue = CDec(0),
                                                                     .MaxValue = CDec(100000000000),
                                                                     .MaxLength = 28,
-                                                                    .FormatString = "d0",
+                                                                    .FormatString = "n0",
                                                                     .Height = 23}
         ItemQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
         ItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.EditEnable
