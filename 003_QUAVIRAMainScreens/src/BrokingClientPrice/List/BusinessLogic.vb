@@ -68,6 +68,7 @@ Public Class BusinessLogic
             Exit Sub
         Catch ex As Exception
             MainForm.LogCustomMethodException(ex)
+            MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
             Exit Sub
         End Try
 
@@ -978,10 +979,14 @@ Public Class BusinessLogic
             ' per row by Grid_GridChanged.
             Grid_IsValid = Not (Fields.Grid.DATA.AsEnumerable.Any(Function(row) Not CBool(row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName))))
 
-            ' If the scan finds an invalid row while the grid is dirty, the result is the validity
-            ' of the current row alone.
+            ' If the scan finds an invalid row while the grid is dirty, the current row is checked
+            ' afresh, and every other row must still carry a valid flag.
             If Not Grid_IsValid AndAlso Fields.Grid.IsDirty Then
-                Return Grid_RowIsValid(Fields.Grid.CurrentRow(True))
+                Dim currentRow As GridRow = Fields.Grid.CurrentRow(True)
+                If Not Grid_RowIsValid(currentRow) Then Return False
+                Dim invalidCount As Integer = Fields.Grid.DATA.AsEnumerable.Count(Function(row) Not CBool(row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName)))
+                If Not CBool(currentRow.Value(Fields.Grid_Columns.COLUMN_ISVALID)) Then invalidCount -= 1
+                Return invalidCount <= 0
             End If
         End If
 
