@@ -56,16 +56,18 @@ Namespace BrokingClientPrice.List
       If Not screenFields.Grid.ErrorData Is Nothing Then
         Dim errorsNotFound As New List(Of String)
         For Each errorRow As DataRow In screenFields.Grid.ErrorData.Rows
-          ' Error rows are matched to fetched rows by ProductID alone. A row with no ProductID
-          ' never reached the database, so it is re-added below instead of matched.
+          ' Error rows are matched to fetched rows by ProductID and SellingClientID. A row with no
+          ' ProductID never reached the database, so it is re-added below instead of matched.
           Dim key As Integer? = errorRow.Field(Of Integer?)(Fields.Grid_Columns.ProductID.ColumnName)
+          Dim clientKey As Integer? = errorRow.Field(Of Integer?)(Common.DAL.Silos.BrokingClientPrice.Fields.SELLINGCLIENTID)
           If key.HasValue Then
             Dim gridRows As IEnumerable(Of DataRow) = gridData.Rows.Cast(Of DataRow).Where(
                 Function(row As DataRow)
                   ' Comparing nullable integers gives Nothing when either side is null.
                   ' GetValueOrDefault turns that into False, so grid rows without a ProductID
                   ' never match.
-                  Return (row.Field(Of Integer?)(Fields.Grid_Columns.ProductID.ColumnName) = key).GetValueOrDefault()
+                  Return (row.Field(Of Integer?)(Fields.Grid_Columns.ProductID.ColumnName) = key).GetValueOrDefault() AndAlso
+                         Nullable.Equals(row.Field(Of Integer?)(Common.DAL.Silos.BrokingClientPrice.Fields.SELLINGCLIENTID), clientKey)
                 End Function
               ).Select(
                 Function(row As DataRow)
@@ -83,8 +85,8 @@ Namespace BrokingClientPrice.List
               'Update
               Dim index As Integer = gridData.Rows.IndexOf(gridRows(0))
               ' ItemArray is copied by position, so ErrorData must keep the same column order as
-              ' gridData, shaping columns included. Only the first grid row with that ProductID is
-              ' overwritten, restoring the user's edits with their error flag and text.
+              ' gridData, shaping columns included. Only the first grid row with that ProductID and
+              ' SellingClientID is overwritten, restoring the user's edits with their error flag and text.
               gridData.Rows(index).ItemArray = errorRow.ItemArray
 
             End If
@@ -159,6 +161,7 @@ Namespace BrokingClientPrice.List
       ' Events are suppressed while filter values are set, so the setters below do not fire change
       ' handlers. They are re-enabled once the display values are loaded.
       WFSV.IsSuppressEvents = True
+      Try
 
       'Reset the main screen filter values
       'To defaults on first control load only
@@ -243,7 +246,9 @@ Namespace BrokingClientPrice.List
       ProductIDFilterSelector_SetDisplayValue()
 
 
-      WFSV.IsSuppressEvents = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
 
       'override default permission type access
       If _cfg.DataBinder.Filters_IsValid Then
@@ -276,7 +281,9 @@ Namespace BrokingClientPrice.List
 
       If screenFields.SellingClientID IsNot Nothing Then
         ' Looks up the client by ID to show its name. An empty result clears the display text.
-        Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, screenFields.SellingClientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, screenFields.SellingClientID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           screenFields.SellingClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString()
         Else
@@ -295,7 +302,9 @@ Namespace BrokingClientPrice.List
       If screenFields.ProductID IsNot Nothing Then
         ' Looks up the product by ID to show its full name. An empty result clears the display
         ' text.
-        Dim dt As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, Nothing, screenFields.ProductID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, Nothing, screenFields.ProductID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           screenFields.ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString()
         Else
