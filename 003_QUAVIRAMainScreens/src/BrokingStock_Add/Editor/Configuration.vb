@@ -322,6 +322,7 @@ Namespace BrokingStock_Add.Editor
                 ' BusinessLogic change handlers. Every normal exit must switch suppression back
                 ' on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 'Set default values that need to occur before screen data load (e.g. so that property can be used from within screen data query)
                 If Not _cfg.IsInitialised Then
@@ -393,6 +394,10 @@ Namespace BrokingStock_Add.Editor
                 ' valid.
                 IsDirty = False
 
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
+
             End With
 
         End Sub
@@ -408,7 +413,9 @@ Namespace BrokingStock_Add.Editor
 
             With _cfg.Fields
                 If .ClientID IsNot Nothing Then
-                    Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+                    Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim dt As DataTable = searchResult.Data
                     ' An empty search result clears the display text instead of failing on row 0.
                     If IsNotEmpty(dt) Then
                         .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString()
