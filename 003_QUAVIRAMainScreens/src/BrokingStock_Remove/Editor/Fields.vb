@@ -89,7 +89,7 @@ Namespace BrokingStock_Remove.Editor
       Me.StockLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
       ' MinValue 0 is the limit Main_PreSave checks and shows in its message. The upper limit is
       ' 100,000,000,000.
-      StockQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "StockQtyTextBox", .IsRequired = True, .MinValue = 0, .MaxValue = 100000000000, .MaxLength = 28, .FormatString = "d0", .Height = 23}
+      StockQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "StockQtyTextBox", .IsRequired = True, .MinValue = 0, .MaxValue = 100000000000, .MaxLength = 28, .FormatString = "n0", .Height = 23}
       StockQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
       StockQtyTextBox.ControlPermissions.DesignPermissionType = WinForms.Security.PermissionType.Enabled
       Me.StockQtyTextBox_Label = New WinForms.Controls.Labels.Label With {.Caption = "Qty: *"}
