@@ -134,6 +134,7 @@ Partial Public Class DataBinder
 
         ' Events are suppressed so that setting the filters below does not fire change handlers.
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load, every filter starts cleared.
         If _cfg.IsInitialised = False Then
@@ -190,7 +191,9 @@ Partial Public Class DataBinder
             cfg.IsNotAnonymousFilter = True
         End If
 
+        Finally
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         ' Checked after events resume; the filter button shows only when the filters are valid.
         If _cfg.DataBinder.Filters_IsValid Then
