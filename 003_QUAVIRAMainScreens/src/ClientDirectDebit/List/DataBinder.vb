@@ -131,6 +131,7 @@ Partial Public Class DataBinder
             ' Events are suppressed while filters are set in code, so their change handlers do not
             ' run.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Filters are reset only on first load. Later refreshes keep the user's choices.
             If Not _cfg.IsInitialised Then
@@ -172,7 +173,9 @@ Partial Public Class DataBinder
                 End If
             End If
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button is hidden until the filters pass validation.
             If _cfg.DataBinder.Filters_IsValid() Then
