@@ -166,6 +166,7 @@ Public Class DataBinder
             ' Filters are set directly below with events suppressed. Suppression is lifted again
             ' at the end of the method.
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             'Clear all inputs (but not SpawnParameters or globals)
             If Not _cfg.IsInitialised Then
@@ -255,7 +256,9 @@ Public Class DataBinder
             'Client Filters display value
             ClientIDFilterSelector_SetDisplayValue()
 
+            Finally
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             'Set the access state for the grid's Filter button based on the state of its filters/values
             If _cfg.DataBinder.Filters_IsValid Then
@@ -340,7 +343,9 @@ Public Class DataBinder
 
             If .ClientID IsNot Nothing Then
 
-                Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(ClientID:=.ClientID).Data
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(ClientID:=.ClientID)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
 
                 ' If the client is not found, the selector shows nothing but ClientID keeps its
                 ' value.
