@@ -335,6 +335,7 @@ Namespace ClientInvoiceSummary_Process.Editor
 		Public Sub RefreshControls()
 			With _cfg.Fields
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only the first load resets every field and takes the ID from the spawn
 				' parameters. Later refreshes keep the current ID and checkbox states.
@@ -394,6 +395,9 @@ Namespace ClientInvoiceSummary_Process.Editor
 				' holds its loaded value.
 				WFSV.IsSuppressEvents = False
 				IsDirty = False
+				Finally
+					WFSV.IsSuppressEvents = False
+				End Try
 			End With
 		End Sub
 
