@@ -71,9 +71,9 @@ Public Class CustomMethods
 
             ' Row 0 exists here because the single-row check above returned otherwise.
             Dim _remoteServerID As Integer? = _location.Data.Rows(0).Field(Of Int32?)(Common.DAL.Silos.Location.Fields.REMOTESERVERID)
-            ' This check runs before any other action, so even a "Mark As Sent"-only save fails
-            ' without a remote server.
-            If Not _remoteServerID.HasValue Then
+            ' This check runs before any other action, but only when an email is to be sent.
+            ' Marking as sent or printing alone does not need a remote server.
+            If Not _remoteServerID.HasValue AndAlso _emailCI AndAlso ((.IsPrintEmailInvoiceSummaryCheckBox.IsChecked AndAlso .IsPrintEmailInvoiceSummaryCheckBox.ControlPermissions.CurrentPermissionType = PermissionType.Edit) OrElse (.IsPrintEmailIndividualInvoicesCheckBox.IsChecked AndAlso .IsPrintEmailIndividualInvoicesCheckBox.ControlPermissions.CurrentPermissionType = PermissionType.Edit)) Then
                 Return New CustomMethodValidation("An Email Remote Server is required to send an email")
 
             End If
