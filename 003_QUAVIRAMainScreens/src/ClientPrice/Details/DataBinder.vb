@@ -236,6 +236,7 @@ Namespace ClientPrice.Details
             ' Events are suppressed while values and lists are set in code, so the control change
             ' handlers do not run during the load. They are turned back on below.
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 f.DBSearchTextFilterTextBox.Value = Nothing
@@ -337,7 +338,9 @@ Namespace ClientPrice.Details
             SupplierIDFilterSelector_SetDisplayValue()
             ProductIDFilterSelector_SetDisplayValue()
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' This check runs after events are turned back on. An invalid filter hides the filter
             ' button rather than disabling it.
@@ -371,7 +374,9 @@ Namespace ClientPrice.Details
 
             ' If the lookup finds no client, the selector shows blank but ClientID stays set.
             If f.ClientID IsNot Nothing Then
-                Dim dt As DataTable = Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(, f.ClientID).Data
+                Dim searchResult = Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(, f.ClientID)
+                If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
 
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     f.ClientIDFilterSelector.Value = (dt.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString)
@@ -388,7 +393,9 @@ Namespace ClientPrice.Details
 
             ' If the lookup finds no supplier, the selector shows blank but SupplierID stays set.
             If f.SupplierID IsNot Nothing Then
-                Dim dt As DataTable = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(, False, f.SupplierID).Data
+                Dim searchResult = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(, False, f.SupplierID)
+                If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
 
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     f.SupplierIDFilterSelector.Value = (dt.Rows(0).Field(Of String)(DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString)
@@ -405,7 +412,9 @@ Namespace ClientPrice.Details
 
             ' If the lookup finds no product, the selector shows blank but ProductID stays set.
             If f.ProductID IsNot Nothing Then
-                Dim dt As DataTable = Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(,, f.ProductID,,,,,,,,,,,,,, False, False, False, False).Data
+                Dim searchResult = Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(,, f.ProductID,,,,,,,,,,,,,, False, False, False, False)
+                If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
 
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     f.ProductIDFilterSelector.Value = (dt.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString)
