@@ -117,6 +117,7 @@ Namespace ClientPriceGroup.List
         ' Events are suppressed so that setting the combo box and selector values here does not
         ' fire their change handlers.
         Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load both filters start empty.
         If Not _cfg.IsInitialised Then
@@ -135,7 +136,9 @@ Namespace ClientPriceGroup.List
         'Initialise the ClientID selector
         ClientIDFilterSelector_SetDisplayValue()
 
-        Settings.WFSV.IsSuppressEvents = False
+        Finally
+          Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         If _cfg.DataBinder.Filters_IsValid() Then
           .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Full
@@ -157,7 +160,9 @@ Namespace ClientPriceGroup.List
     Public Sub ClientIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .ClientID IsNot Nothing Then
-          Dim dt As DataTable = DirectCast(RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing), Global.QUAVIRA.Common.DAL.Framework.CacheItem).Data
+          Dim searchResult = DirectCast(RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing), Global.QUAVIRA.Common.DAL.Framework.CacheItem)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim dt As DataTable = searchResult.Data
 
           If IsNotEmpty(dt) Then
             ' Only the first matching row's client name is displayed.
