@@ -53,9 +53,9 @@ Namespace ClientPriceGroupPrice.Details
 					MessageBoxHelper.ShowOK(ex.UserErrorMessage)
 					Exit Sub
 				Catch ex As Exception
-					' Unexpected errors are logged only; unlike the CacheItemException case above,
-					' no message is shown.
+					' Unexpected errors are logged and the user is told the export did not run.
 					MainForm.LogCustomMethodException(ex)
+					MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
 					Exit Sub
 				End Try
 			End With
@@ -583,9 +583,10 @@ Namespace ClientPriceGroupPrice.Details
 				' with no data counts as invalid and keeps Save passive.
 				If .Grid.ControlPermissions.CurrentPermissionType = PermissionType.Passive OrElse .Grid.Data Is Nothing Then Exit Function
 
-				'If we have already started adding a row then we cannot move away and start editing an existing row.
+				'With an invalid row in a dirty grid, the current row is checked afresh and no other row may be flagged invalid.
 				If (From row In .Grid.Data Where Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName)).Any AndAlso .Grid.IsDirty Then
-					Return Grid_RowIsValid(.Grid.CurrentRow())
+					If Not Grid_RowIsValid(.Grid.CurrentRow()) Then Return False
+					Return (From row In .Grid.Data Where Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName)).Count <= If(CBool(.Grid.CurrentRow().Value(Fields.Grid_Columns.COLUMN_ISVALID)), 0, 1)
 				Else
 					Return Not (From row In .Grid.Data Where Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName)).Any
 				End If
