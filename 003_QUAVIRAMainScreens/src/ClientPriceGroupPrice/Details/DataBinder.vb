@@ -150,6 +150,7 @@ Public Class DataBinder
         ' Events are suppressed while filters are set from code, so handlers do not react to these
         ' assignments.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Filters are cleared only on first load; later refreshes keep what the user chose.
         If Not _cfg.IsInitialised Then
@@ -174,7 +175,9 @@ Public Class DataBinder
         ' The product filter holds an ID, so its shown text is looked up separately.
         Me.ProductIDFilterSelector_SetDisplayValue()
 
-        WFSV.IsSuppressEvents = False
+        Finally
+            WFSV.IsSuppressEvents = False
+        End Try
 
         ' The filter button is hidden unless the strength bounds are in range and at least one
         ' filter is set.
@@ -240,6 +243,7 @@ Public Class DataBinder
         Dim SelectedValue As Integer? = f.ProductID
         If SelectedValue IsNot Nothing Then
             Dim q As DAL.Framework.CacheItem = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, f.ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+            If Not q.Success Then Throw New Structures.ScreenDataException(q, False, False)
             Dim dt As DataTable = q.Data
             If (GeneralHelpers.IsNotEmpty(dt)) Then
                 Dim dr As DataRow = dt.Rows(0)
