@@ -62,6 +62,8 @@ Namespace ClientReceipt.Editor
                 ' again.
                 WFSV.IsSuppressEvents = True
 
+                Try
+
                 ' On first load every field is cleared, then the receipt ID comes from the spawn
                 ' parameters. On later refreshes current values are kept, including an ID set by a
                 ' successful save.
@@ -193,6 +195,10 @@ Namespace ClientReceipt.Editor
 
                 End If
 
+                Finally
+                    WFSV.IsSuppressEvents = False
+                End Try
+
             End With
 
         End Sub
@@ -219,7 +225,9 @@ Namespace ClientReceipt.Editor
                 If .ClientID Is Nothing Then
                     .ClientIDSelector.Value = Nothing
                 Else
-                    Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(ClientID:=.ClientID).Data
+                    Dim searchResult As CacheItem = RENNONOR.DataLayer.Client_Search.Get(ClientID:=.ClientID)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim dt As DataTable = searchResult.Data
                     If GeneralHelpers.IsNotEmpty(dt) Then
                         .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.Client_Search.Fields.CLIENTNAME).ToString
                     Else
