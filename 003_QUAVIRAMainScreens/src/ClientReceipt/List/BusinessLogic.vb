@@ -149,6 +149,7 @@ Namespace ClientReceipt.List
                     Return
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                     Return
                 End Try
 
@@ -289,7 +290,7 @@ Namespace ClientReceipt.List
 
                     Case "GRID_EDITSALESORDERBUTTON"
 
-                        If row.Value(Fields.Grid_Columns.ClientReceiptID) Is Nothing Then Return
+                        If row.Value(Fields.Grid_Columns.SalesOrderID) Is Nothing Then Return
 
                         App.MainForm.OpenScreen(GetType(Screens.SalesOrder.Details.Configuration), New SalesOrder.Details.SpawnParameters() With {.SalesOrderID = row.Value(Fields.Grid_Columns.SalesOrderID)})
 
