@@ -145,6 +145,7 @@ Namespace ClientReceipt.List
                 ' Set back to False at 226, once every filter value and list below has been
                 ' assigned in code.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' -- START ALWAYS SET THESE VALUES TO None/NULL
 
@@ -251,7 +252,9 @@ Namespace ClientReceipt.List
                 ' above, including when ClientID is Nothing.
                 ClientIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Checked after events are resumed. The filter button is hidden whenever a filter
                 ' is out of range.
@@ -317,7 +320,9 @@ Namespace ClientReceipt.List
 
                 If .ClientID IsNot Nothing Then
 
-                    Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(ClientID:=.ClientID).Data
+                    Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(ClientID:=.ClientID)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim dt As DataTable = searchResult.Data
 
 
                     ' When no client row comes back for the ID, the selector is cleared and
