@@ -102,6 +102,7 @@ Public Class DataBinder
             ' Events stay suppressed while filters are set, so change handlers do not fire for
             ' each default.
             WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
             'Default filter values
             If Not _cfg.IsInitialised Then
                 .ClientID = Nothing
@@ -143,7 +144,9 @@ Public Class DataBinder
             'Initialise the filter selectors
             ClientIDFilterSelector_SetDisplayValue()
 
+            Finally
             WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
 
             ' The Filter button is enabled only while both dates are within their pickers' bounds.
@@ -172,7 +175,9 @@ Public Class DataBinder
         With _cfg.Fields
             'Client
             If .ClientID IsNot Nothing Then
-                Dim clientData As DataTable = [Common].Helpers.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+                Dim searchResult = [Common].Helpers.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim clientData As DataTable = searchResult.Data
                 If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(clientData) Then
                     ' The first matching client's name is shown. No match clears the selector.
                     .ClientIDFilterSelector.Value = clientData.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
