@@ -127,15 +127,21 @@ Namespace ClientReceipt_Balance.Details
                         soID = soRow.Field(Of Integer?)(SalesOrder_Unallocated.Fields.SALESORDERID).Value
                         crID = crRow.Field(Of Integer?)(ClientReceipt_Unallocated.Fields.CLIENTRECEIPTID).Value
                         res = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientReceiptReconciliation.Save(crID, soID)
-                        If Not res.Success Then Return New CustomMethodError(res)
+                        If Not res.Success Then
+                            QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_CalcBalance.Execute(.ClientID)
+                            Return New CustomMethodError(res)
+                        End If
                         ' Runs after each pair, so one order matched to several receipts is
                         ' recalculated once per receipt.
                         res = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrder_CalcTotals.Execute(soID)
-                        If Not res.Success Then Return New CustomMethodError(res)
+                        If Not res.Success Then
+                            QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_CalcBalance.Execute(.ClientID)
+                            Return New CustomMethodError(res)
+                        End If
                     Next
                 Next
-                ' The client balance is recalculated once, after all pairs, and is skipped if any
-                ' pair failed.
+                ' The client balance is recalculated once, after all pairs, or before returning if
+                ' any pair failed.
                 res = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_CalcBalance.Execute(.ClientID)
                 If Not res.Success Then Return New CustomMethodError(res)
 
