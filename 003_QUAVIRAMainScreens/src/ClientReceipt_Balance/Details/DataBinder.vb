@@ -61,6 +61,7 @@ Public Class DataBinder
       ' load as user edits. Every normal exit must switch this back, including the abort exit
       ' below.
       WFSV.IsSuppressEvents = True
+      Try
 
       'New screen defaults
       '*********************
@@ -104,7 +105,9 @@ Public Class DataBinder
         .UnallocatedReceiptAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Decimal))(Silos.ClientReceipt_Balance.Fields.UNALLOCATEDRECEIPTAMT, True)
       End If
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' Values just loaded are not user changes, so the screen starts clean.
       IsDirty = False
     End With
