@@ -156,10 +156,10 @@ Partial Public Class DataBinder
 
 
           ' The count is higher only when at least one error row landed on the grid. For example,
-          ' 3 error rows with 1 missing gives Invisible, and 2 error rows with 2 missing gives
+          ' 3 error rows with 1 missing gives Write2, and 2 error rows with 2 missing gives
           ' Disabled.
           If _cfg.Fields.Grid.ErrorData.Rows.Count > missingRowsList.Count Then
-            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Invisible
+            Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Write2
           Else
             Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
           End If
@@ -200,8 +200,9 @@ Partial Public Class DataBinder
   Public Sub RefreshMainFilters()
 
     With _cfg.Fields
-      ' Stays True until the end of the method. A failed lookup below throws and leaves it True.
+      ' Stays True until the end of the method; the Finally resets it also when a failed lookup below throws.
       WFSV.IsSuppressEvents = True
+      Try
 
       '*Set Intitialisation Values
       If Not _cfg.IsInitialised Then
@@ -249,7 +250,9 @@ Partial Public Class DataBinder
 
 
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' Checked after events are re-enabled, so the button state reflects the values set above.
       If _cfg.DataBinder.Filters_IsValid Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Allow
