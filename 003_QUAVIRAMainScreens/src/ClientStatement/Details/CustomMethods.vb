@@ -53,6 +53,7 @@ Namespace ClientStatement.Details
 				If cachItem.IsEmpty Then
 					MessageBoxHelper.ShowOK("This Client now has a zero balance. There will be no current Statement", False)
 					My.Forms.MainForm.CloseScreen(_cfg)
+					Return New CustomMethodSuccess()
 				End If
 
 			End With
@@ -104,7 +105,12 @@ Namespace ClientStatement.Details
 					Return New CustomMethodError(cachItem)
 				End If
 
-				SendEmail_ClientStatement(.ClientStatementID, cachItem.Data.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.ClientStatement.Fields.CLIENTNAME), companyName)
+				Dim emailResult =
+					SendEmail_ClientStatement(.ClientStatementID, cachItem.Data.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.ClientStatement.Fields.CLIENTNAME), companyName)
+
+				If Not TypeOf emailResult Is CustomMethodSuccess Then
+					Return emailResult
+				End If
 
 				' Marking happens only after the email step has returned.
 				Dim procResult =
