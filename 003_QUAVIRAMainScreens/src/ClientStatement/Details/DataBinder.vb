@@ -83,6 +83,7 @@ Namespace ClientStatement.Details
 
                 'Suppress events while we update the fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 '***********************************************************************
                 ' SET DEFAULT CONTROL VALUES (FIRST RUN ONLY)
@@ -206,8 +207,10 @@ Namespace ClientStatement.Details
                 'StatementNoTextTextBox
                 If .ClientStatementID IsNot Nothing Then .StatementNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.ClientStatement.Fields.STATEMENTNOTEXT, True)
 
+                Finally
                 'Enable events after we have updated the fields
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 '***********************************************************************
                 ' END UPDATE UI CONTROL
