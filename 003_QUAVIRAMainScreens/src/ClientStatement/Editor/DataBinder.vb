@@ -33,6 +33,7 @@ Namespace ClientStatement.Editor
     Public Sub RefreshControls()
       With _cfg.Fields
         WFSV.IsSuppressEvents = True
+        Try
 
         'Clear the controls on the screen 
         If Not _cfg.IsInitialised Then
@@ -62,7 +63,9 @@ Namespace ClientStatement.Editor
 
         ClientIDSelector_SetDisplayValue()
 
-        WFSV.IsSuppressEvents = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
         ' Loaded values are not user edits.
         Me.IsDirty = False
       End With
@@ -76,7 +79,9 @@ Namespace ClientStatement.Editor
         If .ClientID.HasValue Then
           ' Looks the client up by ID. If no row is found, the text is blanked while ClientID
           ' stays set.
-          Dim clientTable As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim clientTable As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(clientTable) Then
             .ClientIDSelector.Value = clientTable.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
           Else
