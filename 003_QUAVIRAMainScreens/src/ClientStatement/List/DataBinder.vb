@@ -133,6 +133,7 @@ Namespace ClientStatement.List
             ' Events are suppressed while the filters are reset and reloaded, so their change
             ' handlers do not fire partway through.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' These resets run only before the screen is initialised.
             If Not _cfg.IsInitialised Then
@@ -177,7 +178,9 @@ Namespace ClientStatement.List
             ' This must run after ClientID is set, because the selector text is looked up from it.
             ClientIDFilterSelector_SetDisplayValue()
 
-            WFSV.IsSuppressEvents = False
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button is hidden while either date lies outside its picker's range.
             If _cfg.DataBinder.Filters_IsValid Then
@@ -203,7 +206,9 @@ Namespace ClientStatement.List
         Public Sub ClientIDFilterSelector_SetDisplayValue()
             Dim flds = _cfg.Fields
             If Not flds.ClientID Is Nothing Then
-                Dim dt = RENNONOR.DataLayer.Client_Search.Get(Nothing, flds.ClientID, Nothing, False, False, False, False, Nothing).Data
+                Dim clientSearch = RENNONOR.DataLayer.Client_Search.Get(Nothing, flds.ClientID, Nothing, False, False, False, False, Nothing)
+                If Not clientSearch.Success Then Throw New ScreenDataException(clientSearch)
+                Dim dt = clientSearch.Data
                 If GeneralHelpers.IsNotEmpty(dt) Then
                     ' The selector shows the name of the first client the search returns. An empty
                     ' result clears the selector.
