@@ -48,6 +48,7 @@ Partial Public Class DataBinder
         With _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             ' CACHE VITAL SCREEN-LEVEL / FIELD-LEVEL CONTROLS (VALUES THAT REFRESHDISPLAY MAY UPDATE)
             If Not _cfg.IsInitialised Then
@@ -74,7 +75,9 @@ Partial Public Class DataBinder
             If .SalesOrderLineID.HasValue Then .ClientID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.CLIENTID, True)
             If .SalesOrderLineID.HasValue Then .SubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.SUBTITLETEXT, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             IsDirty = False
 
         End With
@@ -180,6 +183,7 @@ Partial Public Class DataBinder
     Public Sub RefreshMainFilters()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             ' CACHE RELATED VALUES 
             If Not _cfg.IsInitialised Then .LocationIDFilterComboBox.SelectedValue = Nothing
@@ -189,7 +193,9 @@ Partial Public Class DataBinder
             If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM)
             .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location_SimpleList.Fields.LOCATIONID, Location_SimpleList.Fields.LOCATIONNAME)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If _cfg.DataBinder.Filters_IsValid() Then
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Full
