@@ -196,8 +196,9 @@ Namespace ClientStock.List
             With _cfg.Fields
 
                 ' Events stay suppressed until the end of this method. A ScreenDataException
-                ' thrown before then leaves IsSuppressEvents set to True.
+                ' thrown before then still resets IsSuppressEvents to False.
                 GeneralSV.IsSuppressEvents = True
+                Try
 
                 ' Filters are reset only on the first load. Later refreshes keep the user's
                 ' current selections.
@@ -396,7 +397,9 @@ Namespace ClientStock.List
                 ClientIDFilterSelector_SetDisplayValue()
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 GeneralSV.IsSuppressEvents = False
+                End Try
 
                 ' Enable/Disable the Filter Button.
                 If _cfg.DataBinder.Filters_IsValid() Then
@@ -449,7 +452,9 @@ Namespace ClientStock.List
                 ' stays set and still filters the grid.
                 If .ClientID IsNot Nothing Then
                     Dim dt As DataTable
-                    dt = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+                    Dim searchResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                    dt = searchResult.Data
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                         ' The name is taken from the first row returned for this ClientID.
                         .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
@@ -469,7 +474,9 @@ Namespace ClientStock.List
                 ' itself stays set and still filters the grid.
                 If .ProductID IsNot Nothing Then
                     Dim dt As DataTable
-                    dt = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+                    Dim searchResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                    If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                    dt = searchResult.Data
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                         ' The full product name is taken from the first row returned for this
                         ' ProductID.
