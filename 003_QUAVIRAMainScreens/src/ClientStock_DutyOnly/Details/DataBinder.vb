@@ -52,6 +52,7 @@ Namespace ClientStock_DutyOnly.Details
     Public Sub RefreshControls()
       With _cfg.Fields
         WFSV.IsSuppressEvents = True
+        Try
 
         If Not _cfg.IsInitialised Then
           .SalesOrderLineID = Nothing
@@ -69,7 +70,9 @@ Namespace ClientStock_DutyOnly.Details
         ' Without an id the subtitle keeps its earlier value, which is Nothing on the first run.
         If (.SalesOrderLineID.HasValue) Then .SubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.SUBTITLETEXT, True)
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         IsDirty = False
       End With
     End Sub
