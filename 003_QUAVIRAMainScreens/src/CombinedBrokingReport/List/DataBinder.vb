@@ -43,6 +43,7 @@ Public Class DataBinder
   Public Sub RefreshMainFilters()
     With Me._cfg.Fields
       WFSV.IsSuppressEvents = True
+      Try
 
       '#### Clear filter fields
       If Not Me._cfg.IsInitialised Then
@@ -67,7 +68,9 @@ Public Class DataBinder
       Call Me.ClientIDFilterSelector_SetDisplayValue()
       Call Me.ProductIDFilterSelector_SetDisplayValue()
 
-      WFSV.IsSuppressEvents = False
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
 
       '#### Enable/disable buttons based on filter data and other stuff generally
       If Me._cfg.DataBinder.Filters_IsValid Then
@@ -194,7 +197,9 @@ Public Class DataBinder
       If .ClientID IsNot Nothing Then
         ' Shows the first matching row's client name. If no row comes back the box is cleared,
         ' while ClientID is left as it was.
-        Dim result As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+        Dim result As DataTable = searchResult.Data
         If IsNotEmpty(result) Then
           .ClientIDFilterSelector.Value = result.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else
@@ -213,7 +218,9 @@ Public Class DataBinder
     With Me._cfg.Fields
       If .ProductID IsNot Nothing Then
         ' Same rule as the client filter, using the product's full name.
-        Dim result As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+        If Not searchResult.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+        Dim result As DataTable = searchResult.Data
         If IsNotEmpty(result) Then
           .ProductIDFilterSelector.Value = result.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
         Else
