@@ -84,6 +84,7 @@ Namespace Contact.Editor
 
         ' Suppress events
         WFSV.IsSuppressEvents = True
+        Try
 
 #Region " REFRESH CURRENT DATA "
 
@@ -282,8 +283,10 @@ Namespace Contact.Editor
 
 #End Region
 
+        Finally
         ' Restore events
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' Restore the form's dirty flag
         Me.IsDirty = False
