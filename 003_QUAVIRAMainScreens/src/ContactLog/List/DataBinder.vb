@@ -162,9 +162,10 @@ Public Class DataBinder
 	Public Sub RefreshMainFilters()
 		With Me._cfg.Fields
 
-			' Stops change handlers firing while filter values and lists are set. It is reset only
-			' when every load above succeeds.
+			' Stops change handlers firing while filter values and lists are set. The Finally resets it
+			' also when a load fails.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' Defaults apply only on first load. After that, the user's filter values are kept.
 			If Not Me._cfg.IsInitialised Then
@@ -248,7 +249,9 @@ Public Class DataBinder
 			ClientIDFilterSelector_SetDisplayValue()
 			SupplierIDFilterSelector_SetDisplayValue()
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			' The filter button is hidden while the filters are invalid, for example when either
 			' date is empty.
@@ -312,7 +315,9 @@ Public Class DataBinder
 			If .ClientID IsNot Nothing Then
 				Dim dt As DataTable
 				' Only the first row's name is used. No match clears the display but keeps the ID.
-				dt = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+				Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+				If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+				dt = searchResult.Data
 
 				If GeneralHelpers.IsNotEmpty(dt) Then
 					.ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
@@ -335,7 +340,9 @@ Public Class DataBinder
 
 				Dim dt As DataTable
 
-				dt = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+				Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+				If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+				dt = searchResult.Data
 
 
 				If GeneralHelpers.IsNotEmpty(dt) Then
