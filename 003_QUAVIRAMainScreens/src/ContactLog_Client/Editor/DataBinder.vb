@@ -42,6 +42,7 @@ Public Class DataBinder
             ' Events stay suppressed while the controls are filled from code, so no change handler
             ' runs. Every exit path must set this back to False.
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 'First time initialisation
                 'Relies on values stored in spawn parameters to persist after a
@@ -158,6 +159,9 @@ Public Class DataBinder
             ' Cleared after all values are in place, so the loading above never counts as a user
             ' change.
             IsDirty = False 'Now the screen layout/values are all initialised, allow the system to automatically set the IsDirty property. As a result, no environment variable holding the IsDirty status for the current screen should ever be directly set after this point (although the property can still be read if necessary)
+            Finally
+                CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
         End With
     End Sub
 
