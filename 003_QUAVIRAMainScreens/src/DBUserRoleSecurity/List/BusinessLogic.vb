@@ -61,8 +61,9 @@ Namespace DBUserRoleSecurity.List
                     CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)
                     Return
                 Catch ex As System.Exception
-                    ' Any other exception is only logged, with no message to the user.
+                    ' Any other exception is logged and its message is shown to the user.
                     MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\DBUserRoleSecurity\DBUserRoleSecurity.List\BusinessLogic.vb", "ExportReportButton_Click")
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                     Return
                 End Try
             End With
