@@ -67,6 +67,7 @@ Namespace DBUser_CurrentLocation.Editor
         ' Every normal exit below must set IsSuppressEvents back to False, as the early return
         ' does.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Fields are cleared and DBUserID taken from SpawnParameters only before initialisation.
         ' Later refreshes keep the current DBUserID, such as the one returned by a save.
@@ -120,6 +121,9 @@ Namespace DBUser_CurrentLocation.Editor
 
         ' This is cleared last, so changes made while loading do not count as user edits.
         IsDirty = False
+        Finally
+          WFSV.IsSuppressEvents = False
+        End Try
 
       End With
 
