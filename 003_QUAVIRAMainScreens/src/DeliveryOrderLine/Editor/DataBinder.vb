@@ -90,6 +90,7 @@ Namespace DeliveryOrderLine.Editor
 
 				' Suppress events while we load the controls
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Reset the controls if this is the first load
 				If Not _cfg.IsInitialised Then
@@ -225,6 +226,9 @@ Namespace DeliveryOrderLine.Editor
 					IsDirty = False
 
 				End If
+				Finally
+					WFSV.IsSuppressEvents = False
+				End Try
 
 			End With
 
@@ -258,7 +262,9 @@ Namespace DeliveryOrderLine.Editor
 				If .RelatedPurchaseOrderID.HasValue Then
 
 					' Look up the display text
-					Dim data As DataTable = DataLayer.PurchaseOrder_Search.Get(Nothing, .RelatedPurchaseOrderID, Nothing).Data
+					Dim searchResult = DataLayer.PurchaseOrder_Search.Get(Nothing, .RelatedPurchaseOrderID, Nothing)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim data As DataTable = searchResult.Data
 					If GeneralHelpers.IsNotEmpty(data) Then
 						.RelatedPurchaseOrderIDSelector.Value = data.Rows(0).Field(Of String)(Silos.PurchaseOrder_Search.Fields.PURCHASEORDERNOTEXT).ToString()
 					Else
