@@ -60,14 +60,14 @@ Public Class Fields
         }
         MainDeleteButton.ControlPermissions.SecurityGroup = "Purchases"
 
-        ' Weight accepts zero up to one hundred billion, with no negatives. The "g3" format keeps
-        ' three significant digits, so 1234.5 displays as 1.23E+03 and 0.4567 as 0.457.
+        ' Weight accepts zero up to one hundred billion, with no negatives. The "n2" format shows
+        ' two decimals with group separators, so 1234.5 displays as 1,234.50.
         ApproxWeightTextBox = New MaskedNumericTextBox(Of Decimal) With {
             .Name = "ApproxWeightTextBox",
 			.MinValue = 0,
 			.MaxValue = 100000000000,
 			.MaxLength = 28,
-			.FormatString = "g3",
+			.FormatString = "n2",
 			.Height = 23
 		}
 		ApproxWeightTextBox.ControlPermissions.SecurityGroup = "Purchases"
