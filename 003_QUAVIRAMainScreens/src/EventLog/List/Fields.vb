@@ -443,7 +443,7 @@ Namespace EventLog.List
             ' the same one-decimal, grouped layout from the culture's own separators. vbCrLf
             ' splits the header over two lines.
             Grid_Columns.EventSeconds = New WinForms.Controls.Grids.GridColumn(QUAVIRA.Common.DAL.Silos.EventLog_List.Fields.EVENTSECONDS,
-                                                                               WinForms.Controls.Grids.ColumnType.HiddenKey,
+                                                                               WinForms.Controls.Grids.ColumnType.Flag,
                                                                                "Duration" & vbCrLf & "(secs)",
                                                                                90,
                                                                                Telerik.WinControls.UI.PinnedColumnPosition.None,
