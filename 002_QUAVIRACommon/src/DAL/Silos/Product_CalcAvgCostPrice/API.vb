@@ -41,6 +41,7 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
+          _infoMessage = New StringBuilder
           'Open database connection
           If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
             Then Throw New Exception(dbConn.ConnectionError)
@@ -54,7 +55,6 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
           command.Parameters.AddRange(parameters.ToArray)
 
           'Use info message approach to capture error message and return as exception
-          _infoMessage = New StringBuilder
           ' Attached before ExecuteNonQuery so messages printed while the process runs are
           ' collected.
           AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
