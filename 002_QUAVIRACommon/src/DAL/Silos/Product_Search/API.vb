@@ -205,14 +205,14 @@ Namespace DAL.Silos.Product_Search
                         ' All rows are fetched and then only the first MaxRows are kept. For
                         ' example, with MaxRows 500 and 620 rows returned, 500 are kept and
                         ' IsMaxRows is True. If MaxRows is Nothing the comparison is not True, so
-                        ' no cap applies. A MaxRows of 0 with any rows makes CopyToDataTable throw
-                        ' on the empty sequence, and the search fails.
+                        ' no cap applies. A MaxRows of 0 with any rows keeps an empty table with the
+                        ' same columns.
                         If RecCount > NewCacheItem.MaxRows Then
                             NewCacheItem.IsMaxRows = True
-                            DataTable =
+                            DataTable = If(NewCacheItem.MaxRows.Value > 0,
                                 DataTable.AsEnumerable.
                                     Take(NewCacheItem.MaxRows.Value).
-                                    CopyToDataTable
+                                    CopyToDataTable, DataTable.Clone())
                         End If
 
                         NewCacheItem.MasterData = DataTable
