@@ -121,11 +121,11 @@ Namespace DAL.Silos.ActionFilter
 
 #Region " Derived Properties "
 		''' <summary>
-		''' True only when exactly one cached entry has this ID; duplicates give False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+				Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
 			End Get
 		End Property
 #End Region
