@@ -119,11 +119,11 @@ Namespace DAL.Silos.ActionPriority
 
 #Region " Derived Properties "
 		''' <summary>
-		''' True only for exactly one match; zero or duplicate entries give False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+				Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
 			End Get
 		End Property
 #End Region
