@@ -19,9 +19,9 @@ Namespace DAL.Silos.Address
 
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only for exactly one match; two entries with the same id, possible when two
-                ' fills share a clock tick, give False.
-                Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
