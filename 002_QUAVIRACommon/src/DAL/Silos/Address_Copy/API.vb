@@ -21,11 +21,11 @@ Public Class API
 
 #Region "Cache"
     ''' <summary>
-    ''' True only when exactly one cached item has this id; none or duplicates give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return (Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+            Return (Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
         End Get
     End Property
 #End Region
