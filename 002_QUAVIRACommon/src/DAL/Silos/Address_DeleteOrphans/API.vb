@@ -21,11 +21,10 @@ Public Class API
 
 #Region "Cache"
     ''' <summary>
-    ''' Only an exact single match counts; a duplicated id reports False.
     ''' </summary>
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return (Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+            Return (Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
         End Get
     End Property
 #End Region
