@@ -16,9 +16,9 @@ Public Class API
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached item has this id. Having none or having duplicates
-            ' both give False. Each call scans the whole list.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            ' Each call scans the whole list.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
