@@ -18,11 +18,11 @@ Public Class API
 	End Sub
 
 	''' <summary>
-	''' True only when exactly one entry has this id. No entry, or a duplicated id, both give False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(id As Int64) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
