@@ -16,13 +16,13 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
         Friend Property CacheItemList() As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
         Friend Property CacheName() As String = "Address_SalesOrderInvoiceList"
         ''' <summary>
-        ''' True only when exactly one cached item has this id; a duplicate id reads as absent.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
                 Dim controlCount = (From item In CacheItemList
                                     Where item.CacheItemID = id).Count
-                Return controlCount = 1
+                Return controlCount > 0
             End Get
         End Property
 
