@@ -33,12 +33,11 @@ Namespace DAL.Silos.BondedPickListItem
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
 
     ''' <summary>
-    ''' Default indexer: True only when exactly one cached entry has that CacheItemID, so no match
-    ''' and duplicates both give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        Return (From item In CacheItemList Where item.CacheItemID = id).Any()
       End Get
     End Property
 
