@@ -33,8 +33,9 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
 
         Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
             Get
-                ' True only when exactly one cached item has this id; duplicates give False.
-                Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
