@@ -19,12 +19,11 @@ Public Class API
     End Sub
 
     ''' <summary>
-    ''' True only when exactly one cached item has this id; none, or two with the same id, give
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
