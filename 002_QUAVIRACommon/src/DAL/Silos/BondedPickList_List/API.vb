@@ -17,9 +17,9 @@ Namespace DAL.Silos.BondedPickList_List
 
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				' This is True only when exactly one item has this ID. The ID is the load time in
-				' ticks, so two loads in the same tick make it False.
-				Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count() = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Any()
 			End Get
 		End Property
 
