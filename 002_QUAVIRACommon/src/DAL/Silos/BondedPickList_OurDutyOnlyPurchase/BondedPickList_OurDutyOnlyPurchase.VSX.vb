@@ -16,9 +16,9 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 		Friend Property CacheName As String = "BondedPickList_OurDutyOnlyPurchase"
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				' This is True only for exactly one match, so two cached items with the same ID
-				' report False.
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 
