@@ -19,9 +19,9 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
 
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' This is True only when exactly one item has the ID. Both no match and a
-                ' duplicate return False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
