@@ -25,14 +25,13 @@ Public Class API
     Friend Property CacheName As String = "BondedStockPurchaseSummary"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID; both no match and duplicate IDs give
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
             Return (From item As CacheItem
                         In CacheItemList
-                        Where item.CacheItemID = id).Count = 1
+                        Where item.CacheItemID = id).Any()
         End Get
     End Property
 
