@@ -19,12 +19,11 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
         Friend Property CacheName As String = "BondedStockPurchaseSummary_Search"
 
         ''' <summary>
-        ''' True only when exactly one cached item has this ID. Two items with the same ID also give
-        ''' False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
