@@ -22,12 +22,11 @@ Namespace DAL.Silos.BondedStockSaleDetails
 
         Friend Property CacheName As String = "BondedStockSaleDetails"
         ''' <summary>
-        ''' True only when exactly one cached item has this id. Ids are ticks, so two fetches
-        ''' stamped in the same tick would both read as absent.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
