@@ -24,12 +24,11 @@ Namespace DAL.Silos.BondedStockSaleDutyDetails
 
         Friend Property CacheName As String = "BondedStockSaleDutyDetails"
         ''' <summary>
-        ''' True only when exactly one cached item has this id. Ids come from ticks, so a tick
-        ''' collision reads as absent.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
