@@ -15,11 +15,11 @@ Public Class API
     Friend Property CacheName As String = "BondedStockSaleSummary"
 
     ''' <summary>
-    ''' True only when exactly one item has the id; duplicates report False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
     Public Sub New(appDbCredentials As AppDBCredentials)
@@ -82,7 +82,8 @@ Public Class API
             'Parent cache item could not be found in cache, so go to database
             If requestItem.MasterData Is Nothing Then
 
-                ' Two fetches in the same tick share an id, and CacheExists then reports False.
+                ' Two fetches in the same tick share an id, and CacheExists still reports True for
+                ' it.
                 requestItem.CacheItemID = DateTime.Now.Ticks
                 requestItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary)
                 requestItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary)
