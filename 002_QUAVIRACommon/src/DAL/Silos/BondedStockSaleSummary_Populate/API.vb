@@ -34,10 +34,10 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one item has this id. Two items sharing an id, which can
-                ' happen because ids are tick counts, read as absent.
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
                 Return (From item In CacheItemList
-                        Where item.CacheItemID = id).Count = 1
+                        Where item.CacheItemID = id).Any()
             End Get
         End Property
 
