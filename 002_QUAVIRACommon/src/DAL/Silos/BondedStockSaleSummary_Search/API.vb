@@ -28,9 +28,10 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one item has this id, so duplicate ids read as absent.
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
                 Return (From item In CacheItemList
-                        Where item.CacheItemID = id).Count = 1
+                        Where item.CacheItemID = id).Any()
             End Get
         End Property
 
