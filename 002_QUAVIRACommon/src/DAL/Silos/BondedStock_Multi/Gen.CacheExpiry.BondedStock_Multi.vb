@@ -15,8 +15,8 @@ Namespace DAL.Silos.BondedStock_Multi
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' Exactly one match is required, so an ID shared by two items reports False.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
