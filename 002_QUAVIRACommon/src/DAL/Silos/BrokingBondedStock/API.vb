@@ -20,9 +20,9 @@ Namespace DAL.Silos.BrokingBondedStock
 
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one entry has this ID, so two entries sharing an ID also
-                ' give False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
