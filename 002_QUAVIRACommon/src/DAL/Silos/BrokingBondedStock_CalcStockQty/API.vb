@@ -26,8 +26,8 @@ Public Class API
   ' Bool: Does cache exist
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      ' True only when exactly one entry has the ID; duplicate IDs give False.
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 #End Region
