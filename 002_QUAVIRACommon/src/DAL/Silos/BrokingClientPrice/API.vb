@@ -24,7 +24,7 @@ Public Class API
   ' Bool: Does cache exist
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
@@ -118,8 +118,7 @@ Public Class API
       Next
       ' OK, if we don't have an acceptable cache item, which is usual, then create one
       If CacheItem.MasterData Is Nothing Then
-        ' Two items created in the same tick share an ID, and CacheExists then reports False for
-        ' it.
+        ' Two items created in the same tick share an ID, and CacheExists still reports True for it.
         CacheItem.CacheItemID = Date.Now.Ticks
         ' Timeout, expiry and row cap all come from the same lookup key.
         CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6569)
