@@ -26,12 +26,11 @@ Namespace DAL.Silos.BrokingStock_CombinedList
         End Sub
 
         ''' <summary>
-        ''' True only when exactly one cached entry carries this ID; no entries or duplicates give
-        ''' False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
