@@ -17,11 +17,11 @@ Public Class API
     Friend Property CacheName As String = "ClientInvoiceSummary_MarkAsSent"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. No match or duplicate IDs give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
