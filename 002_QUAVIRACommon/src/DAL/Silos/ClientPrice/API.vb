@@ -9,12 +9,11 @@ Namespace DAL.Silos.ClientPrice
         Friend Property CacheName As String = "ClientPrice"
 
         ''' <summary>
-        ''' True only when exactly one item has the ID. IDs come from DateTime.Now.Ticks, so two
-        ''' loads in the same tick would make this False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return (From item As CacheItem In Me.CacheItemList Where item.CacheItemID = id).Count = 1
+                Return (From item As CacheItem In Me.CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
