@@ -12,12 +12,12 @@ Public Class API
     Friend Property CacheName As String = "ClientPriceGroup"
 
     ''' <summary>
-    ''' True only when exactly one cached item carries the id. The ids come from Date.Now.Ticks when
-    ''' an item is filled.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. The ids
+    ''' come from Date.Now.Ticks when an item is filled.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
