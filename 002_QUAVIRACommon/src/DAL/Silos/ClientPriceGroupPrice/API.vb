@@ -22,10 +22,9 @@ Public Class API
 
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      ' This is true only when exactly one cached item has the id; if two share it, the result is
-      ' False.
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True.
       Return (From item In CacheItemList
-              Where item.CacheItemID = id).Count = 1
+              Where item.CacheItemID = id).Any()
     End Get
   End Property
 
