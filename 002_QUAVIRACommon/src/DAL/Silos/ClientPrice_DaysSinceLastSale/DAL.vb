@@ -18,10 +18,10 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one cached item has this id. Zero matches or duplicate
-                ' entries both give False.
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
                 Dim Count As Integer = (From item In Me.CacheItemList Where item.CacheItemID = id).Count
-                Return Count = 1
+                Return Count > 0
             End Get
         End Property
 
