@@ -22,9 +22,9 @@ Namespace DAL.Silos.ClientPrice_Insert
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' This is true only when exactly one cached item has the id. No match or a
-                ' duplicate id gives False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
