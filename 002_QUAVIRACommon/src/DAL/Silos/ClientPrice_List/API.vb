@@ -14,9 +14,9 @@ Namespace DAL.Silos.ClientPrice_List
         Friend Property CacheName As String = "ClientPrice_List"
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one entry has this ID; no match or a duplicate ID both
-                ' give False.
-                Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
         Public Sub New(ByVal appDbCredentials As AppDBCredentials)
