@@ -49,9 +49,8 @@ Public Class API
     ''' <returns>bool</returns>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            ' True only when exactly one item has this id. Ids come from Date.Now.Ticks, so two
-            ' items created in the same tick share an id, and this then returns False for both.
-            Return (From item In Me.CacheItemList Where item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
