@@ -12,12 +12,11 @@ Namespace DAL.Silos.ClientReceiptReconciliation
         Friend Property CacheName As String = "ClientReceiptReconciliation"
 
         ''' <summary>
-        ''' True only when exactly one cached item has this ID. Two items sharing an ID make this
-        ''' return False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
@@ -102,8 +101,8 @@ IsWWAgency
 
                 ' Get the master data if there aren't any existing data in the cache item
                 If i.MasterData Is Nothing Then
-                    ' The tick count serves as the item ID. CacheExists treats two items created
-                    ' in the same tick as not existing.
+                    ' The tick count serves as the item ID. Two items created in the same tick
+                    ' share one, and CacheExists still reports True for it.
                     i.CacheItemID = DateTime.Now.Ticks
                     i.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(69)
                     i.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(69)
