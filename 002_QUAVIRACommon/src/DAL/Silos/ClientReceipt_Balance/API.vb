@@ -21,9 +21,8 @@ Public Class API
   ''' </summary>
   Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-      ' True only when exactly one entry has this ID. Two entries sharing an ID read as not
-      ' existing.
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
