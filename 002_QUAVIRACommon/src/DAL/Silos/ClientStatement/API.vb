@@ -12,12 +12,11 @@ Public Class API
   End Sub
 
   ''' <summary>
-  ''' True only when exactly one entry has this ID; two entries created in the same tick share an ID
-  ''' and give False.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Default ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
