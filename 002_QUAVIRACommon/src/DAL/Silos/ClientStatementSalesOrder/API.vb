@@ -8,12 +8,11 @@ Public Class API
     Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
     Friend Property CacheName As String = "ClientStatementSalesOrder"
     ''' <summary>
-    ''' True only when exactly one entry has this id. Ids come from Date.Now.Ticks at 100 ns each,
-    ''' so two fetches within one tick share an id and this then returns False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean 'Used for dev/testing and block/wait processes
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
     Public Sub New(appDbCredentials As AppDBCredentials)
