@@ -18,11 +18,11 @@ Public Class API
   Friend Property CacheItemList As New BlockingCollection(Of QUAVIRA.Common.DAL.Framework.CacheItem)
   Friend Property CacheName As String = "ClientStatement_MarkAsSent"
   ''' <summary>
-  ''' True only when exactly one cached item has the ID. Duplicates give False.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
   Public Sub New(appDbCredentials As AppDBCredentials)
