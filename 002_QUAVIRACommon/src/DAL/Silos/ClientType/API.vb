@@ -14,9 +14,8 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached item has this ID. No match gives False, and so do
-            ' duplicate IDs.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
@@ -70,7 +69,7 @@ Public Class API
 
 			If cacheItem.MasterData Is Nothing Then
 				' Tick-based IDs are only unique if two loads never fall in the same tick. If they
-				' do, CacheExists returns False for both.
+				' do, CacheExists still reports True for it.
 				cacheItem.CacheItemID = Date.Now.Ticks
 				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(75)
 				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(75)
