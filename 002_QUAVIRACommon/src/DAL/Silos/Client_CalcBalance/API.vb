@@ -19,9 +19,9 @@ Namespace DAL.Silos.Client_CalcBalance
 
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one cached item has this ID; none or duplicates give
-                ' False.
-                Dim result As Boolean = CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Dim result As Boolean = CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
                 Return result
             End Get
         End Property
