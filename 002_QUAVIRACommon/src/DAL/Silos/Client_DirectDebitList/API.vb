@@ -13,12 +13,11 @@ Namespace DAL.Silos.Client_DirectDebitList
         Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
         Friend Property CacheName As String = "Client_DirectDebitList"
         ''' <summary>
-        ''' True only when exactly one cached entry has this ID; no match and duplicate IDs both
-        ''' give False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
