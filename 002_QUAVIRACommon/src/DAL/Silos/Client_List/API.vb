@@ -14,12 +14,12 @@ Public Class API
     Friend Property CacheName As String = "Client_List"
 
     ''' <summary>
-    ''' True only when exactly one entry has this ID. Two entries with the same ID report False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
             Return (From item In Me.CacheItemList
-                    Where item.CacheItemID = id).Count = 1
+                    Where item.CacheItemID = id).Any()
         End Get
     End Property
 
