@@ -27,9 +27,7 @@ Namespace DAL.Silos.Client_Search
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' Requires exactly one item with the id; if two items ever share an id this
-                ' reports False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
