@@ -19,13 +19,12 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 		Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)
 		Friend Property CacheName As String = "CommType_ByPurchaseOrder"
 		''' <summary>
-		''' True only when exactly one cached item has the ID; zero or duplicate matches both give
-		''' False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
 				Dim count As Integer = CacheItemList.Where(Function(item) item.CacheItemID = id).Count
-				Return (count = 1)
+				Return (count > 0)
 			End Get
 		End Property
 
