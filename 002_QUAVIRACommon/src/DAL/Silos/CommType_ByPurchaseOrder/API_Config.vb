@@ -67,9 +67,9 @@ Namespace DAL.Silos.Config
             Get
                 Dim c = (From item As CacheItem In CacheItemList
                          Where item.CacheItemID = id).Count()
-                ' True only when exactly one cached item has this ID; none or duplicates give
-                ' False.
-                Return (c = 1)
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (c > 0)
             End Get
         End Property
 
