@@ -10,16 +10,15 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
     Private _infoMessage As Text.StringBuilder
 
     ''' <summary>
-    ''' Items are matched by CacheItemID, and CacheExists expects at most one item per ID.
+    ''' Items are matched by CacheItemID.
     ''' </summary>
     Friend Property CacheItemList As New BlockingCollection(Of Framework.CacheItem)
     Friend Property CacheName As String = "Config_IsWebsiteActionNotification"
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one cached item has this ID, so both no match and duplicate IDs
-        ' give False.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
