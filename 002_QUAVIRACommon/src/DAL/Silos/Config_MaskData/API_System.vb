@@ -17,9 +17,9 @@ Namespace DAL.Silos.Config_MaskData
 
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one item has the id; a duplicate entry makes this False.
-                ' Every lookup scans the whole collection.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True. Every lookup scans the whole collection.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
