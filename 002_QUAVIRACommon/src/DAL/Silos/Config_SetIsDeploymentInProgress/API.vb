@@ -13,9 +13,8 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        ' Exactly one match is required, so an id cached twice reports False just like a missing
-        ' id.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
