@@ -20,12 +20,11 @@ Namespace DAL.Silos.ContactLogStatus
         Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
         Friend Property CacheName As String = "ContactLogStatus"
         ''' <summary>
-        ''' True only when exactly one cached item has this ID. No match, or a duplicate ID, gives
-        ''' False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
