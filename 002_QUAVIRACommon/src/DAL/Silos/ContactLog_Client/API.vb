@@ -11,12 +11,11 @@ Namespace DAL.Silos.ContactLog_Client
         Friend Property CacheItemList As New BlockingCollection(Of Framework.CacheItem)
         Friend Property CacheName As String = "ContactLog_Client"
         ''' <summary>
-        ''' Returns True only when exactly one cached item has this id. Two items with the same id
-        ''' read as not cached.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
