@@ -10,11 +10,11 @@ Public Class API
   Private ReadOnly _appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials
 
   ''' <summary>
-  ''' True only when exactly one cached item has this ID; none or duplicates give False.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Public Default ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-      Return 1 = (From item In Me.CacheItemList
+      Return 0 < (From item In Me.CacheItemList
                   Where item.CacheItemID = id).Count
     End Get
   End Property
