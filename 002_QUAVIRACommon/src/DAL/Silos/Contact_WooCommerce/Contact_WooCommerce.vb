@@ -20,12 +20,11 @@ Namespace DAL.Silos.Contact_WooCommerce
 		Friend Property CacheName As String = "Contact_WooCommerce"
 
 		''' <summary>
-		''' True only when exactly one cached item has this ID; no match and duplicate IDs both give
-		''' False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 
