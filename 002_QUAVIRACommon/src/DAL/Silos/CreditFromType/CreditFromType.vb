@@ -32,8 +32,9 @@ Public Class API
 	Friend Property CacheName As String = "CreditFromType"
 	Public ReadOnly Property CacheExists(ByVal id as Int64) As Boolean
 		Get
-				' True only when exactly one cached item has this id.
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 	Public Sub New(ByVal appDbCredentials As AppDBCredentials)
