@@ -79,7 +79,7 @@ Public Class API
 	Friend Property CacheName As String = "CreditType_SalesOrderAction"
 	Public ReadOnly Property CacheExists(ByVal id as Int64) As Boolean
 		Get
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 	Public Sub New(ByVal appDbCredentials As AppDBCredentials)
