@@ -20,13 +20,13 @@ Public Class API
     Friend Property CacheName As String = "Currency"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID; no match and duplicates both give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
             Return Me.CacheItemList.Where(Function(item As CacheItem)
                                               Return item.CacheItemID = id
-                                          End Function).Count = 1
+                                          End Function).Any()
         End Get
     End Property
 
