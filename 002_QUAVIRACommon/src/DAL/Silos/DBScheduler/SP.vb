@@ -22,9 +22,7 @@ Namespace DAL.Silos.DBScheduler
         Friend Property CacheName As String = "DBScheduler"
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' Count = 1, so an id held by two items reads as absent; ids are load times in
-                ' ticks.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
