@@ -21,8 +21,7 @@ Namespace DAL.Silos.DBScheduler_List
         Friend Property CacheName As String = "DBScheduler_List"
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' Count = 1, so an id held by two items reads as absent.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
