@@ -11,11 +11,11 @@ Namespace DAL.Silos.DBUser
         Friend Property CacheName As String = "DBUser"
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one entry has this ID. No entry and duplicate entries
-                ' both give False.
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
                 Return CacheItemList.Where(Function(item) _
                                                item.CacheItemID = id _
-                                                ).Count = 1
+                                                ).Any()
             End Get
         End Property
         ''' <summary>
