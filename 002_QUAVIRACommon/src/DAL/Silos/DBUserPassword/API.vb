@@ -32,8 +32,8 @@ Public Class API
     ''' <remarks></remarks>
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            ' Exactly one match is required; duplicate IDs in the list make this False.
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
