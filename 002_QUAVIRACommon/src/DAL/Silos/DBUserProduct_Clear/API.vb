@@ -16,9 +16,9 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one cached item has this ID; no match and duplicate IDs
-                ' both give False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region
