@@ -13,9 +13,9 @@ Namespace DAL.Silos.DBUserRoleSecurity
         Friend Property CacheName As String = "DBUserRoleSecurity"
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one cached item has this ID; no match and duplicate IDs
-                ' both give False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region
@@ -84,7 +84,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
                 If useFromCache.MasterData Is Nothing Then
 
                     ' Ticks serve as the ID that CacheExists looks up. Two loads in the same tick
-                    ' would share an ID, and CacheExists would then return False.
+                    ' would share an ID, and CacheExists still reports True for it.
                     useFromCache.CacheItemID = DateTime.Now.Ticks
                     useFromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(718)
                     useFromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(718)
