@@ -8,14 +8,13 @@ Namespace DAL.Silos.DBUser_ByUserName
 		Friend Property CacheName As String = "DBUser_ByUserName"
 
 		''' <summary>
-		''' True only when exactly one cached item has this ID. Two items created in the same clock
-		''' tick share an ID and give False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
 				Return (From item As CacheItem In Me.CacheItemList _
 						Where item.CacheItemID = id) _
-						.Count = 1
+						.Any()
 			End Get
 		End Property
 
