@@ -15,7 +15,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 			Get
 				Return (From item As Framework.CacheItem In Me.CacheItemList _
 						Where item.CacheItemID = id) _
-						.Count = 1
+						.Any()
 			End Get
 		End Property
 
