@@ -14,13 +14,13 @@ Public Class API
     Friend Property CacheName As String = "DBUser_SimpleList"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. IDs are set from Date.Now.Ticks when the
-    ''' data is fetched.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+    ''' set from Date.Now.Ticks when the data is fetched.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
             Return (From item In CacheItemList
-                    Where item.CacheItemID = id).Count = 1
+                    Where item.CacheItemID = id).Any()
         End Get
     End Property
 
