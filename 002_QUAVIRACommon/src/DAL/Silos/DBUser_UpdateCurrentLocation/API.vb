@@ -131,9 +131,9 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
         ''' <summary>Returns whether an item was found in cache. Accessed using the item ID. Not applicable to list procs</summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' Exactly one match is required, so two cache items sharing the same ID report
-                ' False, as does an empty list.
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
