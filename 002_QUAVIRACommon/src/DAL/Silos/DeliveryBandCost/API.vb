@@ -26,9 +26,9 @@ Public Class API
 
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			' Returns True only when exactly one cached item carries this ID. IDs are the Ticks
-			' value taken when the fetch started.
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			' IDs are the Ticks value taken when the fetch started.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
