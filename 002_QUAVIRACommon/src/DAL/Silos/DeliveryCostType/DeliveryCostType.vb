@@ -18,11 +18,11 @@ Namespace DAL.Silos.DeliveryCostType
         Friend Property CacheName As String = "DeliveryCostType"
 
         ''' <summary>
-        ''' True only when exactly one cached entry carries this ID.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
