@@ -19,8 +19,9 @@ Namespace DAL.Silos.DeliveryItemCost
 
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one cached entry carries this ID.
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
