@@ -22,8 +22,7 @@ Public Class API
     Friend Property CacheName As String = "DeliveryMethod"
 
     ''' <summary>
-    ''' True only when exactly one cached entry has this id, so both no match and duplicates give
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 
@@ -31,7 +30,7 @@ Public Class API
 
             Dim items = From item In CacheItemList Where item.CacheItemID = id
 
-            Return items.Count = 1
+            Return items.Any()
 
         End Get
 
@@ -108,8 +107,8 @@ Public Class API
             ' cached entry matched and item is still the new one.
             If item.MasterData Is Nothing Then
 
-                ' Clock ticks serve as the cache id, so two misses within one tick get the same id
-                ' and CacheExists then reports False for it.
+                ' Clock ticks serve as the cache id, so two misses within one tick get the same id,
+                ' and CacheExists still reports True for it.
                 item.CacheItemID = Date.Now.Ticks
                 ' The same key, 17420, selects the timeout, the expiry and the row limit for this
                 ' fetch.
