@@ -12,11 +12,11 @@ Namespace DAL.Silos.DeliveryMethod_List
     Friend property CacheName As String = "DeliveryMethod_List"
 
     ''' <summary>
-    ''' True only when exactly one cached entry has this ID. Two entries sharing an ID give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public readonly Property CacheExists( Byval id As Long ) As Boolean
       Get
-        Return CacheItemList.Where( Function( item ) item.CacheItemID = id ).Count = 1
+        Return CacheItemList.Where( Function( item ) item.CacheItemID = id ).Any()
       End Get
     End Property
 
