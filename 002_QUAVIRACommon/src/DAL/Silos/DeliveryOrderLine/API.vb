@@ -15,11 +15,11 @@ Namespace DAL.Silos.DeliveryOrderLine
     Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
     Friend Property CacheName As String = "DeliveryOrderLine"
     ''' <summary>
-    ''' True only when exactly one cached item has the ID; none or a duplicate gives False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
