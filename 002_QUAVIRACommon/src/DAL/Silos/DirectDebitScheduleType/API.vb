@@ -142,11 +142,11 @@ Namespace DAL.Silos.DirectDebitScheduleType
 
 #Region "Indexers"
         ''' <summary>
-        ''' True only when exactly one cached item has this ID; none or duplicates give False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region
