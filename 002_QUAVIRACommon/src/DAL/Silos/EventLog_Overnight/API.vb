@@ -23,12 +23,11 @@ Namespace DAL.Silos.EventLog_Overnight
         End Sub
 
         ''' <summary>
-        ''' True only when exactly one cached item has this id; two items sharing an id report
-        ''' False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return (CacheItemList.AsEnumerable.Count(Function(item) item.CacheItemID = id) = 1)
+                Return (CacheItemList.AsEnumerable.Any(Function(item) item.CacheItemID = id))
             End Get
         End Property
 
