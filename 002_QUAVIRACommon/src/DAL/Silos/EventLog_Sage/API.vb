@@ -20,11 +20,11 @@ Namespace DAL.Silos.EventLog_Sage
         End Sub
 
         ''' <summary>
-        ''' Needs exactly one match; duplicate ids report False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return (CacheItemList.AsEnumerable.Count(Function(item) item.CacheItemID = id) = 1)
+                Return (CacheItemList.AsEnumerable.Any(Function(item) item.CacheItemID = id))
             End Get
         End Property
 
@@ -57,8 +57,8 @@ Namespace DAL.Silos.EventLog_Sage
                     Exit For
                 Next
                 If processrslt.MasterData Is Nothing Then
-                    ' Ticks serve as the id; two loads in the same tick would share one, which
-                    ' CacheExists then reports as False.
+                    ' Ticks serve as the id; two loads in the same tick would share one, and
+                    ' CacheExists still reports True for it.
                     processrslt.CacheItemID = DateTime.Now.Ticks
                     processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15527)
                     processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15527)
