@@ -20,7 +20,7 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
 
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return (CacheItemList.AsEnumerable.Count(Function(item) item.CacheItemID = id) = 1)
+                Return (CacheItemList.AsEnumerable.Any(Function(item) item.CacheItemID = id))
             End Get
         End Property
 
