@@ -12,11 +12,11 @@ Public Class API
     Friend Property CacheName As String = "HourOfDay"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID; none or a duplicate both give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Count = 1
+            Return (From item As CacheItem In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
