@@ -13,8 +13,8 @@ Namespace DAL.Silos.Location
 
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        ' True only when exactly one item has this id; none or duplicates give False.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
