@@ -19,12 +19,12 @@ Namespace DAL.Silos.Location_ByBondedPickListType
         Friend Property CacheName As String = "Location_ByBondedPickListType"
 
         ''' <summary>
-        ''' True only when exactly one cached item carries this id.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         ReadOnly Property CacheExists(id As Long) As Boolean
             Get
 
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
 
             End Get
         End Property
