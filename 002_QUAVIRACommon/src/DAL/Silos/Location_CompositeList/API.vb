@@ -19,13 +19,13 @@ Namespace DAL.Silos.Location_CompositeList
     End Sub
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. IDs are the Date.Now ticks taken when
-    ''' the item was fetched.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+    ''' the Date.Now ticks taken when the item was fetched.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
         Return (From item As CacheItem In CacheItemList
-                Where item.CacheItemID = id).Count = 1
+                Where item.CacheItemID = id).Any()
       End Get
     End Property
 
