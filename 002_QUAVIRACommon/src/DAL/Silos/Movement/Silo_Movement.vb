@@ -21,7 +21,7 @@ Namespace DAL.Silos.Movement
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
         Return (From item In CacheItemList
-            Where item.CacheItemID = id).Count = 1
+            Where item.CacheItemID = id).Any()
       End Get
     End Property
 
