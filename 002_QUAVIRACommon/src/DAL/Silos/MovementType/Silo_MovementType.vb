@@ -20,13 +20,13 @@ Namespace DAL.Silos.MovementType
     Friend Property CacheName As String = "MovementType"
 
     ''' <summary>
-    ''' Returns True only when exactly one cached entry carries this ID. Each entry takes its ID
-    ''' from Date.Now.Ticks when it is loaded.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. Each
+    ''' entry takes its ID from Date.Now.Ticks when it is loaded.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
         Return (From item In CacheItemList
-            Where item.CacheItemID = id).Count = 1
+            Where item.CacheItemID = id).Any()
       End Get
     End Property
 
