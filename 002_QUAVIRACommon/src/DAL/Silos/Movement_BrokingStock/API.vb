@@ -24,9 +24,8 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached entry carries this id; ids are set from
-            ' Date.Now.Ticks when an entry is fetched.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
