@@ -35,12 +35,12 @@ Public Class API
 #End Region 'Constructors
 
   ''' <summary>
-  ''' True only when exactly one entry has this ID. IDs are the tick count taken when the entry was
-  ''' fetched.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+  ''' the tick count taken when the entry was fetched.
   ''' </summary>
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
