@@ -12,8 +12,8 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 
 		Public ReadOnly Property CacheExists(id as Long) As Boolean
 		Get
-			' True only when exactly one cached item has this ID; a duplicate ID gives False.
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 		End Property
 
