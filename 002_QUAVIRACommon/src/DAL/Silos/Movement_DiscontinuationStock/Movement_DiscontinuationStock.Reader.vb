@@ -12,7 +12,7 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 
 		Public ReadOnly Property CacheExists(id as Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 		End Property
 
