@@ -16,7 +16,7 @@ Public Class API
 
   Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
@@ -166,8 +166,8 @@ Public Class API
 
       ' Retrieve from the DB if required.
       If result.MasterData Is Nothing Then
-        ' Ticks serve as the cache id. Two loads in the same tick would share an id, and
-        ' CacheExists would then report False for it.
+        ' Ticks serve as the cache id. Two loads in the same tick would share an id, and CacheExists
+        ' still reports True for it.
         result.CacheItemID = DateTime.Now.Ticks
 
         ' All three settings use the same key; change them together.
