@@ -23,7 +23,7 @@ Public Class API
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
