@@ -25,8 +25,8 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one cached item has this id, so a duplicate id gives False.
-        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return (From item In CacheItemList Where item.CacheItemID = id).Any()
       End Get
     End Property
 
