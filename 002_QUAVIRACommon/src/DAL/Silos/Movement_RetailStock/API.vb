@@ -22,9 +22,8 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            ' True only when exactly one item has this id. No match and duplicate ids both give
-            ' False.
-            Return CacheItemList.Where(Function(c) c.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(c) c.CacheItemID = id).Any()
         End Get
     End Property
 
