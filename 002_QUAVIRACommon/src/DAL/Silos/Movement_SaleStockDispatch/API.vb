@@ -25,12 +25,12 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 		End Sub
 
 		''' <summary>
-		''' True only when exactly one cached item has this id; none or duplicates give False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 
 			Get
-				Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+				Return (From item In CacheItemList Where item.CacheItemID = id).Any()
 			End Get
 		End Property
 
