@@ -25,9 +25,8 @@ Public Class API
 #Region "Indexors"
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one item has this id. No match, or two items created in the
-            ' same tick, both give False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 #End Region
