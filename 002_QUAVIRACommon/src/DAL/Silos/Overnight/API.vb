@@ -24,9 +24,8 @@ Namespace DAL.Silos.Overnight
 
       Default Public ReadOnly Property CacheExists(id As Long) As Boolean
          Get
-            ' True only when exactly one item has this id. No match and duplicates both give
-            ' False; for example, two items with id 7 return False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
          End Get
       End Property
 
