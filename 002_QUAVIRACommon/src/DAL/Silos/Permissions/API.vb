@@ -22,9 +22,8 @@ Public Class API
     ''' <returns>TRUE, if the cached object exists.><param name="id">The request ID.</param></returns>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one entry has this ID. IDs come from Date.Now.Ticks, so IDs
-            ' created in the same tick collide.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
