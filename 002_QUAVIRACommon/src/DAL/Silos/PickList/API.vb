@@ -25,13 +25,12 @@ Namespace DAL.Silos.PickList
         End Sub
 
         ''' <summary>
-        ''' True only when exactly one entry carries this id. No entry, or two entries with the same
-        ''' id, both give False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
                 Dim checkItem = CacheItemList.Where(Function(item) item.CacheItemID = id)
-                Return (checkItem.Count = 1)
+                Return (checkItem.Any())
             End Get
         End Property
 
