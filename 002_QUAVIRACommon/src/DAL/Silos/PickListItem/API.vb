@@ -16,8 +16,8 @@ Public Class API
 
   Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
     Get
-      ' True only when exactly one entry has this ID; two entries sharing an ID also give False.
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
