@@ -30,7 +30,7 @@ Namespace DAL.Silos.PickList_Confirm
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
                 Dim checkItem = CacheItemList.Where(Function(item) item.CacheItemID = id)
-                Return (checkItem.Count = 1)
+                Return (checkItem.Any())
             End Get
         End Property
 
