@@ -9,12 +9,12 @@ Namespace DAL.Silos.Producer_List
     Friend Property CacheName As String = "Producer_List"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID; IDs come from DateTime.Now.Ticks at load
-    ''' time.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs come
+    ''' from DateTime.Now.Ticks at load time.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
