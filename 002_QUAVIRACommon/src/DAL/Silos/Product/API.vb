@@ -23,9 +23,8 @@ Public Class API
 
 	Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
-			' Exactly one match is required, so duplicate CacheItemID values make this report
-			' False.
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
@@ -65,7 +64,7 @@ Public Class API
 			If nci.MasterData Is Nothing Then
 
 				' The ID comes from the clock ticks. Two items created within the same tick would
-				' share an ID and break CacheExists.
+				' share an ID, and CacheExists still reports True for it.
 				nci.CacheItemID = Date.Now.Ticks
 				nci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(103)
 				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(103)
