@@ -21,9 +21,9 @@ Namespace DAL.Silos.ProductCategory
 
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				' True only when exactly one cached item has this ID, so no match and duplicate
-				' IDs both give False.
-				Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return (From item In CacheItemList Where item.CacheItemID = id).Any()
 			End Get
 		End Property
 
@@ -90,7 +90,7 @@ Namespace DAL.Silos.ProductCategory
 				' No cache item found - cache item is not valid or expired or we want to ignore cache, so we need to get the data from the databasse
 				If ci.MasterData Is Nothing Then
 
-					' CacheExists relies on this value being unique across cached items.
+					' CacheExists looks items up by this value.
 					ci.CacheItemID = DateTime.Now.Ticks ' Set unique ID
 					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(5293)
 					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(5293)
