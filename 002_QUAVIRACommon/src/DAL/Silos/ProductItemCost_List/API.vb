@@ -15,8 +15,9 @@ Namespace DAL.Silos.ProductItemCost_List
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one entry has this ID. Duplicates give False.
-                CacheExists = CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                CacheExists = CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
