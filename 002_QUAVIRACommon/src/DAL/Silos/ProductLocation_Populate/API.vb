@@ -13,7 +13,7 @@ Namespace DAL.Silos.ProductLocation_Populate
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                CacheExists = CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                CacheExists = CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
