@@ -36,9 +36,8 @@ Public Class API
     Friend Property CacheName As String = "ProductPriceImport_Delete"
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            ' True only when exactly one cached item has this ID; no match or a duplicate ID both
-            ' give False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
