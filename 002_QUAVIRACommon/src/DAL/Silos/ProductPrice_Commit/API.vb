@@ -18,13 +18,12 @@ Namespace DAL.Silos.ProductPrice_Commit
 
 
     ''' <summary>
-    ''' True only when exactly one cached item has the id, so both no match and a duplicate give
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
         Return (From item As CacheItem In CacheItemList
-                Where item.CacheItemID = id).Count = 1
+                Where item.CacheItemID = id).Any()
       End Get
     End Property
 
