@@ -22,7 +22,7 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
