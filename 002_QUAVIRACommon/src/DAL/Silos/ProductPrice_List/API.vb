@@ -22,8 +22,9 @@ Namespace DAL.Silos.ProductPrice_List
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one cached item has this ID. IDs are the tick count at fill time.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs
+        ' are the tick count at fill time.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
