@@ -22,9 +22,7 @@ Namespace DAL.Silos.ProductSelection
 
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' Count = 1 means two items with the same ID report False. CacheItemID comes from
-                ' Date.Now.Ticks, so two loads in the same tick would share an ID.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
