@@ -25,10 +25,9 @@ Namespace DAL.Silos.ProductSelectionItem
         Private ReadOnly _appDbCredentials As AppDBCredentials
         Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
             Get
-                ' True only when exactly one item carries the id, so no match and a duplicate id
-                ' both give False. Ids are Date.Now.Ticks, so two loads started within the same
-                ' clock tick share one.
-                Return CacheItemList.Where(Function(item) (item.CacheItemID = id)).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) (item.CacheItemID = id)).Any()
             End Get
         End Property
 
