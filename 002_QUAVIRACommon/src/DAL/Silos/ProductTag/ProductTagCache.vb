@@ -26,9 +26,9 @@ Namespace DAL.Silos.ProductTag
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one listed item has this id, so duplicate ids also read
-                ' as not cached. Ids are Date.Now ticks, where one tick is 100 ns.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True. Ids are Date.Now ticks, where one tick is 100 ns.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
