@@ -20,11 +20,11 @@ Public Class API
 	Friend Property CacheName As String = "ProductTagItem"
 
 	''' <summary>
-	''' True only when exactly one entry carries the id. Two entries with the same id give False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
