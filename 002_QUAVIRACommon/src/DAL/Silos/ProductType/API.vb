@@ -17,9 +17,9 @@ Namespace DAL.Silos.ProductType
         Friend Property CacheName As String = "ProductType"
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' Exactly one match counts as existing. Zero matches, or duplicate IDs, give
-                ' False.
-                Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
