@@ -26,9 +26,9 @@ Public Class API
   '******** CHECK RUNTIME CACHE ITEM EXISTS ********
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      ' Indexer form api(id). True only when exactly one item has the ID; none, or a duplicate
-      ' from two loads in the same tick, gives False.
-      Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+      ' Indexer form api(id). True when at least one cached item has this ID, so a duplicated ID
+      ' also gives True.
+      Return (From item In CacheItemList Where item.CacheItemID = id).Any()
     End Get
   End Property
 
