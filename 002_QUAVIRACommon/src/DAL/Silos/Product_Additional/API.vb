@@ -10,9 +10,7 @@ Public Class API
     Friend Property CacheName As String = "Product_Additional"
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' Counts as existing only when exactly one cached item has this ID. Zero matches and
-            ' duplicate entries both give False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
