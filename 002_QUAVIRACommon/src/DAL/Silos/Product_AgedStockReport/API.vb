@@ -15,8 +15,8 @@ Public Class API
 
 	Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
-			' True only for exactly one match; an id held by two items reads as False.
-			Return (From x In CacheItemList Where x.CacheItemID = id).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			Return (From x In CacheItemList Where x.CacheItemID = id).Any()
 		End Get
 	End Property
 
