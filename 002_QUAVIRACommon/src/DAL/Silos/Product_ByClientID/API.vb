@@ -30,7 +30,7 @@ Namespace DAL.Silos.Product_ByClientID
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
                 'Check whether specified cache exists
-                Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
@@ -98,8 +98,7 @@ Namespace DAL.Silos.Product_ByClientID
                 ' cached item matched.
                 If tempCacheItem.MasterData Is Nothing Then
                     ' Ticks are 100-nanosecond units. Two loads in the same tick get the same ID,
-                    ' and CacheExists then returns False for it because it requires exactly one
-                    ' match.
+                    ' and CacheExists still reports True for it.
                     tempCacheItem.CacheItemID = DateTime.Now.Ticks
                     tempCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17777)
                     tempCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17777)
