@@ -8,12 +8,11 @@ Namespace DAL.Silos.Product_BySalesOrder
     Friend Property CacheName As String = "Product_BySalesOrder"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. IDs come from Date.Now.Ticks, so two
-    ''' items created in the same tick make this False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        Return ((From item In CacheItemList Where item.CacheItemID = id).Count = 1)
+        Return ((From item In CacheItemList Where item.CacheItemID = id).Any())
       End Get
     End Property
 
