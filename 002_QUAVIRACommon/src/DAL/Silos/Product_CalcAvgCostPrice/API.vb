@@ -10,7 +10,7 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        Return ((From item In CacheItemList Where item.CacheItemID = id).Count = 1)
+        Return ((From item In CacheItemList Where item.CacheItemID = id).Any())
       End Get
     End Property
 
