@@ -14,9 +14,9 @@ Namespace DAL.Silos.Product_Copy
         Friend Property CacheName As String = "Product_Copy"
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one entry has this ID; no match and duplicate matches
-                ' both give False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
         Public Sub New(appDbCredentials As AppDBCredentials)
