@@ -11,11 +11,11 @@ Public Class API
   Friend Property CacheName As String = "Product_FlagList"
 
   ''' <summary>
-  ''' This is True only when exactly one cached item has the ID; zero or several matches give False.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Default Public ReadOnly Property CacheExists(id As Int64) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
