@@ -17,9 +17,8 @@ Namespace DAL.Silos.Product_Flags
       Friend Property CacheName As String = "Product_Flags"
       Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
          Get
-            ' True only when exactly one cached item has this id, so a duplicated entry reads as
-            ' not cached.
-            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
          End Get
       End Property
 
