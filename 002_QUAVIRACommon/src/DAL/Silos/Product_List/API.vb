@@ -15,9 +15,9 @@ Public Class API
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one cached item has this ID; two items sharing an ID give False.
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
         Return (CacheItemList.Where(Function(item) _
-                                      item.CacheItemID = id).Count = 1)
+                                      item.CacheItemID = id).Any())
       End Get
     End Property
 
