@@ -11,14 +11,13 @@ Namespace DAL.Silos.Product_Search
                    New BlockingCollection(Of CacheItem)
         Friend Property CacheName As String = "Product_Search"
         ''' <summary>
-        ''' This is True only when exactly one item has the ID. IDs come from DateTime.Now.Ticks, so
-        ''' two items made in the same tick make it False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
                 Return CacheItemList.Where(
                    Function(item) item.CacheItemID = id) _
-                       .Count = 1
+                       .Any()
             End Get
         End Property
 
