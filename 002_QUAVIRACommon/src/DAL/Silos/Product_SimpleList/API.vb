@@ -19,12 +19,13 @@ Public Class API
     Friend Property CacheName As String = "Product_SimpleList"
 
     ''' <summary>
-    ''' True only when exactly one cached entry has this ID. IDs are the load time in ticks.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+    ''' the load time in ticks.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
             Return (From item In CacheItemList
-                    Where item.CacheItemID = id).Count() = 1
+                    Where item.CacheItemID = id).Any()
         End Get
     End Property
 
