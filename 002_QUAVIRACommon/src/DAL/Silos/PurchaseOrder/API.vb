@@ -19,12 +19,11 @@ Public Class API
   Friend Property CacheName As String = "PurchaseOrder"
 
   ''' <summary>
-  ''' True only when exactly one item has this ID. Two items loaded in the same tick share an ID,
-  ''' and this then returns False for both.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Public ReadOnly Property CacheExists(id As Int64) As Boolean
     Get
-      Return (From t In CacheItemList Where t.CacheItemID = id).Count = 1
+      Return (From t In CacheItemList Where t.CacheItemID = id).Any()
     End Get
   End Property
 
