@@ -19,13 +19,12 @@ Public Class API
 	Friend Property CacheName As String = "PurchaseOrderCreditLine"
 
 	''' <summary>
-	''' True only when exactly one cached item has this ID. No match gives False, and so do
-	''' duplicates.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
 			Return (From item In CacheItemList
-					Where item.CacheItemID = id).Count = 1
+					Where item.CacheItemID = id).Any()
 		End Get
 	End Property
 
