@@ -12,12 +12,12 @@ Partial Public Class API
     Friend Property CacheName As String = "PurchaseOrderLine"
 
     ''' <summary>
-    ''' True only when exactly one entry carries this ID. IDs are the DateTime.Now ticks taken at
-    ''' fetch time.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+    ''' the DateTime.Now ticks taken at fetch time.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
