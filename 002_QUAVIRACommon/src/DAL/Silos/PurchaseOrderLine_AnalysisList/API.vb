@@ -15,12 +15,12 @@ Public Class API
     Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
     Friend Property CacheName As String = "PurchaseOrderLine_AnalysisList"
     ''' <summary>
-    ''' True only when exactly one cached item has this id. Ids come from DateTime.Now.Ticks at load
-    ''' time.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. Ids come
+    ''' from DateTime.Now.Ticks at load time.
     ''' </summary>
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
