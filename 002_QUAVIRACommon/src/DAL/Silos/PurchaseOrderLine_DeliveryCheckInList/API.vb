@@ -13,9 +13,9 @@ Public Class API
   Private ReadOnly _appDbCredentials As Framework.AppDBCredentials
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      ' True only when exactly one cached item carries this id. Ids are tick counts set when a
-      ' result is first fetched.
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True. Ids are
+      ' tick counts set when a result is first fetched.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
