@@ -20,10 +20,9 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one entry has this id. Two entries stamped in the same tick make
-        ' it False.
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
         Return (From item In CacheItemList _
-                Where (item.CacheItemID = id)).Count = 1
+                Where (item.CacheItemID = id)).Any()
       End Get
     End Property
 
