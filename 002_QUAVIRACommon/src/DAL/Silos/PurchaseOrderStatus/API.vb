@@ -19,7 +19,7 @@ Public Class API
 
   Public ReadOnly Property CacheExists(id As Int64) As Boolean
     Get
-      Return (From t In CacheItemList Where t.CacheItemID = id).Count = 1
+      Return (From t In CacheItemList Where t.CacheItemID = id).Any()
     End Get
   End Property
 
