@@ -30,8 +30,8 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
     ''' <value>True if item exists otherwise False</value>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one item has this id. A duplicated id gives False.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
