@@ -17,9 +17,9 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
     Friend Property CacheName As String = "PurchaseOrder_Confirm"
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' Exactly one match counts as cached, so duplicate entries for an id report False.
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
         Return (From item As CacheItem In CacheItemList
-                Where item.CacheItemID = id).Count = 1
+                Where item.CacheItemID = id).Any()
       End Get
     End Property
 
