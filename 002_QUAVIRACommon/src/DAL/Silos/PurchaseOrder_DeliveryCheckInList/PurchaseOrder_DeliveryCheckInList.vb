@@ -34,9 +34,7 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
         ''' <returns>True if the specified cache item exists; otherwise False</returns>
         Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
             Get
-                ' Returns False when no item has this id, and also when more than one item shares
-                ' it.
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
