@@ -13,9 +13,8 @@ Public Class API
 
     Default ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one entry has this ID; two entries sharing an ID read as
-            ' absent.
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
