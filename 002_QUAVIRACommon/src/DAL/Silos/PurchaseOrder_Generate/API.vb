@@ -137,11 +137,11 @@ Public Class API
 
 #Region " Cache existence indexer "
 	''' <summary>
-	''' True only when exactly one cached item has this ID; duplicates give False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return ((From item In CacheItemList Where item.CacheItemID = id).Count = 1)
+			Return ((From item In CacheItemList Where item.CacheItemID = id).Any())
 		End Get
 	End Property
 #End Region
