@@ -32,12 +32,11 @@ Namespace DAL.Silos.PurchaseOrder_List
 #Region "Methods"
 
 		''' <summary>
-		''' True only when exactly one cached item has this ID. IDs come from Date.Now.Ticks, so two
-		''' loads in the same tick would make this False for both.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 
