@@ -7,12 +7,11 @@ Namespace DAL.Silos.PurchaseOrder_MarkAsSent
 Public Class API
 
     ''' <summary>
-    ''' True only when exactly one cached item has this id, so zero matches and duplicate ids both
-    ''' give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
