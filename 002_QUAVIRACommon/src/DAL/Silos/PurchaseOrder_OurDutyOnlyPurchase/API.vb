@@ -11,7 +11,7 @@ Public Class API
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
