@@ -17,9 +17,8 @@ Public Class API
 
     Public ReadOnly Property CacheExists(id As Int64) As Boolean
         Get
-            ' This is True only when exactly one entry has the id. A duplicated id makes it False,
-            ' just as a missing one does.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
