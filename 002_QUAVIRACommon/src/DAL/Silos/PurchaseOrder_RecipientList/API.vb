@@ -22,9 +22,9 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
         Friend Property CacheName As String = "PurchaseOrder_RecipientList"
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one item has the ID, so a duplicate ID gives False, the
-                ' same as a miss.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
         ''' <summary>
