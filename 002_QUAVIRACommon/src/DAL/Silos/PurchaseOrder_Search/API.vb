@@ -20,12 +20,11 @@ Namespace DAL.Silos.PurchaseOrder_Search
         End Sub
 
         ''' <summary>
-        ''' True only when exactly one cached item has this ID; two items with the same ID also give
-        ''' False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).ToList.Count = 1
+                Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).ToList.Any()
             End Get
         End Property
 
