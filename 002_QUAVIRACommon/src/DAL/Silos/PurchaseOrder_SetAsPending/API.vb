@@ -25,7 +25,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
 
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).ToList.Count = 1
+                Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).ToList.Any()
             End Get
         End Property
 
