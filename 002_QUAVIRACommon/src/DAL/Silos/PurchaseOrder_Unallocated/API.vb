@@ -26,8 +26,8 @@ Public Class API
     REM This property must be referenced before any data reference in the concurrent API
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            ' True only when exactly one cached item carries this id.
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
