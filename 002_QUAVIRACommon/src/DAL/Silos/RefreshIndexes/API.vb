@@ -31,7 +31,7 @@ Public Class API
     REM This property must be referenced before any data reference in the concurrent API
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
 
