@@ -13,9 +13,8 @@ Namespace DAL.Silos.RefreshViews
 #Region " - Cache Repository - "
     Default Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
       Get
-        ' True only when exactly one cached item has this id; if two items share an id, this
-        ' returns False.
-        Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count) = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count) > 0
       End Get
     End Property
     Friend Property CacheItemList As Concurrent.BlockingCollection(Of Framework.CacheItem)
