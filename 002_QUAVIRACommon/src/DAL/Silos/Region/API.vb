@@ -9,7 +9,7 @@ Namespace DAL.Silos.Region
 #Region " - Cache Repository - "
     Default Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
       Get
-        Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count) = 1
+        Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count) > 0
       End Get
     End Property
     Friend Property CacheItemList As Concurrent.BlockingCollection(Of CacheItem)
