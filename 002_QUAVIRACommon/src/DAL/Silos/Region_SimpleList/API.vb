@@ -14,12 +14,11 @@ Namespace DAL.Silos.Region_SimpleList
         Friend Property CacheName As String = "Region_SimpleList"
 
         ''' <summary>
-        ''' True only when exactly one cached item has this id; two items with the same id give
-        ''' False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
