@@ -25,11 +25,11 @@ Public Class API
 #End Region
 
     ''' <summary>
-    ''' This is True only when exactly one entry carries the id, so a duplicate id gives False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Public ReadOnly Property CacheExists(ByVal id As System.Int64) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
 
     End Property
