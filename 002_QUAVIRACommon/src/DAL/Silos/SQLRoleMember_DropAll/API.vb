@@ -24,7 +24,7 @@ Friend Property CacheName As String = "SQLRoleMember_DropAll"
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
     End Property
 
