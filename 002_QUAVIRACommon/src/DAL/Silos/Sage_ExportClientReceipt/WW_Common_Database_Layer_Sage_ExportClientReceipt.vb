@@ -28,9 +28,8 @@ Public Class API
     ''' <remarks></remarks>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' An ID that appears more than once gives False, because the check needs exactly one
-            ' match.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
