@@ -24,9 +24,9 @@ Namespace DAL.Silos.Sage_ExportErrorSupplierInvoice
 		' cache exists?
 		Default Public ReadOnly Property CacheExists(id As Int64) As Boolean
 			Get
-				' True only when exactly one cached item has this ID, so no match or several
-				' matches both give False.
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 		Private _infoMessage As StringBuilder
