@@ -22,7 +22,7 @@ Namespace DAL.Silos.Sage_ExportJournal
 		' cache exists?
 		Default Public ReadOnly Property CacheExists(id As Int64) As Boolean
 			Get
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 
