@@ -21,12 +21,12 @@ Namespace DAL.Silos.Sage_ImportSupplier
         Friend Property CacheName As String = "Sage_ImportSupplier"
 
         ''' <summary>
-        ''' Default property, so api(id) can be used. It is True only when exactly one cached item
-        ''' has the id, so zero or duplicate entries both give False.
+        ''' Default property, so api(id) can be used. True when at least one cached item has this
+        ''' ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Dim exists As Boolean = (From item In Me.CacheItemList Where item.CacheItemID = id).Count = 1
+                Dim exists As Boolean = (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
                 Return exists
             End Get
         End Property
