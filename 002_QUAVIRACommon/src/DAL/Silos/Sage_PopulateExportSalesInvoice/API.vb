@@ -24,8 +24,8 @@ Public Class API
 	' override the default item accesser so we can check if the item exists before asking for it in code (allows us to avoid exceptions raised by missing items (bad for performance))
 	Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			' True only for exactly one match. A duplicated id gives False.
-			Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			Return (From item In CacheItemList Where item.CacheItemID = id).Any()
 		End Get
 	End Property
 #Region "Constructors"
