@@ -17,9 +17,8 @@ Public Class API
     '###----------------------------------------------------------###'
     Default ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached item has this ID; two items sharing an ID make
-            ' this return False.
-            Return CacheItemList.AsEnumerable.Count(Function(c) c.CacheItemID = id) = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.AsEnumerable.Any(Function(c) c.CacheItemID = id)
         End Get
     End Property
     '###----------------------------------------------------------###'
