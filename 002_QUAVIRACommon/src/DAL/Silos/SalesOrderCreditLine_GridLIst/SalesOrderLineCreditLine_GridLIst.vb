@@ -10,9 +10,8 @@ Public Class API
 
 	Public Default ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			' True only when exactly one cached item has this ID; if two items share an ID, this
-			' returns False.
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
