@@ -127,11 +127,11 @@ Public Class API
 	End Function
 
 	''' <summary>
-	''' True only when exactly one item has this id; no match or duplicate entries both give False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Default ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
