@@ -17,10 +17,9 @@ Public Class API
 
 	Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
-			' True only when exactly one cached item has this id, so both a missing id and a
-			' duplicated id give False.
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
 			Return (From item In CacheItemList
-				Where item.CacheItemID = id).Count = 1
+				Where item.CacheItemID = id).Any()
 		End Get
 	End Property
 
