@@ -20,7 +20,7 @@ Public Class API
 	Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
 			Return (From item In CacheItemList
-				Where item.CacheItemID = id).Count = 1
+				Where item.CacheItemID = id).Any()
 		End Get
 	End Property
 
