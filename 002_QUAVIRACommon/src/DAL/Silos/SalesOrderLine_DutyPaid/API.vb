@@ -14,7 +14,7 @@ Public Class API
 	Friend Property CacheName As String = "SalesOrderLine_DutyPaid"
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
