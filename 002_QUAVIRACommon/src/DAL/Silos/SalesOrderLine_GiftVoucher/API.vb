@@ -7,12 +7,12 @@ Public Class API
   Friend Property CacheName As String
 
   ''' <summary>
-  ''' Default property, so api(id) runs this check. It is True only when exactly one cached item has
-  ''' the id; none or a duplicate both give False.
+  ''' Default property, so api(id) runs this check. True when at least one cached item has this ID,
+  ''' so a duplicated ID also gives True.
   ''' </summary>
   Default Public ReadOnly Property CacheExists(id As Int64) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
