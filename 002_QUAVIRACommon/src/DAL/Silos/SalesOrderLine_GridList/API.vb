@@ -143,9 +143,8 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one item has this ID. Two loads in the same tick would share
-            ' an ID and make this False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
