@@ -7,12 +7,11 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
     Friend Property CacheName As String = "SalesOrderLine_PendingList"
 
     ''' <summary>
-    ''' True only when exactly one entry has this ID. IDs are load-time ticks, so duplicates make
-    ''' this False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
