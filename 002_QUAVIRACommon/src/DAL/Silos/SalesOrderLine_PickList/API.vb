@@ -18,11 +18,11 @@ Public Class API
     Friend Property CacheName As String = "SalesOrderLine_PickList"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this id; duplicates report false.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+            Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
         End Get
     End Property
 
