@@ -22,9 +22,8 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached item carries the id. No match or a duplicate id
-            ' gives False.
-            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
