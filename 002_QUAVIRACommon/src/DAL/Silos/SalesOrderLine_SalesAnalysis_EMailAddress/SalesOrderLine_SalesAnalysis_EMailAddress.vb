@@ -16,13 +16,12 @@ Public Class API
 	Friend Property CacheItemList As New BlockingCollection(Of CacheItem)
 	Friend Property CacheName As String = "SalesOrderLine_SalesAnalysis_EMailAddress"
 	''' <summary>
-	''' True only when exactly one entry has this id. IDs come from Date.Now.Ticks, so two entries
-	''' made in the same tick would make this return False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
 			Dim _x = Aggregate item In CacheItemList Where item.CacheItemID = id Into Count()
-			Return _x = 1
+			Return _x > 0
 		End Get
 	End Property
 	Public Sub New(appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
