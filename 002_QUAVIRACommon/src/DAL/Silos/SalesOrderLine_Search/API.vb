@@ -10,12 +10,11 @@ Namespace DAL.Silos.SalesOrderLine_Search
         Friend Property CacheName As String = "SalesOrderLine_Search"
 
         ''' <summary>
-        ''' True only when exactly one entry has this id. Ids are creation ticks, so two entries
-        ''' made in the same tick would make this false.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
