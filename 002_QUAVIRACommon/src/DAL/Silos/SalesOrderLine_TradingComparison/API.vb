@@ -37,9 +37,8 @@ Public Class API
 
     Default ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one entry has this ID; IDs come from clock ticks, so two
-            ' entries made in the same tick both report False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
