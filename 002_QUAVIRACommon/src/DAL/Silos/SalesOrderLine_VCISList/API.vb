@@ -8,12 +8,12 @@ Public Class API
     Friend Property CacheItemList As New System.Collections.Concurrent.BlockingCollection(Of CacheItem)()
     Friend Property CacheName As String = "SalesOrderLine_VCISList"
     ''' <summary>
-    ''' True only when exactly one cached item carries this ID. IDs are taken from
-    ''' DateTime.Now.Ticks when the data is fetched.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+    ''' taken from DateTime.Now.Ticks when the data is fetched.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+            Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
         End Get
     End Property
     Public Sub New(appDbCredentials As Framework.AppDBCredentials)
