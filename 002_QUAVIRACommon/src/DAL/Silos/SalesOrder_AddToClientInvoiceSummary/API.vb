@@ -22,12 +22,11 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
     Friend Property CacheName As String = "SalesOrder_AddToClientInvoiceSummary"
 
     ''' <summary>
-    ''' This is True only when exactly one cached item has this ID. Both no match and duplicate
-    ''' matches give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
