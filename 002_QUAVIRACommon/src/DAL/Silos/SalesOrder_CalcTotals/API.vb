@@ -28,10 +28,10 @@ Public Class API
 
     Public ReadOnly Property CacheExists(id As Int64) As Boolean
         Get
-            ' True only when exactly one entry has this id, so a duplicated id reports False.
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
             Return (From item In CacheItemList
                     Where item.CacheItemID = id
-                    ).Count = 1
+                    ).Any()
         End Get
     End Property
 
