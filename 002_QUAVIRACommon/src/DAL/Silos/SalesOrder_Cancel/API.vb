@@ -17,7 +17,7 @@ Public Class API
     Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID; none, or duplicates, give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(ByVal id As Int64) As Boolean
 
@@ -26,7 +26,7 @@ Public Class API
             Return (
                 From item As CacheItem In CacheItemList
                 Where item.CacheItemID = id
-                ).Count = 1
+                ).Any()
 
         End Get
 
