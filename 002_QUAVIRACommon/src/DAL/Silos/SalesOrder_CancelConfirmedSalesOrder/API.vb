@@ -19,11 +19,11 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
         Friend Property CacheName As String = "SalesOrder_CancelConfirmedSalesOrder"
 
         ''' <summary>
-        ''' True only when exactly one cached item has the id; none or duplicates both give False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
