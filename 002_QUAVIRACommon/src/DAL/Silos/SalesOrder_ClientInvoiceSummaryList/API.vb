@@ -21,9 +21,8 @@ Public Class API
 
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      ' This is true only when exactly one item has the id. IDs come from clock ticks, so two
-      ' loads in the same tick would make it report False.
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
