@@ -17,12 +17,11 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
     Friend Property CacheItemList As BlockingCollection(Of CacheItem)
     Friend Property CacheName As String
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. Two items with the same ID also give
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        Return (From item In CacheItemList Where item.CacheItemID = id).Any()
       End Get
     End Property
     Sub New(appDbCredentials As AppDBCredentials)
