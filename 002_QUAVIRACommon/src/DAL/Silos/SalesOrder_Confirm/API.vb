@@ -19,7 +19,7 @@ Namespace DAL.Silos.SalesOrder_Confirm
     Friend Property CacheName As String
     Default ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        Return (From item In CacheItemList Where item.CacheItemID = id).Any()
       End Get
     End Property
     Sub New(appDbCredentials As AppDBCredentials)
