@@ -16,12 +16,11 @@ Public Class API
 	Friend Property CacheName As String = "SalesOrder_Delivery"
 
 	''' <summary>
-	''' True only when exactly one cached item has this ID. No match and a duplicate ID both give
-	''' False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Public ReadOnly Property CacheExists(id As Int64) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Any()
 		End Get
 	End Property
 
