@@ -17,12 +17,12 @@ Public Class API
     Friend Property CacheName As String
 
     ''' <summary>
-    ''' This is true only when exactly one cached item has the id. No match and a duplicate both
-    ''' give False. Each call scans the whole list.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. Each
+    ''' call scans the whole list.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
