@@ -27,9 +27,8 @@ Namespace DAL.Silos.SalesOrder_DispatchList
 
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' True only when exactly one cached item has this ID. No match or a duplicate ID gives
-        ' False.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
