@@ -24,11 +24,11 @@ Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New Blocking
 Friend Property CacheName As String = "SalesOrder_Editor"
 
 ''' <summary>
-''' True only when exactly one cached item carries this ID, so a duplicated ID reads as not cached.
+''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 ''' </summary>
 Default Public Overloads ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
 End Property
 
