@@ -18,15 +18,14 @@ Public Class API
     End Sub
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. No match gives False, and so does a
-    ''' duplicated entry, since a count of 2 fails the test.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
             Dim iCount = (From item As CacheItem In CacheItemList
                          Where item.CacheItemID = id
                          Select item).Count
-            Return iCount = 1
+            Return iCount > 0
         End Get
     End Property
 
