@@ -14,7 +14,7 @@ Private ReadOnly _appDbCredentials As AppDBCredentials
 	Friend Property CacheName As String = "SalesOrder_InvoiceReport"
 Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 	Get
-		Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 	End Get
 End Property
 Public Sub New(ByVal appDbCredentials As AppDBCredentials)
