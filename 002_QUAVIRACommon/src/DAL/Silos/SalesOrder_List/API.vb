@@ -14,8 +14,8 @@ Private ReadOnly _appDbCredentials As AppDBCredentials
 	Friend Property CacheName As String = "SalesOrder_List"
 Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 	Get
-		' True only when exactly one entry has this ID.
-		Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+		' True when at least one cached item has this ID, so a duplicated ID also gives True.
+		Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 	End Get
 End Property
 Public Sub New(ByVal appDbCredentials As AppDBCredentials)
