@@ -104,12 +104,11 @@ Namespace DAL.Silos.SalesOrder_ReOpen
         Friend Property CacheName As String = "SalesOrder_ReOpen"
 
         ''' <summary>
-        ''' True only when exactly one cached item has this id. An id that is absent, or present
-        ''' more than once, gives False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
