@@ -79,7 +79,7 @@ Public Class API
     ''' <remarks>Enables cachable messaging in worker</remarks>
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count() = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 #End Region
