@@ -17,12 +17,12 @@ Public Class API
 Friend Property CacheName As String = "SalesOrder_Unallocated"
 
     ''' <summary>
-    ''' True only when exactly one cached entry carries this ID. IDs are taken from Date.Now.Ticks
-    ''' at fill time.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs are
+    ''' taken from Date.Now.Ticks at fill time.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
     End Property
 
