@@ -17,11 +17,12 @@ Public Class API
 Friend Property CacheName As String = "ServerEdition"
 
     ''' <summary>
-    ''' True only when exactly one cached entry has this ID. The ID is set from Date.Now.Ticks.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True. The ID
+    ''' is set from Date.Now.Ticks.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
     End Property
 
