@@ -25,8 +25,8 @@ Namespace DAL.Silos.StockLocation
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
         Dim c = CacheItemList.Where(Function(item) item.CacheItemID = id).Count
-        ' True only when exactly one cached item has this ID.
-        Return c = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return c > 0
       End Get
     End Property
 
