@@ -29,9 +29,9 @@ Namespace DAL.Silos.StockTake
 
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				' True only when exactly one entry carries the ID; no entry, or more than one,
-				' gives False.
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 #End Region
