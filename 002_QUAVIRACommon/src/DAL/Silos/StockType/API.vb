@@ -20,11 +20,11 @@ Public Class API
   Friend Property CacheName As String = "StockType"
 
   ''' <summary>
-  ''' True only when exactly one cached entry has this ID; none or several give False.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Default Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
     End Get
   End Property
 
