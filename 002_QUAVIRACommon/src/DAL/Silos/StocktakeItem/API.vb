@@ -19,11 +19,11 @@ Namespace DAL.Silos.StocktakeItem
         Friend Property CacheName As String = "StocktakeItem"
 
         ''' <summary>
-        ''' True only when exactly one cached item has this id, so duplicates also give False.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
