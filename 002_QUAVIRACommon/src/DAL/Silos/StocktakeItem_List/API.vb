@@ -22,9 +22,9 @@ Namespace DAL.Silos.StocktakeItem_List
 
         Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only when exactly one cached item has this ID. No item gives False, and so
-                ' do two items that share the same Ticks value.
-                Return CacheItemList.Where(Function(item) (item.CacheItemID = id)).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) (item.CacheItemID = id)).Any()
             End Get
         End Property
 
