@@ -21,12 +21,11 @@ Namespace DAL.Silos.StocktakeItem_Totals
     Friend Property CacheName As String = "StocktakeItem_Totals"
 
     ''' <summary>
-    ''' True only when exactly one cached item has this ID. IDs come from load-time ticks, so two
-    ''' loads in the same tick make this False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
