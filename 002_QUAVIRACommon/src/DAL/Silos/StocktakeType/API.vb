@@ -13,8 +13,8 @@ Public Class API
 
 	Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 		Get
-			' Returns True only for exactly one match, so a duplicated ID gives False.
-			Return (From item In Me.CacheItemList Where (item.CacheItemID = id)).Count = 1
+			' True when at least one cached item has this ID, so a duplicated ID also gives True.
+			Return (From item In Me.CacheItemList Where (item.CacheItemID = id)).Any()
 		End Get
 	End Property
 
