@@ -22,9 +22,9 @@ Namespace DAL.Silos.SupplierInvoice
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one item has this id; no match or two items sharing a
-                ' tick both give False.
-                Return (From i As QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem In Me.CacheItemList Where i.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (From i As QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem In Me.CacheItemList Where i.CacheItemID = id).Any()
             End Get
         End Property
 
