@@ -18,12 +18,11 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 		Friend Property CacheName As String = "SupplierInvoiceReconciliation"
 
 		''' <summary>
-		''' True only when exactly one item has this ID. IDs are fetch-time ticks, so two items from
-		''' the same tick give False.
+		''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 		''' </summary>
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				Return Me.CacheItemList.Where(Function([item]) [item].CacheItemID = id).Count = 1
+				Return Me.CacheItemList.Where(Function([item]) [item].CacheItemID = id).Any()
 			End Get
 		End Property
 
