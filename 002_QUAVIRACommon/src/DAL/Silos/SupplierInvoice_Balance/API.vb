@@ -16,11 +16,11 @@ Public Class API
   Friend Property CacheName As String = "SupplierInvoice_Balance"
 
   ''' <summary>
-  ''' True only when exactly one cached item has this id. Duplicate ids also give False.
+  ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
   ''' </summary>
   Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-      Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+      Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Any()
     End Get
   End Property
 
