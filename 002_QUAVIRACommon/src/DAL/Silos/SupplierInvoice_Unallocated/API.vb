@@ -18,9 +18,9 @@ Public Class API
 
   Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-      ' This is True only when exactly one cached item has the ID. IDs come from
-      ' DateTime.Now.Ticks.
-      Return (From item In Me.CacheItemList Where item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True. IDs come
+      ' from DateTime.Now.Ticks.
+      Return (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
     End Get
   End Property
 
