@@ -22,9 +22,9 @@ Namespace DAL.Silos.SupplierPrice
 
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' This is True only when exactly one entry carries the ID. If two entries were
-                ' stamped in the same tick, both report False.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
