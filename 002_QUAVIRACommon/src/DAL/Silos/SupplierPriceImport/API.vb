@@ -15,8 +15,8 @@ Partial Public Class API
 
   Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
     Get
-      ' This is True only when exactly one cached item has the ID.
-      Return (From item In Me.CacheItemList Where item.CacheItemID = id).Count = 1
+      ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+      Return (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
     End Get
   End Property
 
