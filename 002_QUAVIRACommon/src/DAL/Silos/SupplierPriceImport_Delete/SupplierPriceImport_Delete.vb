@@ -26,7 +26,7 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
