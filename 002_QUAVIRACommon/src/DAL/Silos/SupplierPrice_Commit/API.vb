@@ -16,8 +16,9 @@ Namespace DAL.Silos.SupplierPrice_Commit
 
         Default Public ReadOnly Property CacheExists(id As Long) As Boolean
             Get
-                ' True only for exactly one match. Duplicate IDs give False, as does no match.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 
