@@ -17,11 +17,11 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
     Friend Property CacheName As String
 
     ''' <summary>
-    ''' True only when exactly one cached entry carries this ID.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
