@@ -19,9 +19,9 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
         Friend Property CacheName As String = "SupplierPrice_SimpleList"
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' True only when exactly one cached item has this ID. No match and duplicate IDs
-                ' both give False.
-                Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True.
+                Return (From item In CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 
