@@ -24,12 +24,12 @@ Namespace DAL.Silos.SupplierPrice_Update
 #Region " Cache functions "
 
         ''' <summary>
-        ''' True only when exactly one cached item has this ID.
+        ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
         ''' </summary>
         Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
                 Return (From item As QUAVIRA.Common.DAL.Framework.CacheItem In Me.CacheItemList
-                        Where item.CacheItemID = id).Count = 1
+                        Where item.CacheItemID = id).Any()
             End Get
         End Property
 
