@@ -18,8 +18,7 @@ Public Class API
     Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
     Friend Property CacheName As String = "SupplierPrice_ValidImport"
     ''' <summary>
-    ''' True only when exactly one cached item has this ID; no match or a duplicate ID both return
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
@@ -27,7 +26,7 @@ Public Class API
 
             Dim itemCount As Integer = cacheItems.Count
 
-            If itemCount = 1 Then
+            If itemCount > 0 Then
                 Return True
             Else
                 Return False
