@@ -27,10 +27,9 @@ Namespace DAL.Silos.SupplierQuote
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' This is True only when exactly one item carries the id. Both zero items and
-                ' duplicated ids give False. Ids come from DateTime.Now.Ticks when an item is
-                ' created.
-                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+                ' True when at least one cached item has this ID, so a duplicated ID also gives
+                ' True. Ids come from DateTime.Now.Ticks when an item is created.
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region
