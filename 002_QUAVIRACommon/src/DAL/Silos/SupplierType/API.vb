@@ -8,11 +8,11 @@ Public Class API
     Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
     Friend Property CacheName As String = "SupplierType"
     ''' <summary>
-    ''' True only when exactly one cached item has this ID, so a duplicate ID also gives False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
