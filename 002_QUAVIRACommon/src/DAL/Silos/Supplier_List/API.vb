@@ -23,13 +23,12 @@ Namespace DAL.Silos.Supplier_List
     End Sub
 
     ''' <summary>
-    ''' True only when exactly one cached item has this id; two items with the same id also give
-    ''' False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     ReadOnly Property CacheExists(id As Long) As Boolean
       Get
         Dim itemCount As Integer = CacheItemList.Where(Function(item) item.CacheItemID = id).Count()
-        Return itemCount = 1
+        Return itemCount > 0
       End Get
     End Property
 
