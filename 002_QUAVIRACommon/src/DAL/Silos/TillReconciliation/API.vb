@@ -25,12 +25,12 @@ Namespace DAL.Silos.TillReconciliation
 
 #Region " CacheExists "
     ''' <summary>
-    ''' Default property, so api(id) reads it. True only when exactly one entry has this ID, and IDs
-    ''' are taken from DateTime.Now.Ticks.
+    ''' Default property, so api(id) reads it. True when at least one cached item has this ID, so a
+    ''' duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        Return (From item In CacheItemList Where item.CacheItemID = id).Any()
       End Get
     End Property
 #End Region
