@@ -25,7 +25,7 @@ Namespace DAL.Silos.TillReconciliation_Add
 #Region " CacheExists "
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+        Return (From item In CacheItemList Where item.CacheItemID = id).Any()
       End Get
     End Property
 #End Region
