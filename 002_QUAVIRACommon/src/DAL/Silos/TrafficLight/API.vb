@@ -9,9 +9,9 @@ Namespace DAL.Silos.TrafficLight
 		Friend Property CacheName As String = "TrafficLight"
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				' True only when exactly one cached item has this id, so duplicate ids report
-				' False.
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				' True when at least one cached item has this ID, so a duplicated ID also gives
+				' True.
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 		Public Sub New(appDbCredentials As AppDBCredentials)
