@@ -9,7 +9,7 @@ Namespace DAL.Silos.TwoFactorDevice
 		Friend Property CacheName As String = "TwoFactorDevice"
 		Default Public ReadOnly Property CacheExists(id As Long) As Boolean
 			Get
-				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+				Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
 			End Get
 		End Property
 		Public Sub New(appDbCredentials As AppDBCredentials)
