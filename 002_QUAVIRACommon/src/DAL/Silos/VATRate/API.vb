@@ -25,8 +25,7 @@ Public Class API
   ''' <value> True if an item with the given ID exists in the cache, otherwise False. </value>
   Public ReadOnly Property CacheExists(id As Long) As Boolean
     Get
-      ' An ID present more than once also gives False.
-      Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+      Return (From item In CacheItemList Where item.CacheItemID = id).Any()
     End Get
   End Property
 
@@ -102,7 +101,7 @@ Public Class API
 #Region " Set DAL-Related Cache Item Properties "
 
         ' Ticks serve as the ID. Two fetches in the same tick would share an ID, and CacheExists
-        ' then returns False because it requires exactly one match.
+        ' still reports True for it.
         cacheItem.CacheItemID = Date.Now.Ticks
         cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(168)
         cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(168)
