@@ -17,7 +17,7 @@ Public Class API
     Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
         Get
             ' False when no item has the ID and also when two items share it.
-            Return (CacheItemList.Where(Function(item) item.CacheItemID = id)).Count = 1
+            Return (CacheItemList.Where(Function(item) item.CacheItemID = id)).Any()
         End Get
     End Property
     Sub New(ByVal appDbCredentials As QUAVIRA.Common.DAL.Framework.AppDBCredentials)
