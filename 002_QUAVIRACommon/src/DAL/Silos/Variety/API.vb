@@ -16,9 +16,8 @@ Public Class API
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' Returns True only when exactly one cached item has this ID. Two items sharing an ID
-            ' also give False.
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
@@ -64,8 +63,8 @@ Public Class API
             ' cache hit.
             If newCacheItem.MasterData Is Nothing Then
 
-                ' Ticks serve as a unique ID. Two items created in the same tick would share an
-                ' ID, and CacheExists would then report False for it.
+                ' Ticks serve as a unique ID. Two items created in the same tick would share an ID,
+                ' and CacheExists still reports True for it.
                 newCacheItem.CacheItemID = Date.Now.Ticks
                 newCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(167)
                 newCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(167)
