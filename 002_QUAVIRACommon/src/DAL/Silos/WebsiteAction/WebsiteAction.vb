@@ -19,8 +19,7 @@ Namespace DAL.Silos.WebsiteAction
 
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' Two items built in the same clock tick share an ID, and this then returns False.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
