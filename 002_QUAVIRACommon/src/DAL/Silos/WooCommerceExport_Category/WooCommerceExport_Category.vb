@@ -66,11 +66,10 @@ Public Class API
 	Friend Property CacheName As String
 	
 	''' <summary>
-	''' Exactly one cached entry must carry the id; zero or duplicate ids return False.
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Any()
 		End Get
 	End Property
 	
