@@ -13,7 +13,7 @@ Public Class API
 	
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item As DAL.Framework.CacheItem) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item As DAL.Framework.CacheItem) item.CacheItemID = id).Any()
 		End Get
 	End Property
 	
