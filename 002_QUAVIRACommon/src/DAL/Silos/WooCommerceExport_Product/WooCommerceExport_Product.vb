@@ -39,9 +39,8 @@ Public Class API
     Friend Property CacheName As String = "WooCommerceExport_Product"
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached item has this ID; an absent or duplicated ID gives
-            ' False.
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
     Public Function [Get]() As CacheItem
