@@ -54,11 +54,11 @@ Public Class API
 	Friend Property CacheName As String
 	
 	''' <summary>
-	''' True only when exactly one cached entry has this id; no match or duplicate ids give False.
+	''' True when at least one cached item has this ID, so a duplicated ID also gives True.
 	''' </summary>
 	Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
 		Get
-			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Count = 1
+			Return CacheItemList.Where(Function(item As CacheItem) item.CacheItemID = id).Any()
 		End Get
 	End Property
 	
