@@ -10,10 +10,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
     Friend Property CacheName As String = "WooCommerceExport_ProductBySKU"
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
-        ' True only when exactly one cached item carries this ID; zero or duplicate matches both
-        ' give False.
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
         Return CacheItemList _
-                  .Where(Function(item) item.CacheItemID = id).Count = 1
+                  .Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
     Sub New(ByVal appDbCredentials As AppDBCredentials)
