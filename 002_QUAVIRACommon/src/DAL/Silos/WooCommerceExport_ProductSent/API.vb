@@ -17,7 +17,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
     Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
       Get
         Return CacheItemList _
-                  .Where(Function(item) item.CacheItemID = id).Count = 1
+                  .Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
     Sub New(ByVal appDbCredentials As AppDBCredentials)
