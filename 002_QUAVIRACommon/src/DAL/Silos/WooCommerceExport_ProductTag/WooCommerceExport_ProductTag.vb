@@ -25,9 +25,8 @@ Public Class API
     Friend Property CacheName As String = "WooCommerceExport_ProductTag"
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            ' True only when exactly one cached item has this ID; no match and a duplicate both
-            ' give False.
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
     Public Function [Get](Optional ExportProductID As Integer? = Nothing) As CacheItem
@@ -64,8 +63,8 @@ Public Class API
             '    If the required cache object does not exist then
             '    Create a new object
             If _Item.MasterData Is Nothing Then
-                ' IDs are clock ticks of 100 ns, so two items built within one tick share an ID
-                ' and CacheExists then reports False for it.
+                ' IDs are clock ticks of 100 ns, so two items built within one tick share an ID, and
+                ' CacheExists still reports True for it.
                 _Item.CacheItemID = Date.Now.Ticks
                 _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18155)
                 _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18155)
