@@ -22,7 +22,7 @@ Public Class API
     Friend Property CacheName As String = "WooCommerceExport_Refresh"
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return (From item In CacheItemList Where item.CacheItemID = id).Count = 1
+            Return (From item In CacheItemList Where item.CacheItemID = id).Any()
         End Get
     End Property
     Public Function Execute() As ProcResult
