@@ -129,7 +129,7 @@ Namespace DAL.Silos.WooCommerceExport_Tag
     Friend Property CacheName As String = "WooCommerceExport_Tag"
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
