@@ -94,7 +94,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
     Friend Property CacheName As String = "WooCommerceImport_Category"
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
