@@ -97,8 +97,8 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
     Friend Property CacheName As String = "WooCommerceImport_ClearCategory"
     Public ReadOnly Property CacheExists(id As Long) As Boolean
       Get
-        ' This is true only when exactly one cached item has this ID.
-        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+        ' True when at least one cached item has this ID, so a duplicated ID also gives True.
+        Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
       End Get
     End Property
 
