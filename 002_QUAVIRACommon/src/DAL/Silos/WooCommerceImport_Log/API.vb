@@ -19,11 +19,11 @@ Public Class API
     Friend Property CacheName As String = "WooCommerceImport_Log"
 
     ''' <summary>
-    ''' True only when exactly one item has this ID. Two items sharing an ID report False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     ReadOnly Property CacheExists(id As Long) As Boolean
         Get
-            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+            Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
         End Get
     End Property
 
