@@ -20,8 +20,7 @@ Public Class API
     Friend Property CacheItemList As BlockingCollection(Of CacheItem) = New BlockingCollection(Of CacheItem)
     Friend Property CacheName As String = "WooCommerceImport_LogRetry"
     ''' <summary>
-    ''' True only when exactly one cached entry has this id. No entry and duplicate entries both
-    ''' give False.
+    ''' True when at least one cached item has this ID, so a duplicated ID also gives True.
     ''' </summary>
     Default Public ReadOnly Property CacheExists(id As Long) As Boolean
         Get
@@ -29,7 +28,7 @@ Public Class API
                 From item In CacheItemList
                 Where item.CacheItemID = id)
             Dim i As Integer = items.Count
-            Return i = 1
+            Return i > 0
         End Get
     End Property
     ''' <summary>
