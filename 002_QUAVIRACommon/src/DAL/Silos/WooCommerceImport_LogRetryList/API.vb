@@ -19,7 +19,7 @@ Public Class API
                 From item In CacheItemList
                 Where item.CacheItemID = id)
          Dim i As Integer = items.Count
-         Return i = 1
+         Return i > 0
       End Get
    End Property
     ''' <summary>
