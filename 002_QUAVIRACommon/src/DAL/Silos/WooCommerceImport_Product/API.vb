@@ -16,16 +16,15 @@ Namespace DAL.Silos.WooCommerceImport_Product
 #Region " Cache "
 
         ''' <summary>
-        ''' Holds the cache items for this root. CacheExists treats an id as present only when
-        ''' exactly one entry has it.
+        ''' Holds the cache items for this root. CacheExists treats an id as present when at least
+        ''' one entry has it.
         ''' </summary>
         Friend Property CacheItemList As BlockingCollection(Of Framework.CacheItem) = New BlockingCollection(Of Framework.CacheItem)
         Friend Property CacheName As String = "WooCommerceImport_Product"
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                ' Returns False when two or more entries share the id.
-                Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+                Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
             End Get
         End Property
 
