@@ -16,14 +16,14 @@ Namespace DAL.Silos.WooCommerceImport_Tag
 #Region " Cache "
 
         ''' <summary>
-        ''' Holds the cache items for this root. CacheExists needs exactly one entry per id.
+        ''' Holds the cache items for this root. CacheExists needs at least one entry with the id.
         ''' </summary>
         Friend Property CacheItemList As BlockingCollection(Of Framework.CacheItem) = New BlockingCollection(Of Framework.CacheItem)
         Friend Property CacheName As String = "WooCommerceImport_Tag"
 
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1)
+                Return (CacheItemList.Where(Function(item) item.CacheItemID = id).Any())
             End Get
         End Property
 
