@@ -71,4 +71,18 @@ Public Class CacheTests
         Assert.Equal(1L, result.CacheItemID)
     End Sub
 
+    <Fact>
+    Public Sub AnItemServedFromTheCacheStillExistsWhenAnotherItemHasItsID()
+        ' Two fetches in the same clock tick get the same ID, so both items are cached under it.
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+        Dim silo = dataLayer.PurchaseOrder_StockReturnList
+        silo.CacheItemList.Add(New Common.DAL.Silos.PurchaseOrder_StockReturnList.CacheItem(Nothing, Nothing, Nothing, Nothing, 1) With {.MasterData = New DataTable, .CacheItemID = 7, .CacheExpiryMins = 600})
+        silo.CacheItemList.Add(New Common.DAL.Silos.PurchaseOrder_StockReturnList.CacheItem(Nothing, Nothing, Nothing, Nothing, 2) With {.MasterData = New DataTable, .CacheItemID = 7, .CacheExpiryMins = 600})
+
+        Dim result = silo.Get(SupplierID:=2)
+
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+        Assert.True(silo.CacheExists(result.CacheItemID))
+    End Sub
+
 End Class
