@@ -85,4 +85,14 @@ Public Class CacheTests
         Assert.True(silo.CacheExists(result.CacheItemID))
     End Sub
 
+    <Fact>
+    Public Sub AReportWhoseListFailsThrowsWithTheFailedItem()
+        DataLayerWithCachedConfig(600)
+
+        Dim ex = Assert.Throws(Of Common.Structures.CacheItemException)(Function() New Common.Reports.Supplier.Excel.Report(Nothing, Nothing, Nothing, True))
+
+        Assert.Equal("Supplier_List", ex.CacheItem.RootName)
+        Assert.Contains("Database Server cannot be NULL", ex.CacheItem.ExtendedErrorMessage)
+    End Sub
+
 End Class
