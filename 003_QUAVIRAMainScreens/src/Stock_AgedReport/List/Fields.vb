@@ -274,7 +274,7 @@ Namespace Stock_AgedReport.List
             Grid_Columns.StockQty = New GridColumn(Product_AgedStockReport.Fields.STOCKQTY, ColumnType.Numeric, "Total Stock", 90, , PermissionType.ViewOnly, , , , , , , , "Stock Control", ColumnSummaryType.Sum, "#####,###,###,###,##0.###", , , System.Drawing.ContentAlignment.MiddleRight, , , , "#####,###,###,###,##0.###", "g3")
             ' The "c2" format uses the current culture's currency symbol with two decimals, so the
             ' display depends on the machine's regional settings.
-            Grid_Columns.ItemCostPrice = New GridColumn(Product_AgedStockReport.Fields.ITEMCOSTPRICE, ColumnType.Numeric, "Avg Cost Price", 90, , PermissionType.ViewOnly, , , , , , , , "Stock Control", ColumnSummaryType.Sum, "c2", , , System.Drawing.ContentAlignment.MiddleRight, , , , "c2", "c2")
+            Grid_Columns.ItemCostPrice = New GridColumn(Product_AgedStockReport.Fields.ITEMCOSTPRICE, ColumnType.Numeric, "Avg Cost Price", 90, , PermissionType.ViewOnly, , , , , , , , "Stock Control", ColumnSummaryType.None, "c2", , , System.Drawing.ContentAlignment.MiddleRight, , , , "c2", "c2")
             Grid_Columns.TotalValue = New GridColumn(Product_AgedStockReport.Fields.TOTALVALUE, ColumnType.Numeric, "Total Value", 90, , PermissionType.ViewOnly, , , , , , , , "Stock Control", ColumnSummaryType.Sum, "c2", , , System.Drawing.ContentAlignment.MiddleRight, , , , "c2", "c2")
 
             ' The name is a literal rather than a report field, so this button column carries no
