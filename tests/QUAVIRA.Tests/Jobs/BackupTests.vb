@@ -30,6 +30,24 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub BackupIntoAFolderWithASpaceInItsNameLeavesACompressedBackup()
+            RENNONOR.DataLayer = New AppDBService()
+            Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
+            Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), $"QUAVIRA Backups {Guid.NewGuid():N}")
+            Try
+                Dim info As New List(Of String)
+
+                Dim result = New JobHelper(RENNONOR.DataLayer, RENNONOR.DataLayer.DBConnection.AppDbCredentials, backupFileFolder:=folder).BAKBackup(Sub(m, b) info.Add(m))
+
+                Assert.False(result.IsCriticalError, result.CriticalErrorMessage)
+                Assert.True(New IO.DirectoryInfo(folder).GetFiles("QUAVIRA_*.bak.gz").Any(Function(f) f.Length > 0), String.Join(vbCrLf, info))
+            Finally
+                RENNONOR.DataLayer.CloseConn()
+                If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub ManageBackupsQueuedWithoutParametersKeepsItsRetentionDays()
             RENNONOR.DataLayer = New AppDBService()
             Assert.True(RENNONOR.DataLayer.OpenConn("sqlserver.example", "QUAVIRA", RENNONOR.AppNamespace & "_admin", "Quavira-Admin-1"), RENNONOR.DataLayer.DBConnection.ConnectionError)
