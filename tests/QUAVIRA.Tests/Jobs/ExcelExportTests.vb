@@ -69,6 +69,24 @@ Namespace Jobs
             Assert.False(rows(1).Field(Of Boolean)("IsValid"))
         End Sub
 
+        <Fact>
+        Public Sub ACsvExportKeepsATextWithALineFeedOnItsOwnRow()
+            Dim data As New DataTable
+            data.Columns.Add("CLIENTNAME", GetType(String))
+            data.Columns.Add("DELIVERYPOSTCODE", GetType(String))
+            data.Rows.Add("Hartley Wines" & vbLf & "Cellar door", "YO1 7HH")
+            Dim model As New QUAVIRA.Common.Helpers.CSVExportHelper.Model.CSVExportModel With {.OutputFilename = $"SalesAnalysis_{Guid.NewGuid():N}.csv", .DataSource = data}
+            model.Columns.Add(New QUAVIRA.Common.Helpers.CSVExportHelper.Model.CSVColumn With {.Caption = "Buying Client", .FieldName = "CLIENTNAME"})
+            model.Columns.Add(New QUAVIRA.Common.Helpers.CSVExportHelper.Model.CSVColumn With {.Caption = "Delivery Postcode", .FieldName = "DELIVERYPOSTCODE"})
+            Dim helper As New QUAVIRA.Common.Helpers.CSVExportHelper.CSVExportHelper(model)
+
+            Assert.True(helper.ExportCSVFile(), helper.ErrorMessage)
+            Dim lines = IO.File.ReadAllLines(helper.FileFullName)
+            IO.File.Delete(helper.FileFullName)
+
+            Assert.Equal({"""Buying Client"",""Delivery Postcode""", "=""Hartley Wines Cellar door"",=""YO1 7HH"""}, lines)
+        End Sub
+
     End Class
 
 End Namespace
