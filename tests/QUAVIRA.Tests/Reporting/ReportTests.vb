@@ -104,6 +104,16 @@ Namespace Reporting
         End Sub
 
         <Fact>
+        Public Sub AgedStockTotalRowLeavesTheAverageCostPriceBlank()
+            CultureInfo.CurrentCulture = New CultureInfo("en-GB")
+            Using p As New ExcelPackage(New IO.MemoryStream(New ReportHelper(AgedStock()).GetExcelBytes()))
+                Dim ws = p.Workbook.Worksheets(1)
+                Assert.Equal("Avg Cost Price", ws.Cells(1, 9).Text)
+                Assert.Equal("", ws.Cells(4, 9).Text)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub PdfOfALandscapeReportIsLandscapeWithTheSameTotals()
             CultureInfo.CurrentCulture = New CultureInfo("en-GB")
             Dim pdf = New ReportHelper(AgedStock()).GetPDFBytes()
