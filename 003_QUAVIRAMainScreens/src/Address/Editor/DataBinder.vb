@@ -33,6 +33,7 @@ Public Class DataBinder
       ' Suppresses events so setting values here does not run the TextChanged and
       ' ToggleStateChanged handlers. The flag must be cleared on every exit.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Fields are reset only on first load. Later refreshes keep the AddressID set by a save, so
       ' an address saved once reloads as an existing row.
@@ -75,7 +76,9 @@ Public Class DataBinder
       If .AddressID Is Nothing Then If Not _cfg.IsInitialised Then .IsMainInvoiceAddressCheckBox.IsChecked = False
       If .AddressID IsNot Nothing Then .PostcodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Address.Fields.POSTCODE)
       If .AddressID IsNot Nothing Then .TownTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Address.Fields.TOWN)
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       Me.IsDirty = False
     End With
