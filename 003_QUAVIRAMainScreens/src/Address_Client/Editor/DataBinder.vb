@@ -77,6 +77,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are bound, so change handlers do not react to
             ' loaded data.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' If the screen has been previously initialised then we leave the unchanged controls in an unknown state
             If Not _cfg.IsInitialised Then
@@ -141,7 +142,9 @@ Public Class DataBinder
 
             If .AddressID IsNot Nothing Then .TownTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Address.Fields.TOWN, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             IsDirty = False
 
         End With
