@@ -44,6 +44,7 @@ Public Class DataBinder
 	Public Sub RefreshControls()
 		With _cfg.Fields
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' First load only: blank every control, then take AddressID from the spawn parameters.
 			' Later refreshes keep the current AddressID, which a save may have set.
@@ -121,7 +122,9 @@ Public Class DataBinder
 				.IsClientAddressUpdateCheckBox.IsChecked = True
 			End If
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 			' Controls now match the loaded data.
 			IsDirty = False
 		End With
