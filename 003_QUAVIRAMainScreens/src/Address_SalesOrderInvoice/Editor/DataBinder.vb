@@ -54,6 +54,7 @@ Public Class DataBinder
         ' Stops the field TextChanged and ToggleStateChanged handlers firing while values are
         ' loaded.
         WFSV.IsSuppressEvents = True
+        Try
         ' First load only: blank all fields, then take AddressID from the spawn parameters.
         If Not _cfg.IsInitialised Then
 
@@ -112,6 +113,9 @@ Public Class DataBinder
             End With
 
         End If
+        Finally
+            WFSV.IsSuppressEvents = False
+        End Try
 
     End Sub
 
