@@ -66,6 +66,7 @@ Namespace BondedPickList.Details
 
 				' Setting fields below must not fire change handlers.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				If Not _cfg.IsInitialised Then
 					.BondedPickListID = Nothing
@@ -121,7 +122,9 @@ Namespace BondedPickList.Details
 
 				If .BondedPickListID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.BondedPickList.Fields.NOTES, True)
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' Values just loaded are not user edits.
 				Me.IsDirty = False
@@ -264,6 +267,7 @@ Namespace BondedPickList.Details
 			With _cfg.Fields
 
 				WFSV.IsSuppressEvents = True
+				Try
 
 				If Not _cfg.IsInitialised Then
 					.DBSearchTextFilterTextBox.Value = Nothing
@@ -293,7 +297,9 @@ Namespace BondedPickList.Details
 
 				ProductIDFilterSelector_SetDisplayValue()
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' The Filter button is hidden while the purchase order number is out of range.
 				If _cfg.DataBinder.Filters_IsValid() Then
