@@ -35,6 +35,7 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             If _cfg.IsInitialised = False Then
                 'First time initialising screen
@@ -60,7 +61,9 @@ Public Class DataBinder
                 .BondedStockSubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.PurchaseOrderLine.Fields.BONDEDSTOCKSUBTITLETEXT, True)
             End If
 
+            Finally
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             IsDirty = False
 
@@ -181,6 +184,7 @@ Public Class DataBinder
         With _cfg.Fields
 
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             If _cfg.IsInitialised = False Then
                 'First time initialising screen
@@ -196,7 +200,9 @@ Public Class DataBinder
 
             .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Common.DAL.Silos.Location_SimpleList.Fields.LocationID, Common.DAL.Silos.Location_SimpleList.Fields.LocationName)
 
+            Finally
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filters_IsValid returns True in all cases, so the filter button is always enabled.
             If _cfg.DataBinder.Filters_IsValid() Then
