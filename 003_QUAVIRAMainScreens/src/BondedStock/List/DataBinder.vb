@@ -203,6 +203,7 @@ Namespace BondedStock.List
                 ' Stops filter change handlers from reacting while values are set in code. It is
                 ' turned back on before the filter button state is worked out.
                 IsSuppressEvents = True
+                Try
 
                 ' Reset filter values to default...
                 If Not _cfg.IsInitialised Then
@@ -375,7 +376,9 @@ Namespace BondedStock.List
                 ProductIDFilterSelector_SetDisplayValue()
                 SupplierIDFilterSelector_SetDisplayValue()
 
+                Finally
                 IsSuppressEvents = False
+                End Try
 
                 ' This runs after events are turned back on. Invalid filters hide the filter
                 ' button rather than letting a bad search go to the server.
