@@ -62,6 +62,7 @@ Namespace BondedStock_DutyOnly.Details
             With Me._cfg.Fields
 
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Load the latest data into the item data caches ...
                 If Me._cfg.IsInitialised = False Then
@@ -85,7 +86,9 @@ Namespace BondedStock_DutyOnly.Details
                     .BondedStockSubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.BONDEDSTOCKSUBTITLETEXT, True)
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
 
             End With
