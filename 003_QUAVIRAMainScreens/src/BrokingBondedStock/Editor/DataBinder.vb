@@ -50,6 +50,7 @@ Namespace BrokingBondedStock.Editor
             ' Events stay suppressed while fields are filled in code. Both the abort branch and
             ' the end of the normal branch set this back to False.
             WFSV.IsSuppressEvents = True
+            Try
 
 #Region "Clear if Not initialised"
 
@@ -301,6 +302,9 @@ Namespace BrokingBondedStock.Editor
 
                 f = Nothing
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End Sub
 
         Public Sub SetControlInitialValues()
