@@ -41,6 +41,7 @@ Namespace BrokingBondedStock.List
     Public Sub RefreshMainFilters()
       Dim fields As Fields = _cfg.Fields
       WFSV.IsSuppressEvents = True
+      Try
       If Not _cfg.IsInitialised Then
         fields.LocationIDFilterComboBox.SelectedValue = Nothing
         fields.ClientID = Nothing
@@ -53,7 +54,9 @@ Namespace BrokingBondedStock.List
       If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM)
       fields.LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location_SimpleList.Fields.LOCATIONID, Location_SimpleList.Fields.LOCATIONNAME)
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
     End Sub
 
     ''' <summary>
