@@ -121,6 +121,7 @@ Namespace BrokingStock.List
                 ' Events are suppressed so that setting filter values does not fire the
                 ' TextChanged or SelectedValueChanged handlers.
                 WFSV.IsSuppressEvents = True
+                Try
                 If Not Me._cfg.IsInitialised Then
                     .ClientID = Nothing
                     .LocationIDFilterComboBox.SelectedValue = Nothing
@@ -142,7 +143,9 @@ Namespace BrokingStock.List
 
                 Me.ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The Filter button's enabled state follows Filters_IsValid.
                 If Me._cfg.DataBinder.Filters_IsValid() Then
