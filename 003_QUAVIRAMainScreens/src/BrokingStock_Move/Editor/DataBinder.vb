@@ -65,6 +65,7 @@ Namespace BrokingStock_Move.Editor
 				' It must be switched back on at both exits below: the abort return and the normal
 				' end.
 				WFSV.IsSuppressEvents = True
+				Try
 				' Fields are cleared and the stock ID is taken from the spawn parameters only on
 				' the first load. Later refreshes keep the current ID, which after a successful
 				' save is the value returned by Main_Save.
@@ -162,7 +163,9 @@ Namespace BrokingStock_Move.Editor
 				Else
 					.ToStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.Disabled
 				End If
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				' Filling controls from code does not count as a user edit.
 				IsDirty = False
 			End With
