@@ -37,6 +37,7 @@ Namespace BrokingStock_Remove.Editor
         ' Events stay suppressed while fields are filled in code. Both exit paths below must turn
         ' them back on, or the screen stops reacting.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Only on first load are fields cleared and the id taken from the spawn parameters. Later
         ' refreshes keep the current CurrentStockID, including one set by Main_Save.
@@ -77,7 +78,9 @@ Namespace BrokingStock_Remove.Editor
         If .CurrentStockID IsNot Nothing Then .StockLocationNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Movement_CurrentStock_Editor.Fields.STOCKLOCATIONNAME, True)
         If .CurrentStockID IsNot Nothing Then .StockQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of System.Nullable(Of Decimal))(QUAVIRA.Common.DAL.Silos.Movement_CurrentStock_Editor.Fields.STOCKQTY, True)
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         IsDirty = False
       End With
     End Sub
