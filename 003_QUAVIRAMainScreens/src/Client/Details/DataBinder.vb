@@ -67,6 +67,7 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             '#6A: Screen Defaults
             If Not _cfg.IsInitialised Then
@@ -279,8 +280,10 @@ Public Class DataBinder
 
             If .ClientID IsNot Nothing Then .VATNoTextBox.Value = SCREENDATA.CACHEITEM.GetSingleValue(Of String)(Silos.Client.Fields.VATNO, True)
 
+            Finally
             ' Events are switched back on before IsDirty is cleared.
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filling the controls does not count as a change, so a freshly loaded screen is not
             ' dirty.
