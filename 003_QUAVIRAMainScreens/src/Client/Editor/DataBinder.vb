@@ -33,6 +33,7 @@ Namespace Client.Editor
 			' Events stay suppressed while values are assigned. Both normal exits below switch
 			' suppression back off.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' Only the first load clears the controls. Later refreshes keep what is on screen.
 			If Not _cfg.IsInitialised Then
@@ -115,7 +116,9 @@ Namespace Client.Editor
 
 			End If
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			' Cleared only after every control holds its loaded value.
 			IsDirty = False
