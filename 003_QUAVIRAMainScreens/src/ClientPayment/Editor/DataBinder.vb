@@ -53,6 +53,7 @@ Public Class DataBinder
       ' Events stay suppressed while fields are filled so that handlers do not react. Both exits
       ' below switch them back on.
       WINFSV.IsSuppressEvents = True
+      Try
 
       ' First pass only: every field is cleared, then the receipt id is taken from the spawn
       ' parameters. Later refreshes keep the current id, which a save may have set.
@@ -180,7 +181,9 @@ Public Class DataBinder
         End If
       End If
 
+      Finally
       WINFSV.IsSuppressEvents = False
+      End Try
 
       ' A completed refresh leaves the screen not dirty.
       Me.IsDirty = False
