@@ -29,6 +29,7 @@ Namespace ClientPrice.Editor
 				' Suppresses TextChanged handlers while values are loaded. It must be reset on
 				' every exit, including the abort return below.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only the first load clears the fields. Later refreshes keep the current IDs and
 				' the price text.
@@ -75,7 +76,9 @@ Namespace ClientPrice.Editor
 				End If
 				Me.ProductIDSelector_SetDisplayValue()
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				Me.IsDirty = False
 			End With
 		End Sub
