@@ -60,6 +60,7 @@ Namespace ClientPriceGroup.Editor
 
         'Suppress Events Whilst Setting Bound Values
         WFSV.IsSuppressEvents = True
+        Try
 
         'Reset all controls
         If Not _cfg.IsInitialised Then
@@ -87,8 +88,10 @@ Namespace ClientPriceGroup.Editor
           .ClientPriceGroupNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.ClientPriceGroup.Fields.CLIENTPRICEGROUPNAME)
         End If
 
+        Finally
         'UnSuppress Events Whilst Setting Bound Values
         WFSV.IsSuppressEvents = False
+        End Try
 
         'Set Dirty Flag
         IsDirty = False
