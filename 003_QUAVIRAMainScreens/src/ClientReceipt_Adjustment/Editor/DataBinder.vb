@@ -61,6 +61,7 @@ Namespace ClientReceipt_Adjustment.Editor
                 ' Events stay suppressed while values are set, so the TextChanged and ValueChanged
                 ' handlers do not run. Every normal exit must switch them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' First load: all fields are blanked and then ClientReceiptID is taken from the
                 ' spawn parameters.
@@ -178,7 +179,9 @@ Namespace ClientReceipt_Adjustment.Editor
                     .LocationNameTextBox.Value = RENNONOR.DataLayer.Location.Get(False, False, .LocationID, False).GetSingleValue(Of String)(Common.DAL.Silos.Location.Fields.LOCATIONNAME, True)
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' The values just loaded become the clean baseline.
                 Me.IsDirty = False
             End With
