@@ -29,6 +29,7 @@ Public Sub RefreshControls()
 		' Events stay suppressed while values are set, so change handlers do not fire mid-load.
 		' Every exit path must switch this back off, including the early exit below.
 		CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+		Try
 
 		'initialisers
 		If Not _cfg.IsInitialised Then
@@ -118,7 +119,9 @@ Public Sub RefreshControls()
 			If Not _cfg.IsInitialised Then .ToDate = _cfg.SpawnParameters.ToDate
 		End If
 
+		Finally
 		CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+		End Try
 
 		' Cleared last, so values filled in above do not count as user edits.
 		Me.IsDirty = False
