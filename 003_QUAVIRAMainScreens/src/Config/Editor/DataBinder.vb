@@ -77,6 +77,7 @@ Public Class DataBinder
 
         ' == Initialise == 
         WFSV.IsSuppressEvents = True 'DO NOT TOUCH
+        Try
         'Initialise objects here.
         'TIP : ALL fields are initialise from within this method by reading the values in from the _cfg.GetScreenData method.
 
@@ -136,7 +137,9 @@ Public Class DataBinder
         If Fields.ConfigID IsNot Nothing Then Fields.WWAgencyBankDetailsTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Config.Fields.WWAGENCYBANKDETAILSTEXT, True)
         If Fields.ConfigID IsNot Nothing Then Fields.WWAgencyCompanyFooterTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Config.Fields.WWAGENCYCOMPANYFOOTERTEXT, True)
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         ' Cleared after the load so the values just read count as the unchanged state.
         Me.IsDirty = False
 
