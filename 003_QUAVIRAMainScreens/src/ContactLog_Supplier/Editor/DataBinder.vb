@@ -45,6 +45,7 @@ Namespace ContactLog_Supplier.Editor
     End Sub
 
     Public Sub RefreshControls()
+      Try
       With _cfg.Fields
 
         WFSV.IsSuppressEvents = True
@@ -147,7 +148,9 @@ Namespace ContactLog_Supplier.Editor
 
 
       End With
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' We set _IsDirty because there can be a DBChange from child screens that originated 
       ' from this screen (eg adding a Car to a Job injects a DBChange to the parent)
