@@ -65,6 +65,7 @@ Namespace Contact_Supplier.Editor
         ' Values are set programmatically while events are suppressed. The early exit below must
         ' clear the flag again.
         IsSuppressEvents = True
+        Try
 
         ' First load only: blank every field, then take the ContactID from the spawn parameters.
         ' Later refreshes keep the current ID, including one assigned by a save.
@@ -133,7 +134,9 @@ Namespace Contact_Supplier.Editor
         End If
         If .ContactID IsNot Nothing Then .TitleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(QUAVIRA.Common.DAL.Silos.Contact.Fields.TITLEID)
 
+        Finally
         IsSuppressEvents = False
+        End Try
         ' Freshly loaded values count as unchanged.
         IsDirty = False
 
