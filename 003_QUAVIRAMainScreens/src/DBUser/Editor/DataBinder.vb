@@ -33,6 +33,7 @@ Namespace DBUser.Editor
 				' Suppressed while values are loaded so change handlers do not react to them. It
 				' is switched back on before each normal return.
 				WFSV.IsSuppressEvents = True
+				Try
 				' On the first load only, every field is cleared before DBUserID is taken from the
 				' spawn parameters. Later refreshes keep the DBUserID that a save assigned.
 				If Not _cfg.IsInitialised Then
@@ -91,7 +92,9 @@ Namespace DBUser.Editor
 				' For a new user, IsWebUser follows the role table entry of the selected role.
 				' With no role selected it keeps its earlier value.
 				If Not .DBUserID.HasValue Then If .UserRoleIDComboBox.SelectedValue.HasValue Then .IsWebUser = DirectCast(RENNONOR.DataLayer.DBUserRole.Get(False, .UserRoleIDComboBox.SelectedValue), Framework.CacheItem).GetSingleValue(Of Boolean)(Common.DAL.Silos.DBUserRole.Fields.ISWEBUSER)
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				' Loaded values are not user edits, so the dirty flag is cleared.
 				IsDirty = False
 			End With
