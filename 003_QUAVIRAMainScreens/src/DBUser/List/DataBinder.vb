@@ -31,6 +31,7 @@ Namespace DBUser.List
         Public Sub RefreshMainFilters()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' On the first load the filters take their defaults: active users only, system users left out.
                 If Not _cfg.IsInitialised Then
@@ -46,7 +47,9 @@ Namespace DBUser.List
                 ' A caller (the role list) may open the list on one role.
                 If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.UserRoleID.HasValue Then .UserRoleIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.UserRoleID
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
