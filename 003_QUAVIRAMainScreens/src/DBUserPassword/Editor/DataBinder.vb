@@ -31,6 +31,7 @@ Namespace DBUserPassword.Editor
 		Public Sub RefreshControls()
 			With _cfg.Fields
 				WFSV.IsSuppressEvents = True
+				Try
 				If Not _cfg.IsInitialised Then
 					.DBUserID = Nothing
 					.UserNameTextBox.Value = Nothing
@@ -46,7 +47,9 @@ Namespace DBUserPassword.Editor
 				End If
 				If .DBUserID.HasValue Then .UserNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.DBUser.Fields.USERNAME)
 				.HeaderPanelSubTitleLabel.Caption = .UserNameTextBox.Value
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				IsDirty = False
 			End With
 		End Sub
