@@ -31,6 +31,7 @@ Namespace DBUserRoleSecurity.Editor
 		Public Sub RefreshControls()
 			With _cfg.Fields
 				WFSV.IsSuppressEvents = True
+				Try
 				If Not _cfg.IsInitialised Then
 					.UserRoleSecurityID = _cfg.SpawnParameters.UserRoleSecurityID
 					.UserRoleNameTextBox.Value = Nothing
@@ -53,7 +54,9 @@ Namespace DBUserRoleSecurity.Editor
 					.PermissionTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.PermissionType.Fields.PERMISSIONTYPEID)
 				End If
 				.HeaderPanelSubTitleLabel.Caption = .UserRoleNameTextBox.Value
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				IsDirty = False
 			End With
 		End Sub
