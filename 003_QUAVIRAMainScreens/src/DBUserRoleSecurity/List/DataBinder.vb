@@ -30,6 +30,7 @@ Namespace DBUserRoleSecurity.List
         Public Sub RefreshMainFilters()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .UserRoleIDFilterComboBox.SelectedValue = Nothing
@@ -44,7 +45,9 @@ Namespace DBUserRoleSecurity.List
                 If Not FILTER_PANEL_DATA.SecurityGroupID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.SecurityGroupID_CACHEITEM, False, False)
                 .SecurityGroupIDFilterComboBox.Initialize(FILTER_PANEL_DATA.SecurityGroupID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.DBSecurityGroup.Fields.SECURITYGROUPID, QUAVIRA.Common.DAL.Silos.DBSecurityGroup.Fields.SECURITYGROUPNAME)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
             End With
         End Sub
 
