@@ -31,6 +31,7 @@ Namespace DBUser_Options.Editor
 		Public Sub RefreshControls()
 			With _cfg.Fields
 				WFSV.IsSuppressEvents = True
+				Try
 				If Not _cfg.IsInitialised Then .DBUserID = _cfg.SpawnParameters.DBUserID
 				LoadScreenData()
 				If _cfg.IsAbortAndClose Then
@@ -43,7 +44,9 @@ Namespace DBUser_Options.Editor
 					.HasChangeLogCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Common.DAL.Silos.DBUser.Fields.HASCHANGELOG)
 					.HeaderPanelSubTitleLabel.Caption = SCREENDATA.CacheItem.GetSingleValue(Of String)(Common.DAL.Silos.DBUser.Fields.DISPLAYNAME)
 				End If
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				IsDirty = False
 			End With
 		End Sub
