@@ -80,6 +80,7 @@ Namespace DeliveryMethod.Details
         ' Events stay suppressed while controls are filled. Each normal exit below, including the
         ' abort branch, sets this back to False.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Runs on the first load only. The ID is taken from the spawn parameters once, so a later
         ' refresh keeps the ID that Main_Save returned after an add.
@@ -163,8 +164,10 @@ Namespace DeliveryMethod.Details
           .ShippingCostSubsequentBatchTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.DeliveryMethod.Fields.SHIPPINGCOSTSUBSEQUENTBATCH, True)
         End If
 
+        Finally
         ' The values just loaded count as the clean state.
         WFSV.IsSuppressEvents = False
+        End Try
 
         'Clear all Dirty flags
         IsDirty = False
