@@ -33,6 +33,7 @@ Public Class DataBinder
   Public Sub RefreshControls()
     With _cfg.Fields
       WFSV.IsSuppressEvents = True
+      Try
       If Not _cfg.IsInitialised Then
         .ErrorTypeNameTextBox.Value = Nothing
         .ErrorNoTextBox.Value = Nothing
@@ -62,7 +63,9 @@ Public Class DataBinder
         .AddedDateTimeTextBox.Value = String.Format("{0:dd/MM/yyyy HH:mm:ss}", ci.GetSingleValue(Of Date?)("ADDEDDATETIME", True))
         .VersionTextBox.Value = String.Format("{0}.{1}", ci.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.MAJORVERSION, True), ci.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.ErrorLog.Fields.MINORVERSION, True))
       End If
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       IsDirty = False
     End With
   End Sub
