@@ -59,6 +59,7 @@ Namespace ErrorLog.List
             Dim fld = _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 fld.ErrorTypeIDFilterComboBox.SelectedValue = Nothing
@@ -77,7 +78,9 @@ Namespace ErrorLog.List
             If Not FILTER_PANEL_DATA.ErrorTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ErrorTypeID_CACHEITEM)
             fld.ErrorTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ErrorTypeID_CACHEITEM.Data, "ERRORTYPEID", "ERRORTYPENAME")
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If Filters_IsValid() Then
                 fld.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
