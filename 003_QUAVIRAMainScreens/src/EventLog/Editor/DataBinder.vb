@@ -38,6 +38,7 @@ Public Class DataBinder
     With _cfg.Fields
       ' Events are suppressed so that setting control values does not fire their handlers.
       WFSV.IsSuppressEvents = True
+      Try
       ' On first load every value is reset, then the ID is taken from the spawn parameters.
       If Not _cfg.IsInitialised Then
         'Set values to nothing
@@ -68,7 +69,9 @@ Public Class DataBinder
       If .EventLogID IsNot Nothing Then
         .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.EventLog.Fields.NOTES, True)
       End If
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' Marked clean, so a later Refresh can skip the reload while the cache stays valid.
       IsDirty = False
     End With
