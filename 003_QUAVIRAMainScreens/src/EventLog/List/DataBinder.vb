@@ -74,6 +74,7 @@ Namespace EventLog.List
             Dim fld = _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 fld.EventDateFilterDatePicker.Value = RENNONOR.SysDate
@@ -101,7 +102,9 @@ Namespace EventLog.List
             If Not FILTER_PANEL_DATA.JobID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.JobID_CACHEITEM)
             fld.JobIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobID_CACHEITEM.Data, DBScheduleJob.Fields.JOBID, DBScheduleJob.Fields.JOBDISPLAYNAME)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If Filters_IsValid() Then
                 fld.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
