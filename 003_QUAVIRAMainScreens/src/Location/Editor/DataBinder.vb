@@ -51,6 +51,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are set, so loading does not run change
             ' handlers.
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Only the first load clears the fields and takes LocationID from SpawnParameters.
             ' Later loads keep the current LocationID, which after a save holds the returned ID.
@@ -153,7 +154,9 @@ Public Class DataBinder
                 .DefaultStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Location.Fields.DEFAULTSTOCKLOCATIONID, True)
             End If
 
+            Finally
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
             Me.IsDirty = False
         End With
     End Sub
