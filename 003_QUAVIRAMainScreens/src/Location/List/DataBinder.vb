@@ -51,6 +51,7 @@ Namespace Location.List
             Dim fld = _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 fld.DBSearchTextFilterTextBox.Value = Nothing
@@ -61,7 +62,9 @@ Namespace Location.List
             If Not FILTER_PANEL_DATA.LocationTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.LocationTypeID_CACHEITEM)
             fld.LocationTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationTypeID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.LocationType.Fields.LOCATIONTYPEID, QUAVIRA.Common.DAL.Silos.LocationType.Fields.LOCATIONTYPENAME)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If Filters_IsValid() Then
                 fld.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
