@@ -209,6 +209,7 @@ Namespace Movement_RetailStock.Details
                 ' handlers do not fire for each step. They are switched back on before the filter
                 ' button state is worked out.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' These resets run only before the screen is initialised. A later refresh reloads
                 ' the lists but keeps the user's current filter choices.
@@ -312,7 +313,9 @@ Namespace Movement_RetailStock.Details
                 ProductIDFilterSelector_SetDisplayValue()
                 SupplierIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is enabled only while every vintage and strength value is
                 ' within its box's limits.
