@@ -48,6 +48,7 @@ Public Class DataBinder
 
             'suppress the .Value_Modified events in order to stop the DataBinder looping thru the (.Value_Modified events triggers the _cfg.DataBinder.RefreshControls method)
             WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 .ConfirmedDateTime = Nothing
                 .FromLocationID = Nothing
@@ -90,6 +91,9 @@ Public Class DataBinder
                 ' Values set in code while loading are not user edits, so the screen starts clean.
                 Me.IsDirty = False
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
 
     End Sub
@@ -209,6 +213,7 @@ Public Class DataBinder
 
             'suppress the .Value_Modified events in order to stop the DataBinder looping thru the (.Value_Modified events triggers the _cfg.DataBinder.RefreshControls method)
             WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 .DBSearchTextFilterTextBox.Value = Nothing
                 .ProductID = Nothing
@@ -277,7 +282,9 @@ Public Class DataBinder
 			' This runs while events are still suppressed, so setting the selector text does not
 			' trigger another refresh.
 			Call ProductIDFilterSelector_SetDisplayValue()
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             'update the 'Filter' button's modal permission type complete - filter values have changed
             If _cfg.DataBinder.Filters_IsValid Then
