@@ -23,6 +23,7 @@ Namespace PickList.Editor
                 ' Events are suppressed while controls are filled so that values set here are not
                 ' taken as user edits. The abort return below also turns suppression off.
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
                 ' On the first load every field is cleared, so nothing carries over from an
                 ' earlier record.
                 If Not Me._cfg.IsInitialised Then
@@ -87,7 +88,9 @@ Namespace PickList.Editor
                         .PopulateWithSuggestionCheckBox.IsChecked = False
                     End If
                 End If
+                Finally
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
             End With
         End Sub
