@@ -54,6 +54,7 @@ Namespace PickList.List
             Dim fld = _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 fld.PickListRefFilterTextBox.Value = Nothing
@@ -72,7 +73,9 @@ Namespace PickList.List
             If Not FILTER_PANEL_DATA.ToLocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ToLocationID_CACHEITEM)
             fld.ToLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ToLocationID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Location_SimpleList.Fields.LOCATIONID, QUAVIRA.Common.DAL.Silos.Location_SimpleList.Fields.LOCATIONNAME)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If Filters_IsValid() Then
                 fld.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
