@@ -54,6 +54,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are set from code; both branches below turn them
             ' back on.
             WFSV.IsSuppressEvents = True
+            Try
             ' Only on the first refresh are the controls cleared and ProducerID taken from the
             ' spawn parameters. Later refreshes keep the current ID, such as one set by Main_Save.
             If Not _cfg.IsInitialised Then
@@ -80,6 +81,9 @@ Public Class DataBinder
             Else
                 WFSV.IsSuppressEvents = False
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
     End Sub
 
