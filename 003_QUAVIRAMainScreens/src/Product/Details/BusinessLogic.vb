@@ -245,6 +245,7 @@ Namespace Product.Details
       If WFSV.IsSuppressEvents Then Exit Sub
       With _cfg.Fields
         WFSV.IsSuppressEvents = True
+        Try
         .ProductCategoryIDComboBox.SelectedValue = Nothing
         .ProductSubCategoryIDComboBox.SelectedValue = Nothing
         .ProductSubCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewOnly
@@ -260,7 +261,9 @@ Namespace Product.Details
         End If
         .ProductCategoryIDComboBox.ControlPermissions.ApplyPermissionType()
         .ProductSubCategoryIDComboBox.ControlPermissions.ApplyPermissionType()
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
       End With
       FieldChanged("Main")
       RefreshState()
@@ -273,6 +276,7 @@ Namespace Product.Details
       If WFSV.IsSuppressEvents Then Exit Sub
       With _cfg.Fields
         WFSV.IsSuppressEvents = True
+        Try
         .ProductSubCategoryIDComboBox.SelectedValue = Nothing
         If .ProductCategoryIDComboBox.SelectedValue.HasValue Then
           SCREENDATA.ProductSubCategoryIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDComboBox.SelectedValue(), Nothing)
@@ -283,7 +287,9 @@ Namespace Product.Details
           .ProductSubCategoryIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewOnly
         End If
         .ProductSubCategoryIDComboBox.ControlPermissions.ApplyPermissionType()
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
       End With
       FieldChanged("Main")
     End Sub
