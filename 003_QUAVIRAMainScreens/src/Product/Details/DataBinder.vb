@@ -99,6 +99,7 @@ Namespace Product.Details
 
                 '### Suppress all events
                 WFSV.IsSuppressEvents = True
+                Try
 
                 '### If not initialised, then set all controls to " " state.
                 If _cfg.IsInitialised = False Then
@@ -466,8 +467,10 @@ Namespace Product.Details
                 '### Product Sub-Category
                 If .ProductID.HasValue = True Then .ProductSubCategoryIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Product.Fields.PRODUCTSUBCATEGORYID, True)
 
+                Finally
                 '### Unsuppress all events
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 '### Set to not dirty
                 Me.IsDirty = False
