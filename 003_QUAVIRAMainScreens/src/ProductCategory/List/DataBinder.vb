@@ -134,6 +134,7 @@ Namespace ProductCategory.List
                 ' Events stay suppressed while the filter combo is cleared, refilled and
                 ' preselected.
                 WFSV.IsSuppressEvents = True
+                Try
 
 
                 ' Only on first load is the selection cleared and the spawn value applied. Later
@@ -151,7 +152,9 @@ Namespace ProductCategory.List
                     If _cfg.SpawnParameters.HasSpawnCallValue Then .ProductTypeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductTypeID
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Write Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledPermission
             End With
