@@ -244,6 +244,7 @@ Partial Public Class DataBinder
   Public Sub RefreshMainFilters()
     With _cfg.Fields
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Filters
       If (Not (_cfg.IsInitialised)) Then
@@ -469,9 +470,11 @@ Partial Public Class DataBinder
       ' Runs after SupplierID has its final value for this pass, so the displayed name matches it.
       SupplierIDFilterSelector_SetDisplayValue()
 
+      Finally
       ' Turned back on before the validity check, so the filter button's permission change is not
       ' suppressed.
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is hidden while any filter value is out of range or Filters_IsSelected
       ' returns False.
