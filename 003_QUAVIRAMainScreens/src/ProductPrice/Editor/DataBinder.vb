@@ -38,6 +38,7 @@ Public Class DataBinder
             ' STOPS THE CONTROL WRITES BELOW FROM FIRING CHANGE EVENTS. BOTH BRANCHES MUST TURN IT
             ' BACK OFF.
             WFSV.IsSuppressEvents = True
+            Try
 
             'IF NOT INITIALISED THEN IT IS FRESH DATA, ie: USER DID NOT CANCEL/ABORT OUT TO ADD OR FIND A DIFFERENT RECORD, IF THEY CANCELLED, WE WANT DATA FROM BEFORE IT WITH ID FOR RESTORE
             If Not _cfg.IsInitialised Then 'FIRST PASS (IF NON-INITIALISED, ie: LOAD, IT'S LOAD/RELOAD, SO CLEAR DOWN LIST) (VS ABORT AND SHOWING PREVIOUS POSITION AFTER USER CANCELS OUT WITHOUT ADDING ANYTHING)
@@ -102,6 +103,9 @@ Public Class DataBinder
                 ' FILLING THE CONTROLS IS NOT A USER EDIT, SO THE SCREEN STARTS CLEAN.
                 Me.IsDirty = False
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
     End Sub
 
