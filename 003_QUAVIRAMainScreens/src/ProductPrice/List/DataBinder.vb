@@ -203,6 +203,7 @@ Partial Public Class DataBinder
       ' Events are suppressed so that setting values and lists here does not fire filter change
       ' handlers. Suppression is lifted further down, before validity is checked.
       WFSV.IsSuppressEvents = True
+      Try
       If Not _cfg.IsInitialised Then
         'reset values
         .DBSearchTextFilterTextBox.Value = Nothing
@@ -355,7 +356,9 @@ Partial Public Class DataBinder
       End If
       FilterSupplierIDFilterSelector_SetDisplayValue()
       ProductIDFilterSelector_SetDisplayValue()
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' The filter button is enabled only when the filters pass validation.
       If _cfg.DataBinder.Filters_IsValid() Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
