@@ -54,6 +54,7 @@ Public Class DataBinder
       ' Events stay suppressed while controls are filled so they don't count as edits. Every exit,
       ' including the abort path, must turn this back off.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Controls are cleared and ProductID taken from the spawn parameters only on first load.
       ' Later refreshes keep the current ProductID, which may have been set by Main_Save.
@@ -121,7 +122,9 @@ Public Class DataBinder
 
       End If
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' Filling the controls from stored data is not a user edit.
       IsDirty = False
