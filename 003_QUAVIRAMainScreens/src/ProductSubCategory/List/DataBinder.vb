@@ -134,6 +134,7 @@ Namespace ProductSubCategory.List
                 ' Events stay suppressed while the filter combo is cleared, refilled and
                 ' preselected.
                 WFSV.IsSuppressEvents = True
+                Try
 
 
                 ' Only on first load is the selection cleared and the spawn value applied. Later
@@ -151,7 +152,9 @@ Namespace ProductSubCategory.List
                     If _cfg.SpawnParameters.HasSpawnCallValue Then .ProductCategoryIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductCategoryID
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledPermission
             End With
