@@ -156,6 +156,7 @@ Namespace Product_Flag.List
 			' Events are suppressed while filter values and lists are set, so the change handlers
 			' do not fire once for each assignment.
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 			
 			' Only hard-reset the filters when not initialising.
 			If _cfg.IsInitialised = False Then
@@ -343,7 +344,9 @@ Namespace Product_Flag.List
 			' Set SupplierIDFilter
 			SupplierIDFilterSelector_SetDisplayValue()
 
+			Finally
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 			
 			' The filter button can be used only while every filter value is in range and
 			' Filters_IsSelected reports a selection.
