@@ -49,6 +49,7 @@ Namespace PurchaseOrder.Details
     Public Sub RefreshControls()
       With _cfg.Fields
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+        Try
         ' Only clear all controls when we haven't yet initialised the form - this is to avoid any
         ' clearing of controls / resetting the layout after a save operation.
         If (Not _cfg.IsInitialised) Then
@@ -288,9 +289,11 @@ Namespace PurchaseOrder.Details
         If (.PurchaseOrderID.HasValue) Then
           .TotalWeightTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(QUAVIRA.Common.DAL.Silos.PurchaseOrder.Fields.TOTALWEIGHT)
         End If
+        Finally
         ' Suppression is lifted before IsDirty is reset, so the load itself does not leave the
         ' screen dirty.
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         ' Reset Is Dirty when controls are refreshed with new value.
         Me.IsDirty = False
