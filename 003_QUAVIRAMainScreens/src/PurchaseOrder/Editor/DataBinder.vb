@@ -68,6 +68,7 @@ Public Class DataBinder
         ' Events stay suppressed while fields are filled, so change handlers do not fire for
         ' values set in code. Every exit path must set this back to False.
         Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' Fields are cleared only on the first refresh. Later refreshes keep what the user
         ' entered, which is why new-order defaults below also test IsInitialised.
@@ -179,7 +180,9 @@ Public Class DataBinder
         If Not fields.PurchaseOrderID.HasValue AndAlso
            Not _cfg.IsInitialised Then fields.SupplierQuoteIDComboBox.SelectedValue = _cfg.SpawnParameters.SupplierQuoteID
 
+        Finally
         Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         ' Values set in code above would otherwise count as user edits, so the form starts clean
         ' after each refresh.
