@@ -219,6 +219,7 @@ Namespace PurchaseOrder.List
         ' Setting filter values here must not fire change handlers; suppression is lifted only
         ' after the display values below are set.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load every filter starts empty; later calls keep the user's choices.
         If Not _cfg.IsInitialised Then
@@ -399,7 +400,9 @@ Namespace PurchaseOrder.List
 
         RelatedPurchaseOrderLineIDFilterSelector_SetDisplayValue()
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' The filter button is enabled only while every entered filter value is within its
         ' control's range.
