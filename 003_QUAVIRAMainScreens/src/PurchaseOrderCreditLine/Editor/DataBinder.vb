@@ -72,6 +72,7 @@ Public Class DataBinder
 
     With _cfg.Fields
       WFSV.IsSuppressEvents = True
+      Try
 
       If Not _cfg.IsInitialised Then
         .IsPending = False
@@ -315,8 +316,10 @@ Public Class DataBinder
           End If
       End If
 
+      Finally
       ' Loading the fields is not a user edit, so the dirty flag is reset once events are back on.
       WFSV.IsSuppressEvents = False
+      End Try
       IsDirty = False
 
     End With
