@@ -80,6 +80,7 @@ Public Class DataBinder
 
  			'  Set all control values to Nothing (initialise all control's nullable values)
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			' Fields are cleared only on the first pass. Later refreshes of a new line keep the
 			' IsInitialised-guarded defaults below, but values copied from the parent order are
@@ -491,9 +492,11 @@ Public Class DataBinder
 				End If
 			End If
 
+			Finally
 			' Every normal exit from this method must reach this line; the abort branch above
 			' resets the setting itself.
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			' Finally, Set the changed flag to false (as loading/setting values can inadvertently set it to TRUE)
 			Me.IsDirty = False
