@@ -162,6 +162,7 @@ Public Class DataBinder
 			' Suppressed so that setting filter values and list sources does not fire the change
 			' handlers.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			If Not _cfg.IsInitialised Then
 				.PurchaseOrderNoFilterTextBox.Value = Nothing
@@ -198,7 +199,9 @@ Public Class DataBinder
 
 			ProductIDFilterSelector_SetDisplayValue()
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			' The filter button stays hidden until the filters are valid.
 			If _cfg.DataBinder.Filters_IsValid Then
