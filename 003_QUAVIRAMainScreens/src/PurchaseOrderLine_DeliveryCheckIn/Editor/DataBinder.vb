@@ -66,6 +66,7 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
                 ' Events stay off while fields are filled, so setting values here does not fire
                 ' change handlers. Every exit path below must turn them back on.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load clears the fields. Later refreshes keep the values already
                 ' held, apart from those re-read from the cached line below.
@@ -170,7 +171,9 @@ Namespace PurchaseOrderLine_DeliveryCheckIn.Editor
                 ' matched against the loaded items.
                 If .PurchaseOrderLineID.HasValue Then .DeliveryStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.DEFAULTDELIVERYSTOCKLOCATIONID, True)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Freshly loaded fields match the database, so the binder starts clean.
                 IsDirty = False
