@@ -39,6 +39,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
         Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load clears the controls and takes the line ID from the spawn
                 ' parameters. Later refreshes keep the current ID.
@@ -105,7 +106,9 @@ Namespace PurchaseOrderLine_StockReturn.Editor
                 ' match an item in the list.
                 If .PurchaseOrderLineID.HasValue Then .ReturnStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.PurchaseOrderLine.Fields.DEFAULTDELIVERYSTOCKLOCATIONID)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The controls now match the cached row, so there are no unsaved edits.
                 Me.IsDirty = False
