@@ -54,6 +54,7 @@ Public Class DataBinder
 
       ' Events stay suppressed while values are set, and each exit must turn them back on.
       WFSV.IsSuppressEvents = True
+      Try
 
       'State
       If (Not _cfg.IsInitialised) Then
@@ -88,7 +89,9 @@ Public Class DataBinder
       If (.PurchaseOrderID.HasValue) Then .PurchaseOrderNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.PurchaseOrder.Fields.PURCHASEORDERNOTEXT, True)
       If (.PurchaseOrderID.HasValue) Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.PurchaseOrder.Fields.SUPPLIERNAME, True)
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' Values just loaded count as unchanged.
       Me.IsDirty = False
