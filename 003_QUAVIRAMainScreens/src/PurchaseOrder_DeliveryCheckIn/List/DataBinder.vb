@@ -150,6 +150,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
                 ' Suppresses events while filters are set in code, so their change handlers do not
                 ' fire for each assignment.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .DeliveryLocationIDFilterComboBox.SelectedValue = Nothing
@@ -199,7 +200,9 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
                 '--------------------------------------------------------------------
                 SupplierIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 '-------------------------------------------------------
                 'Set permissions on Filter button based on validation.
