@@ -33,6 +33,7 @@ Public Class DataBinder
 
     ' Setup flags
     WFSV.IsSuppressEvents = True
+    Try
 
     ' Reset Controls
     If Not _cfg.IsInitialised Then
@@ -99,8 +100,10 @@ Public Class DataBinder
     If fields.PurchaseOrderID.HasValue = False AndAlso fields.SupplierID.HasValue Then _
       fields.SupplierTextBox.Value = RENNONOR.DataLayer.Supplier.Get(fields.SupplierID).GetSingleValue(Of String)(Silos.Supplier.Fields.SUPPLIERNAME, True)
 
+    Finally
     ' Reset Flags
     WFSV.IsSuppressEvents = False
+    End Try
     ' Cleared after filling so the values just loaded do not count as unsaved changes.
     Me.IsDirty = False
     fields = Nothing
