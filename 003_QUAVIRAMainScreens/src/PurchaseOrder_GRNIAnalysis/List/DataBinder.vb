@@ -118,6 +118,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			Dim Fields As Fields = _cfg.Fields
 
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			' Get filter state values.
 			If Not _cfg.IsInitialised Then
@@ -146,7 +147,9 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 
 			SupplierIDFilterSelector_SetDisplayValue()
 
+			Finally
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			' Based on the control set the permission levels
 			If _cfg.DataBinder.Filters_IsValid Then
