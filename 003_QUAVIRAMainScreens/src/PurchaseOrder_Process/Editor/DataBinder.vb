@@ -70,6 +70,7 @@ Namespace PurchaseOrder_Process.Editor
       ' Events are suppressed while values are written, so field handlers do not react to the
       ' binding itself.
       WFSV.IsSuppressEvents = True
+      Try
 
       'ApplyScreenData to the fields of the screen
       With fields
@@ -188,6 +189,9 @@ Namespace PurchaseOrder_Process.Editor
         IsDirty = False
 
       End With
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
 
     End Sub
 
