@@ -108,6 +108,7 @@ Namespace PurchaseOrder_StockReturn.List
 				' Events are suppressed while the filter controls are loaded and set, so those
 				' changes do not fire handlers.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Filter values are reset only on first load, so later refreshes keep the user's
 				' choices.
@@ -125,7 +126,9 @@ Namespace PurchaseOrder_StockReturn.List
 
 				SupplierIDFilterSelector_SetDisplayValue()
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' The filter button is hidden until the filters pass validation.
 				If _cfg.DataBinder.Filters_IsValid Then
