@@ -41,6 +41,7 @@ Public Class DataBinder
 			' Initialise all form fields.
 
 			WFSV.IsSuppressEvents = True
+			Try
 			' On first load both flags start false. They change only when a parent filter is set.
 			' Later refreshes with no parent keep the earlier values.
 			If Not _cfg.IsInitialised Then
@@ -49,7 +50,9 @@ Public Class DataBinder
 			End If
 			If .ParentRegionIDFilter.HasValue Then .CanAddChildRegion = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionIDFilter, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Region.Fields.CANADDCHILDREGION, True)
 			If .ParentRegionIDFilter.HasValue Then .CanNavBack = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionIDFilter, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Region.Fields.CANNAVBACK, True)
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			IsDirty = False
 
@@ -164,6 +167,7 @@ Public Class DataBinder
 			' Refresh the filter's Lookups
 
 			WFSV.IsSuppressEvents = True
+			Try
 			' Filters are cleared before any spawn values are applied, so only the spawn values
 			' survive a reload.
 			If Not _cfg.IsInitialised Then
@@ -239,7 +243,9 @@ Public Class DataBinder
 
 			' LOOKUP_TAG_END Region_SimpleList
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			' Allow the FilterPanel to be submitted or refreshed.
 
@@ -280,10 +286,13 @@ Public Class DataBinder
 
 			' Initialise all form fields.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			If .ParentRegionIDFilter.HasValue Then .CanAddChildRegion = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionIDFilter, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Region.Fields.CANADDCHILDREGION, True)
 			If .ParentRegionIDFilter.HasValue Then .CanNavBack = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionIDFilter, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Boolean)(QUAVIRA.Common.DAL.Silos.Region.Fields.CANNAVBACK, True)
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 		End With
 
