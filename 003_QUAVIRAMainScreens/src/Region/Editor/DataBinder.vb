@@ -46,6 +46,7 @@ Namespace Region.Editor
         ' Stops the TextChanged handlers reacting to values set here; it is turned back on before
         ' each normal exit.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' Only the first refresh clears the fields and takes RegionID from the spawn parameters;
         ' later refreshes keep the current RegionID, such as one set by a save.
@@ -89,7 +90,9 @@ Namespace Region.Editor
         If (.RegionID IsNot Nothing) Then .RegionTypeNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(RegionFields.REGIONTYPENAME, True)
         If (.RegionID Is Nothing AndAlso .ParentRegionID IsNot Nothing) Then .RegionTypeNameTextBox.Value = RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(RegionFields.CHILDREGIONTYPENAME, True)
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' The controls now match stored data, so no unsaved edits remain.
         IsDirty = False
