@@ -38,6 +38,7 @@ Namespace RemoteServer.Editor
     Public Sub RefreshControls()
       With _cfg.Fields
         WFSV.IsSuppressEvents = True
+        Try
 
         If Not _cfg.IsInitialised Then .RemoteServerID = _cfg.SpawnParameters.RemoteServerID
 
@@ -69,7 +70,9 @@ Namespace RemoteServer.Editor
 
         .HeaderPanelSubTitleLabel.Caption = If(.RemoteServerID.HasValue, .AdminNameTextBox.Value, "New Remote Server")
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         Me.IsDirty = False
       End With
     End Sub
