@@ -63,6 +63,7 @@ Namespace SalesOrder.Details
 				' Suppressed so the values set below do not fire the controls' change handlers.
 				' The custom handlers that must run are called directly instead.
 				WFSV.IsSuppressEvents = True
+				Try
 
 #Region "[Enable/Load/Clear] Main Controls"
 
@@ -667,7 +668,9 @@ Namespace SalesOrder.Details
 
 #End Region
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' Reset after binding so loaded values do not count as user edits.
 				IsDirty = False
