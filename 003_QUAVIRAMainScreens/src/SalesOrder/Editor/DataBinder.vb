@@ -33,6 +33,7 @@ Public Class DataBinder
             ' SelectedValue here does not fire its handler. Every exit path must set this back to
             ' False.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Fields are cleared only on the first pass. On later refreshes, the values the user
             ' has entered are kept.
@@ -196,7 +197,9 @@ Public Class DataBinder
                 End If
             End If
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Loading values is not a user edit, so the screen starts clean.
             Me.IsDirty = False
