@@ -129,6 +129,7 @@ Namespace SalesOrder.List
                 ' Events stay suppressed while filter values and lists are set. They are turned
                 ' back on before the filter button state is worked out.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load clears the filters. Later calls reload the lists and keep
                 ' the values the user has chosen.
@@ -207,7 +208,9 @@ Namespace SalesOrder.List
                 ' selector shows that client's name.
                 ClientIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is enabled only while Filters_IsValid holds.
                 If _cfg.DataBinder.Filters_IsValid Then
