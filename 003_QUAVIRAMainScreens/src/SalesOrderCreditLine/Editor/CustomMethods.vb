@@ -147,6 +147,7 @@ Namespace SalesOrderCreditLine.Editor
 
 			'# Stop re-entry from Custom Methods
 			WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			With _cfg.Fields
 
@@ -173,8 +174,10 @@ Namespace SalesOrderCreditLine.Editor
 
 			End With
 
+			Finally
 			' Return Custom Methods to normal functioning
 			WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			Return New Common.Structures.CustomMethodSuccess
 
