@@ -45,6 +45,7 @@ Namespace SalesOrderCreditLine.Editor
 				' fire their change handlers. Where a handler is needed, it is called directly
 				' below. Every exit from this method must set the flag back to False.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' The fields are cleared only on the first load. Later refreshes keep whatever the
 				' user has already entered.
@@ -247,7 +248,9 @@ Namespace SalesOrderCreditLine.Editor
 					End If
 				End If
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				' Values loaded here are not user edits, so the screen starts clean.
 				Me.IsDirty = False
 
