@@ -51,6 +51,7 @@ Public Class DataBinder
         Dim screenFields = _cfg.Fields
 
         WFSV.IsSuppressEvents = True
+        Try
         ' Fields are cleared only on first initialisation. Later refreshes keep the current line
         ' ID, including one set by a save, and keep any unsaved entries.
         If Not _cfg.IsInitialised Then
@@ -319,7 +320,9 @@ Public Class DataBinder
                 screenFields.ItemCostPrice = RENNONOR.DataLayer.Product.Get(screenFields.ProductIDComboBox.SelectedValue).GetSingleValue(Of Decimal?)(Silos.Product.Fields.ITEMCOSTPRICE, True)
             End If
         End If
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' The loaded and defaulted values, and anything the hooks wrote, do not count as user
         ' edits.
