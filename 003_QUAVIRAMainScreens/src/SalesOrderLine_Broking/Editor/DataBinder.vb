@@ -48,6 +48,7 @@ Namespace SalesOrderLine_Broking.Editor
 			Dim fields As Fields = _cfg.Fields
 			' Fetch data to show
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 			' Defaults are set only on first load. Later refreshes keep the current field values,
 			' including any SalesOrderLineID assigned by a save.
 			If _cfg.IsInitialised = False Then
@@ -243,7 +244,9 @@ Namespace SalesOrderLine_Broking.Editor
 				End If
 			End If
 
+			Finally
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 			' Values filled in by code are not user changes, so the screen starts out clean.
 			IsDirty = False
 		End Sub
