@@ -34,6 +34,7 @@ Namespace SalesOrderLine_Dispatch.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
                 ' Only on the first load are all values cleared and the line ID taken from the
                 ' spawn parameters. Later refreshes keep the current ID, which after a save is the
                 ' returned value.
@@ -94,7 +95,9 @@ Namespace SalesOrderLine_Dispatch.Editor
                 End If
                 ' Set after Initialize so the list already holds the value being selected.
                 If .SalesOrderLineID IsNot Nothing Then .DefaultDispatchStockLocationIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.SalesOrderLine.Fields.DEFAULTDISPATCHSTOCKLOCATIONID)
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 IsDirty = False
             End With
         End Sub
