@@ -45,6 +45,7 @@ Public Class DataBinder
          ' Values set below must not fire change handlers. Every exit from this method has to set
          ' this back to False, or the screen stops reacting to edits.
          WFSV.IsSuppressEvents = True
+         Try
          If Not _cfg.IsInitialised Then
             .BatchSize = Nothing
             .ClientPriceID = Nothing
@@ -194,7 +195,9 @@ Public Class DataBinder
          If .SalesOrderLineID Is Nothing AndAlso .ProductIDComboBox.SelectedValue IsNot Nothing Then .ItemCostPrice = RENNONOR.DataLayer.Product.Get(.ProductIDComboBox.SelectedValue).GetSingleValue(Of Decimal?)(Silos.Product.Fields.ITEMCOSTPRICE, True)
 
 
+         Finally
          WFSV.IsSuppressEvents = False
+         End Try
          ' Cleared last, so the values loaded above count as unchanged.
          IsDirty = False
       End With
