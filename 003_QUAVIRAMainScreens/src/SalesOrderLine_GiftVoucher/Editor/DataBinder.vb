@@ -50,6 +50,7 @@ Public Class DataBinder
       ' Suppressing events stops these assignments from firing the TextChanged handlers. It must
       ' be turned back on at every exit, including the abort path below.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Runs only on the first refresh. Later refreshes keep SalesOrderLineID, so a line saved in
       ' New mode is then reloaded as an existing line.
@@ -134,7 +135,9 @@ Public Class DataBinder
         If .SalesOrderID IsNot Nothing Then .SaleByUserDisplayNameTextBox.Value = RENNONOR.DataLayer.SalesOrder.Get(.SalesOrderID).GetSingleValue(Of String)(Silos.SalesOrder.Fields.SALEBYUSERDISPLAYNAME)
       End If
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' Loaded values count as unchanged, so Refresh can skip the next reload.
       IsDirty = False
