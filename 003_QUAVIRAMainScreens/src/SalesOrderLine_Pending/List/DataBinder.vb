@@ -137,6 +137,7 @@ Namespace SalesOrderLine_Pending.List
                 ' Setting filter values and reloading lists would otherwise fire change handlers
                 ' halfway through the rebuild.
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' On the first load every filter is cleared, and only then can spawn parameters
                 ' prefill them. Later calls keep the user's choices.
@@ -190,7 +191,9 @@ Namespace SalesOrderLine_Pending.List
                 ' This runs after ProductID is settled so the shown name matches the filter.
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Filters_IsValid always returns True here, so the filter button is always
                 ' writable.
