@@ -294,6 +294,7 @@ Public Class DataBinder
       ' Handlers reacting to each change would otherwise run against a half-built filter panel.
       ' Events are switched back on only after the selector display values are set.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' On first load only, every filter is cleared. Later calls keep the user's selections and
       ' only reload the lists.
@@ -633,7 +634,9 @@ Public Class DataBinder
       ProductIDFilterSelector_SetDisplayValue()
       SupplierIDFilterSelector_SetDisplayValue()
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is hidden while the filters are invalid. For example, a screen opened
       ' from another screen whose spawn parameters give no DateFrom is left with no way to run the
