@@ -142,6 +142,7 @@ Namespace SalesOrderLine_ShortQty.List
         ' This stops the value changes below from firing filter events one by one. It is switched
         ' back on only after every control has been set.
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load every filter starts empty. On later calls the user's current selections
         ' are kept while the lists are reloaded.
@@ -229,7 +230,9 @@ Namespace SalesOrderLine_ShortQty.List
         ProductIDFilterSelector_SetDisplayValue()
         SupplierIDFilterSelector_SetDisplayValue()
 
+        Finally
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         ' This runs after events are re-enabled and after all values are set, so the check sees
         ' the final filter state.
