@@ -153,6 +153,7 @@ Public Class DataBinder
       ' these assignments fire change handlers. Suppression is turned off again before the filter
       ' button's state is worked out.
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+      Try
 
       ' Filters are cleared only on first load. On later calls the user's current filter values
       ' are kept and only the lookup lists are reloaded.
@@ -317,7 +318,9 @@ Public Class DataBinder
       ClientIDFilterSelector_SetDisplayValue()
       ProductIDFilterSelector_SetDisplayValue()
 
+      Finally
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button stays hidden until Filters_IsValid passes, so the grid cannot be queried
       ' without all four dates.
