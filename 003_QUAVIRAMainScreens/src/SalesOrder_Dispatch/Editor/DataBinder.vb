@@ -55,6 +55,7 @@ Public Class DataBinder
 
         ' -- Set the suppress events flag to true to prevent event code executing
         WFSV.IsSuppressEvents = True
+        Try
 
         ' -- Preset some values
         If Not _cfg.IsInitialised Then
@@ -105,8 +106,10 @@ Public Class DataBinder
         If screenFields.SalesOrderID IsNot Nothing Then screenFields.ClientNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.SalesOrder_Editor.Fields.ClientName, True)
         If screenFields.SalesOrderID IsNot Nothing Then screenFields.SalesOrderNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.SalesOrder_Editor.Fields.SalesOrderNoText, True)
 
+        Finally
         ' -- Set the suppress events flag to false now we have finished
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' Values loaded from the data layer are not user edits, so the dirty flag is cleared after
         ' binding.
