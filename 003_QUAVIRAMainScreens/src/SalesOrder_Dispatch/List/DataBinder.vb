@@ -140,6 +140,7 @@ Public Class DataBinder
       ' Events are suppressed while the filters are reset and the combos are reloaded, so that
       ' change handlers do not fire part-way through.
       WFSV.IsSuppressEvents = True
+      Try
       ' Filters are cleared only on first load; later calls keep the user's choices.
       If Not _cfg.IsInitialised Then
         .DispatchLocationIDFilterComboBox.SelectedValue = Nothing
@@ -198,7 +199,9 @@ Public Class DataBinder
 
       ClientIDFilterSelector_SetDisplayValue()
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is enabled only when Filters_IsValid passes, which requires a dispatch
       ' location.
