@@ -31,6 +31,7 @@ Namespace SalesOrder_Generate.Editor
         ' Suppresses events so assignments below don't trigger change handlers; the early exit
         ' re-enables them too.
         WFSV.IsSuppressEvents = True
+        Try
         ' On first load every field is cleared so nothing carries over from an earlier use of the
         ' screen.
         If Not _cfg.IsInitialised Then
@@ -159,7 +160,9 @@ Namespace SalesOrder_Generate.Editor
         End If
         'SCREEN DATA SELECT AND INIT END'
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         ' Values loaded here do not count as user edits.
         IsDirty = False
       End With
