@@ -48,6 +48,7 @@ Namespace SalesOrder_Process.Editor
         Public Sub RefreshControls()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
                 ' Runs only on the first refresh: every field and control is reset, then
                 ' SalesOrderID is taken from the spawn parameters. SalesOrderID must be set last
                 ' because it was cleared above and LoadScreenData reads it next.
@@ -257,8 +258,10 @@ Namespace SalesOrder_Process.Editor
                     End If
                 End If
 
+                Finally
                 ' Suppression ends only after every control has been filled.
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' A freshly refreshed screen counts as having no unsaved changes.
                 Me.IsDirty = False
             End With
