@@ -158,6 +158,7 @@ Public Class DataBinder
 
             ' Prevent event code from firing erroneously
             WFSV.IsSuppressEvents = True
+            Try
 
             ' SET DESIRED STATE
 
@@ -177,8 +178,10 @@ Public Class DataBinder
 
             .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location_SimpleList.Fields.LOCATIONID, Location_SimpleList.Fields.LOCATIONNAME)
 
+            Finally
             ' Release the event block - any event codes now fire an update to the data-state
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' PLACE FILTER BY STATUS - MOVED TO FILTERS_IsValid
 
