@@ -39,6 +39,7 @@ Public Class DataBinder
       ' Field changes are made with events suppressed. Every exit path must switch suppression off
       ' again, including the abort exit below, or later user edits would raise no events.
       WFSV.IsSuppressEvents = True
+      Try
       ' ----------------------------------------------------------
       If Not _cfg.IsInitialised Then ' Set control defaults and DB table fields not bound to a control
         .AddedDateTime = Nothing
@@ -62,8 +63,10 @@ Public Class DataBinder
       If Not .StocktakeID.HasValue AndAlso Not _cfg.IsInitialised Then .IsUnconfirmed = False
       If .StocktakeID.HasValue Then .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.StockTake.Fields.LOCATIONID, True)
       If .StocktakeID.HasValue Then .SubtitleText = SCREENDATA.CacheItem.GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.StockTake.Fields.SUBTITLETEXT, True)
+      Finally
       ' ----------------------------------------------------------
       WFSV.IsSuppressEvents = False
+      End Try
       ' Values just loaded from the database count as unchanged.
       Me.IsDirty = False
     End With
@@ -312,6 +315,7 @@ Public Class DataBinder
     With _cfg.Fields
       ' FILTERS ----------------------------------------------------------
       WFSV.IsSuppressEvents = True
+      Try
       If Not _cfg.IsInitialised Then ' Set filter defaults
         .DBSearchTextFilterTextBox.Value = Nothing
         .StockLocationIDFilterComboBox.SelectedValue = Nothing
@@ -344,8 +348,10 @@ Public Class DataBinder
         If Not _cfg.SpawnParameters.HasSpawnCallValue Then .IsNotAsPlannedFilterCheckBox.IsChecked = False
       End If
       ProductIDFilterSelector_SetDisplayValue()
+      Finally
       'Set Filter Permissions
       WFSV.IsSuppressEvents = False
+      End Try
       ' Filters_IsValid always returns True, so the filter button is always given Update.
       If _cfg.DataBinder.Filters_IsValid() Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Allow
