@@ -18,6 +18,7 @@ Public Class DataBinder
     Public Sub RefreshControls()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             SCREENDATA.LocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.Location_SimpleList.Get(True, False, False, False, False, True, False, False)
             If Not SCREENDATA.LocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.LocationIDComboBox_CACHEITEM)
@@ -33,7 +34,9 @@ Public Class DataBinder
                 .StockTakeTypeIDComboBox.SelectedValue = Nothing
             End If
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             IsDirty = False
         End With
     End Sub
