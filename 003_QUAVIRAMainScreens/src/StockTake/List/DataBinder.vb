@@ -52,6 +52,7 @@ Public Class DataBinder
     Public Sub RefreshMainFilters()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 .LocationIDFilterComboBox.SelectedValue = Nothing
@@ -66,7 +67,9 @@ Public Class DataBinder
             End If
             .LocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.LocationID_CACHEITEM.Data, Location_SimpleList.Fields.LOCATIONID, Location_SimpleList.Fields.LOCATIONNAME)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ALLOW Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowNoAccess
         End With
