@@ -46,6 +46,7 @@ Namespace StockTakeItem.Editor
                 ' Events are suppressed while values are loaded so the change handlers don't react
                 ' to them; each return path below turns suppression back off.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first refresh clears the fields; later refreshes keep what the user
                 ' entered.
@@ -123,7 +124,9 @@ Namespace StockTakeItem.Editor
                     .StockLocationIDComboBox.SelectedValue = _cfg.SpawnParameters.StockLocationID
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' A refresh leaves the screen clean; only later edits should mark it dirty.
                 IsDirty = False
