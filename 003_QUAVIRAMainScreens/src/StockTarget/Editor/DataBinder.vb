@@ -61,6 +61,7 @@ Namespace StockTarget.Editor
                 ' fire for loaded data. They are switched back on at the end and on the abort
                 ' exit.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' First load only: this clears hidden state and controls, then takes the ID from
                 ' the spawn parameters. Later refreshes keep values the user has entered.
@@ -164,7 +165,9 @@ Namespace StockTarget.Editor
                     .DefaultStockLocationIDComboBox.SelectedValue = _cfg.SpawnParameters.DefaultStockLocationID
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' A completed load counts as the clean baseline.
                 IsDirty = False
             End With
