@@ -144,6 +144,7 @@ Namespace StockTarget.List
 #End Region
 
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Filters are cleared only on the first load; later calls keep what the user picked.
       If Not _cfg.IsInitialised Then
@@ -186,8 +187,10 @@ Namespace StockTarget.List
       ProductIDFilterSelector_SetDisplayValue()
       SupplierIDFilterSelector_SetDisplayValue()
 
+      Finally
       ' Suppression stays on until every filter value above has been set.
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is enabled only while at least one filter is set.
       If _cfg.DataBinder.Filters_IsValid Then
