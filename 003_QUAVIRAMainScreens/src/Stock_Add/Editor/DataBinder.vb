@@ -18,6 +18,7 @@ Namespace Stock_Add.Editor
     End Sub
 
     Public Sub RefreshControls()
+      Try
       With _cfg.Fields
         ' Events stay suppressed for the whole reload so that setting values fires no change
         ' handlers. Every exit path must turn them back on.
@@ -87,6 +88,9 @@ Namespace Stock_Add.Editor
       ' Values loaded here do not count as user edits.
       IsDirty = False
       End With
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
     End Sub
 
     Public Sub SetControlInitialValues()
