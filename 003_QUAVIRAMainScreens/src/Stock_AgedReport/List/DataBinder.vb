@@ -131,6 +131,7 @@ Namespace Stock_AgedReport.List
                 ' Change events are held back while values and lists are set. This stops handlers
                 ' from reloading data halfway through the rebuild. They are released further down.
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load every filter starts empty or False.
                 If Not _cfg.IsInitialised Then
@@ -214,7 +215,9 @@ Namespace Stock_AgedReport.List
                 End If
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED
