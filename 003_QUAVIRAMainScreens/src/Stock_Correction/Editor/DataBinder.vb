@@ -47,6 +47,7 @@ Namespace Stock_Correction.Editor
             With _cfg.Fields
                 'default any data dependent control values
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
                 ' Resets only on the first pass, so later refreshes keep what the user typed.
                 ' CurrentStockID must be set here before LoadScreenData, which reads it.
                 If Not _cfg.IsInitialised Then
@@ -119,9 +120,11 @@ Namespace Stock_Correction.Editor
                     .StockQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Common.DAL.Silos.Movement_CurrentStock_Editor.Fields.STOCKQTY, True)
                 End If
 
+                Finally
                 ' Events are turned back on and the screen is marked clean, because the values
                 ' just loaded are not user edits.
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
                 IsDirty = False
             End With
         End Sub
