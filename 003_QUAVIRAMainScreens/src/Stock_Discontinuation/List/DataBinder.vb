@@ -180,6 +180,7 @@ Partial Public Class DataBinder
             ' Events stay suppressed while the filter values and combo lists are reset, so these
             ' changes do not fire the screens' change handlers.
             WFSV.IsSuppressEvents = True
+            Try
 
             '-------------------------------------------
             'Clear filter values only if it is the first time the screen is opened for this session
@@ -278,7 +279,9 @@ Partial Public Class DataBinder
 
 
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             '=====================================================
             If _cfg.DataBinder.Filters_IsValid Then
