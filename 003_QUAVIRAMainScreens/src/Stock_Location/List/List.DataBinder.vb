@@ -133,6 +133,7 @@ Partial Public Class DataBinder
 			' Events are suppressed while filter values are set, so the assignments below do not
 			' fire change handlers. Every value set before the release further down is silent.
 			Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			' [CS_Modified_Field][Reset]
 			If Not _cfg.IsInitialised Then
@@ -356,8 +357,10 @@ Partial Public Class DataBinder
 			'Grid Search
 			ProductIDFilterSelector_SetDisplayValue()
 			SupplierIDFilterSelector_SetDisplayValue()
+			Finally
 			' Events are released only after every filter value and list is in place.
 			Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			' The filter button is hidden while Filters_IsValid is False.
 			If (_cfg.DataBinder.Filters_IsValid) Then
