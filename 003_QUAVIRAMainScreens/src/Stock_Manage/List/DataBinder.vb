@@ -128,6 +128,7 @@ Partial Public Class DataBinder
         With _cfg.Fields
             'prevent re-runs
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
             '--- INITIAL SET UP ONLY
             If Not _cfg.IsInitialised Then
                 ' On first load every filter is cleared before the lists are filled and the
@@ -266,8 +267,10 @@ Partial Public Class DataBinder
 
             ProductIDFilterSelector_SetDisplayValue()
 
+            Finally
             'allow re-runs
             CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
 
             'check parameters?
             If _cfg.DataBinder.Filters_IsValid Then
