@@ -63,6 +63,7 @@ Public Class DataBinder
 
             'Suppress events
             WFSV.IsSuppressEvents = True
+            Try
 
             'Reset fields
             If Not _cfg.IsInitialised Then
@@ -136,8 +137,10 @@ Public Class DataBinder
 
             End If
 
+            Finally
             'Unsuppress events
             WFSV.IsSuppressEvents = False
+            End Try
 
             'Clear dirty flag - control changes above should not trigger the dirty flag
             IsDirty = False
