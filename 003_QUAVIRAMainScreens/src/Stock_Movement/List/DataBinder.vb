@@ -126,6 +126,7 @@ Public Class DataBinder
             ' Filter values are set in code below. Suppressing events keeps the change handlers
             ' from reacting to them.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Only on first load. On later calls the lists are refetched but the user's current
             ' choices are kept.
@@ -236,7 +237,9 @@ Public Class DataBinder
             ' Runs after ProductID and ClientID are final, so the shown names match the IDs.
             ProductIDFilterSelector_SetDisplayValue()
             ClientIDFilterSelector_SetDisplayValue()
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             'set initial state of filter button
             If _cfg.DataBinder.Filters_IsValid Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Normal Else _cfg.Fields.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.AllowNoAccess
