@@ -55,6 +55,7 @@ Namespace Stock_Scrap.Editor
 				' Events stay off while values are filled in, so loading does not trigger change
 				' handlers; both branches below turn them back on.
 				CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+				Try
 
 				' Fields are cleared and the stock ID taken from the spawn parameters only on
 				' first load; a refresh keeps the current ID, including one set by Main_Save.
@@ -96,6 +97,9 @@ Namespace Stock_Scrap.Editor
 				Else
 					CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
 				End If
+				Finally
+					CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+				End Try
 			End With
 		End Sub
 
