@@ -172,6 +172,7 @@ Partial Public Class DataBinder
             ' Events are suppressed while filter values are set, so change handlers do not fire
             ' part-way through. They are switched back on before the filter button is evaluated.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' On the first open every filter starts empty or unchecked. On later calls the user's
             ' choices are kept.
@@ -364,7 +365,9 @@ Partial Public Class DataBinder
             FilterSupplierIDFilterSelector_SetDisplayValue()
             ProductIDFilterSelector_SetDisplayValue()
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button is hidden, not just disabled, while the filters are invalid.
             If _cfg.DataBinder.Filters_IsValid Then
