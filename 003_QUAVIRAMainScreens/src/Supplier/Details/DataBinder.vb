@@ -59,6 +59,7 @@ Public Class DataBinder
             ' react to the load. Both the abort exit and the normal end switch suppression off
             ' again.
             WFSV.IsSuppressEvents = True
+            Try
 
 
             ' if a new initialised, ensure the nullable values are set to their defaults (creating a copy if required for comparison later)
@@ -225,8 +226,10 @@ Public Class DataBinder
             End If
 
 
+            Finally
             ' IsDirty is cleared because the controls now match the loaded data.
             WFSV.IsSuppressEvents = False
+            End Try
             Me.IsDirty = False
 
         End With
