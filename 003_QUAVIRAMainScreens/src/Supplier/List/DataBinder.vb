@@ -55,6 +55,7 @@ Namespace Supplier.List
             Dim fld = _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 fld.DBSearchTextFilterTextBox.Value = Nothing
@@ -72,7 +73,9 @@ Namespace Supplier.List
             If Not FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.CurrencyID_CACHEITEM)
             fld.CurrencyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.CurrencyID_CACHEITEM.Data, QUAVIRA.Common.DAL.Silos.Currency.Fields.CURRENCYID, QUAVIRA.Common.DAL.Silos.Currency.Fields.CURRENCYCODE)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If Filters_IsValid() Then
                 fld.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
