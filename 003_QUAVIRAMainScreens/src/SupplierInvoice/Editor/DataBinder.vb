@@ -54,6 +54,7 @@ Namespace SupplierInvoice.Editor
         ' Change events stay suppressed while controls are filled. They are turned back on at both
         ' exits below.
         WFSV.IsSuppressEvents = True
+        Try
         ' Fields are reset only on first load. Later refreshes keep values for a new invoice.
         If Not _cfg.IsInitialised Then
           .InvoiceID = Nothing
@@ -116,7 +117,9 @@ Namespace SupplierInvoice.Editor
         If Not .InvoiceID.HasValue Then
           If .SupplierID.HasValue Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(SupplierFields.CURRENCYCODE, True)
         End If
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         ' Loaded values do not count as edits.
         IsDirty = False
       End With
