@@ -103,6 +103,7 @@ Namespace SupplierInvoice.List
                 ' Filters are set here in code, so events are suppressed until the values are
                 ' consistent.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load the filters start empty, before any defaults are applied.
                 If Not _cfg.IsInitialised Then
@@ -131,7 +132,9 @@ Namespace SupplierInvoice.List
                 End With
 
                 SupplierIDFilterSelector_SetDisplayValue()
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is hidden while any date lies outside its picker's range.
                 If _cfg.DataBinder.Filters_IsValid() Then
