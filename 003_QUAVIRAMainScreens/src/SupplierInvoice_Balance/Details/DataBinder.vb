@@ -48,6 +48,7 @@ Namespace SupplierInvoice_Balance.Details
                 ' Events are suppressed so that loading values into controls does not run change
                 ' handlers as if the user had edited them.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 '--- RUN ONCE: APPLY DEFAULTS, CHECKBOX/RADIO BUTTON GROUPS, OTHER INITIALISATIONS THAT ARE NOT DATA DRIVEN ---
                 If Not _cfg.IsInitialised Then
@@ -82,7 +83,9 @@ Namespace SupplierInvoice_Balance.Details
                 If .SupplierID IsNot Nothing Then .UnallocatedInvoiceAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of System.Nullable(Of Decimal))(Silos.SupplierInvoice_Balance.Fields.UNALLOCATEDINVOICEAMT, True)
                 If .SupplierID IsNot Nothing Then .UnallocatedOrderAmtTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of System.Nullable(Of Decimal))(Silos.SupplierInvoice_Balance.Fields.UNALLOCATEDORDERAMT, True)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' The values just loaded are not user edits, so the screen starts clean.
                 IsDirty = False
 
