@@ -160,6 +160,7 @@ Namespace SupplierInvoice_Balance.List
 			' Filter values are set below while events are suppressed, and suppression is lifted
 			' again before the validity check.
 			WFSV.IsSuppressEvents = True
+			Try
 #End Region
 
 #Region "If not initialised - clear off filters with defaults if they're not loaded from last time they were open"
@@ -200,7 +201,9 @@ Namespace SupplierInvoice_Balance.List
 #End Region
 
 #Region "Set Is Suppress Events To False. ALWAYS"
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 #End Region
 
 #Region "If filters are valid then the filter button should be willing to offer the default gear, else red ring"
