@@ -57,6 +57,7 @@ Namespace SupplierPrice.Editor
 
             ' Suppress the Screen Events
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Clear current control data
             If Not _cfg.IsInitialised Then
@@ -140,8 +141,10 @@ Namespace SupplierPrice.Editor
             End If
 
 
+            Finally
             ' Enable the Screen Events
             WFSV.IsSuppressEvents = False
+            End Try
             ' IsDirty flag
             IsDirty = False
         End Sub
