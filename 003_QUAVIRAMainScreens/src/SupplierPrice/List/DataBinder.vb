@@ -219,6 +219,7 @@ Public Class DataBinder
     With _cfg.Fields
       'this will cause the filter changed 
       WFSV.IsSuppressEvents = True
+      Try
 
       'clear filters only when not initialized
       If Not _cfg.IsInitialised Then
@@ -323,7 +324,9 @@ Public Class DataBinder
       ProductIDFilterSelector_SetDisplayValue()
 #End Region
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       If _cfg.DataBinder.Filters_IsValid Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType =
