@@ -84,6 +84,7 @@ Public Class DataBinder
             ' Events are suppressed so handlers do not react to values set here. Both the early
             ' exit and the normal end set this back to False.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' ------------------------------------------------------------------------------------
             ' Reset the control values when the screen has not been initialised yet.
@@ -143,7 +144,9 @@ Public Class DataBinder
             ' stored currency.
             If (.SupplierQuoteID Is Nothing) AndAlso (.SupplierID IsNot Nothing) Then .CurrencyCodeTextBox.Value = CType(Common.Helpers.RENNONOR.DataLayer.Supplier.Get(.SupplierID), Common.DAL.Framework.CacheItem).GetSingleValue(Of String)(Common.DAL.Silos.Supplier.Fields.CURRENCYCODE, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             ' Cleared last, since the values set above are not user edits.
             IsDirty = False
 
