@@ -110,6 +110,7 @@ Partial Public Class DataBinder
     Public Sub RefreshMainFilters()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Filters are reset only on the first load. Later calls keep the user's choices.
             If Not _cfg.IsInitialised Then
@@ -131,7 +132,9 @@ Partial Public Class DataBinder
             ' This must run after SupplierID is set, because it looks up the name for that ID.
             SupplierIDFilterSelector_SetDisplayValue()
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             If _cfg.DataBinder.Filters_IsValid() Then
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled
             Else
