@@ -74,6 +74,7 @@ Public Sub RefreshControls()
         ' do not fire change handlers or mark the screen dirty. Every exit path must turn
         ' suppression back off, as the early return below and the end of this method both do.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' resetting 
         If Not _cfg.IsInitialised Then
@@ -233,7 +234,9 @@ Public Sub RefreshControls()
         If .TillReconciliationID IsNot Nothing Then .VouchersRedeemedTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.TillReconciliation.Fields.VOUCHERSREDEEMED, True)
         If .TillReconciliationID IsNot Nothing Then .VouchersSoldTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.TillReconciliation.Fields.VOUCHERSSOLD, True)
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         ' The dirty flag is cleared only after every value has been assigned, so loaded or
         ' recalculated values never count as user edits.
         IsDirty = False
