@@ -143,6 +143,7 @@ Namespace TillReconciliation.List
             Dim screenFields As Fields = _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             With screenFields
 
@@ -166,7 +167,9 @@ Namespace TillReconciliation.List
 
             End With
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' The filter button stays hidden while any date is out of range.
             If _cfg.DataBinder.Filters_IsValid = True Then
