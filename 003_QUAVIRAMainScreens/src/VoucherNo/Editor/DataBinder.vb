@@ -51,6 +51,7 @@ Namespace VoucherNo.Editor
 				' fire. Every exit path must turn suppression back off, including the abort
 				' branch.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only on first load are all fields cleared and the voucher number taken from the
 				' spawn parameters. Later refreshes keep the current VoucherNo and reload it.
@@ -103,7 +104,9 @@ Namespace VoucherNo.Editor
 					End If
 				End If
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' Cleared after the programmatic load so that loaded values do not count as user
 				' edits.
