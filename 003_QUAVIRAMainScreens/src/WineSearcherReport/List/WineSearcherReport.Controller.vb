@@ -186,6 +186,7 @@ Namespace WineSearcherReport.List
                 'set ddls sourcing from db
                 'stop the ddls filtering etc
                 WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 'to initialise, set dependent valuemember/ids etc to null.(if we are initialising)
                 If Not Me._cfg.IsInitialised Then
@@ -399,8 +400,10 @@ Namespace WineSearcherReport.List
                 'therefore do this after setting the dependent ddls,
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 'ensure load doesn't throw 50 events
                 WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 'enable filterbutton according to input state
                 If _cfg.DataBinder.Filters_IsValid Then
