@@ -92,6 +92,7 @@ Namespace BondedStock.List
                     Exit Sub
                 Catch oException As Exception
                     MainForm.LogCustomMethodException(oException)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & oException.Message)
                     Exit Sub
                 End Try
             End With
