@@ -75,6 +75,7 @@ Public Class BusinessLogic
         MessageBoxHelper.ShowOK(ex.UserErrorMessage)
       Catch ex As Exception
         MainForm.LogCustomMethodException(ex)
+        MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
       End Try
     End With
   End Sub
