@@ -69,6 +69,7 @@ Namespace Client.List
                     Exit Sub
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                     Exit Sub
                 End Try
             End With
