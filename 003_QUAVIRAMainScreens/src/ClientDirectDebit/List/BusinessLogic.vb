@@ -70,6 +70,7 @@ Public Class BusinessLogic
 
       Catch ex As Exception
         Call MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\ClientDirectDebit\ClientDirectDebit.List\BusinessLogic.vb", "ExportReportButton_Click")
+        Call MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
 
       End Try
     End With
