@@ -100,6 +100,7 @@ Public Class BusinessLogic
         Exit Sub
       Catch err As Exception
         Main.MainForm.LogCustomMethodException(err)
+        MessageBoxHelper.ShowOK("The report could not be produced: " & err.Message)
         Exit Sub
       End Try
     End With
@@ -121,6 +122,7 @@ Public Class BusinessLogic
         Exit Sub
       Catch err As Exception
         Main.MainForm.LogCustomMethodException(err)
+        MessageBoxHelper.ShowOK("The report could not be produced: " & err.Message)
         Exit Sub
       End Try
     End With
