@@ -64,6 +64,7 @@ Public Class BusinessLogic
 				Return
 			Catch ex As Exception
 				MainForm.LogCustomMethodException(ex)
+				CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
 				Return
 			End Try
 		End With
