@@ -110,6 +110,7 @@ Namespace ClientStatement.List
                     Exit Sub
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                     Exit Sub
                 End Try
             End With
