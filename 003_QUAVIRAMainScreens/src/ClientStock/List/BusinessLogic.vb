@@ -141,8 +141,9 @@ Namespace ClientStock.List
           MainForm.LogCustomMethodException(ex1)
           CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(ex1.UserErrorMessage, False)
         Catch ex As Exception
-          ' Any other failure is only logged, and no message reaches the user.
+          ' Any other failure is logged and its message is shown to the user.
           MainForm.LogCustomMethodException(ex)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
         End Try
       End With
     End Sub
