@@ -44,6 +44,7 @@ Namespace CombinedBrokingReport.List
                     Exit Sub
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex, , "ExportReportButton_Click")
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                     Exit Sub
                 End Try
             End With
