@@ -59,11 +59,12 @@ Namespace DBUser.List
                     End If
                 Catch ex As Common.Structures.CacheItemException
                     ' Only CacheItemException carries a message for the user. Other failures are
-                    ' logged silently.
+                    ' logged and their exception message is shown.
                     MainForm.LogCustomMethodException(ex)
                     MessageBoxHelper.ShowOK(ex.UserErrorMessage)
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                 End Try
             End With
         End Sub
