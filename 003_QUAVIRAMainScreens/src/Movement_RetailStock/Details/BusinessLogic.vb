@@ -119,6 +119,7 @@ Namespace Movement_RetailStock.Details
                     Return
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\Movement_RetailStock\Movement_RetailStock.Details\BusinessLogic.vb", "ExportReportButton_Click")
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                     Return
                 End Try
 
@@ -147,6 +148,7 @@ Namespace Movement_RetailStock.Details
                     Return
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\Movement_RetailStock\Movement_RetailStock.Details\BusinessLogic.vb", "ExportCategorisedReportButton_Click")
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                     Return
                 End Try
 
