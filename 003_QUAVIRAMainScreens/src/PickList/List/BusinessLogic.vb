@@ -102,6 +102,7 @@ Namespace PickList.List
                 Catch ex As Exception
 
                     MainForm.LogCustomMethodException(ex)
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
 
                 End Try
 
