@@ -56,7 +56,7 @@ Namespace ProductList.Details
         Try
           ' Arguments are matched to the report by position, so their order must follow the report
           ' constructor. Calling .Value on an unset checkbox throws. That error, like any other
-          ' not of type CacheItemException, is logged without a message to the user.
+          ' not of type CacheItemException, is logged and its message is shown to the user.
           Dim report As New ReportHelper(New QUAVIRA.Common.Reports.Product.Excel.Report(CStr(.DBSearchTextFilterTextBox.Value), .IsUserProductFilterCheckBox.IsChecked.Value, .ProductTypeIDFilterComboBox.SelectedValue, .ProductCategoryIDFilterComboBox.SelectedValue, .ProductSubCategoryIDFilterComboBox.SelectedValue, .IsOrganicFilterCheckBox.IsChecked.Value, .IsBiodynamicFilterCheckBox.IsChecked.Value, .IsFineWineFilterCheckBox.IsChecked.Value, .IsSparklingFilterCheckBox.IsChecked.Value, .IsVegetarianFilterCheckBox.IsChecked.Value, .IsVeganFilterCheckBox.IsChecked.Value, .ProducerIDFilterComboBox.SelectedValue, .SearchRegionIDFilterComboBox.SelectedValue, .SupplierID, .IsAgencyFilterCheckBox.IsChecked.Value, .IsVindiesFilterCheckBox.IsChecked.Value, .IsAgencyOrVindiesFilterCheckBox.IsChecked.Value, .IsNotAgencyAndNotVindiesFilterCheckBox.IsChecked.Value, .ProductTagIDFilterComboBox.SelectedValue, .ProductVarietyIDFilterComboBox.SelectedValue, .ColourIDFilterComboBox.SelectedValue, .VintageFilterTextBox.Value, .MinProductStrengthFilterTextBox.Value, .MaxProductStrengthFilterTextBox.Value, .ExciseCodeIDFilterComboBox.SelectedValue, .AddedDateFromFilterDatePicker.Value, .IsPendingFilterCheckBox.IsChecked.Value, .IsWebAlwaysFilterCheckBox.IsChecked.Value, .IsWebIfStockFilterCheckBox.IsChecked.Value, .IsWebBondedFilterCheckBox.IsChecked.Value, .IsWebDutyPaidFilterCheckBox.IsChecked.Value, .IsActiveFilterCheckBox.IsChecked.Value))
           If Not report.OpenAsExcel Then
             MessageBoxHelper.ShowOK(report.ErrorMessage)
@@ -66,6 +66,7 @@ Namespace ProductList.Details
           MessageBoxHelper.ShowOK(ex.UserErrorMessage)
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex)
+          MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
         End Try
       End With
     End Sub
@@ -85,6 +86,7 @@ Namespace ProductList.Details
           MessageBoxHelper.ShowOK(ex.UserErrorMessage)
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex)
+          MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
         End Try
       End With
     End Sub
