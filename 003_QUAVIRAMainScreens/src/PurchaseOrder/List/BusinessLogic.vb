@@ -167,10 +167,11 @@ Namespace PurchaseOrder.List
           CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(rex.UserErrorMessage)
           Return
         Catch ex As Exception
-          ' Any other error is only logged. The user sees no message.
+          ' Any other error is logged and its message is shown to the user.
           MainForm.LogCustomMethodException( _
             ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrder\PurchaseOrder.List\BusinessLogic.vb", _
             "ExportReportButton_Click")
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
           Return
         End Try
       End With
