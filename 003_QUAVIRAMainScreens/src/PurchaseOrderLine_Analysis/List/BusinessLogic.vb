@@ -65,6 +65,7 @@ Public Class BusinessLogic
                 MainForm.LogCustomMethodException(ex, _
                                                   "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\PurchaseOrderLine_Analysis\PurchaseOrderLine_Analysis.List\BusinessLogic.vb", _
                                                   "ExportReportButton_Click")
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
 
                 Exit Sub
             End Try
