@@ -53,7 +53,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 					Dim helper As New ReportHelper(New QUAVIRA.Common.Reports.GRNIAnalysis.Excel.Report(.SupplierID, .CurrencyIDFilterComboBox.SelectedValue))
 
 					' A failed export shows the helper's message. Unexpected exceptions below are
-					' only logged.
+					' logged and their message is shown.
 					If Not helper.OpenAsExcel(Nothing, Nothing) Then
 						MessageBoxHelper.ShowOK(helper.ErrorMessage, False)
 					End If
@@ -64,6 +64,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 					Return
 				Catch ex As Exception
 					MainForm.LogCustomMethodException(ex)
+					MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
 					Return
 				End Try
 
