@@ -133,9 +133,9 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                     MessageBoxHelper.ShowOK(ex.UserErrorMessage)
                     Return
                 Catch ex As Exception
-                    ' Any other failure is only logged, and the method returns without a message
-                    ' box, so the user gets no feedback for it.
+                    ' Any other failure is logged and its message is shown before the method returns.
                     MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_SalesAnalysis\SalesOrderLine_SalesAnalysis.Details\BusinessLogic.vb", "ExportEmailListButton_Click")
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                     Return
                 End Try
             End With
