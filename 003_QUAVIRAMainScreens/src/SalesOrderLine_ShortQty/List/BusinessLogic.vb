@@ -64,9 +64,10 @@ Namespace SalesOrderLine_ShortQty.List
                     CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(ex.UserErrorMessage)
                     Exit Sub
                 Catch ex As Exception
-                    ' Any other exception is only logged; the user gets no message and the screen
-                    ' stays open.
+                    ' Any other exception is logged and its message is shown; the screen stays
+                    ' open.
                     MainForm.LogCustomMethodException(ex)
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                     Exit Sub
                 End Try
             End With
