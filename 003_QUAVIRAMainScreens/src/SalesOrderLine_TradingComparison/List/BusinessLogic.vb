@@ -87,9 +87,10 @@ Public Class BusinessLogic
                 MessageBoxHelper.ShowOK(ex.UserErrorMessage)
                 Exit Sub
             Catch ex As Exception
-                ' Any other exception is logged but no message is shown, so the export simply does
-                ' not open.
+                ' Any other exception is logged and its message is shown; the export does not
+                ' open.
                 MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_TradingComparison\SalesOrderLine_TradingComparison.List\BusinessLogic.vb", "ExportExcelReportButton_Click")
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                 Exit Sub
             End Try
         End With
@@ -110,12 +111,13 @@ Public Class BusinessLogic
                 End If
             Catch ex As CacheItemException
                 ' Same handling as the Excel export: cache errors reach the user, and others are
-                ' only logged.
+                ' logged with their message shown.
                 MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_TradingComparison\SalesOrderLine_TradingComparison.List\BusinessLogic.vb", "ExportReportButton_Click")
                 MessageBoxHelper.ShowOK(ex.UserErrorMessage)
                 Exit Sub
             Catch ex As Exception
                 MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderLine_TradingComparison\SalesOrderLine_TradingComparison.List\BusinessLogic.vb", "ExportReportButton_Click")
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                 Exit Sub
             End Try
         End With
