@@ -134,6 +134,7 @@ Namespace StockTake.Details
           MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex)
+          MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
         End Try
       End With
     End Sub
@@ -157,6 +158,7 @@ Namespace StockTake.Details
           MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex)
+          MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
         End Try
       End With
     End Sub
