@@ -84,6 +84,7 @@ Public Class BusinessLogic
                 Return
             Catch ex As Exception
                 MainForm.LogCustomMethodException(ex)
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                 Return
             End Try
         End With
