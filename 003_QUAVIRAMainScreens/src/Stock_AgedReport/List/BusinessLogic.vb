@@ -47,13 +47,14 @@ Public Class BusinessLogic
         End If
 
       Catch ex As CacheItemException
-        ' Cache failures are logged and their user message is shown. Any other exception is only
-        ' logged, and no message is shown.
+        ' Cache failures are logged and their user message is shown. Any other exception is
+        ' logged and its message is shown.
         MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\Stock_AgedReport\Stock_AgedReport.List\BusinessLogic.vb", "ExportReportButton_Click")
         CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
         MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\Stock_AgedReport\Stock_AgedReport.List\BusinessLogic.vb", "ExportReportButton_Click")
+        CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
         Exit Sub
       End Try
     End With
