@@ -87,9 +87,10 @@ Namespace Stock_Location.List
                     MainForm.LogCustomMethodException(ex)
                     WinForms.Helpers.MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)
                 Catch ex As Exception
-                    ' Any other exception is only logged. The user gets no message and the screen
+                    ' Any other exception is logged and its message is shown. The screen
                     ' stays open.
                     MainForm.LogCustomMethodException(ex)
+                    WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                 End Try
 
             End With
