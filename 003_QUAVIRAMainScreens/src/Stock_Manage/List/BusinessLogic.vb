@@ -129,6 +129,7 @@ Public Class BusinessLogic
 
             Catch ex As Exception
                 MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\Stock_Manage\Stock_Manage.List\BusinessLogic.vb", "ExportReportButton_Click")
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                 Exit Sub
 
             End Try
