@@ -64,13 +64,14 @@ Public Class BusinessLogic
                 End If
             Catch ex As CacheItemException
                 ' A CacheItemException carries a message meant for the user. Any other exception
-                ' is only logged, and the user sees nothing.
+                ' is logged and its message is shown.
                 MainForm.LogCustomMethodException(ex)
                 MessageBoxHelper.ShowOK(ex.UserErrorMessage)
                 Exit Sub
 
             Catch ex As Exception
                 MainForm.LogCustomMethodException(ex)
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                 Exit Sub
 
             End Try
