@@ -95,9 +95,10 @@ Public Class BusinessLogic
                 MainForm.LogCustomMethodException(ex)
                 MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)
             Catch ex As Exception
-                ' Anything other than a CacheItemException is logged only, so the user gets no
-                ' message and no file.
+                ' Anything other than a CacheItemException is logged and its message is shown;
+                ' no file is produced.
                 MainForm.LogCustomMethodException(ex)
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
             End Try
         End With
 
