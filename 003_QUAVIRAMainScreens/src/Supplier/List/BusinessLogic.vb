@@ -66,8 +66,9 @@ Public Class BusinessLogic
         MainForm.LogCustomMethodException(ex)
         MessageBoxHelper.ShowOK(ex.UserErrorMessage)
       Catch ex As Exception
-        ' Other exceptions are only logged; the user sees no message.
+        ' Other exceptions are logged and their message is shown.
         MainForm.LogCustomMethodException(ex)
+        MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
       End Try
 
     End With
