@@ -92,6 +92,7 @@ Namespace SupplierInvoice.List
 
         Catch ex As Exception
           MainForm.LogCustomMethodException(ex)
+          CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
         End Try
       End With
     End Sub
