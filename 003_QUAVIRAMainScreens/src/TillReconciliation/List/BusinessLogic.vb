@@ -141,6 +141,7 @@ Public Class BusinessLogic
                 Exit Sub
             Catch ex As Exception
                 MainForm.LogCustomMethodException(ex)
+                MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                 Exit Sub
             End Try
 
