@@ -48,13 +48,14 @@ Namespace VoucherNo.List
                         MessageBoxHelper.ShowOK(rh.ErrorMessage, False)
                     End If
                 Catch CEx As CacheItemException
-                    ' Cache errors carry a message for the user. Any other error is only logged
-                    ' and the export silently does nothing.
+                    ' Cache errors carry a message for the user. Any other error is logged
+                    ' and its message is shown.
                     MainForm.LogCustomMethodException(CEx)
                     MessageBoxHelper.ShowOK(CEx.UserErrorMessage, False)
                     Exit Sub
                 Catch ex As Exception
                     MainForm.LogCustomMethodException(ex)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message, False)
                     Exit Sub
                 End Try
             End With
