@@ -85,6 +85,7 @@ Namespace WineSearcherReport.List
                 Catch ex As Exception
 
                     MainForm.LogCustomMethodException(ex)
+                    MessageBoxHelper.ShowOK("The report could not be produced: " & ex.Message)
                     Return
 
                 End Try
