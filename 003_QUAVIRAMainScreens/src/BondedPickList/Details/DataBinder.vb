@@ -335,7 +335,9 @@ Namespace BondedPickList.Details
 				If .ProductID.HasValue Then
 
 
-					Dim product_List As DataTable = RENNONOR.DataLayer.Product_Search.Get(productID:=.ProductID).Data
+					Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(productID:=.ProductID)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim product_List As DataTable = searchResult.Data
 
 					' If the product is not found, the display is cleared but ProductID is kept,
 					' so it still filters.
