@@ -310,7 +310,9 @@ Public Class DataBinder
         With _cfg.Fields
 
             If .ProductID.HasValue Then
-                Dim ProductRow = DataLayer.Product_Search.Get(Nothing, False, .ProductID).Data 'get the full row as a datatable, faster than doing a seperate common call
+                Dim searchResult = DataLayer.Product_Search.Get(Nothing, False, .ProductID)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim ProductRow = searchResult.Data 'get the full row as a datatable, faster than doing a seperate common call
                 ' An unknown ProductID clears the selector instead of failing.
                 If IsNotEmpty(ProductRow) Then
                     .ProductIDFilterSelector.Value = ProductRow.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
