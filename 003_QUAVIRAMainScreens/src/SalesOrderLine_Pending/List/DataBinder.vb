@@ -225,7 +225,9 @@ Namespace SalesOrderLine_Pending.List
                 ' row, the display is cleared.
                 If .ProductID IsNot Nothing Then
 
-                    Dim productFullNameCacheData = DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+                    Dim searchResult = DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim productFullNameCacheData = searchResult.Data
 
                     If IsNotEmpty(productFullNameCacheData) Then
                         .ProductIDFilterSelector.Value = productFullNameCacheData.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString
