@@ -710,7 +710,9 @@ Public Class DataBinder
       ' The selector shows the client name looked up by ClientID. If the lookup finds no row, the
       ' name is blanked, but ClientID itself is left set and still filters both grids.
       If .ClientID IsNot Nothing Then
-        Dim dataTable As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dataTable As DataTable = searchResult.Data
 
         If GeneralHelpers.IsNotEmpty(dataTable) Then
           .ClientIDFilterSelector.Value = dataTable.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
@@ -728,7 +730,9 @@ Public Class DataBinder
       ' The selector shows the product's full name for ProductID. If no row is found, the display
       ' is blanked and ProductID is left unchanged.
       If .ProductID IsNot Nothing Then
-        Dim dataTable As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dataTable As DataTable = searchResult.Data
 
         If GeneralHelpers.IsNotEmpty(dataTable) Then
           .ProductIDFilterSelector.Value = dataTable.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
