@@ -277,7 +277,9 @@ Namespace SalesOrderLine_ShortQty.List
     Public Sub ClientIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .ClientID.HasValue Then
-          Dim data As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim data As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(data) Then
             .ClientIDFilterSelector.Value = data.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
           Else
@@ -295,7 +297,9 @@ Namespace SalesOrderLine_ShortQty.List
     Public Sub ProductIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .ProductID.HasValue Then
-          Dim data As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+          Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim data As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(data) Then
             .ProductIDFilterSelector.Value = data.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString
           Else
