@@ -263,7 +263,9 @@ Public Class DataBinder
 
       If .ClientID IsNot Nothing Then
         ' Looks up the client's name by ID; the first returned row supplies the display text.
-        Dim Data = DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim Data = searchResult.Data
         If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(Data) Then
           .ClientIDFilterSelector.Value = Data.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else
