@@ -240,7 +240,9 @@ Namespace Stock_AgedReport.List
         Public Sub ProductIDFilterSelector_SetDisplayValue()
             With _cfg.Fields
                 If .ProductID IsNot Nothing Then
-                    Dim dt = DataLayer.Product_Search.Get(ProductID:=.ProductID).Data
+                    Dim searchResult = DataLayer.Product_Search.Get(ProductID:=.ProductID)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim dt = searchResult.Data
                     If GeneralHelpers.IsNotEmpty(dt) Then
                         .ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
                     Else
