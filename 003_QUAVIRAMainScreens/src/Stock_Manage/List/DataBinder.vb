@@ -306,7 +306,9 @@ Partial Public Class DataBinder
             If .ProductID IsNot Nothing Then
                 ' Searches by ProductID alone with every other criterion empty. The search
                 ' result's Success flag is not checked here.
-                Dim dtSearchResults = DataLayer.Product_Search.Get(Nothing, Nothing, .ProductID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+                Dim searchResult = DataLayer.Product_Search.Get(Nothing, Nothing, .ProductID, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim dtSearchResults = searchResult.Data
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dtSearchResults) Then
                     ' Uses the first row returned as the display name.
                     .ProductIDFilterSelector.Value = dtSearchResults.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString
