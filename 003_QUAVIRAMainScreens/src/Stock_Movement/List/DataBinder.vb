@@ -317,7 +317,9 @@ Public Class DataBinder
     Public Sub ProductIDFilterSelector_SetDisplayValue()
         With _cfg.Fields
             If .ProductID.HasValue Then
-                Dim data As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+                Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim data As DataTable = searchResult.Data
                 ' If the product is not found, only the shown name is cleared. ProductID stays set
                 ' and still filters the grid.
                 If GeneralHelpers.IsNotEmpty(data) Then
@@ -338,7 +340,9 @@ Public Class DataBinder
 
             If .ClientID.HasValue Then
 
-                Dim data As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim data As DataTable = searchResult.Data
 
                 ' Same as for products: a client that is not found clears the name but keeps
                 ' ClientID as a filter.
