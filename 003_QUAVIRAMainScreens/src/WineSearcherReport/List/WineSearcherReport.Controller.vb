@@ -440,7 +440,9 @@ Namespace WineSearcherReport.List
                 If .ProductID.HasValue Then
 
                     'call lookup process
-                    Dim data As DataTable = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(ProductID:=.ProductID).Data
+                    Dim searchResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(ProductID:=.ProductID)
+                    If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                    Dim data As DataTable = searchResult.Data
 
                     'if we have data, there can only be one record at the top for start selectors
                     If Common.Helpers.GeneralHelpers.IsNotEmpty(data) Then
