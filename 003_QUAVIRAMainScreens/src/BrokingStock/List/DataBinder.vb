@@ -172,6 +172,7 @@ Namespace BrokingStock.List
                     .ClientIDFilterSelector.Value = Nothing
                 Else
                     Dim cacheItem = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not cacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(cacheItem)
                     Dim dt As DataTable = cacheItem.Data
 
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
@@ -194,6 +195,7 @@ Namespace BrokingStock.List
                 Else
                     Dim cacheItem = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing,
         Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                    If Not cacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(cacheItem)
                     Dim dt As DataTable = cacheItem.Data
 
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
