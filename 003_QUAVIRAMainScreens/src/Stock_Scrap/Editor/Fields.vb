@@ -99,7 +99,7 @@ Namespace Stock_Scrap.Editor
 			StockLocationNameTextBox.ControlPermissions.DesignPermissionType = Security.PermissionType.VisibleEnabledReadOnly
 			StockLocationNameTextBox_Label = New Controls.Labels.Label With {.Caption = "Stock Location:"}
 			StockLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
-			' The minimum of 0 is what Main_PreSave checks against. The "d0" format shows a whole
+			' The minimum of 0 is what Main_PreSave checks against. The "n0" format shows a whole
 			' number, and the maximum is 100,000,000,000.
 			StockQtyTextBox = New Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {
 				.Name = "StockQtyTextBox",
@@ -107,7 +107,7 @@ Namespace Stock_Scrap.Editor
 				.MinValue = 0,
 				.MaxValue = 100000000000D,
 				.MaxLength = 28,
-				.FormatString = "d0",
+				.FormatString = "n0",
 				.Height = 23
 			}
 			StockQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
