@@ -109,7 +109,7 @@ Public Class Fields
         CreditItemPriceTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
 
         ' The quantity floor is 0, so unlike the two price fields it can never be negative.
-        CreditItemQtyTextBox = New MaskedNumericTextBox(Of Decimal)() With {.Name = "CreditItemQtyTextBox", .IsRequired = True, .MinValue = 0D, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "d0", .Height = 23}
+        CreditItemQtyTextBox = New MaskedNumericTextBox(Of Decimal)() With {.Name = "CreditItemQtyTextBox", .IsRequired = True, .MinValue = 0D, .MaxValue = 100000000000D, .MaxLength = 28, .FormatString = "n0", .Height = 23}
         CreditItemQtyTextBox.ControlPermissions.SecurityGroup = "Purchases"
         CreditItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.Editable
         CreditItemQtyTextBox_Label = New Label() With {.Caption = "Credit Qty (Items): *"}
