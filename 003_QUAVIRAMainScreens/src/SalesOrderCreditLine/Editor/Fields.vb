@@ -367,7 +367,7 @@ Namespace SalesOrderCreditLine.Editor
 	.MinValue = 0,
 	.MaxValue = 100000000000D,
 	.MaxLength = 28,
-	.FormatString = "g3",
+	.FormatString = "n0",
 	.Height = 23
 						}
 
