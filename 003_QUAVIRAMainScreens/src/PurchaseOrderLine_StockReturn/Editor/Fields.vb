@@ -47,7 +47,7 @@ Public Class Fields
 		'Panel Detail Fields
 		DeliveryQtyTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {
 			.Name = "DeliveryQtyTextBox",
-            .FormatString = "g3",
+            .FormatString = "n0",
             .Height = 23
 		}
 		DeliveryQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
@@ -58,11 +58,11 @@ Public Class Fields
 		DeliveryQtyTextBox_Label = New Labels.Label() With {.Caption = "Delivered Item Qty:"}
         DeliveryQtyTextBox_Label.ControlPermissions.SecurityGroup="Stock Control"
 
-        ' As with DeliveryQtyTextBox, "g3" shows at most three significant digits: 12.5 stays
-        ' 12.5, but 1234 shows as 1.23E+03.
+        ' As with DeliveryQtyTextBox, "n0" shows a whole number with group separators: 1234
+        ' shows as 1,234.
         ItemQtyTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {
             .Name = "ItemQtyTextBox",
-            .FormatString = "g3",
+            .FormatString = "n0",
             .Height = 23
         }
         ItemQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
