@@ -71,9 +71,9 @@ Namespace Stock_Correction.Editor
             StockLocationNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             StockLocationNameTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Stock Location:"}
             StockLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
-            ' "g3" keeps at most three significant digits, so an expected quantity of 1234 is
-            ' shown as 1.23E+03.
-            StockQtyTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "StockQtyTextBox", .FormatString = "g3", .Height = 23}
+            ' "n0" shows a whole number with group separators, so an expected quantity of 1234
+            ' is shown as 1,234.
+            StockQtyTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "StockQtyTextBox", .FormatString = "n0", .Height = 23}
             StockQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
             StockQtyTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
             StockQtyTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Expected Qty:"}
