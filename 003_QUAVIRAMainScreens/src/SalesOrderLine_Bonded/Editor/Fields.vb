@@ -149,10 +149,9 @@ Public Class Fields
         NotesTextBox_Label = New Label With {.Caption = "Admin Note:"}
         NotesTextBox_Label.ControlPermissions.SecurityGroup = "Sales"
 
-        ' General format with three significant digits, so 1234 shows as 1.23E+03 while 12 shows
-        ' as 12. The other quantity boxes use n0 instead.
+        ' "n0" like the other quantity boxes, so 1234 shows as 1,234.
         RequestedQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "RequestedQtyTextBox", .MinValue = 0, .MaxValue = 100000000000,
-            .MaxLength = 28, .FormatString = "g3", .Height = 23
+            .MaxLength = 28, .FormatString = "n0", .Height = 23
             }
         RequestedQtyTextBox.ControlPermissions.SecurityGroup = "Sales"
         RequestedQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
