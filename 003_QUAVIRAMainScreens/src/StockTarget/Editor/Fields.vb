@@ -118,10 +118,10 @@ Public Class Fields
             .Caption = "Days Since Last Sale:"
         }
         Me.DaysSinceLastSaleTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
-        ' "g3" keeps three significant digits, so 12.345 shows as 12.3.
+        ' "n0" shows a whole number with group separators, so 1234 shows as 1,234.
         Me.Last90DaySalesQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {
             .Name = "Last90DaySalesQtyTextBox",
-            .FormatString = "g3",
+            .FormatString = "n0",
             .Height = 23
         }
         Me.Last90DaySalesQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
@@ -150,7 +150,7 @@ Public Class Fields
             .MinValue = 0D,
             .MaxValue = 100000000000D,
             .MaxLength = 28,
-            .FormatString = "g3",
+            .FormatString = "n0",
             .Height = 23
         }
         Me.MaxQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
@@ -165,7 +165,7 @@ Public Class Fields
             .MinValue = 0D,
             .MaxValue = 100000000000D,
             .MaxLength = 28,
-            .FormatString = "g3",
+            .FormatString = "n0",
             .Height = 23
         }
         Me.MinQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
@@ -198,7 +198,7 @@ Public Class Fields
         Me.SalesDaysTextBox_Label.ControlPermissions.SecurityGroup = "Stock Control"
         Me.StockQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {
             .Name = "StockQtyTextBox",
-            .FormatString = "g3",
+            .FormatString = "n0",
             .Height = 23
         }
         Me.StockQtyTextBox.ControlPermissions.SecurityGroup = "Stock Control"
