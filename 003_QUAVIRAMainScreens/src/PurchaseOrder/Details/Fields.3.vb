@@ -235,16 +235,14 @@ Partial Public Class Fields
         SupplierNoteTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Edit
         SupplierNoteTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Supplier Note:"}
         SupplierNoteTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
-        ' "g3" applies here too. A total of 95.5 shows as "95.5", 123.4 shows as "123", and 1234.5
-        ' shows as "1.23E+03". The same rule applies to the case, volume and weight totals below.
-        TotalCaseEquivalentsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCaseEquivalentsTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+        ' The case totals use "n0" and the volume and weight totals "n2", as on the sales order.
+        TotalCaseEquivalentsTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCaseEquivalentsTextBox", .FormatString = "n0", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
         TotalCaseEquivalentsTextBox.ControlPermissions.SecurityGroup = "Purchases"
         TotalCaseEquivalentsTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
-        ' The caption reads "Equivalent 9L Cases" and the total uses "g3" with the same exponent
-        ' behaviour as the other totals.
+        ' The caption reads "Equivalent 9L Cases".
         TotalCaseEquivalentsTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Equivalent 9L Cases:"}
         TotalCaseEquivalentsTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
-        TotalCasesTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCasesTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+        TotalCasesTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCasesTextBox", .FormatString = "n0", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
         TotalCasesTextBox.ControlPermissions.SecurityGroup = "Purchases"
         TotalCasesTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
         TotalCasesTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "No of Cases:"}
@@ -261,17 +259,16 @@ Partial Public Class Fields
         TotalIncCreditExcVATTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
         TotalIncCreditExcVATTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Total Inc Credit:"}
         TotalIncCreditExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
-        TotalVolumeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVolumeTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+        TotalVolumeTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalVolumeTextBox", .FormatString = "n2", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
         TotalVolumeTextBox.ControlPermissions.SecurityGroup = "Purchases"
         TotalVolumeTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
-        ' The volume in litres uses "g3" as well, so 750 shows as "750" and 1500 as "1.5E+03".
+        ' The volume in litres uses "n2", so 1500 shows as "1,500.00".
         TotalVolumeTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Volume (L):"}
         TotalVolumeTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
-        TotalWeightTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalWeightTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+        TotalWeightTextBox = New CloudStreet.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "TotalWeightTextBox", .FormatString = "n2", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
         TotalWeightTextBox.ControlPermissions.SecurityGroup = "Purchases"
         TotalWeightTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.ReadOnly
-        ' "g3" rounds the weight to three significant digits. For example, 1234 kg shows as
-        ' "1.23E+03".
+        ' "n2" shows the weight to two decimals. For example, 1234 kg shows as "1,234.00".
         TotalWeightTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Approx Weight (KG):"}
         TotalWeightTextBox_Label.ControlPermissions.SecurityGroup = "Purchases"
 
