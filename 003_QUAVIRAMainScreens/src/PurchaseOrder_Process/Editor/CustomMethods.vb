@@ -94,9 +94,9 @@ Namespace PurchaseOrder_Process.Editor
                     Dim remoteServerID As Nullable(Of Integer) =
                         locationResult.Data.Rows(0).Field(Of Integer?)(DAL.Silos.Location.Fields.REMOTESERVERID)
 
-                    ' This is checked before knowing whether an e-mail will be sent, so a save
-                    ' that only confirms or only prints still needs a remote server.
-                    If Not remoteServerID.HasValue Then
+                    ' A remote server is needed only when the order is to be e-mailed; confirming
+                    ' or printing alone does not need one.
+                    If Not remoteServerID.HasValue AndAlso .SendPurchaseOrderCheckBox.IsChecked AndAlso Not .IsCancelled AndAlso Not .SentDateTime.HasValue AndAlso (.CommTypeIDComboBox.SelectedValue = 1 OrElse .CommTypeIDComboBox.SelectedValue = 3) Then
                         Return New CustomMethodValidation("An Email Remote Server is required to send an email")
                     End If
 
