@@ -77,7 +77,7 @@ Namespace ProductType.List
                     ' More error rows than unplaced ones means at least one errored row was put
                     ' back on the grid.
                     If .Grid.ErrorData.Rows.Count > errAffectedRows.Count Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.InvisiblePermission 'Ensures any rows with/without errors can be inserted/deleted from the grid
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled 'Ensures any rows with/without errors can be inserted/deleted from the grid
                     Else
                         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DisabledPermission 'Prevent errors column from being inserted/deleted in the grid. This ensures all errored rows remain ordered at the top of the grid
                     End If
