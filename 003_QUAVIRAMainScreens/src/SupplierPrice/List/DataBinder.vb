@@ -142,7 +142,7 @@ Public Class DataBinder
         If .Grid.ErrorData.Rows.Count > errorList.Count Then
           'can't close screen as there are rows that still error
           'and are not related to pre-existing data
-          COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.HideEdit
+          COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
 
         Else
           COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disable
