@@ -361,7 +361,9 @@ Namespace Movement_RetailStock.Details
                 If .ProductID.HasValue Then
                     ' Only ProductID narrows this search. The other filters are passed as Nothing
                     ' or False, and the first row returned supplies the name.
-                    Dim table As DataTable = CType(RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False), CacheItem).Data
+                    Dim searchResult = CType(RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False), CacheItem)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim table As DataTable = searchResult.Data
 
                     If GeneralHelpers.IsNotEmpty(table) Then
                         .ProductIDFilterSelector.Value = table.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString()
@@ -381,7 +383,9 @@ Namespace Movement_RetailStock.Details
         Public Sub SupplierIDFilterSelector_SetDisplayValue()
             With _cfg.Fields
                 If .SupplierID.HasValue Then
-                    Dim table As DataTable = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), CacheItem).Data
+                    Dim searchResult = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), CacheItem)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim table As DataTable = searchResult.Data
 
                     If GeneralHelpers.IsNotEmpty(table) Then
                         .SupplierIDFilterSelector.Value = table.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString()
