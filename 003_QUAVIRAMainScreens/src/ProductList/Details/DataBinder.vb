@@ -530,7 +530,9 @@ Partial Public Class DataBinder
 
       If (.SupplierID.HasValue) Then
 
-        Dim dt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
 
         If (GeneralHelpers.IsNotEmpty(dt)) Then
 
