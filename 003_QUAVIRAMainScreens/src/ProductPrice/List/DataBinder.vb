@@ -403,8 +403,10 @@ Partial Public Class DataBinder
       ' Only the display text is cleared when no supplier is found. FilterSupplierID itself is
       ' left unchanged.
       If .FilterSupplierID.HasValue Then
-        Dim result = RENNONOR.DataLayer.Supplier_Search.Get(
-            Nothing, False, .FilterSupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(
+            Nothing, False, .FilterSupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim result = searchResult.Data
         If GeneralHelpers.IsNotEmpty(result) Then
           ' Only the first matching row's name is used.
           .FilterSupplierIDFilterSelector.Value = result.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString()
@@ -421,10 +423,12 @@ Partial Public Class DataBinder
     With _cfg.Fields
       ' As with the supplier, a missing product clears the text but keeps ProductID.
       If .ProductID.HasValue Then
-        Dim result = RENNONOR.DataLayer.Product_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
             Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False,
             Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-            False, False, False, False).Data
+            False, False, False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim result = searchResult.Data
         If GeneralHelpers.IsNotEmpty(result) Then
           .ProductIDFilterSelector.Value = result.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString()
         Else
