@@ -108,6 +108,7 @@ Namespace ProductSelection.List
       Dim f As Fields = _cfg.Fields
       '-- build filter states
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+      Try
       ' Filters are reset only on first load, and later refreshes keep what the user chose.
       If Not _cfg.IsInitialised Then
         f.DBSearchTextFilterTextBox.Value = Nothing
@@ -124,7 +125,9 @@ Namespace ProductSelection.List
       '-- special selectors
       ChildProductIDFilterSelector_SetDisplayValue()
       '-- display values
+      Finally
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
       '-- display with filters values
       If _cfg.DataBinder.Filters_IsValid Then
         f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = CloudStreet.WinForms.Security.PermissionType.Active
@@ -148,10 +151,12 @@ Namespace ProductSelection.List
       '-- get value if needed
       If f.ChildProductID IsNot Nothing Then
         ' The product is looked up by ID only to show its full name in the selector.
-        Dim dt As DataTable = CType(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(Nothing, False, f.ChildProductID,
+        Dim searchResult = CType(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(Nothing, False, f.ChildProductID,
                                     Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing,
                                     Nothing, Nothing, Nothing, False, False, False, False),
-                                    QUAVIRA.Common.DAL.Framework.CacheItem).Data
+                                    QUAVIRA.Common.DAL.Framework.CacheItem)
+        If Not searchResult.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         '-- display the value
         If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
           ' The first row's full name is used, and an empty result clears the selector.
