@@ -396,9 +396,11 @@ Namespace Product_Flag.List
 			' cleared but SupplierID keeps its value.
 			If .SupplierID IsNot Nothing Then
 				
-				Dim supplierSearchData As DataTable = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, _
+				Dim searchResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, _
 			                  		False, _
-			                  		.SupplierID).Data
+			                  		.SupplierID)
+				If Not(searchResult.Success) Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+				Dim supplierSearchData As DataTable = searchResult.Data
 				
 				If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(supplierSearchData) Then
 					.SupplierIDFilterSelector.Value = supplierSearchData.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString()
