@@ -513,7 +513,9 @@ Namespace PurchaseOrder.List
 
         If .SupplierID.HasValue Then
 
-          Dim _data As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+          Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim _data As DataTable = searchResult.Data
 
           If GeneralHelpers.IsNotEmpty(_data) Then
 
@@ -548,7 +550,9 @@ Namespace PurchaseOrder.List
 
         If .RelatedPurchaseOrderLineID.HasValue Then
 
-          Dim _data As DataTable = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(Nothing, Nothing, .RelatedPurchaseOrderLineID, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(Nothing, Nothing, .RelatedPurchaseOrderLineID, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim _data As DataTable = searchResult.Data
 
           If GeneralHelpers.IsNotEmpty(_data) Then
 
