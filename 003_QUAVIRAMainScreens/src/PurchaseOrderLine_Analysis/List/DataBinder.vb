@@ -272,12 +272,13 @@ Public Class DataBinder
 
 			If .ProductID IsNot Nothing Then
 
-				Dim dataTable As DataTable = _
-					RENNONOR.DataLayer.Product_Search.Get(
+				Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
 						Nothing, False, .ProductID, Nothing, Nothing,
 						False, False, False, False,
 						Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-						False, False, False, False).Data
+						False, False, False, False)
+				If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+				Dim dataTable As DataTable = searchResult.Data
 
 				If (GeneralHelpers.IsNotEmpty(dataTable)) Then
 
