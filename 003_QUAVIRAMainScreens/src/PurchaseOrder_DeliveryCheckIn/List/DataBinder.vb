@@ -302,6 +302,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
 
                 If .SupplierID.HasValue Then
                     Dim supplierCacheItem As CacheItem = DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+                    If Not supplierCacheItem.Success Then Throw New ScreenDataException(supplierCacheItem)
                     Dim supplierData As DataTable = supplierCacheItem.Data
                     If GeneralHelpers.IsNotEmpty(supplierData) Then
                         ' Only the first row of the search result is used.
