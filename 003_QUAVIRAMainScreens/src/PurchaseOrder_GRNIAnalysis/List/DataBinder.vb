@@ -194,7 +194,9 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			' Validate the current filter selector value.
 			If Fields.SupplierID IsNot Nothing Then
 				' The current form pk filter ID is set, check its values.
-				Dim DT As DataTable = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(,, Fields.SupplierID).Data
+				Dim searchResult = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(,, Fields.SupplierID)
+				If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+				Dim DT As DataTable = searchResult.Data
 
 				If Common.Helpers.GeneralHelpers.IsNotEmpty(DT) Then
 					' Pk data found.
