@@ -218,7 +218,9 @@ Namespace PurchaseOrder_StockReturn.List
 		Public Sub SupplierIDFilterSelector_SetDisplayValue()
 			With _cfg.Fields
 				If .SupplierID IsNot Nothing Then
-					Dim table As DataTable = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), QUAVIRA.Common.DAL.Framework.CacheItem).Data
+					Dim searchResult = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), QUAVIRA.Common.DAL.Framework.CacheItem)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim table As DataTable = searchResult.Data
 					If GeneralHelpers.IsNotEmpty(table) Then
 						.SupplierIDFilterSelector.Value = table.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
 					Else
