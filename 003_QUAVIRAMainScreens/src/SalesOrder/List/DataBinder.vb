@@ -263,8 +263,10 @@ Namespace SalesOrder.List
         Public Sub ClientIDFilterSelector_SetDisplayValue()
             With _cfg.Fields
                 If .ClientID IsNot Nothing Then
-                    Dim tbl As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing,
-                    .ClientID, Nothing, False, False, False, False, Nothing).Data
+                    Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing,
+                    .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim tbl As DataTable = searchResult.Data
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(tbl) Then
                         .ClientIDFilterSelector.Value = tbl.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
                     Else
