@@ -750,7 +750,9 @@ Public Class DataBinder
       ' The selector shows the supplier name for SupplierID. If no row is found, the display is
       ' blanked and SupplierID is left unchanged.
       If .SupplierID IsNot Nothing Then
-        Dim dataTable As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dataTable As DataTable = searchResult.Data
 
         If GeneralHelpers.IsNotEmpty(dataTable) Then
           .SupplierIDFilterSelector.Value = dataTable.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
