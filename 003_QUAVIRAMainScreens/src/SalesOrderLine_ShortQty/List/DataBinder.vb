@@ -317,7 +317,9 @@ Namespace SalesOrderLine_ShortQty.List
     Public Sub SupplierIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .SupplierID.HasValue Then
-          Dim data As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+          Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim data As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(data) Then
             .SupplierIDFilterSelector.Value = data.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString
           Else
