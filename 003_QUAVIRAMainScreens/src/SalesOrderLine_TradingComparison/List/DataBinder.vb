@@ -368,7 +368,7 @@ Public Class DataBinder
   Public Sub ClientIDFilterSelector_SetDisplayValue()
     With _cfg.Fields
       If .ClientID IsNot Nothing Then
-        Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(
                                                     Nothing,
                                                     .ClientID,
                                                     Nothing,
@@ -376,7 +376,9 @@ Public Class DataBinder
                                                     False,
                                                     False,
                                                     False,
-                                                    Nothing).Data
+                                                    Nothing)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else
@@ -395,7 +397,7 @@ Public Class DataBinder
   Public Sub ProductIDFilterSelector_SetDisplayValue()
     With _cfg.Fields
       If .ProductID IsNot Nothing Then
-        Dim dt As DataTable = RENNONOR.DataLayer.Product_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
                                                               Nothing,
                                                               False,
                                                               .ProductID,
@@ -415,7 +417,9 @@ Public Class DataBinder
                                                               False,
                                                               False,
                                                               False,
-                                                              False).Data
+                                                              False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           .ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
         Else
