@@ -373,12 +373,14 @@ Public Class DataBinder
   Public Sub ProductIDFilterSelector_SetDisplayValue()
     With _cfg.Fields
       If .ProductID IsNot Nothing Then
-        Dim filteredData As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, _
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, _
                                                                                   .ProductID, Nothing, Nothing, False, False, _
                                                                                   False, False, _
                                                                                   Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, _
                                                                                   Nothing, False, False, _
-                                                                                  False, False).Data
+                                                                                  False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim filteredData As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(filteredData) Then
           .ProductIDFilterSelector.Value = filteredData.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
         Else
