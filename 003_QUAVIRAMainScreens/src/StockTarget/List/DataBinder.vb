@@ -247,12 +247,14 @@ Namespace StockTarget.List
 #End Region
 
       If screenFields.ProductID IsNot Nothing Then
-        Dim dt As DataTable = RENNONOR.DataLayer.Product_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
             Nothing, False, screenFields.ProductID, Nothing, Nothing,
             False, False, False, False,
             Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
             False, False, False, False
-        ).Data
+        )
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         ' If no product is found, the selector shows nothing while ProductID stays set.
         If GeneralHelpers.IsNotEmpty(dt) Then
           screenFields.ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString
@@ -274,9 +276,11 @@ Namespace StockTarget.List
 #End Region
 
       If screenFields.SupplierID IsNot Nothing Then
-        Dim dt = RENNONOR.DataLayer.Supplier_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(
             Nothing, False, screenFields.SupplierID
-        ).Data
+        )
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           screenFields.SupplierIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString
         Else
