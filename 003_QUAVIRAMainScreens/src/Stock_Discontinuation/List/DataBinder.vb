@@ -414,7 +414,9 @@ Partial Public Class DataBinder
             ' The lookup is made only for a set SupplierID. A lookup with no rows clears the shown
             ' name.
             If .SupplierID.HasValue Then
-                Dim dt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+                Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
 
                 If IsNotEmpty(dt) Then
                     .SupplierIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
