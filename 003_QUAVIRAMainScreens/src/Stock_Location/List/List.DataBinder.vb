@@ -405,7 +405,9 @@ Partial Public Class DataBinder
 		With _cfg.Fields
 			If (.SupplierID IsNot Nothing) Then
 				' Searches by SupplierID. Only the first returned row's name is used.
-				Dim SupplierDt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+				Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+				If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+				Dim SupplierDt As DataTable = searchResult.Data
 				If (QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(SupplierDt)) Then
 					.SupplierIDFilterSelector.Value = SupplierDt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
 				Else
