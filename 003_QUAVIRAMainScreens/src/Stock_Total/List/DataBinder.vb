@@ -408,7 +408,9 @@ Partial Public Class DataBinder
             If .FilterSupplierID.HasValue Then
 
                 ' Only the first returned row is used for the display name.
-                Dim resultTable As DataTable = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .FilterSupplierID), CacheItem).Data
+                Dim searchResult = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .FilterSupplierID), CacheItem)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim resultTable As DataTable = searchResult.Data
 
                 ' If the supplier is not found, the text is cleared while FilterSupplierID keeps
                 ' its value.
@@ -428,7 +430,9 @@ Partial Public Class DataBinder
         With _cfg.Fields
             If .ProductID.HasValue Then
 
-                Dim resultTable As DataTable = CType(RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False), CacheItem).Data
+                Dim searchResult = CType(RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False), CacheItem)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim resultTable As DataTable = searchResult.Data
 
                 ' If the product is not found, the text is cleared while ProductID keeps its
                 ' value.
