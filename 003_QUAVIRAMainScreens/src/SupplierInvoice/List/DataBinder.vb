@@ -163,7 +163,9 @@ Namespace SupplierInvoice.List
                 If .SupplierID IsNot Nothing Then
                     ' The selector shows the supplier name looked up by ID. It is cleared when the
                     ' lookup returns no rows.
-                    Dim _dTable As DataTable = CType(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), CacheItem).Data
+                    Dim searchResult = CType(QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), CacheItem)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim _dTable As DataTable = searchResult.Data
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(_dTable) Then
                         .SupplierIDFilterSelector.Value = _dTable.Rows(0).Field(Of String)(Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString()
                     Else
