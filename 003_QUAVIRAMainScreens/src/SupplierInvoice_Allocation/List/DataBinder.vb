@@ -97,6 +97,7 @@ Public Class DataBinder
 			' Events are suppressed so setting filter values here does not trigger the filter
 			' handlers.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' Filters are cleared only on first load; later refreshes keep the user's choices.
 			If Not _cfg.IsInitialised Then
@@ -108,7 +109,9 @@ Public Class DataBinder
 			SupplierIDFilterSelector_SetDisplayValue()
 
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			If _cfg.DataBinder.Filters_IsValid Then
 				.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Add
@@ -153,7 +156,9 @@ Public Class DataBinder
 	Public Sub SupplierIDFilterSelector_SetDisplayValue()
 		With _cfg.Fields
 			If .SupplierID.HasValue Then
-				Dim supplierTbl = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+				Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+				If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+				Dim supplierTbl = searchResult.Data
 				If GeneralHelpers.IsNotEmpty(supplierTbl) Then
 					.SupplierIDFilterSelector.Value = supplierTbl.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString
 				Else
