@@ -387,7 +387,9 @@ Public Class DataBinder
     With _cfg.Fields
       If .SupplierID IsNot Nothing Then
         'get the underlying datatable with the select
-        Dim dt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
 
         'if exists then set the display text
         If GeneralHelpers.IsNotEmpty(dt) Then
@@ -414,11 +416,12 @@ Public Class DataBinder
     With _cfg.Fields
       If .ProductID IsNot Nothing Then
         'get the underlying datatable with the select
-        Dim dt As DataTable =
-            RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing,
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing,
                                               False, False, False, False,
                                               Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-                                              False, False, False, False).Data
+                                              False, False, False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
 
         'if exists then set the display text
         If GeneralHelpers.IsNotEmpty(dt) Then
