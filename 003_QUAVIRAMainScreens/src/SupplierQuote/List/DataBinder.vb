@@ -155,7 +155,9 @@ Partial Public Class DataBinder
     Public Sub SupplierIDFilterSelector_SetDisplayValue()
         With _cfg.Fields
             If .SupplierID.HasValue Then
-                Dim searchData = RENNONOR.DataLayer.Supplier_Search.Get(, , .SupplierID).Data
+                Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(, , .SupplierID)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim searchData = searchResult.Data
 
 
                 ' If the ID no longer matches any supplier, the selector is cleared. If it does
