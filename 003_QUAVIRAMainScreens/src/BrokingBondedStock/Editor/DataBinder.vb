@@ -326,7 +326,9 @@ Namespace BrokingBondedStock.Editor
                     Dim searchValue = .ClientID
                     ' The search uses ClientID as its value. Only the first row's CLIENTNAME is
                     ' used.
-                    Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, searchValue, Nothing, False, False, False, False, Nothing).Data
+                    Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, searchValue, Nothing, False, False, False, False, Nothing)
+                    If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                    Dim dt As DataTable = searchResult.Data
 
                     If GeneralHelpers.IsNotEmpty(dt) Then
                         .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.Client_Search.Fields.CLIENTNAME).ToString
