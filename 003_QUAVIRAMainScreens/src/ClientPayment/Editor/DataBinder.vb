@@ -201,7 +201,9 @@ Public Class DataBinder
       ' lookup display value from table
       If .ClientID.HasValue Then
         ' When no client row is found, the display value is cleared.
-        Dim lookupRow = WWFH.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = WWFH.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New WWFS.ScreenDataException(searchResult)
+        Dim lookupRow = searchResult.Data
         If WWFH.GeneralHelpers.IsNotEmpty(lookupRow) Then
           .ClientIDSelector.Value = lookupRow.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else
