@@ -168,7 +168,9 @@ Public Class DataBinder
         With _cfg.Fields
             If .SupplierID Is Nothing = False Then
                 ' Takes SUPPLIERNAME from the first row returned for this SupplierID.
-                Dim dt = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+                Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+                If searchResult.Success = False Then Throw New ScreenDataException(searchResult)
+                Dim dt = searchResult.Data
                 If GeneralHelpers.IsNotEmpty(dt) Then
                     .SupplierIDSelector.Value = dt.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString()
                 Else
