@@ -204,7 +204,9 @@ Public Class DataBinder
 
         ' If no supplier is set, or the search returns no row, the selector is cleared.
         If fields.SupplierID.HasValue Then
-            Dim tbl As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID).Data
+            Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID)
+            If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+            Dim tbl As DataTable = searchResult.Data
             If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(tbl) Then
                 fields.SupplierIDSelector.Value = tbl.Rows(0).Field(Of String)(Supplier_Search.Fields.SupplierName).ToString
             Else
