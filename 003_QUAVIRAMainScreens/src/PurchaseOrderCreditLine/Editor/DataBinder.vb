@@ -343,7 +343,9 @@ Public Class DataBinder
     With _cfg.Fields
       If .PurchaseOrderLineID.HasValue Then
 
-        Dim dt As DataTable = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(nothing, nothing, .PurchaseOrderLineID, nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(nothing, nothing, .PurchaseOrderLineID, nothing)
+        If Not searchResult.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
             .PurchaseOrderLineIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.PurchaseOrderLine_Search.Fields.PURCHASEORDERLINENOTEXT).ToString
         Else
