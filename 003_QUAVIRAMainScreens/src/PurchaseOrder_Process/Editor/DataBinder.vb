@@ -217,6 +217,7 @@ Namespace PurchaseOrder_Process.Editor
 
         If .DutyOnlySupplierID.HasValue Then
           Dim CacheItem As CacheItem = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .DutyOnlySupplierID)
+          If Not CacheItem.Success Then Throw New ScreenDataException(CacheItem)
           Dim Table As DataTable = CacheItem.Data
           If GeneralHelpers.IsNotEmpty(Table) Then
             .DutyOnlySupplierIDSelector.Value = Table.Rows(0).Field(Of String)(Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
