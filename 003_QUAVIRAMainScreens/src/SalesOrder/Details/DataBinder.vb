@@ -702,7 +702,9 @@ Namespace SalesOrder.Details
 			With _cfg.Fields
 				If .SellingClientID IsNot Nothing _
 					Then
-					Dim dt As DataTable = RENNONOR.DATALAYER.Client_Search.Get(Nothing, .SellingClientID, Nothing, False, False, False, False, Nothing).Data
+					Dim searchResult = RENNONOR.DATALAYER.Client_Search.Get(Nothing, .SellingClientID, Nothing, False, False, False, False, Nothing)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim dt As DataTable = searchResult.Data
 					If GeneralHelpers.IsNotEmpty(dt) Then
 						.SellingClientIDSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString()
 					Else
@@ -723,7 +725,9 @@ Namespace SalesOrder.Details
 			With _cfg.Fields
 				If .ClientID IsNot Nothing _
 					Then
-					Dim dt As DataTable = RENNONOR.DATALAYER.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+					Dim searchResult = RENNONOR.DATALAYER.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim dt As DataTable = searchResult.Data
 					If GeneralHelpers.IsNotEmpty(dt) Then
 						.ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString()
 					Else
