@@ -216,7 +216,9 @@ Public Class DataBinder
     Public Sub ClientIDSelector_SetDisplayValue()
         With _cfg.Fields
             If .ClientID IsNot Nothing Then
-                Dim dt = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim dt = searchResult.Data
                 If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString()
                 Else
@@ -234,7 +236,9 @@ Public Class DataBinder
     Public Sub SellingClientIDSelector_SetDisplayValue()
         With _cfg.Fields
             If .SellingClientID IsNot Nothing Then
-                Dim dt = RENNONOR.DataLayer.Client_Search.Get(Nothing, .SellingClientID, Nothing, False, False, False, False, Nothing).Data
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .SellingClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim dt = searchResult.Data
                 If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     .SellingClientIDSelector.Value = dt.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString()
                 Else
