@@ -265,7 +265,9 @@ Namespace SalesOrderCreditLine.Editor
 
 			With _cfg.Fields
 				If .SalesOrderLineID IsNot Nothing Then
-					Dim x = RENNONOR.DataLayer.SalesOrderLine_Search.Get(Nothing, Nothing, .SalesOrderLineID, Nothing).Data
+					Dim searchResult = RENNONOR.DataLayer.SalesOrderLine_Search.Get(Nothing, Nothing, .SalesOrderLineID, Nothing)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim x = searchResult.Data
 					' If the search returns no row, the selector is cleared rather than left
 					' showing a stale line number.
 					If GeneralHelpers.IsNotEmpty(x) Then
