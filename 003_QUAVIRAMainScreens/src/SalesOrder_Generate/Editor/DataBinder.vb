@@ -176,7 +176,9 @@ Namespace SalesOrder_Generate.Editor
         If .ClientID IsNot Nothing Then
           ' If the client is not found, the selector is cleared rather than left showing a stale
           ' name.
-          Dim clientData As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim clientData As DataTable = searchResult.Data
           If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(clientData) Then
             .ClientIDSelector.Value = clientData.Rows(0).Field(Of String)(Client_Search.Fields.ClientName).ToString
           Else
