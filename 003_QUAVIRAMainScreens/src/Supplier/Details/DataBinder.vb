@@ -246,7 +246,9 @@ Public Class DataBinder
             If .ClientID IsNot Nothing Then
                 ' The client is looked up by ClientID, and the first returned row's CLIENTNAME is
                 ' shown. No rows leaves the selector empty.
-                Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data  ' ### MODSTAMP: 10/9/2018 10:14:42 AM
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data  ' ### MODSTAMP: 10/9/2018 10:14:42 AM
 
                 If GeneralHelpers.IsNotEmpty(dt) Then
                     .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.Client_Search.Fields.CLIENTNAME).ToString() ' ### MODSTAMP: 10/9/2018 10:14:42 AM
