@@ -148,7 +148,9 @@ Namespace SupplierInvoice.Editor
     Public Sub SupplierIDSelector_SetDisplayValue()
       With _cfg.Fields
         If .SupplierID.HasValue Then
-          Dim dataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+          Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim dataTable = searchResult.Data
           If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dataTable) Then
             ' Shows the first matching supplier's name. No match clears the display text.
             .SupplierIDSelector.Value = dataTable.Rows(0).Field(Of String)(SupplierSearchFields.SUPPLIERNAME).ToString
