@@ -172,7 +172,9 @@ Public Class DataBinder
         With _cfg.Fields
 
             If .SupplierID IsNot Nothing Then
-                Dim dt As DataTable = CType(Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), Common.DAL.Framework.CacheItem).Data
+                Dim searchResult As Common.DAL.Framework.CacheItem = CType(Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), Common.DAL.Framework.CacheItem)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     ' Only the first row's SUPPLIERNAME is shown. An empty result clears the
                     ' display.
