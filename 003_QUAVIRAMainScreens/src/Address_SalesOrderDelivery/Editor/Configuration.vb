@@ -139,8 +139,8 @@ Public Class Configuration
 		Fields.MainDeleteButton.Caption = "Clear"
 
 		DataBinder.SetControlInitialValues()
-        ' Set only after the first full load. Later Refresh calls then keep AddressID and user
-        ' edits, reloading only when the screen is dirty or its data is not valid.
+        ' Set only after the first full load. Later Refresh calls then keep AddressID, reloading
+        ' the controls only when the screen is dirty or its data is not valid.
         IsInitialised = True
     End Sub
 

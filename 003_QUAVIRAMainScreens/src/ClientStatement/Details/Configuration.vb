@@ -240,8 +240,8 @@ Inherits CloudStreet.WinForms.Base.Configuration
     Catch ex As Exception
       Me.SetAbortAndClose(19, Nothing, ex)
     Finally
-      ' After a failure the dirty flag is cleared, so the next Refresh passes the check above and
-      ' reloads every control.
+      ' After a failure the dirty flag is cleared, so the screen no longer counts as having
+      ' unsaved edits.
       If Me.IsAbortAndClose Then
         Me.DataBinder.IsDirty = False 'Make sure adding comes back next time.
         Me.BusinessLogic.Main_RefreshControlPermissions(CloudStreet.WinForms.Constants.UserInteractionType.Refresh)

@@ -118,15 +118,15 @@ Namespace DBUser.Editor
 			DialogForm.AcceptButton = Fields.MainSaveButton.ButtonControl
 			DialogForm.CancelButton = Fields.MainCancelButton.ButtonControl
 			DataBinder.SetControlInitialValues()
-			' Set only after the first refresh, so later Refresh calls keep unsaved edits while
-			' the data stays valid.
+			' Set only after the first refresh, so later Refresh calls keep the controls of a clean
+			' screen while the data stays valid.
 			IsInitialised = True
 		End Sub
 
 		Public Overrides Sub Refresh()
 			Try
-				' Controls are reloaded unless the screen is initialised and has unsaved edits.
-				' Invalid screen data forces a reload even then, which discards those edits.
+				' Controls are reloaded unless the screen is initialised and has no unsaved edits, so
+				' Cancel's Refresh discards the edits. Invalid screen data forces a reload even then.
 				If Not (IsInitialised AndAlso Not _dataBinder.IsDirty) OrElse Not SCREENDATA.IsValid Then _dataBinder.RefreshControls()
 				IsContentShowing = True
 				_businessLogic.Main_RefreshControlPermissions(Global.CloudStreet.WinForms.Constants.UserInteractionType.OnRefresh)
