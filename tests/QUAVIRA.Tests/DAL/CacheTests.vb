@@ -71,4 +71,28 @@ Public Class CacheTests
         Assert.Equal(1L, result.CacheItemID)
     End Sub
 
+    <Fact>
+    Public Sub AnItemServedFromTheCacheStillExistsWhenAnotherItemHasItsID()
+        ' Two fetches in the same clock tick get the same ID, so both items are cached under it.
+        Dim dataLayer = DataLayerWithCachedConfig(600)
+        Dim silo = dataLayer.PurchaseOrder_StockReturnList
+        silo.CacheItemList.Add(New Common.DAL.Silos.PurchaseOrder_StockReturnList.CacheItem(Nothing, Nothing, Nothing, Nothing, 1) With {.MasterData = New DataTable, .CacheItemID = 7, .CacheExpiryMins = 600})
+        silo.CacheItemList.Add(New Common.DAL.Silos.PurchaseOrder_StockReturnList.CacheItem(Nothing, Nothing, Nothing, Nothing, 2) With {.MasterData = New DataTable, .CacheItemID = 7, .CacheExpiryMins = 600})
+
+        Dim result = silo.Get(SupplierID:=2)
+
+        Assert.True(result.Success, result.ExtendedErrorMessage)
+        Assert.True(silo.CacheExists(result.CacheItemID))
+    End Sub
+
+    <Fact>
+    Public Sub AReportWhoseListFailsThrowsWithTheFailedItem()
+        DataLayerWithCachedConfig(600)
+
+        Dim ex = Assert.Throws(Of Common.Structures.CacheItemException)(Function() New Common.Reports.Supplier.Excel.Report(Nothing, Nothing, Nothing, True))
+
+        Assert.Equal("Supplier_List", ex.CacheItem.RootName)
+        Assert.Contains("Database Server cannot be NULL", ex.CacheItem.ExtendedErrorMessage)
+    End Sub
+
 End Class

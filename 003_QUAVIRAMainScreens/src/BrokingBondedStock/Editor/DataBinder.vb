@@ -50,6 +50,7 @@ Namespace BrokingBondedStock.Editor
             ' Events stay suppressed while fields are filled in code. Both the abort branch and
             ' the end of the normal branch set this back to False.
             WFSV.IsSuppressEvents = True
+            Try
 
 #Region "Clear if Not initialised"
 
@@ -301,6 +302,9 @@ Namespace BrokingBondedStock.Editor
 
                 f = Nothing
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End Sub
 
         Public Sub SetControlInitialValues()
@@ -322,7 +326,9 @@ Namespace BrokingBondedStock.Editor
                     Dim searchValue = .ClientID
                     ' The search uses ClientID as its value. Only the first row's CLIENTNAME is
                     ' used.
-                    Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, searchValue, Nothing, False, False, False, False, Nothing).Data
+                    Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, searchValue, Nothing, False, False, False, False, Nothing)
+                    If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                    Dim dt As DataTable = searchResult.Data
 
                     If GeneralHelpers.IsNotEmpty(dt) Then
                         .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.Client_Search.Fields.CLIENTNAME).ToString

@@ -121,6 +121,7 @@ Namespace BrokingStock.List
                 ' Events are suppressed so that setting filter values does not fire the
                 ' TextChanged or SelectedValueChanged handlers.
                 WFSV.IsSuppressEvents = True
+                Try
                 If Not Me._cfg.IsInitialised Then
                     .ClientID = Nothing
                     .LocationIDFilterComboBox.SelectedValue = Nothing
@@ -142,7 +143,9 @@ Namespace BrokingStock.List
 
                 Me.ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The Filter button's enabled state follows Filters_IsValid.
                 If Me._cfg.DataBinder.Filters_IsValid() Then
@@ -169,6 +172,7 @@ Namespace BrokingStock.List
                     .ClientIDFilterSelector.Value = Nothing
                 Else
                     Dim cacheItem = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not cacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(cacheItem)
                     Dim dt As DataTable = cacheItem.Data
 
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
@@ -191,6 +195,7 @@ Namespace BrokingStock.List
                 Else
                     Dim cacheItem = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing,
         Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                    If Not cacheItem.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(cacheItem)
                     Dim dt As DataTable = cacheItem.Data
 
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then

@@ -53,6 +53,7 @@ Public Class DataBinder
       ' Events stay suppressed while fields are filled so that handlers do not react. Both exits
       ' below switch them back on.
       WINFSV.IsSuppressEvents = True
+      Try
 
       ' First pass only: every field is cleared, then the receipt id is taken from the spawn
       ' parameters. Later refreshes keep the current id, which a save may have set.
@@ -180,7 +181,9 @@ Public Class DataBinder
         End If
       End If
 
+      Finally
       WINFSV.IsSuppressEvents = False
+      End Try
 
       ' A completed refresh leaves the screen not dirty.
       Me.IsDirty = False
@@ -198,7 +201,9 @@ Public Class DataBinder
       ' lookup display value from table
       If .ClientID.HasValue Then
         ' When no client row is found, the display value is cleared.
-        Dim lookupRow = WWFH.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = WWFH.RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New WWFS.ScreenDataException(searchResult)
+        Dim lookupRow = searchResult.Data
         If WWFH.GeneralHelpers.IsNotEmpty(lookupRow) Then
           .ClientIDSelector.Value = lookupRow.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else

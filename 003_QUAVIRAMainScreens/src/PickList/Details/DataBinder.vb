@@ -48,6 +48,7 @@ Public Class DataBinder
 
             'suppress the .Value_Modified events in order to stop the DataBinder looping thru the (.Value_Modified events triggers the _cfg.DataBinder.RefreshControls method)
             WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 .ConfirmedDateTime = Nothing
                 .FromLocationID = Nothing
@@ -90,6 +91,9 @@ Public Class DataBinder
                 ' Values set in code while loading are not user edits, so the screen starts clean.
                 Me.IsDirty = False
             End If
+            Finally
+                WFSV.IsSuppressEvents = False
+            End Try
         End With
 
     End Sub
@@ -209,6 +213,7 @@ Public Class DataBinder
 
             'suppress the .Value_Modified events in order to stop the DataBinder looping thru the (.Value_Modified events triggers the _cfg.DataBinder.RefreshControls method)
             WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 .DBSearchTextFilterTextBox.Value = Nothing
                 .ProductID = Nothing
@@ -277,7 +282,9 @@ Public Class DataBinder
 			' This runs while events are still suppressed, so setting the selector text does not
 			' trigger another refresh.
 			Call ProductIDFilterSelector_SetDisplayValue()
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             'update the 'Filter' button's modal permission type complete - filter values have changed
             If _cfg.DataBinder.Filters_IsValid Then
@@ -303,7 +310,9 @@ Public Class DataBinder
         With _cfg.Fields
 
             If .ProductID.HasValue Then
-                Dim ProductRow = DataLayer.Product_Search.Get(Nothing, False, .ProductID).Data 'get the full row as a datatable, faster than doing a seperate common call
+                Dim searchResult = DataLayer.Product_Search.Get(Nothing, False, .ProductID)
+                If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                Dim ProductRow = searchResult.Data 'get the full row as a datatable, faster than doing a seperate common call
                 ' An unknown ProductID clears the selector instead of failing.
                 If IsNotEmpty(ProductRow) Then
                     .ProductIDFilterSelector.Value = ProductRow.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString

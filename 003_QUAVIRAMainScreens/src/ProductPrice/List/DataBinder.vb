@@ -203,6 +203,7 @@ Partial Public Class DataBinder
       ' Events are suppressed so that setting values and lists here does not fire filter change
       ' handlers. Suppression is lifted further down, before validity is checked.
       WFSV.IsSuppressEvents = True
+      Try
       If Not _cfg.IsInitialised Then
         'reset values
         .DBSearchTextFilterTextBox.Value = Nothing
@@ -355,7 +356,9 @@ Partial Public Class DataBinder
       End If
       FilterSupplierIDFilterSelector_SetDisplayValue()
       ProductIDFilterSelector_SetDisplayValue()
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' The filter button is enabled only when the filters pass validation.
       If _cfg.DataBinder.Filters_IsValid() Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
@@ -400,8 +403,10 @@ Partial Public Class DataBinder
       ' Only the display text is cleared when no supplier is found. FilterSupplierID itself is
       ' left unchanged.
       If .FilterSupplierID.HasValue Then
-        Dim result = RENNONOR.DataLayer.Supplier_Search.Get(
-            Nothing, False, .FilterSupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(
+            Nothing, False, .FilterSupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim result = searchResult.Data
         If GeneralHelpers.IsNotEmpty(result) Then
           ' Only the first matching row's name is used.
           .FilterSupplierIDFilterSelector.Value = result.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString()
@@ -418,10 +423,12 @@ Partial Public Class DataBinder
     With _cfg.Fields
       ' As with the supplier, a missing product clears the text but keeps ProductID.
       If .ProductID.HasValue Then
-        Dim result = RENNONOR.DataLayer.Product_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
             Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False,
             Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-            False, False, False, False).Data
+            False, False, False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim result = searchResult.Data
         If GeneralHelpers.IsNotEmpty(result) Then
           .ProductIDFilterSelector.Value = result.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString()
         Else

@@ -82,7 +82,7 @@ Namespace ProductSubCategory.List
                     ' More error rows than unplaced ones means at least one errored row was put
                     ' back on the grid.
                     If .Grid.ErrorData.Rows.Count > errAffectedRows.Count Then
-                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.InvisiblePermission 'Ensures any rows with/without errors can be inserted/deleted from the grid
+                        Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Enabled 'Ensures any rows with/without errors can be inserted/deleted from the grid
                     Else
                         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.DisabledPermission 'Prevent errors column from being inserted/deleted in the grid. This ensures all errored rows remain ordered at the top of the grid
                     End If
@@ -134,6 +134,7 @@ Namespace ProductSubCategory.List
                 ' Events stay suppressed while the filter combo is cleared, refilled and
                 ' preselected.
                 WFSV.IsSuppressEvents = True
+                Try
 
 
                 ' Only on first load is the selection cleared and the spawn value applied. Later
@@ -151,7 +152,9 @@ Namespace ProductSubCategory.List
                     If _cfg.SpawnParameters.HasSpawnCallValue Then .ProductCategoryIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductCategoryID
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid() Then .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled Else .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledPermission
             End With

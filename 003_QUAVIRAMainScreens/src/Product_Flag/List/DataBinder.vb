@@ -156,6 +156,7 @@ Namespace Product_Flag.List
 			' Events are suppressed while filter values and lists are set, so the change handlers
 			' do not fire once for each assignment.
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 			
 			' Only hard-reset the filters when not initialising.
 			If _cfg.IsInitialised = False Then
@@ -343,7 +344,9 @@ Namespace Product_Flag.List
 			' Set SupplierIDFilter
 			SupplierIDFilterSelector_SetDisplayValue()
 
+			Finally
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 			
 			' The filter button can be used only while every filter value is in range and
 			' Filters_IsSelected reports a selection.
@@ -393,9 +396,11 @@ Namespace Product_Flag.List
 			' cleared but SupplierID keeps its value.
 			If .SupplierID IsNot Nothing Then
 				
-				Dim supplierSearchData As DataTable = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, _
+				Dim searchResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, _
 			                  		False, _
-			                  		.SupplierID).Data
+			                  		.SupplierID)
+				If Not(searchResult.Success) Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+				Dim supplierSearchData As DataTable = searchResult.Data
 				
 				If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(supplierSearchData) Then
 					.SupplierIDFilterSelector.Value = supplierSearchData.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString()

@@ -68,6 +68,7 @@ Public Class DataBinder
         ' Events stay suppressed while fields are filled, so change handlers do not fire for
         ' values set in code. Every exit path must set this back to False.
         Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' Fields are cleared only on the first refresh. Later refreshes keep what the user
         ' entered, which is why new-order defaults below also test IsInitialised.
@@ -179,7 +180,9 @@ Public Class DataBinder
         If Not fields.PurchaseOrderID.HasValue AndAlso
            Not _cfg.IsInitialised Then fields.SupplierQuoteIDComboBox.SelectedValue = _cfg.SpawnParameters.SupplierQuoteID
 
+        Finally
         Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         ' Values set in code above would otherwise count as user edits, so the form starts clean
         ' after each refresh.
@@ -201,7 +204,9 @@ Public Class DataBinder
 
         ' If no supplier is set, or the search returns no row, the selector is cleared.
         If fields.SupplierID.HasValue Then
-            Dim tbl As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID).Data
+            Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, fields.SupplierID)
+            If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+            Dim tbl As DataTable = searchResult.Data
             If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(tbl) Then
                 fields.SupplierIDSelector.Value = tbl.Rows(0).Field(Of String)(Supplier_Search.Fields.SupplierName).ToString
             Else

@@ -219,6 +219,7 @@ Namespace PurchaseOrder.List
         ' Setting filter values here must not fire change handlers; suppression is lifted only
         ' after the display values below are set.
         WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load every filter starts empty; later calls keep the user's choices.
         If Not _cfg.IsInitialised Then
@@ -399,7 +400,9 @@ Namespace PurchaseOrder.List
 
         RelatedPurchaseOrderLineIDFilterSelector_SetDisplayValue()
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' The filter button is enabled only while every entered filter value is within its
         ' control's range.
@@ -510,7 +513,9 @@ Namespace PurchaseOrder.List
 
         If .SupplierID.HasValue Then
 
-          Dim _data As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+          Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim _data As DataTable = searchResult.Data
 
           If GeneralHelpers.IsNotEmpty(_data) Then
 
@@ -545,7 +550,9 @@ Namespace PurchaseOrder.List
 
         If .RelatedPurchaseOrderLineID.HasValue Then
 
-          Dim _data As DataTable = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(Nothing, Nothing, .RelatedPurchaseOrderLineID, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(Nothing, Nothing, .RelatedPurchaseOrderLineID, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim _data As DataTable = searchResult.Data
 
           If GeneralHelpers.IsNotEmpty(_data) Then
 

@@ -72,6 +72,7 @@ Public Class DataBinder
 
     With _cfg.Fields
       WFSV.IsSuppressEvents = True
+      Try
 
       If Not _cfg.IsInitialised Then
         .IsPending = False
@@ -315,8 +316,10 @@ Public Class DataBinder
           End If
       End If
 
+      Finally
       ' Loading the fields is not a user edit, so the dirty flag is reset once events are back on.
       WFSV.IsSuppressEvents = False
+      End Try
       IsDirty = False
 
     End With
@@ -340,7 +343,9 @@ Public Class DataBinder
     With _cfg.Fields
       If .PurchaseOrderLineID.HasValue Then
 
-        Dim dt As DataTable = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(nothing, nothing, .PurchaseOrderLineID, nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.PurchaseOrderLine_Search.Get(nothing, nothing, .PurchaseOrderLineID, nothing)
+        If Not searchResult.Success Then Throw New QUAVIRA.Common.Structures.ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
             .PurchaseOrderLineIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.PurchaseOrderLine_Search.Fields.PURCHASEORDERLINENOTEXT).ToString
         Else

@@ -162,6 +162,7 @@ Public Class DataBinder
 			' Suppressed so that setting filter values and list sources does not fire the change
 			' handlers.
 			WFSV.IsSuppressEvents = True
+			Try
 
 			If Not _cfg.IsInitialised Then
 				.PurchaseOrderNoFilterTextBox.Value = Nothing
@@ -198,7 +199,9 @@ Public Class DataBinder
 
 			ProductIDFilterSelector_SetDisplayValue()
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 
 			' The filter button stays hidden until the filters are valid.
 			If _cfg.DataBinder.Filters_IsValid Then
@@ -269,12 +272,13 @@ Public Class DataBinder
 
 			If .ProductID IsNot Nothing Then
 
-				Dim dataTable As DataTable = _
-					RENNONOR.DataLayer.Product_Search.Get(
+				Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
 						Nothing, False, .ProductID, Nothing, Nothing,
 						False, False, False, False,
 						Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-						False, False, False, False).Data
+						False, False, False, False)
+				If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+				Dim dataTable As DataTable = searchResult.Data
 
 				If (GeneralHelpers.IsNotEmpty(dataTable)) Then
 

@@ -150,6 +150,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
                 ' Suppresses events while filters are set in code, so their change handlers do not
                 ' fire for each assignment.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .DeliveryLocationIDFilterComboBox.SelectedValue = Nothing
@@ -199,7 +200,9 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
                 '--------------------------------------------------------------------
                 SupplierIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 '-------------------------------------------------------
                 'Set permissions on Filter button based on validation.
@@ -299,6 +302,7 @@ Namespace PurchaseOrder_DeliveryCheckIn.List
 
                 If .SupplierID.HasValue Then
                     Dim supplierCacheItem As CacheItem = DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+                    If Not supplierCacheItem.Success Then Throw New ScreenDataException(supplierCacheItem)
                     Dim supplierData As DataTable = supplierCacheItem.Data
                     If GeneralHelpers.IsNotEmpty(supplierData) Then
                         ' Only the first row of the search result is used.

@@ -118,6 +118,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			Dim Fields As Fields = _cfg.Fields
 
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			' Get filter state values.
 			If Not _cfg.IsInitialised Then
@@ -146,7 +147,9 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 
 			SupplierIDFilterSelector_SetDisplayValue()
 
+			Finally
 			CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			' Based on the control set the permission levels
 			If _cfg.DataBinder.Filters_IsValid Then
@@ -191,7 +194,9 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			' Validate the current filter selector value.
 			If Fields.SupplierID IsNot Nothing Then
 				' The current form pk filter ID is set, check its values.
-				Dim DT As DataTable = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(,, Fields.SupplierID).Data
+				Dim searchResult = Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(,, Fields.SupplierID)
+				If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+				Dim DT As DataTable = searchResult.Data
 
 				If Common.Helpers.GeneralHelpers.IsNotEmpty(DT) Then
 					' Pk data found.

@@ -70,6 +70,7 @@ Namespace PurchaseOrder_Process.Editor
       ' Events are suppressed while values are written, so field handlers do not react to the
       ' binding itself.
       WFSV.IsSuppressEvents = True
+      Try
 
       'ApplyScreenData to the fields of the screen
       With fields
@@ -188,6 +189,9 @@ Namespace PurchaseOrder_Process.Editor
         IsDirty = False
 
       End With
+      Finally
+        WFSV.IsSuppressEvents = False
+      End Try
 
     End Sub
 
@@ -213,6 +217,7 @@ Namespace PurchaseOrder_Process.Editor
 
         If .DutyOnlySupplierID.HasValue Then
           Dim CacheItem As CacheItem = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .DutyOnlySupplierID)
+          If Not CacheItem.Success Then Throw New ScreenDataException(CacheItem)
           Dim Table As DataTable = CacheItem.Data
           If GeneralHelpers.IsNotEmpty(Table) Then
             .DutyOnlySupplierIDSelector.Value = Table.Rows(0).Field(Of String)(Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString

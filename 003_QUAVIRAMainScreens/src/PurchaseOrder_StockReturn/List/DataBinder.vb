@@ -108,6 +108,7 @@ Namespace PurchaseOrder_StockReturn.List
 				' Events are suppressed while the filter controls are loaded and set, so those
 				' changes do not fire handlers.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Filter values are reset only on first load, so later refreshes keep the user's
 				' choices.
@@ -125,7 +126,9 @@ Namespace PurchaseOrder_StockReturn.List
 
 				SupplierIDFilterSelector_SetDisplayValue()
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' The filter button is hidden until the filters pass validation.
 				If _cfg.DataBinder.Filters_IsValid Then
@@ -215,7 +218,9 @@ Namespace PurchaseOrder_StockReturn.List
 		Public Sub SupplierIDFilterSelector_SetDisplayValue()
 			With _cfg.Fields
 				If .SupplierID IsNot Nothing Then
-					Dim table As DataTable = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), QUAVIRA.Common.DAL.Framework.CacheItem).Data
+					Dim searchResult = CType(RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), QUAVIRA.Common.DAL.Framework.CacheItem)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim table As DataTable = searchResult.Data
 					If GeneralHelpers.IsNotEmpty(table) Then
 						.SupplierIDFilterSelector.Value = table.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString
 					Else

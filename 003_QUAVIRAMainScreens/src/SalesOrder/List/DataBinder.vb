@@ -129,6 +129,7 @@ Namespace SalesOrder.List
                 ' Events stay suppressed while filter values and lists are set. They are turned
                 ' back on before the filter button state is worked out.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load clears the filters. Later calls reload the lists and keep
                 ' the values the user has chosen.
@@ -207,7 +208,9 @@ Namespace SalesOrder.List
                 ' selector shows that client's name.
                 ClientIDFilterSelector_SetDisplayValue()
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is enabled only while Filters_IsValid holds.
                 If _cfg.DataBinder.Filters_IsValid Then
@@ -260,8 +263,10 @@ Namespace SalesOrder.List
         Public Sub ClientIDFilterSelector_SetDisplayValue()
             With _cfg.Fields
                 If .ClientID IsNot Nothing Then
-                    Dim tbl As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing,
-                    .ClientID, Nothing, False, False, False, False, Nothing).Data
+                    Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing,
+                    .ClientID, Nothing, False, False, False, False, Nothing)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim tbl As DataTable = searchResult.Data
                     If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(tbl) Then
                         .ClientIDFilterSelector.Value = tbl.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
                     Else

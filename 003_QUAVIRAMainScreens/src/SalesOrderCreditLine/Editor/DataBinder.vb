@@ -45,6 +45,7 @@ Namespace SalesOrderCreditLine.Editor
 				' fire their change handlers. Where a handler is needed, it is called directly
 				' below. Every exit from this method must set the flag back to False.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' The fields are cleared only on the first load. Later refreshes keep whatever the
 				' user has already entered.
@@ -247,7 +248,9 @@ Namespace SalesOrderCreditLine.Editor
 					End If
 				End If
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				' Values loaded here are not user edits, so the screen starts clean.
 				Me.IsDirty = False
 
@@ -262,7 +265,9 @@ Namespace SalesOrderCreditLine.Editor
 
 			With _cfg.Fields
 				If .SalesOrderLineID IsNot Nothing Then
-					Dim x = RENNONOR.DataLayer.SalesOrderLine_Search.Get(Nothing, Nothing, .SalesOrderLineID, Nothing).Data
+					Dim searchResult = RENNONOR.DataLayer.SalesOrderLine_Search.Get(Nothing, Nothing, .SalesOrderLineID, Nothing)
+					If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+					Dim x = searchResult.Data
 					' If the search returns no row, the selector is cleared rather than left
 					' showing a stale line number.
 					If GeneralHelpers.IsNotEmpty(x) Then

@@ -137,6 +137,7 @@ Namespace SalesOrderLine_Pending.List
                 ' Setting filter values and reloading lists would otherwise fire change handlers
                 ' halfway through the rebuild.
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' On the first load every filter is cleared, and only then can spawn parameters
                 ' prefill them. Later calls keep the user's choices.
@@ -190,7 +191,9 @@ Namespace SalesOrderLine_Pending.List
                 ' This runs after ProductID is settled so the shown name matches the filter.
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Filters_IsValid always returns True here, so the filter button is always
                 ' writable.
@@ -222,7 +225,9 @@ Namespace SalesOrderLine_Pending.List
                 ' row, the display is cleared.
                 If .ProductID IsNot Nothing Then
 
-                    Dim productFullNameCacheData = DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+                    Dim searchResult = DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim productFullNameCacheData = searchResult.Data
 
                     If IsNotEmpty(productFullNameCacheData) Then
                         .ProductIDFilterSelector.Value = productFullNameCacheData.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString

@@ -294,6 +294,7 @@ Public Class DataBinder
       ' Handlers reacting to each change would otherwise run against a half-built filter panel.
       ' Events are switched back on only after the selector display values are set.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' On first load only, every filter is cleared. Later calls keep the user's selections and
       ' only reload the lists.
@@ -633,7 +634,9 @@ Public Class DataBinder
       ProductIDFilterSelector_SetDisplayValue()
       SupplierIDFilterSelector_SetDisplayValue()
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is hidden while the filters are invalid. For example, a screen opened
       ' from another screen whose spawn parameters give no DateFrom is left with no way to run the
@@ -707,7 +710,9 @@ Public Class DataBinder
       ' The selector shows the client name looked up by ClientID. If the lookup finds no row, the
       ' name is blanked, but ClientID itself is left set and still filters both grids.
       If .ClientID IsNot Nothing Then
-        Dim dataTable As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dataTable As DataTable = searchResult.Data
 
         If GeneralHelpers.IsNotEmpty(dataTable) Then
           .ClientIDFilterSelector.Value = dataTable.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
@@ -725,7 +730,9 @@ Public Class DataBinder
       ' The selector shows the product's full name for ProductID. If no row is found, the display
       ' is blanked and ProductID is left unchanged.
       If .ProductID IsNot Nothing Then
-        Dim dataTable As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dataTable As DataTable = searchResult.Data
 
         If GeneralHelpers.IsNotEmpty(dataTable) Then
           .ProductIDFilterSelector.Value = dataTable.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
@@ -743,7 +750,9 @@ Public Class DataBinder
       ' The selector shows the supplier name for SupplierID. If no row is found, the display is
       ' blanked and SupplierID is left unchanged.
       If .SupplierID IsNot Nothing Then
-        Dim dataTable As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dataTable As DataTable = searchResult.Data
 
         If GeneralHelpers.IsNotEmpty(dataTable) Then
           .SupplierIDFilterSelector.Value = dataTable.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString

@@ -142,6 +142,7 @@ Namespace SalesOrderLine_ShortQty.List
         ' This stops the value changes below from firing filter events one by one. It is switched
         ' back on only after every control has been set.
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load every filter starts empty. On later calls the user's current selections
         ' are kept while the lists are reloaded.
@@ -229,7 +230,9 @@ Namespace SalesOrderLine_ShortQty.List
         ProductIDFilterSelector_SetDisplayValue()
         SupplierIDFilterSelector_SetDisplayValue()
 
+        Finally
         CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+        End Try
 
         ' This runs after events are re-enabled and after all values are set, so the check sees
         ' the final filter state.
@@ -274,7 +277,9 @@ Namespace SalesOrderLine_ShortQty.List
     Public Sub ClientIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .ClientID.HasValue Then
-          Dim data As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim data As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(data) Then
             .ClientIDFilterSelector.Value = data.Rows(0).Field(Of String)(Client_Search.Fields.CLIENTNAME).ToString
           Else
@@ -292,7 +297,9 @@ Namespace SalesOrderLine_ShortQty.List
     Public Sub ProductIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .ProductID.HasValue Then
-          Dim data As DataTable = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False).Data
+          Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing, False, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, False)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim data As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(data) Then
             .ProductIDFilterSelector.Value = data.Rows(0).Field(Of String)(Product_Search.Fields.PRODUCTFULLNAME).ToString
           Else
@@ -310,7 +317,9 @@ Namespace SalesOrderLine_ShortQty.List
     Public Sub SupplierIDFilterSelector_SetDisplayValue()
       With _cfg.Fields
         If .SupplierID.HasValue Then
-          Dim data As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+          Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim data As DataTable = searchResult.Data
           If GeneralHelpers.IsNotEmpty(data) Then
             .SupplierIDFilterSelector.Value = data.Rows(0).Field(Of String)(Supplier_Search.Fields.SUPPLIERNAME).ToString
           Else

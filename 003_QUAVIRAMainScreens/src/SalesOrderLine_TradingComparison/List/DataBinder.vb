@@ -153,6 +153,7 @@ Public Class DataBinder
       ' these assignments fire change handlers. Suppression is turned off again before the filter
       ' button's state is worked out.
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+      Try
 
       ' Filters are cleared only on first load. On later calls the user's current filter values
       ' are kept and only the lookup lists are reloaded.
@@ -317,7 +318,9 @@ Public Class DataBinder
       ClientIDFilterSelector_SetDisplayValue()
       ProductIDFilterSelector_SetDisplayValue()
 
+      Finally
       CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button stays hidden until Filters_IsValid passes, so the grid cannot be queried
       ' without all four dates.
@@ -365,7 +368,7 @@ Public Class DataBinder
   Public Sub ClientIDFilterSelector_SetDisplayValue()
     With _cfg.Fields
       If .ClientID IsNot Nothing Then
-        Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(
                                                     Nothing,
                                                     .ClientID,
                                                     Nothing,
@@ -373,7 +376,9 @@ Public Class DataBinder
                                                     False,
                                                     False,
                                                     False,
-                                                    Nothing).Data
+                                                    Nothing)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           .ClientIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else
@@ -392,7 +397,7 @@ Public Class DataBinder
   Public Sub ProductIDFilterSelector_SetDisplayValue()
     With _cfg.Fields
       If .ProductID IsNot Nothing Then
-        Dim dt As DataTable = RENNONOR.DataLayer.Product_Search.Get(
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(
                                                               Nothing,
                                                               False,
                                                               .ProductID,
@@ -412,7 +417,9 @@ Public Class DataBinder
                                                               False,
                                                               False,
                                                               False,
-                                                              False).Data
+                                                              False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
         If GeneralHelpers.IsNotEmpty(dt) Then
           .ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
         Else

@@ -140,6 +140,7 @@ Public Class DataBinder
       ' Events are suppressed while the filters are reset and the combos are reloaded, so that
       ' change handlers do not fire part-way through.
       WFSV.IsSuppressEvents = True
+      Try
       ' Filters are cleared only on first load; later calls keep the user's choices.
       If Not _cfg.IsInitialised Then
         .DispatchLocationIDFilterComboBox.SelectedValue = Nothing
@@ -198,7 +199,9 @@ Public Class DataBinder
 
       ClientIDFilterSelector_SetDisplayValue()
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is enabled only when Filters_IsValid passes, which requires a dispatch
       ' location.
@@ -260,7 +263,9 @@ Public Class DataBinder
 
       If .ClientID IsNot Nothing Then
         ' Looks up the client's name by ID; the first returned row supplies the display text.
-        Dim Data = DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+        Dim searchResult = DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim Data = searchResult.Data
         If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(Data) Then
           .ClientIDFilterSelector.Value = Data.Rows(0).Field(Of String)(QUAVIRA.Common.DAL.Silos.Client_Search.Fields.CLIENTNAME).ToString
         Else

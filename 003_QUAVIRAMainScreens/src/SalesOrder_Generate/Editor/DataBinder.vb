@@ -31,6 +31,7 @@ Namespace SalesOrder_Generate.Editor
         ' Suppresses events so assignments below don't trigger change handlers; the early exit
         ' re-enables them too.
         WFSV.IsSuppressEvents = True
+        Try
         ' On first load every field is cleared so nothing carries over from an earlier use of the
         ' screen.
         If Not _cfg.IsInitialised Then
@@ -159,7 +160,9 @@ Namespace SalesOrder_Generate.Editor
         End If
         'SCREEN DATA SELECT AND INIT END'
 
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         ' Values loaded here do not count as user edits.
         IsDirty = False
       End With
@@ -173,7 +176,9 @@ Namespace SalesOrder_Generate.Editor
         If .ClientID IsNot Nothing Then
           ' If the client is not found, the selector is cleared rather than left showing a stale
           ' name.
-          Dim clientData As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data
+          Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim clientData As DataTable = searchResult.Data
           If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(clientData) Then
             .ClientIDSelector.Value = clientData.Rows(0).Field(Of String)(Client_Search.Fields.ClientName).ToString
           Else

@@ -131,6 +131,7 @@ Namespace Stock_AgedReport.List
                 ' Change events are held back while values and lists are set. This stops handlers
                 ' from reloading data halfway through the rebuild. They are released further down.
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load every filter starts empty or False.
                 If Not _cfg.IsInitialised Then
@@ -214,7 +215,9 @@ Namespace Stock_AgedReport.List
                 End If
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 CloudStreet.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.ENABLED
@@ -237,7 +240,9 @@ Namespace Stock_AgedReport.List
         Public Sub ProductIDFilterSelector_SetDisplayValue()
             With _cfg.Fields
                 If .ProductID IsNot Nothing Then
-                    Dim dt = DataLayer.Product_Search.Get(ProductID:=.ProductID).Data
+                    Dim searchResult = DataLayer.Product_Search.Get(ProductID:=.ProductID)
+                    If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+                    Dim dt = searchResult.Data
                     If GeneralHelpers.IsNotEmpty(dt) Then
                         .ProductIDFilterSelector.Value = dt.Rows(0).Field(Of String)(DAL.Silos.Product_Search.Fields.PRODUCTFULLNAME).ToString
                     Else

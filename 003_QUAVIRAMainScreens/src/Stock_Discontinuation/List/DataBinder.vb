@@ -180,6 +180,7 @@ Partial Public Class DataBinder
             ' Events stay suppressed while the filter values and combo lists are reset, so these
             ' changes do not fire the screens' change handlers.
             WFSV.IsSuppressEvents = True
+            Try
 
             '-------------------------------------------
             'Clear filter values only if it is the first time the screen is opened for this session
@@ -278,7 +279,9 @@ Partial Public Class DataBinder
 
 
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             '=====================================================
             If _cfg.DataBinder.Filters_IsValid Then
@@ -411,7 +414,9 @@ Partial Public Class DataBinder
             ' The lookup is made only for a set SupplierID. A lookup with no rows clears the shown
             ' name.
             If .SupplierID.HasValue Then
-                Dim dt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+                Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
 
                 If IsNotEmpty(dt) Then
                     .SupplierIDFilterSelector.Value = dt.Rows(0).Field(Of String)(Common.DAL.Silos.Supplier_Search.Fields.SUPPLIERNAME).ToString

@@ -59,6 +59,7 @@ Public Class DataBinder
             ' react to the load. Both the abort exit and the normal end switch suppression off
             ' again.
             WFSV.IsSuppressEvents = True
+            Try
 
 
             ' if a new initialised, ensure the nullable values are set to their defaults (creating a copy if required for comparison later)
@@ -225,8 +226,10 @@ Public Class DataBinder
             End If
 
 
+            Finally
             ' IsDirty is cleared because the controls now match the loaded data.
             WFSV.IsSuppressEvents = False
+            End Try
             Me.IsDirty = False
 
         End With
@@ -243,7 +246,9 @@ Public Class DataBinder
             If .ClientID IsNot Nothing Then
                 ' The client is looked up by ClientID, and the first returned row's CLIENTNAME is
                 ' shown. No rows leaves the selector empty.
-                Dim dt As DataTable = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing).Data  ' ### MODSTAMP: 10/9/2018 10:14:42 AM
+                Dim searchResult = RENNONOR.DataLayer.Client_Search.Get(Nothing, .ClientID, Nothing, False, False, False, False, Nothing)
+                If Not searchResult.Success Then Throw New Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data  ' ### MODSTAMP: 10/9/2018 10:14:42 AM
 
                 If GeneralHelpers.IsNotEmpty(dt) Then
                     .ClientIDSelector.Value = dt.Rows(0).Field(Of String)(Silos.Client_Search.Fields.CLIENTNAME).ToString() ' ### MODSTAMP: 10/9/2018 10:14:42 AM

@@ -54,6 +54,7 @@ Namespace SupplierInvoice.Editor
         ' Change events stay suppressed while controls are filled. They are turned back on at both
         ' exits below.
         WFSV.IsSuppressEvents = True
+        Try
         ' Fields are reset only on first load. Later refreshes keep values for a new invoice.
         If Not _cfg.IsInitialised Then
           .InvoiceID = Nothing
@@ -116,7 +117,9 @@ Namespace SupplierInvoice.Editor
         If Not .InvoiceID.HasValue Then
           If .SupplierID.HasValue Then .CurrencyCodeTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(SupplierFields.CURRENCYCODE, True)
         End If
+        Finally
         WFSV.IsSuppressEvents = False
+        End Try
         ' Loaded values do not count as edits.
         IsDirty = False
       End With
@@ -145,7 +148,9 @@ Namespace SupplierInvoice.Editor
     Public Sub SupplierIDSelector_SetDisplayValue()
       With _cfg.Fields
         If .SupplierID.HasValue Then
-          Dim dataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+          Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+          If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+          Dim dataTable = searchResult.Data
           If QUAVIRA.Common.Helpers.GeneralHelpers.IsNotEmpty(dataTable) Then
             ' Shows the first matching supplier's name. No match clears the display text.
             .SupplierIDSelector.Value = dataTable.Rows(0).Field(Of String)(SupplierSearchFields.SUPPLIERNAME).ToString

@@ -142,7 +142,7 @@ Public Class DataBinder
         If .Grid.ErrorData.Rows.Count > errorList.Count Then
           'can't close screen as there are rows that still error
           'and are not related to pre-existing data
-          COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.HideEdit
+          COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Edit
 
         Else
           COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disable
@@ -219,6 +219,7 @@ Public Class DataBinder
     With _cfg.Fields
       'this will cause the filter changed 
       WFSV.IsSuppressEvents = True
+      Try
 
       'clear filters only when not initialized
       If Not _cfg.IsInitialised Then
@@ -323,7 +324,9 @@ Public Class DataBinder
       ProductIDFilterSelector_SetDisplayValue()
 #End Region
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       If _cfg.DataBinder.Filters_IsValid Then
         .FilterPanelFilterButton.ControlPermissions.ModalPermissionType =
@@ -384,7 +387,9 @@ Public Class DataBinder
     With _cfg.Fields
       If .SupplierID IsNot Nothing Then
         'get the underlying datatable with the select
-        Dim dt As DataTable = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID).Data
+        Dim searchResult = RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
 
         'if exists then set the display text
         If GeneralHelpers.IsNotEmpty(dt) Then
@@ -411,11 +416,12 @@ Public Class DataBinder
     With _cfg.Fields
       If .ProductID IsNot Nothing Then
         'get the underlying datatable with the select
-        Dim dt As DataTable =
-            RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing,
+        Dim searchResult = RENNONOR.DataLayer.Product_Search.Get(Nothing, False, .ProductID, Nothing, Nothing,
                                               False, False, False, False,
                                               Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
-                                              False, False, False, False).Data
+                                              False, False, False, False)
+        If Not searchResult.Success Then Throw New ScreenDataException(searchResult)
+        Dim dt As DataTable = searchResult.Data
 
         'if exists then set the display text
         If GeneralHelpers.IsNotEmpty(dt) Then

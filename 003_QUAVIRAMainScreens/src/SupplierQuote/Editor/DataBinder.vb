@@ -84,6 +84,7 @@ Public Class DataBinder
             ' Events are suppressed so handlers do not react to values set here. Both the early
             ' exit and the normal end set this back to False.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' ------------------------------------------------------------------------------------
             ' Reset the control values when the screen has not been initialised yet.
@@ -143,7 +144,9 @@ Public Class DataBinder
             ' stored currency.
             If (.SupplierQuoteID Is Nothing) AndAlso (.SupplierID IsNot Nothing) Then .CurrencyCodeTextBox.Value = CType(Common.Helpers.RENNONOR.DataLayer.Supplier.Get(.SupplierID), Common.DAL.Framework.CacheItem).GetSingleValue(Of String)(Common.DAL.Silos.Supplier.Fields.CURRENCYCODE, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             ' Cleared last, since the values set above are not user edits.
             IsDirty = False
 
@@ -169,7 +172,9 @@ Public Class DataBinder
         With _cfg.Fields
 
             If .SupplierID IsNot Nothing Then
-                Dim dt As DataTable = CType(Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), Common.DAL.Framework.CacheItem).Data
+                Dim searchResult As Common.DAL.Framework.CacheItem = CType(Common.Helpers.RENNONOR.DataLayer.Supplier_Search.Get(Nothing, False, .SupplierID), Common.DAL.Framework.CacheItem)
+                If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                Dim dt As DataTable = searchResult.Data
                 If Common.Helpers.GeneralHelpers.IsNotEmpty(dt) Then
                     ' Only the first row's SUPPLIERNAME is shown. An empty result clears the
                     ' display.

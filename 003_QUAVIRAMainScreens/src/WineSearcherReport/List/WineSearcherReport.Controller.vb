@@ -186,6 +186,7 @@ Namespace WineSearcherReport.List
                 'set ddls sourcing from db
                 'stop the ddls filtering etc
                 WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 'to initialise, set dependent valuemember/ids etc to null.(if we are initialising)
                 If Not Me._cfg.IsInitialised Then
@@ -399,8 +400,10 @@ Namespace WineSearcherReport.List
                 'therefore do this after setting the dependent ddls,
                 ProductIDFilterSelector_SetDisplayValue()
 
+                Finally
                 'ensure load doesn't throw 50 events
                 WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 'enable filterbutton according to input state
                 If _cfg.DataBinder.Filters_IsValid Then
@@ -437,7 +440,9 @@ Namespace WineSearcherReport.List
                 If .ProductID.HasValue Then
 
                     'call lookup process
-                    Dim data As DataTable = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(ProductID:=.ProductID).Data
+                    Dim searchResult = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.Product_Search.Get(ProductID:=.ProductID)
+                    If Not searchResult.Success Then Throw New Common.Structures.ScreenDataException(searchResult)
+                    Dim data As DataTable = searchResult.Data
 
                     'if we have data, there can only be one record at the top for start selectors
                     If Common.Helpers.GeneralHelpers.IsNotEmpty(data) Then
