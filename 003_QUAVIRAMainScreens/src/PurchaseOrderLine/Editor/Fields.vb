@@ -138,7 +138,7 @@ Public Class Fields
         ' below Integer.MaxValue (2,147,483,647).
         BatchSizeTextBox = New MaskedNumericTextBox(Of Integer) With {
             .Name = "BatchSizeTextBox",
-            .IsRequired = True, .MinValue = 0, .MaxValue = 2000000000, .MaxLength = 9,
+            .IsRequired = True, .MinValue = 0, .MaxValue = 2000000000, .MaxLength = 10,
             .FormatString = "n0",
             .Height = 23
         }
