@@ -412,10 +412,10 @@ Namespace Global.QUAVIRA.Main
                     ' The loop runs until a validation succeeds. Cancelling the code-entry dialog
                     ' leaves IsTwoFactorAccessCodeRequired True, so the type selection is shown
                     ' again.
+                    Dim SetupTextVisible As Boolean = Not LoginResult.IsTwoFactorAuthenticatorEmailSent
                     While LoginResult.IsTwoFactorAccessCodeRequired
                         ' When no authenticator email has gone out yet, setup text is requested
                         ' once for type 2 and shown in the validate dialog.
-                        Dim SetupTextVisible As Boolean = Not LoginResult.IsTwoFactorAuthenticatorEmailSent
                         Dim IsAppSetupTextVisible As Boolean = Not LoginResult.IsTwoFactorAuthenticatorEmailSent
                         Dim TwoFactorEditor As CloudStreet.WinForms.Layout.Screens.ScreenResult
 
@@ -430,6 +430,7 @@ Namespace Global.QUAVIRA.Main
                         Dim TwoFactorTypeID As Integer? = CType(TwoFactorEditor.Fields, Main.Screens.Login_TwoFactor.Editor.Fields).TwoFactorTypeIDComboBox.SelectedValue
                         If TwoFactorTypeID Is Nothing Then
                             MessageBoxHelper.ShowOK("Please select Two Factor Authentication Type", False)
+                            Continue While
                         End If
                         LoginResult.DefaultTwoFactorTypeID = TwoFactorTypeID
 
@@ -1049,8 +1050,7 @@ Namespace Global.QUAVIRA.Main
                     contextIndex = ex.StackTrace.IndexOf(contextToSearch,
                                                          System.StringComparison.OrdinalIgnoreCase)
                     If contextIndex >= 0 Then
-                        stackTrace = ex.StackTrace.Substring(contextIndex,
-                                                             contextToSearch.Length)
+                        stackTrace = ex.StackTrace.Substring(contextIndex + contextToSearch.Length)
                     Else
                         stackTrace = ex.StackTrace
                     End If
@@ -1118,6 +1118,17 @@ Namespace Global.QUAVIRA.Main
                 ' Application.Exit raises ApplicationExit, which runs OnExit and so PerformLogOut.
                 Application.Exit()
             Catch
+                Try
+                    LogError("Critical Error", 4, systemMessage, Nothing, Nothing, ex, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, feedback)
+                Catch
+                End Try
+                Try
+                    If Not ex.Message.Contains(OUT_OF_MEMORY_ERROR_MESSAGE) Then
+                        Process.Start(Application.ExecutablePath)
+                    End If
+                Catch
+                End Try
+                Application.Exit()
             End Try
 
         End Sub
