@@ -875,7 +875,8 @@ Public Class MenuManager
                 .LeftCaption = "Change Current Sale Depot"
             })
         End If
-        If IsMenuItemVisible({"Admin"}) Then
+        ' The Admin and System options below also need the section's group, since they look it up.
+        If IsMenuItemVisible({"Universal Full Access"}) AndAlso IsMenuItemVisible({"Admin"}) Then
             menuSections("Tools").AddMenuOption(New MenuOption() With {
                 .Name = "Config_Editor",
                 .TopCaption = "Vin&otek Options",
@@ -899,7 +900,7 @@ Public Class MenuManager
                 .IsExcludeLeftMenu = True
             })
         End If
-        If IsMenuItemVisible({"System"}) Then
+        If IsMenuItemVisible({"Universal Full Access"}) AndAlso IsMenuItemVisible({"System"}) Then
             menuSections("Tools").MenuSubSections("Cache").AddMenuOption(New MenuOption() With {
                 .Name = "RedrawNextView",
                 .TopCaption = "Redraw Next View",
