@@ -85,6 +85,10 @@ Public Class BusinessLogic
                 .ParentRegionNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.REGIONNAME, True), Nothing)
                 .RegionTypeNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPENAME, True), Nothing)
 
+                _cfg.DataBinder.IsDirty = True
+
+                Main_RefreshControlPermissions(UserInteractionType.None)
+
             End With
 
         Catch exScreen As ScreenDataException
