@@ -333,12 +333,12 @@ Partial Public Class BusinessLogic
 #Region "DeliveryDetails"
     Public Sub DELIVERYDETAILS_ADDCONTACTBUTTON_Click(ByVal sender As Object, ByVal e As EventArgs)
         With _cfg.Fields
-            Dim myDialogResult As ScreenResult = App.MainForm.OpenDialog(GetType(Screens.Contact.Editor.Configuration), New Screens.Contact.Editor.SpawnParameters() With {.ClientID = _cfg.Fields.ClientID})
+            Dim myDialogResult As ScreenResult = App.MainForm.OpenDialog(GetType(Screens.Contact.Editor.Configuration), New Screens.Contact.Editor.SpawnParameters() With {.ClientID = _cfg.Fields.DeliveryClientID})
             Dim myFields As Screens.Contact.Editor.Fields = CType(myDialogResult.Fields, Screens.Contact.Editor.Fields)
 
             If Not myDialogResult.Result = Windows.Forms.DialogResult.Cancel Then
                 ' This gate uses DeliveryClientID rather than SalesOrderID, and the contact list
-                ' is reloaded for the delivery client. The dialog itself was opened with ClientID,
+                ' is reloaded for the delivery client. The dialog itself was opened with DeliveryClientID,
                 ' so a new contact is only offered here when a delivery client is set.
                 If .DeliveryClientID.HasValue Then
                     .DeliveryContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ViewAllow
