@@ -68,7 +68,7 @@ Namespace SalesOrder.Details
         ElseIf warningDaysResult.IsSingleRow = False Then
           Return New CustomMethodSingleRowDataError(warningDaysResult, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Custom\SalesOrder.Details\CustomMethods.vb", "DeliveryDetails_PreSave")
         End If
-        Dim warningDays As Int32? = warningDaysResult.Data.Rows(0).Field(Of Int32)(Silos.Config.Fields.SCHEDULEDISPATCHWARNINGDAYS)
+        Dim warningDays As Int32? = warningDaysResult.Data.Rows(0).Field(Of Int32?)(Silos.Config.Fields.SCHEDULEDISPATCHWARNINGDAYS)
 
         ' The prompt is the last condition, so it only appears when the date is set, has changed
         ' (or had no previous value), and lies beyond today plus the configured warning days.
