@@ -104,16 +104,6 @@ Namespace SalesOrder.Editor
                     ' too.
                     If previousValue <> .ClientID OrElse (Not previousValue.HasValue AndAlso .ClientID.HasValue) OrElse (previousValue.HasValue AndAlso Not .ClientID.HasValue) Then
                         _cfg.BusinessLogic.ClientIDSelector_TextChanged(sender, e)
-                        ' Errors here are logged and end the click, but the screen stays open.
-                        ' Errors in the same custom method inside ClientIDSelector_TextChanged
-                        ' abort and close the screen.
-                        Try
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.ClientIDSelector_TextChanged(sender, e)
-                            If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
-                        Catch ex As Exception
-                            MainForm.LogCustomMethodException(ex)
-                            Exit Sub
-                        End Try
                     End If
                 End If
             End With
