@@ -68,7 +68,7 @@ Namespace SalesOrderCreditLine.Editor
 				Else
 					' The rate is a fraction. For example, exc 100 at rate 0.2 gives inc 120 and
 					' VAT 20.
-					.CreditLinePriceIncVATTextBox.Value = .CreditLinePriceExcVATTextBox.Value * (1 + .VATRate)
+					.CreditLinePriceIncVATTextBox.Value = .CreditLinePriceExcVATTextBox.Value * (1 + .VATRate.GetValueOrDefault())
 					.CreditLinePriceVATTextBox.Value = .CreditLinePriceIncVATTextBox.Value - .CreditLinePriceExcVATTextBox.Value
 				End If
 				' The line totals have changed, so the unit price is worked back from them and the
@@ -90,7 +90,7 @@ Namespace SalesOrderCreditLine.Editor
 				Else
 					' This reverses the exc-VAT edit: inc 120 at rate 0.2 gives exc 100 and VAT
 					' 20.
-					.CreditLinePriceExcVATTextBox.Value = .CreditLinePriceIncVATTextBox.Value / (1 + .VATRate)
+					.CreditLinePriceExcVATTextBox.Value = .CreditLinePriceIncVATTextBox.Value / (1 + .VATRate.GetValueOrDefault())
 					.CreditLinePriceVATTextBox.Value = .CreditLinePriceIncVATTextBox.Value - .CreditLinePriceExcVATTextBox.Value
 				End If
 				CalcCreditItemPrice()
@@ -157,7 +157,10 @@ Namespace SalesOrderCreditLine.Editor
 
 					Dim rslt = DataLayer.BondedStockSaleSummary.Get(.DispatchLocationID, .SalesOrderLineID, True)
 					If Not rslt.Success Then
-						Return New Common.Structures.CustomMethodSuccess
+						.RotationNoUnboundComboBox.Initialize(New DataTable,
+								Common.DAL.Silos.BondedStockSaleSummary.Fields.ROTATIONNO,
+								Common.DAL.Silos.BondedStockSaleSummary.Fields.ROTATIONNO)
+						Return New Common.Structures.CustomMethodError(rslt, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Custom\SalesOrderCreditLine.Editor\CustomMethods.vb", "InitialiseRotationNoComboBox")
 					End If
 
 					.RotationNoUnboundComboBox.Initialize(rslt.Data,
