@@ -146,13 +146,16 @@ Public Class BusinessLogic
                         Throw New ScreenDataException(SCREENDATA.ProductIDComboBox_CACHEITEM)
                     Else
                         ' Events are suppressed while the list is filled so that loading does not
-                        ' run the product change logic. If Initialize throws, the reset below is
-                        ' skipped.
+                        ' run the product change logic. The reset below runs even if Initialize
+                        ' throws.
                         WFSV.IsSuppressEvents = True
-                        Call .ProductIDComboBox.Initialize(SCREENDATA.ProductIDComboBox_CACHEITEM.Data,
-                            DAL.Silos.Product_BySalesOrder.Fields.PRODUCTID,
-                            DAL.Silos.Product_BySalesOrder.Fields.PRODUCTFULLNAME)
-                        WFSV.IsSuppressEvents = False
+                        Try
+                            Call .ProductIDComboBox.Initialize(SCREENDATA.ProductIDComboBox_CACHEITEM.Data,
+                                DAL.Silos.Product_BySalesOrder.Fields.PRODUCTID,
+                                DAL.Silos.Product_BySalesOrder.Fields.PRODUCTFULLNAME)
+                        Finally
+                            WFSV.IsSuppressEvents = False
+                        End Try
                     End If
                 Else
                     .ProductIDComboBox.ControlPermissions.DependencyPermissionType = CloudStreet.WinForms.Security.PermissionType.RecordReadOnly
