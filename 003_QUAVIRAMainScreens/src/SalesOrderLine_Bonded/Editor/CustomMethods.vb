@@ -21,9 +21,9 @@ Namespace SalesOrderLine_Bonded.Editor
 
                     result = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.SalesOrderLine_LookUpInfo.Get(.ProductIDComboBox.SelectedValue, .SalesOrderID)
 
-                    ' A failed lookup returns success straight away. No field is changed, and
+                    ' A failed lookup returns an error straight away. No field is changed, and
                     ' rotation numbers and quantities are not reset.
-                    If result.Success = False Then Return New QUAVIRA.Common.Structures.CustomMethodSuccess
+                    If result.Success = False Then Return New QUAVIRA.Common.Structures.CustomMethodError(result)
                     ' The lookup must return exactly one row for the product.
                     If result.IsSingleRow = False Then Return New QUAVIRA.Common.Structures.CustomMethodSingleRowDataError(result)
 
