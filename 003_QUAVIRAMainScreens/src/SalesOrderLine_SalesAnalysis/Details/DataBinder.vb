@@ -292,7 +292,7 @@ Public Class DataBinder
     With _cfg.Fields
       ' Events are suppressed while filters are cleared, lists are reloaded and values are set.
       ' Handlers reacting to each change would otherwise run against a half-built filter panel.
-      ' Events are switched back on only after the selector display values are set.
+      ' Events are switched back on after the selector display values are set, or when a step fails.
       WFSV.IsSuppressEvents = True
       Try
 
