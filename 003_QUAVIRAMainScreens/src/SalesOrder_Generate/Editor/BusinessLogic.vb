@@ -122,11 +122,6 @@ Public Class BusinessLogic
 					' either side is Nothing, and If treats that as False, so the two extra tests
 					' catch a client being set or cleared.
 					_cfg.BusinessLogic.ClientIDSelector_TextChanged(sender, e)
-					Try : _cfg.CustomMethodResult = _cfg.CustomMethods.ClientIDSelector_TextChanged(sender, e)
-						If _cfg.CustomMethodResult.HasMessage Then MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
-					Catch exCustom As Exception
-						MainForm.LogCustomMethodException(exCustom) : Return
-					End Try
 				End If
 			End If
 		End With
