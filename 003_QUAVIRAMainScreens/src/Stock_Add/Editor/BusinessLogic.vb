@@ -383,9 +383,6 @@ Namespace Stock_Add.Editor
                         ' Setting DialogResult does not stop this method. Post-save below still
                         ' runs before the dialog actually closes.
                         _cfg.DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
-                    ElseIf Not _cfg.IsResetOnSave Then
-                        _cfg.IsInitialised = False
-                        _cfg.Refresh()
                     End If
                 End If
 
@@ -401,7 +398,7 @@ Namespace Stock_Add.Editor
                     ' The reset is deferred until after post-save, because Main_PostSave reads the
                     ' product and stock location from the fields. Resetting first would
                     ' recalculate with cleared values.
-                    If _cfg.IsResetOnSave Then
+                    If _cfg.IsResetOnSave OrElse Not _cfg.IsCloseOnSave Then
                         _cfg.IsInitialised = False
                         _cfg.Refresh()
                     End If
