@@ -358,7 +358,7 @@ Partial Public Class DataBinder
 			ProductIDFilterSelector_SetDisplayValue()
 			SupplierIDFilterSelector_SetDisplayValue()
 			Finally
-			' Events are released only after every filter value and list is in place.
+			' Events are released after every filter value and list is in place, or when a load fails.
 			Settings.WFSV.IsSuppressEvents = False
 			End Try
 
