@@ -216,6 +216,8 @@ Namespace Stock_Scrap.Editor
       Dim success As Boolean = True
       Dim postCommit As Boolean = False
 
+      Try
+
       With _cfg.Fields
         ' Repeats the permission check because this is also reached from Alt+S and from the Enter
         ' key, not only from an enabled button.
@@ -252,6 +254,13 @@ Namespace Stock_Scrap.Editor
           End If
         End If
       End With
+      Catch ex As ScreenDataException
+        _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage, Nothing)
+      Catch ex As Exception
+        _cfg.SetAbortAndClose(19, Nothing, ex, Nothing, Nothing, Nothing)
+      Finally
+        If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
+      End Try
     End Sub
 
 
