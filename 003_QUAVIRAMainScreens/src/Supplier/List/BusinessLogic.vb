@@ -357,6 +357,7 @@ Public Class BusinessLogic
           _cfg.IsFilterButtonClicked = False
           _cfg.SetContentPanelVisibility(False)
         End If
+        RefreshState()
       End With
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, Nothing, ex.ParameterText, ex.UserErrorMessage)
