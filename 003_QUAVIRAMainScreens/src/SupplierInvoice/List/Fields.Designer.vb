@@ -220,7 +220,7 @@ Namespace SupplierInvoice.List
 
       Grid_Columns.EditSupplierInvoiceButton = New GridColumn("GRID_EDITSUPPLIERINVOICEBUTTON", ColumnType.Button, ">>", 29, PinnedColumnPosition.Right, PermissionType.DenyAccess, True, False, False, False, Nothing, Nothing, Nothing, "Supplier Invoices", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
-      Grid = New Grid("Grid", GetType(Grid_Columns), QUAVIRA.Common.DAL.Silos.SupplierInvoice.Fields.SUPPLIERID, PermissionType.DenyAccess, False, False, False, False, False, False, "Supplier Invoices", False, Nothing, Nothing, Nothing, False, False)
+      Grid = New Grid("Grid", GetType(Grid_Columns), QUAVIRA.Common.DAL.Silos.SupplierInvoice.Fields.INVOICEID, PermissionType.DenyAccess, False, False, False, False, False, False, "Supplier Invoices", False, Nothing, Nothing, Nothing, False, False)
 
       Tabs = New TabStrip(New List(Of Tab)({GridTab}), "Grid")
       Tabs.UseCustomKeyHandlers(_cfg)
