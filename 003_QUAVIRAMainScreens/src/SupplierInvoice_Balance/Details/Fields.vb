@@ -193,7 +193,7 @@ Namespace SupplierInvoice_Balance.Details
 
       SupplierNameTextBox_Label = New Label With
         {
-          .Caption = "Supplier Balance Total:"
+          .Caption = "Supplier Name:"
         }
 
       SupplierNameTextBox_Label.ControlPermissions.SecurityGroup = "Supplier Invoices"
