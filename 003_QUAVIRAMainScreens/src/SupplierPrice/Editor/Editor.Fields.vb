@@ -132,7 +132,7 @@ Public Class Fields
         .IsRequired = True,
         .MinValue = 0D,
         .MaxValue = 2000000000D,
-        .MaxLength = 9,
+        .MaxLength = 10,
         .FormatString = "n0",
         .Height = 23
       }
