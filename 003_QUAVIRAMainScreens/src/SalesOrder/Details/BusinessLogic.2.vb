@@ -116,15 +116,7 @@ Namespace SalesOrder.Details
 					' Nothing. For example, 5 to 7 or Nothing to 5 runs the handlers; Nothing to
 					' Nothing or 5 to 5 does not.
 					If (tmpOrigID = .SellingClientID) = False OrElse ((tmpOrigID Is Nothing AndAlso .SellingClientID IsNot Nothing) OrElse (tmpOrigID IsNot Nothing AndAlso .SellingClientID Is Nothing)) Then
-						' The screen's own handler runs before the custom hook, so the hook sees
-						' its effects.
 						_cfg.BusinessLogic.SellingClientIDSelector_TextChanged(sender, e)
-						Try
-							_cfg.CustomMethodResult = _cfg.CustomMethods.SellingClientIDSelector_TextChanged(sender, e)
-							If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
-						Catch ex As Exception
-							Call MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrder\SalesOrder.Details\BusinessLogic.vb", "SellingClientIDSelectorButton_Click")
-						End Try
 					End If
 				End If
 			End With
@@ -145,12 +137,6 @@ Namespace SalesOrder.Details
 					' counts as a change.
 					If (tmpOrigID = .ClientID) = False OrElse ((tmpOrigID Is Nothing AndAlso .ClientID IsNot Nothing) OrElse (tmpOrigID IsNot Nothing AndAlso .ClientID Is Nothing)) Then
 						_cfg.BusinessLogic.ClientIDSelector_TextChanged(sender, e)
-						Try
-							_cfg.CustomMethodResult = _cfg.CustomMethods.ClientIDSelector_TextChanged(sender, e)
-							If _cfg.CustomMethodResult.HasMessage Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
-						Catch ex As Exception
-							Call MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrder\SalesOrder.Details\BusinessLogic.vb", "ClientIDSelectorButton_Click")
-						End Try
 					End If
 				End If
 			End With
