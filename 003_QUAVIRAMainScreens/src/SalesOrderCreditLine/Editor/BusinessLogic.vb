@@ -134,19 +134,6 @@ Public Class BusinessLogic
         If curVal <> .SalesOrderLineID OrElse (curVal Is Nothing AndAlso .SalesOrderLineID IsNot Nothing) OrElse (curVal IsNot Nothing AndAlso .SalesOrderLineID Is Nothing) Then
           ' Ensure secondary control events are raised
           Me._cfg.BusinessLogic.SalesOrderLineIDSelector_TextChanged(sender, e)
-
-          ' A failure in the custom method is only logged and ends this handler. Unlike the field
-          ' handlers, it does not abort the screen.
-          Try
-            Me._cfg.CustomMethodResult = Me._cfg.CustomMethods.SalesOrderLineIDSelector_TextChanged(sender, e)
-
-            If Me._cfg.CustomMethodResult.HasMessage Then
-              MessageBoxHelper.ShowOK(Me._cfg.CustomMethodResult.UserMessage, False)
-            End If
-          Catch ex As Exception
-            MainForm.LogCustomMethodException(ex, "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Gen\SalesOrderCreditLine\SalesOrderCreditLine.Editor\BusinessLogic.vb", "SalesOrderLineIDSelectorButton_Click")
-            Exit Sub
-          End Try
         End If
 
       End If
