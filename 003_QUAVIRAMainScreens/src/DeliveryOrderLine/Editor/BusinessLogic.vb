@@ -134,21 +134,6 @@ Namespace DeliveryOrderLine.Editor
 
                         'Call the TextChanged method for the clicked button. This will make sure the screen is marked as dirty.
                         _cfg.BusinessLogic.RelatedPurchaseOrderIDSelector_TextChanged(sender, e)
-
-                        'Check for CustomMethod errors
-                        Try
-                            _cfg.CustomMethodResult = _cfg.CustomMethods.RelatedPurchaseOrderIDSelector_TextChanged(sender, e)
-
-                            If _cfg.CustomMethodResult.HasMessage Then
-                                Call MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserMessage, False)
-                            End If
-                        Catch ex As Exception
-                            ' A failing custom method is logged and ends the sub without aborting
-                            ' the screen. By then the TextChanged call above has already marked
-                            ' the screen dirty.
-                            Call MainForm.LogCustomMethodException(ex)
-                            Exit Sub
-                        End Try
                     End If
 
                 End If
