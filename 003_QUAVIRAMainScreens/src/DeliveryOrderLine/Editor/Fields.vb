@@ -160,7 +160,7 @@ Public Class Fields
             .Name = "NoOfCasesTextBox",
             .MinValue = 0,
             .MaxValue = 2000000000,
-            .MaxLength = 9,
+            .MaxLength = 10,
             .FormatString = "n0",
             .Height = 23
         }
@@ -175,7 +175,7 @@ Public Class Fields
             .Name = "NoOfPalletsTextBox",
             .MinValue = 0,
             .MaxValue = 2000000000,
-            .MaxLength = 9,
+            .MaxLength = 10,
             .FormatString = "n0",
             .Height = 23
         }
