@@ -334,7 +334,7 @@ Partial Public Class Fields
 		Me.CreditDaysTextBox = New MaskedNumericTextBox(Of Int32) With {.Name = "CreditDaysTextBox",
 																		.MinValue = 0,
 																		.MaxValue = 2000000000,
-																		.MaxLength = 9,
+																		.MaxLength = 10,
 																		.FormatString = "n0",
 																		.Height = 23}
 		' Credit days accepts whole numbers from 0 to 2,000,000,000, which is below Int32.MaxValue
@@ -352,7 +352,7 @@ Partial Public Class Fields
 		Me.CreditDaysGraceTextBox = New MaskedNumericTextBox(Of Int32) With {.Name = "CreditDaysGraceTextBox",
 																			 .MinValue = 0,
 																			 .MaxValue = 2000000000,
-																			 .MaxLength = 9,
+																			 .MaxLength = 10,
 																			 .FormatString = "n0",
 																			 .Height = 23}
 		Me.CreditDaysGraceTextBox.ControlPermissions.SecurityGroup = "Clients"
