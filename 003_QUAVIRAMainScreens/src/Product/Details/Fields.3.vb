@@ -563,7 +563,7 @@ Partial Public Class Fields
             .Name = "VintageTextBox",
             .MinValue = 0D,
             .MaxValue = 2000000000D,
-            .MaxLength = 9,
+            .MaxLength = 10,
             .FormatString = "d0",
             .Height = 23
         }
@@ -883,7 +883,7 @@ Partial Public Class Fields
             .IsRequired = True,
             .MinValue = 0D,
             .MaxValue = 2000000000D,
-            .MaxLength = 9,
+            .MaxLength = 10,
             .FormatString = "n0",
             .Height = 23
         }
