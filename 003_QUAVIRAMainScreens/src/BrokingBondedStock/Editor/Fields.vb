@@ -60,7 +60,7 @@ Public Class Fields
                                                                          .IsRequired = True,
                                                                          .MinValue = CDec(0),
                                                                          .MaxValue = CDec(2000000000),
-                                                                         .MaxLength = 9,
+                                                                         .MaxLength = 10,
                                                                          .FormatString = "n0",
                                                                          .Height = 23}
         BatchSizeTextBox.ControlPermissions.SecurityGroup = "Stock Control"
