@@ -65,7 +65,7 @@ Public Class Fields
 
         ' Case size is an Integer box, and MaxValue stays below Integer.MaxValue (2,147,483,647).
         BatchSizeTextBox = New MaskedNumericTextBox(Of Integer) With {.Name = "BatchSizeTextBox",
-            .IsRequired = True, .MinValue = 0, .MaxValue = 2000000000, .MaxLength = 9, .FormatString = "n0", .Height = 23
+            .IsRequired = True, .MinValue = 0, .MaxValue = 2000000000, .MaxLength = 10, .FormatString = "n0", .Height = 23
             }
         BatchSizeTextBox.ControlPermissions.SecurityGroup = "Sales"
         BatchSizeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadWrite
