@@ -374,7 +374,7 @@ Partial Public Class Fields
 End Class
 
 #Region "Grid Columns"
-#If False Then ' repeat: the column sets are the Friend Structures of Fields.3.vb, Fields.4.vb and SageExport_Fields.vb (BusinessLogic reads them), the grids the properties of Fields.vb
+#If False Then ' repeat: the column sets are the Friend Structures of Fields.CustomerSupplierSalesInvoiceGridColumns.vb, Fields.ReceiptSupplierInvoiceJournalGridColumns.vb and SageExport_Fields.vb (BusinessLogic reads them), the grids the properties of Fields.vb
 Partial Public Class Fields
 
     ' Sage_ExportCustomerGrid_Columns

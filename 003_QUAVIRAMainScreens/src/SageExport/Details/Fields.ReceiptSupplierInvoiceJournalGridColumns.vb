@@ -3,7 +3,7 @@ Partial Public Class Fields
     Implements CloudStreet.WinForms.Interfaces.IFields
 
 
-#If False Then ' repeat of Sage_ExportSalesInvoiceGrid_Columns in Fields.3.vb
+#If False Then ' repeat of Sage_ExportSalesInvoiceGrid_Columns in Fields.CustomerSupplierSalesInvoiceGridColumns.vb
     Partial Friend Structure Sage_ExportSalesInvoiceGrid_Columns
 
         ''' <summary>

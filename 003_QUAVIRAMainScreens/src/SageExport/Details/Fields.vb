@@ -19,7 +19,7 @@ Partial Public Class Fields
     ''' AppScreenID is Integer? and may be Nothing. Check HasValue before reading Value, which
     ''' throws InvalidOperationException when no value is set.
     ''' </summary>
-    ' Public Property AppScreenID As Integer?  (repeat of Fields.2.vb's declaration)
+    ' Public Property AppScreenID As Integer?  (repeat of Fields.DeclarationsAndConstructor.vb's declaration)
 
 #Region "Tabs"
 
@@ -54,9 +54,9 @@ Partial Public Class Fields
     ''' Each flag is Boolean?, so it has three states. Nothing means unset and is distinct from
     ''' False, so a test that treats Nothing as False loses that difference.
     ''' </summary>
-    ' Public Property HasPendingTaskList As Boolean?  (repeat of Fields.2.vb's declaration)
-    ' Public Property IsAllPending As Boolean?  (repeat of Fields.2.vb's declaration)
-    ' Public Property IsCriticalError As Boolean?  (repeat of Fields.2.vb's declaration)
+    ' Public Property HasPendingTaskList As Boolean?  (repeat of Fields.DeclarationsAndConstructor.vb's declaration)
+    ' Public Property IsAllPending As Boolean?  (repeat of Fields.DeclarationsAndConstructor.vb's declaration)
+    ' Public Property IsCriticalError As Boolean?  (repeat of Fields.DeclarationsAndConstructor.vb's declaration)
 
 #End Region
 
