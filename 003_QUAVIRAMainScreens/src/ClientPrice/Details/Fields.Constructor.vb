@@ -572,10 +572,8 @@ Namespace ClientPrice.Details
 
             'Setup the tab strip
             Me.Tabs = New CloudStreet.WinForms.Layout.Tabs.TabStrip(New List(Of Tab)(New Tab() {Me.ClientPriceTab}), "ClientPrice")
-            ' The cast throws InvalidCastException if _cfg is not a
-            ' CloudStreet.WinForms.Base.Configuration. The "ClientPrice" name given to the strip
-            ' matches the Name set on ClientPriceTab.
-            Me.Tabs.UseCustomKeyHandlers(CType(Me._cfg, CloudStreet.WinForms.Base.Configuration))
+            ' The "ClientPrice" name given to the strip matches the Name set on ClientPriceTab.
+            Me.Tabs.UseCustomKeyHandlers(Me._cfg)
 
 
         End Sub

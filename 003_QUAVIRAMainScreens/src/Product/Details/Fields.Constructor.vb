@@ -2221,11 +2221,9 @@ Partial Public Class Fields
             "Main"
         )
 
-        ' CType to CloudStreet.WinForms.Base.Configuration throws InvalidCastException if _cfg
-        ' holds an object of an unrelated type. A Nothing value passes through the cast as
-        ' Nothing. This call comes last, after Tabs has been assigned, because it runs on the
-        ' finished tab strip.
-        Me.Tabs.UseCustomKeyHandlers(CType(_cfg, CloudStreet.WinForms.Base.Configuration))
+        ' This call comes last, after Tabs has been assigned, because it runs on the finished tab
+        ' strip.
+        Me.Tabs.UseCustomKeyHandlers(_cfg)
 
     End Sub
 
