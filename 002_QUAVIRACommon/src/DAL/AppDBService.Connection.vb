@@ -85,7 +85,7 @@ Namespace DAL
 
             Dim DefaultTimeoutSecs As Integer = 30
 
-            If ProcID = 18544 Then Return DefaultTimeoutSecs 'Prevent unnecessary self call
+            If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then Return DefaultTimeoutSecs 'Prevent unnecessary self call
 
             Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
             ' A ProcID with no row gives a Nothing Row, so it gets the default just like a row
@@ -106,7 +106,7 @@ Namespace DAL
             ' 900 minutes is 15 hours.
             Dim DefaultExpiryMins As Integer = 900
 
-            If ProcID = 18544 Then Return DefaultExpiryMins 'Prevent unnecessary self call
+            If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then Return DefaultExpiryMins 'Prevent unnecessary self call
 
             Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
             Dim ExpiryMins As Integer? = Row?.Field(Of Integer?)(Silos.DBProcData.Fields.CACHEEXPIRYMINS)
@@ -124,7 +124,7 @@ Namespace DAL
 
             Dim DefaultMaxRows As Integer? = Nothing 'Maybe in time we should apply a default? Right now there's not defined requirement for it.
 
-            If ProcID = 18544 Then Return DefaultMaxRows 'Prevent unnecessary self call
+            If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then Return DefaultMaxRows 'Prevent unnecessary self call
 
             Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
             Dim MaxRows As Integer? = Row?.Field(Of Integer?)(Silos.DBProcData.Fields.MAXROWS)
