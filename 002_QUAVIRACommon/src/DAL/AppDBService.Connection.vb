@@ -129,7 +129,7 @@ Namespace DAL
             Dim Row As DataRow = SafeRows(Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
             Dim MaxRows As Integer? = Row?.Field(Of Integer?)(Silos.DBProcData.Fields.MAXROWS)
 
-            If Not MaxRows.HasValue Then 'ie. The MaxRows value is PostNull in the DB record or the row could not be found at all.
+            If Not MaxRows.HasValue Then 'ie. The MaxRows value is DBNull in the DB record or the row could not be found at all.
                 Return DefaultMaxRows
             Else
                 Return MaxRows
