@@ -4,7 +4,7 @@ Imports QUAVIRA.Common.DAL.Silos
 Namespace DAL
 Partial Public Class AppDBService
 
-#Region " Declarations 12 of 13 "
+#Region " Declarations "
 
 	Public ReadOnly Property SalesOrderLine_DutyPaid As Silos.SalesOrderLine_DutyPaid.API
 		Get
