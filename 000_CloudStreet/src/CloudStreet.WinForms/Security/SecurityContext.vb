@@ -16,8 +16,8 @@ Namespace CloudStreet.WinForms.Security
         Dim granted As PermissionType
         Select Case CInt(row("PERMISSIONTYPEID"))
           ' The DAL's DBPermissionType: 1 FullAccess, 2 ReadOnly, 3 AccessDenied.
-          Case 1 : granted = PermissionType.Enabled
-          Case 2 : granted = PermissionType.ReadOnly
+          Case QUAVIRA.Common.DAL.Constants.DBPermissionType.FullAccess : granted = PermissionType.Enabled
+          Case QUAVIRA.Common.DAL.Constants.DBPermissionType.ReadOnly : granted = PermissionType.ReadOnly
           Case Else : granted = PermissionType.None
         End Select
         ' A group listed more than once keeps its widest grant.
