@@ -4,212 +4,212 @@ Namespace CloudStreet.WinForms.Constants
   ' the error type when it is above 0; every member here carries the log code of a screen critical error (19).
 
   Public Enum ErrorTypes
-    APPLICATION_ERROR = 19
-    Critical = 19
-    Error_Unexpected_Type2 = 19
-    Exception = 19
-    FormatException = 19
-    General = 19
-    GeneralError = 19
-    InitialisationException = 19
-    Other = 19
-    StatusLineInfoMessage = 19
-    Undefined = 19
-    Unhandled = 19
-    UnHandledProgramError = 19
-    Unknown = 19
-    UnknownError = 19
+    APPLICATION_ERROR = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Critical = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Error_Unexpected_Type2 = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Exception = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    FormatException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    General = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    GeneralError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    InitialisationException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Other = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    StatusLineInfoMessage = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Undefined = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unhandled = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnHandledProgramError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unknown = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnknownError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorType
-    CodeError = 19
-    CriticalError = 19
-    Exception = 19
-    ExceptionCaught = 19
-    MethodNotCoded = 19
-    Other = 19
-    OtherError = 19
-    Rethrow = 19
-    ScreenConfiguration = 19
-    ScreenInitialisation = 19
-    SystemError = 19
-    TryCatchError = 19
-    Undefined = 19
-    Unexpected = 19
-    Unknown = 19
-    Unspecified = 19
-    UnspecifiedError = 19
-    ExceptionStop = 19
-    Unhandled = 19
-    UnResolvable = 19
-    CODE_EXCEPTION = 19
-    NonDataException = 19
+    CodeError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    CriticalError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Exception = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    ExceptionCaught = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    MethodNotCoded = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Other = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    OtherError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Rethrow = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    ScreenConfiguration = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    ScreenInitialisation = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    SystemError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    TryCatchError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Undefined = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unexpected = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unknown = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unspecified = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnspecifiedError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    ExceptionStop = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unhandled = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnResolvable = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    CODE_EXCEPTION = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    NonDataException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum AbortAndCloseMessageType
-    UnexpectedCriticalError = 19
+    UnexpectedCriticalError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ERROR_TYPE
-    ScreenFailure = 19
-    Unexpected = 19
-    UnhandledException = 19
+    ScreenFailure = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Unexpected = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnhandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ApplicationErrorType
-    ERR019 = 19
-    GenericFatalError = 19
+    ERR019 = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    GenericFatalError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorTypeCode
-    UnExpected = 19
+    UnExpected = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ProcErrorType
-    GenericException = 19
+    GenericException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorTypeEnum
-    [Default] = 19
-    Generic = 19
-    UnhandledException = 19
-    GeneralError = 19
+    [Default] = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    Generic = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnhandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    GeneralError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum GeneralErrorType
-    Other = 19
+    Other = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ControlException
-    ExceptionTypeId = 19
-    UnexpectedExceptionLayoutTypeId = 19
+    ExceptionTypeId = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    UnexpectedExceptionLayoutTypeId = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorNumberEnum
-    errUnexpectedSystemError = 19
+    errUnexpectedSystemError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum SystemError
-    Unexpected = 19
+    Unexpected = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ApplicationError
-    UnidentifiedError = 19
+    UnidentifiedError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum UserErrorType
-    ProgramError = 19
+    ProgramError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ScreenDataErrorType
-    ErrorOccurred = 19
+    ErrorOccurred = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum StandardError
-    UnhandledException = 19
+    UnhandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ControlErrorType
-    UnExpectedException = 19
+    UnExpectedException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorStatus
-    Abort = 19
+    Abort = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ExceptionTypes
-    BusinessLogic = 19
-    ScreenError = 19
+    BusinessLogic = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    ScreenError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorCodes
-    Unexpected_Error = 19
+    Unexpected_Error = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrMsgCategory
-    Unexpected = 19
+    Unexpected = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ScreenErrorTypes
-    SystemError = 19
+    SystemError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum DataErrorType
-    UnHandledException = 19
+    UnHandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ProcResultErrorType
-    Exception = 19
-    RunTime = 19
+    Exception = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    RunTime = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum FatalErrorType
-    Unknown = 19
+    Unknown = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum CacheItemExceptionType
-    UnhandledException = 19
+    UnhandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ApplicationErrors
-    ScreenLoadError = 19
+    ScreenLoadError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum SystemErrorType
-    ScreenApplicationError = 19
+    ScreenApplicationError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ScreenAbortAndCloseCode
-    UnexpectedError = 19
+    UnexpectedError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ResultType
-    UnknownError = 19
+    UnknownError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum DataErrorTypes
-    General = 19
+    General = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum DATA_TYPE
-    APPLICATION_ERROR = 19
+    APPLICATION_ERROR = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum AbortReason
-    UnhandledError = 19
+    UnhandledError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum CommonErrorTypes
-    ScreenCorruption = 19
+    ScreenCorruption = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum CloudStreetErrorType
-    InitialiseScreen = 19
+    InitialiseScreen = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ApplicationExceptionTypes
-    UnHandledException = 19
+    UnHandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum Errors
-    CUSTOM_SCREEN_CODE_EXCEPTION = 19
+    CUSTOM_SCREEN_CODE_EXCEPTION = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum CriticalErrorType
-    Unspecified = 19
+    Unspecified = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ExceptionDataType
-    UnhandledException = 19
+    UnhandledException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum ErrorTypeCodes
-    UnexpectedError = 19
+    UnexpectedError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum UserErrorMessageType
-    ScreenDataError = 19
-    ScreenInitialisationError = 19
+    ScreenDataError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
+    ScreenInitialisationError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
 End Namespace

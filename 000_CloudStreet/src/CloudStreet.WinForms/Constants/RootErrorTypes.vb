@@ -2,22 +2,22 @@
 ' each is logged as a screen critical error (19).
 Namespace CloudStreet
   Public Enum ERRORTYPE
-    UNKNOWN = 19
+    UNKNOWN = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 
   Public Enum CommonExceptionErrorTypes
-    InternalError = 19
+    InternalError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 End Namespace
 
 Namespace CloudStreet.Enum
   Public Enum AppErrorType
-    UnknownApplicationError = 19
+    UnknownApplicationError = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 End Namespace
 
 Namespace CloudStreet.WinForms
   Public Enum ErrorTyp
-    OtherException = 19
+    OtherException = QUAVIRA.Common.DAL.Constants.ErrorType.ScreenCriticalError
   End Enum
 End Namespace
