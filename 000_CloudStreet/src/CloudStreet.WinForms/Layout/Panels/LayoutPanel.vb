@@ -35,10 +35,10 @@ Namespace CloudStreet.WinForms.Layout.Panels
     ''' <summary>The focused control of the screen (or, when nothing has the focus, this panel).</summary>
     Public ReadOnly Property ActiveControl As Control
       Get
-        Dim container As ContainerControl = TryCast(FindForm(), ContainerControl)
+        Dim container As ContainerControl = FindForm()
         Dim active = container?.ActiveControl
         ' The form's ActiveControl stops at the first container control (a framework control); go no deeper.
-        Return If(active, CType(Me, Control))
+        Return If(active, Me)
       End Get
     End Property
 

@@ -19,7 +19,7 @@ Namespace CloudStreet.WinForms.Layout.Panels
     ''' parent when one is given; Nothing when there is none.
     ''' </summary>
     Public Function FindPanelById(id As String, Optional parent As Object = Nothing) As LayoutPanel
-      Return Find(If(TryCast(parent, Control), CType(Me, Control)), id)
+      Return Find(If(TryCast(parent, Control), Me), id)
     End Function
 
     Private Shared Function Find(parent As Control, id As String) As LayoutPanel
