@@ -303,7 +303,7 @@ Namespace CloudStreet.Reporting.Sections
                        Optional arrangeMode As GraphSeriesArrangeMode = GraphSeriesArrangeMode.Cluster,
                        Optional p10 As Object = Nothing, Optional p11 As Object = Nothing,
                        Optional p12 As Boolean = False, Optional p13 As Boolean = False,
-                       Optional p14 As GraphItemPosition = GraphItemPosition.None, Optional p15 As Object = Nothing,
+                       Optional legendPosition As GraphItemPosition = GraphItemPosition.None, Optional p15 As Object = Nothing,
                        Optional p16 As GraphItemPosition = GraphItemPosition.None)
             Me.PageType = pageType
             Me.Data = data
@@ -313,7 +313,7 @@ Namespace CloudStreet.Reporting.Sections
             Me.ValueAxis = valueAxis
             Me.CategoryAxis = categoryAxis
             Me.SortField = sortField
-            Me.LegendPosition = p14
+            Me.LegendPosition = legendPosition
         End Sub
     End Class
 

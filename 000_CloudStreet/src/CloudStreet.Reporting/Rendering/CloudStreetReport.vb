@@ -69,14 +69,14 @@ Namespace CloudStreet.Reporting.Rendering
 
         ''' <summary>
         ''' One line of the filters the report ran with. value is the chosen value (an ID, a date, a flag);
-        ''' when p3 is text it is the readable name of that value. Consecutive lines form one block.
+        ''' valueText, when it is a String, is the readable name of that value. Consecutive lines form one block.
         ''' </summary>
-        Public Sub AddFilterListSection(label As String, value As Object, Optional p3 As Object = Nothing, Optional p4 As Boolean? = Nothing)
+        Public Sub AddFilterListSection(label As String, value As Object, Optional valueText As Object = Nothing, Optional p4 As Boolean? = Nothing)
             Dim shown As String
             If value Is Nothing OrElse IsDBNull(value) Then
                 shown = "All"
-            ElseIf TypeOf p3 Is String Then
-                shown = CStr(p3)
+            ElseIf TypeOf valueText Is String Then
+                shown = CStr(valueText)
             ElseIf TypeOf value Is Date Then
                 shown = CDate(value).ToString("dd MMM yyyy")
             Else
