@@ -8,12 +8,13 @@ Namespace CloudStreet.Reporting.Rendering
     ''' <summary>Reads the loosely typed arguments of the section members and formats values for both renderers.</summary>
     Friend Module ReportValues
 
-        ''' <summary>The name of an enum value (flags joined by ", "); an Integer is read as a SpacerType.</summary>
+        ''' <summary>The name of an enum value (flags joined by ", ").</summary>
         Friend Function EnumName(value As Object) As String
             If value Is Nothing Then Return Nothing
             Return value.ToString()
         End Function
 
+        ''' <summary>The name of a spacer type; an Integer is read as a SpacerType.</summary>
         Friend Function SpacerName(value As Object) As String
             If value Is Nothing Then Return Nothing
             If TypeOf value Is [Enum] Then Return value.ToString()
