@@ -99,7 +99,7 @@ Namespace CloudStreet.Reporting.Rendering
 
         ''' <summary>Adds text with its line breaks kept.</summary>
         Private Sub AddLines(p As Paragraph, text As String)
-            Dim lines = If(text, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(ChrW(10))
+            Dim lines = If(text, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(ControlChars.Lf)
             For i = 0 To lines.Length - 1
                 If i > 0 Then p.AddLineBreak()
                 If lines(i) <> "" Then p.AddText(lines(i))
@@ -108,7 +108,7 @@ Namespace CloudStreet.Reporting.Rendering
 
         Private Function LineCount(text As String) As Integer
             If String.IsNullOrEmpty(text) Then Return 0
-            Return text.Replace(vbCrLf, vbLf).Split(ChrW(10)).Length
+            Return text.Replace(vbCrLf, vbLf).Split(ControlChars.Lf).Length
         End Function
 
         ''' <summary>Logo, title and subtitle, "Page x of y"; address (left) and contact (right) below; a separator line.
