@@ -1,6 +1,6 @@
 -- Get, Save and Delete procedures of the business entities P to R (PickList, Producer, Product*, PurchaseOrder*, Region): Gets read the entity table
 -- with its look-ups, Saves insert when the key is empty and update otherwise, Deletes refuse rows in use.
--- The Process procedures and the Gets that compute their columns are in 33_functions_process_p_z.sql.
+-- The Process procedures and the Gets that compute their columns are in 33_functions_orders_stock.sql.
 
 CREATE FUNCTION usp_deletepicklist(p_picklistid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$

@@ -1,6 +1,6 @@
 -- Get, Save and Delete procedures of the business entities T to Z (TillReconciliation, Title, Variety, VAT*, VoucherNo, WooCommerce*): Gets read the entity table
 -- with its look-ups, Saves insert when the key is empty and update otherwise, Deletes refuse rows in use.
--- The Process procedures and the Gets that compute their columns are in 33_functions_process_p_z.sql.
+-- The Process procedures and the Gets that compute their columns are in 33_functions_orders_stock.sql.
 
 CREATE FUNCTION usp_deletetillreconciliation(p_tillreconciliationid int DEFAULT NULL)
 RETURNS void LANGUAGE plpgsql AS $$
