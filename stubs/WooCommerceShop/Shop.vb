@@ -262,7 +262,7 @@ Friend Module Shop
 
     Private Sub SetPrice(item As JsonObject)
         If item("regular_price") IsNot Nothing Then
-            item("regular_price") = If(CStr(item("regular_price").ToString()) = "", "", Money(Amount(item("regular_price"), 0D)))
+            item("regular_price") = If(item("regular_price").ToString() = "", "", Money(Amount(item("regular_price"), 0D)))
             item("price") = CStr(item("regular_price"))
         End If
     End Sub
