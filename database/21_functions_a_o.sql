@@ -205,8 +205,8 @@ LANGUAGE sql STABLE AS $$
     homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar,
     (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar, (t.clientid)::int,
-    (cl176.clientname)::varchar, (t.confirmedbyuid)::int, (t.confirmeddatetime)::timestamp,
-    (t.fromlocationid)::int, (coalesce(bo175.hasclient, false))::boolean,
+    (c.clientname)::varchar, (t.confirmedbyuid)::int, (t.confirmeddatetime)::timestamp,
+    (t.fromlocationid)::int, (coalesce(bplt.hasclient, false))::boolean,
     -- a list made for another, or one another list was made for (a duty payment's redemption)
     (coalesce(t.relatedbondedpicklistid IS NOT NULL
       OR EXISTS (SELECT 1 FROM bondedpicklist r WHERE r.relatedbondedpicklistid = t.bondedpicklistid), false))::boolean,
@@ -218,8 +218,8 @@ LANGUAGE sql STABLE AS $$
     6, '0')) || CASE WHEN t.confirmeddatetime IS NULL THEN ' (unconfirmed)' ELSE ' (confirmed)' END)::varchar,
     (t.tolocationid)::int
   FROM bondedpicklist t
-  LEFT JOIN client cl176 ON cl176.clientid = t.clientid
-  LEFT JOIN bondedpicklisttype bo175 ON bo175.bondedpicklisttypeid = t.bondedpicklisttypeid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN bondedpicklisttype bplt ON bplt.bondedpicklisttypeid = t.bondedpicklisttypeid
   WHERE (p_bondedpicklistid IS NULL OR t.bondedpicklistid = p_bondedpicklistid)
   ORDER BY 1
 $$;
@@ -267,17 +267,17 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTREF" varchar, "BONDEDPICKL
   "SHORTNOTES" varchar, "TOLOCATIONID" int, "TOLOCATIONNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT (t.bondedpicklistid)::int, (('BPL' || lpad(t.bondedpicklistid::text, 6, '0')))::varchar,
-    (t.bondedpicklisttypeid)::int, (bo191.bondedpicklisttypename)::varchar, (t.clientid)::int,
-    (cl192.clientname)::varchar, (db193.displayname)::varchar, (t.fromlocationid)::int,
-    (lo194.locationname)::varchar, (coalesce(t.confirmeddatetime IS NULL, false))::boolean,
+    (t.bondedpicklisttypeid)::int, (bplt.bondedpicklisttypename)::varchar, (t.clientid)::int,
+    (c.clientname)::varchar, (confirmedby.displayname)::varchar, (t.fromlocationid)::int,
+    (fromlocation.locationname)::varchar, (coalesce(t.confirmeddatetime IS NULL, false))::boolean,
     (t.addeddatetime)::timestamp, (left(t.notes, 100))::varchar, (t.tolocationid)::int,
-    (lo198.locationname)::varchar, (CASE WHEN t.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
+    (tolocation.locationname)::varchar, (CASE WHEN t.confirmeddatetime IS NULL THEN 2 ELSE 1 END)::int
   FROM bondedpicklist t
-  LEFT JOIN bondedpicklisttype bo191 ON bo191.bondedpicklisttypeid = t.bondedpicklisttypeid
-  LEFT JOIN client cl192 ON cl192.clientid = t.clientid
-  LEFT JOIN dbuser db193 ON db193.dbuserid = t.confirmedbyuid
-  LEFT JOIN location lo194 ON lo194.locationid = t.fromlocationid
-  LEFT JOIN location lo198 ON lo198.locationid = t.tolocationid
+  LEFT JOIN bondedpicklisttype bplt ON bplt.bondedpicklisttypeid = t.bondedpicklisttypeid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN dbuser confirmedby ON confirmedby.dbuserid = t.confirmedbyuid
+  LEFT JOIN location fromlocation ON fromlocation.locationid = t.fromlocationid
+  LEFT JOIN location tolocation ON tolocation.locationid = t.tolocationid
   WHERE (p_datefrom IS NULL OR t.addeddatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.addeddatetime < p_dateto::date + 1)
     AND (p_bondedpicklisttypeid IS NULL OR t.bondedpicklisttypeid = p_bondedpicklisttypeid)
@@ -357,19 +357,19 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTNAME" varc
   "PURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar, "SALESORDERID" int, "SALESORDERLINEID" int,
   "SALESORDERLINENOTEXT" varchar, "SUPPLIERNAME" varchar, "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (cl257.clientname)::varchar,
+  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (c.clientname)::varchar,
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (coalesce((t.salesorderid IS NOT NULL),
-    false))::boolean, (t.itemqty)::numeric, (t.locationid)::int, (lo255.locationname)::varchar,
-    (mo252.movementtypename)::varchar, (fn_productfullname(t.productid))::varchar, (pl.purchaseorderid)::int,
+    false))::boolean, (t.itemqty)::numeric, (t.locationid)::int, (l.locationname)::varchar,
+    (mt.movementtypename)::varchar, (fn_productfullname(t.productid))::varchar, (pl.purchaseorderid)::int,
     (t.purchaseorderlineid)::int, ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar,
     (t.salesorderid)::int, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
-    (su283.suppliername)::varchar, (t.movementdatetime)::timestamp
+    (s.suppliername)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
-  LEFT JOIN client cl257 ON cl257.clientid = t.clientid
-  LEFT JOIN location lo255 ON lo255.locationid = t.locationid
-  LEFT JOIN movementtype mo252 ON mo252.movementtypeid = t.movementtypeid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN location l ON l.locationid = t.locationid
+  LEFT JOIN movementtype mt ON mt.movementtypeid = t.movementtypeid
   LEFT JOIN purchaseorderline pl ON pl.purchaseorderlineid = t.purchaseorderlineid
-  LEFT JOIN supplier su283 ON su283.supplierid = (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = pl.purchaseorderid)
+  LEFT JOIN supplier s ON s.supplierid = (SELECT supplierid FROM purchaseorder WHERE purchaseorderid = pl.purchaseorderid)
   WHERE t.purchaseorderlineid IS NOT NULL
     AND t.stocktypeid IN (3, 5)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -391,14 +391,14 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.orderstatusname FROM purchaseorder o JOIN purchaseorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.purchaseorderid = t.purchaseorderid))::varchar,
     (p_originalpurchaseorderlineid)::int,
     ((SELECT 'PO' || o.purchaseorderid || '/' || o.purchaseorderlineid FROM purchaseorderline o WHERE o.purchaseorderlineid = p_originalpurchaseorderlineid))::varchar,
-    (fn_productfullname(t.productid))::varchar, (pr359.productstrength)::numeric,
-    (pr359.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
-    (su363.suppliername)::varchar,
+    (fn_productfullname(t.productid))::varchar, (prod.productstrength)::numeric,
+    (prod.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (sup.suppliername)::varchar,
     (CASE WHEN (SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8 THEN 3 ELSE 1 END)::int,
     ((SELECT orderdatetime FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid))::timestamp
   FROM purchaseorderline t
-  LEFT JOIN product pr359 ON pr359.productid = t.productid
-  LEFT JOIN supplier su363 ON su363.supplierid = t.supplierid
+  LEFT JOIN product prod ON prod.productid = t.productid
+  LEFT JOIN supplier sup ON sup.supplierid = t.supplierid
   WHERE EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedpurchaseorderid = t.purchaseorderid AND i.productid = t.productid AND i.purchaseorderlineid = p_originalpurchaseorderlineid)
   ORDER BY 1
 $$;
@@ -428,7 +428,7 @@ RETURNS TABLE ("BATCHCOSTPRICE" numeric, "BATCHSELLINGPRICE" numeric, "BATCHSIZE
 LANGUAGE sql STABLE AS $$
   SELECT (t.batchprice)::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)) * coalesce(t.batchsize,
-    1))::numeric, (t.batchsize)::int, (pr399.colourid)::int, (cu416.currencycode)::varchar,
+    1))::numeric, (t.batchsize)::int, (p.colourid)::int, (cur.currencycode)::varchar,
     ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.stocktypeid = 1 AND m.locationid IN (SELECT locationid FROM location WHERE locationtypeid = 3)))::numeric,
     (h.qty)::numeric, (h.qty * coalesce(t.batchprice, 0) / greatest(coalesce(t.batchsize, 1), 1))::numeric, (-(SELECT coalesce(sum(m.itemqty),
@@ -436,62 +436,62 @@ LANGUAGE sql STABLE AS $$
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 1))::numeric,
     (h.qty)::numeric,
-    (pr399.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (coalesce(pr399.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
+    (p.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (coalesce(p.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
-    (coalesce(pr399.isbiodynamic, false))::boolean, (coalesce(pr399.isfinewine, false))::boolean,
+    (coalesce(p.isbiodynamic, false))::boolean, (coalesce(p.isfinewine, false))::boolean,
     (h.qty <> 0)::boolean, (coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr399.isorganic,
-    false))::boolean, (coalesce(pr399.issparkling, false))::boolean, (coalesce(pr399.isvegan, false))::boolean,
-    (coalesce(pr399.isvegetarian, false))::boolean, (coalesce(pr399.isvindies, false))::boolean,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(p.isorganic,
+    false))::boolean, (coalesce(p.issparkling, false))::boolean, (coalesce(p.isvegan, false))::boolean,
+    (coalesce(p.isvegetarian, false))::boolean, (coalesce(p.isvindies, false))::boolean,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     (h.locationid)::int, ((SELECT locationname FROM location WHERE locationid = h.locationid))::varchar,
     (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 22 AND m.stocktypeid = 3))::numeric,
-    (pu400.orderdatetime)::timestamp, (t.itemqty)::numeric, (pr399.producerid)::int,
-    (pr407.producername)::varchar, (pr399.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
+    (po.orderdatetime)::timestamp, (t.itemqty)::numeric, (p.producerid)::int,
+    (pr.producername)::varchar, (p.productcategoryid)::int, (fn_productfullname(t.productid))::varchar,
     (t.productid)::int, ((SELECT bondedproductpriceid FROM product WHERE productid = t.productid))::int,
-    (pr399.productsubcategoryid)::int, (pr399.producttypeid)::int, (pr410.producttypename)::varchar,
-    (pr399.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
+    (p.productsubcategoryid)::int, (p.producttypeid)::int, (pt.producttypename)::varchar,
+    (p.productvolume)::numeric, (t.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.purchaseorderid)::int, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.movementtypeid = 18))::numeric,
-    (h.rotationno)::varchar, (t.supplierid)::int, (su403.suppliername)::varchar, (pr399.vintage)::int
+    (h.rotationno)::varchar, (t.supplierid)::int, (sup.suppliername)::varchar, (p.vintage)::int
   FROM purchaseorderline t
-  LEFT JOIN product pr399 ON pr399.productid = t.productid
-  LEFT JOIN purchaseorder pu400 ON pu400.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu416 ON cu416.currencyid = pu400.currencyid
-  LEFT JOIN producer pr407 ON pr407.producerid = pr399.producerid
-  LEFT JOIN producttype pr410 ON pr410.producttypeid = pr399.producttypeid
-  LEFT JOIN supplier su403 ON su403.supplierid = t.supplierid
+  LEFT JOIN product p ON p.productid = t.productid
+  LEFT JOIN purchaseorder po ON po.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cur ON cur.currencyid = po.currencyid
+  LEFT JOIN producer pr ON pr.producerid = p.producerid
+  LEFT JOIN producttype pt ON pt.producttypeid = p.producttypeid
+  LEFT JOIN supplier sup ON sup.supplierid = t.supplierid
   -- one row for each location and rotation number where the line's bonded stock of its wine (not what it was
   -- bottled into) lies now (transfers move it); a line without stock shows its delivery location and rotation number
   LEFT JOIN LATERAL (SELECT m.locationid, m.rotationno, sum(m.itemqty) AS qty FROM movement m
                      WHERE m.purchaseorderlineid = t.purchaseorderlineid AND m.productid = t.productid AND m.stocktypeid = 3
                      GROUP BY m.locationid, m.rotationno HAVING sum(m.itemqty) <> 0) s ON true
-  CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, pu400.deliverylocationid) ELSE s.locationid END AS locationid,
+  CROSS JOIN LATERAL (SELECT CASE WHEN s.qty IS NULL THEN coalesce(t.deliverylocationid, po.deliverylocationid) ELSE s.locationid END AS locationid,
                         CASE WHEN s.qty IS NULL THEN t.deliveryrotationno ELSE s.rotationno END AS rotationno, coalesce(s.qty, 0) AS qty) h
   WHERE coalesce(t.stocktypeid, (SELECT stocktypeid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid)) = 3
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cu416.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = h.locationid))::varchar, (pr407.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pr410.producttypename)::varchar, ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, (su403.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_colourid IS NULL OR pr399.colourid = p_colourid)
-    AND (p_filterregionid IS NULL OR pr399.regionid = p_filterregionid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cur.currencycode)::varchar, ((SELECT locationname FROM location WHERE locationid = h.locationid))::varchar, (pr.producername)::varchar, (fn_productfullname(t.productid))::varchar, (pt.producttypename)::varchar, ('PO' || t.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (h.rotationno)::varchar, (sup.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR p.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR p.regionid = p_filterregionid)
     AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr399.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr399.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr399.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr399.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(p.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(p.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(p.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(p.issparkling, false))
     AND (p_locationid IS NULL OR h.locationid = p_locationid)
-    AND (p_producerid IS NULL OR pr399.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr399.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR p.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR p.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr399.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr399.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR p.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR p.producttypeid = p_producttypeid)
     AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
     AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
-    AND (p_vintage IS NULL OR pr399.vintage = p_vintage)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr399.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr399.isvegetarian, false))
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr399.isagency, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr399.isvindies, false))
+    AND (p_vintage IS NULL OR p.vintage = p_vintage)
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(p.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(p.isvegetarian, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(p.isagency, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(p.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnonzerostock, false) OR h.qty <> 0)
@@ -532,17 +532,17 @@ RETURNS TABLE ("BONDEDPICKLISTID" int, "BONDEDPICKLISTNO" int, "CLIENTID" int, "
   "RELATEDPURCHASEORDERLINEID" int, "RELATEDPURCHASEORDERLINENOTEXT" varchar, "ROTATIONNO" varchar,
   "SALESORDERID" int, "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (cl482.clientname)::varchar,
+  SELECT (t.bondedpicklistid)::int, (t.bondedpicklistid)::int, (t.clientid)::int, (c.clientname)::varchar,
     (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean, (t.itemqty)::numeric, (t.locationid)::int,
-    (lo480.locationname)::varchar, (t.movementid)::int, (mo477.movementtypename)::varchar,
+    (l.locationname)::varchar, (t.movementid)::int, (mt.movementtypename)::varchar,
     (fn_productfullname(t.productid))::varchar, (pl.purchaseorderid)::int, (t.purchaseorderlineid)::int,
     ('PO' || pl.purchaseorderid || '/' || t.purchaseorderlineid)::varchar, (t.rotationno)::varchar, (sl.salesorderid)::int,
     (t.salesorderlineid)::int, ('SO' || sl.salesorderid || '/' || t.salesorderlineid)::varchar, (t.movementdatetime)::timestamp
   FROM movement t
   LEFT JOIN salesorderline sl ON sl.salesorderlineid = t.salesorderlineid
-  LEFT JOIN client cl482 ON cl482.clientid = t.clientid
-  LEFT JOIN location lo480 ON lo480.locationid = t.locationid
-  LEFT JOIN movementtype mo477 ON mo477.movementtypeid = t.movementtypeid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN location l ON l.locationid = t.locationid
+  LEFT JOIN movementtype mt ON mt.movementtypeid = t.movementtypeid
   LEFT JOIN purchaseorderline pl ON pl.purchaseorderlineid = t.purchaseorderlineid
   WHERE t.salesorderlineid IS NOT NULL
     AND t.stocktypeid IN (2, 5)
@@ -560,7 +560,7 @@ RETURNS TABLE ("CLIENTNAME" varchar, "EXCISECODE" varchar, "ITEMPRICE" numeric, 
   "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "TRAFFICLIGHTID" int,
   "TRANSACTIONDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (cl582.clientname)::varchar,
+  SELECT (c.clientname)::varchar,
     ((SELECT x.excisecode FROM excisecode x JOIN product p ON p.producttypeid = x.producttypeid WHERE p.productid = t.productid ORDER BY x.productcategoryid NULLS LAST LIMIT 1))::varchar,
     (t.itemprice)::numeric, (t.itemqty)::numeric, (coalesce(t.linepriceincvat,
     t.itemqty * t.itemprice))::numeric,
@@ -568,14 +568,14 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.orderstatusname FROM salesorder o JOIN salesorderstatus s ON s.orderstatusid = o.orderstatusid WHERE o.salesorderid = t.salesorderid))::varchar,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = p_originalsalesorderlineid))::int,
     (p_originalsalesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = p_originalsalesorderlineid))::varchar,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr587.productstrength)::numeric,
-    (pr587.productvolume)::numeric, (t.salesorderid)::int, (t.salesorderlineid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (prod.productstrength)::numeric,
+    (prod.productvolume)::numeric, (t.salesorderid)::int, (t.salesorderlineid)::int,
     ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar,
     (CASE WHEN (SELECT orderstatusid FROM salesorder WHERE salesorderid = t.salesorderid) = 8 THEN 3 ELSE 1 END)::int,
     ((SELECT orderdatetime FROM salesorder WHERE salesorderid = t.salesorderid))::timestamp
   FROM salesorderline t
-  LEFT JOIN client cl582 ON cl582.clientid = t.clientid
-  LEFT JOIN product pr587 ON pr587.productid = t.productid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN product prod ON prod.productid = t.productid
   WHERE (SELECT stocktypeid FROM salesorder WHERE salesorderid = t.salesorderid) = 4
     AND (t.relatedpurchaseorderlineid IS NOT NULL AND EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.purchaseorderlineid = t.relatedpurchaseorderlineid) OR EXISTS (SELECT 1 FROM bondedpicklist b JOIN bondedpicklistitem i ON i.bondedpicklistid = b.bondedpicklistid WHERE b.relatedsalesorderid = t.salesorderid AND i.salesorderlineid = p_originalsalesorderlineid AND i.productid = t.productid))
   ORDER BY 1
@@ -618,62 +618,62 @@ RETURNS TABLE ("BATCHSIZE" int, "BONDEDSALEREDEMPTIONQTY" numeric, "CLIENTID" in
 LANGUAGE sql STABLE AS $$
   SELECT (t.batchsize)::int, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 21))::numeric,
-    (t.clientid)::int, (cl670.clientname)::varchar, (pr669.colourid)::int, ((SELECT coalesce(sum(m.itemqty),
+    (t.clientid)::int, (c.clientname)::varchar, (p.colourid)::int, ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.stocktypeid = 2 AND m.clientid IS NOT NULL))::numeric,
     (t.stockqty * coalesce((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid),
     0))::numeric, (t.stockqty)::numeric, (-(SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.movementtypeid = 23))::numeric,
-    (pr669.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (coalesce(pr669.isbiodynamic, false))::boolean, (coalesce(pr669.isfinewine, false))::boolean,
+    (p.regionid)::int, ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
+    (coalesce(p.isbiodynamic, false))::boolean, (coalesce(p.isfinewine, false))::boolean,
     (coalesce(t.stockqty <> 0, false))::boolean,
     (coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
-    (coalesce(NOT coalesce(cl670.iswwagency, false), false))::boolean, (coalesce(pr669.isorganic,
-    false))::boolean, (coalesce(pr669.issparkling, false))::boolean, (coalesce(pr669.isvegan, false))::boolean,
-    (coalesce(pr669.isvegetarian, false))::boolean,
+    (coalesce(NOT coalesce(c.iswwagency, false), false))::boolean, (coalesce(p.isorganic,
+    false))::boolean, (coalesce(p.issparkling, false))::boolean, (coalesce(p.isvegan, false))::boolean,
+    (coalesce(p.isvegetarian, false))::boolean,
     (coalesce((SELECT iswoocommerce FROM client WHERE clientid = t.clientid), false))::boolean,
-    (coalesce(cl670.iswwagency, false))::boolean,
+    (coalesce(c.iswwagency, false))::boolean,
     ((SELECT itemprice FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::numeric,
     ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
-    (t.locationid)::int, (lo668.locationname)::varchar,
+    (t.locationid)::int, (loc.locationname)::varchar,
     ((SELECT o.orderdatetime FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
     ((SELECT x.itemqty FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::numeric,
-    (t.itemqty)::numeric, (pr669.producerid)::int, (pr669.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr669.productsubcategoryid)::int,
-    (sa667.producttypeid)::int, (pr669.productvolume)::numeric,
+    (t.itemqty)::numeric, (p.producerid)::int, (p.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (p.productsubcategoryid)::int,
+    (sol.producttypeid)::int, (p.productvolume)::numeric,
     ((SELECT o.orderdatetime FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid JOIN purchaseorder o ON o.purchaseorderid = x.purchaseorderid WHERE l.salesorderlineid = t.salesorderlineid))::timestamp,
     ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar,
     ((SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::int,
     (t.rotationno)::varchar, ((SELECT coalesce(sum(m.itemqty),
     0) FROM movement m WHERE m.salesorderlineid = t.salesorderlineid AND m.stocktypeid = 5 AND m.clientid IS NOT NULL))::numeric,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int,
-    (t.salesorderlineid)::int, ('SO' || sa667.salesorderid || '/' || t.salesorderlineid)::varchar,
+    (t.salesorderlineid)::int, ('SO' || sol.salesorderid || '/' || t.salesorderlineid)::varchar,
     ((SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::int
   FROM bondedstocksalesummary t
-  LEFT JOIN client cl670 ON cl670.clientid = t.clientid
-  LEFT JOIN product pr669 ON pr669.productid = t.productid
-  LEFT JOIN location lo668 ON lo668.locationid = t.locationid
-  LEFT JOIN salesorderline sa667 ON sa667.salesorderlineid = t.salesorderlineid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl670.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (lo668.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, ('SO' || sa667.salesorderid || '/' || t.salesorderlineid)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN product p ON p.productid = t.productid
+  LEFT JOIN location loc ON loc.locationid = t.locationid
+  LEFT JOIN salesorderline sol ON sol.salesorderlineid = t.salesorderlineid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (c.clientname)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (loc.locationname)::varchar, (fn_productfullname(t.productid))::varchar, ((SELECT 'PO' || x.purchaseorderid || '/' || x.purchaseorderlineid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid))::varchar, (t.rotationno)::varchar, ('SO' || sol.salesorderid || '/' || t.salesorderlineid)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    AND (p_colourid IS NULL OR pr669.colourid = p_colourid)
-    AND (p_filterregionid IS NULL OR pr669.regionid = p_filterregionid)
+    AND (p_colourid IS NULL OR p.colourid = p_colourid)
+    AND (p_filterregionid IS NULL OR p.regionid = p_filterregionid)
     AND (p_filtervarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_filtervarietyid))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr669.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr669.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr669.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr669.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(p.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(p.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(p.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(p.issparkling, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
-    AND (p_producerid IS NULL OR pr669.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr669.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR p.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR p.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr669.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR sa667.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR p.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR sol.producttypeid = p_producttypeid)
     AND (p_purchaseorderno IS NULL OR (SELECT x.purchaseorderid FROM salesorderline l JOIN purchaseorderline x ON x.purchaseorderlineid = l.relatedpurchaseorderlineid WHERE l.salesorderlineid = t.salesorderlineid) = p_purchaseorderno)
     AND (p_salesorderno IS NULL OR (SELECT salesorderid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid) = p_salesorderno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl670.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl670.iswwagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr669.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr669.isvegetarian, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(c.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(c.iswwagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(p.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(p.isvegetarian, false))
     AND (NOT coalesce(p_isnotwoocommerce, false) OR coalesce((SELECT NOT iswoocommerce FROM client WHERE clientid = t.clientid), false))
     AND (NOT coalesce(p_iswoocommerce, false) OR coalesce((SELECT iswoocommerce FROM client WHERE clientid = t.clientid), false))
     AND (NOT coalesce(p_isnonzerostock, false) OR coalesce(t.stockqty <> 0, false))
@@ -715,18 +715,18 @@ RETURNS TABLE ("BATCHSIZE" int, "BROKINGBONDEDSTOCKID" int, "CLIENTID" int, "CLI
   "SALESORDERLINEID" int, "SALESORDERLINENOTEXT" varchar, "STOCKTYPENAME" varchar,
   "TOTALBROKINGCLIENTVALUE" numeric, "TOTALSELLINGVALUE" numeric, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (cl737.clientname)::varchar,
+  SELECT (t.batchsize)::int, (t.brokingbondedstockid)::int, (t.clientid)::int, (c.clientname)::varchar,
     (t.commissionexcvat)::numeric, ((SELECT coalesce(sum(stockqty),
     0) FROM bondedstocksalesummary x WHERE x.salesorderlineid = t.salesorderlineid))::numeric,
-    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (lo738.locationname)::varchar,
+    (t.itempriceexcvat)::numeric, (t.itemqty)::numeric, (t.locationid)::int, (l.locationname)::varchar,
     (t.notes)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.rotationno)::varchar, (t.salesorderlineid)::int, ((SELECT 'SO' || salesorderid || '/' || salesorderlineid FROM salesorderline WHERE salesorderlineid = t.salesorderlineid))::varchar,
     ('Broking Bonded')::varchar, (coalesce(t.itemqty, 0) * (coalesce(t.itempriceexcvat,
     0) - coalesce(t.commissionexcvat, 0)))::numeric, (coalesce(t.itemqty, 0) * coalesce(t.itempriceexcvat,
     0))::numeric, (CASE WHEN coalesce(t.itemqty, 0) > 0 THEN 1 ELSE 12 END)::int
   FROM brokingbondedstock t
-  LEFT JOIN client cl737 ON cl737.clientid = t.clientid
-  LEFT JOIN location lo738 ON lo738.locationid = t.locationid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN location l ON l.locationid = t.locationid
   WHERE (p_brokingbondedstockid IS NULL OR t.brokingbondedstockid = p_brokingbondedstockid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
@@ -776,32 +776,32 @@ RETURNS TABLE ("COMMISSIONEXCVAT" numeric, "COMMISSIONINCVAT" numeric, "COMMISSI
   "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "PRODUCTSUBCATEGORYID" int, "PRODUCTTYPEID" int,
   "RETAILPRICEEXCVAT" numeric, "SELLINGCLIENTID" int, "SELLINGCLIENTNAME" varchar, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * (1 + fn_vatrate(pr774.vattypeid)), 2))::numeric,
+  SELECT (t.commissionexcvat)::numeric, (round(coalesce(t.commissionexcvat, 0) * (1 + fn_vatrate(p.vattypeid)), 2))::numeric,
     (CASE WHEN coalesce(t.itempriceexcvat, 0) <> 0 THEN round(t.commissionexcvat / t.itempriceexcvat,
-    4) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * fn_vatrate(pr774.vattypeid), 2))::numeric, (coalesce(pr774.isbiodynamic,
-    false))::boolean, (coalesce(pr774.isfinewine, false))::boolean, (coalesce(pr774.isorganic,
-    false))::boolean, (coalesce(pr774.issparkling, false))::boolean, (coalesce(pr774.isvegan, false))::boolean,
-    (coalesce(pr774.isvegetarian, false))::boolean, (t.itempriceexcvat)::numeric, (t.producerid)::int,
+    4) END)::numeric, (round(coalesce(t.commissionexcvat, 0) * fn_vatrate(p.vattypeid), 2))::numeric, (coalesce(p.isbiodynamic,
+    false))::boolean, (coalesce(p.isfinewine, false))::boolean, (coalesce(p.isorganic,
+    false))::boolean, (coalesce(p.issparkling, false))::boolean, (coalesce(p.isvegan, false))::boolean,
+    (coalesce(p.isvegetarian, false))::boolean, (t.itempriceexcvat)::numeric, (t.producerid)::int,
     (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.productsubcategoryid)::int, (t.producttypeid)::int,
-    (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / (1 + fn_vatrate(pr774.vattypeid)),
-    2))::numeric, (t.sellingclientid)::int, (cl777.clientname)::varchar, (t.stocktypeid)::int
+    (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / (1 + fn_vatrate(p.vattypeid)),
+    2))::numeric, (t.sellingclientid)::int, (sellingclient.clientname)::varchar, (t.stocktypeid)::int
   FROM brokingclientprice t
-  LEFT JOIN product pr774 ON pr774.productid = t.productid
-  LEFT JOIN client cl777 ON cl777.clientid = t.sellingclientid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (cl777.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr774.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr774.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr774.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr774.issparkling, false))
+  LEFT JOIN product p ON p.productid = t.productid
+  LEFT JOIN client sellingclient ON sellingclient.clientid = t.sellingclientid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (fn_productfullname(t.productid))::varchar, (sellingclient.clientname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(p.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(p.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(p.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(p.issparkling, false))
     AND (p_producerid IS NULL OR t.producerid = p_producerid)
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_productsubcategoryid IS NULL OR t.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
     AND (p_sellingclientid IS NULL OR t.sellingclientid = p_sellingclientid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr774.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr774.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(p.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(p.isvegetarian, false))
   ORDER BY 1
 $$;
 
@@ -834,44 +834,44 @@ RETURNS TABLE ("BATCHSIZE" int, "CLIENTID" int, "CLIENTNAME" varchar, "COMMISSIO
   "ROTATIONNO" varchar, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT defaultclientbatchsize FROM producttype y JOIN product p ON p.producttypeid = y.producttypeid WHERE p.productid = t.productid))::int,
-    (t.clientid)::int, (cl792.clientname)::varchar,
+    (t.clientid)::int, (c.clientname)::varchar,
     (bp.commissionexcvat)::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
-    (pr793.regionid)::int,
+    (prod.regionid)::int,
     (bp.itempriceexcvat)::numeric,
-    (st794.locationid)::int, (lo815.locationname)::varchar,
+    (sl.locationid)::int, (l.locationname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     ((SELECT max(m.salesorderlineid) FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::int,
     ((SELECT max(m.salesorderlineid)::varchar FROM movement m WHERE m.productid = t.productid AND m.clientid = t.clientid AND m.stocklocationid = t.stocklocationid))::varchar,
-    (t.stockqty)::numeric, (st795.stocktypename)::varchar,
+    (t.stockqty)::numeric, (st.stocktypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
     (t.stockqty * (coalesce(bp.itempriceexcvat,
     0) - coalesce(bp.commissionexcvat,
     0)))::numeric,
     (t.stockqty * coalesce(bp.itempriceexcvat,
-    0))::numeric, (t.rotationno)::varchar, (pr793.vintage)::int
+    0))::numeric, (t.rotationno)::varchar, (prod.vintage)::int
   FROM currentstock t
-  LEFT JOIN client cl792 ON cl792.clientid = t.clientid
-  LEFT JOIN product pr793 ON pr793.productid = t.productid
-  LEFT JOIN stocklocation st794 ON st794.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo815 ON lo815.locationid = st794.locationid
-  LEFT JOIN stocktype st795 ON st795.stocktypeid = t.stocktypeid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN product prod ON prod.productid = t.productid
+  LEFT JOIN stocklocation sl ON sl.stocklocationid = t.stocklocationid
+  LEFT JOIN location l ON l.locationid = sl.locationid
+  LEFT JOIN stocktype st ON st.stocktypeid = t.stocktypeid
   -- duty paid broking stock is priced by the selling client's broking price, bonded broking stock by its Bonded Stock Broking offer
   LEFT JOIN LATERAL ((SELECT b.itempriceexcvat, b.commissionexcvat FROM brokingclientprice b WHERE t.stocktypeid = 2 AND b.productid = t.productid
                       AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1)
                      UNION ALL
                      (SELECT k.itempriceexcvat, k.commissionexcvat FROM brokingbondedstock k WHERE t.stocktypeid = 5 AND k.productid = t.productid
-                      AND k.clientid = t.clientid AND k.locationid = st794.locationid AND k.rotationno IS NOT DISTINCT FROM t.rotationno
+                      AND k.clientid = t.clientid AND k.locationid = sl.locationid AND k.rotationno IS NOT DISTINCT FROM t.rotationno
                       ORDER BY k.brokingbondedstockid DESC LIMIT 1)) bp ON true
   WHERE t.stocktypeid IN (2, 5)
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_vintage IS NULL OR pr793.vintage = p_vintage)
-    AND (p_filterregionid IS NULL OR pr793.regionid = p_filterregionid)
+    AND (p_vintage IS NULL OR prod.vintage = p_vintage)
+    AND (p_filterregionid IS NULL OR prod.regionid = p_filterregionid)
   ORDER BY 1
 $$;
 
@@ -957,7 +957,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT count(*) FROM address a WHERE a.clientid = t.clientid AND a.salesorderid IS NULL))::int,
     (fn_client_balance(t.clientid))::numeric, (t.clientid)::int, (t.clientname)::varchar,
     (t.clientpricegroupid)::int, (t.clientshortname)::varchar, (t.clienttypeid)::int,
-    (cl818.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
+    (ct.clienttypename)::varchar, ((SELECT count(*) FROM contact c WHERE c.clientid = t.clientid))::int,
     ((SELECT count(*) FROM contactlog c WHERE c.clientid = t.clientid))::int, (t.creditdays)::int,
     (t.creditdaysgrace)::int, (t.creditfromtypeid)::int, (t.creditlimit)::numeric,
     (t.creditlimitgrace)::numeric, (t.defaultdeliverymethodid)::int, (t.defaultmargin)::numeric,
@@ -972,7 +972,7 @@ LANGUAGE sql STABLE AS $$
     homephone) FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar,
     (t.mainphone)::varchar, (t.notes)::varchar, (t.picklistanddispatchnotes)::varchar, (fn_sage_clientref(t.clientid))::varchar, (t.vatno)::varchar
   FROM client t
-  LEFT JOIN clienttype cl818 ON cl818.clienttypeid = t.clienttypeid
+  LEFT JOIN clienttype ct ON ct.clienttypeid = t.clienttypeid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
   ORDER BY t.clientid
 $$;
@@ -1029,7 +1029,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "DIRECTDEBITSCHEDULETYPEID"
   "ISWWAGENCY" boolean, "TRAFFICLIGHTID" int, "UNALLOCATEDSALESORDERAMT" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.clientid)::int, (t.clientname)::varchar, (t.directdebitscheduletypeid)::int,
-    (di831.directdebitscheduletypename)::varchar, (coalesce(fn_client_unallocatedreceiptamt(t.clientid) <> 0,
+    (ddst.directdebitscheduletypename)::varchar, (coalesce(fn_client_unallocatedreceiptamt(t.clientid) <> 0,
     false))::boolean, (coalesce((SELECT coalesce(sum(fn_salesorder_unallocatedamt(s.salesorderid)),
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
     0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)) >= 0,
@@ -1043,7 +1043,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND coalesce(s.orderstatusid,
     0) <> 8 AND (p_datefrom IS NULL OR s.invoicedate >= p_datefrom::date) AND (p_dateto IS NULL OR s.invoicedate <= p_dateto::date)))::numeric
   FROM client t
-  LEFT JOIN directdebitscheduletype di831 ON di831.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN directdebitscheduletype ddst ON ddst.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.directdebitscheduletypeid IS DISTINCT FROM 5
     AND t.clientid <> 1
     AND (p_directdebitscheduletypeid IS NULL OR t.directdebitscheduletypeid = p_directdebitscheduletypeid OR (p_directdebitscheduletypeid = -1 AND t.directdebitscheduletypeid <> 5))
@@ -1067,9 +1067,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "KEYCONTACTFIRSTNAME" varchar, "KEYCONTACTLASTNAME" varchar, "MAINDELIVERYPOSTCODE" varchar,
   "MAINDELIVERYTOWN" varchar, "SHORTNOTES" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db834.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
-    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (cl836.clienttypename)::varchar,
-    (de838.deliverymethodname)::varchar, (di840.directdebitscheduletypename)::varchar,
+  SELECT (t.accountmanageruid)::int, (accountmanager.displayname)::varchar, (t.clientid)::int, (t.clientname)::varchar,
+    (t.clientpricegroupid)::int, (t.clienttypeid)::int, (ct.clienttypename)::varchar,
+    (defaultdeliverymethod.deliverymethodname)::varchar, (ddst.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(t.isactive, false))::boolean, (coalesce(t.clientid <> 1,
     false))::boolean, (coalesce(NOT t.iswoocommerce, false))::boolean, (coalesce(NOT coalesce(t.iswwagency,
     false), false))::boolean, (coalesce(t.issentstatements, false))::boolean, (coalesce(t.iswoocommerce,
@@ -1082,11 +1082,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
     (left(t.notes, 100))::varchar
   FROM client t
-  LEFT JOIN dbuser db834 ON db834.dbuserid = t.accountmanageruid
-  LEFT JOIN clienttype cl836 ON cl836.clienttypeid = t.clienttypeid
-  LEFT JOIN deliverymethod de838 ON de838.deliverymethodid = t.defaultdeliverymethodid
-  LEFT JOIN directdebitscheduletype di840 ON di840.directdebitscheduletypeid = t.directdebitscheduletypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db834.displayname)::varchar, (t.clientname)::varchar, (cl836.clienttypename)::varchar, (de838.deliverymethodname)::varchar, (di840.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN dbuser accountmanager ON accountmanager.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype ct ON ct.clienttypeid = t.clienttypeid
+  LEFT JOIN deliverymethod defaultdeliverymethod ON defaultdeliverymethod.deliverymethodid = t.defaultdeliverymethodid
+  LEFT JOIN directdebitscheduletype ddst ON ddst.directdebitscheduletypeid = t.directdebitscheduletypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (accountmanager.displayname)::varchar, (t.clientname)::varchar, (ct.clienttypename)::varchar, (defaultdeliverymethod.deliverymethodname)::varchar, (ddst.directdebitscheduletypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT firstname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT lastname FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, ((SELECT postcode FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, ((SELECT town FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
@@ -1109,7 +1109,7 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CLIENTTYPEID" int, "CLIENT
   "KEYCONTACTEMAIL" varchar, "KEYCONTACTNAME" varchar, "MAINDELIVERYSHORTADDRESS" varchar,
   "PARENTCLIENTTYPEID" int, "SAGEREF" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl845.clienttypename)::varchar,
+  SELECT (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (ct.clienttypename)::varchar,
     (coalesce(t.isactive, false))::boolean, (coalesce(t.clientid <> 1, false))::boolean,
     (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean, (coalesce(t.iswoocommerce, false))::boolean,
     (coalesce(t.iswwagency, false))::boolean,
@@ -1117,17 +1117,17 @@ LANGUAGE sql STABLE AS $$
     (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1,
     ''), nullif(town, ''), nullif(postcode,
     '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar,
-    (cl845.parentclienttypeid)::int, (fn_sage_clientref(t.clientid))::varchar
+    (ct.parentclienttypeid)::int, (fn_sage_clientref(t.clientid))::varchar
   FROM client t
-  LEFT JOIN clienttype cl845 ON cl845.clienttypeid = t.clienttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (cl845.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN clienttype ct ON ct.clienttypeid = t.clienttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.clientname)::varchar, (ct.clienttypename)::varchar, ((SELECT emailaddress FROM contact WHERE contactid = fn_client_keycontactid(t.clientid)))::varchar, (fn_contactname(fn_client_keycontactid(t.clientid)))::varchar, ((SELECT concat_ws(', ', nullif(address1, ''), nullif(town, ''), nullif(postcode, '')) FROM address WHERE addressid = fn_client_mainaddressid(t.clientid, true)))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (NOT coalesce(p_isnotanonymous, false) OR coalesce(t.clientid <> 1, false))
     AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(t.iswwagency, false), false))
     AND (NOT coalesce(p_iswwagency, false) OR coalesce(t.iswwagency, false))
-    AND (p_parentclienttypeid IS NULL OR cl845.parentclienttypeid = p_parentclienttypeid)
+    AND (p_parentclienttypeid IS NULL OR ct.parentclienttypeid = p_parentclienttypeid)
   ORDER BY t.clientname
 $$;
 
@@ -1152,7 +1152,7 @@ RETURNS TABLE ("ADDEDBYUSERDISPLAYNAME" varchar, "CLIENTID" int, "CLIENTINVOICES
   "ISNOTSENT" boolean, "ISNOTWWAGENCY" boolean, "ISWWAGENCY" boolean, "SENTDATETIME" timestamp,
   "STATEMENTDATETIME" timestamp)
 LANGUAGE sql STABLE AS $$
-  SELECT (db862.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl861.clientname)::varchar,
+  SELECT (addedby.displayname)::varchar, (t.clientid)::int, (t.clientinvoicesummaryid)::int, (cl.clientname)::varchar,
     (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     ((SELECT c.emailaddress FROM contact c WHERE c.clientid = t.clientid AND coalesce(c.isactive,
     true) ORDER BY coalesce(c.isinvoicecontact, false) DESC, c.contactid LIMIT 1))::varchar,
@@ -1163,8 +1163,8 @@ LANGUAGE sql STABLE AS $$
     false))::boolean, (coalesce(t.iswwagency, false))::boolean, (t.sentdatetime)::timestamp,
     (t.statementdatetime)::timestamp
   FROM clientinvoicesummary t
-  LEFT JOIN dbuser db862 ON db862.dbuserid = t.addedbyuid
-  LEFT JOIN client cl861 ON cl861.clientid = t.clientid
+  LEFT JOIN dbuser addedby ON addedby.dbuserid = t.addedbyuid
+  LEFT JOIN client cl ON cl.clientid = t.clientid
   WHERE (p_statementdatefrom IS NULL OR t.statementdatetime >= p_statementdatefrom::date)
     AND (p_statementdateto IS NULL OR t.statementdatetime < p_statementdateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1241,28 +1241,28 @@ LANGUAGE sql STABLE AS $$
     ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar,
     (t.clientid)::int, (CASE WHEN coalesce(t.clientresaleprice,
     0) <> 0 THEN round((t.clientresaleprice - coalesce(t.itemprice, 0)) / t.clientresaleprice, 4) END)::numeric,
-    (cl890.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
-    (t.clientpriceid)::int, (t.clientpricetypeid)::int, (cl905.clientpricetypename)::varchar, (t.clientresaleprice)::numeric,
+    (cl.clientname)::varchar, ((SELECT clientpricegroupid FROM client WHERE clientid = t.clientid))::int,
+    (t.clientpriceid)::int, (t.clientpricetypeid)::int, (cpt.clientpricetypename)::varchar, (t.clientresaleprice)::numeric,
     (coalesce(t.dayssincelastsale, fn_dayssincelastsale(t.productid, t.clientid)))::int,
-    (coalesce(cl890.isactive, false))::boolean, (coalesce(pr891.isagency, false))::boolean,
+    (coalesce(cl.isactive, false))::boolean, (coalesce(prod.isagency, false))::boolean,
     (coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr891.isbiodynamic,
-    false))::boolean, (coalesce(pr891.isfinewine, false))::boolean, (coalesce(NOT (SELECT coalesce(isagency,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(prod.isbiodynamic,
+    false))::boolean, (coalesce(prod.isfinewine, false))::boolean, (coalesce(NOT (SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
-    (coalesce(t.clientpricetypeid <> 2, false))::boolean, (coalesce(pr891.isorganic, false))::boolean, (coalesce(pr891.issparkling,
-    false))::boolean, (coalesce(pr891.isvegan, false))::boolean, (coalesce(pr891.isvegetarian,
-    false))::boolean, (coalesce(pr891.isvindies, false))::boolean,
+    (coalesce(t.clientpricetypeid <> 2, false))::boolean, (coalesce(prod.isorganic, false))::boolean, (coalesce(prod.issparkling,
+    false))::boolean, (coalesce(prod.isvegan, false))::boolean, (coalesce(prod.isvegetarian,
+    false))::boolean, (coalesce(prod.isvindies, false))::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
-    0) <> 0 THEN round((t.itemprice / (1 + fn_vatrate(pr891.vattypeid)) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
-    0)) / (t.itemprice / (1 + fn_vatrate(pr891.vattypeid))), 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
-    (round(t.itemprice / (1 + fn_vatrate(pr891.vattypeid)), 2))::numeric, (t.itemprice)::numeric, (pr891.producerid)::int,
-    (pr891.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (pr891.productstrength)::numeric, (pr891.productsubcategoryid)::int, (pr891.producttypeid)::int,
-    (pr904.producttypename)::varchar, (t.refno)::varchar,
+    0) <> 0 THEN round((t.itemprice / (1 + fn_vatrate(prod.vattypeid)) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0)) / (t.itemprice / (1 + fn_vatrate(prod.vattypeid))), 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
+    (round(t.itemprice / (1 + fn_vatrate(prod.vattypeid)), 2))::numeric, (t.itemprice)::numeric, (prod.producerid)::int,
+    (prod.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (prod.productstrength)::numeric, (prod.productsubcategoryid)::int, (prod.producttypeid)::int,
+    (pt.producttypename)::varchar, (t.refno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
-    (CASE WHEN coalesce(t.itemprice / (1 + fn_vatrate(pr891.vattypeid)),
+    (CASE WHEN coalesce(t.itemprice / (1 + fn_vatrate(prod.vattypeid)),
     0) < coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
     0) THEN 3 ELSE 1 END)::int
   -- a client's own prices, and the prices of its exception group for the products it has no own price for
@@ -1272,27 +1272,27 @@ LANGUAGE sql STABLE AS $$
         SELECT NULL, k.clientid, NULL, g.itemprice, g.productid, NULL, NULL, 2
         FROM clientpricegroupprice g JOIN client k ON k.clientpricegroupid = g.clientpricegroupid
         WHERE NOT EXISTS (SELECT 1 FROM clientprice c WHERE c.clientid = k.clientid AND c.productid = g.productid)) t
-  LEFT JOIN clientpricetype cl905 ON cl905.clientpricetypeid = t.clientpricetypeid
-  LEFT JOIN client cl890 ON cl890.clientid = t.clientid
-  LEFT JOIN product pr891 ON pr891.productid = t.productid
-  LEFT JOIN producttype pr904 ON pr904.producttypeid = pr891.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl890.clientname)::varchar, (cl905.clientpricetypename)::varchar, (fn_productfullname(t.productid))::varchar, (pr904.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN clientpricetype cpt ON cpt.clientpricetypeid = t.clientpricetypeid
+  LEFT JOIN client cl ON cl.clientid = t.clientid
+  LEFT JOIN product prod ON prod.productid = t.productid
+  LEFT JOIN producttype pt ON pt.producttypeid = prod.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT u.displayname FROM client c JOIN dbuser u ON u.dbuserid = c.accountmanageruid WHERE c.clientid = t.clientid))::varchar, (cl.clientname)::varchar, (cpt.clientpricetypename)::varchar, (fn_productfullname(t.productid))::varchar, (pt.producttypename)::varchar, (t.refno)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr891.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr891.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr891.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr891.issparkling, false))
-    AND (p_producerid IS NULL OR pr891.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr891.productcategoryid = p_productcategoryid)
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(prod.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(prod.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(prod.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(prod.issparkling, false))
+    AND (p_producerid IS NULL OR prod.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR prod.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr891.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr891.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR prod.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR prod.producttypeid = p_producttypeid)
     AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr891.isagency, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr891.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr891.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr891.isvindies, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(prod.isagency, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(prod.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(prod.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(prod.isvindies, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
     AND (p_clientpricegroupid IS NULL OR (SELECT clientpricegroupid FROM client WHERE clientid = t.clientid) = p_clientpricegroupid)
@@ -1353,22 +1353,22 @@ RETURNS TABLE ("CLIENTPRICEGROUPID" int, "CLIENTPRICEGROUPNAME" varchar, "CLIENT
   "MAXPRODUCTSTRENGTH" numeric, "MINPRODUCTSTRENGTH" numeric, "PRODUCTID" int, "PRODUCTNAME" varchar,
   "PRODUCTSTRENGTH" numeric, "PRODUCTTYPEID" int, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientpricegroupid)::int, (cl918.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
+  SELECT (t.clientpricegroupid)::int, (cpg.clientpricegroupname)::varchar, (t.clientpricegrouppriceid)::int,
     (fn_dayssincelastsale(t.productid))::int,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric, (t.itemprice)::numeric,
     (CASE WHEN coalesce(t.itemprice,
-    0) <> 0 THEN round((t.itemprice / (1 + fn_vatrate(pr919.vattypeid)) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
-    0)) / (t.itemprice / (1 + fn_vatrate(pr919.vattypeid))), 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
-    (t.productid)::int, (pr919.productname)::varchar, (pr919.productstrength)::numeric, (t.producttypeid)::int,
-    (pr920.producttypename)::varchar
+    0) <> 0 THEN round((t.itemprice / (1 + fn_vatrate(p.vattypeid)) - coalesce((SELECT itemcostprice FROM product WHERE productid = t.productid),
+    0)) / (t.itemprice / (1 + fn_vatrate(p.vattypeid))), 4) END)::numeric, (p_maxproductstrength)::numeric, (p_minproductstrength)::numeric,
+    (t.productid)::int, (p.productname)::varchar, (p.productstrength)::numeric, (t.producttypeid)::int,
+    (pt.producttypename)::varchar
   FROM clientpricegroupprice t
-  LEFT JOIN clientpricegroup cl918 ON cl918.clientpricegroupid = t.clientpricegroupid
-  LEFT JOIN product pr919 ON pr919.productid = t.productid
-  LEFT JOIN producttype pr920 ON pr920.producttypeid = t.producttypeid
+  LEFT JOIN clientpricegroup cpg ON cpg.clientpricegroupid = t.clientpricegroupid
+  LEFT JOIN product p ON p.productid = t.productid
+  LEFT JOIN producttype pt ON pt.producttypeid = t.producttypeid
   WHERE (p_clientpricegroupid IS NULL OR t.clientpricegroupid = p_clientpricegroupid)
     AND (p_productid IS NULL OR t.productid = p_productid)
     AND (p_producttypeid IS NULL OR t.producttypeid = p_producttypeid)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cl918.clientpricegroupname)::varchar, (pr919.productname)::varchar, (pr920.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (cpg.clientpricegroupname)::varchar, (p.productname)::varchar, (pt.producttypename)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_maxproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) <= p_maxproductstrength)
     AND (p_minproductstrength IS NULL OR (SELECT productstrength FROM product WHERE productid = t.productid) >= p_minproductstrength)
   ORDER BY 1
@@ -1403,22 +1403,22 @@ RETURNS TABLE ("ADDEDBYUSERINITIALS" varchar, "CLIENTID" int, "CLIENTNAME" varch
   "RECEIPTAMT" numeric, "RECEIPTDATETIME" timestamp, "SALEBYUSERINITIALS" varchar, "SALESORDERID" int,
   "SALESORDERNOTEXT" varchar, "VOUCHERNO" int, "VOUCHERNOTEXT" varchar, "WOOCOMMERCETRANSACTIONID" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (db937.userinitials)::varchar, (t.clientid)::int, (cl933.clientname)::varchar, (t.clientreceiptid)::int,
+  SELECT (addedby.userinitials)::varchar, (t.clientid)::int, (c.clientname)::varchar, (t.clientreceiptid)::int,
     (coalesce((t.salesorderid IS NOT NULL), false))::boolean, (coalesce(t.paymentmethodid = 7,
     false))::boolean, (coalesce((coalesce(t.ispayment, false) AND t.paymentmethodid IS DISTINCT FROM 7),
     false))::boolean, (coalesce((NOT coalesce(t.ispayment, false) AND t.paymentmethodid IS DISTINCT FROM 7),
-    false))::boolean, (coalesce(NOT coalesce(cl933.iswwagency, false), false))::boolean,
-    (coalesce(cl933.iswwagency, false))::boolean, (t.locationid)::int, (lo934.locationname)::varchar,
+    false))::boolean, (coalesce(NOT coalesce(c.iswwagency, false), false))::boolean,
+    (coalesce(c.iswwagency, false))::boolean, (t.locationid)::int, (l.locationname)::varchar,
     (fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric, (t.paymentmethodid)::int,
-    (pa935.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -t.receiptamt ELSE t.receiptamt END)::numeric, (t.receiptdatetime)::timestamp,
+    (pm.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -t.receiptamt ELSE t.receiptamt END)::numeric, (t.receiptdatetime)::timestamp,
     ((SELECT u.userinitials FROM salesorder s JOIN dbuser u ON u.dbuserid = s.salebyuid WHERE s.salesorderid = t.salesorderid))::varchar,
     (t.salesorderid)::int, ('SO' || t.salesorderid)::varchar, (t.voucherno)::int,
     ('GV' || t.voucherno)::varchar, (t.woocommercetransactionid)::varchar
   FROM clientreceipt t
-  LEFT JOIN dbuser db937 ON db937.dbuserid = t.addedbyuid
-  LEFT JOIN client cl933 ON cl933.clientid = t.clientid
-  LEFT JOIN location lo934 ON lo934.locationid = t.locationid
-  LEFT JOIN paymentmethod pa935 ON pa935.paymentmethodid = t.paymentmethodid
+  LEFT JOIN dbuser addedby ON addedby.dbuserid = t.addedbyuid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN location l ON l.locationid = t.locationid
+  LEFT JOIN paymentmethod pm ON pm.paymentmethodid = t.paymentmethodid
   WHERE (p_datefrom IS NULL OR t.receiptdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.receiptdatetime < p_dateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1426,8 +1426,8 @@ LANGUAGE sql STABLE AS $$
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
     AND (p_voucherno IS NULL OR t.voucherno = p_voucherno)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl933.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl933.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(c.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(c.iswwagency, false))
   ORDER BY t.receiptdatetime DESC, t.clientreceiptid DESC
 $$;
 
@@ -1503,9 +1503,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "LASTUNALLOCATEDINVOICEDATE" timestamp,
   "SAGEREF" varchar, "UNALLOCATEDINVOICEAMT" numeric, "UNALLOCATEDRECEIPTAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db978.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
-    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (cl980.clienttypename)::varchar,
-    (di984.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (coalesce(t.isactive,
+  SELECT (t.accountmanageruid)::int, (accountmanager.displayname)::varchar, (fn_client_balance(t.clientid))::numeric,
+    (t.clientid)::int, (t.clientname)::varchar, (t.clienttypeid)::int, (ct.clienttypename)::varchar,
+    (ddst.directdebitscheduletypename)::varchar, (t.directdebitscheduletypeid)::int, (coalesce(t.isactive,
     false))::boolean,
     (coalesce((fn_client_unallocatedinvoiceamt(t.clientid) <> 0 OR fn_client_unallocatedreceiptamt(t.clientid) <> 0),
     false))::boolean, (coalesce(NOT coalesce(t.iswwagency, false), false))::boolean,
@@ -1518,11 +1518,11 @@ LANGUAGE sql STABLE AS $$
     (fn_client_unallocatedinvoiceamt(t.clientid))::numeric,
     (fn_client_unallocatedreceiptamt(t.clientid))::numeric
   FROM client t
-  LEFT JOIN dbuser db978 ON db978.dbuserid = t.accountmanageruid
-  LEFT JOIN clienttype cl980 ON cl980.clienttypeid = t.clienttypeid
-  LEFT JOIN directdebitscheduletype di984 ON di984.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN dbuser accountmanager ON accountmanager.dbuserid = t.accountmanageruid
+  LEFT JOIN clienttype ct ON ct.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype ddst ON ddst.directdebitscheduletypeid = t.directdebitscheduletypeid
   WHERE t.clientid <> 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db978.displayname)::varchar, (t.clientname)::varchar, (cl980.clienttypename)::varchar, (di984.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (accountmanager.displayname)::varchar, (t.clientname)::varchar, (ct.clienttypename)::varchar, (ddst.directdebitscheduletypename)::varchar, ((SELECT l.locationname FROM salesorder s JOIN location l ON l.locationid = s.salelocationid WHERE s.clientid = t.clientid AND s.woocommerceid IS NULL ORDER BY s.salesorderid DESC LIMIT 1))::varchar, (fn_sage_clientref(t.clientid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_lastunallocatedinvoicedatefrom IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) >= p_lastunallocatedinvoicedatefrom::date)
     AND (p_lastunallocatedinvoicedateto IS NULL OR (SELECT max(s.invoicedate) FROM salesorder s WHERE s.clientid = t.clientid AND s.invoicedate IS NOT NULL AND fn_salesorder_unallocatedamt(s.salesorderid) <> 0) <= p_lastunallocatedinvoicedateto::date)
     AND (p_accountmanageruid IS NULL OR t.accountmanageruid = p_accountmanageruid)
@@ -1542,12 +1542,12 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTRECEIPTID" int, "ISSELECTED" boolean, "PAY
 LANGUAGE sql STABLE AS $$
   -- Refunds as negatives, to be matched to credit notes.
   SELECT (t.clientid)::int, (t.clientreceiptid)::int, (coalesce(false, false))::boolean,
-    (pa989.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * t.receiptamt)::numeric, (to_char(t.receiptdatetime,
+    (pm.paymentmethodname)::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * t.receiptamt)::numeric, (to_char(t.receiptdatetime,
     'DD/MM/YYYY'))::varchar, (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * (coalesce(t.receiptamt,
     0) - fn_clientreceipt_unallocatedamt(t.clientreceiptid)))::numeric,
     (CASE WHEN coalesce(t.ispayment, false) THEN -1 ELSE 1 END * fn_clientreceipt_unallocatedamt(t.clientreceiptid))::numeric
   FROM clientreceipt t
-  LEFT JOIN paymentmethod pa989 ON pa989.paymentmethodid = t.paymentmethodid
+  LEFT JOIN paymentmethod pm ON pm.paymentmethodid = t.paymentmethodid
   WHERE fn_clientreceipt_unallocatedamt(t.clientreceiptid) <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
   ORDER BY t.receiptdatetime, t.clientreceiptid
@@ -1568,29 +1568,29 @@ RETURNS TABLE ("ALLOCATEDAMT" numeric, "CLIENTID" int, "CLIENTNAME" varchar, "CL
   "NETTOTALINCVAT" numeric, "PAYMENTMETHODID" int, "PAYMENTMETHODNAME" varchar, "RECEIPTAMT" numeric,
   "RECEIPTDATETIME" timestamp, "SALESORDERID" int, "SALESORDERNO" int, "VOUCHERNO" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (cl1023.clientname)::varchar, (t.clientreceiptid)::int,
-    (sa1027.invoicedate)::timestamp, (coalesce(NOT coalesce(cl1023.iswwagency, false), false))::boolean,
+  SELECT (t.allocatedamt)::numeric, (t.clientid)::int, (c.clientname)::varchar, (t.clientreceiptid)::int,
+    (so.invoicedate)::timestamp, (coalesce(NOT coalesce(c.iswwagency, false), false))::boolean,
     (coalesce((SELECT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (coalesce((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
-    (coalesce(cl1023.iswwagency, false))::boolean, (t.locationid)::int, (sa1027.nettotalincvat)::numeric,
-    (t.paymentmethodid)::int, (pa1026.paymentmethodname)::varchar,
-    (CASE WHEN coalesce(cl1024.ispayment, false) THEN -cl1024.receiptamt ELSE cl1024.receiptamt END)::numeric,
-    (cl1024.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cl1024.voucherno)::int
+    (coalesce(c.iswwagency, false))::boolean, (t.locationid)::int, (so.nettotalincvat)::numeric,
+    (t.paymentmethodid)::int, (pm.paymentmethodname)::varchar,
+    (CASE WHEN coalesce(cr.ispayment, false) THEN -cr.receiptamt ELSE cr.receiptamt END)::numeric,
+    (cr.receiptdatetime)::timestamp, (t.salesorderid)::int, (t.salesorderid)::int, (cr.voucherno)::int
   FROM clientreceiptreconciliation t
-  LEFT JOIN client cl1023 ON cl1023.clientid = t.clientid
-  LEFT JOIN salesorder sa1027 ON sa1027.salesorderid = t.salesorderid
-  LEFT JOIN paymentmethod pa1026 ON pa1026.paymentmethodid = t.paymentmethodid
-  LEFT JOIN clientreceipt cl1024 ON cl1024.clientreceiptid = t.clientreceiptid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN salesorder so ON so.salesorderid = t.salesorderid
+  LEFT JOIN paymentmethod pm ON pm.paymentmethodid = t.paymentmethodid
+  LEFT JOIN clientreceipt cr ON cr.clientreceiptid = t.clientreceiptid
   WHERE (p_datefrom IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) >= p_datefrom::date)
     AND (p_dateto IS NULL OR (SELECT receiptdatetime FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid) < p_dateto::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
     AND (p_paymentmethodid IS NULL OR t.paymentmethodid = p_paymentmethodid)
     AND (p_salesorderid IS NULL OR t.salesorderid = p_salesorderid)
-    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(cl1023.iswwagency, false), false))
-    AND (NOT coalesce(p_iswwagency, false) OR coalesce(cl1023.iswwagency, false))
+    AND (NOT coalesce(p_isnotwwagency, false) OR coalesce(NOT coalesce(c.iswwagency, false), false))
+    AND (NOT coalesce(p_iswwagency, false) OR coalesce(c.iswwagency, false))
   ORDER BY 1
 $$;
 
@@ -1640,7 +1640,7 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ADDRESSTEXT" varchar, "AGE30DAYS" numer
 LANGUAGE sql STABLE AS $$
   SELECT (t.accountmanageruid)::int, (fn_addresstext(fn_client_mainaddressid(t.clientid, false)))::varchar,
     (t.age30days)::numeric, (t.age60days)::numeric, (t.age90days)::numeric, (t.agecurrent)::numeric,
-    (t.ageolderdays)::numeric, (t.clientid)::int, (cl1065.clientname)::varchar, (t.clientstatementid)::int,
+    (t.ageolderdays)::numeric, (t.clientid)::int, (cl.clientname)::varchar, (t.clientstatementid)::int,
     (t.clienttypeid)::int, (t.directdebitscheduletypeid)::int, (coalesce(coalesce(t.statementbalance, 0) > 0,
     false))::boolean,
     (coalesce(EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
@@ -1654,7 +1654,7 @@ LANGUAGE sql STABLE AS $$
     ((SELECT clientname FROM client WHERE clientid = t.clientid) || ' - statement ' || t.clientstatementid || ' of ' || to_char(t.statementdatetime,
     'DD/MM/YYYY'))::varchar
   FROM clientstatement t
-  LEFT JOIN client cl1065 ON cl1065.clientid = t.clientid
+  LEFT JOIN client cl ON cl.clientid = t.clientid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1696,26 +1696,26 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACCOUNTMANAGERUSERDISPLAYNAME" varchar,
   "LASTSALELOCATIONID" int, "LASTSALELOCATIONNAME" varchar, "RECEIPTTOTAL" numeric, "SALETOTAL" numeric,
   "STATEMENTBALANCE" numeric, "STATEMENTDATE" timestamp, "STATEMENTNOTEXT" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.accountmanageruid)::int, (db1097.displayname)::varchar, (t.age30days)::numeric, (t.age60days)::numeric,
+  SELECT (t.accountmanageruid)::int, (accountmanager.displayname)::varchar, (t.age30days)::numeric, (t.age60days)::numeric,
     (t.age90days)::numeric, (t.agecurrent)::numeric, (t.ageolderdays)::numeric, (t.clientid)::int,
-    (cl1098.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
-    (cl1099.clienttypename)::varchar, (di1100.directdebitscheduletypename)::varchar,
+    (cl.clientname)::varchar, (t.clientstatementid)::int, (t.clienttypeid)::int,
+    (ct.clienttypename)::varchar, (ddst.directdebitscheduletypename)::varchar,
     (t.directdebitscheduletypeid)::int, (coalesce(coalesce(t.statementbalance, 0) > 0, false))::boolean,
     (coalesce(EXISTS (SELECT 1 FROM contact c WHERE c.clientid = t.clientid AND c.isstatementcontact AND coalesce(c.isactive,
     true) AND c.emailaddress IS NOT NULL), false))::boolean, (coalesce(t.sentdatetime IS NULL,
     false))::boolean, (coalesce((SELECT NOT coalesce(iswwagency,
     false) FROM client WHERE clientid = t.clientid), false))::boolean, (coalesce(t.sentdatetime IS NOT NULL,
     false))::boolean, (coalesce((SELECT coalesce(iswwagency, false) FROM client WHERE clientid = t.clientid),
-    false))::boolean, (t.lastsalelocationid)::int, (lo1101.locationname)::varchar, (t.receipttotal)::numeric,
+    false))::boolean, (t.lastsalelocationid)::int, (lastsalelocation.locationname)::varchar, (t.receipttotal)::numeric,
     (t.saletotal)::numeric, (t.statementbalance)::numeric, (t.statementdatetime::date)::timestamp,
     ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar
   FROM clientstatement t
-  LEFT JOIN dbuser db1097 ON db1097.dbuserid = t.accountmanageruid
-  LEFT JOIN client cl1098 ON cl1098.clientid = t.clientid
-  LEFT JOIN clienttype cl1099 ON cl1099.clienttypeid = t.clienttypeid
-  LEFT JOIN directdebitscheduletype di1100 ON di1100.directdebitscheduletypeid = t.directdebitscheduletypeid
-  LEFT JOIN location lo1101 ON lo1101.locationid = t.lastsalelocationid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1097.displayname)::varchar, (cl1098.clientname)::varchar, (cl1099.clienttypename)::varchar, (di1100.directdebitscheduletypename)::varchar, (lo1101.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN dbuser accountmanager ON accountmanager.dbuserid = t.accountmanageruid
+  LEFT JOIN client cl ON cl.clientid = t.clientid
+  LEFT JOIN clienttype ct ON ct.clienttypeid = t.clienttypeid
+  LEFT JOIN directdebitscheduletype ddst ON ddst.directdebitscheduletypeid = t.directdebitscheduletypeid
+  LEFT JOIN location lastsalelocation ON lastsalelocation.locationid = t.lastsalelocationid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (accountmanager.displayname)::varchar, (cl.clientname)::varchar, (ct.clienttypename)::varchar, (ddst.directdebitscheduletypename)::varchar, (lastsalelocation.locationname)::varchar, ('ST' || lpad(t.clientstatementid::text, 6, '0'))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_fromdate IS NULL OR t.statementdatetime >= p_fromdate::date)
     AND (p_todate IS NULL OR t.statementdatetime < p_todate::date + 1)
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -1739,11 +1739,11 @@ LANGUAGE sql STABLE AS $$
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
     (coalesce((SELECT NOT coalesce(ispayment,
     false) FROM clientreceipt r WHERE r.clientreceiptid = t.clientreceiptid), false))::boolean,
-    (pa1127.paymentmethodname)::varchar, (CASE WHEN coalesce(cl1117.ispayment, false) THEN -cl1117.receiptamt ELSE cl1117.receiptamt END)::numeric,
-    (cl1117.receiptdatetime)::timestamp, (CASE WHEN coalesce(cl1117.ispayment, false) THEN -t.unallocatedamt ELSE t.unallocatedamt END)::numeric
+    (pm.paymentmethodname)::varchar, (CASE WHEN coalesce(cr.ispayment, false) THEN -cr.receiptamt ELSE cr.receiptamt END)::numeric,
+    (cr.receiptdatetime)::timestamp, (CASE WHEN coalesce(cr.ispayment, false) THEN -t.unallocatedamt ELSE t.unallocatedamt END)::numeric
   FROM clientstatementreceipt t
-  LEFT JOIN clientreceipt cl1117 ON cl1117.clientreceiptid = t.clientreceiptid
-  LEFT JOIN paymentmethod pa1127 ON pa1127.paymentmethodid = cl1117.paymentmethodid
+  LEFT JOIN clientreceipt cr ON cr.clientreceiptid = t.clientreceiptid
+  LEFT JOIN paymentmethod pm ON pm.paymentmethodid = cr.paymentmethodid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1752,12 +1752,12 @@ CREATE FUNCTION usp_getclientstatementsalesorder(p_clientstatementid int DEFAULT
 RETURNS TABLE ("CLIENTSTATEMENTID" int, "INVOICEDATE" timestamp, "NETTOTALINCVAT" numeric, "SALESORDERID" int,
   "SALESORDERNO" int, "SALESORDERNOTEXT" varchar, "STOCKTYPENAME" varchar, "UNALLOCATEDAMT" numeric)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientstatementid)::int, (sa1131.invoicedate)::timestamp, (sa1131.nettotalincvat)::numeric,
+  SELECT (t.clientstatementid)::int, (so.invoicedate)::timestamp, (so.nettotalincvat)::numeric,
     (t.salesorderid)::int, (t.salesorderid)::int, ('SO' || t.salesorderid)::varchar,
-    (st1154.stocktypename)::varchar, (t.unallocatedamt)::numeric
+    (st.stocktypename)::varchar, (t.unallocatedamt)::numeric
   FROM clientstatementsalesorder t
-  LEFT JOIN salesorder sa1131 ON sa1131.salesorderid = t.salesorderid
-  LEFT JOIN stocktype st1154 ON st1154.stocktypeid = sa1131.stocktypeid
+  LEFT JOIN salesorder so ON so.salesorderid = t.salesorderid
+  LEFT JOIN stocktype st ON st.stocktypeid = so.stocktypeid
   WHERE (p_clientstatementid IS NULL OR t.clientstatementid = p_clientstatementid)
   ORDER BY 1
 $$;
@@ -1769,9 +1769,9 @@ RETURNS TABLE ("CLIENTTYPEID" int, "CLIENTTYPENAME" varchar, "DEPARTMENTCODE" in
 LANGUAGE sql STABLE AS $$
   SELECT (t.clienttypeid)::int, (t.clienttypename)::varchar, (t.departmentcode)::int,
     (t.marginfloorpercent)::numeric, (t.marginincldeliveryfloorpercent)::numeric, (t.nominalcode)::varchar,
-    (t.parentclienttypeid)::int, (cl1159.clienttypename)::varchar, (t.promotiontext)::varchar
+    (t.parentclienttypeid)::int, (parentclienttype.clienttypename)::varchar, (t.promotiontext)::varchar
   FROM clienttype t
-  LEFT JOIN clienttype cl1159 ON cl1159.clienttypeid = t.parentclienttypeid
+  LEFT JOIN clienttype parentclienttype ON parentclienttype.clienttypeid = t.parentclienttypeid
   WHERE (p_clienttypeid IS NULL OR t.clienttypeid = p_clienttypeid)
   ORDER BY 1
 $$;
@@ -1947,21 +1947,21 @@ RETURNS TABLE ("ACTIONBYUID" int, "ACTIONBYUSERINITIALS" varchar, "ACTIONDATE" t
   "NOTES" varchar, "PRIORITYSORTORDER" int, "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int,
   "SUPPLIERNAME" varchar, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.actionbyuid)::int, (db1197.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
-    (ac1198.actionpriorityname)::varchar, (t.addedbyuid)::int, (db1199.userinitials)::varchar,
-    (t.addeddatetime)::timestamp, (t.clientid)::int, (cl1200.clientname)::varchar, (t.completedbyuid)::int,
-    (db1201.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
+  SELECT (t.actionbyuid)::int, (actionby.userinitials)::varchar, (t.actiondate)::timestamp, (t.actionpriorityid)::int,
+    (ap.actionpriorityname)::varchar, (t.addedbyuid)::int, (addedby.userinitials)::varchar,
+    (t.addeddatetime)::timestamp, (t.clientid)::int, (c.clientname)::varchar, (t.completedbyuid)::int,
+    (completedby.userinitials)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (t.notes)::varchar, (coalesce(t.actionpriorityid, 99))::int, (left(t.notes,
-    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (su1202.suppliername)::varchar,
+    100))::varchar, (t.subject)::varchar, (t.supplierid)::int, (s.suppliername)::varchar,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
-  LEFT JOIN dbuser db1197 ON db1197.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1198 ON ac1198.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1199 ON db1199.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1200 ON cl1200.clientid = t.clientid
-  LEFT JOIN dbuser db1201 ON db1201.dbuserid = t.completedbyuid
-  LEFT JOIN supplier su1202 ON su1202.supplierid = t.supplierid
+  LEFT JOIN dbuser actionby ON actionby.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ap ON ap.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser addedby ON addedby.dbuserid = t.addedbyuid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN dbuser completedby ON completedby.dbuserid = t.completedbyuid
+  LEFT JOIN supplier s ON s.supplierid = t.supplierid
   WHERE (p_clientid IS NULL OR t.clientid = p_clientid)
     AND (p_contactlogid IS NULL OR t.contactlogid = p_contactlogid)
     AND (p_supplierid IS NULL OR t.supplierid = p_supplierid)
@@ -1977,9 +1977,9 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERINITIALS
   "SHORTNOTES" varchar, "SUBJECT" varchar, "SUPPLIERID" int, "TRAFFICLIGHTID" int)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
-    (db1214.userinitials)::varchar, (t.actiondate)::timestamp,
+    (actionby.userinitials)::varchar, (t.actiondate)::timestamp,
     (CASE WHEN t.actiondate <= current_date THEN 1 WHEN t.actiondate <= current_date + 7 THEN 2 WHEN t.actiondate <= current_date + 30 THEN 3 ELSE 4 END)::int,
-    (ac1215.actionpriorityname)::varchar, (db1216.displayname)::varchar, (t.addeddatetime)::timestamp,
+    (ap.actionpriorityname)::varchar, (addedby.displayname)::varchar, (t.addeddatetime)::timestamp,
     (t.clientid)::int, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactlogid)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
@@ -1988,12 +1988,12 @@ LANGUAGE sql STABLE AS $$
     (t.supplierid)::int,
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int
   FROM contactlog t
-  LEFT JOIN dbuser db1214 ON db1214.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1215 ON ac1215.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1216 ON db1216.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser actionby ON actionby.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ap ON ap.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser addedby ON addedby.dbuserid = t.addedbyuid
   WHERE t.completeddatetime IS NULL
     AND t.actiondate IS NOT NULL
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1214.userinitials)::varchar, (ac1215.actionpriorityname)::varchar, (db1216.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (actionby.userinitials)::varchar, (ap.actionpriorityname)::varchar, (addedby.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
     AND (p_actionfilterid IS NULL OR p_actionfilterid = 4 OR t.actiondate <= current_date + CASE p_actionfilterid WHEN 1 THEN 0 WHEN 2 THEN 7 ELSE 30 END)
@@ -2045,11 +2045,11 @@ RETURNS TABLE ("ACCOUNTMANAGERUID" int, "ACTIONBYUID" int, "ACTIONBYUSERDISPLAYN
   "SUBJECT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT accountmanageruid FROM client WHERE clientid = t.clientid))::int, (t.actionbyuid)::int,
-    (db1231.displayname)::varchar, (ac1232.actionpriorityname)::varchar, (t.addedbyuid)::int,
-    (db1233.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
+    (actionby.displayname)::varchar, (ap.actionpriorityname)::varchar, (t.addedbyuid)::int,
+    (addedby.displayname)::varchar, (t.addeddatetime)::timestamp, (t.clientid)::int,
     (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid),
     (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar,
-    (db1235.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
+    (completedby.displayname)::varchar, (t.completeddatetime)::timestamp, (t.contactlogid)::int,
     (CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END)::int,
     ((SELECT contactlogstatusname FROM contactlogstatus WHERE contactlogstatusid = CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END))::varchar,
     (t.contactname)::varchar, (coalesce(t.clientid IS NOT NULL, false))::boolean,
@@ -2057,13 +2057,13 @@ LANGUAGE sql STABLE AS $$
     (CASE CASE WHEN t.completeddatetime IS NOT NULL THEN 2 WHEN t.actiondate IS NULL THEN 1 WHEN t.actiondate < current_date THEN 3 ELSE 4 END WHEN 2 THEN 1 WHEN 3 THEN 3 WHEN 4 THEN 2 ELSE 6 END)::int,
     (t.subject)::varchar
   FROM contactlog t
-  LEFT JOIN dbuser db1231 ON db1231.dbuserid = t.actionbyuid
-  LEFT JOIN actionpriority ac1232 ON ac1232.actionpriorityid = t.actionpriorityid
-  LEFT JOIN dbuser db1233 ON db1233.dbuserid = t.addedbyuid
-  LEFT JOIN dbuser db1235 ON db1235.dbuserid = t.completedbyuid
+  LEFT JOIN dbuser actionby ON actionby.dbuserid = t.actionbyuid
+  LEFT JOIN actionpriority ap ON ap.actionpriorityid = t.actionpriorityid
+  LEFT JOIN dbuser addedby ON addedby.dbuserid = t.addedbyuid
+  LEFT JOIN dbuser completedby ON completedby.dbuserid = t.completedbyuid
   WHERE (p_addeddatefrom IS NULL OR t.addeddatetime >= p_addeddatefrom::date)
     AND (p_addeddateto IS NULL OR t.addeddatetime < p_addeddateto::date + 1)
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (db1231.displayname)::varchar, (ac1232.actionpriorityname)::varchar, (db1233.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (db1235.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (actionby.displayname)::varchar, (ap.actionpriorityname)::varchar, (addedby.displayname)::varchar, (coalesce((SELECT clientname FROM client WHERE clientid = t.clientid), (SELECT suppliername FROM supplier WHERE supplierid = t.supplierid)))::varchar, (completedby.displayname)::varchar, (t.contactname)::varchar, (t.subject)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_accountmanageruid IS NULL OR (SELECT accountmanageruid FROM client WHERE clientid = t.clientid) = p_accountmanageruid)
     AND (p_actionbyuid IS NULL OR t.actionbyuid = p_actionbyuid)
     AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
@@ -2297,10 +2297,10 @@ END $$;
 CREATE FUNCTION usp_getdeliverymethod_list(p_isactive boolean DEFAULT NULL)
 RETURNS TABLE ("DELIVERYCOSTTYPENAME" varchar, "DELIVERYMETHODID" int, "DELIVERYMETHODNAME" varchar, "ISACTIVE" boolean)
 LANGUAGE sql STABLE AS $$
-  SELECT (de1254.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
+  SELECT (dct.deliverycosttypename)::varchar, (t.deliverymethodid)::int, (t.deliverymethodname)::varchar,
     (coalesce(t.isactive, false))::boolean
   FROM deliverymethod t
-  LEFT JOIN deliverycosttype de1254 ON de1254.deliverycosttypeid = t.deliverycosttypeid
+  LEFT JOIN deliverycosttype dct ON dct.deliverycosttypeid = t.deliverycosttypeid
   WHERE (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
   ORDER BY t.deliverymethodname
 $$;
@@ -2323,7 +2323,7 @@ RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLO
   "RELEASECODE" varchar, "SCHEDULEDDELIVERYDATE" timestamp, "SUBTITLETEXT" varchar)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
-    (cu1259.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (cur.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
     (t.deliveryservicelevelid)::int,
     (coalesce((SELECT orderstatusid FROM purchaseorder WHERE purchaseorderid = t.purchaseorderid) = 8,
     false))::boolean,
@@ -2335,8 +2335,8 @@ LANGUAGE sql STABLE AS $$
     (t.releasecode)::varchar, (t.scheduleddeliverydate)::timestamp,
     ('Delivery order ' || t.purchaseorderid || ' line ' || t.deliveryorderlineid)::varchar
   FROM deliveryorderline t
-  LEFT JOIN purchaseorder pu1256 ON pu1256.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu1259 ON cu1259.currencyid = pu1256.currencyid
+  LEFT JOIN purchaseorder po ON po.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cur ON cur.currencyid = po.currencyid
   WHERE (p_deliveryorderlineid IS NULL OR t.deliveryorderlineid = p_deliveryorderlineid)
   ORDER BY 1
 $$;
@@ -2381,8 +2381,8 @@ RETURNS TABLE ("APPROXWEIGHT" numeric, "COLLECTIONDATE" timestamp, "COLLECTIONLO
   "SHORTDELIVERYLOCATION" varchar, "TOTALITEMQTY" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT (t.approxweight)::numeric, (t.collectiondate)::timestamp, (t.collectionlocation)::varchar,
-    (cu1274.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
-    (de1270.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
+    (cur.currencycode)::varchar, (t.deliverylocation)::varchar, (t.deliveryorderlineid)::int,
+    (dsl.deliveryservicelevelname)::varchar, (CASE WHEN (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)) > 0 THEN round(coalesce(t.lineprice, 0) / (SELECT coalesce(sum(itemqty),
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
@@ -2398,9 +2398,9 @@ LANGUAGE sql STABLE AS $$
     0) FROM purchaseorderline x WHERE x.purchaseorderid = coalesce(t.relatedpurchaseorderid,
     t.purchaseorderid)))::numeric
   FROM deliveryorderline t
-  LEFT JOIN purchaseorder pu1271 ON pu1271.purchaseorderid = t.purchaseorderid
-  LEFT JOIN currency cu1274 ON cu1274.currencyid = pu1271.currencyid
-  LEFT JOIN deliveryservicelevel de1270 ON de1270.deliveryservicelevelid = t.deliveryservicelevelid
+  LEFT JOIN purchaseorder po ON po.purchaseorderid = t.purchaseorderid
+  LEFT JOIN currency cur ON cur.currencyid = po.currencyid
+  LEFT JOIN deliveryservicelevel dsl ON dsl.deliveryservicelevelid = t.deliveryservicelevelid
   WHERE (p_purchaseorderid IS NULL OR t.purchaseorderid = p_purchaseorderid)
   ORDER BY 1
 $$;
@@ -2409,13 +2409,13 @@ CREATE FUNCTION usp_getexcisecode()
 RETURNS TABLE ("EXCISECATEGORYNAME" varchar, "EXCISECODE" varchar, "EXCISECODEID" int, "EXCISERATE" numeric,
   "ISNOTZERODUTY" boolean, "PRODUCTCATEGORYNAME" varchar, "PRODUCTTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (ex1285.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
-    (coalesce(coalesce(t.exciserate, 0) <> 0, false))::boolean, (pr1287.productcategoryname)::varchar,
-    (pr1286.producttypename)::varchar
+  SELECT (ec.excisecategoryname)::varchar, (t.excisecode)::varchar, (t.excisecodeid)::int, (t.exciserate)::numeric,
+    (coalesce(coalesce(t.exciserate, 0) <> 0, false))::boolean, (pc.productcategoryname)::varchar,
+    (pt.producttypename)::varchar
   FROM excisecode t
-  LEFT JOIN excisecategory ex1285 ON ex1285.excisecategoryid = t.excisecategoryid
-  LEFT JOIN productcategory pr1287 ON pr1287.productcategoryid = t.productcategoryid
-  LEFT JOIN producttype pr1286 ON pr1286.producttypeid = t.producttypeid
+  LEFT JOIN excisecategory ec ON ec.excisecategoryid = t.excisecategoryid
+  LEFT JOIN productcategory pc ON pc.productcategoryid = t.productcategoryid
+  LEFT JOIN producttype pt ON pt.producttypeid = t.producttypeid
   ORDER BY t.excisecode
 $$;
 
@@ -2565,11 +2565,11 @@ RETURNS TABLE ("CANDUTYPAIDDISPATCHFROMBOND" boolean, "DEPARTMENTCODE" varchar, 
 LANGUAGE sql STABLE AS $$
   SELECT (coalesce(t.candutypaiddispatchfrombond, false))::boolean, (t.departmentcode)::varchar, (coalesce(t.isactive,
     false))::boolean, (t.locationid)::int, (t.locationname)::varchar, (t.locationtypeid)::int,
-    (lo1322.locationtypename)::varchar, (su1324.suppliername)::varchar
+    (lt.locationtypename)::varchar, (s.suppliername)::varchar
   FROM location t
-  LEFT JOIN locationtype lo1322 ON lo1322.locationtypeid = t.locationtypeid
-  LEFT JOIN supplier su1324 ON su1324.supplierid = t.supplierid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lo1322.locationtypename)::varchar, (su1324.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN locationtype lt ON lt.locationtypeid = t.locationtypeid
+  LEFT JOIN supplier s ON s.supplierid = t.supplierid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (t.departmentcode)::varchar, (t.locationname)::varchar, (lt.locationtypename)::varchar, (s.suppliername)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
     AND (p_locationtypeid IS NULL OR t.locationtypeid = p_locationtypeid)
   ORDER BY t.sortorder, t.locationname
@@ -2613,35 +2613,35 @@ RETURNS TABLE ("ADDEDBYUID" int, "ADDEDBYUSERDISPLAYNAME" varchar, "BONDEDPICKLI
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKTAKEID" int, "STOCKTYPEID" int,
   "STOCKTYPENAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.addedbyuid)::int, (db1351.displayname)::varchar, (t.bondedpicklistid)::int,
+  SELECT (t.addedbyuid)::int, (addedby.displayname)::varchar, (t.bondedpicklistid)::int,
     ('BPL' || lpad(t.bondedpicklistid::text, 6, '0'))::varchar,
     ((SELECT c.clientname FROM salesorder s JOIN client c ON c.clientid = s.clientid WHERE s.salesorderid = t.salesorderid))::varchar,
-    (t.clientid)::int, (cl1342.clientname)::varchar, (t.creditsalesorderid)::int,
+    (t.clientid)::int, (cl.clientname)::varchar, (t.creditsalesorderid)::int,
     ('SO' || t.creditsalesorderid)::varchar, (coalesce((t.bondedpicklistid IS NOT NULL), false))::boolean,
     (coalesce((t.creditsalesorderid IS NOT NULL), false))::boolean, (coalesce((t.picklistid IS NOT NULL),
     false))::boolean, (coalesce((t.purchaseorderid IS NOT NULL), false))::boolean,
     (coalesce((t.salesorderid IS NOT NULL), false))::boolean, (coalesce(t.iscurrent, false))::boolean,
     (coalesce(t.clientid IS NULL, false))::boolean, (coalesce(t.movementtypeid IN (9, 10), false))::boolean,
-    (t.itemqty)::numeric, (t.locationid)::int, (lo1340.locationname)::varchar, (t.movementdatetime)::timestamp,
-    (t.movementid)::int, (t.movementtypeid)::int, (mo1337.movementtypename)::varchar, (t.notes)::varchar,
-    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr1354.producername)::varchar,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1338.productcode)::varchar,
-    (pr1338.producttypeid)::int, (pr1357.producttypename)::varchar, (t.purchaseorderid)::int,
-    ('PO' || pl1358.purchaseorderid || '/' || pl1358.purchaseorderlineid)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
+    (t.itemqty)::numeric, (t.locationid)::int, (l.locationname)::varchar, (t.movementdatetime)::timestamp,
+    (t.movementid)::int, (t.movementtypeid)::int, (mt.movementtypename)::varchar, (t.notes)::varchar,
+    (t.picklistid)::int, ('PL' || lpad(t.picklistid::text, 6, '0'))::varchar, (pr.producername)::varchar,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (p.productcode)::varchar,
+    (p.producttypeid)::int, (pt.producttypename)::varchar, (t.purchaseorderid)::int,
+    ('PO' || pol.purchaseorderid || '/' || pol.purchaseorderlineid)::varchar, (t.purchaseorderid)::int, (t.rotationno)::varchar,
     (t.salesorderid)::int, ('SO' || t.salesorderid || '/' || t.salesorderlineid)::varchar, (left(t.notes, 100))::varchar,
-    (t.stocklocationid)::int, (st1339.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
-    (st1341.stocktypename)::varchar
+    (t.stocklocationid)::int, (sl.stocklocationname)::varchar, (t.stocktakeid)::int, (t.stocktypeid)::int,
+    (st.stocktypename)::varchar
   FROM movement t
-  LEFT JOIN dbuser db1351 ON db1351.dbuserid = t.addedbyuid
-  LEFT JOIN client cl1342 ON cl1342.clientid = t.clientid
-  LEFT JOIN location lo1340 ON lo1340.locationid = t.locationid
-  LEFT JOIN movementtype mo1337 ON mo1337.movementtypeid = t.movementtypeid
-  LEFT JOIN product pr1338 ON pr1338.productid = t.productid
-  LEFT JOIN producer pr1354 ON pr1354.producerid = pr1338.producerid
-  LEFT JOIN producttype pr1357 ON pr1357.producttypeid = pr1338.producttypeid
-  LEFT JOIN purchaseorderline pl1358 ON pl1358.purchaseorderlineid = t.purchaseorderlineid
-  LEFT JOIN stocklocation st1339 ON st1339.stocklocationid = t.stocklocationid
-  LEFT JOIN stocktype st1341 ON st1341.stocktypeid = t.stocktypeid
+  LEFT JOIN dbuser addedby ON addedby.dbuserid = t.addedbyuid
+  LEFT JOIN client cl ON cl.clientid = t.clientid
+  LEFT JOIN location l ON l.locationid = t.locationid
+  LEFT JOIN movementtype mt ON mt.movementtypeid = t.movementtypeid
+  LEFT JOIN product p ON p.productid = t.productid
+  LEFT JOIN producer pr ON pr.producerid = p.producerid
+  LEFT JOIN producttype pt ON pt.producttypeid = p.producttypeid
+  LEFT JOIN purchaseorderline pol ON pol.purchaseorderlineid = t.purchaseorderlineid
+  LEFT JOIN stocklocation sl ON sl.stocklocationid = t.stocklocationid
+  LEFT JOIN stocktype st ON st.stocktypeid = t.stocktypeid
   WHERE (p_datefrom IS NULL OR t.movementdatetime >= p_datefrom::date)
     AND (p_dateto IS NULL OR t.movementdatetime < p_dateto::date + 1)
     AND (p_addedbyuid IS NULL OR t.addedbyuid = p_addedbyuid)
@@ -2654,7 +2654,7 @@ LANGUAGE sql STABLE AS $$
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
     AND (p_purchaseorderno IS NULL OR t.purchaseorderid = p_purchaseorderno)
-    AND (p_producttypeid IS NULL OR pr1338.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR p.producttypeid = p_producttypeid)
   ORDER BY t.movementid DESC
 $$;
 
@@ -2665,9 +2665,9 @@ RETURNS TABLE ("BROKINGSELLINGPRICEEXCVAT" numeric, "CLIENTID" int, "CLIENTNAME"
   "TOTALCOMMISSIONVALUE" numeric, "TOTALSELLINGVALUE" numeric)
 LANGUAGE sql STABLE AS $$
   SELECT ((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1))::numeric,
-    (t.clientid)::int, (cl1442.clientname)::varchar, (st1444.locationid)::int, (lo1465.locationname)::varchar,
+    (t.clientid)::int, (c.clientname)::varchar, (sl.locationid)::int, (l.locationname)::varchar,
     (t.currentstockid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (pr1443.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
+    (p.producttypeid)::int, (t.stockqty)::numeric, (t.stocktypeid)::int,
     (t.stockqty * (coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0) - coalesce((SELECT b.commissionexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0)))::numeric,
@@ -2676,10 +2676,10 @@ LANGUAGE sql STABLE AS $$
     (t.stockqty * coalesce((SELECT b.itempriceexcvat FROM brokingclientprice b WHERE b.productid = t.productid AND b.sellingclientid = t.clientid ORDER BY b.brokingclientpriceid DESC LIMIT 1),
     0))::numeric
   FROM currentstock t
-  LEFT JOIN client cl1442 ON cl1442.clientid = t.clientid
-  LEFT JOIN stocklocation st1444 ON st1444.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1465 ON lo1465.locationid = st1444.locationid
-  LEFT JOIN product pr1443 ON pr1443.productid = t.productid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN stocklocation sl ON sl.stocklocationid = t.stocklocationid
+  LEFT JOIN location l ON l.locationid = sl.locationid
+  LEFT JOIN product p ON p.productid = t.productid
   WHERE t.stocktypeid = 2
     AND t.stockqty <> 0
     AND (p_clientid IS NULL OR t.clientid = p_clientid)
@@ -2700,40 +2700,40 @@ RETURNS TABLE ("CURRENTSTOCKID" int, "ISACTIVE" boolean, "ISBIODYNAMIC" boolean,
   "PRODUCTNOTEXT" varchar, "PRODUCTSUBCATEGORYID" int, "PRODUCTTAGID" int, "PRODUCTTYPEID" int,
   "STOCKLOCATIONID" int, "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.currentstockid)::int, (coalesce(pr1467.isactive, false))::boolean, (coalesce(pr1467.isbiodynamic,
-    false))::boolean, (coalesce(pr1467.isfinewine, false))::boolean, (coalesce(pr1467.isorganic,
-    false))::boolean, (coalesce(pr1467.issparkling, false))::boolean, (coalesce(pr1482.isstockitem,
-    false))::boolean, (coalesce(pr1467.isvegan, false))::boolean, (coalesce(pr1467.isvegetarian,
-    false))::boolean, (st1468.locationid)::int, (lo1489.locationname)::varchar,
-    (pr1467.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
-    (t.productid::varchar)::varchar, (pr1467.productsubcategoryid)::int,
+  SELECT (t.currentstockid)::int, (coalesce(p.isactive, false))::boolean, (coalesce(p.isbiodynamic,
+    false))::boolean, (coalesce(p.isfinewine, false))::boolean, (coalesce(p.isorganic,
+    false))::boolean, (coalesce(p.issparkling, false))::boolean, (coalesce(pt.isstockitem,
+    false))::boolean, (coalesce(p.isvegan, false))::boolean, (coalesce(p.isvegetarian,
+    false))::boolean, (sl.locationid)::int, (l.locationname)::varchar,
+    (p.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
+    (t.productid::varchar)::varchar, (p.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (pr1467.producttypeid)::int, (t.stocklocationid)::int, (st1468.stocklocationname)::varchar,
+    (p.producttypeid)::int, (t.stocklocationid)::int, (sl.stocklocationname)::varchar,
     (t.stockqty)::numeric, (t.stocktypeid)::int
   FROM currentstock t
-  LEFT JOIN client cl1466 ON cl1466.clientid = t.clientid
-  LEFT JOIN product pr1467 ON pr1467.productid = t.productid
-  LEFT JOIN producttype pr1482 ON pr1482.producttypeid = pr1467.producttypeid
-  LEFT JOIN stocklocation st1468 ON st1468.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1489 ON lo1489.locationid = st1468.locationid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN product p ON p.productid = t.productid
+  LEFT JOIN producttype pt ON pt.producttypeid = p.producttypeid
+  LEFT JOIN stocklocation sl ON sl.stocklocationid = t.stocklocationid
+  LEFT JOIN location l ON l.locationid = sl.locationid
   WHERE t.stockqty <> 0
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (lo1489.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (st1468.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (NOT coalesce(p_isactive, false) OR coalesce(pr1467.isactive, false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1467.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1467.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1467.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1467.issparkling, false))
-    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1482.isstockitem, false))
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (l.locationname)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, (sl.stocklocationname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (NOT coalesce(p_isactive, false) OR coalesce(p.isactive, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(p.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(p.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(p.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(p.issparkling, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pt.isstockitem, false))
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
-    AND (p_productcategoryid IS NULL OR pr1467.productcategoryid = p_productcategoryid)
+    AND (p_productcategoryid IS NULL OR p.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1467.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR p.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR pr1467.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR p.producttypeid = p_producttypeid)
     AND (p_stocklocationid IS NULL OR t.stocklocationid = p_stocklocationid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1467.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1467.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(p.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(p.isvegetarian, false))
   ORDER BY 3, 1
 $$;
 
@@ -2742,14 +2742,14 @@ RETURNS TABLE ("CLIENTID" int, "CLIENTNAME" varchar, "CURRENTSTOCKID" int, "LOCA
   "NOTES" varchar, "PRODUCTFULLNAME" varchar, "PRODUCTID" int, "STOCKLOCATIONID" int,
   "STOCKLOCATIONNAME" varchar, "STOCKQTY" numeric, "STOCKTYPEID" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.clientid)::int, (cl1490.clientname)::varchar, (t.currentstockid)::int, (st1492.locationid)::int,
-    (lo1513.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
-    (t.productid)::int, (t.stocklocationid)::int, (st1492.stocklocationname)::varchar, (t.stockqty)::numeric,
+  SELECT (t.clientid)::int, (c.clientname)::varchar, (t.currentstockid)::int, (sl.locationid)::int,
+    (l.locationname)::varchar, (NULL::varchar)::varchar, (fn_productfullname(t.productid))::varchar,
+    (t.productid)::int, (t.stocklocationid)::int, (sl.stocklocationname)::varchar, (t.stockqty)::numeric,
     (t.stocktypeid)::int
   FROM currentstock t
-  LEFT JOIN client cl1490 ON cl1490.clientid = t.clientid
-  LEFT JOIN stocklocation st1492 ON st1492.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1513 ON lo1513.locationid = st1492.locationid
+  LEFT JOIN client c ON c.clientid = t.clientid
+  LEFT JOIN stocklocation sl ON sl.stocklocationid = t.stocklocationid
+  LEFT JOIN location l ON l.locationid = sl.locationid
   WHERE (p_currentstockid IS NULL OR t.currentstockid = p_currentstockid)
   ORDER BY 1
 $$;
@@ -2769,28 +2769,28 @@ RETURNS TABLE ("COLOURID" int, "COLOURNAME" varchar, "DAYSSINCELASTSALE" int, "F
   "PRODUCTVOLUME" numeric, "PRODUCTWEIGHT" numeric, "REGIONID" int, "REGIONNAME" varchar, "SUPPLIERID" int,
   "VATTYPEID" int, "VINTAGE" int)
 LANGUAGE sql STABLE AS $$
-  SELECT (t.colourid)::int, (co1515.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
+  SELECT (t.colourid)::int, (col.colourname)::varchar, (fn_dayssincelastsale(t.productid))::int, (t.regionid)::int,
     (coalesce(t.isactive, false))::boolean, (coalesce(t.isbiodynamic, false))::boolean, (coalesce(t.isfinewine,
     false))::boolean, (coalesce(t.isorganic, false))::boolean, (coalesce(t.issparkling, false))::boolean,
     (coalesce(t.isvegan, false))::boolean, (coalesce(t.isvegetarian, false))::boolean, (t.producerid)::int,
-    (pr1516.producername)::varchar, (t.productcategoryid)::int, (pr1517.productcategoryname)::varchar,
+    (pr.producername)::varchar, (t.productcategoryid)::int, (pc.productcategoryname)::varchar,
     (t.productcode)::varchar, (t.productid)::int, (t.productname)::varchar, (t.productid::varchar)::varchar,
-    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (pr1518.productsubcategoryname)::varchar,
-    (t.producttypeid)::int, (pr1519.producttypename)::varchar,
+    (t.productstrength)::numeric, (t.productsubcategoryid)::int, (psc.productsubcategoryname)::varchar,
+    (t.producttypeid)::int, (pt.producttypename)::varchar,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
-    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (re1520.regionname)::varchar,
+    (t.productvolume)::numeric, (t.productweight)::numeric, (t.regionid)::int, (r.regionname)::varchar,
     ((SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid))::int,
     (t.vattypeid)::int, (t.vintage)::int
   FROM product t
-  LEFT JOIN colour co1515 ON co1515.colourid = t.colourid
-  LEFT JOIN producer pr1516 ON pr1516.producerid = t.producerid
-  LEFT JOIN productcategory pr1517 ON pr1517.productcategoryid = t.productcategoryid
-  LEFT JOIN productsubcategory pr1518 ON pr1518.productsubcategoryid = t.productsubcategoryid
-  LEFT JOIN producttype pr1519 ON pr1519.producttypeid = t.producttypeid
-  LEFT JOIN region re1520 ON re1520.regionid = t.regionid
+  LEFT JOIN colour col ON col.colourid = t.colourid
+  LEFT JOIN producer pr ON pr.producerid = t.producerid
+  LEFT JOIN productcategory pc ON pc.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory psc ON psc.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pt ON pt.producttypeid = t.producttypeid
+  LEFT JOIN region r ON r.regionid = t.regionid
   WHERE NOT coalesce(t.isactive, true)
     AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND true) > 0
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1515.colourname)::varchar, (pr1516.producername)::varchar, (pr1517.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (pr1518.productsubcategoryname)::varchar, (pr1519.producttypename)::varchar, (re1520.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (col.colourname)::varchar, (pr.producername)::varchar, (pc.productcategoryname)::varchar, (t.productcode)::varchar, (t.productname)::varchar, (t.productid::varchar)::varchar, (psc.productsubcategoryname)::varchar, (pt.producttypename)::varchar, (r.regionname)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
     AND (p_filterregionid IS NULL OR p_filterregionid IN (t.regionid, (SELECT continentregionid FROM region WHERE regionid = t.regionid), (SELECT countryregionid FROM region WHERE regionid = t.regionid), (SELECT regionregionid FROM region WHERE regionid = t.regionid), (SELECT subregionregionid FROM region WHERE regionid = t.regionid)))
     AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(t.isbiodynamic, false))
@@ -2827,25 +2827,25 @@ RETURNS TABLE ("COLOURID" int, "DAYSSINCELASTSALE" int, "DEFAULTSTOCKLOCATIONNAM
   "PRODUCTTAGID" int, "PRODUCTTYPEID" int, "PRODUCTVARIETYID" int, "REGIONID" int, "RETAILPRICE" numeric,
   "STOCKQTY" numeric, "STOCKVALUE" numeric, "SUPPLIERID" int, "SUPPLIERNAME" varchar)
 LANGUAGE sql STABLE AS $$
-  SELECT (pr1539.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
+  SELECT (prod.colourid)::int, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (coalesce(t.stockqty > 0, false))::boolean, (coalesce(pr1539.isactive, false))::boolean,
-    (coalesce(pr1539.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
+    (coalesce(t.stockqty > 0, false))::boolean, (coalesce(prod.isactive, false))::boolean,
+    (coalesce(prod.isagency, false))::boolean, (coalesce((SELECT coalesce(isagency,
     false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))::boolean,
-    (coalesce(pr1539.isbiodynamic, false))::boolean, (coalesce(pr1539.isfinewine, false))::boolean,
+    (coalesce(prod.isbiodynamic, false))::boolean, (coalesce(prod.isfinewine, false))::boolean,
     (coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies,
-    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(pr1539.isorganic,
-    false))::boolean, (coalesce(pr1539.issparkling, false))::boolean, (coalesce(pr1539.isvegan,
-    false))::boolean, (coalesce(pr1539.isvegetarian, false))::boolean, (coalesce(pr1539.isvindies,
+    false) FROM product WHERE productid = t.productid), false))::boolean, (coalesce(prod.isorganic,
+    false))::boolean, (coalesce(prod.issparkling, false))::boolean, (coalesce(prod.isvegan,
+    false))::boolean, (coalesce(prod.isvegetarian, false))::boolean, (coalesce(prod.isvindies,
     false))::boolean, ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
-    (t.locationid)::int, (lo1538.locationname)::varchar,
-    ((SELECT round((pp.itemprice / (1 + fn_vatrate(pr1539.vattypeid)) - coalesce(pr1539.itemcostprice, 0)) / (pp.itemprice / (1 + fn_vatrate(pr1539.vattypeid))), 4) FROM productprice pp WHERE pp.productpriceid = pr1539.retailproductpriceid AND pp.itemprice > 0))::numeric,
-    (pr1539.producerid)::int, (pr1547.producername)::varchar, (pr1539.productcategoryid)::int,
+    (t.locationid)::int, (loc.locationname)::varchar,
+    ((SELECT round((pp.itemprice / (1 + fn_vatrate(prod.vattypeid)) - coalesce(prod.itemcostprice, 0)) / (pp.itemprice / (1 + fn_vatrate(prod.vattypeid))), 4) FROM productprice pp WHERE pp.productpriceid = prod.retailproductpriceid AND pp.itemprice > 0))::numeric,
+    (prod.producerid)::int, (pr.producername)::varchar, (prod.productcategoryid)::int,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productid::varchar)::varchar,
-    (pr1539.productsubcategoryid)::int,
+    (prod.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (pr1539.producttypeid)::int,
+    (prod.producttypeid)::int,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     ((SELECT regionid FROM product WHERE productid = t.productid))::int,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
@@ -2854,34 +2854,34 @@ LANGUAGE sql STABLE AS $$
     ((SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid))::int,
     ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar
   FROM productlocation t
-  LEFT JOIN product pr1539 ON pr1539.productid = t.productid
-  LEFT JOIN location lo1538 ON lo1538.locationid = t.locationid
-  LEFT JOIN producer pr1547 ON pr1547.producerid = pr1539.producerid
+  LEFT JOIN product prod ON prod.productid = t.productid
+  LEFT JOIN location loc ON loc.locationid = t.locationid
+  LEFT JOIN producer pr ON pr.producerid = prod.producerid
   WHERE coalesce(t.stocktypeid, 1) = 1
-    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (lo1538.locationname)::varchar, (pr1547.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
-    AND (p_colourid IS NULL OR pr1539.colourid = p_colourid)
+    AND (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar, (loc.locationname)::varchar, (pr.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar, ((SELECT x.suppliername FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid JOIN supplier x ON x.supplierid = s.supplierid WHERE p.productid = t.productid))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+    AND (p_colourid IS NULL OR prod.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(t.stockqty > 0, false))
-    AND (NOT coalesce(p_isactive, false) OR coalesce(pr1539.isactive, false))
-    AND (NOT coalesce(p_isagency, false) OR coalesce(pr1539.isagency, false))
+    AND (NOT coalesce(p_isactive, false) OR coalesce(prod.isactive, false))
+    AND (NOT coalesce(p_isagency, false) OR coalesce(prod.isagency, false))
     AND (NOT coalesce(p_isagencyorvindies, false) OR coalesce((SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1539.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1539.isfinewine, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(prod.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(prod.isfinewine, false))
     AND (NOT coalesce(p_isnotagencyandnotvindies, false) OR coalesce(NOT (SELECT coalesce(isagency, false) OR coalesce(isvindies, false) FROM product WHERE productid = t.productid), false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1539.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1539.issparkling, false))
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1539.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1539.isvegetarian, false))
-    AND (NOT coalesce(p_isvindies, false) OR coalesce(pr1539.isvindies, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(prod.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(prod.issparkling, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(prod.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(prod.isvegetarian, false))
+    AND (NOT coalesce(p_isvindies, false) OR coalesce(prod.isvindies, false))
     AND (p_locationid IS NULL OR t.locationid = p_locationid)
-    AND (p_productcategoryid IS NULL OR pr1539.productcategoryid = p_productcategoryid)
+    AND (p_productcategoryid IS NULL OR prod.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1539.productsubcategoryid = p_productsubcategoryid)
+    AND (p_productsubcategoryid IS NULL OR prod.productsubcategoryid = p_productsubcategoryid)
     AND (p_producttagid IS NULL OR EXISTS (SELECT 1 FROM producttagitem x WHERE x.productid = t.productid AND x.producttagid = p_producttagid))
-    AND (p_producttypeid IS NULL OR pr1539.producttypeid = p_producttypeid)
+    AND (p_producttypeid IS NULL OR prod.producttypeid = p_producttypeid)
     AND (p_productvarietyid IS NULL OR EXISTS (SELECT 1 FROM productvariety x WHERE x.productid = t.productid AND x.varietyid = p_productvarietyid))
     AND (p_regionid IS NULL OR (SELECT regionid FROM product WHERE productid = t.productid) = p_regionid)
     AND (p_supplierid IS NULL OR (SELECT s.supplierid FROM product p JOIN supplierprice s ON s.supplierpriceid = p.supplierpriceid WHERE p.productid = t.productid) = p_supplierid)
-    AND (p_producerid IS NULL OR pr1539.producerid = p_producerid)
+    AND (p_producerid IS NULL OR prod.producerid = p_producerid)
   ORDER BY t.locationid, 1
 $$;
 
@@ -2894,14 +2894,14 @@ LANGUAGE sql STABLE AS $$
   SELECT (t.stockqty)::numeric, (coalesce((current_date - t.lastsaledate)::int,
     fn_dayssincelastsale(t.productid)))::int, (coalesce(coalesce(t.stocktypeid, 1) IN (3, 5), false))::boolean,
     (coalesce((SELECT locationtypeid <> 4 FROM location WHERE locationid = t.locationid), false))::boolean,
-    (t.locationid)::int, (lo1556.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric,
+    (t.locationid)::int, (loc.locationname)::varchar, (t.stockqty - t.allocatedqty)::numeric,
     (t.allocatedqty)::numeric, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (CASE WHEN (SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') > 0 THEN (t.stockqty / ((SELECT sum(-m.itemqty) FROM movement m WHERE m.productid = t.productid AND m.locationid = t.locationid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '90 days') / 90))::int END)::int,
     ((SELECT s.stocklocationname FROM location l JOIN stocklocation s ON s.stocklocationid = l.defaultstocklocationid WHERE l.locationid = t.locationid))::varchar,
-    (t.stocktypeid)::int, (st1558.stocktypename)::varchar
+    (t.stocktypeid)::int, (st.stocktypename)::varchar
   FROM productlocation t
-  LEFT JOIN location lo1556 ON lo1556.locationid = t.locationid
-  LEFT JOIN stocktype st1558 ON st1558.stocktypeid = t.stocktypeid
+  LEFT JOIN location loc ON loc.locationid = t.locationid
+  LEFT JOIN stocktype st ON st.stocktypeid = t.stocktypeid
   WHERE (t.stockqty <> 0 OR t.allocatedqty <> 0)
     AND (p_productid IS NULL OR t.productid = p_productid)
   ORDER BY t.locationid
@@ -2935,7 +2935,7 @@ LANGUAGE sql STABLE AS $$
   SELECT ((SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname ILIKE '%%boa%%'))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT bondedproductpriceid FROM product WHERE productid = t.productid)))::numeric,
-    (t.colourid)::int, (co1575.colourname)::varchar,
+    (t.colourid)::int, (col.colourname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT coalesce(sum(c.stockqty),
@@ -2962,11 +2962,11 @@ LANGUAGE sql STABLE AS $$
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND l.locationname NOT ILIKE '%%tilbury%%' AND l.locationname NOT ILIKE '%%boa%%' AND l.locationname NOT ILIKE '%%edin%%' AND l.locationname NOT ILIKE '%%inv%%'
     AND l.locationid IS DISTINCT FROM (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
-    (t.producerid)::int, (t.productcategoryid)::int, (pr1577.productcategoryname)::varchar,
+    (t.producerid)::int, (t.productcategoryid)::int, (pc.productcategoryname)::varchar,
     (fn_productfullname(t.productid))::varchar, (t.productid)::int, (t.productstrength)::numeric,
-    (t.productsubcategoryid)::int, (pr1578.productsubcategoryname)::varchar,
+    (t.productsubcategoryid)::int, (psc.productsubcategoryname)::varchar,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
-    (t.producttypeid)::int, (pr1579.producttypename)::varchar,
+    (t.producttypeid)::int, (pt.producttypename)::varchar,
     ((SELECT min(varietyid) FROM productvariety WHERE productid = t.productid))::int,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     (round((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)) / (1 + fn_vatrate(t.vattypeid)),
@@ -2990,11 +2990,11 @@ LANGUAGE sql STABLE AS $$
     ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar,
     (t.vintage)::int
   FROM product t
-  LEFT JOIN colour co1575 ON co1575.colourid = t.colourid
-  LEFT JOIN productcategory pr1577 ON pr1577.productcategoryid = t.productcategoryid
-  LEFT JOIN productsubcategory pr1578 ON pr1578.productsubcategoryid = t.productsubcategoryid
-  LEFT JOIN producttype pr1579 ON pr1579.producttypeid = t.producttypeid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (co1575.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pr1577.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (pr1578.productsubcategoryname)::varchar, (pr1579.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN colour col ON col.colourid = t.colourid
+  LEFT JOIN productcategory pc ON pc.productcategoryid = t.productcategoryid
+  LEFT JOIN productsubcategory psc ON psc.productsubcategoryid = t.productsubcategoryid
+  LEFT JOIN producttype pt ON pt.producttypeid = t.producttypeid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (col.colourname)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.countryregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar, (pc.productcategoryname)::varchar, (fn_productfullname(t.productid))::varchar, (psc.productsubcategoryname)::varchar, (pt.producttypename)::varchar, ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar, ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar, ((SELECT locationname FROM location WHERE locationid = (SELECT currentlocationid FROM dbuser WHERE dbuserid = fn_currentdbuserid())))::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_colourid IS NULL OR t.colourid = p_colourid)
     AND (NOT coalesce(p_hasstock, false) OR coalesce(((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) + (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 3 AND true)) > 0, false))
     AND (NOT coalesce(p_isactive, false) OR coalesce(t.isactive, false))
@@ -3078,7 +3078,7 @@ LANGUAGE sql STABLE AS $$
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty),
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty),
     0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3),
-    false))::boolean, (coalesce(t.issparkling, false))::boolean, (coalesce(pr1603.isstockitem,
+    false))::boolean, (coalesce(t.issparkling, false))::boolean, (coalesce(pt.isstockitem,
     false))::boolean, (coalesce(t.isvegan, false))::boolean, (coalesce(t.isvegetarian, false))::boolean,
     (coalesce(t.isvindies, false))::boolean,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
@@ -3093,7 +3093,7 @@ LANGUAGE sql STABLE AS $$
     o.stocktypeid, 1) = 1 AND o.orderstatusid IN (1, 4, 5, 11)))::numeric,
     ((SELECT coalesce(sum(greatest(coalesce(l.itemqty, 0) - coalesce(l.dispatchedqty, 0), 0)),
     0) FROM salesorderline l JOIN salesorder o ON o.salesorderid = l.salesorderid WHERE l.productid = t.productid AND coalesce(o.stocktypeid,
-    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr1600.producername)::varchar,
+    1) = 1 AND o.orderstatusid IN (1, 4, 5, 9)))::numeric, (t.producerid)::int, (pr.producername)::varchar,
     (t.productcategoryid)::int, (fn_productfullname(t.productid))::varchar, (t.productid)::int,
     (t.productid::varchar)::varchar, (t.productsubcategoryid)::int,
     ((SELECT min(producttagid) FROM producttagitem WHERE productid = t.productid))::int,
@@ -3121,9 +3121,9 @@ LANGUAGE sql STABLE AS $$
     0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) <= 0 THEN 2 ELSE 1 END)::int,
     (t.vintage)::int
   FROM product t
-  LEFT JOIN producttype pr1603 ON pr1603.producttypeid = t.producttypeid
-  LEFT JOIN producer pr1600 ON pr1600.producerid = t.producerid
-  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr1600.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
+  LEFT JOIN producttype pt ON pt.producttypeid = t.producttypeid
+  LEFT JOIN producer pr ON pr.producerid = t.producerid
+  WHERE (coalesce(p_dbsearchtext, '') = '' OR concat_ws(' ', (pr.producername)::varchar, (fn_productfullname(t.productid))::varchar, (t.productid::varchar)::varchar) ILIKE '%' || p_dbsearchtext || '%')
     AND (p_filtersupplierid IS NULL OR (SELECT s.supplierid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierid)
     AND (p_filtersupplierquoteid IS NULL OR (SELECT s.supplierquoteid FROM supplierprice s WHERE s.supplierpriceid = t.supplierpriceid) = p_filtersupplierquoteid)
     AND (NOT coalesce(p_hasdutypaidstock, false) OR coalesce((SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) > 0, false))
@@ -3134,7 +3134,7 @@ LANGUAGE sql STABLE AS $$
     AND (NOT coalesce(p_isorganic, false) OR coalesce(t.isorganic, false))
     AND (NOT coalesce(p_isrecentlowdutypaidstock, false) OR coalesce(((SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') > 0 AND (SELECT coalesce(sum(c.stockqty), 0) FROM currentstock c JOIN stocklocation s ON s.stocklocationid = c.stocklocationid JOIN location l ON l.locationid = s.locationid WHERE c.productid = t.productid AND c.clientid IS NULL AND c.stocktypeid = 1 AND true) < (SELECT coalesce(sum(-m.itemqty), 0) FROM movement m WHERE m.productid = t.productid AND m.movementtypeid = 22 AND m.movementdatetime > localtimestamp - interval '30 days') / 3), false))
     AND (NOT coalesce(p_issparkling, false) OR coalesce(t.issparkling, false))
-    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pr1603.isstockitem, false))
+    AND (NOT coalesce(p_isstockitem, false) OR coalesce(pt.isstockitem, false))
     AND (NOT coalesce(p_isvegan, false) OR coalesce(t.isvegan, false))
     AND (NOT coalesce(p_isvegetarian, false) OR coalesce(t.isvegetarian, false))
     AND (p_productcategoryid IS NULL OR t.productcategoryid = p_productcategoryid)
@@ -3172,7 +3172,7 @@ LANGUAGE sql STABLE AS $$
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
     ((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::int,
-    (co1634.colourname)::varchar,
+    (col.colourname)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.continentregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid))::numeric,
     ((SELECT itemcostprice FROM product WHERE productid = t.productid) * (SELECT coalesce(y.defaultclientbatchsize,
@@ -3181,24 +3181,24 @@ LANGUAGE sql STABLE AS $$
     (coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL,
     false))::boolean,
     (coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL,
-    false))::boolean, (coalesce(pr1623.isbiodynamic, false))::boolean, (coalesce(pr1623.isfinewine,
-    false))::boolean, (coalesce(pr1623.isorganic, false))::boolean, (coalesce(pr1623.issparkling,
-    false))::boolean, (coalesce(pr1623.isvegan, false))::boolean, (coalesce(pr1623.isvegetarian,
-    false))::boolean, (st1624.locationid)::int, (lo1645.locationname)::varchar,
-    (pr1623.longtastingnote)::varchar, (t.stockqty)::numeric,
+    false))::boolean, (coalesce(prod.isbiodynamic, false))::boolean, (coalesce(prod.isfinewine,
+    false))::boolean, (coalesce(prod.isorganic, false))::boolean, (coalesce(prod.issparkling,
+    false))::boolean, (coalesce(prod.isvegan, false))::boolean, (coalesce(prod.isvegetarian,
+    false))::boolean, (sl.locationid)::int, (l.locationname)::varchar,
+    (prod.longtastingnote)::varchar, (t.stockqty)::numeric,
     (floor(t.stockqty / greatest((SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid),
-    1)))::int, (pr1623.producerid)::int, (pr1635.producername)::varchar, (pr1623.productcategoryid)::int,
-    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (pr1623.productname)::varchar,
-    (t.productid)::int, (pr1623.productsubcategoryid)::int, (pr1623.producttypeid)::int,
-    (pr1638.producttypename)::varchar,
+    1)))::int, (prod.producerid)::int, (pr.producername)::varchar, (prod.productcategoryid)::int,
+    (fn_productfullname(t.productid))::varchar, (t.productid)::int, (prod.productname)::varchar,
+    (t.productid)::int, (prod.productsubcategoryid)::int, (prod.producttypeid)::int,
+    (pt.producttypename)::varchar,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.regionregionid WHERE p2.productid = t.productid))::varchar,
     (t.rotationno)::varchar,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT retailproductpriceid FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)))::numeric,
     ((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) * (SELECT coalesce(y.defaultclientbatchsize,
     12) FROM product p JOIN producttype y ON y.producttypeid = p.producttypeid WHERE p.productid = t.productid))::numeric,
-    (pr1623.shorttastingnote)::varchar, (t.stocktypeid)::int, (st1625.stocktypename)::varchar,
+    (prod.shorttastingnote)::varchar, (t.stocktypeid)::int, (st.stocktypename)::varchar,
     ((SELECT productstrength FROM product WHERE productid = t.productid))::numeric,
     ((SELECT r2.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid JOIN region r2 ON r2.regionid = r1.subregionregionid WHERE p2.productid = t.productid))::varchar,
     ((SELECT r1.regionname FROM product p2 JOIN region r1 ON r1.regionid = p2.regionid WHERE p2.productid = t.productid AND r1.regiontypeid = 6))::varchar,
@@ -3214,32 +3214,32 @@ LANGUAGE sql STABLE AS $$
     ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
     pv.productvarietyid OFFSET 3 LIMIT 1))::varchar,
     ((SELECT v.varietyname FROM productvariety pv JOIN variety v ON v.varietyid = pv.varietyid WHERE pv.productid = t.productid ORDER BY pv.sortorder,
-    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (pr1623.vintage)::int,
+    pv.productvarietyid OFFSET 4 LIMIT 1))::varchar, (prod.vintage)::int,
     ((SELECT productvolume FROM product WHERE productid = t.productid))::numeric
   FROM currentstock t
-  LEFT JOIN product pr1623 ON pr1623.productid = t.productid
-  LEFT JOIN colour co1634 ON co1634.colourid = pr1623.colourid
-  LEFT JOIN stocklocation st1624 ON st1624.stocklocationid = t.stocklocationid
-  LEFT JOIN location lo1645 ON lo1645.locationid = st1624.locationid
-  LEFT JOIN producer pr1635 ON pr1635.producerid = pr1623.producerid
-  LEFT JOIN producttype pr1638 ON pr1638.producttypeid = pr1623.producttypeid
-  LEFT JOIN stocktype st1625 ON st1625.stocktypeid = t.stocktypeid
+  LEFT JOIN product prod ON prod.productid = t.productid
+  LEFT JOIN colour col ON col.colourid = prod.colourid
+  LEFT JOIN stocklocation sl ON sl.stocklocationid = t.stocklocationid
+  LEFT JOIN location l ON l.locationid = sl.locationid
+  LEFT JOIN producer pr ON pr.producerid = prod.producerid
+  LEFT JOIN producttype pt ON pt.producttypeid = prod.producttypeid
+  LEFT JOIN stocktype st ON st.stocktypeid = t.stocktypeid
   WHERE t.stockqty > 0
     AND t.clientid IS NULL
     AND (NOT coalesce(p_hasnosellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NULL, false))
     AND (NOT coalesce(p_hassellingprice, false) OR coalesce((SELECT itemprice FROM productprice WHERE productpriceid = (SELECT CASE WHEN t.stocktypeid = 3 THEN bondedproductpriceid ELSE retailproductpriceid END FROM product WHERE productid = t.productid)) IS NOT NULL, false))
-    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(pr1623.isbiodynamic, false))
-    AND (NOT coalesce(p_isfinewine, false) OR coalesce(pr1623.isfinewine, false))
-    AND (NOT coalesce(p_isorganic, false) OR coalesce(pr1623.isorganic, false))
-    AND (NOT coalesce(p_issparkling, false) OR coalesce(pr1623.issparkling, false))
+    AND (NOT coalesce(p_isbiodynamic, false) OR coalesce(prod.isbiodynamic, false))
+    AND (NOT coalesce(p_isfinewine, false) OR coalesce(prod.isfinewine, false))
+    AND (NOT coalesce(p_isorganic, false) OR coalesce(prod.isorganic, false))
+    AND (NOT coalesce(p_issparkling, false) OR coalesce(prod.issparkling, false))
     AND (p_locationid IS NULL OR t.stocklocationid IN (SELECT stocklocationid FROM stocklocation WHERE locationid = p_locationid))
-    AND (p_producerid IS NULL OR pr1623.producerid = p_producerid)
-    AND (p_productcategoryid IS NULL OR pr1623.productcategoryid = p_productcategoryid)
+    AND (p_producerid IS NULL OR prod.producerid = p_producerid)
+    AND (p_productcategoryid IS NULL OR prod.productcategoryid = p_productcategoryid)
     AND (p_productid IS NULL OR t.productid = p_productid)
-    AND (p_productsubcategoryid IS NULL OR pr1623.productsubcategoryid = p_productsubcategoryid)
-    AND (p_producttypeid IS NULL OR pr1623.producttypeid = p_producttypeid)
+    AND (p_productsubcategoryid IS NULL OR prod.productsubcategoryid = p_productsubcategoryid)
+    AND (p_producttypeid IS NULL OR prod.producttypeid = p_producttypeid)
     AND (p_stocktypeid IS NULL OR t.stocktypeid = p_stocktypeid)
-    AND (NOT coalesce(p_isvegan, false) OR coalesce(pr1623.isvegan, false))
-    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(pr1623.isvegetarian, false))
+    AND (NOT coalesce(p_isvegan, false) OR coalesce(prod.isvegan, false))
+    AND (NOT coalesce(p_isvegetarian, false) OR coalesce(prod.isvegetarian, false))
   ORDER BY t.productid
 $$;
