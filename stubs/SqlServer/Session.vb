@@ -427,11 +427,11 @@ Friend Class Session
 
     ''' <summary>usp_X(@A, @B) → SELECT * FROM usp_x(p_a => $1, p_b => $2); output parameters from the row.</summary>
     Private Sub CallProc(w As TdsWriter, proc As String, params As List(Of Param), more As Boolean)
-        Dim more_ = If(more, DONE_MORE, 0US)
+        Dim moreStatus = If(more, DONE_MORE, 0US)
         Dim fn = proc.Replace("[", "").Replace("]", "").ToLowerInvariant()
         If Not Regex.IsMatch(fn, "^[a-z_][\w.]*$") Then
             w.Message(2812, 16, $"Could not find stored procedure '{proc}'.", proc)
-            w.Done(TK_DONEPROC, DONE_ERROR Or more_, 0)
+            w.Done(TK_DONEPROC, DONE_ERROR Or moreStatus, 0)
             Return
         End If
         Dim args As New List(Of String)
@@ -448,11 +448,11 @@ Friend Class Session
             End Using
         Catch ex As PostgresException When ex.SqlState = "42883" AndAlso Not FunctionExists(fn)
             w.Message(2812, 16, $"Could not find stored procedure '{proc}'.", proc)
-            w.Done(TK_DONEPROC, DONE_ERROR Or more_, 0)
+            w.Done(TK_DONEPROC, DONE_ERROR Or moreStatus, 0)
             Return
         Catch ex As Exception When Not TypeOf ex Is OperationCanceledException
             WriteError(w, ex, proc)
-            w.Done(TK_DONEPROC, DONE_ERROR Or more_, 0)
+            w.Done(TK_DONEPROC, DONE_ERROR Or moreStatus, 0)
             Return
         End Try
 
@@ -469,7 +469,7 @@ Friend Class Session
             If col >= 0 AndAlso rs.Rows.Count > 0 Then value = rs.Rows(0)(col)
             w.ReturnValue(i, params(i).Name, params(i).Type.AsColumn(params(i).Name), value)
         Next
-        w.Done(TK_DONEPROC, more_, 0)
+        w.Done(TK_DONEPROC, moreStatus, 0)
     End Sub
 
     ''' <summary>
