@@ -4,16 +4,16 @@ Namespace Structures
         Inherits CacheItemException
 
         ''' <summary>
-        ''' Single-row and empty-data errors map to ScreenDataError. Every other error maps to
-        ''' ScreenCacheItemError.
-        ''' </summary>
-        ''' <summary>
         ''' The error types screens pass to SetAbortAndClose for an exception that is not a ScreenDataException.
         ''' </summary>
         Public Enum ErrorTypes
             Exception = DAL.Constants.Enums.ErrorType.ScreenCriticalError
         End Enum
 
+        ''' <summary>
+        ''' Single-row and empty-data errors map to ScreenDataError. Every other error maps to
+        ''' ScreenCacheItemError.
+        ''' </summary>
         Public ReadOnly Property ErrorType As DAL.Constants.Enums.ErrorType
             Get
                 If IsSingleRowDataError OrElse IsEmptyDataError Then
