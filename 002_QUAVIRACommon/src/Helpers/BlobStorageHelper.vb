@@ -342,7 +342,7 @@ Namespace Helpers
 				If result.IsCriticalError Then Return result
 
 				' Upload the new file
-				Dim tempFilePath As String = CStr(result.Information)
+				Dim tempFilePath As String = result.Information
 				result = UploadFile(blobName, tempFilePath, metadataItems:=metadataItems, deleteSourceFile:=True)
 				If tempFilePath IsNot Nothing AndAlso File.Exists(tempFilePath) Then File.Delete(tempFilePath)
 				If result.IsCriticalError Then Return result

@@ -60,7 +60,7 @@ Namespace DAL.Silos.PickList
                 '-------------------------------------
                 For i As Integer = 1 To CacheItemList.Count
                     Dim taken As CacheItem = Nothing
-                    If CacheItemList.TryTake(taken) AndAlso CDate(taken.ExpiryDateTime) > Date.Now Then CacheItemList.Add(taken)
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
                 Next
 
 
