@@ -136,7 +136,7 @@ Namespace Helpers
 				Return New JobHelperResult(Nothing, Nothing, False, UploadStatus.Success)
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while uploading the file '{Path.GetFileName(sourceFilePath)}'"
-				GeneralHelpers.LogError("Blob File Upload Error", 30, errorMessage, Nothing, $"Source File: '{sourceFilePath}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
+				GeneralHelpers.LogError("Blob File Upload Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Source File: '{sourceFilePath}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
 				Return New JobHelperResult(errorMessage)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -183,11 +183,11 @@ Namespace Helpers
 				Return New JobHelperResult(Nothing, information:=filePath)
 			Catch ex As IOException
 				Dim errorMessage As String = $"An error occurred while downloading the file: Please ensure the file and its viewing application are closed."
-				GeneralHelpers.LogError("Blob File Download Error", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
+				GeneralHelpers.LogError("Blob File Download Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
 				Return New JobHelperResult(errorMessage)
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while downloading the file"
-				GeneralHelpers.LogError("Blob File Download Error", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
+				GeneralHelpers.LogError("Blob File Download Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}File Folder: '{fileFolder}'", ex)
 				Return New JobHelperResult(errorMessage)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -210,7 +210,7 @@ Namespace Helpers
 				Return (New JobHelperResult(), ms)
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while downloading the file"
-				GeneralHelpers.LogError("Blob File Download Error", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
+				GeneralHelpers.LogError("Blob File Download Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
 				Return (New JobHelperResult(errorMessage), Nothing)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -243,7 +243,7 @@ Namespace Helpers
 				Return New JobHelperResult()
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while deleting the file"
-				GeneralHelpers.LogError("Blob File Delete Error", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
+				GeneralHelpers.LogError("Blob File Delete Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'", ex)
 				Return New JobHelperResult(errorMessage)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -278,7 +278,7 @@ Namespace Helpers
 				Return (New JobHelperResult(), value)
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while getting file info"
-				GeneralHelpers.LogError("Blob File Metadata Error", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}Key Name: '{keyName}'", ex)
+				GeneralHelpers.LogError("Blob File Metadata Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'{vbNewLine}{vbNewLine}Key Name: '{keyName}'", ex)
 				Return (New JobHelperResult(errorMessage), Nothing)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -319,7 +319,7 @@ Namespace Helpers
 				Return (New JobHelperResult(), blobFiles)
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while getting the file list"
-				GeneralHelpers.LogError("Blob File List Error", 30, errorMessage, Nothing, Nothing, ex)
+				GeneralHelpers.LogError("Blob File List Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, Nothing, ex)
 				Return (New JobHelperResult(errorMessage), Nothing)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -350,7 +350,7 @@ Namespace Helpers
 				Return result
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while copying the file"
-				GeneralHelpers.LogError("Blob File Copy Error", 30, errorMessage, Nothing, $"Source Blob: '{sourceBlobName}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
+				GeneralHelpers.LogError("Blob File Copy Error", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Source Blob: '{sourceBlobName}'{vbNewLine}{vbNewLine}Blob Name: '{blobName}'", ex)
 				Return New JobHelperResult(errorMessage)
 			Finally
 				RENNONOR.HideProcessHourGlass?.Invoke()
@@ -369,7 +369,7 @@ Namespace Helpers
 				' Get the Remote Server record
 				If _remoteServerID Is Nothing AndAlso _remoteServerRow Is Nothing Then
 					Dim errorMessage As String = "The Blob Storage Remote Server has not been defined"
-					GeneralHelpers.LogError("Blob Storage Remote Server not configured", 30, errorMessage)
+					GeneralHelpers.LogError("Blob Storage Remote Server not configured", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage)
 					Return New JobHelperResult(errorMessage)
 				End If
 
@@ -379,7 +379,7 @@ Namespace Helpers
 
 					If Not GeneralHelpers.IsSingleRow(result.Data) Then
 						Dim errorMessage As String = "The Blob Storage Remote Server record could not be found"
-						GeneralHelpers.LogError("Blob Storage Remote Server record not found", 30, errorMessage, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, result.ParameterText)
+						GeneralHelpers.LogError("Blob Storage Remote Server record not found", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, result.ParameterText)
 						Return New JobHelperResult(errorMessage)
 					End If
 
@@ -411,7 +411,7 @@ Namespace Helpers
 			Catch ex As Exception
 				Dim errorMessage As String = $"An error occurred while connecting to the Blob Storage Server"
 				Dim safeConnectionString As String = If(_connectionString Is Nothing, Nothing, Regex.Replace(_connectionString, "AccountKey=[^;]*", "AccountKey=****"))
-				GeneralHelpers.LogError("Blob Storage Server connection failure", 30, errorMessage, Nothing, safeConnectionString, ex)
+				GeneralHelpers.LogError("Blob Storage Server connection failure", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, safeConnectionString, ex)
 				Return New JobHelperResult(errorMessage)
 			End Try
 			Return New JobHelperResult()
@@ -439,7 +439,7 @@ Namespace Helpers
 			Dim blobExists As Boolean = blob.Exists().Value
 			If Not blobExists Then
 				Dim errorMessage As String = $"An error occurred while getting the file: The file does not exist"
-				GeneralHelpers.LogError("Blob File could not be found", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'")
+				GeneralHelpers.LogError("Blob File could not be found", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'")
 				Return (New JobHelperResult(errorMessage), Nothing)
 			End If
 
@@ -453,7 +453,7 @@ Namespace Helpers
 						If tag.Value = "Malicious" Then
 							' This is malware so can never be used
 							Dim errorMessage As String = "This file has been identified as malware or spam and cannot be opened"
-							GeneralHelpers.LogError("Malware Identified", 25, errorMessage, Nothing, $"Blob Name: '{blobName}'")
+							GeneralHelpers.LogError("Malware Identified", DAL.Constants.Enums.ErrorType.MalwareIdentified, errorMessage, Nothing, $"Blob Name: '{blobName}'")
 							Return (New JobHelperResult(errorMessage), Nothing)
 						ElseIf tag.Value <> "No threats found" Then
 							Dim errorMessage As String
@@ -462,7 +462,7 @@ Namespace Helpers
 							Else
 								errorMessage = "Malware scanning failed for this file, the file must be manually scanned before it can be opened."
 							End If
-							GeneralHelpers.LogError("Blob File malware scan failed", 30, errorMessage, tag.Value, $"Blob Name: '{blobName}'")
+							GeneralHelpers.LogError("Blob File malware scan failed", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, tag.Value, $"Blob Name: '{blobName}'")
 							Return (New JobHelperResult(errorMessage), Nothing)
 						End If
 					End If
@@ -471,7 +471,7 @@ Namespace Helpers
 				If Not malwareScanned Then
 					' This file isn't ready to open yet, please try later
 					Dim errorMessage As String = "This file has not yet been scanned for malware, please try again later."
-					GeneralHelpers.LogError("Blob File not malware scanned", 30, errorMessage, Nothing, $"Blob Name: '{blobName}'")
+					GeneralHelpers.LogError("Blob File not malware scanned", DAL.Constants.Enums.ErrorType.FileManagementError, errorMessage, Nothing, $"Blob Name: '{blobName}'")
 					Return (New JobHelperResult(errorMessage), Nothing)
 				End If
 			End If

@@ -448,7 +448,7 @@ Namespace Helpers
                 End If
 
                 'REPORT ERROR
-                GeneralHelpers.LogError("Account Unauthorised", 26, Nothing, sbEmailBody.ToString())
+                GeneralHelpers.LogError("Account Unauthorised", DAL.Constants.Enums.ErrorType.SecurityIssue, Nothing, sbEmailBody.ToString())
 
                 'EMAIL SECURIY TO LET THEM KNOW
                 emailResult = SendEmail_UnauthorisedAdminAlert(userName, dtUnauthorised, itemLoginSession.Data)

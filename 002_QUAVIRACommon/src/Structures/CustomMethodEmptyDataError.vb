@@ -39,7 +39,7 @@ Namespace Structures
 
             ' Success stays False, while HasError, IsEmptyDataError and IsScreenDataException are
             ' True.
-            LogError($"{GetScreenNameFromFilePath(filePath)} - {methodName}", 16, UserMessage, 'The user UnivWpf will see
+            LogError($"{GetScreenNameFromFilePath(filePath)} - {methodName}", DAL.Constants.Enums.ErrorType.CustomMethodDataError, UserMessage, 'The user UnivWpf will see
                      Message, 'This is the verbose error returned from the SQL stored procedure
                      Nothing, Nothing, Nothing, Nothing, Nothing, cacheItem.ParameterText, Nothing, Nothing, Nothing, Nothing)
         End Sub

@@ -56,7 +56,7 @@ Namespace Structures
             ' constructor leaves the flag False.
             _IsScreenDataException = True
 
-            LogError($"{GetScreenNameFromFilePath(filePath)} - {methodName}", 18, UserMessage, 'The user UnivWpf will see
+            LogError($"{GetScreenNameFromFilePath(filePath)} - {methodName}", DAL.Constants.Enums.ErrorType.CustomMethodCacheItemError, UserMessage, 'The user UnivWpf will see
                      Message, 'This is the verbose error returned from the SQL stored procedure
                      Nothing, Nothing, Nothing, Nothing, Nothing, cacheItem.ParameterText, Nothing, Nothing, Nothing, Nothing)
         End Sub
@@ -69,7 +69,7 @@ Namespace Structures
             _Message = procResult.ExtendedErrorMessage
             _UserMessage = procResult.UserErrorMessage()
             If procResult.IsNotValidation Then 'We don't log the validations here no matter the level of logging as they get logged when the validation rules are triggered in CacheItemValidationRules.vb
-                LogError($"{GetScreenNameFromFilePath(filePath)} - {methodName}", 23, UserMessage, 'The user UnivWpf will see
+                LogError($"{GetScreenNameFromFilePath(filePath)} - {methodName}", DAL.Constants.Enums.ErrorType.CustomMethodProcResultError, UserMessage, 'The user UnivWpf will see
                          Message, 'This is the verbose error returned from the SQL stored procedure
                          Nothing, Nothing, Nothing, Nothing, Nothing, procResult.ParameterText, Nothing, Nothing, Nothing, Nothing)
             End If
