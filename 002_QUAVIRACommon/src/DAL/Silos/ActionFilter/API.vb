@@ -58,9 +58,9 @@ Namespace DAL.Silos.ActionFilter
 				If result.MasterData Is Nothing Then
 					' The creation time in ticks is the ID that CacheExists looks up.
 					result.CacheItemID = DateTime.Now.Ticks
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10600)
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10600)
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(10600)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetActionFilter)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetActionFilter)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionFilter)
 
 					Dim conn As New Connection
 					Dim sqlComm As SqlCommand

@@ -56,9 +56,9 @@ Namespace DAL.Silos.ActionPriority
 				If result.MasterData Is Nothing Then
 					' The creation time in ticks becomes the ID that CacheExists checks.
 					result.CacheItemID = DateTime.Now.Ticks
-					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(49)
-					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(49)
-					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(49)
+					result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetActionPriority)
+					result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetActionPriority)
+					result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionPriority)
 
 					Dim conn As New Connection
 					Dim sqlComm As SqlCommand

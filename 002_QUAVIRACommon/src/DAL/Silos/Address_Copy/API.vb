@@ -72,7 +72,7 @@ Public Class API
                 With cm
                     .Connection = cn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20024)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_Copy)
                     .CommandText = pr.ProcName
                     .Parameters.AddRange(procParameters.ToArray)
 

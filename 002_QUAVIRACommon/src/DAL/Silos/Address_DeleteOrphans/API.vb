@@ -70,7 +70,7 @@ Public Class API
                 With cm
                     .Connection = cn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10398)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_DeleteOrphans)
                     .CommandText = pr.ProcName
                     .Parameters.AddRange(procParameters.ToArray)
 

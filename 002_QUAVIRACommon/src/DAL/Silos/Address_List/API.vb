@@ -84,9 +84,9 @@ Public Class API
                 cachedItem.CacheItemID = Now.Ticks
                 ' All three settings are read with the same key, so they stay in step for this
                 ' silo.
-                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20007)
-                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20007)
-                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20007)
+                cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress_List)
+                cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_List)
+                cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_List)
 
                 Dim dba As New Connection
                 Dim command As SqlCommand

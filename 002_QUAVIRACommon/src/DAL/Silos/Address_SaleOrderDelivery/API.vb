@@ -97,7 +97,7 @@ Public Class API
                 comm = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20025),
+                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress_SaleOrderDelivery),
                       .CommandText = DALResult.ProcName
                 }
                 comm.Parameters.AddRange(sqlParams.ToArray)

@@ -79,7 +79,7 @@ Public Class API
 				entityCommand = New SqlClient.SqlCommand With {
 					.Connection = connection.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20026),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress_SaleOrderInvoice),
 					.CommandText = result.ProcName
 				}
 

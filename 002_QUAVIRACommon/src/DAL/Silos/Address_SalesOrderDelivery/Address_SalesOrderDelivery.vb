@@ -65,9 +65,9 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                 If ret.MasterData Is Nothing Then
                     ' The fetch time in ticks becomes the id that CacheExists looks up.
                     ret.CacheItemID = Now.Ticks
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20028)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20028)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(20028)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDelivery)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDelivery)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDelivery)
                     Dim Conn As New Connection()
                     Dim Comm As SqlCommand
                     Dim DA As New SqlDataAdapter

@@ -62,9 +62,9 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                 If ret.MasterData Is Nothing Then
                     ' The fetch time in ticks becomes the id that CacheExists looks up.
                     ret.CacheItemID = Now.Ticks
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20022)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20022)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(20022)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress_SalesOrderDeliveryList)
                     Dim Conn As New Connection()
                     Dim Comm As SqlCommand
                     Dim DA As New SqlDataAdapter

@@ -88,9 +88,9 @@ Public Class API
             If masterCacheItem.MasterData Is Nothing Then
 
                 masterCacheItem.CacheItemID = Date.Now.Ticks
-                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(589)
-                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(589)
-                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(589)
+                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedPickList)
+                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickList)
+                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickList)
 
                 ' Nothing in the cache - reload data from the database
                 Dim cnSql As New Framework.Connection
@@ -198,7 +198,7 @@ Public Class API
                 Dim startTick As Long = DateTime.Now.Ticks
                 Try
                     If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(592), .CommandText = procResult.ProcName}
+                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBondedPickList), .CommandText = procResult.ProcName}
                     cmSQL.Parameters.AddRange(params.ToArray)
                     cmSQL.ExecuteNonQuery()
                     ' A DBNull output counts as failure and is finalised as a general exception,
@@ -243,7 +243,7 @@ Public Class API
                 Dim startTick As Long = DateTime.Now.Ticks
                 Try
                     If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(602), .CommandText = procResult.ProcName}
+                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBondedPickList), .CommandText = procResult.ProcName}
                     cmSQL.Parameters.AddRange(params.ToArray)
                     cmSQL.ExecuteNonQuery()
                     procResult.Finalise(connectionError, startTick)

@@ -106,9 +106,9 @@ Public Class API
             If masterCacheItem.MasterData Is Nothing Then
 
                 masterCacheItem.CacheItemID = Date.Now.Ticks
-                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(591)
-                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(591)
-                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(591)
+                masterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedPickListType)
+                masterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickListType)
+                masterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickListType)
 
                 ' Nothing in the cache - reload data from the database
                 Dim cnSql As New Framework.Connection

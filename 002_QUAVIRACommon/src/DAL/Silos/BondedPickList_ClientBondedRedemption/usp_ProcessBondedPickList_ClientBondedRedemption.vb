@@ -94,7 +94,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                     With comm
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(594)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientBondedRedemption)
                         .CommandText = procResult.ProcName
                         .Parameters.AddRange(inputParameters.ToArray())
 

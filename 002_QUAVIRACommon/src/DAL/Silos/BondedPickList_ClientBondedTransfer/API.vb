@@ -88,7 +88,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                     With comm
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(595)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientBondedTransfer)
                         .CommandText = procResult.ProcName
                         .Parameters.AddRange(inputParameters.ToArray())
 

@@ -62,7 +62,7 @@ Public Class API
 
                 sc.Connection = conn.Conn
                 sc.CommandType = CommandType.StoredProcedure
-                sc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(596)
+                sc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientDutyOnlySale)
 
                 sc.CommandText = procResultInstance.ProcName
                 sc.Parameters.AddRange(ParameterList.ToArray)

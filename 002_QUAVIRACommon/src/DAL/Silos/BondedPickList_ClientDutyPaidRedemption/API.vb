@@ -67,7 +67,7 @@ Public Class API
 
                 sqlCommand.Connection = connection.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(597)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientDutyPaidRedemption)
                 sqlCommand.CommandText = procResult.ProcName
 
                 sqlCommand.Parameters.AddRange(arParameters.ToArray())

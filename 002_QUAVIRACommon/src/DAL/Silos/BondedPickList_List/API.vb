@@ -123,9 +123,9 @@ Namespace DAL.Silos.BondedPickList_List
 				If oWhere.MasterData Is Nothing Then
 
 					oWhere.CacheItemID = Date.Now.Ticks
-					oWhere.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17912)
-					oWhere.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17912)
-					oWhere.MaxRows = RENNONOR.DataLayer.GetMaxRows(17912)
+					oWhere.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedPickList_List)
+					oWhere.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedPickList_List)
+					oWhere.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedPickList_List)
 
 					Dim cnnWW As New Connection
 					Dim cmdData As SqlClient.SqlCommand

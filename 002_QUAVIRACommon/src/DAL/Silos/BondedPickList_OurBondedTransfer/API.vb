@@ -57,7 +57,7 @@ Public Class API
                               _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(599)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurBondedTransfer)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

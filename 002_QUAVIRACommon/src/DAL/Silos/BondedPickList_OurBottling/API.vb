@@ -58,7 +58,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10397)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurBottling)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray())
 

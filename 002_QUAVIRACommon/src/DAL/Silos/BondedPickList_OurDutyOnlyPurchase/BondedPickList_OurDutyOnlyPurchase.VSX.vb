@@ -67,7 +67,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 
 					sqlCmd.Connection = conn.Conn
 					sqlCmd.CommandType = CommandType.StoredProcedure
-					sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(600)
+					sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurDutyOnlyPurchase)
 					sqlCmd.CommandText = pr.ProcName
 
 					sqlCmd.Parameters.AddRange(sqlParameters.ToArray)

@@ -60,7 +60,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                     If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                     cmd.Connection = Conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(601)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurDutyPaidRedemption)
                     'set the procedure name and parameters 
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(paramCol.ToArray)

@@ -88,9 +88,9 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
 
                     ' Tick count as ID, so two fetches in the same tick share an ID.
                     cacheItem.CacheItemID = Date.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(53)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(53)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(53)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDetails)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDetails)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseDetails)
 
                     Dim connection As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim sqlCommand As SqlClient.SqlCommand

@@ -86,9 +86,9 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                 If result.MasterData Is Nothing Then
                     ' The current tick count becomes the cache ID that CacheExists looks up.
                     result.CacheItemID = Date.Now.Ticks
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15243)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15243)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15243)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockPurchaseSummary_Search)
                     Dim cn As New Framework.Connection
                     Dim daCmd As SqlCommand
                     Dim da As New SqlDataAdapter

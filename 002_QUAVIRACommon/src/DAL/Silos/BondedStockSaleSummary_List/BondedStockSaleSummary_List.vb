@@ -222,9 +222,9 @@ Public Class API
             If result.MasterData Is Nothing Then 'needs to be (re)loaded 
                 ' The load time in ticks becomes the id that CacheExists looks up.
                 result.CacheItemID = DateTime.Now.Ticks
-                result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15905)
-                result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15905)
-                result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15905)
+                result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_List)
+                result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_List)
+                result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_List)
 
                 Dim db As New DAL.Framework.Connection
                 Dim rowCmd As SqlClient.SqlCommand

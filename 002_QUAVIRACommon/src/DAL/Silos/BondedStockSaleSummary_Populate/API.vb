@@ -98,7 +98,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                     command.CommandType = System.Data.CommandType.StoredProcedure
                     ' Replaces SqlCommand's 30-second default with the configured timeout, since a
                     ' rebuild can run longer.
-                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15904)
+                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedStockSaleSummary_Populate)
                     command.CommandText = result.ProcName
                     command.Parameters.AddRange(Params.ToArray)
 

@@ -114,13 +114,13 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                     cacheItem.CacheItemID = DateTime.Now.Ticks
 
                     ' Set the Timeout for the Query
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15237)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_Search)
 
                     ' Set the CacheItem Expiration (Mins)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15237)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_Search)
 
                     ' Set the maximum rows returned by the query
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15237)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSaleSummary_Search)
 
                     ' Instantiate a new Connection object
                     Dim connection As New Connection

@@ -71,9 +71,9 @@ Namespace DAL.Silos.BondedStockSummary
           ' then reports as False.
           _cacheItem.CacheItemID = System.DateTime.Now.Ticks
           ' Timeout, expiry and row limit are all looked up with the same key.
-          _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18454)
-          _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18454)
-          _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18454)
+          _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBondedStockSummary)
+          _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBondedStockSummary)
+          _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBondedStockSummary)
 
           ' OK so no cache item available _ CREATE it by calling DB !
 

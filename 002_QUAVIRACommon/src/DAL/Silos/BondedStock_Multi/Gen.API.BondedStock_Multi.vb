@@ -57,7 +57,7 @@ Partial Public Class API
         With sqlComm
           .Connection = dbConn.Conn
           .CommandType = CommandType.StoredProcedure
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18456)
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedStock_Multi)
           .CommandText = result.ProcName
         End With
 

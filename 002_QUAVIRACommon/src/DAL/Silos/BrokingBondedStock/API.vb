@@ -94,9 +94,9 @@ Namespace DAL.Silos.BrokingBondedStock
                     cacheResult.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit share one key for this fetch; Save and Delete
                     ' read theirs under their own keys.
-                    cacheResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10219)
-                    cacheResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10219)
-                    cacheResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10219)
+                    cacheResult.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
+                    cacheResult.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
+                    cacheResult.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingBondedStock)
 
                     Using dbConn As New Connection
 
@@ -212,7 +212,7 @@ Namespace DAL.Silos.BrokingBondedStock
                             Throw New Exception(dbConn.ConnectionError)
                         End If
 
-                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10220), .CommandText = procResult.ProcName}
+                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingBondedStock), .CommandText = procResult.ProcName}
                         sqlComm.Parameters.AddRange(lstParams.ToArray)
                         sqlComm.ExecuteNonQuery()
 
@@ -262,7 +262,7 @@ Namespace DAL.Silos.BrokingBondedStock
 
                     Try
                         If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
-                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10221), .CommandText = procResult.ProcName}
+                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingBondedStock), .CommandText = procResult.ProcName}
                         sqlComm.Parameters.AddRange(lstParams.ToArray)
                         sqlComm.ExecuteNonQuery()
 

@@ -62,7 +62,7 @@ Public Class API
                               Throw New Exception(cnn.ConnectionError)
         cmd.Connection = cnn.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10345)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBrokingBondedStock_CalcStockQty)
         cmd.CommandText = ProcResult.ProcName
         cmd.Parameters.AddRange(params.ToArray)
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -121,9 +121,9 @@ Public Class API
         ' Two items created in the same tick share an ID, and CacheExists still reports True for it.
         CacheItem.CacheItemID = Date.Now.Ticks
         ' Timeout, expiry and row cap all come from the same lookup key.
-        CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6569)
-        CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(6569)
-        CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(6569)
+        CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
+        CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
+        CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBrokingClientPrice)
         Dim cnn As New Connection
         Dim cmd As SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
@@ -213,7 +213,7 @@ Public Class API
         If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn,
                    .CommandType = CommandType.StoredProcedure,
-                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(6571),
+                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingClientPrice),
                    .CommandText = ProcResult.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()
@@ -266,7 +266,7 @@ Public Class API
         If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn,
                    .CommandType = CommandType.StoredProcedure,
-                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(6572),
+                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingClientPrice),
                    .CommandText = ProcResult.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()

@@ -79,9 +79,9 @@ Public Class API
             If item.MasterData Is Nothing Then
                 ' CacheExists looks items up by this ID.
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(60)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(60)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(60)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientInvoiceSummary)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientInvoiceSummary)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientInvoiceSummary)
                 ' Create a connection, command, adapter and table that we can then use to 
                 ' retrieve the relevant objects from the RENNONOR DB, if valid.
                 Dim conn = New Connection

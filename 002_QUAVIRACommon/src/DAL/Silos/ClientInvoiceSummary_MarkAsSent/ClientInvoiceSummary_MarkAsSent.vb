@@ -50,7 +50,7 @@ Public Class API
                 Else
                     l_cmd.Connection = l_conn.Conn
                     l_cmd.CommandType = CommandType.StoredProcedure
-                    l_cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(565)
+                    l_cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientInvoiceSummary_MarkAsSent)
                     l_cmd.CommandText = x_res.ProcName
                     l_cmd.Parameters.AddRange(l_Params.ToArray)
                     AddHandler l_cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -66,9 +66,9 @@ Namespace DAL.Silos.ClientPrice
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Read only on a miss, so a cached item keeps the timeout, expiry and row
                     ' limit it was loaded with.
-                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(62)
-                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(62)
-                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(62)
+                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPrice)
+                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPrice)
+                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice)
 
                     'Step 4B Config objects/Start Time
                     Dim dbConnection As New Framework.Connection
@@ -194,7 +194,7 @@ Namespace DAL.Silos.ClientPrice
                     With cmd
                         .Connection = dbConnection.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12728)
+                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPrice)
                         .CommandText = procResult.ProcName
                         .Parameters.AddRange(params.ToArray)
                         .ExecuteNonQuery()
@@ -261,7 +261,7 @@ Namespace DAL.Silos.ClientPrice
                     With cmd
                         .Connection = dbConnection.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(5)
+                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPrice)
                         .CommandText = procResult.ProcName
                         .Parameters.AddRange(params.ToArray)
                         .ExecuteNonQuery()

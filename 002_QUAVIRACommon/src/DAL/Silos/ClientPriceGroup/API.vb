@@ -73,9 +73,9 @@ Public Class API
             'Data processing:
             If cacheItem.MasterData Is Nothing Then
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(63)
-                cacheItem.CacheExpiryMins = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(63)
-                cacheItem.MaxRows = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(63)
+                cacheItem.QueryTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
+                cacheItem.CacheExpiryMins = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
+                cacheItem.MaxRows = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPriceGroup)
 
                 Dim AppDBConnection As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -162,7 +162,7 @@ Public Class API
             Dim procStartTime As Long = Date.Now.Ticks
             Try
                 If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(288), .CommandText = procResult.ProcName}
+                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A missing output id is treated as a failure and recorded through the general
@@ -210,7 +210,7 @@ Public Class API
             Dim procStartTime As Long = Date.Now.Ticks
             Try
                 If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19363), .CommandText = procResult.ProcName}
+                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 procResult.Finalise(errLocation, procStartTime,,,)

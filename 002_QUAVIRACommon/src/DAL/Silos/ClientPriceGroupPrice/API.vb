@@ -84,9 +84,9 @@ Public Class API
     If item.MasterData Is Nothing Then 'Nothing validated
       'This logic means that you can only cache one business object concurrently
       item.CacheItemID = Date.Now.Ticks
-      item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12730)
-      item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12730)
-      item.MaxRows = RENNONOR.DataLayer.GetMaxRows(12730) 'set by the client at the time
+      item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice)
+      item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice)
+      item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPriceGroupPrice) 'set by the client at the time
 
       Using conn As New Framework.Connection
         Using da As New SqlDataAdapter
@@ -209,7 +209,7 @@ Public Class API
           cmd = New SqlCommand With {
     .Connection = conn.Conn,
     .CommandType = CommandType.StoredProcedure,
-    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12731),
+    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroupPrice),
     .CommandText = result.ProcName
 }
 
@@ -280,7 +280,7 @@ Public Class API
           cmd = New SqlCommand With {
     .Connection = conn.Conn,
     .CommandType = CommandType.StoredProcedure,
-    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12729),
+    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroupPrice),
     .CommandText = result.ProcName
 }
 

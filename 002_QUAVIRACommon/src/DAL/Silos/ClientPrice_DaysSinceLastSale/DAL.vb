@@ -69,7 +69,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
                         .CommandType = CommandType.StoredProcedure
                         ' The timeout comes from the data layer, so it can be set for this call
                         ' without changing the code here.
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13984)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_DaysSinceLastSale)
                         .CommandText = _procResult.ProcName
 
                         .Parameters.AddRange(ProcParameters.ToArray)

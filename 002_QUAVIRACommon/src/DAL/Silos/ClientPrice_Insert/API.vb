@@ -87,7 +87,7 @@ Namespace DAL.Silos.ClientPrice_Insert
 
                     sqlComm.Connection = oConn.Conn
                     sqlComm.CommandType = CommandType.StoredProcedure
-                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13242)
+                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_Insert)
                     sqlComm.CommandText = result.ProcName
                     sqlComm.Parameters.AddRange(parameters.ToArray)
 

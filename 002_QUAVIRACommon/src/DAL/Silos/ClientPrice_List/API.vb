@@ -215,9 +215,9 @@ Namespace DAL.Silos.ClientPrice_List
                 If result.MasterData Is Nothing Then
                     result.CacheItemID = Date.Now.Ticks
                     ' The same setting key feeds the timeout, expiry and row limit.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14967)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14967)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(14967)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientPrice_List)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientPrice_List)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientPrice_List)
 
                     Dim DBConn As New Connection
                     Dim sqlCom As SqlCommand

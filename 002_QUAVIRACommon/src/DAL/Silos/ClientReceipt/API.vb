@@ -186,9 +186,9 @@ Public Class API
 
                 ' A new id is assigned only when this item will be queried and added to the cache.
                 cacheItem.CacheItemID = Date.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(66)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(66)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(66)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceipt)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt)
 
                 Dim dbConn As New Framework.Connection
                 Dim dbCmd As SqlClient.SqlCommand
@@ -326,7 +326,7 @@ Public Class API
                 dbCmd = New SqlClient.SqlCommand() With {
                     .Connection = dbConn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(290),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceipt),
                     .CommandText = icud.ProcName
                 }
 

@@ -104,9 +104,9 @@ IsWWAgency
                     ' The tick count serves as the item ID. Two items created in the same tick
                     ' share one, and CacheExists still reports True for it.
                     i.CacheItemID = DateTime.Now.Ticks
-                    i.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(69)
-                    i.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(69)
-                    i.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(69)
+                    i.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
+                    i.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
+                    i.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceiptReconciliation)
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand
                     Dim da As New SqlClient.SqlDataAdapter
@@ -201,7 +201,7 @@ IsWWAgency)
                 Dim sqlStartTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(291), .CommandText = result.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceiptReconciliation), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(SQLParams.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A save that returns no SalesOrderID counts as a failure, even though the
@@ -252,7 +252,7 @@ IsWWAgency)
                 Dim sqlStartTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(1933), .CommandText = result.ProcName}
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientReceiptReconciliation), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(SQLParams.ToArray)
                     cmd.ExecuteNonQuery()
                     result.Finalise(errMsg, sqlStartTime)

@@ -79,9 +79,9 @@ Public Class API
         ' Ah OK, we need to fetch the data
         item.CacheItemID = DateTime.Now.Ticks
         ' The same key, 67, is used for the timeout, expiry and row-limit lookups.
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(67)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(67)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(67)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientReceipt_Balance)
         Dim conn As New Connection
         Dim sqlComm As SqlCommand
         Dim da As New SqlDataAdapter

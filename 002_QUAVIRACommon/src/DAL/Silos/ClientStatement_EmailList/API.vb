@@ -79,9 +79,9 @@ Public Class API
                 ' Set up the current cache item based on the settings in the resource file specified against the database.
                 currentCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' 72 selects this silo's timeout, expiry and row limit settings.
-                currentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(72)
-                currentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(72)
-                currentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(72)
+                currentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientStatement_EmailList)
+                currentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientStatement_EmailList)
+                currentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientStatement_EmailList)
 
                 ' Create objects needed to get information from the database.
                 Dim conn As New DAL.Framework.Connection()

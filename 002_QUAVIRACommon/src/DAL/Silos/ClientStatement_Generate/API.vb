@@ -77,7 +77,7 @@ Public Class API
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 ' 2094 selects this procedure's timeout setting.
-                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(2094)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_Generate)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
 

@@ -58,7 +58,7 @@ Public Class API
         Else
           _cm.Connection = _cn.Conn
           _cm.CommandType = CommandType.StoredProcedure
-          _cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(216)
+          _cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_MarkAsSent)
           _cm.CommandText = _result.ProcName
           _cm.Parameters.AddRange(_plist.ToArray)
           ' Attached before ExecuteNonQuery so that messages raised by the procedure are captured.

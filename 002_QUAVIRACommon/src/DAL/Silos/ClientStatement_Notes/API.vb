@@ -57,7 +57,7 @@ Public Class API
 
 				sqlCmd.Connection = thisConnection.Conn
 				sqlCmd.CommandType = CommandType.StoredProcedure
-				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13365)
+				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_Notes)
 				sqlCmd.CommandText = procResult.ProcName
 				sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
 

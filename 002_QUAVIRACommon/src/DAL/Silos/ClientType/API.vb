@@ -71,9 +71,9 @@ Public Class API
 				' Tick-based IDs are only unique if two loads never fall in the same tick. If they
 				' do, CacheExists still reports True for it.
 				cacheItem.CacheItemID = Date.Now.Ticks
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(75)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(75)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(75)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientType)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientType)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientType)
 				Dim thisConnection As New Connection
 				Dim sqlCmd As SqlCommand
 				Dim dataAdapter As New SqlDataAdapter
@@ -170,7 +170,7 @@ Public Class API
 				sqlCmd = New SqlCommand() With {
 					.Connection = thisConnection.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(293),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientType),
 					.CommandText = procResult.ProcName
 				}
 

@@ -115,7 +115,7 @@ Namespace DAL.Silos.Client_Add
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(209)
+                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_Add)
                     cmd.CommandText = p.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     ' A new builder is created before the handler is attached, so the handler

@@ -58,7 +58,7 @@ Namespace DAL.Silos.Client_CalcBalance
 
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14534)
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_CalcBalance)
 					cmd.CommandText = result.ProcName
 					cmd.Parameters.AddRange(paramList.ToArray())
 

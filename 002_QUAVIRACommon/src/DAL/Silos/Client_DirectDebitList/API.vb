@@ -75,9 +75,9 @@ Namespace DAL.Silos.Client_DirectDebitList
                 If item.MasterData Is Nothing Then
                     ' No valid cache entry, run query and cache the results
                     item.CacheItemID = DateTime.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15758)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15758)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(15758)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_DirectDebitList)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_DirectDebitList)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_DirectDebitList)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -149,9 +149,9 @@ Public Class API
             If cacheItem.MasterData Is Nothing Then
                 ' Tick count doubles as the entry ID.
                 cacheItem.CacheItemID = DateTime.Now.Ticks
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10217)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10217)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10217)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_List)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_List)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_List)
 
                 Dim appDBConnection = New Framework.Connection
                 Dim sqlCommand As SqlCommand

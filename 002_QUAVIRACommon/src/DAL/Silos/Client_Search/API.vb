@@ -143,9 +143,9 @@ Namespace DAL.Silos.Client_Search
                     cacheItem.CacheItemID = Date.Now.Ticks
 
                     'Set limits.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1897)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1897)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(1897)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_Search)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_Search)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_Search)
 
                     Dim genDAL = New DAL.Framework.Connection
                     With genDAL

@@ -65,9 +65,9 @@ Namespace DAL.Silos.CommType
 
 					'populate expiry date before executing the query
 					cacheitem.CacheItemID = DateTime.Now.Ticks
-					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20174)
-					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20174)
-					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20174)
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType)
 					Dim dbConnection As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter

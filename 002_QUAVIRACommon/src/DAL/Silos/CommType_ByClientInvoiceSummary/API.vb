@@ -76,9 +76,9 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 
 					'populate expiry date before executing the query
 					cacheitem.CacheItemID = DateTime.Now.Ticks
-					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14949)
-					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14949)
-					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14949)
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType_ByClientInvoiceSummary)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType_ByClientInvoiceSummary)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType_ByClientInvoiceSummary)
 					Dim dbConnection As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter

@@ -77,9 +77,9 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 
 					'populate expiry date before executing the query
 					cacheitem.CacheItemID = DateTime.Now.Ticks
-					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14950)
-					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14950)
-					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14950)
+					cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
+					cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
+					cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
 					Dim dbConnection As New Connection
 					Dim sqlCommand As SqlCommand
 					Dim sqlDataAdapter As New SqlDataAdapter

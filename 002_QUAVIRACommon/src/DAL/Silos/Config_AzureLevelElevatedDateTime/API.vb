@@ -78,7 +78,7 @@ Public Class API
 
                 _command.Connection = _connection.Conn
                 _command.CommandType = CommandType.StoredProcedure
-                _command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21970)
+                _command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
                 _command.CommandText = _result.ProcName
 
                 _command.Parameters.AddRange(_parameters.ToArray)

@@ -49,7 +49,7 @@ Namespace DAL.Silos.Config_ClearSecurityRefresh
                     End If
                     cmd.Connection = connection.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14408)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessConfig_ClearSecurityRefresh)
 
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)

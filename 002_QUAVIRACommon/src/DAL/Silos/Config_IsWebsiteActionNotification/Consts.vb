@@ -90,7 +90,7 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
             .Connection = oConn.Conn
             .CommandType = Data.CommandType.StoredProcedure
             ' The timeout comes from the data layer for this key, not from the command's default.
-            .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19785)
+            .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsWebsiteActionNotification)
             .CommandText = oProcResult.ProcName
             .Parameters.AddRange(oParams.ToArray)
             ' Attached only after the connection is open, so only messages raised while the proc

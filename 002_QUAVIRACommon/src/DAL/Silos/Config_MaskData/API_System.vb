@@ -81,7 +81,7 @@ Namespace DAL.Silos.Config_MaskData
                     If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConn.ConnectionError)
                     dbCmd.Connection = dbConn.Conn
                     dbCmd.CommandType = CommandType.StoredProcedure
-                    dbCmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19947)
+                    dbCmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_MaskData)
                     dbCmd.CommandText = procResult.ProcName
                     dbCmd.Parameters.AddRange(sqlParamList.ToArray)
                     ' The handler is attached after the builder is created so that server messages

@@ -75,7 +75,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 					If wwConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 						cmd.Connection = wwConn.Conn
 						cmd.CommandType = CommandType.StoredProcedure
-						cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13930)
+						cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_ReSetIsDeploymentInProgress)
 						cmd.CommandText = procResult.ProcName
 
 						cmd.Parameters.AddRange(procParams.ToArray())

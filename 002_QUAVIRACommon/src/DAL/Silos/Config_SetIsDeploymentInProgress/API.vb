@@ -61,7 +61,7 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
           cmd.Connection = c.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13929)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_SetIsDeploymentInProgress)
           cmd.CommandText = r.ProcName
           cmd.Parameters.AddRange(parList.ToArray)
 

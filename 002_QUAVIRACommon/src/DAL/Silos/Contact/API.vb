@@ -108,9 +108,9 @@ Public Class API
                 ' Ticks give each fetch its own ID, which CacheExists looks up.
                 myCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row limit come from the data layer settings for this query.
-                myCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(77)
-                myCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(77)
-                myCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(77)
+                myCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContact)
+                myCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact)
+                myCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact)
 
                 Using myConn As New Connection
 
@@ -246,7 +246,7 @@ Public Class API
                     myCommand = New SqlClient.SqlCommand() With {
                         .Connection = myConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(295),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContact),
                         .CommandText = myProcResult.ProcName
                     }
                     myCommand.Parameters.AddRange(SQLParameters.ToArray)
@@ -315,7 +315,7 @@ Public Class API
                     myCommand = New SqlClient.SqlCommand() With {
                         .Connection = myConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(11),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContact),
                         .CommandText = myProcResult.ProcName
                     }
                     myCommand.Parameters.AddRange(SQLParameters.ToArray)

@@ -65,7 +65,7 @@ Namespace DAL.Silos.ContactLog_Client
                     Dim sqlCmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15529),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Client),
                         .CommandText = result.ProcName
                     }
                     sqlCmd.Parameters.AddRange(parameters.ToArray)

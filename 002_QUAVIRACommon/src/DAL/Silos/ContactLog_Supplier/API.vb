@@ -73,7 +73,7 @@ Public Class API
                     myCommand = New SqlClient.SqlCommand() With {
                         .Connection = myConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15530),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Supplier),
                         .CommandText = myProcResult.ProcName
                     }
                     myCommand.Parameters.AddRange(SQLParameters.ToArray)

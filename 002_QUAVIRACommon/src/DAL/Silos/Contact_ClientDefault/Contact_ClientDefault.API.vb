@@ -80,9 +80,9 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         '************************ fields to change - start ************************
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15658)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15658)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15658)
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContact_ClientDefault)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact_ClientDefault)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact_ClientDefault)
         '************************ fields to change - end **************************
 
         Dim conn As New Framework.Connection

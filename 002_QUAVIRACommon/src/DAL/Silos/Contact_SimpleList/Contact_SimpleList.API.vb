@@ -84,9 +84,9 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         '************************ fields to change - start ************************
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15203)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15203)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15203)
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
         '************************ fields to change - end **************************
 
         Dim conn As New Framework.Connection

@@ -77,7 +77,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16680)
+						.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessContact_WooCommerce)
 						.CommandText = pd.ProcName
 						.Parameters.AddRange(params.ToArray)
 					End With

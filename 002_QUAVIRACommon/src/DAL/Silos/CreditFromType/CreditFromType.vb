@@ -69,9 +69,9 @@ Public Class API
 			If cacheItem.MasterData Is Nothing Then
 				' CacheExists later looks items up by this value.
 				cacheItem.CacheItemID = Date.Now.Ticks
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(80)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(80)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(80)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCreditFromType)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCreditFromType)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCreditFromType)
 				Dim cn As New Connection
 				Dim cmd As System.Data.SqlClient.SqlCommand
 				Dim sda As New System.Data.SqlClient.SqlDataAdapter

@@ -124,9 +124,9 @@ Public Class API
 			Next
 			If cacheItem.MasterData Is Nothing Then
 				cacheItem.CacheItemID = Date.Now.Ticks
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15624)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15624)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15624)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCreditType_PurchaseOrderAction)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCreditType_PurchaseOrderAction)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCreditType_PurchaseOrderAction)
 				Dim cn As New Connection
 				Dim cmd As System.Data.SqlClient.SqlCommand
 				Dim sda As New System.Data.SqlClient.SqlDataAdapter

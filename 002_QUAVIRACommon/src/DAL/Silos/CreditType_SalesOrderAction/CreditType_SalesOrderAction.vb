@@ -125,9 +125,9 @@ Public Class API
 			Next
 			If cacheItem.MasterData Is Nothing Then
 				cacheItem.CacheItemID = Date.Now.Ticks
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15625)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15625)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15625)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCreditType_SalesOrderAction)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCreditType_SalesOrderAction)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCreditType_SalesOrderAction)
 				Dim cn As New Connection
 				Dim cmd As System.Data.SqlClient.SqlCommand
 				Dim sda As New System.Data.SqlClient.SqlDataAdapter

@@ -64,9 +64,9 @@ Namespace DAL.Silos.DBSchedule
                 If CacheItem.MasterData Is Nothing Then
                     CacheItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are all read with this query's key.
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10302)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10302)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10302)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
 
 
                     Dim Connection As New Connection

@@ -62,9 +62,9 @@ Namespace DAL.Silos.DBScheduler
                 If CacheItem.MasterData Is Nothing Then
                     CacheItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are all read with this query's key.
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14956)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14956)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14956)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBScheduler)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBScheduler)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBScheduler)
 
 
                     Dim Connection As New Connection

@@ -50,9 +50,9 @@ Namespace DAL.Silos.DBScheduler_List
                 If CacheItem.MasterData Is Nothing Then
                     CacheItem.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row limit are all read with this query's key.
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15713)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15713)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15713)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBScheduler_List)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBScheduler_List)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBScheduler_List)
 
 
                     Dim Connection As New Connection

@@ -60,9 +60,9 @@ Namespace DAL.Silos.DBUser
                     'We use Ticks to achieve unique ID for: same or differing QueryParams. 
                     '2**63-1 (9,223,372,036,854,775,807) Long.MaxValue
                     CacheItem.CacheItemID = DateTime.Now.Ticks
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(715)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(715)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(715)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
                     Dim conn As New Framework.Connection
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
@@ -154,7 +154,7 @@ Namespace DAL.Silos.DBUser
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(739), .CommandText = SaveCacheItem.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser), .CommandText = SaveCacheItem.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
                     ' Looking up "@DBUserID" needs CreateParameter to have named the parameter
@@ -200,7 +200,7 @@ Namespace DAL.Silos.DBUser
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(709), .CommandText = DeleteCacheItem.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = DeleteCacheItem.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
                     DeleteCacheItem.Finalise(callerModuleName, startTime)

@@ -70,7 +70,7 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18273), .CommandText = procResult.ProcName}
+                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserPassword), .CommandText = procResult.ProcName}
 
                 cmd.Parameters.AddRange(sqlParams.ToArray)
                 cmd.ExecuteNonQuery()

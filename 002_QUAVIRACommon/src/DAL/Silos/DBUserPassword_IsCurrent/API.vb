@@ -58,7 +58,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 sqlCommand.Connection = conn.Conn
                 sqlCommand.CommandType = CommandType.StoredProcedure
-                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21359)
+                sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUserPassword_IsCurrent)
                 sqlCommand.CommandText = ProcResult.ProcName
                 sqlCommand.Parameters.AddRange(parameters.ToArray)
                 ' The handler must be attached before ExecuteNonQuery, because info messages

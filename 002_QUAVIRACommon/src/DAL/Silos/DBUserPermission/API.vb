@@ -72,9 +72,9 @@ Public Class API
             If objCacheItem.MasterData Is Nothing Then
                 ' The load time in ticks becomes the item's ID, as checked by CacheExists.
                 objCacheItem.CacheItemID = Date.Now.Ticks
-                objCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(716)
-                objCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(716)
-                objCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(716)
+                objCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
+                objCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
+                objCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
                 Dim conn As New Connection
                 Dim sqlCommand As SqlClient.SqlCommand
                 Dim adptr As New SqlClient.SqlDataAdapter

@@ -62,7 +62,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
                     'onto processing
                     dbComm.Connection = conn.Conn
                     dbComm.CommandType = CommandType.StoredProcedure
-                    dbComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17914)
+                    dbComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessDBUserProduct_Clear)
                     dbComm.CommandText = procResult.ProcName
                     dbComm.Parameters.AddRange(sqlParams.ToArray)
 

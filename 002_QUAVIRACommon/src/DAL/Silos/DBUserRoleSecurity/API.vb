@@ -86,9 +86,9 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     ' Ticks serve as the ID that CacheExists looks up. Two loads in the same tick
                     ' would share an ID, and CacheExists still reports True for it.
                     useFromCache.CacheItemID = DateTime.Now.Ticks
-                    useFromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(718)
-                    useFromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(718)
-                    useFromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(718)
+                    useFromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                    useFromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                    useFromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
 
                     ' New connection
                     Dim conn As Connection = New Connection()
@@ -224,7 +224,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     'onto processing
-                    dbComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(741), .CommandText = procResult.ProcName}
+                    dbComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRoleSecurity), .CommandText = procResult.ProcName}
                     dbComm.Parameters.AddRange(sqlParams.ToArray)
                     dbComm.ExecuteNonQuery()
                     ' CType on DBNull would throw a cast error, so an empty output gets a clear

@@ -57,11 +57,11 @@ Namespace DAL.Silos.DBUser_ByUserName
 				If userCacheItem.MasterData Is Nothing Then
 					' Carry out database query to refresh cache
 					userCacheItem.CacheItemID = Date.Now.Ticks
-					userCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17115)
+					userCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
-					userCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17115)
+					userCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
-					userCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17115)
+					userCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
 					Dim conn As New Framework.Connection
 					Dim cmd As SqlClient.SqlCommand

@@ -53,7 +53,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					End If
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18262)
+					cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_CheckPassword)
 					cmd.CommandText = processCacheItem.ProcName
 					cmd.Parameters.AddRange(parameterList.ToArray)
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

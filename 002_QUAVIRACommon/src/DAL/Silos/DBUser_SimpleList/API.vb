@@ -80,9 +80,9 @@ Public Class API
             ' CacheItem has no data until it is filled.
             If item.MasterData Is Nothing Then
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21223)
-                item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(21223)
-                item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(21223)
+                item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
+                item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
+                item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDBUser_SimpleList)
                 Dim conn As New Connection
                 Dim sqlComm As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter

@@ -52,7 +52,7 @@ Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 sqlComm.Connection = conn.Conn
                 sqlComm.CommandType = CommandType.StoredProcedure
-                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18269)
+                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
                 sqlComm.CommandText = result.ProcName
                 sqlComm.Parameters.AddRange(parms.ToArray)
                 AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage

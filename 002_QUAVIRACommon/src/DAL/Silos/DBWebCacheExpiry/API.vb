@@ -69,9 +69,9 @@ Public Class API
 				' The ID is the fetch start time in ticks (100 ns units).
 				newCacheItem.CacheItemID = Date.Now.Ticks
 				'get query timeout from primefacts
-				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18634)
-				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18634)
-				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18634)
+				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
+				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
+				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
 
 				'Execute proc
 				Dim dbConnection As New Connection
@@ -199,7 +199,7 @@ Public Class API
 				dbCommand = New SqlClient.SqlCommand()
 				dbCommand.Connection = dbConnection.Conn
 				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18635)
+				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveDBWebCacheExpiry)
 				dbCommand.CommandText = r.ProcName
 				dbCommand.Parameters.AddRange(parameters.ToArray)
 
@@ -260,7 +260,7 @@ Public Class API
 				dbCommand = New SqlClient.SqlCommand()
 				dbCommand.Connection = dbConnection.Conn
 				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18633)
+				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_DeleteDBWebCacheExpiry)
 				dbCommand.CommandText = r.ProcName
 				dbCommand.Parameters.AddRange(parameters.ToArray)
 

@@ -80,9 +80,9 @@ Public Class API
 			If newCacheItem.MasterData Is Nothing Then
 				newCacheItem.CacheItemID = Date.Now.Ticks
 				'get query timeout from primefacts
-				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17426)
-				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17426)
-				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17426)
+				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
+				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
+				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryBandCost)
 
 				'Execute proc
 				Dim dbConnection As New Connection
@@ -209,7 +209,7 @@ Public Class API
 				dbCommand = New SqlClient.SqlCommand()
 				dbCommand.Connection = dbConnection.Conn
 				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17427)
+				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryBandCost)
 				dbCommand.CommandText = r.ProcName
 				dbCommand.Parameters.AddRange(parameters.ToArray)
 
@@ -272,7 +272,7 @@ Public Class API
 				dbCommand = New SqlClient.SqlCommand()
 				dbCommand.Connection = dbConnection.Conn
 				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17425)
+				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryBandCost)
 				dbCommand.CommandText = r.ProcName
 				dbCommand.Parameters.AddRange(parameters.ToArray)
 

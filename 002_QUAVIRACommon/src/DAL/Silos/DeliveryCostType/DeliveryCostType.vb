@@ -61,9 +61,9 @@ Namespace DAL.Silos.DeliveryCostType
                     ' The tick count of creation doubles as the entry's ID for CacheExists.
                     _cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' One key feeds the timeout, expiry and row limit for this read.
-                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17428)
-                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17428)
-                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17428)
+                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryCostType)
+                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryCostType)
+                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryCostType)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -69,9 +69,9 @@ Namespace DAL.Silos.DeliveryItemCost
                 If _cacheItem.MasterData Is Nothing Then
                     _cacheItem.CacheItemID = DateTime.Now.Ticks
                     ' One key feeds the timeout, expiry and row limit for this read.
-                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17423)
-                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17423)
-                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17423)
+                    _cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryItemCost)
+                    _cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryItemCost)
+                    _cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryItemCost)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
@@ -178,7 +178,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17424),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryItemCost),
                     .CommandText = _procResult.ProcName
                 }
                     cmd.Parameters.AddRange(_Parameters.ToArray)
@@ -244,7 +244,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17422),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryItemCost),
                     .CommandText = _procResult.ProcName
                 }
                     cmd.Parameters.AddRange(_Parameters.ToArray)

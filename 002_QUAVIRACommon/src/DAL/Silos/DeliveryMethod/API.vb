@@ -112,9 +112,9 @@ Public Class API
                 item.CacheItemID = Date.Now.Ticks
                 ' The same key, 17420, selects the timeout, the expiry and the row limit for this
                 ' fetch.
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17420)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17420)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(17420)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryMethod)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryMethod)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryMethod)
 
                 Dim conn As New Framework.Connection
 
@@ -273,7 +273,7 @@ Public Class API
 
                 cmd = New SqlCommand With {.Connection = conn.Conn,
                                            .CommandType = CommandType.StoredProcedure,
-                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17421),
+                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryMethod),
                                            .CommandText = pResult.ProcName}
 
                 cmd.Parameters.AddRange(params.ToArray)
@@ -358,7 +358,7 @@ Public Class API
 
                 cmd = New SqlCommand With {.Connection = conn.Conn,
                                            .CommandType = CommandType.StoredProcedure,
-                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17419),
+                                           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryMethod),
                                            .CommandText = pResult.ProcName}
 
                 cmd.Parameters.AddRange(params.ToArray)

@@ -101,9 +101,9 @@ Namespace DAL.Silos.DeliveryMethod_List
           CacheItem.CacheItemID = DateTime.Now.Ticks
 
           ' The same setting key is passed for timeout, expiry and max rows.
-          CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout( 17429 )
-          CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins( 17429 )
-          CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows( 17429 )
+          CacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout( Constants.Enums.DBProcData.usp_GetDeliveryMethod_List )
+          CacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins( Constants.Enums.DBProcData.usp_GetDeliveryMethod_List )
+          CacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows( Constants.Enums.DBProcData.usp_GetDeliveryMethod_List )
 
           SQLConn = New QUAVIRA.Common.DAL.Framework.Connection
           DDA = New SqlDataAdapter

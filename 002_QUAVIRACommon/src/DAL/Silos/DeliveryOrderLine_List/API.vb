@@ -95,9 +95,9 @@ Public Class API
 
                 l_CacheItem.CacheItemID = DateTime.Now.Ticks
                 ' The timeout, the expiry and the row cap all read the same settings key.
-                l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15614)
-                l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15614)
-                l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15614)
+                l_CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
+                l_CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
+                l_CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryOrderLine_List)
 
                 Dim l_Conn As New Connection
                 Dim cmd As SqlCommand

@@ -53,9 +53,9 @@ Namespace DAL.Silos.DeliveryServiceLevel
                     'No valid CacheItem found, so build a new one...
                     newCacheItem.CacheItemID = Date.Now.Ticks
                     ' One setting id feeds the timeout, expiry and row limit.
-                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(84)
-                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(84)
-                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(84)
+                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryServiceLevel)
+                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryServiceLevel)
+                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryServiceLevel)
 
                     Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand

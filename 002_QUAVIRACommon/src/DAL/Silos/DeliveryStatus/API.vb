@@ -57,9 +57,9 @@ Namespace DAL.Silos.DeliveryStatus
                     'No valid CacheItem found, so build a new one...
                     newCacheItem.CacheItemID = Date.Now.Ticks
                     ' One setting id feeds the timeout, expiry and row limit.
-                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(85)
-                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(85)
-                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(85)
+                    newCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
+                    newCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
+                    newCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
 
                     Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim cmd As SqlClient.SqlCommand

@@ -48,7 +48,7 @@ Namespace DAL.Silos.DropAllFunctions
           End If
           MyCommand.Connection = MyConnection.Conn
           MyCommand.CommandType = System.Data.CommandType.StoredProcedure
-          MyCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17301)
+          MyCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
           MyCommand.CommandText = tmpProcResult.ProcName
           MyCommand.Parameters.AddRange(ParamList.ToArray)
           ' The handler is attached before ExecuteNonQuery so that server messages raised by the

@@ -107,9 +107,9 @@ Namespace DAL.Silos.ErrorLog
         If tmpCacheItem.MasterData Is Nothing Then
           'No prior cache found
           tmpCacheItem.CacheItemID = DateTime.Now.Ticks
-          tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(4121)
-          tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(4121)
-          tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(4121)
+          tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetErrorLog)
+          tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetErrorLog)
+          tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetErrorLog)
 
           'Run process
           Dim MyConnection As New Connection
@@ -199,7 +199,7 @@ Namespace DAL.Silos.ErrorLog
           If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             Throw New Exception(MyConnection.ConnectionError)
           End If
-          Dim MyCommand As New SqlCommand With {.Connection = MyConnection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(4122), .CommandText = tmpProcResult.ProcName}
+          Dim MyCommand As New SqlCommand With {.Connection = MyConnection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog), .CommandText = tmpProcResult.ProcName}
           MyCommand.Parameters.AddRange(ParamList.ToArray)
           MyCommand.ExecuteNonQuery()
           'Check for success then set ReturnValue

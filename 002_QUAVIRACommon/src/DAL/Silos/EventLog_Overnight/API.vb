@@ -66,7 +66,7 @@ Namespace DAL.Silos.EventLog_Overnight
                     If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
                     sqlCmd.Connection = DataBaseConn.Conn
                     sqlCmd.CommandType = CommandType.StoredProcedure
-                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20076)
+                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessEventLog_Overnight)
                     sqlCmd.CommandText = processrslt.ProcName
                     sqlCmd.Parameters.AddRange(sParams.ToArray)
                     AddHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)

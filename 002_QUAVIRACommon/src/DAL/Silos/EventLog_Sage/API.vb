@@ -60,9 +60,9 @@ Namespace DAL.Silos.EventLog_Sage
                     ' Ticks serve as the id; two loads in the same tick would share one, and
                     ' CacheExists still reports True for it.
                     processrslt.CacheItemID = DateTime.Now.Ticks
-                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15527)
-                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15527)
-                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(15527)
+                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEventLog_Sage)
+                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEventLog_Sage)
+                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEventLog_Sage)
                     Dim DataBaseConn As New Connection
                     Dim sqlCmd As SqlCommand
                     Dim sqlDA As New SqlDataAdapter

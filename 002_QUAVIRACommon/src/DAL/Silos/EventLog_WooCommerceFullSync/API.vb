@@ -53,9 +53,9 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                 Next
                 If processrslt.MasterData Is Nothing Then
                     processrslt.CacheItemID = DateTime.Now.Ticks
-                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18109)
-                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18109)
-                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(18109)
+                    processrslt.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEventLog_WooCommerceFullSync)
+                    processrslt.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEventLog_WooCommerceFullSync)
+                    processrslt.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEventLog_WooCommerceFullSync)
                     Dim DataBaseConn As New Connection
                     Dim sqlCmd As SqlCommand
                     Dim sqlDA As New SqlDataAdapter

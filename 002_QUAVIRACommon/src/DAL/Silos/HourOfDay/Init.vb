@@ -58,9 +58,9 @@ Public Class API
             'Create a new cacheID 
             If returnData.MasterData Is Nothing Then
                 returnData.CacheItemID = DateTime.Now.Ticks
-                returnData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(3544)
-                returnData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(3544)
-                returnData.MaxRows = RENNONOR.DataLayer.GetMaxRows(3544)
+                returnData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetHourOfDay)
+                returnData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetHourOfDay)
+                returnData.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetHourOfDay)
 
                 Dim conn As New DAL.Framework.Connection
 

@@ -71,9 +71,9 @@ Namespace DAL.Silos.Location
 
           ' setup cache params
           cacheItem.CacheItemID = DateTime.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(88)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(88)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(88)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation)
 
           ' setup sql params
           Dim dbConnection As New Connection
@@ -183,7 +183,7 @@ Namespace DAL.Silos.Location
 
           ' open the connection and create the procedure command object
           If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
-          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(301), .CommandText = saveResult.ProcName}
+          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = saveResult.ProcName}
           cmdSQL.Parameters.AddRange(saveParams.ToArray)
 
           ' execute the procedure
@@ -248,7 +248,7 @@ Namespace DAL.Silos.Location
 
           ' open the connection and create the procedure command object
           If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
-          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17), .CommandText = deleteResult.ProcName}
+          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteLocation), .CommandText = deleteResult.ProcName}
           cmdSQL.Parameters.AddRange(deleteParams.ToArray)
 
           ' execute the procedure

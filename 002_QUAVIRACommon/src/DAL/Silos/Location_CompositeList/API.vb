@@ -55,9 +55,9 @@ Namespace DAL.Silos.Location_CompositeList
           'Call API
           lrs.CacheItemID = Date.Now.Ticks
           ' The same setting ID supplies the timeout, the cache expiry and the row cap.
-          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15983)
-          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15983)
-          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(15983)
+          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_CompositeList)
+          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_CompositeList)
+          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_CompositeList)
           Dim appDBConn As Connection = New Connection()
           Dim SQLComm As SqlCommand
           Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()

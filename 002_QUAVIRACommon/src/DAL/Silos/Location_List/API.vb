@@ -63,9 +63,9 @@ Namespace DAL.Silos.Location_List
           'Call API
           lrs.CacheItemID = Date.Now.Ticks
           ' The same setting ID supplies the timeout, the cache expiry and the row cap.
-          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(89)
-          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(89)
-          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(89)
+          lrs.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_List)
+          lrs.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_List)
+          lrs.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_List)
           Dim appDBConn As Connection = New Connection()
           Dim SQLComm As SqlCommand
           Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()

@@ -87,9 +87,9 @@ Namespace DAL.Silos.Movement
         If newItem.MasterData Is Nothing Then
 
           newItem.CacheItemID = Date.Now.Ticks
-          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(91)
-          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(91)
-          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(91)
+          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement)
+          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement)
+          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement)
 
           Dim dbOperator As New Framework.Connection
           Dim cmd As SqlClient.SqlCommand

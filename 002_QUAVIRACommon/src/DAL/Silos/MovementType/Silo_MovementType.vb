@@ -64,9 +64,9 @@ Namespace DAL.Silos.MovementType
         If newItem.MasterData Is Nothing Then
 
           newItem.CacheItemID = Date.Now.Ticks
-          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(95)
-          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(95)
-          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(95)
+          newItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovementType)
+          newItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovementType)
+          newItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovementType)
 
           Dim dbOperator As New Framework.Connection
           Dim cmd As System.Data.SqlClient.SqlCommand

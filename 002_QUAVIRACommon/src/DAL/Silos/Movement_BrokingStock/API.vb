@@ -93,9 +93,9 @@ Public Class API
                 'Data not available in cache, so get from DB
                 cacheResult.CacheItemID = Date.Now.Ticks
                 ' All three limits are looked up with the same key.
-                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6570)
-                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(6570)
-                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(6570)
+                cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
+                cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
+                cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_BrokingStock)
 
                 Dim db As New Connection()
                 Dim cmd As SqlCommand

@@ -173,9 +173,9 @@ Public Class API
 
           ' This tick value becomes the key that CacheExists looks up.
           .CacheItemID = DateTime.Now.Ticks
-          .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(92)
-          .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(92)
-          .MaxRows = RENNONOR.DataLayer.GetMaxRows(92)
+          .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
+          .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
+          .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
 
           Dim dbconn As New Connection
           Dim cmd As SqlCommand

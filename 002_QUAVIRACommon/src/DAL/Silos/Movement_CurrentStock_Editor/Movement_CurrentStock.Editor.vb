@@ -57,9 +57,9 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 				If cacheItemToReturn.MasterData Is Nothing Then
           cacheItemToReturn.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row limit are all read with the same key, so they change together.
-          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15230)
-          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15230)
-          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(15230)
+          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock_Editor)
+          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock_Editor)
+          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock_Editor)
 
           Dim conn As New Framework.Connection
           Dim sqlCN As SqlClient.SqlCommand

@@ -111,9 +111,9 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 				If cacheItemToReturn.MasterData Is Nothing Then
           cacheItemToReturn.CacheItemID = Date.Now.Ticks
           ' Timeout, expiry and row limit share one key.
-          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(6360)
-          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(6360)
-          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(6360)
+          cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
+          cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
+          cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_DiscontinuationStock)
 
           Dim conn As New Framework.Connection
           Dim sqlCN As SqlClient.SqlCommand

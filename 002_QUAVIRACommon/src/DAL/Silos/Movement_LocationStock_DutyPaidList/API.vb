@@ -171,9 +171,9 @@ Public Class API
         result.CacheItemID = DateTime.Now.Ticks
 
         ' All three settings use the same key; change them together.
-        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17945)
-        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17945)
-        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17945)
+        result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
+        result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
+        result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_LocationStock_DutyPaidList)
 
         Using conn As New Framework.Connection, da As New SqlClient.SqlDataAdapter
           Dim cmd As SqlClient.SqlCommand

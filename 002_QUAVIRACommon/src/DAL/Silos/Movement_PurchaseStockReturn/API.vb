@@ -77,7 +77,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
 
           oComm.Connection = oConn.Conn
           oComm.CommandType = CommandType.StoredProcedure
-          oComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(225)
+          oComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn)
 
           oComm.CommandText = presult.ProcName
 

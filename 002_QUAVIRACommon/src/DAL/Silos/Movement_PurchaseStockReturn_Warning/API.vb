@@ -101,7 +101,7 @@ Public Class API
                 ' Build the stored procedure command
                 sqlComm.Connection = dbAccess.Conn
                 sqlComm.CommandType = Data.CommandType.StoredProcedure
-                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(20941)
+                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn_Warning)
                 sqlComm.CommandText = result.ProcName
                 sqlComm.Parameters.AddRange(paramList.ToArray())
 

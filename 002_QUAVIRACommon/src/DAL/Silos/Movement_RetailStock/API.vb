@@ -271,9 +271,9 @@ Public Class API
                 ' Either we have no data or cache expired for the required DataTable; 
                 ' (re)get the required DataTables from DB, and store them in the cache
                 dbCacheItem.CacheItemID = Date.Now.Ticks
-                dbCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(6371)
-                dbCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(6371)
-                dbCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(6371)
+                dbCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_RetailStock)
+                dbCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_RetailStock)
+                dbCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_RetailStock)
 
                 ' Open the database connection
                 Dim dbAccess As Connection = New Connection

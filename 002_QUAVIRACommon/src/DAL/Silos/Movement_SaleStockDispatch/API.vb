@@ -76,7 +76,7 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 					End If
 					SQLCmd.Connection = DBConn.Conn
 					SQLCmd.CommandType = CommandType.StoredProcedure
-					SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(226)
+					SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_SaleStockDispatch)
 					SQLCmd.CommandText = result.ProcName
 					SQLCmd.Parameters.AddRange(pList.ToArray)
 					AddHandler SQLCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

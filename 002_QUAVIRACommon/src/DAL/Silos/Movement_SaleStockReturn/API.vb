@@ -72,7 +72,7 @@ Namespace DAL.Silos.Movement_SaleStockReturn
 
                     cmd.Connection = connection.Conn
                     cmd.CommandType = System.Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(227)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_SaleStockReturn)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 

@@ -57,7 +57,7 @@ Public Class API
 				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
 				cmd.Connection = client.Conn
 				cmd.CommandType = CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(228)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockAdd)
 				cmd.CommandText = Result.ProcName
 				cmd.Parameters.AddRange(Parameters.ToArray)
 				' Attached before execution so PRINT and low-severity messages raised by the

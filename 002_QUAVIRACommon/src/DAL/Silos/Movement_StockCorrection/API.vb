@@ -55,7 +55,7 @@ Public Class API
 				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
 				cmd.Connection = client.Conn
 				cmd.CommandType = CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(229)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockCorrection)
 				cmd.CommandText = Result.ProcName
 				cmd.Parameters.AddRange(Parameters.ToArray)
 				' Registered before execution so messages printed by the procedure during the

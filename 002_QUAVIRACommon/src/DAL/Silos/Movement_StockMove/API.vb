@@ -88,7 +88,7 @@ Public Class API
 				'Set the command for execution...
 				oDBComm.Connection = oDBConn.Conn
 				oDBComm.CommandType = CommandType.StoredProcedure
-				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(230)
+				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockMove)
 				oDBComm.CommandText = retObject.ProcName
 
 				'Add the parameter collection...

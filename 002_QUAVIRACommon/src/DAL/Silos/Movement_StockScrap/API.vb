@@ -85,7 +85,7 @@ Public Class API
 				'Set the command for execution...
 				oDBComm.Connection = oDBConn.Conn
 				oDBComm.CommandType = CommandType.StoredProcedure
-				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(231)
+				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockScrap)
 				oDBComm.CommandText = retObject.ProcName
 
 				'Add the parameter collection...

@@ -111,9 +111,9 @@ Public Class API
 
                 ' The ID is the creation time in ticks.
                 NewCache.CacheItemID = DateTime.Now.Ticks
-                NewCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17948)
-                NewCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17948)
-                NewCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(17948)
+                NewCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_TotalStockList)
+                NewCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_TotalStockList)
+                NewCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_TotalStockList)
 
                 Dim Conn As New Connection
                 Dim Cmd As SqlCommand

@@ -66,7 +66,7 @@ Namespace DAL.Silos.Overnight
 
                objComm.Connection = a_I_Connection.Conn
                objComm.CommandType = CommandType.StoredProcedure
-               objComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20223)
+               objComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessOvernight)
                objComm.CommandText = a_ProcResult.ProcName
                objComm.Parameters.AddRange(SqlParameterList.ToArray())
 

@@ -87,9 +87,9 @@ Public Class API
             If requestCacheItem.MasterData Is Nothing Then
                 requestCacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are looked up with the same key.
-                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(97)
-                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(97)
-                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(97)
+                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPaymentMethod)
+                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPaymentMethod)
+                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPaymentMethod)
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim dataAdapter As New SqlClient.SqlDataAdapter

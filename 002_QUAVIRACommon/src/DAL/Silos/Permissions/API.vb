@@ -73,9 +73,9 @@ Public Class API
             If requestCacheItem.MasterData Is Nothing Then
                 requestCacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are looked up with the same key.
-                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(721)
-                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(721)
-                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(721)
+                requestCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
+                requestCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
+                requestCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim dataAdapter As New SqlClient.SqlDataAdapter

@@ -89,9 +89,9 @@ Namespace DAL.Silos.PickList
                     itemCache.CacheItemID = Date.Now.Ticks
                     ' Timeout, cache lifetime and row cap are all read with the same key, so they
                     ' stay consistent for this silo.
-                    itemCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(603)
-                    itemCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(603)
-                    itemCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(603)
+                    itemCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPickList)
+                    itemCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPickList)
+                    itemCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPickList)
 
 
                     'Do lookup
@@ -209,7 +209,7 @@ Namespace DAL.Silos.PickList
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(605), .CommandText = ProcResult.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePickList), .CommandText = ProcResult.ProcName}
                     cmd.Parameters.AddRange(ParamList.ToArray)
                     cmd.ExecuteNonQuery()
 
@@ -274,7 +274,7 @@ Namespace DAL.Silos.PickList
                 Dim startTime As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(607), .CommandText = ProcResult.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePickList), .CommandText = ProcResult.ProcName}
                     cmd.Parameters.AddRange(ParamList.ToArray)
                     cmd.ExecuteNonQuery()
 

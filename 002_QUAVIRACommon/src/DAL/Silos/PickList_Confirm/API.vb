@@ -69,7 +69,7 @@ Namespace DAL.Silos.PickList_Confirm
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(606)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPickList_Confirm)
                     cmd.CommandText = ProcResult.ProcName
                     cmd.Parameters.AddRange(ParamList.ToArray)
 

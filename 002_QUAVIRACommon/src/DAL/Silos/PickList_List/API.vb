@@ -95,9 +95,9 @@ Namespace DAL.Silos.PickList_List
                 If item.MasterData Is Nothing Then
                     item.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read on each fetch, never on a cache hit.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18409)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18409)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18409)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPickList_List)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPickList_List)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPickList_List)
 
                     Dim connection As New Connection
                     Dim cmd As SqlCommand

@@ -71,9 +71,9 @@ Public Class API
                 ' Ticks count 100-nanosecond intervals, giving each new cache entry a time-based
                 ' ID.
                 item.CacheItemID = Date.Now.Ticks
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(102)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(102)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(102)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProducer)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProducer)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProducer)
 
                 'Get this item from the database
                 Dim cn1 As New Connection
@@ -175,7 +175,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = cn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(306),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProducer),
                     .CommandText = proc.ProcName
                 }
                 cmd.Parameters.AddRange(sqlparams.ToArray)
@@ -229,7 +229,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = cn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProducer),
                     .CommandText = proc.ProcName
                 }
                 cmd.Parameters.AddRange(sqlparams.ToArray)

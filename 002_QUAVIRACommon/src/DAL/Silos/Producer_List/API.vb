@@ -60,9 +60,9 @@ Namespace DAL.Silos.Producer_List
         ' MasterData is still Nothing only when no cached item matched.
         If oCacheItem.MasterData Is Nothing Then
           oCacheItem.CacheItemID = DateTime.Now.Ticks
-          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16331)
-          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16331)
-          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(16331)
+          oCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProducer_List)
+          oCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProducer_List)
+          oCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProducer_List)
 
           Dim oConnection As New Connection()
           Dim oSqlAdaptor As New SqlClient.SqlDataAdapter

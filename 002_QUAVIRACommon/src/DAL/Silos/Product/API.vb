@@ -66,9 +66,9 @@ Public Class API
 				' The ID comes from the clock ticks. Two items created within the same tick would
 				' share an ID, and CacheExists still reports True for it.
 				nci.CacheItemID = Date.Now.Ticks
-				nci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(103)
-				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(103)
-				nci.MaxRows = RENNONOR.DataLayer.GetMaxRows(103)
+				nci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct)
+				nci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct)
+				nci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct)
 
 				Dim dataLayerConn As New Connection
 				Dim sqlCmd As SqlCommand
@@ -231,7 +231,7 @@ Public Class API
 				cmd = New SqlCommand With {
 					.Connection = dataLayerConn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(307),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct),
 					.CommandText = _ProcResult.ProcName
 				}
 
@@ -305,7 +305,7 @@ Public Class API
 				cmd = New SqlCommand With {
 					.Connection = dataLayerConn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProduct),
 					.CommandText = _ProcResult.ProcName
 					}
 

@@ -92,9 +92,9 @@ Namespace DAL.Silos.ProductCategory
 
 					' CacheExists looks items up by this value.
 					ci.CacheItemID = DateTime.Now.Ticks ' Set unique ID
-					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(5293)
-					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(5293)
-					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(5293)
+					ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductCategory)
+					ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductCategory)
+					ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductCategory)
 
 					Dim conn As New Connection
 					Dim cmd As SqlCommand
@@ -216,7 +216,7 @@ Namespace DAL.Silos.ProductCategory
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(5295),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductCategory),
 						.CommandText = result.ProcName
 					}
 
@@ -286,7 +286,7 @@ Namespace DAL.Silos.ProductCategory
 					cmd = New SqlCommand With {
 						.Connection = conn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(5291),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductCategory),
 						.CommandText = result.ProcName
 					}
 

@@ -74,9 +74,9 @@ Namespace DAL.Silos.ProductItemCost_List
 
                     ' Ticks give the new entry its ID. One tick is 100 ns.
                     cacheItem.CacheItemID = Date.Now.Ticks
-                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17179)
-                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17179)
-                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17179)
+                    cacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductItemCost_List)
+                    cacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductItemCost_List)
+                    cacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductItemCost_List)
 
                     Dim conn As Connection = New Connection
                     Dim cmd As SqlCommand

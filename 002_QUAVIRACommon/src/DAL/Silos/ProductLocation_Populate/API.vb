@@ -64,7 +64,7 @@ Namespace DAL.Silos.ProductLocation_Populate
                     End If
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15896)
+                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductLocation_Populate)
                     cmd.CommandText = Execute.ProcName
                     cmd.Parameters.AddRange(sqlParameters.ToArray)
 

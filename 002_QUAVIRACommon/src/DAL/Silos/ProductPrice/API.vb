@@ -82,9 +82,9 @@ Public Class API
 
                 ' set cache data
                 CacheItem.CacheItemID = DateTime.Now.Ticks
-                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(108)
-                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(108)
-                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(108)
+                CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice)
+                CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice)
+                CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice)
 
                 Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                 Dim cmd As SqlCommand
@@ -187,7 +187,7 @@ Public Class API
                 cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(308),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPrice),
                 .CommandText = result.ProcName
             }
                 cmd.Parameters.AddRange(SQLParameters.ToArray())
@@ -241,7 +241,7 @@ Public Class API
                 cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(22),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductPrice),
                 .CommandText = result.ProcName
             }
                 cmd.Parameters.AddRange(SQLParameters.ToArray())

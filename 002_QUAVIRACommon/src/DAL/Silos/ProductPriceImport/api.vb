@@ -66,7 +66,7 @@ Namespace DAL.Silos.ProductPriceImport
                     ' connection error in the result.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password()) Then Throw New System.Exception(conn.ConnectionError)
 
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(309), .CommandText = output.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPriceImport), .CommandText = output.ProcName}
 
                     cmd.Parameters.AddRange(parColl.ToArray())
                     cmd.ExecuteNonQuery()

@@ -69,7 +69,7 @@ Public Class API
                 End If
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(243)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductPriceImport_Delete)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(SQLParameters.ToArray())
                 ' The server's PRINT and low-severity messages arrive through the connection's

@@ -72,7 +72,7 @@ Namespace DAL.Silos.ProductPrice_Commit
           ' set up the stored procedure call
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(242)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductPrice_Commit)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(SQLParameters.ToArray)
           ' Attached before the proc runs, so every server message it raises ends up in

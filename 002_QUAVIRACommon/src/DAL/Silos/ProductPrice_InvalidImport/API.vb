@@ -59,9 +59,9 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
           With cacheitem
             .CacheItemID = Date.Now.Ticks
             ' The settings for this silo are read on each fill, so changes apply to the next fill.
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1946)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1946)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(1946)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
           End With
           Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
           Dim cmd As SqlCommand, starttime As Long = Date.Now.Ticks

@@ -141,9 +141,9 @@ Namespace DAL.Silos.ProductPrice_List
             .CacheItemID = Date.Now.Ticks
             ' Timeout, expiry and row cap are read on each fill, so a changed setting applies to
             ' the next fill.
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18420)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18420)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(18420)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice_List)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_List)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_List)
           End With
           Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
           Dim cmd As SqlCommand, starttime As Long = Date.Now.Ticks

@@ -156,9 +156,9 @@ Public Class API
                     _CacheItem.CacheItemID = Date.Now.Ticks
                     ' All three settings are read with the same key, so timeout, lifetime and row
                     ' limit are looked up together.
-                    _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1947)
-                    _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1947)
-                    _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(1947)
+                    _CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductPrice_validImport)
+                    _CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductPrice_validImport)
+                    _CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_validImport)
 
                     REM =====================================
                     REM CALL THE STORED PROCEDURE

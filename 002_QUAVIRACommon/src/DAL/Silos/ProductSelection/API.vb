@@ -122,9 +122,9 @@ Namespace DAL.Silos.ProductSelection
                     cacheItemFromGet.CacheItemID = Date.Now.Ticks
                     ' Timeout, expiry and row cap are read on each load, so changed settings apply
                     ' to the next load.
-                    cacheItemFromGet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(111)
-                    cacheItemFromGet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(111)
-                    cacheItemFromGet.MaxRows = RENNONOR.DataLayer.GetMaxRows(111)
+                    cacheItemFromGet.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductSelection)
+                    cacheItemFromGet.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductSelection)
+                    cacheItemFromGet.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSelection)
 
                     Dim dbConnection As New Connection
                     Dim dbCommand As SqlCommand
@@ -270,7 +270,7 @@ Namespace DAL.Silos.ProductSelection
                     dbCommand = New SqlCommand With {
                     .Connection = dbConnection.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(310),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelection),
                     .CommandText = procResultToReturn.ProcName
                 }
 

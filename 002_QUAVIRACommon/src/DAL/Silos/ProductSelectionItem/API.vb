@@ -118,7 +118,7 @@ Partial Public Class API
                     cmd = New SqlClient.SqlCommand() With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(311),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelectionItem),
                         .CommandText = _ProcResult.ProcName
                     }
 

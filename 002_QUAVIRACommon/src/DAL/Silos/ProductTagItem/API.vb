@@ -87,9 +87,9 @@ Public Class API
 
 				' Ticks serve as the cache ID, which ties the ID to the creation time.
 				defaultItem.CacheItemID = DateTime.Now.Ticks
-				defaultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(114)
-				defaultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(114)
-				defaultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(114)
+				defaultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductTagItem)
+				defaultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductTagItem)
+				defaultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductTagItem)
 
 				Dim DataController As New Connection
 
@@ -245,7 +245,7 @@ Public Class API
 				cmd = New SqlCommand
 				cmd.Connection = dc.Conn
 				cmd.CommandType = Data.CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(313)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductTagItem)
 				cmd.CommandText = result.ProcName
 				cmd.Parameters.AddRange(params.ToArray)
 
@@ -338,7 +338,7 @@ Public Class API
 				cmd = New SqlCommand
 				cmd.Connection = dc.Conn
 				cmd.CommandType = CommandType.StoredProcedure
-				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(25)
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductTagItem)
 				cmd.CommandText = result.ProcName
 				cmd.Parameters.AddRange(params.ToArray)
 

@@ -80,9 +80,9 @@ Namespace DAL.Silos.ProductType
                     ' The ID comes from the clock ticks when the item is loaded. CacheExists looks
                     ' items up by this ID.
                     item.CacheItemID = Date.Now.Ticks
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(115)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(115)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(115)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductType)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductType)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType)
 
                     Dim conn As New Framework.Connection, sqlComm As SqlCommand, sqlDataAdapter As New SqlDataAdapter, dt As New DataTable
                     Dim startTick As Long = Date.Now.Ticks

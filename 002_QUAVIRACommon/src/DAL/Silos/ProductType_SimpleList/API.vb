@@ -85,13 +85,13 @@ Public Class API
         cacheItem.CacheItemID = Date.Now.Ticks
 
         'get the connection
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15528)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductType_SimpleList)
 
         'get the cache expiry time (this is also the refresh schedule)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15528)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductType_SimpleList)
 
         'get the maximum row return restriction
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15528)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType_SimpleList)
 
         'get the data
         Dim Conn As New QUAVIRA.Common.DAL.Framework.Connection

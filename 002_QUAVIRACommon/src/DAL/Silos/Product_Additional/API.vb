@@ -54,7 +54,7 @@ Public Class API
                 If Not (__Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
                     Throw New System.Exception(__Connection.ConnectionError)
                 End If
-                dbComm_ = New System.Data.SqlClient.SqlCommand With {.Connection = __Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15865), .CommandText = results_.ProcName}
+                dbComm_ = New System.Data.SqlClient.SqlCommand With {.Connection = __Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Additional), .CommandText = results_.ProcName}
                 dbComm_.Parameters.AddRange(Params_.ToArray)
                 dbComm_.ExecuteNonQuery()
                 ' The name "@ProductID" must match the name the helper gave the parameter. A

@@ -165,9 +165,9 @@ Public Class API
 
 				' Creation ticks are the id that CacheExists looks up.
 				result.CacheItemID = DateTime.Now.Ticks
-				result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(104)
-				result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(104)
-				result.MaxRows = RENNONOR.DataLayer.GetMaxRows(104)
+				result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
+				result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
+				result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_AgedStockReport)
 
 				Dim cn As New Framework.Connection
 				Dim cmd As SqlCommand

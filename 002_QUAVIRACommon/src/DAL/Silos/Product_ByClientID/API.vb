@@ -100,9 +100,9 @@ Namespace DAL.Silos.Product_ByClientID
                     ' Ticks are 100-nanosecond units. Two loads in the same tick get the same ID,
                     ' and CacheExists still reports True for it.
                     tempCacheItem.CacheItemID = DateTime.Now.Ticks
-                    tempCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17777)
-                    tempCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17777)
-                    tempCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17777)
+                    tempCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_ByClientID)
+                    tempCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_ByClientID)
+                    tempCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_ByClientID)
 
 
                     Dim connection As New Connection

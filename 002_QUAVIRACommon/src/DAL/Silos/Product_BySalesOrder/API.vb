@@ -57,9 +57,9 @@ Namespace DAL.Silos.Product_BySalesOrder
             ' Ticks run at ten million per second, so IDs differ unless two misses start in the
             ' same tick.
             .CacheItemID = Date.Now.Ticks
-            .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15622)
-            .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15622)
-            .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15622)
+            .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_BySalesOrder)
+            .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_BySalesOrder)
+            .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_BySalesOrder)
           End With
 
           Dim dbConn As New DAL.Framework.Connection

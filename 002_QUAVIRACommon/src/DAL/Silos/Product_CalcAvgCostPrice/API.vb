@@ -48,7 +48,7 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
           command.Connection = dbConn.Conn
           command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(240)
+          command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProduct_CalcAvgCostPrice)
           command.CommandText = result.ProcName
 
           'For update/insert, we don't need to load any recordset from the db

@@ -50,7 +50,7 @@ Namespace DAL.Silos.Product_Copy
                     End If
                     cmd.Connection = con.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(241)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProduct_Copy)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(cmdParameters.ToArray)
                     ' Attached before the call so messages raised while the procedure runs are

@@ -184,9 +184,9 @@ Public Class API
       If item.MasterData Is Nothing Then
         ' The ID comes from the clock, so two items created in the same tick get the same ID.
         item.CacheItemID = Date.Now.Ticks
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16395)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16395)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(16395)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_FlagList)
 
         Using cn As New Connection, da As New SqlDataAdapter
           Dim cmd As SqlCommand

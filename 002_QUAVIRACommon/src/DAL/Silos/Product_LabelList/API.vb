@@ -57,9 +57,9 @@ Public Class API
         If cacheItem.MasterData Is Nothing Then
 
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17915)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17915)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17915)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_LabelList)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_LabelList)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_LabelList)
 
           Dim conn As New Connection()
           Dim cmd As SqlClient.SqlCommand

@@ -178,9 +178,9 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
         If cacheItem.MasterData Is Nothing Then
 
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(106)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(106)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(106)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_List)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_List)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_List)
 
           Dim conn As New Connection()
           Dim cmd As SqlClient.SqlCommand

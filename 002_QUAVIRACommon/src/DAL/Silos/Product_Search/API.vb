@@ -168,9 +168,9 @@ Namespace DAL.Silos.Product_Search
 
                     ' These three settings are read only on a cache miss, and they are kept on the
                     ' item.
-                    NewCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(1892)
-                    NewCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(1892)
-                    NewCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(1892)
+                    NewCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_Search)
+                    NewCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_Search)
+                    NewCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_Search)
 
                     Dim Conn As New Framework.Connection
                     Dim Cmd As SqlClient.SqlCommand

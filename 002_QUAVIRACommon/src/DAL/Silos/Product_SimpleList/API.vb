@@ -94,9 +94,9 @@ Public Class API
             If cacheEntry.MasterData Is Nothing Then
 
                 cacheEntry.CacheItemID = DateTime.Now.Ticks
-                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(107)
-                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(107)
-                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(107)
+                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
+                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
+                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
 
                 Dim cn = New Connection
                 Dim cmd As SqlCommand

@@ -91,7 +91,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = cn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15867),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_TastingNotes),
                     .CommandText = ret.ProcName
                 }
                 cmd.Parameters.AddRange(params.ToArray())

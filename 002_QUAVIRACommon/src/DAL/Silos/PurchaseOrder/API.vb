@@ -91,9 +91,9 @@ Public Class API
         ' stamps the same tick.
         ci.CacheItemID = DateTime.Now.Ticks
         ' Timeout, expiry and row limit are all read with the same key, so they change together.
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(117)
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(117)
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(117)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
 
         Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable
@@ -223,7 +223,7 @@ Public Class API
         cmd = New Data.SqlClient.SqlCommand With {
             .Connection = cn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(316),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrder),
             .CommandText = pr.ProcName
           }
         cmd.Parameters.AddRange(pp.ToArray)

@@ -83,9 +83,9 @@ Public Class API
 			If ci.MasterData Is Nothing Then
 				' This tick value becomes the ID that CacheExists looks up.
 				ci.CacheItemID = Now.Ticks
-				ci.QueryTimeout = DataLayer.GetQueryTimeout(121)
-				ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(121)
-				ci.MaxRows = DataLayer.GetMaxRows(121)
+				ci.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+				ci.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+				ci.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
 				Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
 				Dim cmd As SqlCommand
 				Dim dataAdapter As New SqlDataAdapter
@@ -208,7 +208,7 @@ Public Class API
 				cmd = New SqlCommand() With {
 					.Connection = dbConnection.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = DataLayer.GetQueryTimeout(317),
+					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrderCreditLine),
 					.CommandText = pr.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray())
@@ -269,7 +269,7 @@ Public Class API
 				cmd = New SqlCommand() With {
 					.Connection = dbConnection.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = DataLayer.GetQueryTimeout(29),
+					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePurchaseOrderCreditLine),
 					.CommandText = pr.ProcName
 				}
 				cmd.Parameters.AddRange(parameters.ToArray())

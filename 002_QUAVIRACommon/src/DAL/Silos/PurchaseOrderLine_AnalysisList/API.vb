@@ -86,9 +86,9 @@ Public Class API
             If cacheItemInstance.MasterData Is Nothing Then
 
                 cacheItemInstance.CacheItemID = DateTime.Now.Ticks
-                cacheItemInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16567)
-                cacheItemInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16567)
-                cacheItemInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(16567)
+                cacheItemInstance.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_AnalysisList)
+                cacheItemInstance.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_AnalysisList)
+                cacheItemInstance.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_AnalysisList)
 
 
 

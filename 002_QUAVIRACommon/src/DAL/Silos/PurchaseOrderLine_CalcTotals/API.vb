@@ -71,7 +71,7 @@ Public Class API
         'create the sql command
         sqlCmd.Connection = _let.Conn
         sqlCmd.CommandType = CommandType.StoredProcedure
-        sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(251)
+        sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrderLine_CalcTotals)
         sqlCmd.CommandText = result.ProcName
 
         'add parameters and execute stored proc

@@ -86,9 +86,9 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
 
         'if we are still here, then we need to call the stored procedure
         result.CacheItemID = System.DateTime.Now.Ticks
-        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18886)
-        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18886)
-        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18886)
+        result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
+        result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
+        result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryCheckInList)
         Dim _let As New Framework.Connection
         Dim sqlCmd As SqlClient.SqlCommand
         Dim ad As New SqlClient.SqlDataAdapter

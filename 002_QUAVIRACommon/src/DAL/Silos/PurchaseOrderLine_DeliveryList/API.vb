@@ -79,9 +79,9 @@ Public Class API
 				' one.
 				resultItem.CacheItemID = Now.Ticks
 				' Timeout, expiry and row limit are all looked up with the same key.
-				resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15281)
-				resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15281)
-				resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15281)
+				resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
+				resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
+				resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
 
 				Dim connection As New Connection
 				Dim command As SqlCommand

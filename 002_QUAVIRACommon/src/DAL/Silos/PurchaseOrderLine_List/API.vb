@@ -78,9 +78,9 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                 If outputItem.MasterData Is Nothing Then
                     ' The current ticks become the id that CacheExists looks up.
                     outputItem.CacheItemID = DateTime.Now.Ticks
-                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(123)
-                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(123)
-                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(123)
+                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
+                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
+                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
 
                     Dim _DBConnection As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim command As SqlCommand

@@ -93,9 +93,9 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                 ' Reached only when no cached item matched.
                 If outputItem.MasterData Is Nothing Then
                     outputItem.CacheItemID = DateTime.Now.Ticks
-                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(124)
-                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(124)
-                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(124)
+                    outputItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
+                    outputItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
+                    outputItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
 
                     Dim _DBConnection As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim command As SqlCommand

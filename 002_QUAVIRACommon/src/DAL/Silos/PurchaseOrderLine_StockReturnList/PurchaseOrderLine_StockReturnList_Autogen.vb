@@ -107,9 +107,9 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
         If cacheEntry.MasterData Is Nothing Then
           ' The id is the tick count, so two fetches in the same tick share an id.
           cacheEntry.CacheItemID = Date.Now.Ticks
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20375)
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20375)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(20375)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_StockReturnList)
 
           Dim sqlConn As New Framework.Connection
           Dim DA As New SqlDataAdapter

@@ -87,9 +87,9 @@ Public Class API
         ' The ID comes from the clock, so two loads in the same tick share it.
         ci.CacheItemID = DateTime.Now.Ticks
         ' Timeout, expiry and row limit share one key.
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(13367)
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(13367)
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(13367)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderStatus)
 
         Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable

@@ -76,7 +76,7 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(244)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_CalcTotals)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 

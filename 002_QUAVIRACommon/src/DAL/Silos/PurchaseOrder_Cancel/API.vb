@@ -67,7 +67,7 @@ Public Class API
                         
                         cmdObj.Connection = ConnObj.Conn
                         cmdObj.CommandType = CommandType.StoredProcedure
-                        cmdObj.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13371)
+                        cmdObj.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Cancel)
                         cmdObj.CommandText = .ProcName
                         cmdObj.Parameters.AddRange(_fiParameters.ToArray)
                 

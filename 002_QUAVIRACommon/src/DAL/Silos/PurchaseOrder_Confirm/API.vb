@@ -77,7 +77,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
           cmd.Connection = conn.Conn
 
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(246)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Confirm)
           cmd.CommandText = ProcResult.ProcName
           cmd.Parameters.AddRange(params.ToArray)
 

@@ -158,9 +158,9 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                     newCacheItem.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are read on each database call, all using the
                     ' same key.
-                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18885)
-                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18885)
-                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18885)
+                    newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
+                    newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
+                    newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_DeliveryCheckInList)
 
                     ' Get the requested data from the database
                     Using sqlConn As New Connection

@@ -86,7 +86,7 @@ Public Class API
 				Else
 					cmdQuery.Connection = scope.Conn
 					cmdQuery.CommandType = CommandType.StoredProcedure
-					cmdQuery.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(614)
+					cmdQuery.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Generate)
 					cmdQuery.CommandText = procResult.ProcName
 					cmdQuery.Parameters.AddRange(pList.ToArray)
 					' Attached before execution so PRINT messages raised during the procedure are

@@ -131,9 +131,9 @@ Namespace DAL.Silos.PurchaseOrder_List
         ' found and the query must run.
         If CacheItem.MasterData Is Nothing Then
           CacheItem.CacheItemID = Date.Now.Ticks
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(118)
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(118)
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(118)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
 
           Dim Connection As New Connection
           Dim SQLCommand As SqlCommand

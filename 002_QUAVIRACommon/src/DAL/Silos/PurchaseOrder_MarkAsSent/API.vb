@@ -48,7 +48,7 @@ Public Class API
                 End If
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = DataLayer.GetQueryTimeout(248)
+                cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_MarkAsSent)
                 cmd.CommandText = res.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

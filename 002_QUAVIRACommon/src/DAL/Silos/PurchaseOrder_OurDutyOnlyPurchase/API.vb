@@ -48,7 +48,7 @@ Public Class API
                 End If
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = DataLayer.GetQueryTimeout(249)
+                cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_OurDutyOnlyPurchase)
                 cmd.CommandText = res.ProcName
                 cmd.Parameters.AddRange(paramList.ToArray)
 

@@ -66,7 +66,7 @@ Public Class API
 
                 myCmd.Connection = myConnection.Conn
                 myCmd.CommandType = CommandType.StoredProcedure
-                myCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(250)
+                myCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_ReOpen)
                 myCmd.CommandText = returnValue.ProcName
 
                 myCmd.Parameters.AddRange(parameterList.ToArray)

@@ -89,9 +89,9 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
 
                     REM initialise the CacheItem
                     lCacheItem.CacheItemID = Date.Now.Ticks
-                    lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15660)
-                    lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15660)
-                    lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15660)
+                    lCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                    lCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                    lCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
                     Dim lConnection As New Framework.Connection
                     Dim lSqlCommand As Data.SqlClient.SqlCommand
                     Dim lSqlDataAdapter As New Data.SqlClient.SqlDataAdapter

@@ -80,9 +80,9 @@ Namespace DAL.Silos.PurchaseOrder_Search
                     results.CacheItemID = Date.Now.Ticks
 
                     ' Set Cache expiry minutes
-                    results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(119)
-                    results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(119)
-                    results.MaxRows = RENNONOR.DataLayer.GetMaxRows(119)
+                    results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Search)
+                    results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Search)
+                    results.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Search)
 
                     ' Create the database connection
                     Dim conn As New Framework.Connection

@@ -70,7 +70,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                         ' Set up the command object used to run the stored procedure
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(1465)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_SetAsPending)
 
                         ' Set up the stored procedure name
                         .CommandText = results.ProcName

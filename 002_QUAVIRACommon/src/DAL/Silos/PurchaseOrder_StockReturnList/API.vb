@@ -117,11 +117,11 @@ Public Class API
                 cacheItem.CacheItemID = Date.Now.Ticks
                 ' All three settings are read under the same key, so they must be kept together
                 ' for this silo.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15275)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15275)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
                 ' If this has no value, the comparison further down is Nothing, which If treats as
                 ' False, so no cap applies.
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15275)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_StockReturnList)
 
 
                 Dim dbConnection As New Connection

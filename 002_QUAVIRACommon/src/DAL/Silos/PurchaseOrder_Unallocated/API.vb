@@ -70,9 +70,9 @@ Public Class API
             If result.MasterData Is Nothing Then
                 ' Creation time in ticks becomes the id that CacheExists looks up.
                 result.CacheItemID = Date.Now.Ticks
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(120)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(120)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(120)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_Unallocated)
                 REM Instantiate base DB Objects
                 Dim c As New Connection
                 Dim cmd As SqlCommand

@@ -72,7 +72,7 @@ Public Class API
                 REM Initialise the command using the connection and set the procedure 
                 cmd.Connection = c.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(3539)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshIndexes)
                 cmd.CommandText = result.ProcName
                 REM Add the Parameters to the command
                 cmd.Parameters.AddRange(parameters.ToArray)

@@ -68,7 +68,7 @@ Namespace DAL.Silos.RefreshViews
 
           cmdInsert.Connection = cnnDB.Conn
           cmdInsert.CommandType = CommandType.StoredProcedure
-          cmdInsert.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(3540)
+          cmdInsert.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshViews)
           cmdInsert.CommandText = result.ProcName
 
           cmdInsert.Parameters.AddRange(sqlParameters.ToArray)

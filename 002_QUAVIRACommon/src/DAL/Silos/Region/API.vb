@@ -105,9 +105,9 @@ Namespace DAL.Silos.Region
         If selectedItem.MasterData Is Nothing Then
           ' The creation time in ticks is used as the cache id.
           selectedItem.CacheItemID = Date.Now.Ticks
-          selectedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(125)
-          selectedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(125)
-          selectedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(125)
+          selectedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetRegion)
+          selectedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetRegion)
+          selectedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetRegion)
 
           'procedure can run
           Dim cnnDB As New Framework.Connection

@@ -76,9 +76,9 @@ Namespace DAL.Silos.Region_SimpleList
                 ' needed.
                 If cacheItem.MasterData Is Nothing Then
                     cacheItem.CacheItemID = DateTime.Now.Ticks
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20136)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20136)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(20136)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetRegion_SimpleList)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetRegion_SimpleList)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetRegion_SimpleList)
                     Using conn = New QUAVIRA.Common.DAL.Framework.Connection
 
                         Dim sqlDataAdapter = New SqlClient.SqlDataAdapter

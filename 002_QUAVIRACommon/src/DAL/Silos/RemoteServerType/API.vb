@@ -80,9 +80,9 @@ Public Class API
 
                 CurrentCacheItem.CacheItemID = System.DateTime.Now.Ticks
                 ' The timeout, expiry and row limit are all read with the same key.
-                CurrentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10891)
-                CurrentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10891)
-                CurrentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10891)
+                CurrentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
+                CurrentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
+                CurrentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
 
                 Dim oConn As New Connection
                 Dim ocmd As SqlCommand

@@ -76,9 +76,9 @@ Public Class API
                 result.CacheItemID = Date.Now.Ticks
                 ' The query timeout, cache expiry and row limit are all looked up with the same
                 ' key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21575)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21575)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(21575)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServer_UpdateScript)
                 Dim DBConn As New Connection
                 Dim SQLQueryCommand As SqlCommand
                 Dim SQLDataAdapter As New SqlDataAdapter

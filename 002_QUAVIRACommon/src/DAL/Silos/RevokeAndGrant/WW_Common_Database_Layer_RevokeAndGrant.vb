@@ -90,7 +90,7 @@ Public Class API
                 End If
                 SQLCommand.Connection = dbConn.Conn
                 SQLCommand.CommandType = CommandType.StoredProcedure
-                SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14451)
+                SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessRevokeAndGrant)
                 SQLCommand.CommandText = processResult.ProcName
                 SQLCommand.Parameters.AddRange(SQLParameters.ToArray)
                 AddHandler SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -66,7 +66,7 @@ Public Function Execute() As ProcResult
 
             cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(2101)
+            cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessSQLRoleMember_DropAll)
             cmd.CommandText = result.ProcName
             cmd.Parameters.AddRange(parameters.ToArray)
             ' Attached before execution so messages raised while the proc runs are collected.

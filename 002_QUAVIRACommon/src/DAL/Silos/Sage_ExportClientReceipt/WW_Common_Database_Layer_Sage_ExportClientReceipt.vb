@@ -74,9 +74,9 @@ Public Class API
                 result.CacheItemID = Date.Now.Ticks
                 ' The query timeout, cache expiry and row limit are all looked up with the same
                 ' key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(127)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(127)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(127)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSage_ExportClientReceipt)
                 Dim DBConn As New Connection
                 Dim SQLQueryCommand As SqlCommand
                 Dim SQLDataAdapter As New SqlDataAdapter

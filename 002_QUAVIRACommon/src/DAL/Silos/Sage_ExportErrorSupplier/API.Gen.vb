@@ -79,7 +79,7 @@ Namespace DAL.Silos.Sage_ExportErrorSupplier
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					' Each process API reads its own timeout entry from the data layer settings.
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(257) ' QueryTimeout - GENERATED FROM fnDALCache
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_ExportErrorSupplier) ' QueryTimeout - GENERATED FROM fnDALCache
 
 					' execute stored proc using parameter array
 					cmd.CommandText = procResult.ProcName

@@ -80,7 +80,7 @@ Namespace DAL.Silos.Sage_ExportErrorSupplierInvoice
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
 					' Each process API reads its own timeout entry from the data layer settings.
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(258) ' QueryTimeout - GENERATED FROM fnDALCache
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_ExportErrorSupplierInvoice) ' QueryTimeout - GENERATED FROM fnDALCache
 
 					' execute stored proc using parameter array
 					cmd.CommandText = procResult.ProcName

@@ -62,9 +62,9 @@ Namespace DAL.Silos.Sage_ExportJournal
 					'do sql stuff, build a data table and load it into the cache
 					item.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row limit all come from the same settings entry.
-					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(130)
-					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(130)
-					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(130)
+					item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSage_ExportJournal)
+					item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSage_ExportJournal)
+					item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSage_ExportJournal)
 
 					' execute ....
 					Dim conn As New Framework.Connection

@@ -82,7 +82,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     End If
                     cmd.Connection = con.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(259)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_ImportClearTables)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(Parameters.ToArray)
 

@@ -105,7 +105,7 @@ Namespace DAL.Silos.Sage_ImportCustomer
                     Dim cmd As SqlCommand = New SqlCommand With {
                         .Connection = con.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(322),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSage_ImportCustomer),
                         .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(Parameters.ToArray)

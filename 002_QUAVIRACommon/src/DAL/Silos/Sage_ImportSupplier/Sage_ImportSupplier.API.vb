@@ -108,7 +108,7 @@ Namespace DAL.Silos.Sage_ImportSupplier
                     Dim cmd As SqlCommand = New SqlCommand With {
                             .Connection = con.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(323),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSage_ImportSupplier),
                             .CommandText = result.ProcName
                         }
                     cmd.Parameters.AddRange(Parameters.ToArray)

@@ -83,7 +83,7 @@ Public Class API
                     cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(324),
+                        .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSage_ImportTransaction),
                         .CommandText = procResult.ProcName
                     }
                     cmd.Parameters.AddRange(params.ToArray)

@@ -66,7 +66,7 @@ Public Class API
 
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(262)
+                    cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateExportCustomer)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray())
 

@@ -63,7 +63,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 ' The timeout comes from the data layer rather than the SqlCommand default of 30
                 ' seconds.
-                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(266)
+                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateExportSupplierInvoice)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray())
                 ' Attached before execution so PRINT output and low-severity server messages

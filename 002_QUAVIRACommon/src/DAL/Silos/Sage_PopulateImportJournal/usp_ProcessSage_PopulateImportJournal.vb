@@ -62,7 +62,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 ' The timeout comes from the data layer rather than the SqlCommand default of 30
                 ' seconds.
-                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(270)
+                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateImportJournal)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(params.ToArray())
                 ' Attached before execution so PRINT output and low-severity server messages

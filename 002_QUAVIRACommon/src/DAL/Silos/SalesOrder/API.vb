@@ -67,9 +67,9 @@ Public Class API
                 ' ID.
                 ReturnItem.CacheItemID = Date.Now.Ticks
                 ' Settings are read on each miss, so changes apply to the next load.
-                ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(135)
-                ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(135)
-                ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(135)
+                ReturnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder)
+                ReturnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder)
+                ReturnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder)
                 Dim sc As New Connection
                 Dim sqlComm As SqlCommand
                 Dim adapter As New SqlDataAdapter
@@ -184,7 +184,7 @@ Public Class API
                     sqlComm = New SqlCommand With {
                         .Connection = sc.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(326),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder),
                         .CommandText = ReturnItem.ProcName
                     }
                     sqlComm.Parameters.AddRange(Parameters.ToArray)

@@ -55,9 +55,9 @@ Public Class API
 			If res.MasterData Is Nothing Then
 				' The creation time in ticks becomes the ID that CacheExists looks up.
 				res.CacheItemID = System.DateTime.Now.Ticks
-				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15279)
-				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15279)
-				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(15279)
+				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderCreditLine_GridLIst)
+				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderCreditLine_GridLIst)
+				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderCreditLine_GridLIst)
 				Dim dbConnection As New Framework.Connection
 				Dim dbCmd As SqlClient.SqlCommand
 				Dim dbDataAdaptor As New SqlClient.SqlDataAdapter

@@ -60,9 +60,9 @@ Public Class API
 				res.CacheItemID = System.DateTime.Now.Ticks
 				' Timeout, expiry and row limit are read from the data layer on each miss, so the
 				' settings current at that time apply to the new item.
-				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(142)
-				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(142)
-				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(142)
+				res.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
+				res.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
+				res.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine)
 				Dim dbConnection As New Framework.Connection
 				Dim dbCmd As SqlClient.SqlCommand
 				Dim dbDataAdaptor As New SqlClient.SqlDataAdapter
@@ -136,7 +136,7 @@ Public Class API
 
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
 
-				dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(34), .CommandText = res.ProcName}
+				dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSalesOrderLine), .CommandText = res.ProcName}
 				dbCmd.Parameters.AddRange(params.ToArray)
 				dbCmd.ExecuteNonQuery()
 

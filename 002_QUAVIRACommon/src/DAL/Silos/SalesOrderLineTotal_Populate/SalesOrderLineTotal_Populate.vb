@@ -41,7 +41,7 @@ Public Class API
 
 				dbCmd.Connection = dbConnection.Conn
 				dbCmd.CommandType = CommandType.StoredProcedure
-				dbCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(17120)
+				dbCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLineTotal_Populate)
 				dbCmd.CommandText = res.ProcName
 				dbCmd.Parameters.AddRange(params.ToArray)
 

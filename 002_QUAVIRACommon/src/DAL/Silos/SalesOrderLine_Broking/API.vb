@@ -53,7 +53,7 @@ Public Class API
 					' A failed open is thrown so the catch blocks below record it in the result
 					' like any other error.
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15704), .CommandText = procRes.ProcName}
+					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_Broking), .CommandText = procRes.ProcName}
 					cmd.Parameters.AddRange(params.ToArray)
 					cmd.ExecuteNonQuery()
 

@@ -50,7 +50,7 @@ Public Class API
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 					cmd.Connection = conn.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(278)
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLine_CalcTotals)
 					cmd.CommandText = procRes.ProcName
 					cmd.Parameters.AddRange(params.ToArray)
 

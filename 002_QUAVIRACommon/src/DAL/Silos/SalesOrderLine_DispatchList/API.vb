@@ -70,9 +70,9 @@ Public Class API
 			If cacheitem.MasterData Is Nothing Then
 				' Tick count of the load time becomes the id that CacheExists looks up.
 				cacheitem.CacheItemID = Date.Now.Ticks
-				cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(13380)
-				cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(13380)
-				cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(13380)
+				cacheitem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_DispatchList)
+				cacheitem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_DispatchList)
+				cacheitem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_DispatchList)
 
 				Dim DataConn As New Connection
 				Dim SqlCmd As SqlCommand

@@ -66,7 +66,7 @@ Public Class API
 				Dim cmd As New SqlCommand With {
 					.Connection = DataConn.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15701),
+					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_DutyPaid),
 					.CommandText = savepacket.ProcName
 				}
 				cmd.Parameters.AddRange(params.ToArray)

@@ -47,7 +47,7 @@ Public Class API
       Dim DALTrace_StartTime As Long = DateTime.Now.Ticks
       Try
         If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
-        Command = New SqlClient.SqlCommand With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15699), .CommandText = ProcResult.ProcName}
+        Command = New SqlClient.SqlCommand With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_GiftVoucher), .CommandText = ProcResult.ProcName}
         Command.Parameters.AddRange(Params.ToArray)
         Call Command.ExecuteNonQuery()
         ' A procedure that returns no line number is treated as a failure and handled by the

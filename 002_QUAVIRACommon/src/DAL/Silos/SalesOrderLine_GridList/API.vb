@@ -61,9 +61,9 @@ Public Class API
                     result.CacheItemID = DateTime.Now.Ticks
                     ' The timeout, the expiry and the row cap are all read with the same settings
                     ' key.
-                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15278)
-                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15278)
-                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15278)
+                    result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
+                    result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
+                    result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_GridList)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim Command As SqlClient.SqlCommand

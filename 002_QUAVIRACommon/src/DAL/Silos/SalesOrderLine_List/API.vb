@@ -142,9 +142,9 @@ Public Class API
                 ' CacheExists looks items up by this tick-based ID.
                 cacheItem.CacheItemID = DateTime.Now.Ticks
                 ' All three settings are read with the same key.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(143)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(143)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(143)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_List)
 
                 'Use data adapter to load data
                 Dim cn As New Framework.Connection

@@ -57,9 +57,9 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
         If result.MasterData Is Nothing Then
           result.CacheItemID = DateTime.Now.Ticks
           ' All three settings are read with the same key; change them together.
-          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(144)
-          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(144)
-          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(144)
+          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_LookUpInfo)
+          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_LookUpInfo)
+          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_LookUpInfo)
           Dim conn As New Framework.Connection()
           Dim cmd As SqlClient.SqlCommand
           Dim adapter As New SqlClient.SqlDataAdapter()

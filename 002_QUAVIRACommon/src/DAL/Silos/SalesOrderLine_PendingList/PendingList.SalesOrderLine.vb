@@ -62,10 +62,10 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
         ' Only an unmatched new result lacks MasterData.
         If result.MasterData Is Nothing Then
           result.CacheItemID = DateTime.Now.Ticks
-          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17121)
-          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17121)
+          result.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PendingList)
+          result.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PendingList)
           ' The same key is used for timeout, expiry and row cap.
-          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17121)
+          result.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PendingList)
           Dim conn As New Framework.Connection()
           Dim cmd As SqlClient.SqlCommand
           Dim adapter As New SqlClient.SqlDataAdapter()

@@ -79,9 +79,9 @@ Public Class API
                 item.CacheItemID = Date.Now.Ticks
 
                 ' The same key is passed for timeout, expiry and row limit.
-                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12235)
-                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12235)
-                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(12235)
+                item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PickList)
+                item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PickList)
+                item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_PickList)
 
                 Dim cn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand

@@ -207,9 +207,9 @@ Public Class API
                 ci.CacheItemID = Date.Now.Ticks
                 ' The timeout, expiry and row limit are read on each fresh fetch, so changed
                 ' settings apply to the next uncached request.
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(145)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(145)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(145)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis)
 
                 Dim conn As New Framework.Connection
                 Dim SQLCommand As SqlClient.SqlCommand

@@ -314,9 +314,9 @@ Public Class API
 				_cacheItem.CacheItemID = Date.Now.Ticks
 				' Timeout, expiry and row limit are read on every fetch. A change to them affects
 				' the next uncached call, not entries already held.
-				_cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(146)
-				_cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(146)
-				_cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(146)
+				_cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis_EMailAddress)
+				_cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis_EMailAddress)
+				_cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_SalesAnalysis_EMailAddress)
 
 				Dim _conn As New QUAVIRA.Common.DAL.Framework.Connection()
 				Dim _sqlCommand As SqlCommand

@@ -78,9 +78,9 @@ Namespace DAL.Silos.SalesOrderLine_Search
                 If searchItem.MasterData Is Nothing Then
 
                     searchItem.CacheItemID = DateTime.Now.Ticks
-                    searchItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(147)
-                    searchItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(147)
-                    searchItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(147)
+                    searchItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_Search)
+                    searchItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_Search)
+                    searchItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_Search)
 
                     Dim connection As New DAL.Framework.Connection
                     Dim dap As New Data.SqlClient.SqlDataAdapter

@@ -103,9 +103,9 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                     ' Tick-based id; not unique for calls within the same tick.
                     c.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row cap are read only on a cache miss.
-                    c.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15988)
-                    c.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15988)
-                    c.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15988)
+                    c.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_ShortQty)
+                    c.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_ShortQty)
+                    c.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_ShortQty)
 
                     Dim dbc As New QUAVIRA.Common.DAL.Framework.Connection
                     Dim SqlCmd As SqlClient.SqlCommand

@@ -204,11 +204,11 @@ Public Class API
 
                 ' Enrich with custom cache settings from data layer, or use default settings from API if none found
                 Item.CacheItemID = Date.Now.Ticks
-                Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(148)
-                Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(148)
+                Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_TradingComparison)
+                Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_TradingComparison)
                 ' MaxRows is nullable; when it is Nothing, the row-limit comparison below
                 ' evaluates to Nothing, which If treats as False, so nothing is capped.
-                Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(148)
+                Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_TradingComparison)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand

@@ -61,9 +61,9 @@ Public Class API
                 bm_OutputCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row cap are read only when going to the database. A cache
                 ' hit keeps the values it was stored with.
-                bm_OutputCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19314)
-                bm_OutputCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(19314)
-                bm_OutputCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(19314)
+                bm_OutputCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderLine_VCISList)
+                bm_OutputCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderLine_VCISList)
+                bm_OutputCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderLine_VCISList)
                 Dim bm_Connection As New Framework.Connection
                 Dim bm_SQLCommand As SqlClient.SqlCommand
                 Dim bm_DataAdapter As New SqlClient.SqlDataAdapter

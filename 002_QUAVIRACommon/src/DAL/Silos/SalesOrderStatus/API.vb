@@ -48,9 +48,9 @@ Public Class API
                 bm_OutputCacheItem.CacheItemID = DateTime.Now.Ticks
                 ' Settings are read per database fetch. Cached items keep the timeout, expiry and
                 ' cap they were loaded with.
-                bm_OutputCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13366)
-                bm_OutputCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(13366)
-                bm_OutputCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(13366)
+                bm_OutputCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrderStatus)
+                bm_OutputCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrderStatus)
+                bm_OutputCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrderStatus)
                 Dim bm_Connection As New Framework.Connection
                 Dim bm_SQLCommand As SqlClient.SqlCommand
                 Dim bm_DataAdapter As New SqlClient.SqlDataAdapter

@@ -88,7 +88,7 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
 
           command.Connection = conn.Conn
           command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(274)
+          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddFromClientPrice)
           command.CommandText = result.ProcName
           command.Parameters.AddRange(parameters.ToArray)
 

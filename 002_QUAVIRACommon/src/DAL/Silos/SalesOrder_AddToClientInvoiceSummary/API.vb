@@ -78,7 +78,7 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
 
           command.Connection = conn.Conn
           command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(555)
+          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddToClientInvoiceSummary)
           command.CommandText = result.ProcName
           command.Parameters.AddRange(parameters.ToArray)
 

@@ -88,7 +88,7 @@ Public Class API
                 With cmd
                     .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(275)
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_CalcTotals)
 
                     .CommandText = result.ProcName
                     .Parameters.AddRange(Parameters.ToArray)

@@ -73,7 +73,7 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
 
                     oSQLComm.Connection = oSQLConn.Conn
                     oSQLComm.CommandType = CommandType.StoredProcedure
-                    oSQLComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21938)
+                    oSQLComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_CancelConfirmedSalesOrder)
                     oSQLComm.CommandText = PR.ProcName
 
                     oSQLComm.Parameters.AddRange(plParams.ToArray)

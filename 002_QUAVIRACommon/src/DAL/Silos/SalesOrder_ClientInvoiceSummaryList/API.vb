@@ -89,9 +89,9 @@ Public Class API
       If currentCacheItem.MasterData Is Nothing Then
         currentCacheItem.CacheItemID = Date.Now.Ticks
         ' All three settings are read with the same key.
-        currentCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15257)
-        currentCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15257)
-        currentCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15257)
+        currentCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
+        currentCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
+        currentCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryList)
 
         ' load data from database
         Dim appConnection As New QUAVIRA.Common.DAL.Framework.Connection

@@ -67,9 +67,9 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
         If resultItem.MasterData Is Nothing Then
           ' The current time in ticks serves as the cache ID.
           resultItem.CacheItemID = System.DateTime.Now.Ticks
-          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15277)
-          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15277)
-          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15277)
+          resultItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
+          resultItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
+          resultItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_ClientInvoiceSummaryReport)
           Dim dal As New Connection
           Dim sqlCmd As SqlCommand
           Dim sqlDA As New SqlDataAdapter

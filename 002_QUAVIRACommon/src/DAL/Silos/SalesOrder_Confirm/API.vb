@@ -55,7 +55,7 @@ Namespace DAL.Silos.SalesOrder_Confirm
 
           sqlCmd.Connection = dal.Conn
           sqlCmd.CommandType = CommandType.StoredProcedure
-          sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(276)
+          sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_Confirm)
           sqlCmd.CommandText = result.ProcName
 
           sqlCmd.Parameters.AddRange(sqlParams.ToArray())

@@ -81,7 +81,7 @@ Public Class API
                         {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16686),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_DeliveryAddress),
                             .CommandText = procResult.ProcName
                         }
                 cmd.Parameters.AddRange(SP.ToArray)

@@ -140,9 +140,9 @@ Namespace DAL.Silos.SalesOrder_DispatchList
 
           ' The tick count becomes the ID that CacheExists looks up.
           item.CacheItemID = Date.Now.Ticks
-          item.QueryTimeout = DataLayer.GetQueryTimeout(15256)
-          item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(15256)
-          item.MaxRows = DataLayer.GetMaxRows(15256)
+          item.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
+          item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
+          item.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_DispatchList)
 
           Dim sqlServerConnection As New Connection
           Dim sqlCommand1 As SqlClient.SqlCommand

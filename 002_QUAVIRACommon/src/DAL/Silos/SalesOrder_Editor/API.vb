@@ -74,9 +74,9 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             ' Ticks are 100 ns units, so two loads within the same tick get the same ID.
             cacheItem.CacheItemID = Date.Now.Ticks
             ' The same key sets the timeout, the expiry and the row limit.
-            cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15229)
-            cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15229)
-            cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15229)
+            cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
+            cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
+            cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Editor)
             Dim Cn As New Connection, Cmd As SqlCommand, Da As New SqlDataAdapter, Dt As New DataTable
             ' Taken before the connection opens, so the timing passed to Finalise includes connect
             ' time.

@@ -79,7 +79,7 @@ Public Class API
                 cmd = New System.Data.SqlClient.SqlCommand
                 cmd.Connection = dba.Conn
                 cmd.CommandType = System.Data.CommandType.StoredProcedure
-                cmd.CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(16687)
+                cmd.CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_InvoiceAddress)
                 cmd.CommandText = rtn.ProcName
                 cmd.Parameters.AddRange(oParms.ToArray)
                 cmd.ExecuteNonQuery()

@@ -49,9 +49,9 @@ Public Function [Get](
 		' Nothing here means no cached entry matched.
 		If DALCache.MasterData Is Nothing Then
 			DALCache.CacheItemID = System.DateTime.Now.Ticks
-			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15798)
-			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15798)
-			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(15798)
+			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_InvoiceReport)
+			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_InvoiceReport)
+			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_InvoiceReport)
 			Dim DBCon As Connection = New Connection
 			Dim SQLCmd As SqlCommand
 			Dim SQLAdp As New SqlDataAdapter

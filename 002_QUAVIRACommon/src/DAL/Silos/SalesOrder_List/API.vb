@@ -73,9 +73,9 @@ Public Function [Get](
 		If DALCache.MasterData Is Nothing Then
 			' The tick count at creation is the ID that CacheExists looks up.
 			DALCache.CacheItemID = System.DateTime.Now.Ticks
-			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(136)
-			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(136)
-			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(136)
+			DALCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
+			DALCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
+			DALCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_List)
 			Dim DBCON As Connection = New Connection
 			Dim SQLCmd As SqlCommand
 			Dim SQLAdp As New SqlDataAdapter

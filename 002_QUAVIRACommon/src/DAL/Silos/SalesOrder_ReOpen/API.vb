@@ -163,7 +163,7 @@ Namespace DAL.Silos.SalesOrder_ReOpen
 
                     cmd.Connection = cn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(277)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_ReOpen)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(paramList.ToArray)
                     ' The handler must be attached before ExecuteNonQuery, so that messages the

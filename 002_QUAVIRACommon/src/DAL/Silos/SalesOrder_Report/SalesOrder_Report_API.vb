@@ -131,9 +131,9 @@ Public Class API
                 response.CacheItemID = Date.Now.Ticks
                 ' The query timeout, expiry and row cap are all read per load with the same key,
                 ' so they stay consistent for one entry.
-                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16752)
-                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16752)
-                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(16752)
+                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Report)
+                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Report)
+                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Report)
                 Dim connection As New Framework.Connection
                 Dim sqlCommand As SqlCommand
                 Dim sqlDataAdapter As New SqlDataAdapter

@@ -133,9 +133,9 @@ Public Class API
                 'Populate the parameters for the Cache reference
                 response.CacheItemID = Date.Now.Ticks
                 ' The timeout, expiry minutes and row cap share one key and are read on each load.
-                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(139)
-                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(139)
-                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(139)
+                response.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_TastingNotes)
+                response.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_TastingNotes)
+                response.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_TastingNotes)
                 Dim connection As New Framework.Connection
                 Dim sqlCommand As SqlCommand
                 Dim sqlDataAdapter As New SqlDataAdapter

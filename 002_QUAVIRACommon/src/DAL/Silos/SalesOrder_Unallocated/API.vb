@@ -67,9 +67,9 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
     If cacheItem.MasterData Is Nothing Then
 
         cacheItem.CacheItemID = Date.Now.Ticks
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(140)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(140)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(140)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSalesOrder_Unallocated)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSalesOrder_Unallocated)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSalesOrder_Unallocated)
 
         Dim conn As New Connection
 

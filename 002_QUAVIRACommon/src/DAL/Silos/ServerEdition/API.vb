@@ -55,9 +55,9 @@ Public Function [Get]() As CacheItem
     If cacheItem.MasterData Is Nothing Then
 
         cacheItem.CacheItemID = Date.Now.Ticks
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(808)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(808)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(808)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetServerEdition)
 
         Dim conn As New Connection
 

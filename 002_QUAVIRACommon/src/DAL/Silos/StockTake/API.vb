@@ -87,9 +87,9 @@ Namespace DAL.Silos.StockTake
 					' set, so a cached item never reaches this block.
 					With ciStockTake
 						.CacheItemID = Date.Now.Ticks()
-						.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(150)
-						.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(150)
-						.MaxRows = RENNONOR.DataLayer.GetMaxRows(150)
+						.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTake)
+						.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTake)
+						.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTake)
 					End With
 
 					Dim conn As New Connection
@@ -221,7 +221,7 @@ Namespace DAL.Silos.StockTake
 					With comm
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(330)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTake)
 						.CommandText = procResult.ProcName
 					End With
 					comm.Parameters.AddRange(params.ToArray)
@@ -287,7 +287,7 @@ Namespace DAL.Silos.StockTake
 					With comm
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(36)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTake)
 						.CommandText = procResult.ProcName
 					End With
 					comm.Parameters.AddRange(params.ToArray)

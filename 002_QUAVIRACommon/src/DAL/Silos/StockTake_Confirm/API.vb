@@ -74,7 +74,7 @@ Namespace DAL.Silos.StockTake_Confirm
 					With comm
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(279)
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessStockTake_Confirm)
 						.CommandText = procResult.ProcName
 					End With
 					comm.Parameters.AddRange(params.ToArray)

@@ -77,9 +77,9 @@ Public Class API
             If cacheitem.MasterData Is Nothing Then
                 'No matching cache item found. Run and save to cache a new SP call
                 cacheItem.CacheItemID = DateTime.Now.Ticks
-                cacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15989)
-                cacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15989)
-                cacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15989)
+                cacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTarget_List)
+                cacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTarget_List)
+                cacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTarget_List)
                 Dim dbConn As New QUAVIRA.Common.DAL.Framework.Connection
                 Dim dbCommand As System.Data.SqlClient.SqlCommand
                 Dim dbAdaptor As New System.Data.SqlClient.SqlDataAdapter

@@ -87,9 +87,9 @@ Public Class API
       ' added to the cache.
       If item.MasterData Is Nothing Then
         item.CacheItemID = System.DateTime.Now.Ticks
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(154)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(154)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(154)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockType)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockType)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockType)
 
         Dim conn = New Connection
         Dim cmd As SqlClient.SqlCommand

@@ -83,9 +83,9 @@ Namespace DAL.Silos.StocktakeItem_Totals
         If ci.MasterData Is Nothing Then
 
           ci.CacheItemID = DateTime.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(3521)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(3521)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(3521)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
 
           Dim con As New DAL.Framework.Connection
           Dim cmd As SqlClient.SqlCommand

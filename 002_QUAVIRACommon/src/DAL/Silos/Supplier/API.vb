@@ -71,9 +71,9 @@ Public Class API
                 cacheItemToLoad.CacheItemID = DateTime.Now.Ticks
                 ' Timeout, expiry and row cap are read on every database load, so setting changes
                 ' apply to the next load and not to items already cached.
-                cacheItemToLoad.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(155)
-                cacheItemToLoad.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(155)
-                cacheItemToLoad.MaxRows = RENNONOR.DataLayer.GetMaxRows(155)
+                cacheItemToLoad.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier)
+                cacheItemToLoad.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier)
+                cacheItemToLoad.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier)
 
                 Dim conn As New Framework.Connection
                 Dim SQLComm As SqlCommand = Nothing
@@ -220,7 +220,7 @@ Public Class API
                 sqlComm = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(333),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplier),
                 .CommandText = procResult.ProcName
                 }
                 sqlComm.Parameters.AddRange(params.ToArray())
@@ -294,7 +294,7 @@ Public Class API
                 sqlComm = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
-                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(38),
+                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplier),
                 .CommandText = procResult.ProcName
                 }
                 sqlComm.Parameters.AddRange(params.ToArray())

@@ -93,9 +93,9 @@ Namespace DAL.Silos.SupplierInvoice
                 result.CacheItemID = Date.Now.Ticks
                 ' Timeout, expiry and row limit are all read from the data layer under the same
                 ' key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(156)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(156)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(156)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice)
                 Dim conn As New Connection(),
                     cmd As SqlCommand,
                     da As New SqlDataAdapter,
@@ -192,7 +192,7 @@ Namespace DAL.Silos.SupplierInvoice
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(334),
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoice),
                                                .CommandText = pr.ProcName}
                         cmd.Parameters.AddRange(SQLParameters.ToArray)
                         cmd.ExecuteNonQuery()
@@ -247,7 +247,7 @@ Namespace DAL.Silos.SupplierInvoice
                     If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         cmd = New SqlCommand With {.Connection = conn.Conn,
                                                .CommandType = CommandType.StoredProcedure,
-                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(39),
+                                               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoice),
                                                .CommandText = pr.ProcName}
                         cmd.Parameters.AddRange(SQLParameters.ToArray)
                         cmd.ExecuteNonQuery()

@@ -71,9 +71,9 @@ Public Class API
       ' MasterData is still Nothing only when no cached item matched.
       If ci.MasterData Is Nothing Then
         ci.CacheItemID = Date.Now.Ticks
-        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(157)
-        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(157)
-        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(157)
+        ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
+        ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
+        ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Balance)
         Dim conn As Connection = New Connection()
         Dim cmd As SqlCommand
         Dim da As SqlDataAdapter = New SqlDataAdapter()

@@ -86,9 +86,9 @@ Public Class API
       If ret.MasterData Is Nothing Then
         'No valid cache item found, load data then try to cache it
         ret.CacheItemID = DateTime.Now.Ticks
-        ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(158)
-        ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(158)
-        ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(158)
+        ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
+        ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
+        ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierInvoice_Unallocated)
 
         Dim cnt As New Connection()
         Dim cmd As SqlCommand

@@ -91,9 +91,9 @@ Namespace DAL.Silos.SupplierPrice
                     _Result.CacheItemID = DateTime.Now.Ticks
                     ' Timeout, expiry and row limit are read again on every miss, so changed
                     ' settings apply to the next load.
-                    _Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(160)
-                    _Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(160)
-                    _Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(160)
+                    _Result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice)
+                    _Result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice)
+                    _Result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice)
 
                     '' Load Data from source table:-
                     Dim _Conn As New Connection, _Command As SqlClient.SqlCommand, _DataAdapter As New SqlClient.SqlDataAdapter, _DataTable As New Data.DataTable
@@ -233,7 +233,7 @@ Namespace DAL.Silos.SupplierPrice
 
                     _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
-                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(336) _
+                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice) _
                                                               , .CommandText = _Result.ProcName _
                                                               }
                     _Command.Parameters.AddRange(_Parameters.ToArray)
@@ -305,7 +305,7 @@ Namespace DAL.Silos.SupplierPrice
 
                     _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
-                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(40) _
+                                                              , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierPrice) _
                                                               , .CommandText = _Result.ProcName _
                                                               }
                     _Command.Parameters.AddRange(_Parameters.ToArray)

@@ -38,7 +38,7 @@ Partial Public Class API
         If Not cnt.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
           Throw New Exception(cnt.ConnectionError)
         Else
-          cmd = New SqlCommand() With {.Connection = cnt.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(337), .CommandText = ret.ProcName}
+          cmd = New SqlCommand() With {.Connection = cnt.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPriceImport), .CommandText = ret.ProcName}
 
           'Add parameters as SqlParameters into the request body
           cmd.Parameters.AddRange(Parameters.ToArray)

@@ -68,7 +68,7 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                     _Command.Connection = _Conn.Conn
                     _Command.CommandType = CommandType.StoredProcedure
-                    _Command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(281)
+                    _Command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPriceImport_Delete)
                     _Command.CommandText = _Result.ProcName
                     _Command.Parameters.AddRange(_Parameters.ToArray)
 

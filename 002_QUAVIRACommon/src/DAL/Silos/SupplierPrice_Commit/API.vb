@@ -55,7 +55,7 @@ Namespace DAL.Silos.SupplierPrice_Commit
 
                     cmd.Connection = Conn.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(280)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPrice_Commit)
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(procParameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -62,9 +62,9 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
         If cacheItem.MasterData Is Nothing Then
           ' The creation time in ticks becomes the cache ID used by CacheExists.
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(1942)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(1942)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(1942)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_InvalidImport)
           dataLayer = New DAL.Framework.Connection
           sqlDataAdapater = New SqlClient.SqlDataAdapter
           dt = New DataTable

@@ -106,9 +106,9 @@ Namespace DAL.Silos.SupplierPrice_List
         ' Reached with MasterData empty only when no cached entry qualified.
         If cacheItem.MasterData Is Nothing Then
           cacheItem.CacheItemID = Date.Now.Ticks
-          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18421)
-          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18421)
-          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18421)
+          cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
+          cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
+          cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_List)
           dataLayer = New DAL.Framework.Connection
           sqlDataAdapater = New SqlClient.SqlDataAdapter
           dt = New DataTable

@@ -73,9 +73,9 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                     ' Get a unique key for this iteration
                     Item.CacheItemID = Date.Now.Ticks
                     ' Set timeout and expiry
-                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15206)
-                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15206)
-                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(15206)
+                    Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierPrice_SimpleList)
+                    Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierPrice_SimpleList)
+                    Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierPrice_SimpleList)
                     ' Create the connection
                     Dim conn As New Connection
                     ' Create the dataadapter

@@ -88,7 +88,7 @@ Namespace DAL.Silos.SupplierPrice_Update
                         .Connection = cache.Conn
                         .CommandType = CommandType.StoredProcedure
 
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15991)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice_Update)
 
                         .CommandText = result.ProcName
                     End With

@@ -142,14 +142,14 @@ Namespace DAL.Silos.SupplierQuote
                     CacheItem.CacheItemID = DateTime.Now.Ticks
 
                     'Get the query timeout value for this proc from the DataLayer config
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(162)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierQuote)
 
                     'Get the default cache expiry time (in minutes) for this proc from the DataLayer config
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(162)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierQuote)
 
                     'Get the maximum number of rows that this proc can return should the caller not specify a max number of rows 
                     'to return (to be used to prevent excessive database reads)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(162)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierQuote)
 
                     'Create a new connection
                     Dim Conn As New Connection
@@ -319,7 +319,7 @@ Namespace DAL.Silos.SupplierQuote
                     Cmd = New SqlCommand With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(338),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierQuote),
                         .CommandText = res.ProcName
                     }
 
@@ -418,7 +418,7 @@ Namespace DAL.Silos.SupplierQuote
                     'Create a new SQLCommand object, passing in the Connection and specifying the query type (Stored Proc).
                     Cmd = New SqlCommand With {.Connection = Conn.Conn,
                                                     .CommandType = CommandType.StoredProcedure,
-                                                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20750),
+                                                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierQuote),
                                                     .CommandText = res.ProcName}
                     'Add the parameters into the SqlCommand object
                     Cmd.Parameters.AddRange(Parameters.ToArray())

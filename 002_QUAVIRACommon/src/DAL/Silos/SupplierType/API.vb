@@ -51,9 +51,9 @@ Public Class API
             If Result.MasterData Is Nothing Then
                 ' Creation ticks serve as the cache item ID.
                 Result.CacheItemID = Date.Now.Ticks
-                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(164)
-                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(164)
-                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(164)
+                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierType)
+                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierType)
+                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierType)
 
                 Dim Conn As New Framework.Connection
 
@@ -143,7 +143,7 @@ Public Class API
                 If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                 SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
-                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(339),
+                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierType),
                                          .CommandText = Result.ProcName}
                 SqlCommand.Parameters.AddRange(Params.ToArray)
                 SqlCommand.ExecuteNonQuery()
@@ -193,7 +193,7 @@ Public Class API
                 If Not Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Conn.ConnectionError)
                 SqlCommand = New SqlClient.SqlCommand With {.Connection = Conn.Conn,
                                          .CommandType = CommandType.StoredProcedure,
-                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(42),
+                                         .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierType),
                                          .CommandText = Result.ProcName}
                 SqlCommand.Parameters.AddRange(Params.ToArray)
                 SqlCommand.ExecuteNonQuery()

@@ -84,9 +84,9 @@ Namespace DAL.Silos.Supplier_List
         If cacheEntry.MasterData Is Nothing Then
 
           cacheEntry.CacheItemID = DateTime.Now.Ticks
-          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15241)
-          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15241)
-          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(15241)
+          cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier_List)
+          cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier_List)
+          cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier_List)
 
           Dim conn As New Connection()
           Dim Cmd As SqlCommand

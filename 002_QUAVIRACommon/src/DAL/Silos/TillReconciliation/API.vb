@@ -114,9 +114,9 @@ Namespace DAL.Silos.TillReconciliation
           ' Prepare for the call
 
           ci.CacheItemID = DateTime.Now.Ticks
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(165)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(165)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(165)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTillReconciliation)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTillReconciliation)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTillReconciliation)
 
           Dim l_Connection As New Connection
           Dim l_SQLCommand As SqlCommand
@@ -300,7 +300,7 @@ Namespace DAL.Silos.TillReconciliation
             {
               .Connection = l_Connection.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(340),
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTillReconciliation),
               .CommandText = l_ProcResult.ProcName
             }
 
@@ -387,7 +387,7 @@ Namespace DAL.Silos.TillReconciliation
             {
               .Connection = l_Connection.Conn,
               .CommandType = CommandType.StoredProcedure,
-              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(43),
+              .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTillReconciliation),
               .CommandText = l_ProcResult.ProcName
             }
 

@@ -75,7 +75,7 @@ Namespace DAL.Silos.TillReconciliation_Add
 
           ClientSQLConnection.Connection = l_Connection.Conn
           ClientSQLConnection.CommandType = CommandType.StoredProcedure
-          ClientSQLConnection.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(282)
+          ClientSQLConnection.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Add)
           ClientSQLConnection.CommandText = l_ProcResult.ProcName
           ClientSQLConnection.Parameters.AddRange(l_LinqParameters.ToArray)
 

@@ -65,7 +65,7 @@ Namespace DAL.Silos.TillReconciliation_Confirm
 
                     _sqlCommand.Connection = conn.Conn
                     _sqlCommand.CommandType = CommandType.StoredProcedure
-                    _sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(283)
+                    _sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Confirm)
                     _sqlCommand.CommandText = result.ProcName
                     _sqlCommand.Parameters.AddRange(paramCollection.ToArray)
 

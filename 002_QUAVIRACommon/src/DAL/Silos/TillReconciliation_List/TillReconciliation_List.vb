@@ -75,9 +75,9 @@ Namespace DAL.Silos.TillReconciliation_List
 
                     With tmpCacheItem
                         .CacheItemID = DateTime.Now.Ticks
-                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15242)
-                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15242)
-                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(15242)
+                        .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTillReconciliation_List)
+                        .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTillReconciliation_List)
+                        .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTillReconciliation_List)
                     End With
 
                     Dim conn As New Framework.Connection

@@ -38,9 +38,9 @@ Namespace DAL.Silos.TrafficLight
 					newItem.CacheItemID = Date.Now.Ticks
 					' Timeout, expiry and row limit are read again on each load, so a settings
 					' change applies from the next load.
-					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(811)
-					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(811)
-					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(811)
+					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
+					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
+					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
 					Dim APIConn As New Connection
 					Dim APICommand As SqlCommand
 					Dim APIDataAdapter As New SqlDataAdapter

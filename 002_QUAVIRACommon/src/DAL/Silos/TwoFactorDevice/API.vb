@@ -45,9 +45,9 @@ Namespace DAL.Silos.TwoFactorDevice
 					' Timeout, expiry and row limit are read again on each load, so a settings
 					' change applies from the next load.
 					newItem.CacheItemID = Date.Now.Ticks
-					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21800)
-					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21800)
-					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(21800)
+					newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
+					newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
+					newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetTwoFactorDevice)
 					Dim APIConn As New Connection
 					Dim APICommand As SqlCommand
 					Dim APIDataAdapter As New SqlDataAdapter

@@ -103,9 +103,9 @@ Public Class API
         ' Ticks serve as the ID. Two fetches in the same tick would share an ID, and CacheExists
         ' still reports True for it.
         cacheItem.CacheItemID = Date.Now.Ticks
-        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(168)
-        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(168)
-        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(168)
+        cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVATRate)
+        cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVATRate)
+        cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATRate)
 
 #End Region 'Set DAL-Related Cache Item Properties
 
@@ -252,7 +252,7 @@ Public Class API
           sqlCmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(343),
+            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATRate),
             .CommandText = procResult.ProcName
           }
           sqlCmd.Parameters.AddRange(paramList.ToArray)
@@ -318,7 +318,7 @@ Public Class API
           sqlCmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(46),
+            .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATRate),
             .CommandText = procResult.ProcName
           }
           sqlCmd.Parameters.AddRange(paramList.ToArray)

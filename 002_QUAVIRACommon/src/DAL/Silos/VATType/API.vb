@@ -57,10 +57,10 @@ Public Class API
                 'Harvest fresh stuff
                 lookforcacheitem.CacheItemID = DateTime.Now.Ticks
 
-                lookforcacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(169)
-                lookforcacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(169)
+                lookforcacheitem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVATType)
+                lookforcacheitem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVATType)
                 'Set the Query Row Limit for safety
-                lookforcacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(169)
+                lookforcacheitem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATType)
 
                 Dim sqlConnectionWrapper As New Framework.Connection
 
@@ -173,7 +173,7 @@ Public Class API
             Dim dtStart As Long = DateTime.Now.Ticks
             Try
                 If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
-                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(344), .CommandText = procresult.ProcName}
+                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATType), .CommandText = procresult.ProcName}
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
                 ' After the call the VATTypeID output must hold a value. A DBNull is recorded as a
                 ' failure even if the procedure ran.
@@ -228,7 +228,7 @@ Public Class API
             Dim dtStart As Long = DateTime.Now.Ticks
             Try
                 If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
-                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(47), .CommandText = procresult.ProcName}
+                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATType), .CommandText = procresult.ProcName}
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
                 sqlcmd.ExecuteNonQuery()
 

@@ -66,9 +66,9 @@ Public Class API
                 ' Ticks serve as a unique ID. Two items created in the same tick would share an ID,
                 ' and CacheExists still reports True for it.
                 newCacheItem.CacheItemID = Date.Now.Ticks
-                newCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(167)
-                newCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(167)
-                newCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(167)
+                newCacheItem.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVariety)
+                newCacheItem.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVariety)
+                newCacheItem.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVariety)
 
                 Dim SqlConn As New Framework.Connection
                 Dim SqlCommand As SqlClient.SqlCommand
@@ -196,7 +196,7 @@ Public Class API
                 With SqlCommand
                     .Connection = SqlConn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
-                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(342)
+                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVariety)
                     .CommandText = item.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)
@@ -268,7 +268,7 @@ Public Class API
                 With SqlCommand
                     .Connection = SqlConn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
-                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(45)
+                    .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVariety)
                     .CommandText = item.ProcName
 
                     .Parameters.AddRange(parameters.ToArray)

@@ -79,9 +79,9 @@ Public Class API
         item.CacheItemID = Date.Now.Ticks
 
         ' All three settings are read with the same key.
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14853)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14853)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(14853)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVoucherNo)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVoucherNo)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVoucherNo)
         '  setup data adapter
         Dim dc As New Framework.Connection
         Dim cmd As SqlClient.SqlCommand

@@ -110,9 +110,9 @@ Public Class API
         item.CacheItemID = Date.Now.Ticks
 
         ' All three settings are read with the same key.
-        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(170)
-        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(170)
-        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(170)
+        item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVoucherNo_List)
+        item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVoucherNo_List)
+        item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVoucherNo_List)
 
         '  setup data adapter
         Dim dc As New Framework.Connection

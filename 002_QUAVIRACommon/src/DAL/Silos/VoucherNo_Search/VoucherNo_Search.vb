@@ -83,9 +83,9 @@ Namespace DAL.Silos.VoucherNo_Search
           ' Instantiate the cache item
           ci.CacheItemID = Date.Now.Ticks
           ' All three settings are read with the same key.
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(16732)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(16732)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(16732)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVoucherNo_Search)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVoucherNo_Search)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVoucherNo_Search)
 
           ' Load the data
           Dim cn As New DAL.Framework.Connection

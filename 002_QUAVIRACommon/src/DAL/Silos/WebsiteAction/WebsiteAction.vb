@@ -68,9 +68,9 @@ Namespace DAL.Silos.WebsiteAction
           ' Instantiate the cache item
           ci.CacheItemID = Date.Now.Ticks
           ' All three settings are read with the same key.
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(21315)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(21315)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(21315)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetWebsiteAction)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetWebsiteAction)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetWebsiteAction)
 
           ' Load the data
           Dim cn As New DAL.Framework.Connection

@@ -119,9 +119,9 @@ Public Class API
 				' The load-time ticks become the id that CacheExists looks up.
 				item.CacheItemID = DateTime.Now.Ticks
 				' Timeout, expiry and row limit are all read with the same setting key.
-				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18152)
-				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18152)
-				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18152)
+				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Category)
+				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Category)
+				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Category)
 				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
 				Dim command As SqlClient.SqlCommand
 				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter

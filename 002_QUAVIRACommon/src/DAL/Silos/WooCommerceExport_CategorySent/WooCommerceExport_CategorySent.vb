@@ -60,7 +60,7 @@ Public Class API
 				End If
 				command.Connection = dc.Conn
 				command.CommandType = System.Data.CommandType.StoredProcedure
-				command.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18140)
+				command.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_CategorySent)
 				command.CommandText = Proc.ProcName
 				command.Parameters.AddRange(SqlParameters.ToArray)
 				

@@ -69,11 +69,11 @@ Public Class API
             If _Item.MasterData Is Nothing Then
                 ' Tick-based IDs can collide when two items are built within the same 100 ns tick.
                 _Item.CacheItemID = Date.Now.Ticks
-                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18125)
-                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18125)
+                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Product)
+                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Product)
                 ' One shared setting key supplies the timeout, expiry and row cap for this
                 ' procedure.
-                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18125)
+                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_Product)
                 Dim p_DBConnection As New Connection
                 Dim p_SqlCommand As SqlCommand
                 Dim p_SqlAdapter As New SqlDataAdapter

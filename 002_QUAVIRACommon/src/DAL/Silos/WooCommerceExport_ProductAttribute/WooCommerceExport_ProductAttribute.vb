@@ -104,9 +104,9 @@ Public Class API
 			If item.MasterData Is Nothing Then
 				' The ticks of the load time become the id that CacheExists looks up.
 				item.CacheItemID = DateTime.Now.Ticks
-				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18153)
-				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18153)
-				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18153)
+				item.QueryTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
+				item.CacheExpiryMins = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
+				item.MaxRows = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductAttribute)
 				Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
 				Dim command As SqlClient.SqlCommand
 				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter

@@ -54,9 +54,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
         If returnValue.MasterData Is Nothing Then
           ' The tick count becomes the cache ID that CacheExists looks up.
           returnValue.CacheItemID = Date.Now.Ticks
-          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18643)
-          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18643)
-          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(18643)
+          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
+          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
+          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductBySKU)
           Dim db As New Connection
           Dim cmd As SqlCommand
           Dim da As New SqlDataAdapter

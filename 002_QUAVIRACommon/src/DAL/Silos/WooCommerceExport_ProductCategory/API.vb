@@ -56,9 +56,9 @@ Namespace DAL.Silos.WooCommerceExport_ProductCategory
         If returnValue.MasterData Is Nothing Then
           ' The tick count becomes the cache ID that CacheExists looks up.
           returnValue.CacheItemID = Date.Now.Ticks
-          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18154)
-          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18154)
-          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(18154)
+          returnValue.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductCategory)
+          returnValue.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductCategory)
+          returnValue.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductCategory)
           Dim db As New Connection
           Dim cmd As SqlCommand
           Dim da As New SqlDataAdapter

@@ -55,7 +55,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
 
           cmd.Connection = db.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18141)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_ProductSent)
           cmd.CommandText = returnValue.ProcName
           cmd.Parameters.AddRange(parameters.ToArray)
 

@@ -66,9 +66,9 @@ Public Class API
                 ' IDs are clock ticks of 100 ns, so two items built within one tick share an ID, and
                 ' CacheExists still reports True for it.
                 _Item.CacheItemID = Date.Now.Ticks
-                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18155)
-                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18155)
-                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18155)
+                _Item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductTag)
+                _Item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductTag)
+                _Item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetWooCommerceExport_ProductTag)
                 Dim p_DBConnection As New Connection
                 Dim p_SqlCommand As SqlCommand
                 Dim p_SqlAdapter As New SqlDataAdapter

@@ -48,7 +48,7 @@ Public Class API
                 Else
                     p_SQLCommand.Connection = p_DBConnection.Conn
                     p_SQLCommand.CommandType = CommandType.StoredProcedure
-                    p_SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18165)
+                    p_SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_Refresh)
                     p_SQLCommand.CommandText = response.ProcName
                     p_SQLCommand.Parameters.AddRange(_Parameters.ToArray())
                     '    Attach the info message event handler

@@ -80,7 +80,7 @@ Namespace DAL.Silos.WooCommerceImport_Product
                     {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18161),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWooCommerceImport_Product),
                         .CommandText = procResult.ProcName
                     }
 

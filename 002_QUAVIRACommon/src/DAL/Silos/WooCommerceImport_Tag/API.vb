@@ -75,7 +75,7 @@ Namespace DAL.Silos.WooCommerceImport_Tag
                     {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18162),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWooCommerceImport_Tag),
                         .CommandText = procResult.ProcName
                     }
 
