@@ -137,7 +137,7 @@ Namespace Helpers
         ''' </summary>
         Public Function BAKBackup(AddInfo As Action(Of String, Boolean), Optional isDeployment As Boolean = False) As JobHelperResult
             If _backupFileFolder Is Nothing Then
-                Return New JobHelperResult($"{"An error occurred while"} performing backup: Backup File Folder has not been set", Nothing)
+                Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} performing backup: Backup File Folder has not been set", Nothing)
             End If
 
             Dim localDateTime_CacheItem As CacheItem = RENNONOR.DataLayer.LocalDateTime.Get()
@@ -224,7 +224,7 @@ Namespace Helpers
                     Next
                 End If
             Catch ex As Exception
-                Return New JobHelperResult($"{"An error occurred while"} managing backups:{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
+                Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} managing backups:{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
             End Try
 
             Return New JobHelperResult()
@@ -266,7 +266,7 @@ Namespace Helpers
             Dim cmdText As String = $"ALTER DATABASE {QuoteName(toDatabaseName)} MODIFY(SERVICE_OBJECTIVE='{QuoteLiteral(targetAzureLevelName)}')"
             Dim sqlProcResult As ProcResult = _toAppDbService.ExecuteSqlCommand(cmdText)
             If Not sqlProcResult.Success Then
-                Return New JobHelperResult($"{"An error occurred while"} setting Azure Level: {sqlProcResult.ExtendedErrorMessage}", Nothing)
+                Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} setting Azure Level: {sqlProcResult.ExtendedErrorMessage}", Nothing)
             End If
 
             ' Records the elevation state, then re-reads Config so the message below shows the
@@ -375,11 +375,11 @@ Namespace Helpers
                 ' Connects to master on the target server with the target credentials. CREATE and
                 ' DROP DATABASE are run there, not in the user database.
                 If Not cmdAppDBService.OpenConn(_toAppDbService.DBConnection.AppDbCredentials.Server, "master", _toAppDbService.DBConnection.AppDbCredentials.UserName, _toAppDbService.DBConnection.AppDbCredentials.Password) Then
-                    Return New JobHelperResult($"{"An error occurred while"} while connecting to the master database", Nothing)
+                    Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} while connecting to the master database", Nothing)
                 End If
 
                 If Not cmdAppDBService.IsAzure Then
-                    Return New JobHelperResult($"{"An error occurred while"} creating {toServer}/{toDatabase}: Master Database is not a SQL Azure database", Nothing)
+                    Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} creating {toServer}/{toDatabase}: Master Database is not a SQL Azure database", Nothing)
                 End If
 
                 AddInfo.Invoke($"Dropping database: {toServer}/{toDatabase} ...", Nothing)
@@ -462,7 +462,7 @@ Namespace Helpers
             Dim cmdAppDBService As AppDBService = New AppDBService
             Try
                 If Not cmdAppDBService.OpenConn(_toAppDbService.DBConnection.AppDbCredentials.Server, "master", _toAppDbService.DBConnection.AppDbCredentials.UserName, _toAppDbService.DBConnection.AppDbCredentials.Password) Then
-                    Return New JobHelperResult($"{"An error occurred while"} while connecting to the master database", Nothing)
+                    Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} while connecting to the master database", Nothing)
                 End If
 
                 AddInfo.Invoke($"Dropping database: {toServer}/{toDatabase} ...", Nothing)
@@ -535,7 +535,7 @@ Namespace Helpers
 
                 result = New JobHelperResult()
             Catch ex As Exception
-                result = New JobHelperResult($"{"An error occurred while"} compressing file '{fi.FullName}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
+                result = New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} compressing file '{fi.FullName}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
             End Try
 
             Return result
@@ -550,7 +550,7 @@ Namespace Helpers
                 End If
 
             Catch ex As Exception
-                result = New JobHelperResult($"{"An error occurred while"} creating directory '{directory}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
+                result = New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} creating directory '{directory}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
                 Return result
             End Try
 
@@ -565,7 +565,7 @@ Namespace Helpers
                 ' as success.
                 File.Delete(filePath)
             Catch ex As Exception
-                result = New JobHelperResult($"{"An error occurred while"} deleting file '{filePath}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
+                result = New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} deleting file '{filePath}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
                 Return result
             End Try
 
@@ -579,7 +579,7 @@ Namespace Helpers
                 ' Throws if the destination exists, and that is turned into an error result.
                 System.IO.File.Copy(source, destination)
             Catch ex As Exception
-                result = New JobHelperResult($"{"An error occurred while"} copying file '{source}' to '{destination}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
+                result = New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} copying file '{source}' to '{destination}':{vbCrLf}{vbCrLf}{ex.Message}", Nothing)
                 Return result
             End Try
 
@@ -590,7 +590,7 @@ Namespace Helpers
         ''' Get Current Azure Level Loaded into JobHelpeResult.Information
         ''' </summary>
         Friend Function GetCurrentAzureLevel() As JobHelperResult
-            Dim errorMessage As String = $"{"An error occurred while"} getting the current Azure Level:"
+            Dim errorMessage As String = $"{AN_ERROR_OCCURRED_WHILE} getting the current Azure Level:"
 
             'SELECT DATABASEPROPERTYEX(DB_NAME(), 'Edition');
             Dim levelCacheItem As CacheItem = _toAppDbService.ExecuteSqlSelect("SELECT service_objective AS LevelName FROM sys.database_service_objectives;")

@@ -19,10 +19,10 @@ Namespace Jobs
 #Region " ManageBackups "
 
       Dim backupFileFolder As String = _jobExecution.DBScheduleJobDataRow.Field(Of String)(DAL.Silos.DBScheduleJob.Fields.BACKUPFILEFOLDER)
-      If backupFileFolder Is Nothing Then Return Result($"{"An error occurred while"} managing backups: Backup File Folder has not been set")
+      If backupFileFolder Is Nothing Then Return Result($"{AN_ERROR_OCCURRED_WHILE} managing backups: Backup File Folder has not been set")
 
       Dim backupRetentionDays As Integer? = GetParameter(Of Integer?)("BackupRetentionDays")
-      If Not backupRetentionDays.HasValue Then Return Result($"{"An error occurred while"} managing backups: BackupRetentionDays has not been set in the job's parameters")
+      If Not backupRetentionDays.HasValue Then Return Result($"{AN_ERROR_OCCURRED_WHILE} managing backups: BackupRetentionDays has not been set in the job's parameters")
 
       AddInfo($"Deleting Backup Files older than {backupRetentionDays} days from {backupFileFolder} ...", True, True)
 

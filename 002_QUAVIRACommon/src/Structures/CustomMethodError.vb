@@ -45,7 +45,7 @@ Namespace Structures
             _Message = jobExecutionResult.JobErrorMessage
             ' With a job error of "Timeout", the user sees "An error occurred while executing the
             ' local job:", two line breaks, then "Timeout".
-            _UserMessage = $"{"An error occurred while"} executing the local job:{vbCrLf}{vbCrLf}{jobExecutionResult.JobErrorMessage}"
+            _UserMessage = $"{AN_ERROR_OCCURRED_WHILE} executing the local job:{vbCrLf}{vbCrLf}{jobExecutionResult.JobErrorMessage}"
         End Sub
 
         Public Sub New(cacheItem As CacheItem, <CallerFilePath()> Optional filePath As String = Nothing, <CallerMemberName()> Optional methodName As String = Nothing)

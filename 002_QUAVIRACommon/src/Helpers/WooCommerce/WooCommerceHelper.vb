@@ -131,14 +131,14 @@ Namespace Helpers.WooCommerce
             morePages = getWCRecords.Result.Count = pageSize : pageNum += 1
             wcRecords.AddRange(getWCRecords.Result)
           Else
-            Return New JobHelperResult($"{"An error occurred while"} retrieving Tags: WooCommerce has failed to return any records within the timeout period ({timeout} ms)")
+            Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrieving Tags: WooCommerce has failed to return any records within the timeout period ({timeout} ms)")
           End If
 
         End While
       Catch ex As Exception
         ' Wait throws an AggregateException when the task faults, so the inner message is the
         ' useful one.
-        Return New JobHelperResult($"{"An error occurred while"} retrieving Tags:{vbCrLf}{vbCrLf}{If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)}")
+        Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrieving Tags:{vbCrLf}{vbCrLf}{If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)}")
       End Try
 
       If wcRecords.Count = 0 Then
@@ -198,12 +198,12 @@ Namespace Helpers.WooCommerce
             morePages = getWCRecords.Result.Count = pageSize : pageNum += 1
             wcRecords.AddRange(getWCRecords.Result)
           Else
-            Return New JobHelperResult($"{"An error occurred while"} retrieving Categories: WooCommerce has failed to return any records within the timeout period ({timeout} ms)")
+            Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrieving Categories: WooCommerce has failed to return any records within the timeout period ({timeout} ms)")
           End If
 
         End While
       Catch ex As Exception
-        Return New JobHelperResult($"{"An error occurred while"} retrieving Categories:{vbCrLf}{vbCrLf}{If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)}")
+        Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrieving Categories:{vbCrLf}{vbCrLf}{If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)}")
       End Try
 
       If wcRecords.Count = 0 Then
@@ -260,12 +260,12 @@ Namespace Helpers.WooCommerce
             morePages = getWCRecords.Result.Count = pageSize : pageNum += 1
             wcRecords.AddRange(getWCRecords.Result)
           Else
-            Return New JobHelperResult($"{"An error occurred while"} retrieving Products: WooCommerce has failed to return any records within the timeout period ({timeout} ms){vbCrLf}{vbCrLf}{getWCRecords.Exception?.Message}")
+            Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrieving Products: WooCommerce has failed to return any records within the timeout period ({timeout} ms){vbCrLf}{vbCrLf}{getWCRecords.Exception?.Message}")
           End If
 
         End While
       Catch ex As Exception
-        Return New JobHelperResult($"{"An error occurred while"} retrieving Products:{vbCrLf}{vbCrLf}{If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)}")
+        Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrieving Products:{vbCrLf}{vbCrLf}{If(ex.InnerException IsNot Nothing, ex.InnerException.Message, ex.Message)}")
       End Try
 
       If wcRecords.Count = 0 Then
@@ -356,19 +356,19 @@ Namespace Helpers.WooCommerce
             wcRecSvr = Me._wcObject.Category.Update(categoryID, wcRec).Result
           End If
         Catch ex As Exception
-          Return New JobHelperResult($"{"An error occurred while"} {action} the category:{vbCrLf}{vbCrLf}{If(TypeOf ex.InnerException Is WebException, ex.InnerException.Message, ex.Message)}")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the category:{vbCrLf}{vbCrLf}{If(TypeOf ex.InnerException Is WebException, ex.InnerException.Message, ex.Message)}")
         End Try
 
         If wcRecSvr Is Nothing Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the category: {vbCrLf}{vbCrLf}WooCommerce Category was not returned")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the category: {vbCrLf}{vbCrLf}WooCommerce Category was not returned")
         End If
 
         If isAdd AndAlso Not wcRecSvr.id.HasValue Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the category: {vbCrLf}{vbCrLf}WooCommerceCategoryID was not returned")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the category: {vbCrLf}{vbCrLf}WooCommerceCategoryID was not returned")
         End If
 
         If isUpdate AndAlso Not wcRec.id.Equals(wcRecSvr.id) Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the category: {vbCrLf}{vbCrLf}WooCommerceCategoryID does not match")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the category: {vbCrLf}{vbCrLf}WooCommerceCategoryID does not match")
         End If
 
         ' The shop may return names HTML-encoded ('&' as '&amp;'), so the returned name is decoded
@@ -445,19 +445,19 @@ Namespace Helpers.WooCommerce
             wcRecSvr = Me._wcObject.Tag.Update(tagID, wcRec).Result
           End If
         Catch ex As Exception
-          Return New JobHelperResult($"{"An error occurred while"} {action} the tag:{vbCrLf}{vbCrLf}{If(TypeOf ex.InnerException Is WebException, ex.InnerException.Message, ex.Message)}")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the tag:{vbCrLf}{vbCrLf}{If(TypeOf ex.InnerException Is WebException, ex.InnerException.Message, ex.Message)}")
         End Try
 
         If wcRecSvr Is Nothing Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the tag: {vbCrLf}{vbCrLf}WooCommerce Tag was not returned")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the tag: {vbCrLf}{vbCrLf}WooCommerce Tag was not returned")
         End If
 
         If isAdd AndAlso Not wcRecSvr.id.HasValue Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the tag: {vbCrLf}{vbCrLf}WooCommerceTagID was not returned")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the tag: {vbCrLf}{vbCrLf}WooCommerceTagID was not returned")
         End If
 
         If isUpdate AndAlso Not wcRec.id.Equals(wcRecSvr.id) Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the tag: {vbCrLf}{vbCrLf}WooCommerceTagID does not match")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the tag: {vbCrLf}{vbCrLf}WooCommerceTagID does not match")
         End If
 
         If wcRec.name <> wcRecSvr.name Then
@@ -559,19 +559,19 @@ Namespace Helpers.WooCommerce
 
           End If
         Catch ex As Exception
-          Return New JobHelperResult($"{"An error occurred while"} {action} the product:{vbCrLf}{vbCrLf}{If(TypeOf ex.InnerException Is WebException, ex.InnerException.Message, ex.Message)}")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the product:{vbCrLf}{vbCrLf}{If(TypeOf ex.InnerException Is WebException, ex.InnerException.Message, ex.Message)}")
         End Try
 
         If Not isRemove And wcRecSvr Is Nothing Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the product: {vbCrLf}{vbCrLf}WooCommerce Product was not returned")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the product: {vbCrLf}{vbCrLf}WooCommerce Product was not returned")
         End If
 
         If isAdd AndAlso Not wcRecSvr.id.HasValue Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the product: {vbCrLf}{vbCrLf}WooCommerceProductID was not returned")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the product: {vbCrLf}{vbCrLf}WooCommerceProductID was not returned")
         End If
 
         If isUpdate AndAlso Not wcRec.id.Equals(wcRecSvr.id) Then
-          Return New JobHelperResult($"{"An error occurred while"} {action} the product: {vbCrLf}{vbCrLf}WooCommerceProductID does not match")
+          Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} {action} the product: {vbCrLf}{vbCrLf}WooCommerceProductID does not match")
         End If
 
         Dim result = RENNONOR.DataLayer.WooCommerceImport_Product.Save(wcRecSvr.name, Me.GetProductText(wcRecSvr), wcRecSvr.sku, wcRecSvr.status, wcRecSvr.type, wcRecSvr.id)
@@ -669,7 +669,7 @@ Namespace Helpers.WooCommerce
           If success Then
             wcSalesOrders = getWCSalesOrders.Result
           Else
-            Return New JobHelperResult($"{"An error occurred while"} importing Sales Orders: WooCommerce has failed to return new Orders within the timeout period ({timeout} ms)")
+            Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} importing Sales Orders: WooCommerce has failed to return new Orders within the timeout period ({timeout} ms)")
           End If
 
           If Not processedFirstBatch And wcSalesOrders.Count > 0 Then
@@ -745,7 +745,7 @@ Namespace Helpers.WooCommerce
 
         End While
       Catch ex As Exception
-        Return New JobHelperResult($"{"An error occurred while"} importing Sales Orders:{vbCrLf}{vbCrLf}{ex.InnerException.Message}")
+        Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} importing Sales Orders:{vbCrLf}{vbCrLf}{ex.InnerException.Message}")
       End Try
 
       Return New JobHelperResult()
@@ -800,7 +800,7 @@ Namespace Helpers.WooCommerce
           If success Then
             wcSalesOrders = getWCSalesOrders.Result
           Else
-            Return New JobHelperResult($"{"An error occurred while"} retrying Sales Order Import: WooCommerce has failed to return new Orders within the timeout period ({timeout} ms)")
+            Return New JobHelperResult($"{AN_ERROR_OCCURRED_WHILE} retrying Sales Order Import: WooCommerce has failed to return new Orders within the timeout period ({timeout} ms)")
           End If
 
           If Not processedFirstBatch And wcSalesOrders.Count > 0 Then
