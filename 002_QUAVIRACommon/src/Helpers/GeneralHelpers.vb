@@ -237,12 +237,11 @@ Public Module UiMessages
 End Module
 
 ''' <summary>
-''' The scheduled-job definitions that screens queue for immediate execution
-''' (Enums.DBScheduleJobDef holds the same numbers).
+''' The scheduled-job definitions that screens queue for immediate execution.
 ''' </summary>
 Public Enum DBScheduleType
-    WooCommerceFullSync = 173
-    WooCommerceFullSyncPreview = 175
+    WooCommerceFullSync = DBScheduleJobDef.CustomWooCommerceExportFullSync
+    WooCommerceFullSyncPreview = DBScheduleJobDef.CustomWooCommerceExportFullSyncPreview
 End Enum
 
 ''' <summary>
