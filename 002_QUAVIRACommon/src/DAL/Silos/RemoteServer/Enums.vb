@@ -6,10 +6,10 @@ Namespace DAL.Silos.RemoteServer
 	Public Module Enums
 
 		''' <summary>
-		''' WebAPI is the security web service's row (Constants.Enums.RemoteServer.SecurityWebService).
+		''' WebAPI is the security web service's row.
 		''' </summary>
 		Public Enum RemoteServerType
-			WebAPI = 6
+			WebAPI = Constants.Enums.RemoteServer.SecurityWebService
 		End Enum
 
 	End Module
