@@ -63,7 +63,7 @@ Namespace Helpers
 
     Public Sub New(Optional remoteServerID As Integer? = Nothing, Optional remoteServerCacheItem As DAL.Framework.CacheItem = Nothing)
       ' A missing server ID falls back to remote server record 1.
-      _emailRemoteServerID = If(remoteServerID, 1)
+      _emailRemoteServerID = If(remoteServerID, DAL.Constants.Enums.RemoteServer.MainEmail)
       _emailRemoteServerCacheItem = remoteServerCacheItem
     End Sub
 

@@ -59,7 +59,7 @@ Public Class JobManager
     End If
     ' RemoteServer record 1 is reloaded on every call, before any check on the job record, because
     ' CompleteJob needs it to finish the run even when the job lookup failed.
-    _remoteServerCacheItem = RENNONOR.DataLayer.RemoteServer.Get(1, Nothing)
+    _remoteServerCacheItem = RENNONOR.DataLayer.RemoteServer.Get(DAL.Constants.Enums.RemoteServer.MainEmail, Nothing)
 
     ' The remote server is checked first, so a remote server failure hides any problem with the
     ' job record and only the first failing condition sets the message.

@@ -162,7 +162,7 @@ Public Class SQLTimeoutAlert
 			bodyText.AppendLine(_azureLevelText)
 		End If
 
-		Dim email As New EmailHelper(1, Nothing) With {
+		Dim email As New EmailHelper(DAL.Constants.Enums.RemoteServer.MainEmail, Nothing) With {
 			.Subject = _timeoutAlertFullText,
 			.Body = bodyText.ToString
 		}
@@ -182,7 +182,7 @@ Public Class SQLTimeoutAlert
 			bodyText.AppendLine($"<p><b><font size=""3"" color=""{colourHashCode}"">{_azureLevelText}</font></b></p>")
 		End If
 
-		Dim email As New EmailHelper(1, Nothing) With {
+		Dim email As New EmailHelper(DAL.Constants.Enums.RemoteServer.MainEmail, Nothing) With {
 			.Subject = _timeoutAlertFullText,
 			.Body = bodyText.ToString()
 		}
