@@ -140,178 +140,178 @@ Public Class JobManager
           ' A null OPERATIONSUBTYPEID or JOBID matches no Case and lands in the matching Case
           ' Else, leaving oJob as Nothing.
           Select Case .Field(Of Integer?)(DBScheduleJob.Fields.OPERATIONSUBTYPEID)
-            Case 30
+            Case DAL.Constants.Enums.DBOperationSubType.BackupDatabase
               oJob = New BakBackup(oJobExecution)
-            Case 33
+            Case DAL.Constants.Enums.DBOperationSubType.ManageBackups
               oJob = New ManageBackups(oJobExecution)
-            Case 45
+            Case DAL.Constants.Enums.DBOperationSubType.SecurityRefresh
               oJob = New SecurityRefresh(oJobExecution)
-            Case 57
+            Case DAL.Constants.Enums.DBOperationSubType.SQLTimeoutAlert
               oJob = New SQLTimeoutAlert(oJobExecution)
-            Case 54
+            Case DAL.Constants.Enums.DBOperationSubType.ExecProc
               ' Each job class appears under three JOBIDs, one per database copy, so a new or
               ' renumbered job must be added to every group or it falls through to Case Else.
               Select Case .Field(Of Integer?)(DBScheduleJob.Fields.JOBID)
-                Case 1626
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcAddressDeleteOrphansjhzx0qn7udWW
                   oJob = New Address_DeleteOrphans(oJobExecution)
-                Case 1008
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcBondedStockSaleSummaryPopulatejhzx0qn7udWW
                   oJob = New BondedStockSaleSummary_Populate(oJobExecution)
-                Case 1622
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcBrokingBondedStockCalcStockQtyjhzx0qn7udWW
                   oJob = New BrokingBondedStock_CalcStockQty(oJobExecution)
-                Case 1624
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcClientCalcBalancejhzx0qn7udWW
                   oJob = New Client_CalcBalance(oJobExecution)
-                Case 1628
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcClientPriceDaysSinceLastSalejhzx0qn7udWW
                   oJob = New ClientPrice_DaysSinceLastSale(oJobExecution)
-                Case 2259
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcDBUserDeleteIsNotVerifiedjhzx0qn7udWW
                   oJob = New DBUser_DeleteIsNotVerified(oJobExecution)
-                Case 1612
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcErrorLogOvernightjhzx0qn7udWW
                   oJob = New ErrorLog_Overnight(oJobExecution)
-                Case 850
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcErrorLogRetryjhzx0qn7udWW
                   oJob = New ErrorLog_Retry(oJobExecution)
-                Case 1614
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcEventLogOvernightjhzx0qn7udWW
                   oJob = New EventLog_Overnight(oJobExecution)
-                Case 1616
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcLoginSessionOvernightjhzx0qn7udWW
                   oJob = New LoginSession_Overnight(oJobExecution)
-                Case 1000
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcMovementCalcIsCurrentjhzx0qn7udWW
                   oJob = New Movement_CalcIsCurrent(oJobExecution)
-                Case 2187
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcMovementPopulateCurrentStockjhzx0qn7udWW
                   oJob = New Movement_PopulateCurrentStock(oJobExecution)
-                Case 1949
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcOvernightjhzx0qn7udWW
                   oJob = New Overnight(oJobExecution)
-                Case 1618
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcProductCalcAvgCostPricejhzx0qn7udWW
                   oJob = New Product_CalcAvgCostPrice(oJobExecution)
-                Case 994
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcProductLocationPopulatejhzx0qn7udWW
                   oJob = New ProductLocation_Populate(oJobExecution)
-                Case 367
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcRefreshIndexesjhzx0qn7udWW
                   oJob = New RefreshIndexes(oJobExecution)
-                Case 1620
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcSalesOrderLineTotalPopulatejhzx0qn7udWW
                   oJob = New SalesOrderLineTotal_Populate(oJobExecution)
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                 ' Supplement to cover the scenario where the JobID for the newly
                 ' cloned database is different to the live database.
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-                Case 2001
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcAddressDeleteOrphansWWQA
                   oJob = New Address_DeleteOrphans(oJobExecution)
-                Case 1992
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcBondedStockSaleSummaryPopulateWWQA
                   oJob = New BondedStockSaleSummary_Populate(oJobExecution)
-                Case 1999
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcBrokingBondedStockCalcStockQtyWWQA
                   oJob = New BrokingBondedStock_CalcStockQty(oJobExecution)
-                Case 2000
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcClientCalcBalanceWWQA
                   oJob = New Client_CalcBalance(oJobExecution)
-                Case 2002
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcClientPriceDaysSinceLastSaleWWQA
                   oJob = New ClientPrice_DaysSinceLastSale(oJobExecution)
-                Case 2261
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcDBUserDeleteIsNotVerifiedWWQA
                   oJob = New DBUser_DeleteIsNotVerified(oJobExecution)
-                Case 1994
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcErrorLogOvernightWWQA
                   oJob = New ErrorLog_Overnight(oJobExecution)
-                Case 1988
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcErrorLogRetryWWQA
                   oJob = New ErrorLog_Retry(oJobExecution)
-                Case 1995
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcEventLogOvernightWWQA
                   oJob = New EventLog_Overnight(oJobExecution)
-                Case 1996
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcLoginSessionOvernightWWQA
                   oJob = New LoginSession_Overnight(oJobExecution)
-                Case 1991
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcMovementCalcIsCurrentWWQA
                   oJob = New Movement_CalcIsCurrent(oJobExecution)
-                Case 2189
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcMovementPopulateCurrentStockWWQA
                   oJob = New Movement_PopulateCurrentStock(oJobExecution)
-                Case 2024
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcOvernightWWQA
                   oJob = New Overnight(oJobExecution)
-                Case 1997
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcProductCalcAvgCostPriceWWQA
                   oJob = New Product_CalcAvgCostPrice(oJobExecution)
-                Case 1990
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcProductLocationPopulateWWQA
                   oJob = New ProductLocation_Populate(oJobExecution)
-                Case 1983
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcRefreshIndexesWWQA
                   oJob = New RefreshIndexes(oJobExecution)
-                Case 1998
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcSalesOrderLineTotalPopulateWWQA
                   oJob = New SalesOrderLineTotal_Populate(oJobExecution)
-                Case 1835
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcAddressDeleteOrphansWWTEST
                   oJob = New Address_DeleteOrphans(oJobExecution)
-                Case 1723
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcBondedStockSaleSummaryPopulateWWTEST
                   oJob = New BondedStockSaleSummary_Populate(oJobExecution)
-                Case 1833
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcBrokingBondedStockCalcStockQtyWWTEST
                   oJob = New BrokingBondedStock_CalcStockQty(oJobExecution)
-                Case 1834
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcClientCalcBalanceWWTEST
                   oJob = New Client_CalcBalance(oJobExecution)
-                Case 1836
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcClientPriceDaysSinceLastSaleWWTEST
                   oJob = New ClientPrice_DaysSinceLastSale(oJobExecution)
-                Case 2260
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcDBUserDeleteIsNotVerifiedWWTEST
                   oJob = New DBUser_DeleteIsNotVerified(oJobExecution)
-                Case 1828
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcErrorLogOvernightWWTEST
                   oJob = New ErrorLog_Overnight(oJobExecution)
-                Case 1715
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcErrorLogRetryWWTEST
                   oJob = New ErrorLog_Retry(oJobExecution)
-                Case 1829
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcEventLogOvernightWWTEST
                   oJob = New EventLog_Overnight(oJobExecution)
-                Case 1830
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcLoginSessionOvernightWWTEST
                   oJob = New LoginSession_Overnight(oJobExecution)
-                Case 959
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcMovementCalcIsCurrentWWTEST
                   oJob = New Movement_CalcIsCurrent(oJobExecution)
-                Case 2188
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcMovementPopulateCurrentStockWWTEST
                   oJob = New Movement_PopulateCurrentStock(oJobExecution)
-                Case 1950
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcOvernightWWTEST
                   oJob = New Overnight(oJobExecution)
-                Case 1831
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcProductCalcAvgCostPriceWWTEST
                   oJob = New Product_CalcAvgCostPrice(oJobExecution)
-                Case 1722
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcProductLocationPopulateWWTEST
                   oJob = New ProductLocation_Populate(oJobExecution)
-                Case 1710
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcRefreshIndexesWWTEST
                   oJob = New RefreshIndexes(oJobExecution)
-                Case 1832
+                Case DAL.Constants.Enums.DBScheduleJob.ExecProcSalesOrderLineTotalPopulateWWTEST
                   oJob = New SalesOrderLineTotal_Populate(oJobExecution)
                 Case Else
                   oJobExecution.JobExecutionResult.Result = DAL.Constants.Enums.EventStatus.AbortedWithCriticalError
                   oJobExecution.JobExecutionResult.JobErrorMessage = String.Format("The Exec Proc Job '{0}' was not recognised by the Job Manager", _
                    .Field(Of String)(DBScheduleJob.Fields.JOBNAME))
               End Select
-            Case 27
+            Case DAL.Constants.Enums.DBOperationSubType.Custom
               ' As with the exec proc jobs, each accounting or shop job has one JOBID per database
               ' copy and all of them must stay in step.
               Select Case .Field(Of Integer?)(DBScheduleJob.Fields.JOBID)
-                Case 967
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageExportjhzx0qn7udWW
                   oJob = New SageExport(oJobExecution)
-                Case 963
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageImportjhzx0qn7udWW
                   oJob = New SageImport(oJobExecution)
-                Case 970
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageQuickSyncjhzx0qn7udWW
                   oJob = New SageQuickSync(oJobExecution)
-                Case 1028
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportjhzx0qn7udWW
                   oJob = New WooCommerceExport(oJobExecution)
-                Case 1240
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportFullSyncjhzx0qn7udWW
                   oJob = New WooCommerceExportFullSync(oJobExecution)
-                Case 1241
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportFullSyncPreviewjhzx0qn7udWW
                   oJob = New WooCommerceExportFullSyncPreview(oJobExecution)
-                Case 1134
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceSalesOrderImportjhzx0qn7udWW
                   oJob = New WooCommerceSalesOrderImport(oJobExecution)
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                 ' Supplement to cover the scenario where the JobID for the newly
                 ' cloned database is different to the live database.
                 '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-                Case 1970
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageExportWWQA
                   oJob = New SageExport(oJobExecution)
-                Case 1969
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageImportWWQA
                   oJob = New SageImport(oJobExecution)
-                Case 1971
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageQuickSyncWWQA
                   oJob = New SageQuickSync(oJobExecution)
-                Case 1973
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportWWQA
                   oJob = New WooCommerceExport(oJobExecution)
-                Case 1975
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportFullSyncWWQA
                   oJob = New WooCommerceExportFullSync(oJobExecution)
-                Case 1976
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportFullSyncPreviewWWQA
                   oJob = New WooCommerceExportFullSyncPreview(oJobExecution)
-                Case 1974
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceSalesOrderImportWWQA
                   oJob = New WooCommerceSalesOrderImport(oJobExecution)
-                Case 966
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageExportWWTEST
                   oJob = New SageExport(oJobExecution)
-                Case 964
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageImportWWTEST
                   oJob = New SageImport(oJobExecution)
-                Case 969
+                Case DAL.Constants.Enums.DBScheduleJob.CustomSageQuickSyncWWTEST
                   oJob = New SageQuickSync(oJobExecution)
-                Case 1026
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportWWTEST
                   oJob = New WooCommerceExport(oJobExecution)
-                Case 1238
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportFullSyncWWTEST
                   oJob = New WooCommerceExportFullSync(oJobExecution)
-                Case 1239
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceExportFullSyncPreviewWWTEST
                   oJob = New WooCommerceExportFullSyncPreview(oJobExecution)
-                Case 1133
+                Case DAL.Constants.Enums.DBScheduleJob.CustomWooCommerceSalesOrderImportWWTEST
                   oJob = New WooCommerceSalesOrderImport(oJobExecution)
                 Case Else
                   oJobExecution.JobExecutionResult.Result = DAL.Constants.Enums.EventStatus.AbortedWithCriticalError
