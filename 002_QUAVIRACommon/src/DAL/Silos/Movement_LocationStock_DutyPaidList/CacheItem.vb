@@ -228,7 +228,7 @@ Public Class CacheItem
         'only filter if the cache clear indcates one of our key fields and we have masterdata
         If (Me.LinqParameters IsNot Nothing AndAlso Me.LinqParameters.Count > 0) Then
 
-            '#14893 changed to maintain original row order, to preserve the latest record being at the start of the table
+            'Maintains the original row order, to preserve the latest record being at the start of the table
             Dim FilteredRows As IEnumerable(Of DataRow) = Nothing
             Try
                 ' ToList runs the query inside this Try, so errors from row.Field are wrapped.
