@@ -74,7 +74,7 @@ Public Class SQLTimeoutAlert
 							If jobHelperResult.IsCriticalError Then
 								Return Failure(jobHelperResult, Nothing)
 							Else
-								Dim azureLevel As String = CType(jobHelperResult.Information, String)
+								Dim azureLevel As String = jobHelperResult.Information
 								' The current level counts as elevated only when its name equals
 								' the configured elevated level name.
 								isAlreadyElevated = azureLevel = elevatedAzureLevelName

@@ -78,7 +78,7 @@ Namespace DAL.Silos.Movement_SaleStockReturn
 
                     ' Attached before the command runs so that messages the procedure raises are
                     ' collected.
-                    AddHandler CType(cmd.Connection, System.Data.SqlClient.SqlConnection).InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
                     ' No exception is passed on success. SqlException and other errors go to
@@ -94,7 +94,7 @@ Namespace DAL.Silos.Movement_SaleStockReturn
                     ' returned.
                     procResult.Information = _infoMessage
                     ' Detached so the SqlConnection no longer calls back into this instance.
-                    If Not cmd.Connection Is Nothing Then RemoveHandler CType(cmd.Connection, System.Data.SqlClient.SqlConnection).InfoMessage, AddressOf Proc_InfoMessage
+                    If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' Runs after success and failure alike, so cached lists are dropped whenever
                     ' the process was attempted.

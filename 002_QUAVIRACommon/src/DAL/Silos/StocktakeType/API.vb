@@ -77,7 +77,7 @@ Public Class API
 
 					sqlDataAdaptor.SelectCommand = queryCommand
 					queryTable.BeginLoadData()
-					CType(sqlDataAdaptor, System.Data.Common.DbDataAdapter).Fill(queryTable)
+					sqlDataAdaptor.Fill(queryTable)
 					queryTable.EndLoadData()
 
 					Dim rowsCount As Integer = queryTable.Rows.Count

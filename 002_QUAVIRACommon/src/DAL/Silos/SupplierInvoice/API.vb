@@ -61,8 +61,8 @@ Namespace DAL.Silos.SupplierInvoice
                     Else
                         'not max rows so we have all the records
                         'just need to apply linq to get the subset we want
-                        If DirectCast(ExactMatch(i.DateFrom, DateFrom), Boolean) Then
-                            If DirectCast(ExactMatch(i.DateTo, DateTo), Boolean) Then
+                        If ExactMatch(i.DateFrom, DateFrom) Then
+                            If ExactMatch(i.DateTo, DateTo) Then
                                 ' ApplyLinq takes no dates or search text, so these must match the
                                 ' cached item exactly. VB string equality treats Nothing and an
                                 ' empty string as equal.
@@ -71,9 +71,9 @@ Namespace DAL.Silos.SupplierInvoice
                                     ' currency, so ApplyLinq can narrow it to any requested one.
                                     ' An item cached with a CurrencyID serves only a matching
                                     ' request. The same rule applies to InvoiceID and SupplierID.
-                                    If i.CurrencyID Is Nothing OrElse Not i.CurrencyID Is Nothing AndAlso DirectCast(ExactMatch(i.CurrencyID, CurrencyID), Boolean) Then
-                                        If i.InvoiceID Is Nothing OrElse Not i.InvoiceID Is Nothing AndAlso DirectCast(ExactMatch(i.InvoiceID, InvoiceID), Boolean) Then
-                                            If i.SupplierID Is Nothing OrElse Not i.SupplierID Is Nothing AndAlso DirectCast(ExactMatch(i.SupplierID, SupplierID), Boolean) Then
+                                    If i.CurrencyID Is Nothing OrElse Not i.CurrencyID Is Nothing AndAlso ExactMatch(i.CurrencyID, CurrencyID) Then
+                                        If i.InvoiceID Is Nothing OrElse Not i.InvoiceID Is Nothing AndAlso ExactMatch(i.InvoiceID, InvoiceID) Then
+                                            If i.SupplierID Is Nothing OrElse Not i.SupplierID Is Nothing AndAlso ExactMatch(i.SupplierID, SupplierID) Then
                                                 result = i
                                                 Exit For
 

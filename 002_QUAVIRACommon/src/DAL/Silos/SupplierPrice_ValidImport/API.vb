@@ -127,17 +127,17 @@ Public Class API
 
                     ' Reached only after a successful fill, so a failed query never leaves an
                     ' entry in the cache.
-                    ci.Finalise(errors, CType(th, Long))
+                    ci.Finalise(errors, th)
 
                 Catch ex As SqlException
 
                     ' SQL errors go in their own Finalise argument, separate from other
                     ' exceptions.
-                    ci.Finalise(errors, CType(th, Long), , , ex)
+                    ci.Finalise(errors, th, , , ex)
 
                 Catch ex As Exception
 
-                    ci.Finalise(errors, CType(th, Long), , ex, , False)
+                    ci.Finalise(errors, th, , ex, , False)
 
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
