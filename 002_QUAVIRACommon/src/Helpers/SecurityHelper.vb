@@ -117,7 +117,7 @@ Namespace Helpers
                 If sqlServerUserList Is Nothing Then
                     Dim itemSQLServerList = RENNONOR.DataLayer.DBUser_SQLServerList.Get()
                     If Not itemSQLServerList.Success Then Return New JobHelperResult(itemSQLServerList.ExtendedErrorMessage)
-                    sqlServerUserList = (From x In itemSQLServerList.Data Select CStr(x.Field(Of String)(Silos.DBUser_SQLServerList.Fields.USERNAME)).ToLower()).ToList()
+                    sqlServerUserList = (From x In itemSQLServerList.Data Select x.Field(Of String)(Silos.DBUser_SQLServerList.Fields.USERNAME).ToLower()).ToList()
                 End If
 
                 AddInfo("Clearing inactive Logins ...", True)

@@ -66,7 +66,7 @@ Namespace DAL.Silos.PickList
 
                 'Check if an identical call has already been made and is cached. If so, use it.
                 '-----------------------------------------------------------------------------
-                For Each item In (From cacheEntry In CacheItemList Order By CDate(cacheEntry.ExpiryDateTime) Descending)
+                For Each item In (From cacheEntry In CacheItemList Order By cacheEntry.ExpiryDateTime Descending)
                     If item.IsMaxRows Then 'Can service any call for these parameters regardless of if rows are maxed
                         If GeneralHelpers.ExactMatch(item.PickListID, PickListID) Then
                             itemCache = item

@@ -280,24 +280,24 @@ Namespace DAL.Silos.Product_FlagList
                     filteredQuery = From row As DataRow In Me.MasterData Where _
                            (If(result.ColourID.HasValue = False, True, If(result.ColourID Is Nothing, False, row.Field(Of Integer?)(Fields.COLOURID) = result.ColourID))) And _
                            (If(result.ExciseCodeID.HasValue = False, True, If(result.ExciseCodeID Is Nothing, False, row.Field(Of Integer?)(Fields.EXCISECODEID) = result.ExciseCodeID))) And _
-                           (If(result.HasStock = False, True, If(result.HasStock = False, False, CBool(row.Field(Of Boolean)(Fields.HASSTOCK))))) And _
-                           (If(result.IsActive = False, True, If(result.IsActive = False, False, CBool(row.Field(Of Boolean)(Fields.ISACTIVE))))) And _
-                           (If(result.IsAgency = False, True, If(result.IsAgency = False, False, CBool(row.Field(Of Boolean)(Fields.ISAGENCY))))) And _
-                           (If(result.IsAgencyOrVindies = False, True, If(result.IsAgencyOrVindies = False, False, CBool(row.Field(Of Boolean)(Fields.ISAGENCYORVINDIES))))) And _
-                           (If(result.IsBiodynamic = False, True, If(result.IsBiodynamic = False, False, CBool(row.Field(Of Boolean)(Fields.ISBIODYNAMIC))))) And _
-                           (If(result.IsFineWine = False, True, If(result.IsFineWine = False, False, CBool(row.Field(Of Boolean)(Fields.ISFINEWINE))))) And _
-                           (If(result.IsNotAgencyAndNotVindies = False, True, If(result.IsNotAgencyAndNotVindies = False, False, CBool(row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES))))) And _
-                           (If(result.IsNotSelection = False, True, If(result.IsNotSelection = False, False, CBool(row.Field(Of Boolean)(Fields.ISNOTSELECTION))))) And _
-                           (If(result.IsOrganic = False, True, If(result.IsOrganic = False, False, CBool(row.Field(Of Boolean)(Fields.ISORGANIC))))) And _
-                           (If(result.IsPending = False, True, If(result.IsPending = False, False, CBool(row.Field(Of Boolean)(Fields.ISPENDING))))) And _
-                           (If(result.IsSparkling = False, True, If(result.IsSparkling = False, False, CBool(row.Field(Of Boolean)(Fields.ISSPARKLING))))) And _
-                           (If(result.IsVegan = False, True, If(result.IsVegan = False, False, CBool(row.Field(Of Boolean)(Fields.ISVEGAN))))) And _
-                           (If(result.IsVegetarian = False, True, If(result.IsVegetarian = False, False, CBool(row.Field(Of Boolean)(Fields.ISVEGETARIAN))))) And _
-                           (If(result.IsVindies = False, True, If(result.IsVindies = False, False, CBool(row.Field(Of Boolean)(Fields.ISVINDIES))))) And _
-                           (If(result.IsWebAlways = False, True, If(result.IsWebAlways = False, False, CBool(row.Field(Of Boolean)(Fields.ISWEBALWAYS))))) And _
-                           (If(result.IsWebBonded = False, True, If(result.IsWebBonded = False, False, CBool(row.Field(Of Boolean)(Fields.ISWEBBONDED))))) And _
-                           (If(result.IsWebDutyPaid = False, True, If(result.IsWebDutyPaid = False, False, CBool(row.Field(Of Boolean)(Fields.ISWEBDUTYPAID))))) And _
-                           (If(result.IsWebIfStock = False, True, If(result.IsWebIfStock = False, False, CBool(row.Field(Of Boolean)(Fields.ISWEBIFSTOCK))))) And _
+                           (If(result.HasStock = False, True, If(result.HasStock = False, False, row.Field(Of Boolean)(Fields.HASSTOCK)))) And _
+                           (If(result.IsActive = False, True, If(result.IsActive = False, False, row.Field(Of Boolean)(Fields.ISACTIVE)))) And _
+                           (If(result.IsAgency = False, True, If(result.IsAgency = False, False, row.Field(Of Boolean)(Fields.ISAGENCY)))) And _
+                           (If(result.IsAgencyOrVindies = False, True, If(result.IsAgencyOrVindies = False, False, row.Field(Of Boolean)(Fields.ISAGENCYORVINDIES)))) And _
+                           (If(result.IsBiodynamic = False, True, If(result.IsBiodynamic = False, False, row.Field(Of Boolean)(Fields.ISBIODYNAMIC)))) And _
+                           (If(result.IsFineWine = False, True, If(result.IsFineWine = False, False, row.Field(Of Boolean)(Fields.ISFINEWINE)))) And _
+                           (If(result.IsNotAgencyAndNotVindies = False, True, If(result.IsNotAgencyAndNotVindies = False, False, row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES)))) And _
+                           (If(result.IsNotSelection = False, True, If(result.IsNotSelection = False, False, row.Field(Of Boolean)(Fields.ISNOTSELECTION)))) And _
+                           (If(result.IsOrganic = False, True, If(result.IsOrganic = False, False, row.Field(Of Boolean)(Fields.ISORGANIC)))) And _
+                           (If(result.IsPending = False, True, If(result.IsPending = False, False, row.Field(Of Boolean)(Fields.ISPENDING)))) And _
+                           (If(result.IsSparkling = False, True, If(result.IsSparkling = False, False, row.Field(Of Boolean)(Fields.ISSPARKLING)))) And _
+                           (If(result.IsVegan = False, True, If(result.IsVegan = False, False, row.Field(Of Boolean)(Fields.ISVEGAN)))) And _
+                           (If(result.IsVegetarian = False, True, If(result.IsVegetarian = False, False, row.Field(Of Boolean)(Fields.ISVEGETARIAN)))) And _
+                           (If(result.IsVindies = False, True, If(result.IsVindies = False, False, row.Field(Of Boolean)(Fields.ISVINDIES)))) And _
+                           (If(result.IsWebAlways = False, True, If(result.IsWebAlways = False, False, row.Field(Of Boolean)(Fields.ISWEBALWAYS)))) And _
+                           (If(result.IsWebBonded = False, True, If(result.IsWebBonded = False, False, row.Field(Of Boolean)(Fields.ISWEBBONDED)))) And _
+                           (If(result.IsWebDutyPaid = False, True, If(result.IsWebDutyPaid = False, False, row.Field(Of Boolean)(Fields.ISWEBDUTYPAID)))) And _
+                           (If(result.IsWebIfStock = False, True, If(result.IsWebIfStock = False, False, row.Field(Of Boolean)(Fields.ISWEBIFSTOCK)))) And _
                            (If(result.ProducerID.HasValue = False, True, If(result.ProducerID Is Nothing, False, row.Field(Of Integer?)(Fields.PRODUCERID) = result.ProducerID))) And _
                            (If(result.ProductCategoryID.HasValue = False, True, If(result.ProductCategoryID Is Nothing, False, row.Field(Of Integer?)(Fields.PRODUCTCATEGORYID) = result.ProductCategoryID))) And _
                            (If(result.ProductSubCategoryID.HasValue = False, True, If(result.ProductSubCategoryID Is Nothing, False, row.Field(Of Integer?)(Fields.PRODUCTSUBCATEGORYID) = result.ProductSubCategoryID))) And _
