@@ -1066,9 +1066,7 @@ Namespace Helpers.WooCommerce
       End While
 
       ' Decoded last, so encoded and plain text from either side compare equal.
-      Dim retVal As String = WebUtility.HtmlDecode(textValue)
-
-      Return retVal
+      Return WebUtility.HtmlDecode(textValue)
 
     End Function
 

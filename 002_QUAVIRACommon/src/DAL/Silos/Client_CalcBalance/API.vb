@@ -21,8 +21,7 @@ Namespace DAL.Silos.Client_CalcBalance
             Get
                 ' True when at least one cached item has this ID, so a duplicated ID also gives
                 ' True.
-                Dim result As Boolean = CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
-                Return result
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Any()
             End Get
         End Property
 

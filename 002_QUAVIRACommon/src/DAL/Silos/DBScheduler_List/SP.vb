@@ -134,8 +134,7 @@ Namespace DAL.Silos.DBScheduler_List
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
             Get
-                Dim _SQLParameters = New List(Of SqlClient.SqlParameter)
-                Return _SQLParameters
+                Return New List(Of SqlClient.SqlParameter)
             End Get
         End Property
         Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)

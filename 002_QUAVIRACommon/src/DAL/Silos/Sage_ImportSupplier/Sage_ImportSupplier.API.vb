@@ -26,8 +26,7 @@ Namespace DAL.Silos.Sage_ImportSupplier
         ''' </summary>
         Default Public ReadOnly Property CacheExists(ByVal id As Long) As Boolean
             Get
-                Dim exists As Boolean = (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
-                Return exists
+                Return (From item In Me.CacheItemList Where item.CacheItemID = id).Any()
             End Get
         End Property
 #End Region

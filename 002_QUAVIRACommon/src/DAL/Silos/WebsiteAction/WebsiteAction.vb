@@ -181,9 +181,7 @@ Namespace DAL.Silos.WebsiteAction
 
       Get
 
-        Dim pars = New List(Of SqlParameter)
-
-        Return pars
+        Return New List(Of SqlParameter)
 
       End Get
 
