@@ -12,8 +12,6 @@ Public Class CacheExpiry
  ''' data needs its own Clear here.
  ''' </summary>
  Public Shared Sub ExpireSaveRelatedCache()
-  ' The With expression is evaluated once, so every .DataLayer below goes through the same RENNONOR
-  ' reference for the whole sub.
 
    QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientPriceGroup.CacheItemList.Clear( )
    QUAVIRA.Common.Helpers.RENNONOR.DataLayer.ClientPriceGroupPrice.CacheItemList.Clear( )
