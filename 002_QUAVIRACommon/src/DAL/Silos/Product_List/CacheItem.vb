@@ -227,28 +227,28 @@ Namespace DAL.Silos.Product_List
 					dL = From row In MasterData _
 						 Where If(oItem.ColourID.HasValue, oItem.ColourID.HasValue AndAlso row.Field(Of Integer?)(Fields.COLOURID) = oItem.ColourID, True) _
 						 AndAlso If(oItem.ExciseCodeID.HasValue, oItem.ExciseCodeID.HasValue AndAlso row.Field(Of Integer?)(Fields.EXCISECODEID) = oItem.ExciseCodeID, True) _
-						 AndAlso If(oItem.IsActive, CType(row.Field(Of Boolean)(Fields.ISACTIVE), Boolean), True) _
-						 AndAlso If(oItem.IsBiodynamic, CType(row.Field(Of Boolean)(Fields.ISBIODYNAMIC), Boolean), True) _
-						 AndAlso If(oItem.IsFineWine, CType(row.Field(Of Boolean)(Fields.ISFINEWINE), Boolean), True) _
-						 AndAlso If(oItem.IsOrganic, CType(row.Field(Of Boolean)(Fields.ISORGANIC), Boolean), True) _
-						 AndAlso If(oItem.IsSparkling, CType(row.Field(Of Boolean)(Fields.ISSPARKLING), Boolean), True) _
+						 AndAlso If(oItem.IsActive, row.Field(Of Boolean)(Fields.ISACTIVE), True) _
+						 AndAlso If(oItem.IsBiodynamic, row.Field(Of Boolean)(Fields.ISBIODYNAMIC), True) _
+						 AndAlso If(oItem.IsFineWine, row.Field(Of Boolean)(Fields.ISFINEWINE), True) _
+						 AndAlso If(oItem.IsOrganic, row.Field(Of Boolean)(Fields.ISORGANIC), True) _
+						 AndAlso If(oItem.IsSparkling, row.Field(Of Boolean)(Fields.ISSPARKLING), True) _
 						 AndAlso If(oItem.ProducerID.HasValue, oItem.ProducerID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCERID) = oItem.ProducerID, True) _
 						 AndAlso If(oItem.ProductCategoryID.HasValue, oItem.ProductCategoryID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCTCATEGORYID) = oItem.ProductCategoryID, True) _
 						 AndAlso If(oItem.ProductSubCategoryID.HasValue, oItem.ProductSubCategoryID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCTSUBCATEGORYID) = oItem.ProductSubCategoryID, True) _
 						 AndAlso If(oItem.ProductTypeID.HasValue, oItem.ProductTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = oItem.ProductTypeID, True) _
 						 AndAlso If(oItem.Vintage.HasValue, oItem.Vintage.HasValue AndAlso row.Field(Of Integer?)(Fields.VINTAGE) = oItem.Vintage, True) _
-						 AndAlso If(oItem.IsAgency, CType(row.Field(Of Boolean)(Fields.ISAGENCY), Boolean), True) _
-						 AndAlso If(oItem.IsPending, CType(row.Field(Of Boolean)(Fields.ISPENDING), Boolean), True) _
-						 AndAlso If(oItem.IsVegan, CType(row.Field(Of Boolean)(Fields.ISVEGAN), Boolean), True) _
-						 AndAlso If(oItem.IsVegetarian, CType(row.Field(Of Boolean)(Fields.ISVEGETARIAN), Boolean), True) _
-						 AndAlso If(oItem.IsVindies, CType(row.Field(Of Boolean)(Fields.ISVINDIES), Boolean), True) _
-						 AndAlso If(oItem.IsWebAlways, CType(row.Field(Of Boolean)(Fields.ISWEBALWAYS), Boolean), True) _
-						 AndAlso If(oItem.IsWebIfStock, CType(row.Field(Of Boolean)(Fields.ISWEBIFSTOCK), Boolean), True) _
-						 AndAlso If(oItem.IsAgencyOrVindies, CType(row.Field(Of Boolean)(Fields.ISAGENCYORVINDIES), Boolean), True) _
-						 AndAlso If(oItem.IsNotAgencyAndNotVindies, CType(row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES), Boolean), True) _
-						 AndAlso If(oItem.IsWebBonded, CType(row.Field(Of Boolean)(Fields.ISWEBBONDED), Boolean), True) _
-						 AndAlso If(oItem.IsWebDutyPaid, CType(row.Field(Of Boolean)(Fields.ISWEBDUTYPAID), Boolean), True) _
-						 AndAlso If(oItem.IsUserProduct, CType(row.Field(Of Boolean)(Fields.ISUSERPRODUCT), Boolean), True) _
+						 AndAlso If(oItem.IsAgency, row.Field(Of Boolean)(Fields.ISAGENCY), True) _
+						 AndAlso If(oItem.IsPending, row.Field(Of Boolean)(Fields.ISPENDING), True) _
+						 AndAlso If(oItem.IsVegan, row.Field(Of Boolean)(Fields.ISVEGAN), True) _
+						 AndAlso If(oItem.IsVegetarian, row.Field(Of Boolean)(Fields.ISVEGETARIAN), True) _
+						 AndAlso If(oItem.IsVindies, row.Field(Of Boolean)(Fields.ISVINDIES), True) _
+						 AndAlso If(oItem.IsWebAlways, row.Field(Of Boolean)(Fields.ISWEBALWAYS), True) _
+						 AndAlso If(oItem.IsWebIfStock, row.Field(Of Boolean)(Fields.ISWEBIFSTOCK), True) _
+						 AndAlso If(oItem.IsAgencyOrVindies, row.Field(Of Boolean)(Fields.ISAGENCYORVINDIES), True) _
+						 AndAlso If(oItem.IsNotAgencyAndNotVindies, row.Field(Of Boolean)(Fields.ISNOTAGENCYANDNOTVINDIES), True) _
+						 AndAlso If(oItem.IsWebBonded, row.Field(Of Boolean)(Fields.ISWEBBONDED), True) _
+						 AndAlso If(oItem.IsWebDutyPaid, row.Field(Of Boolean)(Fields.ISWEBDUTYPAID), True) _
+						 AndAlso If(oItem.IsUserProduct, row.Field(Of Boolean)(Fields.ISUSERPRODUCT), True) _
 						 Select row
 					dL = dL.ToList()
 				Catch ex As Exception

@@ -76,11 +76,11 @@ Public Class CacheItem
                 ' ToList runs the query inside this Try.
                 dataRows = From row In Me.MasterData
                            Where (fcCacheItem.ClientID Is Nothing OrElse
-                                 (fcCacheItem.ClientID IsNot Nothing AndAlso (CType(row.Field(Of Integer?)(Fields.CLIENTID), Integer?) = fcCacheItem.ClientID))) AndAlso
+                                 (fcCacheItem.ClientID IsNot Nothing AndAlso (row.Field(Of Integer?)(Fields.CLIENTID) = fcCacheItem.ClientID))) AndAlso
                                  (fcCacheItem.SalesOrderLineID Is Nothing OrElse
-                                 (fcCacheItem.SalesOrderLineID IsNot Nothing AndAlso (CType(row.Field(Of Integer?)(Fields.SALESORDERLINEID), Integer?) = fcCacheItem.SalesOrderLineID))) AndAlso
+                                 (fcCacheItem.SalesOrderLineID IsNot Nothing AndAlso (row.Field(Of Integer?)(Fields.SALESORDERLINEID) = fcCacheItem.SalesOrderLineID))) AndAlso
                                  (fcCacheItem.StockTypeID Is Nothing OrElse
-                                 (fcCacheItem.StockTypeID IsNot Nothing AndAlso (CType(row.Field(Of Integer?)(Fields.STOCKTYPEID), Integer?) = fcCacheItem.StockTypeID)))
+                                 (fcCacheItem.StockTypeID IsNot Nothing AndAlso (row.Field(Of Integer?)(Fields.STOCKTYPEID) = fcCacheItem.StockTypeID)))
                            Select row
                 dataRows = dataRows.ToList()
             Catch ex As Exception
