@@ -96,7 +96,7 @@ Namespace Helpers
                     dacService.ExportBacpac(bacpacFile, $"{snapshotDatabaseName}")
 
                 Catch ex As DacServicesException
-                    Return New JobHelperResult(String.Format("{0} performing the BACPAC Export: @{1}{2}{3}{4}", "An error occurred while", RENNONOR.LocalDateTime, vbCrLf, vbCrLf, ex.Message & If(ex.InnerException Is Nothing, "", vbCrLf & vbCrLf & ex.InnerException.Message)), Nothing)
+                    Return New JobHelperResult(String.Format("{0} performing the BACPAC Export: @{1}{2}{3}{4}", AN_ERROR_OCCURRED_WHILE, RENNONOR.LocalDateTime, vbCrLf, vbCrLf, ex.Message & If(ex.InnerException Is Nothing, "", vbCrLf & vbCrLf & ex.InnerException.Message)), Nothing)
                 End Try
 
                 ' The export always writes the fixed name {DB}.bacpac, and that file stays in the
@@ -124,7 +124,7 @@ Namespace Helpers
                         End If
                     End If
                 Else
-                    Return New JobHelperResult(String.Format("{0} performing the BACPAC Export: File '{1}' does not exist", "An error occurred while", bacpacFile), Nothing)
+                    Return New JobHelperResult(String.Format("{0} performing the BACPAC Export: File '{1}' does not exist", AN_ERROR_OCCURRED_WHILE, bacpacFile), Nothing)
                 End If
 
                 Return New JobHelperResult()

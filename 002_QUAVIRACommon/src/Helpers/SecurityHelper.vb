@@ -737,14 +737,14 @@ Namespace Helpers
                     Dim response As HttpResponseMessage = httpClient.SendAsync(request).Result
                     If Not response.IsSuccessStatusCode Then
                         Dim responseJson As String = response.Content.ReadAsStringAsync().Result
-                        If String.IsNullOrEmpty(responseJson) Then Return New JobHelperResult(String.Format("{0} verifying your login: {1}", "An error occurred while", response.ReasonPhrase))
+                        If String.IsNullOrEmpty(responseJson) Then Return New JobHelperResult(String.Format("{0} verifying your login: {1}", AN_ERROR_OCCURRED_WHILE, response.ReasonPhrase))
                         Dim result As ErrorResult = JsonConvert.DeserializeObject(Of ErrorResult)(responseJson)
                         Return New JobHelperResult(result.ErrorMessage)
                     End If
                     Return New JobHelperResult()
                 End Using
             Catch ex As Exception
-                Return New JobHelperResult(String.Format("{0} requesting an Authenticator App Setup Email: {1}", "An error occurred while", ex.Message))
+                Return New JobHelperResult(String.Format("{0} requesting an Authenticator App Setup Email: {1}", AN_ERROR_OCCURRED_WHILE, ex.Message))
             End Try
         End Function
 
@@ -763,14 +763,14 @@ Namespace Helpers
                     Dim response As HttpResponseMessage = httpClient.SendAsync(request).Result
                     If Not response.IsSuccessStatusCode Then
                         Dim responseJson As String = response.Content.ReadAsStringAsync().Result
-                        If String.IsNullOrEmpty(responseJson) Then Return New JobHelperResult(String.Format("{0} verifying your login: {1}", "An error occurred while", response.ReasonPhrase))
+                        If String.IsNullOrEmpty(responseJson) Then Return New JobHelperResult(String.Format("{0} verifying your login: {1}", AN_ERROR_OCCURRED_WHILE, response.ReasonPhrase))
                         Dim result As ErrorResult = JsonConvert.DeserializeObject(Of ErrorResult)(responseJson)
                         Return New JobHelperResult(result.ErrorMessage)
                     End If
                     Return New JobHelperResult()
                 End Using
             Catch ex As Exception
-                Return New JobHelperResult(String.Format("{0} requesting an Access Code: {1}", "An error occurred while", ex.Message))
+                Return New JobHelperResult(String.Format("{0} requesting an Access Code: {1}", AN_ERROR_OCCURRED_WHILE, ex.Message))
             End Try
         End Function
 
@@ -783,7 +783,7 @@ Namespace Helpers
         Public Shared Function GetTwoFactorSetup(dbUserID As Integer?) As TwoFactorSetupInfo
             Dim twoFactorSecretKey As String = GetTwoFactorSecretKey(dbUserID)
             If twoFactorSecretKey Is Nothing Then
-                Return New TwoFactorSetupInfo() With {.ErrorMessage = String.Format("{0} retrieving Two Factor Authentication Setup Code: Two Factor Secret Key is not configured", "An error occurred while")}
+                Return New TwoFactorSetupInfo() With {.ErrorMessage = String.Format("{0} retrieving Two Factor Authentication Setup Code: Two Factor Secret Key is not configured", AN_ERROR_OCCURRED_WHILE)}
             End If
 
             Dim itemDBUser = RENNONOR.DataLayer.DBUser.Get(dbUserID)
@@ -797,7 +797,7 @@ Namespace Helpers
             ' False tells the library the secret key is not Base32, so it encodes the raw text
             ' itself. 3 is the QR pixels per module.
             Dim setupCode As Google.Authenticator.SetupCode = twoFactorAuthenticator.GenerateSetupCode(accountTitleNoSpaces, itemDBUser.Data.Rows(0).Field(Of String)(Silos.DBUser.Fields.COMPOSITEUSERNAME), twoFactorSecretKey, False, 3)
-            If setupCode Is Nothing Then Return New TwoFactorSetupInfo() With {.ErrorMessage = String.Format("{0} retrieving Two Factor Authentication Setup Code", "An error occurred while")}
+            If setupCode Is Nothing Then Return New TwoFactorSetupInfo() With {.ErrorMessage = String.Format("{0} retrieving Two Factor Authentication Setup Code", AN_ERROR_OCCURRED_WHILE)}
 
             ' QrCodeSetupImageUrl is a PNG data URI. Stripping this exact prefix leaves Base64
             ' that decodes to the attachment bytes. Any other prefix makes FromBase64String throw
@@ -877,7 +877,7 @@ Namespace Helpers
         Public Shared Function SendEmail_TwoFactorAuthenicatorApp(dbUserID As Integer?) As JobHelperResult
             ' Sends the QR code and manual key for the authenticator app, then marks the email as
             ' sent.
-            Dim genericErrorMessage As String = $"{ "An error occurred while" } requesting a Two Factor Authenticator App setup email"
+            Dim genericErrorMessage As String = $"{ AN_ERROR_OCCURRED_WHILE } requesting a Two Factor Authenticator App setup email"
             Dim userErrorMessage As String = "Your Two Factor Authenticator App setup email could not be sent"
 
             'Get User Details
@@ -928,7 +928,7 @@ Namespace Helpers
         Public Shared Function SendEmail_TwoFactorAccessCodeRequest(dbUserID As Integer?) As JobHelperResult
             ' The procedure runs before the user row is read, so the TWOFACTORACCESSCODE read
             ' below reflects what it wrote.
-            Dim genericErrorMessage = $"{ "An error occurred while" } requesting an access code"
+            Dim genericErrorMessage = $"{ AN_ERROR_OCCURRED_WHILE } requesting an access code"
             Dim userErrorMessage = "Your access code could not be sent"
 
             'Get Two Factor Acesss Code Email Settings

@@ -130,7 +130,7 @@ Public Class JobManager
         If Not oJobExecution.SaveEventLog Then
           oJobExecution.JobExecutionResult.Result = DAL.Constants.Enums.EventStatus.AbortedWithCriticalError
           oJobExecution.JobExecutionResult.JobErrorMessage = String.Format("{0} creating the Event Log record for JobID = {1}", _
-           "An error occurred while", .Field(Of Integer?)(DBScheduleJob.Fields.JOBID))
+           AN_ERROR_OCCURRED_WHILE, .Field(Of Integer?)(DBScheduleJob.Fields.JOBID))
         Else
 
         ' The Try covers only creating and running the job, so errors in the lookups and the event
@@ -334,7 +334,7 @@ Public Class JobManager
           ' always receives a result and CompleteJob is still reached.
           oJobExecution.JobExecutionResult.Result = DAL.Constants.Enums.EventStatus.AbortedWithCriticalError
           oJobExecution.JobExecutionResult.JobErrorMessage = String.Format("{0} executing the Job:{1}{2}{3}", _
-           "An error occurred while", vbNewLine, vbNewLine, ex.Message)
+           AN_ERROR_OCCURRED_WHILE, vbNewLine, vbNewLine, ex.Message)
         Finally
           ' Clear the DB access objects that get set up to be used by the job
           ' to avoid data leaking between jobs & datasets.

@@ -93,12 +93,12 @@ Public Class SageHelper
         ' Only a null name counts as unconfigured. An empty name passes this check and then fails
         ' the host comparison below.
         If (SageServerName Is Nothing) Then
-            Return New Structures.JobHelperResult(String.Format("{0} validating the Local Machine: Sage Scheduler has not been configured", "An error occurred while"), Nothing, Nothing, Nothing, Nothing)
+            Return New Structures.JobHelperResult(String.Format("{0} validating the Local Machine: Sage Scheduler has not been configured", AN_ERROR_OCCURRED_WHILE), Nothing, Nothing, Nothing, Nothing)
         End If
 
         ' Case-insensitive, so "sageserver" and "SAGESERVER" match.
         If ((Net.Dns.GetHostName()).ToUpper <> SageServerName.ToUpper()) Then
-            Return New Structures.JobHelperResult(String.Format("{0} validating the Local Machine: This Scheduler is not configured as the Sage Server", "An error occurred while"), Nothing, Nothing, Nothing, Nothing)
+            Return New Structures.JobHelperResult(String.Format("{0} validating the Local Machine: This Scheduler is not configured as the Sage Server", AN_ERROR_OCCURRED_WHILE), Nothing, Nothing, Nothing, Nothing)
         End If
 
         Return New Structures.JobHelperResult(Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -759,12 +759,12 @@ Public Class SageHelper
             If (Not checkRowCountResult.Success) Then
                 Return New Structures.JobHelperResult(checkRowCountResult.ExtendedErrorMessage, Nothing, Nothing, Nothing, Nothing)
             ElseIf (Helpers.GeneralHelpers.IsEmpty(checkRowCountResult.Data)) OrElse (checkRowCountResult.Data.Rows(0).Field(Of Int32)("RowCount") <> Data.Rows.Count) Then
-                Return New Structures.JobHelperResult(String.Format("{0} performing Bulk Copy: No data has been inserted", "An error occurred while"), Nothing, Nothing, Nothing, Nothing)
+                Return New Structures.JobHelperResult(String.Format("{0} performing Bulk Copy: No data has been inserted", AN_ERROR_OCCURRED_WHILE), Nothing, Nothing, Nothing, Nothing)
             End If
 
         Catch ex As Exception
 
-            Return New Structures.JobHelperResult(String.Format("{0} performing Bulk Copy:{1}{2}{3}", "An error occurred while", vbNewLine, vbNewLine, ex.Message), Nothing, Nothing, Nothing, Nothing)
+            Return New Structures.JobHelperResult(String.Format("{0} performing Bulk Copy:{1}{2}{3}", AN_ERROR_OCCURRED_WHILE, vbNewLine, vbNewLine, ex.Message), Nothing, Nothing, Nothing, Nothing)
 
         End Try
 
