@@ -610,9 +610,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' Each flag is True when the matching ID is Nothing. The arguments go client first,
             ' then supplier.
-            Dim State As New State(.ClientID Is Nothing, .SupplierID Is Nothing)
-
-            Return State
+            Return New State(.ClientID Is Nothing, .SupplierID Is Nothing)
         End With
 
     End Function

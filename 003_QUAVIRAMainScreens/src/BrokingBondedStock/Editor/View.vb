@@ -186,8 +186,7 @@ Public Class View
         columns(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .Padding = New Padding(0, 10, 0, 0), .WidthSizeType = SizeType.Absolute, .Width = 100})
 
         ' This is a plain Panel, not a LayoutPanel; CreateScreen nests it in the content cell.
-        Dim Screen = New CloudStreet.WinForms.Layout.Panels.Panel(columns)
-        Return Screen
+        Return New CloudStreet.WinForms.Layout.Panels.Panel(columns)
 
     End Function
 

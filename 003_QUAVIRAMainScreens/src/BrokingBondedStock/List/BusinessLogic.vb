@@ -518,9 +518,7 @@ Public Class BusinessLogic
 		With _cfg.Fields
 
 			' There is no grid data when there is no cache item or its data is empty.
-			Dim state As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-			Return state
+			Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
 		End With
 	End Function
 

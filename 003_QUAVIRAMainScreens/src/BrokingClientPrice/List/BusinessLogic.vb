@@ -1023,9 +1023,7 @@ Public Class BusinessLogic
         Dim Fields As Fields = _cfg.Fields
         ' The state has no grid data when nothing is cached or the cached data is empty. This
         ' disables the export.
-        Dim State As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-        Return State
+        Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
     End Function
     Sub RefreshState()
         Try

@@ -479,9 +479,7 @@ Public Class BusinessLogic
     End With
 
     ' HasNoGridData is true when there is no cache item, or when the cache item holds no rows.
-    Dim State As New State(Grid_DATA.CacheItem Is Nothing OrElse Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-    Return State
+    Return New State(Grid_DATA.CacheItem Is Nothing OrElse Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
   End Function
 
   Public Sub RefreshState()

@@ -292,9 +292,7 @@ Public Class BusinessLogic
             Dim Add As Boolean = .CurrentStockID.HasValue = False
             Dim Edit As Boolean = .CurrentStockID.HasValue = True
 
-            Dim o As New State(Add, Edit)
-
-            Return o
+            Return New State(Add, Edit)
 
 
         End With

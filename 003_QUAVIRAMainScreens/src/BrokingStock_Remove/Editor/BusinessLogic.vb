@@ -124,8 +124,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             Dim Add As Boolean = .CurrentStockID.HasValue = False
             Dim Edit As Boolean = .CurrentStockID.HasValue = True
-            Dim o As New State(Add, Edit)
-            Return o
+            Return New State(Add, Edit)
         End With
     End Function
     Public Sub RefreshState()

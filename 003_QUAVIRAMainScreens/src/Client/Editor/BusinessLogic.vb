@@ -429,8 +429,7 @@ Public Class BusinessLogic
           With _cfg.Fields
                ' The first two values are always opposites. A record without a ClientID is treated
                ' as new.
-               Dim newState As New State(Not .ClientID.HasValue, .ClientID.HasValue, .SalesOrderID.HasValue)
-               Return newState
+               Return New State(Not .ClientID.HasValue, .ClientID.HasValue, .SalesOrderID.HasValue)
           End With
      End Function
 

@@ -422,8 +422,7 @@ Namespace Client.List
         Protected Function GetState() As State
             With cfg.Fields
                 ' No cache item and an empty cache item both count as having no grid data.
-                Dim state As New State((Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data)))
-                Return state
+                Return New State((Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data)))
             End With
         End Function
 

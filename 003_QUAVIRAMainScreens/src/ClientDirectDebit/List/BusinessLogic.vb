@@ -458,9 +458,7 @@ Public Class BusinessLogic
   ''' </summary>
   Protected Function GetState() As State
     With _cfg.Fields
-      Dim state As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-      Return state
+      Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
     End With
   End Function
 

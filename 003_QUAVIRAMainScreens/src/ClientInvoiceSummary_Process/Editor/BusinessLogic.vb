@@ -219,8 +219,7 @@ Namespace ClientInvoiceSummary_Process.Editor
             With _cfg.Fields
                 ' The arguments are: no summary ID yet, has a summary ID, has a sent date, and the
                 ' summary box is not checked.
-                Dim state As New State(Not .ClientInvoiceSummaryID.HasValue, .ClientInvoiceSummaryID.HasValue, .SentDateTime.HasValue, Common.Helpers.GeneralHelpers.ExactMatch(.IsPrintEmailInvoiceSummaryCheckBox.IsChecked, False))
-                Return state
+                Return New State(Not .ClientInvoiceSummaryID.HasValue, .ClientInvoiceSummaryID.HasValue, .SentDateTime.HasValue, Common.Helpers.GeneralHelpers.ExactMatch(.IsPrintEmailInvoiceSummaryCheckBox.IsChecked, False))
             End With
         End Function
 

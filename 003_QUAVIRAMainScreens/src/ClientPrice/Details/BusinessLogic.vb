@@ -1304,8 +1304,7 @@ Public Class BusinessLogic
     With _cfg.Fields
       ' The first flag is true only when both grid caches are cleared, which every filter edit
       ' does. The second flag is true when the client grid cache is cleared or holds no rows.
-      Dim state As New State(ClientPriceGrid_DATA.CacheItem Is Nothing AndAlso ClientPrice_InternalGrid_DATA.CacheItem Is Nothing, ClientPriceGrid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(ClientPriceGrid_DATA.CacheItem.Data))
-      Return state
+      Return New State(ClientPriceGrid_DATA.CacheItem Is Nothing AndAlso ClientPrice_InternalGrid_DATA.CacheItem Is Nothing, ClientPriceGrid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(ClientPriceGrid_DATA.CacheItem.Data))
     End With
   End Function
 

@@ -123,9 +123,7 @@ Public Class View
 		sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
 		sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
-		Dim panel = New Panel(sections, Nothing, Nothing)
-
-		Return panel
+		Return New Panel(sections, Nothing, Nothing)
 	End Function
 End Class
 End Namespace

@@ -617,8 +617,7 @@ Namespace ClientPriceGroupPrice.Details
 		Protected Function GetState() As State
 			With _cfg.Fields
 				'There is no grid data when nothing has been retrieved or the retrieved data is empty
-				Dim result As New State(Grid_DATA.CacheItem Is Nothing OrElse Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-				Return result
+				Return New State(Grid_DATA.CacheItem Is Nothing OrElse Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
 			End With 'config
 		End Function
 

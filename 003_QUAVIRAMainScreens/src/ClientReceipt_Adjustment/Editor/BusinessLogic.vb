@@ -214,8 +214,7 @@ Public Class BusinessLogic
   Protected Function GetState() As State
     With _cfg.Fields
       ' Exactly one of the two flags is set, depending on whether a ClientReceiptID exists.
-      Dim state As New State(Not .ClientReceiptID.HasValue, .ClientReceiptID.HasValue)
-      Return state
+      Return New State(Not .ClientReceiptID.HasValue, .ClientReceiptID.HasValue)
     End With
   End Function
 

@@ -592,8 +592,7 @@ Public Class BusinessLogic
     Protected Function GetState() As State
         With _cfg.Fields
             ' The state reports no data when there is no cache item or its data is empty.
-            Dim state As State = New State(Grid_DATA.CacheItem Is Nothing OrElse IsEmpty(Grid_DATA.CacheItem.Data))
-            Return state
+            Return New State(Grid_DATA.CacheItem Is Nothing OrElse IsEmpty(Grid_DATA.CacheItem.Data))
         End With
     End Function
 

@@ -411,8 +411,7 @@ Public Class BusinessLogic
         With Me._cfg.Fields
             ' Both flags come only from whether ClientID has a value, so they are always
             ' opposites.
-            Dim State As New State(Not .ClientID.HasValue, .ClientID.HasValue)
-            Return State
+            Return New State(Not .ClientID.HasValue, .ClientID.HasValue)
         End With
     End Function
     Public Sub RefreshState()

@@ -466,9 +466,7 @@ Namespace ClientStatement.Details
             ' cell on the screen.
             lstMainViewSections(0).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Report = _cfg.Fields.ClientStatementReport_TabReport}}})
 
-            Dim pnl As New Panel(lstMainViewSections)
-
-            Return pnl
+            Return New Panel(lstMainViewSections)
         End Function
 
     End Class

@@ -186,9 +186,7 @@ Namespace ClientStatement.Editor
       With _cfg.Fields
         ' Add before a statement exists, Edit once ClientStatementID is set. Exactly one of them
         ' is True.
-        Dim toReturn As New State(Not .ClientStatementID.HasValue, .ClientStatementID.HasValue)
-
-        Return toReturn
+        Return New State(Not .ClientStatementID.HasValue, .ClientStatementID.HasValue)
       End With
     End Function
 

@@ -687,9 +687,7 @@ Namespace ClientStatement.List
                 ' The state is built from one fact only: whether the grid cache is empty. The
                 ' filter handlers, FilterButton_Click and ClearFilterButton_Click all set the
                 ' cache to Nothing.
-                Dim newState As New State(Grid_DATA.CacheItem Is Nothing)
-
-                Return newState
+                Return New State(Grid_DATA.CacheItem Is Nothing)
             End With
         End Function
 

@@ -40,10 +40,7 @@ Namespace ClientStatement_Process.Editor
 
       ' Header and content are both nested in the panel tagged SCREEN_PANEL, which is what the
       ' caller receives.
-      Dim MainPanel = New CloudStreet.WinForms.Layout.Panels.LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
-
-
-      Return MainPanel
+      Return New CloudStreet.WinForms.Layout.Panels.LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 
@@ -76,8 +73,7 @@ Namespace ClientStatement_Process.Editor
       sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New CloudStreet.WinForms.Layout.Views.ViewCell With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
       sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New CloudStreet.WinForms.Layout.Views.ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
-      Dim ReturnPanel = New CloudStreet.WinForms.Layout.Panels.Panel(sections)
-      Return ReturnPanel
+      Return New CloudStreet.WinForms.Layout.Panels.Panel(sections)
 
     End Function
 

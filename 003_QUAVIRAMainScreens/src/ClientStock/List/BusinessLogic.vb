@@ -1529,9 +1529,7 @@ Namespace ClientStock.List
     Protected Function GetState() As State
       With _cfg.Fields
         ' No grid data means either no cache item or an empty result, and both disable export.
-        Dim rv As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-        Return rv
+        Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
       End With
     End Function
 

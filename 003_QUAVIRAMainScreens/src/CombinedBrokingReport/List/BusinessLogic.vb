@@ -406,8 +406,7 @@ Namespace CombinedBrokingReport.List
         Protected Function GetState() As State
             With _cfg.Fields
                 ' A missing cache and an empty result both count as no grid data.
-                Dim newState As New State(Grid_DATA.CacheItem Is Nothing OrElse Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-                Return newState
+                Return New State(Grid_DATA.CacheItem Is Nothing OrElse Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
             End With
         End Function
 

@@ -536,8 +536,7 @@ Namespace Config.Editor
 
                 ' The first argument is True only when there is no ConfigID and the second only
                 ' when there is one, so exactly one of them holds.
-                Dim state = New State(Not .ConfigID.HasValue, .ConfigID.HasValue)
-                Return state
+                Return New State(Not .ConfigID.HasValue, .ConfigID.HasValue)
 
             End With
 

@@ -743,8 +743,7 @@ Public Class BusinessLogic
         Dim f As Fields = _cfg.Fields
         ' Both flags are True when neither filter is set, and at most one is False because
         ' choosing one filter clears the other.
-        Dim newState As New State(f.ClientID Is Nothing, f.SupplierID Is Nothing)
-        Return newState
+        Return New State(f.ClientID Is Nothing, f.SupplierID Is Nothing)
     End Function
 
     Public Sub RefreshState()

@@ -244,8 +244,7 @@ Namespace DBUserPassword.Editor
         Protected Function GetState() As State
             With _cfg.Fields
                 ' A user with no DBUserID counts as new.
-                Dim newState As New State(IsNew:=Not .DBUserID.HasValue, IsNotNew:=.DBUserID.HasValue)
-                Return newState
+                Return New State(IsNew:=Not .DBUserID.HasValue, IsNotNew:=.DBUserID.HasValue)
             End With
         End Function
 

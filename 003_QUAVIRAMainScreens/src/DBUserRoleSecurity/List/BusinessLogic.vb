@@ -300,8 +300,7 @@ Namespace DBUserRoleSecurity.List
         Protected Function GetState() As State
             With _cfg.Fields
                 ' Both a missing cache and a cache with empty data count as no data.
-                Dim newState As New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-                Return newState
+                Return New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
             End With
         End Function
 

@@ -171,8 +171,7 @@ Namespace DBUser_CurrentLocation.Editor
       With _cfg.Fields
         ' Add is true when there is no DBUserID and Edit when there is one, so exactly one of them
         ' is set.
-        Dim currentState As New State(Not .DBUserID.HasValue, .DBUserID.HasValue)
-        Return currentState
+        Return New State(Not .DBUserID.HasValue, .DBUserID.HasValue)
       End With
 
     End Function

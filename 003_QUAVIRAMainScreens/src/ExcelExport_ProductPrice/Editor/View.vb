@@ -144,8 +144,7 @@ Namespace ExcelExport_ProductPrice.Editor
 				.Padding = New Padding(0, 10, 0, 0)
 			})
 
-			Dim pnlMain As New Panel(viewSections, Nothing, Nothing)
-			Return pnlMain
+			Return New Panel(viewSections, Nothing, Nothing)
 		End Function
 
 	#End Region

@@ -146,8 +146,7 @@ Public Class View
                                 .Width = 100,
                                 .Padding = New Padding(0, 10, 0, 0)
                                 })
-        Dim o As New Panel(viewSections)
-        Return o
+        Return New Panel(viewSections)
     End Function
 
 End Class

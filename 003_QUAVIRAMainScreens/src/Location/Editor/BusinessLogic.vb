@@ -365,8 +365,7 @@ Namespace Location.Editor
 
         Protected Function GetState() As State
             With _cfg.Fields
-                Dim state As New State(Not .LocationID.HasValue, .LocationID.HasValue)
-                Return state
+                Return New State(Not .LocationID.HasValue, .LocationID.HasValue)
             End With
         End Function
 

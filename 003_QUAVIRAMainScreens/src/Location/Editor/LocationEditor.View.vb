@@ -348,9 +348,7 @@ Namespace Location.Editor
 				  .Padding = New Padding(0, 10, 0, 0)
 			  })
 
-			Dim _panel = New CloudStreet.WinForms.Layout.Panels.Panel(_sections)
-
-			Return _panel
+			Return New CloudStreet.WinForms.Layout.Panels.Panel(_sections)
 
 		End Function
 

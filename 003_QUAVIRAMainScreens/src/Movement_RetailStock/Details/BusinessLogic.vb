@@ -1431,9 +1431,7 @@ Namespace Movement_RetailStock.Details
                 Dim GridRow = (Grid_DATA.CacheItem Is Nothing) AndAlso (CategorisedGrid_DATA.CacheItem Is Nothing)
 
 
-                Dim newState = New State(GridRow)
-
-                Return newState
+                Return New State(GridRow)
 
             End With
         End Function

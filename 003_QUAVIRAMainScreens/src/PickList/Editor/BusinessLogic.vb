@@ -263,9 +263,7 @@ Public Class BusinessLogic
 
             ' The two flags are always opposite: no PickListID means Add, and an existing one
             ' means Edit.
-            Dim s As New State(Not .PickListID.HasValue, .PickListID.HasValue)
-
-            Return s
+            Return New State(Not .PickListID.HasValue, .PickListID.HasValue)
 
         End With
     End Function

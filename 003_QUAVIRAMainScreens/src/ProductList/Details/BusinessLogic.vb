@@ -1245,8 +1245,7 @@ Namespace ProductList.Details
         ' The first argument is true when both grids' cached data has been dropped, which every
         ' filter change does until Filter is pressed again. The second compares the user-product
         ' checkbox with False using ExactMatch.
-        Dim result As New State(Grid_DATA.CacheItem Is Nothing AndAlso Product_LabelGrid_DATA.CacheItem Is Nothing, GeneralHelpers.ExactMatch(.IsUserProductFilterCheckBox.IsChecked, False))
-        Return result
+        Return New State(Grid_DATA.CacheItem Is Nothing AndAlso Product_LabelGrid_DATA.CacheItem Is Nothing, GeneralHelpers.ExactMatch(.IsUserProductFilterCheckBox.IsChecked, False))
       End With
     End Function
 

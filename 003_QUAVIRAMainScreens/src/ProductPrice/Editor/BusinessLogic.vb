@@ -225,8 +225,7 @@ Namespace ProductPrice.Editor
 		Protected Function GetState() As State
 			With _cfg.Fields
 				' Add and Edit are always opposites. Having no ProductPriceID means a new record.
-				Dim state As State = New State(Add:=Not .ProductPriceID.HasValue, Edit:=.ProductPriceID.HasValue)
-				Return state
+				Return New State(Add:=Not .ProductPriceID.HasValue, Edit:=.ProductPriceID.HasValue)
 			End With
 		End Function
 

@@ -87,9 +87,7 @@ Namespace Product_Flag.List
             ' The content cell holds the whole tab dock, not the grid panel.
             s(1).ViewColumns(2).AddViewRow(New CloudStreet.WinForms.Layout.Views.ViewRow With {.ViewCells = New List(Of CloudStreet.WinForms.Layout.Views.ViewCell) From {New CloudStreet.WinForms.Layout.Views.ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
-            Dim r As New CloudStreet.WinForms.Layout.Panels.LayoutPanel(s) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
-
-            Return r
+            Return New CloudStreet.WinForms.Layout.Panels.LayoutPanel(s) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
 
         End Function
 
@@ -119,9 +117,7 @@ Namespace Product_Flag.List
 
             ' With AutoScroll on, AutoScrollMinSize is the size below which scroll bars appear.
             ' Under 935 by 240 px the grid and buttons are scrolled rather than squeezed further.
-            Dim r As New CloudStreet.WinForms.Layout.Panels.Panel(s) With {.AutoScrollMinSize = New Size(935, 240), .AutoScroll = True}
-
-            Return r
+            Return New CloudStreet.WinForms.Layout.Panels.Panel(s) With {.AutoScrollMinSize = New Size(935, 240), .AutoScroll = True}
         End Function
         ''' <summary>
         ''' Builds the scrolling list of filter controls that sits in the sidebar's FILTER_PANEL
@@ -225,9 +221,7 @@ Namespace Product_Flag.List
             ' The fixed rows above total 1529 px: 13 text, dropdown or date filters at 64 px each
             ' (832 px) and 17 checkbox filters at 41 px each (697 px). The section adds 20 px of
             ' top padding on top of that.
-            Dim r As New CloudStreet.WinForms.Layout.Panels.Panel(s, 1535)
-
-            Return r
+            Return New CloudStreet.WinForms.Layout.Panels.Panel(s, 1535)
         End Function
     End Class
 End Namespace

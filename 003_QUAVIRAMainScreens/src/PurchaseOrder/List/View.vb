@@ -261,9 +261,7 @@ Public Class View
         })
 
         ' The sections are fully built before the LayoutPanel is made from them.
-        Dim tmp = New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
-
-        Return tmp
+        Return New LayoutPanel(sections) With {.Id = CloudStreet.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
     ''' <summary>

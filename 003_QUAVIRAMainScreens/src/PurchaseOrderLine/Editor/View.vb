@@ -557,9 +557,7 @@ Public Class View
         .Padding = New Padding(0, 10, 0, 0)}
             )
 
-    Dim portalPanel = New Panels.Panel(myView)
-
-    Return portalPanel
+    Return New Panels.Panel(myView)
 
   End Function
 

@@ -215,8 +215,7 @@ Namespace PurchaseOrderLine_StockReturn.Editor
             With _cfg.Fields
                 ' Arguments in order: no line ID, has line ID, no return location, not bonded.
                 ' Only a StockTypeID that exactly matches 3 counts as bonded.
-                Dim state As New State(Not .PurchaseOrderLineID.HasValue, .PurchaseOrderLineID.HasValue, Not .ReturnStockLocationIDComboBox.SelectedValue.HasValue, Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.StockTypeID, New Integer?(3)))
-                Return state
+                Return New State(Not .PurchaseOrderLineID.HasValue, .PurchaseOrderLineID.HasValue, Not .ReturnStockLocationIDComboBox.SelectedValue.HasValue, Not QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.StockTypeID, New Integer?(3)))
             End With
         End Function
 

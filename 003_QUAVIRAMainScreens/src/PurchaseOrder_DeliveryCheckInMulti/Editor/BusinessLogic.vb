@@ -229,9 +229,7 @@ Public Class BusinessLogic
     Protected Function GetState() As State
 
         With _cfg.Fields
-            Dim retVal As State = New State(Add:=Not .PurchaseOrderID.HasValue, Edit:=.PurchaseOrderID.HasValue)
-
-            Return retVal
+            Return New State(Add:=Not .PurchaseOrderID.HasValue, Edit:=.PurchaseOrderID.HasValue)
         End With
 
     End Function

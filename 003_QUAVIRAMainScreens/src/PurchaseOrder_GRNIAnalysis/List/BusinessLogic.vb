@@ -369,9 +369,7 @@ Namespace PurchaseOrder_GRNIAnalysis.List
 			With _cfg.Fields
 				' There is no grid data when nothing is cached yet or the cached data is empty,
 				' which is the case after any filter change.
-				Dim state As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-				Return state
+				Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
 			End With
 		End Function
 

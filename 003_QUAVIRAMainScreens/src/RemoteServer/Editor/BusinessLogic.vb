@@ -404,8 +404,7 @@ Public Class BusinessLogic
     Protected Function GetState() As State
 
         With _cfg.Fields
-            Dim state As State = New State(Not (.RemoteServerID).HasValue, (.RemoteServerID).HasValue)
-            Return state
+            Return New State(Not (.RemoteServerID).HasValue, (.RemoteServerID).HasValue)
         End With
 
     End Function

@@ -161,9 +161,7 @@ Namespace SalesOrder.Details
            })
 
       ' No AutoScrollMinSize or AutoScroll is set here, unlike the dispatch and history panels.
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -190,9 +188,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -219,9 +215,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -248,9 +242,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -277,9 +269,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -306,9 +296,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
     ''' <summary>
@@ -335,9 +323,7 @@ Namespace SalesOrder.Details
              }
            })
 
-      Dim x As New Panels.Panel(views)
-
-      Return x
+      Return New Panels.Panel(views)
     End Function
 
   End Class

@@ -538,9 +538,7 @@ Public Class View
                                        .Padding = New Padding(0, 10, 0, 0)
                               })
 
-        Dim panel As New CloudStreet.WinForms.Layout.Panels.Panel(sections)
-
-        Return panel
+        Return New CloudStreet.WinForms.Layout.Panels.Panel(sections)
     End Function
 End Class
 

@@ -448,9 +448,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
         .Padding = New Padding(0, 10, 0, 0)
           })
 
-      Dim mainPanel As New CloudStreet.WinForms.Layout.Panels.Panel(viewSections)
-
-      Return mainPanel
+      Return New CloudStreet.WinForms.Layout.Panels.Panel(viewSections)
 
     End Function
 

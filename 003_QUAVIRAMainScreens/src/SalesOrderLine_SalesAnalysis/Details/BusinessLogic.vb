@@ -2136,8 +2136,7 @@ Namespace SalesOrderLine_SalesAnalysis.Details
                 Dim hasDatasetError = Grid_DATA.CacheItem Is Nothing AndAlso SalesAnalysis_EmailAddressGrid_DATA.CacheItem Is Nothing
 
                 ' Instantiate the state
-                Dim eState = New State(hasDatasetError)
-                Return eState
+                Return New State(hasDatasetError)
 
             End With
         End Function

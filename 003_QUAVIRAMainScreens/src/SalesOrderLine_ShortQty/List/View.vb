@@ -98,9 +98,7 @@ Namespace SalesOrderLine_ShortQty.List
 
             ' With AutoScroll on, an area smaller than 935 by 200 scrolls rather than squeezing
             ' the grid further.
-            Dim panel = New Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
-
-            Return panel
+            Return New Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
         End Function
 
         Private Function GetFilterPanel() As Panel

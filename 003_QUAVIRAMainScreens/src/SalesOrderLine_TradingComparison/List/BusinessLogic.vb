@@ -1248,8 +1248,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' The flag is True when nothing is cached or the cached data is empty. After any
             ' filter change or Clear, the cache is Nothing, so it is True until the next reload.
-            Dim state = New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-            Return state
+            Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
         End With
 
     End Function

@@ -37,9 +37,7 @@ Namespace SalesOrder_Generate.Editor
                                                   }
                                                   })
 
-            Dim lp As New LayoutPanel(sections) With {.Id = SCREEN_PANEL}
-
-            Return lp
+            Return New LayoutPanel(sections) With {.Id = SCREEN_PANEL}
 
         End Function
 
@@ -89,9 +87,7 @@ Namespace SalesOrder_Generate.Editor
             sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
             sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
-            Dim p As Panel = New Panel(sections)
-
-            Return p
+            Return New Panel(sections)
 
         End Function
 

@@ -214,8 +214,7 @@ Namespace StockTakeItem.Editor
     Protected Function GetState() As State
       With _cfg.Fields
         ' The two flags are always opposite: no StocktakeItemID means a new item.
-        Dim s As New State(.StocktakeItemID Is Nothing, .StocktakeItemID IsNot Nothing)
-        Return s
+        Return New State(.StocktakeItemID Is Nothing, .StocktakeItemID IsNot Nothing)
       End With
     End Function
 

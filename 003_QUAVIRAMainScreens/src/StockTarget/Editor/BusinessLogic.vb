@@ -302,8 +302,7 @@ Public Class BusinessLogic
     Protected Function GetState() As State
         With _cfg.Fields
             ' Both flags come from StockTargetID, so exactly one of them is always set.
-            Dim newState As New State(Not .StockTargetID.HasValue, .StockTargetID.HasValue)
-            Return newState
+            Return New State(Not .StockTargetID.HasValue, .StockTargetID.HasValue)
         End With
     End Function
 

@@ -606,8 +606,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' The state counts as having no grid data when nothing is cached or the cached data is
             ' empty.
-            Dim s As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-            Return s
+            Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
         End With
     End Function
 

@@ -324,8 +324,7 @@ Namespace Stock_Add.Editor
             With _cfg.Fields
                 ' With no CurrentStockID the screen is New, otherwise Edit. Exactly one of the two
                 ' flags is True.
-                Dim screenState = New State(Not .CurrentStockID.HasValue, .CurrentStockID.HasValue)
-                Return screenState
+                Return New State(Not .CurrentStockID.HasValue, .CurrentStockID.HasValue)
             End With
 
         End Function

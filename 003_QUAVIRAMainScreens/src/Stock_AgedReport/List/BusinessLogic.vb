@@ -784,9 +784,7 @@ Public Class BusinessLogic
     With _cfg.Fields
 
       ' HasNoGridData is true when there is no cache item, or when its data is empty.
-      Dim state = New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-      Return state
+      Return New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
     End With
   End Function
 

@@ -1061,9 +1061,7 @@ Public Class BusinessLogic
 
         With _cfg.Fields
 
-            Dim state As New State(IsEmpty:=(Grid_DATA.CacheItem Is Nothing OrElse IsEmpty(Grid_DATA.CacheItem.Data)))
-
-            Return state
+            Return New State(IsEmpty:=(Grid_DATA.CacheItem Is Nothing OrElse IsEmpty(Grid_DATA.CacheItem.Data)))
 
         End With
 

@@ -862,9 +862,7 @@ Public Class BusinessLogic
     ''' </summary>
     Protected Function GetState() As State
         With _cfg.Fields
-            Dim newState = New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-            Return newState
+            Return New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
         End With
     End Function
 

@@ -804,8 +804,7 @@ Public Class BusinessLogic
 		With _cfg.Fields
 			' A missing SupplierID means the screen is adding a new supplier, and a present one
 			' means it is editing. The two states never hold at the same time.
-			Dim state As State = New State(.SupplierID Is Nothing, .SupplierID IsNot Nothing)
-			Return state
+			Return New State(.SupplierID Is Nothing, .SupplierID IsNot Nothing)
 		End With
 	End Function
 

@@ -462,9 +462,7 @@ Namespace SupplierInvoice.Editor
 
                 ' Exactly one of the two flags is True: the first for a new invoice, the second
                 ' once an InvoiceID exists.
-                Dim result = New State(Not .InvoiceID.HasValue, .InvoiceID.HasValue)
-
-                Return result
+                Return New State(Not .InvoiceID.HasValue, .InvoiceID.HasValue)
 
             End With
         End Function

@@ -381,8 +381,7 @@ Namespace SupplierPrice.Editor
       With _cfg.Fields
         ' The two flags are always opposite. A record with no ID is new, and a record with an ID
         ' is being edited.
-        Dim NewState As New State(.SupplierPriceID Is Nothing, Not (.SupplierPriceID Is Nothing))
-        Return NewState
+        Return New State(.SupplierPriceID Is Nothing, Not (.SupplierPriceID Is Nothing))
       End With
     End Function
 

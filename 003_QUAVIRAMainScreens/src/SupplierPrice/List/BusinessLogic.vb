@@ -851,8 +851,7 @@ Namespace SupplierPrice.List
         Protected Function GetState() As State
             With _cfg.Fields
                 ' HasNoGridData is True when nothing has been loaded or the loaded data is empty.
-                Dim tempState = New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-                Return tempState
+                Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
             End With
         End Function
 

@@ -566,8 +566,7 @@ Namespace TillReconciliation.Details
 			With _cfg.Fields
 				' The arguments are: new record (no ID), existing record (has ID), and confirmed
 				' (ConfirmedByUID set). The state is taken from the field values as they are now.
-				Dim stateData As New State(.TillReconciliationID Is Nothing, Not .TillReconciliationID Is Nothing, Not .ConfirmedByUID Is Nothing)
-				Return stateData
+				Return New State(.TillReconciliationID Is Nothing, Not .TillReconciliationID Is Nothing, Not .ConfirmedByUID Is Nothing)
 			End With
 
 		End Function

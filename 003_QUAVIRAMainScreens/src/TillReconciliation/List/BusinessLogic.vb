@@ -420,8 +420,7 @@ Public Class BusinessLogic
             ' A missing cache item and an empty data set both count as no data.
             gridHasNoData = (Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
 
-            Dim state As New State(gridHasNoData)
-            Return state
+            Return New State(gridHasNoData)
 
         End With
     End Function

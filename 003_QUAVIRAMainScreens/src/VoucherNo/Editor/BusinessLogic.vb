@@ -200,8 +200,7 @@ Namespace VoucherNo.Editor
         Protected Function GetState() As State
             With _cfg.Fields
                 ' Exactly one flag is true: Add when no voucher id is held, Edit when one is.
-                Dim s = New State(.VoucherNo Is Nothing, .VoucherNo IsNot Nothing)
-                Return s
+                Return New State(.VoucherNo Is Nothing, .VoucherNo IsNot Nothing)
             End With
         End Function
 

@@ -961,9 +961,7 @@ Namespace WineSearcherReport.List
 
                 ' No data means either that no rows were loaded or that the loaded set is empty.
                 ' Both cases count the same.
-                Dim result As New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-                Return result
+                Return New State(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
 
             End With
 
