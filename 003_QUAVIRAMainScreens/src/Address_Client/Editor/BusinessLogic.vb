@@ -325,9 +325,8 @@ Namespace Address_Client.Editor
                 ' A missing AddressID means the screen is adding a record; the second flag is
                 ' always the opposite of the first.
                 Dim isAdd = (.AddressID Is Nothing)
-                Dim state As New State(isAdd, (.AddressID IsNot Nothing), (.ClientID Is Nothing),
+                Return New State(isAdd, (.AddressID IsNot Nothing), (.ClientID Is Nothing),
                     .PostcodeTextBox.Value Is Nothing)
-                Return state
             End With
         End Function
 

@@ -453,13 +453,12 @@ Public Class BusinessLogic
             ' The arguments are positional, so their order must match the State constructor's
             ' parameters. The first two come from whether AddressID has a value, which separates a
             ' new record from a saved one.
-            Dim state = New State(
+            Return New State(
                 Not .AddressID.HasValue,
                 .AddressID.HasValue,
                 (Not .PostcodeTextBox.Value IsNot Nothing),
                 GeneralHelpers.ExactMatch(.IsClientAddressUpdateCheckBox.IsChecked, False)
             )
-            Return state
         End With
     End Function
 

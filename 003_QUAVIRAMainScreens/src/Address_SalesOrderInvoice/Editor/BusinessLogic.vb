@@ -452,12 +452,11 @@ Public Class BusinessLogic
             ' The arguments are positional and must follow the State constructor order: new record
             ' (no AddressID), existing record, no postcode, client address update explicitly
             ' unchecked.
-            Dim state As New State(Not .AddressID.HasValue, 
+            Return New State(Not .AddressID.HasValue, 
                                    .AddressID.HasValue, 
                                    .PostcodeTextBox.Value Is Nothing, 
                                    GeneralHelpers.ExactMatch(.IsClientAddressUpdateCheckBox.IsChecked, New Boolean?(False))
                                             )
-            Return state
         End With
     End Function
 

@@ -1056,7 +1056,7 @@ Namespace BondedPickList.Details
       ' each type ID, ConfirmedByUID splits the flag into a confirmed or an unconfirmed pair.
       ' BondedPickListTypeID holds one value, so at most one of the sixteen type/confirmation
       ' flags is true at a time.
-      Dim newScreenState As New State(Not .BondedPickListID.HasValue,
+      Return New State(Not .BondedPickListID.HasValue,
                                       Not ExactMatch(.BondedPickListTypeID, 7),
                                       CBool(.ConfirmedByUID IsNot Nothing AndAlso (.BondedPickListTypeID = 9)),
                                       CBool(.ConfirmedByUID IsNot Nothing AndAlso (.BondedPickListTypeID = 4)),
@@ -1078,7 +1078,6 @@ Namespace BondedPickList.Details
                                       CBool(.ConfirmedByUID Is Nothing AndAlso (.BondedPickListTypeID = 5)),
                                       ExactMatch(.IsConfirmedDutyPayment, False),
                                       ExactMatch(.IsNotToUnit, True))
-      Return newScreenState
 
     End With
 

@@ -360,10 +360,9 @@ Namespace BondedPickListItem.Editor
                 ' The first two flags are always opposite: no BondedPickListItemID means the line
                 ' has not been saved yet. ExactMatch against True means an IsConfirmed of Nothing
                 ' counts as not confirmed.
-                Dim resultState As New State(.BondedPickListItemID Is Nothing,
+                Return New State(.BondedPickListItemID Is Nothing,
                                              .BondedPickListItemID IsNot Nothing,
                                              QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.IsConfirmed, New Boolean?(True)))
-                Return resultState
             End With
 
         End Function

@@ -476,14 +476,12 @@ Namespace BrokingBondedStock.Editor
 				' The arguments are positional, and all six are Booleans. Reordering them would
 				' silently map the wrong condition onto each State member. The last one is True
 				' when any of client, location or product is missing.
-				Dim newState As New State(Not .BrokingBondedStockID.HasValue,
+				Return New State(Not .BrokingBondedStockID.HasValue,
 					.BrokingBondedStockID.HasValue,
 					Not .SalesOrderLineID.HasValue,
 					Not .RotationNoTextBox.Value Is Nothing,
 					.SalesOrderLineID.HasValue,
 					.ClientID.HasValue = False OrElse .LocationIDComboBox.SelectedValue.HasValue = False OrElse .ProductIDComboBox.SelectedValue.HasValue = False)
-
-				Return newState
 			End With
 
 		End Function

@@ -275,14 +275,12 @@ Namespace ClientPayment.Editor
 
         ' State is built only from whether ClientReceiptID and ClientID have values. The arguments
         ' are positional, so their order must match State's constructor.
-        Dim result As New State(
+        Return New State(
           Not .ClientReceiptID.HasValue,
           .ClientReceiptID.HasValue,
           .ClientID.HasValue,
           .ClientReceiptID.HasValue
         )
-
-        Return result
       End With
     End Function
 

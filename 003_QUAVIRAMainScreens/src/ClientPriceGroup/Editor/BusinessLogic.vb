@@ -213,10 +213,8 @@ Namespace ClientPriceGroup.Editor
     ''' </summary>
     Protected Function GetState() As State
 
-      Dim result As New State(Add:=(Not _cfg.Fields.ClientPriceGroupID.HasValue),
+      Return New State(Add:=(Not _cfg.Fields.ClientPriceGroupID.HasValue),
                               Edit:=(_cfg.Fields.ClientPriceGroupID.HasValue))
-
-      Return result
 
     End Function
 

@@ -366,12 +366,10 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' Add is true exactly when there is no ClientStatementID, and the second flag is its
             ' opposite. IsSent comes from comparing the sent checkbox value with True.
-            Dim _state As New State(
+            Return New State(
                 (.ClientStatementID Is Nothing),
                 (.ClientStatementID IsNot Nothing),
                 QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.IsSentCheckBox.IsChecked, True))
-
-            Return _state
         End With
 
     End Function

@@ -474,12 +474,10 @@ Public Class BusinessLogic
 
             ' The first argument is True for a new record without a ContactID, and the second is
             ' True when a ContactID exists. The two are always opposite.
-            Dim s As State = New State(
+            Return New State(
                 (Not hasContactID),
                 (hasContactID)
             )
-
-            Return s
         End With
 
 

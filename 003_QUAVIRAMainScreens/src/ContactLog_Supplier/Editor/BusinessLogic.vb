@@ -474,10 +474,8 @@ Namespace ContactLog_Supplier.Editor
 
             Dim _fld = _cfg.Fields
 
-            Dim state = New State(Not _fld.ContactLogID.HasValue,
+            Return New State(Not _fld.ContactLogID.HasValue,
                                   _fld.ContactLogID.HasValue)
-
-            Return state
 
         End Function
 

@@ -1360,12 +1360,10 @@ Namespace PickList.Details
                 ' Add is true only when PickListID is Nothing. The two IsUnconfirmed arguments are
                 ' compared separately against False and True, not derived from each other, so a
                 ' state can have neither set.
-                Dim output As New State((.PickListID Is Nothing), _
+                Return New State((.PickListID Is Nothing), _
                                         (.PickListID IsNot Nothing), _
                                         GeneralHelpers.ExactMatch(.IsUnconfirmed, False), _
                                         GeneralHelpers.ExactMatch(.IsUnconfirmed, True))
-
-                Return output
 
             End With
         End Function

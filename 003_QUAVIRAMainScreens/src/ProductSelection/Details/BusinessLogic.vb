@@ -487,11 +487,8 @@ Partial Public Class BusinessLogic
         With _cfg.Fields
 
             ' A screen with no ProductID is in Add state.
-            Dim State As New State(Not .ProductID.HasValue,
+            Return New State(Not .ProductID.HasValue,
                 .ProductID.HasValue)
-
-
-            Return State
 
         End With
 

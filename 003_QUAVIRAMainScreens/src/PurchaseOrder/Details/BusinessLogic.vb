@@ -1171,7 +1171,7 @@ Namespace PurchaseOrder.Details
 
 				' The flags are rebuilt from the current field values on every call. ExactMatch is
 				' used for values that can be Nothing, and OrderStatusID is compared with 10.
-				Dim newState As New State(Not .PurchaseOrderID.HasValue,
+				Return New State(Not .PurchaseOrderID.HasValue,
 										  .PurchaseOrderID.HasValue,
 										  Not .DutyOnlyPurchaseOrderID.HasValue,
 										  GeneralHelpers.ExactMatch(.HasLineItems, False),
@@ -1184,8 +1184,6 @@ Namespace PurchaseOrder.Details
 										  GeneralHelpers.ExactMatch(.IsConfirmed, False) AndAlso GeneralHelpers.ExactMatch(.IsPending, False),
 										  GeneralHelpers.ExactMatch(.IsPending, True),
 										  GeneralHelpers.ExactMatch(.OrderStatusID, 10))
-
-				Return newState
 
 			End With
 

@@ -603,15 +603,13 @@ Namespace PurchaseOrder.Editor
 
         ' The arguments are positional, so their order must match the State constructor. The last
         ' two both test stock type ID 3 and must stay consistent with each other.
-        Dim state As New State( _
+        Return New State( _
           Not .PurchaseOrderID.HasValue,
           .PurchaseOrderID.HasValue,
           GeneralHelpers.ExactMatch(.GenerateItemsCheckBox.IsChecked, New Boolean?(False)),
           GeneralHelpers.ExactMatch(.StockTypeIDComboBox.SelectedValue, New Integer?(3)) AndAlso GeneralHelpers.ExactMatch(.InBondDeliveryCheckBox.IsChecked, New Boolean?(False)),
           Not GeneralHelpers.ExactMatch(.StockTypeIDComboBox.SelectedValue, New Integer?(3))
           )
-
-        Return state
 
       End With
 

@@ -1550,12 +1550,10 @@ Namespace PurchaseOrder.List
     ''' </summary>
     Protected Function GetState() As [State]
       With _cfg.Fields
-        Dim value As New [State]( _
+        Return New [State]( _
            Grid_DATA.CacheItem Is Nothing _
            OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data) _
            )
-
-        Return value
       End With
 
     End Function

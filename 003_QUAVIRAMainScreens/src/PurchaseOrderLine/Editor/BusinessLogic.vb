@@ -769,7 +769,7 @@ Namespace PurchaseOrderLine.Editor
                 ' The first argument is True for a new line with no PurchaseOrderLineID, and the
                 ' third is its opposite. IsDelivered counts only when StockTypeID is exactly 3;
                 ' for any other stock type False is passed.
-                Dim currentState As New State(
+                Return New State(
                     (Nothing Is .PurchaseOrderLineID),
                     If(ExactMatch(.StockTypeID, 3), .IsDelivered, False).Value,
                     (.PurchaseOrderLineID IsNot Nothing),
@@ -780,8 +780,6 @@ Namespace PurchaseOrderLine.Editor
                     Not .ProductIDComboBox.SelectedValue.HasValue OrElse ExactMatch(.ProductIDComboBox.SelectedDataRow.Field(Of Boolean)(Product_SimpleList.Fields.HASSUPPLIERPRICE), False),
                     ExactMatch(.StockTypeID, 4),
                     ExactMatch(.StockTypeID, 1))
-
-                Return currentState
 
             End With
 

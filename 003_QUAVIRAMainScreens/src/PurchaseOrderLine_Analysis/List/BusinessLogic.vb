@@ -406,10 +406,9 @@ Public Class BusinessLogic
         ' The state is built only from the grid cache: there is no data when the cache is empty or
         ' holds no rows.
         With _cfg.Fields
-            Dim newState As New State( _
+            Return New State( _
                 (Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data)) _
                 )
-            Return newState
         End With
     End Function
 

@@ -733,11 +733,9 @@ Public Class BusinessLogic
   Protected Function GetState() As State
 
     With Me._cfg.Fields
-      Dim result As New State(
+      Return New State(
       Grid_DATA.CacheItem Is Nothing, _
       Not .Tabs.SelectedTab = "DeliveryCheckInReport")
-      
-      Return result
     End With
 
   End Function

@@ -671,14 +671,11 @@ Namespace SageExport.Details
                 ' Each flag is passed through ExactMatch against True when the state is built. The
                 ' state is rebuilt on every RefreshState call, with nothing carried over from the
                 ' previous one.
-                Dim sb As New State( _
+                Return New State( _
                     QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.HasPendingTaskList, True), _
                     QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.IsAllPending, True), _
                     QUAVIRA.Common.Helpers.GeneralHelpers.ExactMatch(.IsCriticalError, True) _
                     )
-
-
-                Return sb
             End With
         End Function
 

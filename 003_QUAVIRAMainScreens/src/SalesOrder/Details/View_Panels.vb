@@ -43,11 +43,10 @@ Namespace SalesOrder.Details
             })
 
       ' Below 1150 by 200 pixels the panel scrolls rather than shrinking the grid any further.
-      Dim x As New Panels.Panel(views) With {
+      Return New Panels.Panel(views) With {
         .AutoScrollMinSize = New System.Drawing.Size(1150, 200),
         .AutoScroll = True
       }
-      Return x
 
     End Function
 
@@ -124,12 +123,10 @@ Namespace SalesOrder.Details
 
       ' Scrollbars appear once the panel is smaller than 1150 by 447 pixels; that height is set
       ' here, not worked out from the four 29-pixel rows (116 pixels).
-      Dim x As New Panels.Panel(views) With {
+      Return New Panels.Panel(views) With {
         .AutoScrollMinSize = New System.Drawing.Size(1150, 447),
         .AutoScroll = True
       }
-
-      Return x
     End Function
 
     ''' <summary>

@@ -533,7 +533,7 @@ Namespace SalesOrder.Editor
 
                 ' Positional arguments: ClientID is matched against 1 and the stock type against
                 ' 3, 2 and 1. Their order must match the State constructor.
-                Dim state = New State(
+                Return New State(
                     Not .SalesOrderID.HasValue,
                     GeneralHelpers.ExactMatch(.ClientID, 1),
                     .SalesOrderID.HasValue,
@@ -542,8 +542,6 @@ Namespace SalesOrder.Editor
                     GeneralHelpers.ExactMatch(.StockTypeIDComboBox.SelectedValue, 2),
                     GeneralHelpers.ExactMatch(.StockTypeIDComboBox.SelectedValue, 1)
                 )
-
-                Return state
 
             End With
         End Function

@@ -1112,7 +1112,7 @@ End Sub
       ' Every credit-type flag is also true when no type is selected, so a missing type locks
       ' fields as if each condition held. The order-line flag holds only while no line is chosen.
       ' The last flag is true whenever StockTypeID is anything other than exactly 3.
-      Dim newState As State = New State(.SalesOrderCreditLineID Is Nothing,
+      Return New State(.SalesOrderCreditLineID Is Nothing,
                                         .CreditTypeIDComboBox.SelectedValue Is Nothing OrElse GeneralHelpers.ExactMatch(.CreditTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Silos.CreditType_SalesOrderAction.Fields.ISDELIVERY), True),
                                         .CreditTypeIDComboBox.SelectedValue Is Nothing OrElse GeneralHelpers.ExactMatch(.CreditTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Silos.CreditType_SalesOrderAction.Fields.ISNOTSTOCKRELATED), False),
                                         .CreditTypeIDComboBox.SelectedValue Is Nothing OrElse GeneralHelpers.ExactMatch(.CreditTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Silos.CreditType_SalesOrderAction.Fields.ISNOTSTOCKRELATED), True),
@@ -1124,7 +1124,6 @@ End Sub
                                         GeneralHelpers.ExactMatch(.IsConfirmed, True),
                                         .SalesOrderLineID Is Nothing AndAlso (.CreditTypeIDComboBox.SelectedValue Is Nothing OrElse GeneralHelpers.ExactMatch(.CreditTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(Silos.CreditType_SalesOrderAction.Fields.ISRELATEDORDERLINEREQ), True)),
                                         Not GeneralHelpers.ExactMatch(.StockTypeID, 3))
-      Return newState
     End With
   End Function
 

@@ -227,12 +227,10 @@ Namespace SalesOrderLine_Dispatch.Editor
 
                 ' The two flags are always opposite. The first marks a new line with no
                 ' SalesOrderLineID, and the second an existing one.
-                Dim result As State = New State( _
+                Return New State( _
                                     (Not .SalesOrderLineID.HasValue) _
                                     , (.SalesOrderLineID.HasValue) _
                                     )
-
-                Return result
             End With
         End Function
 

@@ -588,7 +588,7 @@ Namespace SalesOrderLine_DutyPaid.Editor
         Dim hasNoItemListPrice As Boolean = .ItemListPriceTextBox.Value Is Nothing
         Dim hasNoProductID As Boolean = .ProductIDComboBox.SelectedValue Is Nothing
 
-        Dim state As New State(isNew, _
+        Return New State(isNew, _
                                isEdit, _
                                hasClientPriceID, _
                                hasNoItemListPrice, _
@@ -596,8 +596,6 @@ Namespace SalesOrderLine_DutyPaid.Editor
                                If(Not GeneralHelpers.ExactMatch(.IsConfirmed, True), .IsCancelled, True), _
                                GeneralHelpers.ExactMatch(.IsDispatchTilburyDutyPaid, False), _
                                GeneralHelpers.ExactMatch(.IsDutyPaidDispatchFromBond, False))
-
-        Return state
       End With
     End Function
 

@@ -101,11 +101,10 @@ Namespace SalesOrder_Dispatch.Editor
 		''' </summary>
 		Protected Function GetState() As State
 			With _cfg.Fields
-				Dim result = New State( _
+				Return New State( _
 				 .SalesOrderID Is Nothing, _
 				 .SalesOrderID.HasValue _
 				)
-				Return result
 			End With
 		End Function
 		Public Sub RefreshState()

@@ -477,10 +477,9 @@ Public Class BusinessLogic
 		With _cfg.Fields
 			' The two flags are complements: (True, False) for an unsaved order, (False, True)
 			' once SalesOrderID is set.
-			Dim result As New State( _
+			Return New State( _
 									(.SalesOrderID Is Nothing), _
 									(.SalesOrderID IsNot Nothing))
-			Return result
 		End With
 	End Function
 

@@ -1462,10 +1462,9 @@ Public Class BusinessLogic
         '-
         With _cfg.Fields
             '-
-            Dim o = New State(Not .FilterSupplierID.HasValue,
+            Return New State(Not .FilterSupplierID.HasValue,
                                Not .FilterSupplierQuoteIDFilterComboBox.SelectedValue.HasValue, Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data)
                            )
-            Return o
             '-
         End With
     End Function

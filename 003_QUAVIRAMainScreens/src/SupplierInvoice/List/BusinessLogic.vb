@@ -608,9 +608,8 @@ Namespace SupplierInvoice.List
 
     Protected Function GetState() As State
       With Me._cfg.Fields
-        Dim newState As New State(
-    CType(Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data), Boolean))
-        Return newState
+        Return New State(
+    Grid_DATA.CacheItem Is Nothing OrElse GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
       End With
     End Function
 

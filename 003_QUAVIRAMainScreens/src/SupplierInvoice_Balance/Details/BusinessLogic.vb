@@ -315,10 +315,8 @@ Namespace SupplierInvoice_Balance.Details
     Protected Function GetState() As State
       With _cfg.Fields
         ' The two flags are always opposites, both derived from whether SupplierID is set.
-        Dim CurrentState As New State(.SupplierID Is Nothing,
+        Return New State(.SupplierID Is Nothing,
                                       .SupplierID IsNot Nothing)
-
-        Return CurrentState
       End With
     End Function
 

@@ -206,10 +206,9 @@ Namespace SupplierPriceImport.Details
         ''' </summary>
         Protected Function GetState() As State
             With _cfg.Fields
-                Dim result As New State( _
+                Return New State( _
                         GeneralHelpers.GreaterThan(.INVALIDROWSCOUNT, 0), _
                         GeneralHelpers.ExactMatch(.VALIDROWSCOUNT, 0))
-                Return result
             End With
         End Function
 
