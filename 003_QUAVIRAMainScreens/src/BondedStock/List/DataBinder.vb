@@ -73,7 +73,7 @@ Namespace BondedStock.List
                     )
                 ' A failed fetch throws here, before the grid or its error data is touched, so the
                 ' grid keeps whatever it showed before.
-                If Not CType(Grid_DATA.CacheItem, CacheItem).Success Then
+                If Not Grid_DATA.CacheItem.Success Then
                     Throw New ScreenDataException(Grid_DATA.CacheItem, False, False)
                 End If
 
@@ -247,7 +247,7 @@ Namespace BondedStock.List
 
                 ' Filter by location
                 FILTER_PANEL_DATA.LocationID_CACHEITEM = RENNONOR.DataLayer.Location_SimpleList.Get(False, True, False, False, False, False, False, False)
-                If Not CType(FILTER_PANEL_DATA.LocationID_CACHEITEM, CacheItem).Success Then
+                If Not FILTER_PANEL_DATA.LocationID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.LocationID_CACHEITEM, False, False)
                 End If
 
@@ -262,7 +262,7 @@ Namespace BondedStock.List
 
                 ' Filter by Product Type...
                 FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType_SimpleList.Get(False)
-                If Not CType(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM, CacheItem).Success Then
+                If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM, False, False)
                 End If
                 .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ProductType_SimpleList.Fields.PRODUCTTYPEID, ProductType_SimpleList.Fields.PRODUCTTYPENAME)
@@ -279,21 +279,21 @@ Namespace BondedStock.List
 
                 ' Filter by Producer...
                 FILTER_PANEL_DATA.ProducerID_CACHEITEM = RENNONOR.DataLayer.Producer_List.Get(Nothing, False)
-                If Not CType(FILTER_PANEL_DATA.ProducerID_CACHEITEM, CacheItem).Success Then
+                If Not FILTER_PANEL_DATA.ProducerID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.ProducerID_CACHEITEM, False, False)
                 End If
                 .ProducerIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProducerID_CACHEITEM.Data, Producer_List.Fields.PRODUCERID, Producer_List.Fields.PRODUCERNAME)
 
                 ' Filter by Region...
                 FILTER_PANEL_DATA.FilterRegionID_CACHEITEM = RENNONOR.DataLayer.Region_SimpleList.Get(Nothing, Nothing)
-                If Not CType(FILTER_PANEL_DATA.FilterRegionID_CACHEITEM, CacheItem).Success Then
+                If Not FILTER_PANEL_DATA.FilterRegionID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.FilterRegionID_CACHEITEM, False, False)
                 End If
                 .FilterRegionIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterRegionID_CACHEITEM.Data, Region_SimpleList.Fields.REGIONID, Region_SimpleList.Fields.REGIONNAME)
 
                 ' Filter by colour...
                 FILTER_PANEL_DATA.ColourID_CACHEITEM = RENNONOR.DataLayer.Colour.Get
-                If Not CType(FILTER_PANEL_DATA.ColourID_CACHEITEM, CacheItem).Success Then
+                If Not FILTER_PANEL_DATA.ColourID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.ColourID_CACHEITEM, False, False)
                 End If
 
@@ -307,7 +307,7 @@ Namespace BondedStock.List
 
                 ' Filter by Variety...
                 FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM = RENNONOR.DataLayer.Variety.Get(Nothing)
-                If Not CType(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM, CacheItem).Success Then
+                If Not FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM, False, False)
                 End If
                 .FilterVarietyIDFilterComboBox.Initialize(FILTER_PANEL_DATA.FilterVarietyID_CACHEITEM.Data, Common.DAL.Silos.Variety.Fields.VARIETYID, Common.DAL.Silos.Variety.Fields.VARIETYNAME)
@@ -332,7 +332,7 @@ Namespace BondedStock.List
                     ' after the product type list is set up, and before the sub-category block
                     ' that depends on it.
                     FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductCategory.Get(Nothing, .ProductTypeIDFilterComboBox.SelectedValue)
-                    If Not CType(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, CacheItem).Success Then
+                    If Not FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM.Success Then
                         Throw New ScreenDataException(FILTER_PANEL_DATA.ProductCategoryID_CACHEITEM, False, False)
                     End If
 
@@ -358,7 +358,7 @@ Namespace BondedStock.List
                 ' Filter by Product SubCategory...
                 If .ProductCategoryIDFilterComboBox.SelectedValue.HasValue Then
                     FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM = RENNONOR.DataLayer.ProductSubCategory.Get(.ProductCategoryIDFilterComboBox.SelectedValue, Nothing)
-                    If Not CType(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, CacheItem).Success Then
+                    If Not FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Success Then
                         Throw New ScreenDataException(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM, False, False)
                     End If
                     .ProductSubCategoryIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductSubCategoryID_CACHEITEM.Data, Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYID, Common.DAL.Silos.ProductSubCategory.Fields.PRODUCTSUBCATEGORYNAME)

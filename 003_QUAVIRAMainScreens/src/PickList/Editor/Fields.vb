@@ -34,7 +34,7 @@ Namespace PickList.Editor
             Dim newCtrl_FromLocationIDComboBox As New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "FromLocationIDComboBox"}
             ' Both depot combos are required, and their labels carry "*" to match.
             newCtrl_FromLocationIDComboBox.IsRequired = True
-            newCtrl_FromLocationIDComboBox.Height = CInt(23)
+            newCtrl_FromLocationIDComboBox.Height = 23
             Me.FromLocationIDComboBox = newCtrl_FromLocationIDComboBox
             Me.FromLocationIDComboBox.ControlPermissions.SecurityGroup = "Stock Control"
             ' Input controls take the Admin design permission type. Labels only take the security
@@ -45,8 +45,8 @@ Namespace PickList.Editor
 
             ' The notes box is multi-line and allows up to 250000 characters, though its height is
             ' one line.
-            Dim newCtrl_NotesTextBox As New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "NotesTextBox", .MaxLength = CInt(250000), .IsMultiLine = True}
-            newCtrl_NotesTextBox.Height = CInt(23)
+            Dim newCtrl_NotesTextBox As New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "NotesTextBox", .MaxLength = 250000, .IsMultiLine = True}
+            newCtrl_NotesTextBox.Height = 23
             Me.NotesTextBox = newCtrl_NotesTextBox
             Me.NotesTextBox.ControlPermissions.SecurityGroup = "Stock Control"
             Me.NotesTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Admin
@@ -55,7 +55,7 @@ Namespace PickList.Editor
 
             Dim newCtrl_ToLocationIDComboBox As New CloudStreet.WinForms.Controls.ComboBoxes.ComboBox With {.Name = "ToLocationIDComboBox"}
             newCtrl_ToLocationIDComboBox.IsRequired = True
-            newCtrl_ToLocationIDComboBox.Height = CInt(23)
+            newCtrl_ToLocationIDComboBox.Height = 23
             Me.ToLocationIDComboBox = newCtrl_ToLocationIDComboBox
             Me.ToLocationIDComboBox.ControlPermissions.SecurityGroup = "Stock Control"
             Me.ToLocationIDComboBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Admin
@@ -64,7 +64,7 @@ Namespace PickList.Editor
 
             ' The check box is not required. RefreshControls unchecks it on the first load.
             Dim newCtrl_PopulateWithSuggestionCheckBox As New CloudStreet.WinForms.Controls.CheckBoxes.CheckBox With {.Name = "PopulateWithSuggestionCheckBox"}
-            newCtrl_PopulateWithSuggestionCheckBox.Height = CInt(23)
+            newCtrl_PopulateWithSuggestionCheckBox.Height = 23
             Me.PopulateWithSuggestionCheckBox = newCtrl_PopulateWithSuggestionCheckBox
             Me.PopulateWithSuggestionCheckBox.ControlPermissions.SecurityGroup = "Stock Control"
             Me.PopulateWithSuggestionCheckBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Admin

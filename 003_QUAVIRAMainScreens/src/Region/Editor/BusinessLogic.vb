@@ -80,10 +80,10 @@ Public Class BusinessLogic
 
                 ' Populate some fields that depend on the value of this field.
 
-                .RegionTypeID = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPEID, True), Nothing)
+                .RegionTypeID = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of Integer?)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPEID, True), Nothing)
 
-                .ParentRegionNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.REGIONNAME, True), Nothing)
-                .RegionTypeNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, CType(.ParentRegionID, Integer?), Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPENAME, True), Nothing)
+                .ParentRegionNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.REGIONNAME, True), Nothing)
+                .RegionTypeNameTextBox.Value = If(.ParentRegionID IsNot Nothing, RENNONOR.DataLayer.Region.Get(Nothing, Nothing, .ParentRegionID, Nothing, Nothing, Nothing, Nothing).GetSingleValue(Of String)(QUAVIRA.Common.DAL.Silos.Region.Fields.CHILDREGIONTYPENAME, True), Nothing)
 
                 _cfg.DataBinder.IsDirty = True
 

@@ -120,7 +120,7 @@ Public Class Fields
     ' The " *" suffix mirrors IsRequired on price, size and quote. Keep the two in step when
     ' changing which fields are required.
     BatchPriceTextBox_Label = New Label With {
-        .Caption = CStr("Case Price:") & " *"
+        .Caption = "Case Price:" & " *"
       }
     BatchPriceTextBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
@@ -140,7 +140,7 @@ Public Class Fields
     BatchSizeTextBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     BatchSizeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     BatchSizeTextBox_Label = New Label With {
-        .Caption = CStr("Case Size:") & " *"
+        .Caption = "Case Size:" & " *"
       }
     BatchSizeTextBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
@@ -153,7 +153,7 @@ Public Class Fields
     StockTypeIDComboBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     StockTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     StockTypeIDComboBox_Label = New Label With {
-        .Caption = CStr("Stock Type:")
+        .Caption = "Stock Type:"
       }
     StockTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
@@ -165,7 +165,7 @@ Public Class Fields
     SupplierIDComboBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     SupplierIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     SupplierIDComboBox_Label = New Label With {
-        .Caption = CStr("Supplier:")
+        .Caption = "Supplier:"
       }
     SupplierIDComboBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
@@ -182,7 +182,7 @@ Public Class Fields
     ' Volume and currency use Hidden, where the other editing fields use ReadOnly.
     ProductVolumeTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
     ProductVolumeTextBox_Label = New Label With {
-        .Caption = CStr("Volume") & " (l):"
+        .Caption = "Volume" & " (l):"
       }
     ProductVolumeTextBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
@@ -196,7 +196,7 @@ Public Class Fields
     SupplierQuoteIDComboBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     SupplierQuoteIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     SupplierQuoteIDComboBox_Label = New Label With {
-        .Caption = CStr("Supplier Quote:") & " *"
+        .Caption = "Supplier Quote:" & " *"
       }
     SupplierQuoteIDComboBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
