@@ -487,20 +487,16 @@ Namespace Address.Editor
 
         Protected Function GetState() As State
 
-            Dim epc As State
-
             With _cfg.Fields
 
                 ' The arguments are positional and must stay in the order of State's constructor.
                 ' The third feeds HasNoClientID and the fourth feeds HasNoPostcode.
-                epc = New State(.AddressID Is Nothing,
+                Return New State(.AddressID Is Nothing,
                                 .AddressID IsNot Nothing,
                                 .ClientID Is Nothing,
                                 .PostcodeTextBox.Value Is Nothing)
 
             End With
-
-            Return epc
 
         End Function
 

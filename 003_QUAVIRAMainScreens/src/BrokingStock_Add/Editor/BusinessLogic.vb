@@ -274,13 +274,11 @@ Namespace BrokingStock_Add.Editor
             End With
         End Function
         Protected Function GetState() As State
-            Dim sState As State
             With _cfg.Fields
                 ' A screen with no current stock ID is treated as adding a new record. One with an
                 ' ID is treated as existing.
-                sState = New State(Not .CurrentStockID.HasValue, .CurrentStockID.HasValue)
+                Return New State(Not .CurrentStockID.HasValue, .CurrentStockID.HasValue)
             End With
-            Return sState
         End Function
         Public Sub RefreshState()
             Try

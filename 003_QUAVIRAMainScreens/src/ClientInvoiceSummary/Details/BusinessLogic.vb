@@ -849,16 +849,13 @@ Namespace ClientInvoiceSummary.Details
 
         Protected Function GetState() As State
 
-            Dim screenState As State
             With _cfg.Fields
 
                 ' The State flag is true whenever any tab other than the report tab is selected.
                 ' This literal must match the report tab's Name used in RefreshState.
-                screenState = New State(.Tabs.SelectedTab <> "ClientInvoiceSummaryReport")
+                Return New State(.Tabs.SelectedTab <> "ClientInvoiceSummaryReport")
 
             End With
-
-            GetState = screenState
 
         End Function
 

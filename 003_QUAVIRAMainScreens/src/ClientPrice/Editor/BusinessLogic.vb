@@ -381,17 +381,13 @@ Namespace ClientPrice.Editor
         ''' </summary>
         Protected Function GetState() As State
 
-            Dim returnState As State
-
             With _cfg.Fields
 
-                returnState = New State(
+                Return New State(
                     Not .ClientPriceID.HasValue,
                     .ClientPriceID.HasValue)
 
             End With
-
-            Return returnState
 
         End Function
 

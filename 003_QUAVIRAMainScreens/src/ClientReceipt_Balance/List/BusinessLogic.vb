@@ -531,11 +531,8 @@ Public Class BusinessLogic
 	Protected Function GetState() As State
 		With _cfg.Fields
 
-			Dim o As State
 			' Both a missing cache item and one with empty data count as no grid data.
-			o = New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
-
-			Return o
+			Return New State(Grid_DATA.CacheItem Is Nothing OrElse QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
 
 		End With
 	End Function

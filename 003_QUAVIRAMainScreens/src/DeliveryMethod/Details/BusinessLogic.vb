@@ -887,11 +887,9 @@ Namespace DeliveryMethod.Details
         ''' </summary>
         Protected Function GetState() As State
 
-            Dim result As State
-
             With _cfg.Fields
 
-                result = New State _
+                Return New State _
                         (
                             Not .DeliveryMethodID.HasValue,
                             Not .DeliveryCostTypeIDComboBox.SelectedValue.HasValue OrElse GeneralHelpers.ExactMatch(.DeliveryCostTypeIDComboBox.SelectedDataRow.Field(Of Boolean)(QUAVIRA.Common.DAL.Silos.DeliveryCostType.Fields.ISBANDCOST), False),
@@ -902,8 +900,6 @@ Namespace DeliveryMethod.Details
                              )
 
             End With
-
-            Return result
 
         End Function
 

@@ -232,16 +232,13 @@ Public Class BusinessLogic
 #Region "State Handling"
 
     Protected Function GetState() As State
-        Dim state As State
 
         With _cfg.Fields
 
             ' With no RegionID the screen adds a new record. Otherwise it edits the existing one.
-            state = New State(Add:=If(.RegionID Is Nothing, True, False), Edit:=If(.RegionID IsNot Nothing, True, False))
+            Return New State(Add:=If(.RegionID Is Nothing, True, False), Edit:=If(.RegionID IsNot Nothing, True, False))
 
         End With
-
-        Return state
 
     End Function
 

@@ -228,14 +228,12 @@ Public Class BusinessLogic
 #Region "State Maintenance"
 
   Protected Function GetState() As State
-    Dim state As State
     With _cfg.Fields
       ' isNew and isEdit are always opposites, both derived from whether SupplierQuoteID has a
       ' value.
-      state = (New State(Add:=Not .SupplierQuoteID.HasValue,
-                         Edit:=.SupplierQuoteID.HasValue))
+      Return New State(Add:=Not .SupplierQuoteID.HasValue,
+                         Edit:=.SupplierQuoteID.HasValue)
     End With
-    Return state
   End Function
 
   Public Sub RefreshState()

@@ -501,15 +501,12 @@ Namespace VoucherNo.List
 
         'enumeration of screen states
         Protected Function GetState() As State
-            Dim result As State = Nothing
-
             With _cfg.Fields
                 'determine screen state
-                result = New State(
+                Return New State(
                                 Grid_DATA.CacheItem Is Nothing OrElse
                                 QUAVIRA.Common.Helpers.GeneralHelpers.IsEmpty(Grid_DATA.CacheItem.Data))
             End With
-            Return result
         End Function
 
 #End Region
