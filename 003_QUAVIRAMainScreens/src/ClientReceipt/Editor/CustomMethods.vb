@@ -166,9 +166,9 @@ Namespace ClientReceipt.Editor
 
                     ' A stock return movement is raised only when the order has credit lines
                     ' matching these filters.
-                    Dim ors = RENNONOR.DataLayer.SalesOrderCreditLine.Get(Nothing, 2, Nothing, .SalesOrderID)
-                    If Not ors.Success Then Return New CustomMethodError(ors)
-                    If Not ors.IsEmpty Then
+                    Dim creditLines = RENNONOR.DataLayer.SalesOrderCreditLine.Get(Nothing, 2, Nothing, .SalesOrderID)
+                    If Not creditLines.Success Then Return New CustomMethodError(creditLines)
+                    If Not creditLines.IsEmpty Then
                         result = RENNONOR.DataLayer.Movement_SaleStockReturn.Execute(.SalesOrderID)
                         If Not result.Success Then Return New CustomMethodError(result)
                     End If

@@ -19,27 +19,27 @@ Public Class Fields
         ' The subtitle has no caption here, so it stays blank until other code sets one.
         HeaderPanelSubTitleLabel = New CloudStreet.WinForms.Controls.Labels.Label With {.Font = CloudStreet.WinForms.Helpers.StyleHelper.GetFont(12, False, False), .ForeColor = System.Drawing.Color.Yellow}
 
-        Dim bok = New CloudStreet.WinForms.Controls.Buttons.Button With {
+        Dim newCancelButton = New CloudStreet.WinForms.Controls.Buttons.Button With {
             .Name = "CancelButton",
             .Caption = "&Close"
         }
-        bok.Height = 29
-        bok.DefaultTabStop = False
-        Me.MainCancelButton = bok
+        newCancelButton.Height = 29
+        newCancelButton.DefaultTabStop = False
+        Me.MainCancelButton = newCancelButton
 
-        Dim bom = New CloudStreet.WinForms.Controls.Buttons.Button With {
+        Dim newSaveButton = New CloudStreet.WinForms.Controls.Buttons.Button With {
             .IsDataAction = True, .Caption = "&Save"
         }
-        bom.Height = 29
-        bom.DefaultTabStop = False
-        Me.MainSaveButton = bom
+        newSaveButton.Height = 29
+        newSaveButton.DefaultTabStop = False
+        Me.MainSaveButton = newSaveButton
         ' Save belongs to the "Deliveries" security group like the fields, while the Close button
         ' is given no group.
         Me.MainSaveButton.ControlPermissions.SecurityGroup = "Deliveries"
 
-        Dim boo = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PurchaseOrderNoTextTextBox"}
-        boo.Height = 23
-        Me.PurchaseOrderNoTextTextBox = boo
+        Dim newPurchaseOrderNoTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "PurchaseOrderNoTextTextBox"}
+        newPurchaseOrderNoTextBox.Height = 23
+        Me.PurchaseOrderNoTextTextBox = newPurchaseOrderNoTextBox
         Me.PurchaseOrderNoTextTextBox.ControlPermissions.SecurityGroup = "Deliveries"
         ' The order number is shown for reference and is set read-only at design level, so it
         ' cannot be edited on this screen.
@@ -48,9 +48,9 @@ Public Class Fields
         PurchaseOrderNoTextTextBox_Label = New CloudStreet.WinForms.Controls.Labels.Label With {.Caption = "Order No:"}
         PurchaseOrderNoTextTextBox_Label.ControlPermissions.SecurityGroup = "Deliveries"
 
-        Dim bos = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SupplierNameTextBox"}
-        bos.Height = 23
-        Me.SupplierNameTextBox = bos
+        Dim newSupplierNameTextBox = New CloudStreet.WinForms.Controls.TextBoxes.NonMaskedTextBox With {.Name = "SupplierNameTextBox"}
+        newSupplierNameTextBox.Height = 23
+        Me.SupplierNameTextBox = newSupplierNameTextBox
         Me.SupplierNameTextBox.ControlPermissions.SecurityGroup = "Deliveries"
         ' The supplier name is read-only at design level for the same reason as the order number.
         Me.SupplierNameTextBox.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Read_Only

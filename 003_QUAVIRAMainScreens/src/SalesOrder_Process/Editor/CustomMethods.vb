@@ -486,10 +486,10 @@ Public Class CustomMethods
 
 			' If no invoice contacts are found, the email is rejected before anything is attached
 			' or sent.
-			Dim rdo = RENNONOR.DataLayer.Contact_SimpleList.Get(.ClientID, True, True)
-			If Not rdo.Success Then
-				Return New CustomMethodError(rdo)
-			ElseIf rdo.IsEmpty Then
+			Dim invoiceContacts = RENNONOR.DataLayer.Contact_SimpleList.Get(.ClientID, True, True)
+			If Not invoiceContacts.Success Then
+				Return New CustomMethodError(invoiceContacts)
+			ElseIf invoiceContacts.IsEmpty Then
 				Return New CustomMethodValidation("No Invoice Contacts where found for this Client")
 			End If
 
@@ -500,7 +500,7 @@ Public Class CustomMethods
 			eml.Body = "Please see the attached Invoice relating to your recent Order."
 
 			'Add the Contact email address
-			Dim Results = eml.AddRecipientData(rdo, Contact_SimpleList.Fields.EMAILADDRESS, Contact_SimpleList.Fields.CONTACTSHORTNAME, Nothing, Nothing, Nothing)
+			Dim Results = eml.AddRecipientData(invoiceContacts, Contact_SimpleList.Fields.EMAILADDRESS, Contact_SimpleList.Fields.CONTACTSHORTNAME, Nothing, Nothing, Nothing)
 			If Results.IsCriticalError Then
 				Return New CustomMethodError(Results)
 			End If

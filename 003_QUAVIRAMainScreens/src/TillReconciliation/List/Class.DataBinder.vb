@@ -78,7 +78,7 @@ Namespace TillReconciliation.List
             'Add error rows to main data list
             If screenFields.Grid.ErrorData IsNot Nothing Then
 
-                Dim rowlnbs As List(Of String) = New List(Of String)
+                Dim rowErrors As List(Of String) = New List(Of String)
 
                 For Each err As DataRow In screenFields.Grid.ErrorData.Rows
                     ' An error row with no ID has never been saved.
@@ -92,7 +92,7 @@ Namespace TillReconciliation.List
                             Dim errtext As String = err.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)
                             ' Each unmatched row is listed as "TillReconciliationID: 42", a line
                             ' break, then the error text from its first "*" onwards.
-                            rowlnbs.Add(String.Format("{0}: {1}{2}{3}", Fields.Grid_Columns.TillReconciliationID.ColumnName, colval, vbCrLf, errtext.Substring(errtext.IndexOf("*")) & vbCrLf & ""))
+                            rowErrors.Add(String.Format("{0}: {1}{2}{3}", Fields.Grid_Columns.TillReconciliationID.ColumnName, colval, vbCrLf, errtext.Substring(errtext.IndexOf("*")) & vbCrLf & ""))
                         Else
                             ' Overwrite the loaded values with the error row so the user's unsaved
                             ' edits and error state stay visible.
@@ -107,13 +107,13 @@ Namespace TillReconciliation.List
                     End If
                 Next
 
-                If rowlnbs.Count > 0 Then
-                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, rowlnbs.ToArray)), False)
+                If rowErrors.Count > 0 Then
+                    CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbCrLf & vbCrLf, vbCrLf & vbCrLf, String.Join(vbCrLf, rowErrors.ToArray)), False)
                 End If
 
                 ' Show the error button only if at least one error row reached the grid. With 3
                 ' error rows and 1 unmatched, 2 are shown and the button stays visible.
-                If screenFields.Grid.ErrorData.Rows.Count > rowlnbs.Count Then
+                If screenFields.Grid.ErrorData.Rows.Count > rowErrors.Count Then
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.AllowViewOnly
                 Else
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = CloudStreet.WinForms.Security.PermissionType.Hidden

@@ -25,7 +25,7 @@ Namespace WooCommerceExport.Details
         ''' </summary>
         Friend Function ExportToWebButton_Click(ByVal sender As Object, ByVal e As EventArgs) As ICustomMethodResult
             With _cfg.Fields
-                Dim ap As QUAVIRA.Common.DAL.Silos.Config.CacheItem
+                Dim configItem As QUAVIRA.Common.DAL.Silos.Config.CacheItem
                 Dim result As ProcResult
                 Dim DatabaseID As Integer?
 
@@ -33,18 +33,18 @@ Namespace WooCommerceExport.Details
                 DatabaseID = Nothing
                 ' The config read must succeed and return exactly one row. Otherwise the error
                 ' result is returned before the user is asked anything.
-                ap = RENNONOR.DataLayer.Config.Get(DatabaseID)
-                If Not ap.Success Then
-                    Return New CustomMethodError(ap, _
+                configItem = RENNONOR.DataLayer.Config.Get(DatabaseID)
+                If Not configItem.Success Then
+                    Return New CustomMethodError(configItem, _
                         "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Custom\WooCommerceExport.Details\CustomMethods.vb", _
                         "ExportToWebButton_Click")
-                ElseIf Not ap.IsSingleRow Then
-                    Return New CustomMethodSingleRowDataError(ap, _
+                ElseIf Not configItem.IsSingleRow Then
+                    Return New CustomMethodSingleRowDataError(configItem, _
                         "C:\ProjectsSVN\QUAVIRA\QUAVIRA.Main\Screens\Custom\WooCommerceExport.Details\CustomMethods.vb", _
                         "ExportToWebButton_Click")
                 End If
 
-                DatabaseID = ap.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.Config.Fields.DATABASEID)
+                DatabaseID = configItem.Data.Rows(0).Field(Of Integer?)(QUAVIRA.Common.DAL.Silos.Config.Fields.DATABASEID)
                 ' Only the live database may queue the export. This is checked before the
                 ' confirmation, so users on other databases are never prompted.
                 If DatabaseID <> DatabaseType.Live Then
