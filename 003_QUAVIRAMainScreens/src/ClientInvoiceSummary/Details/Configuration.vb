@@ -64,7 +64,7 @@ Namespace ClientInvoiceSummary.Details
         Friend ReadOnly Property IsCancelButtonActive As Boolean
             Get
                 ' True only when the focused control is named "CancelButton".
-                Return CBool(Screen.ActiveControl.Name = "CancelButton")
+                Return Screen.ActiveControl.Name = "CancelButton"
             End Get
         End Property
 

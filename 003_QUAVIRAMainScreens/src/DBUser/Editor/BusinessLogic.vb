@@ -277,7 +277,7 @@ Public Class BusinessLogic
       'Needs to be DirtyControl
       If Not (isDirty = oldIsDirty) Then
         'if the status of IsDirty has not changed we do not need to update the permissions
-        oldIsDirty = CBool(isDirty)
+        oldIsDirty = isDirty
         'double negatives.  If not readonly default to edit permission other wise to read
         If isDirty Then
           saveButtonPermissionTrue = PermissionType.ReadOnly

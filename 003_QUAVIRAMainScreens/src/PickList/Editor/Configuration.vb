@@ -241,7 +241,7 @@ Namespace PickList.Editor
         Friend ReadOnly Property IsCancelButtonActive As Boolean
             Get
                 ' True only when the active control's Name is exactly "CancelButton".
-                Return If(Screen.ActiveControl.Name = "CancelButton", True, False)
+                Return Screen.ActiveControl.Name = "CancelButton"
             End Get
         End Property
 

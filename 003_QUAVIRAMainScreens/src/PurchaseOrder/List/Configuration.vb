@@ -77,7 +77,7 @@ Namespace PurchaseOrder.List
     Friend ReadOnly Property IsCancelButtonActive As Boolean
       Get
         ' True only when the focused control on the content panel is named "CancelButton".
-        Return If(Screen.ActiveControl.Name = "CancelButton", True, False)
+        Return Screen.ActiveControl.Name = "CancelButton"
       End Get
     End Property
 

@@ -236,7 +236,7 @@ Public Class BusinessLogic
         With _cfg.Fields
 
             ' With no RegionID the screen adds a new record. Otherwise it edits the existing one.
-            Return New State(Add:=If(.RegionID Is Nothing, True, False), Edit:=If(.RegionID IsNot Nothing, True, False))
+            Return New State(Add:=.RegionID Is Nothing, Edit:=.RegionID IsNot Nothing)
 
         End With
 

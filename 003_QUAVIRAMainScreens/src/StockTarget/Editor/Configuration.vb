@@ -251,7 +251,7 @@ Namespace StockTarget.Editor
             Get
                 ' Matches on the control's Name, so this is true only when the active control is
                 ' named exactly "CancelButton".
-                Return If(Screen.ActiveControl.Name = "CancelButton", True, False)
+                Return Screen.ActiveControl.Name = "CancelButton"
             End Get
         End Property
 
