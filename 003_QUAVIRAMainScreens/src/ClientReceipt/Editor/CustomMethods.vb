@@ -166,7 +166,7 @@ Namespace ClientReceipt.Editor
 
                     ' A stock return movement is raised only when the order has credit lines
                     ' matching these filters.
-                    Dim creditLines = RENNONOR.DataLayer.SalesOrderCreditLine.Get(Nothing, 2, Nothing, .SalesOrderID)
+                    Dim creditLines = RENNONOR.DataLayer.SalesOrderCreditLine.Get(Nothing, QUAVIRA.Common.DAL.Constants.Enums.CreditType.StockReturn, Nothing, .SalesOrderID)
                     If Not creditLines.Success Then Return New CustomMethodError(creditLines)
                     If Not creditLines.IsEmpty Then
                         result = RENNONOR.DataLayer.Movement_SaleStockReturn.Execute(.SalesOrderID)
