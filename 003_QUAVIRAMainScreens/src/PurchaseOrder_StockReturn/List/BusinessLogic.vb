@@ -37,7 +37,7 @@ Namespace PurchaseOrder_StockReturn.List
                 'ALT+F                      {Filter}
                 'ALT+L                      {Clear Filters} (L represents last)
 
-                'Shift+F to Shift+L are used for the grid's multi-select functions. However, Alt+L is reserved for clear filter button. 22/05/2015 Bug#693 Removal of hard coded short cut key for Shift + L
+                'Shift+F to Shift+L are used for the grid's multi-select functions. However, Alt+L is reserved for clear filter button. 22/05/2015 Removal of hard coded short cut key for Shift + L
                 With _cfg
                     ' F11 and Alt+C return before the other checks, so this handler takes no
                     ' action for them.

@@ -98,7 +98,7 @@ Public Class BusinessLogic
 
             With _cfg
 
-                '3291: F18 doesn't work as stbf doesn't grab focus.
+                'F18 doesn't work as stbf doesn't grab focus.
                 If e.KeyCode = Keys.F12 Then
                     If .Fields.Tabs.SelectedTab = "Grid" Then _cfg.Fields.GridSaveButton.Select()
                     Return

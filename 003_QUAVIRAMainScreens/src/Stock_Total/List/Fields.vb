@@ -76,7 +76,7 @@ Public Class Fields
 
 #Region "Filter Controls" 'controls
 
-  '#90591: Allow FILTERS for (controls) on SCREENS (dynamically disable filter controls if dataaction not allowed) 
+  'Allow FILTERS for (controls) on SCREENS (dynamically disable filter controls if dataaction not allowed) 
   '(in BaseScreenControl.RefreshHeaderPanel() underneath the indicator text update
 #Region "DBSearchTextFilterTextBox" 'filter_control
 
@@ -276,7 +276,7 @@ Public Class Fields
   ''' GetType(Grid_Columns) rather than instances, so anything it reads from here comes from these
   ''' shared values. Being Friend, the structure is visible only within this assembly.
   ''' </summary>
-  Friend Structure Grid_Columns '#90593
+  Friend Structure Grid_Columns
 
 #Region "Auto-Generated System Columns"
 

@@ -150,7 +150,7 @@ Public Class Configuration
                 _dataBinder.RefreshTabFilters_MainTab()
                 IsScreenTabFilterRefreshInProgress = False
             End If
-            ' resetting the perms - must be done before showing no data image (Bug 31397to21)
+            ' resetting the perms - must be done before showing no data image
             If Not Me.Fields.Grid.IsInitialised Then
                 Me.Fields.Grid.Initialise()
             End If

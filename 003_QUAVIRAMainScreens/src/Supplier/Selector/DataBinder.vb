@@ -61,7 +61,7 @@ Public Class DataBinder
                     End If
                 End If
             End If
-            ' setting grid control permission (Bug 31397to21)
+            ' setting grid control permission
             .Grid.ApplyPermissionType()
             ' Cleared after every refresh, so the next search needs a fresh change.
             .HasFiltersChanged = False
