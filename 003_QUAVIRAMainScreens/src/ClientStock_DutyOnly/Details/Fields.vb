@@ -262,7 +262,7 @@ Public Class Fields : Implements IFields
         Tabs = New TabStrip(New List(Of Tab)({MainTab}), "Main")
         ' Uses the configuration stored in _cfg by the constructor, so the tab strip gets this
         ' screen's custom key handling.
-        Tabs.UseCustomKeyHandlers(CType(_cfg, Base.Configuration))
+        Tabs.UseCustomKeyHandlers(_cfg)
 
 #End Region
     End Sub

@@ -71,7 +71,7 @@ Namespace PurchaseOrderCreditLine.Editor
         result = MainForm.OpenDialog(GetType(Screens.PurchaseOrderLine.Selector.Configuration), New Screens.PurchaseOrderLine.Selector.SpawnParameters With {
           .Main_PurchaseOrderID = _cfg.Fields.PurchaseOrderID,
           .Main_SupplierID = _cfg.Fields.SupplierID,
-          .PurchaseOrderLineID = CType(Nothing, Integer?)
+          .PurchaseOrderLineID = Nothing
         })
         If result.Result <> DialogResult.Cancel Then
           Dim oldID As Integer? = .PurchaseOrderLineID

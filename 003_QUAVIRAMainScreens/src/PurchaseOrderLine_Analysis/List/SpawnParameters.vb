@@ -11,10 +11,10 @@ Public Class SpawnParameters : Implements CloudStreet.WinForms.Interfaces.ISpawn
     Public Property ProductID As Integer?
 
         Get
-            Return CType(Me._ProductID, Integer?)
+            Return Me._ProductID
         End Get
         Set(value As Integer?)
-            Me._ProductID = CType(value, Integer?)
+            Me._ProductID = value
             ' Setting either value raises both flags; assigning Nothing never clears flags already
             ' raised.
             If value.HasValue Then Me.HasSpawnCallValue = True
@@ -27,10 +27,10 @@ Public Class SpawnParameters : Implements CloudStreet.WinForms.Interfaces.ISpawn
     Public Property PurchaseOrderNo As Integer?
 
         Get
-            Return CType(Me._PurchaseOrderNo, Integer?)
+            Return Me._PurchaseOrderNo
         End Get
         Set(value As Integer?)
-            Me._PurchaseOrderNo = CType(value, Integer?)
+            Me._PurchaseOrderNo = value
             If value.HasValue Then Me.HasSpawnCallValue = True
             If value.HasValue Then Me.HasVisibleFilterSpawnCallValue = True
         End Set
