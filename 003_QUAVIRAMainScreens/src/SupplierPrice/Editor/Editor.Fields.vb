@@ -75,37 +75,34 @@ Public Class Fields
 
 #Region " Standard Fields "
     ' Close has no security group and is not a data action, unlike Save and Delete.
-    Dim mcb As New Button With {
+    MainCancelButton = New Button With {
         .Name = "CancelButton",
         .Caption = "&Close",
         .Height = 29,
         .DefaultTabStop = False
       }
-    MainCancelButton = mcb
 
-    Dim msb As New Button With {
+    MainSaveButton = New Button With {
         .IsDataAction = True,
         .Caption = "&Save",
         .Height = 29,
         .DefaultTabStop = False
       }
-    MainSaveButton = msb
     MainSaveButton.ControlPermissions.SecurityGroup = "Supplier Prices"
 
-    Dim mdb As New Button With {
+    MainDeleteButton = New Button With {
         .IsDataAction = True,
         .Caption = "&Delete",
         .Height = 29,
         .DefaultTabStop = False
       }
-    MainDeleteButton = mdb
     MainDeleteButton.ControlPermissions.SecurityGroup = "Supplier Prices"
 #End Region
 
 #Region " Editing Controls "
     ' Case price is required and ranges from 0 to 1,000,000,000,000. "n4" shows four decimals, so
     ' 12.5 displays as 12.5000. MaxLength 13 matches the thirteen digits of the maximum.
-    Dim bptb As New MaskedNumericTextBox(Of Decimal) With {
+    BatchPriceTextBox = New MaskedNumericTextBox(Of Decimal) With {
         .Name = "BatchPriceTextBox",
         .IsRequired = True,
         .MinValue = 0D,
@@ -114,7 +111,6 @@ Public Class Fields
         .FormatString = "n4",
         .Height = 23
       }
-    BatchPriceTextBox = bptb
     BatchPriceTextBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     BatchPriceTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     ' The " *" suffix mirrors IsRequired on price, size and quote. Keep the two in step when
@@ -127,7 +123,7 @@ Public Class Fields
     ' Case size is an Integer, so the 2,000,000,000 maximum stays below Int32.MaxValue
     ' (2,147,483,647). "n0" shows no decimals with group separators, e.g. 1200 as 1,200 under
     ' en-US.
-    Dim bstb As New MaskedNumericTextBox(Of Integer) With {
+    BatchSizeTextBox = New MaskedNumericTextBox(Of Integer) With {
         .Name = "BatchSizeTextBox",
         .IsRequired = True,
         .MinValue = 0D,
@@ -136,7 +132,6 @@ Public Class Fields
         .FormatString = "n0",
         .Height = 23
       }
-    BatchSizeTextBox = bstb
     BatchSizeTextBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     BatchSizeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     BatchSizeTextBox_Label = New Label With {
@@ -145,11 +140,10 @@ Public Class Fields
     BatchSizeTextBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
     ' Stock type and supplier are not required, so their labels carry no " *".
-    Dim stcb As New ComboBox With {
+    StockTypeIDComboBox = New ComboBox With {
         .Name = "StockTypeIDComboBox",
         .Height = 23
         }
-    StockTypeIDComboBox = stcb
     StockTypeIDComboBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     StockTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     StockTypeIDComboBox_Label = New Label With {
@@ -157,11 +151,10 @@ Public Class Fields
       }
     StockTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
-    Dim scb As New ComboBox With {
+    SupplierIDComboBox = New ComboBox With {
         .Name = "SupplierIDComboBox",
         .Height = 23
       }
-    SupplierIDComboBox = scb
     SupplierIDComboBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     SupplierIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     SupplierIDComboBox_Label = New Label With {
@@ -172,12 +165,11 @@ Public Class Fields
 
     ' Volume has no range or required flag. "g3" keeps three significant digits, so 1.2345
     ' displays as 1.23.
-    Dim pvtb As New MaskedNumericTextBox(Of Decimal) With {
+    ProductVolumeTextBox = New MaskedNumericTextBox(Of Decimal) With {
         .Name = "ProductVolumeTextBox",
         .FormatString = "g3",
         .Height = 23
       }
-    ProductVolumeTextBox = pvtb
     ProductVolumeTextBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     ' Volume and currency use Hidden, where the other editing fields use ReadOnly.
     ProductVolumeTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
@@ -187,12 +179,11 @@ Public Class Fields
     ProductVolumeTextBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
 
-    Dim sqcb As New ComboBox With {
+    SupplierQuoteIDComboBox = New ComboBox With {
         .Name = "SupplierQuoteIDComboBox",
         .IsRequired = True,
         .Height = 23
       }
-    SupplierQuoteIDComboBox = sqcb
     SupplierQuoteIDComboBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     SupplierQuoteIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
     SupplierQuoteIDComboBox_Label = New Label With {
@@ -201,11 +192,10 @@ Public Class Fields
     SupplierQuoteIDComboBox_Label.ControlPermissions.SecurityGroup = "Supplier Prices"
 
     ' The currency code has no label of its own.
-    Dim ccb As New NonMaskedTextBox With {
+    CurrencyCodeTextBox = New NonMaskedTextBox With {
         .Name = "CurrencyCodeTextBox",
         .Height = 23
     }
-    CurrencyCodeTextBox = ccb
     CurrencyCodeTextBox.ControlPermissions.SecurityGroup = "Supplier Prices"
     CurrencyCodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.Hidden
 #End Region
