@@ -511,7 +511,7 @@ Namespace WooCommerceImport.Details
         ''' Last dirty state applied by Main_RefreshControlPermissions. It is False until the first
         ''' change.
         ''' </summary>
-        Private nb As Boolean
+        Private previousIsDirty As Boolean
 
         ''' <summary>
         ''' This just sets if the SAVE and CANCEL buttons will appear to the user
@@ -536,11 +536,11 @@ Namespace WooCommerceImport.Details
                 Dim screenIsValid As Boolean = True
                 If Not WooCommerceImport_LogGrid_IsValid() Then screenIsValid = False
 
-                ' nb holds the dirty state applied on the previous call and starts False, so this
+                ' previousIsDirty holds the dirty state applied on the previous call and starts False, so this
                 ' block runs only when that state flips. Menus, tabs, filters and other windows
                 ' are switched once per change, not on every grid edit.
-                If screenIsDirty <> nb Then
-                    nb = screenIsDirty
+                If screenIsDirty <> previousIsDirty Then
+                    previousIsDirty = screenIsDirty
                     MainForm.IsModal = screenIsDirty
 
                     ' While there are unsaved changes, navigation, other windows and filter inputs
