@@ -896,8 +896,8 @@ Public Class BusinessLogic
         ' edits leaves those permissions as they are.
         Static _isModal As Boolean
         Dim f = _cfg.Fields
-        Dim microsoftControlPermissionType As PermissionType
-        Dim transparentControlPermissionType As PermissionType
+        Dim inputModalPermissionType As PermissionType
+        Dim buttonModalPermissionType As PermissionType
         ' The screen is modal while either the data binder or the grid holds unsaved changes.
         Dim isModal As Boolean = _cfg.DataBinder.IsDirty
         If _cfg.Fields.Grid.IsDirty Then isModal = True
@@ -910,41 +910,41 @@ Public Class BusinessLogic
             ' While edits are pending, input controls drop to Read and buttons to None. The user
             ' must save or cancel before filtering, exporting or leaving through the menus.
             If isModal Then
-                microsoftControlPermissionType = PermissionType.Read
-                transparentControlPermissionType = PermissionType.None
+                inputModalPermissionType = PermissionType.Read
+                buttonModalPermissionType = PermissionType.None
             Else
-                microsoftControlPermissionType = PermissionType.Write
-                transparentControlPermissionType = PermissionType.Write
+                inputModalPermissionType = PermissionType.Write
+                buttonModalPermissionType = PermissionType.Write
             End If
 
-            App.MainForm.SetNonActiveWindows(microsoftControlPermissionType)
+            App.MainForm.SetNonActiveWindows(inputModalPermissionType)
 
             'Get own windows to comply with the above permission
-            App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.DBSearchTextFilterTextBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.SellingClientIDFilterSelector.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.SellingClientIDFilterSelector_Button.ControlPermissions.ModalPermissionType = transparentControlPermissionType
-            f.ProductTypeIDFilterComboBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.ProductCategoryIDFilterComboBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.ProductSubCategoryIDFilterComboBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.IsOrganicFilterCheckBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.IsBiodynamicFilterCheckBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.IsFineWineFilterCheckBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.IsSparklingFilterCheckBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.IsVegetarianFilterCheckBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.IsVeganFilterCheckBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.ProducerIDFilterComboBox.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.ProductIDFilterSelector.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
-            f.ProductIDFilterSelector_Button.ControlPermissions.ModalPermissionType = transparentControlPermissionType
+            App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.DBSearchTextFilterTextBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.SellingClientIDFilterSelector.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.SellingClientIDFilterSelector_Button.ControlPermissions.ModalPermissionType = buttonModalPermissionType
+            f.ProductTypeIDFilterComboBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.ProductCategoryIDFilterComboBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.ProductSubCategoryIDFilterComboBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.IsOrganicFilterCheckBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.IsBiodynamicFilterCheckBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.IsFineWineFilterCheckBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.IsSparklingFilterCheckBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.IsVegetarianFilterCheckBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.IsVeganFilterCheckBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.ProducerIDFilterComboBox.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.ProductIDFilterSelector.ControlPermissions.ModalPermissionType = inputModalPermissionType
+            f.ProductIDFilterSelector_Button.ControlPermissions.ModalPermissionType = buttonModalPermissionType
 
-            f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = transparentControlPermissionType
-            f.FilterPanelClearButton.ControlPermissions.ModalPermissionType = transparentControlPermissionType
+            f.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = buttonModalPermissionType
+            f.FilterPanelClearButton.ControlPermissions.ModalPermissionType = buttonModalPermissionType
 
-            f.ExportReportButton.ControlPermissions.ModalPermissionType = transparentControlPermissionType
+            f.ExportReportButton.ControlPermissions.ModalPermissionType = buttonModalPermissionType
             ' The stock button follows the input-control rule, so it is Read rather than hidden
             ' while edits are pending.
-            Fields.Grid_Columns.ViewBrokingStockButton.ControlPermissions.ModalPermissionType = microsoftControlPermissionType
+            Fields.Grid_Columns.ViewBrokingStockButton.ControlPermissions.ModalPermissionType = inputModalPermissionType
 
         End If
 

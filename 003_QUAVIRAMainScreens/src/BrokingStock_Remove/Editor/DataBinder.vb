@@ -90,12 +90,12 @@ Namespace BrokingStock_Remove.Editor
     End Sub
     Public Function Main_PreSave() As Boolean
       With _cfg.Fields
-        Dim MSDIitems As New List(Of String)
+        Dim errors As New List(Of String)
         ' An empty quantity passes this check. Only a value below MinValue is reported, e.g. -1
         ' against 0 gives "Qty is less than the minimum value (0)".
-        If .StockQtyTextBox.Value IsNot Nothing AndAlso .StockQtyTextBox.Value < .StockQtyTextBox.MinValue Then MSDIitems.Add(String.Format("* Qty is less than the minimum value ({0})", .StockQtyTextBox.MinValue))
-        If MSDIitems.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbNewLine, MSDIitems), False)
-        Return MSDIitems.Count = 0
+        If .StockQtyTextBox.Value IsNot Nothing AndAlso .StockQtyTextBox.Value < .StockQtyTextBox.MinValue Then errors.Add(String.Format("* Qty is less than the minimum value ({0})", .StockQtyTextBox.MinValue))
+        If errors.Count > 0 Then CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbNewLine, errors), False)
+        Return errors.Count = 0
       End With
     End Function
     Public Function Main_Save() As Boolean

@@ -189,12 +189,12 @@ Namespace ClientReceipt.Editor
             With _cfg.Fields
                 ' Client 1 is skipped, so its balance box keeps whatever it held.
                 If .ClientID.HasValue AndAlso .ClientID <> 1 Then
-                    Dim expenditureCache = RENNONOR.DataLayer.ClientReceipt_Balance.Get(.ClientID)
-                    If Not expenditureCache.Success Then Return New CustomMethodError(expenditureCache)
+                    Dim balanceResult = RENNONOR.DataLayer.ClientReceipt_Balance.Get(.ClientID)
+                    If Not balanceResult.Success Then Return New CustomMethodError(balanceResult)
 
                     ' The null-conditional access leaves the box empty when no balance row comes
                     ' back.
-                    .Client_BalanceTextBox.Value = GeneralHelpers.SafeRows(expenditureCache.Data, 0)?.Field(Of Decimal?)(QUAVIRA.Common.DAL.Silos.ClientReceipt_Balance.Fields.CLIENTBALANCE)
+                    .Client_BalanceTextBox.Value = GeneralHelpers.SafeRows(balanceResult.Data, 0)?.Field(Of Decimal?)(QUAVIRA.Common.DAL.Silos.ClientReceipt_Balance.Fields.CLIENTBALANCE)
 
 
                 End If

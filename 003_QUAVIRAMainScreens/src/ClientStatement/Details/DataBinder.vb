@@ -510,12 +510,12 @@ Namespace ClientStatement.Details
             With _cfg.Fields
 
                 'Define a list
-                Dim ields = New List(Of String)
+                Dim errors = New List(Of String)
 
-                If ields.Count > 0 Then MessageBoxHelper.ShowOK(userMessage:=String.Join(vbNewLine, ields), isError:=False)
+                If errors.Count > 0 Then MessageBoxHelper.ShowOK(userMessage:=String.Join(vbNewLine, errors), isError:=False)
 
                 'Return the success status
-                Return (ields.Count = 0)
+                Return (errors.Count = 0)
 
             End With
         End Function

@@ -63,8 +63,8 @@ Namespace ExcelExport_SupplierPrice.Editor
 
 				Dim helper As New Common.Helpers.ExcelExportHelper.ExcelExportHelper(workSheetData)
 				' UpdateProgress is called back while rows are written.
-				Dim helpPermissionEx As Common.Helpers.ExcelExportHelper.Model.ExcelExportResult = helper.Export(AddressOf UpdateProgress)
-				If Not (helpPermissionEx.IsSuccess) Then Return New CustomMethodError(helpPermissionEx.ErrorMessage)
+				Dim exportResult As Common.Helpers.ExcelExportHelper.Model.ExcelExportResult = helper.Export(AddressOf UpdateProgress)
+				If Not (exportResult.IsSuccess) Then Return New CustomMethodError(exportResult.ErrorMessage)
 
 				' The file is opened only after the export reports success.
 				MainFormHelpers.ViewFile(workSheetData.FileName)

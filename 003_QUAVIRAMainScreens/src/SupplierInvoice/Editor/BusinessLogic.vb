@@ -512,8 +512,8 @@ Namespace SupplierInvoice.Editor
 
         Public Sub MainSaveButton_Click(sender As Object, e As EventArgs)
 
-            Dim formterClosing As Boolean = True  ' used to determine whether the form closes
-            Dim formterRefreshing As Boolean = True  ' used to determine whether the values are refreshed
+            Dim isFormClosing As Boolean = True  ' used to determine whether the form closes
+            Dim isFormRefreshing As Boolean = True  ' used to determine whether the values are refreshed
             Dim dataSaved As Boolean = False
 
             With _cfg.Fields
@@ -524,11 +524,11 @@ Namespace SupplierInvoice.Editor
 
                 ' Main_Save's result decides everything after it. On False nothing else happens:
                 ' the screen stays open with the user's edits and stays dirty.
-                formterClosing = _cfg.DataBinder.Main_Save()
-                If formterClosing Then dataSaved = True
+                isFormClosing = _cfg.DataBinder.Main_Save()
+                If isFormClosing Then dataSaved = True
 
                 ' form closing
-                If formterClosing And formterRefreshing Then
+                If isFormClosing And isFormRefreshing Then
                     ' After a successful save, IsCloseOnSave closes the dialog with OK. Otherwise,
                     ' unless IsResetOnSave is set, the current InvoiceID goes into the spawn
                     ' parameters before the refresh, so the screen reloads that invoice.
@@ -543,7 +543,7 @@ Namespace SupplierInvoice.Editor
                 End If
 
                 ' just reset the form
-                If formterClosing And formterRefreshing AndAlso _cfg.IsResetOnSave Then
+                If isFormClosing And isFormRefreshing AndAlso _cfg.IsResetOnSave Then
                     _cfg.IsInitialised = False
                     _cfg.Refresh()
                     Exit Sub
