@@ -716,7 +716,7 @@ Namespace DeliveryOrderLine.Editor
             'Default Settings
             Dim saveSuccessful As Boolean = True
             Dim saveOK As Boolean = True
-            Dim isSocketChange As Boolean = False
+            Dim isPostSave As Boolean = False
 
             ' This permission test repeats the one in KeyDown, so a direct click or call cannot
             ' save either while Save lacks full control. If Main_PreSave or Main_Save returns
@@ -735,9 +735,9 @@ Namespace DeliveryOrderLine.Editor
                 'Save The Data Returns True If Successful
                 saveSuccessful = _cfg.DataBinder.Main_Save()
 
-                'Set the SocketChange flag
+                'Set the PostSave flag
                 If saveSuccessful = True Then
-                    isSocketChange = True
+                    isPostSave = True
                 End If
 
                 ' Setting DialogResult does not stop this handler, so PostSave below still runs on
@@ -762,7 +762,7 @@ Namespace DeliveryOrderLine.Editor
                 End If 'SaveSuccessful
 
                 'Post Save Control Permission Reset
-                If isSocketChange Then
+                If isPostSave Then
                     'Execute the PostSave Function
                     _cfg.BusinessLogic.Main_PostSave()
                 End If

@@ -30,20 +30,20 @@ Namespace SalesOrder_Generate.Editor
                 ' With no balance row for the client, the save goes ahead without any credit
                 ' check.
                 If result.IsEmpty = False Then
-                    Dim cn As String = result.Data.Rows(0).Field(Of String)(DAL.Silos.ClientReceipt_Balance.Fields.CLIENTNAME)
-                    Dim climit As Decimal? = result.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.ClientReceipt_Balance.Fields.CREDITLIMIT)
-                    Dim cout As Decimal? = result.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.ClientReceipt_Balance.Fields.CLIENTBALANCE)
-                    Dim crem As Decimal? = result.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.ClientReceipt_Balance.Fields.CREDITLIMITREMAINING)
+                    Dim clientName As String = result.Data.Rows(0).Field(Of String)(DAL.Silos.ClientReceipt_Balance.Fields.CLIENTNAME)
+                    Dim creditLimit As Decimal? = result.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.ClientReceipt_Balance.Fields.CREDITLIMIT)
+                    Dim creditOutstanding As Decimal? = result.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.ClientReceipt_Balance.Fields.CLIENTBALANCE)
+                    Dim creditRemaining As Decimal? = result.Data.Rows(0).Field(Of Decimal?)(DAL.Silos.ClientReceipt_Balance.Fields.CREDITLIMITREMAINING)
                     ' A null remaining credit makes this comparison Nothing, which counts as
                     ' False, so the warning shows only when remaining credit is known and below
                     ' zero.
-                    If crem < 0 Then
+                    If creditRemaining < 0 Then
                         ' A missing credit limit is shown as zero, while a missing outstanding
                         ' balance formats as blank.
-                        Dim message As String = cn & vbNewLine & vbNewLine _
-                            & $"Credit Limit: {String.Format("{0:C2}", climit.GetValueOrDefault())}{vbNewLine}" _
-                            & $"Credit Outstanding: {String.Format("{0:C2}", cout)}{vbNewLine}" _
-                            & $"Credit Remaining: {String.Format("{0:C2}", crem)}{vbNewLine}{vbNewLine}" _
+                        Dim message As String = clientName & vbNewLine & vbNewLine _
+                            & $"Credit Limit: {String.Format("{0:C2}", creditLimit.GetValueOrDefault())}{vbNewLine}" _
+                            & $"Credit Outstanding: {String.Format("{0:C2}", creditOutstanding)}{vbNewLine}" _
+                            & $"Credit Remaining: {String.Format("{0:C2}", creditRemaining)}{vbNewLine}{vbNewLine}" _
                             & "Are you sure you want to continue?"
                         Dim ok As Windows.Forms.DialogResult = CloudStreet.WinForms.Helpers.MessageBoxHelper.ShowYesNo(message, False)
                         ' Only an explicit Yes lets the save continue. Any other answer returns a

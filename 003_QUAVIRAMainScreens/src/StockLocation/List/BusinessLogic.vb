@@ -321,9 +321,9 @@ Namespace StockLocation.List
                 ' A grid whose permission is Ignored, or that has no data, counts as valid.
                 If .Grid.ControlPermissions.CurrentPermissionType = PermissionType.Ignored OrElse .Grid.Data Is Nothing Then Return True
 
-                Dim anything As System.Data.EnumerableRowCollection(Of DataRow) = .Grid.Data.AsEnumerable()
+                Dim gridRows As System.Data.EnumerableRowCollection(Of DataRow) = .Grid.Data.AsEnumerable()
                 ' ReSharper disable once ReplaceWithSingleCallToAny
-                Dim hasErrors = anything.Any(Function(row) Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName))
+                Dim hasErrors = gridRows.Any(Function(row) Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName))
                 ' Stored flags can lag behind the row being edited. With no stored failure on a
                 ' dirty grid, the current row is checked directly.
                 If Not hasErrors AndAlso .Grid.IsDirty Then Return Grid_RowIsValid(.Grid.CurrentRow(True))
