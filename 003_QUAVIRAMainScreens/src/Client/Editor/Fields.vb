@@ -124,22 +124,20 @@ Namespace Client.Editor
   .ForeColor = Color.Yellow
 }
       ' Neither main button is given a default tab stop.
-      Dim cancelButton = New Button() With {
+      MainCancelButton = New Button() With {
 .Name = "CancelButton",
 .Caption = "&Close",
 .Height = 29,
   .DefaultTabStop = False
 }
-      MainCancelButton = cancelButton
 
       ' Only the save button is marked as a data action, not the close button.
-      Dim saveButton = New Button() With {
+      MainSaveButton = New Button() With {
 .IsDataAction = True,
 .Caption = "&Save",
 .Height = 29,
   .DefaultTabStop = False
 }
-      MainSaveButton = saveButton
 
       ' Save is tied to the same "Clients" group as the fields it commits.
       MainSaveButton.ControlPermissions.SecurityGroup = "Clients"
@@ -150,12 +148,11 @@ Namespace Client.Editor
 
       ' Client name and email address share the longest limit of 100 characters. Phones take 50,
       ' and first and last names take 35.
-      Dim ClientNameTextBox_obj = New NonMaskedTextBox() With {
+      ClientNameTextBox = New NonMaskedTextBox() With {
   .Name = "ClientNameTextBox",
   .MaxLength = 100,
 .Height = 23
 }
-      ClientNameTextBox = ClientNameTextBox_obj
       ClientNameTextBox.ControlPermissions.SecurityGroup = "Clients"
       ' Every data control uses a design permission of ReadOnly except the client type name, which
       ' uses NoRights.
@@ -166,11 +163,10 @@ Namespace Client.Editor
       ' Labels get the security group but no design permission type of their own.
       ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim IsWWAgencyCheckBox_obj = New CheckBox() With {
+      IsWWAgencyCheckBox = New CheckBox() With {
   .Name = "IsWWAgencyCheckBox",
 .Height = 23
 }
-      IsWWAgencyCheckBox = IsWWAgencyCheckBox_obj
       IsWWAgencyCheckBox.ControlPermissions.SecurityGroup = "Clients"
       IsWWAgencyCheckBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       IsWWAgencyCheckBox_Label = New Label() With {
@@ -178,12 +174,11 @@ Namespace Client.Editor
 }
       IsWWAgencyCheckBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim Address1TextBox_obj = New NonMaskedTextBox() With {
+      Address1TextBox = New NonMaskedTextBox() With {
   .Name = "Address1TextBox",
   .MaxLength = 50,
 .Height = 23
 }
-      Address1TextBox = Address1TextBox_obj
       Address1TextBox.ControlPermissions.SecurityGroup = "Clients"
       Address1TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Address1TextBox_Label = New Label() With {
@@ -191,12 +186,11 @@ Namespace Client.Editor
 }
       Address1TextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim Address2TextBox_obj = New NonMaskedTextBox() With {
+      Address2TextBox = New NonMaskedTextBox() With {
   .Name = "Address2TextBox",
   .MaxLength = 35,
 .Height = 23
 }
-      Address2TextBox = Address2TextBox_obj
       Address2TextBox.ControlPermissions.SecurityGroup = "Clients"
       Address2TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Address2TextBox_Label = New Label() With {
@@ -204,12 +198,11 @@ Namespace Client.Editor
 }
       Address2TextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim Address3TextBox_obj = New NonMaskedTextBox() With {
+      Address3TextBox = New NonMaskedTextBox() With {
   .Name = "Address3TextBox",
   .MaxLength = 35,
 .Height = 23
 }
-      Address3TextBox = Address3TextBox_obj
       Address3TextBox.ControlPermissions.SecurityGroup = "Clients"
       Address3TextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       Address3TextBox_Label = New Label() With {
@@ -217,12 +210,11 @@ Namespace Client.Editor
 }
       Address3TextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim CountryTextBox_obj = New NonMaskedTextBox() With {
+      CountryTextBox = New NonMaskedTextBox() With {
   .Name = "CountryTextBox",
   .MaxLength = 35,
 .Height = 23
 }
-      CountryTextBox = CountryTextBox_obj
       CountryTextBox.ControlPermissions.SecurityGroup = "Clients"
       CountryTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       CountryTextBox_Label = New Label() With {
@@ -230,12 +222,11 @@ Namespace Client.Editor
 }
       CountryTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim CountyTextBox_obj = New NonMaskedTextBox() With {
+      CountyTextBox = New NonMaskedTextBox() With {
   .Name = "CountyTextBox",
   .MaxLength = 35,
 .Height = 23
 }
-      CountyTextBox = CountyTextBox_obj
       CountyTextBox.ControlPermissions.SecurityGroup = "Clients"
       CountyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       CountyTextBox_Label = New Label() With {
@@ -243,12 +234,11 @@ Namespace Client.Editor
 }
       CountyTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim EmailAddressTextBox_obj = New NonMaskedTextBox() With {
+      EmailAddressTextBox = New NonMaskedTextBox() With {
   .Name = "EmailAddressTextBox",
   .MaxLength = 100,
 .Height = 23
 }
-      EmailAddressTextBox = EmailAddressTextBox_obj
       EmailAddressTextBox.ControlPermissions.SecurityGroup = "Clients"
       EmailAddressTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       EmailAddressTextBox_Label = New Label() With {
@@ -256,12 +246,11 @@ Namespace Client.Editor
 }
       EmailAddressTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim FirstNameTextBox_obj = New NonMaskedTextBox() With {
+      FirstNameTextBox = New NonMaskedTextBox() With {
   .Name = "FirstNameTextBox",
   .MaxLength = 35,
 .Height = 23
 }
-      FirstNameTextBox = FirstNameTextBox_obj
       FirstNameTextBox.ControlPermissions.SecurityGroup = "Clients"
       FirstNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       FirstNameTextBox_Label = New Label() With {
@@ -269,12 +258,11 @@ Namespace Client.Editor
 }
       FirstNameTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim HomePhoneTextBox_obj = New NonMaskedTextBox() With {
+      HomePhoneTextBox = New NonMaskedTextBox() With {
   .Name = "HomePhoneTextBox",
   .MaxLength = 50,
 .Height = 23
 }
-      HomePhoneTextBox = HomePhoneTextBox_obj
       HomePhoneTextBox.ControlPermissions.SecurityGroup = "Clients"
       HomePhoneTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       HomePhoneTextBox_Label = New Label() With {
@@ -283,13 +271,12 @@ Namespace Client.Editor
       HomePhoneTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
       ' Last name is the only field in this class with IsRequired set.
-      Dim LastNameTextBox_obj = New NonMaskedTextBox() With {
+      LastNameTextBox = New NonMaskedTextBox() With {
   .Name = "LastNameTextBox",
 .IsRequired = True,
   .MaxLength = 35,
   .Height = 23
 }
-      LastNameTextBox = LastNameTextBox_obj
       LastNameTextBox.ControlPermissions.SecurityGroup = "Clients"
       LastNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       ' The asterisk in this caption marks the required field. Keep it in step with IsRequired on
@@ -299,12 +286,11 @@ Namespace Client.Editor
 }
       LastNameTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim MobilePhoneTextBox_obj = New NonMaskedTextBox() With {
+      MobilePhoneTextBox = New NonMaskedTextBox() With {
   .Name = "MobilePhoneTextBox",
   .MaxLength = 50,
 .Height = 23
 }
-      MobilePhoneTextBox = MobilePhoneTextBox_obj
       MobilePhoneTextBox.ControlPermissions.SecurityGroup = "Clients"
       MobilePhoneTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       MobilePhoneTextBox_Label = New Label() With {
@@ -312,12 +298,11 @@ Namespace Client.Editor
 }
       MobilePhoneTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim OfficePhoneTextBox_obj = New NonMaskedTextBox() With {
+      OfficePhoneTextBox = New NonMaskedTextBox() With {
   .Name = "OfficePhoneTextBox",
   .MaxLength = 50,
 .Height = 23
 }
-      OfficePhoneTextBox = OfficePhoneTextBox_obj
       OfficePhoneTextBox.ControlPermissions.SecurityGroup = "Clients"
       OfficePhoneTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       OfficePhoneTextBox_Label = New Label() With {
@@ -326,12 +311,11 @@ Namespace Client.Editor
       OfficePhoneTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
       ' Postcode is capped at 8 characters, the shortest limit among these fields.
-      Dim PostcodeTextBox_obj = New NonMaskedTextBox() With {
+      PostcodeTextBox = New NonMaskedTextBox() With {
   .Name = "PostcodeTextBox",
   .MaxLength = 8,
 .Height = 23
 }
-      PostcodeTextBox = PostcodeTextBox_obj
       PostcodeTextBox.ControlPermissions.SecurityGroup = "Clients"
       PostcodeTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       PostcodeTextBox_Label = New Label() With {
@@ -340,11 +324,10 @@ Namespace Client.Editor
       PostcodeTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
       ' The title is picked from a combo box, so no MaxLength is set.
-      Dim TitleIDComboBox_obj = New ComboBox() With {
+      TitleIDComboBox = New ComboBox() With {
   .Name = "TitleIDComboBox",
 .Height = 23
 }
-      TitleIDComboBox = TitleIDComboBox_obj
       TitleIDComboBox.ControlPermissions.SecurityGroup = "Clients"
       TitleIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       TitleIDComboBox_Label = New Label() With {
@@ -352,12 +335,11 @@ Namespace Client.Editor
 }
       TitleIDComboBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
-      Dim TownTextBox_obj = New NonMaskedTextBox() With {
+      TownTextBox = New NonMaskedTextBox() With {
   .Name = "TownTextBox",
   .MaxLength = 35,
 .Height = 23
 }
-      TownTextBox = TownTextBox_obj
       TownTextBox.ControlPermissions.SecurityGroup = "Clients"
       TownTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       TownTextBox_Label = New Label() With {
@@ -366,11 +348,10 @@ Namespace Client.Editor
       TownTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
       ' No MaxLength is set on the client type name, unlike the other text boxes.
-      Dim ClientTypeNameTextBox_obj = New NonMaskedTextBox() With {
+      ClientTypeNameTextBox = New NonMaskedTextBox() With {
   .Name = "ClientTypeNameTextBox",
 .Height = 23
 }
-      ClientTypeNameTextBox = ClientTypeNameTextBox_obj
       ClientTypeNameTextBox.ControlPermissions.SecurityGroup = "Clients"
       ClientTypeNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.NoRights
       ClientTypeNameTextBox_Label = New Label() With {

@@ -80,8 +80,7 @@ Namespace Client_WithAdd.Selector
     ''' True afterwards.
     ''' </summary>
     Public Overrides Sub ShowScreen()
-      Dim cachedValue As Common.DAL.Framework.CacheItem = Nothing
-      Grid_DATA.CacheItem = cachedValue
+      Grid_DATA.CacheItem = Nothing
       Fields.Grid.Clear()
       Refresh()
 

@@ -27,15 +27,12 @@ Namespace SupplierInvoice.Editor
 
             ' The close button gets no security group, unlike save and delete, and is not marked
             ' IsDataAction.
-            Dim cancelButton = New Button With {.Name = "CancelButton", .Caption = "&Close", .Height = 29, .DefaultTabStop = False}
-            Me.MainCancelButton = cancelButton
+            Me.MainCancelButton = New Button With {.Name = "CancelButton", .Caption = "&Close", .Height = 29, .DefaultTabStop = False}
 
-            Dim saveButton = New Button With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}
-            Me.MainSaveButton = saveButton
+            Me.MainSaveButton = New Button With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}
             Me.MainSaveButton.ControlPermissions.SecurityGroup = "Supplier Invoices"
 
-            Dim deleteButton = New Button With {.IsDataAction = True, .Caption = "&Delete", .Height = 29, .DefaultTabStop = False}
-            Me.MainDeleteButton = deleteButton
+            Me.MainDeleteButton = New Button With {.IsDataAction = True, .Caption = "&Delete", .Height = 29, .DefaultTabStop = False}
             Me.MainDeleteButton.ControlPermissions.SecurityGroup = "Supplier Invoices"
 
             ' Day and month are both 1 in each bound, so CDate reads them the same in day-first
