@@ -27,7 +27,7 @@ Namespace ClientPrice.Editor
     Friend Function Main_PreSave(sender As Object, e As EventArgs) As ICustomMethodResult
 
         ' set up references to screen controls and data
-        Dim screenFields As Fields = CType(_cfg.Fields, Fields)
+        Dim screenFields As Fields = _cfg.Fields
 
         ' get the client price group and alert the user if it is an Exceptions price group
 

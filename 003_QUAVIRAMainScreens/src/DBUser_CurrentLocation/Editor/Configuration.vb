@@ -67,26 +67,26 @@ Namespace DBUser_CurrentLocation.Editor
         ' Each part is created only once and reused when the screen is initialised again. As a
         ' result, Controller adds its event handlers only once.
         If _fields Is Nothing Then
-          _fields = New Fields(CType(Me, Configuration))
+          _fields = New Fields(Me)
         End If
 
         If _dataBinder Is Nothing Then
-          _dataBinder = New DataBinder(CType(Me, Configuration))
+          _dataBinder = New DataBinder(Me)
         End If
 
         If _businessLogic Is Nothing Then
-          _businessLogic = New BusinessLogic(CType(Me, Configuration))
+          _businessLogic = New BusinessLogic(Me)
         End If
 
         ' Controller must be created after Fields and BusinessLogic, because its constructor hooks
         ' the Fields controls to BusinessLogic handlers.
         If _controller Is Nothing Then
-          _controller = New Controller(CType(Me, Configuration))
+          _controller = New Controller(Me)
         End If
 
 
         If _view Is Nothing Then
-          _view = New View(CType(Me, Configuration))
+          _view = New View(Me)
         End If
 
 

@@ -1684,7 +1684,7 @@ Namespace PickList.Details
                 ' with the screen already gone.
                 If success Then
                     ' Close the screen.
-                    MainForm.CloseScreen(CType(_cfg, CloudStreet.WinForms.Base.Configuration))
+                    MainForm.CloseScreen(_cfg)
                 End If
                 If success Then
                     MessageBoxHelper.ShowOK("The Pick List has been discarded", False)

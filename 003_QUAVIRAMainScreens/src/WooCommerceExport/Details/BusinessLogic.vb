@@ -73,7 +73,7 @@ Namespace WooCommerceExport.Details
             Catch ex As Exception
                 _cfg.SetAbortAndClose(ErrorTypes.UnknownError, , ex)
             Finally
-                If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(CType(_cfg, CloudStreet.WinForms.Base.Configuration))
+                If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
         End Sub
 

@@ -99,7 +99,7 @@ Namespace WooCommerceExport.Details
             Finally
                 ' Runs on success and on both kinds of error. The screen is reported as a critical
                 ' error only when one of the Catch blocks set the abort flag.
-                If IsAbortAndClose Then MainForm.ScreenCriticalError(CType(Me, CloudStreet.WinForms.Base.Configuration))
+                If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
         End Sub
 
@@ -166,7 +166,7 @@ Namespace WooCommerceExport.Details
             Catch ex As Exception
                 SetAbortAndClose(ErrorTypes.UnknownError, , ex)
             Finally
-                If IsAbortAndClose Then MainForm.ScreenCriticalError(CType(Me, CloudStreet.WinForms.Base.Configuration))
+                If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
         End Sub
 
