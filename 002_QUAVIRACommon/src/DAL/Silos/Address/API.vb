@@ -56,7 +56,7 @@ Namespace DAL.Silos.Address
             requiredCacheItem.RootName = "Address"
             requiredCacheItem.RootDisplayName = "Address"
 
-            Dim error_message As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             'Write the Date to the Last Activity file 
@@ -172,14 +172,14 @@ Namespace DAL.Silos.Address
                         'Add our new result to our cache store
                         CacheItemList.Add(requiredCacheItem)
 
-                        requiredCacheItem.Finalise(error_message, execution_time)
+                        requiredCacheItem.Finalise(webUserName, execution_time)
 
                     Catch ex As SqlClient.SqlException
                         ' SQL errors and other exceptions go to different Finalise arguments so
                         ' Finalise can tell them apart.
-                        requiredCacheItem.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                        requiredCacheItem.Finalise(webUserName, execution_time, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        requiredCacheItem.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                        requiredCacheItem.Finalise(webUserName, execution_time, Nothing, ex, Nothing)
                     Finally
                         'Disconnect from Database, destroy all leftover structures
                         If conn IsNot Nothing Then conn.CloseConn()
@@ -227,7 +227,7 @@ Namespace DAL.Silos.Address
                     ) As Framework.ProcResult
 
             Dim Parameters As New List(Of SqlClient.SqlParameter)
-            Dim error_message As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             'Write the Date to the Last Activity file 
@@ -284,14 +284,14 @@ Namespace DAL.Silos.Address
                         If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
                         save_result.ReturnValue = cmd.Parameters("@AddressID").Value
 
-                        save_result.Finalise(error_message, execution_time)
+                        save_result.Finalise(webUserName, execution_time)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    save_result.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                    save_result.Finalise(webUserName, execution_time, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    save_result.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                    save_result.Finalise(webUserName, execution_time, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -316,7 +316,7 @@ Namespace DAL.Silos.Address
                     ) As Framework.ProcResult
 
             Dim Parameters As New List(Of SqlClient.SqlParameter)
-            Dim error_message As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             'Write the Date to the Last Activity file 
@@ -357,14 +357,14 @@ Namespace DAL.Silos.Address
                         cmd.ExecuteNonQuery()
 
 
-                        delete_result.Finalise(error_message, execution_time)
+                        delete_result.Finalise(webUserName, execution_time)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    delete_result.Finalise(error_message, execution_time, Nothing, Nothing, ex)
+                    delete_result.Finalise(webUserName, execution_time, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    delete_result.Finalise(error_message, execution_time, Nothing, ex, Nothing)
+                    delete_result.Finalise(webUserName, execution_time, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireDeleteRelatedCache()

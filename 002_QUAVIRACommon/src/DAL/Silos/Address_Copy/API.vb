@@ -42,7 +42,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional ByVal AddressID As Integer? = Nothing) As ProcResult
         Dim procParameters As New List(Of SqlClient.SqlParameter)()
-        Dim exceptionMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         'Ensures that the last activity date/time is initiated before each procedure call execution (class level tracking not procedure level tracking)
         RENNONOR.LastActivityDateTime = Date.Now
@@ -81,14 +81,14 @@ Public Class API
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     .ExecuteNonQuery()
-                    pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, Nothing, False)
+                    pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 End With
             Catch ex As SqlClient.SqlException
                 ' SqlException must be caught before Exception, which would otherwise take it into
                 ' the other argument slot.
-                pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, ex, False)
+                pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                pr.Finalise(exceptionMessage, startTicks, Nothing, ex, Nothing, False)
+                pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 pr.Information = _infoMessage
 

@@ -42,7 +42,7 @@ Public Class API
     Public Function Execute() As ProcResult
         ' Stays empty but is still passed on, so the result and command always hold a list.
         Dim procParameters As New List(Of SqlClient.SqlParameter)()
-        Dim exceptionMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         'Ensures that the last activity date/time is initiated before each procedure call execution (class level tracking not procedure level tracking)
         RENNONOR.LastActivityDateTime = Date.Now
@@ -77,12 +77,12 @@ Public Class API
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     .ExecuteNonQuery()
-                    pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, Nothing, False)
+                    pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 End With
             Catch ex As SqlClient.SqlException
-                pr.Finalise(exceptionMessage, startTicks, Nothing, Nothing, ex, False)
+                pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                pr.Finalise(exceptionMessage, startTicks, Nothing, ex, Nothing, False)
+                pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 pr.Information = _infoMessage
 

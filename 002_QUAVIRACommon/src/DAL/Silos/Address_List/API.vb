@@ -48,7 +48,7 @@ Public Class API
                                                         .RootName = "Address_List",
                                                         .RootDisplayName = "Address_List"}
 
-        Dim message As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Now
 
         Try 'manage the hour glass cursor.
@@ -138,15 +138,15 @@ Public Class API
                     CacheItemList.Add(cachedItem)
 
                     'report success.
-                    cachedItem.Finalise(message, startTime)
+                    cachedItem.Finalise(webUserName, startTime)
 
                 Catch ex As SqlException
                     ' On failure Finalise reports the error and nothing is added to the cache, so
                     ' the next call queries again.
-                    cachedItem.Finalise(message, startTime, , , ex)
+                    cachedItem.Finalise(webUserName, startTime, , , ex)
 
                 Catch ex As Exception
-                    cachedItem.Finalise(message, startTime, , ex)
+                    cachedItem.Finalise(webUserName, startTime, , ex)
 
                 Finally
                     'Cleardown.

@@ -33,7 +33,7 @@ Public Class API
 	''' </summary>
 	Public Function Save(Address1 As String, Address2 As String, Address3 As String, AddressID As Integer?, Country As String, County As String, IsMainDeliveryAddress As Boolean, IsMainInvoiceAddress As Boolean, Postcode As String, SalesOrderID As Integer?, Town As String, IsClientAddressUpdate As Boolean) As ProcResult
 		Dim parameterList As New List(Of SqlClient.SqlParameter)
-		Dim moduleName As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
@@ -99,14 +99,14 @@ Public Class API
 					result.ReturnValue = CType(entityCommand.Parameters("@AddressID").Value, Integer?)
 				End If
 
-				result.Finalise(moduleName, startTicks, Nothing, Nothing, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 				' A SqlException goes in a different Finalise slot from other exceptions, so this
 				' Catch must stay ahead of the general one.
-				result.Finalise(moduleName, startTicks, Nothing, Nothing, ex, False)
+				result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				result.Finalise(moduleName, startTicks, Nothing, ex, Nothing, False)
+				result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs on success and failure alike, so related caches are cleared even when
 				' nothing was saved.

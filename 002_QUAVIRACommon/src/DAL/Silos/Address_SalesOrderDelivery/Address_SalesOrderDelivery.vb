@@ -36,7 +36,7 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
             ret.ProcName = "usp_GetAddress_SalesOrderDelivery"
             ret.RootName = "Address_SalesOrderDelivery"
             ret.RootDisplayName = "Address_SalesOrderDelivery"
-            Dim userUID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
                 If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= (Now)) Then
@@ -102,11 +102,11 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
                         CacheItemList.Add(ret)
-                        ret.Finalise(userUID, t1, Nothing, Nothing, Nothing, False)
+                        ret.Finalise(webUserName, t1, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        ret.Finalise(userUID, t1, Nothing, Nothing, ex, False)
+                        ret.Finalise(webUserName, t1, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ret.Finalise(userUID, t1, Nothing, ex, Nothing, False)
+                        ret.Finalise(webUserName, t1, Nothing, ex, Nothing, False)
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()

@@ -37,7 +37,7 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
             ret.ProcName = "usp_GetAddress_SalesOrderDeliveryList"
             ret.RootName = "Address_SalesOrderDeliveryList"
             ret.RootDisplayName = "Address_SalesOrderDeliveryList"
-            Dim userUID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
                 Dim liveItems = (From ci In CacheItemList
@@ -99,11 +99,11 @@ Namespace DAL.Silos.Address_SalesOrderDeliveryList
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
                         CacheItemList.Add(ret)
-                        ret.Finalise(userUID, t1, Nothing, Nothing, Nothing, False)
+                        ret.Finalise(webUserName, t1, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        ret.Finalise(userUID, t1, Nothing, Nothing, ex, False)
+                        ret.Finalise(webUserName, t1, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ret.Finalise(userUID, t1, Nothing, ex, Nothing, False)
+                        ret.Finalise(webUserName, t1, Nothing, ex, Nothing, False)
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()

@@ -23,7 +23,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
             .RootDisplayName = "Address_SalesOrderInvoice"
           }
       '---------------------------------------------------------------------------------
-      Dim resultMessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now      '-> Can be used to autoclose the database at off-peak periods.
       Try
 
@@ -98,7 +98,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
               ' Only a completed load gets here, so failed loads are never cached.
               CacheItemList.Add(resultItem)
               '------------------------------------------------------------------------------
-              resultItem.Finalise(resultMessage,
+              resultItem.Finalise(webUserName,
                                  start)
               '------------------------------------------------------------------------------
             Else
@@ -106,11 +106,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoice
             End If
 
           Catch sqlEx As SqlException
-            resultItem.Finalise(resultMessage,
+            resultItem.Finalise(webUserName,
                                start,
                                sqlException:=sqlEx)
           Catch ex As Exception
-            resultItem.Finalise(resultMessage,
+            resultItem.Finalise(webUserName,
                                start,
                                exception:=ex)
           Finally

@@ -24,7 +24,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
             .RootDisplayName = "Address_SalesOrderInvoiceList"
           }
       '---------------------------------------------------------------------------------
-      Dim resultMessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now      '-> Can be used to autoclose the database at off-peak periods.
       Try
 
@@ -105,7 +105,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
               ' Only a completed load gets here, so failed loads are never cached.
               CacheItemList.Add(resultItem)
               '------------------------------------------------------------------------------
-              resultItem.Finalise(resultMessage,
+              resultItem.Finalise(webUserName,
                                  start)
               '------------------------------------------------------------------------------
             Else
@@ -113,11 +113,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
             End If
 
           Catch sqlEx As SqlException
-            resultItem.Finalise(resultMessage,
+            resultItem.Finalise(webUserName,
                                start,
                                sqlException:=sqlEx)
           Catch ex As Exception
-            resultItem.Finalise(resultMessage,
+            resultItem.Finalise(webUserName,
                                start,
                                exception:=ex)
           Finally

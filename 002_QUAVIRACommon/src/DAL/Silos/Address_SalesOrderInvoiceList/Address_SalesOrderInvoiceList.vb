@@ -36,7 +36,7 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
             ret.ProcName = "usp_GetAddress_SalesOrderInvoiceList"
             ret.RootName = "Address_SalesOrderInvoiceList"
             ret.RootDisplayName = "Address_SalesOrderInvoiceList"
-            Dim userUID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now()
             Try
                 For i As Integer = 1 To CacheItemList.Count
@@ -96,11 +96,11 @@ Namespace DAL.Silos.Address_SalesOrderInvoiceList
                         End If
                         ret.MasterData = DT
                         CacheItemList.Add(ret)
-                        ret.Finalise(userUID, t1, Nothing, Nothing, Nothing, False)
+                        ret.Finalise(webUserName, t1, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        ret.Finalise(userUID, t1, Nothing, Nothing, ex, False)
+                        ret.Finalise(webUserName, t1, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ret.Finalise(userUID, t1, Nothing, ex, Nothing, False)
+                        ret.Finalise(webUserName, t1, Nothing, ex, Nothing, False)
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()

@@ -54,7 +54,7 @@ Public Class API
         masterCacheItem.ProcName = procName
         masterCacheItem.RootName = "BondedPickList"
         masterCacheItem.RootDisplayName = "BondedPickList"
-        Dim connectionError As String = Nothing
+        Dim webUserName As String = Nothing
         ' Marks activity even when the cache answers the call.
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -136,12 +136,12 @@ Public Class API
                     CacheItemList.Add(masterCacheItem)
 
                     'Finalise the cache item
-                    masterCacheItem.Finalise(connectionError, startTick)
+                    masterCacheItem.Finalise(webUserName, startTick)
 
                 Catch ex As SqlException
-                    masterCacheItem.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTick, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    masterCacheItem.Finalise(connectionError, startTick, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTick, Nothing, ex)
                 Finally
                     ' Free resources
                     If cnSql IsNot Nothing Then cnSql.CloseConn()
@@ -178,7 +178,7 @@ Public Class API
         Public Function Save(BondedPickListID As Integer?, BondedPickListTypeID As Integer?, ClientID As Integer?, FromLocationID As Integer?, ToLocationID As Integer?,
                Notes As String, RelatedBondedPickListID As Integer?) As Framework.ProcResult
             Dim params As New List(Of SqlParameter)
-            Dim connectionError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' InputOutput so the procedure can write the ID back. It is read only after
@@ -205,11 +205,11 @@ Public Class API
                     ' leaving ReturnValue unset.
                     If cmSQL.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
                     procResult.ReturnValue = CType(cmSQL.Parameters.Item("@BondedPickListID").Value, Integer?)
-                    procResult.Finalise(connectionError, startTick)
+                    procResult.Finalise(webUserName, startTick)
                 Catch ex As SqlException
-                    procResult.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    procResult.Finalise(connectionError, startTick, Nothing, ex)
+                    procResult.Finalise(webUserName, startTick, Nothing, ex)
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -231,7 +231,7 @@ Public Class API
         ''' </summary>
         Public Function Delete(BondedPickListID As Integer?) As Framework.ProcResult
             Dim params As New List(Of SqlParameter)
-            Dim connectionError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
@@ -246,11 +246,11 @@ Public Class API
                     cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBondedPickList), .CommandText = procResult.ProcName}
                     cmSQL.Parameters.AddRange(params.ToArray)
                     cmSQL.ExecuteNonQuery()
-                    procResult.Finalise(connectionError, startTick)
+                    procResult.Finalise(webUserName, startTick)
                 Catch ex As SqlException
-                    procResult.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    procResult.Finalise(connectionError, startTick, Nothing, ex)
+                    procResult.Finalise(webUserName, startTick, Nothing, ex)
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireDeleteRelatedCache()

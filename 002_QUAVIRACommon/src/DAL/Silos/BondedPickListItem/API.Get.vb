@@ -23,7 +23,7 @@ Namespace DAL.Silos.BondedPickListItem
             .RootDisplayName = "BondedPickListItem"
           }
       '---------------------------------------------------------------------------------
-      Dim resultMessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now      '-> Can be used to autoclose the database at off-peak periods.
       Try
 
@@ -97,7 +97,7 @@ Namespace DAL.Silos.BondedPickListItem
               ' Only a completed load gets here, so failed loads are never cached.
               CacheItemList.Add(resultItem)
               '------------------------------------------------------------------------------
-              resultItem.Finalise(resultMessage,
+              resultItem.Finalise(webUserName,
                                  start)
               '------------------------------------------------------------------------------
             Else
@@ -105,11 +105,11 @@ Namespace DAL.Silos.BondedPickListItem
             End If
 
           Catch sqlEx As SqlException
-            resultItem.Finalise(resultMessage,
+            resultItem.Finalise(webUserName,
                                start,
                                sqlException:=sqlEx)
           Catch ex As Exception
-            resultItem.Finalise(resultMessage,
+            resultItem.Finalise(webUserName,
                                start,
                                exception:=ex)
           Finally

@@ -34,7 +34,7 @@ Namespace DAL.Silos.BondedPickListItem
       '-------------------------------------------------------------------------------
       Dim params As New List(Of SqlParameter)
       '-------------------------------------------------------------------------------
-      Dim resultMessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now      '-> Can be used to autoclose the database at off-peak periods.
       Try
         params.Add(CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
@@ -91,7 +91,7 @@ Namespace DAL.Silos.BondedPickListItem
             ' InvalidCastException.
             result.ReturnValue = DirectCast(sqlCmd.Parameters("@BondedPickListItemID").Value, Integer?)
             '------------------------------------------------------------------------------
-            result.Finalise(resultMessage,
+            result.Finalise(webUserName,
                              start)
             '------------------------------------------------------------------------------
           Else
@@ -101,11 +101,11 @@ Namespace DAL.Silos.BondedPickListItem
           End If
 
         Catch sqlEx As SqlException
-          result.Finalise(resultMessage,
+          result.Finalise(webUserName,
                            start,
                            sqlException:=sqlEx)
         Catch ex As Exception
-          result.Finalise(resultMessage,
+          result.Finalise(webUserName,
                            start,
                            exception:=ex)
         Finally

@@ -45,7 +45,7 @@ Public Class API
             .RootDisplayName = "BondedPickListItem_List"
         } ' <><><>
 
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' MOD START 101878
         RENNONOR.LastActivityDateTime = Date.Now
@@ -142,15 +142,15 @@ Public Class API
                         ' This is reached only after a successful fill, so failed loads never
                         ' enter the cache.
                         CacheItemList.Add(searchCacheItem)
-                        searchCacheItem.Finalise(errorMessage, queryTimestamp, Nothing, Nothing, Nothing, False)
+                        searchCacheItem.Finalise(webUserName, queryTimestamp, Nothing, Nothing, Nothing, False)
                     End If
 
                 Catch ex As SqlException
                     ' SqlException and other exceptions go to different Finalise arguments, which
                     ' lets callers tell database errors apart from other failures.
-                    searchCacheItem.Finalise(errorMessage, queryTimestamp, Nothing, Nothing, ex, False)
+                    searchCacheItem.Finalise(webUserName, queryTimestamp, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    searchCacheItem.Finalise(errorMessage, queryTimestamp, Nothing, ex, Nothing, False)
+                    searchCacheItem.Finalise(webUserName, queryTimestamp, Nothing, ex, Nothing, False)
                 Finally
                     If objConnection IsNot Nothing Then
                         objConnection.CloseConn()

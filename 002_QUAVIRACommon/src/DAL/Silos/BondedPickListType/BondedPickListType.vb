@@ -73,7 +73,7 @@ Public Class API
         masterCacheItem.ProcName = procName
         masterCacheItem.RootName = "BondedPickListType"
         masterCacheItem.RootDisplayName = "BondedPickListType"
-        Dim connectionError As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
@@ -152,12 +152,12 @@ Public Class API
                     CacheItemList.Add(masterCacheItem)
 
                     'Finalise the cache item
-                    masterCacheItem.Finalise(connectionError, startTick)
+                    masterCacheItem.Finalise(webUserName, startTick)
 
                 Catch ex As SqlException
-                    masterCacheItem.Finalise(connectionError, startTick, Nothing, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTick, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    masterCacheItem.Finalise(connectionError, startTick, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTick, Nothing, ex)
                 Finally
                     ' Free resources
                     If cnSql IsNot Nothing Then cnSql.CloseConn()

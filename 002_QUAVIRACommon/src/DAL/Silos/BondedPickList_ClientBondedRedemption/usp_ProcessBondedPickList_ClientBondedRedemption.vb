@@ -55,7 +55,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
 
 
             Dim inputParameters As New List(Of SqlParameter)
-            Dim lastErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Stamped before any work, so a call that fails still counts as activity.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -109,15 +109,15 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                     End With
 
                     ' obtain the output parameter after the command has been executed
-                    procResult.Finalise(lastErrorMessage, startDartTime)
+                    procResult.Finalise(webUserName, startDartTime)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception. With the order swapped,
                     ' database errors would reach the general branch and lose their own argument
                     ' slot in Finalise.
-                    procResult.Finalise(lastErrorMessage, startDartTime, , , sqlEx)
+                    procResult.Finalise(webUserName, startDartTime, , , sqlEx)
                 Catch ex As Exception
-                    procResult.Finalise(lastErrorMessage, startDartTime, , ex)
+                    procResult.Finalise(webUserName, startDartTime, , ex)
                 Finally
                     ' Append debug information messages
                     procResult.Information = _infoMessage

@@ -54,7 +54,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
 
 
             Dim inputParameters As New List(Of SqlParameter)
-            Dim lastErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -101,14 +101,14 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                     End With
 
                     ' obtain the output parameter after the command has been executed
-                    procResult.Finalise(lastErrorMessage, startDartTime)
+                    procResult.Finalise(webUserName, startDartTime)
 
                 Catch sqlEx As SqlException
                     ' Keep SqlException ahead of Exception, or database errors fall into the
                     ' general branch.
-                    procResult.Finalise(lastErrorMessage, startDartTime, , , sqlEx)
+                    procResult.Finalise(webUserName, startDartTime, , , sqlEx)
                 Catch ex As Exception
-                    procResult.Finalise(lastErrorMessage, startDartTime, , ex)
+                    procResult.Finalise(webUserName, startDartTime, , ex)
                 Finally
                     ' Append debug information messages
                     procResult.Information = _infoMessage

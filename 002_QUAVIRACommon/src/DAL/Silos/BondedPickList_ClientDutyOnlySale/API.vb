@@ -33,7 +33,7 @@ Public Class API
                             Optional SalesOrderID? As Integer = Nothing) As ProcResult
 
         Dim ParameterList As New List(Of SqlParameter)
-        Dim auditID As String = Nothing
+        Dim webUserName As String = Nothing
         Dim procResultInstance As ProcResult
 
         RENNONOR.LastActivityDateTime = Date.Now
@@ -78,11 +78,11 @@ Public Class API
                     procResultInstance.ReturnValue = CType(sc.Parameters("@SalesOrderID").Value, Integer?)
                 End If
 
-                procResultInstance.Finalise(auditID, started, Nothing, Nothing, Nothing, False)
+                procResultInstance.Finalise(webUserName, started, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                procResultInstance.Finalise(auditID, started, Nothing, Nothing, ex, False)
+                procResultInstance.Finalise(webUserName, started, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                procResultInstance.Finalise(auditID, started, Nothing, ex, Nothing, False)
+                procResultInstance.Finalise(webUserName, started, Nothing, ex, Nothing, False)
             Finally
                 procResultInstance.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this

@@ -31,7 +31,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional ByVal BondedPickListID As Integer? = Nothing) As Framework.ProcResult
         Dim arParameters As New List(Of SqlClient.SqlParameter)
-        Dim errorTrace As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
@@ -75,13 +75,13 @@ Public Class API
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 sqlCommand.ExecuteNonQuery()
-                procResult.Finalise(errorTrace, startTicks, Nothing, Nothing, Nothing, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(errorTrace, startTicks, Nothing, Nothing, sqlEx, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
             Catch ex As Exception
-                procResult.Finalise(errorTrace, startTicks, Nothing, ex, Nothing, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
             Finally
                 ' Set on success and on failure.

@@ -48,7 +48,7 @@ Namespace DAL.Silos.BondedPickList_List
 			oWhere.RootName = "BondedPickList_List"
 			oWhere.RootDisplayName = "BondedPickList_List"
 
-			Dim Pursue As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
@@ -175,12 +175,12 @@ Namespace DAL.Silos.BondedPickList_List
 
 						End If
 
-						oWhere.Finalise(Pursue, BeginTicks)
+						oWhere.Finalise(webUserName, BeginTicks)
 
 					Catch sex As SqlClient.SqlException
-						oWhere.Finalise(Pursue, BeginTicks, SQLException:=sex)
+						oWhere.Finalise(webUserName, BeginTicks, SQLException:=sex)
 					Catch ex As Exception
-						oWhere.Finalise(Pursue, BeginTicks, Exception:=ex)
+						oWhere.Finalise(webUserName, BeginTicks, Exception:=ex)
 					Finally
 						If cnnWW IsNot Nothing Then cnnWW.CloseConn()
 						cnnWW.Dispose()

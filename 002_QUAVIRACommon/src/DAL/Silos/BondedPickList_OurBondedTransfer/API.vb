@@ -39,7 +39,7 @@ Public Class API
                            Optional ByVal BondedPickListID As Integer? = Nothing
                        ) As ProcResult
         Dim params As New List(Of SqlParameter)
-        Dim queryCacheExpiry As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
@@ -62,7 +62,7 @@ Public Class API
                     cmd.Parameters.AddRange(params.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    result.Finalise(queryCacheExpiry, nowTicks)
+                    result.Finalise(webUserName, nowTicks)
                 Else
                     'error
                     Throw New Exception(conn.ConnectionError)
@@ -70,9 +70,9 @@ Public Class API
             Catch sqlEx As SqlException
                 ' Errors are stored on the result and not rethrown, and the Finally block still
                 ' attaches the messages gathered so far.
-                result.Finalise(queryCacheExpiry, nowTicks, , , sqlEx)
+                result.Finalise(webUserName, nowTicks, , , sqlEx)
             Catch ex As Exception
-                result.Finalise(queryCacheExpiry, nowTicks, , ex)
+                result.Finalise(webUserName, nowTicks, , ex)
             Finally
                 result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then

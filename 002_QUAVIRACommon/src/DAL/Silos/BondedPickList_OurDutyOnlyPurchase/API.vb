@@ -35,7 +35,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 		''' </summary>
 		Public Function Execute(Optional BondedPickListID? As Integer = Nothing, Optional PurchaseOrderID? As Integer = Nothing) As ProcResult
 			Dim sqlParameters As New List(Of SqlParameter)
-			Dim sqlMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
@@ -78,13 +78,13 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 
 					' Casting DBNull to Integer? would throw, so a NULL output becomes Nothing.
 					If sqlCmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then pr.ReturnValue = Nothing Else pr.ReturnValue = CType(sqlCmd.Parameters("@PurchaseOrderID").Value, Integer?)
-					pr.Finalise(sqlMessage, startTicks, Nothing, Nothing, Nothing, False)
+					pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch sqlEx As SqlException
-					pr.Finalise(sqlMessage, startTicks, Nothing, Nothing, sqlEx, False)
+					pr.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
 				Catch ex As Exception
-					pr.Finalise(sqlMessage, startTicks, Nothing, ex, Nothing, False)
+					pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 				Finally
 					pr.Information = _infoMessage

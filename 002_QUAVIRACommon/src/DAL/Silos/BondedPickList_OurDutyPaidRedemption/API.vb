@@ -32,7 +32,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
         ''' <summary>Executes the [usp_ProcessBondedPickList_OurDutyPaidRedemption] procedure and returns a <see cref="ProcResult"/></summary>
         Public Function Execute(Optional BondedPickListID As Integer? = Nothing) As ProcResult
             Dim paramCol As New List(Of SqlClient.SqlParameter)
-            Dim postProcessCall As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' The activity time is set before the call runs, so it is updated even when the call
             ' fails.
@@ -66,13 +66,13 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                     cmd.Parameters.AddRange(paramCol.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage ' Register to receive InfoMessage events (PRINT statements from the DB)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(postProcessCall, timeStamp, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, timeStamp, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlClient.SqlException
                     ' SqlException must be caught before Exception, or the general handler would
                     ' take it and it would be recorded in the other error slot.
-                    result.Finalise(postProcessCall, timeStamp, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, timeStamp, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(postProcessCall, timeStamp, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, timeStamp, Nothing, ex, Nothing, False)
                 Finally
                     ' Information is set even on failure, so it keeps any messages printed before
                     ' the error.

@@ -39,7 +39,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
             cacheItem.RootName = "BondedStockPurchaseDetails"
             cacheItem.RootDisplayName = "BondedStockPurchaseDetails"
 
-            Dim methodExecutionTime As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -141,12 +141,12 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                         ' Only successful fills are cached, so a failed query is tried again on
                         ' the next call.
                         CacheItemList.Add(cacheItem)
-                        cacheItem.Finalise(methodExecutionTime, methodStartTickCount, Nothing, Nothing, Nothing, False)
+                        cacheItem.Finalise(webUserName, methodStartTickCount, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        cacheItem.Finalise(methodExecutionTime, methodStartTickCount, Nothing, Nothing, ex, False)
+                        cacheItem.Finalise(webUserName, methodStartTickCount, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItem.Finalise(methodExecutionTime, methodStartTickCount, Nothing, ex, Nothing, False)
+                        cacheItem.Finalise(webUserName, methodStartTickCount, Nothing, ex, Nothing, False)
                     Finally
                         connection.CloseConn()
                         connection.Dispose()

@@ -58,7 +58,7 @@ Public Class API
         resultItem.RootName = "BondedStockPurchaseSummary"
         resultItem.RootDisplayName = "BondedStockPurchaseSummary"
 
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Set before the cache lookup, so a cache hit also counts as activity.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -245,13 +245,13 @@ Public Class API
                     ' Only reached when Fill succeeded, so failed loads are never added to the
                     ' cache.
                     CacheItemList.Add(resultItem)
-                    resultItem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+                    resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
-                    resultItem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx, False)
+                    resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
-                    resultItem.Finalise(errorMessage, startTicks, Nothing, ex, Nothing, False)
+                    resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Runs on success and failure alike, so the connection is always closed.

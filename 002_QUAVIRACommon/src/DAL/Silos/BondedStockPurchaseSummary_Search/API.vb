@@ -46,7 +46,7 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
             result.RootName = "BondedStockPurchaseSummary_Search"
             result.RootDisplayName = "BondedStockPurchaseSummary_Search"
 
-            Dim errCode As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'ALWAYS remove expired objects from cache
@@ -119,11 +119,11 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                         ' Reached only after a fill without an exception, so a failed load is
                         ' never cached.
                         CacheItemList.Add(result)
-                        result.Finalise(errCode, timeElapsed)
+                        result.Finalise(webUserName, timeElapsed)
                     Catch ex As SqlException
-                        result.Finalise(errCode, timeElapsed, Nothing, Nothing, ex)
+                        result.Finalise(webUserName, timeElapsed, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        result.Finalise(errCode, timeElapsed, Nothing, ex)
+                        result.Finalise(webUserName, timeElapsed, Nothing, ex)
                     Finally
                         If cn IsNot Nothing Then
                             cn.CloseConn()

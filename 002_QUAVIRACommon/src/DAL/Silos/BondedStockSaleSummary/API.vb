@@ -34,7 +34,7 @@ Public Class API
         requestItem.ProcName = "usp_GetBondedStockSaleSummary"
         requestItem.RootName = "BondedStockSaleSummary"
         requestItem.RootDisplayName = "BondedStockSaleSummary"
-        Dim user As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
@@ -140,16 +140,16 @@ Public Class API
                     'Add cache item into cache item list
                     CacheItemList.Add(requestItem)
 
-                    requestItem.Finalise(user, executionDateTime, Nothing, Nothing, Nothing, False)
+                    requestItem.Finalise(webUserName, executionDateTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
 
                     ' SQL errors take their own Finalise argument, apart from other exceptions.
-                    requestItem.Finalise(user, executionDateTime, Nothing, Nothing, ex, False)
+                    requestItem.Finalise(webUserName, executionDateTime, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
 
-                    requestItem.Finalise(user, executionDateTime, Nothing, ex, Nothing, False)
+                    requestItem.Finalise(webUserName, executionDateTime, Nothing, ex, Nothing, False)
 
                 Finally
 

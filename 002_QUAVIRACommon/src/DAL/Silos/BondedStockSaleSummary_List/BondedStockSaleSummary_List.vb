@@ -38,7 +38,7 @@ Public Class API
         result.RootName = "BondedStockSaleSummary_List"
         result.RootDisplayName = "BondedStockSaleSummary_List"
 
-        Dim paramRowCreatedByID As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, cache hits included.
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -272,12 +272,12 @@ Public Class API
                     ' the next call.
                     Me.CacheItemList.Add(result)
 
-                    result.Finalise(paramRowCreatedByID, sqlStartedAt, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, sqlStartedAt, Nothing, Nothing, Nothing, False)
 
                 Catch sqlExc As SqlClient.SqlException
-                    result.Finalise(paramRowCreatedByID, sqlStartedAt, Nothing, Nothing, sqlExc, False)
+                    result.Finalise(webUserName, sqlStartedAt, Nothing, Nothing, sqlExc, False)
                 Catch exc As Exception
-                    result.Finalise(paramRowCreatedByID, sqlStartedAt, Nothing, exc, Nothing, False)
+                    result.Finalise(webUserName, sqlStartedAt, Nothing, exc, Nothing, False)
 
                 Finally
                     If db IsNot Nothing Then db.CloseConn()

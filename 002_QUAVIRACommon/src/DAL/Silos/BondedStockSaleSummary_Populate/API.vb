@@ -50,7 +50,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
 
             ' The procedure takes no parameters, so this list stays empty.
             Dim Params As New List(Of SqlParameter)
-            Dim ErrorText As String = Nothing
+            Dim webUserName As String = Nothing
             ' Update the Last Activity DateTime as user is performing an Activity
             RENNONOR.LastActivityDateTime = DateTime.Now()
 
@@ -110,14 +110,14 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
 
                     ' Execute the Procedure and assign results to the Process object
                     command.ExecuteNonQuery()
-                    result.Finalise(ErrorText, Start)
+                    result.Finalise(webUserName, Start)
 
                 Catch ex As SqlException
                     ' SqlException must be caught before Exception. Otherwise the general handler
                     ' takes it and the SQL-specific argument stays Nothing.
-                    result.Finalise(ErrorText, Start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, Start, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(ErrorText, Start, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, Start, Nothing, ex, Nothing)
                 Finally
 
                     ' Feed back any info message

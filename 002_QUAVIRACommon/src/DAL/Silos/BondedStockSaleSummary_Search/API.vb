@@ -59,7 +59,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
             cacheItem.RootName = "BondedStockSaleSummary_Search"
             cacheItem.RootDisplayName = "BondedStockSaleSummary_Search"
 
-            Dim ErrorText As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Update the Last Activity DateTime as user is performing an Activity
             RENNONOR.LastActivityDateTime = DateTime.Now()
@@ -191,14 +191,14 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         CacheItemList.Add(cacheItem)
 
                         ' Finalise the cache item (SUCCESS)
-                        cacheItem.Finalise(ErrorText, Start)
+                        cacheItem.Finalise(webUserName, Start)
 
                     Catch ex As SqlException
                         ' Finalise the cache item (FAILURE)
-                        cacheItem.Finalise(ErrorText, Start, Nothing, Nothing, ex)
+                        cacheItem.Finalise(webUserName, Start, Nothing, Nothing, ex)
                     Catch ex As Exception
                         ' Finalise the cache item (FAILURE)
-                        cacheItem.Finalise(ErrorText, Start, Nothing, ex, Nothing)
+                        cacheItem.Finalise(webUserName, Start, Nothing, ex, Nothing)
                     Finally
                         ' Close Connection if open
                         If connection IsNot Nothing Then connection.CloseConn()

@@ -25,7 +25,7 @@ Namespace DAL.Silos.BondedStockSummary
         .RootName = "BondedStockSummary"
         .RootDisplayName = "BondedStockSummary"
       End With
-      Dim sScopeIdentity As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Activity time is updated on cache hits too, not only on database loads.
       RENNONOR.LastActivityDateTime = Date.Now
@@ -123,14 +123,14 @@ Namespace DAL.Silos.BondedStockSummary
             ' cache the item
             CacheItemList.Add(_cacheItem)
 
-            _cacheItem.Finalise(sScopeIdentity, iStart, Nothing, Nothing, Nothing, False)
+            _cacheItem.Finalise(webUserName, iStart, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlClient.SqlException
             ' On failure the item is never added to the cache, so the next call queries the
             ' database again.
-            _cacheItem.Finalise(sScopeIdentity, iStart, Nothing, Nothing, ex, False)
+            _cacheItem.Finalise(webUserName, iStart, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            _cacheItem.Finalise(sScopeIdentity, iStart, Nothing, ex, Nothing, False)
+            _cacheItem.Finalise(webUserName, iStart, Nothing, ex, Nothing, False)
           Finally
             ' Runs on every path, so the connection is closed even when Fill throws.
             oDBConn.CloseConn()

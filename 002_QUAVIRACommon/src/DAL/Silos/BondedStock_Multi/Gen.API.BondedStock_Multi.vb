@@ -25,7 +25,7 @@ Partial Public Class API
   Public Function Execute(Optional ByVal LocationID As Integer? = Nothing, Optional ByVal NewLocationID As Integer? = Nothing, Optional ByVal NewRotationNo As String = Nothing, Optional ByVal PurchaseOrderLineID As Integer? = Nothing, Optional ByVal RotationNo As String = Nothing, Optional ByVal ProductID As Integer? = Nothing, Optional ByVal CurrentClientStockQty As Integer? = Nothing, Optional ByVal CurrentStockQty As Integer? = Nothing) As Framework.ProcResult
     Dim cList = New List(Of SqlClient.SqlParameter)
 
-    Dim _scopeIdentity As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       cList.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
@@ -68,12 +68,12 @@ Partial Public Class API
 
         sqlComm.ExecuteNonQuery()
 
-        result.Finalise(_scopeIdentity, iStart, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, iStart, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlClient.SqlException
-        result.Finalise(_scopeIdentity, iStart, Nothing, Nothing, ex, False)
+        result.Finalise(webUserName, iStart, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        result.Finalise(_scopeIdentity, iStart, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, iStart, Nothing, ex, Nothing, False)
       Finally
         result.Information = _infoMessage
         ' Connection is still unset when OpenConn fails, because the With block never ran.

@@ -43,7 +43,7 @@ Namespace DAL.Silos.BrokingBondedStock
             cacheResult.ProcName = "usp_GetBrokingBondedStock"
             cacheResult.RootName = "BrokingBondedStock"
             cacheResult.RootDisplayName = "BrokingBondedStock"
-            Dim ErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 Dim itemX As CacheItem = Nothing
@@ -136,12 +136,12 @@ Namespace DAL.Silos.BrokingBondedStock
                             ' nothing in the list.
                             cacheResult.MasterData = proxyData
                             CacheItemList.Add(cacheResult)
-                            cacheResult.Finalise(ErrorMessage, start)
+                            cacheResult.Finalise(webUserName, start)
 
                         Catch sqlEx As SqlException
-                            cacheResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                            cacheResult.Finalise(webUserName, start, Nothing, Nothing, sqlEx)
                         Catch ex As Exception
-                            cacheResult.Finalise(ErrorMessage, start, Nothing, ex)
+                            cacheResult.Finalise(webUserName, start, Nothing, ex)
                         Finally
                             dbConn.CloseConn()
                             dbConn.Dispose()
@@ -181,7 +181,7 @@ Namespace DAL.Silos.BrokingBondedStock
                              SalesOrderLineID As Integer?) As ProcResult
 
             Dim lstParams As New List(Of SqlParameter)
-            Dim ErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -224,14 +224,14 @@ Namespace DAL.Silos.BrokingBondedStock
                             procResult.ReturnValue = sqlComm.Parameters("@BrokingBondedStockID").Value
                         End If
 
-                        procResult.Finalise(ErrorMessage, start)
+                        procResult.Finalise(webUserName, start)
 
                     Catch sqlEx As SqlException
-                        procResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                        procResult.Finalise(webUserName, start, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
                         ' Every exception is recorded in procResult rather than rethrown, so
                         ' callers must check the result.
-                        procResult.Finalise(ErrorMessage, start, Nothing, ex)
+                        procResult.Finalise(webUserName, start, Nothing, ex)
                     Finally
                         ' In Finally, so the caches are cleared even when the save fails partway.
                         CacheExpiry.ExpireSaveRelatedCache()
@@ -248,7 +248,7 @@ Namespace DAL.Silos.BrokingBondedStock
         Public Function Delete(BrokingBondedStockID As Integer?) As ProcResult
 
             Dim lstParams As New List(Of SqlParameter)
-            Dim ErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -266,11 +266,11 @@ Namespace DAL.Silos.BrokingBondedStock
                         sqlComm.Parameters.AddRange(lstParams.ToArray)
                         sqlComm.ExecuteNonQuery()
 
-                        procResult.Finalise(ErrorMessage, start)
+                        procResult.Finalise(webUserName, start)
                     Catch sqlEx As SqlException
-                        procResult.Finalise(ErrorMessage, start, Nothing, Nothing, sqlEx)
+                        procResult.Finalise(webUserName, start, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
-                        procResult.Finalise(ErrorMessage, start, Nothing, ex)
+                        procResult.Finalise(webUserName, start, Nothing, ex)
                     Finally
                         ' In Finally, so the caches are cleared whether or not the delete
                         ' succeeds.

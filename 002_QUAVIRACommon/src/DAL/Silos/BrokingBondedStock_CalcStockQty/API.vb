@@ -40,7 +40,7 @@ Public Class API
   Public Function Execute(Optional SalesOrderLineID As System.Nullable(Of Integer) = Nothing) As ProcResult
     Dim ProcResult As ProcResult
     Dim params As New List(Of SqlParameter)
-    Dim cnnErr As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       params.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
@@ -67,11 +67,11 @@ Public Class API
         cmd.Parameters.AddRange(params.ToArray)
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
-        ProcResult.Finalise(cnnErr, StartTicks)
+        ProcResult.Finalise(webUserName, StartTicks)
       Catch sqlex As SqlException
-        ProcResult.Finalise(cnnErr, StartTicks, , , sqlex)
+        ProcResult.Finalise(webUserName, StartTicks, , , sqlex)
       Catch ex As Exception
-        ProcResult.Finalise(cnnErr, StartTicks, , ex)
+        ProcResult.Finalise(webUserName, StartTicks, , ex)
       Finally
         ProcResult.Information = _infoMessage
         ' Connection is still Nothing when OpenConn failed before it was assigned, so there is no

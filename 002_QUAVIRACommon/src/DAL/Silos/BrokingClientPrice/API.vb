@@ -66,7 +66,7 @@ Public Class API
     CacheItem.ProcName = "usp_GetBrokingClientPrice"
     CacheItem.RootName = "BrokingClientPrice"
     CacheItem.RootDisplayName = "BrokingClientPrice"
-    Dim cnnErr As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       If CacheItemList.Any(Function(ci) ci.ExpiryDateTime <= Date.Now) Then
@@ -146,11 +146,11 @@ Public Class API
           CacheItem.MasterData = dt
           ' Only reached when the fill succeeded, so failed queries are never cached.
           CacheItemList.Add(CacheItem)
-          CacheItem.Finalise(cnnErr, StartTicks)
+          CacheItem.Finalise(webUserName, StartTicks)
         Catch sqlex As SqlException
-          CacheItem.Finalise(cnnErr, StartTicks, , , sqlex)
+          CacheItem.Finalise(webUserName, StartTicks, , , sqlex)
         Catch ex As Exception
-          CacheItem.Finalise(cnnErr, StartTicks, , ex)
+          CacheItem.Finalise(webUserName, StartTicks, , ex)
         Finally
           If Not cnn Is Nothing Then cnn.CloseConn()
           cnn.Dispose()
@@ -194,7 +194,7 @@ Public Class API
                         SellingClientID As Nullable(Of Integer)
       ) As ProcResult
     Dim params As New List(Of SqlParameter), ProcResult As ProcResult
-    Dim cnnErr As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       params.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
@@ -220,11 +220,11 @@ Public Class API
         ' A DBNull output is reported as failure even though the proc has already run.
         If cmd.Parameters("@SellingClientID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SellingClientID")
         ProcResult.ReturnValue = CType(cmd.Parameters("@SellingClientID").Value, Nullable(Of Integer))
-        ProcResult.Finalise(cnnErr, StartTicks)
+        ProcResult.Finalise(webUserName, StartTicks)
       Catch sqlex As SqlException
-        ProcResult.Finalise(cnnErr, StartTicks, , , sqlex)
+        ProcResult.Finalise(webUserName, StartTicks, , , sqlex)
       Catch ex As Exception
-        ProcResult.Finalise(cnnErr, StartTicks, , ex)
+        ProcResult.Finalise(webUserName, StartTicks, , ex)
       Finally
         ' Runs whether or not the save succeeded.
         CacheExpiry.ExpireSaveRelatedCache() ' Need a new Select if cached data can't be updated
@@ -249,7 +249,7 @@ Public Class API
                            StockTypeID As Nullable(Of Integer)
        ) As ProcResult
     Dim params As New List(Of SqlParameter), ProcResult As ProcResult
-    Dim cnnErr As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
@@ -270,11 +270,11 @@ Public Class API
                    .CommandText = ProcResult.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()
-        ProcResult.Finalise(cnnErr, StartTicks)
+        ProcResult.Finalise(webUserName, StartTicks)
       Catch sqlex As SqlException
-        ProcResult.Finalise(cnnErr, StartTicks, , , sqlex)
+        ProcResult.Finalise(webUserName, StartTicks, , , sqlex)
       Catch ex As Exception
-        ProcResult.Finalise(cnnErr, StartTicks, , ex)
+        ProcResult.Finalise(webUserName, StartTicks, , ex)
       Finally
         CacheExpiry.ExpireDeleteRelatedCache() ' Need a new Select if cached data can't be updated
         If Not cnn Is Nothing Then cnn.CloseConn()

@@ -50,7 +50,7 @@ Namespace DAL.Silos.BrokingStock_CombinedList
             CacheItem.RootName = "BrokingStock_CombinedList"
             CacheItem.RootDisplayName = "BrokingStock_CombinedList"
 
-            Dim perfLogName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -164,12 +164,12 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                         ' Only a successfully filled entry is cached; failed fetches never are.
                         CacheItemList.Add(CacheItem)
 
-                        CacheItem.Finalise(perfLogName, dtStart, Nothing, Nothing, Nothing, False)
+                        CacheItem.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(perfLogName, dtStart, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, dtStart, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(perfLogName, dtStart, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()

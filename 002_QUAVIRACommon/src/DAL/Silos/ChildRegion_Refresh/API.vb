@@ -37,7 +37,7 @@ Namespace DAL.Silos.ChildRegion_Refresh
         Public Function Execute() As ProcResult
 
             Dim params As New List(Of SqlClient.SqlParameter)
-            Dim perfLogName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -69,12 +69,12 @@ Namespace DAL.Silos.ChildRegion_Refresh
                     AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     command.ExecuteNonQuery()
 
-                    result.Finalise(perfLogName, dtStart, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(perfLogName, dtStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, dtStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(perfLogName, dtStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Set even on failure, keeping any messages received before the error.
                     result.Information = _infoMessage

@@ -41,7 +41,7 @@ Public Class API
         CacheItem.ProcName = "usp_GetClient"
         CacheItem.RootName = "Client"
         CacheItem.RootDisplayName = "Client"
-        Dim ErrMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Activity is recorded even when the result comes from cache.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -135,7 +135,7 @@ Public Class API
                         ' cached and the next call queries again.
                         Me.CacheItemList.Add(CacheItem)
 
-                        CacheItem.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, Nothing, False)
+                        CacheItem.Finalise(webUserName, ProcStartTime, Nothing, Nothing, Nothing, False)
 
                     Else
                         ' A connection failure is raised as a general Exception, so the handler
@@ -146,9 +146,9 @@ Public Class API
                 Catch ex As SqlException
                     ' SqlExceptions and other exceptions go to different Finalise arguments, so
                     ' callers can tell database errors from others.
-                    CacheItem.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, ex, False)
+                    CacheItem.Finalise(webUserName, ProcStartTime, Nothing, Nothing, ex, False)
                 Catch ex2 As Exception
-                    CacheItem.Finalise(ErrMsg, ProcStartTime, Nothing, ex2, Nothing, False)
+                    CacheItem.Finalise(webUserName, ProcStartTime, Nothing, ex2, Nothing, False)
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()
@@ -183,7 +183,7 @@ Public Class API
     Public Function Save(AccountManagerUID As Integer?, ClientID As Integer?, ClientName As String, ClientPriceGroupID As Integer?, ClientShortName As String, ClientTypeID As Integer?, CreditDays As Integer?, CreditDaysGrace As Integer?, CreditFromTypeID As Integer?, CreditLimit As Decimal?, CreditLimitGrace As Decimal?, DefaultMargin As Decimal?, DeliveryDayOfWeekID As Integer?, DirectDebitScheduleTypeID As Integer?, DiscPercent As Decimal?, IsActive As Boolean, IsAllowedSales As Boolean, IsSentStatements As Boolean, MainPhone As String, Notes As String, VATNo As String, IsWWAgency As Boolean, DefaultDeliveryMethodID As Integer?, PickListAndDispatchNotes As String) As Framework.ProcResult
 
         Dim Params As New List(Of SqlParameter)
-        Dim ErrMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -253,16 +253,16 @@ Public Class API
                         ProcResult.ReturnValue = CType(Comm.Parameters("@ClientID").Value, Integer?)
                     End If
 
-                    ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, Nothing, False)
 
                 Else
                     Throw New Exception(Conn.ConnectionError)
                 End If
 
             Catch ex As System.Data.SqlClient.SqlException
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, ex, False)
             Catch ex2 As Exception
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, ex2, Nothing, False)
+                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, ex2, Nothing, False)
             Finally
                 'Blanket expiry
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -287,7 +287,7 @@ Public Class API
     Public Function Delete(ClientID As Integer?) As Framework.ProcResult
 
         Dim Params As New List(Of SqlParameter)
-        Dim ErrMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -323,15 +323,15 @@ Public Class API
                     Comm.Parameters.AddRange(Params.ToArray)
 
                     Comm.ExecuteNonQuery()
-                    ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(Conn.ConnectionError)
                 End If
 
             Catch ex As System.Data.SqlClient.SqlException
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, ex, False)
             Catch ex2 As Exception
-                ProcResult.Finalise(ErrMsg, ProcStartTime, Nothing, ex2, Nothing, False)
+                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, ex2, Nothing, False)
             Finally
                 'Blanket expiry
                 CacheExpiry.ExpireDeleteRelatedCache()

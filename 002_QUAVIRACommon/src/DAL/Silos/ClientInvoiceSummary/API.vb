@@ -29,7 +29,7 @@ Public Class API
 
         ' Local variables.
         Dim item = New CacheItem(StatementDateFrom, StatementDateTo, ClientID, ClientInvoiceSummaryID, IsNotSent, IsNotWWAgency, IsWWAgency)
-        Dim sqlErrorNumbers As String = Nothing
+        Dim webUserName As String = Nothing
 
         item.ProcName = "usp_GetClientInvoiceSummary"
         item.RootName = "ClientInvoiceSummary"
@@ -144,18 +144,18 @@ Public Class API
                     CacheItemList.Add(item)
 
                     ' Finalise the item's values and raise an event to show how successful the method was.
-                    item.Finalise(sqlErrorNumbers, startTicks, Nothing, Nothing, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
 
                     ' A failed fetch never reaches CacheItemList.Add, so nothing is cached and the
                     ' next call queries again.
-                    item.Finalise(sqlErrorNumbers, startTicks, Nothing, Nothing, ex, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
 
                     ' Exceptions other than SqlException go in the slot before the SQL one.
-                    item.Finalise(sqlErrorNumbers, startTicks, Nothing, ex, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Close the connection.

@@ -27,7 +27,7 @@ Public Class API
 
     Public Function Execute(Optional ClientInvoiceSummaryID As Integer? = Nothing) As ProcResult
         Dim l_Params As New List(Of SqlParameter)
-        Dim l_ParamStrings As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             l_Params.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
@@ -57,12 +57,12 @@ Public Class API
                     l_cmd.ExecuteNonQuery()
                     ' Finalise takes a SQL error and any other error in separate slots, so each
                     ' Catch passes its exception in a different position.
-                    x_res.Finalise(l_ParamStrings, l_Start, Nothing, Nothing, Nothing, False)
+                    x_res.Finalise(webUserName, l_Start, Nothing, Nothing, Nothing, False)
                 End If
             Catch ex As SqlException
-                x_res.Finalise(l_ParamStrings, l_Start, Nothing, Nothing, ex, False)
+                x_res.Finalise(webUserName, l_Start, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                x_res.Finalise(l_ParamStrings, l_Start, Nothing, ex, Nothing, False)
+                x_res.Finalise(webUserName, l_Start, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on the success path and the failure path alike.
                 x_res.Information = Me._infoMessage

@@ -30,7 +30,7 @@ Namespace DAL.Silos.ClientPrice
             cacheItem.RootName = "ClientPrice"
             cacheItem.RootDisplayName = "ClientPrice"
 
-            Dim procResultText As String = Nothing
+            Dim webUserName As String = Nothing
             ' Set before the cache lookup, so cache hits also count as activity.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -115,14 +115,14 @@ Namespace DAL.Silos.ClientPrice
                         ' the next Get queries again.
                         Me.CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(procResultText, startTime)
+                        cacheItem.Finalise(webUserName, startTime)
 
                     Catch ex As SqlClient.SqlException
                         ' SqlException must be caught before Exception. It goes into a different
                         ' Finalise argument than other errors.
-                        cacheItem.Finalise(procResultText, startTime, , , ex)
+                        cacheItem.Finalise(webUserName, startTime, , , ex)
                     Catch ex As Exception
-                        cacheItem.Finalise(procResultText, startTime, , ex)
+                        cacheItem.Finalise(webUserName, startTime, , ex)
                     Finally
                         If dbConnection IsNot Nothing Then dbConnection.CloseConn()
                         dbConnection.Dispose()
@@ -164,7 +164,7 @@ Namespace DAL.Silos.ClientPrice
             Dim procResult As New Framework.ProcResult 'In: ClientID, ClientPriceID, ClientResalePrice, ItemPrice, ProductID, RefNo : Out: ClientPriceID
             procResult.ProcName = "usp_SaveClientPrice"
             procResult.RootName = "ClientPrice"
-            Dim procResultText As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -206,12 +206,12 @@ Namespace DAL.Silos.ClientPrice
                             procResult.ReturnValue = .Parameters("@ClientPriceID").Value
                         End If
                     End With
-                    procResult.Finalise(procResultText, startTime)
+                    procResult.Finalise(webUserName, startTime)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(procResultText, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTime, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(procResultText, startTime, , ex)
+                    procResult.Finalise(webUserName, startTime, , ex)
                 Finally
                     ' In Finally, so related cache is expired whether or not the save succeeded.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -238,7 +238,7 @@ Namespace DAL.Silos.ClientPrice
             Dim procResult As New Framework.ProcResult 'In: ClientPriceID
             procResult.ProcName = "usp_DeleteClientPrice"
             procResult.RootName = "ClientPrice"
-            Dim procResultText As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -266,12 +266,12 @@ Namespace DAL.Silos.ClientPrice
                         .Parameters.AddRange(params.ToArray)
                         .ExecuteNonQuery()
                     End With
-                    procResult.Finalise(procResultText, startTime)
+                    procResult.Finalise(webUserName, startTime)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(procResultText, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTime, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(procResultText, startTime, , ex)
+                    procResult.Finalise(webUserName, startTime, , ex)
                 Finally
                     ' In Finally, so related cache is expired even when the delete fails.
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -37,7 +37,7 @@ Public Class API
         cacheItem.RootName = "ClientPriceGroup"
         cacheItem.RootDisplayName = "ClientPriceGroup"
 
-        Dim errLocation As String = Nothing
+        Dim webUserName As String = Nothing
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Cache cleanup - expired items:
@@ -106,11 +106,11 @@ Public Class API
                     ' The item is cached only after the fill succeeds, so a failed query is
                     ' retried on the next call. The truncated set is cached too.
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(errLocation, procStartTime, , , )
+                    cacheItem.Finalise(webUserName, procStartTime, , , )
                 Catch sqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(errLocation, procStartTime, , , sqlEx)
+                    cacheItem.Finalise(webUserName, procStartTime, , , sqlEx)
                 Catch ex As Exception
-                    cacheItem.Finalise(errLocation, procStartTime, , ex)
+                    cacheItem.Finalise(webUserName, procStartTime, , ex)
                 Finally
                     AppDBConnection?.CloseConn()
                     AppDBConnection.Dispose()
@@ -140,7 +140,7 @@ Public Class API
     ''' </summary>
     Public Function Save(ClientPriceGroupId As Integer?, ClientPriceGroupName As String) As Framework.ProcResult
         Dim Parameters As New List(Of SqlClient.SqlParameter)
-        Dim errLocation As String = Nothing
+        Dim webUserName As String = Nothing
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Parameters:
@@ -169,11 +169,11 @@ Public Class API
                 ' catch.
                 If cmd.Parameters("@ClientPriceGroupId").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientPriceGroupId")
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@ClientPriceGroupId").Value, Integer?)
-                procResult.Finalise(errLocation, procStartTime,,,)
+                procResult.Finalise(webUserName, procStartTime,,,)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(errLocation, procStartTime,,, sqlEx)
+                procResult.Finalise(webUserName, procStartTime,,, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(errLocation, procStartTime,, ex)
+                procResult.Finalise(webUserName, procStartTime,, ex)
             Finally
                 ' The cache is expired in Finally, so it runs whether the save succeeded or
                 ' failed.
@@ -189,7 +189,7 @@ Public Class API
 
     Public Function Delete(ClientPriceGroupID As Integer?) As Framework.ProcResult
         Dim Parameters As New List(Of SqlClient.SqlParameter)
-        Dim errLocation As String = Nothing
+        Dim webUserName As String = Nothing
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Parameters:
@@ -213,11 +213,11 @@ Public Class API
                 cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                procResult.Finalise(errLocation, procStartTime,,,)
+                procResult.Finalise(webUserName, procStartTime,,,)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(errLocation, procStartTime,,, sqlEx)
+                procResult.Finalise(webUserName, procStartTime,,, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(errLocation, procStartTime,, ex)
+                procResult.Finalise(webUserName, procStartTime,, ex)
             Finally
                 ' As in Save, related cache is expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -42,7 +42,7 @@ Public Class API
     ' The new item has no MasterData until it is filled. If no cached item matches, this item is
     ' sent to the database.
     Dim item As New CacheItem(ClientPriceGroupID, ProductID, ProductTypeID, DBSearchText, MaxProductStrength, MinProductStrength) With {.ProcName = "usp_GetClientPriceGroupPrice", .RootName = "ClientPriceGroupPrice", .RootDisplayName = "ClientPriceGroupPrice"}
-    Dim errProcName As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
     Try
@@ -142,12 +142,12 @@ Public Class API
             CacheItemList.Add(item)
 
             'Finalise the item
-            item.Finalise(errProcName, startTime)
+            item.Finalise(webUserName, startTime)
 
           Catch ex As SqlException
-            item.Finalise(errProcName, startTime, Nothing, Nothing, ex)
+            item.Finalise(webUserName, startTime, Nothing, Nothing, ex)
           Catch ex As Exception
-            item.Finalise(errProcName, startTime, Nothing, ex)
+            item.Finalise(webUserName, startTime, Nothing, ex)
           Finally
             conn?.CloseConn()
           End Try
@@ -173,7 +173,7 @@ Public Class API
 
   Public Function Save(ClientPriceGroupID As Integer?, ClientPriceGroupPriceID As Integer?, ItemPrice As Decimal?, ProductID As Integer?) As ProcResult
 
-    Dim errProcName As String = Nothing
+    Dim webUserName As String = Nothing
     Dim parameters As New List(Of SqlParameter)
 
     RENNONOR.LastActivityDateTime = Date.Now
@@ -224,12 +224,12 @@ Public Class API
           ' value throws above.
           result.ReturnValue = CType(cmd.Parameters("@ClientPriceGroupPriceID").Value, Nullable(Of Integer))
 
-          result.Finalise(errProcName, startTime)
+          result.Finalise(webUserName, startTime)
 
         Catch ex As SqlException
-          result.Finalise(errProcName, startTime, Nothing, Nothing, ex)
+          result.Finalise(webUserName, startTime, Nothing, Nothing, ex)
         Catch ex As Exception
-          result.Finalise(errProcName, startTime, Nothing, ex)
+          result.Finalise(webUserName, startTime, Nothing, ex)
         Finally
           ' This is in Finally, so related caches are expired even when the save fails or the
           ' connection cannot open.
@@ -249,7 +249,7 @@ Public Class API
 
   Public Function Delete(ClientPriceGroupPriceID As Integer?) As ProcResult
 
-    Dim errProcName As String = Nothing
+    Dim webUserName As String = Nothing
     Dim parameters As New List(Of SqlParameter)
 
     RENNONOR.LastActivityDateTime = Date.Now
@@ -289,12 +289,12 @@ Public Class API
 
           cmd.ExecuteNonQuery() 'execute the sql and fill data table
 
-          result.Finalise(errProcName, startTime)
+          result.Finalise(webUserName, startTime)
 
         Catch ex As SqlException
-          result.Finalise(errProcName, startTime, Nothing, Nothing, ex)
+          result.Finalise(webUserName, startTime, Nothing, Nothing, ex)
         Catch ex As Exception
-          result.Finalise(errProcName, startTime, Nothing, ex)
+          result.Finalise(webUserName, startTime, Nothing, ex)
         Finally
           ' This is in Finally, so related caches are expired even when the delete fails.
           CacheExpiry.ExpireDeleteRelatedCache()

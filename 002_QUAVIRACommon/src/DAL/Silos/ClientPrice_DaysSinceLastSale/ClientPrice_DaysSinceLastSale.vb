@@ -32,7 +32,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
         Public Function Execute() As Framework.ProcResult
             Dim _procResult As Framework.ProcResult
             Dim ProcParameters As New List(Of SqlParameter)
-            Dim ProcResultId As String = Nothing
+            Dim webUserName As String = Nothing
             ' Activity time is stamped before the call, so a failed run still counts as activity.
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -82,17 +82,17 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
                         ' Reached only when ExecuteNonQuery did not throw, so this is the success
                         ' outcome.
-                        _procResult.Finalise(ProcResultId, ExecutionStartTick, Nothing, Nothing, Nothing, False)
+                        _procResult.Finalise(webUserName, ExecutionStartTick, Nothing, Nothing, Nothing, False)
 
                     End With
 
                 Catch SQLEx As SqlException
                     ' Must stay ahead of the general Exception clause. SqlException derives from
                     ' Exception, so a later clause would never run.
-                    _procResult.Finalise(ProcResultId, ExecutionStartTick, Nothing, Nothing, SQLEx, False)
+                    _procResult.Finalise(webUserName, ExecutionStartTick, Nothing, Nothing, SQLEx, False)
 
                 Catch ex As Exception
-                    _procResult.Finalise(ProcResultId, ExecutionStartTick, Nothing, ex, Nothing, False)
+                    _procResult.Finalise(webUserName, ExecutionStartTick, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Server messages are attached to the result whatever the outcome.

@@ -44,7 +44,7 @@ Namespace DAL.Silos.ClientPrice_Insert
             Optional ByVal ProductID As Integer? = Nothing) As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
-            Dim productKey As String = Nothing
+            Dim webUserName As String = Nothing
             ' The activity time is stamped before any work, so it moves forward even when the call
             ' fails.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -94,14 +94,14 @@ Namespace DAL.Silos.ClientPrice_Insert
                     AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     sqlComm.ExecuteNonQuery()
-                    result.Finalise(productKey, intStart, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, intStart, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception, because it derives from
                     ' Exception and would otherwise never reach this branch.
-                    result.Finalise(productKey, intStart, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, intStart, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(productKey, intStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, intStart, Nothing, ex, Nothing, False)
                 Finally
                     result.Information = _infoMessage
                     ' Detaching the handler stops the connection from holding this instance and

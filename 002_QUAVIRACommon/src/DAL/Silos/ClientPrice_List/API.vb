@@ -80,7 +80,7 @@ Namespace DAL.Silos.ClientPrice_List
                 .RootName = "ClientPrice_List"
                 .RootDisplayName = "ClientPrice_List"
             End With
-            Dim callerMemberName As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Updated on every call, whether or not the cache is hit.
             RENNONOR.LastActivityDateTime = Now()
@@ -257,15 +257,15 @@ Namespace DAL.Silos.ClientPrice_List
                                 ' Only a successful fill reaches the cache; a failed query is
                                 ' never stored.
                                 CacheItemList.Add(result)
-                                result.Finalise(callerMemberName, sqlStartTime, Nothing, Nothing, Nothing, False)
+                                result.Finalise(webUserName, sqlStartTime, Nothing, Nothing, Nothing, False)
                             End With
                         End If
                     Catch ex As SqlException
                         ' SQL errors and other errors are recorded in different Finalise
                         ' arguments. Neither is rethrown; the caller sees them through Success.
-                        result.Finalise(callerMemberName, sqlStartTime, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, sqlStartTime, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(callerMemberName, sqlStartTime, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, sqlStartTime, Nothing, ex, Nothing, False)
                     Finally
                         DBConn?.CloseConn()
                         DBConn.Dispose()

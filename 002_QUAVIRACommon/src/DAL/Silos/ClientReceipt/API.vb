@@ -74,7 +74,7 @@ Public Class API
         cacheItem.RootName = "ClientReceipt"
         cacheItem.RootDisplayName = "ClientReceipt"
 
-        Dim sqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Every call, including a cache hit, counts as activity.
         RENNONOR.LastActivityDateTime = Date.Now
@@ -239,12 +239,12 @@ Public Class API
                     Me.CacheItemList.Add(cacheItem)
 
                     ' dateTime holds the ticks taken before the connection was opened.
-                    cacheItem.Finalise(sqlError, dateTime, Nothing, Nothing, Nothing, False)
+                    cacheItem.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(sqlError, dateTime, Nothing, Nothing, sqlEx, False)
+                    cacheItem.Finalise(webUserName, dateTime, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    cacheItem.Finalise(sqlError, dateTime, Nothing, ex, Nothing, False)
+                    cacheItem.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
 
                 Finally
                     dbConn?.CloseConn()
@@ -287,7 +287,7 @@ Public Class API
 
         Dim parameters As New List(Of SqlClient.SqlParameter)
 
-        Dim sqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -340,12 +340,12 @@ Public Class API
                     icud.ReturnValue = CType(dbCmd.Parameters("@ClientReceiptID").Value, Integer?)
                 End If
 
-                icud.Finalise(sqlError, dateTime, Nothing, Nothing, Nothing, False)
+                icud.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
-                icud.Finalise(sqlError, dateTime, Nothing, Nothing, sqlEx, False)
+                icud.Finalise(webUserName, dateTime, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                icud.Finalise(sqlError, dateTime, Nothing, ex, Nothing, False)
+                icud.Finalise(webUserName, dateTime, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether the save succeeded or failed, so cached lists are never served
                 ' after a save attempt that may have changed data.

@@ -55,7 +55,7 @@ IsWWAgency
                 .RootName = "ClientReceiptReconciliation"
                 .RootDisplayName = "ClientReceiptReconciliation"
             End With
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Activity is stamped before any work, so it is updated even when the call fails.
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -134,11 +134,11 @@ IsWWAgency
                         ' The item is cached only after the fill succeeds. A failed query leaves
                         ' nothing in the cache.
                         CacheItemList.Add(i)
-                        i.Finalise(errMsg, sqlStartTime)
+                        i.Finalise(webUserName, sqlStartTime)
                     Catch ex As SqlClient.SqlException
-                        i.Finalise(errMsg, sqlStartTime, , , ex)
+                        i.Finalise(webUserName, sqlStartTime, , , ex)
                     Catch ex As Exception
-                        i.Finalise(errMsg, sqlStartTime, , ex)
+                        i.Finalise(webUserName, sqlStartTime, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()
@@ -182,7 +182,7 @@ IsWWAgency)
         ) As DAL.Framework.ProcResult
             Dim result As DAL.Framework.ProcResult
             Dim SQLParams As New List(Of SqlClient.SqlParameter)
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             ' Errors while building parameters are outside the inner Try. They propagate to the
@@ -209,11 +209,11 @@ IsWWAgency)
                     ' the "@" prefix.
                     If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
                     result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
-                    result.Finalise(errMsg, sqlStartTime)
+                    result.Finalise(webUserName, sqlStartTime)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errMsg, sqlStartTime, , , ex)
+                    result.Finalise(webUserName, sqlStartTime, , , ex)
                 Catch ex As Exception
-                    result.Finalise(errMsg, sqlStartTime, , ex)
+                    result.Finalise(webUserName, sqlStartTime, , ex)
                 Finally
                     ' Related caches are expired in Finally, so they are cleared even when the
                     ' save fails partway.
@@ -237,7 +237,7 @@ IsWWAgency)
         ) As DAL.Framework.ProcResult
             Dim result As DAL.Framework.ProcResult
             Dim SQLParams As New List(Of SqlClient.SqlParameter)
-            Dim errMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -255,11 +255,11 @@ IsWWAgency)
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientReceiptReconciliation), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(SQLParams.ToArray)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(errMsg, sqlStartTime)
+                    result.Finalise(webUserName, sqlStartTime)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(errMsg, sqlStartTime, , , ex)
+                    result.Finalise(webUserName, sqlStartTime, , , ex)
                 Catch ex As Exception
-                    result.Finalise(errMsg, sqlStartTime, , ex)
+                    result.Finalise(webUserName, sqlStartTime, , ex)
                 Finally
                     ' Related caches are expired in Finally, so they are cleared even when the
                     ' delete fails.

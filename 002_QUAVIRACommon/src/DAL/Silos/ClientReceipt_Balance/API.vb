@@ -41,7 +41,7 @@ Public Class API
     item.RootName = "ClientReceipt_Balance"
     item.RootDisplayName = "ClientReceipt_Balance"
 
-    Dim SagePaySiteCode As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -126,13 +126,13 @@ Public Class API
             Me.CacheItemList.Add(item)
             ' Errors are not rethrown here. They go to Finalise, and callers learn of them through
             ' item.Success.
-            item.Finalise(SagePaySiteCode, fetchStarted, Nothing, Nothing, Nothing, False)
+            item.Finalise(webUserName, fetchStarted, Nothing, Nothing, Nothing, False)
 
           Catch sex As SqlException
             ' Some sql error
-            item.Finalise(SagePaySiteCode, fetchStarted, Nothing, Nothing, sex, False)
+            item.Finalise(webUserName, fetchStarted, Nothing, Nothing, sex, False)
           Catch ex As Exception
-            item.Finalise(SagePaySiteCode, fetchStarted, Nothing, ex, Nothing, False)
+            item.Finalise(webUserName, fetchStarted, Nothing, ex, Nothing, False)
           End Try
         Finally
           If conn IsNot Nothing Then

@@ -31,7 +31,7 @@ Public Class API
         sqlItem.ProcName = "usp_GetClientReceipt_Unallocated"
         sqlItem.RootName = "ClientReceipt_Unallocated"
         sqlItem.RootDisplayName = "ClientReceipt_Unallocated"
-        Dim userName As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
         Try
@@ -96,11 +96,11 @@ Public Class API
 
                     ' Only successful fills are cached, so a failure is retried on the next Get.
                     Me.CacheItemList.Add(sqlItem)
-                    sqlItem.Finalise(userName, startTime, Nothing, Nothing, Nothing, False)
+                    sqlItem.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlClient.SqlException
-                    sqlItem.Finalise(userName, startTime, Nothing, Nothing, sqlEx, False)
+                    sqlItem.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    sqlItem.Finalise(userName, startTime, Nothing, ex, Nothing, False)
+                    sqlItem.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

@@ -33,7 +33,7 @@ Public Class API
     cacheItem.RootName = "ClientStatement"
     cacheItem.RootDisplayName = "ClientStatement"
 
-    Dim errMessage As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' Updated on every call, including cache hits.
     RENNONOR.LastActivityDateTime = Now
@@ -101,11 +101,11 @@ Public Class API
           ' Added only after the rows are in place; a load that throws is not cached and the next
           ' call queries again.
           CacheItemList.Add(cacheItem)
-          cacheItem.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
+          cacheItem.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
         Catch exSQL As SqlClient.SqlException
-          cacheItem.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+          cacheItem.Finalise(webUserName, starttime, Nothing, Nothing, exSQL, False)
         Catch ex As Exception
-          cacheItem.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+          cacheItem.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()
@@ -136,7 +136,7 @@ Public Class API
     Notes As String) As Framework.ProcResult
 
     Dim params As New List(Of SqlClient.SqlParameter)
-    Dim errMessage As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Now
 
@@ -161,11 +161,11 @@ Public Class API
         ' A missing output ID counts as a failure through the generic catch.
         If cmd.Parameters("@ClientStatementID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientStatementID")
         result.ReturnValue = DirectCast(cmd.Parameters("@ClientStatementID").Value, Integer?)
-        result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
       Catch exSQL As SqlClient.SqlException
-        result.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+        result.Finalise(webUserName, starttime, Nothing, Nothing, exSQL, False)
       Catch ex As Exception
-        result.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether or not the procedure succeeded, so the next Get always reloads.
         Call CacheExpiry.ExpireSaveRelatedCache
@@ -183,7 +183,7 @@ Public Class API
   Public Function Delete(ClientStatementID As Integer?) As Framework.ProcResult
 
     Dim params As New List(Of SqlClient.SqlParameter)
-    Dim errMessage As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Now
 
@@ -202,11 +202,11 @@ Public Class API
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientStatement), .CommandText = result.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()
-        result.Finalise(errMessage, starttime, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
       Catch exSQL As SqlClient.SqlException
-        result.Finalise(errMessage, starttime, Nothing, Nothing, exSQL, False)
+        result.Finalise(webUserName, starttime, Nothing, Nothing, exSQL, False)
       Catch ex As Exception
-        result.Finalise(errMessage, starttime, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether or not the delete succeeded, so the next Get always reloads.
         Call CacheExpiry.ExpireDeleteRelatedCache

@@ -42,7 +42,7 @@ Public Class API
         currentCacheItem.RootName = "ClientStatement_EmailList"
         currentCacheItem.RootDisplayName = "ClientStatement_EmailList"
 
-        Dim originatedFrom As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
@@ -120,11 +120,11 @@ Public Class API
 
                     ' Add the entry to the cache for use next time.
                     CacheItemList.Add(currentCacheItem)
-                    currentCacheItem.Finalise(originatedFrom, startOfGet)
+                    currentCacheItem.Finalise(webUserName, startOfGet)
                 Catch sqlEx As SqlClient.SqlException
-                    currentCacheItem.Finalise(originatedFrom, startOfGet, sqlexception:=sqlEx)
+                    currentCacheItem.Finalise(webUserName, startOfGet, sqlexception:=sqlEx)
                 Catch ex As Exception
-                    currentCacheItem.Finalise(originatedFrom, startOfGet, exception:=ex)
+                    currentCacheItem.Finalise(webUserName, startOfGet, exception:=ex)
                 Finally
                     ' Runs on success and failure, so the connection and adapter are released
                     ' either way.

@@ -48,7 +48,7 @@ Public Class API
         Optional ClientStatementID As Integer? = Nothing) As QUAVIRA.Common.DAL.Framework.ProcResult
 
         Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-        Dim originatedFrom As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
@@ -92,13 +92,13 @@ Public Class API
                     procResult.ReturnValue = CType(cmd.Parameters("@ClientStatementID").Value, Integer?)
                 End If
 
-                procResult.Finalise(originatedFrom, startOfProc)
+                procResult.Finalise(webUserName, startOfProc)
 
             Catch sqlex As SqlClient.SqlException
-                procResult.Finalise(originatedFrom, startOfProc, sqlexception:=sqlex)
+                procResult.Finalise(webUserName, startOfProc, sqlexception:=sqlex)
 
             Catch ex As Exception
-                procResult.Finalise(originatedFrom, startOfProc, exception:=ex)
+                procResult.Finalise(webUserName, startOfProc, exception:=ex)
 
             Finally
                 ' Set in Finally, so messages received before a failure are still reported.

@@ -35,7 +35,7 @@ Public Class API
   ''' </summary>
   Public Function Execute(Optional ClientStatementID As Integer? = Nothing) As ProcResult
     Dim _plist As New List(Of SqlParameter)
-    Dim _retMsg As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
       _plist.Add(ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
@@ -65,12 +65,12 @@ Public Class API
           ' It is removed in Finally.
           AddHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
           _cm.ExecuteNonQuery()
-          _result.Finalise(_retMsg, _ticks, Nothing, Nothing, Nothing, False)
+          _result.Finalise(webUserName, _ticks, Nothing, Nothing, Nothing, False)
         End If
       Catch _sqlExc As SqlException
-        _result.Finalise(_retMsg, _ticks, Nothing, Nothing, _sqlExc, False)
+        _result.Finalise(webUserName, _ticks, Nothing, Nothing, _sqlExc, False)
       Catch _exc As Exception
-        _result.Finalise(_retMsg, _ticks, Nothing, _exc, Nothing, False)
+        _result.Finalise(webUserName, _ticks, Nothing, _exc, Nothing, False)
       Finally
         _result.Information = _infoMessage
         If _cm.Connection IsNot Nothing Then RemoveHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -27,7 +27,7 @@ Public Class API
 
     Public Function Execute(Optional ClientStatementID As Integer? = Nothing, Optional Notes As String = Nothing) As ProcResult
         Dim sqlParameters = New List (Of SqlParameter)
-		Dim errLogID As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now	'signifies use of this API (particularly ShowHourGlass)
 		Try
 			'Create SQL parameters
@@ -66,12 +66,12 @@ Public Class API
 				AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				sqlCmd.ExecuteNonQuery()
 
-				procResult.Finalise(errLogID, ticksStart)
+				procResult.Finalise(webUserName, ticksStart)
 
 			Catch sqlEx As SqlException
-				procResult.Finalise(errLogID, ticksStart, sqlException:=sqlEx)
+				procResult.Finalise(webUserName, ticksStart, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(errLogID, ticksStart, exception:=ex)
+				procResult.Finalise(webUserName, ticksStart, exception:=ex)
 			Finally
 				' This is set in Finally, so the messages gathered before a failure still reach
 				' the caller.

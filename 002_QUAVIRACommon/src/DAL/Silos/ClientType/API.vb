@@ -31,7 +31,7 @@ Public Class API
 		cacheItem.ProcName = "usp_GetClientType"
 		cacheItem.RootName = "ClientType"
 		cacheItem.RootDisplayName = "ClientType"
-		Dim errLogID As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now	'signifies use of this API (particularly ShowHourGlass)
 		Try
 
@@ -112,12 +112,12 @@ Public Class API
 					cacheItem.MasterData = dataTable
 					'Add this new cache item
 					CacheItemList.Add(cacheItem)
-					cacheItem.Finalise(errLogID, ticksStart)
+					cacheItem.Finalise(webUserName, ticksStart)
 
 				Catch ex As SqlException
-					cacheItem.Finalise(errLogID, ticksStart, sqlException:=ex)
+					cacheItem.Finalise(webUserName, ticksStart, sqlException:=ex)
 				Catch ex As Exception
-					cacheItem.Finalise(errLogID, ticksStart, exception:=ex)
+					cacheItem.Finalise(webUserName, ticksStart, exception:=ex)
 				Finally
 					thisConnection?.CloseConn
 					thisConnection.Dispose
@@ -138,7 +138,7 @@ Public Class API
 
     Public Function Save(ClientTypeID As Integer?, ClientTypeName As String, DepartmentCode As Integer?, MarginFloorPercent As Decimal?, NominalCode As String, ParentClientTypeID As Integer?, PromotionText As String, MarginInclDeliveryFloorPercent As Decimal?) As ProcResult
         Dim sqlParameters = New List (Of SqlParameter)
-		Dim errLogID As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now	'signifies use of this API (particularly ShowHourGlass)
 		Try
 			'Create SQL parameters
@@ -180,12 +180,12 @@ Public Class API
 				If sqlCmd.Parameters("@ClientTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientTypeID")
 				procResult.ReturnValue = sqlCmd.Parameters("@ClientTypeID").Value
 
-				procResult.Finalise(errLogID, ticksStart)
+				procResult.Finalise(webUserName, ticksStart)
 
 			Catch sqlEx As SqlException
-				procResult.Finalise(errLogID, ticksStart, sqlException:=sqlEx)
+				procResult.Finalise(webUserName, ticksStart, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(errLogID, ticksStart, exception:=ex)
+				procResult.Finalise(webUserName, ticksStart, exception:=ex)
 			Finally
 				' Runs in Finally, so caches are expired even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache

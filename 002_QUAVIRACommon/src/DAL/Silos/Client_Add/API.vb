@@ -62,7 +62,7 @@ Namespace DAL.Silos.Client_Add
                                 Optional IsWWAgency As Boolean = False,
                                 Optional SalesOrderID As Integer? = Nothing) As ProcResult
             Dim parameters As New List(Of SqlClient.SqlParameter)
-            Dim cacheKey As String = Nothing
+            Dim webUserName As String = Nothing
             ' The activity time is stamped before any work, so it updates even when the call
             ' fails.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -131,12 +131,12 @@ Namespace DAL.Silos.Client_Add
                         p.ReturnValue = DirectCast(cmd.Parameters("@ClientID").Value, Integer?)
                     End If
 
-                    p.Finalise(cacheKey, startedAt, Nothing, Nothing, Nothing, False)
+                    p.Finalise(webUserName, startedAt, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    p.Finalise(cacheKey, startedAt, Nothing, Nothing, sqlEx, False)
+                    p.Finalise(webUserName, startedAt, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    p.Finalise(cacheKey, startedAt, Nothing, ex, Nothing, False)
+                    p.Finalise(webUserName, startedAt, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs on success and failure alike. On failure it holds the messages that
                     ' arrived before the error.

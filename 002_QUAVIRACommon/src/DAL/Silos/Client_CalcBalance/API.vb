@@ -33,7 +33,7 @@ Namespace DAL.Silos.Client_CalcBalance
 
 		Public Function Execute(Optional ByVal ClientID As Integer? = Nothing) As ProcResult
 			Dim paramList As New List(Of SqlParameter)
-			Dim errorReference As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = Date.Now
 
@@ -64,11 +64,11 @@ Namespace DAL.Silos.Client_CalcBalance
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
-					result.Finalise(errorReference, swStartTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, swStartTicks, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As SqlException
-					result.Finalise(errorReference, swStartTicks, Nothing, Nothing, sqlEx, False)
+					result.Finalise(webUserName, swStartTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					result.Finalise(errorReference, swStartTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, swStartTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Set in Finally so messages received before a failure stay with the error
 					' result.

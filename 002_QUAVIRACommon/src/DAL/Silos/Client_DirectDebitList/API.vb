@@ -30,7 +30,7 @@ Namespace DAL.Silos.Client_DirectDebitList
             item.ProcName = "usp_GetClient_DirectDebitList"
             item.RootName = "Client_DirectDebitList"
             item.RootDisplayName = "Client_DirectDebitList"
-            Dim appInstanceID As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove old cache entries
@@ -117,11 +117,11 @@ Namespace DAL.Silos.Client_DirectDebitList
                         ' Reached only on success, so failures are never cached and the next call
                         ' queries again.
                         CacheItemList.Add(item)
-                        item.Finalise(appInstanceID, startTimestamp, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, startTimestamp, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        item.Finalise(appInstanceID, startTimestamp, Nothing, Nothing, ex, False)
+                        item.Finalise(webUserName, startTimestamp, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        item.Finalise(appInstanceID, startTimestamp, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, startTimestamp, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

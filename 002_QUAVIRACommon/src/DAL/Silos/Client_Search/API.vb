@@ -55,7 +55,7 @@ Namespace DAL.Silos.Client_Search
                 .RootDisplayName = "Client_Search"
             End With
 
-            Dim strEndUserErrMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Updated on every call, including calls answered from cache.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -194,12 +194,12 @@ Namespace DAL.Silos.Client_Search
                             ' cached.
                             CacheItemList.Add(cacheItem)
 
-                            cacheItem.Finalise(strEndUserErrMessage, firstFetchDateTime, Nothing, Nothing, Nothing, False)
+                            cacheItem.Finalise(webUserName, firstFetchDateTime, Nothing, Nothing, Nothing, False)
 
                         Catch ex As SqlClient.SqlException
-                            cacheItem.Finalise(strEndUserErrMessage, firstFetchDateTime, Nothing, Nothing, ex, False)
+                            cacheItem.Finalise(webUserName, firstFetchDateTime, Nothing, Nothing, ex, False)
                         Catch ex As Exception
-                            cacheItem.Finalise(strEndUserErrMessage, firstFetchDateTime, Nothing, ex, Nothing, False)
+                            cacheItem.Finalise(webUserName, firstFetchDateTime, Nothing, ex, Nothing, False)
                         Finally
                             ' Runs whether or not the fill succeeded, so the connection and
                             ' adapter are released on every path.

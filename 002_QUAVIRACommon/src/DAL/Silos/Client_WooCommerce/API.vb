@@ -32,7 +32,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional ByVal ClientID As Integer? = Nothing, Optional ByVal FirstName As String = Nothing, Optional ByVal LastName As String = Nothing, Optional ByVal WooCommerceCustomerID As Integer? = Nothing, Optional ByVal EmailAddress As String = Nothing, Optional ByVal Address1 As String = Nothing, Optional ByVal Address2 As String = Nothing, Optional ByVal Country As String = Nothing, Optional ByVal County As String = Nothing, Optional ByVal Postcode As String = Nothing, Optional ByVal Town As String = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
@@ -79,11 +79,11 @@ Public Class API
                 Else
                     objResult.ReturnValue = CType(cmd.Parameters("@ClientID").Value, Integer?)
                 End If
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 objResult.Information = _infoMessage
                 If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -35,7 +35,7 @@ Public Class API
             .RootName = "Colour"
             .RootDisplayName = "Colour"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -99,14 +99,14 @@ Public Class API
                     ' This is reached only when the fill succeeds. A failed query is never cached,
                     ' so the next call tries the database again.
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
                     ' Errors are recorded on the item through Finalise instead of being rethrown.
                     ' The caller must check Success.
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     If objConnn IsNot Nothing Then objConnn.CloseConn()
                     objConnn.Dispose()
@@ -133,7 +133,7 @@ Public Class API
 #Region "Save Functions"
     Public Function Save(ByVal ColourID As Integer?, ByVal ColourName As String) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             'build params
@@ -171,11 +171,11 @@ Public Class API
                 Else
                     objSaveResult.ReturnValue = CType(cmd.Parameters("@ColourID").Value, Integer?)
                 End If
-                objSaveResult.Finalise(ErrorMessage, StartTicks)
+                objSaveResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objSaveResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objSaveResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objSaveResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objSaveResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Related caches are expired in Finally, so this happens whether the save
                 ' succeeded or failed.
@@ -199,7 +199,7 @@ Public Class API
     ''' </summary>
     Public Function Delete(ByVal ColourID As Integer?) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
@@ -230,11 +230,11 @@ Public Class API
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
                 cmd.ExecuteNonQuery()
-                objDeleteResult.Finalise(ErrorMessage, StartTicks)
+                objDeleteResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objDeleteResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objDeleteResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objDeleteResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objDeleteResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' As with Save, related caches are expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -41,7 +41,7 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 			cacheitem.ProcName = "usp_GetCommType_ByClientInvoiceSummary"
 			cacheitem.RootName = "CommType_ByClientInvoiceSummary"
 			cacheitem.RootDisplayName = "CommType_ByClientInvoiceSummary"
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 
 
@@ -125,18 +125,18 @@ Namespace DAL.Silos.CommType_ByClientInvoiceSummary
 						' Reached only after a fill and trim succeed, so failed loads are never
 						' cached.
 						CacheItemList.Add(cacheitem)
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
 					Catch sqlException As SqlClient.SqlException
 
 						' This handler must stay before the general one, or SQL errors would go
 						' there instead.
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlException, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlException, False)
 
 					Catch generalException As Exception
 
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, generalException, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, generalException, Nothing, False)
 
 					Finally
 						If dbConnection IsNot Nothing Then

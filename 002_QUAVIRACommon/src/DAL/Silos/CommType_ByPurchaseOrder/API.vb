@@ -41,7 +41,7 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 			cacheitem.ProcName = "usp_GetCommType_ByPurchaseOrder"
 			cacheitem.RootName = "CommType_ByPurchaseOrder"
 			cacheitem.RootDisplayName = "CommType_ByPurchaseOrder"
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 
 
@@ -126,18 +126,18 @@ Namespace DAL.Silos.CommType_ByPurchaseOrder
 						' Reached only after a fill and trim succeed, so failed loads are never
 						' cached.
 						CacheItemList.Add(cacheitem)
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 
 					Catch sqlException As SqlClient.SqlException
 
 						' This handler must stay before the general one, or SQL errors would go
 						' there instead.
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlException, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlException, False)
 
 					Catch generalException As Exception
 
-						cacheitem.Finalise(errorMessage, startTicks, Nothing, generalException, Nothing, False)
+						cacheitem.Finalise(webUserName, startTicks, Nothing, generalException, Nothing, False)
 
 					Finally
 						If dbConnection IsNot Nothing Then

@@ -84,7 +84,7 @@ Namespace DAL.Silos.Config
             cacheItem.RootName = "Config"
             cacheItem.RootDisplayName = "Config"
 
-            Dim func As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             ' The hide handler runs on every exit, including cache hits where the show handler was
@@ -165,12 +165,12 @@ Namespace DAL.Silos.Config
                         ' add cache item to collection
                         CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(func, executeID)
+                        cacheItem.Finalise(webUserName, executeID)
 
                     Catch eX As SqlException
-                        cacheItem.Finalise(func, executeID, , , eX)
+                        cacheItem.Finalise(webUserName, executeID, , , eX)
                     Catch ex As Exception
-                        cacheItem.Finalise(func, executeID, , ex)
+                        cacheItem.Finalise(webUserName, executeID, , ex)
                     Finally
                         ' Runs whether the fill succeeded or not, so the connection is closed and
                         ' disposed on both paths.
@@ -205,7 +205,7 @@ Namespace DAL.Silos.Config
         Public Function [Save](ByVal BankDetailsText As String, ByVal CompanyFooterText As String, ByVal CompanyName As String, ByVal ConfigID As Nullable(Of Integer), ByVal CriticalStockLevelPercent As Nullable(Of Decimal), ByVal CurrentDateTime As Nullable(Of Date), ByVal PurchaseOrderEmailCC As String, ByVal ReportTitle As String, ByVal RRPMargin As Nullable(Of Decimal), ByVal SageFromDate As Nullable(Of Date), ByVal SageToDate As Nullable(Of Date), ByVal TestEmailAddress As String, ByVal WWAgencyBankDetailsText As String, ByVal WWAgencyCompanyFooterText As String) As Framework.ProcResult
 
             Dim ListVar As New List(Of SqlParameter)
-            Dim func As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -269,12 +269,12 @@ Namespace DAL.Silos.Config
                     If cmd.Parameters("@ConfigID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ConfigID")
                     procResult.ReturnValue = cmd.Parameters("@ConfigID").Value
 
-                    procResult.Finalise(func, executeID)
+                    procResult.Finalise(webUserName, executeID)
 
                 Catch eX As SqlException
-                    procResult.Finalise(func, executeID, , , eX)
+                    procResult.Finalise(webUserName, executeID, , , eX)
                 Catch ex As Exception
-                    procResult.Finalise(func, executeID, , ex)
+                    procResult.Finalise(webUserName, executeID, , ex)
                 Finally
                     ' expire cache
                     CacheExpiry.ExpireSaveRelatedCache()

@@ -35,7 +35,7 @@ Public Class API
     Public Function Execute(Optional IsElevated As Boolean = False) As ProcResult
         Dim _result As ProcResult
         Dim _parameters = New List(Of SqlClient.SqlParameter)
-        Dim _traceInfo As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Reset last activity
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -89,15 +89,15 @@ Public Class API
 
                 _command.ExecuteNonQuery()
 
-                _result.Finalise(_traceInfo, _startTicks)
+                _result.Finalise(webUserName, _startTicks)
 
             Catch ex As SqlClient.SqlException
                 ' The SqlException catch must stay ahead of the general Exception catch.
                 ' SqlException derives from Exception, so the general catch would otherwise take
                 ' it.
-                _result.Finalise(_traceInfo, _startTicks,, ,ex)
+                _result.Finalise(webUserName, _startTicks,, ,ex)
             Catch ex As Exception
-                _result.Finalise(_traceInfo, _startTicks, , ex)
+                _result.Finalise(webUserName, _startTicks, , ex)
             Finally
 
                 'Capture information messages and free handler

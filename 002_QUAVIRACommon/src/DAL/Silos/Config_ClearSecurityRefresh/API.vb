@@ -28,7 +28,7 @@ Namespace DAL.Silos.Config_ClearSecurityRefresh
 
         Public Function Execute() As ProcResult
             Dim parameters = New List(Of SqlParameter)
-            Dim procMessage As String = Nothing
+            Dim webUserName As String = Nothing
             ' Recorded before the call, so it is updated even when the connection fails.
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -58,11 +58,11 @@ Namespace DAL.Silos.Config_ClearSecurityRefresh
                     ' runs are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    result.Finalise(procMessage, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    result.Finalise(procMessage, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(procMessage, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     result.Information = _infoMessage
                     ' Stays Nothing when the open failed, because the connection was never

@@ -45,7 +45,7 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
       ' Create array of parameters
       Dim oParams As New List(Of SqlClient.SqlParameter)
       ' Never assigned, so every Finalise call receives Nothing as the bulk update key.
-      Dim strBulkUpdateKey As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Set last activity date time for inactivity monitoring
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -98,15 +98,15 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
             AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
             .ExecuteNonQuery()
             ' No exceptions are passed, which marks the call as successful.
-            oProcResult.Finalise(strBulkUpdateKey, lngStartTicks, Nothing, Nothing, Nothing, False)
+            oProcResult.Finalise(webUserName, lngStartTicks, Nothing, Nothing, Nothing, False)
           End With
 
         Catch ex As SqlClient.SqlException ' caught here to prevent the Proc_InfoMessage event swallowing the exception
           ' A SQL error goes in the fifth argument and any other error in the fourth, so callers
           ' can tell them apart. Both are returned in the result, not rethrown.
-          oProcResult.Finalise(strBulkUpdateKey, lngStartTicks, Nothing, Nothing, ex, False)
+          oProcResult.Finalise(webUserName, lngStartTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          oProcResult.Finalise(strBulkUpdateKey, lngStartTicks, Nothing, ex, Nothing, False)
+          oProcResult.Finalise(webUserName, lngStartTicks, Nothing, ex, Nothing, False)
         Finally
           ' Runs in Finally, so server messages are attached and the related caches are cleared
           ' whether the proc succeeded, raised a SQL error or failed to connect.

@@ -48,7 +48,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 			' The procedure takes no parameters, so this list stays empty but is still passed to
 			' the command and recorded on the result.
 			Dim procParams As New List(Of SqlParameter)
-			Dim executionId As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -86,7 +86,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 						cmd.ExecuteNonQuery()
 
-						procResult.Finalise(executionId, startTickCount, Nothing, Nothing, Nothing, False)
+						procResult.Finalise(webUserName, startTickCount, Nothing, Nothing, Nothing, False)
 					Else
 						' A failure to open is raised here so the general handler below records it
 						' as a non-SQL error.
@@ -96,10 +96,10 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 				Catch ex1 As SqlException
 					' SqlException must be caught before Exception, which would otherwise take it;
 					' it is passed in its own argument.
-					procResult.Finalise(executionId, startTickCount, Nothing, Nothing, ex1, False)
+					procResult.Finalise(webUserName, startTickCount, Nothing, Nothing, ex1, False)
 
 				Catch ex As Exception
-					procResult.Finalise(executionId, startTickCount, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, startTickCount, Nothing, ex, Nothing, False)
 
 				Finally
 					procResult.Information = _infoMessage

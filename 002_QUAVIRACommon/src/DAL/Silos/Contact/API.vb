@@ -38,7 +38,7 @@ Public Class API
         ' Starts as an empty request. If no cached item matches, this object is filled from the
         ' database and cached.
         Dim myCacheItem As New CacheItem(ClientID, ContactID, IsActive, SupplierID)
-        Dim MemberDescription As String = Nothing
+        Dim webUserName As String = Nothing
 
         myCacheItem.ProcName = "usp_GetContact"
         myCacheItem.RootName = "Contact"
@@ -158,12 +158,12 @@ Public Class API
                         CacheItemList.Add(myCacheItem)
 
                         ' Wrap up the Save Process:
-                        myCacheItem.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, Nothing, False)
+                        myCacheItem.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlClient.SqlException
-                        myCacheItem.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, ex, False)
+                        myCacheItem.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        myCacheItem.Finalise(MemberDescription, myStartDateTime, Nothing, ex, Nothing, False)
+                        myCacheItem.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
                     Finally
                         myConn?.CloseConn()
                         da?.Dispose()
@@ -200,7 +200,7 @@ Public Class API
     Public Function Save(ByVal ClientID As Integer?, ByVal ContactID As Integer?, ByVal EmailAddress As String, ByVal FirstName As String, ByVal HomePhone As String, ByVal IsActive As Boolean, ByVal IsInvoiceContact As Boolean, ByVal IsKeyContact As Boolean, ByVal IsPOContact As Boolean, ByVal LastName As String, ByVal MobilePhone As String, ByVal Notes As String, ByVal OfficePhone As String, ByVal Position As String, ByVal SupplierID As Integer?, ByVal TitleID As Integer?, ByVal IsStatementContact As Boolean) As ProcResult
         Const CallingMemberName As String = NameOf(Save)
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)
-        Dim MemberDescription As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -258,12 +258,12 @@ Public Class API
                     End If
 
                     myProcResult.ReturnValue = CType(myCommand.Parameters("@ContactID").Value, Integer?)
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, Nothing, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, ex, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, ex, Nothing, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -286,7 +286,7 @@ Public Class API
     Public Function Delete(ByVal ContactID As Integer?) As ProcResult
         Const CallingMemberName As String = NameOf(Delete)
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)
-        Dim MemberDescription As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -320,12 +320,12 @@ Public Class API
                     }
                     myCommand.Parameters.AddRange(SQLParameters.ToArray)
                     myCommand.ExecuteNonQuery()
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, Nothing, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, ex, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, ex, Nothing, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireDeleteRelatedCache()

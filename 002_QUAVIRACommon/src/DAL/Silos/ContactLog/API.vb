@@ -34,7 +34,7 @@ Namespace DAL.Silos.ContactLog
             Result.ProcName = "usp_GetContactLog"
             Result.RootName = "ContactLog"
             Result.RootDisplayName = "ContactLog"
-            Dim SilentError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now
             Try
                 'First remove all expired cache items
@@ -115,12 +115,12 @@ Namespace DAL.Silos.ContactLog
                         ' The item is cached before Finalise, so an exception raised before this
                         ' line leaves nothing cached.
                         CacheItemList.Add(Result)
-                        Result.Finalise(SilentError, startTicks)
+                        Result.Finalise(webUserName, startTicks)
 
                     Catch exSQL As SqlException
-                        Result.Finalise(SilentError, startTicks, , , exSQL)
+                        Result.Finalise(webUserName, startTicks, , , exSQL)
                     Catch ex As Exception
-                        Result.Finalise(SilentError, startTicks, , ex)
+                        Result.Finalise(webUserName, startTicks, , ex)
                     Finally
                         db?.CloseConn()
                         db.Dispose() 'Includes call to CloseConn
@@ -148,7 +148,7 @@ Namespace DAL.Silos.ContactLog
         ''' </summary>
         Public Function Delete(ByVal ContactLogID As Integer?) As ProcResult
             Dim SQLParams As New List(Of SqlParameter)
-            Dim SilentError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now
             Try
                 SQLParams.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.Input, ContactLogID))
@@ -165,11 +165,11 @@ Namespace DAL.Silos.ContactLog
                     comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = Result.ProcName}
                     comm.Parameters.AddRange(SQLParams.ToArray)
                     comm.ExecuteNonQuery()
-                    Result.Finalise(SilentError, startTicks)
+                    Result.Finalise(webUserName, startTicks)
                 Catch exSQL As SqlException
-                    Result.Finalise(SilentError, startTicks, , , exSQL)
+                    Result.Finalise(webUserName, startTicks, , , exSQL)
                 Catch ex As Exception
-                    Result.Finalise(SilentError, startTicks, , ex)
+                    Result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Runs in Finally, so the related caches are cleared whether the delete
                     ' succeeded or failed.

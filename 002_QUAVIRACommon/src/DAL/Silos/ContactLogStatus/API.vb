@@ -33,7 +33,7 @@ Namespace DAL.Silos.ContactLogStatus
             Result.ProcName = "usp_GetContactLogStatus"
             Result.RootName = "ContactLogStatus"
             Result.RootDisplayName = "ContactLogStatus"
-            Dim SilentError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now
             Try
                 'First remove all expired cache items
@@ -87,12 +87,12 @@ Namespace DAL.Silos.ContactLogStatus
                         ' The item is cached before Finalise, so an exception raised before this
                         ' line leaves nothing cached and the next call queries again.
                         CacheItemList.Add(Result)
-                        Result.Finalise(SilentError, startTicks)
+                        Result.Finalise(webUserName, startTicks)
 
                     Catch exSQL As SqlException
-                        Result.Finalise(SilentError, startTicks, , , exSQL)
+                        Result.Finalise(webUserName, startTicks, , , exSQL)
                     Catch ex As Exception
-                        Result.Finalise(SilentError, startTicks, , ex)
+                        Result.Finalise(webUserName, startTicks, , ex)
                     Finally
                         db?.CloseConn()
                         db.Dispose() 'Includes call to CloseConn

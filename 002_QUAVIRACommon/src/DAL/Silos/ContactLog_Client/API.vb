@@ -26,7 +26,7 @@ Namespace DAL.Silos.ContactLog_Client
         Public Function Save(ByVal ActionByUID As Integer?, ByVal ActionDate As Date?, ByVal ActionPriorityID As Integer?, ByVal AddedByUID As Integer?, ByVal AddedDateTime As Date?, ByVal ClientID As Integer?, ByVal CompletedByUID As Integer?, ByVal CompletedDateTime As Date?, ByVal ContactLogID As Integer?, ByVal ContactName As String, ByVal Notes As String, ByVal Subject As String) As ProcResult
 
             Dim parameters As New List(Of SqlParameter)
-            Dim returnvalue As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' This timestamp is set before any validation, so a failed save still counts as
             ' activity.
@@ -79,12 +79,12 @@ Namespace DAL.Silos.ContactLog_Client
 
                     ' This is reached only after the ID is read back. SQL errors and other errors
                     ' go to separate Finalise overloads.
-                    result.Finalise(returnvalue, start)
+                    result.Finalise(webUserName, start)
 
                 Catch ex As SqlException
-                    result.Finalise(returnvalue, start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, start, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(returnvalue, start, Nothing, ex)
+                    result.Finalise(webUserName, start, Nothing, ex)
                 Finally
                     '--- as we are expecting to use this as a creator we expire all saved related objects
                     CacheExpiry.ExpireSaveRelatedCache()

@@ -38,7 +38,7 @@ Public Class API
     CacheItem.RootName = "ContactLog_List"
     CacheItem.RootDisplayName = "ContactLog_List"
 
-    Dim msg As String = Nothing
+    Dim webUserName As String = Nothing
 
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -153,12 +153,12 @@ Public Class API
           ' Only loads that got this far are cached; a failure before this line adds nothing.
           CacheItemList.Add(CacheItem)
 
-          CacheItem.Finalise(msg, start, Nothing, Nothing, Nothing, False)
+          CacheItem.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
-          CacheItem.Finalise(msg, start, Nothing, Nothing, ex, False)
+          CacheItem.Finalise(webUserName, start, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          CacheItem.Finalise(msg, start, Nothing, ex, Nothing, False)
+          CacheItem.Finalise(webUserName, start, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()

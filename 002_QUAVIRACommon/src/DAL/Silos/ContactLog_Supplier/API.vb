@@ -29,7 +29,7 @@ Public Class API
     Public Function Save(ByVal ActionByUID As Integer?, ByVal ActionDate As Date?, ByVal ActionPriorityID As Integer?, ByVal AddedByUID As Integer?, ByVal AddedDateTime As DateTime?, ByVal CompletedByUID As Integer?, ByVal CompletedDateTime As DateTime?, ByVal ContactLogID As Integer?, ByVal ContactName As String, ByVal Notes As String, ByVal Subject As String, ByVal SupplierID As Integer?) As ProcResult
         Const CallingMemberName As String = NameOf(Save)
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)
-        Dim MemberDescription As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Stamped before any work, so a failed save still counts as activity.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -87,12 +87,12 @@ Public Class API
                     ' The output parameter is read only after ExecuteNonQuery, because its value
                     ' is set when the procedure finishes.
                     myProcResult.ReturnValue = CType(myCommand.Parameters("@ContactLogID").Value, Integer?)
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, Nothing, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, Nothing, ex, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(MemberDescription, myStartDateTime, Nothing, ex, Nothing, False)
+                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()

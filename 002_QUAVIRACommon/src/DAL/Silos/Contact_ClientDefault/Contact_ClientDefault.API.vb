@@ -34,7 +34,7 @@ Public Class API
     result.ProcName = "usp_GetContact_ClientDefault"
     result.RootName = "Contact_ClientDefault"
     result.RootDisplayName = "Contact_ClientDefault"
-    Dim outputParams As String = Nothing
+    Dim webUserName As String = Nothing
 
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -133,13 +133,13 @@ Public Class API
           ' cached.
           Me.CacheItemList.Add(result)
 
-          result.Finalise(outputParams, timeStarted)
+          result.Finalise(webUserName, timeStarted)
 
         Catch ex1 As SqlClient.SqlException
-          result.Finalise(outputParams, timeStarted, , , ex1)
+          result.Finalise(webUserName, timeStarted, , , ex1)
 
         Catch ex2 As Exception
-          result.Finalise(outputParams, timeStarted, , ex2)
+          result.Finalise(webUserName, timeStarted, , ex2)
 
         Finally
           If conn IsNot Nothing Then conn.CloseConn()

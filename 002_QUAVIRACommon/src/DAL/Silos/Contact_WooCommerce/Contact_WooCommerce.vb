@@ -31,7 +31,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 		Public Function Execute(Optional ClientID As Integer? = Nothing, Optional ContactID As Integer? = Nothing, Optional EmailAddress As String = Nothing, Optional FirstName As String = Nothing, Optional LastName As String = Nothing, Optional MobilePhone As String = Nothing) As Framework.ProcResult
 
 			Dim params As New List(Of SqlClient.SqlParameter)
-			Dim bizRuleError As String = Nothing
+			Dim webUserName As String = Nothing
 
 			' Stamped before anything else, so a call that fails still counts as activity.
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -94,12 +94,12 @@ Namespace DAL.Silos.Contact_WooCommerce
 						pd.ReturnValue = DirectCast(cmd.Parameters("@ContactID").Value, Integer?)
 					End If
 
-					pd.Finalise(bizRuleError, execTicks)
+					pd.Finalise(webUserName, execTicks)
 
 				Catch elSql As SqlClient.SqlException
-					pd.Finalise(bizRuleError, execTicks, , , elSql)
+					pd.Finalise(webUserName, execTicks, , , elSql)
 				Catch el As Exception
-					pd.Finalise(bizRuleError, execTicks, , el)
+					pd.Finalise(webUserName, execTicks, , el)
 				Finally
 					pd.Information = _infoMessage
 					' Detached so the connection object does not keep calling back into this

@@ -50,7 +50,7 @@ Public Class API
 		cacheItem.ProcName = "usp_GetCreditFromType"
 		cacheItem.RootName = "CreditFromType"
 		cacheItem.RootDisplayName = "CreditFromType"
-		Dim userName As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim rowCount As Int32
 
 		RENNONOR.LastActivityDateTime = Date.Now()
@@ -99,11 +99,11 @@ Public Class API
 					' Any exception above skips this line, so only a fully loaded table enters the
 					' cache.
 					CacheItemList.Add(cacheItem)
-					cacheItem.Finalise(userName, startTicks,, Nothing, Nothing, False)
+					cacheItem.Finalise(webUserName, startTicks,, Nothing, Nothing, False)
 				Catch ex As SqlException
-					cacheItem.Finalise(userName, startTicks,, Nothing, ex, False)
+					cacheItem.Finalise(webUserName, startTicks,, Nothing, ex, False)
 				Catch ex As Exception
-					cacheItem.Finalise(userName, startTicks,, ex, Nothing, False)
+					cacheItem.Finalise(webUserName, startTicks,, ex, Nothing, False)
 				Finally
 					If cn IsNot Nothing Then cn.CloseConn()
 					cn.Dispose()

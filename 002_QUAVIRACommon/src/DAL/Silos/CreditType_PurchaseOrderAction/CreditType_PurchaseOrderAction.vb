@@ -94,7 +94,7 @@ Public Class API
 		cacheItem.ProcName = "usp_GetCreditType_PurchaseOrderAction"
 		cacheItem.RootName = "CreditType_PurchaseOrderAction"
 		cacheItem.RootDisplayName = "CreditType_PurchaseOrderAction"
-		Dim userName As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim rowCount As Int32
 
 		RENNONOR.LastActivityDateTime = Date.Now()
@@ -150,11 +150,11 @@ Public Class API
 					End If
 					cacheItem.MasterData = dt
 					CacheItemList.Add(cacheItem)
-					cacheItem.Finalise(userName, startTicks,, Nothing, Nothing, False)
+					cacheItem.Finalise(webUserName, startTicks,, Nothing, Nothing, False)
 				Catch ex As SqlException
-					cacheItem.Finalise(userName, startTicks,, Nothing, ex, False)
+					cacheItem.Finalise(webUserName, startTicks,, Nothing, ex, False)
 				Catch ex As Exception
-					cacheItem.Finalise(userName, startTicks,, ex, Nothing, False)
+					cacheItem.Finalise(webUserName, startTicks,, ex, Nothing, False)
 				Finally
 					If cn IsNot Nothing Then cn.CloseConn()
 					cn.Dispose()

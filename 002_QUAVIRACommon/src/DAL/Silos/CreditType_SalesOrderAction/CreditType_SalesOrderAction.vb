@@ -95,7 +95,7 @@ Public Class API
 		cacheItem.ProcName = "usp_GetCreditType_SalesOrderAction"
 		cacheItem.RootName = "CreditType_SalesOrderAction"
 		cacheItem.RootDisplayName = "CreditType_SalesOrderAction"
-		Dim userName As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim rowCount As Int32
 
 		RENNONOR.LastActivityDateTime = Date.Now()
@@ -156,11 +156,11 @@ Public Class API
 					' Any exception above skips this line, so only a fully loaded table enters the
 					' cache.
 					CacheItemList.Add(cacheItem)
-					cacheItem.Finalise(userName, startTicks,, Nothing, Nothing, False)
+					cacheItem.Finalise(webUserName, startTicks,, Nothing, Nothing, False)
 				Catch ex As SqlException
-					cacheItem.Finalise(userName, startTicks,, Nothing, ex, False)
+					cacheItem.Finalise(webUserName, startTicks,, Nothing, ex, False)
 				Catch ex As Exception
-					cacheItem.Finalise(userName, startTicks,, ex, Nothing, False)
+					cacheItem.Finalise(webUserName, startTicks,, ex, Nothing, False)
 				Finally
 					If cn IsNot Nothing Then cn.CloseConn()
 					cn.Dispose()

@@ -49,7 +49,7 @@ Public Class API
         o.ProcName = "usp_GetCurrency"
         o.RootName = "Currency"
         o.RootDisplayName = "Currency"
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
 
         'Keep a track of the most recent time there was any activity
         RENNONOR.LastActivityDateTime = Date.Now
@@ -134,13 +134,13 @@ Public Class API
                     ' cache.
                     Me.CacheItemList.Add(o)
 
-                    o.Finalise(errString, queryStartTime)
+                    o.Finalise(webUserName, queryStartTime)
                 Catch ex As SqlException
                     ' SqlException and other exceptions go to different Finalise arguments; keep
                     ' the SqlException catch first or it would never be reached.
-                    o.Finalise(errString, queryStartTime, , , ex)
+                    o.Finalise(webUserName, queryStartTime, , , ex)
                 Catch ex As Exception
-                    o.Finalise(errString, queryStartTime, , ex)
+                    o.Finalise(webUserName, queryStartTime, , ex)
                 Finally
                     If Not dbConn Is Nothing Then
                         dbConn.CloseConn()
@@ -171,7 +171,7 @@ Public Class API
     ''' </summary>
     Public Function Save(CurrencyCode As String, CurrencyID? As Integer, CurrencyName As String, ExchangeRate? As Decimal, SageCurrency? As Integer) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -209,12 +209,12 @@ Public Class API
                         result.ReturnValue = DirectCast(.Parameters("@CurrencyID").Value, Integer?)
                     End If
 
-                    result.Finalise(errString, queryStartTime)
+                    result.Finalise(webUserName, queryStartTime)
                 End With
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, queryStartTime, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, queryStartTime, , ex)
             Finally
                 ' In Finally, so related cache is expired even when the save fails or the
                 ' connection never opens.
@@ -235,7 +235,7 @@ Public Class API
 
     Public Function Delete(CurrencyID? As Integer) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -260,12 +260,12 @@ Public Class API
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
 
-                    result.Finalise(errString, queryStartTime)
+                    result.Finalise(webUserName, queryStartTime)
                 End With
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, queryStartTime, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, queryStartTime, , ex)
             Finally
                 ' Related cache is expired whether or not the delete succeeded.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -31,7 +31,7 @@ Namespace DAL.Silos.DBSchedule
             CacheItem.ProcName = "usp_System_GetDBSchedule"
             CacheItem.RootName = "DBSchedule"
             CacheItem.RootDisplayName = "DBSchedule"
-            Dim Source As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -108,13 +108,13 @@ Namespace DAL.Silos.DBSchedule
                             ' Only a successful load is cached.
                             CacheItemList.Add(CacheItem)
 
-                            CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, Nothing, False)
+                            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                         End If
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(Source, StartTicks, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                     Finally
                         Connection?.CloseConn()
                         Connection.Dispose()

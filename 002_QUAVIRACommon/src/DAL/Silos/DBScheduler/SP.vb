@@ -31,7 +31,7 @@ Namespace DAL.Silos.DBScheduler
             CacheItem.ProcName = "usp_System_GetDBScheduler"
             CacheItem.RootName = "DBScheduler"
             CacheItem.RootDisplayName = "DBScheduler"
-            Dim Source As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -113,13 +113,13 @@ Namespace DAL.Silos.DBScheduler
                             ' stored.
                             CacheItemList.Add(CacheItem)
 
-                            CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, Nothing, False)
+                            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                         End If
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(Source, StartTicks, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                     Finally
                         Connection?.CloseConn()
                         Connection.Dispose()

@@ -30,7 +30,7 @@ Namespace DAL.Silos.DBScheduler_List
             CacheItem.ProcName = "usp_System_GetDBScheduler_List"
             CacheItem.RootName = "DBScheduler_List"
             CacheItem.RootDisplayName = "DBScheduler_List"
-            Dim Source As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -95,13 +95,13 @@ Namespace DAL.Silos.DBScheduler_List
                             ' Only a successful load is cached.
                             CacheItemList.Add(CacheItem)
 
-                            CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, Nothing, False)
+                            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                         End If
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(Source, StartTicks, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(Source, StartTicks, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                     Finally
                         Connection?.CloseConn()
                         Connection.Dispose()

@@ -27,7 +27,7 @@ Namespace DAL.Silos.DBUser
             CacheItem.ProcName = "usp_Permissions_GetDBUser"
             CacheItem.RootName = "DBUser"
             CacheItem.RootDisplayName = "DBUser"
-            Dim callerModuleName As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 'Clean up expired cache in CacheItemList
@@ -99,11 +99,11 @@ Namespace DAL.Silos.DBUser
                         ' added, so the next call queries again. Truncated results are cached
                         ' along with their IsMaxRows flag.
                         CacheItemList.Add(CacheItem)
-                        CacheItem.Finalise(callerModuleName, startTime)
+                        CacheItem.Finalise(webUserName, startTime)
                     Catch ex As SqlException
-                        CacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
+                        CacheItem.Finalise(webUserName, startTime, SqlException:=ex)
                     Catch ex As Exception
-                        CacheItem.Finalise(callerModuleName, startTime, exception:=ex)
+                        CacheItem.Finalise(webUserName, startTime, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -127,7 +127,7 @@ Namespace DAL.Silos.DBUser
         End Function
         Public Function Save(DBUserID As Integer?, DisplayName As String, EmailAddress As String, IsActive As Boolean, OfficePhone As String, UserInitials As String, UserName As String, UserRoleID As Integer?, HasTwoFactor As Boolean, CurrentLocationID As Integer?, IsAccountManager As Boolean) As DAL.Framework.ProcResult
             Dim params As New List(Of SqlParameter)
-            Dim callerModuleName As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Create parameters
@@ -162,11 +162,11 @@ Namespace DAL.Silos.DBUser
                     ' A DBNull output counts as a failed save.
                     If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
                     SaveCacheItem.ReturnValue = cmd.Parameters("@DBUserID").Value
-                    SaveCacheItem.Finalise(callerModuleName, startTime)
+                    SaveCacheItem.Finalise(webUserName, startTime)
                 Catch ex As SqlException
-                    SaveCacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
+                    SaveCacheItem.Finalise(webUserName, startTime, SqlException:=ex)
                 Catch ex As Exception
-                    SaveCacheItem.Finalise(callerModuleName, startTime, exception:=ex)
+                    SaveCacheItem.Finalise(webUserName, startTime, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the save succeeded
                     ' or failed.
@@ -183,7 +183,7 @@ Namespace DAL.Silos.DBUser
         End Function
         Public Function Delete(DBUserID As Integer?) As DAL.Framework.ProcResult
             Dim params As New List(Of SqlParameter)
-            Dim callerModuleName As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Create parameters
@@ -203,11 +203,11 @@ Namespace DAL.Silos.DBUser
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = DeleteCacheItem.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
-                    DeleteCacheItem.Finalise(callerModuleName, startTime)
+                    DeleteCacheItem.Finalise(webUserName, startTime)
                 Catch ex As SqlException
-                    DeleteCacheItem.Finalise(callerModuleName, startTime, SqlException:=ex)
+                    DeleteCacheItem.Finalise(webUserName, startTime, SqlException:=ex)
                 Catch ex As Exception
-                    DeleteCacheItem.Finalise(callerModuleName, startTime, exception:=ex)
+                    DeleteCacheItem.Finalise(webUserName, startTime, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the delete succeeded
                     ' or failed.

@@ -43,7 +43,7 @@ Public Class API
 
     Public Function Save(ByVal DBUserID As Integer?, ByVal UserPassword As String, ByVal WebUID As Integer?) As ProcResult
         Dim sqlParams As New List(Of SqlClient.SqlParameter)
-        Dim xOK As String = Nothing
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -80,11 +80,11 @@ Public Class API
                 If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
 
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@DBUserID").Value, Integer?)
-                procResult.Finalise(xOK, startTicks, Nothing, Nothing, Nothing, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                procResult.Finalise(xOK, startTicks, Nothing, Nothing, ex, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                procResult.Finalise(xOK, startTicks, Nothing, ex, Nothing, False)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on success and failure alike, so related caches are cleared even when the
                 ' save fails.

@@ -43,7 +43,7 @@ Public Class API
         objCacheItem.ProcName = "usp_Permissions_GetDBUserPermission"
         objCacheItem.RootName = "DBUserPermission"
         objCacheItem.RootDisplayName = "DBUserPermission"
-        Dim cmdText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             ' Clear out expired CacheItems
@@ -106,11 +106,11 @@ Public Class API
                     objCacheItem.MasterData = dt
                     ' Reached only after a successful fill, so a failed load is never cached.
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(cmdText, startTicks, Nothing, Nothing, Nothing, False)
+                    objCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlClient.SqlException
-                    objCacheItem.Finalise(cmdText, startTicks, Nothing, Nothing, ex, False)
+                    objCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    objCacheItem.Finalise(cmdText, startTicks, Nothing, ex, Nothing, False)
+                    objCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

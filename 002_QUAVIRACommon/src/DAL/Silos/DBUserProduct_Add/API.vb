@@ -42,7 +42,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional ProductID As Integer? = Nothing, Optional IsUserProduct As Boolean = False) As ProcResult
         Dim parameters = New List(Of SqlClient.SqlParameter)
-        Dim cmdText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             ' With CommandType StoredProcedure, these names must match the procedure's own
@@ -73,14 +73,14 @@ Public Class API
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sqlCommand.ExecuteNonQuery()
 
-                ProcResult.Finalise(cmdText, startTicks, Nothing, Nothing, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
                 ' Must stay ahead of the general catch, since SqlException goes to a separate
                 ' Finalise argument.
-                ProcResult.Finalise(cmdText, startTicks, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ProcResult.Finalise(cmdText, startTicks, Nothing, ex, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ProcResult.Information = _infoMessage
                 If sqlCommand.Connection IsNot Nothing Then RemoveHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -34,7 +34,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
             Dim sqlParams As New List(Of SqlParameter)
 
-            Dim cacheExpiryDateTime As String
+            Dim webUserName As String
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -70,15 +70,15 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
                     dbComm.ExecuteNonQuery()
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime)
+                    procResult.Finalise(webUserName, startTime)
 
                 Catch ex As SqlException
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTime, , , ex)
 
                 Catch ex As Exception
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime, , ex)
+                    procResult.Finalise(webUserName, startTime, , ex)
 
                 Finally
 

@@ -38,7 +38,7 @@ Public Class API
             .RootName = "DBUserRole"
             .RootDisplayName = "DBUserRole"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -96,12 +96,12 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     If objConn IsNot Nothing Then objConn.CloseConn()
                     objConn.Dispose()
@@ -128,7 +128,7 @@ Public Class API
     ''' </summary>
     Public Function Save(ByVal UserRoleID As Integer?, ByVal UserRoleName As String, ByVal UserRoleTypeID As Integer?, ByVal IsWebUser As Boolean?, ByVal IsWindowsUser As Boolean?) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleID))
@@ -150,11 +150,11 @@ Public Class API
                 sqlcmd.ExecuteNonQuery()
                 If sqlcmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
                 result.ReturnValue = DirectCast(sqlcmd.Parameters("@UserRoleID").Value, Integer?)
-                result.Finalise(errString, queryStartTime)
+                result.Finalise(webUserName, queryStartTime)
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, queryStartTime, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, queryStartTime, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
                 dbConn.CloseConn()
@@ -168,7 +168,7 @@ Public Class API
 
     Public Function Delete(ByVal UserRoleID As Integer?) As ProcResult
         Dim parameters As New List(Of SqlParameter)
-        Dim errString As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = Date.Now
         Try
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
@@ -184,11 +184,11 @@ Public Class API
                                                   .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUserRole)}
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
                 sqlcmd.ExecuteNonQuery()
-                result.Finalise(errString, queryStartTime)
+                result.Finalise(webUserName, queryStartTime)
             Catch ex As SqlException
-                result.Finalise(errString, queryStartTime, , , ex)
+                result.Finalise(webUserName, queryStartTime, , , ex)
             Catch ex As Exception
-                result.Finalise(errString, queryStartTime, , ex)
+                result.Finalise(webUserName, queryStartTime, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
                 dbConn.CloseConn()

@@ -33,7 +33,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
             ' signal to load from the database.
             Dim useFromCache As CacheItem = New CacheItem(UserRoleSecurityID) With {.ProcName = "usp_Permissions_GetDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .RootDisplayName = "DBUserRoleSecurity"}
 
-            Dim cacheExpiryDateTime As String
+            Dim webUserName As String
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -149,15 +149,15 @@ Namespace DAL.Silos.DBUserRoleSecurity
                         'Add to list
                         CacheItemList.Add(useFromCache)
 
-                        useFromCache.Finalise(cacheExpiryDateTime, startTime)
+                        useFromCache.Finalise(webUserName, startTime)
 
                     Catch ex As SqlException
 
-                        useFromCache.Finalise(cacheExpiryDateTime, startTime, , , ex)
+                        useFromCache.Finalise(webUserName, startTime, , , ex)
 
                     Catch ex As Exception
 
-                        useFromCache.Finalise(cacheExpiryDateTime, startTime, , ex)
+                        useFromCache.Finalise(webUserName, startTime, , ex)
 
                     Finally
 
@@ -198,7 +198,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
 
             Dim sqlParams As New List(Of SqlParameter)
 
-            Dim cacheExpiryDateTime As String
+            Dim webUserName As String
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -232,15 +232,15 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     If dbComm.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
                     procResult.ReturnValue = CType(dbComm.Parameters("@UserRoleSecurityID").Value, Integer)
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime)
+                    procResult.Finalise(webUserName, startTime)
 
                 Catch ex As SqlException
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTime, , , ex)
 
                 Catch ex As Exception
 
-                    procResult.Finalise(cacheExpiryDateTime, startTime, , ex)
+                    procResult.Finalise(webUserName, startTime, , ex)
 
                 Finally
                     ' Runs in Finally, so save-related caches are expired even when the save

@@ -38,7 +38,7 @@ Public Class API
             .RootName = "DBUserRole_InvalidSQLRole"
             .RootDisplayName = "DBUserRole InvalidSQLRole"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -92,12 +92,12 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     If objConn IsNot Nothing Then objConn.CloseConn()
                     objConn.Dispose()

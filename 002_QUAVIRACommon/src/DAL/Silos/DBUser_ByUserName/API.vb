@@ -29,7 +29,7 @@ Namespace DAL.Silos.DBUser_ByUserName
 				.RootName = "DBUser_ByUserName",
 				.RootDisplayName = "DBUser_ByUserName"
 			}
-			Dim matchFlag As String = Nothing
+			Dim webUserName As String = Nothing
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				' Delete expired cache items
@@ -95,11 +95,11 @@ Namespace DAL.Silos.DBUser_ByUserName
 						' The item is added only after the fill succeeds, so a failed query is
 						' never cached.
 						Me.CacheItemList.Add(userCacheItem)
-						userCacheItem.Finalise(matchFlag, startedDateTime, Nothing, Nothing, Nothing, False)
+						userCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, Nothing, False)
 					Catch exSql As SqlClient.SqlException
-						userCacheItem.Finalise(matchFlag, startedDateTime, Nothing, Nothing, exSql, False)
+						userCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, exSql, False)
 					Catch ex As Exception
-						userCacheItem.Finalise(matchFlag, startedDateTime, Nothing, ex, Nothing, False)
+						userCacheItem.Finalise(webUserName, startedDateTime, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()

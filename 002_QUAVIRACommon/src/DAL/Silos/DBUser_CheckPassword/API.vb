@@ -25,7 +25,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 
 		Public Function Execute(Optional DBUserID As Integer? = Nothing, Optional UserPassword As String = Nothing, Optional WebUID As Integer? = Nothing) As Framework.ProcResult
 			Dim parameterList As New List(Of SqlClient.SqlParameter)
-			Dim matchFlag As String = Nothing
+			Dim webUserName As String = Nothing
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				' InputOutput, so the procedure may replace the ID passed in. The value is read
@@ -64,11 +64,11 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					Else
 						processCacheItem.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
 					End If
-					processCacheItem.Finalise(matchFlag, startedDateTime, Nothing, Nothing, Nothing, False)
+					processCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, Nothing, False)
 				Catch exSql As SqlClient.SqlException
-					processCacheItem.Finalise(matchFlag, startedDateTime, Nothing, Nothing, exSql, False)
+					processCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, exSql, False)
 				Catch ex As Exception
-					processCacheItem.Finalise(matchFlag, startedDateTime, Nothing, ex, Nothing, False)
+					processCacheItem.Finalise(webUserName, startedDateTime, Nothing, ex, Nothing, False)
 				Finally
 					' Set in Finally so that messages sent before an error still reach the caller.
 					processCacheItem.Information = _infoMessage

@@ -31,7 +31,7 @@ Public Class API
     ''' </summary>
     Public Function Save(Optional ByVal DBUserID As Integer? = Nothing, Optional ByVal IsAutoCollapseLeftMenu As Boolean? = Nothing, Optional ByVal IsAutoCollapseFilterPanel As Boolean? = Nothing, Optional ByVal HasChangeLog As Boolean? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
@@ -68,11 +68,11 @@ Public Class API
                 Else
                     objResult.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
                 End If
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 

@@ -29,7 +29,7 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
         Public Function Execute(Optional ByVal CurrentLocationID As Integer? = Nothing, Optional ByVal DBUserID As Integer? = Nothing) As ProcResult
 
             Dim Parameters As New List(Of Data.SqlClient.SqlParameter)
-            Dim logComment As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Activity time is stamped before anything runs, so it updates even when the call
             ' fails.
@@ -70,7 +70,7 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
-                    Result.Finalise(logComment, dtStart, Nothing, Nothing, Nothing, False)
+                    Result.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
 
                     '-------------------------------------------------------------------------------------------------------------------------------
                     'record any failure information
@@ -78,9 +78,9 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
                     ' Server errors go into a different Finalise argument from other exceptions,
                     ' and neither is rethrown, so callers must inspect the returned ProcResult for
                     ' failure.
-                    Result.Finalise(logComment, dtStart, Nothing, Nothing, ex, False)
+                    Result.Finalise(webUserName, dtStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    Result.Finalise(logComment, dtStart, Nothing, ex, Nothing, False)
+                    Result.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
                     '-------------------------------------------------------------------------------------------------------------------------------
                 Finally
 

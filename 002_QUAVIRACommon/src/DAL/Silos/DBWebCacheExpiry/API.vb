@@ -50,7 +50,7 @@ Public Class API
 		newCacheItem.RootName = "DBWebCacheExpiry"
 		newCacheItem.RootDisplayName = "DBWebCacheExpiry"
 
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -127,14 +127,14 @@ Public Class API
 					' never cached.
 					CacheItemList.Add(newCacheItem)
 
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks)
+					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks)
 
 				Catch ex As SqlClient.SqlException
 					' SqlException goes in a different optional slot from other exceptions, so
 					' Finalise can tell them apart.
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
 				Catch ex As Exception
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
 				Finally
 					' The connection is closed and disposed whether or not the fetch worked.
 					If dbConnection IsNot Nothing Then dbConnection.CloseConn()
@@ -172,7 +172,7 @@ Public Class API
 	''' </summary>
 	Public Function Save(ByVal ProcID As Integer?) As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -212,12 +212,12 @@ Public Class API
 					r.ReturnValue = CType(dbCommand.Parameters("@ProcID").Value, Integer?)
 				End If
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
 			Finally
 			' This runs even when the save failed. A throw here would escape before r is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
@@ -236,7 +236,7 @@ Public Class API
 	''' </summary>
 	Public Function Delete() As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -266,12 +266,12 @@ Public Class API
 
 				dbCommand.ExecuteNonQuery()
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
 			Finally
 			CacheExpiry.ExpireDeleteRelatedCache()
 			If dbConnection IsNot Nothing Then dbConnection.CloseConn()

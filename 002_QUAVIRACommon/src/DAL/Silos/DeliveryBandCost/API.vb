@@ -50,7 +50,7 @@ Public Class API
 		newCacheItem.RootName = "DeliveryBandCost"
 		newCacheItem.RootDisplayName = "DeliveryBandCost"
 
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -134,14 +134,14 @@ Public Class API
 					' never cached.
 					CacheItemList.Add(newCacheItem)
 
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks)
+					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks)
 
 				Catch ex As SqlClient.SqlException
 					' SqlException goes in a different optional slot from other exceptions, so
 					' Finalise can tell them apart.
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
 				Catch ex As Exception
-					newCacheItem.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
 				Finally
 					If dbConnection IsNot Nothing Then dbConnection.CloseConn()
 					dbConnection.Dispose()
@@ -178,7 +178,7 @@ Public Class API
 	''' </summary>
 	Public Function Save(ByVal BandCost As Decimal?, ByVal DeliveryBandCostID As Integer?, ByVal DeliveryMethodID As Integer?, ByVal MaxItemQty As Integer?) As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -222,12 +222,12 @@ Public Class API
 					r.ReturnValue = CType(dbCommand.Parameters("@DeliveryBandCostID").Value, Integer?)
 				End If
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
 			Finally
 			' This runs even when the save failed. A throw here would escape before r is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
@@ -246,7 +246,7 @@ Public Class API
 	''' </summary>
 	Public Function Delete(ByVal DeliveryBandCostID As Integer?) As ProcResult
 		Dim parameters As New List(Of SqlClient.SqlParameter)
-		Dim eMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		'Reset inactivity timer
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -278,12 +278,12 @@ Public Class API
 
 				dbCommand.ExecuteNonQuery()
 
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(eMsg, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
 			Finally
 			' This runs even when the delete failed. A throw here would escape before r is
 			' returned.

@@ -37,7 +37,7 @@ Namespace DAL.Silos.DeliveryCostType
                 .RootDisplayName = "DeliveryCostType"
             }
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -100,13 +100,13 @@ Namespace DAL.Silos.DeliveryCostType
                         ' Only a successful fill reaches this line, so failed reads are never
                         ' cached.
                         CacheItemList.Add(_cacheItem)
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SQL errors go in a different Finalise argument from other errors;
                         ' neither is rethrown, and callers check Success.
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        _cacheItem.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

@@ -40,7 +40,7 @@ Namespace DAL.Silos.DeliveryItemCost
                 .RootDisplayName = "DeliveryItemCost"
             }
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -109,13 +109,13 @@ Namespace DAL.Silos.DeliveryItemCost
                         _cacheItem.MasterData = dt
                         ' Reached only after a successful fill, so errors are never cached.
                         CacheItemList.Add(_cacheItem)
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SqlException and other exceptions go in different Finalise arguments;
                         ' nothing is rethrown, so callers must check Success.
-                        _cacheItem.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        _cacheItem.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -147,7 +147,7 @@ Namespace DAL.Silos.DeliveryItemCost
 
             Dim _Parameters As New List(Of SqlParameter)
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' InputOutput, so the ID the procedure sets comes back in this parameter after
@@ -193,11 +193,11 @@ Namespace DAL.Silos.DeliveryItemCost
                         _procResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryItemCostID").Value, Integer?)
                     End If
 
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                    _procResult.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs even when the save fails, so cached item costs and delivery methods are
                     ' always refetched on the next read.
@@ -220,7 +220,7 @@ Namespace DAL.Silos.DeliveryItemCost
 
             Dim _Parameters As New List(Of SqlParameter)
 
-            Dim Detail As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Input only, unlike Save, because nothing is returned.
@@ -250,11 +250,11 @@ Namespace DAL.Silos.DeliveryItemCost
                     cmd.Parameters.AddRange(_Parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, Nothing, False)
+                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(Detail, startTime, Nothing, Nothing, ex, False)
+                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(Detail, startTime, Nothing, ex, Nothing, False)
+                    _procResult.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
                 Finally
                     ' Clears the caches whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()

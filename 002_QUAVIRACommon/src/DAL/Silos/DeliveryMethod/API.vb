@@ -61,7 +61,7 @@ Public Class API
         Dim item As New CacheItem(DeliveryMethodID) With {.ProcName = "usp_GetDeliveryMethod",
                                                           .RootName = "DeliveryMethod",
                                                           .RootDisplayName = "DeliveryMethod"}
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, including cache hits.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -173,15 +173,15 @@ Public Class API
                     ' Added only on the success path, so a failed fetch is never cached.
                     CacheItemList.Add(item)
 
-                    item.Finalise(errMsg, fetchStart)
+                    item.Finalise(webUserName, fetchStart)
 
                 Catch sEx As SqlException
 
-                    item.Finalise(errMsg, fetchStart, Nothing, Nothing, sEx)
+                    item.Finalise(webUserName, fetchStart, Nothing, Nothing, sEx)
 
                 Catch ex As Exception
 
-                    item.Finalise(errMsg, fetchStart, Nothing, ex)
+                    item.Finalise(webUserName, fetchStart, Nothing, ex)
 
                 Finally
 
@@ -229,7 +229,7 @@ Public Class API
     Public Function Save(DeliveryCostTypeID As Integer?, DeliveryMethodID As Integer?, DeliveryMethodName As String, FlatCost As Decimal?, IsActive As Boolean, PackingCostUpTo12Item As Decimal?, PackingCostUpTo1Item As Decimal?, PackingCostUpTo3Item As Decimal?, PackingCostUpTo6Item As Decimal?, ShippingCostFirstBatch As Decimal?, ShippingCostSubsequentBatch As Decimal?) As ProcResult
 
         Dim params As New List(Of SqlParameter)
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -284,15 +284,15 @@ Public Class API
                 If cmd.Parameters("@DeliveryMethodID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DeliveryMethodID")
                 pResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryMethodID").Value, Integer?)
 
-                pResult.Finalise(errMsg, saveStart)
+                pResult.Finalise(webUserName, saveStart)
 
             Catch sEx As SqlException
 
-                pResult.Finalise(errMsg, saveStart, Nothing, Nothing, sEx)
+                pResult.Finalise(webUserName, saveStart, Nothing, Nothing, sEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(errMsg, saveStart, Nothing, ex)
+                pResult.Finalise(webUserName, saveStart, Nothing, ex)
 
             Finally
 
@@ -328,7 +328,7 @@ Public Class API
     Public Function Delete(DeliveryMethodID As Integer?) As ProcResult
 
         Dim params As New List(Of SqlParameter)
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -364,15 +364,15 @@ Public Class API
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
 
-                pResult.Finalise(errMsg, deleteStart)
+                pResult.Finalise(webUserName, deleteStart)
 
             Catch sEx As SqlException
 
-                pResult.Finalise(errMsg, deleteStart, Nothing, Nothing, sEx)
+                pResult.Finalise(webUserName, deleteStart, Nothing, Nothing, sEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(errMsg, deleteStart, Nothing, ex)
+                pResult.Finalise(webUserName, deleteStart, Nothing, ex)
 
             Finally
 

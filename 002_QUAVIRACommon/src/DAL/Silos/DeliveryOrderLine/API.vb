@@ -39,7 +39,7 @@ Namespace DAL.Silos.DeliveryOrderLine
       cacheEntry.RootName = "DeliveryOrderLine"
       cacheEntry.RootDisplayName = "DeliveryOrderLine"
 
-      Dim errorMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -127,7 +127,7 @@ Namespace DAL.Silos.DeliveryOrderLine
               ' Reached only after a successful fill, so a failed read never adds to the cache.
               Me.CacheItemList.Add(cacheEntry)
 
-              cacheEntry.Finalise(errorMsg, timeExecStart)
+              cacheEntry.Finalise(webUserName, timeExecStart)
 
             Else
               ' Sends the connection message to the general handler, so it ends up in Finalise
@@ -138,10 +138,10 @@ Namespace DAL.Silos.DeliveryOrderLine
           Catch exSql As SqlException
             ' Handled before the general Exception because it is more specific. It goes to a
             ' different Finalise argument.
-            cacheEntry.Finalise(errorMsg, timeExecStart, , , exSql)
+            cacheEntry.Finalise(webUserName, timeExecStart, , , exSql)
 
           Catch ex As Exception
-            cacheEntry.Finalise(errorMsg, timeExecStart, , ex)
+            cacheEntry.Finalise(webUserName, timeExecStart, , ex)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()
@@ -217,7 +217,7 @@ Namespace DAL.Silos.DeliveryOrderLine
 
       ' Errors are recorded on the ProcResult and not thrown to the caller.
       Dim parameterlist As New List(Of SqlParameter)
-      Dim errorMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -281,13 +281,13 @@ Namespace DAL.Silos.DeliveryOrderLine
           End If
 
           'checks for success / failure
-          pResult.Finalise(errorMsg, timeExecStart)
+          pResult.Finalise(webUserName, timeExecStart)
 
         Catch exSQL As SqlException
-          pResult.Finalise(errorMsg, timeExecStart, , , exSQL)
+          pResult.Finalise(webUserName, timeExecStart, , , exSQL)
 
         Catch ex As Exception
-          pResult.Finalise(errorMsg, timeExecStart, , ex)
+          pResult.Finalise(webUserName, timeExecStart, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared even when the save fails, and later reads
@@ -319,7 +319,7 @@ Namespace DAL.Silos.DeliveryOrderLine
 
       ' Input only; a Nothing ID is passed on to the procedure unchanged.
       Dim parameterlist As New List(Of SqlParameter)
-      Dim errorMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -356,13 +356,13 @@ Namespace DAL.Silos.DeliveryOrderLine
           command.ExecuteNonQuery()
 
           'checks for success / failure
-          pResult.Finalise(errorMsg, timeExecStart)
+          pResult.Finalise(webUserName, timeExecStart)
 
         Catch exSQL As SqlException
-          pResult.Finalise(errorMsg, timeExecStart, , , exSQL)
+          pResult.Finalise(webUserName, timeExecStart, , , exSQL)
 
         Catch ex As Exception
-          pResult.Finalise(errorMsg, timeExecStart, , ex)
+          pResult.Finalise(webUserName, timeExecStart, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared whether or not the delete succeeded.

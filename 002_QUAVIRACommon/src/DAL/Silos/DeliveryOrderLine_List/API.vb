@@ -49,7 +49,7 @@ Public Class API
         l_CacheItem.RootName = "DeliveryOrderLine_List"
         l_CacheItem.RootDisplayName = "DeliveryOrderLine_List"
 
-        Dim l_CacheItemID As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Set before any cache or database work, so a cache hit also counts as activity.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -144,14 +144,14 @@ Public Class API
                     ' never cached, so the next call queries again.
                     CacheItemList.Add(l_CacheItem)
 
-                    l_CacheItem.Finalise(l_CacheItemID, l_DALStartDateTime, Nothing, Nothing, Nothing, False)
+                    l_CacheItem.Finalise(webUserName, l_DALStartDateTime, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' Errors are recorded on the item through Finalise rather than thrown; callers
                     ' check Success.
-                    l_CacheItem.Finalise(l_CacheItemID, l_DALStartDateTime, Nothing, Nothing, sqlEx, False)
+                    l_CacheItem.Finalise(webUserName, l_DALStartDateTime, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    l_CacheItem.Finalise(l_CacheItemID, l_DALStartDateTime, Nothing, ex, Nothing, False)
+                    l_CacheItem.Finalise(webUserName, l_DALStartDateTime, Nothing, ex, Nothing, False)
                 Finally
                     If l_Conn IsNot Nothing Then
                         l_Conn.CloseConn()

@@ -27,7 +27,7 @@ Namespace DAL.Silos.DirectDebitScheduleType
                 .RootName = "DirectDebitScheduleType",
                 .RootDisplayName = "DirectDebitScheduleType"
                 }
-            Dim sqlExecutesAt As String = Nothing
+            Dim webUserName As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -109,13 +109,13 @@ Namespace DAL.Silos.DirectDebitScheduleType
                         ' Added only after the fill and trim succeed.
                         CacheItemList.Add(newCacheItem)
 
-                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, Nothing, Nothing, False)
+                        newCacheItem.Finalise(webUserName, sqlExecutedAt, Nothing, Nothing, Nothing, False)
 
                     Catch sqlX As SqlClient.SqlException
-                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, Nothing, sqlX, False)
+                        newCacheItem.Finalise(webUserName, sqlExecutedAt, Nothing, Nothing, sqlX, False)
 
                     Catch x As Exception
-                        newCacheItem.Finalise(sqlExecutesAt, sqlExecutedAt, Nothing, x, Nothing, False)
+                        newCacheItem.Finalise(webUserName, sqlExecutedAt, Nothing, x, Nothing, False)
 
                     Finally
                         conn?.CloseConn()

@@ -28,7 +28,7 @@ Namespace DAL.Silos.DropAllFunctions
 
     Public Function Execute() As ProcResult
       Dim ParamList As New List(Of SqlParameter)
-      Dim ProcError As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -56,11 +56,11 @@ Namespace DAL.Silos.DropAllFunctions
           AddHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
           MyCommand.ExecuteNonQuery()
           'Check for success
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
+          tmpProcResult.Finalise(webUserName, ExecutionTicks, Nothing, Nothing, Nothing, False)
         Catch sex As SqlException
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
+          tmpProcResult.Finalise(webUserName, ExecutionTicks, Nothing, Nothing, sex, False)
         Catch ex As Exception
-          tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, ex, Nothing, False)
+          tmpProcResult.Finalise(webUserName, ExecutionTicks, Nothing, ex, Nothing, False)
         Finally
           ' Set on the failure paths too, so messages printed before an error still reach the
           ' caller.

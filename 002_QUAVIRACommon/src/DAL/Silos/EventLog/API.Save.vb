@@ -14,7 +14,7 @@ Partial Public Class API
     ''' </summary>
     Public Function Save(Optional ByVal JobID As Integer? = Nothing, Optional ByVal EventTypeID As Integer? = Nothing, Optional ByVal EventStatusID As Integer? = Nothing, Optional ByVal ScheduleID As Integer? = Nothing, Optional ByVal SchedulerID As Integer? = Nothing, Optional ByVal ScheduleDateTime As DateTime? = Nothing, Optional ByVal SchedulerName As String = Nothing, Optional ByVal ScheduleName As String = Nothing, Optional ByVal RequestedByUID As Integer? = Nothing, Optional ByVal ParameterText As String = Nothing, Optional ByVal EventLogID As Integer? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
@@ -58,11 +58,11 @@ Partial Public Class API
                 Else
                     objResult.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
                 End If
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 If objConn IsNot Nothing Then objConn.CloseConn()
                 objConn.Dispose()

@@ -31,7 +31,7 @@ Public Class API
     ''' </summary>
     Public Function Save(Optional ByVal EventLogID As Integer? = Nothing, Optional ByVal Notes As String = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
@@ -66,11 +66,11 @@ Public Class API
                 Else
                     objResult.ReturnValue = CType(cmd.Parameters("@EventLogID").Value, Integer?)
                 End If
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 

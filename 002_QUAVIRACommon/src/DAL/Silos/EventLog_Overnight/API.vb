@@ -40,7 +40,7 @@ Namespace DAL.Silos.EventLog_Overnight
 
             Dim processrslt As ProcResult
             Dim sParams As New List(Of SqlParameter)
-            Dim exemessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -71,12 +71,12 @@ Namespace DAL.Silos.EventLog_Overnight
                     sqlCmd.Parameters.AddRange(sParams.ToArray)
                     AddHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
                     sqlCmd.ExecuteNonQuery()
-                    processrslt.Finalise(exemessage, exeDuration, , , , False)
+                    processrslt.Finalise(webUserName, exeDuration, , , , False)
 
                 Catch ex As SqlException
-                    processrslt.Finalise(exemessage, exeDuration, , , ex, False)
+                    processrslt.Finalise(webUserName, exeDuration, , , ex, False)
                 Catch ex As Exception
-                    processrslt.Finalise(exemessage, exeDuration, , ex, , False)
+                    processrslt.Finalise(webUserName, exeDuration, , ex, , False)
                 Finally
                     processrslt.Information = _infoMessage
                     ' Connection is only set after OpenConn succeeds, so after a failed open there

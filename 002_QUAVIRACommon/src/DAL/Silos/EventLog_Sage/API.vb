@@ -40,7 +40,7 @@ Namespace DAL.Silos.EventLog_Sage
                 .RootName = "EventLog_Sage",
                 .RootDisplayName = "EventLog_Sage"
             }
-            Dim exemessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -97,12 +97,12 @@ Namespace DAL.Silos.EventLog_Sage
                         ' Reached only after a successful fill, so failed loads never enter the
                         ' cache.
                         CacheItemList.Add(processrslt)
-                        processrslt.Finalise(exemessage, exeDuration, , , , False)
+                        processrslt.Finalise(webUserName, exeDuration, , , , False)
 
                     Catch ex As SqlException
-                        processrslt.Finalise(exemessage, exeDuration, , , ex, False)
+                        processrslt.Finalise(webUserName, exeDuration, , , ex, False)
                     Catch ex As Exception
-                        processrslt.Finalise(exemessage, exeDuration, , ex, , False)
+                        processrslt.Finalise(webUserName, exeDuration, , ex, , False)
                     Finally
                         If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
                         DataBaseConn.Dispose()

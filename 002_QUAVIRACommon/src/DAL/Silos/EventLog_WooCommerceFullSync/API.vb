@@ -35,7 +35,7 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                 .RootName = "EventLog_WooCommerceFullSync",
                 .RootDisplayName = "EventLog_WooCommerceFullSync"
             }
-            Dim exemessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -88,12 +88,12 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                         processrslt.MasterData = sqlDT
                         ' Only a successful fill is cached.
                         CacheItemList.Add(processrslt)
-                        processrslt.Finalise(exemessage, exeDuration, , , , False)
+                        processrslt.Finalise(webUserName, exeDuration, , , , False)
 
                     Catch ex As SqlException
-                        processrslt.Finalise(exemessage, exeDuration, , , ex, False)
+                        processrslt.Finalise(webUserName, exeDuration, , , ex, False)
                     Catch ex As Exception
-                        processrslt.Finalise(exemessage, exeDuration, , ex, , False)
+                        processrslt.Finalise(webUserName, exeDuration, , ex, , False)
                     Finally
                         If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
                         DataBaseConn.Dispose()

@@ -34,7 +34,7 @@ Public Class API
             .RootName = "HourOfDay"
             .RootDisplayName = "HourOfDay"
         End With
-        Dim Err As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -108,15 +108,15 @@ Public Class API
                     ' cached.
                     CacheItemList.Add(returnData)
 
-                    returnData.Finalise(Err, TimeSpan, Nothing, Nothing, Nothing, False)
+                    returnData.Finalise(webUserName, TimeSpan, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
 
-                    returnData.Finalise(Err, TimeSpan, Nothing, Nothing, ex, False)
+                    returnData.Finalise(webUserName, TimeSpan, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
 
-                    returnData.Finalise(Err, TimeSpan, Nothing, ex, Nothing, False)
+                    returnData.Finalise(webUserName, TimeSpan, Nothing, ex, Nothing, False)
 
 
                 Finally

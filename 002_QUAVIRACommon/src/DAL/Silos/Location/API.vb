@@ -24,7 +24,7 @@ Namespace DAL.Silos.Location
 
     Public Function [Get](Optional ByVal IsActive As Boolean = False, Optional ByVal IsHeadOffice As Boolean = False, Optional ByVal LocationID As Integer? = Nothing, Optional ByVal IsWWAgency As Boolean = False) As CacheItem
       Dim cacheItem As New CacheItem(IsActive, IsHeadOffice, LocationID, IsWWAgency) With {.ProcName = "usp_GetLocation", .RootName = "Location", .RootDisplayName = "Location"}
-      Dim AuditLogID As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' This is recorded even when the result comes from the cache.
       RENNONOR.LastActivityDateTime = DateTime.Now
@@ -120,12 +120,12 @@ Namespace DAL.Silos.Location
             CacheItemList.Add(cacheItem)
 
             ' update the cache item and the query audit
-            cacheItem.Finalise(AuditLogID, SQLTicks)
+            cacheItem.Finalise(webUserName, SQLTicks)
 
           Catch ex As SqlException
-            cacheItem.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+            cacheItem.Finalise(webUserName, SQLTicks, sQLException:=ex)
           Catch ex As Exception
-            cacheItem.Finalise(AuditLogID, SQLTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, SQLTicks, exception:=ex)
           Finally
             dbConnection?.CloseConn()
             dbConnection.Dispose()
@@ -150,7 +150,7 @@ Namespace DAL.Silos.Location
 
     Public Function Save(ByVal AddressText As String, ByVal ContactText As String, ByVal DefaultStockLocationID As Integer?, ByVal DepartmentCode As String, ByVal IsActive As Boolean, ByVal LocationID As Integer?, ByVal LocationName As String, ByVal LocationTypeID As Integer?, ByVal RemoteServerID As Integer?, ByVal SortOrder As Integer?, ByVal SupplierID As Integer?) As ProcResult
       Dim saveParams As New List(Of SqlParameter)
-      Dim AuditLogID As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -199,12 +199,12 @@ Namespace DAL.Silos.Location
           End If
 
           ' update the process result and write to the query audit
-          saveResult.Finalise(AuditLogID, SQLTicks)
+          saveResult.Finalise(webUserName, SQLTicks)
 
         Catch ex As SqlException
-          saveResult.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+          saveResult.Finalise(webUserName, SQLTicks, sQLException:=ex)
         Catch ex As Exception
-          saveResult.Finalise(AuditLogID, SQLTicks, exception:=ex)
+          saveResult.Finalise(webUserName, SQLTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache
@@ -225,7 +225,7 @@ Namespace DAL.Silos.Location
 
     Public Function Delete(ByVal LocationID As Integer?) As ProcResult
       Dim deleteParams As New List(Of SqlParameter)
-      Dim AuditLogID As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -255,12 +255,12 @@ Namespace DAL.Silos.Location
           cmdSQL.ExecuteNonQuery()
 
           ' update the process result and write to the query audit
-          deleteResult.Finalise(AuditLogID, SQLTicks)
+          deleteResult.Finalise(webUserName, SQLTicks)
 
         Catch ex As SqlException
-          deleteResult.Finalise(AuditLogID, SQLTicks, sQLException:=ex)
+          deleteResult.Finalise(webUserName, SQLTicks, sQLException:=ex)
         Catch ex As Exception
-          deleteResult.Finalise(AuditLogID, SQLTicks, exception:=ex)
+          deleteResult.Finalise(webUserName, SQLTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache

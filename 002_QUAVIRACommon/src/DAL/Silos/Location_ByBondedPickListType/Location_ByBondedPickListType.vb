@@ -53,7 +53,7 @@ Namespace DAL.Silos.Location_ByBondedPickListType
             result.RootName = "Location_ByBondedPickListType"
             result.RootDisplayName = "Location_ByBondedPickListType"
 
-            Dim errorMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -144,14 +144,14 @@ Namespace DAL.Silos.Location_ByBondedPickListType
                             ' failed query never adds a cache entry.
                             CacheItemList.Add(result)
 
-                            result.Finalise(errorMsg, t, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
-                        result.Finalise(errorMsg, t, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, t, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(errorMsg, t, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, t, Nothing, ex, Nothing, False)
                     Finally
                         If cn IsNot Nothing Then
                             cn.CloseConn()

@@ -45,7 +45,7 @@ Namespace DAL.Silos.Location_ByStockType
             result.RootName = "Location_ByStockType"
             result.RootDisplayName = "Location_ByStockType"
 
-            Dim errorMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -136,14 +136,14 @@ Namespace DAL.Silos.Location_ByStockType
                             ' failed queries are not cached.
                             CacheItemList.Add(result)
 
-                            result.Finalise(errorMsg, t, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
-                        result.Finalise(errorMsg, t, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, t, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(errorMsg, t, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, t, Nothing, ex, Nothing, False)
                     Finally
                         If cn IsNot Nothing Then
                             cn.CloseConn()

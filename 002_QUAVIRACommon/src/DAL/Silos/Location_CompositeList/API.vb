@@ -36,7 +36,7 @@ Namespace DAL.Silos.Location_CompositeList
     Public Function [Get]() As CacheItem
       Dim lrsp As CacheItem
       Dim lrs As CacheItem = New CacheItem() With {.ProcName = "usp_GetLocation_CompositeList", .RootName = "Location_CompositeList", .RootDisplayName = "Location_CompositeList"}
-      Dim cnnErr As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'Handle any expired results
@@ -83,11 +83,11 @@ Namespace DAL.Silos.Location_CompositeList
             lrs.MasterData = apiData
             ' Only a filled result reaches this line, so a failed call is never cached.
             CacheItemList.Add(lrs)
-            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, Nothing, False)
+            lrs.Finalise(webUserName, startDate, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, sqlex, False)
+            lrs.Finalise(webUserName, startDate, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            lrs.Finalise(cnnErr, startDate, Nothing, ex, Nothing, False)
+            lrs.Finalise(webUserName, startDate, Nothing, ex, Nothing, False)
           Finally
             appDBConn?.CloseConn()
             appDBConn.Dispose()

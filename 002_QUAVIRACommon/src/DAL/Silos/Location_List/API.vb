@@ -31,7 +31,7 @@ Namespace DAL.Silos.Location_List
     Public Function [Get](Optional DBSearchText As String = Nothing, Optional IsActive As Boolean = False, Optional LocationTypeID As Integer? = Nothing) As CacheItem
       Dim lrsp As CacheItem
       Dim lrs As CacheItem = New CacheItem(DBSearchText, IsActive, LocationTypeID) With {.ProcName = "usp_GetLocation_List", .RootName = "Location_List", .RootDisplayName = "Location_List"}
-      Dim cnnErr As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'Handle any expired results
@@ -90,11 +90,11 @@ Namespace DAL.Silos.Location_List
             End If
             lrs.MasterData = apiData
             CacheItemList.Add(lrs)
-            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, Nothing, False)
+            lrs.Finalise(webUserName, startDate, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            lrs.Finalise(cnnErr, startDate, Nothing, Nothing, sqlex, False)
+            lrs.Finalise(webUserName, startDate, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            lrs.Finalise(cnnErr, startDate, Nothing, ex, Nothing, False)
+            lrs.Finalise(webUserName, startDate, Nothing, ex, Nothing, False)
           Finally
             appDBConn?.CloseConn()
             appDBConn.Dispose()

@@ -40,7 +40,7 @@ Namespace DAL.Silos.Movement
 
       End With
 
-      Dim AppName As String = Nothing
+      Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -133,12 +133,12 @@ Namespace DAL.Silos.Movement
             ' Only a successful load reaches this point, so failures are never cached.
             CacheItemList.Add(newItem)
 
-            newItem.Finalise(AppName, sqlStart)
+            newItem.Finalise(webUserName, sqlStart)
 
           Catch ex As SqlClient.SqlException
-            newItem.Finalise(AppName, sqlStart, sqlException:=ex)
+            newItem.Finalise(webUserName, sqlStart, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(AppName, sqlStart, exception:=ex)
+            newItem.Finalise(webUserName, sqlStart, exception:=ex)
           Finally
             dbOperator?.CloseConn()
             dbOperator.Dispose()

@@ -44,7 +44,7 @@ Namespace DAL.Silos.MovementType
 
       End With
 
-      Dim AppName As String = Nothing
+      Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -111,12 +111,12 @@ Namespace DAL.Silos.MovementType
             ' Only a load that got this far is cached. A failed load is returned but never stored.
             CacheItemList.Add(newItem)
 
-            newItem.Finalise(AppName, sqlStart)
+            newItem.Finalise(webUserName, sqlStart)
 
           Catch ex As SqlClient.SqlException
-            newItem.Finalise(AppName, sqlStart, sqlException:=ex)
+            newItem.Finalise(webUserName, sqlStart, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(AppName, sqlStart, exception:=ex)
+            newItem.Finalise(webUserName, sqlStart, exception:=ex)
           Finally
             dbOperator?.CloseConn()
             dbOperator.Dispose()

@@ -39,7 +39,7 @@ Public Class API
             cacheResult.ProcName = "usp_GetMovement_BrokingStock"
             cacheResult.RootName = "Movement_BrokingStock"
             cacheResult.RootDisplayName = "Movement_BrokingStock"
-        Dim errMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -139,12 +139,12 @@ Public Class API
                     cacheResult.MasterData = MasterData
                     ' Only a completed fill reaches this line, so a failed query is never cached.
                     CacheItemList.Add(cacheResult)
-                    cacheResult.Finalise(errMessage, procStartTicks, Nothing, Nothing, Nothing, False)
+                    cacheResult.Finalise(webUserName, procStartTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlex As SqlException
-                    cacheResult.Finalise(errMessage, procStartTicks, Nothing, Nothing, sqlex, False)
+                    cacheResult.Finalise(webUserName, procStartTicks, Nothing, Nothing, sqlex, False)
                 Catch ex As Exception
-                    cacheResult.Finalise(errMessage, procStartTicks, Nothing, ex, Nothing, False)
+                    cacheResult.Finalise(webUserName, procStartTicks, Nothing, ex, Nothing, False)
                 Finally
                     If db IsNot Nothing Then db.CloseConn()
                     db.Dispose()

@@ -32,7 +32,7 @@ Public Class API
 
         ' The procedure takes no parameters; the empty list is still stored on the result.
         Dim parameters As New List(Of SqlParameter)
-        Dim errMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -68,12 +68,12 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                result.Finalise(errMessage, procStartTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, procStartTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlex As SqlException
-                result.Finalise(errMessage, procStartTicks, Nothing, Nothing, sqlex, False)
+                result.Finalise(webUserName, procStartTicks, Nothing, Nothing, sqlex, False)
             Catch ex As Exception
-                result.Finalise(errMessage, procStartTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, procStartTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 ' The handler is detached before the connection is closed.

@@ -89,7 +89,7 @@ Public Class API
             .RootName = "Movement_CurrentStock",
             .RootDisplayName = "Movement_CurrentStock"}
 
-    Dim errorMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -232,13 +232,13 @@ Public Class API
             CacheItemList.Add(details)
 
             'Time how long it took
-            .Finalise(errorMsg, ms)
+            .Finalise(webUserName, ms)
 
           Catch ex As SqlException
             ' SQL errors go in a different Finalise argument from other exceptions.
-            .Finalise(errorMsg, ms, Nothing, Nothing, ex)
+            .Finalise(webUserName, ms, Nothing, Nothing, ex)
           Catch ex As Exception
-            .Finalise(errorMsg, ms, Nothing, ex)
+            .Finalise(webUserName, ms, Nothing, ex)
           Finally
             ' Runs on failure too, so the connection is always released.
             dbconn?.CloseConn()

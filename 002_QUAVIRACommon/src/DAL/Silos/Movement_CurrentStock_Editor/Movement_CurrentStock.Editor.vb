@@ -28,7 +28,7 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 				cacheItemToReturn.ProcName = "usp_GetMovement_CurrentStock_Editor"
 			cacheItemToReturn.RootName = "Movement_CurrentStock_Editor"
 			cacheItemToReturn.RootDisplayName = "Movement_CurrentStock_Editor"
-			Dim CheckCreatedDateTime As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
@@ -97,11 +97,11 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 
             ' Only reached when the fill succeeds, so failed loads are never cached.
             CacheItemList.Add(cacheItemToReturn)
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEX As SqlClient.SqlException
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
+            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
           Catch ex As Exception
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, ex, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, ex, Nothing, False)
           Finally
             conn?.CloseConn()
             conn.Dispose()

@@ -30,7 +30,7 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 				cacheItemToReturn.ProcName = "usp_GetMovement_DiscontinuationStock"
 			cacheItemToReturn.RootName = "Movement_DiscontinuationStock"
 			cacheItemToReturn.RootDisplayName = "Movement_DiscontinuationStock"
-			Dim CheckCreatedDateTime As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
@@ -148,11 +148,11 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 
             ' Only successful loads reach the cache.
             CacheItemList.Add(cacheItemToReturn)
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEX As SqlClient.SqlException
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
+            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
           Catch ex As Exception
-            cacheItemToReturn.Finalise(CheckCreatedDateTime, GetItemsStartTicks, Nothing, ex, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, ex, Nothing, False)
           Finally
             conn?.CloseConn()
             conn.Dispose()

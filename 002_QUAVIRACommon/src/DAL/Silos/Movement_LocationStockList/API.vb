@@ -37,7 +37,7 @@ Public Class API
     result.ProcName = "usp_GetMovement_LocationStockList"
     result.RootName = "Movement_LocationStockList"
     result.RootDisplayName = "Movement_LocationStockList"
-    Dim tempUserID As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -121,11 +121,11 @@ Public Class API
             CacheItemList.Add(result)
 
             ' Finalise data access operation.
-            result.Finalise(tempUserID, startDate, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startDate, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(tempUserID, startDate, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startDate, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(tempUserID, startDate, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startDate, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()

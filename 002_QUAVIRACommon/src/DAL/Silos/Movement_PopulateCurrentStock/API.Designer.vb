@@ -39,7 +39,7 @@ Public Class API
                             Optional IsScheduled As Boolean = False) As ProcResult
 
         Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -79,12 +79,12 @@ Public Class API
 
                 ' Execute the command
                 cmd.ExecuteNonQuery()
-                result.Finalise(errorMessage, startTime)
+                result.Finalise(webUserName, startTime)
 
             Catch ex As SqlException
-                result.Finalise(errorMessage, startTime, , , ex)
+                result.Finalise(webUserName, startTime, , , ex)
             Catch ex As Exception
-                result.Finalise(errorMessage, startTime, , ex)
+                result.Finalise(webUserName, startTime, , ex)
             Finally
                 result.Information = _infoMessage
                 If Not cmd.Connection Is Nothing Then

@@ -47,7 +47,7 @@ Public Class API
                             Optional SupplierID As Int32? = Nothing) As ProcResult
 
         Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -96,12 +96,12 @@ Public Class API
                 ' Execute the command
                 cmd.ExecuteNonQuery()
                 If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then result.ReturnValue = CType(Nothing, Int32?) Else result.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
-                result.Finalise(errorMessage, startTime)
+                result.Finalise(webUserName, startTime)
 
             Catch ex As SqlException
-                result.Finalise(errorMessage, startTime, , , ex)
+                result.Finalise(webUserName, startTime, , , ex)
             Catch ex As Exception
-                result.Finalise(errorMessage, startTime, , ex)
+                result.Finalise(webUserName, startTime, , ex)
             Finally
                 result.Information = _infoMessage
                 If Not cmd.Connection Is Nothing Then

@@ -44,7 +44,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
 
       Dim presult As ProcResult
       Dim sqlparams As New List(Of SqlParameter)
-      Dim errorMessagePrefix As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -90,13 +90,13 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
           'execute the command
           oComm.ExecuteNonQuery()
 
-          presult.Finalise(errorMessagePrefix, startedticks, Nothing, Nothing, Nothing, False)
+          presult.Finalise(webUserName, startedticks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
-          presult.Finalise(errorMessagePrefix, startedticks, Nothing, Nothing, ex, False)
+          presult.Finalise(webUserName, startedticks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
-          presult.Finalise(errorMessagePrefix, startedticks, Nothing, ex, Nothing, False)
+          presult.Finalise(webUserName, startedticks, Nothing, ex, Nothing, False)
 
         Finally
           presult.Information = _infoMessage

@@ -45,7 +45,7 @@ Public Class API
         Dim result As ProcResult
 
         Dim paramList As New List(Of SqlClient.SqlParameter)
-        Dim auditData As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Update the Last Activity
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -115,13 +115,13 @@ Public Class API
 
                 ' SQL and other errors are passed to Finalise and not rethrown, so callers learn
                 ' of a failure only through the returned result.
-                result.Finalise(auditData, timeStart, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, timeStart, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
                 ' Process (hide) any SQL Server specific errors
-                result.Finalise(auditData, timeStart, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, timeStart, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(auditData, timeStart, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, timeStart, Nothing, ex, Nothing, False)
             Finally
                 ' Append all of the external SP's text:* messages
                 result.Information = _infoMessage

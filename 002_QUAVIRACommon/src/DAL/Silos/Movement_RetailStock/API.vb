@@ -96,7 +96,7 @@ Public Class API
         dbCacheItem.RootName = "Movement_RetailStock"
         dbCacheItem.RootDisplayName = "Movement_RetailStock"
         ' Passed to Finalise as Nothing on every path.
-        Dim tableNameList As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Update the Last Activity
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -333,13 +333,13 @@ Public Class API
 
                     ' Only reached once the item is in the cache. A failed fetch is never added,
                     ' so the next call goes back to the database.
-                    dbCacheItem.Finalise(tableNameList, timeStart, Nothing, Nothing, Nothing, False)
+                    dbCacheItem.Finalise(webUserName, timeStart, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
                     ' Process (hide) any SQL Server specific errors
-                    dbCacheItem.Finalise(tableNameList, timeStart, Nothing, Nothing, sqlEx, False)
+                    dbCacheItem.Finalise(webUserName, timeStart, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    dbCacheItem.Finalise(tableNameList, timeStart, Nothing, ex, Nothing, False)
+                    dbCacheItem.Finalise(webUserName, timeStart, Nothing, ex, Nothing, False)
                 Finally
                     If dbAccess IsNot Nothing Then
                         dbAccess.CloseConn()

@@ -39,7 +39,7 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 		''' </summary>
 		Public Function Execute(Optional DispatchQty As Decimal? = Nothing, Optional DispatchStockLocationID As Int32? = Nothing, Optional IsSaleProcess As Boolean = Nothing, Optional Notes As String = Nothing, Optional SalesOrderID As Int32? = Nothing, Optional SalesOrderLineID As Int32? = Nothing) As ProcResult
 			Dim pList As New List(Of SqlParameter)
-			Dim cacheKey As String = Nothing
+			Dim webUserName As String = Nothing
 
 			'Update LastActivityDateTime so we know when we last used an API. (May not have asked for any data from the SS).
 			RENNONOR.LastActivityDateTime = DateTime.Now
@@ -89,11 +89,11 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 						result.ReturnValue = CType(SQLCmd.Parameters("@SalesOrderID").Value, Int32?)
 					End If
 
-					result.Finalise(cacheKey, DateTimeStartTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, DateTimeStartTicks, Nothing, Nothing, Nothing, False)
 				Catch ex2 As SqlClient.SqlException
-					result.Finalise(cacheKey, DateTimeStartTicks, Nothing, Nothing, ex2, False)
+					result.Finalise(webUserName, DateTimeStartTicks, Nothing, Nothing, ex2, False)
 				Catch ex As Exception
-					result.Finalise(cacheKey, DateTimeStartTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, DateTimeStartTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs on success or failure, so server messages and cache expiry happen
 					' either way.

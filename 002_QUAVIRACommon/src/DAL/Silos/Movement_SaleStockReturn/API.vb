@@ -38,7 +38,7 @@ Namespace DAL.Silos.Movement_SaleStockReturn
 
             Dim procResult As QUAVIRA.Common.DAL.Framework.ProcResult
             Dim parameters = New List(Of SqlParameter)
-            Dim startDate As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Recorded before the connection is tried, so a failed call still counts as activity.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -83,12 +83,12 @@ Namespace DAL.Silos.Movement_SaleStockReturn
                     cmd.ExecuteNonQuery()
                     ' No exception is passed on success. SqlException and other errors go to
                     ' separate arguments below.
-                    procResult.Finalise(startDate, startTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(startDate, startTicks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(startDate, startTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so that messages gathered before a failure are still
                     ' returned.

@@ -33,7 +33,7 @@ Public Class API
 	Public Function Execute(Optional ByVal ClientID As Nullable(Of Integer) = Nothing, Optional ByVal Notes As String = Nothing, Optional ByVal ProductID As Nullable(Of Integer) = Nothing, Optional ByVal StockLocationID As Nullable(Of Integer) = Nothing, Optional ByVal StockQty As Nullable(Of Decimal) = Nothing, Optional ByVal StockTypeID As Nullable(Of Integer) = Nothing) As ProcResult
 
 		Dim Parameters As New List(Of SqlClient.SqlParameter)
-		Dim record As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			Parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
@@ -73,12 +73,12 @@ Public Class API
 					Result.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
-				Result.Finalise(record, requestStart, Nothing, Nothing, Nothing, False)
+				Result.Finalise(webUserName, requestStart, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
-				Result.Finalise(record, requestStart, Nothing, Nothing, ex, False)
+				Result.Finalise(webUserName, requestStart, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Result.Finalise(record, requestStart, Nothing, ex, Nothing, False)
+				Result.Finalise(webUserName, requestStart, Nothing, ex, Nothing, False)
 			Finally
 				Result.Information = _infoMessage
 				' Detached before closing so the connection keeps no reference to this instance.

@@ -41,7 +41,7 @@ Public Class API
 
 		Dim Parameters As New List(Of SqlClient.SqlParameter)
 		' Stays Nothing for the whole call and is passed unchanged to every Finalise.
-		Dim PreviousProcName As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
@@ -111,17 +111,17 @@ Public Class API
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, Nothing, False)
+				retObject.Finalise(webUserName, milliseconds, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, ex, False)
+				retObject.Finalise(webUserName, milliseconds, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, ex, Nothing, False)
+				retObject.Finalise(webUserName, milliseconds, Nothing, ex, Nothing, False)
 
 			Finally
 

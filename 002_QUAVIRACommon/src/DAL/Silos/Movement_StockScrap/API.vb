@@ -40,7 +40,7 @@ Public Class API
 
 		Dim Parameters As New List(Of SqlClient.SqlParameter)
 		' Never assigned after this, so every Finalise receives Nothing.
-		Dim PreviousProcName As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
@@ -108,17 +108,17 @@ Public Class API
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, Nothing, False)
+				retObject.Finalise(webUserName, milliseconds, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, Nothing, ex, False)
+				retObject.Finalise(webUserName, milliseconds, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(PreviousProcName, milliseconds, Nothing, ex, Nothing, False)
+				retObject.Finalise(webUserName, milliseconds, Nothing, ex, Nothing, False)
 
 			Finally
 

@@ -36,7 +36,7 @@ Public Class API
         Dim NewCache As New CacheItem(DBSearchText, FilterSupplierID, FilterSupplierQuoteID, HasDutyPaidStock, IsActive, IsBiodynamic, IsDutyPaidStockRequired, IsFineWine, IsOrganic, IsRecentLowDutyPaidStock, IsSparkling, IsStockItem, IsVegan, IsVegetarian, ProductCategoryID, ProductID, ProductSubCategoryID, ProductTagID, ProductTypeID, Vintage, ProducerID, IsAgency, IsVindies) With {.ProcName = "usp_GetMovement_TotalStockList", .RootName = "Movement_TotalStockList", .RootDisplayName = "Movement_TotalStockList"}
 
         'check cache
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -162,12 +162,12 @@ Public Class API
                     ' cached.
                     CacheItemList.Add(NewCache)
 
-                    NewCache.Finalise(errorMessage, SW)
+                    NewCache.Finalise(webUserName, SW)
 
                 Catch ex As SqlException
-                    NewCache.Finalise(errorMessage, SW, , , ex)
+                    NewCache.Finalise(webUserName, SW, , , ex)
                 Catch ex As Exception
-                    NewCache.Finalise(errorMessage, SW, , ex)
+                    NewCache.Finalise(webUserName, SW, , ex)
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()

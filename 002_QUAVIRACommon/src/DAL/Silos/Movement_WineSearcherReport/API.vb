@@ -42,7 +42,7 @@ Public Class API
             ci.ProcName = "usp_GetMovement_WineSearcherReport"
             ci.RootName = "Movement_WineSearcherReport"
             ci.RootDisplayName = "Movement_WineSearcherReport"
-            Dim exceptionGUID As String = Nothing
+            Dim webUserName As String = Nothing
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
             Try
                 'Loop through CacheItemList & remove any Expired entries.
@@ -176,11 +176,11 @@ Public Class API
                         ' Reached only after a successful fill, so failed queries never enter the
                         ' cache.
                         CacheItemList.Add(ci)
-                        ci.Finalise(exceptionGUID, start, Nothing, Nothing, Nothing, False)
+                        ci.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlClient.SqlException
-                        ci.Finalise(exceptionGUID, start, Nothing, Nothing, ex, False)
+                        ci.Finalise(webUserName, start, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ci.Finalise(exceptionGUID, start, Nothing, ex, Nothing, False)
+                        ci.Finalise(webUserName, start, Nothing, ex, Nothing, False)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()

@@ -43,7 +43,7 @@ Namespace DAL.Silos.Overnight
          Dim a_ProcResult As ProcResult
          Dim SqlParameterList As New List(Of SqlParameter)
 
-         Dim a_ScalarValue As String = Nothing
+         Dim webUserName As String = Nothing
 
          RENNONOR.LastActivityDateTime = DateTime.Now
          Try
@@ -77,14 +77,14 @@ Namespace DAL.Silos.Overnight
                ' Run the proc
                objComm.ExecuteNonQuery()
 
-               a_ProcResult.Finalise(a_ScalarValue, a_StartTicks, Nothing, Nothing, Nothing, False)
+               a_ProcResult.Finalise(webUserName, a_StartTicks, Nothing, Nothing, Nothing, False)
             Catch e As SqlClient.SqlException
                ' SqlException must be caught before Exception, or the general handler would take
                ' it. Server errors go in the fifth Finalise argument and other errors in the
                ' fourth.
-               a_ProcResult.Finalise(a_ScalarValue, a_StartTicks, Nothing, Nothing, e, False)
+               a_ProcResult.Finalise(webUserName, a_StartTicks, Nothing, Nothing, e, False)
             Catch e As Exception
-               a_ProcResult.Finalise(a_ScalarValue, a_StartTicks, Nothing, e, Nothing, False)
+               a_ProcResult.Finalise(webUserName, a_StartTicks, Nothing, e, Nothing, False)
             Finally
                ' Store any InfoMessage(s) before we unhook the method
                a_ProcResult.Information = _infoMessage

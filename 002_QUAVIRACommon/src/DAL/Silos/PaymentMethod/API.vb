@@ -37,7 +37,7 @@ Public Class API
         requestCacheItem.ProcName = "usp_GetPaymentMethod"
         requestCacheItem.RootName = "PaymentMethod"
         requestCacheItem.RootDisplayName = "PaymentMethod"
-        Dim requestError As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -127,7 +127,7 @@ Public Class API
                     ' without data as a miss.
                     requestCacheItem.MasterData = responseDataTable
                     CacheItemList.Add(requestCacheItem)
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
@@ -135,14 +135,14 @@ Public Class API
                                               False)
 
                 Catch thisException As SqlClient.SqlException
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
                                               thisException,
                                               False)
                 Catch logicException As Exception
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               logicException,

@@ -35,7 +35,7 @@ Public Class API
         requestCacheItem.ProcName = "usp_Permissions_GetPermissions"
         requestCacheItem.RootName = "Permissions"
         requestCacheItem.RootDisplayName = "Permissions"
-        Dim requestError As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -110,7 +110,7 @@ Public Class API
                     ' MasterData must be set before Add, because the lookup at 327 relies on it.
                     requestCacheItem.MasterData = responseDataTable
                     CacheItemList.Add(requestCacheItem)
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
@@ -118,14 +118,14 @@ Public Class API
                                               False)
 
                 Catch thisException As SqlClient.SqlException
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               Nothing,
                                               thisException,
                                               False)
                 Catch logicException As Exception
-                    requestCacheItem.Finalise(requestError,
+                    requestCacheItem.Finalise(webUserName,
                                               startTicks,
                                               Nothing,
                                               logicException,

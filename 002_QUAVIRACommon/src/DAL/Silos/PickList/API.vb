@@ -47,7 +47,7 @@ Namespace DAL.Silos.PickList
             itemCache.ProcName = "usp_GetPickList"
             itemCache.RootName = "PickList"
             itemCache.RootDisplayName = "PickList"
-            Dim MethodName As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -137,14 +137,14 @@ Namespace DAL.Silos.PickList
                         ' the next call retries.
                         itemCache.MasterData = dt
                         CacheItemList.Add(itemCache) 'Add all cache to cache list
-                        itemCache.Finalise(MethodName, startTime)
+                        itemCache.Finalise(webUserName, startTime)
 
                     Catch sex As SqlException
                         ' SqlException must be caught before Exception so it reaches Finalise as
                         ' sqlEx.
-                        itemCache.Finalise(MethodName, startTime, sqlException:=sex)
+                        itemCache.Finalise(webUserName, startTime, sqlException:=sex)
                     Catch ex As Exception
-                        itemCache.Finalise(MethodName, startTime, exception:=ex)
+                        itemCache.Finalise(webUserName, startTime, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -180,7 +180,7 @@ Namespace DAL.Silos.PickList
             'Init
             '=====
             Dim ParamList As New List(Of SqlParameter)
-            Dim MethodName As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -220,12 +220,12 @@ Namespace DAL.Silos.PickList
                     ' holds a returned id.
                     ProcResult.ReturnValue = cmd.Parameters("@PickListID").Value
 
-                    ProcResult.Finalise(MethodName, startTime)
+                    ProcResult.Finalise(webUserName, startTime)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
+                    ProcResult.Finalise(webUserName, startTime, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTime, exception:=ex)
                 Finally
                     ' Runs in Finally, so the related caches are emptied whether the save
                     ' succeeded or failed.
@@ -253,7 +253,7 @@ Namespace DAL.Silos.PickList
             'Init
             '=====
             Dim ParamList As New List(Of SqlParameter)
-            Dim MethodName As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -280,12 +280,12 @@ Namespace DAL.Silos.PickList
 
                     'Returned Dataset validation
                     '===========================
-                    ProcResult.Finalise(MethodName, startTime)
+                    ProcResult.Finalise(webUserName, startTime)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
+                    ProcResult.Finalise(webUserName, startTime, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTime, exception:=ex)
                 Finally
                     ' Like the save, this clears the related caches on success and failure alike.
                     CacheExpiry.ExpireDeleteRelatedCache()

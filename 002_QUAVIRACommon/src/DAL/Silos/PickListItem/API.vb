@@ -53,7 +53,7 @@ Public Class API
       .RootName = "PickListItem"
       .RootDisplayName = "PickListItem"
     End With
-    Dim pMSG As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -160,13 +160,13 @@ Public Class API
           ' unchanged.
           CacheItemList.Add(NewItem)
 
-          NewItem.Finalise(pMSG, sStart, Nothing, Nothing, Nothing, False)
+          NewItem.Finalise(webUserName, sStart, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
           ' SQL errors go in their own Finalise argument, separate from general exceptions.
-          NewItem.Finalise(pMSG, sStart, Nothing, Nothing, ex, False)
+          NewItem.Finalise(webUserName, sStart, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          NewItem.Finalise(pMSG, sStart, Nothing, ex, Nothing, False)
+          NewItem.Finalise(webUserName, sStart, Nothing, ex, Nothing, False)
         Finally
           w?.CloseConn()
           w.Dispose()
@@ -202,7 +202,7 @@ Public Class API
     Public Function [Save](ActualItemQty As Decimal?, Notes As String, PickListItemID As Int32?) As ProcResult
 
     Dim procParameterNames As New List(Of SqlClient.SqlParameter)
-    Dim strProcError As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -244,12 +244,12 @@ Public Class API
         End If
         saveResult.ReturnValue = CType(sqlCmd.Parameters("@PickListItemID").Value, Int32?)
 
-        saveResult.Finalise(strProcError, sStart, Nothing, Nothing, Nothing, False)
+        saveResult.Finalise(webUserName, sStart, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        saveResult.Finalise(strProcError, sStart, Nothing, Nothing, ex, False)
+        saveResult.Finalise(webUserName, sStart, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        saveResult.Finalise(strProcError, sStart, Nothing, ex, Nothing, False)
+        saveResult.Finalise(webUserName, sStart, Nothing, ex, Nothing, False)
       Finally
         ' This runs even when the save fails. It clears the list on RENNONOR.DataLayer.PickListItem,
         ' so later Get calls re-query.

@@ -44,7 +44,7 @@ Namespace DAL.Silos.PickList_Confirm
             'Init
             '=====
             Dim ParamList As New List(Of SqlParameter)
-            Dim MethodName As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -82,12 +82,12 @@ Namespace DAL.Silos.PickList_Confirm
 
                     'Returned Dataset validation
                     '===========================
-                    ProcResult.Finalise(MethodName, startTime)
+                    ProcResult.Finalise(webUserName, startTime)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(MethodName, startTime, sqlException:=sex)
+                    ProcResult.Finalise(webUserName, startTime, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(MethodName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTime, exception:=ex)
                 Finally
                     ' Set in Finally so messages printed before an error still reach the caller.
                     ProcResult.Information = _infoMessage

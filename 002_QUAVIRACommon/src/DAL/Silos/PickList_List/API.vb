@@ -39,7 +39,7 @@ Namespace DAL.Silos.PickList_List
                 .RootName = "PickList_List",
                 .RootDisplayName = "PickList_List"
             }
-            Dim errorString As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Recorded on every call, including cache hits.
             RENNONOR.LastActivityDateTime = Now
@@ -138,12 +138,12 @@ Namespace DAL.Silos.PickList_List
                         ' leaves the cache unchanged.
                         CacheItemList.Add(item)
 
-                        item.Finalise(errorString, sw)
+                        item.Finalise(webUserName, sw)
 
                     Catch ex As SqlException
-                        item.Finalise(errorString, sw, Nothing, Nothing, ex)
+                        item.Finalise(webUserName, sw, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        item.Finalise(errorString, sw, Nothing, ex)
+                        item.Finalise(webUserName, sw, Nothing, ex)
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()

@@ -39,7 +39,7 @@ Public Class API
         item.ProcName = "usp_GetProducer"
         item.RootName = "Producer"
         item.RootDisplayName = "Producer"
-        Dim User As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -115,12 +115,12 @@ Public Class API
                     ' Added to the cache only after a successful fill, so failed lookups are never
                     ' cached and are retried on the next call.
                     CacheItemList.Add(item)
-                    item.Finalise(User, ProcStartTime)
+                    item.Finalise(webUserName, ProcStartTime)
 
                 Catch sqlex As SqlException
-                    item.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                    item.Finalise(webUserName, ProcStartTime, Nothing, Nothing, sqlex)
                 Catch ex As Exception
-                    item.Finalise(User, ProcStartTime, Nothing, ex)
+                    item.Finalise(webUserName, ProcStartTime, Nothing, ex)
                 Finally
                     If cn1 IsNot Nothing Then
                         cn1.CloseConn()
@@ -150,7 +150,7 @@ Public Class API
     ''' </summary>
     Public Function Save(IsActive As Boolean, ProducerID As Integer?, ProducerName As String, Notes As String) As ProcResult
         Dim sqlparams As New List(Of SqlParameter)
-        Dim User As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             sqlparams.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
@@ -187,11 +187,11 @@ Public Class API
                 Else
                     proc.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
                 End If
-                proc.Finalise(User, ProcStartTime)
+                proc.Finalise(webUserName, ProcStartTime)
             Catch sqlex As SqlException
-                proc.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                proc.Finalise(webUserName, ProcStartTime, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(User, ProcStartTime, Nothing, ex)
+                proc.Finalise(webUserName, ProcStartTime, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -209,7 +209,7 @@ Public Class API
     ''' </summary>
     Public Function Delete(ProducerID As Integer?) As ProcResult
         Dim sqlparams As New List(Of SqlParameter)
-        Dim User As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
@@ -235,11 +235,11 @@ Public Class API
                 cmd.Parameters.AddRange(sqlparams.ToArray)
                 cmd.ExecuteNonQuery()
 
-                proc.Finalise(User, ProcStartTime)
+                proc.Finalise(webUserName, ProcStartTime)
             Catch sqlex As SqlException
-                proc.Finalise(User, ProcStartTime, Nothing, Nothing, sqlex)
+                proc.Finalise(webUserName, ProcStartTime, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(User, ProcStartTime, Nothing, ex)
+                proc.Finalise(webUserName, ProcStartTime, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

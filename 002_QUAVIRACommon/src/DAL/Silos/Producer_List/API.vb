@@ -27,7 +27,7 @@ Namespace DAL.Silos.Producer_List
       oCacheItem.ProcName = "usp_GetProducer_List"
       oCacheItem.RootName = "Producer_List"
       oCacheItem.RootDisplayName = "Producer_List"
-      Dim ErrMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -104,13 +104,13 @@ Namespace DAL.Silos.Producer_List
             oCacheItem.MasterData = oDT  'master data has the full list of items
 
             CacheItemList.Add(oCacheItem)
-            oCacheItem.Finalise(ErrMsg, StartLoad, Nothing, Nothing, Nothing, False)
+            oCacheItem.Finalise(webUserName, StartLoad, Nothing, Nothing, Nothing, False)
 
           Catch sex As SqlClient.SqlException
-            oCacheItem.Finalise(ErrMsg, StartLoad, Nothing, Nothing, sex, False)
+            oCacheItem.Finalise(webUserName, StartLoad, Nothing, Nothing, sex, False)
 
           Catch ex As Exception
-            oCacheItem.Finalise(ErrMsg, StartLoad, Nothing, ex, Nothing, False)
+            oCacheItem.Finalise(webUserName, StartLoad, Nothing, ex, Nothing, False)
 
           Finally
             oConnection?.CloseConn()

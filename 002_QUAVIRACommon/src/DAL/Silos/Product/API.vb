@@ -35,7 +35,7 @@ Public Class API
 		nci.RootName = "Product"
 		nci.RootDisplayName = "Product"
 
-		Dim ErrorInfo As String = Nothing
+		Dim webUserName As String = Nothing
 
 		' Activity is stamped before the cache lookup, so cache hits also count as activity.
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -116,12 +116,12 @@ Public Class API
 					' served from the cache.
 					CacheItemList.Add(nci)
 
-					nci.Finalise(ErrorInfo, timerCounter, Nothing)
+					nci.Finalise(webUserName, timerCounter, Nothing)
 
 				Catch ex As SqlException
-					nci.Finalise(ErrorInfo, timerCounter, Nothing, , ex)
+					nci.Finalise(webUserName, timerCounter, Nothing, , ex)
 				Catch ex As Exception
-					nci.Finalise(ErrorInfo, timerCounter, Nothing, ex)
+					nci.Finalise(webUserName, timerCounter, Nothing, ex)
 				Finally
 					If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
 					dataLayerConn.Dispose()
@@ -187,7 +187,7 @@ Public Class API
 
 		Dim sqlParams As New List(Of SqlParameter)
 
-		Dim ErrorInfo As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
@@ -247,13 +247,13 @@ Public Class API
 					_ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
 				End If
 
-				_ProcResult.Finalise(ErrorInfo, timerCounter, Nothing)
+				_ProcResult.Finalise(webUserName, timerCounter, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , , ex)
+				_ProcResult.Finalise(webUserName, timerCounter, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , ex)
+				_ProcResult.Finalise(webUserName, timerCounter, , ex)
 
 			Finally
 				' Save-related cache is expired in Finally, so it runs even when the save fails.
@@ -279,7 +279,7 @@ Public Class API
 
 		Dim sqlParams As New List(Of SqlParameter)
 
-		Dim ErrorInfo As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
@@ -313,13 +313,13 @@ Public Class API
 
 				cmd.ExecuteNonQuery()
 
-				_ProcResult.Finalise(ErrorInfo, timerCounter, Nothing)
+				_ProcResult.Finalise(webUserName, timerCounter, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , , ex)
+				_ProcResult.Finalise(webUserName, timerCounter, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(ErrorInfo, timerCounter, , ex)
+				_ProcResult.Finalise(webUserName, timerCounter, , ex)
 
 			Finally
 				' Delete-related cache is expired in Finally, so it runs even when the delete

@@ -37,7 +37,7 @@ Namespace DAL.Silos.ProductCategory
 			ci.RootName = "ProductCategory"
 			ci.RootDisplayName = "ProductCategory" 'RootName
 
-			Dim logItemID As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -145,12 +145,12 @@ Namespace DAL.Silos.ProductCategory
 						' queries the database again.
 						CacheItemList.Add(ci)
 
-						ci.Finalise(logItemID, startTicks, Nothing, Nothing, Nothing, False)
+						ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 					Catch ex As SqlException
-						ci.Finalise(logItemID, startTicks, Nothing, Nothing, ex, False)
+						ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 					Catch ex As Exception
-						ci.Finalise(logItemID, startTicks, Nothing, ex, Nothing, False)
+						ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()
@@ -182,7 +182,7 @@ Namespace DAL.Silos.ProductCategory
 		Public Function Save(ProductCategoryID As Integer?, ProductCategoryName As String, ProductTypeID As Integer?) As ProcResult
 
 			Dim params As New List(Of SqlParameter)
-			Dim logItemID As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -231,12 +231,12 @@ Namespace DAL.Silos.ProductCategory
 
 					result.ReturnValue = DirectCast(cmd.Parameters("@ProductCategoryID").Value, Integer?)
 
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(logItemID, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs whether or not the save succeeded, so related cache is dropped either
 					' way.
@@ -256,7 +256,7 @@ Namespace DAL.Silos.ProductCategory
 		Public Function Delete(ProductCategoryID As Integer?) As ProcResult
 
 			Dim params As New List(Of SqlParameter)
-			Dim logItemID As String = Nothing
+			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -293,12 +293,12 @@ Namespace DAL.Silos.ProductCategory
 					cmd.Parameters.AddRange(params.ToArray)
 					cmd.ExecuteNonQuery()
 
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
-					result.Finalise(logItemID, startTicks, Nothing, Nothing, ex, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					result.Finalise(logItemID, startTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs whether or not the delete succeeded, so related cache is dropped either
 					' way.

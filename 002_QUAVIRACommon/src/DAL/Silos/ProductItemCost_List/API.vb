@@ -36,7 +36,7 @@ Namespace DAL.Silos.ProductItemCost_List
             cacheItem.RootName = "ProductItemCost_List"
             cacheItem.RootDisplayName = "ProductItemCost_List"
 
-            Dim errorText As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -132,11 +132,11 @@ Namespace DAL.Silos.ProductItemCost_List
                         ' and the next call retries the database.
                         Me.CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(errorText, startTicks, Nothing, Nothing, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        cacheItem.Finalise(errorText, startTicks, Nothing, Nothing, ex, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItem.Finalise(errorText, startTicks, Nothing, ex, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then
                             conn.CloseConn()

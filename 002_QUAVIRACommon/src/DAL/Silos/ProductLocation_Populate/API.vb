@@ -32,7 +32,7 @@ Namespace DAL.Silos.ProductLocation_Populate
             ) As ProcResult
 
             Dim sqlParameters As List(Of SqlParameter) = New List(Of SqlParameter)
-            Dim errorText As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -74,11 +74,11 @@ Namespace DAL.Silos.ProductLocation_Populate
 
                     cmd.ExecuteNonQuery()
 
-                    Execute.Finalise(errorText, startTicks, Nothing, Nothing, Nothing, False)
+                    Execute.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    Execute.Finalise(errorText, startTicks, Nothing, Nothing, ex, False)
+                    Execute.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    Execute.Finalise(errorText, startTicks, Nothing, ex, Nothing, False)
+                    Execute.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so that messages gathered before an error are still returned.
                     Execute.Information = _infoMessage

@@ -53,7 +53,7 @@ Public Class API
         CacheItem.ProcName = "usp_GetProductPrice"
         CacheItem.RootName = "ProductPrice"
         CacheItem.RootDisplayName = "ProductPrice"
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -127,12 +127,12 @@ Public Class API
                     ' next call.
                     CacheItemList.Add(CacheItem)
 
-                    CacheItem.Finalise(ErrorMsg, startTicks)
+                    CacheItem.Finalise(webUserName, startTicks)
 
                 Catch se As SqlException
-                    CacheItem.Finalise(ErrorMsg, startTicks, sqlException:=se)
+                    CacheItem.Finalise(webUserName, startTicks, sqlException:=se)
                 Catch ex As Exception
-                    CacheItem.Finalise(ErrorMsg, startTicks, exception:=ex)
+                    CacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     conn?.CloseConn()
                     conn.Dispose()
@@ -163,7 +163,7 @@ Public Class API
     Public Function Save(ByVal ClientTypeID As Integer?, ByVal ProductID As Integer?, ByVal StockTypeID As Integer?, ByVal ItemPrice As Decimal?, ByVal ProductPriceID As Integer?) As ProcResult
 
         Dim SQLParameters As New List(Of SqlParameter)()
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -199,11 +199,11 @@ Public Class API
                 Else
                     result.ReturnValue = cmd.Parameters("@ProductPriceID").Value
                 End If
-                result.Finalise(ErrorMsg, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch se As SqlException
-                result.Finalise(ErrorMsg, StartTicks, sqlException:=se)
+                result.Finalise(webUserName, StartTicks, sqlException:=se)
             Catch ex As Exception
-                result.Finalise(ErrorMsg, StartTicks, exception:=ex)
+                result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally
                 ' In Finally so related caches are cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -223,7 +223,7 @@ Public Class API
     Public Function Delete(ByVal ProductPriceID As Integer?) As ProcResult
 
         Dim SQLParameters As New List(Of SqlParameter)()
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -246,11 +246,11 @@ Public Class API
             }
                 cmd.Parameters.AddRange(SQLParameters.ToArray())
                 cmd.ExecuteNonQuery()
-                result.Finalise(ErrorMsg, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch se As SqlException
-                result.Finalise(ErrorMsg, StartTicks, sqlException:=se)
+                result.Finalise(webUserName, StartTicks, sqlException:=se)
             Catch ex As Exception
-                result.Finalise(ErrorMsg, StartTicks, exception:=ex)
+                result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally
                 ' In Finally so related caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -48,7 +48,7 @@ Public Class API
     Public Function Execute() As ProcResult
 
         Dim SQLParameters As New List(Of SqlParameter)()
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -76,11 +76,11 @@ Public Class API
                 ' InfoMessage event rather than as results, so they are collected here.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                result.Finalise(ErrorMsg, StartTicks)
+                result.Finalise(webUserName, StartTicks)
             Catch se As SqlException
-                result.Finalise(ErrorMsg, StartTicks, sqlException:=se)
+                result.Finalise(webUserName, StartTicks, sqlException:=se)
             Catch ex As Exception
-                result.Finalise(ErrorMsg, StartTicks, exception:=ex)
+                result.Finalise(webUserName, StartTicks, exception:=ex)
             Finally
                 ' Set in Finally so messages raised before a failure still reach the caller.
                 result.Information = _infoMessage

@@ -44,7 +44,7 @@ Namespace DAL.Silos.ProductPrice_Commit
       ' Stays empty because the proc takes no parameters and commits whatever price changes are
       ' already staged.
       Dim SQLParameters As New Generic.List(Of SqlClient.SqlParameter)
-      Dim timeOutOverride As String = Nothing
+      Dim webUserName As String = Nothing
       ' Set on entry, so a call that fails still counts as activity.
       RENNONOR.LastActivityDateTime = Date.Now
       Try
@@ -81,13 +81,13 @@ Namespace DAL.Silos.ProductPrice_Commit
           ' execute the proc
           cmd.ExecuteNonQuery()
           ' finalise
-          result.Finalise(timeOutOverride, ticks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
           ' return it with the exception details
-          result.Finalise(timeOutOverride, ticks, Nothing, Nothing, sqlEx, False)
+          result.Finalise(webUserName, ticks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
           ' return it with the exception details
-          result.Finalise(timeOutOverride, ticks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
         Finally
           result.Information = _infoMessage
           If cmd.Connection IsNot Nothing Then

@@ -41,7 +41,7 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
         .RootName = "ProductPrice_InvalidImport"
         .RootDisplayName = "ProductPrice_InvalidImport"
       End With
-      Dim errormessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'remove expired items from the cache list
@@ -83,11 +83,11 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
             cacheitem.MasterData = dtbl
             ' Cached only after a successful fill, so failures are not reused.
             CacheItemList.Add(cacheitem)
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, Nothing, False)
+            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, sqlex, False)
+            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            cacheitem.Finalise(errormessage, starttime, Nothing, ex, Nothing, False)
+            cacheitem.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
           Finally
             connx?.CloseConn : connx.Dispose : daap.Dispose
           End Try

@@ -47,7 +47,7 @@ Namespace DAL.Silos.ProductPrice_List
         .RootName = "ProductPrice_List"
         .RootDisplayName = "ProductPrice_List"
       End With
-      Dim errormessage As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         'remove expired items from the cache list
@@ -169,13 +169,13 @@ Namespace DAL.Silos.ProductPrice_List
             ' The item is added only after a successful fill, so a failure leaves the cache
             ' unchanged.
             CacheItemList.Add(cacheitem)
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, Nothing, False)
+            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
             ' Exceptions are not rethrown. Finalise gets them in a slot by type, and callers check
             ' Success.
-            cacheitem.Finalise(errormessage, starttime, Nothing, Nothing, sqlex, False)
+            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            cacheitem.Finalise(errormessage, starttime, Nothing, ex, Nothing, False)
+            cacheitem.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
           Finally
             ' Closes the connection and disposes the adapter whether or not the fill succeeded.
             connx?.CloseConn : connx.Dispose : daap.Dispose

@@ -72,7 +72,7 @@ Public Class API
             REM occur.
             REM =====================================
 
-            Dim MethodError As String = Nothing
+            Dim webUserName As String = Nothing
 
             REM =====================================
             REM UPDATE THE LAST ACTIVITY INDICATOR
@@ -276,7 +276,7 @@ Public Class API
                         REM FINALISE THIS PROCESS
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks)
+                        _CacheItem.Finalise(webUserName, startTicks)
 
                     Catch sqlEx As SqlException
                         REM =====================================
@@ -285,7 +285,7 @@ Public Class API
                         REM With a sql exception error
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks, Nothing, Nothing, sqlEx)
+                        _CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                     Catch ex As Exception
                         REM =====================================
@@ -294,7 +294,7 @@ Public Class API
                         REM With a server error
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks, Nothing, ex)
+                        _CacheItem.Finalise(webUserName, startTicks, Nothing, ex)
 
                     Finally
                         REM =====================================

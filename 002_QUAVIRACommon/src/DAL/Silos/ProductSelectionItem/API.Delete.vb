@@ -34,7 +34,7 @@ Partial Public Class API
             REM The last exception (if any) to
             REM occur.
             REM =====================================
-            Dim MethodError As String = Nothing
+            Dim webUserName As String = Nothing
 
             REM =====================================
             REM UPDATE THE LAST ACTIVITY INDICATOR
@@ -135,7 +135,7 @@ Partial Public Class API
 
                     ' Reached only when ExecuteNonQuery raised nothing; no result from the
                     ' procedure is checked.
-                    _ProcResult.Finalise(MethodError, startTicks)
+                    _ProcResult.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     REM =====================================
@@ -144,7 +144,7 @@ Partial Public Class API
                     REM With a sql exception error
                     REM =====================================
 
-                    _ProcResult.Finalise(MethodError, startTicks, Nothing, Nothing, sqlEx)
+                    _ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                 Catch ex As Exception
                     REM =====================================
@@ -153,7 +153,7 @@ Partial Public Class API
                     REM With a server error
                     REM =====================================
 
-                    _ProcResult.Finalise(MethodError, startTicks, Nothing, ex)
+                    _ProcResult.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
 

@@ -68,7 +68,7 @@ Namespace DAL.Silos.ProductSelectionItem
             REM occur.
             REM =====================================
 
-            Dim MethodError As String = Nothing
+            Dim webUserName As String = Nothing
 
             REM =====================================
             REM UPDATE THE LAST ACTIVITY INDICATOR
@@ -303,7 +303,7 @@ Namespace DAL.Silos.ProductSelectionItem
                         REM FINALISE THIS PROCESS
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks)
+                        _CacheItem.Finalise(webUserName, startTicks)
 
                     Catch sqlEx As SqlException
                         REM =====================================
@@ -312,7 +312,7 @@ Namespace DAL.Silos.ProductSelectionItem
                         REM With a sql exception error
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks, Nothing, Nothing, sqlEx)
+                        _CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                     Catch ex As Exception
                         REM =====================================
@@ -321,7 +321,7 @@ Namespace DAL.Silos.ProductSelectionItem
                         REM With a server error
                         REM =====================================
 
-                        _CacheItem.Finalise(MethodError, startTicks, Nothing, ex)
+                        _CacheItem.Finalise(webUserName, startTicks, Nothing, ex)
 
                     Finally
                         REM =====================================

@@ -34,7 +34,7 @@ Partial Public Class API
             REM The last exception (if any) to
             REM occur.
             REM =====================================
-            Dim MethodError As String = Nothing
+            Dim webUserName As String = Nothing
 
             REM =====================================
             REM UPDATE THE LAST ACTIVITY INDICATOR
@@ -150,7 +150,7 @@ Partial Public Class API
                     ' Read by the name @ProductID. If cmd.Parameters holds no parameter under that
                     ' name, the lookup throws and the general Catch records it.
                     _ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
-                    _ProcResult.Finalise(MethodError, startTicks)
+                    _ProcResult.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     REM =====================================
@@ -159,7 +159,7 @@ Partial Public Class API
                     REM With a sql exception error
                     REM =====================================
 
-                    _ProcResult.Finalise(MethodError, startTicks, Nothing, Nothing, sqlEx)
+                    _ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 
                 Catch ex As Exception
                     REM =====================================
@@ -168,7 +168,7 @@ Partial Public Class API
                     REM With a server error
                     REM =====================================
 
-                    _ProcResult.Finalise(MethodError, startTicks, Nothing, ex)
+                    _ProcResult.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
 

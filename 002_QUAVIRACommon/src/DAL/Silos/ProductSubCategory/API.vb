@@ -40,7 +40,7 @@ Namespace DAL.Silos.ProductSubCategory
             cacheItem.RootName = "ProductSubCategory"
             cacheItem.RootDisplayName = "ProductSubCategory"
 
-            Dim additionalFlags As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -133,17 +133,17 @@ Namespace DAL.Silos.ProductSubCategory
                             ' never cached.
                             CacheItemList.Add(cacheItem)
 
-                            cacheItem.Finalise(additionalFlags, queryStartTicks)
+                            cacheItem.Finalise(webUserName, queryStartTicks)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
 
-                        cacheItem.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                        cacheItem.Finalise(webUserName, queryStartTicks, SqlException:=ex)
 
                     Catch ex As Exception
 
-                        cacheItem.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                        cacheItem.Finalise(webUserName, queryStartTicks, Exception:=ex)
 
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
@@ -183,7 +183,7 @@ Namespace DAL.Silos.ProductSubCategory
 
             Dim params As New List(Of SqlClient.SqlParameter)
             Dim result As DAL.Framework.ProcResult
-            Dim additionalFlags As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -221,17 +221,17 @@ Namespace DAL.Silos.ProductSubCategory
                             result.ReturnValue = CType(command.Parameters("@ProductSubCategoryID").Value, Integer?)
                         End If
 
-                        result.Finalise(additionalFlags, queryStartTicks)
+                        result.Finalise(webUserName, queryStartTicks)
 
                     End If
 
                 Catch ex As SqlClient.SqlException
 
-                    result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                    result.Finalise(webUserName, queryStartTicks, SqlException:=ex)
 
                 Catch ex As Exception
 
-                    result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                    result.Finalise(webUserName, queryStartTicks, Exception:=ex)
 
                 Finally
                     ' The cache is expired even when the save fails, so later reads go back to the
@@ -257,7 +257,7 @@ Namespace DAL.Silos.ProductSubCategory
 
             Dim params As New List(Of SqlClient.SqlParameter)
             Dim result As DAL.Framework.ProcResult
-            Dim additionalFlags As String = Nothing
+            Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -282,17 +282,17 @@ Namespace DAL.Silos.ProductSubCategory
 
                         command.ExecuteNonQuery()
 
-                        result.Finalise(additionalFlags, queryStartTicks)
+                        result.Finalise(webUserName, queryStartTicks)
 
                     End If
 
                 Catch ex As SqlClient.SqlException
 
-                    result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                    result.Finalise(webUserName, queryStartTicks, SqlException:=ex)
 
                 Catch ex As Exception
 
-                    result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                    result.Finalise(webUserName, queryStartTicks, Exception:=ex)
 
                 Finally
                     ' The cache is expired even when the delete fails.

@@ -57,7 +57,7 @@ Namespace DAL.Silos.ProductTag
             cacheItem.RootDisplayName = "ProductTag"
 
             ' Specify UI procedures
-            Dim UIProcs As String = Nothing
+            Dim webUserName As String = Nothing
             ' Activity time is stamped on cache hits as well as on queries.
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -145,12 +145,12 @@ Namespace DAL.Silos.ProductTag
                         CacheItemList.Add(cacheItem)
 
                         'Finalise proc result
-                        cacheItem.Finalise(UIProcs, startDate)
+                        cacheItem.Finalise(webUserName, startDate)
 
                     Catch ex As SqlException
-                        cacheItem.Finalise(UIProcs, startDate, sqlException:=ex)
+                        cacheItem.Finalise(webUserName, startDate, sqlException:=ex)
                     Catch ex As Exception
-                        cacheItem.Finalise(UIProcs, startDate, exception:=ex)
+                        cacheItem.Finalise(webUserName, startDate, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -199,7 +199,7 @@ Namespace DAL.Silos.ProductTag
             Dim SQLParameters As New List(Of SqlClient.SqlParameter)
 
             'Register input parameter values
-            Dim UIProcs As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -250,12 +250,12 @@ Namespace DAL.Silos.ProductTag
                     End If
 
                     'Finalise proc result
-                    procResult.Finalise(UIProcs, startDate)
+                    procResult.Finalise(webUserName, startDate)
 
                 Catch ex As SqlException
-                    procResult.Finalise(UIProcs, startDate, sqlException:=ex)
+                    procResult.Finalise(webUserName, startDate, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(UIProcs, startDate, exception:=ex)
+                    procResult.Finalise(webUserName, startDate, exception:=ex)
                 Finally
                     'Expire cache
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -289,7 +289,7 @@ Namespace DAL.Silos.ProductTag
             Dim SQLParameters As New List(Of SqlClient.SqlParameter)
 
             'Register input parameter values
-            Dim UIProcs As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -329,12 +329,12 @@ Namespace DAL.Silos.ProductTag
                     cmd.ExecuteNonQuery()
 
                     'Finalise proc result
-                    procResult.Finalise(UIProcs, startDate)
+                    procResult.Finalise(webUserName, startDate)
 
                 Catch ex As SqlException
-                    procResult.Finalise(UIProcs, startDate, sqlException:=ex)
+                    procResult.Finalise(webUserName, startDate, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(UIProcs, startDate, exception:=ex)
+                    procResult.Finalise(webUserName, startDate, exception:=ex)
                 Finally
                     'Expire cache
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -46,7 +46,7 @@ Public Class API
 		defaultItem.RootName = "ProductTagItem"
 		defaultItem.RootDisplayName = "ProductTagItem"
 
-		Dim debugData As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim timerStart As Long
 
 		'**********************************************************************************
@@ -152,13 +152,13 @@ Public Class API
 					CacheItemList.Add(defaultItem)
 
 					'Finalise proc result
-					defaultItem.Finalise(debugData,timerStart,Nothing,Nothing,Nothing,False)
+					defaultItem.Finalise(webUserName,timerStart,Nothing,Nothing,Nothing,False)
 
 				Catch sex As SqlException
 					' SqlException is caught first so it lands in its own argument of Finalise.
-					defaultItem.Finalise(debugData,timerStart,Nothing,Nothing,sex,False)
+					defaultItem.Finalise(webUserName,timerStart,Nothing,Nothing,sex,False)
 				Catch ex As Exception
-					defaultItem.Finalise(debugData,timerStart,Nothing,ex,Nothing,False)
+					defaultItem.Finalise(webUserName,timerStart,Nothing,ex,Nothing,False)
 				Finally
 					' Runs on success and on failure so the connection is always closed.
 					If DataController IsNot Nothing Then DataController.CloseConn()
@@ -200,7 +200,7 @@ Public Class API
 		'Init the result object
 		Dim params As New List(Of SqlParameter)
 		Dim result As ProcResult
-		Dim debugData As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim timerStart As Long
 
 		'Set last activity time
@@ -260,11 +260,11 @@ Public Class API
 					result.ReturnValue = CType(cmd.Parameters("@ProductTagID").Value,Integer?)
 				End If
 
-				result.Finalise(debugData,timerStart,Nothing,Nothing,Nothing,False)
+				result.Finalise(webUserName,timerStart,Nothing,Nothing,Nothing,False)
 			Catch sex As SqlException
-				result.Finalise(debugData,timerStart,Nothing,Nothing,sex,False)
+				result.Finalise(webUserName,timerStart,Nothing,Nothing,sex,False)
 			Catch ex As Exception
-				result.Finalise(debugData,timerStart,Nothing,ex,Nothing,False)
+				result.Finalise(webUserName,timerStart,Nothing,ex,Nothing,False)
 			Finally
 				'Expire any cached data which could have been affected by the Save
 				CacheExpiry.ExpireSaveRelatedCache()
@@ -294,7 +294,7 @@ Public Class API
 		'Init the result object
 		Dim params As New List(Of SqlParameter)
 		Dim result As ProcResult
-		Dim debugData As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim timerStart As Long
 
 		'Set last activity time
@@ -345,11 +345,11 @@ Public Class API
 				'Execute the command
 				cmd.ExecuteNonQuery()
 
-				result.Finalise(debugData,timerStart,Nothing,Nothing,Nothing,False)
+				result.Finalise(webUserName,timerStart,Nothing,Nothing,Nothing,False)
 			Catch sex As SqlException
-				result.Finalise(debugData,timerStart,Nothing,Nothing,sex,False)
+				result.Finalise(webUserName,timerStart,Nothing,Nothing,sex,False)
 			Catch ex As Exception
-				result.Finalise(debugData,timerStart,Nothing,ex,Nothing,False)
+				result.Finalise(webUserName,timerStart,Nothing,ex,Nothing,False)
 			Finally
 				'Expire any cached data which could have been affected by the Delete
 				CacheExpiry.ExpireDeleteRelatedCache()

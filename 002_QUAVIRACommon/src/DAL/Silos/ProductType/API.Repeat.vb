@@ -43,7 +43,7 @@ Partial Public Class API
 
     SetDBParams(appDB, appUser, appPw)
 
-    Dim errormess As String = Nothing
+    Dim webUserName As String = Nothing
 
     'update last activity time to prevent automated log off
     RENNONOR.LastActivityDateTime = Date.Now
@@ -146,17 +146,17 @@ Partial Public Class API
             CacheItemList.Add(cacheItem)
 
             'log performance of successful refresh
-            cacheItem.Finalise(errormess, guid)
+            cacheItem.Finalise(webUserName, guid)
 
           Catch ex As SqlClient.SqlException
 
             'log performance of failed refresh
-            cacheItem.Finalise(errormess, guid, , , ex)
+            cacheItem.Finalise(webUserName, guid, , , ex)
 
           Catch ex As Exception
 
             'log performance of failed refresh
-            cacheItem.Finalise(errormess, guid, , ex)
+            cacheItem.Finalise(webUserName, guid, , ex)
 
           Finally
 

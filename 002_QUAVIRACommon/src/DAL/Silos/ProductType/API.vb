@@ -41,7 +41,7 @@ Namespace DAL.Silos.ProductType
                 .RootName = "ProductType"
                 .RootDisplayName = "ProductType"
             End With
-            Dim currentSPName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
 
@@ -121,12 +121,12 @@ Namespace DAL.Silos.ProductType
                         ' line leaves the cache unchanged.
                         CacheItemList.Add(item)
 
-                        item.Finalise(currentSPName, startTick, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        item.Finalise(currentSPName, startTick, Nothing, Nothing, ex, False)
+                        item.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        item.Finalise(currentSPName, startTick, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -164,7 +164,7 @@ Namespace DAL.Silos.ProductType
         Public Function [Save](DefaultClientBatchSize As Integer?, DefaultDeliveryLeadTime As Integer?, DefaultSupplierBatchSize As Integer?, IsStockItem As Boolean, ProductTypeID As Integer?, ProductTypeName As String, SortOrder As Integer?) As ProcResult
 
             Dim myParameters As New List(Of SqlParameter)
-            Dim currentSPName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -208,12 +208,12 @@ Namespace DAL.Silos.ProductType
                         procResult.ReturnValue = DirectCast(sqlComm.Parameters("@ProductTypeID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(currentSPName, startTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
                 Finally
                     ' This runs in Finally, so related caches are expired even when the save fails
                     ' or no ID comes back.
@@ -241,7 +241,7 @@ Namespace DAL.Silos.ProductType
         Public Function [Delete](ProductTypeID As Integer?) As ProcResult
 
             Dim myParameters As New List(Of SqlParameter)
-            Dim currentSPName As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -270,12 +270,12 @@ Namespace DAL.Silos.ProductType
 
                     sqlComm.ExecuteNonQuery()
 
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(currentSPName, startTick, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(currentSPName, startTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
                 Finally
                     ' Related caches are expired whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -38,7 +38,7 @@ Public Class API
             .RootName = "ProductVariety"
             .RootDisplayName = "ProductVariety"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -94,12 +94,12 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     If objConn IsNot Nothing Then objConn.CloseConn()
                     objConn.Dispose()
@@ -126,7 +126,7 @@ Public Class API
     ''' </summary>
     Public Function Save(Optional ByVal ProductID As Integer? = Nothing, Optional ByVal SortOrder As Integer? = Nothing, Optional ByVal VarietyID As Integer? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
@@ -162,11 +162,11 @@ Public Class API
                 Else
                     objResult.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
                 End If
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
@@ -188,7 +188,7 @@ Public Class API
     ''' </summary>
     Public Function Delete(Optional ByVal ProductID As Integer? = Nothing, Optional ByVal VarietyID As Integer? = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
@@ -217,11 +217,11 @@ Public Class API
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
                 cmd.ExecuteNonQuery()
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
 

@@ -56,7 +56,7 @@ Public Class API
 		result.ProcName = "usp_GetProduct_AgedStockReport"
 		result.RootName = "Product_AgedStockReport"
 		result.RootDisplayName = "Product_AgedStockReport"
-		Dim err As String = Nothing
+		Dim webUserName As String = Nothing
 
 		' Activity time is stamped on every call, cache hits included.
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -208,12 +208,12 @@ Public Class API
 					' Added only after a successful fill, so failed loads are never cached.
 					CacheItemList.Add(result)
 
-					result.Finalise(err, start_ticks)
+					result.Finalise(webUserName, start_ticks)
 
 				Catch ex As SqlException
-					result.Finalise(err, start_ticks, Nothing, Nothing, ex)
+					result.Finalise(webUserName, start_ticks, Nothing, Nothing, ex)
 				Catch ex As Exception
-					result.Finalise(err, start_ticks, Nothing, ex)
+					result.Finalise(webUserName, start_ticks, Nothing, ex)
 				Finally
 					cn?.CloseConn()
 					cn.Dispose()

@@ -52,7 +52,7 @@ Namespace DAL.Silos.Product_ByClientID
             tempCacheItem.ProcName = "usp_GetProduct_ByClientID"
             tempCacheItem.RootName = "Product_ByClientID"
             tempCacheItem.RootDisplayName = "Product_ByClientID"
-            Dim CorrelationId As String = Nothing
+            Dim webUserName As String = Nothing
 
 
             ' Updated on every call, including calls answered from the cache.
@@ -144,15 +144,15 @@ Namespace DAL.Silos.Product_ByClientID
                         Me.CacheItemList.Add(tempCacheItem)
 
 
-                        tempCacheItem.Finalise(CorrelationId, StartTick, , , , False)
+                        tempCacheItem.Finalise(webUserName, StartTick, , , , False)
 
 
                     Catch ex0 As SqlClient.SqlException
                         ' Errors go to Finalise instead of propagating, so the caller gets the
                         ' item back rather than an exception.
-                        tempCacheItem.Finalise(CorrelationId, StartTick, , , ex0, False)
+                        tempCacheItem.Finalise(webUserName, StartTick, , , ex0, False)
                     Catch ex As Exception
-                        tempCacheItem.Finalise(CorrelationId, StartTick, , ex, , False)
+                        tempCacheItem.Finalise(webUserName, StartTick, , ex, , False)
                     Finally
                         If connection IsNot Nothing Then connection.CloseConn()
                         connection.Dispose()

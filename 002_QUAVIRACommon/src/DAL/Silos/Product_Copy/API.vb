@@ -27,7 +27,7 @@ Namespace DAL.Silos.Product_Copy
         Public Function Execute(Optional NewProductID As Integer? = Nothing, Optional ProductID As Integer? = Nothing) As ProcResult
             Const PROC_NAME = "usp_ProcessProduct_Copy"
             Dim cmdParameters As New List(Of SqlClient.SqlParameter)
-            Dim errorCode As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 cmdParameters.Add(ParameterHelper.CreateParameter("NewProductID", SqlDbType.Int, ParameterDirection.InputOutput, NewProductID))
@@ -65,13 +65,13 @@ Namespace DAL.Silos.Product_Copy
                     Else
                         procResult.ReturnValue = DirectCast(cmd.Parameters("@NewProductID").Value, Integer?)
                     End If
-                    procResult.Finalise(errorCode, timeTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, timeTick, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlClient.SqlException
                     ' Errors are recorded on the result instead of being rethrown, so callers must
                     ' check the returned ProcResult.
-                    procResult.Finalise(errorCode, timeTick, Nothing, Nothing, sqlEx, False)
+                    procResult.Finalise(webUserName, timeTick, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    procResult.Finalise(errorCode, timeTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, timeTick, Nothing, ex, Nothing, False)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Me.Proc_InfoMessage

@@ -67,7 +67,7 @@ Public Class API
     item.RootName = "Product_FlagList"
     item.RootDisplayName = "Product_FlagList"
 
-    Dim ErrorSource As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' This is updated on every call, including cache hits.
     RENNONOR.LastActivityDateTime = Date.Now
@@ -229,17 +229,17 @@ Public Class API
             ' Items are added only after a successful fill, so failed queries are never cached.
             CacheItemList.Add(item)
 
-            item.Finalise(ErrorSource, startTicks)
+            item.Finalise(webUserName, startTicks)
 
           Catch e As SqlException
 
             ' A data exception occurred.
-            item.Finalise(ErrorSource, startTicks, exception:=e)
+            item.Finalise(webUserName, startTicks, exception:=e)
 
           Catch e As Exception
 
             ' A general exception occurred.
-            item.Finalise(ErrorSource, startTicks, exception:=e)
+            item.Finalise(webUserName, startTicks, exception:=e)
 
           Finally
 

@@ -39,7 +39,7 @@ Namespace DAL.Silos.Product_Flags
 
          'Make the parameter list
          Dim paramList As New List(Of System.Data.SqlClient.SqlParameter)
-         Dim userName As String = Nothing
+         Dim webUserName As String = Nothing
 
          ' Stamped before any work, so a failed save still counts as activity.
          QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
@@ -94,13 +94,13 @@ Namespace DAL.Silos.Product_Flags
                   procR.ReturnValue = CType(SQLComm.Parameters("@ProductID").Value, Integer?)
                End If
 
-               procR.Finalise(userName, startDT, Nothing, Nothing, Nothing, False)
+               procR.Finalise(webUserName, startDT, Nothing, Nothing, Nothing, False)
 
             Catch dbex As System.Data.SqlClient.SqlException
                ' Database errors go to Finalise in a separate argument from other exceptions.
-               procR.Finalise(userName, startDT, Nothing, Nothing, dbex, False)
+               procR.Finalise(webUserName, startDT, Nothing, Nothing, dbex, False)
             Catch ex As Exception
-               procR.Finalise(userName, startDT, Nothing, ex, Nothing, False)
+               procR.Finalise(webUserName, startDT, Nothing, ex, Nothing, False)
             Finally
                'Only use one finally or other code will be run first (ie. popup exception messages)
                CacheExpiry.ExpireSaveRelatedCache()

@@ -35,7 +35,7 @@ Public Class API
         .RootDisplayName = "Product_LabelList"
       End With
 
-      Dim format As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -99,12 +99,12 @@ Public Class API
             cacheItem.MasterData = dt
             ' Added only after a successful fill, so a failed query leaves nothing in the cache.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(format, logUsage)
+            cacheItem.Finalise(webUserName, logUsage)
 
           Catch ex As SqlClient.SqlException
-            cacheItem.Finalise(format, logUsage, Nothing, Nothing, ex)
+            cacheItem.Finalise(webUserName, logUsage, Nothing, Nothing, ex)
           Catch ex As Exception
-            cacheItem.Finalise(format, logUsage, Nothing, ex)
+            cacheItem.Finalise(webUserName, logUsage, Nothing, ex)
           Finally
             conn?.CloseConn()
             conn.Dispose()

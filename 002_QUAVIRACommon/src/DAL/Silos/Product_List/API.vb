@@ -72,7 +72,7 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
         .RootDisplayName = "Product_List"
       End With
 
-      Dim format As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -221,12 +221,12 @@ Optional ByVal MinProductStrength? As Decimal = Nothing
             cacheItem.MasterData = dt
             ' Added only after a successful fill, so a failed query leaves nothing in the cache.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(format, logUsage)
+            cacheItem.Finalise(webUserName, logUsage)
 
           Catch ex As SqlClient.SqlException
-            cacheItem.Finalise(format, logUsage, Nothing, Nothing, ex)
+            cacheItem.Finalise(webUserName, logUsage, Nothing, Nothing, ex)
           Catch ex As Exception
-            cacheItem.Finalise(format, logUsage, Nothing, ex)
+            cacheItem.Finalise(webUserName, logUsage, Nothing, ex)
           Finally
             conn?.CloseConn()
             conn.Dispose()

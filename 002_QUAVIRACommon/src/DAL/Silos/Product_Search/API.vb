@@ -76,7 +76,7 @@ Namespace DAL.Silos.Product_Search
             NewCacheItem.ProcName = "usp_GetProduct_Search"
             NewCacheItem.RootName = "Product_Search"
             NewCacheItem.RootDisplayName = "Product_Search"
-            Dim UserName As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' This is set before the cache lookup, so a cache hit still counts as activity.
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -218,13 +218,13 @@ Namespace DAL.Silos.Product_Search
                         ' Only a fill that completes is cached. A failed search is never added to
                         ' the list.
                         CacheItemList.Add(NewCacheItem)
-                        NewCacheItem.Finalise(UserName, StartMs)
+                        NewCacheItem.Finalise(webUserName, StartMs)
 
                     Catch ex As SqlClient.SqlException
-                        NewCacheItem.Finalise(UserName, StartMs, , , ex)
+                        NewCacheItem.Finalise(webUserName, StartMs, , , ex)
 
                     Catch ex As Exception
-                        NewCacheItem.Finalise(UserName, StartMs, , ex)
+                        NewCacheItem.Finalise(webUserName, StartMs, , ex)
 
                     Finally
                         If Conn IsNot Nothing Then Conn.CloseConn()

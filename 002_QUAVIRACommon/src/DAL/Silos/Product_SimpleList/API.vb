@@ -47,7 +47,7 @@ Public Class API
                 .RootDisplayName = "Product_SimpleList"
         }
 
-        Dim spName As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -140,12 +140,12 @@ Public Class API
                     ' call.
                     CacheItemList.Add(cacheEntry)
 
-                    cacheEntry.Finalise(spName, spStart, Nothing, Nothing, Nothing, False)
+                    cacheEntry.Finalise(webUserName, spStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    cacheEntry.Finalise(spName, spStart, Nothing, Nothing, ex, False)
+                    cacheEntry.Finalise(webUserName, spStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    cacheEntry.Finalise(spName, spStart, Nothing, ex, Nothing, False)
+                    cacheEntry.Finalise(webUserName, spStart, Nothing, ex, Nothing, False)
                 Finally
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()

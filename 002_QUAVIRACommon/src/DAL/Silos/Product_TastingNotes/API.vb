@@ -50,7 +50,7 @@ Public Class API
         ) As ProcResult
 
         Dim params = New List(Of SqlParameter)
-        Dim spName As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             params.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
@@ -103,11 +103,11 @@ Public Class API
                 End If
                 ret.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 
-                ret.Finalise(spName, spStart, Nothing, Nothing, Nothing, False)
+                ret.Finalise(webUserName, spStart, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                ret.Finalise(spName, spStart, Nothing, Nothing, ex, False)
+                ret.Finalise(webUserName, spStart, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ret.Finalise(spName, spStart, Nothing, ex, Nothing, False)
+                ret.Finalise(webUserName, spStart, Nothing, ex, Nothing, False)
             Finally
                 ' Runs in Finally, so related caches are expired whether or not the save
                 ' succeeded.

@@ -45,7 +45,7 @@ Public Class API
     ci.RootName = "PurchaseOrder"
     ci.RootDisplayName = "PurchaseOrder"
 
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -129,13 +129,13 @@ Public Class API
           ci.MasterData = dt
           CacheItemList.Add(ci)
 
-          ci.Finalise(errMsg, sqlStartTime)
+          ci.Finalise(webUserName, sqlStartTime)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
+          ci.Finalise(webUserName, sqlStartTime, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(errMsg, sqlStartTime, exception:=ex)
+          ci.Finalise(webUserName, sqlStartTime, exception:=ex)
 
         Finally
           cn?.CloseConn()
@@ -185,7 +185,7 @@ Public Class API
       ) As DAL.Framework.ProcResult
 
     Dim pp As New List(Of Data.SqlClient.SqlParameter)
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -235,13 +235,13 @@ Public Class API
         Else
           pr.ReturnValue = DirectCast(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
         End If
-        pr.Finalise(errMsg, sqlStartTime)
+        pr.Finalise(webUserName, sqlStartTime)
 
       Catch sqlEx As Data.SqlClient.SqlException
-        pr.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
+        pr.Finalise(webUserName, sqlStartTime, sqlException:=sqlEx)
 
       Catch ex As Exception
-        pr.Finalise(errMsg, sqlStartTime, exception:=ex)
+        pr.Finalise(webUserName, sqlStartTime, exception:=ex)
 
       Finally
         ' In Finally, so related caches are expired whether the save succeeded or failed.

@@ -45,7 +45,7 @@ Public Class API
 		ci.ProcName = "usp_GetPurchaseOrderCreditLine"
 		ci.RootName = "PurchaseOrderCreditLine"
 		ci.RootDisplayName = "PurchaseOrderCreditLine"
-		Dim qpm As String = Nothing
+		Dim webUserName As String = Nothing
 		LastActivityDateTime = Now
 		Try
 
@@ -127,14 +127,14 @@ Public Class API
 
 					' Only a successful fetch is cached. A failed one is retried on the next call.
 					CacheItemList.Add(ci)
-					ci.Finalise(qpm, startTicks, Nothing, Nothing, Nothing, False)
+					ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 				Catch ex As SqlException
 					' Errors are recorded on ci rather than thrown. SqlException and other
 					' exceptions go into separate Finalise arguments.
-					ci.Finalise(qpm, startTicks, Nothing, Nothing, ex, False)
+					ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					ci.Finalise(qpm, startTicks, Nothing, ex, Nothing, False)
+					ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					dbConnection?.CloseConn()
 					dbConnection.Dispose()
@@ -173,7 +173,7 @@ Public Class API
 		) As ProcResult
 
 		Dim parameters As New List(Of SqlParameter)
-		Dim qpm As String = Nothing
+		Dim webUserName As String = Nothing
 		LastActivityDateTime = Now
 		Try
 			parameters.Add(ParameterHelper.CreateParameter("CreditItemPrice", SqlDbType.Money, ParameterDirection.Input, CreditItemPrice))
@@ -218,12 +218,12 @@ Public Class API
 				If cmd.Parameters("@PurchaseOrderCreditLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderCreditLineID")
 				pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderCreditLineID").Value, Integer?)
 
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, Nothing, False)
+				pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlException
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, ex, False)
+				pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				pr.Finalise(qpm, startTicks, Nothing, ex, Nothing, False)
+				pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs whether the save succeeded or failed, so related caches are cleared even
 				' after an error.
@@ -244,7 +244,7 @@ Public Class API
 		) As ProcResult
 
 		Dim parameters As New List(Of SqlParameter)
-		Dim qpm As String = Nothing
+		Dim webUserName As String = Nothing
 		LastActivityDateTime = Now
 		Try
 
@@ -275,12 +275,12 @@ Public Class API
 				cmd.Parameters.AddRange(parameters.ToArray())
 				cmd.ExecuteNonQuery()
 
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, Nothing, False)
+				pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlException
-				pr.Finalise(qpm, startTicks, Nothing, Nothing, ex, False)
+				pr.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				pr.Finalise(qpm, startTicks, Nothing, ex, Nothing, False)
+				pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs whether the delete succeeded or failed, so related caches are cleared even
 				' after an error.

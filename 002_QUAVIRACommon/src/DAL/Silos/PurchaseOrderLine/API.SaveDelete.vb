@@ -26,7 +26,7 @@ Partial Public Class API
         ' Errors while opening, executing or reading the ID come back in the ProcResult through
         ' Finalise. An exception while building parameters escapes to the caller.
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim enderror As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' A save counts as activity even if it fails.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -84,14 +84,14 @@ Partial Public Class API
                 proc.ReturnValue = sqlCmd.Parameters("@PurchaseOrderLineID").Value
 
                 ' finalise dal
-                proc.Finalise(enderror, logStartTicks)
+                proc.Finalise(webUserName, logStartTicks)
 
             Catch sqlEx As SqlClient.SqlException
                 ' finalise dal
-                proc.Finalise(enderror, logStartTicks, Nothing, Nothing, sqlEx)
+                proc.Finalise(webUserName, logStartTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
                 ' finalise dal
-                proc.Finalise(enderror, logStartTicks, Nothing, ex)
+                proc.Finalise(webUserName, logStartTicks, Nothing, ex)
             Finally
                 ' This sits in Finally, so related cache entries are expired whether or not the
                 ' save succeeded, and before the connection closes.
@@ -124,7 +124,7 @@ Partial Public Class API
         Dim proc As New Framework.ProcResult
         ' Same flow as Save, but with no output parameter and no ReturnValue.
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim enderror As String = Nothing
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -162,14 +162,14 @@ Partial Public Class API
                 sqlCmd.ExecuteNonQuery()
 
                 ' finalise dal
-                proc.Finalise(enderror, logStartTicks)
+                proc.Finalise(webUserName, logStartTicks)
 
             Catch sqlEx As SqlClient.SqlException
                 ' finalise dal
-                proc.Finalise(enderror, logStartTicks, Nothing, Nothing, sqlEx)
+                proc.Finalise(webUserName, logStartTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
                 ' finalise dal
-                proc.Finalise(enderror, logStartTicks, Nothing, ex)
+                proc.Finalise(webUserName, logStartTicks, Nothing, ex)
             Finally
                 ' Related cache entries are expired even when the delete failed.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -36,7 +36,7 @@ Public Class API
                          ) As CacheItem
 
         Dim cacheItemInstance As New CacheItem(PurchaseOrderNo,ProductID,OrderStatusID,ProducerID) With {.ProcName = "usp_GetPurchaseOrderLine_AnalysisList", .RootName = "PurchaseOrderLine_AnalysisList", .RootDisplayName = "PurchaseOrderLine_AnalysisList"}
-        Dim linqException As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -135,12 +135,12 @@ Public Class API
                         ' Reached only after Fill succeeds, so a failed load is never cached.
                         CacheItemList.Add(cacheItemInstance)
 
-                        cacheItemInstance.Finalise(linqException, spStartTime, Nothing, Nothing, Nothing, False)
+                        cacheItemInstance.Finalise(webUserName, spStartTime, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        cacheItemInstance.Finalise(linqException, spStartTime, Nothing, Nothing, ex, False)
+                        cacheItemInstance.Finalise(webUserName, spStartTime, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItemInstance.Finalise(linqException, spStartTime, Nothing, ex, Nothing, False)
+                        cacheItemInstance.Finalise(webUserName, spStartTime, Nothing, ex, Nothing, False)
                     Finally
                         If dbconnection IsNot Nothing Then dbconnection.CloseConn()
                         dbconnection.Dispose

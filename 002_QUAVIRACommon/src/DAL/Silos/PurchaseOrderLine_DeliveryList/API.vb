@@ -41,7 +41,7 @@ Public Class API
 		resultItem.ProcName = "usp_GetPurchaseOrderLine_DeliveryList"
 		resultItem.RootName = "PurchaseOrderLine_DeliveryList"
 		resultItem.RootDisplayName = "PurchaseOrderLine_DeliveryList"
-		Dim errorMessage As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Now
 
 		Try
@@ -121,12 +121,12 @@ Public Class API
 						resultItem.MasterData = dataTable
 						' Only reached when the fill succeeded; failed fetches are never cached.
 						CacheItemList.Add(resultItem)
-						resultItem.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+						resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 					Catch ex As SqlException
-						resultItem.Finalise(errorMessage, startTicks, Nothing, Nothing, ex, False)
+						resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 					Catch ex As Exception
-						resultItem.Finalise(errorMessage, startTicks, Nothing, ex, Nothing, False)
+						resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					End Try
 				Finally
 					If connection IsNot Nothing Then connection.CloseConn()

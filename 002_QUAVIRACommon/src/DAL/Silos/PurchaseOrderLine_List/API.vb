@@ -44,7 +44,7 @@ Namespace DAL.Silos.PurchaseOrderLine_List
             'If the field/column is the same as alias then it is probably a root
             outputItem.RootName = "PurchaseOrderLine_List"
             outputItem.RootDisplayName = "PurchaseOrderLine_List"
-            Dim ErrorText As String = Nothing
+            Dim webUserName As String = Nothing
             ' Set on every call, including calls served from the cache.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -112,7 +112,7 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                             ' Only a load that got this far is cached; failed loads are never
                             ' added, so the next call queries again.
                             CacheItemList.Add(outputItem)
-                            outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, Nothing, False)
+                            outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, Nothing, False)
                         Else
                             ' Raised so that the general catch below records ConnectionError
                             ' through Finalise.
@@ -121,10 +121,10 @@ Namespace DAL.Silos.PurchaseOrderLine_List
 
                     Catch ex As SqlException
                         ' SQL errors and other errors go to different Finalise arguments.
-                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, ex, False)
+                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, ex, False)
 
                     Catch ex As System.Exception
-                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, ex, Nothing, False)
+                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()

@@ -46,7 +46,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
             'If the field/column is the same as alias then it is probably a root
             outputItem.RootName = "PurchaseOrderLine_Search"
             outputItem.RootDisplayName = "PurchaseOrderLine_Search"
-            Dim ErrorText As String = Nothing
+            Dim webUserName As String = Nothing
             ' Set on every call, including calls served from the cache.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -125,7 +125,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                             ' Only a load that got this far is cached; failed loads are never
                             ' added.
                             CacheItemList.Add(outputItem)
-                            outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, Nothing, False)
+                            outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, Nothing, False)
                         Else
                             ' Raised so that the general catch records ConnectionError through
                             ' Finalise.
@@ -133,10 +133,10 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                         End If
 
                     Catch ex As SqlException
-                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, Nothing, ex, False)
+                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, ex, False)
 
                     Catch ex As System.Exception
-                        outputItem.Finalise(ErrorText, ActivityTicks, Nothing, ex, Nothing, False)
+                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()

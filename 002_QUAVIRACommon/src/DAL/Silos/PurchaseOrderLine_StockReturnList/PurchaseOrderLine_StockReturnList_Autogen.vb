@@ -48,7 +48,7 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
       cacheEntry.RootName = "PurchaseOrderLine_StockReturnList"
       cacheEntry.RootDisplayName = "PurchaseOrderLine_StockReturnList"
 
-      Dim sql As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
 
       Try
@@ -151,12 +151,12 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
             ' next call retries.
             CacheItemList.Add(cacheEntry)
 
-            cacheEntry.Finalise(sql, ts, Nothing, Nothing, Nothing, False)
+            cacheEntry.Finalise(webUserName, ts, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlException
-            cacheEntry.Finalise(sql, ts, Nothing, Nothing, ex, False)
+            cacheEntry.Finalise(webUserName, ts, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cacheEntry.Finalise(sql, ts, Nothing, ex, Nothing, False)
+            cacheEntry.Finalise(webUserName, ts, Nothing, ex, Nothing, False)
           Finally
             If sqlConn IsNot Nothing Then
               sqlConn.CloseConn()

@@ -39,7 +39,7 @@ Public Class API
     ci.RootName = "PurchaseOrderStatus"
     ci.RootDisplayName = "PurchaseOrderStatus"
 
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -124,13 +124,13 @@ Public Class API
           ' Do NOT add the user option data to the cache
           '-----------------------------------------------------------
           '
-          ci.Finalise(errMsg, sqlStartTime)
+          ci.Finalise(webUserName, sqlStartTime)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(errMsg, sqlStartTime, sqlException:=sqlEx)
+          ci.Finalise(webUserName, sqlStartTime, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(errMsg, sqlStartTime, exception:=ex)
+          ci.Finalise(webUserName, sqlStartTime, exception:=ex)
 
         Finally
           cn?.CloseConn()

@@ -44,7 +44,7 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing, Optional SalesOrderID As Integer? = Nothing) As Framework.ProcResult
 
       Dim parameters As New List(Of SqlParameter)
-      Dim fileName As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Recorded before anything else, so the activity time moves even when the call fails.
       RENNONOR.LastActivityDateTime = Date.Now
@@ -86,15 +86,15 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
           cmd.ExecuteNonQuery()
 
-          result.Finalise(fileName, start, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
 
-          result.Finalise(fileName, start, Nothing, Nothing, ex, False)
+          result.Finalise(webUserName, start, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
 
-          result.Finalise(fileName, start, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
 
         Finally
 

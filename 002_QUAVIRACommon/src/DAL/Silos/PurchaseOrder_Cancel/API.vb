@@ -30,7 +30,7 @@ Public Class API
     Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As Framework.ProcResult
         
         Dim _fiParameters As New List(Of SqlClient.SqlParameter)
-        Dim _json As String = Nothing
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         
@@ -75,17 +75,17 @@ Public Class API
                     
                         cmdObj.ExecuteNonQuery()
 
-                        .Finalise(_json, _startTime, Nothing, Nothing, Nothing, False)
+                        .Finalise(webUserName, _startTime, Nothing, Nothing, Nothing, False)
 
                     End If
             
                 Catch sqlEx As SqlClient.SqlException
                 
-                    .Finalise(_json, _startTime, Nothing, Nothing, sqlEx, False)
+                    .Finalise(webUserName, _startTime, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
 
-                    .Finalise(_json, _startTime, Nothing, ex, Nothing, False)
+                    .Finalise(webUserName, _startTime, Nothing, ex, Nothing, False)
 
                 Finally
 

@@ -32,7 +32,7 @@ Public Class API
         r.ProcName = "usp_GetPurchaseOrder_GRNIAnalysisList"
         r.RootName = "PurchaseOrder_GRNIAnalysisList"
         r.RootDisplayName = "PurchaseOrder_GRNIAnalysisList"
-        Dim M_OerrMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -134,11 +134,11 @@ Public Class API
                         'Nothing wrong so far
                         'Add to cache
                         CacheItemList.Add(r)
-                        r.Finalise(M_OerrMsg, ts, Nothing, Nothing, Nothing, False)
+                        r.Finalise(webUserName, ts, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlClient.SqlException
-                        r.Finalise(M_OerrMsg, ts, Nothing, Nothing, ex, False)
+                        r.Finalise(webUserName, ts, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        r.Finalise(M_OerrMsg, ts, Nothing, ex, Nothing, False)
+                        r.Finalise(webUserName, ts, Nothing, ex, Nothing, False)
                     End Try
                 Finally
                     conn?.CloseConn()

@@ -56,7 +56,7 @@ Public Class API
 	) As ProcResult
 
 		Dim pList As New List(Of SqlParameter)
-		Dim dcID As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			pList.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
@@ -98,12 +98,12 @@ Public Class API
 					Else
 						procResult.ReturnValue = CType(cmdQuery.Parameters("@PurchaseOrderID").Value, Integer?)
 					End If
-					procResult.Finalise(dcID, startDateTime, Nothing, Nothing, Nothing, False)
+					procResult.Finalise(webUserName, startDateTime, Nothing, Nothing, Nothing, False)
 				End If
 			Catch sqlex As SqlException
-				procResult.Finalise(dcID, startDateTime, Nothing, Nothing, sqlex, False)
+				procResult.Finalise(webUserName, startDateTime, Nothing, Nothing, sqlex, False)
 			Catch ex As Exception
-				procResult.Finalise(dcID, startDateTime, Nothing, ex, Nothing, False)
+				procResult.Finalise(webUserName, startDateTime, Nothing, ex, Nothing, False)
 			Finally
 				' Set in Finally so messages printed before a failure still reach the caller.
 				procResult.Information = _infoMessage

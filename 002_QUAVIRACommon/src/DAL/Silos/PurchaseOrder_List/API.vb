@@ -62,7 +62,7 @@ Namespace DAL.Silos.PurchaseOrder_List
       CacheItem.RootName = "PurchaseOrder_List"
       CacheItem.RootDisplayName = "PurchaseOrder_List"
 
-      Dim ClientString As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now()
       Try
         ' Remove stale cache records
@@ -178,12 +178,12 @@ Namespace DAL.Silos.PurchaseOrder_List
 
               ' Add the data to the collection
               Me.CacheItemList.Add(CacheItem)
-              CacheItem.Finalise(ClientString, StartTicks, Nothing, Nothing, Nothing, False)
+              CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
             End If
           Catch ex As SqlException
-            CacheItem.Finalise(ClientString, StartTicks, Nothing, Nothing, ex, False)
+            CacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            CacheItem.Finalise(ClientString, StartTicks, Nothing, ex, Nothing, False)
+            CacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
           Finally
             Connection?.CloseConn()
             Connection.Dispose()

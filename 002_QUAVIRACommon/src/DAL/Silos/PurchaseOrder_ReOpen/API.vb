@@ -32,7 +32,7 @@ Public Class API
         Dim returnValue As Framework.ProcResult
 
         Dim parameterList As New List(Of SqlParameter)
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' This is stamped before connecting, so a failed attempt still counts as activity.
         RENNONOR.LastActivityDateTime = Date.Now
@@ -80,17 +80,17 @@ Public Class API
 
                 '### If no failure in the query executing, we get to this point. 
                 '### Notify the user that the query completed and that we have some results to work with
-                returnValue.Finalise(errorMessage, startTicks, Nothing, Nothing, Nothing, False)
+                returnValue.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlException
 
                 ' Errors are recorded, not rethrown, so callers must inspect the returned
                 ' ProcResult to detect failure.
-                returnValue.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx, False)
+                returnValue.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
             Catch ex As Exception
 
-                returnValue.Finalise(errorMessage, startTicks, Nothing, ex, Nothing, False)
+                returnValue.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
             Finally
 

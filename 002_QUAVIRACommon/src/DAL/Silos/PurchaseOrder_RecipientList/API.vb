@@ -52,7 +52,7 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
             REM The cache table has columns that can be linq queried
             REM So this silo will be loaded progressively on demand
 
-            Dim tError As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
@@ -132,15 +132,15 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                         ' and the next call queries again.
                         CacheItemList.Add(lCacheItem)
 
-                        lCacheItem.Finalise(tError, lStartDateTime, Nothing, Nothing, Nothing, False)
+                        lCacheItem.Finalise(webUserName, lStartDateTime, Nothing, Nothing, Nothing, False)
 
                     Catch tSqlException As SqlClient.SqlException
-                        lCacheItem.Finalise(tError, lStartDateTime, Nothing, Nothing, tSqlException, False)
+                        lCacheItem.Finalise(webUserName, lStartDateTime, Nothing, Nothing, tSqlException, False)
                         ' Exit Try falls through to the Success check below instead of returning
                         ' from inside the handler.
                         Exit Try
                     Catch tException As Exception
-                        lCacheItem.Finalise(tError, lStartDateTime, Nothing, tException, Nothing, False)
+                        lCacheItem.Finalise(webUserName, lStartDateTime, Nothing, tException, Nothing, False)
                         Exit Try
                     Finally
                         lConnection?.CloseConn()

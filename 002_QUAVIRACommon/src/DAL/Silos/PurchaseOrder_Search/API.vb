@@ -35,7 +35,7 @@ Namespace DAL.Silos.PurchaseOrder_Search
         Public Function [Get](Optional ByVal DBSearchText As String = Nothing, Optional ByVal PurchaseOrderID As Integer? = Nothing, Optional ByVal SupplierID As Integer? = Nothing) As CacheItem
 
             Dim results As New CacheItem(DBSearchText, PurchaseOrderID, SupplierID)
-            Dim infoMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set the procedures and classes to use
             results.ProcName = "usp_GetPurchaseOrder_Search"
@@ -139,14 +139,14 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         CacheItemList.Add(results)
 
                         ' Process done
-                        results.Finalise(infoMessage, startTime, Nothing, Nothing, Nothing, False)
+                        results.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
                     Catch exSql As System.Data.SqlClient.SqlException
                         ' SQL errors
-                        results.Finalise(infoMessage, startTime, Nothing, Nothing, exSql, False)
+                        results.Finalise(webUserName, startTime, Nothing, Nothing, exSql, False)
                     Catch ex As Exception
                         ' Other errors
-                        results.Finalise(infoMessage, startTime, Nothing, ex, Nothing, False)
+                        results.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
 
                     Finally
                         ' Always close the DB connection if it's open

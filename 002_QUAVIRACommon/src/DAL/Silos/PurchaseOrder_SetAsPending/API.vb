@@ -36,7 +36,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
         Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As ProcResult
 
             Dim paramList As New List(Of SqlParameter)
-            Dim infoMessage As String = Nothing
+            Dim webUserName As String = Nothing
             Dim results As ProcResult
 
             RENNONOR.LastActivityDateTime = Date.Now()
@@ -86,14 +86,14 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                     End With
 
                     ' Process done
-                    results.Finalise(infoMessage, startTime, Nothing, Nothing, Nothing, False)
+                    results.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
 
                 Catch exSql As System.Data.SqlClient.SqlException
                     ' SQL errors
-                    results.Finalise(infoMessage, startTime, Nothing, Nothing, exSql, False)
+                    results.Finalise(webUserName, startTime, Nothing, Nothing, exSql, False)
                 Catch ex As Exception
                     ' Other errors
-                    results.Finalise(infoMessage, startTime, Nothing, ex, Nothing, False)
+                    results.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Pass back any info messages from the server

@@ -61,7 +61,7 @@ Public Class API
     Public Function [Get](Optional OrderFromDate As Date? = Nothing, Optional OrderToDate As Date? = Nothing, Optional DeliveryLocationID As Integer? = Nothing, Optional PurchaseOrderNo As Integer? = Nothing, Optional SupplierID As Integer? = Nothing) As CacheItem
         Dim cacheItem = New CacheItem(OrderFromDate, OrderToDate, DeliveryLocationID, PurchaseOrderNo, SupplierID) With {.ProcName = "usp_GetPurchaseOrder_StockReturnList", .RootName = "PurchaseOrder_StockReturnList", .RootDisplayName = "PurchaseOrder_StockReturnList"}
 
-        Dim errorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' This is updated on every call, including calls answered from the cache.
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -178,12 +178,12 @@ Public Class API
                     ' The item is added only after a successful fill. A failed fetch is never
                     ' cached, so the next call tries the database again.
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(errorMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch SqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(errorMsg, startTicks, Nothing, Nothing, SqlEx, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
                 Catch ex As Exception
-                    cacheItem.Finalise(errorMsg, startTicks, Nothing, ex, Nothing, False)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' This runs on success and on failure, so the connection is closed either way.
                     If Not dbConnection Is Nothing Then dbConnection.CloseConn()

@@ -43,7 +43,7 @@ Public Class API
         result.ProcName = "usp_GetPurchaseOrder_Unallocated"
         result.RootName = "PurchaseOrder_Unallocated"
         result.RootDisplayName = "PurchaseOrder_Unallocated"
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
         REM Update Last Activity Date Time (to keep session open)
         RENNONOR.LastActivityDateTime = Date.Now
         ' The outer Finally hides the hour glass on every return path, including cache hits.
@@ -105,11 +105,11 @@ Public Class API
                     ' again.
                     CacheItemList.Add(result)
                     REM Finalise the data object
-                    result.Finalise(errMsg, queryStartTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, queryStartTime, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
-                    result.Finalise(errMsg, queryStartTime, Nothing, Nothing, exSQL, False)
+                    result.Finalise(webUserName, queryStartTime, Nothing, Nothing, exSQL, False)
                 Catch ex As Exception
-                    result.Finalise(errMsg, queryStartTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStartTime, Nothing, ex, Nothing, False)
                 Finally
                     If Not c Is Nothing Then c.CloseConn()
                     c.Dispose()

@@ -46,7 +46,7 @@ Public Class API
         Dim parameters As New List(Of SqlParameter)
         REM No need to retain data integrity for null parameters - not cached as no parameters
         REM Retrieve the data from the data layer
-        Dim errMsg As String = Nothing
+        Dim webUserName As String = Nothing
         REM Update Last Activity Date Time (to keep session open)
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -81,11 +81,11 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 REM Finalise the data object
-                result.Finalise(errMsg, queryStartTime, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, queryStartTime, Nothing, Nothing, Nothing, False)
             Catch exSQL As SqlException
-                result.Finalise(errMsg, queryStartTime, Nothing, Nothing, exSQL, False)
+                result.Finalise(webUserName, queryStartTime, Nothing, Nothing, exSQL, False)
             Catch ex As Exception
-                result.Finalise(errMsg, queryStartTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, queryStartTime, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 ' Detached before the connection closes so the connection keeps no reference to

@@ -34,7 +34,7 @@ Namespace DAL.Silos.RefreshViews
       'setup the process
       Dim result As Framework.ProcResult
       Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-      Dim returnValue As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' The activity time is stamped before any work starts, so calls that fail still count as
       ' activity.
@@ -82,13 +82,13 @@ Namespace DAL.Silos.RefreshViews
           cmdInsert.ExecuteNonQuery()
 
           'finalise the result
-          result.Finalise(returnValue, starTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, starTicks, Nothing, Nothing, Nothing, False)
         Catch sqlX As SqlClient.SqlException
           'finalise the result
-          result.Finalise(returnValue, starTicks, Nothing, Nothing, sqlX, False)
+          result.Finalise(webUserName, starTicks, Nothing, Nothing, sqlX, False)
         Catch ex As Exception
           'finalise the result
-          result.Finalise(returnValue, starTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, starTicks, Nothing, ex, Nothing, False)
         Finally
           'enclose execution meta test
           result.Information = _infoMessage

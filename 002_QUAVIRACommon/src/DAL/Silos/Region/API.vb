@@ -42,7 +42,7 @@ Namespace DAL.Silos.Region
       selectedItem.RootName = "Region"
       selectedItem.RootDisplayName = "Region"
 
-      Dim returnMessage As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -159,13 +159,13 @@ Namespace DAL.Silos.Region
             CacheItemList.Add(selectedItem)
 
             'finalise the result
-            selectedItem.Finalise(returnMessage, starTicks, Nothing, Nothing, Nothing, False)
+            selectedItem.Finalise(webUserName, starTicks, Nothing, Nothing, Nothing, False)
           Catch sqlX As SqlClient.SqlException
             'finalise the result
-            selectedItem.Finalise(returnMessage, starTicks, Nothing, Nothing, sqlX, False)
+            selectedItem.Finalise(webUserName, starTicks, Nothing, Nothing, sqlX, False)
           Catch ex As Exception
             'finalise the result
-            selectedItem.Finalise(returnMessage, starTicks, Nothing, ex, Nothing, False)
+            selectedItem.Finalise(webUserName, starTicks, Nothing, ex, Nothing, False)
           Finally
             'tidy connections/data
             If Not cnnDB Is Nothing Then cnnDB.CloseConn()

@@ -38,7 +38,7 @@ Namespace DAL.Silos.Region_SimpleList
             cacheItem.RootName = "Region_SimpleList"
             cacheItem.RootDisplayName = "Region_SimpleList"
 
-            Dim strFl As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -123,14 +123,14 @@ Namespace DAL.Silos.Region_SimpleList
                                 ' applied afterwards by ApplyLinq.
                                 CacheItemList.Add(cacheItem)
 
-                                cacheItem.Finalise(strFl, startTickCount)
+                                cacheItem.Finalise(webUserName, startTickCount)
 
                             End If
 
                         Catch exSQL As SqlClient.SqlException
-                            cacheItem.Finalise(strFl, startTickCount,,, exSQL)
+                            cacheItem.Finalise(webUserName, startTickCount,,, exSQL)
                         Catch ex As Exception
-                            cacheItem.Finalise(strFl, startTickCount,, ex)
+                            cacheItem.Finalise(webUserName, startTickCount,, ex)
                         Finally
                             conn.CloseConn()
                             sqlDataAdapter.Dispose()

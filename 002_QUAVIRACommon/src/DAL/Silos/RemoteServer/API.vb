@@ -38,7 +38,7 @@ Public Class API
             .RootName = "RemoteServer"
             .RootDisplayName = "RemoteServer"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -95,12 +95,12 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     If objConn IsNot Nothing Then objConn.CloseConn()
                     objConn.Dispose()
@@ -130,7 +130,7 @@ Public Class API
 
         Dim params As New List(Of SqlParameter)
         Dim result As ProcResult
-        Dim additionalFlags As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
@@ -166,11 +166,11 @@ Public Class API
                 End If
                 result.ReturnValue = CType(command.Parameters("@RemoteServerID").Value, Integer?)
 
-                result.Finalise(additionalFlags, queryStartTicks)
+                result.Finalise(webUserName, queryStartTicks)
             Catch ex As SqlException
-                result.Finalise(additionalFlags, queryStartTicks, SqlException:=ex)
+                result.Finalise(webUserName, queryStartTicks, SqlException:=ex)
             Catch ex As Exception
-                result.Finalise(additionalFlags, queryStartTicks, Exception:=ex)
+                result.Finalise(webUserName, queryStartTicks, Exception:=ex)
             Finally
                 Dim staleItem As CacheItem = Nothing
                 While CacheItemList.TryTake(staleItem)

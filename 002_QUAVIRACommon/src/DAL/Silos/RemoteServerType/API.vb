@@ -57,7 +57,7 @@ Public Class API
         CurrentCacheItem.RootDisplayName = "RemoteServerType"
 
 
-        Dim ExceptionMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' update the last activity datetime to now so no timeout
         RENNONOR.LastActivityDateTime = System.DateTime.Now
@@ -126,14 +126,14 @@ Public Class API
 
                     ' If the cache was successful, add to the cacheitemlist
                     CacheItemList.Add(CurrentCacheItem)
-                    CurrentCacheItem.Finalise(ExceptionMessage, clockStart, Nothing, Nothing, Nothing, False)
+                    CurrentCacheItem.Finalise(webUserName, clockStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' SQL errors go in the fifth argument of Finalise, other errors in the fourth.
-                    CurrentCacheItem.Finalise(ExceptionMessage, clockStart, Nothing, Nothing, ex, False)
+                    CurrentCacheItem.Finalise(webUserName, clockStart, Nothing, Nothing, ex, False)
 
                 Catch ex As System.Exception
-                    CurrentCacheItem.Finalise(ExceptionMessage, clockStart, Nothing, ex, Nothing, False)
+                    CurrentCacheItem.Finalise(webUserName, clockStart, Nothing, ex, Nothing, False)
 
                 Finally
                     If oConn IsNot Nothing Then

@@ -49,7 +49,7 @@ Public Class API
                                             .RootName = "RemoteServer_UpdateScript",
                                             .RootDisplayName = "RemoteServer_UpdateScript"
                                             }
-        Dim errorText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         ' Items whose ExpiryDateTime has passed are dropped first. The item with the latest
@@ -121,11 +121,11 @@ Public Class API
                     ' The item is added only after Fill succeeds, so a failed query is never
                     ' cached and the next call goes back to the database.
                     CacheItemList.Add(result)
-                    result.Finalise(errorText, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch exSQL As SqlException
-                    result.Finalise(errorText, startTicks, , , exSQL)
+                    result.Finalise(webUserName, startTicks, , , exSQL)
                 Catch ex As Exception
-                    result.Finalise(errorText, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If DBConn IsNot Nothing Then DBConn.CloseConn()
                     DBConn.Dispose()

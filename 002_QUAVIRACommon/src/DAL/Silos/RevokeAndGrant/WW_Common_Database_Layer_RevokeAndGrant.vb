@@ -58,7 +58,7 @@ Public Class API
 
         Dim processResult As Framework.ProcResult
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)
-        Dim ErrorText As String = Nothing
+        Dim webUserName As String = Nothing
 
 #End Region
 
@@ -95,11 +95,11 @@ Public Class API
                 SQLCommand.Parameters.AddRange(SQLParameters.ToArray)
                 AddHandler SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 SQLCommand.ExecuteNonQuery()
-                processResult.Finalise(ErrorText, startTicks)
+                processResult.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                processResult.Finalise(ErrorText, startTicks, , , ex)
+                processResult.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                processResult.Finalise(ErrorText, startTicks, , ex)
+                processResult.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' This is set in Finally so that messages sent before a failure are still
                 ' returned.

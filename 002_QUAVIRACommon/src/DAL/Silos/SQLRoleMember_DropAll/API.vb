@@ -36,7 +36,7 @@ Public Function Execute() As ProcResult
 
     Dim parameters As New List(Of SqlParameter)
 
-    Dim errorMsg As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -73,12 +73,12 @@ Public Function Execute() As ProcResult
             AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
             cmd.ExecuteNonQuery()
 
-            result.Finalise(errorMsg, startTicks)
+            result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-            result.Finalise(errorMsg, startTicks, sqlException:=ex)
+            result.Finalise(webUserName, startTicks, sqlException:=ex)
         Catch ex As Exception
-            result.Finalise(errorMsg, startTicks, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
             ' Assigned in Finally so messages gathered before a failure are still returned.

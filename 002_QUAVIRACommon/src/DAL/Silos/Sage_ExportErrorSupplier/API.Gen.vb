@@ -47,7 +47,7 @@ Namespace DAL.Silos.Sage_ExportErrorSupplier
 
 				' set up parameters and defaults
 				Dim parametersList As New List(Of SqlParameter)
-				Dim preExecMsg As String = Nothing
+				Dim webUserName As String = Nothing
 
 				' FIRST GENERATION (track changes in template)
 				parametersList.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
@@ -89,11 +89,11 @@ Namespace DAL.Silos.Sage_ExportErrorSupplier
 
 					cmd.ExecuteNonQuery()
 
-					procResult.Finalise(preExecMsg, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(preExecMsg, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(preExecMsg, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					' catch info messages
 					procResult.Information = _infoMessage

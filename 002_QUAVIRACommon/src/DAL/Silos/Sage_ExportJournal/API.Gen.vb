@@ -39,7 +39,7 @@ Namespace DAL.Silos.Sage_ExportJournal
 			' common properties
 			RENNONOR.LastActivityDateTime = Date.Now
 
-			Dim preExecMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			' The Finally hides the hourglass on every return, including a cache hit where it was
 			' never shown.
@@ -112,11 +112,11 @@ Namespace DAL.Silos.Sage_ExportJournal
 						' add result item to our collection
 						CacheItemList.Add(item)
 
-						item.Finalise(preExecMsg, startTicks)
+						item.Finalise(webUserName, startTicks)
 					Catch sqlEx As SqlException
-						item.Finalise(preExecMsg, startTicks, Nothing, Nothing, sqlEx)
+						item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 					Catch ex As Exception
-						item.Finalise(preExecMsg, startTicks, Nothing, ex)
+						item.Finalise(webUserName, startTicks, Nothing, ex)
 					Finally
 						If conn IsNot Nothing Then conn.CloseConn()
 						conn.Dispose()

@@ -46,7 +46,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
         ''' </summary>
         Public Function Execute() As ProcResult
             Dim Parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
-            Dim executionToken As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Ensure that the last activity time is set so we can determine if the app has gone passive.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -90,11 +90,11 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
-                    result.Finalise(executionToken, activityStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, activityStartTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlException
-                    result.Finalise(executionToken, activityStartTicks, , , sqlEx, False)
+                    result.Finalise(webUserName, activityStartTicks, , , sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(executionToken, activityStartTicks, , ex, , False)
+                    result.Finalise(webUserName, activityStartTicks, , ex, , False)
                 Finally
                     'Retrieve info messages for result
                     result.Information = _infoMessage

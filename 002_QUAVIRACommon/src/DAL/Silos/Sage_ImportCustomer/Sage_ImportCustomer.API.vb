@@ -42,7 +42,7 @@ Namespace DAL.Silos.Sage_ImportCustomer
         ''' </summary>
         Public Function Save(ByVal ACCOUNT_REF As String, ByVal ADDRESS_1 As String, ByVal ADDRESS_2 As String, ByVal ADDRESS_3 As String, ByVal ADDRESS_4 As String, ByVal ADDRESS_5 As String, ByVal BANK_ACCOUNT_NAME As String, ByVal BANK_ACCOUNT_NUMBER As String, ByVal BANK_ADDRESS_1 As String, ByVal BANK_NAME As String, ByVal BANK_SORT_CODE As String, ByVal CONTACT_NAME As String, ByVal COUNTRY_CODE As String, ByVal CREDIT_LIMIT As Double?, ByVal CURRENCY As Short?, ByVal DEF_NOM_CODE As String, ByVal DEF_TAX_CODE As String, ByVal DEPT_NUMBER As Short?, ByVal FAX As String, ByVal NAME As String, ByVal TELEPHONE As String, ByVal TELEPHONE_2 As String, ByVal TERMS_AGREED_FLAG As Short?, ByVal VAT_REG_NUMBER As String) As Framework.ProcResult
             Dim Parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
-            Dim executionToken As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Ensure that the last activity time is set so we can determine if the app has gone passive.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -112,14 +112,14 @@ Namespace DAL.Silos.Sage_ImportCustomer
                     cmd.ExecuteNonQuery()
                     ' This is the success path. The Finally below still expires cache and closes
                     ' the connection on every outcome.
-                    result.Finalise(executionToken, activityStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, activityStartTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' Must precede the general Catch, because the first matching Catch wins. SQL
                     ' errors use their own Finalise argument.
-                    result.Finalise(executionToken, activityStartTicks, , , sqlEx, False)
+                    result.Finalise(webUserName, activityStartTicks, , , sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(executionToken, activityStartTicks, , ex, , False)
+                    result.Finalise(webUserName, activityStartTicks, , ex, , False)
                 Finally
 
                     '*** No results to map...  ie: SAVE *********************************************************************

@@ -45,7 +45,7 @@ Public Class API
 			' Each argument maps to a stored procedure parameter of the same name, so renaming one
 			' here needs the same change in the procedure.
 			Dim params As New List(Of SqlParameter)
-			Dim resultId As String = Nothing
+			Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
 			' The outer Finally hides the hourglass on every exit path, including a failure while
@@ -89,15 +89,15 @@ Public Class API
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
                     ' capture the timing for reporting
-                    procResult.Finalise(resultId, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
 					' SQL Server errors take a different Finalise slot from other exceptions.
 					' Neither is rethrown, so callers must check the returned ProcResult.
-					procResult.Finalise(resultId, ticks, Nothing, Nothing, ex, False)
+					procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
 
 				Catch ex As Exception
-					procResult.Finalise(resultId, ticks, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
 
 				Finally
                     'clear relevant caches

@@ -41,7 +41,7 @@ Public Class API
 							) As Framework.ProcResult
 
 			Dim params As New List(Of SqlParameter)
-			Dim resultId As String = Nothing
+			Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
 			Try
@@ -76,15 +76,15 @@ Public Class API
 
                     cmd.ExecuteNonQuery()
                     ' capture the timing for reporting
-                    procResult.Finalise(resultId, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' Errors are recorded, not rethrown, so callers must check the returned
                     ' ProcResult.
-                    procResult.Finalise(resultId, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    procResult.Finalise(resultId, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
 
                 Finally
                     procResult.Information = _infoMessage

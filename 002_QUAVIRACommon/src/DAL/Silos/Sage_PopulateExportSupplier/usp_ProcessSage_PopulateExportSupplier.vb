@@ -32,7 +32,7 @@ Public Class API
     Public Function Execute() As ProcResult
         Dim params As New List(Of SqlClient.SqlParameter)
         Dim result As ProcResult
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Set unsynchronised "now" so it is just about right to avoid time segments being skipped.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -70,13 +70,13 @@ Public Class API
                 ' raised during the run are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                result.Finalise(errorMessage, startedOn, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startedOn, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
                 ' SQL errors go to Finalise's SQL slot. This Catch must stay ahead of the general
                 ' one, which would otherwise take them.
-                result.Finalise(errorMessage, startedOn, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startedOn, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(errorMessage, startedOn, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startedOn, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then

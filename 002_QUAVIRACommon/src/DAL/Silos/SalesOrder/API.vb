@@ -35,7 +35,7 @@ Public Class API
         ReturnItem.ProcName = "usp_GetSalesOrder"
         ReturnItem.RootName = "SalesOrder"
         ReturnItem.RootDisplayName = "SalesOrder"
-        Dim iDebug As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on every call, cache hits included.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -103,7 +103,7 @@ Public Class API
                         ReturnItem.MasterData = ListData
                         ' Only a successful fill reaches here, so failed loads are never cached.
                         CacheItemList.Add(ReturnItem)
-                        ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, Nothing, False)
+                        ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, Nothing, False)
 
                     Else
                         Throw New Exception(sc.ConnectionError)
@@ -111,9 +111,9 @@ Public Class API
                 Catch ex As SqlException
                     ' SQL and general exceptions go to different Finalise arguments; keep that
                     ' split when adding handlers.
-                    ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, ex, False)
+                    ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ReturnItem.Finalise(iDebug, StartTime, Nothing, ex, Nothing, False)
+                    ReturnItem.Finalise(webUserName, StartTime, Nothing, ex, Nothing, False)
                 Finally
                     If sc IsNot Nothing Then
                         sc.CloseConn()
@@ -145,7 +145,7 @@ Public Class API
     ''' </summary>
     Public Function Save(ClientID As Integer?, DefaultDiscPercent As Decimal?, DeliveryExcVAT As Decimal?, DeliveryLocationID As Integer?, DispatchLocationID As Integer?, InvoiceDueDate As Date?, SaleByUID As Integer?, SaleLocationID As Integer?, SalesOrderID As Integer?, SellingClientID As Integer?, StockTypeID As Integer?, WooCommerceID As Integer?, WooCommerceNo As Integer?, DeliveryIncVAT As Decimal?, ClientPORef As String, InvoiceAddressID As Integer?, OrderContactID As Integer?) As ProcResult
         Dim Parameters As New List(Of SqlParameter)
-        Dim iDebug As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             Parameters.Add(CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
@@ -195,14 +195,14 @@ Public Class API
                         Throw New Exception("No value was returned for SalesOrderID")
                     End If
                     ReturnItem.ReturnValue = sqlComm.Parameters("@SalesOrderID").Value
-                    ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, Nothing, False)
+                    ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(sc.ConnectionError)
                 End If
             Catch ex As SqlException
-                ReturnItem.Finalise(iDebug, StartTime, Nothing, Nothing, ex, False)
+                ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ReturnItem.Finalise(iDebug, StartTime, Nothing, ex, Nothing, False)
+                ReturnItem.Finalise(webUserName, StartTime, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether or not the save succeeded, before the connection is closed.
                 CacheExpiry.ExpireSaveRelatedCache()

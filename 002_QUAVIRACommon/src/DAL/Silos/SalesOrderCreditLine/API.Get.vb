@@ -22,7 +22,7 @@ Partial Public Class API
       .RootName = "SalesOrderCreditLine",
       .RootDisplayName = "SalesOrderCreditLine"
     }
-    Dim procCallLOG As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
 
@@ -114,13 +114,13 @@ Partial Public Class API
           ' Added only after the fill succeeds, so a failed call leaves nothing in the cache.
           Me.CacheItemList.Add(cacheItem)
 
-          cacheItem.Finalise(procCallLOG, proc_ms, Nothing, Nothing, Nothing, Nothing)
+          cacheItem.Finalise(webUserName, proc_ms, Nothing, Nothing, Nothing, Nothing)
 
         Catch ex_sql As SqlClient.SqlException
-          cacheItem.Finalise(procCallLOG, proc_ms, Nothing, Nothing, ex_sql, Nothing)
+          cacheItem.Finalise(webUserName, proc_ms, Nothing, Nothing, ex_sql, Nothing)
 
         Catch ex As Exception
-          cacheItem.Finalise(procCallLOG, proc_ms, Nothing, ex, Nothing, Nothing)
+          cacheItem.Finalise(webUserName, proc_ms, Nothing, ex, Nothing, Nothing)
 
         Finally
           If conn IsNot Nothing Then conn.CloseConn()

@@ -27,7 +27,7 @@ Partial Public Class API
         SalesOrderLineID As Integer?) As ProcResult
 
     Dim parameters As New List(Of SqlClient.SqlParameter)
-    Dim procCallLOG As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
 
@@ -82,13 +82,13 @@ Partial Public Class API
         If cmd.Parameters("@SalesOrderCreditLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderCreditLineID")
         procResult.ReturnValue = cmd.Parameters("@SalesOrderCreditLineID").Value
 
-        procResult.Finalise(procCallLOG, proc_ms, Nothing, Nothing, Nothing, Nothing)
+        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, Nothing, Nothing)
 
       Catch ex_sql As SqlClient.SqlException
-        procResult.Finalise(procCallLOG, proc_ms, Nothing, Nothing, ex_sql, Nothing)
+        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, ex_sql, Nothing)
 
       Catch ex As Exception
-        procResult.Finalise(procCallLOG, proc_ms, Nothing, ex, Nothing, Nothing)
+        procResult.Finalise(webUserName, proc_ms, Nothing, ex, Nothing, Nothing)
 
       Finally
         ' In Finally, so related cache is cleared whether or not the save succeeded.
@@ -118,7 +118,7 @@ Partial Public Class API
         SalesOrderCreditLineID As Integer?) As ProcResult
 
     Dim parameters As New List(Of SqlClient.SqlParameter)
-    Dim procCallLOG As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
 
@@ -153,13 +153,13 @@ Partial Public Class API
 
         cmd.ExecuteNonQuery()
 
-        procResult.Finalise(procCallLOG, proc_ms, Nothing, Nothing, Nothing, Nothing)
+        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, Nothing, Nothing)
 
       Catch ex_sql As SqlClient.SqlException
-        procResult.Finalise(procCallLOG, proc_ms, Nothing, Nothing, ex_sql, Nothing)
+        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, ex_sql, Nothing)
 
       Catch ex As Exception
-        procResult.Finalise(procCallLOG, proc_ms, Nothing, ex, Nothing, Nothing)
+        procResult.Finalise(webUserName, proc_ms, Nothing, ex, Nothing, Nothing)
 
       Finally
         ' Cleared even when the delete fails, so later reads go to the database.

@@ -24,7 +24,7 @@ Public Class API
 		res.ProcName = "usp_GetSalesOrderCreditLine_GridLIst"
 		res.RootName = "SalesOrderCreditLine_GridLIst"
 		res.RootDisplayName = "SalesOrderCreditLine_GridLIst"
-		Dim info As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
@@ -90,11 +90,11 @@ Public Class API
 					res.MasterData = dbDataTbl
 					' Only a completed fill reaches this line, so a failed query is never cached.
 					CacheItemList.Add(res)
-					res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+					res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+					res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+					res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
 				Finally
 					dbConnection?.CloseConn()
 					dbConnection.Dispose()

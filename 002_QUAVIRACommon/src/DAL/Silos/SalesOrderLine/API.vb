@@ -23,7 +23,7 @@ Public Class API
 		res.ProcName = "usp_GetSalesOrderLine"
 		res.RootName = "SalesOrderLine"
 		res.RootDisplayName = "SalesOrderLine"
-		Dim info As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
@@ -91,11 +91,11 @@ Public Class API
 
 					res.MasterData = dbDataTbl
 					CacheItemList.Add(res)
-					res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+					res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+					res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+					res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
 				Finally
 					dbConnection?.CloseConn()
 					dbConnection.Dispose()
@@ -117,7 +117,7 @@ Public Class API
 
 	Public Function Delete(ByVal SalesOrderLineID As Integer?) As Framework.ProcResult
 		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim info As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
@@ -140,11 +140,11 @@ Public Class API
 				dbCmd.Parameters.AddRange(params.ToArray)
 				dbCmd.ExecuteNonQuery()
 
-				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+				res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
 			Finally
 				' Runs in Finally, so the related caches are expired whether the delete succeeds
 				' or fails.

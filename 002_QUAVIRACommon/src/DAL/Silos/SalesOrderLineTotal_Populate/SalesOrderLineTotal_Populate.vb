@@ -21,7 +21,7 @@ Public Class API
 
 	Public Function Execute() As Framework.ProcResult
 		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim info As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
@@ -51,11 +51,11 @@ Public Class API
 
 				dbCmd.ExecuteNonQuery()
 
-				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(info, startProcedureRuntime, Nothing, Nothing, ex, False)
+				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(info, startProcedureRuntime, Nothing, ex, Nothing, False)
+				res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
 			Finally
 				' Set in Finally so that messages received before a failure are still returned.
 				res.Information = _infoMessage

@@ -43,7 +43,7 @@ Public Class API
 
 		Dim cmd As SqlClient.SqlCommand
 		Dim List As New List(Of SqlClient.SqlParameter)
-		Dim sp_Exec_Call As String = Nothing
+		Dim webUserName As String = Nothing
 		' Set before any work, so it is refreshed even when the save fails.
 		rennonor.LastActivityDateTime = Date.Now
 
@@ -103,14 +103,14 @@ Public Class API
 				If cmd.Parameters("@" & "SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for " & "SalesOrderLineID")
 				pResult.ReturnValue = cmd.Parameters("@" & "SalesOrderLineID").Value
 
-				pResult.Finalise(sp_Exec_Call, Timer_Start)
+				pResult.Finalise(webUserName, Timer_Start)
 
 			Catch DBex As SqlClient.SqlException
 				' SqlException must be caught before Exception, and it goes to a different
 				' Finalise argument so the result can tell database errors apart from the rest.
-				pResult.Finalise(sp_Exec_Call, Timer_Start, Nothing, Nothing, DBex)
+				pResult.Finalise(webUserName, Timer_Start, Nothing, Nothing, DBex)
 			Catch ex As Exception
-				pResult.Finalise(sp_Exec_Call, Timer_Start, Nothing, ex)
+				pResult.Finalise(webUserName, Timer_Start, Nothing, ex)
 			Finally
 				' Runs in Finally, so caches are cleared after every attempt, even one that failed
 				' or never reached the database.

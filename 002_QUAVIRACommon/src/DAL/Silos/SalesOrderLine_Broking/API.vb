@@ -29,7 +29,7 @@ Public Class API
 
     Public Function Save(BatchSize As Integer?, BrokingItemPrice As Decimal?, ItemPrice As Decimal?, ItemQty As Decimal?, Notes As String, ProductID As Integer?, SalesOrderID As Integer?, SalesOrderLineID As Integer?) As ProcResult
 		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim cacheKey As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
 			params.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
@@ -64,13 +64,13 @@ Public Class API
 					End If
 
 					procRes.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, Nothing, False)
+					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
 					' Errors are recorded in the result rather than rethrown, so callers must
 					' check the returned ProcResult.
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, SqlEx, False)
+					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(cacheKey, debugTicks, Nothing, ex, Nothing, False)
+					procRes.Finalise(webUserName, debugTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs in Finally, so the related caches are cleared after a failed save as
 					' well as a successful one.

@@ -30,7 +30,7 @@ Public Class API
 
     Public Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
 		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim cacheKey As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
 			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
@@ -60,11 +60,11 @@ Public Class API
 
 					cmd.ExecuteNonQuery()
 
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, Nothing, False)
+					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
-					procRes.Finalise(cacheKey, debugTicks, Nothing, Nothing, SqlEx, False)
+					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(cacheKey, debugTicks, Nothing, ex, Nothing, False)
+					procRes.Finalise(webUserName, debugTicks, Nothing, ex, Nothing, False)
 				Finally
 					procRes.Information = _infoMessage
 					' Detached only when a connection was assigned.

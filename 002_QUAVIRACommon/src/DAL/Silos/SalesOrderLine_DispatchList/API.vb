@@ -41,7 +41,7 @@ Public Class API
 		cacheitem.ProcName = "usp_GetSalesOrderLine_DispatchList"
 		cacheitem.RootName = "SalesOrderLine_DispatchList"
 		cacheitem.RootDisplayName = "SalesOrderLine_DispatchList"
-		Dim ErrMsg As String = Nothing
+		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
@@ -115,12 +115,12 @@ Public Class API
 					CacheItemList.Add(cacheitem)
 
 					' Log query...
-					cacheitem.Finalise(ErrMsg, startTicks)
+					cacheitem.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					cacheitem.Finalise(ErrMsg, startTicks, , , ex)
+					cacheitem.Finalise(webUserName, startTicks, , , ex)
 				Catch ex As Exception
-					cacheitem.Finalise(ErrMsg, startTicks, , ex)
+					cacheitem.Finalise(webUserName, startTicks, , ex)
 				Finally
 					' Close connection...
 					If DataConn IsNot Nothing Then DataConn.CloseConn()

@@ -30,7 +30,7 @@ Public Class API
 	''' </summary>
 	Public Function Save(ByVal BatchSize As Integer?, ByVal ItemListPrice As Decimal?, ByVal ItemPrice As Decimal?, ByVal ItemQty As Decimal?, ByVal Notes As String,
 	ByVal ProductID As Integer?, ByVal SalesOrderID As Integer?, ByVal SalesOrderLineID As Integer?, ByVal RequestedQty As Decimal?, ByVal WooCommerceID As Integer?, ByVal DispatchRotationNo As String, ByVal RelatedPurchaseOrderLineID As Integer?) As ProcResult
-		Dim ErrMsg As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim params As New List(Of SqlParameter)
 
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -77,12 +77,12 @@ Public Class API
 				If cmd.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
 				savepacket.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
 
-				savepacket.Finalise(ErrMsg, startTicks)
+				savepacket.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlException
-				savepacket.Finalise(ErrMsg, startTicks, , , ex)
+				savepacket.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				savepacket.Finalise(ErrMsg, startTicks, , ex)
+				savepacket.Finalise(webUserName, startTicks, , ex)
 			Finally
 				' Expire cache...
 				CacheExpiry.ExpireSaveRelatedCache()

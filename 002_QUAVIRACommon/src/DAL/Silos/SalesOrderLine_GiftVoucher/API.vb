@@ -29,7 +29,7 @@ Public Class API
   ''' </summary>
   Public Function Save(ItemPrice As System.Nullable(Of Decimal), Notes As String, SalesOrderID As System.Nullable(Of Int32), SalesOrderLineID As System.Nullable(Of Int32), WooCommerceVoucherNo As String) As Framework.ProcResult
     Dim Params As New List(Of SqlClient.SqlParameter)
-    Dim TranName As String = Nothing
+    Dim webUserName As String = Nothing
 
     ' Stamped before the call, so a failed save still counts as activity.
     RENNONOR.LastActivityDateTime = DateTime.Now
@@ -54,11 +54,11 @@ Public Class API
         ' general catch.
         If Command.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
         ProcResult.ReturnValue = CType(Command.Parameters("@SalesOrderLineID").Value, System.Nullable(Of Int32))
-        Call ProcResult.Finalise(TranName, DALTrace_StartTime, Nothing, Nothing, Nothing, False)
+        Call ProcResult.Finalise(webUserName, DALTrace_StartTime, Nothing, Nothing, Nothing, False)
       Catch DBEx As SqlClient.SqlException
-        Call ProcResult.Finalise(TranName, DALTrace_StartTime, Nothing, Nothing, DBEx, False)
+        Call ProcResult.Finalise(webUserName, DALTrace_StartTime, Nothing, Nothing, DBEx, False)
       Catch ex As Exception
-        Call ProcResult.Finalise(TranName, DALTrace_StartTime, Nothing, ex, Nothing, False)
+        Call ProcResult.Finalise(webUserName, DALTrace_StartTime, Nothing, ex, Nothing, False)
       Finally
         ' In Finally, so the caches are cleared even when the save fails.
         Call CacheExpiry.ExpireSaveRelatedCache()

@@ -24,7 +24,7 @@ Public Class API
         result.RootName = "SalesOrderLine_GridList"
         result.RootDisplayName = "SalesOrderLine_GridList"
 
-        Dim LastChangedRowVersion As String = Nothing
+        Dim webUserName As String = Nothing
 
             ' Set on every call, whether the result comes from the cache or the database.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -103,14 +103,14 @@ Public Class API
                             result.MasterData = dt
                             ' Only a successful fill is added, so failed loads are never cached.
                             CacheItemList.Add(result)
-                            result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, StartDateTime, Nothing, Nothing, Nothing, False)
                         End If
                     Catch ex As SqlClient.SqlException
                         ' Nothing is rethrown here. Callers must check Success on the returned
                         ' item.
-                        result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, StartDateTime, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(LastChangedRowVersion, StartDateTime, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, StartDateTime, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

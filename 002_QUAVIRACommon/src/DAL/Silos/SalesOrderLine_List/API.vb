@@ -55,7 +55,7 @@ Public Class API
         cacheItem.ProcName = "usp_GetSalesOrderLine_List"
         cacheItem.RootName = "SalesOrderLine_List"
         cacheItem.RootDisplayName = "SalesOrderLine_List"
-        Dim errorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on every call, whether the result comes from the cache or from the database.
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -194,14 +194,14 @@ Public Class API
                     'Add to cache sollection
                     Me.CacheItemList.Add(cacheItem)
 
-                    cacheItem.Finalise(errorMsg, processingStartTimer)
+                    cacheItem.Finalise(webUserName, processingStartTimer)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go to a different Finalise argument than other exceptions.
-                    cacheItem.Finalise(errorMsg, processingStartTimer, Nothing, Nothing, ex)
+                    cacheItem.Finalise(webUserName, processingStartTimer, Nothing, Nothing, ex)
 
                 Catch ex As Exception
-                    cacheItem.Finalise(errorMsg, processingStartTimer, Nothing, ex)
+                    cacheItem.Finalise(webUserName, processingStartTimer, Nothing, ex)
 
                 Finally
                     cn?.CloseConn()

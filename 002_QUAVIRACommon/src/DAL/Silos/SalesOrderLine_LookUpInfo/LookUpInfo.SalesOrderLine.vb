@@ -28,7 +28,7 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
       result.ProcName = "usp_GetSalesOrderLine_LookUpInfo"
       result.RootName = "SalesOrderLine_LookUpInfo"
       result.RootDisplayName = "SalesOrderLine_LookUpInfo"
-      Dim message As String = Nothing
+      Dim webUserName As String = Nothing
       ' Stamped on every call, cache hits included.
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -89,11 +89,11 @@ Namespace DAL.Silos.SalesOrderLine_LookUpInfo
             result.MasterData = table
             ' Only successful loads are cached, so a failed load is retried on the next call.
             CacheItemList.Add(result)
-            result.Finalise(message, startTicks, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(message, startTicks, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(message, startTicks, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then conn.CloseConn()
             conn.Dispose()

@@ -28,7 +28,7 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
       result.ProcName = "usp_GetSalesOrderLine_PendingList"
       result.RootName = "SalesOrderLine_PendingList"
       result.RootDisplayName = "SalesOrderLine_PendingList"
-      Dim message As String = Nothing
+      Dim webUserName As String = Nothing
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         For i As Integer = 1 To CacheItemList.Count
@@ -91,11 +91,11 @@ Namespace DAL.Silos.SalesOrderLine_PendingList
             result.MasterData = table
             ' Cached only on success; a failure is reloaded on the next call.
             CacheItemList.Add(result)
-            result.Finalise(message, startTicks, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(message, startTicks, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(message, startTicks, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then conn.CloseConn()
             conn.Dispose()

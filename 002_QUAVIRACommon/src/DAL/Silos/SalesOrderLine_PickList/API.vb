@@ -46,7 +46,7 @@ Public Class API
         ' ========================================================================
         ' get item from cache object - START
         ' ========================================================================
-        Dim errorText As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' check cache everytime a cached item is requested, remove any expired item(s)
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -124,12 +124,12 @@ Public Class API
                     ' add item to cache
                     Me.CacheItemList.Add(item)
 
-                    item.Finalise(errorText, processStartTicks)
+                    item.Finalise(webUserName, processStartTicks)
 
                 Catch exSQL As SqlClient.SqlException
-                    item.Finalise(errorText, processStartTicks, Nothing, Nothing, exSQL)
+                    item.Finalise(webUserName, processStartTicks, Nothing, Nothing, exSQL)
                 Catch ex As Exception
-                    item.Finalise(errorText, processStartTicks, Nothing, ex)
+                    item.Finalise(webUserName, processStartTicks, Nothing, ex)
                 Finally
                     If Not cn Is Nothing Then
                         cn.CloseConn()

@@ -123,7 +123,7 @@ Public Class API
 			.RootName = "SalesOrderLine_SalesAnalysis_EMailAddress",
 			.RootDisplayName = "SalesOrderLine_SalesAnalysis_EMailAddress"}
 
-		Dim _userName As String = Nothing
+		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
 			For i As Integer = 1 To CacheItemList.Count
@@ -359,13 +359,13 @@ Public Class API
 					' Added only after a successful Fill, so a failed query is never cached and
 					' the next call tries again.
 					CacheItemList.Add(_cacheItem)
-					_cacheItem.Finalise(_userName, _startTicks, Nothing, Nothing, Nothing, False)
+					_cacheItem.Finalise(webUserName, _startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
 					' SQL errors and other errors go in separate Finalise arguments, so callers
 					' can tell a database failure from a local one.
-					_cacheItem.Finalise(_userName, _startTicks, Nothing, Nothing, ex, False)
+					_cacheItem.Finalise(webUserName, _startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					_cacheItem.Finalise(_userName, _startTicks, Nothing, ex, Nothing, False)
+					_cacheItem.Finalise(webUserName, _startTicks, Nothing, ex, Nothing, False)
 				Finally
 					_conn?.CloseConn()
 					_conn.Dispose()

@@ -37,7 +37,7 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
                     .RootName = "SalesOrderLine_ShortQty",
                     .RootDisplayName = "SalesOrderLine_ShortQty"
                 }
-            Dim SQLCacheExists As String = Nothing
+            Dim webUserName As String = Nothing
             ' Updated on every call, including cache hits.
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -151,14 +151,14 @@ Namespace DAL.Silos.SalesOrderLine_ShortQty
 
                         'finalise
                         CacheItemList.Add(c)
-                        c.Finalise(SQLCacheExists, startTicks, Nothing, Nothing, Nothing, False)
+                        c.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlClient.SqlException
                         ' SQL errors go to their own Finalise argument, separate from other
                         ' exceptions.
-                        c.Finalise(SQLCacheExists, startTicks, Nothing, Nothing, ex, False)
+                        c.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As System.Exception
-                        c.Finalise(SQLCacheExists, startTicks, Nothing, ex, Nothing, False)
+                        c.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If dbc IsNot Nothing Then dbc.CloseConn()
                         dbc.Dispose()

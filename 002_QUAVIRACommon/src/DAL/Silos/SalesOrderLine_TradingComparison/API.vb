@@ -98,7 +98,7 @@ Public Class API
         Item.ProcName = "usp_GetSalesOrderLine_TradingComparison"
         Item.RootName = "SalesOrderLine_TradingComparison"
         Item.RootDisplayName = "SalesOrderLine_TradingComparison"
-        Dim ExceptionMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on every call, cache hits included.
         RENNONOR.LastActivityDateTime = Date.Now
 
@@ -275,14 +275,14 @@ Public Class API
                     ' Save the cache item
                     CacheItemList.Add(Item)
 
-                    Item.Finalise(ExceptionMsg, startTicks, Nothing, Nothing, Nothing, False)
+                    Item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' SQL errors go in the fifth argument and other errors in the fourth, keeping
                     ' the two kinds apart.
-                    Item.Finalise(ExceptionMsg, startTicks, Nothing, Nothing, ex, False)
+                    Item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    Item.Finalise(ExceptionMsg, startTicks, Nothing, ex, Nothing, False)
+                    Item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

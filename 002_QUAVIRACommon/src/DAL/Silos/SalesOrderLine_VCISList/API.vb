@@ -28,7 +28,7 @@ Public Class API
         bm_OutputCacheItem.ProcName = "usp_GetSalesOrderLine_VCISList"
         bm_OutputCacheItem.RootName = "SalesOrderLine_VCISList"
         bm_OutputCacheItem.RootDisplayName = "SalesOrderLine_VCISList"
-        Dim ParentCacheItemID As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Clear expired cache items
@@ -106,11 +106,11 @@ Public Class API
                     ' Only a fill that got this far is cached. Failed fetches are finalised with
                     ' their exception and never added.
                     CacheItemList.Add(bm_OutputCacheItem)
-                    bm_OutputCacheItem.Finalise(ParentCacheItemID, StartTicks, Nothing, Nothing, Nothing, False)
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                 Catch sex As SqlClient.SqlException
-                    bm_OutputCacheItem.Finalise(ParentCacheItemID, StartTicks, Nothing, Nothing, sex, False)
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, sex, False)
                 Catch ex As Exception
-                    bm_OutputCacheItem.Finalise(ParentCacheItemID, StartTicks, Nothing, ex, Nothing, False)
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                 Finally
                     If bm_Connection IsNot Nothing Then
                         bm_Connection.CloseConn()

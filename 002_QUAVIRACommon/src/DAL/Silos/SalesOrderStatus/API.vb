@@ -24,7 +24,7 @@ Public Class API
         bm_OutputCacheItem.ProcName = "usp_GetSalesOrderStatus"
         bm_OutputCacheItem.RootName = "SalesOrderStatus"
         bm_OutputCacheItem.RootDisplayName = "SalesOrderStatus"
-        Dim ParentCacheItemID As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Clear expired cache items
@@ -87,11 +87,11 @@ Public Class API
                     End If
                     bm_OutputCacheItem.MasterData = bm_Data
                     CacheItemList.Add(bm_OutputCacheItem)
-                    bm_OutputCacheItem.Finalise(ParentCacheItemID, StartTicks, Nothing, Nothing, Nothing, False)
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, Nothing, False)
                 Catch sex As SqlClient.SqlException
-                    bm_OutputCacheItem.Finalise(ParentCacheItemID, StartTicks, Nothing, Nothing, sex, False)
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, Nothing, sex, False)
                 Catch ex As Exception
-                    bm_OutputCacheItem.Finalise(ParentCacheItemID, StartTicks, Nothing, ex, Nothing, False)
+                    bm_OutputCacheItem.Finalise(webUserName, StartTicks, Nothing, ex, Nothing, False)
                 Finally
                     If bm_Connection IsNot Nothing Then
                         bm_Connection.CloseConn()

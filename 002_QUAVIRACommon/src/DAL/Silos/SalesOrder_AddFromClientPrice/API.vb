@@ -47,7 +47,7 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
 
       Dim parameters As New List(Of SqlParameter)
 
-      Dim cacheItemId As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' This runs before any work, so the activity time moves even when the call later fails.
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -105,21 +105,21 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
             result.ReturnValue = DirectCast(command.Parameters("@SalesOrderID").Value, Integer?)
           End If
 
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 Nothing,
                                 Nothing,
                                 False)
         Catch sqlEx As SqlException
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 Nothing,
                                 sqlEx,
                                 False)
         Catch ex As Exception
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 ex,

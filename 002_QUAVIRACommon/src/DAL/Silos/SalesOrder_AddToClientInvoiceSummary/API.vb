@@ -45,7 +45,7 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
 
       Dim parameters As New List(Of SqlParameter)
 
-      Dim cacheItemId As String = Nothing
+      Dim webUserName As String = Nothing
 
       QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -86,21 +86,21 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
           command.ExecuteNonQuery()
 
           ' ReturnValue is never set on this path; success is recorded only through Finalise.
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 Nothing,
                                 Nothing,
                                 False)
         Catch sqlEx As SqlException
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 Nothing,
                                 sqlEx,
                                 False)
         Catch ex As Exception
-          result.Finalise(cacheItemId,
+          result.Finalise(webUserName,
                                 startTime,
                                 Nothing,
                                 ex,

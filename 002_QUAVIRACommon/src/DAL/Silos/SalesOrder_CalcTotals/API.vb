@@ -48,7 +48,7 @@ Public Class API
     Public Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
         'Initialise parameters based on proc_SalesOrder_CalcTotals
         Dim Parameters As New List(Of SqlParameter)
-        Dim InfoMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -100,15 +100,15 @@ Public Class API
 
                     .ExecuteNonQuery()
 
-                    result.Finalise(InfoMsg, procStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, procStartTicks, Nothing, Nothing, Nothing, False)
 
                 End With
             Catch ex As SqlException
                 ' Server errors go in a separate argument from other exceptions, so the result can
                 ' tell them apart.
-                result.Finalise(InfoMsg, procStartTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, procStartTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(InfoMsg, procStartTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, procStartTicks, Nothing, ex, Nothing, False)
             Finally
                 'Close info messages handler
                 result.Information = _infoMessage

@@ -43,7 +43,7 @@ Public Class API
     ) As ProcResult
 
         Dim inputParamList As New List(Of SqlClient.SqlParameter)
-        Dim paramAtty As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -91,15 +91,15 @@ Public Class API
                 ' collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                proc.Finalise(paramAtty, started)
+                proc.Finalise(webUserName, started)
 
             Catch ex As SqlClient.SqlException
 
-                proc.Finalise(paramAtty, started, sqlException:=ex)
+                proc.Finalise(webUserName, started, sqlException:=ex)
 
             Catch ex As Exception
 
-                proc.Finalise(paramAtty, started, exception:=ex)
+                proc.Finalise(webUserName, started, exception:=ex)
 
             Finally
                 ' Set in Finally so messages gathered before a failure are still returned.

@@ -39,7 +39,7 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
             Optional SalesOrderID As Integer? = Nothing) As ProcResult
 
             Dim plParams As New List(Of SqlParameter)
-            Dim SPRC As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Stamped before the call, so activity is recorded even when the call fails.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -84,12 +84,12 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
 
                     oSQLComm.ExecuteNonQuery()
 
-                    PR.Finalise(SPRC, ms, Nothing, Nothing, Nothing, False)
+                    PR.Finalise(webUserName, ms, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    PR.Finalise(SPRC, ms, Nothing, Nothing, ex, False)
+                    PR.Finalise(webUserName, ms, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    PR.Finalise(SPRC, ms, Nothing, ex, Nothing, False)
+                    PR.Finalise(webUserName, ms, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so server messages come back on failure as well as on
                     ' success.

@@ -40,7 +40,7 @@ Public Class API
     currentCacheItem.RootName = "SalesOrder_ClientInvoiceSummaryList"
     currentCacheItem.RootDisplayName = "SalesOrder_ClientInvoiceSummaryList"
 
-    Dim strSQLAdditionalInfo As String = Nothing
+    Dim webUserName As String = Nothing
 
     QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
     Try
@@ -133,13 +133,13 @@ Public Class API
 
           ' Only a successful fill reaches the cache; a failure never does.
           CacheItemList.Add(currentCacheItem)
-          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, Nothing, Nothing, False)
+          currentCacheItem.Finalise(webUserName, ProcStartDateTime, Nothing, Nothing, Nothing, False)
 
         Catch odbcEx As SqlException
-          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, Nothing, odbcEx, False)
+          currentCacheItem.Finalise(webUserName, ProcStartDateTime, Nothing, Nothing, odbcEx, False)
 
         Catch ex As Exception
-          currentCacheItem.Finalise(strSQLAdditionalInfo, ProcStartDateTime, Nothing, ex, Nothing, False)
+          currentCacheItem.Finalise(webUserName, ProcStartDateTime, Nothing, ex, Nothing, False)
 
         Finally
           ' Runs on every path, so the connection is closed even when the fill fails.

@@ -32,7 +32,7 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
 
     Function [Get](Optional ClientInvoiceSummaryID As Integer? = Nothing) As QUAVIRA.Common.DAL.Silos.SalesOrder_ClientInvoiceSummaryReport.CacheItem
       Dim resultItem As New QUAVIRA.Common.DAL.Silos.SalesOrder_ClientInvoiceSummaryReport.CacheItem(ClientInvoiceSummaryID)
-      Dim err As String = Nothing
+      Dim webUserName As String = Nothing
       resultItem.ProcName = "usp_GetSalesOrder_ClientInvoiceSummaryReport"
       resultItem.RootName = "SalesOrder_ClientInvoiceSummaryReport"
       resultItem.RootDisplayName = "SalesOrder_ClientInvoiceSummaryReport"
@@ -109,11 +109,11 @@ Namespace DAL.Silos.SalesOrder_ClientInvoiceSummaryReport
             ' An exception in OpenConn or Fill jumps past this line, so failed loads are not added
             ' to the cache.
             CacheItemList.Add(resultItem)
-            resultItem.Finalise(err, startTicks, Nothing, Nothing, Nothing, False)
+            resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlException
-            resultItem.Finalise(err, startTicks, Nothing, Nothing, ex, False)
+            resultItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As System.Exception
-            resultItem.Finalise(err, startTicks, Nothing, ex, Nothing, False)
+            resultItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If dal IsNot Nothing Then
               dal.CloseConn()

@@ -30,7 +30,7 @@ Namespace DAL.Silos.SalesOrder_Confirm
     Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
       Dim result As ProcResult
       Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
-      Dim err As String = Nothing
+      Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
         sqlParams.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
@@ -64,11 +64,11 @@ Namespace DAL.Silos.SalesOrder_Confirm
           AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           sqlCmd.ExecuteNonQuery()
 
-          result.Finalise(err, startTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch ex As SqlException
-          result.Finalise(err, startTicks, Nothing, Nothing, ex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As System.Exception
-          result.Finalise(err, startTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' This is set in Finally so that messages printed before a failure still reach the
           ' caller.

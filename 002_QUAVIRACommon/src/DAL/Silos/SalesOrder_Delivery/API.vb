@@ -48,7 +48,7 @@ Public Class API
 	) As ProcResult
 		Dim pr As ProcResult
 		Dim params As New List(Of SqlClient.SqlParameter)
-		Dim callingProcName As String = Nothing
+		Dim webUserName As String = Nothing
 		' Set before any work is done, so a failed save still counts as activity.
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -91,11 +91,11 @@ Public Class API
 					If comm.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
 					pr.ReturnValue = CType(comm.Parameters("@SalesOrderID").Value, Integer?)
 
-					pr.Finalise(callingProcName, sw, Nothing, Nothing, Nothing, False)
+					pr.Finalise(webUserName, sw, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As SqlClient.SqlException
-					pr.Finalise(callingProcName, sw, Nothing, Nothing, sqlEx, False)
+					pr.Finalise(webUserName, sw, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					pr.Finalise(callingProcName, sw, Nothing, ex, Nothing, False)
+					pr.Finalise(webUserName, sw, Nothing, ex, Nothing, False)
 				Finally
 					' Runs on success and failure alike, even when the connection never opened, so
 					' the caches are cleared after every attempt.

@@ -41,7 +41,7 @@ Public Class API
         'Updates the base table SalesOrder_DeliveryAddress
 
         Dim SP As New List(Of SqlClient.SqlParameter)
-        Dim jText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
@@ -91,12 +91,12 @@ Public Class API
                 If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
                 procResult.ReturnValue = cmd.Parameters("@SalesOrderID").Value
 
-                procResult.Finalise(jText, startTicks)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch ex1 As SqlClient.SqlException
-                procResult.Finalise(jText, startTicks, , , ex1)
+                procResult.Finalise(webUserName, startTicks, , , ex1)
             Catch ex As Exception
-                procResult.Finalise(jText, startTicks, , ex)
+                procResult.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' The related cache is expired even when the save failed.
                 CacheExpiry.ExpireSaveRelatedCache()

@@ -62,7 +62,7 @@ Namespace DAL.Silos.SalesOrder_DispatchList
       item.RootName = "SalesOrder_DispatchList"
       item.RootDisplayName = "SalesOrder_DispatchList"
 
-      Dim sqlCommandText As String = Nothing
+      Dim webUserName As String = Nothing
       LastActivityDateTime = Date.Now
       Try
         'Remove expired cache
@@ -182,14 +182,14 @@ Namespace DAL.Silos.SalesOrder_DispatchList
             item.MasterData = resultTable
             ' Only a load that got this far is cached; a failed query never enters CacheItemList.
             CacheItemList.Add(item)
-            item.Finalise(sqlCommandText, queryStartTick, Nothing, Nothing, Nothing, False)
+            item.Finalise(webUserName, queryStartTick, Nothing, Nothing, Nothing, False)
 
           Catch exc As SqlClient.SqlException
             ' Errors are not rethrown. Finalise records them on the item, and the caller checks
             ' Success.
-            item.Finalise(sqlCommandText, queryStartTick, Nothing, Nothing, exc, False)
+            item.Finalise(webUserName, queryStartTick, Nothing, Nothing, exc, False)
           Catch exc As Exception
-            item.Finalise(sqlCommandText, queryStartTick, Nothing, exc, Nothing, False)
+            item.Finalise(webUserName, queryStartTick, Nothing, exc, Nothing, False)
           Finally
             If sqlServerConnection IsNot Nothing Then
               sqlServerConnection.CloseConn()

@@ -44,7 +44,7 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             .RootName = "SalesOrder_Editor",
             .RootDisplayName = "SalesOrder_Editor"
         }
-    Dim ErrorMessage As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
         'loop through the cache items and remove expired items from the BlockingCollection
@@ -106,11 +106,11 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
                 cacheItem.MasterData = Dt
                 ' Added only after a successful fill, so a failed query never enters the cache.
                 CacheItemList.Add(cacheItem)
-                cacheItem.Finalise(ErrorMessage, DateTimeQueryStart, Nothing, Nothing, Nothing, False)
+                cacheItem.Finalise(webUserName, DateTimeQueryStart, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
-                cacheItem.Finalise(ErrorMessage, DateTimeQueryStart, Nothing, Nothing, ex, False)
+                cacheItem.Finalise(webUserName, DateTimeQueryStart, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                cacheItem.Finalise(ErrorMessage, DateTimeQueryStart, Nothing, ex, Nothing, False)
+                cacheItem.Finalise(webUserName, DateTimeQueryStart, Nothing, ex, Nothing, False)
             Finally
                 Cn?.CloseConn() : Cn?.Dispose()
                 Da?.Dispose()

@@ -38,7 +38,7 @@ Public Class API
 
 
         Dim cmd As SqlCommand = Nothing
-        Dim connClosing As String = Nothing
+        Dim webUserName As String = Nothing
         Dim oParms = New List(Of SqlParameter)
         Dim procName As String = Nothing
         Dim rtn As New ProcResult
@@ -93,14 +93,14 @@ Public Class API
                     rtn.ReturnValue = cmd.Parameters("@SalesOrderID").Value
                 End If
 
-                rtn.Finalise(connClosing, _startTimeTicks, Nothing, Nothing, Nothing, False)
+                rtn.Finalise(webUserName, _startTimeTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As System.Data.SqlClient.SqlException
                 ' SQL errors go in a different Finalise argument from other exceptions, so the two
                 ' kinds can be told apart in the result.
-                rtn.Finalise(connClosing, _startTimeTicks, Nothing, Nothing, ex, False)
+                rtn.Finalise(webUserName, _startTimeTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                rtn.Finalise(connClosing, _startTimeTicks, Nothing, ex, Nothing, False)
+                rtn.Finalise(webUserName, _startTimeTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on failure too, so the related caches are emptied even when nothing was
                 ' saved.

@@ -26,7 +26,7 @@ Public Function [Get](
 	DALCache.ProcName = "usp_GetSalesOrder_InvoiceReport"
 	DALCache.RootName = "SalesOrder_InvoiceReport"
 	DALCache.RootDisplayName = "SalesOrder_InvoiceReport"
-	Dim errorMessage As String = Nothing
+	Dim webUserName As String = Nothing
 	RENNONOR.LastActivityDateTime = System.DateTime.Now
 	Try
 		For i As Integer = 1 To CacheItemList.Count
@@ -79,11 +79,11 @@ Public Function [Get](
 					DALCache.MasterData = DT
 					' Only successful fills are cached.
 					CacheItemList.Add(DALCache)
-					DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, Nothing, False)
+					DALCache.Finalise(webUserName, DALCallStart, Nothing, Nothing, Nothing, False)
 			Catch sqlEx As SqlException
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, sqlEx, False)
+				DALCache.Finalise(webUserName, DALCallStart, Nothing, Nothing, sqlEx, False)
 			Catch ex As Exception
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, ex, Nothing, False)
+				DALCache.Finalise(webUserName, DALCallStart, Nothing, ex, Nothing, False)
 			Finally
 				If DBCon IsNot Nothing Then DBCon.CloseConn()
 				DBCon.Dispose()

@@ -47,7 +47,7 @@ Public Function [Get](
 	DALCache.ProcName = "usp_GetSalesOrder_List"
 	DALCache.RootName = "SalesOrder_List"
 	DALCache.RootDisplayName = "SalesOrder_List"
-	Dim errorMessage As String = Nothing
+	Dim webUserName As String = Nothing
 	RENNONOR.LastActivityDateTime = System.DateTime.Now
 	Try
 		For i As Integer = 1 To CacheItemList.Count
@@ -104,11 +104,11 @@ Public Function [Get](
 					' Only successful fills are cached, so a failed query is retried on the next
 					' call.
 					CacheItemList.Add(DALCache)
-					DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, Nothing, False)
+					DALCache.Finalise(webUserName, DALCallStart, Nothing, Nothing, Nothing, False)
 			Catch sqlEx As SqlException
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, Nothing, sqlEx, False)
+				DALCache.Finalise(webUserName, DALCallStart, Nothing, Nothing, sqlEx, False)
 			Catch ex As Exception
-				DALCache.Finalise(errorMessage, DALCallStart, Nothing, ex, Nothing, False)
+				DALCache.Finalise(webUserName, DALCallStart, Nothing, ex, Nothing, False)
 			Finally
 				If DBCon IsNot Nothing Then DBCon.CloseConn()
 				DBCon.Dispose()

@@ -100,7 +100,7 @@ Public Class API
         response.ProcName = "usp_GetSalesOrder_Report"
         response.RootName = "SalesOrder_Report"
         response.RootDisplayName = "SalesOrder_Report"
-        Dim SqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -176,14 +176,14 @@ Public Class API
                     response.MasterData = dataTable
                     'Add table to cache
                     CacheItemList.Add(response)
-                    response.Finalise(SqlError, startTicks)
+                    response.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must be caught before Exception. It goes into a different
                     ' Finalise argument than other errors, keeping them distinguishable.
-                    response.Finalise(SqlError, startTicks, , , ex)
+                    response.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    response.Finalise(SqlError, startTicks, , ex)
+                    response.Finalise(webUserName, startTicks, , ex)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()

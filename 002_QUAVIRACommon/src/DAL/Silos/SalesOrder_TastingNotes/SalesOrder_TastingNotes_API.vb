@@ -103,7 +103,7 @@ Public Class API
         response.ProcName = "usp_GetSalesOrder_TastingNotes"
         response.RootName = "SalesOrder_TastingNotes"
         response.RootDisplayName = "SalesOrder_TastingNotes"
-        Dim SqlError As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -176,14 +176,14 @@ Public Class API
                     response.MasterData = dataTable
                     'Add table to cache
                     CacheItemList.Add(response)
-                    response.Finalise(SqlError, startTicks)
+                    response.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' This Catch must precede the general one. SQL errors fill a separate Finalise
                     ' argument from other exceptions.
-                    response.Finalise(SqlError, startTicks, , , ex)
+                    response.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    response.Finalise(SqlError, startTicks, , ex)
+                    response.Finalise(webUserName, startTicks, , ex)
                 Finally
                     connection?.CloseConn()
                     connection.Dispose()

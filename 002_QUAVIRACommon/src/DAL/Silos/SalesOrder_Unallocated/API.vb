@@ -34,7 +34,7 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
     cacheItem.RootName = "SalesOrder_Unallocated"
     cacheItem.RootDisplayName = "SalesOrder_Unallocated"
 
-    Dim errorMsg As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -117,12 +117,12 @@ Public Function [Get](Optional ClientID As Integer? = Nothing) As CacheItem
             ' without being stored.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(errorMsg, startTicks)
+            cacheItem.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-            cacheItem.Finalise(errorMsg, startTicks, sqlException:=ex)
+            cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
         Catch ex As Exception
-            cacheItem.Finalise(errorMsg, startTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, startTicks, exception:=ex)
         Finally
             If conn IsNot Nothing Then
                 conn.CloseConn()

@@ -34,7 +34,7 @@ Public Function [Get]() As CacheItem
     cacheItem.RootName = "ServerEdition"
     cacheItem.RootDisplayName = "ServerEdition"
 
-    Dim errorMsg As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -104,12 +104,12 @@ Public Function [Get]() As CacheItem
             ' The item is stored before Finalise, and only when the fill succeeded.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(errorMsg, startTicks)
+            cacheItem.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-            cacheItem.Finalise(errorMsg, startTicks, sqlException:=ex)
+            cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
         Catch ex As Exception
-            cacheItem.Finalise(errorMsg, startTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, startTicks, exception:=ex)
         Finally
             If conn IsNot Nothing Then
                 conn.CloseConn()

@@ -52,7 +52,7 @@ Namespace DAL.Silos.StockTake
 				.RootDisplayName = "StockTake"
 			End With
 
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			' Stamped before the cache lookup, so a cache hit also counts as activity.
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
@@ -147,12 +147,12 @@ Namespace DAL.Silos.StockTake
 						CacheItemList.Add(ciStockTake)
 
 						'Finished - call finalise routine
-						ciStockTake.Finalise(errorMessage, procStartTicks)
+						ciStockTake.Finalise(webUserName, procStartTicks)
 
 					Catch sqlEx As SqlException
-						ciStockTake.Finalise(errorMessage, procStartTicks, Nothing, Nothing, sqlEx)
+						ciStockTake.Finalise(webUserName, procStartTicks, Nothing, Nothing, sqlEx)
 					Catch ex As Exception
-						ciStockTake.Finalise(errorMessage, procStartTicks, Nothing, ex)
+						ciStockTake.Finalise(webUserName, procStartTicks, Nothing, ex)
 					Finally
 						conn?.CloseConn
 						conn.Dispose
@@ -188,7 +188,7 @@ Namespace DAL.Silos.StockTake
 		 ) As ProcResult
 
 			Dim params As New List(Of SqlParameter)
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
@@ -234,11 +234,11 @@ Namespace DAL.Silos.StockTake
 					Else
 						procResult.ReturnValue = DirectCast(comm.Parameters("@StockTakeID").Value, Integer?)
 					End If
-					procResult.Finalise(errorMessage, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					' In Finally, so the caches are cleared whether the save succeeded or failed.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -258,7 +258,7 @@ Namespace DAL.Silos.StockTake
 		Public Function Delete(ByVal StockTakeID As Int32?) As ProcResult
 
 			Dim params As New List(Of SqlParameter)
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
@@ -293,11 +293,11 @@ Namespace DAL.Silos.StockTake
 					comm.Parameters.AddRange(params.ToArray)
 					comm.ExecuteNonQuery()
 
-					procResult.Finalise(errorMessage, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					' In Finally, so a failed delete also empties the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()

@@ -46,7 +46,7 @@ Namespace DAL.Silos.StockTake_Confirm
 
 			Dim params As New List(Of SqlParameter)
 
-			Dim errorMessage As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
@@ -88,11 +88,11 @@ Namespace DAL.Silos.StockTake_Confirm
 					'Now execute procedure
 					comm.ExecuteNonQuery()
 
-					procResult.Finalise(errorMessage, startTicks)
+					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
-					procResult.Finalise(errorMessage, startTicks, Nothing, Nothing, sqlEx)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
-					procResult.Finalise(errorMessage, startTicks, Nothing, ex)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					'this is the printed output we need to send to the io stream
 					procResult.Information = _infoMessage

@@ -46,7 +46,7 @@ Public Class API
       .RootName = "StockType"
       .RootDisplayName = "StockType"
     End With
-    Dim queryErrors As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = DateTime.Now ' used to record the start of a silo access, for tooling such as the API SVCS silo monitor screen etc
 
     Try
@@ -127,12 +127,12 @@ Public Class API
 
           ' finally, add the item to the cache
           CacheItemList.Add(item)
-          item.Finalise(queryErrors, queryStartDT, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, queryStartDT, Nothing, Nothing, Nothing, False)
 
         Catch ex1 As SqlClient.SqlException
-          item.Finalise(queryErrors, queryStartDT, Nothing, Nothing, ex1, False)
+          item.Finalise(webUserName, queryStartDT, Nothing, Nothing, ex1, False)
         Catch ex2 As Exception
-          item.Finalise(queryErrors, queryStartDT, Nothing, ex2, Nothing, False)
+          item.Finalise(webUserName, queryStartDT, Nothing, ex2, Nothing, False)
         Finally
           If conn IsNot Nothing Then
             conn.CloseConn()

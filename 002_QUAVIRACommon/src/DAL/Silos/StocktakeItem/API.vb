@@ -40,7 +40,7 @@ Namespace DAL.Silos.StocktakeItem
             iItemResult.RootDisplayName = "StocktakeItem"
 
             ' Flag this for the logging object
-            Dim myMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Updated on every call, whether or not the cache is hit.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -105,11 +105,11 @@ Namespace DAL.Silos.StocktakeItem
                         ' Reached only after the fill succeeds, so a failed fetch is never cached.
                         ' The item goes into the cache before Finalise runs.
                         CacheItemList.Add(iItemResult)
-                        iItemResult.Finalise(myMessage, New Long?(msecsBeforeCall))
+                        iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall))
                     Catch sqlEx As SqlClient.SqlException
-                        iItemResult.Finalise(myMessage, New Long?(msecsBeforeCall), , , sqlEx)
+                        iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
                     Catch ex As Exception
-                        iItemResult.Finalise(myMessage, New Long?(msecsBeforeCall), , ex)
+                        iItemResult.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
                     Finally
                         If dbConn IsNot Nothing Then
                             dbConn.CloseConn()
@@ -143,7 +143,7 @@ Namespace DAL.Silos.StocktakeItem
             Dim iParams As New List(Of SqlClient.SqlParameter)
             Dim iResult As Framework.ProcResult
             ' Flag this for the logging object
-            Dim myMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -179,11 +179,11 @@ Namespace DAL.Silos.StocktakeItem
                         Throw New Exception("No value was returned for " & "StockTakeItemID")
                     End If
                     iResult.ReturnValue = sqlcmd.Parameters("@StockTakeItemID").Value
-                    iResult.Finalise(myMessage, New Long?(msecsBeforeCall))
+                    iResult.Finalise(webUserName, New Long?(msecsBeforeCall))
                 Catch sqlEx As SqlClient.SqlException
-                    iResult.Finalise(myMessage, New Long?(msecsBeforeCall), , , sqlEx)
+                    iResult.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
                 Catch ex As Exception
-                    iResult.Finalise(myMessage, New Long?(msecsBeforeCall), , ex)
+                    iResult.Finalise(webUserName, New Long?(msecsBeforeCall), , ex)
                 Finally
                     ' We need to expire cache here if we reach this point.
                     CacheExpiry.ExpireSaveRelatedCache()

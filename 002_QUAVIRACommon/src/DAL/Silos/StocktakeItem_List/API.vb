@@ -64,7 +64,7 @@ Namespace DAL.Silos.StocktakeItem_List
                 .RootName = "StocktakeItem_List"
                 .RootDisplayName = "StocktakeItem_List"
             End With
-            Dim errorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set on every call, whether or not the cache answers it.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -185,16 +185,16 @@ Namespace DAL.Silos.StocktakeItem_List
                                 ' this line, so it is never cached.
                                 CacheItemList.Add(result)
 
-                                result.Finalise(errorMessage, startMs, Nothing, Nothing, Nothing, False)
+                                result.Finalise(webUserName, startMs, Nothing, Nothing, Nothing, False)
                             End If
 
                         Catch sqlEx As SqlException
                             ' Finalise takes the SqlException and a general Exception in separate
                             ' arguments.
-                            result.Finalise(errorMessage, startMs, Nothing, Nothing, sqlEx, False)
+                            result.Finalise(webUserName, startMs, Nothing, Nothing, sqlEx, False)
 
                         Catch ex As Exception
-                            result.Finalise(errorMessage, startMs, Nothing, ex, Nothing, False)
+                            result.Finalise(webUserName, startMs, Nothing, ex, Nothing, False)
 
                         Finally
                             ' Runs even when OpenConn returned False.

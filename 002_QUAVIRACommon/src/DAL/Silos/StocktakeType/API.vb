@@ -38,7 +38,7 @@ Public Class API
 		result.ProcName = "usp_GetStocktakeType"
 		result.RootName = "StocktakeType"
 		result.RootDisplayName = "StocktakeType"
-		Dim errorMessage As String = Nothing
+		Dim webUserName As String = Nothing
 
 		' Set before the cache lookup, so cache hits also count as activity.
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -93,11 +93,11 @@ Public Class API
 					' Reached only after a successful fill, so failed queries are never cached.
 					Me.CacheItemList.Add(result)
 
-					result.Finalise(errorMessage, queryStart, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As Data.SqlClient.SqlException
-					result.Finalise(errorMessage, queryStart, Nothing, Nothing, sqlEx, False)
+					result.Finalise(webUserName, queryStart, Nothing, Nothing, sqlEx, False)
 				Catch ex As System.Exception
-					result.Finalise(errorMessage, queryStart, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
 				Finally
 					If dalConnection IsNot Nothing Then dalConnection.CloseConn()
 					dalConnection.Dispose()

@@ -37,7 +37,7 @@ Public Class API
         cacheItemToLoad.RootName = "Supplier"
         cacheItemToLoad.RootDisplayName = "Supplier"
 
-        Dim transactionId As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -119,11 +119,11 @@ Public Class API
                     ' Only a successful fill reaches this point, so a failed load is never cached.
                     CacheItemList.Add(cacheItemToLoad)
 
-                    cacheItemToLoad.Finalise(transactionId, queryStartTime)
+                    cacheItemToLoad.Finalise(webUserName, queryStartTime)
                 Catch ex As SqlException
-                    cacheItemToLoad.Finalise(transactionId, queryStartTime, , , ex)
+                    cacheItemToLoad.Finalise(webUserName, queryStartTime, , , ex)
                 Catch ex As Exception
-                    cacheItemToLoad.Finalise(transactionId, queryStartTime, , ex)
+                    cacheItemToLoad.Finalise(webUserName, queryStartTime, , ex)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()
@@ -174,7 +174,7 @@ Public Class API
     AWRSCode As String) As Framework.ProcResult
 
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim transactionId As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -237,11 +237,11 @@ Public Class API
                     procResult.ReturnValue = CType(returnID, Nullable(Of Int32))
                 End If
 
-                procResult.Finalise(transactionId, queryStartTime)
+                procResult.Finalise(webUserName, queryStartTime)
             Catch ex As SqlException
-                procResult.Finalise(transactionId, queryStartTime, , , ex)
+                procResult.Finalise(webUserName, queryStartTime, , , ex)
             Catch ex As Exception
-                procResult.Finalise(transactionId, queryStartTime, , ex)
+                procResult.Finalise(webUserName, queryStartTime, , ex)
             Finally
                 ' Related cache is cleared in Finally, so it is cleared even when the save failed.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -264,7 +264,7 @@ Public Class API
 
     Public Function Delete(SupplierID As Int32?) As Framework.ProcResult
         Dim params As New List(Of SqlClient.SqlParameter)
-        Dim transactionId As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -300,11 +300,11 @@ Public Class API
                 sqlComm.Parameters.AddRange(params.ToArray())
                 sqlComm.ExecuteNonQuery()
 
-                procResult.Finalise(transactionId, queryStartTime)
+                procResult.Finalise(webUserName, queryStartTime)
             Catch ex As SqlException
-                procResult.Finalise(transactionId, queryStartTime, , , ex)
+                procResult.Finalise(webUserName, queryStartTime, , , ex)
             Catch ex As Exception
-                procResult.Finalise(transactionId, queryStartTime, , ex)
+                procResult.Finalise(webUserName, queryStartTime, , ex)
             Finally
                 ' Related cache is cleared in Finally, so it is cleared even when the delete
                 ' failed.

@@ -40,7 +40,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 			ci.ProcName = "usp_GetSupplierInvoiceReconciliation"
 			ci.RootName = "SupplierInvoiceReconciliation"
 			ci.RootDisplayName = "SupplierInvoiceReconciliation"
-			Dim errorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -118,11 +118,11 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						ci.MasterData = dt
 						' Only a filled table is cached, so a failed fetch never enters the list.
 						Me.CacheItemList.Add(ci)
-						ci.Finalise(errorMsg, connectionStarted)
+						ci.Finalise(webUserName, connectionStarted)
 					Catch ex As SqlException
-						ci.Finalise(errorMsg, connectionStarted, sqlException:=ex)
+						ci.Finalise(webUserName, connectionStarted, sqlException:=ex)
 					Catch ex As Exception
-						ci.Finalise(errorMsg, connectionStarted, exception:=ex)
+						ci.Finalise(webUserName, connectionStarted, exception:=ex)
 					Finally
 						If Not conn Is Nothing Then conn.CloseConn()
 						conn.Dispose()
@@ -155,7 +155,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 		Public Function Save(InvoiceID As Nullable(Of Integer), PurchaseOrderID As Nullable(Of Integer)) As QUAVIRA.Common.DAL.Framework.ProcResult
 
 			Dim parameters As List(Of System.Data.SqlClient.SqlParameter) = New List(Of System.Data.SqlClient.SqlParameter)
-			Dim errorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -180,12 +180,12 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					cmd.ExecuteNonQuery()
 					If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderID")
 					pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
-					pr.Finalise(errorMsg, connectionStarted)
+					pr.Finalise(webUserName, connectionStarted)
 
 				Catch ex As SqlException
-					pr.Finalise(errorMsg, connectionStarted, , sqlException:=ex)
+					pr.Finalise(webUserName, connectionStarted, , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(errorMsg, connectionStarted, exception:=ex)
+					pr.Finalise(webUserName, connectionStarted, exception:=ex)
 				Finally
 					' Runs in Finally, so the caches are cleared even when the save fails.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -209,7 +209,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 		Public Function Delete(InvoiceID As Nullable(Of Integer), PurchaseOrderID As Nullable(Of Integer)) As QUAVIRA.Common.DAL.Framework.ProcResult
 
 			Dim parameters As List(Of System.Data.SqlClient.SqlParameter) = New List(Of System.Data.SqlClient.SqlParameter)
-			Dim errorMsg As String = Nothing
+			Dim webUserName As String = Nothing
 
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -232,12 +232,12 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
-					pr.Finalise(errorMsg, connectionStarted)
+					pr.Finalise(webUserName, connectionStarted)
 
 				Catch ex As SqlException
-					pr.Finalise(errorMsg, connectionStarted, , , sqlException:=ex)
+					pr.Finalise(webUserName, connectionStarted, , , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(errorMsg, connectionStarted, , exception:=ex)
+					pr.Finalise(webUserName, connectionStarted, , exception:=ex)
 				Finally
 					' Runs in Finally, so a failed delete also clears the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()

@@ -33,7 +33,7 @@ Public Class API
     ci.ProcName = "usp_GetSupplierInvoice_Balance"
     ci.RootName = "SupplierInvoice_Balance"
     ci.RootDisplayName = "SupplierInvoice_Balance"
-    Dim strMessage As String = Nothing
+    Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
 
     Try
@@ -101,11 +101,11 @@ Public Class API
             ci.MasterData = dt
             ' Only a fill that completes without an exception reaches the cache.
             CacheItemList.Add(ci)
-            ci.Finalise(strMessage, startTicks, Nothing, Nothing, Nothing, False)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEx As SqlException
-            ci.Finalise(strMessage, startTicks, Nothing, Nothing, sqlEx, False)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            ci.Finalise(strMessage, startTicks, Nothing, ex, Nothing, False)
+            ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           End Try
         Finally
           If conn IsNot Nothing Then conn.CloseConn()

@@ -47,7 +47,7 @@ Public Class API
     ret.RootName = "SupplierInvoice_Unallocated"
     ret.RootDisplayName = "SupplierInvoice_Unallocated"
 
-    Dim spName As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
@@ -132,16 +132,16 @@ Public Class API
             Me.CacheItemList.Add(ret)
 
             'Debug: code executed to populate cache
-            ret.Finalise(spName, tickStart)
+            ret.Finalise(webUserName, tickStart)
           End If
 
         Catch ex As SqlClient.SqlException
           ' The exception is stored through Finalise, and the failed item is never cached.
-          ret.Finalise(spName, tickStart, sqlException:=ex)
+          ret.Finalise(webUserName, tickStart, sqlException:=ex)
 
         Catch ex As Exception
           'Unhandled exception
-          ret.Finalise(spName, tickStart, exception:=ex)
+          ret.Finalise(webUserName, tickStart, exception:=ex)
 
         Finally
           If cnt IsNot Nothing Then

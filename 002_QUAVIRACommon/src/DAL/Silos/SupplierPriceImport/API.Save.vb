@@ -13,7 +13,7 @@ Partial Public Class API
     ''' </summary>
     Public Function Save(ByVal BatchPrice As Decimal?, ByVal IsValid As Boolean, ByVal SupplierPriceID As Integer?, ByVal ErrorMessage As String, ByVal RowNo As Integer?) As ProcResult
     Dim Parameters As New List(Of SqlParameter)
-        Dim spName As String = Nothing
+        Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -52,15 +52,15 @@ Partial Public Class API
             ret.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
           End If
 
-                    ret.Finalise(spName, tickStart)
+                    ret.Finalise(webUserName, tickStart)
                 End If
 
             Catch ex As SqlClient.SqlException
-                ret.Finalise(spName, tickStart, sqlException:=ex)
+                ret.Finalise(webUserName, tickStart, sqlException:=ex)
 
             Catch ex As Exception
                 'Unhandled exception
-                ret.Finalise(spName, tickStart, exception:=ex)
+                ret.Finalise(webUserName, tickStart, exception:=ex)
 
             Finally
                 'Expire related caches

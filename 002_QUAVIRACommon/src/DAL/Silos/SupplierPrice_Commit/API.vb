@@ -32,7 +32,7 @@ Namespace DAL.Silos.SupplierPrice_Commit
         Public Function Execute() As ProcResult
 
             Dim procParameters As New List(Of SqlParameter)
-            Dim cacheError As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set before the Try, so activity is recorded even when the run fails.
             RENNONOR.LastActivityDateTime = Date.Now
@@ -62,14 +62,14 @@ Namespace DAL.Silos.SupplierPrice_Commit
 
                     cmd.ExecuteNonQuery()
 
-                    procResult.Finalise(cacheError, startTicks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' This Catch must stay ahead of the general one. SQL errors go to Finalise's
                     ' fifth argument, and other errors go to its fourth.
-                    procResult.Finalise(cacheError, startTicks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(cacheError, startTicks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     procResult.Information = _infoMessage
                     ' cmd.Connection is Nothing when OpenConn failed. Removing the handler stops

@@ -38,7 +38,7 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
         .RootName = "SupplierPrice_InvalidImport",
         .RootDisplayName = "SupplierPrice_InvalidImport"
       }
-      Dim userName As String = Nothing
+      Dim webUserName As String = Nothing
       Dim dataLayer As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
       Dim sqlDataAdapater As SqlDataAdapter
@@ -94,11 +94,11 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
             ' Only a fully loaded table is cached; a failed load is reported through Finalise and
             ' never stored.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, Nothing, False)
+            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, Nothing, False)
           Catch sqlEx As System.Data.SqlClient.SqlException
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, sqlEx, False)
+            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, ex, Nothing, False)
+            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, ex, Nothing, False)
           Finally
             dataLayer?.CloseConn()
             dataLayer.Dispose()

@@ -44,7 +44,7 @@ Namespace DAL.Silos.SupplierPrice_List
         .RootName = "SupplierPrice_List",
         .RootDisplayName = "SupplierPrice_List"
       }
-      Dim userName As String = Nothing
+      Dim webUserName As String = Nothing
       Dim dataLayer As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
       Dim sqlDataAdapater As SqlDataAdapter
@@ -137,11 +137,11 @@ Namespace DAL.Silos.SupplierPrice_List
             cacheItem.MasterData = dt
             ' Only a successful load is cached; failures go through Finalise.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, Nothing, False)
+            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, Nothing, False)
           Catch sqlEx As System.Data.SqlClient.SqlException
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, Nothing, sqlEx, False)
+            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            cacheItem.Finalise(userName, sqlExecTime, Nothing, ex, Nothing, False)
+            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, ex, Nothing, False)
           Finally
             dataLayer?.CloseConn()
             dataLayer.Dispose()

@@ -34,7 +34,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
             Item.ProcName = "usp_GetSupplierPrice_SimpleList"
             Item.RootName = "SupplierPrice_SimpleList"
             Item.RootDisplayName = "SupplierPrice_SimpleList"
-            Dim ErrorMessage As String = Nothing
+            Dim webUserName As String = Nothing
             ' Stamped on every call, cache hits included.
             RENNONOR.LastActivityDateTime = Date.Now
             Try
@@ -119,11 +119,11 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                         Item.MasterData = dt
                         ' Cache this item
                         CacheItemList.Add(Item)
-                        Item.Finalise(ErrorMessage, starttick)
+                        Item.Finalise(webUserName, starttick)
                     Catch ex As SqlException
-                        Item.Finalise(ErrorMessage, starttick, , , ex)
+                        Item.Finalise(webUserName, starttick, , , ex)
                     Catch ex As Exception
-                        Item.Finalise(ErrorMessage, starttick, , ex)
+                        Item.Finalise(webUserName, starttick, , ex)
                     Finally
                         If Not conn Is Nothing Then
                             conn.CloseConn()

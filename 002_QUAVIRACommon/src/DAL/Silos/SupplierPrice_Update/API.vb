@@ -52,7 +52,7 @@ Namespace DAL.Silos.SupplierPrice_Update
         ''' </summary>
         Public Function Save(ByVal BatchPrice As Decimal?, ByVal BatchSize As Integer?, ByVal ProductID As Integer?, ByVal SupplierPriceID As Integer?, ByVal SupplierQuoteID As Integer?) As ProcResult
             Dim params As New List(Of Data.SqlClient.SqlParameter)
-            Dim identifier As String = Nothing
+            Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
@@ -104,13 +104,13 @@ Namespace DAL.Silos.SupplierPrice_Update
                         result.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
                     End If
 
-                    result.Finalise(identifier, startTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(identifier, startTicks, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    result.Finalise(identifier, startTicks, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' This sits in Finally, so related caches are expired even when the save

@@ -58,7 +58,7 @@ Namespace DAL.Silos.SupplierQuote
             CacheItem.RootDisplayName = "SupplierQuote"
 
             'Initialise an empty error message (this variable will be set with a DB related error message)
-            Dim ErrMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Update the last activity date/time
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -223,18 +223,18 @@ Namespace DAL.Silos.SupplierQuote
                         CacheItemList.Add(CacheItem)
 
                         'Finalise this cache
-                        CacheItem.Finalise(ErrMsg,
+                        CacheItem.Finalise(webUserName,
                                            StartTimeTicks)
                     Catch ex As SqlException
                         ' SqlException must be caught before Exception because it derives from it.
                         ' It is passed in a different Finalise argument position than a general
                         ' exception, so the two are reported separately.
-                        CacheItem.Finalise(ErrMsg,
+                        CacheItem.Finalise(webUserName,
                                            StartTimeTicks,
                                            , ,
                                            ex)
                     Catch ex As Exception
-                        CacheItem.Finalise(ErrMsg,
+                        CacheItem.Finalise(webUserName,
                                            StartTimeTicks,
                                            , ex)
                     Finally
@@ -280,7 +280,7 @@ Namespace DAL.Silos.SupplierQuote
             Dim Parameters As New List(Of SqlParameter)
 
             'Initialise an empty error message (this variable will be set with a DB related error message)
-            Dim ErrMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Update the last activity date/time
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -336,18 +336,18 @@ Namespace DAL.Silos.SupplierQuote
                     res.ReturnValue = DirectCast(Cmd.Parameters("@SupplierQuoteID").Value, Integer?)
 
                     'Finalise this result
-                    res.Finalise(ErrMsg,
+                    res.Finalise(webUserName,
                             startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
                     ' general exception.
-                    res.Finalise(ErrMsg,
+                    res.Finalise(webUserName,
                             StartTimeTicks,
                             , ,
                             ex)
                 Catch ex As Exception
-                    res.Finalise(ErrMsg,
+                    res.Finalise(webUserName,
                             StartTimeTicks,
                             , ex)
                 Finally
@@ -384,7 +384,7 @@ Namespace DAL.Silos.SupplierQuote
             Dim Parameters As New List(Of SqlParameter)
 
             'Initialise an empty error message (this variable will be set with a DB related error message)
-            Dim ErrMsg As String = Nothing
+            Dim webUserName As String = Nothing
 
             'Update the last activity date/time
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -427,18 +427,18 @@ Namespace DAL.Silos.SupplierQuote
                     Cmd.ExecuteNonQuery()
 
                     'Finalise this result
-                    res.Finalise(ErrMsg,
+                    res.Finalise(webUserName,
                                 startTimer:=StartTimeTicks)
 
                 Catch ex As SqlException
                     ' A SqlException goes into its own Finalise argument position, apart from a
                     ' general exception.
-                    res.Finalise(ErrMsg,
+                    res.Finalise(webUserName,
                                 StartTimeTicks,
                                 , ,
                                 ex)
                 Catch ex As Exception
-                    res.Finalise(ErrMsg,
+                    res.Finalise(webUserName,
                                 StartTimeTicks,
                                 , ex)
                 Finally

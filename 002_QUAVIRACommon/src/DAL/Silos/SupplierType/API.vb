@@ -31,7 +31,7 @@ Public Class API
         Result.RootName = "SupplierType"
         Result.RootDisplayName = "SupplierType"
 
-        Dim sLastCallingMethod As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
 
@@ -90,11 +90,11 @@ Public Class API
                     ' Only a fill that got this far is cached, so failed reads are queried again
                     ' on the next call.
                     CacheItemList.Add(Result)
-                    Result.Finalise(sLastCallingMethod, StartTicks)
+                    Result.Finalise(webUserName, StartTicks)
                 Catch ex_ As SqlClient.SqlException
-                    Result.Finalise(sLastCallingMethod, StartTicks, , , ex_)
+                    Result.Finalise(webUserName, StartTicks, , , ex_)
                 Catch ex As Exception
-                    Result.Finalise(sLastCallingMethod, StartTicks, , ex)
+                    Result.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     ' Runs whether or not the fill succeeded, so the connection and adapter are
                     ' always released.
@@ -124,7 +124,7 @@ Public Class API
     Public Function Save(SupplierTypeID As Integer?,
                          SupplierTypeName As String) As Framework.ProcResult
         Dim Params As New List(Of SqlClient.SqlParameter)
-        Dim sLastCallingMethod As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try  'We need to show the HourGlass if called from a DAL Method
             Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierTypeID))
@@ -151,12 +151,12 @@ Public Class API
                 If SqlCommand.Parameters("@SupplierTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SupplierTypeID")
                 Result.ReturnValue = SqlCommand.Parameters("@SupplierTypeID").Value
 
-                Result.Finalise(sLastCallingMethod, StartTicks)
+                Result.Finalise(webUserName, StartTicks)
 
             Catch ex_ As SqlClient.SqlException
-                Result.Finalise(sLastCallingMethod, StartTicks, , , ex_)
+                Result.Finalise(webUserName, StartTicks, , , ex_)
             Catch ex As Exception
-                Result.Finalise(sLastCallingMethod, StartTicks, , ex)
+                Result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Clears the dependent caches even when the save failed, so the next reads go to
                 ' the database.
@@ -176,7 +176,7 @@ Public Class API
     ''' </summary>
     Public Function Delete(SupplierTypeID As Integer?) As Framework.ProcResult
         Dim Params As New List(Of SqlClient.SqlParameter)
-        Dim sLastCallingMethod As String = Nothing
+        Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try  'We need to show the HourGlass if called from a DAL Method
@@ -199,12 +199,12 @@ Public Class API
                 SqlCommand.ExecuteNonQuery()
 
 
-                Result.Finalise(sLastCallingMethod, StartTicks)
+                Result.Finalise(webUserName, StartTicks)
 
             Catch ex_ As SqlClient.SqlException
-                Result.Finalise(sLastCallingMethod, StartTicks, , , ex_)
+                Result.Finalise(webUserName, StartTicks, , , ex_)
             Catch ex As Exception
-                Result.Finalise(sLastCallingMethod, StartTicks, , ex)
+                Result.Finalise(webUserName, StartTicks, , ex)
             Finally
                 ' Clears the related caches on failure as well as on success.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -39,7 +39,7 @@ Namespace DAL.Silos.Supplier_List
       cacheEntry.ProcName = "usp_GetSupplier_List"
       cacheEntry.RootName = "Supplier_List"
       cacheEntry.RootDisplayName = "Supplier_List"
-      Dim errorText As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
@@ -131,12 +131,12 @@ Namespace DAL.Silos.Supplier_List
             ' Only a list that loaded without error is cached; a failed load is never added.
             CacheItemList.Add(cacheEntry)
 
-            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, Nothing, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTimeTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlException
-            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, Nothing, ex, False)
+            cacheEntry.Finalise(webUserName, startTimeTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cacheEntry.Finalise(errorText, startTimeTicks, Nothing, ex, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTimeTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()

@@ -34,7 +34,7 @@ Public Class API
         CacheData.RootName = "SysDate"
         CacheData.RootDisplayName = "SysDate"
 
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Activity time is updated on every call, including calls served from the cache.
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -116,16 +116,16 @@ Public Class API
                     ' queries again.
                     CacheItemList.Add(CacheData)
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime)
+                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime)
 
 
                 Catch sqlex As SqlException
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , , sqlex)
+                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime, , , sqlex)
 
                 Catch ex As Exception
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , ex)
+                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime, , ex)
 
                 Finally
 

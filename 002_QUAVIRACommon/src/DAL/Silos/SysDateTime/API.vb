@@ -34,7 +34,7 @@ Public Class API
         CacheData.RootName = "SysDateTime"
         CacheData.RootDisplayName = "SysDateTime"
 
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
 
 
         Try
@@ -113,16 +113,16 @@ Public Class API
                     ' queries again.
                     CacheItemList.Add(CacheData)
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime)
+                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime)
 
 
                 Catch sqlex As SqlException
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , , sqlex)
+                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime, , , sqlex)
 
                 Catch ex As Exception
 
-                    CacheData.Finalise(ErrorMsg, _CacheItemCreationDateTime, , ex)
+                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime, , ex)
 
                 Finally
 

@@ -55,7 +55,7 @@ Namespace DAL.Silos.TillReconciliation
       ci.RootDisplayName = "TillReconciliation"
 
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Set before the cache check, so a cache hit also counts as activity.
       RENNONOR.LastActivityDateTime = Date.Now
@@ -188,14 +188,14 @@ Namespace DAL.Silos.TillReconciliation
 
             ' Finalise
 
-            ci.Finalise(methodName, startTicks)
+            ci.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
             ' A SqlException goes in the fifth argument and any other exception in the fourth.
-            ci.Finalise(methodName, startTicks, , , ex)
+            ci.Finalise(webUserName, startTicks, , , ex)
 
           Catch ex As Exception
-            ci.Finalise(methodName, startTicks, , ex)
+            ci.Finalise(webUserName, startTicks, , ex)
 
           Finally
 
@@ -259,7 +259,7 @@ Namespace DAL.Silos.TillReconciliation
 
       Const cl_ProcName As String = "usp_SaveTillReconciliation"
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -319,13 +319,13 @@ Namespace DAL.Silos.TillReconciliation
 
           End If
 
-          l_ProcResult.Finalise(methodName, startTicks)
+          l_ProcResult.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+          l_ProcResult.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(methodName, startTicks, , ex)
+          l_ProcResult.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' In Finally, so a failed or timed-out save still forces the next Get and list load to
@@ -356,7 +356,7 @@ Namespace DAL.Silos.TillReconciliation
 
       Const cl_ProcName As String = "usp_DeleteTillReconciliation"
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -394,13 +394,13 @@ Namespace DAL.Silos.TillReconciliation
           ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
           ClientSQLConnection.ExecuteNonQuery()
 
-          l_ProcResult.Finalise(methodName, startTicks)
+          l_ProcResult.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+          l_ProcResult.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(methodName, startTicks, , ex)
+          l_ProcResult.Finalise(webUserName, startTicks, , ex)
 
         Finally
 

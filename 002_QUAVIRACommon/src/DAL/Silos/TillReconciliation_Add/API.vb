@@ -42,7 +42,7 @@ Namespace DAL.Silos.TillReconciliation_Add
 
       Const cl_ProcName As String = "usp_ProcessTillReconciliation_Add"
 
-      Dim methodName As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -95,13 +95,13 @@ Namespace DAL.Silos.TillReconciliation_Add
 
           End If
 
-          l_ProcResult.Finalise(methodName, startTicks)
+          l_ProcResult.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          l_ProcResult.Finalise(methodName, startTicks, , , ex)
+          l_ProcResult.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
-          l_ProcResult.Finalise(methodName, startTicks, , ex)
+          l_ProcResult.Finalise(webUserName, startTicks, , ex)
 
         Finally
 

@@ -33,7 +33,7 @@ Namespace DAL.Silos.TillReconciliation_Confirm
         Public Function Execute(Optional TillReconciliationID As Integer? = Nothing) As Framework.ProcResult
 
             Dim paramCollection As New List(Of SqlParameter)
-            Dim statsInitialValues As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -80,15 +80,15 @@ Namespace DAL.Silos.TillReconciliation_Confirm
                         result.ReturnValue = CType(_sqlCommand.Parameters("@TillReconciliationID").Value, Integer?)
                     End If
 
-                    result.Finalise(statsInitialValues, uTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, uTicks, Nothing, Nothing, Nothing, False)
 
                 Catch SQLEx As SqlException
 
-                    result.Finalise(statsInitialValues, uTicks, Nothing, Nothing, SQLEx, False)
+                    result.Finalise(webUserName, uTicks, Nothing, Nothing, SQLEx, False)
 
                 Catch Ex As Exception
 
-                    result.Finalise(statsInitialValues, uTicks, Nothing, Ex, Nothing, False)
+                    result.Finalise(webUserName, uTicks, Nothing, Ex, Nothing, False)
 
                 Finally
 

@@ -33,7 +33,7 @@ Namespace DAL.Silos.TillReconciliation_List
                 .RootDisplayName = "TillReconciliation_List"
             End With
 
-            Dim statsInitialValues As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -125,15 +125,15 @@ Namespace DAL.Silos.TillReconciliation_List
                         ' call.
                         CacheItemList.Add(tmpCacheItem)
 
-                        tmpCacheItem.Finalise(statsInitialValues, uTicks, Nothing, Nothing, Nothing, False)
+                        tmpCacheItem.Finalise(webUserName, uTicks, Nothing, Nothing, Nothing, False)
 
                     Catch SQLEx As SqlException
 
-                        tmpCacheItem.Finalise(statsInitialValues, uTicks, Nothing, Nothing, SQLEx, False)
+                        tmpCacheItem.Finalise(webUserName, uTicks, Nothing, Nothing, SQLEx, False)
 
                     Catch Ex As Exception
 
-                        tmpCacheItem.Finalise(statsInitialValues, uTicks, Nothing, Ex, Nothing, False)
+                        tmpCacheItem.Finalise(webUserName, uTicks, Nothing, Ex, Nothing, False)
 
                     Finally
 

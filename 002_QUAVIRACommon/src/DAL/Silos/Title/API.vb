@@ -38,7 +38,7 @@ Public Class API
             .RootName = "Title"
             .RootDisplayName = "Title"
         End With
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
 
@@ -92,12 +92,12 @@ Public Class API
                     End If
                     objCacheItem.MasterData = dt
                     CacheItemList.Add(objCacheItem)
-                    objCacheItem.Finalise(ErrorMessage, StartTicks)
+                    objCacheItem.Finalise(webUserName, StartTicks)
 
                 Catch ex As SqlException
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , , ex)
                 Catch ex As Exception
-                    objCacheItem.Finalise(ErrorMessage, StartTicks, , ex)
+                    objCacheItem.Finalise(webUserName, StartTicks, , ex)
                 Finally
                     If objConn IsNot Nothing Then objConn.CloseConn()
                     objConn.Dispose()
@@ -120,7 +120,7 @@ Public Class API
 #Region "Save Functions"
     Public Function Save(ByVal TitleID As Integer?, ByVal TitleName As String) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             'build params
@@ -156,11 +156,11 @@ Public Class API
                 Else
                     objSaveResult.ReturnValue = CType(cmd.Parameters("@TitleID").Value, Integer?)
                 End If
-                objSaveResult.Finalise(ErrorMessage, StartTicks)
+                objSaveResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objSaveResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objSaveResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objSaveResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objSaveResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
@@ -178,7 +178,7 @@ Public Class API
 #Region "Delete Functions"
     Public Function Delete(ByVal TitleID As Integer?) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
@@ -209,11 +209,11 @@ Public Class API
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
                 cmd.ExecuteNonQuery()
-                objDeleteResult.Finalise(ErrorMessage, StartTicks)
+                objDeleteResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objDeleteResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objDeleteResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objDeleteResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objDeleteResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
 

@@ -19,7 +19,7 @@ Namespace DAL.Silos.TrafficLight
 		End Sub
 		Public Function [Get](Optional TrafficLightID As Integer? = Nothing) As CacheItem
 			Dim newItem As New CacheItem With {.ProcName = "usp_System_GetTrafficLight", .RootName = "TrafficLight", .RootDisplayName = "TrafficLight"}
-			Dim callingMethod As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				For i As Integer = 1 To CacheItemList.Count
@@ -76,11 +76,11 @@ Namespace DAL.Silos.TrafficLight
 						' The item is cached only after a successful fill, so a failed load is
 						' retried on the next call.
 						CacheItemList.Add(newItem)
-						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, Nothing, False)
+						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
 					Catch sqlEX As SqlException
-						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, sqlEX, False)
+						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEX, False)
 					Catch ex As Exception
-						newItem.Finalise(callingMethod, dtStart, Nothing, ex, Nothing, False)
+						newItem.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
 					Finally
 						If APIConn IsNot Nothing Then APIConn.CloseConn()
 						APIConn.Dispose()

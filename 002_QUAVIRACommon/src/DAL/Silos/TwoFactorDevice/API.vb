@@ -19,7 +19,7 @@ Namespace DAL.Silos.TwoFactorDevice
 			' The arguments go to the procedure and are also the cache key, since rows are
 			' filtered on the server.
 			Dim newItem As New CacheItem(DBUserID, DeviceName) With {.ProcName = "usp_Permissions_GetTwoFactorDevice", .RootName = "TwoFactorDevice", .RootDisplayName = "TwoFactorDevice"}
-			Dim callingMethod As String = Nothing
+			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				For i As Integer = 1 To CacheItemList.Count
@@ -79,11 +79,11 @@ Namespace DAL.Silos.TwoFactorDevice
 						' Only successful loads are cached, so a failure is retried on the next
 						' call.
 						CacheItemList.Add(newItem)
-						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, Nothing, False)
+						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
 					Catch sqlEX As SqlException
-						newItem.Finalise(callingMethod, dtStart, Nothing, Nothing, sqlEX, False)
+						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEX, False)
 					Catch ex As Exception
-						newItem.Finalise(callingMethod, dtStart, Nothing, ex, Nothing, False)
+						newItem.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
 					Finally
 						If APIConn IsNot Nothing Then APIConn.CloseConn()
 						APIConn.Dispose()

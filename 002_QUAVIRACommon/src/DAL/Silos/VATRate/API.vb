@@ -49,7 +49,7 @@ Public Class API
     cacheItem.RootName = "VATRate"
     cacheItem.RootDisplayName = "VATRate"
 
-    Dim invokerClassAndProc As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -158,12 +158,12 @@ Public Class API
             ' cache.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(invokerClassAndProc, dtStart)
+            cacheItem.Finalise(webUserName, dtStart)
 
           Catch sqlEx As SqlClient.SqlException
-            cacheItem.Finalise(invokerClassAndProc, dtStart, Nothing, Nothing, sqlEx)
+            cacheItem.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEx)
           Catch ex As Exception
-            cacheItem.Finalise(invokerClassAndProc, dtStart, Nothing, ex)
+            cacheItem.Finalise(webUserName, dtStart, Nothing, ex)
           Finally
             conn.CloseConn()
             sqlDataAdapter.Dispose()
@@ -213,7 +213,7 @@ Public Class API
                        VATRateID As Integer?,
                        VATTypeID As Integer?) As Framework.ProcResult
     Dim paramList As New List(Of SqlClient.SqlParameter)
-    Dim invokerClassAndProc As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -260,12 +260,12 @@ Public Class API
 
           If sqlCmd.Parameters("@VATRateID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATRateID")
           procResult.ReturnValue = CType(sqlCmd.Parameters("@VATRateID").Value, Integer?)
-          procResult.Finalise(invokerClassAndProc, dtStart)
+          procResult.Finalise(webUserName, dtStart)
 
         Catch sqlEx As SqlClient.SqlException
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, Nothing, sqlEx)
+          procResult.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, ex)
+          procResult.Finalise(webUserName, dtStart, Nothing, ex)
         Finally
           ' The related cache is expired whether the save succeeded or failed.
           CacheExpiry.ExpireSaveRelatedCache()
@@ -285,7 +285,7 @@ Public Class API
 
   Public Function Delete(VATRateID As Integer?) As Framework.ProcResult
     Dim paramList As New List(Of SqlClient.SqlParameter)
-    Dim invokerClassAndProc As String = Nothing
+    Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -324,12 +324,12 @@ Public Class API
           sqlCmd.Parameters.AddRange(paramList.ToArray)
           sqlCmd.ExecuteNonQuery()
 
-          procResult.Finalise(invokerClassAndProc, dtStart)
+          procResult.Finalise(webUserName, dtStart)
 
         Catch sqlEx As SqlClient.SqlException
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, Nothing, sqlEx)
+          procResult.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-          procResult.Finalise(invokerClassAndProc, dtStart, Nothing, ex)
+          procResult.Finalise(webUserName, dtStart, Nothing, ex)
         Finally
           ' The related cache is expired whether the delete succeeded or failed.
           CacheExpiry.ExpireDeleteRelatedCache()

@@ -39,7 +39,7 @@ Public Class API
         lookforcacheitem.RootName = "VATType"
         lookforcacheitem.RootDisplayName = "VATType"
 
-        Dim UserMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
@@ -110,14 +110,14 @@ Public Class API
                     CacheItemList.Add(lookforcacheitem)
 
                     ' The item is already visible to other callers before Finalise runs.
-                    lookforcacheitem.Finalise(UserMessage, dtStart)
+                    lookforcacheitem.Finalise(webUserName, dtStart)
 
                 Catch e As Data.SqlClient.SqlException
                     ' A SqlException goes in a different Finalise slot than other exceptions.
-                    lookforcacheitem.Finalise(UserMessage, dtStart, , , e)
+                    lookforcacheitem.Finalise(webUserName, dtStart, , , e)
 
                 Catch ex As Exception
-                    lookforcacheitem.Finalise(UserMessage, dtStart, , ex)
+                    lookforcacheitem.Finalise(webUserName, dtStart, , ex)
 
                 Finally
                     sqlConnectionWrapper?.CloseConn()
@@ -160,7 +160,7 @@ Public Class API
 
         Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
 
-        Dim UserMessage As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             parameters.Add(ParameterHelper.CreateParameter("SortOrder", Data.SqlDbType.Int, Data.ParameterDirection.Input, SortOrder))
@@ -184,12 +184,12 @@ Public Class API
                 ' ReturnValue holds the key exactly as the procedure returned it.
                 procresult.ReturnValue = CType(sqlcmd.Parameters("@VATTypeID").Value, Nullable(Of Integer))
 
-                procresult.Finalise(UserMessage, dtStart)
+                procresult.Finalise(webUserName, dtStart)
 
             Catch e As Data.SqlClient.SqlException
-                procresult.Finalise(UserMessage, dtStart, , , e)
+                procresult.Finalise(webUserName, dtStart, , , e)
             Catch ex As Exception
-                procresult.Finalise(UserMessage, dtStart, , ex)
+                procresult.Finalise(webUserName, dtStart, , ex)
             Finally
 
 
@@ -217,7 +217,7 @@ Public Class API
                                             ) As Framework.ProcResult
 
         Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)()
-        Dim UserMessage As String = Nothing
+        Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             parameters.Add(ParameterHelper.CreateParameter("VATTypeID", Data.SqlDbType.Int, Data.ParameterDirection.Input, VATTypeID))
@@ -232,12 +232,12 @@ Public Class API
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
                 sqlcmd.ExecuteNonQuery()
 
-                procresult.Finalise(UserMessage, dtStart)
+                procresult.Finalise(webUserName, dtStart)
 
             Catch e As Data.SqlClient.SqlException
-                procresult.Finalise(UserMessage, dtStart, , , e)
+                procresult.Finalise(webUserName, dtStart, , , e)
             Catch ex As Exception
-                procresult.Finalise(UserMessage, dtStart, , ex)
+                procresult.Finalise(webUserName, dtStart, , ex)
             Finally
 
 

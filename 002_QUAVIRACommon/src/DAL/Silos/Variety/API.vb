@@ -28,7 +28,7 @@ Public Class API
     Public Overloads Function [Get](Optional ByVal DBSearchText As String = Nothing) As CacheItem
 
         Dim newCacheItem As New CacheItem(DBSearchText) With {.ProcName = "usp_GetVariety", .RootName = "Variety", .RootDisplayName = "Variety"}
-        Dim DBDateFormat As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Recorded on every call, including cache hits.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
@@ -121,12 +121,12 @@ Public Class API
                     ' the next call retries.
                     CacheItemList.Add(newCacheItem)
 
-                    newCacheItem.Finalise(DBDateFormat, startDateTime)
+                    newCacheItem.Finalise(webUserName, startDateTime)
 
                 Catch sqlEx As SqlException
-                    newCacheItem.Finalise(DBDateFormat, startDateTime, sqlException:=sqlEx)
+                    newCacheItem.Finalise(webUserName, startDateTime, sqlException:=sqlEx)
                 Catch ex As Exception
-                    newCacheItem.Finalise(DBDateFormat, startDateTime, exception:=ex)
+                    newCacheItem.Finalise(webUserName, startDateTime, exception:=ex)
                 Finally
                     SqlConn.CloseConn()
                     SqlConn.Dispose()
@@ -161,7 +161,7 @@ Public Class API
         ) As DAL.Framework.ProcResult
 
         Dim parameters As New List(Of SqlParameter)
-        Dim DBDateFormat As String = Nothing
+        Dim webUserName As String = Nothing
         Dim item As Framework.ProcResult
         Dim spStartTime As Long
 
@@ -210,13 +210,13 @@ Public Class API
                     item.ReturnValue = .Parameters("@VarietyID").Value
                 End With
 
-                item.Finalise(DBDateFormat, spStartTime)
+                item.Finalise(webUserName, spStartTime)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(DBDateFormat, spStartTime, sqlException:=sqlEx)
+                item.Finalise(webUserName, spStartTime, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(DBDateFormat, spStartTime, exception:=ex)
+                item.Finalise(webUserName, spStartTime, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared whether or not the save succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -237,7 +237,7 @@ Public Class API
         ) As DAL.Framework.ProcResult
 
         Dim parameters As New List(Of SqlParameter)
-        Dim DBDateFormat As String = Nothing
+        Dim webUserName As String = Nothing
         Dim item As Framework.ProcResult
         Dim spStartTime As Long
 
@@ -276,13 +276,13 @@ Public Class API
 
                 End With
 
-                item.Finalise(DBDateFormat, spStartTime)
+                item.Finalise(webUserName, spStartTime)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(DBDateFormat, spStartTime, sqlException:=sqlEx)
+                item.Finalise(webUserName, spStartTime, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(DBDateFormat, spStartTime, exception:=ex)
+                item.Finalise(webUserName, spStartTime, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

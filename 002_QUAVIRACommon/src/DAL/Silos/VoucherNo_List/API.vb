@@ -38,7 +38,7 @@ Public Class API
     item.RootDisplayName = "VoucherNo_List"
 
 
-    Dim errMsg As String = Nothing
+    Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Date.Now
     Try
@@ -149,13 +149,13 @@ Public Class API
           ' Added only after a successful fill, so failed calls are never cached.
           CacheItemList.Add(item)
 
-          item.Finalise(errMsg, timerStart, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, timerStart, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlClient.SqlException
-          item.Finalise(errMsg, timerStart, Nothing, Nothing, ex, False)
+          item.Finalise(webUserName, timerStart, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
-          item.Finalise(errMsg, timerStart, Nothing, ex, Nothing, False)
+          item.Finalise(webUserName, timerStart, Nothing, ex, Nothing, False)
 
         Finally
           If dc IsNot Nothing Then

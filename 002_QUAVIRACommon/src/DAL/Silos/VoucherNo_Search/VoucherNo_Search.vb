@@ -41,7 +41,7 @@ Namespace DAL.Silos.VoucherNo_Search
       ci.ProcName = "usp_GetVoucherNo_Search"
       ci.RootName = "VoucherNo_Search"
       ci.RootDisplayName = "VoucherNo_Search"
-      Dim errMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -146,13 +146,13 @@ Namespace DAL.Silos.VoucherNo_Search
             CacheItemList.Add(ci)
 
             ' Success!
-            ci.Finalise(errMsg, audStart, Nothing, Nothing, Nothing, False)
+            ci.Finalise(webUserName, audStart, Nothing, Nothing, Nothing, False)
 
           Catch sqlex As SqlException
             ' SQL errors and other errors go to different Finalise arguments.
-            ci.Finalise(errMsg, audStart, Nothing, Nothing, sqlex, False)
+            ci.Finalise(webUserName, audStart, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            ci.Finalise(errMsg, audStart, Nothing, ex, Nothing, False)
+            ci.Finalise(webUserName, audStart, Nothing, ex, Nothing, False)
           Finally
             If Not (cn Is Nothing) Then cn.CloseConn()
             cn.Dispose()

@@ -41,7 +41,7 @@ Namespace DAL.Silos.WebsiteAction
       ci.ProcName = "usp_System_GetWebsiteAction"
       ci.RootName = "WebsiteAction"
       ci.RootDisplayName = "WebsiteAction"
-      Dim errMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -128,12 +128,12 @@ Namespace DAL.Silos.WebsiteAction
             CacheItemList.Add(ci)
 
             ' Success!
-            ci.Finalise(errMsg, audStart, Nothing, Nothing, Nothing, False)
+            ci.Finalise(webUserName, audStart, Nothing, Nothing, Nothing, False)
 
           Catch sqlex As SqlException
-            ci.Finalise(errMsg, audStart, Nothing, Nothing, sqlex, False)
+            ci.Finalise(webUserName, audStart, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            ci.Finalise(errMsg, audStart, Nothing, ex, Nothing, False)
+            ci.Finalise(webUserName, audStart, Nothing, ex, Nothing, False)
           Finally
             If Not (cn Is Nothing) Then cn.CloseConn()
             cn.Dispose()

@@ -93,7 +93,7 @@ Public Class API
 			.RootDisplayName = "WooCommerceExport_Category"
 		End With
 		
-		Dim ExceptionMessage As String = Nothing
+		Dim webUserName As String = Nothing
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			For i As Integer = 1 To CacheItemList.Count
@@ -155,11 +155,11 @@ Public Class API
 					item.MasterData = DT
 					' Cached only once the fill has worked; query failures add nothing.
 					CacheItemList.Add(item)
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+					item.Finalise(webUserName, BeginTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+					item.Finalise(webUserName, BeginTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+					item.Finalise(webUserName, BeginTicks, Nothing, ex, Nothing, False)
 				Finally
 					If dc IsNot Nothing Then
 						dc.CloseConn

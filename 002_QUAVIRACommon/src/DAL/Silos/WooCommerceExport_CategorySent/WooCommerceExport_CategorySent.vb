@@ -32,7 +32,7 @@ Public Class API
 		Optional WooCommerceCategoryID As Integer? = Nothing
 	) As DAL.Framework.ProcResult
 		Dim SqlParameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
-		Dim ExceptionMessage As String = Nothing
+		Dim webUserName As String = Nothing
 		Dim Proc As DAL.Framework.ProcResult
 		
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -66,11 +66,11 @@ Public Class API
 				
 				AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				command.ExecuteNonQuery()
-				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+				Proc.Finalise(webUserName, BeginTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+				Proc.Finalise(webUserName, BeginTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Proc.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+				Proc.Finalise(webUserName, BeginTicks, Nothing, ex, Nothing, False)
 			Finally
 				Proc.Information = _infoMessage
 				' Connection is set only after OpenConn succeeds, so it is Nothing when opening

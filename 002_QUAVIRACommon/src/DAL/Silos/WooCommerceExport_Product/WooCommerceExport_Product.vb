@@ -48,7 +48,7 @@ Public Class API
         _Item.ProcName = "usp_GetWooCommerceExport_Product"
         _Item.RootName = "WooCommerceExport_Product"
         _Item.RootDisplayName = "WooCommerceExport_Product"
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Updated on each call, cache hit or not.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -107,14 +107,14 @@ Public Class API
                         ' Cached only after the fill completes, so a failed load is retried on the
                         ' next call.
                         CacheItemList.Add(_Item)
-                        _Item.Finalise(ErrorMsg, SProcStartTime)
+                        _Item.Finalise(webUserName, SProcStartTime)
                     Else
                         Throw New Exception(p_DBConnection.ConnectionError)
                     End If
                 Catch sqlEx As SqlException
-                    _Item.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+                    _Item.Finalise(webUserName, SProcStartTime, , , sqlEx)
                 Catch ex As Exception
-                    _Item.Finalise(ErrorMsg, SProcStartTime, , ex)
+                    _Item.Finalise(webUserName, SProcStartTime, , ex)
                 Finally
                     If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
                     p_DBConnection.Dispose()

@@ -77,7 +77,7 @@ Public Class API
 			.RootDisplayName = "WooCommerceExport_ProductAttribute"
 		End With
 		
-		Dim ExceptionMessage As String = Nothing
+		Dim webUserName As String = Nothing
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
 			For i As Integer = 1 To CacheItemList.Count
@@ -139,11 +139,11 @@ Public Class API
 					' Added only after a successful fill, so a failed query adds nothing to the
 					' cache.
 					CacheItemList.Add(item)
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, Nothing, False)
+					item.Finalise(webUserName, BeginTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, Nothing, ex, False)
+					item.Finalise(webUserName, BeginTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					item.Finalise(ExceptionMessage, BeginTicks, Nothing, ex, Nothing, False)
+					item.Finalise(webUserName, BeginTicks, Nothing, ex, Nothing, False)
 				Finally
 					If dc IsNot Nothing Then
 						dc.CloseConn

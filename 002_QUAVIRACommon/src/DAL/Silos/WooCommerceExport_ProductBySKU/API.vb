@@ -24,7 +24,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
     ''' </summary>
     Public Function [Get](Optional ByVal SKU As String = Nothing) As CacheItem
       Dim returnValue As New CacheItem(SKU) With {.ProcName = "usp_GetWooCommerceExport_ProductBySKU", .RootName = "WooCommerceExport_ProductBySKU", .RootDisplayName = "WooCommerceExport_ProductBySKU"}
-      Dim errMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -93,12 +93,12 @@ Namespace DAL.Silos.WooCommerceExport_ProductBySKU
             returnValue.MasterData = dt
             ' Only a successful fill reaches the cache; failed queries are never stored.
             CacheItemList.Add(returnValue)
-            returnValue.Finalise(errMsg, startTicks)
+            returnValue.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
-            returnValue.Finalise(errMsg, startTicks, Nothing, Nothing, ex)
+            returnValue.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            returnValue.Finalise(errMsg, startTicks, Nothing, ex)
+            returnValue.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             db?.CloseConn()
             db.Dispose()

@@ -30,7 +30,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
     Public Function Execute(Optional ByVal ExportProductID As Integer? = Nothing,
                             Optional ByVal WooCommerceProductID As Integer? = Nothing) As ProcResult
       Dim parameters As New List(Of SqlParameter)
-      Dim errMsg As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Date.Now
 
@@ -64,12 +64,12 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           cmd.ExecuteNonQuery()
-          returnValue.Finalise(errMsg, startTicks)
+          returnValue.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          returnValue.Finalise(errMsg, startTicks, , , ex)
+          returnValue.Finalise(webUserName, startTicks, , , ex)
         Catch ex As Exception
-          returnValue.Finalise(errMsg, startTicks, , ex)
+          returnValue.Finalise(webUserName, startTicks, , ex)
         Finally
           ' Set even when the procedure fails, so any messages received before the failure are
           ' still returned.

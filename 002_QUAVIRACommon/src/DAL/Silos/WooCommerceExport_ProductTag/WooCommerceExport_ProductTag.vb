@@ -34,7 +34,7 @@ Public Class API
         _Item.ProcName = "usp_GetWooCommerceExport_ProductTag"
         _Item.RootName = "WooCommerceExport_ProductTag"
         _Item.RootDisplayName = "WooCommerceExport_ProductTag"
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         ' Stamped on every call, whether or not the cache answers it.
         RENNONOR.LastActivityDateTime = Date.Now
         Try
@@ -103,14 +103,14 @@ Public Class API
                         ' Added only after a completed fill; a failed load is returned uncached
                         ' and the next call runs the procedure again.
                         CacheItemList.Add(_Item)
-                        _Item.Finalise(ErrorMsg, SProcStartTime)
+                        _Item.Finalise(webUserName, SProcStartTime)
                     Else
                         Throw New Exception(p_DBConnection.ConnectionError)
                     End If
                 Catch sqlEx As SqlException
-                    _Item.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+                    _Item.Finalise(webUserName, SProcStartTime, , , sqlEx)
                 Catch ex As Exception
-                    _Item.Finalise(ErrorMsg, SProcStartTime, , ex)
+                    _Item.Finalise(webUserName, SProcStartTime, , ex)
                 Finally
                     If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
                     p_DBConnection.Dispose()

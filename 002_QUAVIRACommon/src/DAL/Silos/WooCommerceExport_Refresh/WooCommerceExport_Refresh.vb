@@ -28,7 +28,7 @@ Public Class API
     Public Function Execute() As ProcResult
         ' Stays empty; the procedure is given no arguments.
         Dim _Parameters As New List(Of SqlParameter)
-        Dim ErrorMsg As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             Dim response As New ProcResult
@@ -56,12 +56,12 @@ Public Class API
                     ' InfoMessage instead of raising them as errors.
                     AddHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     p_SQLCommand.ExecuteNonQuery()
-                    response.Finalise(ErrorMsg, SProcStartTime)
+                    response.Finalise(webUserName, SProcStartTime)
                 End If
             Catch sqlEx As SqlException
-                response.Finalise(ErrorMsg, SProcStartTime, , , sqlEx)
+                response.Finalise(webUserName, SProcStartTime, , , sqlEx)
             Catch ex As Exception
-                response.Finalise(ErrorMsg, SProcStartTime, , ex)
+                response.Finalise(webUserName, SProcStartTime, , ex)
             Finally
                 response.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this builder.

@@ -24,7 +24,7 @@ Namespace DAL.Silos.WooCommerceExport_Tag
           .RootDisplayName = "WooCommerceExport_Tag"
         }
 
-      Dim errNumber As String = Nothing
+      Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -92,12 +92,12 @@ Namespace DAL.Silos.WooCommerceExport_Tag
             ' Only a load that got this far is cached. A failed query never leaves an entry.
             CacheItemList.Add(result)
 
-            result.Finalise(errNumber, queryStartTicks)
+            result.Finalise(webUserName, queryStartTicks)
 
           Catch sqlEx As SqlException
-            result.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
+            result.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            result.Finalise(errNumber, queryStartTicks, exception:=ex)
+            result.Finalise(webUserName, queryStartTicks, exception:=ex)
           Finally
             If dbConn IsNot Nothing Then dbConn.CloseConn
             dbConn.Dispose()

@@ -20,7 +20,7 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
     Function Execute(Optional TagID As Integer? = Nothing, Optional WooCommerceTagID As Integer? = Nothing) As ProcResult
 
       Dim procParams As New List(Of SqlParameter)
-      Dim errNumber As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' Activity is stamped before any work, so a call that fails still counts as activity.
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -66,12 +66,12 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check the
           ' returned result.
-          Execute.Finalise(errNumber, queryStartTicks)
+          Execute.Finalise(webUserName, queryStartTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
+          Execute.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(errNumber, queryStartTicks, exception:=ex)
+          Execute.Finalise(webUserName, queryStartTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output gathered before a failure is still returned.
           Execute.Information = _infoMessage

@@ -19,7 +19,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
     Function Save(CategoryName As String, ParentWooCommerceCategoryID As Integer?, WooCommerceCategoryID As Integer?) As ProcResult
 
       Dim procParams As New List(Of SqlParameter)
-      Dim errNumber As String = Nothing
+      Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -68,12 +68,12 @@ Namespace DAL.Silos.WooCommerceImport_Category
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check Success
           ' on the result.
-          Save.Finalise(errNumber, queryStartTicks)
+          Save.Finalise(webUserName, queryStartTicks)
 
         Catch sqlEx As SqlException
-          Save.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
+          Save.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Save.Finalise(errNumber, queryStartTicks, exception:=ex)
+          Save.Finalise(webUserName, queryStartTicks, exception:=ex)
         Finally
           ' This runs on success and failure alike, so the category export cache never outlives a
           ' save attempt.

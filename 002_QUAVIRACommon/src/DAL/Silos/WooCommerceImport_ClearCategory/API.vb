@@ -19,7 +19,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
     Function Execute() As ProcResult
 
       Dim procParams As New List(Of SqlParameter)
-      Dim errNumber As String = Nothing
+      Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -60,12 +60,12 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check the
           ' returned result.
-          Execute.Finalise(errNumber, queryStartTicks)
+          Execute.Finalise(webUserName, queryStartTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(errNumber, queryStartTicks, sqlException:=sqlEx)
+          Execute.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(errNumber, queryStartTicks, exception:=ex)
+          Execute.Finalise(webUserName, queryStartTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output collected before a failure is still returned.
           Execute.Information = _infoMessage

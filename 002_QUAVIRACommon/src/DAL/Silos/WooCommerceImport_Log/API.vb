@@ -47,7 +47,7 @@ Public Class API
         currentItem.ProcName = "usp_GetWooCommerceImport_Log"
         currentItem.RootName = "WooCommerceImport_Log"
         currentItem.RootDisplayName = "WooCommerceImport_Log"
-        Dim sourceSection As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Now()
 
@@ -135,12 +135,12 @@ Public Class API
                     ' the next call queries again.
                     CacheItemList.Add(currentItem)
 
-                    currentItem.Finalise(sourceSection, sourceStartTicks)
+                    currentItem.Finalise(webUserName, sourceStartTicks)
 
                 Catch sqlex As SqlClient.SqlException
-                    currentItem.Finalise(sourceSection, sourceStartTicks, sqlException:=sqlex)
+                    currentItem.Finalise(webUserName, sourceStartTicks, sqlException:=sqlex)
                 Catch ex As Exception
-                    currentItem.Finalise(sourceSection, sourceStartTicks, exception:=ex)
+                    currentItem.Finalise(webUserName, sourceStartTicks, exception:=ex)
                 Finally
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()
@@ -182,7 +182,7 @@ Public Class API
                             As ProcResult
 
         Dim parameters As New List(Of SqlParameter)
-        Dim sourceSection As String = Nothing
+        Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Now()
 
@@ -238,12 +238,12 @@ Public Class API
                     result.ReturnValue = DirectCast(command.Parameters("@LogID").Value, Integer?)
                 End If
 
-                result.Finalise(sourceSection, sourceStartTicks)
+                result.Finalise(webUserName, sourceStartTicks)
 
             Catch sqlex As SqlClient.SqlException
-                result.Finalise(sourceSection, sourceStartTicks, sqlException:=sqlex)
+                result.Finalise(webUserName, sourceStartTicks, sqlException:=sqlex)
             Catch ex As Exception
-                result.Finalise(sourceSection, sourceStartTicks, exception:=ex)
+                result.Finalise(webUserName, sourceStartTicks, exception:=ex)
             Finally
                 ' Set even when the call failed, so messages printed before the error are still
                 ' returned.

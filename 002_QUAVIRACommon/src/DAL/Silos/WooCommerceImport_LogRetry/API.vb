@@ -40,7 +40,7 @@ Public Class API
         Optional LogID As Integer? = Nothing) _
         As ProcResult
         Dim parameters As New List(Of SqlClient.SqlParameter)
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -89,12 +89,12 @@ Public Class API
                             procResult.ReturnValue = CType(cmd.Parameters("@LogID").Value, Integer?)
                         End If
 
-                        procResult.Finalise(errorMessage, start)
+                        procResult.Finalise(webUserName, start)
 
                     Catch ex As SqlClient.SqlException
-                        procResult.Finalise(errorMessage, start, sqlException:=ex)
+                        procResult.Finalise(webUserName, start, sqlException:=ex)
                     Catch ex As Exception
-                        procResult.Finalise(errorMessage, start, exception:=ex)
+                        procResult.Finalise(webUserName, start, exception:=ex)
                     Finally
                         procResult.Information = _infoMessage
                         ' Detaching here stops the connection from keeping a handler that writes

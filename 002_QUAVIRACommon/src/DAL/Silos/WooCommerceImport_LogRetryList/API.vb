@@ -34,7 +34,7 @@ Public Class API
         inputCacheItem.ProcName = "usp_GetWooCommerceImport_LogRetryList"
         inputCacheItem.RootName = "WooCommerceImport_LogRetryList"
         inputCacheItem.RootDisplayName = "WooCommerceImport_LogRetryList"
-        Dim errorMessage As String = Nothing
+        Dim webUserName As String = Nothing
 
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -119,12 +119,12 @@ Public Class API
                             ' Only a completed fill is cached. A failed fetch leaves the list
                             ' unchanged.
                             CacheItemList.Add(inputCacheItem)
-                            inputCacheItem.Finalise(errorMessage, start)
+                            inputCacheItem.Finalise(webUserName, start)
 
                         Catch ex As SqlClient.SqlException
-                            inputCacheItem.Finalise(errorMessage, start, sqlException:=ex)
+                            inputCacheItem.Finalise(webUserName, start, sqlException:=ex)
                         Catch ex As Exception
-                            inputCacheItem.Finalise(errorMessage, start, exception:=ex)
+                            inputCacheItem.Finalise(webUserName, start, exception:=ex)
                         Finally
                             conn.CloseConn()
                         End Try

@@ -47,7 +47,7 @@ Namespace DAL.Silos.WooCommerceImport_Product
         Public Function Save(ByVal [Name] As String, ByVal ProductText As String, ByVal SKU As String, ByVal [Status] As String, ByVal [Type] As String, ByVal WooCommerceProductID As Integer?) As Framework.ProcResult
 
             Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
-            Dim errorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -93,12 +93,12 @@ Namespace DAL.Silos.WooCommerceImport_Product
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@WooCommerceProductID").Value, Integer?)
 
-                    procResult.Finalise(errorMessage, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessage, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessage, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
                 Finally
 
                     ' Runs on success and failure alike, so the export product cache is always

@@ -46,7 +46,7 @@ Namespace DAL.Silos.WooCommerceImport_Tag
         Public Function Save(ByVal TagName As String, ByVal WooCommerceTagID As Integer?) As Framework.ProcResult
 
             Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
-            Dim errorMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
@@ -86,12 +86,12 @@ Namespace DAL.Silos.WooCommerceImport_Tag
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@WooCommerceTagID").Value, Integer?)
 
-                    procResult.Finalise(errorMessage, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(errorMessage, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(errorMessage, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
                 Finally
 
                     ' Clears the export tag cache even when the save failed.
