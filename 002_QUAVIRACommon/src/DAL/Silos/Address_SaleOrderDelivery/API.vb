@@ -49,7 +49,7 @@ Public Class API
                   ) As ProcResult
 
         Dim sqlParams As New List(Of SqlParameter)
-        Dim exceptionText As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Set before any work, so a failed save still counts as activity.
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -108,13 +108,13 @@ Public Class API
                 ' instead, and either way the general Catch records the save as failed.
                 If comm.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
                 DALResult.ReturnValue = CType(comm.Parameters("@AddressID").Value, Int32?)
-                DALResult.Finalise(exceptionText, startTicks, Nothing, Nothing, Nothing, False)
+                DALResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlException
-                DALResult.Finalise(exceptionText, startTicks, Nothing, Nothing, ex, False)
+                DALResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
             Catch ex As Exception
-                DALResult.Finalise(exceptionText, startTicks, Nothing, ex, Nothing, False)
+                DALResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
             Finally
                 ' ###########################
@@ -123,8 +123,7 @@ Public Class API
                 CacheExpiry.ExpireSaveRelatedCache()
                 If Not conn Is Nothing Then conn.CloseConn()
                 conn.Dispose()
-                ' Caller should handle any exceptions and check the success status OR
-                ' inspect the exceptionText parameter
+                ' Caller should handle any exceptions and check the success status
             End Try
 
             Return DALResult

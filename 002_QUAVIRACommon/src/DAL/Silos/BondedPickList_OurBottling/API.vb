@@ -31,7 +31,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
         Public Function Execute(Optional ByVal BondedPickListID As Integer? = Nothing) As ProcResult
             Dim procResult As ProcResult
             Dim parameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
-            Dim data As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Stamped before anything can fail, so a failed call still counts as activity.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -68,13 +68,12 @@ Namespace DAL.Silos.BondedPickList_OurBottling
 
                     cmd.ExecuteNonQuery()
 
-                    ' data stays Nothing because ExecuteNonQuery reads no result set.
-                    procResult.Finalise(data, callDateEpoch)
+                    procResult.Finalise(webUserName, callDateEpoch)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(data, callDateEpoch, sqlException:=ex)
+                    procResult.Finalise(webUserName, callDateEpoch, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(data, callDateEpoch, exception:=ex)
+                    procResult.Finalise(webUserName, callDateEpoch, exception:=ex)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

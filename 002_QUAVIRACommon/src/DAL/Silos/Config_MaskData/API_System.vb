@@ -44,7 +44,7 @@ Namespace DAL.Silos.Config_MaskData
 
             ' The procedure takes no parameters; the list stays empty, so AddRange adds nothing.
             Dim sqlParamList = New List(Of System.Data.SqlClient.SqlParameter)
-            Dim procRawData As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Set before the call, so activity is recorded even when the procedure fails.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -89,18 +89,16 @@ Namespace DAL.Silos.Config_MaskData
                     AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     dbCmd.ExecuteNonQuery()
-                    ' procRawData stays Nothing because ExecuteNonQuery returns no rows to
-                    ' capture.
-                    procResult.Finalise(procRawData, sproc_StartTime, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, sproc_StartTime, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException  ' Handle the SQL exception
                     ' This catch must stay ahead of the general one, or SqlException would be
                     ' caught there and passed in the wrong Finalise slot. SQL errors go in the
                     ' fifth argument, all others in the fourth.
-                    procResult.Finalise(procRawData, sproc_StartTime, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, sproc_StartTime, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception                         ' Handle all other exceptions
-                    procResult.Finalise(procRawData, sproc_StartTime, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, sproc_StartTime, Nothing, ex, Nothing, False)
 
                 Finally
                     procResult.Information = _infoMessage

@@ -28,8 +28,8 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
       Dim parList As New List(Of SqlClient.SqlParameter)
 
-      ' This stays Nothing on every call, so Finalise always receives a Nothing key.
-      Dim key As String = Nothing
+      ' This stays Nothing on every call, so Finalise never receives a web user name.
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -69,17 +69,17 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
           cmd.ExecuteNonQuery()
 
-          r.Finalise(key, startTicks)
+          r.Finalise(webUserName, startTicks)
 
         Catch ex As SqlClient.SqlException
 
           ' A SqlException goes in a different argument slot from other exceptions, so Finalise
           ' can tell the two kinds apart.
-          r.Finalise(key, startTicks, , , ex)
+          r.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
 
-          r.Finalise(key, startTicks, , ex)
+          r.Finalise(webUserName, startTicks, , ex)
 
         Finally
 

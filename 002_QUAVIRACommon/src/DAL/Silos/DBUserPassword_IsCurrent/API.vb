@@ -38,7 +38,7 @@ Public Class API
 
     Public Function Execute() As ProcResult
         Dim parameters = New List(Of SqlClient.SqlParameter)   ' No parameters,
-        Dim cmdText As String = Nothing                        ' cmdText not used at present but may be passed to Finalise like in the Queries
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             Dim ProcResult As New ProcResult With {
@@ -66,14 +66,14 @@ Public Class API
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sqlCommand.ExecuteNonQuery()
 
-                ProcResult.Finalise(cmdText, startTicks, Nothing, Nothing, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlClient.SqlException
                 ' SqlException goes to a different Finalise argument from other errors, so this
                 ' catch must stay ahead of the general one.
-                ProcResult.Finalise(cmdText, startTicks, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ProcResult.Finalise(cmdText, startTicks, Nothing, ex, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ProcResult.Information = _infoMessage
                 If sqlCommand.Connection IsNot Nothing Then RemoveHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

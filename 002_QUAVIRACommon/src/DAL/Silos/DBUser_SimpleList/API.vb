@@ -41,7 +41,7 @@ Public Class API
         item.ProcName = "usp_GetDBUser_SimpleList"
         item.RootName = "DBUser_SimpleList"
         item.RootDisplayName = "DBUser_SimpleList"
-        Const infoMessage As String = Nothing
+        Const webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             'Remove cache items beyond their expiry time as soon as possible so as not to consume memory
@@ -118,11 +118,11 @@ Public Class API
                     ' Only a successful fill reaches this line, so a failed query never enters the
                     ' cache.
                     CacheItemList.Add(item)
-                    item.Finalise(infoMessage, timeStarted, Nothing, Nothing, Nothing, False)
+                    item.Finalise(webUserName, timeStarted, Nothing, Nothing, Nothing, False)
                 Catch sqlExp As SqlException
-                    item.Finalise(infoMessage, timeStarted, Nothing, Nothing, sqlExp, False)
+                    item.Finalise(webUserName, timeStarted, Nothing, Nothing, sqlExp, False)
                 Catch exp As Exception
-                    item.Finalise(infoMessage, timeStarted, Nothing, exp, Nothing, False)
+                    item.Finalise(webUserName, timeStarted, Nothing, exp, Nothing, False)
                 Finally
                     conn.CloseConn() 'Always close the connection
                     conn.Dispose()

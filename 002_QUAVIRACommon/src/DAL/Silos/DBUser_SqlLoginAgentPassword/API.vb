@@ -30,7 +30,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional UserPassword As String = Nothing) As ProcResult
         Dim parms As New List(Of SqlParameter)
-        Const infoMessage As String = Nothing
+        Const webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
             parms.Add(ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
@@ -57,11 +57,11 @@ Public Class API
                 sqlComm.Parameters.AddRange(parms.ToArray)
                 AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sqlComm.ExecuteNonQuery()
-                result.Finalise(infoMessage, timeStarted, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, timeStarted, Nothing, Nothing, Nothing, False)
             Catch sqlExp As SqlException
-                result.Finalise(infoMessage, timeStarted, Nothing, Nothing, sqlExp, False)
+                result.Finalise(webUserName, timeStarted, Nothing, Nothing, sqlExp, False)
             Catch exp As Exception
-                result.Finalise(infoMessage, timeStarted, Nothing, exp, Nothing, False)
+                result.Finalise(webUserName, timeStarted, Nothing, exp, Nothing, False)
             Finally
                 ' Set in Finally so the messages are attached whether the proc succeeded or
                 ' failed.

@@ -16,7 +16,7 @@ Partial Public Class API
     ''' </summary>
     Public Function Execute(ByVal EventLogID As Integer?, ByVal EventStatusID As Integer?, ByVal Notes As String, Optional ByVal JobErrorMessage As String = Nothing) As ProcResult
         Dim procParams As New List(Of SqlParameter)
-        Dim ErrorMessage As String = Nothing
+        Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.Input, EventLogID))
@@ -47,11 +47,11 @@ Partial Public Class API
                 }
                 cmd.Parameters.AddRange(procParams.ToArray)
                 cmd.ExecuteNonQuery()
-                objResult.Finalise(ErrorMessage, StartTicks)
+                objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
-                objResult.Finalise(ErrorMessage, StartTicks, , , ex)
+                objResult.Finalise(webUserName, StartTicks, , , ex)
             Catch ex As Exception
-                objResult.Finalise(ErrorMessage, StartTicks, , ex)
+                objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
                 CacheExpiry.ExpireProcessRelatedCache()
 

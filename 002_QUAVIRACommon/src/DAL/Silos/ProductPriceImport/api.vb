@@ -37,7 +37,7 @@ Namespace DAL.Silos.ProductPriceImport
                               ProductPriceID As Integer?) As Framework.ProcResult
             Dim output As New Framework.ProcResult
             Dim parColl As New System.Collections.Generic.List(Of SqlParameter)
-            Dim CacheName As String = Nothing
+            Dim webUserName As String = Nothing
             ' Set before anything else, so a failed save still counts as activity.
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -75,14 +75,14 @@ Namespace DAL.Silos.ProductPriceImport
                     ' and recorded, not passed to the caller.
                     If cmd.Parameters("@ProductPriceID").Value Is System.DBNull.Value Then Throw New System.Exception("No value was returned for ProductPriceID")
                     output.ReturnValue = CType(cmd.Parameters("@ProductPriceID").Value, System.Nullable(Of Integer))
-                    output.Finalise(CacheName, Start)
+                    output.Finalise(webUserName, Start)
 
                 Catch ex As SqlException
                     ' SqlException must stay ahead of the general Catch, because it goes into a
                     ' different Finalise argument.
-                    output.Finalise(CacheName, Start, Nothing, Nothing, ex)
+                    output.Finalise(webUserName, Start, Nothing, Nothing, ex)
                 Catch ex As System.Exception
-                    output.Finalise(CacheName, Start, Nothing, ex)
+                    output.Finalise(webUserName, Start, Nothing, ex)
                 Finally
                     ' Runs in Finally, so the import caches are cleared even when the save failed.
                     CacheExpiry.ExpireSaveRelatedCache()

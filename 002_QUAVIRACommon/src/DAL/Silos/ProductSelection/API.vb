@@ -37,7 +37,7 @@ Namespace DAL.Silos.ProductSelection
             cacheItemFromGet.ProcName = "usp_GetProductSelection"
             cacheItemFromGet.RootName = "ProductSelection"
             cacheItemFromGet.RootDisplayName = "ProductSelection"
-            Dim exceptionMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' track last activity for the api
             RENNONOR.LastActivityDateTime = Date.Now
@@ -175,14 +175,14 @@ Namespace DAL.Silos.ProductSelection
                         CacheItemList.Add(cacheItemFromGet)
 
                         ' finalise the get
-                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs)
+                        cacheItemFromGet.Finalise(webUserName, dbStartMs)
 
                     Catch ex As SqlException
                         ' SqlException must be caught before Exception, because it derives from
                         ' it. It is passed in its own Finalise slot.
-                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs, , , ex)
+                        cacheItemFromGet.Finalise(webUserName, dbStartMs, , , ex)
                     Catch ex As Exception
-                        cacheItemFromGet.Finalise(exceptionMessage, dbStartMs, , ex)
+                        cacheItemFromGet.Finalise(webUserName, dbStartMs, , ex)
                     Finally
                         ' close the connection
                         If dbConnection IsNot Nothing Then : dbConnection.CloseConn()
@@ -231,7 +231,7 @@ Namespace DAL.Silos.ProductSelection
 
             ' populate ProcResult params
             Dim params As New List(Of SqlParameter)
-            Dim exceptionMessage As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' track last activity for the api
             RENNONOR.LastActivityDateTime = Date.Now
@@ -289,12 +289,12 @@ Namespace DAL.Silos.ProductSelection
                     End If
 
                     ' finalise the procResult
-                    procResultToReturn.Finalise(exceptionMessage, dbStartMs)
+                    procResultToReturn.Finalise(webUserName, dbStartMs)
 
                 Catch ex As SqlException
-                    procResultToReturn.Finalise(exceptionMessage, dbStartMs, , , ex)
+                    procResultToReturn.Finalise(webUserName, dbStartMs, , , ex)
                 Catch ex As Exception
-                    procResultToReturn.Finalise(exceptionMessage, dbStartMs, , ex)
+                    procResultToReturn.Finalise(webUserName, dbStartMs, , ex)
                 Finally
                     ' in all cases:
                     ' expire the relevant cache

@@ -24,7 +24,7 @@ Public Class API
     ''' </summary>
     Public Function Save(AllowSplitCaseTransfer As System.Boolean,BarCodeCaseNo As System.String,BarCodeNo As System.String,DeliveryLeadTimeDays As System.Nullable(Of System.Int32),ProductID As System.Nullable(Of System.Int32),ProductURL As System.String,CanBeBottled As System.Boolean) As QUAVIRA.Common.DAL.Framework.ProcResult
         Dim Params_ As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
-        Dim functionOutcome_ As System.String = Nothing
+        Dim webUserName As System.String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = System.DateTime.Now
         Try
 
@@ -61,11 +61,11 @@ Public Class API
                 ' DBNull here counts as a failed save.
                 If dbComm_.Parameters("@ProductID").Value Is DBNull.Value Then Throw New System.Exception("No value was returned for ProductID")
                 results_.ReturnValue = DirectCast(dbComm_.Parameters("@ProductID").Value, Integer?)
-                results_.Finalise(functionOutcome_, startTime_, Nothing, Nothing, Nothing, False)
+                results_.Finalise(webUserName, startTime_, Nothing, Nothing, Nothing, False)
             Catch sqlE_ As System.Data.SqlClient.SqlException
-                results_.Finalise(functionOutcome_, startTime_, Nothing, Nothing, sqlE_, False)
+                results_.Finalise(webUserName, startTime_, Nothing, Nothing, sqlE_, False)
             Catch e_ As System.Exception
-                results_.Finalise(functionOutcome_, startTime_, Nothing, e_, Nothing, False)
+                results_.Finalise(webUserName, startTime_, Nothing, e_, Nothing, False)
             Finally
                 ' Runs on success and on failure, so related cache entries expire even when the
                 ' save did not complete.

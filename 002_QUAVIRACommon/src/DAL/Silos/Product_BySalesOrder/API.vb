@@ -23,7 +23,7 @@ Namespace DAL.Silos.Product_BySalesOrder
 
     Public Function [Get](Optional ByVal SalesOrderID As Nullable(Of Integer) = Nothing, Optional ByVal SalesOrderLineID As Nullable(Of Integer) = Nothing) As CacheItem
       Dim result = New CacheItem(SalesOrderID, SalesOrderLineID) With {.ProcName = "usp_GetProduct_BySalesOrder", .RootName = "Product_BySalesOrder", .RootDisplayName = "Product_BySalesOrder"}
-      Dim exception As String = Nothing
+      Dim webUserName As String = Nothing
       ' Set before any cache or database work, so a cache hit also counts as activity.
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -102,11 +102,11 @@ Namespace DAL.Silos.Product_BySalesOrder
             ' Added only after Fill succeeds, so a failed query never enters the cache.
             CacheItemList.Add(result)
 
-            result.Finalise(exception, startTicks)
+            result.Finalise(webUserName, startTicks)
           Catch sqlEx As SqlClient.SqlException
-            result.Finalise(exception, startTicks, sqlException:=sqlEx)
+            result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            result.Finalise(exception, startTicks, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
           Finally
             If dbConn IsNot Nothing Then dbConn.CloseConn()
             dbConn.Dispose()

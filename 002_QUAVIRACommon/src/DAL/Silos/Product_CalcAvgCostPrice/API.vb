@@ -24,7 +24,7 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
     Public Function Execute(Optional ByVal ProductID As Nullable(Of Integer) = Nothing,
                             Optional ByVal IsOvernight As Boolean = False) As DAL.Framework.ProcResult
       Dim parameters As New List(Of SqlClient.SqlParameter)
-      Dim exception As String = Nothing
+      Dim webUserName As String = Nothing
       Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
       Try
@@ -61,11 +61,11 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
           command.ExecuteNonQuery()
 
-          result.Finalise(exception, startTicks)
+          result.Finalise(webUserName, startTicks)
         Catch sqlEx As SqlClient.SqlException
-          result.Finalise(exception, startTicks, sqlException:=sqlEx)
+          result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          result.Finalise(exception, startTicks, exception:=ex)
+          result.Finalise(webUserName, startTicks, exception:=ex)
         Finally
           ' Assigned in Finally, so messages printed before an error still reach the caller.
           result.Information = _infoMessage

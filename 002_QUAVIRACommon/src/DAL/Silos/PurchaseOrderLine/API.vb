@@ -48,8 +48,8 @@ Partial Public Class API
         CacheItem.RootName = "PurchaseOrderLine"
         CacheItem.RootDisplayName = "PurchaseOrderLine"
 
-        ' define enderror
-        Dim enderror As String = Nothing
+        ' define webUserName
+        Dim webUserName As String = Nothing
 
         ' This is set before the cache lookup, so a cache hit also counts as activity.
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -150,14 +150,14 @@ Partial Public Class API
                     CacheItemList.Add(CacheItem)
 
                     ' finalise cache item
-                    CacheItem.Finalise(enderror, logStartTicks)
+                    CacheItem.Finalise(webUserName, logStartTicks)
 
                 Catch SqlEx As SqlClient.SqlException
                     ' finalise cache item
-                    CacheItem.Finalise(enderror, logStartTicks, Nothing, Nothing, SqlEx)
+                    CacheItem.Finalise(webUserName, logStartTicks, Nothing, Nothing, SqlEx)
                 Catch ex As Exception
                     ' finalise cache item
-                    CacheItem.Finalise(enderror, logStartTicks, Nothing, ex)
+                    CacheItem.Finalise(webUserName, logStartTicks, Nothing, ex)
                 Finally
                     ' close connection
                     If Not conn Is Nothing Then conn.CloseConn()

@@ -37,7 +37,7 @@ Public Class API
 
     'prepare parameters
     Dim cmdParms As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
-    Dim TracLogStorageSeq As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
+    Dim webUserName As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
 
     'show the hourglass
     Try
@@ -84,14 +84,14 @@ Public Class API
         sqlCmd.ExecuteNonQuery()
 
         'finalise the result
-        result.Finalise(TracLogStorageSeq, TracLogStartTicks)
+        result.Finalise(webUserName, TracLogStartTicks)
 
       Catch ex_OR As System.Data.SqlClient.SqlException
         ' Both catch paths still fall through to the Finally, so messages are attached and caches
         ' expired even when the procedure fails part-way.
-        result.Finalise(TracLogStorageSeq, TracLogStartTicks, sqlException:=ex_OR)
+        result.Finalise(webUserName, TracLogStartTicks, sqlException:=ex_OR)
       Catch ex_SY As Exception
-        result.Finalise(TracLogStorageSeq, TracLogStartTicks, exception:=ex_SY)
+        result.Finalise(webUserName, TracLogStartTicks, exception:=ex_SY)
       Finally
 
         'just before we leave set the information property

@@ -39,7 +39,7 @@ Public Class API
                                                                                                                                           .RootDisplayName = "PurchaseOrderLine_DeliveryCheckInList"}
 
     'reset the Last Activity variable used for logging
-    Dim TracLogStorageSeq As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
+    Dim webUserName As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
 
     'show the hourglass
     Try
@@ -121,14 +121,14 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
           CacheItemList.Add(result)
 
           'finalise the result
-          result.Finalise(TracLogStorageSeq, TracLogStartTicks)
+          result.Finalise(webUserName, TracLogStartTicks)
 
         Catch ex_OR As SqlClient.SqlException
           ' Failed queries are finalised but never reach the cache, so the next call queries
           ' again.
-          result.Finalise(TracLogStorageSeq, TracLogStartTicks, sqlException:=ex_OR)
+          result.Finalise(webUserName, TracLogStartTicks, sqlException:=ex_OR)
         Catch ex_SY As Exception
-          result.Finalise(TracLogStorageSeq, TracLogStartTicks, exception:=ex_SY)
+          result.Finalise(webUserName, TracLogStartTicks, exception:=ex_SY)
         Finally
           If _let IsNot Nothing Then _let.CloseConn()
           _let.Dispose()

@@ -42,7 +42,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
 
       Dim params As New List(Of SqlClient.SqlParameter)
-      Dim result As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Now
       Try
@@ -83,11 +83,11 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          ProcResult.Finalise(result, tick, Nothing, Nothing, Nothing, False)
+          ProcResult.Finalise(webUserName, tick, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
-          ProcResult.Finalise(result, tick, Nothing, Nothing, sqlEx, False)
+          ProcResult.Finalise(webUserName, tick, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          ProcResult.Finalise(result, tick, Nothing, ex, Nothing, False)
+          ProcResult.Finalise(webUserName, tick, Nothing, ex, Nothing, False)
         Finally
           ' Set on success and failure alike, so messages the server sent before an error still
           ' reach the caller.

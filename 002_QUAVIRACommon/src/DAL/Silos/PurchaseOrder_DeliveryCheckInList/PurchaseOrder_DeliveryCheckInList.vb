@@ -72,8 +72,8 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
             newCacheItem.RootName = "PurchaseOrder_DeliveryCheckInList"
             newCacheItem.RootDisplayName = "PurchaseOrder_DeliveryCheckInList"
 
-            ' No session is passed to Finalise for this silo.
-            Const Session As String = Nothing
+            ' No web user name is passed to Finalise for this silo.
+            Const webUserName As String = Nothing
 
             ' Recorded on every call, including calls answered from the cache.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -211,14 +211,14 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
 
                             ' Reached only after a successful fill, so failed reads are never
                             ' added to the cache.
-                            newCacheItem.Finalise(Session, qryStartTicks, Nothing, Nothing, Nothing, False)
+                            newCacheItem.Finalise(webUserName, qryStartTicks, Nothing, Nothing, Nothing, False)
 
                         Catch ex As SqlException
                             ' SQL errors go to Finalise in a different argument position from
                             ' other errors.
-                            newCacheItem.Finalise(Session, qryStartTicks, Nothing, Nothing, ex, False)
+                            newCacheItem.Finalise(webUserName, qryStartTicks, Nothing, Nothing, ex, False)
                         Catch ex As Exception
-                            newCacheItem.Finalise(Session, qryStartTicks, Nothing, ex, Nothing, False)
+                            newCacheItem.Finalise(webUserName, qryStartTicks, Nothing, ex, Nothing, False)
                         Finally
                             ' Runs whether or not the fill succeeded.
                             sqlConn.CloseConn()

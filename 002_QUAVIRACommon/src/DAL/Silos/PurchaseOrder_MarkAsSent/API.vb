@@ -25,7 +25,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
         Dim paramList As New List(Of SqlClient.SqlParameter)
-        Dim t As String = Nothing
+        Dim webUserName As String = Nothing
 
         LastActivityDateTime = Date.Now
         Try
@@ -57,12 +57,12 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
-                res.Finalise(t, msStart)
+                res.Finalise(webUserName, msStart)
 
             Catch ex As SqlClient.SqlException
-                res.Finalise(t, msStart, , , ex)
+                res.Finalise(webUserName, msStart, , , ex)
             Catch ex As Exception
-                res.Finalise(t, msStart, , ex)
+                res.Finalise(webUserName, msStart, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
                 res.Information = _infoMessage

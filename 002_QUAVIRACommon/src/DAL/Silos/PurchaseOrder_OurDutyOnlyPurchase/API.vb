@@ -25,7 +25,7 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional NewPurchaseOrderID As Integer? = Nothing, Optional PurchaseOrderID As Integer? = Nothing, Optional SupplierID As Integer? = Nothing) As ProcResult
         Dim paramList As New List(Of SqlClient.SqlParameter)
-        Dim t As String = Nothing
+        Dim webUserName As String = Nothing
 
         LastActivityDateTime = Date.Now
         Try
@@ -64,14 +64,14 @@ Public Class API
                 End If
                 ' When any step above throws, ReturnValue is never set, so a failed result carries
                 ' no new order id.
-                res.Finalise(t, msStart)
+                res.Finalise(webUserName, msStart)
 
             Catch ex As SqlClient.SqlException
                 ' SqlException must stay ahead of the general Exception handler, which would
                 ' otherwise catch it first.
-                res.Finalise(t, msStart, , , ex)
+                res.Finalise(webUserName, msStart, , , ex)
             Catch ex As Exception
-                res.Finalise(t, msStart, , ex)
+                res.Finalise(webUserName, msStart, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
                 res.Information = _infoMessage

@@ -20,7 +20,7 @@ Namespace DAL.Silos.Region
       'setup the process
       Dim result As Framework.ProcResult
       Dim sqlParameters As New List(Of SqlClient.SqlParameter)
-      Dim returnValue As String = Nothing
+      Dim webUserName As String = Nothing
 
       ' The activity time is stamped before any work starts, so failed saves also count as
       ' activity.
@@ -76,13 +76,13 @@ Namespace DAL.Silos.Region
           End If
 
           'finalise the result
-          result.Finalise(returnValue, starTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, starTicks, Nothing, Nothing, Nothing, False)
         Catch sqlX As SqlClient.SqlException
           'finalise the result
-          result.Finalise(returnValue, starTicks, Nothing, Nothing, sqlX, False)
+          result.Finalise(webUserName, starTicks, Nothing, Nothing, sqlX, False)
         Catch ex As Exception
           'finalise the result
-          result.Finalise(returnValue, starTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, starTicks, Nothing, ex, Nothing, False)
         Finally
           'expire cache (donot reload, lazy)
           CacheExpiry.ExpireSaveRelatedCache()

@@ -49,7 +49,7 @@ Public Class API
                                             .RootName = "Sage_ExportClientReceipt",
                                             .RootDisplayName = "Sage_ExportClientReceipt"
                                             }
-        Dim errorText As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         ' Only items with MasterData already filled are ever cached, so a hit leaves MasterData
@@ -117,11 +117,11 @@ Public Class API
                     ' Only a completed Fill reaches this line, so failures are never cached and
                     ' are retried on the next call.
                     CacheItemList.Add(result)
-                    result.Finalise(errorText, startTicks)
+                    result.Finalise(webUserName, startTicks)
                 Catch exSQL As SqlException
-                    result.Finalise(errorText, startTicks, , , exSQL)
+                    result.Finalise(webUserName, startTicks, , , exSQL)
                 Catch ex As Exception
-                    result.Finalise(errorText, startTicks, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' These run in Finally, so the connection and adapter are released on every
                     ' path, whether the call succeeds or fails.

@@ -76,7 +76,7 @@ Public Class API
         ci.RootName = "SalesOrderLine_SalesAnalysis"
         ci.RootDisplayName = "SalesOrderLine_SalesAnalysis"
 
-        Dim from As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, including ones answered from the cache.
         RENNONOR.LastActivityDateTime = Date.Now
@@ -253,13 +253,13 @@ Public Class API
                     ' Items enter the list only after MasterData is set.
                     Me.CacheItemList.Add(ci)
 
-                    ci.Finalise(from, started, Nothing, Nothing, Nothing, False)
+                    ci.Finalise(webUserName, started, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go in their own Finalise argument, apart from other exceptions.
-                    ci.Finalise(from, started, Nothing, Nothing, ex, False)
+                    ci.Finalise(webUserName, started, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ci.Finalise(from, started, Nothing, ex, Nothing, False)
+                    ci.Finalise(webUserName, started, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

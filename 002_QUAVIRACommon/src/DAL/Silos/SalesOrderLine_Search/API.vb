@@ -27,7 +27,7 @@ Namespace DAL.Silos.SalesOrderLine_Search
             searchItem.ProcName = "usp_GetSalesOrderLine_Search"
             searchItem.RootName = "SalesOrderLine_Search"
             searchItem.RootDisplayName = "SalesOrderLine_Search"
-            Dim procName$ = Nothing
+            Dim webUserName$ = Nothing
 
             ' Updated on every call, whether the cache answers it or not.
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -127,12 +127,12 @@ Namespace DAL.Silos.SalesOrderLine_Search
 
                         ' Reached only after a successful fill, so a failed fetch is never cached.
                         CacheItemList.Add(searchItem)
-                        searchItem.Finalise(procName, methodTicks)
+                        searchItem.Finalise(webUserName, methodTicks)
 
                     Catch ex As Data.SqlClient.SqlException
-                        searchItem.Finalise(procName, methodTicks, , , ex)
+                        searchItem.Finalise(webUserName, methodTicks, , , ex)
                     Catch ex As Exception
-                        searchItem.Finalise(procName, methodTicks, , ex)
+                        searchItem.Finalise(webUserName, methodTicks, , ex)
                     Finally
                         If connection IsNot Nothing Then connection.CloseConn()
                         connection.Dispose()

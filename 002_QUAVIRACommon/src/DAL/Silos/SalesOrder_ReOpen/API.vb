@@ -125,9 +125,9 @@ Namespace DAL.Silos.SalesOrder_ReOpen
             ) As ProcResult
 
             Dim paramList As New List(Of SqlParameter)
-            ' sql is never assigned here because a stored procedure runs by name, so every
+            ' webUserName is never assigned here, so every
             ' Finalise call receives Nothing for it.
-            Dim sql As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' The activity time is stamped before any work, so a call that later fails still
             ' counts as activity.
@@ -170,17 +170,17 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                     ' procedure raises while running are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    procResult.Finalise(sql, timerStart, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, timerStart, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' SqlException derives from Exception, so this handler must stay above the
                     ' general one. Swapping them would send database errors to the wrong Finalise
                     ' argument.
-                    procResult.Finalise(sql, timerStart, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, timerStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
                     ' Exceptions are not rethrown. Callers learn of a failure only through the
                     ' returned ProcResult.
-                    procResult.Finalise(sql, timerStart, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, timerStart, Nothing, ex, Nothing, False)
                 Finally
                     ' This is assigned in Finally, so messages collected before a failure are
                     ' still returned with the result.

@@ -46,7 +46,7 @@ Namespace DAL.Silos.StockLocation
       ci.RootName = "StockLocation"
       ci.RootDisplayName = "StockLocation"
 
-      Dim ss As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -144,14 +144,14 @@ Namespace DAL.Silos.StockLocation
               CacheItemList.Add(ci)
 
               'finalise
-              ci.Finalise(ss, MillisecondsStart)
+              ci.Finalise(webUserName, MillisecondsStart)
 
             Catch pSqlEx As SqlClient.SqlException
               ' Errors are recorded on the cache item rather than thrown. Callers must check
               ' Success. A failed fetch is never added to the cache.
-              ci.Finalise(ss, MillisecondsStart, sqlException:=pSqlEx)
+              ci.Finalise(webUserName, MillisecondsStart, sqlException:=pSqlEx)
             Catch ex As Exception
-              ci.Finalise(ss, MillisecondsStart, exception:=ex)
+              ci.Finalise(webUserName, MillisecondsStart, exception:=ex)
             End Try
           Finally
             ' Runs whether or not the connection opened, so close and dispose happen on every
@@ -192,7 +192,7 @@ Namespace DAL.Silos.StockLocation
       'set params
       Dim Params As New List(Of SqlClient.SqlParameter)
 
-      Dim ss As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -243,12 +243,12 @@ Namespace DAL.Silos.StockLocation
             ' there is treated as a failed save.
             apcr.ReturnValue = cmd.Parameters("@StockLocationID").Value
 
-            apcr.Finalise(ss, MillisecondsStart)
+            apcr.Finalise(webUserName, MillisecondsStart)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(ss, MillisecondsStart, sqlException:=sqlEx)
+            apcr.Finalise(webUserName, MillisecondsStart, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(ss, MillisecondsStart, exception:=ex)
+            apcr.Finalise(webUserName, MillisecondsStart, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the save succeeded, and before the connection
@@ -277,7 +277,7 @@ Namespace DAL.Silos.StockLocation
       'set params
       Dim Params As New List(Of SqlClient.SqlParameter)
 
-      Dim ss As String = Nothing
+      Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -317,12 +317,12 @@ Namespace DAL.Silos.StockLocation
             'execute command
             cmd.ExecuteNonQuery()
 
-            apcr.Finalise(ss, MillisecondsStart)
+            apcr.Finalise(webUserName, MillisecondsStart)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(ss, MillisecondsStart, sqlException:=sqlEx)
+            apcr.Finalise(webUserName, MillisecondsStart, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(ss, MillisecondsStart, exception:=ex)
+            apcr.Finalise(webUserName, MillisecondsStart, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the delete succeeded.

@@ -46,7 +46,7 @@ Public Class API
             .RootDisplayName = "StockTarget"
         End With
 
-        Dim query As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'clean up the cache, remove expired items
@@ -112,12 +112,12 @@ Public Class API
             ' Added only after a successful fill, so a failed query is retried on the next call.
             Me.CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(query, startTime)
+            cacheItem.Finalise(webUserName, startTime)
 
         Catch sqlEx As SqlClient.SqlException
-            cacheItem.Finalise(query, startTime, Nothing, Nothing, sqlEx)
+            cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-            cacheItem.Finalise(query, startTime, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTime, Nothing, ex)
         Finally
             conn.CloseConn()
             conn.Dispose()
@@ -143,7 +143,7 @@ Public Class API
     Public Function Save(ByVal DefaultStockLocationID? As Integer, ByVal LocationID? As Integer, ByVal MaxQty? As Decimal, ByVal MinQty? As Decimal, ByVal ProductID? As Integer, ByVal StockTargetID? As Integer, IsMoveStock As Boolean, ByVal RowVersionID? As Long) As ProcResult
 
         Dim params As New List(Of SqlParameter)
-        Dim query As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
@@ -185,12 +185,12 @@ Public Class API
                 If cmd.Parameters("@StockTargetID").Value Is DBNull.Value Then Throw New Exception("No value was returned for StockTargetID")
                 procResult.ReturnValue = cmd.Parameters("@StockTargetID").Value
 
-                procResult.Finalise(query, startTime)
+                procResult.Finalise(webUserName, startTime)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(query, startTime, Nothing, Nothing, sqlEx)
+                procResult.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(query, startTime, Nothing, ex)
+                procResult.Finalise(webUserName, startTime, Nothing, ex)
             Finally
                 ' In Finally so related cache is cleared even when the save fails. This runs
                 ' before the connection is closed.
@@ -212,7 +212,7 @@ Public Class API
     Public Function Delete(ByVal StockTargetID? As Integer) As ProcResult
 
         Dim params As New List(Of SqlParameter)
-        Dim query As String = Nothing
+        Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
@@ -242,12 +242,12 @@ Public Class API
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
-                procResult.Finalise(query, startTime)
+                procResult.Finalise(webUserName, startTime)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(query, startTime, Nothing, Nothing, sqlEx)
+                procResult.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(query, startTime, Nothing, ex)
+                procResult.Finalise(webUserName, startTime, Nothing, ex)
             Finally
                 ' In Finally so related cache is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -28,8 +28,7 @@ Public Class API
         cacheItem.RootName = "StockTarget_List"
         cacheItem.RootDisplayName = "StockTarget_List"
 
-        'Clear stack trace (used for SQL logging)
-        Dim stack As String = Nothing
+        Dim webUserName As String = Nothing
 
         'Update LastActivityDateTime on every data call
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -123,14 +122,14 @@ Public Class API
                     CacheItemList.Add(cacheitem)
 
                     'Record successful call  
-                    cacheitem.Finalise(stack, stackStartTick)
+                    cacheitem.Finalise(webUserName, stackStartTick)
 
                 Catch ex As System.Data.SqlClient.SqlException
                     'Record SQL error
-                    cacheitem.Finalise(stack, stackStartTick, , , ex)
+                    cacheitem.Finalise(webUserName, stackStartTick, , , ex)
                 Catch ex As Exception
                     'Record other error
-                    cacheitem.Finalise(stack, stackStartTick, , ex)
+                    cacheitem.Finalise(webUserName, stackStartTick, , ex)
                 Finally
                     'Release db object
                     If dbConn IsNot Nothing Then

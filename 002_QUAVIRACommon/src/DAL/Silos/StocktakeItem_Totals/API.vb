@@ -41,7 +41,7 @@ Namespace DAL.Silos.StocktakeItem_Totals
       ci.RootDisplayName = "StocktakeItem_Totals"
 
       ' Activity time is updated on every call, whether or not the cache is hit.
-      Dim SQLx As String = Nothing : RENNONOR.LastActivityDateTime = DateTime.Now
+      Dim webUserName As String = Nothing : RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
         ' Delete expired cache items from global cache list.
@@ -126,17 +126,17 @@ Namespace DAL.Silos.StocktakeItem_Totals
               ' Items are added only after Fill completes.
               CacheItemList.Add(ci) ' Add to cache
 
-              ci.Finalise(SQLx, sTime, Nothing, Nothing, Nothing, False) '1)
+              ci.Finalise(webUserName, sTime, Nothing, Nothing, Nothing, False) '1)
             Else
               Throw New Exception(con.ConnectionError)
             End If
 
           Catch ex As SqlException
             ' SQL errors go in the fifth Finalise argument and other errors in the fourth.
-            ci.Finalise(SQLx, sTime, Nothing, Nothing, ex, False) '2)
+            ci.Finalise(webUserName, sTime, Nothing, Nothing, ex, False) '2)
 
           Catch ex As Exception
-            ci.Finalise(SQLx, sTime, Nothing, ex, Nothing, False) '3)
+            ci.Finalise(webUserName, sTime, Nothing, ex, Nothing, False) '3)
 
           Finally
             If con IsNot Nothing Then con.CloseConn()

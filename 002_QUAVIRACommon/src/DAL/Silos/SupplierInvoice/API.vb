@@ -33,7 +33,7 @@ Namespace DAL.Silos.SupplierInvoice
         End Sub
 
         Public Function [Get](Optional ByVal DateFrom As Date? = Nothing, Optional ByVal DateTo As Date? = Nothing, Optional ByVal DBSearchText As String = Nothing, Optional ByVal CurrencyID As Int32? = Nothing, Optional ByVal InvoiceID As Int32? = Nothing, Optional ByVal SupplierID As Int32? = Nothing) As QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem
-            Dim result = New QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem(DateFrom, DateTo, DBSearchText, CurrencyID, InvoiceID, SupplierID) With {.ProcName = "usp_GetSupplierInvoice", .RootName = "SupplierInvoice", .RootDisplayName = "SupplierInvoice"}, lastActivityDetail As String = Nothing
+            Dim result = New QUAVIRA.Common.DAL.Silos.SupplierInvoice.CacheItem(DateFrom, DateTo, DBSearchText, CurrencyID, InvoiceID, SupplierID) With {.ProcName = "usp_GetSupplierInvoice", .RootName = "SupplierInvoice", .RootDisplayName = "SupplierInvoice"}, webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'clear out all the expired cache items
@@ -130,7 +130,7 @@ Namespace DAL.Silos.SupplierInvoice
                         ' The item reaches the list only after the query and the trim succeed. Any
                         ' exception before this leaves it uncached, so the next call queries
                         ' again.
-                        result.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, Nothing, False)
+                        result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         ' Raising here sends a connection failure through the general Catch, so it
                         ' is recorded by Finalise like any other error.
@@ -138,9 +138,9 @@ Namespace DAL.Silos.SupplierInvoice
                     End If
                 Catch ex As SqlException
                     ' Finalise takes SQL errors and other errors in separate argument positions.
-                    result.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(lastActivityDetail, queryStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()
@@ -166,7 +166,7 @@ Namespace DAL.Silos.SupplierInvoice
         End Function
 
         Public Function Save(ByVal CurrencyID As Int32?, ByVal InvoiceDate As Date?, ByVal InvoiceID As Int32?, ByVal InvoiceNo As String, ByVal Notes As String, ByVal SupplierID As Int32?, ByVal TotalExcVAT As Decimal?, ByVal TotalIncVAT As Decimal?, ByVal TotalVAT As Decimal?) As ProcResult
-            Dim SQLParameters As New List(Of SqlParameter), lastActivityDetail As String = Nothing
+            Dim SQLParameters As New List(Of SqlParameter), webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 SQLParameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
@@ -205,14 +205,14 @@ Namespace DAL.Silos.SupplierInvoice
                             ' result always carries ReturnValue.
                             Throw New Exception("No value was returned for InvoiceID")
                         End If
-                        pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, Nothing, False)
+                        pr.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, ex, False)
+                    pr.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, ex, Nothing, False)
+                    pr.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs in Finally, so the related caches are cleared even when the save fails.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -231,7 +231,7 @@ Namespace DAL.Silos.SupplierInvoice
         ''' row count is checked.
         ''' </summary>
         Public Function Delete(ByVal InvoiceID As Int32?) As ProcResult
-            Dim SQLParameters As New List(Of SqlParameter), lastActivityDetail As String = Nothing
+            Dim SQLParameters As New List(Of SqlParameter), webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, InvoiceID))
@@ -251,14 +251,14 @@ Namespace DAL.Silos.SupplierInvoice
                                                .CommandText = pr.ProcName}
                         cmd.Parameters.AddRange(SQLParameters.ToArray)
                         cmd.ExecuteNonQuery()
-                        pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, Nothing, False)
+                        pr.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else
                         Throw New Exception(conn.ConnectionError)
                     End If
                 Catch ex As SqlException
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, Nothing, ex, False)
+                    pr.Finalise(webUserName, queryStart, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    pr.Finalise(lastActivityDetail, queryStart, Nothing, ex, Nothing, False)
+                    pr.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
                 Finally
                     ' Deleting clears more lists than saving, including the purchase order caches,
                     ' and does so even when the delete fails.

@@ -47,7 +47,7 @@ Namespace DAL.Silos.SupplierPrice
             _Result.RootName = "SupplierPrice"
             _Result.RootDisplayName = "SupplierPrice"
 
-            Dim sLogList As String = Nothing
+            Dim webUserName As String = Nothing
 
             ' Activity time is updated on cache hits as well as on loads.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -147,14 +147,14 @@ Namespace DAL.Silos.SupplierPrice
                         '' Add to the Cache:-
                         CacheItemList.Add(_Result)
 
-                        _Result.Finalise(sLogList, _startTicks)
+                        _Result.Finalise(webUserName, _startTicks)
                     Catch SQLEx As SqlException
                         ' SqlException must be caught before Exception. Otherwise the general
                         ' handler would take it and the SQL error slot of Finalise would stay
                         ' empty.
-                        _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                        _Result.Finalise(webUserName, _startTicks, , , SQLEx)
                     Catch ex As Exception
-                        _Result.Finalise(sLogList, _startTicks, , ex)
+                        _Result.Finalise(webUserName, _startTicks, , ex)
                     Finally
                         '' Close the DB when we are done:-
                         If _Conn IsNot Nothing Then _Conn.CloseConn()
@@ -198,7 +198,7 @@ Namespace DAL.Silos.SupplierPrice
             ) As ProcResult
 
             ' _Result is assigned before the inner Try, so every Catch has an object to finalise.
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), sLogList As String = Nothing
+            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -250,11 +250,11 @@ Namespace DAL.Silos.SupplierPrice
                     ' "@SupplierPriceID". Otherwise it throws and the save is reported as failed.
                     _Result.ReturnValue = CType(_Command.Parameters("@SupplierPriceID").Value, Integer?)
 
-                    _Result.Finalise(sLogList, _startTicks)
+                    _Result.Finalise(webUserName, _startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                    _Result.Finalise(webUserName, _startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(sLogList, _startTicks, , ex)
+                    _Result.Finalise(webUserName, _startTicks, , ex)
                 Finally
 
                     '' Expire any supplierprice cache
@@ -278,7 +278,7 @@ Namespace DAL.Silos.SupplierPrice
             ByVal SupplierPriceID? As Integer
             ) As ProcResult
 
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), sLogList As String = Nothing
+            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -314,11 +314,11 @@ Namespace DAL.Silos.SupplierPrice
                     ' error, not that a row was removed.
                     _Command.ExecuteNonQuery()
 
-                    _Result.Finalise(sLogList, _startTicks)
+                    _Result.Finalise(webUserName, _startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                    _Result.Finalise(webUserName, _startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(sLogList, _startTicks, , ex)
+                    _Result.Finalise(webUserName, _startTicks, , ex)
                 Finally
                     ' This runs on failure too, so caches are cleared whether or not the delete
                     ' took effect.

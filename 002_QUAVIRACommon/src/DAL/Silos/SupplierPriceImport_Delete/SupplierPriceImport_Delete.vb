@@ -40,7 +40,7 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
         Public Function Execute() As ProcResult
 
             ' The proc takes no parameters, so this list stays empty.
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), sLogList As String = Nothing
+            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
@@ -78,11 +78,11 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                     _Command.ExecuteNonQuery()
 
-                    _Result.Finalise(sLogList, _startTicks)
+                    _Result.Finalise(webUserName, _startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(sLogList, _startTicks, , , SQLEx)
+                    _Result.Finalise(webUserName, _startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(sLogList, _startTicks, , ex)
+                    _Result.Finalise(webUserName, _startTicks, , ex)
                 Finally
 
                     ' This is set in Finally so messages printed before a failure are still

@@ -42,7 +42,7 @@ Public Class API
         Dim ci As New CacheItem With {.ProcName = "usp_GetSupplierPrice_ValidImport",
                                       .RootName = "SupplierPrice_ValidImport",
                                       .RootDisplayName = "SupplierPrice_ValidImport"}
-        Dim errors As String = Nothing
+        Dim webUserName As String = Nothing
 
         ' Updated on every call, whether the data comes from the cache or the database.
         LastActivityDateTime = Date.Now
@@ -127,17 +127,17 @@ Public Class API
 
                     ' Reached only after a successful fill, so a failed query never leaves an
                     ' entry in the cache.
-                    ci.Finalise(errors, th)
+                    ci.Finalise(webUserName, th)
 
                 Catch ex As SqlException
 
                     ' SQL errors go in their own Finalise argument, separate from other
                     ' exceptions.
-                    ci.Finalise(errors, th, , , ex)
+                    ci.Finalise(webUserName, th, , , ex)
 
                 Catch ex As Exception
 
-                    ci.Finalise(errors, th, , ex, , False)
+                    ci.Finalise(webUserName, th, , ex, , False)
 
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
