@@ -263,7 +263,7 @@ Namespace DAL.Silos.Address
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim execution_time As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally expires save-related cache whether or not the save succeeded, then
                 ' closes the connection.
@@ -284,14 +284,14 @@ Namespace DAL.Silos.Address
                         If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
                         save_result.ReturnValue = cmd.Parameters("@AddressID").Value
 
-                        save_result.Finalise(webUserName, execution_time)
+                        save_result.Finalise(webUserName, startTicks)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    save_result.Finalise(webUserName, execution_time, Nothing, Nothing, ex)
+                    save_result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    save_result.Finalise(webUserName, execution_time, Nothing, ex, Nothing)
+                    save_result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -339,7 +339,7 @@ Namespace DAL.Silos.Address
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim execution_time As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally expires delete-related cache on success and on failure before
                 ' closing.
@@ -357,14 +357,14 @@ Namespace DAL.Silos.Address
                         cmd.ExecuteNonQuery()
 
 
-                        delete_result.Finalise(webUserName, execution_time)
+                        delete_result.Finalise(webUserName, startTicks)
 
                     End With
 
                 Catch ex As SqlClient.SqlException
-                    delete_result.Finalise(webUserName, execution_time, Nothing, Nothing, ex)
+                    delete_result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    delete_result.Finalise(webUserName, execution_time, Nothing, ex, Nothing)
+                    delete_result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
                     'Expire cache for environment as data has been updated!
                     CacheExpiry.ExpireDeleteRelatedCache()

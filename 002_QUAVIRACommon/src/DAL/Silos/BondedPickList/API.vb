@@ -195,7 +195,7 @@ Public Class API
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim cnSql As New Framework.Connection
                 Dim cmSQL As SqlCommand
-                Dim startTick As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
                     cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBondedPickList), .CommandText = procResult.ProcName}
@@ -205,11 +205,11 @@ Public Class API
                     ' leaving ReturnValue unset.
                     If cmSQL.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
                     procResult.ReturnValue = CType(cmSQL.Parameters.Item("@BondedPickListID").Value, Integer?)
-                    procResult.Finalise(webUserName, startTick)
+                    procResult.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startTick, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -240,17 +240,17 @@ Public Class API
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim cnSql As New Framework.Connection
                 Dim cmSQL As SqlCommand
-                Dim startTick As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
                     cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBondedPickList), .CommandText = procResult.ProcName}
                     cmSQL.Parameters.AddRange(params.ToArray)
                     cmSQL.ExecuteNonQuery()
-                    procResult.Finalise(webUserName, startTick)
+                    procResult.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startTick, Nothing, ex)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -81,7 +81,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                 Dim comm As New SqlCommand
                 ' Taken before the connection opens, so the timing passed to Finalise includes
                 ' connect time. Ticks are 100 ns units: 10,000,000 ticks is one second.
-                Dim startDartTime As Int64 = DateTime.Now.Ticks
+                Dim startTicks As Int64 = DateTime.Now.Ticks
                 _infoMessage = New StringBuilder
 
                 Try
@@ -109,15 +109,15 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                     End With
 
                     ' obtain the output parameter after the command has been executed
-                    procResult.Finalise(webUserName, startDartTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception. With the order swapped,
                     ' database errors would reach the general branch and lose their own argument
                     ' slot in Finalise.
-                    procResult.Finalise(webUserName, startDartTime, , , sqlEx)
+                    procResult.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startDartTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Append debug information messages
                     procResult.Information = _infoMessage

@@ -77,7 +77,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                 Dim comm As New SqlCommand
                 ' Taken before opening the connection, so the recorded duration includes connect
                 ' time (ticks are 100 ns; 10,000,000 per second).
-                Dim startDartTime As Int64 = DateTime.Now.Ticks
+                Dim startTicks As Int64 = DateTime.Now.Ticks
 
                 Try
                     _infoMessage = New StringBuilder
@@ -101,14 +101,14 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                     End With
 
                     ' obtain the output parameter after the command has been executed
-                    procResult.Finalise(webUserName, startDartTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
                     ' Keep SqlException ahead of Exception, or database errors fall into the
                     ' general branch.
-                    procResult.Finalise(webUserName, startDartTime, , , sqlEx)
+                    procResult.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startDartTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Append debug information messages
                     procResult.Information = _infoMessage

@@ -53,7 +53,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New Connection, sc As New SqlCommand
-            Dim started = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 ' A fresh builder on each call, so messages from an earlier run are not carried
                 ' over.
@@ -78,11 +78,11 @@ Public Class API
                     procResultInstance.ReturnValue = CType(sc.Parameters("@SalesOrderID").Value, Integer?)
                 End If
 
-                procResultInstance.Finalise(webUserName, started, Nothing, Nothing, Nothing, False)
+                procResultInstance.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                procResultInstance.Finalise(webUserName, started, Nothing, Nothing, ex, False)
+                procResultInstance.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                procResultInstance.Finalise(webUserName, started, Nothing, ex, Nothing, False)
+                procResultInstance.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 procResultInstance.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this

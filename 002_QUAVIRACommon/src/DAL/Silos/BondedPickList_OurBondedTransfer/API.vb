@@ -47,7 +47,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection()
             Dim cmd As New SqlClient.SqlCommand
-            Dim nowTicks As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             ' A new builder is created before the handler is attached, so the messages
             ' belong to this run only.
             _infoMessage = New StringBuilder
@@ -62,7 +62,7 @@ Public Class API
                     cmd.Parameters.AddRange(params.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    result.Finalise(webUserName, nowTicks)
+                    result.Finalise(webUserName, startTicks)
                 Else
                     'error
                     Throw New Exception(conn.ConnectionError)
@@ -70,9 +70,9 @@ Public Class API
             Catch sqlEx As SqlException
                 ' Errors are stored on the result and not rethrown, and the Finally block still
                 ' attaches the messages gathered so far.
-                result.Finalise(webUserName, nowTicks, , , sqlEx)
+                result.Finalise(webUserName, startTicks, , , sqlEx)
             Catch ex As Exception
-                result.Finalise(webUserName, nowTicks, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then

@@ -47,7 +47,7 @@ Namespace DAL.Silos.BondedPickList_OurBottling
                 Dim cmd As New SqlClient.SqlCommand
                 ' Ticks count 100-nanosecond units from year one, not a Unix epoch. It is taken
                 ' before connecting, so the time passed on includes opening the connection.
-                Dim callDateEpoch As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New StringBuilder
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -68,12 +68,12 @@ Namespace DAL.Silos.BondedPickList_OurBottling
 
                     cmd.ExecuteNonQuery()
 
-                    procResult.Finalise(webUserName, callDateEpoch)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(webUserName, callDateEpoch, sqlException:=ex)
+                    procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, callDateEpoch, exception:=ex)
+                    procResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -50,7 +50,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim Conn As New Framework.Connection
                 Dim cmd As New SqlClient.SqlCommand
-                Dim timeStamp As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     ' A new buffer is created before the handler is attached, so Information holds
                     ' only this call's server messages.
@@ -66,13 +66,13 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                     cmd.Parameters.AddRange(paramCol.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage ' Register to receive InfoMessage events (PRINT statements from the DB)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(webUserName, timeStamp, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlClient.SqlException
                     ' SqlException must be caught before Exception, or the general handler would
                     ' take it and it would be recorded in the other error slot.
-                    result.Finalise(webUserName, timeStamp, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(webUserName, timeStamp, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Information is set even on failure, so it keeps any messages printed before
                     ' the error.

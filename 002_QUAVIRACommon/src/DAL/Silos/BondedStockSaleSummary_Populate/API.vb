@@ -73,7 +73,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                 Dim command As New SqlCommand
 
                 ' Get the Start DateTime
-                Dim Start As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
 
                 ' Connection and SQL failures are recorded on the result rather than thrown, so
@@ -110,14 +110,14 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
 
                     ' Execute the Procedure and assign results to the Process object
                     command.ExecuteNonQuery()
-                    result.Finalise(webUserName, Start)
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must be caught before Exception. Otherwise the general handler
                     ' takes it and the SQL-specific argument stays Nothing.
-                    result.Finalise(webUserName, Start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(webUserName, Start, Nothing, ex, Nothing)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                 Finally
 
                     ' Feed back any info message

@@ -44,7 +44,7 @@ Partial Public Class API
 
       Dim dbConn As New Connection
       Dim sqlComm As New SqlClient.SqlCommand
-      Dim iStart As Long = Date.Now.Ticks
+      Dim startTicks As Long = Date.Now.Ticks
       ' A new builder each call, so messages from an earlier call are not carried over.
       _infoMessage = New StringBuilder
 
@@ -68,12 +68,12 @@ Partial Public Class API
 
         sqlComm.ExecuteNonQuery()
 
-        result.Finalise(webUserName, iStart, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlClient.SqlException
-        result.Finalise(webUserName, iStart, Nothing, Nothing, ex, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        result.Finalise(webUserName, iStart, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         result.Information = _infoMessage
         ' Connection is still unset when OpenConn fails, because the With block never ran.

@@ -205,7 +205,7 @@ Namespace DAL.Silos.BrokingBondedStock
 
                 Using dbConn As New Connection
                     Dim sqlComm As SqlCommand
-                    Dim start As Long = Now.Ticks
+                    Dim startTicks As Long = Now.Ticks
 
                     Try
                         If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -224,14 +224,14 @@ Namespace DAL.Silos.BrokingBondedStock
                             procResult.ReturnValue = sqlComm.Parameters("@BrokingBondedStockID").Value
                         End If
 
-                        procResult.Finalise(webUserName, start)
+                        procResult.Finalise(webUserName, startTicks)
 
                     Catch sqlEx As SqlException
-                        procResult.Finalise(webUserName, start, Nothing, Nothing, sqlEx)
+                        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
                         ' Every exception is recorded in procResult rather than rethrown, so
                         ' callers must check the result.
-                        procResult.Finalise(webUserName, start, Nothing, ex)
+                        procResult.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         ' In Finally, so the caches are cleared even when the save fails partway.
                         CacheExpiry.ExpireSaveRelatedCache()
@@ -258,7 +258,7 @@ Namespace DAL.Silos.BrokingBondedStock
                 Using dbConn As New Connection
 
                     Dim sqlComm As SqlCommand
-                    Dim start As Long = Now.Ticks
+                    Dim startTicks As Long = Now.Ticks
 
                     Try
                         If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
@@ -266,11 +266,11 @@ Namespace DAL.Silos.BrokingBondedStock
                         sqlComm.Parameters.AddRange(lstParams.ToArray)
                         sqlComm.ExecuteNonQuery()
 
-                        procResult.Finalise(webUserName, start)
+                        procResult.Finalise(webUserName, startTicks)
                     Catch sqlEx As SqlException
-                        procResult.Finalise(webUserName, start, Nothing, Nothing, sqlEx)
+                        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
-                        procResult.Finalise(webUserName, start, Nothing, ex)
+                        procResult.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         ' In Finally, so the caches are cleared whether or not the delete
                         ' succeeds.

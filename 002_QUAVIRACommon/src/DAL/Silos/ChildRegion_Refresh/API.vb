@@ -49,7 +49,7 @@ Namespace DAL.Silos.ChildRegion_Refresh
 
                 Dim connection As New Connection
                 Dim command As New SqlClient.SqlCommand
-                Dim dtStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -69,12 +69,12 @@ Namespace DAL.Silos.ChildRegion_Refresh
                     AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     command.ExecuteNonQuery()
 
-                    result.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(webUserName, dtStart, Nothing, Nothing, ex, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    result.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set even on failure, keeping any messages received before the error.
                     result.Information = _infoMessage

@@ -227,7 +227,7 @@ Public Class API
 
             Dim Conn As New Connection
             Dim Comm As SqlCommand
-            Dim ProcStartTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -253,16 +253,16 @@ Public Class API
                         ProcResult.ReturnValue = CType(Comm.Parameters("@ClientID").Value, Integer?)
                     End If
 
-                    ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Else
                     Throw New Exception(Conn.ConnectionError)
                 End If
 
             Catch ex As System.Data.SqlClient.SqlException
-                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex2 As Exception
-                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, ex2, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
             Finally
                 'Blanket expiry
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -307,7 +307,7 @@ Public Class API
 
             Dim Conn As New Connection
             Dim Comm As SqlCommand
-            Dim ProcStartTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -323,15 +323,15 @@ Public Class API
                     Comm.Parameters.AddRange(Params.ToArray)
 
                     Comm.ExecuteNonQuery()
-                    ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(Conn.ConnectionError)
                 End If
 
             Catch ex As System.Data.SqlClient.SqlException
-                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, Nothing, ex, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex2 As Exception
-                ProcResult.Finalise(webUserName, ProcStartTime, Nothing, ex2, Nothing, False)
+                ProcResult.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
             Finally
                 'Blanket expiry
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -38,7 +38,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim l_conn As New Connection
             Dim l_cmd As New SqlCommand
-            Dim l_Start As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 ' A fresh buffer on each call keeps server messages from different executions
                 ' apart. The handler is attached before execution so that messages raised
@@ -57,12 +57,12 @@ Public Class API
                     l_cmd.ExecuteNonQuery()
                     ' Finalise takes a SQL error and any other error in separate slots, so each
                     ' Catch passes its exception in a different position.
-                    x_res.Finalise(webUserName, l_Start, Nothing, Nothing, Nothing, False)
+                    x_res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 End If
             Catch ex As SqlException
-                x_res.Finalise(webUserName, l_Start, Nothing, Nothing, ex, False)
+                x_res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                x_res.Finalise(webUserName, l_Start, Nothing, ex, Nothing, False)
+                x_res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on the success path and the failure path alike.
                 x_res.Information = Me._infoMessage

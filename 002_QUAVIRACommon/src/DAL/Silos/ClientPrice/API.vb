@@ -185,7 +185,7 @@ Namespace DAL.Silos.ClientPrice
                 'Step 4) Execute DAL Code
                 Dim dbConnection As New Framework.Connection
                 Dim cmd As System.Data.SqlClient.SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbConnection.ConnectionError)
@@ -206,12 +206,12 @@ Namespace DAL.Silos.ClientPrice
                             procResult.ReturnValue = .Parameters("@ClientPriceID").Value
                         End If
                     End With
-                    procResult.Finalise(webUserName, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(webUserName, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' In Finally, so related cache is expired whether or not the save succeeded.
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -252,7 +252,7 @@ Namespace DAL.Silos.ClientPrice
                 'Step 4) Execute DAL code
                 Dim dbConnection As New Framework.Connection
                 Dim cmd As System.Data.SqlClient.SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbConnection.ConnectionError)
@@ -266,12 +266,12 @@ Namespace DAL.Silos.ClientPrice
                         .Parameters.AddRange(params.ToArray)
                         .ExecuteNonQuery()
                     End With
-                    procResult.Finalise(webUserName, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
-                    procResult.Finalise(webUserName, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' In Finally, so related cache is expired even when the delete fails.
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -159,7 +159,7 @@ Public Class API
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim AppDBConnection As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
-            Dim procStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
                 cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroup), .CommandText = procResult.ProcName}
@@ -169,11 +169,11 @@ Public Class API
                 ' catch.
                 If cmd.Parameters("@ClientPriceGroupId").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientPriceGroupId")
                 procResult.ReturnValue = DirectCast(cmd.Parameters("@ClientPriceGroupId").Value, Integer?)
-                procResult.Finalise(webUserName, procStartTime,,,)
+                procResult.Finalise(webUserName, startTicks,,,)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(webUserName, procStartTime,,, sqlEx)
+                procResult.Finalise(webUserName, startTicks,,, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(webUserName, procStartTime,, ex)
+                procResult.Finalise(webUserName, startTicks,, ex)
             Finally
                 ' The cache is expired in Finally, so it runs whether the save succeeded or
                 ' failed.
@@ -207,17 +207,17 @@ Public Class API
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim AppDBConnection As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
-            Dim procStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
                 cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
-                procResult.Finalise(webUserName, procStartTime,,,)
+                procResult.Finalise(webUserName, startTicks,,,)
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(webUserName, procStartTime,,, sqlEx)
+                procResult.Finalise(webUserName, startTicks,,, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(webUserName, procStartTime,, ex)
+                procResult.Finalise(webUserName, startTicks,, ex)
             Finally
                 ' As in Save, related cache is expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

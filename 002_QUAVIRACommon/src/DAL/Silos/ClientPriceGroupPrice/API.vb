@@ -198,7 +198,7 @@ Public Class API
 
       Using conn As New Framework.Connection
         Dim cmd As SqlCommand
-        Dim startTime As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           'establish a connection
@@ -224,12 +224,12 @@ Public Class API
           ' value throws above.
           result.ReturnValue = CType(cmd.Parameters("@ClientPriceGroupPriceID").Value, Nullable(Of Integer))
 
-          result.Finalise(webUserName, startTime)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          result.Finalise(webUserName, startTime, Nothing, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
-          result.Finalise(webUserName, startTime, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' This is in Finally, so related caches are expired even when the save fails or the
           ' connection cannot open.
@@ -269,7 +269,7 @@ Public Class API
 
       Using conn As New Framework.Connection
         Dim cmd As SqlCommand
-        Dim startTime As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           'establish a connection
@@ -289,12 +289,12 @@ Public Class API
 
           cmd.ExecuteNonQuery() 'execute the sql and fill data table
 
-          result.Finalise(webUserName, startTime)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          result.Finalise(webUserName, startTime, Nothing, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
-          result.Finalise(webUserName, startTime, Nothing, ex)
+          result.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' This is in Finally, so related caches are expired even when the delete fails.
           CacheExpiry.ExpireDeleteRelatedCache()

@@ -52,7 +52,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
                 Dim dbComm As New SqlCommand
 
                 ' Taken before the connection opens, so the recorded duration includes connecting.
-                Dim ExecutionStartTick As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 _infoMessage = New StringBuilder
 
                 Try
@@ -82,17 +82,17 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
                         ' Reached only when ExecuteNonQuery did not throw, so this is the success
                         ' outcome.
-                        _procResult.Finalise(webUserName, ExecutionStartTick, Nothing, Nothing, Nothing, False)
+                        _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     End With
 
                 Catch SQLEx As SqlException
                     ' Must stay ahead of the general Exception clause. SqlException derives from
                     ' Exception, so a later clause would never run.
-                    _procResult.Finalise(webUserName, ExecutionStartTick, Nothing, Nothing, SQLEx, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, SQLEx, False)
 
                 Catch ex As Exception
-                    _procResult.Finalise(webUserName, ExecutionStartTick, Nothing, ex, Nothing, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Server messages are attached to the result whatever the outcome.

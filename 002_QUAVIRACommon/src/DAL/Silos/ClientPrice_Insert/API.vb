@@ -69,7 +69,7 @@ Namespace DAL.Silos.ClientPrice_Insert
                 Dim sqlComm As New SqlCommand
                 ' The start is taken in ticks of 100 nanoseconds before the connection opens, so
                 ' any interval measured from it includes the connect time.
-                Dim intStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' A new builder for each call keeps server messages from earlier calls out of
                 ' this result. It must exist before the handler is attached, because the
@@ -94,14 +94,14 @@ Namespace DAL.Silos.ClientPrice_Insert
                     AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     sqlComm.ExecuteNonQuery()
-                    result.Finalise(webUserName, intStart, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' SqlException must be caught before Exception, because it derives from
                     ' Exception and would otherwise never reach this branch.
-                    result.Finalise(webUserName, intStart, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(webUserName, intStart, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     result.Information = _infoMessage
                     ' Detaching the handler stops the connection from holding this instance and

@@ -198,7 +198,7 @@ IsWWAgency)
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim sqlStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceiptReconciliation), .CommandText = result.ProcName}
@@ -209,11 +209,11 @@ IsWWAgency)
                     ' the "@" prefix.
                     If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
                     result.ReturnValue = cmd.Parameters("@SalesOrderID").Value
-                    result.Finalise(webUserName, sqlStartTime)
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(webUserName, sqlStartTime, , , ex)
+                    result.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    result.Finalise(webUserName, sqlStartTime, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Related caches are expired in Finally, so they are cleared even when the
                     ' save fails partway.
@@ -249,17 +249,17 @@ IsWWAgency)
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
-                Dim sqlStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientReceiptReconciliation), .CommandText = result.ProcName}
                     cmd.Parameters.AddRange(SQLParams.ToArray)
                     cmd.ExecuteNonQuery()
-                    result.Finalise(webUserName, sqlStartTime)
+                    result.Finalise(webUserName, startTicks)
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(webUserName, sqlStartTime, , , ex)
+                    result.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    result.Finalise(webUserName, sqlStartTime, , ex)
+                    result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' Related caches are expired in Finally, so they are cleared even when the
                     ' delete fails.

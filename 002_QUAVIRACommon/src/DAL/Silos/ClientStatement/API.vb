@@ -152,7 +152,7 @@ Public Class API
 
       Dim conn As New Framework.Connection
       Dim cmd As SqlClient.SqlCommand
-      Dim starttime = DateTime.Now.Ticks
+      Dim startTicks = DateTime.Now.Ticks
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientStatement), .CommandText = result.ProcName}
@@ -161,11 +161,11 @@ Public Class API
         ' A missing output ID counts as a failure through the generic catch.
         If cmd.Parameters("@ClientStatementID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientStatementID")
         result.ReturnValue = DirectCast(cmd.Parameters("@ClientStatementID").Value, Integer?)
-        result.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
       Catch exSQL As SqlClient.SqlException
-        result.Finalise(webUserName, starttime, Nothing, Nothing, exSQL, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
       Catch ex As Exception
-        result.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether or not the procedure succeeded, so the next Get always reloads.
         Call CacheExpiry.ExpireSaveRelatedCache
@@ -196,17 +196,17 @@ Public Class API
 
       Dim conn As New Framework.Connection
       Dim cmd As SqlClient.SqlCommand
-      Dim starttime = DateTime.Now.Ticks
+      Dim startTicks = DateTime.Now.Ticks
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientStatement), .CommandText = result.ProcName}
         cmd.Parameters.AddRange(params.ToArray)
         cmd.ExecuteNonQuery()
-        result.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
       Catch exSQL As SqlClient.SqlException
-        result.Finalise(webUserName, starttime, Nothing, Nothing, exSQL, False)
+        result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
       Catch ex As Exception
-        result.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
+        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' Runs whether or not the delete succeeded, so the next Get always reloads.
         Call CacheExpiry.ExpireDeleteRelatedCache

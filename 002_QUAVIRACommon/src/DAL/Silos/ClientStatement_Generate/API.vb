@@ -67,7 +67,7 @@ Public Class API
 
             Dim conn As New DAL.Framework.Connection()
             Dim cmd As New SqlClient.SqlCommand
-            Dim startOfProc As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 ' Reset before the handler is attached, so a call reports only its own messages.
@@ -92,13 +92,13 @@ Public Class API
                     procResult.ReturnValue = CType(cmd.Parameters("@ClientStatementID").Value, Integer?)
                 End If
 
-                procResult.Finalise(webUserName, startOfProc)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch sqlex As SqlClient.SqlException
-                procResult.Finalise(webUserName, startOfProc, sqlexception:=sqlex)
+                procResult.Finalise(webUserName, startTicks, sqlexception:=sqlex)
 
             Catch ex As Exception
-                procResult.Finalise(webUserName, startOfProc, exception:=ex)
+                procResult.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 ' Set in Finally, so messages received before a failure are still reported.

@@ -47,7 +47,7 @@ Public Class API
       Dim _cn As New Connection
       Dim _cm As New SqlCommand
       ' Start time in ticks, which Finalise receives for timing.
-      Dim _ticks As Long = Date.Now.Ticks
+      Dim startTicks As Long = Date.Now.Ticks
       ' Server info messages for this call are collected here and attached to the result as
       ' Information.
       _infoMessage = New StringBuilder
@@ -65,12 +65,12 @@ Public Class API
           ' It is removed in Finally.
           AddHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
           _cm.ExecuteNonQuery()
-          _result.Finalise(webUserName, _ticks, Nothing, Nothing, Nothing, False)
+          _result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         End If
       Catch _sqlExc As SqlException
-        _result.Finalise(webUserName, _ticks, Nothing, Nothing, _sqlExc, False)
+        _result.Finalise(webUserName, startTicks, Nothing, Nothing, _sqlExc, False)
       Catch _exc As Exception
-        _result.Finalise(webUserName, _ticks, Nothing, _exc, Nothing, False)
+        _result.Finalise(webUserName, startTicks, Nothing, _exc, Nothing, False)
       Finally
         _result.Information = _infoMessage
         If _cm.Connection IsNot Nothing Then RemoveHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage

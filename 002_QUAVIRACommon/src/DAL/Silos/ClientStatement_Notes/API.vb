@@ -44,7 +44,7 @@ Public Class API
 
 			Dim thisConnection As New Connection
 			Dim sqlCmd As New SqlCommand
-			Dim ticksStart As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 				' Each call starts a new buffer, so server messages from an earlier call are not
@@ -66,12 +66,12 @@ Public Class API
 				AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				sqlCmd.ExecuteNonQuery()
 
-				procResult.Finalise(webUserName, ticksStart)
+				procResult.Finalise(webUserName, startTicks)
 
 			Catch sqlEx As SqlException
-				procResult.Finalise(webUserName, ticksStart, sqlException:=sqlEx)
+				procResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(webUserName, ticksStart, exception:=ex)
+				procResult.Finalise(webUserName, startTicks, exception:=ex)
 			Finally
 				' This is set in Finally, so the messages gathered before a failure still reach
 				' the caller.

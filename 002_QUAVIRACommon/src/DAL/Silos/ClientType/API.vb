@@ -160,7 +160,7 @@ Public Class API
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim thisConnection As New Connection
 			Dim sqlCmd As SqlCommand
-			Dim ticksStart As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 				If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
@@ -180,12 +180,12 @@ Public Class API
 				If sqlCmd.Parameters("@ClientTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientTypeID")
 				procResult.ReturnValue = sqlCmd.Parameters("@ClientTypeID").Value
 
-				procResult.Finalise(webUserName, ticksStart)
+				procResult.Finalise(webUserName, startTicks)
 
 			Catch sqlEx As SqlException
-				procResult.Finalise(webUserName, ticksStart, sqlException:=sqlEx)
+				procResult.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(webUserName, ticksStart, exception:=ex)
+				procResult.Finalise(webUserName, startTicks, exception:=ex)
 			Finally
 				' Runs in Finally, so caches are expired even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache

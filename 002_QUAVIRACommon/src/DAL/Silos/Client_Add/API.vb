@@ -103,7 +103,7 @@ Namespace DAL.Silos.Client_Add
                 Dim cmd As New SqlClient.SqlCommand
                 ' The start time in ticks is passed to every Finalise call, including the error
                 ' paths.
-                Dim startedAt As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 _infoMessage = New Text.StringBuilder()
 
                 Try
@@ -131,12 +131,12 @@ Namespace DAL.Silos.Client_Add
                         p.ReturnValue = DirectCast(cmd.Parameters("@ClientID").Value, Integer?)
                     End If
 
-                    p.Finalise(webUserName, startedAt, Nothing, Nothing, Nothing, False)
+                    p.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
-                    p.Finalise(webUserName, startedAt, Nothing, Nothing, sqlEx, False)
+                    p.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    p.Finalise(webUserName, startedAt, Nothing, ex, Nothing, False)
+                    p.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs on success and failure alike. On failure it holds the messages that
                     ' arrived before the error.

@@ -46,7 +46,7 @@ Namespace DAL.Silos.Client_CalcBalance
 
 				Dim conn As New Connection
 				Dim cmd As New SqlCommand
-				Dim swStartTicks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 				_infoMessage = New System.Text.StringBuilder
 				Try
 					' A failed open becomes an exception so it is finalised into the result like
@@ -64,11 +64,11 @@ Namespace DAL.Silos.Client_CalcBalance
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 					cmd.ExecuteNonQuery()
-					result.Finalise(webUserName, swStartTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As SqlException
-					result.Finalise(webUserName, swStartTicks, Nothing, Nothing, sqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					result.Finalise(webUserName, swStartTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Set in Finally so messages received before a failure stay with the error
 					' result.

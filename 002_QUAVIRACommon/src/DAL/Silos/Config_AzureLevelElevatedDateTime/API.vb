@@ -63,7 +63,7 @@ Public Class API
 
             ' The start time is taken before the connection opens, so the reported timing includes
             ' the time spent connecting.
-            Dim _startTicks = DateTime.Now.Ticks
+            Dim startTicks = DateTime.Now.Ticks
 
             Try
 
@@ -89,15 +89,15 @@ Public Class API
 
                 _command.ExecuteNonQuery()
 
-                _result.Finalise(webUserName, _startTicks)
+                _result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
                 ' The SqlException catch must stay ahead of the general Exception catch.
                 ' SqlException derives from Exception, so the general catch would otherwise take
                 ' it.
-                _result.Finalise(webUserName, _startTicks,, ,ex)
+                _result.Finalise(webUserName, startTicks,, ,ex)
             Catch ex As Exception
-                _result.Finalise(webUserName, _startTicks, , ex)
+                _result.Finalise(webUserName, startTicks, , ex)
             Finally
 
                 'Capture information messages and free handler

@@ -70,7 +70,7 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
 
         ' Taken before the connection opens, so the elapsed time passed to Finalise includes
         ' connecting as well as running the proc.
-        Dim lngStartTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         ' Created before the handler is attached, so Proc_InfoMessage never appends to
         ' Nothing. It is reset on every call so that one call's messages do not carry into the
         ' next.
@@ -98,15 +98,15 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
             AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
             .ExecuteNonQuery()
             ' No exceptions are passed, which marks the call as successful.
-            oProcResult.Finalise(webUserName, lngStartTicks, Nothing, Nothing, Nothing, False)
+            oProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           End With
 
         Catch ex As SqlClient.SqlException ' caught here to prevent the Proc_InfoMessage event swallowing the exception
           ' A SQL error goes in the fifth argument and any other error in the fourth, so callers
           ' can tell them apart. Both are returned in the result, not rethrown.
-          oProcResult.Finalise(webUserName, lngStartTicks, Nothing, Nothing, ex, False)
+          oProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          oProcResult.Finalise(webUserName, lngStartTicks, Nothing, ex, Nothing, False)
+          oProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Runs in Finally, so server messages are attached and the related caches are cleared
           ' whether the proc succeeded, raised a SQL error or failed to connect.

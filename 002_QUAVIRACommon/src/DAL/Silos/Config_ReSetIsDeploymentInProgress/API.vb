@@ -64,7 +64,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 				Dim wwConn As New Connection()
 				Dim cmd As New SqlCommand
-				Dim startTickCount As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 
 				Try
 
@@ -86,7 +86,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 						cmd.ExecuteNonQuery()
 
-						procResult.Finalise(webUserName, startTickCount, Nothing, Nothing, Nothing, False)
+						procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 					Else
 						' A failure to open is raised here so the general handler below records it
 						' as a non-SQL error.
@@ -96,10 +96,10 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 				Catch ex1 As SqlException
 					' SqlException must be caught before Exception, which would otherwise take it;
 					' it is passed in its own argument.
-					procResult.Finalise(webUserName, startTickCount, Nothing, Nothing, ex1, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex1, False)
 
 				Catch ex As Exception
-					procResult.Finalise(webUserName, startTickCount, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 				Finally
 					procResult.Information = _infoMessage

@@ -236,7 +236,7 @@ Public Class API
 
             Using myConn As New Connection
                 Dim myCommand As SqlClient.SqlCommand
-                Dim myStartDateTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally below clears related caches after failures as well as successes.
                 Try
@@ -258,12 +258,12 @@ Public Class API
                     End If
 
                     myProcResult.ReturnValue = CType(myCommand.Parameters("@ContactID").Value, Integer?)
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -304,7 +304,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Using myConn As New Connection
                 Dim myCommand As SqlClient.SqlCommand
-                Dim myStartDateTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally below clears delete-related caches whether or not the delete
                 ' succeeded.
@@ -320,12 +320,12 @@ Public Class API
                     }
                     myCommand.Parameters.AddRange(SQLParameters.ToArray)
                     myCommand.ExecuteNonQuery()
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -58,7 +58,7 @@ Namespace DAL.Silos.ContactLog_Client
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Framework.Connection
-                Dim start As Int64 = DateTime.Now.Ticks
+                Dim startTicks As Int64 = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
@@ -79,12 +79,12 @@ Namespace DAL.Silos.ContactLog_Client
 
                     ' This is reached only after the ID is read back. SQL errors and other errors
                     ' go to separate Finalise overloads.
-                    result.Finalise(webUserName, start)
+                    result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    result.Finalise(webUserName, start, Nothing, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(webUserName, start, Nothing, ex)
+                    result.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     '--- as we are expecting to use this as a creator we expire all saved related objects
                     CacheExpiry.ExpireSaveRelatedCache()

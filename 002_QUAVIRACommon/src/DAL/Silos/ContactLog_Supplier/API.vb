@@ -62,7 +62,7 @@ Public Class API
 
             Using myConn As New Connection
                 Dim myCommand As SqlClient.SqlCommand
-                Dim myStartDateTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally below clears related caches after failures as well as successes, so
                 ' no path keeps cached reads taken before this call.
@@ -87,12 +87,12 @@ Public Class API
                     ' The output parameter is read only after ExecuteNonQuery, because its value
                     ' is set when the procedure finishes.
                     myProcResult.ReturnValue = CType(myCommand.Parameters("@ContactLogID").Value, Integer?)
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    myProcResult.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
+                    myProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()

@@ -64,7 +64,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 
 				' Taken before the connection opens, so the time passed to Finalise includes
 				' opening the connection.
-				Dim execTicks = DateTime.Now.Ticks
+				Dim startTicks = DateTime.Now.Ticks
 				' A new builder for each call, so only this run's server messages are collected.
 				_infoMessage = New StringBuilder
 
@@ -94,12 +94,12 @@ Namespace DAL.Silos.Contact_WooCommerce
 						pd.ReturnValue = DirectCast(cmd.Parameters("@ContactID").Value, Integer?)
 					End If
 
-					pd.Finalise(webUserName, execTicks)
+					pd.Finalise(webUserName, startTicks)
 
 				Catch elSql As SqlClient.SqlException
-					pd.Finalise(webUserName, execTicks, , , elSql)
+					pd.Finalise(webUserName, startTicks, , , elSql)
 				Catch el As Exception
-					pd.Finalise(webUserName, execTicks, , el)
+					pd.Finalise(webUserName, startTicks, , el)
 				Finally
 					pd.Information = _infoMessage
 					' Detached so the connection object does not keep calling back into this

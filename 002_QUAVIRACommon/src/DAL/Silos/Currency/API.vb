@@ -188,7 +188,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim dbConn As New Connection
             Dim sqlcmd As SqlCommand
-            Dim queryStartTime = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(dbConn.ConnectionError)
@@ -209,12 +209,12 @@ Public Class API
                         result.ReturnValue = DirectCast(.Parameters("@CurrencyID").Value, Integer?)
                     End If
 
-                    result.Finalise(webUserName, queryStartTime)
+                    result.Finalise(webUserName, startTicks)
                 End With
             Catch ex As SqlException
-                result.Finalise(webUserName, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(webUserName, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' In Finally, so related cache is expired even when the save fails or the
                 ' connection never opens.
@@ -246,7 +246,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim dbConn As New Connection
             Dim sqlcmd As SqlCommand
-            Dim queryStartTime = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(dbConn.ConnectionError)
@@ -260,12 +260,12 @@ Public Class API
                     .Parameters.AddRange(parameters.ToArray)
                     .ExecuteNonQuery()
 
-                    result.Finalise(webUserName, queryStartTime)
+                    result.Finalise(webUserName, startTicks)
                 End With
             Catch ex As SqlException
-                result.Finalise(webUserName, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(webUserName, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Related cache is expired whether or not the delete succeeded.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -151,7 +151,7 @@ Namespace DAL.Silos.DBUser
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser), .CommandText = SaveCacheItem.ProcName}
@@ -162,11 +162,11 @@ Namespace DAL.Silos.DBUser
                     ' A DBNull output counts as a failed save.
                     If cmd.Parameters("@DBUserID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DBUserID")
                     SaveCacheItem.ReturnValue = cmd.Parameters("@DBUserID").Value
-                    SaveCacheItem.Finalise(webUserName, startTime)
+                    SaveCacheItem.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    SaveCacheItem.Finalise(webUserName, startTime, SqlException:=ex)
+                    SaveCacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
                 Catch ex As Exception
-                    SaveCacheItem.Finalise(webUserName, startTime, exception:=ex)
+                    SaveCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the save succeeded
                     ' or failed.
@@ -197,17 +197,17 @@ Namespace DAL.Silos.DBUser
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = DeleteCacheItem.ProcName}
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
-                    DeleteCacheItem.Finalise(webUserName, startTime)
+                    DeleteCacheItem.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    DeleteCacheItem.Finalise(webUserName, startTime, SqlException:=ex)
+                    DeleteCacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
                 Catch ex As Exception
-                    DeleteCacheItem.Finalise(webUserName, startTime, exception:=ex)
+                    DeleteCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' This is in Finally, so related cache is expired whether the delete succeeded
                     ' or failed.

@@ -51,7 +51,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
                 Dim dbComm As New SqlCommand()
 
-                Dim startTime = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 Try
 
                     ' A new builder for each call, created before the handler is attached, so
@@ -70,15 +70,15 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
                     dbComm.ExecuteNonQuery()
 
-                    procResult.Finalise(webUserName, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
 
-                    procResult.Finalise(webUserName, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
 
                 Catch ex As Exception
 
-                    procResult.Finalise(webUserName, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
 
                 Finally
 

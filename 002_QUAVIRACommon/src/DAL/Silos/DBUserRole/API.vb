@@ -139,7 +139,7 @@ Public Class API
             Dim result As New ProcResult With {.ProcName = "usp_Permissions_SaveDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             ShowDALHourGlass?.Invoke()
             Dim dbConn As New Connection
-            Dim queryStartTime = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(dbConn.ConnectionError)
@@ -150,11 +150,11 @@ Public Class API
                 sqlcmd.ExecuteNonQuery()
                 If sqlcmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
                 result.ReturnValue = DirectCast(sqlcmd.Parameters("@UserRoleID").Value, Integer?)
-                result.Finalise(webUserName, queryStartTime)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                result.Finalise(webUserName, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(webUserName, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
                 dbConn.CloseConn()
@@ -175,7 +175,7 @@ Public Class API
             Dim result As New ProcResult With {.ProcName = "usp_Permissions_DeleteDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             ShowDALHourGlass?.Invoke()
             Dim dbConn As New Connection
-            Dim queryStartTime = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(dbConn.ConnectionError)
@@ -184,11 +184,11 @@ Public Class API
                                                   .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUserRole)}
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
                 sqlcmd.ExecuteNonQuery()
-                result.Finalise(webUserName, queryStartTime)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                result.Finalise(webUserName, queryStartTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(webUserName, queryStartTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
                 dbConn.CloseConn()

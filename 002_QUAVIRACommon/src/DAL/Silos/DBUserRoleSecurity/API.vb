@@ -217,7 +217,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
                 Dim conn As New Connection()
 
                 Dim dbComm As SqlCommand
-                Dim startTime = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
 
                 Try
 
@@ -232,15 +232,15 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     If dbComm.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
                     procResult.ReturnValue = CType(dbComm.Parameters("@UserRoleSecurityID").Value, Integer)
 
-                    procResult.Finalise(webUserName, startTime)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
 
-                    procResult.Finalise(webUserName, startTime, , , ex)
+                    procResult.Finalise(webUserName, startTicks, , , ex)
 
                 Catch ex As Exception
 
-                    procResult.Finalise(webUserName, startTime, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
 
                 Finally
                     ' Runs in Finally, so save-related caches are expired even when the save

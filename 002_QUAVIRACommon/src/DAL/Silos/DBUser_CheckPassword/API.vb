@@ -43,7 +43,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 				QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 				Dim conn As New Framework.Connection
 				Dim cmd As New SqlClient.SqlCommand
-				Dim startedDateTime As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				Try
 					' A new builder on each call keeps server messages from earlier calls out of
 					' this result.
@@ -64,11 +64,11 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					Else
 						processCacheItem.ReturnValue = CType(cmd.Parameters("@DBUserID").Value, Integer?)
 					End If
-					processCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, Nothing, False)
+					processCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch exSql As SqlClient.SqlException
-					processCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, exSql, False)
+					processCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
 				Catch ex As Exception
-					processCacheItem.Finalise(webUserName, startedDateTime, Nothing, ex, Nothing, False)
+					processCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Set in Finally so that messages sent before an error still reach the caller.
 					processCacheItem.Information = _infoMessage

@@ -44,7 +44,7 @@ Public Class API
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim sqlComm As New SqlClient.SqlCommand
-            Dim timeStarted As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 ' A fresh builder for each call. The handler appends the server's informational
                 ' messages raised during ExecuteNonQuery.
@@ -57,11 +57,11 @@ Public Class API
                 sqlComm.Parameters.AddRange(parms.ToArray)
                 AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 sqlComm.ExecuteNonQuery()
-                result.Finalise(webUserName, timeStarted, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch sqlExp As SqlException
-                result.Finalise(webUserName, timeStarted, Nothing, Nothing, sqlExp, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExp, False)
             Catch exp As Exception
-                result.Finalise(webUserName, timeStarted, Nothing, exp, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, exp, Nothing, False)
             Finally
                 ' Set in Finally so the messages are attached whether the proc succeeded or
                 ' failed.

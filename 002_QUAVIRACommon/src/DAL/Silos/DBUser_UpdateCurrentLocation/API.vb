@@ -50,7 +50,7 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
                 Dim conn As New Connection
                 Dim cmd As New SqlClient.SqlCommand
                 ' Start ticks are handed to Finalise, which receives them alongside the outcome.
-                Dim dtStart As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 Try
 
@@ -70,7 +70,7 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
-                    Result.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
+                    Result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     '-------------------------------------------------------------------------------------------------------------------------------
                     'record any failure information
@@ -78,9 +78,9 @@ Namespace DAL.Silos.DBUser_UpdateCurrentLocation
                     ' Server errors go into a different Finalise argument from other exceptions,
                     ' and neither is rethrown, so callers must inspect the returned ProcResult for
                     ' failure.
-                    Result.Finalise(webUserName, dtStart, Nothing, Nothing, ex, False)
+                    Result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    Result.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
+                    Result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     '-------------------------------------------------------------------------------------------------------------------------------
                 Finally
 

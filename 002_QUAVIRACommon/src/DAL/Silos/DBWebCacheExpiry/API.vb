@@ -190,7 +190,7 @@ Public Class API
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim dbConnection As New Connection
 			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					Throw New Exception(dbConnection.ConnectionError)
@@ -212,12 +212,12 @@ Public Class API
 					r.ReturnValue = CType(dbCommand.Parameters("@ProcID").Value, Integer?)
 				End If
 
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, startTicks, , ex)
 			Finally
 			' This runs even when the save failed. A throw here would escape before r is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
@@ -251,7 +251,7 @@ Public Class API
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim dbConnection As New Connection
 			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					Throw New Exception(dbConnection.ConnectionError)
@@ -266,12 +266,12 @@ Public Class API
 
 				dbCommand.ExecuteNonQuery()
 
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, startTicks, , ex)
 			Finally
 			CacheExpiry.ExpireDeleteRelatedCache()
 			If dbConnection IsNot Nothing Then dbConnection.CloseConn()

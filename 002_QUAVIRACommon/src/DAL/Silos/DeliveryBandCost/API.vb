@@ -200,7 +200,7 @@ Public Class API
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim dbConnection As New Connection
 			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					Throw New Exception(dbConnection.ConnectionError)
@@ -222,12 +222,12 @@ Public Class API
 					r.ReturnValue = CType(dbCommand.Parameters("@DeliveryBandCostID").Value, Integer?)
 				End If
 
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, startTicks, , ex)
 			Finally
 			' This runs even when the save failed. A throw here would escape before r is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
@@ -263,7 +263,7 @@ Public Class API
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim dbConnection As New Connection
 			Dim dbCommand As SqlClient.SqlCommand
-			Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 			Try
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					Throw New Exception(dbConnection.ConnectionError)
@@ -278,12 +278,12 @@ Public Class API
 
 				dbCommand.ExecuteNonQuery()
 
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks)
+				r.Finalise(webUserName, startTicks)
 
 			Catch ex As SqlClient.SqlException
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
+				r.Finalise(webUserName, startTicks, , , ex)
 			Catch ex As Exception
-				r.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
+				r.Finalise(webUserName, startTicks, , ex)
 			Finally
 			' This runs even when the delete failed. A throw here would escape before r is
 			' returned.

@@ -168,7 +168,7 @@ Namespace DAL.Silos.DeliveryItemCost
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -193,11 +193,11 @@ Namespace DAL.Silos.DeliveryItemCost
                         _procResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryItemCostID").Value, Integer?)
                     End If
 
-                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Runs even when the save fails, so cached item costs and delivery methods are
                     ' always refetched on the next read.
@@ -235,7 +235,7 @@ Namespace DAL.Silos.DeliveryItemCost
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
 
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -250,11 +250,11 @@ Namespace DAL.Silos.DeliveryItemCost
                     cmd.Parameters.AddRange(_Parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
-                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch ex As SqlException
-                    _procResult.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    _procResult.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                    _procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Clears the caches whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -261,7 +261,7 @@ Public Class API
             Dim conn As New Framework.Connection
 
             Dim cmd As SqlCommand
-            Dim saveStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -284,15 +284,15 @@ Public Class API
                 If cmd.Parameters("@DeliveryMethodID").Value Is DBNull.Value Then Throw New Exception("No value was returned for DeliveryMethodID")
                 pResult.ReturnValue = DirectCast(cmd.Parameters("@DeliveryMethodID").Value, Integer?)
 
-                pResult.Finalise(webUserName, saveStart)
+                pResult.Finalise(webUserName, startTicks)
 
             Catch sEx As SqlException
 
-                pResult.Finalise(webUserName, saveStart, Nothing, Nothing, sEx)
+                pResult.Finalise(webUserName, startTicks, Nothing, Nothing, sEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(webUserName, saveStart, Nothing, ex)
+                pResult.Finalise(webUserName, startTicks, Nothing, ex)
 
             Finally
 
@@ -346,7 +346,7 @@ Public Class API
             Dim conn As New Framework.Connection
 
             Dim cmd As SqlCommand
-            Dim deleteStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -364,15 +364,15 @@ Public Class API
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
 
-                pResult.Finalise(webUserName, deleteStart)
+                pResult.Finalise(webUserName, startTicks)
 
             Catch sEx As SqlException
 
-                pResult.Finalise(webUserName, deleteStart, Nothing, Nothing, sEx)
+                pResult.Finalise(webUserName, startTicks, Nothing, Nothing, sEx)
 
             Catch ex As Exception
 
-                pResult.Finalise(webUserName, deleteStart, Nothing, ex)
+                pResult.Finalise(webUserName, startTicks, Nothing, ex)
 
             Finally
 

@@ -252,7 +252,7 @@ Namespace DAL.Silos.DeliveryOrderLine
 
         Dim conn As New Connection
         Dim command As SqlCommand
-        Dim timeExecStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
           ' Moves a failed connection into the general handler, so it is reported through
@@ -281,13 +281,13 @@ Namespace DAL.Silos.DeliveryOrderLine
           End If
 
           'checks for success / failure
-          pResult.Finalise(webUserName, timeExecStart)
+          pResult.Finalise(webUserName, startTicks)
 
         Catch exSQL As SqlException
-          pResult.Finalise(webUserName, timeExecStart, , , exSQL)
+          pResult.Finalise(webUserName, startTicks, , , exSQL)
 
         Catch ex As Exception
-          pResult.Finalise(webUserName, timeExecStart, , ex)
+          pResult.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared even when the save fails, and later reads
@@ -337,7 +337,7 @@ Namespace DAL.Silos.DeliveryOrderLine
 
         Dim conn As New Connection
         Dim command As SqlCommand
-        Dim timeExecStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
           If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -356,13 +356,13 @@ Namespace DAL.Silos.DeliveryOrderLine
           command.ExecuteNonQuery()
 
           'checks for success / failure
-          pResult.Finalise(webUserName, timeExecStart)
+          pResult.Finalise(webUserName, startTicks)
 
         Catch exSQL As SqlException
-          pResult.Finalise(webUserName, timeExecStart, , , exSQL)
+          pResult.Finalise(webUserName, startTicks, , , exSQL)
 
         Catch ex As Exception
-          pResult.Finalise(webUserName, timeExecStart, , ex)
+          pResult.Finalise(webUserName, startTicks, , ex)
 
         Finally
           ' Runs in Finally, so related cache is cleared whether or not the delete succeeded.

@@ -39,7 +39,7 @@ Namespace DAL.Silos.DropAllFunctions
         RENNONOR.ShowDALHourGlass?.Invoke()
         Dim MyConnection As New Connection
         Dim MyCommand As New SqlCommand
-        Dim ExecutionTicks = DateTime.Now.Ticks
+        Dim startTicks = DateTime.Now.Ticks
         Try
           ' A fresh buffer per call keeps messages from an earlier run out of this result.
           _infoMessage = New Text.StringBuilder
@@ -56,11 +56,11 @@ Namespace DAL.Silos.DropAllFunctions
           AddHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
           MyCommand.ExecuteNonQuery()
           'Check for success
-          tmpProcResult.Finalise(webUserName, ExecutionTicks, Nothing, Nothing, Nothing, False)
+          tmpProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sex As SqlException
-          tmpProcResult.Finalise(webUserName, ExecutionTicks, Nothing, Nothing, sex, False)
+          tmpProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
         Catch ex As Exception
-          tmpProcResult.Finalise(webUserName, ExecutionTicks, Nothing, ex, Nothing, False)
+          tmpProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Set on the failure paths too, so messages printed before an error still reach the
           ' caller.

@@ -57,7 +57,7 @@ Namespace DAL.Silos.EventLog_Overnight
                 Dim sqlCmd As New SqlCommand
                 ' Start ticks are taken before the connection opens, so the duration passed to
                 ' Finalise includes connect time.
-                Dim exeDuration = DateTime.Now.Ticks
+                Dim startTicks = DateTime.Now.Ticks
                 ' The buffer exists before the handler is attached, so the first message
                 ' raised during the run has somewhere to go.
                 _infoMessage = New StringBuilder
@@ -71,12 +71,12 @@ Namespace DAL.Silos.EventLog_Overnight
                     sqlCmd.Parameters.AddRange(sParams.ToArray)
                     AddHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
                     sqlCmd.ExecuteNonQuery()
-                    processrslt.Finalise(webUserName, exeDuration, , , , False)
+                    processrslt.Finalise(webUserName, startTicks, , , , False)
 
                 Catch ex As SqlException
-                    processrslt.Finalise(webUserName, exeDuration, , , ex, False)
+                    processrslt.Finalise(webUserName, startTicks, , , ex, False)
                 Catch ex As Exception
-                    processrslt.Finalise(webUserName, exeDuration, , ex, , False)
+                    processrslt.Finalise(webUserName, startTicks, , ex, , False)
                 Finally
                     processrslt.Information = _infoMessage
                     ' Connection is only set after OpenConn succeeds, so after a failed open there

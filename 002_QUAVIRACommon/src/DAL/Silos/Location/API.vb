@@ -177,7 +177,7 @@ Namespace DAL.Silos.Location
 
         Dim dbConnection As New Connection
         Dim cmdSQL As SqlCommand
-        Dim SQLTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
@@ -199,12 +199,12 @@ Namespace DAL.Silos.Location
           End If
 
           ' update the process result and write to the query audit
-          saveResult.Finalise(webUserName, SQLTicks)
+          saveResult.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          saveResult.Finalise(webUserName, SQLTicks, sQLException:=ex)
+          saveResult.Finalise(webUserName, startTicks, sQLException:=ex)
         Catch ex As Exception
-          saveResult.Finalise(webUserName, SQLTicks, exception:=ex)
+          saveResult.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache
@@ -242,7 +242,7 @@ Namespace DAL.Silos.Location
 
         Dim dbConnection As New Connection
         Dim cmdSQL As SqlCommand
-        Dim SQLTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
@@ -255,12 +255,12 @@ Namespace DAL.Silos.Location
           cmdSQL.ExecuteNonQuery()
 
           ' update the process result and write to the query audit
-          deleteResult.Finalise(webUserName, SQLTicks)
+          deleteResult.Finalise(webUserName, startTicks)
 
         Catch ex As SqlException
-          deleteResult.Finalise(webUserName, SQLTicks, sQLException:=ex)
+          deleteResult.Finalise(webUserName, startTicks, sQLException:=ex)
         Catch ex As Exception
-          deleteResult.Finalise(webUserName, SQLTicks, exception:=ex)
+          deleteResult.Finalise(webUserName, startTicks, exception:=ex)
         Finally
 
           ' Expire RelatedTo Cache

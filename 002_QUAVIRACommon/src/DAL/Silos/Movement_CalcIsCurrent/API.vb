@@ -49,7 +49,7 @@ Public Class API
 
             Dim db As New Connection()
             Dim cmd As New SqlCommand()
-            Dim procStartTicks As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
 
@@ -68,12 +68,12 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
-                result.Finalise(webUserName, procStartTicks, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlex As SqlException
-                result.Finalise(webUserName, procStartTicks, Nothing, Nothing, sqlex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
             Catch ex As Exception
-                result.Finalise(webUserName, procStartTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 ' The handler is detached before the connection is closed.

@@ -63,7 +63,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection()
             Dim cmd As New SqlCommand()
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 _infoMessage = New StringBuilder()
@@ -79,12 +79,12 @@ Public Class API
 
                 ' Execute the command
                 cmd.ExecuteNonQuery()
-                result.Finalise(webUserName, startTime)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlException
-                result.Finalise(webUserName, startTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(webUserName, startTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 result.Information = _infoMessage
                 If Not cmd.Connection Is Nothing Then

@@ -79,7 +79,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection()
             Dim cmd As New SqlCommand()
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 _infoMessage = New StringBuilder()
@@ -96,12 +96,12 @@ Public Class API
                 ' Execute the command
                 cmd.ExecuteNonQuery()
                 If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then result.ReturnValue = CType(Nothing, Int32?) Else result.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
-                result.Finalise(webUserName, startTime)
+                result.Finalise(webUserName, startTicks)
 
             Catch ex As SqlException
-                result.Finalise(webUserName, startTime, , , ex)
+                result.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                result.Finalise(webUserName, startTime, , ex)
+                result.Finalise(webUserName, startTicks, , ex)
             Finally
                 result.Information = _infoMessage
                 If Not cmd.Connection Is Nothing Then

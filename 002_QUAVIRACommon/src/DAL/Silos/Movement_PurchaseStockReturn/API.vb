@@ -66,7 +66,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
         Dim oComm As New SqlCommand
         ' Taken before connecting, so any duration measured from it includes the connect time. One
         ' second is 10,000,000 ticks.
-        Dim startedticks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
@@ -90,13 +90,13 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
           'execute the command
           oComm.ExecuteNonQuery()
 
-          presult.Finalise(webUserName, startedticks, Nothing, Nothing, Nothing, False)
+          presult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
-          presult.Finalise(webUserName, startedticks, Nothing, Nothing, ex, False)
+          presult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
-          presult.Finalise(webUserName, startedticks, Nothing, ex, Nothing, False)
+          presult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
           presult.Information = _infoMessage

@@ -84,7 +84,7 @@ Public Class API
             Dim dbAccess As Connection = New Connection
             ' Create the stored procedure command
             Dim sqlComm As New SqlClient.SqlCommand
-            Dim timeStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 ' Read all of the external SP's text:* messages
@@ -115,13 +115,13 @@ Public Class API
 
                 ' SQL and other errors are passed to Finalise and not rethrown, so callers learn
                 ' of a failure only through the returned result.
-                result.Finalise(webUserName, timeStart, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch sqlEx As SqlClient.SqlException
                 ' Process (hide) any SQL Server specific errors
-                result.Finalise(webUserName, timeStart, Nothing, Nothing, sqlEx, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
             Catch ex As Exception
-                result.Finalise(webUserName, timeStart, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Append all of the external SP's text:* messages
                 result.Information = _infoMessage

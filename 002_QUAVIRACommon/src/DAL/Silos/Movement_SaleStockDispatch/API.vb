@@ -65,7 +65,7 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 
 				Dim DBConn As New Connection
 				Dim SQLCmd As New SqlCommand
-				Dim DateTimeStartTicks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 				Try
 					' A fresh buffer on each call keeps one call's server messages out of the next
 					' call's result.
@@ -89,11 +89,11 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 						result.ReturnValue = CType(SQLCmd.Parameters("@SalesOrderID").Value, Int32?)
 					End If
 
-					result.Finalise(webUserName, DateTimeStartTicks, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex2 As SqlClient.SqlException
-					result.Finalise(webUserName, DateTimeStartTicks, Nothing, Nothing, ex2, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex2, False)
 				Catch ex As Exception
-					result.Finalise(webUserName, DateTimeStartTicks, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs on success or failure, so server messages and cache expiry happen
 					' either way.

@@ -50,7 +50,7 @@ Public Class API
 
 			Dim client As New Framework.Connection
 			Dim cmd As New SqlClient.SqlCommand
-			Dim requestStart As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			_infoMessage = New StringBuilder
 			Try
 				' A failed open throws here so the general Catch records the connection error.
@@ -73,12 +73,12 @@ Public Class API
 					Result.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
-				Result.Finalise(webUserName, requestStart, Nothing, Nothing, Nothing, False)
+				Result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
-				Result.Finalise(webUserName, requestStart, Nothing, Nothing, ex, False)
+				Result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Result.Finalise(webUserName, requestStart, Nothing, ex, Nothing, False)
+				Result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				Result.Information = _infoMessage
 				' Detached before closing so the connection keeps no reference to this instance.

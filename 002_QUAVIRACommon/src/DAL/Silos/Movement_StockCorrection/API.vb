@@ -49,7 +49,7 @@ Public Class API
 
 			Dim client As New Framework.Connection
 			Dim cmd As New SqlClient.SqlCommand
-			Dim requestStart As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			Try
 				_infoMessage = New StringBuilder
 				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
@@ -71,12 +71,12 @@ Public Class API
 					Result.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
-				Result.Finalise(webUserName, requestStart, Nothing, Nothing, Nothing, False)
+				Result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
-				Result.Finalise(webUserName, requestStart, Nothing, Nothing, ex, False)
+				Result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Result.Finalise(webUserName, requestStart, Nothing, ex, Nothing, False)
+				Result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				Result.Information = _infoMessage
 				' Detached before closing so the connection keeps no reference to this instance.

@@ -73,7 +73,7 @@ Public Class API
 			Dim oDBComm As New SqlClient.SqlCommand
 
 			'Get ticks in order to start a stopwatch for timing the process...
-			Dim milliseconds As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 
@@ -111,17 +111,17 @@ Public Class API
 				End If
 
 				'Finalise the result...
-				retObject.Finalise(webUserName, milliseconds, Nothing, Nothing, Nothing, False)
+				retObject.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
 			Catch ex As SqlClient.SqlException
 
 				'Finalise the result with any error...
-				retObject.Finalise(webUserName, milliseconds, Nothing, Nothing, ex, False)
+				retObject.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
 			Catch ex As Exception
 
 				'Finalise the result with any error...
-				retObject.Finalise(webUserName, milliseconds, Nothing, ex, Nothing, False)
+				retObject.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 			Finally
 

@@ -54,7 +54,7 @@ Namespace DAL.Silos.Overnight
             Dim a_I_Connection = New Framework.Connection
             Dim objComm As New SqlClient.SqlCommand
 
-            Dim a_StartTicks As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
             Try
                ' Initialise the StringBuilder so we collect any InfoMessages, then hook up a method to handle the event
                _infoMessage = New StringBuilder()
@@ -77,14 +77,14 @@ Namespace DAL.Silos.Overnight
                ' Run the proc
                objComm.ExecuteNonQuery()
 
-               a_ProcResult.Finalise(webUserName, a_StartTicks, Nothing, Nothing, Nothing, False)
+               a_ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch e As SqlClient.SqlException
                ' SqlException must be caught before Exception, or the general handler would take
                ' it. Server errors go in the fifth Finalise argument and other errors in the
                ' fourth.
-               a_ProcResult.Finalise(webUserName, a_StartTicks, Nothing, Nothing, e, False)
+               a_ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, e, False)
             Catch e As Exception
-               a_ProcResult.Finalise(webUserName, a_StartTicks, Nothing, e, Nothing, False)
+               a_ProcResult.Finalise(webUserName, startTicks, Nothing, e, Nothing, False)
             Finally
                ' Store any InfoMessage(s) before we unhook the method
                a_ProcResult.Information = _infoMessage

@@ -206,7 +206,7 @@ Namespace DAL.Silos.PickList
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePickList), .CommandText = ProcResult.ProcName}
@@ -220,12 +220,12 @@ Namespace DAL.Silos.PickList
                     ' holds a returned id.
                     ProcResult.ReturnValue = cmd.Parameters("@PickListID").Value
 
-                    ProcResult.Finalise(webUserName, startTime)
+                    ProcResult.Finalise(webUserName, startTicks)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(webUserName, startTime, sqlException:=sex)
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(webUserName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Runs in Finally, so the related caches are emptied whether the save
                     ' succeeded or failed.
@@ -271,7 +271,7 @@ Namespace DAL.Silos.PickList
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePickList), .CommandText = ProcResult.ProcName}
@@ -280,12 +280,12 @@ Namespace DAL.Silos.PickList
 
                     'Returned Dataset validation
                     '===========================
-                    ProcResult.Finalise(webUserName, startTime)
+                    ProcResult.Finalise(webUserName, startTicks)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(webUserName, startTime, sqlException:=sex)
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(webUserName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Like the save, this clears the related caches on success and failure alike.
                     CacheExpiry.ExpireDeleteRelatedCache()

@@ -63,7 +63,7 @@ Namespace DAL.Silos.PickList_Confirm
                 ' Created up front, unlike the other silos, so the Finally can test cmd.Connection
                 ' even when opening the connection fails.
                 Dim cmd As New SqlCommand
-                Dim startTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New StringBuilder()
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
@@ -82,12 +82,12 @@ Namespace DAL.Silos.PickList_Confirm
 
                     'Returned Dataset validation
                     '===========================
-                    ProcResult.Finalise(webUserName, startTime)
+                    ProcResult.Finalise(webUserName, startTicks)
 
                 Catch sex As SqlException
-                    ProcResult.Finalise(webUserName, startTime, sqlException:=sex)
+                    ProcResult.Finalise(webUserName, startTicks, sqlException:=sex)
                 Catch ex As Exception
-                    ProcResult.Finalise(webUserName, startTime, exception:=ex)
+                    ProcResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Set in Finally so messages printed before an error still reach the caller.
                     ProcResult.Information = _infoMessage

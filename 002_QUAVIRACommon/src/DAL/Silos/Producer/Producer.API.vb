@@ -165,7 +165,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim cn As New Connection
             Dim cmd As SqlCommand
-            Dim ProcStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -187,11 +187,11 @@ Public Class API
                 Else
                     proc.ReturnValue = CType(cmd.Parameters("@ProducerID").Value, Integer?)
                 End If
-                proc.Finalise(webUserName, ProcStartTime)
+                proc.Finalise(webUserName, startTicks)
             Catch sqlex As SqlException
-                proc.Finalise(webUserName, ProcStartTime, Nothing, Nothing, sqlex)
+                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(webUserName, ProcStartTime, Nothing, ex)
+                proc.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -219,7 +219,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim cn As New Connection
             Dim cmd As SqlCommand
-            Dim ProcStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
 
             Try
                 If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -235,11 +235,11 @@ Public Class API
                 cmd.Parameters.AddRange(sqlparams.ToArray)
                 cmd.ExecuteNonQuery()
 
-                proc.Finalise(webUserName, ProcStartTime)
+                proc.Finalise(webUserName, startTicks)
             Catch sqlex As SqlException
-                proc.Finalise(webUserName, ProcStartTime, Nothing, Nothing, sqlex)
+                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
             Catch ex As Exception
-                proc.Finalise(webUserName, ProcStartTime, Nothing, ex)
+                proc.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -223,7 +223,7 @@ Public Class API
 
 			Dim dataLayerConn As New Connection
 			Dim cmd As SqlCommand
-			Dim timerCounter As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
@@ -247,13 +247,13 @@ Public Class API
 					_ProcResult.ReturnValue = cmd.Parameters("@ProductID").Value
 				End If
 
-				_ProcResult.Finalise(webUserName, timerCounter, Nothing)
+				_ProcResult.Finalise(webUserName, startTicks, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(webUserName, timerCounter, , , ex)
+				_ProcResult.Finalise(webUserName, startTicks, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(webUserName, timerCounter, , ex)
+				_ProcResult.Finalise(webUserName, startTicks, , ex)
 
 			Finally
 				' Save-related cache is expired in Finally, so it runs even when the save fails.
@@ -297,7 +297,7 @@ Public Class API
 
 			Dim dataLayerConn As New Connection
 			Dim cmd As SqlCommand
-			Dim timerCounter As Long = Date.Now.Ticks
+			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
@@ -313,13 +313,13 @@ Public Class API
 
 				cmd.ExecuteNonQuery()
 
-				_ProcResult.Finalise(webUserName, timerCounter, Nothing)
+				_ProcResult.Finalise(webUserName, startTicks, Nothing)
 
 			Catch ex As SqlException
-				_ProcResult.Finalise(webUserName, timerCounter, , , ex)
+				_ProcResult.Finalise(webUserName, startTicks, , , ex)
 
 			Catch ex As Exception
-				_ProcResult.Finalise(webUserName, timerCounter, , ex)
+				_ProcResult.Finalise(webUserName, startTicks, , ex)
 
 			Finally
 				' Delete-related cache is expired in Finally, so it runs even when the delete

@@ -59,7 +59,7 @@ Namespace DAL.Silos.ProductPriceImport
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection()
                 Dim cmd As SqlCommand
-                Dim Start = DateTime.Now.Ticks
+                Dim startTicks = DateTime.Now.Ticks
 
                 Try
                     ' A failed open becomes an exception here, so the general Catch records the
@@ -75,14 +75,14 @@ Namespace DAL.Silos.ProductPriceImport
                     ' and recorded, not passed to the caller.
                     If cmd.Parameters("@ProductPriceID").Value Is System.DBNull.Value Then Throw New System.Exception("No value was returned for ProductPriceID")
                     output.ReturnValue = CType(cmd.Parameters("@ProductPriceID").Value, System.Nullable(Of Integer))
-                    output.Finalise(webUserName, Start)
+                    output.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' SqlException must stay ahead of the general Catch, because it goes into a
                     ' different Finalise argument.
-                    output.Finalise(webUserName, Start, Nothing, Nothing, ex)
+                    output.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As System.Exception
-                    output.Finalise(webUserName, Start, Nothing, ex)
+                    output.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Runs in Finally, so the import caches are cleared even when the save failed.
                     CacheExpiry.ExpireSaveRelatedCache()

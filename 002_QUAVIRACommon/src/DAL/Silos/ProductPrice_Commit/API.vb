@@ -60,7 +60,7 @@ Namespace DAL.Silos.ProductPrice_Commit
         Dim cmd As New SqlClient.SqlCommand
         ' Taken before the connection opens, so the elapsed time passed to Finalise includes
         ' opening it.
-        Dim ticks As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
         Try
           _infoMessage = New Text.StringBuilder
           ' open the connection
@@ -81,13 +81,13 @@ Namespace DAL.Silos.ProductPrice_Commit
           ' execute the proc
           cmd.ExecuteNonQuery()
           ' finalise
-          result.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
           ' return it with the exception details
-          result.Finalise(webUserName, ticks, Nothing, Nothing, sqlEx, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
           ' return it with the exception details
-          result.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           result.Information = _infoMessage
           If cmd.Connection IsNot Nothing Then

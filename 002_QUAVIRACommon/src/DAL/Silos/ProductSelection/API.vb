@@ -258,7 +258,7 @@ Namespace DAL.Silos.ProductSelection
 
                 Dim dbConnection As New Connection
                 Dim dbCommand As SqlCommand
-                Dim dbStartMs As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
 
                 Try
@@ -289,12 +289,12 @@ Namespace DAL.Silos.ProductSelection
                     End If
 
                     ' finalise the procResult
-                    procResultToReturn.Finalise(webUserName, dbStartMs)
+                    procResultToReturn.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResultToReturn.Finalise(webUserName, dbStartMs, , , ex)
+                    procResultToReturn.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    procResultToReturn.Finalise(webUserName, dbStartMs, , ex)
+                    procResultToReturn.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' in all cases:
                     ' expire the relevant cache

@@ -199,7 +199,7 @@ Namespace DAL.Silos.ProductSubCategory
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand
-                Dim queryStartTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -221,17 +221,17 @@ Namespace DAL.Silos.ProductSubCategory
                             result.ReturnValue = CType(command.Parameters("@ProductSubCategoryID").Value, Integer?)
                         End If
 
-                        result.Finalise(webUserName, queryStartTicks)
+                        result.Finalise(webUserName, startTicks)
 
                     End If
 
                 Catch ex As SqlClient.SqlException
 
-                    result.Finalise(webUserName, queryStartTicks, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
 
                 Catch ex As Exception
 
-                    result.Finalise(webUserName, queryStartTicks, Exception:=ex)
+                    result.Finalise(webUserName, startTicks, Exception:=ex)
 
                 Finally
                     ' The cache is expired even when the save fails, so later reads go back to the
@@ -269,7 +269,7 @@ Namespace DAL.Silos.ProductSubCategory
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim command As SqlClient.SqlCommand
-                Dim queryStartTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -282,17 +282,17 @@ Namespace DAL.Silos.ProductSubCategory
 
                         command.ExecuteNonQuery()
 
-                        result.Finalise(webUserName, queryStartTicks)
+                        result.Finalise(webUserName, startTicks)
 
                     End If
 
                 Catch ex As SqlClient.SqlException
 
-                    result.Finalise(webUserName, queryStartTicks, SqlException:=ex)
+                    result.Finalise(webUserName, startTicks, SqlException:=ex)
 
                 Catch ex As Exception
 
-                    result.Finalise(webUserName, queryStartTicks, Exception:=ex)
+                    result.Finalise(webUserName, startTicks, Exception:=ex)
 
                 Finally
                     ' The cache is expired even when the delete fails.

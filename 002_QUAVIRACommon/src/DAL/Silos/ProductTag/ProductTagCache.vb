@@ -219,7 +219,7 @@ Namespace DAL.Silos.ProductTag
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startDate As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 'Open conection and execute procedure
                 Try
@@ -250,12 +250,12 @@ Namespace DAL.Silos.ProductTag
                     End If
 
                     'Finalise proc result
-                    procResult.Finalise(webUserName, startDate)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, startDate, sqlException:=ex)
+                    procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startDate, exception:=ex)
+                    procResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     'Expire cache
                     CacheExpiry.ExpireSaveRelatedCache()
@@ -306,7 +306,7 @@ Namespace DAL.Silos.ProductTag
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
-                Dim startDate As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 'Open conection and execute procedure
                 Try
@@ -329,12 +329,12 @@ Namespace DAL.Silos.ProductTag
                     cmd.ExecuteNonQuery()
 
                     'Finalise proc result
-                    procResult.Finalise(webUserName, startDate)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, startDate, sqlException:=ex)
+                    procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startDate, exception:=ex)
+                    procResult.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     'Expire cache
                     CacheExpiry.ExpireDeleteRelatedCache()

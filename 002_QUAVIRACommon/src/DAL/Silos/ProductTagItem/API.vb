@@ -201,7 +201,7 @@ Public Class API
 		Dim params As New List(Of SqlParameter)
 		Dim result As ProcResult
 		Dim webUserName As String = Nothing
-		Dim timerStart As Long
+		Dim startTicks As Long
 
 		'Set last activity time
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -227,7 +227,7 @@ Public Class API
 			Dim dc As New Connection, cmd As SqlCommand
 
 			'Time the proc
-			timerStart = DateTime.Now.Ticks
+			startTicks = DateTime.Now.Ticks
 
 			' The Finally below clears the related caches even when the command fails or the
 			' connection never opens.
@@ -260,11 +260,11 @@ Public Class API
 					result.ReturnValue = CType(cmd.Parameters("@ProductTagID").Value,Integer?)
 				End If
 
-				result.Finalise(webUserName,timerStart,Nothing,Nothing,Nothing,False)
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
 			Catch sex As SqlException
-				result.Finalise(webUserName,timerStart,Nothing,Nothing,sex,False)
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,sex,False)
 			Catch ex As Exception
-				result.Finalise(webUserName,timerStart,Nothing,ex,Nothing,False)
+				result.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 			Finally
 				'Expire any cached data which could have been affected by the Save
 				CacheExpiry.ExpireSaveRelatedCache()
@@ -295,7 +295,7 @@ Public Class API
 		Dim params As New List(Of SqlParameter)
 		Dim result As ProcResult
 		Dim webUserName As String = Nothing
-		Dim timerStart As Long
+		Dim startTicks As Long
 
 		'Set last activity time
 		RENNONOR.LastActivityDateTime = DateTime.Now
@@ -320,7 +320,7 @@ Public Class API
 			Dim dc As New Connection, cmd As SqlCommand
 
 			'Time the proc
-			timerStart = DateTime.Now.Ticks
+			startTicks = DateTime.Now.Ticks
 
 			' The Finally below clears the related caches whether or not the delete succeeded.
 			Try
@@ -345,11 +345,11 @@ Public Class API
 				'Execute the command
 				cmd.ExecuteNonQuery()
 
-				result.Finalise(webUserName,timerStart,Nothing,Nothing,Nothing,False)
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
 			Catch sex As SqlException
-				result.Finalise(webUserName,timerStart,Nothing,Nothing,sex,False)
+				result.Finalise(webUserName,startTicks,Nothing,Nothing,sex,False)
 			Catch ex As Exception
-				result.Finalise(webUserName,timerStart,Nothing,ex,Nothing,False)
+				result.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 			Finally
 				'Expire any cached data which could have been affected by the Delete
 				CacheExpiry.ExpireDeleteRelatedCache()

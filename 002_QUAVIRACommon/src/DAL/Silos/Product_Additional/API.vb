@@ -47,7 +47,7 @@ Public Class API
             Dim dbComm_ As System.Data.SqlClient.SqlCommand
             ' Start time in ticks, handed to Finalise on every path so the call's duration can be
             ' recorded.
-            Dim startTime_ As Long = System.DateTime.Now.Ticks
+            Dim startTicks As Long = System.DateTime.Now.Ticks
             Try
                 ' A failed open becomes an ordinary exception. The general Catch below records it
                 ' in the result.
@@ -61,11 +61,11 @@ Public Class API
                 ' DBNull here counts as a failed save.
                 If dbComm_.Parameters("@ProductID").Value Is DBNull.Value Then Throw New System.Exception("No value was returned for ProductID")
                 results_.ReturnValue = DirectCast(dbComm_.Parameters("@ProductID").Value, Integer?)
-                results_.Finalise(webUserName, startTime_, Nothing, Nothing, Nothing, False)
+                results_.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch sqlE_ As System.Data.SqlClient.SqlException
-                results_.Finalise(webUserName, startTime_, Nothing, Nothing, sqlE_, False)
+                results_.Finalise(webUserName, startTicks, Nothing, Nothing, sqlE_, False)
             Catch e_ As System.Exception
-                results_.Finalise(webUserName, startTime_, Nothing, e_, Nothing, False)
+                results_.Finalise(webUserName, startTicks, Nothing, e_, Nothing, False)
             Finally
                 ' Runs on success and on failure, so related cache entries expire even when the
                 ' save did not complete.

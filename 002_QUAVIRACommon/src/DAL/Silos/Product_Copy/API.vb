@@ -38,7 +38,7 @@ Namespace DAL.Silos.Product_Copy
                 Dim cmd As New SqlClient.SqlCommand
                 ' Taken before connecting, so the timing passed to Finalise includes the time
                 ' spent opening the connection.
-                Dim timeTick As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New System.Text.StringBuilder
                     If Not con.OpenConn(_appDbCredentials.Server,
@@ -65,13 +65,13 @@ Namespace DAL.Silos.Product_Copy
                     Else
                         procResult.ReturnValue = DirectCast(cmd.Parameters("@NewProductID").Value, Integer?)
                     End If
-                    procResult.Finalise(webUserName, timeTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlClient.SqlException
                     ' Errors are recorded on the result instead of being rethrown, so callers must
                     ' check the returned ProcResult.
-                    procResult.Finalise(webUserName, timeTick, Nothing, Nothing, sqlEx, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, timeTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     procResult.Information = _infoMessage
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Me.Proc_InfoMessage

@@ -68,7 +68,7 @@ Namespace DAL.Silos.Product_Flags
             Dim SQLComm As System.Data.SqlClient.SqlCommand
 
             'time it
-            Dim startDT As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -94,13 +94,13 @@ Namespace DAL.Silos.Product_Flags
                   procR.ReturnValue = CType(SQLComm.Parameters("@ProductID").Value, Integer?)
                End If
 
-               procR.Finalise(webUserName, startDT, Nothing, Nothing, Nothing, False)
+               procR.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch dbex As System.Data.SqlClient.SqlException
                ' Database errors go to Finalise in a separate argument from other exceptions.
-               procR.Finalise(webUserName, startDT, Nothing, Nothing, dbex, False)
+               procR.Finalise(webUserName, startTicks, Nothing, Nothing, dbex, False)
             Catch ex As Exception
-               procR.Finalise(webUserName, startDT, Nothing, ex, Nothing, False)
+               procR.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                'Only use one finally or other code will be run first (ie. popup exception messages)
                CacheExpiry.ExpireSaveRelatedCache()

@@ -80,7 +80,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim cn = New Connection
             Dim cmd As SqlCommand
-            Dim spStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
             Try
                 ' A failed open is rethrown so the general handler below records the connection
                 ' error.
@@ -103,11 +103,11 @@ Public Class API
                 End If
                 ret.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
 
-                ret.Finalise(webUserName, spStart, Nothing, Nothing, Nothing, False)
+                ret.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlException
-                ret.Finalise(webUserName, spStart, Nothing, Nothing, ex, False)
+                ret.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ret.Finalise(webUserName, spStart, Nothing, ex, Nothing, False)
+                ret.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs in Finally, so related caches are expired whether or not the save
                 ' succeeded.

@@ -216,7 +216,7 @@ Public Class API
       RENNONOR.ShowDALHourGlass?.Invoke()
       Dim cn As New DAL.Framework.Connection
       Dim cmd As Data.SqlClient.SqlCommand
-      Dim sqlStartTime As Int64 = DateTime.Now.Ticks
+      Dim startTicks As Int64 = DateTime.Now.Ticks
       Try
         If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
 
@@ -235,13 +235,13 @@ Public Class API
         Else
           pr.ReturnValue = DirectCast(cmd.Parameters("@PurchaseOrderID").Value, Int32?)
         End If
-        pr.Finalise(webUserName, sqlStartTime)
+        pr.Finalise(webUserName, startTicks)
 
       Catch sqlEx As Data.SqlClient.SqlException
-        pr.Finalise(webUserName, sqlStartTime, sqlException:=sqlEx)
+        pr.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 
       Catch ex As Exception
-        pr.Finalise(webUserName, sqlStartTime, exception:=ex)
+        pr.Finalise(webUserName, startTicks, exception:=ex)
 
       Finally
         ' In Finally, so related caches are expired whether the save succeeded or failed.

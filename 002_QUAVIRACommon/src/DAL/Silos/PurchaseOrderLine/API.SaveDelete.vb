@@ -61,7 +61,7 @@ Partial Public Class API
             Dim conn As New Framework.Connection
             Dim sqlCmd As SqlClient.SqlCommand
             ' Taken before the connection opens, so the logged time includes connect time.
-            Dim logStartTicks As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -84,14 +84,14 @@ Partial Public Class API
                 proc.ReturnValue = sqlCmd.Parameters("@PurchaseOrderLineID").Value
 
                 ' finalise dal
-                proc.Finalise(webUserName, logStartTicks)
+                proc.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
                 ' finalise dal
-                proc.Finalise(webUserName, logStartTicks, Nothing, Nothing, sqlEx)
+                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
                 ' finalise dal
-                proc.Finalise(webUserName, logStartTicks, Nothing, ex)
+                proc.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' This sits in Finally, so related cache entries are expired whether or not the
                 ' save succeeded, and before the connection closes.
@@ -145,7 +145,7 @@ Partial Public Class API
             ' define infrastructure
             Dim conn As New Framework.Connection
             Dim sqlCmd As SqlClient.SqlCommand
-            Dim logStartTicks As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -162,14 +162,14 @@ Partial Public Class API
                 sqlCmd.ExecuteNonQuery()
 
                 ' finalise dal
-                proc.Finalise(webUserName, logStartTicks)
+                proc.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
                 ' finalise dal
-                proc.Finalise(webUserName, logStartTicks, Nothing, Nothing, sqlEx)
+                proc.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
                 ' finalise dal
-                proc.Finalise(webUserName, logStartTicks, Nothing, ex)
+                proc.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' Related cache entries are expired even when the delete failed.
                 CacheExpiry.ExpireDeleteRelatedCache()

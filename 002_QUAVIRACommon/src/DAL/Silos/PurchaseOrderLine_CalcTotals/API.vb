@@ -57,7 +57,7 @@ Public Class API
       Dim _let As New Framework.Connection
       Dim sqlCmd As New SqlClient.SqlCommand
 
-      Dim TracLogStartTicks As Long = System.DateTime.Now.Ticks
+      Dim startTicks As Long = System.DateTime.Now.Ticks
       ' If the connection fails to open, no handler is attached and the command never runs, but
       ' the caches are still expired.
       Try
@@ -84,14 +84,14 @@ Public Class API
         sqlCmd.ExecuteNonQuery()
 
         'finalise the result
-        result.Finalise(webUserName, TracLogStartTicks)
+        result.Finalise(webUserName, startTicks)
 
       Catch ex_OR As System.Data.SqlClient.SqlException
         ' Both catch paths still fall through to the Finally, so messages are attached and caches
         ' expired even when the procedure fails part-way.
-        result.Finalise(webUserName, TracLogStartTicks, sqlException:=ex_OR)
+        result.Finalise(webUserName, startTicks, sqlException:=ex_OR)
       Catch ex_SY As Exception
-        result.Finalise(webUserName, TracLogStartTicks, exception:=ex_SY)
+        result.Finalise(webUserName, startTicks, exception:=ex_SY)
       Finally
 
         'just before we leave set the information property

@@ -60,7 +60,7 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
         Dim conn As New Connection
         Dim cmd As New SqlCommand
-        Dim start As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
@@ -86,15 +86,15 @@ Namespace DAL.Silos.PurchaseOrder_CalcTotals
 
           cmd.ExecuteNonQuery()
 
-          result.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
 
-          result.Finalise(webUserName, start, Nothing, Nothing, ex, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
 
-          result.Finalise(webUserName, start, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
 

@@ -51,7 +51,7 @@ Public Class API
             
                 Dim ConnObj As New DAL.Framework.Connection
                 Dim cmdObj As New SqlClient.SqlCommand
-                Dim _startTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' Assigned before the handler is attached, so messages raised during
                 ' ExecuteNonQuery have a builder to go into.
@@ -75,17 +75,17 @@ Public Class API
                     
                         cmdObj.ExecuteNonQuery()
 
-                        .Finalise(webUserName, _startTime, Nothing, Nothing, Nothing, False)
+                        .Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     End If
             
                 Catch sqlEx As SqlClient.SqlException
                 
-                    .Finalise(webUserName, _startTime, Nothing, Nothing, sqlEx, False)
+                    .Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
                 Catch ex As Exception
 
-                    .Finalise(webUserName, _startTime, Nothing, ex, Nothing, False)
+                    .Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
 

@@ -64,7 +64,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
         Dim conn As New Connection
         Dim cmd As New SqlClient.SqlCommand
         ' Captured before connecting, so the time passed to Finalise includes connection setup.
-        Dim tick As Long = Now.Ticks
+        Dim startTicks As Long = Now.Ticks
         _infoMessage = New Text.StringBuilder
         Try
 
@@ -83,11 +83,11 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()
-          ProcResult.Finalise(webUserName, tick, Nothing, Nothing, Nothing, False)
+          ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sqlEx As SqlClient.SqlException
-          ProcResult.Finalise(webUserName, tick, Nothing, Nothing, sqlEx, False)
+          ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
         Catch ex As Exception
-          ProcResult.Finalise(webUserName, tick, Nothing, ex, Nothing, False)
+          ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           ' Set on success and failure alike, so messages the server sent before an error still
           ' reach the caller.

@@ -76,7 +76,7 @@ Public Class API
 			RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim scope As New Connection()
 			Dim cmdQuery As New SqlCommand()
-			Dim startDateTime = DateTime.Now.Ticks
+			Dim startTicks = DateTime.Now.Ticks
 			Try
 				' The buffer is an instance field, so each call replaces the one from the
 				' previous call.
@@ -98,12 +98,12 @@ Public Class API
 					Else
 						procResult.ReturnValue = CType(cmdQuery.Parameters("@PurchaseOrderID").Value, Integer?)
 					End If
-					procResult.Finalise(webUserName, startDateTime, Nothing, Nothing, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				End If
 			Catch sqlex As SqlException
-				procResult.Finalise(webUserName, startDateTime, Nothing, Nothing, sqlex, False)
+				procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
 			Catch ex As Exception
-				procResult.Finalise(webUserName, startDateTime, Nothing, ex, Nothing, False)
+				procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Set in Finally so messages printed before a failure still reach the caller.
 				procResult.Information = _infoMessage

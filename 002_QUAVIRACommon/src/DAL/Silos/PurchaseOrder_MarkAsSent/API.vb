@@ -38,7 +38,7 @@ Public Class API
             ' open a connection ... don't use a transaction as SPs will create their own
             Dim conn As New Framework.Connection
             Dim cmd As New SqlClient.SqlCommand
-            Dim msStart As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -57,12 +57,12 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
-                res.Finalise(webUserName, msStart)
+                res.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
-                res.Finalise(webUserName, msStart, , , ex)
+                res.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                res.Finalise(webUserName, msStart, , ex)
+                res.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
                 res.Information = _infoMessage

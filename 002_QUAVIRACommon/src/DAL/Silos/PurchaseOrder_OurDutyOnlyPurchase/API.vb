@@ -40,7 +40,7 @@ Public Class API
             ' open a connection ... don't use a transaction as SPs will create their own
             Dim conn As New Framework.Connection
             Dim cmd As New SqlClient.SqlCommand
-            Dim msStart As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -64,14 +64,14 @@ Public Class API
                 End If
                 ' When any step above throws, ReturnValue is never set, so a failed result carries
                 ' no new order id.
-                res.Finalise(webUserName, msStart)
+                res.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
                 ' SqlException must stay ahead of the general Exception handler, which would
                 ' otherwise catch it first.
-                res.Finalise(webUserName, msStart, , , ex)
+                res.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                res.Finalise(webUserName, msStart, , ex)
+                res.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Set in Finally so that messages raised before a failure are still returned.
                 res.Information = _infoMessage

@@ -55,7 +55,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 Dim conn As New Framework.Connection
                 ' Created before the Try so that the Finally block can inspect its Connection.
                 Dim sqlCmd As New SqlCommand
-                Dim startTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
 
                     _infoMessage = New Text.StringBuilder
@@ -86,14 +86,14 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                     End With
 
                     ' Process done
-                    results.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                    results.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch exSql As System.Data.SqlClient.SqlException
                     ' SQL errors
-                    results.Finalise(webUserName, startTime, Nothing, Nothing, exSql, False)
+                    results.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
                 Catch ex As Exception
                     ' Other errors
-                    results.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                    results.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     ' Pass back any info messages from the server

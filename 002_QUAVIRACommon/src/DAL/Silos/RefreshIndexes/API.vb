@@ -64,7 +64,7 @@ Public Class API
             Dim c As New Connection
             Dim cmd As New SqlCommand
             REM Set the current time for cache item, query start time, process result and query duration for handling response
-            Dim queryStartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 _infoMessage = New StringBuilder
                 REM Open the Connection (using passed credentials and connection string)
@@ -81,11 +81,11 @@ Public Class API
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 REM Finalise the data object
-                result.Finalise(webUserName, queryStartTime, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch exSQL As SqlException
-                result.Finalise(webUserName, queryStartTime, Nothing, Nothing, exSQL, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
             Catch ex As Exception
-                result.Finalise(webUserName, queryStartTime, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 ' Detached before the connection closes so the connection keeps no reference to

@@ -56,7 +56,7 @@ Namespace DAL.Silos.RefreshViews
         'procedure can run
         Dim cnnDB As New Framework.Connection
         Dim cmdInsert As New SqlClient.SqlCommand
-        Dim starTicks As Int64 = Date.Now.Ticks
+        Dim startTicks As Int64 = Date.Now.Ticks
 
         Try
           _infoMessage = New System.Text.StringBuilder
@@ -82,13 +82,13 @@ Namespace DAL.Silos.RefreshViews
           cmdInsert.ExecuteNonQuery()
 
           'finalise the result
-          result.Finalise(webUserName, starTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sqlX As SqlClient.SqlException
           'finalise the result
-          result.Finalise(webUserName, starTicks, Nothing, Nothing, sqlX, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
         Catch ex As Exception
           'finalise the result
-          result.Finalise(webUserName, starTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           'enclose execution meta test
           result.Information = _infoMessage

@@ -42,7 +42,7 @@ Namespace DAL.Silos.Region
         'procedure can run
         Dim cnnDB As New Framework.Connection
         Dim cmdDB As SqlClient.SqlCommand
-        Dim starTicks As Int64 = Date.Now.Ticks
+        Dim startTicks As Int64 = Date.Now.Ticks
 
         Try
           ' OpenConn signals failure through its return value, so the error is rethrown here and
@@ -58,13 +58,13 @@ Namespace DAL.Silos.Region
           cmdDB.ExecuteNonQuery()
 
           'finalise the result
-          result.Finalise(webUserName, starTicks, Nothing, Nothing, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sqlX As SqlClient.SqlException
           'finalise the result
-          result.Finalise(webUserName, starTicks, Nothing, Nothing, sqlX, False)
+          result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
         Catch ex As Exception
           'finalise the result
-          result.Finalise(webUserName, starTicks, Nothing, ex, Nothing, False)
+          result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           'expire cache (donot reload, lazy)
           CacheExpiry.ExpireDeleteRelatedCache()

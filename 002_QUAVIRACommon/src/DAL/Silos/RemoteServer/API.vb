@@ -150,7 +150,7 @@ Public Class API
             ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim command As SqlCommand
-            Dim queryStartTicks As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -166,11 +166,11 @@ Public Class API
                 End If
                 result.ReturnValue = CType(command.Parameters("@RemoteServerID").Value, Integer?)
 
-                result.Finalise(webUserName, queryStartTicks)
+                result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                result.Finalise(webUserName, queryStartTicks, SqlException:=ex)
+                result.Finalise(webUserName, startTicks, SqlException:=ex)
             Catch ex As Exception
-                result.Finalise(webUserName, queryStartTicks, Exception:=ex)
+                result.Finalise(webUserName, startTicks, Exception:=ex)
             Finally
                 Dim staleItem As CacheItem = Nothing
                 While CacheItemList.TryTake(staleItem)

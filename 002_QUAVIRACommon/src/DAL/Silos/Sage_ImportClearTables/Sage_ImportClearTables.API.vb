@@ -69,7 +69,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
                 Dim cmd As SqlCommand = New SqlCommand
                 ' Taken before the connection is opened, so the recorded duration includes
                 ' connecting. Ticks are 100 ns, so one second is 10,000,000 ticks.
-                Dim activityStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     'Initialise info message handler
                     _infoMessage = New System.Text.StringBuilder
@@ -90,11 +90,11 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
-                    result.Finalise(webUserName, activityStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlException
-                    result.Finalise(webUserName, activityStartTicks, , , sqlEx, False)
+                    result.Finalise(webUserName, startTicks, , , sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(webUserName, activityStartTicks, , ex, , False)
+                    result.Finalise(webUserName, startTicks, , ex, , False)
                 Finally
                     'Retrieve info messages for result
                     result.Information = _infoMessage

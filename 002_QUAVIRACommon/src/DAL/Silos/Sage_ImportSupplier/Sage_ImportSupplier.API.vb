@@ -94,7 +94,7 @@ Namespace DAL.Silos.Sage_ImportSupplier
                 Dim con As New Framework.Connection
                 ' Started before the open, so timing covers connecting too. 10,000,000 ticks make
                 ' one second.
-                Dim activityStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     ' A failed open is thrown so the general Catch stores the connection error in
                     ' the result.
@@ -115,14 +115,14 @@ Namespace DAL.Silos.Sage_ImportSupplier
                     cmd.ExecuteNonQuery()
                     ' This is the success path. The Finally below still expires cache and closes
                     ' the connection on every outcome.
-                    result.Finalise(webUserName, activityStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' Must precede the general Catch, because the first matching Catch wins. SQL
                     ' errors use their own Finalise argument.
-                    result.Finalise(webUserName, activityStartTicks, , , sqlEx, False)
+                    result.Finalise(webUserName, startTicks, , , sqlEx, False)
                 Catch ex As Exception
-                    result.Finalise(webUserName, activityStartTicks, , ex, , False)
+                    result.Finalise(webUserName, startTicks, , ex, , False)
                 Finally
 
                     '*** No results to map...  ie: SAVE *********************************************************************

@@ -73,7 +73,7 @@ Public Class API
 
 				' Taken before the connection opens, so the recorded duration includes connect
 				' time.
-				Dim ticks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				Try
 					' A failed open is raised as an exception so it is recorded in the ProcResult
@@ -89,15 +89,15 @@ Public Class API
                     cmd.Parameters.AddRange(params.ToArray)
                     cmd.ExecuteNonQuery()
                     ' capture the timing for reporting
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
 					' SQL Server errors take a different Finalise slot from other exceptions.
 					' Neither is rethrown, so callers must check the returned ProcResult.
-					procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
 				Catch ex As Exception
-					procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
+					procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
 				Finally
                     'clear relevant caches

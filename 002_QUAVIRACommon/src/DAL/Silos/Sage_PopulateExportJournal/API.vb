@@ -57,7 +57,7 @@ Public Class API
 				Dim conn As New Framework.Connection
 				Dim cmd As New SqlCommand
 				' Taken before the connection opens, so connect time counts in the duration.
-				Dim ticks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				Try
 					' A fresh buffer per run keeps earlier runs' messages out of Information.
@@ -76,15 +76,15 @@ Public Class API
 
                     cmd.ExecuteNonQuery()
                     ' capture the timing for reporting
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' Errors are recorded, not rethrown, so callers must check the returned
                     ' ProcResult.
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     procResult.Information = _infoMessage

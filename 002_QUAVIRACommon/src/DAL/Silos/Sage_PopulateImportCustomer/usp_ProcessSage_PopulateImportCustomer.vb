@@ -50,7 +50,7 @@ Public Class API
             Dim conn = New Connection
             Dim cmd = New SqlClient.SqlCommand
             ' Taken before the connection opens, so the recorded duration includes connecting.
-            Dim startedOn = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -69,13 +69,13 @@ Public Class API
                 ' raised during the run are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                result.Finalise(webUserName, startedOn, Nothing, Nothing, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
                 ' SQL errors go to Finalise's SQL slot. This Catch must stay ahead of the general
                 ' one, which would otherwise take them.
-                result.Finalise(webUserName, startedOn, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(webUserName, startedOn, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 result.Information = _infoMessage
                 If cmd.Connection IsNot Nothing Then

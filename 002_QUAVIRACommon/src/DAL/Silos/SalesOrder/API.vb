@@ -178,7 +178,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim sc As New Connection
             Dim sqlComm As SqlCommand
-            Dim StartTime As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             Try
                 If sc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     sqlComm = New SqlCommand With {
@@ -195,14 +195,14 @@ Public Class API
                         Throw New Exception("No value was returned for SalesOrderID")
                     End If
                     ReturnItem.ReturnValue = sqlComm.Parameters("@SalesOrderID").Value
-                    ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, Nothing, False)
+                    ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(sc.ConnectionError)
                 End If
             Catch ex As SqlException
-                ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, ex, False)
+                ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                ReturnItem.Finalise(webUserName, StartTime, Nothing, ex, Nothing, False)
+                ReturnItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs whether or not the save succeeded, before the connection is closed.
                 CacheExpiry.ExpireSaveRelatedCache()

@@ -61,7 +61,7 @@ Partial Public Class API
 
       Dim conn As New Connection
       Dim cmd As SqlClient.SqlCommand
-      Dim proc_ms = Date.Now.Ticks
+      Dim startTicks = Date.Now.Ticks
 
       Try
 
@@ -82,13 +82,13 @@ Partial Public Class API
         If cmd.Parameters("@SalesOrderCreditLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderCreditLineID")
         procResult.ReturnValue = cmd.Parameters("@SalesOrderCreditLineID").Value
 
-        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, Nothing, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, Nothing)
 
       Catch ex_sql As SqlClient.SqlException
-        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, ex_sql, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex_sql, Nothing)
 
       Catch ex As Exception
-        procResult.Finalise(webUserName, proc_ms, Nothing, ex, Nothing, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, Nothing)
 
       Finally
         ' In Finally, so related cache is cleared whether or not the save succeeded.
@@ -137,7 +137,7 @@ Partial Public Class API
 
       Dim conn As New Connection
       Dim cmd As SqlClient.SqlCommand
-      Dim proc_ms = Date.Now.Ticks
+      Dim startTicks = Date.Now.Ticks
 
       Try
 
@@ -153,13 +153,13 @@ Partial Public Class API
 
         cmd.ExecuteNonQuery()
 
-        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, Nothing, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, Nothing)
 
       Catch ex_sql As SqlClient.SqlException
-        procResult.Finalise(webUserName, proc_ms, Nothing, Nothing, ex_sql, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex_sql, Nothing)
 
       Catch ex As Exception
-        procResult.Finalise(webUserName, proc_ms, Nothing, ex, Nothing, Nothing)
+        procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, Nothing)
 
       Finally
         ' Cleared even when the delete fails, so later reads go to the database.

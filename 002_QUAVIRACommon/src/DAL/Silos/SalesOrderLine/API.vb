@@ -130,7 +130,7 @@ Public Class API
 
 			Dim dbConnection As New Framework.Connection
 			Dim dbCmd As SqlClient.SqlCommand
-			Dim startProcedureRuntime As Long = System.DateTime.Now.Ticks
+			Dim startTicks As Long = System.DateTime.Now.Ticks
 
 			Try
 
@@ -140,11 +140,11 @@ Public Class API
 				dbCmd.Parameters.AddRange(params.ToArray)
 				dbCmd.ExecuteNonQuery()
 
-				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+				res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
+				res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
+				res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Runs in Finally, so the related caches are expired whether the delete succeeds
 				' or fails.

@@ -31,7 +31,7 @@ Public Class API
 
 			Dim dbConnection As New Framework.Connection
 			Dim dbCmd As New SqlClient.SqlCommand
-			Dim startProcedureRuntime As Long = System.DateTime.Now.Ticks
+			Dim startTicks As Long = System.DateTime.Now.Ticks
 
 			Try
 
@@ -51,11 +51,11 @@ Public Class API
 
 				dbCmd.ExecuteNonQuery()
 
-				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+				res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
+				res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
+				res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				' Set in Finally so that messages received before a failure are still returned.
 				res.Information = _infoMessage

@@ -81,7 +81,7 @@ Public Class API
 	        Dim Conn As New Connection
 			' Ticks are 100 ns units, so 10,000 ticks is 1 ms; Finalise works out the elapsed time
 			' from this start.
-			Dim Timer_Start As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 
 			Try
 
@@ -103,14 +103,14 @@ Public Class API
 				If cmd.Parameters("@" & "SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for " & "SalesOrderLineID")
 				pResult.ReturnValue = cmd.Parameters("@" & "SalesOrderLineID").Value
 
-				pResult.Finalise(webUserName, Timer_Start)
+				pResult.Finalise(webUserName, startTicks)
 
 			Catch DBex As SqlClient.SqlException
 				' SqlException must be caught before Exception, and it goes to a different
 				' Finalise argument so the result can tell database errors apart from the rest.
-				pResult.Finalise(webUserName, Timer_Start, Nothing, Nothing, DBex)
+				pResult.Finalise(webUserName, startTicks, Nothing, Nothing, DBex)
 			Catch ex As Exception
-				pResult.Finalise(webUserName, Timer_Start, Nothing, ex)
+				pResult.Finalise(webUserName, startTicks, Nothing, ex)
 			Finally
 				' Runs in Finally, so caches are cleared after every attempt, even one that failed
 				' or never reached the database.

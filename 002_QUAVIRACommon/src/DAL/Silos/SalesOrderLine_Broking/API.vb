@@ -48,7 +48,7 @@ Public Class API
 
 			Using conn As New Connection
 				Dim cmd As SqlCommand
-				Dim debugTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				Try
 					' A failed open is thrown so the catch blocks below record it in the result
 					' like any other error.
@@ -64,13 +64,13 @@ Public Class API
 					End If
 
 					procRes.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, Integer?)
-					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, Nothing, False)
+					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
 					' Errors are recorded in the result rather than rethrown, so callers must
 					' check the returned ProcResult.
-					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, SqlEx, False)
+					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(webUserName, debugTicks, Nothing, ex, Nothing, False)
+					procRes.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs in Finally, so the related caches are cleared after a failed save as
 					' well as a successful one.

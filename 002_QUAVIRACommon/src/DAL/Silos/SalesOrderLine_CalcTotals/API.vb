@@ -42,7 +42,7 @@ Public Class API
 				' Created before the open so the Finally block can test cmd.Connection, which
 				' stays Nothing when the open fails.
 				Dim cmd As New SqlCommand
-				Dim debugTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				Try
 					' Builder is an instance field, replaced on each run so messages from an
 					' earlier call are not carried over.
@@ -60,11 +60,11 @@ Public Class API
 
 					cmd.ExecuteNonQuery()
 
-					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, Nothing, False)
+					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch SqlEx As SqlException
-					procRes.Finalise(webUserName, debugTicks, Nothing, Nothing, SqlEx, False)
+					procRes.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx, False)
 				Catch ex As Exception
-					procRes.Finalise(webUserName, debugTicks, Nothing, ex, Nothing, False)
+					procRes.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					procRes.Information = _infoMessage
 					' Detached only when a connection was assigned.

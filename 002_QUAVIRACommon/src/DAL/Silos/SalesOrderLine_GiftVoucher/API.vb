@@ -44,7 +44,7 @@ Public Class API
       RENNONOR.ShowDALHourGlass?.Invoke()
       Dim Connection As New Framework.Connection
       Dim Command As SqlClient.SqlCommand
-      Dim DALTrace_StartTime As Long = DateTime.Now.Ticks
+      Dim startTicks As Long = DateTime.Now.Ticks
       Try
         If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
         Command = New SqlClient.SqlCommand With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_GiftVoucher), .CommandText = ProcResult.ProcName}
@@ -54,11 +54,11 @@ Public Class API
         ' general catch.
         If Command.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
         ProcResult.ReturnValue = CType(Command.Parameters("@SalesOrderLineID").Value, System.Nullable(Of Int32))
-        Call ProcResult.Finalise(webUserName, DALTrace_StartTime, Nothing, Nothing, Nothing, False)
+        Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
       Catch DBEx As SqlClient.SqlException
-        Call ProcResult.Finalise(webUserName, DALTrace_StartTime, Nothing, Nothing, DBEx, False)
+        Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, DBEx, False)
       Catch ex As Exception
-        Call ProcResult.Finalise(webUserName, DALTrace_StartTime, Nothing, ex, Nothing, False)
+        Call ProcResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' In Finally, so the caches are cleared even when the save fails.
         Call CacheExpiry.ExpireSaveRelatedCache()

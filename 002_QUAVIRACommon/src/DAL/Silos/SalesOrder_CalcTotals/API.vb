@@ -69,7 +69,7 @@ Public Class API
             Dim conn As New Connection
             Dim cmd As New SqlCommand()
             ' Taken before the connection opens, so the recorded duration includes connect time.
-            Dim procStartTicks As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
@@ -100,15 +100,15 @@ Public Class API
 
                     .ExecuteNonQuery()
 
-                    result.Finalise(webUserName, procStartTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 End With
             Catch ex As SqlException
                 ' Server errors go in a separate argument from other exceptions, so the result can
                 ' tell them apart.
-                result.Finalise(webUserName, procStartTicks, Nothing, Nothing, ex, False)
+                result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                result.Finalise(webUserName, procStartTicks, Nothing, ex, Nothing, False)
+                result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 'Close info messages handler
                 result.Information = _infoMessage

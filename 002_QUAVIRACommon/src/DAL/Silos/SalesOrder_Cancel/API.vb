@@ -69,7 +69,7 @@ Public Class API
             Dim conn As New Connection
             Dim cmd As New SqlClient.SqlCommand
             ' Taken before the connection opens, so the recorded timing includes connect time.
-            Dim started As Int64 = DateTime.Now.Ticks
+            Dim startTicks As Int64 = DateTime.Now.Ticks
             Try
 
                 ' Reset on each call; as a field it is shared by every call on this instance.
@@ -91,15 +91,15 @@ Public Class API
                 ' collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
-                proc.Finalise(webUserName, started)
+                proc.Finalise(webUserName, startTicks)
 
             Catch ex As SqlClient.SqlException
 
-                proc.Finalise(webUserName, started, sqlException:=ex)
+                proc.Finalise(webUserName, startTicks, sqlException:=ex)
 
             Catch ex As Exception
 
-                proc.Finalise(webUserName, started, exception:=ex)
+                proc.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 ' Set in Finally so messages gathered before a failure are still returned.

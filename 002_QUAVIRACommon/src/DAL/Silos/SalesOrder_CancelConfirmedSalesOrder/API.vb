@@ -59,7 +59,7 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
                 Dim oSQLConn As New Framework.Connection
                 Dim oSQLComm As New SqlCommand
                 ' Start time in ticks of 100 ns, not milliseconds.
-                Dim ms As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
                     ' A fresh buffer for each call keeps messages from earlier calls out of this
@@ -84,12 +84,12 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
 
                     oSQLComm.ExecuteNonQuery()
 
-                    PR.Finalise(webUserName, ms, Nothing, Nothing, Nothing, False)
+                    PR.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    PR.Finalise(webUserName, ms, Nothing, Nothing, ex, False)
+                    PR.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    PR.Finalise(webUserName, ms, Nothing, ex, Nothing, False)
+                    PR.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Set in Finally so server messages come back on failure as well as on
                     ' success.

@@ -42,7 +42,7 @@ Public Class API
         Dim oParms = New List(Of SqlParameter)
         Dim procName As String = Nothing
         Dim rtn As New ProcResult
-        Dim _startTimeTicks As Long
+        Dim startTicks As Long
 
         ' Stamped before any work is done, so a failed save still counts as activity.
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -70,7 +70,7 @@ Public Class API
 
             Dim dba As New Framework.Connection
             ' Taken before the connection is opened, so the reported timing includes connect time.
-            _startTimeTicks = DateTime.Now.Ticks
+            startTicks = DateTime.Now.Ticks
             Try
                 If dba.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                     Throw New Exception(dba.ConnectionError)
@@ -93,14 +93,14 @@ Public Class API
                     rtn.ReturnValue = cmd.Parameters("@SalesOrderID").Value
                 End If
 
-                rtn.Finalise(webUserName, _startTimeTicks, Nothing, Nothing, Nothing, False)
+                rtn.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As System.Data.SqlClient.SqlException
                 ' SQL errors go in a different Finalise argument from other exceptions, so the two
                 ' kinds can be told apart in the result.
-                rtn.Finalise(webUserName, _startTimeTicks, Nothing, Nothing, ex, False)
+                rtn.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                rtn.Finalise(webUserName, _startTimeTicks, Nothing, ex, Nothing, False)
+                rtn.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 ' Runs on failure too, so the related caches are emptied even when nothing was
                 ' saved.

@@ -153,7 +153,7 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                 Dim cmd As New SqlCommand
                 ' Ticks are 100-nanosecond units, so a 2.5-second call spans 25,000,000 ticks.
                 ' Finalise uses this start value to time the call.
-                Dim timerStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New StringBuilder
                     ' OpenConn reports failure by returning False. Throwing here sends that
@@ -170,17 +170,17 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                     ' procedure raises while running are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
-                    procResult.Finalise(webUserName, timerStart, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' SqlException derives from Exception, so this handler must stay above the
                     ' general one. Swapping them would send database errors to the wrong Finalise
                     ' argument.
-                    procResult.Finalise(webUserName, timerStart, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
                     ' Exceptions are not rethrown. Callers learn of a failure only through the
                     ' returned ProcResult.
-                    procResult.Finalise(webUserName, timerStart, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' This is assigned in Finally, so messages collected before a failure are
                     ' still returned with the result.

@@ -216,7 +216,7 @@ Namespace DAL.Silos.StockLocation
         RENNONOR.ShowDALHourGlass?.Invoke()
         Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim MillisecondsStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           Try
 
@@ -243,12 +243,12 @@ Namespace DAL.Silos.StockLocation
             ' there is treated as a failed save.
             apcr.ReturnValue = cmd.Parameters("@StockLocationID").Value
 
-            apcr.Finalise(webUserName, MillisecondsStart)
+            apcr.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(webUserName, MillisecondsStart, sqlException:=sqlEx)
+            apcr.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(webUserName, MillisecondsStart, exception:=ex)
+            apcr.Finalise(webUserName, startTicks, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the save succeeded, and before the connection
@@ -297,7 +297,7 @@ Namespace DAL.Silos.StockLocation
         RENNONOR.ShowDALHourGlass?.Invoke()
         Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
         Dim cmd As SqlClient.SqlCommand
-        Dim MillisecondsStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           Try
 
@@ -317,12 +317,12 @@ Namespace DAL.Silos.StockLocation
             'execute command
             cmd.ExecuteNonQuery()
 
-            apcr.Finalise(webUserName, MillisecondsStart)
+            apcr.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            apcr.Finalise(webUserName, MillisecondsStart, sqlException:=sqlEx)
+            apcr.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            apcr.Finalise(webUserName, MillisecondsStart, exception:=ex)
+            apcr.Finalise(webUserName, startTicks, exception:=ex)
           End Try
         Finally
           ' Related cache is expired whether or not the delete succeeded.

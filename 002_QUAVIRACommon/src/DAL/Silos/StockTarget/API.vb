@@ -166,7 +166,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -185,12 +185,12 @@ Public Class API
                 If cmd.Parameters("@StockTargetID").Value Is DBNull.Value Then Throw New Exception("No value was returned for StockTargetID")
                 procResult.ReturnValue = cmd.Parameters("@StockTargetID").Value
 
-                procResult.Finalise(webUserName, startTime)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(webUserName, startTime, Nothing, ex)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' In Finally so related cache is cleared even when the save fails. This runs
                 ' before the connection is closed.
@@ -228,7 +228,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -242,12 +242,12 @@ Public Class API
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
-                procResult.Finalise(webUserName, startTime)
+                procResult.Finalise(webUserName, startTicks)
 
             Catch sqlEx As SqlClient.SqlException
-                procResult.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx)
+                procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
             Catch ex As Exception
-                procResult.Finalise(webUserName, startTime, Nothing, ex)
+                procResult.Finalise(webUserName, startTicks, Nothing, ex)
             Finally
                 ' In Finally so related cache is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -208,9 +208,9 @@ Public Class API
 
             Dim conn As New Framework.Connection
             Dim sqlComm As SqlCommand
-            Dim queryStartTime As Long
+            Dim startTicks As Long
 
-            queryStartTime = DateTime.Now.Ticks
+            startTicks = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -237,11 +237,11 @@ Public Class API
                     procResult.ReturnValue = CType(returnID, Nullable(Of Int32))
                 End If
 
-                procResult.Finalise(webUserName, queryStartTime)
+                procResult.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                procResult.Finalise(webUserName, queryStartTime, , , ex)
+                procResult.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                procResult.Finalise(webUserName, queryStartTime, , ex)
+                procResult.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Related cache is cleared in Finally, so it is cleared even when the save failed.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -282,9 +282,9 @@ Public Class API
 
             Dim conn As New Framework.Connection
             Dim sqlComm As SqlCommand
-            Dim queryStartTime As Long
+            Dim startTicks As Long
 
-            queryStartTime = DateTime.Now.Ticks
+            startTicks = DateTime.Now.Ticks
 
             Try
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -300,11 +300,11 @@ Public Class API
                 sqlComm.Parameters.AddRange(params.ToArray())
                 sqlComm.ExecuteNonQuery()
 
-                procResult.Finalise(webUserName, queryStartTime)
+                procResult.Finalise(webUserName, startTicks)
             Catch ex As SqlException
-                procResult.Finalise(webUserName, queryStartTime, , , ex)
+                procResult.Finalise(webUserName, startTicks, , , ex)
             Catch ex As Exception
-                procResult.Finalise(webUserName, queryStartTime, , ex)
+                procResult.Finalise(webUserName, startTicks, , ex)
             Finally
                 ' Related cache is cleared in Finally, so it is cleared even when the delete
                 ' failed.

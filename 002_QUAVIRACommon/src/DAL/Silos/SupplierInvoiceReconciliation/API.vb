@@ -170,7 +170,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 
 				Dim conn = New Connection()
 				Dim cmd As SqlCommand
-				Dim connectionStarted = Date.Now.Ticks
+				Dim startTicks = Date.Now.Ticks
 
 				Try
 
@@ -180,12 +180,12 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					cmd.ExecuteNonQuery()
 					If cmd.Parameters("@PurchaseOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderID")
 					pr.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
-					pr.Finalise(webUserName, connectionStarted)
+					pr.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					pr.Finalise(webUserName, connectionStarted, , sqlException:=ex)
+					pr.Finalise(webUserName, startTicks, , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(webUserName, connectionStarted, exception:=ex)
+					pr.Finalise(webUserName, startTicks, exception:=ex)
 				Finally
 					' Runs in Finally, so the caches are cleared even when the save fails.
 					CacheExpiry.ExpireSaveRelatedCache()
@@ -224,7 +224,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 
 				Dim conn = New Connection()
 				Dim cmd As SqlCommand
-				Dim connectionStarted = Date.Now.Ticks
+				Dim startTicks = Date.Now.Ticks
 
 				Try
 
@@ -232,12 +232,12 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoiceReconciliation), .CommandText = pr.ProcName}
 					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
-					pr.Finalise(webUserName, connectionStarted)
+					pr.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					pr.Finalise(webUserName, connectionStarted, , , sqlException:=ex)
+					pr.Finalise(webUserName, startTicks, , , sqlException:=ex)
 				Catch ex As Exception
-					pr.Finalise(webUserName, connectionStarted, , exception:=ex)
+					pr.Finalise(webUserName, startTicks, , exception:=ex)
 				Finally
 					' Runs in Finally, so a failed delete also clears the caches.
 					CacheExpiry.ExpireDeleteRelatedCache()

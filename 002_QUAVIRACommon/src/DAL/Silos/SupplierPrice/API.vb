@@ -223,7 +223,7 @@ Namespace DAL.Silos.SupplierPrice
 
                 '' Load Data from source table:-
                 Dim _Conn As New Connection, _Command As SqlClient.SqlCommand
-                Dim _startTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -250,11 +250,11 @@ Namespace DAL.Silos.SupplierPrice
                     ' "@SupplierPriceID". Otherwise it throws and the save is reported as failed.
                     _Result.ReturnValue = CType(_Command.Parameters("@SupplierPriceID").Value, Integer?)
 
-                    _Result.Finalise(webUserName, _startTicks)
+                    _Result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(webUserName, _startTicks, , , SQLEx)
+                    _Result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(webUserName, _startTicks, , ex)
+                    _Result.Finalise(webUserName, startTicks, , ex)
                 Finally
 
                     '' Expire any supplierprice cache
@@ -295,7 +295,7 @@ Namespace DAL.Silos.SupplierPrice
 
                 '' Load Data from source table:-
                 Dim _Conn As New Connection, _Command As SqlClient.SqlCommand
-                Dim _startTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -314,11 +314,11 @@ Namespace DAL.Silos.SupplierPrice
                     ' error, not that a row was removed.
                     _Command.ExecuteNonQuery()
 
-                    _Result.Finalise(webUserName, _startTicks)
+                    _Result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(webUserName, _startTicks, , , SQLEx)
+                    _Result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(webUserName, _startTicks, , ex)
+                    _Result.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' This runs on failure too, so caches are cleared whether or not the delete
                     ' took effect.

@@ -31,7 +31,7 @@ Partial Public Class API
 
       Dim cnt As New Connection()
       Dim cmd As SqlCommand
-      Dim tickStart As Long = DateTime.Now.Ticks
+      Dim startTicks As Long = DateTime.Now.Ticks
       ' The inner Finally clears the related import caches after every attempt, including failed
       ' connections and failed saves.
       Try
@@ -52,15 +52,15 @@ Partial Public Class API
             ret.ReturnValue = DirectCast(cmd.Parameters("@SupplierPriceID").Value, Integer?)
           End If
 
-                    ret.Finalise(webUserName, tickStart)
+                    ret.Finalise(webUserName, startTicks)
                 End If
 
             Catch ex As SqlClient.SqlException
-                ret.Finalise(webUserName, tickStart, sqlException:=ex)
+                ret.Finalise(webUserName, startTicks, sqlException:=ex)
 
             Catch ex As Exception
                 'Unhandled exception
-                ret.Finalise(webUserName, tickStart, exception:=ex)
+                ret.Finalise(webUserName, startTicks, exception:=ex)
 
             Finally
                 'Expire related caches

@@ -55,7 +55,7 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                 '' Load Data from source table:-
                 Dim _Conn As New Connection, _Command As New System.Data.SqlClient.SqlCommand
-                Dim _startTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -78,11 +78,11 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                     _Command.ExecuteNonQuery()
 
-                    _Result.Finalise(webUserName, _startTicks)
+                    _Result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
-                    _Result.Finalise(webUserName, _startTicks, , , SQLEx)
+                    _Result.Finalise(webUserName, startTicks, , , SQLEx)
                 Catch ex As Exception
-                    _Result.Finalise(webUserName, _startTicks, , ex)
+                    _Result.Finalise(webUserName, startTicks, , ex)
                 Finally
 
                     ' This is set in Finally so messages printed before a failure are still

@@ -54,7 +54,7 @@ Namespace DAL.Silos.TillReconciliation_Confirm
 
                 Dim conn As New Framework.Connection
                 Dim _sqlCommand As New SqlCommand
-                Dim uTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -80,15 +80,15 @@ Namespace DAL.Silos.TillReconciliation_Confirm
                         result.ReturnValue = CType(_sqlCommand.Parameters("@TillReconciliationID").Value, Integer?)
                     End If
 
-                    result.Finalise(webUserName, uTicks, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch SQLEx As SqlException
 
-                    result.Finalise(webUserName, uTicks, Nothing, Nothing, SQLEx, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, SQLEx, False)
 
                 Catch Ex As Exception
 
-                    result.Finalise(webUserName, uTicks, Nothing, Ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Ex, Nothing, False)
 
                 Finally
 

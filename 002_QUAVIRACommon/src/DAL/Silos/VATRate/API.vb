@@ -241,7 +241,7 @@ Public Class API
 
       Using conn As New Framework.Connection
         Dim sqlCmd As SqlClient.SqlCommand
-        Dim dtStart As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           If conn.OpenConn(_appDbCredentials.Server,
@@ -260,12 +260,12 @@ Public Class API
 
           If sqlCmd.Parameters("@VATRateID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATRateID")
           procResult.ReturnValue = CType(sqlCmd.Parameters("@VATRateID").Value, Integer?)
-          procResult.Finalise(webUserName, dtStart)
+          procResult.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
-          procResult.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEx)
+          procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-          procResult.Finalise(webUserName, dtStart, Nothing, ex)
+          procResult.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' The related cache is expired whether the save succeeded or failed.
           CacheExpiry.ExpireSaveRelatedCache()
@@ -307,7 +307,7 @@ Public Class API
 
       Using conn As New Framework.Connection
         Dim sqlCmd As SqlClient.SqlCommand
-        Dim dtStart As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         Try
           If conn.OpenConn(_appDbCredentials.Server,
@@ -324,12 +324,12 @@ Public Class API
           sqlCmd.Parameters.AddRange(paramList.ToArray)
           sqlCmd.ExecuteNonQuery()
 
-          procResult.Finalise(webUserName, dtStart)
+          procResult.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
-          procResult.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEx)
+          procResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-          procResult.Finalise(webUserName, dtStart, Nothing, ex)
+          procResult.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
           ' The related cache is expired whether the delete succeeded or failed.
           CacheExpiry.ExpireDeleteRelatedCache()

@@ -170,7 +170,7 @@ Public Class API
             Dim procresult As Framework.ProcResult = New Framework.ProcResult() With {.ProcName = "usp_SaveVATType", .RootName = "VATType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim sqlConnectionWrapper As Framework.Connection = New Framework.Connection()
-            Dim dtStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
             Try
                 If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
                 Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATType), .CommandText = procresult.ProcName}
@@ -184,12 +184,12 @@ Public Class API
                 ' ReturnValue holds the key exactly as the procedure returned it.
                 procresult.ReturnValue = CType(sqlcmd.Parameters("@VATTypeID").Value, Nullable(Of Integer))
 
-                procresult.Finalise(webUserName, dtStart)
+                procresult.Finalise(webUserName, startTicks)
 
             Catch e As Data.SqlClient.SqlException
-                procresult.Finalise(webUserName, dtStart, , , e)
+                procresult.Finalise(webUserName, startTicks, , , e)
             Catch ex As Exception
-                procresult.Finalise(webUserName, dtStart, , ex)
+                procresult.Finalise(webUserName, startTicks, , ex)
             Finally
 
 
@@ -225,19 +225,19 @@ Public Class API
             Dim procresult As Framework.ProcResult = New Framework.ProcResult() With {.ProcName = "usp_DeleteVATType", .RootName = "VATType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim sqlConnectionWrapper As Framework.Connection = New Framework.Connection()
-            Dim dtStart As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
             Try
                 If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
                 Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATType), .CommandText = procresult.ProcName}
                 sqlcmd.Parameters.AddRange(parameters.ToArray)
                 sqlcmd.ExecuteNonQuery()
 
-                procresult.Finalise(webUserName, dtStart)
+                procresult.Finalise(webUserName, startTicks)
 
             Catch e As Data.SqlClient.SqlException
-                procresult.Finalise(webUserName, dtStart, , , e)
+                procresult.Finalise(webUserName, startTicks, , , e)
             Catch ex As Exception
-                procresult.Finalise(webUserName, dtStart, , ex)
+                procresult.Finalise(webUserName, startTicks, , ex)
             Finally
 
 

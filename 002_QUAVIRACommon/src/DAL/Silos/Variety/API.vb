@@ -163,7 +163,7 @@ Public Class API
         Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         Dim item As Framework.ProcResult
-        Dim spStartTime As Long
+        Dim startTicks As Long
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -185,7 +185,7 @@ Public Class API
 
             Dim SqlCommand As SqlClient.SqlCommand
 
-            spStartTime = Date.Now.Ticks
+            startTicks = Date.Now.Ticks
 
             Try
                 If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -210,13 +210,13 @@ Public Class API
                     item.ReturnValue = .Parameters("@VarietyID").Value
                 End With
 
-                item.Finalise(webUserName, spStartTime)
+                item.Finalise(webUserName, startTicks)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(webUserName, spStartTime, sqlException:=sqlEx)
+                item.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(webUserName, spStartTime, exception:=ex)
+                item.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared whether or not the save succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
@@ -239,7 +239,7 @@ Public Class API
         Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         Dim item As Framework.ProcResult
-        Dim spStartTime As Long
+        Dim startTicks As Long
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now()
 
@@ -257,7 +257,7 @@ Public Class API
 
             Dim SqlCommand As SqlClient.SqlCommand
 
-            spStartTime = Date.Now.Ticks
+            startTicks = Date.Now.Ticks
 
             Try
                 If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -276,13 +276,13 @@ Public Class API
 
                 End With
 
-                item.Finalise(webUserName, spStartTime)
+                item.Finalise(webUserName, startTicks)
 
 
             Catch sqlEx As SqlException
-                item.Finalise(webUserName, spStartTime, sqlException:=sqlEx)
+                item.Finalise(webUserName, startTicks, sqlException:=sqlEx)
             Catch ex As Exception
-                item.Finalise(webUserName, spStartTime, exception:=ex)
+                item.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Runs in Finally, so the caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()

@@ -50,7 +50,7 @@ Public Class API
 			QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 			Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
 			Dim command As SqlClient.SqlCommand = New SqlClient.SqlCommand
-			Dim BeginTicks As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			Try
 				' A fresh builder for each call collects the informational messages (PRINT output
 				' and low-severity RAISERROR) raised during this execution.
@@ -66,11 +66,11 @@ Public Class API
 				
 				AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				command.ExecuteNonQuery()
-				Proc.Finalise(webUserName, BeginTicks, Nothing, Nothing, Nothing, False)
+				Proc.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
-				Proc.Finalise(webUserName, BeginTicks, Nothing, Nothing, ex, False)
+				Proc.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 			Catch ex As Exception
-				Proc.Finalise(webUserName, BeginTicks, Nothing, ex, Nothing, False)
+				Proc.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				Proc.Information = _infoMessage
 				' Connection is set only after OpenConn succeeds, so it is Nothing when opening

@@ -40,7 +40,7 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim p_DBConnection As New Connection
             Dim p_SQLCommand As New SqlCommand
-            Dim SProcStartTime = Date.Now.Ticks
+            Dim startTicks = Date.Now.Ticks
             Try
                 _infoMessage = New StringBuilder
                 If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
@@ -56,12 +56,12 @@ Public Class API
                     ' InfoMessage instead of raising them as errors.
                     AddHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     p_SQLCommand.ExecuteNonQuery()
-                    response.Finalise(webUserName, SProcStartTime)
+                    response.Finalise(webUserName, startTicks)
                 End If
             Catch sqlEx As SqlException
-                response.Finalise(webUserName, SProcStartTime, , , sqlEx)
+                response.Finalise(webUserName, startTicks, , , sqlEx)
             Catch ex As Exception
-                response.Finalise(webUserName, SProcStartTime, , ex)
+                response.Finalise(webUserName, startTicks, , ex)
             Finally
                 response.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this builder.

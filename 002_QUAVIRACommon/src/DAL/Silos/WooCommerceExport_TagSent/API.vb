@@ -45,7 +45,7 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
 
         Dim dbConn As New Connection
         Dim cmd As New SqlCommand
-        Dim queryStartTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           ' A new buffer is made for each call, so print output from an earlier run never shows up
           ' in this result.
@@ -66,12 +66,12 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check the
           ' returned result.
-          Execute.Finalise(webUserName, queryStartTicks)
+          Execute.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
+          Execute.Finalise(webUserName, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(webUserName, queryStartTicks, exception:=ex)
+          Execute.Finalise(webUserName, startTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output gathered before a failure is still returned.
           Execute.Information = _infoMessage

@@ -43,7 +43,7 @@ Namespace DAL.Silos.WooCommerceImport_Category
 
         Dim dbConn As New Connection
         Dim cmd As SqlCommand
-        Dim queryStartTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                  _appDbCredentials.Password) Then _
@@ -68,12 +68,12 @@ Namespace DAL.Silos.WooCommerceImport_Category
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check Success
           ' on the result.
-          Save.Finalise(webUserName, queryStartTicks)
+          Save.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlException
-          Save.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
+          Save.Finalise(webUserName, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Save.Finalise(webUserName, queryStartTicks, exception:=ex)
+          Save.Finalise(webUserName, startTicks, exception:=ex)
         Finally
           ' This runs on success and failure alike, so the category export cache never outlives a
           ' save attempt.

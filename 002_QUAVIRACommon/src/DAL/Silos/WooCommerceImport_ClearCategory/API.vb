@@ -39,7 +39,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
 
         Dim dbConn As New Connection
         Dim cmd As New SqlCommand
-        Dim queryStartTicks As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         Try
           ' A new buffer is made for each run, so print output from an earlier run never shows up
           ' in this result.
@@ -60,12 +60,12 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
 
           ' Errors are recorded through Finalise and not rethrown, so callers must check the
           ' returned result.
-          Execute.Finalise(webUserName, queryStartTicks)
+          Execute.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlException
-          Execute.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
+          Execute.Finalise(webUserName, startTicks, sqlException:=sqlEx)
         Catch ex As Exception
-          Execute.Finalise(webUserName, queryStartTicks, exception:=ex)
+          Execute.Finalise(webUserName, startTicks, exception:=ex)
         Finally
           ' This is set in Finally so print output collected before a failure is still returned.
           Execute.Information = _infoMessage

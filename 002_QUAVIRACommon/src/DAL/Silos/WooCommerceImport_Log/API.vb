@@ -213,7 +213,7 @@ Public Class API
 
             Dim cn As New Connection
             Dim command As New SqlClient.SqlCommand()
-            Dim sourceStartTicks As Long = Now.Ticks
+            Dim startTicks As Long = Now.Ticks
 
             Try
                 ' Reset on each call. Being an instance field, it is shared by all calls on this
@@ -238,12 +238,12 @@ Public Class API
                     result.ReturnValue = DirectCast(command.Parameters("@LogID").Value, Integer?)
                 End If
 
-                result.Finalise(webUserName, sourceStartTicks)
+                result.Finalise(webUserName, startTicks)
 
             Catch sqlex As SqlClient.SqlException
-                result.Finalise(webUserName, sourceStartTicks, sqlException:=sqlex)
+                result.Finalise(webUserName, startTicks, sqlException:=sqlex)
             Catch ex As Exception
-                result.Finalise(webUserName, sourceStartTicks, exception:=ex)
+                result.Finalise(webUserName, startTicks, exception:=ex)
             Finally
                 ' Set even when the call failed, so messages printed before the error are still
                 ' returned.

@@ -58,7 +58,7 @@ Public Class API
 
             Using conn As New Connection
                 Using cmd As New SqlClient.SqlCommand()
-                    Dim start As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     Try
                         ' A new builder is made for each call before the handler is attached, so
@@ -89,12 +89,12 @@ Public Class API
                             procResult.ReturnValue = CType(cmd.Parameters("@LogID").Value, Integer?)
                         End If
 
-                        procResult.Finalise(webUserName, start)
+                        procResult.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
-                        procResult.Finalise(webUserName, start, sqlException:=ex)
+                        procResult.Finalise(webUserName, startTicks, sqlException:=ex)
                     Catch ex As Exception
-                        procResult.Finalise(webUserName, start, exception:=ex)
+                        procResult.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         procResult.Information = _infoMessage
                         ' Detaching here stops the connection from keeping a handler that writes

@@ -71,7 +71,7 @@ Namespace DAL.Silos.WooCommerceImport_Product
 
                 Dim conn As Framework.Connection = New Framework.Connection
                 ' Taken before the connection opens, so the recorded duration includes connecting.
-                Dim ticks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
@@ -93,12 +93,12 @@ Namespace DAL.Silos.WooCommerceImport_Product
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@WooCommerceProductID").Value, Integer?)
 
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
 
                     ' Runs on success and failure alike, so the export product cache is always

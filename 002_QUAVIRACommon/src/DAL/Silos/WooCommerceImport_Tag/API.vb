@@ -66,7 +66,7 @@ Namespace DAL.Silos.WooCommerceImport_Tag
 
                 Dim conn As Framework.Connection = New Framework.Connection
                 ' Taken before opening, so the timing includes connecting.
-                Dim ticks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(conn.ConnectionError)
@@ -86,12 +86,12 @@ Namespace DAL.Silos.WooCommerceImport_Tag
                     End If
                     procResult.ReturnValue = CType(cmd.Parameters("@WooCommerceTagID").Value, Integer?)
 
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, ticks, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, ticks, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
 
                     ' Clears the export tag cache even when the save failed.
