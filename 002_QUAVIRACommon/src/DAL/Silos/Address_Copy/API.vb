@@ -41,7 +41,7 @@ Public Class API
     ''' Failures are recorded in the returned ProcResult rather than thrown.
     ''' </summary>
     Public Function Execute(Optional ByVal AddressID As Integer? = Nothing) As ProcResult
-        Dim procParameters As New List(Of SqlClient.SqlParameter)()
+        Dim parameters As New List(Of SqlClient.SqlParameter)()
         Dim webUserName As String = Nothing
 
         'Ensures that the last activity date/time is initiated before each procedure call execution (class level tracking not procedure level tracking)
@@ -49,32 +49,32 @@ Public Class API
 
         ' This Try exists so the hourglass is always hidden again.
         Try
-            procParameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
+            parameters.Add(ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.Input, AddressID))
 
             Dim pr As New ProcResult With {
                 .ProcName = "usp_ProcessAddress_Copy",
                 .RootName = "Address_Copy",
-                .Parameters = procParameters,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn As New Framework.Connection()
-            Dim cm As New SqlClient.SqlCommand()
+            Dim conn As New Framework.Connection()
+            Dim cmd As New SqlClient.SqlCommand()
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 _infoMessage = New StringBuilder
                 ' A failed connect throws into the general catch below and is recorded like any
                 ' other error.
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                With cm
-                    .Connection = cn.Conn
+                With cmd
+                    .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_Copy)
                     .CommandText = pr.ProcName
-                    .Parameters.AddRange(procParameters.ToArray)
+                    .Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before executing so server messages raised by the procedure end up
                     ' in pr.Information.
@@ -92,12 +92,12 @@ Public Class API
             Finally
                 pr.Information = _infoMessage
 
-                If cm.Connection IsNot Nothing Then RemoveHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 ' Placed in Finally, so caches are cleared even after a failure.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return pr

@@ -41,7 +41,7 @@ Public Class API
     ''' </summary>
     Public Function Execute() As ProcResult
         ' Stays empty but is still passed on, so the result and command always hold a list.
-        Dim procParameters As New List(Of SqlClient.SqlParameter)()
+        Dim parameters As New List(Of SqlClient.SqlParameter)()
         Dim webUserName As String = Nothing
 
         'Ensures that the last activity date/time is initiated before each procedure call execution (class level tracking not procedure level tracking)
@@ -51,28 +51,28 @@ Public Class API
             Dim pr As New ProcResult With {
                 .ProcName = "usp_ProcessAddress_DeleteOrphans",
                 .RootName = "Address_DeleteOrphans",
-                .Parameters = procParameters,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
             }
 
             ' Hidden again in the outer Finally even if anything below throws.
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn As New Framework.Connection()
-            Dim cm As New SqlClient.SqlCommand()
+            Dim conn As New Framework.Connection()
+            Dim cmd As New SqlClient.SqlCommand()
             Dim startTicks As Long = DateTime.Now.Ticks
 
             ' Reset per call so Information holds only this run's messages.
             _infoMessage = New StringBuilder
 
             Try
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                With cm
-                    .Connection = cn.Conn
+                With cmd
+                    .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_DeleteOrphans)
                     .CommandText = pr.ProcName
-                    .Parameters.AddRange(procParameters.ToArray)
+                    .Parameters.AddRange(parameters.ToArray)
 
                     AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -87,12 +87,12 @@ Public Class API
                 pr.Information = _infoMessage
 
                 ' Detached before closing so the handler does not outlive this call.
-                If cm.Connection IsNot Nothing Then RemoveHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 ' Runs on every path, including failed connects and SQL errors.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return pr

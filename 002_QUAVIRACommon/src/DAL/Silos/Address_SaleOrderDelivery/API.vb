@@ -48,40 +48,40 @@ Public Class API
                   IsClientAddressUpdate As Boolean
                   ) As ProcResult
 
-        Dim sqlParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
 
         ' Set before any work, so a failed save still counts as activity.
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
             ' InputOutput: the value passed in goes to the procedure, and the value the procedure
             ' sets is read back after execution. This is the only value Save returns.
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.InputOutput, AddressID))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainDeliveryAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainDeliveryAddress))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
-            sqlParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsClientAddressUpdate", SqlDbType.Bit, ParameterDirection.Input, IsClientAddressUpdate))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.InputOutput, AddressID))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainDeliveryAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainDeliveryAddress))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsClientAddressUpdate", SqlDbType.Bit, ParameterDirection.Input, IsClientAddressUpdate))
 
             Dim DALResult As New ProcResult With
             {
                 .ProcName = "usp_SaveAddress_SaleOrderDelivery",
                 .RootName = "Address_SaleOrderDelivery",
-                .Parameters = sqlParams,
+                .Parameters = parameters,
                 .ProcType = ProcType.SAVE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New Connection
-            Dim comm As SqlCommand
+            Dim cmd As SqlCommand
             ' Taken before the connection opens, so the elapsed time passed to Finalise includes
             ' connect time.
             Dim startTicks As Long = DateTime.Now.Ticks
@@ -94,20 +94,20 @@ Public Class API
                 If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False _
                 Then Throw New Exception(conn.ConnectionError)
 
-                comm = New SqlCommand() With {
+                cmd = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                      .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress_SaleOrderDelivery),
                       .CommandText = DALResult.ProcName
                 }
-                comm.Parameters.AddRange(sqlParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
-                comm.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 ' A DBNull output would fail the cast below anyway; this gives a clear message
                 ' instead, and either way the general Catch records the save as failed.
-                If comm.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
-                DALResult.ReturnValue = CType(comm.Parameters("@AddressID").Value, Int32?)
+                If cmd.Parameters("@AddressID").Value Is DBNull.Value Then Throw New Exception("No value was returned for AddressID")
+                DALResult.ReturnValue = CType(cmd.Parameters("@AddressID").Value, Int32?)
                 DALResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
             Catch ex As SqlException

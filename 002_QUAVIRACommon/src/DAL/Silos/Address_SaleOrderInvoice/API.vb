@@ -32,38 +32,38 @@ Public Class API
 	''' for an exception.
 	''' </summary>
 	Public Function Save(Address1 As String, Address2 As String, Address3 As String, AddressID As Integer?, Country As String, County As String, IsMainDeliveryAddress As Boolean, IsMainInvoiceAddress As Boolean, Postcode As String, SalesOrderID As Integer?, Town As String, IsClientAddressUpdate As Boolean) As ProcResult
-		Dim parameterList As New List(Of SqlClient.SqlParameter)
+		Dim parameters As New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
 			'Setup the parameters for the stored procedure
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
 			' InputOutput: whatever the procedure writes back replaces the AddressID passed in and
 			' becomes the result's ReturnValue.
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.InputOutput, AddressID))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainDeliveryAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainDeliveryAddress))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
-			parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsClientAddressUpdate", SqlDbType.Bit, ParameterDirection.Input, IsClientAddressUpdate))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("AddressID", SqlDbType.Int, ParameterDirection.InputOutput, AddressID))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainDeliveryAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainDeliveryAddress))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsMainInvoiceAddress", SqlDbType.Bit, ParameterDirection.Input, IsMainInvoiceAddress))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsClientAddressUpdate", SqlDbType.Bit, ParameterDirection.Input, IsClientAddressUpdate))
 
 			'Create and save the results for the procedure to this object
 			Const procName = "usp_SaveAddress_SaleOrderInvoice"
 			' The result and the command share the same parameter objects. A SqlParameter can
 			' belong to only one collection at a time, so the list is built fresh on every call.
-			Dim result As New ProcResult With {.ProcName = procName, .RootName = "Address_SaleOrderInvoice", .Parameters = parameterList, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
+			Dim result As New ProcResult With {.ProcName = procName, .RootName = "Address_SaleOrderInvoice", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Dim connection As DAL.Framework.Connection = New DAL.Framework.Connection
-			Dim entityCommand As SqlClient.SqlCommand
+			Dim cmd As SqlClient.SqlCommand
 			Dim startTicks As Long = DateTime.Now.Ticks
 
 			Try
@@ -76,7 +76,7 @@ Public Class API
 				End If
 
 				'Create a SqlCommand
-				entityCommand = New SqlClient.SqlCommand With {
+				cmd = New SqlClient.SqlCommand With {
 					.Connection = connection.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress_SaleOrderInvoice),
@@ -85,18 +85,18 @@ Public Class API
 
 
 				'Add the parameters
-				entityCommand.Parameters.AddRange(parameterList.ToArray())
+				cmd.Parameters.AddRange(parameters.ToArray())
 
 
 				'Execute the Command
-				entityCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
 				' A null AddressID counts as a failed save even when the procedure ran without
 				' error. ReturnValue is then left unset.
-				If entityCommand.Parameters("@AddressID").Value Is DBNull.Value Then
+				If cmd.Parameters("@AddressID").Value Is DBNull.Value Then
 					Throw New Exception("No value was returned for AddressID")
 				Else
-					result.ReturnValue = CType(entityCommand.Parameters("@AddressID").Value, Integer?)
+					result.ReturnValue = CType(cmd.Parameters("@AddressID").Value, Integer?)
 				End If
 
 				result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)

@@ -177,34 +177,34 @@ Public Class API
         ''' </summary>
         Public Function Save(BondedPickListID As Integer?, BondedPickListTypeID As Integer?, ClientID As Integer?, FromLocationID As Integer?, ToLocationID As Integer?,
                Notes As String, RelatedBondedPickListID As Integer?) As Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' InputOutput so the procedure can write the ID back. It is read only after
                 ' ExecuteNonQuery.
-                params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.InputOutput, BondedPickListID))
-                params.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
-                params.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                params.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
-                params.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
-                params.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-                params.Add(ParameterHelper.CreateParameter("RelatedBondedPickListID", SqlDbType.Int, ParameterDirection.Input, RelatedBondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.InputOutput, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListTypeID", SqlDbType.Int, ParameterDirection.Input, BondedPickListTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("FromLocationID", SqlDbType.Int, ParameterDirection.Input, FromLocationID))
+                parameters.Add(ParameterHelper.CreateParameter("ToLocationID", SqlDbType.Int, ParameterDirection.Input, ToLocationID))
+                parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                parameters.Add(ParameterHelper.CreateParameter("RelatedBondedPickListID", SqlDbType.Int, ParameterDirection.Input, RelatedBondedPickListID))
 
-                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_SaveBondedPickList", .RootName = "BondedPickList", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE}
+                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_SaveBondedPickList", .RootName = "BondedPickList", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim cnSql As New Framework.Connection
-                Dim cmSQL As SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBondedPickList), .CommandText = procResult.ProcName}
-                    cmSQL.Parameters.AddRange(params.ToArray)
-                    cmSQL.ExecuteNonQuery()
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBondedPickList), .CommandText = procResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' A DBNull output counts as failure and is finalised as a general exception,
                     ' leaving ReturnValue unset.
-                    If cmSQL.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
-                    procResult.ReturnValue = CType(cmSQL.Parameters.Item("@BondedPickListID").Value, Integer?)
+                    If cmd.Parameters.Item("@BondedPickListID").Value Is DBNull.Value Then Throw New Exception("No value was returned for BondedPickListID")
+                    procResult.ReturnValue = CType(cmd.Parameters.Item("@BondedPickListID").Value, Integer?)
                     procResult.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
                     procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
@@ -213,8 +213,8 @@ Public Class API
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If cnSql IsNot Nothing Then cnSql.CloseConn()
-                    cnSql.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return procResult
@@ -230,22 +230,22 @@ Public Class API
         ''' when an exception is raised.
         ''' </summary>
         Public Function Delete(BondedPickListID As Integer?) As Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 
-                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_DeleteBondedPickList", .RootName = "BondedPickList", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+                Dim procResult As New Framework.ProcResult With {.ProcName = "usp_DeleteBondedPickList", .RootName = "BondedPickList", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim cnSql As New Framework.Connection
-                Dim cmSQL As SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not cnSql.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnSql.ConnectionError)
-                    cmSQL = New SqlCommand With {.Connection = cnSql.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBondedPickList), .CommandText = procResult.ProcName}
-                    cmSQL.Parameters.AddRange(params.ToArray)
-                    cmSQL.ExecuteNonQuery()
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBondedPickList), .CommandText = procResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     procResult.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
                     procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
@@ -254,8 +254,8 @@ Public Class API
                 Finally
                     ' Free resources
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    If cnSql IsNot Nothing Then cnSql.CloseConn()
-                    cnSql.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return procResult

@@ -54,7 +54,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
          ) As ProcResult
 
 
-            Dim inputParameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             ' Stamped before any work, so a call that fails still counts as activity.
@@ -62,14 +62,14 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
 
             Try
                 ' add parameters
-                inputParameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 
 
                 ' execute proc
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_ProcessBondedPickList_ClientBondedRedemption",
                     .RootName = "BondedPickList_ClientBondedRedemption",
-                    .Parameters = inputParameters,
+                    .Parameters = parameters,
                     .ProcType = Constants.Enums.ProcType.PROCESS
                 }
 
@@ -78,7 +78,7 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Connection
-                Dim comm As New SqlCommand
+                Dim cmd As New SqlCommand
                 ' Taken before the connection opens, so the timing passed to Finalise includes
                 ' connect time. Ticks are 100 ns units: 10,000,000 ticks is one second.
                 Dim startTicks As Int64 = DateTime.Now.Ticks
@@ -91,12 +91,12 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    With comm
+                    With cmd
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientBondedRedemption)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(inputParameters.ToArray())
+                        .Parameters.AddRange(parameters.ToArray())
 
                         ' Attach Proc_InfoMessage event to capture the debug messages from the stored procedure
                         ' Attached before ExecuteNonQuery so that PRINT output sent during
@@ -122,10 +122,10 @@ Namespace DAL.Silos.BondedPickList_ClientBondedRedemption
                     ' Append debug information messages
                     procResult.Information = _infoMessage
                     ' Delete the attached event so that it will not impact other events
-                    If comm.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Connection is Nothing when opening failed, because it is only assigned
                         ' after a successful open.
-                        RemoveHandler comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Runs in Finally, so the related caches are cleared after a failed run as

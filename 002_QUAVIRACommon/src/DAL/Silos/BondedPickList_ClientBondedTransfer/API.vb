@@ -53,28 +53,28 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
          ) As ProcResult
 
 
-            Dim inputParameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 ' add parameters
-                inputParameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 
 
                 ' execute proc
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_ProcessBondedPickList_ClientBondedTransfer",
                     .RootName = "BondedPickList_ClientBondedTransfer",
-                    .Parameters = inputParameters,
+                    .Parameters = parameters,
                     .ProcType = Constants.Enums.ProcType.PROCESS
                 }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Connection
-                Dim comm As New SqlCommand
+                Dim cmd As New SqlCommand
                 ' Taken before opening the connection, so the recorded duration includes connect
                 ' time (ticks are 100 ns; 10,000,000 per second).
                 Dim startTicks As Int64 = DateTime.Now.Ticks
@@ -85,12 +85,12 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    With comm
+                    With cmd
                         .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientBondedTransfer)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(inputParameters.ToArray())
+                        .Parameters.AddRange(parameters.ToArray())
 
                         ' Attach Proc_InfoMessage event to capture the debug messages from the stored procedure
                         ' Must be attached before ExecuteNonQuery to catch PRINT output. It must
@@ -113,10 +113,10 @@ Namespace DAL.Silos.BondedPickList_ClientBondedTransfer
                     ' Append debug information messages
                     procResult.Information = _infoMessage
                     ' Delete the attached event so that it will not impact other events
-                    If comm.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Connection stays Nothing when opening failed, since it is assigned only
                         ' after a successful open.
-                        RemoveHandler comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Runs after failures too, so related caches are cleared after every attempted

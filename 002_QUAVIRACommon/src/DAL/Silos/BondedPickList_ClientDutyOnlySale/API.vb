@@ -32,27 +32,27 @@ Public Class API
     Public Function Execute(Optional ByVal BondedPickListID? As Integer = Nothing,
                             Optional SalesOrderID? As Integer = Nothing) As ProcResult
 
-        Dim ParameterList As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         Dim procResultInstance As ProcResult
 
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-            ParameterList.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+            parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
             ' InputOutput so the procedure can send back the sales order number it creates; that
             ' value becomes ReturnValue.
-            ParameterList.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
             procResultInstance = New ProcResult With {
                 .ProcName = "usp_ProcessBondedPickList_ClientDutyOnlySale",
                 .RootName = "BondedPickList_ClientDutyOnlySale",
-                .Parameters = ParameterList,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim conn As New Connection, sc As New SqlCommand
+            Dim conn As New Connection, cmd As New SqlCommand
             Dim startTicks = Date.Now.Ticks
             Try
                 ' A fresh builder on each call, so messages from an earlier run are not carried
@@ -60,22 +60,22 @@ Public Class API
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                sc.Connection = conn.Conn
-                sc.CommandType = CommandType.StoredProcedure
-                sc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientDutyOnlySale)
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientDutyOnlySale)
 
-                sc.CommandText = procResultInstance.ProcName
-                sc.Parameters.AddRange(ParameterList.ToArray)
+                cmd.CommandText = procResultInstance.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray)
                 ' Attached before execution so that messages the procedure prints while running
                 ' are collected.
-                AddHandler sc.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                sc.ExecuteNonQuery()
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                cmd.ExecuteNonQuery()
 
                 ' DBNull means no order number came back; it is mapped to Nothing, not cast.
-                If sc.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+                If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
                     procResultInstance.ReturnValue = Nothing
                 Else
-                    procResultInstance.ReturnValue = CType(sc.Parameters("@SalesOrderID").Value, Integer?)
+                    procResultInstance.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Integer?)
                 End If
 
                 procResultInstance.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -87,7 +87,7 @@ Public Class API
                 procResultInstance.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this
                 ' instance's builder.
-                If sc.Connection IsNot Nothing Then RemoveHandler sc.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Runs whether or not the procedure succeeded, so cached lists are never served
                 ' from before the call.
                 CacheExpiry.ExpireProcessRelatedCache()

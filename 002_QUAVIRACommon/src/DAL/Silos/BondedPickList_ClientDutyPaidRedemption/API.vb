@@ -30,19 +30,19 @@ Public Class API
     ''' rather than raised.
     ''' </summary>
     Public Function Execute(Optional ByVal BondedPickListID As Integer? = Nothing) As Framework.ProcResult
-        Dim arParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
-            arParameters.Add(Helpers.ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 
             Dim procResult = New Framework.ProcResult() With
                     {
                         .ProcName = "usp_ProcessBondedPickList_ClientDutyPaidRedemption",
                         .RootName = "BondedPickList_ClientDutyPaidRedemption",
-                        .Parameters = arParameters,
+                        .Parameters = parameters,
                         .ProcType = Constants.Enums.ProcType.PROCESS
                     }
 
@@ -70,7 +70,7 @@ Public Class API
                 sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_ClientDutyPaidRedemption)
                 sqlCommand.CommandText = procResult.ProcName
 
-                sqlCommand.Parameters.AddRange(arParameters.ToArray())
+                sqlCommand.Parameters.AddRange(parameters.ToArray())
 
                 AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

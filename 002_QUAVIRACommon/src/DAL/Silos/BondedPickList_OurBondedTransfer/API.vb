@@ -38,12 +38,12 @@ Public Class API
     Public Function Execute(
                            Optional ByVal BondedPickListID As Integer? = Nothing
                        ) As ProcResult
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            params.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
-            Dim result As New ProcResult With {.ProcName = "usp_ProcessBondedPickList_OurBondedTransfer", .RootName = "BondedPickList_OurBondedTransfer", .Parameters = params, .ProcType = Enums.ProcType.PROCESS}
+            parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+            Dim result As New ProcResult With {.ProcName = "usp_ProcessBondedPickList_OurBondedTransfer", .RootName = "BondedPickList_OurBondedTransfer", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection()
             Dim cmd As New SqlClient.SqlCommand
@@ -59,7 +59,7 @@ Public Class API
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurBondedTransfer)
                     cmd.CommandText = result.ProcName
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
                     result.Finalise(webUserName, startTicks)

@@ -34,20 +34,20 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 		''' ReturnValue holds the purchase order ID written back by the procedure.
 		''' </summary>
 		Public Function Execute(Optional BondedPickListID? As Integer = Nothing, Optional PurchaseOrderID? As Integer = Nothing) As ProcResult
-			Dim sqlParameters As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				sqlParameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+				parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
 				' This parameter is InputOutput so the procedure can write back the ID of the
 				' purchase order it creates.
-				sqlParameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
+				parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
 
 				Dim pr As New ProcResult With {
 					.ProcName = "usp_ProcessBondedPickList_OurDutyOnlyPurchase",
 					.RootName = "BondedPickList_OurDutyOnlyPurchase",
-					.Parameters = sqlParameters,
+					.Parameters = parameters,
 					.ProcType = Enums.ProcType.PROCESS
 				}
 
@@ -70,7 +70,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyOnlyPurchase
 					sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurDutyOnlyPurchase)
 					sqlCmd.CommandText = pr.ProcName
 
-					sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
+					sqlCmd.Parameters.AddRange(parameters.ToArray)
 
 					AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

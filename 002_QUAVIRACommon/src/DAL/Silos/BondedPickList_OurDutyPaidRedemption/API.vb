@@ -31,7 +31,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
 
         ''' <summary>Executes the [usp_ProcessBondedPickList_OurDutyPaidRedemption] procedure and returns a <see cref="ProcResult"/></summary>
         Public Function Execute(Optional BondedPickListID As Integer? = Nothing) As ProcResult
-            Dim paramCol As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim webUserName As String = Nothing
 
             ' The activity time is set before the call runs, so it is updated even when the call
@@ -40,12 +40,12 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
             Try
                 'build parameters based on original types (input, data type defined by sql param context) & directions (by sql param context) for all parameters instead of just populating ones passed
                 'need to get all parameters even if they are output as we defined it in the return base type / list
-                paramCol.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
+                parameters.Add(ParameterHelper.CreateParameter("BondedPickListID", SqlDbType.Int, ParameterDirection.Input, BondedPickListID))
                 'create the result
                 Dim result As New ProcResult With {
                     .ProcName = "usp_ProcessBondedPickList_OurDutyPaidRedemption",
                     .RootName = "BondedPickList_OurDutyPaidRedemption",
-                    .Parameters = paramCol,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.PROCESS}
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim Conn As New Framework.Connection
@@ -63,7 +63,7 @@ Namespace DAL.Silos.BondedPickList_OurDutyPaidRedemption
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedPickList_OurDutyPaidRedemption)
                     'set the procedure name and parameters 
                     cmd.CommandText = result.ProcName
-                    cmd.Parameters.AddRange(paramCol.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage ' Register to receive InfoMessage events (PRINT statements from the DB)
                     cmd.ExecuteNonQuery()
                     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)

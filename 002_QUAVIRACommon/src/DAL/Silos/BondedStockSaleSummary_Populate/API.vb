@@ -49,7 +49,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
         Public Function Execute() As ProcResult
 
             ' The procedure takes no parameters, so this list stays empty.
-            Dim Params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             ' Update the Last Activity DateTime as user is performing an Activity
             RENNONOR.LastActivityDateTime = DateTime.Now()
@@ -61,7 +61,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                 ' Get the Process object and set the Procedure Parameters etc
                 Dim result = New ProcResult With {.ProcName = "usp_ProcessBondedStockSaleSummary_Populate",
                                                   .RootName = "BondedStockSaleSummary_Populate",
-                                                  .Parameters = Params,
+                                                  .Parameters = parameters,
                                                   .ProcType = Constants.Enums.ProcType.PROCESS}
                 ' Display the HourGlass Cursor
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -70,7 +70,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                 Dim connection As New Connection
 
                 ' Instantiate a new Command object
-                Dim command As New SqlCommand
+                Dim cmd As New SqlCommand
 
                 ' Get the Start DateTime
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -94,22 +94,22 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
 
 
                     ' Setup the Command object with the Connection object, Procedure Parameters etc.
-                    command.Connection = connection.Conn
-                    command.CommandType = System.Data.CommandType.StoredProcedure
+                    cmd.Connection = connection.Conn
+                    cmd.CommandType = System.Data.CommandType.StoredProcedure
                     ' Replaces SqlCommand's 30-second default with the configured timeout, since a
                     ' rebuild can run longer.
-                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedStockSaleSummary_Populate)
-                    command.CommandText = result.ProcName
-                    command.Parameters.AddRange(Params.ToArray)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedStockSaleSummary_Populate)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
 
                     ' Setup the Info Message event
                     ' Attached before ExecuteNonQuery so that messages raised during the run are
                     ' captured.
-                    AddHandler command.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+                    AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
                     ' Execute the Procedure and assign results to the Process object
-                    command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                     result.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
@@ -124,10 +124,10 @@ Namespace DAL.Silos.BondedStockSaleSummary_Populate
                     result.Information = _infoMessage
 
                     ' Remove info Event Handler from the Command object
-                    If command.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Detached so the connection holds no reference to this instance. The
                         ' cache expiry below also runs after a failed or partial rebuild.
-                        RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Expire all items from Cache related to Key DB Entities affected by Procedure

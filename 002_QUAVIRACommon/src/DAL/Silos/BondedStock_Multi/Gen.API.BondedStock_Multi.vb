@@ -23,50 +23,50 @@ Partial Public Class API
   ''' and any server messages, and stock caches are cleared on success and failure alike.
   ''' </summary>
   Public Function Execute(Optional ByVal LocationID As Integer? = Nothing, Optional ByVal NewLocationID As Integer? = Nothing, Optional ByVal NewRotationNo As String = Nothing, Optional ByVal PurchaseOrderLineID As Integer? = Nothing, Optional ByVal RotationNo As String = Nothing, Optional ByVal ProductID As Integer? = Nothing, Optional ByVal CurrentClientStockQty As Integer? = Nothing, Optional ByVal CurrentStockQty As Integer? = Nothing) As Framework.ProcResult
-    Dim cList = New List(Of SqlClient.SqlParameter)
+    Dim parameters = New List(Of SqlClient.SqlParameter)
 
     Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      cList.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-      cList.Add(ParameterHelper.CreateParameter("NewLocationID", SqlDbType.Int, ParameterDirection.Input, NewLocationID))
-      cList.Add(ParameterHelper.CreateParameter("NewRotationNo", SqlDbType.VarChar, ParameterDirection.Input, NewRotationNo))
-      cList.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
-      cList.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
-      cList.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-      cList.Add(ParameterHelper.CreateParameter("CurrentClientStockQty", SqlDbType.Int, ParameterDirection.Input, CurrentClientStockQty))
-      cList.Add(ParameterHelper.CreateParameter("CurrentStockQty", SqlDbType.Int, ParameterDirection.Input, CurrentStockQty))
+      parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+      parameters.Add(ParameterHelper.CreateParameter("NewLocationID", SqlDbType.Int, ParameterDirection.Input, NewLocationID))
+      parameters.Add(ParameterHelper.CreateParameter("NewRotationNo", SqlDbType.VarChar, ParameterDirection.Input, NewRotationNo))
+      parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+      parameters.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+      parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+      parameters.Add(ParameterHelper.CreateParameter("CurrentClientStockQty", SqlDbType.Int, ParameterDirection.Input, CurrentClientStockQty))
+      parameters.Add(ParameterHelper.CreateParameter("CurrentStockQty", SqlDbType.Int, ParameterDirection.Input, CurrentStockQty))
 
-      Dim result As New Framework.ProcResult With {.ProcName = "usp_ProcessBondedStock_Multi", .RootName = "BondedStock_Multi", .Parameters = cList, .ProcType = Constants.Enums.ProcType.PROCESS}
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_ProcessBondedStock_Multi", .RootName = "BondedStock_Multi", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
       ' Shown before the inner Try; the outer Finally hides it on every path.
       RENNONOR.ShowDALHourGlass?.Invoke()
 
-      Dim dbConn As New Connection
-      Dim sqlComm As New SqlClient.SqlCommand
+      Dim conn As New Connection
+      Dim cmd As New SqlClient.SqlCommand
       Dim startTicks As Long = Date.Now.Ticks
       ' A new builder each call, so messages from an earlier call are not carried over.
       _infoMessage = New StringBuilder
 
       Try
 
-        If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-          Throw New Exception(dbConn.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          Throw New Exception(conn.ConnectionError)
         End If
 
-        With sqlComm
-          .Connection = dbConn.Conn
+        With cmd
+          .Connection = conn.Conn
           .CommandType = CommandType.StoredProcedure
           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBondedStock_Multi)
           .CommandText = result.ProcName
         End With
 
-        sqlComm.Parameters.AddRange(cList.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         ' PRINT and low-severity server messages arrive through this event. The handler must come
         ' off the connection again in Finally.
-        AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-        sqlComm.ExecuteNonQuery()
+        cmd.ExecuteNonQuery()
 
         result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
@@ -77,11 +77,11 @@ Partial Public Class API
       Finally
         result.Information = _infoMessage
         ' Connection is still unset when OpenConn fails, because the With block never ran.
-        If sqlComm.Connection IsNot Nothing Then RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         ' Runs even when the procedure failed, so no stock cache survives an attempted move.
         CacheExpiry.ExpireProcessRelatedCache()
-        dbConn.CloseConn()
-        dbConn.Dispose()
+        conn.CloseConn()
+        conn.Dispose()
       End Try
 
       Return result

@@ -180,48 +180,48 @@ Namespace DAL.Silos.BrokingBondedStock
                              RotationNo As String,
                              SalesOrderLineID As Integer?) As ProcResult
 
-            Dim lstParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
-                lstParams.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
                 ' The read below looks up "@BrokingBondedStockID", so the name this parameter ends
                 ' up with must match it.
-                lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.InputOutput, BrokingBondedStockID))
-                lstParams.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-                lstParams.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
-                lstParams.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
-                lstParams.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
-                lstParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-                lstParams.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-                lstParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                lstParams.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
-                lstParams.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+                parameters.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.InputOutput, BrokingBondedStockID))
+                parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
+                parameters.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
+                parameters.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+                parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+                parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+                parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
 
-                Dim procResult = New ProcResult With {.ProcName = "usp_SaveBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.SAVE}
+                Dim procResult = New ProcResult With {.ProcName = "usp_SaveBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Using dbConn As New Connection
-                    Dim sqlComm As SqlCommand
+                Using conn As New Connection
+                    Dim cmd As SqlCommand
                     Dim startTicks As Long = Now.Ticks
 
                     Try
-                        If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                            Throw New Exception(dbConn.ConnectionError)
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                            Throw New Exception(conn.ConnectionError)
                         End If
 
-                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingBondedStock), .CommandText = procResult.ProcName}
-                        sqlComm.Parameters.AddRange(lstParams.ToArray)
-                        sqlComm.ExecuteNonQuery()
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingBondedStock), .CommandText = procResult.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
+                        cmd.ExecuteNonQuery()
 
                         ' A DBNull output counts as a failure, even though ExecuteNonQuery has
                         ' already completed.
-                        If sqlComm.Parameters("@BrokingBondedStockID").Value Is DBNull.Value Then
+                        If cmd.Parameters("@BrokingBondedStockID").Value Is DBNull.Value Then
                             Throw New Exception("No value was returned for BrokingBondedStockID")
                         Else
-                            procResult.ReturnValue = sqlComm.Parameters("@BrokingBondedStockID").Value
+                            procResult.ReturnValue = cmd.Parameters("@BrokingBondedStockID").Value
                         End If
 
                         procResult.Finalise(webUserName, startTicks)
@@ -235,7 +235,7 @@ Namespace DAL.Silos.BrokingBondedStock
                     Finally
                         ' In Finally, so the caches are cleared even when the save fails partway.
                         CacheExpiry.ExpireSaveRelatedCache()
-                        dbConn.CloseConn()
+                        conn.CloseConn()
                     End Try
                 End Using
 
@@ -247,24 +247,24 @@ Namespace DAL.Silos.BrokingBondedStock
 
         Public Function Delete(BrokingBondedStockID As Integer?) As ProcResult
 
-            Dim lstParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
-                lstParams.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
-                Dim procResult = New ProcResult With {.ProcName = "usp_DeleteBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = lstParams, .ProcType = Constants.Enums.ProcType.DELETE}
+                parameters.Add(ParameterHelper.CreateParameter("BrokingBondedStockID", SqlDbType.Int, ParameterDirection.Input, BrokingBondedStockID))
+                Dim procResult = New ProcResult With {.ProcName = "usp_DeleteBrokingBondedStock", .RootName = "BrokingBondedStock", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Using dbConn As New Connection
+                Using conn As New Connection
 
-                    Dim sqlComm As SqlCommand
+                    Dim cmd As SqlCommand
                     Dim startTicks As Long = Now.Ticks
 
                     Try
-                        If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(dbConn.ConnectionError)
-                        sqlComm = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingBondedStock), .CommandText = procResult.ProcName}
-                        sqlComm.Parameters.AddRange(lstParams.ToArray)
-                        sqlComm.ExecuteNonQuery()
+                        If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+                        cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingBondedStock), .CommandText = procResult.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
+                        cmd.ExecuteNonQuery()
 
                         procResult.Finalise(webUserName, startTicks)
                     Catch sqlEx As SqlException
@@ -275,7 +275,7 @@ Namespace DAL.Silos.BrokingBondedStock
                         ' In Finally, so the caches are cleared whether or not the delete
                         ' succeeds.
                         CacheExpiry.ExpireDeleteRelatedCache()
-                        dbConn.CloseConn()
+                        conn.CloseConn()
                     End Try
                 End Using
 

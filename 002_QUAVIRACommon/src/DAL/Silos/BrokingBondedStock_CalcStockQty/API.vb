@@ -39,32 +39,32 @@ Public Class API
   ''' </summary>
   Public Function Execute(Optional SalesOrderLineID As System.Nullable(Of Integer) = Nothing) As ProcResult
     Dim ProcResult As ProcResult
-    Dim params As New List(Of SqlParameter)
+    Dim parameters As New List(Of SqlParameter)
     Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      params.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+      parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
       ProcResult = New ProcResult With {
           .ProcName = "usp_ProcessBrokingBondedStock_CalcStockQty",
           .RootName = "BrokingBondedStock_CalcStockQty",
-          .Parameters = params,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.PROCESS
       }
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cnn As New Connection
+      Dim conn As New Connection
       Dim cmd As New SqlClient.SqlCommand
       Dim StartTicks As Long = Date.Now.Ticks
       ' A fresh builder per call keeps server messages from an earlier run out of this result.
       _infoMessage = New StringBuilder
       Try
-        If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials _
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials _
                             .Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then _
-                              Throw New Exception(cnn.ConnectionError)
-        cmd.Connection = cnn.Conn
+                              Throw New Exception(conn.ConnectionError)
+        cmd.Connection = conn.Conn
         cmd.CommandType = CommandType.StoredProcedure
         cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessBrokingBondedStock_CalcStockQty)
         cmd.CommandText = ProcResult.ProcName
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         cmd.ExecuteNonQuery()
         ProcResult.Finalise(webUserName, StartTicks)
@@ -82,8 +82,8 @@ Public Class API
         ' Runs on failure as well as success, so the next read of each dependent cache queries
         ' again.
         CacheExpiry.ExpireProcessRelatedCache()
-        If Not cnn Is Nothing Then cnn.CloseConn()
-        cnn.Dispose()
+        If Not conn Is Nothing Then conn.CloseConn()
+        conn.Dispose()
       End Try
       Return ProcResult
     Finally

@@ -193,29 +193,29 @@ Public Class API
                         ProductID As Nullable(Of Integer),
                         SellingClientID As Nullable(Of Integer)
       ) As ProcResult
-    Dim params As New List(Of SqlParameter), ProcResult As ProcResult
+    Dim parameters As New List(Of SqlParameter), ProcResult As ProcResult
     Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      params.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
-      params.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
-      params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+      parameters.Add(ParameterHelper.CreateParameter("CommissionExcVAT", SqlDbType.Money, ParameterDirection.Input, CommissionExcVAT))
+      parameters.Add(ParameterHelper.CreateParameter("ItemPriceExcVAT", SqlDbType.Money, ParameterDirection.Input, ItemPriceExcVAT))
+      parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
       ' InputOutput: the SellingClientID the proc returns becomes ProcResult.ReturnValue.
-      params.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.InputOutput, SellingClientID))
+      parameters.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.InputOutput, SellingClientID))
       ProcResult = New ProcResult With {.ProcName = "usp_SaveBrokingClientPrice",
           .RootName = "BrokingClientPrice",
-          .Parameters = params,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.SAVE}
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cnn As New Connection, cmd As SqlClient.SqlCommand
+      Dim conn As New Connection, cmd As SqlClient.SqlCommand
       Dim StartTicks As Long = Date.Now.Ticks
       Try
-        If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
-        cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn,
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                    .CommandType = CommandType.StoredProcedure,
                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBrokingClientPrice),
                    .CommandText = ProcResult.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         ' A DBNull output is reported as failure even though the proc has already run.
         If cmd.Parameters("@SellingClientID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SellingClientID")
@@ -228,8 +228,8 @@ Public Class API
       Finally
         ' Runs whether or not the save succeeded.
         CacheExpiry.ExpireSaveRelatedCache() ' Need a new Select if cached data can't be updated
-        If Not cnn Is Nothing Then cnn.CloseConn()
-        cnn.Dispose()
+        If Not conn Is Nothing Then conn.CloseConn()
+        conn.Dispose()
       End Try
       Return ProcResult
     Finally
@@ -248,27 +248,27 @@ Public Class API
                            SellingClientID As Nullable(Of Integer),
                            StockTypeID As Nullable(Of Integer)
        ) As ProcResult
-    Dim params As New List(Of SqlParameter), ProcResult As ProcResult
+    Dim parameters As New List(Of SqlParameter), ProcResult As ProcResult
     Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-      params.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.Input, SellingClientID))
-      params.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+      parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+      parameters.Add(ParameterHelper.CreateParameter("SellingClientID", SqlDbType.Int, ParameterDirection.Input, SellingClientID))
+      parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
       ProcResult = New ProcResult With {.ProcName = "usp_DeleteBrokingClientPrice",
           .RootName = "BrokingClientPrice",
-          .Parameters = params,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.DELETE}
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cnn As New Connection, cmd As SqlClient.SqlCommand
+      Dim conn As New Connection, cmd As SqlClient.SqlCommand
       Dim StartTicks As Long = Date.Now.Ticks
       Try
-        If Not cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cnn.ConnectionError)
-        cmd = New SqlClient.SqlCommand With {.Connection = cnn.Conn,
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+        cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn,
                    .CommandType = CommandType.StoredProcedure,
                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBrokingClientPrice),
                    .CommandText = ProcResult.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         ProcResult.Finalise(webUserName, StartTicks)
       Catch sqlex As SqlException
@@ -277,8 +277,8 @@ Public Class API
         ProcResult.Finalise(webUserName, StartTicks, , ex)
       Finally
         CacheExpiry.ExpireDeleteRelatedCache() ' Need a new Select if cached data can't be updated
-        If Not cnn Is Nothing Then cnn.CloseConn()
-        cnn.Dispose()
+        If Not conn Is Nothing Then conn.CloseConn()
+        conn.Dispose()
       End Try
       Return ProcResult
     Finally

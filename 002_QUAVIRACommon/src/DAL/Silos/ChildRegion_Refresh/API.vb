@@ -36,19 +36,19 @@ Namespace DAL.Silos.ChildRegion_Refresh
         ''' </summary>
         Public Function Execute() As ProcResult
 
-            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
-                Dim result As New ProcResult With {.ProcName = "usp_ProcessChildRegion_Refresh", .RootName = "ChildRegion_Refresh", .Parameters = params, .ProcType = Enums.ProcType.PROCESS}
+                Dim result As New ProcResult With {.ProcName = "usp_ProcessChildRegion_Refresh", .RootName = "ChildRegion_Refresh", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim connection As New Connection
-                Dim command As New SqlClient.SqlCommand
+                Dim cmd As New SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
@@ -57,17 +57,17 @@ Namespace DAL.Silos.ChildRegion_Refresh
                     _infoMessage = New StringBuilder
                     If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
 
-                    command.Connection = connection.Conn
-                    command.CommandType = System.Data.CommandType.StoredProcedure
-                    command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessChildRegion_Refresh)
-                    command.CommandText = result.ProcName
+                    cmd.Connection = connection.Conn
+                    cmd.CommandType = System.Data.CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessChildRegion_Refresh)
+                    cmd.CommandText = result.ProcName
 
-                    command.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before execution so messages printed during the procedure are
                     ' collected.
-                    AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                    command.ExecuteNonQuery()
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    cmd.ExecuteNonQuery()
 
                     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
@@ -80,8 +80,8 @@ Namespace DAL.Silos.ChildRegion_Refresh
                     result.Information = _infoMessage
                     ' The command's connection is set only after a successful open, so it is
                     ' Nothing when opening failed.
-                    If Not command.Connection Is Nothing Then
-                        RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If Not cmd.Connection Is Nothing Then
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
                     ' Inside Finally, so related cache is expired whether or not the procedure
                     ' succeeded.

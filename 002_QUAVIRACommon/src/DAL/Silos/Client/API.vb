@@ -182,75 +182,75 @@ Public Class API
     ''' </summary>
     Public Function Save(AccountManagerUID As Integer?, ClientID As Integer?, ClientName As String, ClientPriceGroupID As Integer?, ClientShortName As String, ClientTypeID As Integer?, CreditDays As Integer?, CreditDaysGrace As Integer?, CreditFromTypeID As Integer?, CreditLimit As Decimal?, CreditLimitGrace As Decimal?, DefaultMargin As Decimal?, DeliveryDayOfWeekID As Integer?, DirectDebitScheduleTypeID As Integer?, DiscPercent As Decimal?, IsActive As Boolean, IsAllowedSales As Boolean, IsSentStatements As Boolean, MainPhone As String, Notes As String, VATNo As String, IsWWAgency As Boolean, DefaultDeliveryMethodID As Integer?, PickListAndDispatchNotes As String) As Framework.ProcResult
 
-        Dim Params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             'Create parameters
-            Params.Add(Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("AccountManagerUID", SqlDbType.Int, ParameterDirection.Input, AccountManagerUID))
             ' The client ID is InputOutput so the procedure can hand back the saved client's ID,
             ' which is read after execution.
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientName", SqlDbType.VarChar, ParameterDirection.Input, ClientName))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientShortName", SqlDbType.VarChar, ParameterDirection.Input, ClientShortName))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditDays", SqlDbType.Int, ParameterDirection.Input, CreditDays))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditDaysGrace", SqlDbType.Int, ParameterDirection.Input, CreditDaysGrace))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditFromTypeID", SqlDbType.Int, ParameterDirection.Input, CreditFromTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditLimit", SqlDbType.Money, ParameterDirection.Input, CreditLimit))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("CreditLimitGrace", SqlDbType.Money, ParameterDirection.Input, CreditLimitGrace))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DefaultMargin", SqlDbType.Decimal, ParameterDirection.Input, DefaultMargin))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryDayOfWeekID", SqlDbType.Int, ParameterDirection.Input, DeliveryDayOfWeekID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, DirectDebitScheduleTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DiscPercent", SqlDbType.Decimal, ParameterDirection.Input, DiscPercent))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsAllowedSales", SqlDbType.Bit, ParameterDirection.Input, IsAllowedSales))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsSentStatements", SqlDbType.Bit, ParameterDirection.Input, IsSentStatements))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("MainPhone", SqlDbType.VarChar, ParameterDirection.Input, MainPhone))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("DefaultDeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryMethodID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("PickListAndDispatchNotes", SqlDbType.VarChar, ParameterDirection.Input, PickListAndDispatchNotes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientName", SqlDbType.VarChar, ParameterDirection.Input, ClientName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientPriceGroupID", SqlDbType.Int, ParameterDirection.Input, ClientPriceGroupID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientShortName", SqlDbType.VarChar, ParameterDirection.Input, ClientShortName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditDays", SqlDbType.Int, ParameterDirection.Input, CreditDays))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditDaysGrace", SqlDbType.Int, ParameterDirection.Input, CreditDaysGrace))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditFromTypeID", SqlDbType.Int, ParameterDirection.Input, CreditFromTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditLimit", SqlDbType.Money, ParameterDirection.Input, CreditLimit))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("CreditLimitGrace", SqlDbType.Money, ParameterDirection.Input, CreditLimitGrace))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DefaultMargin", SqlDbType.Decimal, ParameterDirection.Input, DefaultMargin))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryDayOfWeekID", SqlDbType.Int, ParameterDirection.Input, DeliveryDayOfWeekID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DirectDebitScheduleTypeID", SqlDbType.Int, ParameterDirection.Input, DirectDebitScheduleTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DiscPercent", SqlDbType.Decimal, ParameterDirection.Input, DiscPercent))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsAllowedSales", SqlDbType.Bit, ParameterDirection.Input, IsAllowedSales))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsSentStatements", SqlDbType.Bit, ParameterDirection.Input, IsSentStatements))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("MainPhone", SqlDbType.VarChar, ParameterDirection.Input, MainPhone))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsWWAgency", SqlDbType.Bit, ParameterDirection.Input, IsWWAgency))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DefaultDeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DefaultDeliveryMethodID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PickListAndDispatchNotes", SqlDbType.VarChar, ParameterDirection.Input, PickListAndDispatchNotes))
 
             Dim ProcResult As New Framework.ProcResult With {
                 .ProcName = "usp_SaveClient",
                 .RootName = "Client",
-                .Parameters = Params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim Conn As New Connection
-            Dim Comm As SqlCommand
+            Dim cmd As SqlCommand
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
                 If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                    Comm = New SqlCommand() With {
+                    cmd = New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClient),
                         .CommandText = ProcResult.ProcName
                     }
 
-                    Comm.Parameters.AddRange(Params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    Comm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     'Check return value has been set
-                    If Comm.Parameters("@ClientID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ClientID").Value Is DBNull.Value Then
                         ' Throwing inside the Try sends this to the general handler, so the caller
                         ' gets a failed ProcResult rather than an exception.
                         Throw New Exception("No value was returned for ClientID")
                     Else
-                        ProcResult.ReturnValue = CType(Comm.Parameters("@ClientID").Value, Integer?)
+                        ProcResult.ReturnValue = CType(cmd.Parameters("@ClientID").Value, Integer?)
                     End If
 
                     ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -286,7 +286,7 @@ Public Class API
     ''' </summary>
     Public Function Delete(ClientID As Integer?) As Framework.ProcResult
 
-        Dim Params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -294,35 +294,35 @@ Public Class API
         Try
 
             'Create parameters
-            Params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
             Dim ProcResult As New Framework.ProcResult With {
                 .ProcName = "usp_DeleteClient",
                 .RootName = "Client",
-                .Parameters = Params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim Conn As New Connection
-            Dim Comm As SqlCommand
+            Dim cmd As SqlCommand
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
 
                 If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-                    Comm = New SqlCommand() With {
+                    cmd = New SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClient),
                         .CommandText = ProcResult.ProcName
                     }
 
-                    Comm.Parameters.AddRange(Params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    Comm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                     ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
                     Throw New Exception(Conn.ConnectionError)

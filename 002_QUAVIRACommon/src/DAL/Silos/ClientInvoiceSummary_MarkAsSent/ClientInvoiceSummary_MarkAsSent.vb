@@ -26,35 +26,35 @@ Public Class API
     End Property
 
     Public Function Execute(Optional ClientInvoiceSummaryID As Integer? = Nothing) As ProcResult
-        Dim l_Params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
-            l_Params.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientInvoiceSummaryID", SqlDbType.Int, ParameterDirection.Input, ClientInvoiceSummaryID))
             Dim x_res As New ProcResult() With {.ProcName = "usp_ProcessClientInvoiceSummary_MarkAsSent",
                                                        .RootName = "ClientInvoiceSummary_MarkAsSent",
-                                                       .Parameters = l_Params,
+                                                       .Parameters = parameters,
                                                        .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS}
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim l_conn As New Connection
-            Dim l_cmd As New SqlCommand
+            Dim conn As New Connection
+            Dim cmd As New SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
                 ' A fresh buffer on each call keeps server messages from different executions
                 ' apart. The handler is attached before execution so that messages raised
                 ' during it are caught.
                 Me._infoMessage = New StringBuilder
-                If Not l_conn.OpenConn(Me._appDbCredentials.Server,Me._appDbCredentials.Database,
+                If Not conn.OpenConn(Me._appDbCredentials.Server,Me._appDbCredentials.Database,
                                        Me._appDbCredentials.UserName,Me._appDbCredentials.Password) Then
-                    Throw New Exception(l_conn.ConnectionError)
+                    Throw New Exception(conn.ConnectionError)
                 Else
-                    l_cmd.Connection = l_conn.Conn
-                    l_cmd.CommandType = CommandType.StoredProcedure
-                    l_cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientInvoiceSummary_MarkAsSent)
-                    l_cmd.CommandText = x_res.ProcName
-                    l_cmd.Parameters.AddRange(l_Params.ToArray)
-                    AddHandler l_cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                    l_cmd.ExecuteNonQuery()
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientInvoiceSummary_MarkAsSent)
+                    cmd.CommandText = x_res.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    cmd.ExecuteNonQuery()
                     ' Finalise takes a SQL error and any other error in separate slots, so each
                     ' Catch passes its exception in a different position.
                     x_res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -66,14 +66,14 @@ Public Class API
             Finally
                 ' Runs on the success path and the failure path alike.
                 x_res.Information = Me._infoMessage
-                If Not l_cmd.Connection Is Nothing Then
-                    RemoveHandler l_cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If Not cmd.Connection Is Nothing Then
+                    RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 End If
                 ' The related caches are cleared whether the procedure succeeded or failed. This
                 ' keeps cached summary lists from showing a sent state they can no longer trust.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If Not l_conn Is Nothing Then l_conn.CloseConn()
-                l_conn.Dispose()
+                If Not conn Is Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return x_res
         Finally

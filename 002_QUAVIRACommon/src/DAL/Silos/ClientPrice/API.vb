@@ -158,7 +158,7 @@ Namespace DAL.Silos.ClientPrice
         Public Function Save(ByVal ClientID As Integer?, ByVal ClientPriceID As Integer?, ByVal ClientResalePrice As Decimal?, ByVal ItemPrice As Decimal?, ByVal ProductID As Integer?, ByVal RefNo As String) As Framework.ProcResult
 
             'Step 1) Config objects
-            Dim params As New List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
 
             'Step 2) Set proc info
             Dim procResult As New Framework.ProcResult 'In: ClientID, ClientPriceID, ClientResalePrice, ItemPrice, ProductID, RefNo : Out: ClientPriceID
@@ -169,34 +169,34 @@ Namespace DAL.Silos.ClientPrice
 
             Try
                 'Step 3) Set proc Params
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
                 ' InputOutput lets the procedure write the ID back. It is read by the name
                 ' "@ClientPriceID", so rename both together.
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ClientPriceID))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientResalePrice", SqlDbType.Money, ParameterDirection.Input, ClientResalePrice))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RefNo", SqlDbType.VarChar, ParameterDirection.Input, RefNo))
-                procResult.Parameters = params
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ClientPriceID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientResalePrice", SqlDbType.Money, ParameterDirection.Input, ClientResalePrice))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RefNo", SqlDbType.VarChar, ParameterDirection.Input, RefNo))
+                procResult.Parameters = parameters
                 procResult.ProcType = DAL.Constants.Enums.ProcType.SAVE
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                 'Step 4) Execute DAL Code
-                Dim dbConnection As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As System.Data.SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlClient.SqlCommand
                     With cmd
-                        .Connection = dbConnection.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPrice)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(params.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
                         .ExecuteNonQuery()
                         ' DBNull means the procedure gave back no ID. Throwing sends this to the
                         ' generic catch, so the caller gets a failed ProcResult, not an exception.
@@ -215,8 +215,8 @@ Namespace DAL.Silos.ClientPrice
                 Finally
                     ' In Finally, so related cache is expired whether or not the save succeeded.
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-                    dbConnection.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 'Return result of saved data to caller
@@ -232,7 +232,7 @@ Namespace DAL.Silos.ClientPrice
         Public Function Delete(ByVal ClientPriceID As Integer?) As Framework.ProcResult
 
             'Step 1) Config objects
-            Dim params As New List(Of System.Data.SqlClient.SqlParameter)
+            Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
 
             'Step 2) Set proc info
             Dim procResult As New Framework.ProcResult 'In: ClientPriceID
@@ -243,27 +243,27 @@ Namespace DAL.Silos.ClientPrice
 
             Try
                 'Step 3) Set proc Params
-                params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.Input, ClientPriceID))
-                procResult.Parameters = params
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ClientPriceID", SqlDbType.Int, ParameterDirection.Input, ClientPriceID))
+                procResult.Parameters = parameters
                 procResult.ProcType = DAL.Constants.Enums.ProcType.DELETE
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                 'Step 4) Execute DAL code
-                Dim dbConnection As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As System.Data.SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     cmd = New SqlClient.SqlCommand
                     With cmd
-                        .Connection = dbConnection.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPrice)
                         .CommandText = procResult.ProcName
-                        .Parameters.AddRange(params.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
                         .ExecuteNonQuery()
                     End With
                     procResult.Finalise(webUserName, startTicks)
@@ -275,8 +275,8 @@ Namespace DAL.Silos.ClientPrice
                 Finally
                     ' In Finally, so related cache is expired even when the delete fails.
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-                    dbConnection.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 'Return result of delete to caller

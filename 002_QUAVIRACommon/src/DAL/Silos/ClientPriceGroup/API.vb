@@ -157,12 +157,12 @@ Public Class API
 
             'Execute stored procedure:
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim AppDBConnection As New Framework.Connection
+            Dim conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
-                If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroup), .CommandText = procResult.ProcName}
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A missing output id is treated as a failure and recorded through the general
@@ -178,8 +178,8 @@ Public Class API
                 ' The cache is expired in Finally, so it runs whether the save succeeded or
                 ' failed.
                 CacheExpiry.ExpireSaveRelatedCache()
-                AppDBConnection?.CloseConn()
-                AppDBConnection.Dispose()
+                conn?.CloseConn()
+                conn.Dispose()
             End Try
             Return procResult
         Finally
@@ -205,12 +205,12 @@ Public Class API
 
             'Execute stored procedure:
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim AppDBConnection As New Framework.Connection
+            Dim conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
-                If Not AppDBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(AppDBConnection.ConnectionError)
-                cmd = New SqlClient.SqlCommand() With {.Connection = AppDBConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroup), .CommandText = procResult.ProcName}
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientPriceGroup), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(Parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 procResult.Finalise(webUserName, startTicks,,,)
@@ -221,8 +221,8 @@ Public Class API
             Finally
                 ' As in Save, related cache is expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
-                AppDBConnection?.CloseConn()
-                AppDBConnection.Dispose()
+                conn?.CloseConn()
+                conn.Dispose()
             End Try
             Return procResult
         Finally

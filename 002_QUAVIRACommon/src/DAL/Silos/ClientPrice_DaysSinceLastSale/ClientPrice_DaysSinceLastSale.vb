@@ -31,7 +31,7 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
         Public Function Execute() As Framework.ProcResult
             Dim _procResult As Framework.ProcResult
-            Dim ProcParameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             ' Activity time is stamped before the call, so a failed run still counts as activity.
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -39,17 +39,17 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
 
             Try
 
-                ' ProcParameters stays empty. The same list is kept on the result and added to the
+                ' parameters stays empty. The same list is kept on the result and added to the
                 ' command.
                 _procResult = New Framework.ProcResult With {.ProcName = "usp_ProcessClientPrice_DaysSinceLastSale", .RootName = "ClientPrice_DaysSinceLastSale",
-                    .Parameters = ProcParameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+                    .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
                 ' Shown inside the outer Try, so the Finally hides it on every exit. Nothing
                 ' happens when no handler is assigned.
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim dbConn As New Framework.Connection
-                Dim dbComm As New SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As New SqlCommand
 
                 ' Taken before the connection opens, so the recorded duration includes connecting.
                 Dim startTicks As Long = Date.Now.Ticks
@@ -58,27 +58,27 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
                 Try
 
                     'Open Database Connection and set SQL Command Objects
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' A failed open is caught by the general handler below and recorded in the
                         ' result, not passed to the caller.
-                        Throw New Exception(dbConn.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    With dbComm
-                        .Connection = dbConn.Conn
+                    With cmd
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
                         ' The timeout comes from the data layer, so it can be set for this call
                         ' without changing the code here.
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_DaysSinceLastSale)
                         .CommandText = _procResult.ProcName
 
-                        .Parameters.AddRange(ProcParameters.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
 
                         'Set up the event handler
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                         'Execute the SQL Statement
-                        dbComm.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
                         ' Reached only when ExecuteNonQuery did not throw, so this is the success
                         ' outcome.
@@ -99,17 +99,17 @@ Namespace DAL.Silos.ClientPrice_DaysSinceLastSale
                     _procResult.Information = _infoMessage
                     ' Connection is unset when the open failed, and then there is no handler to
                     ' detach. Detaching stops the connection from referring to this instance.
-                    If dbComm.Connection IsNot Nothing Then
-                        RemoveHandler dbComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Caches are cleared whether the procedure succeeded or failed.
                     Call CacheExpiry.ExpireProcessRelatedCache()
 
-                    If Not dbConn Is Nothing Then
-                        dbConn.CloseConn()
+                    If Not conn Is Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConn.Dispose()
+                    conn.Dispose()
 
                 End Try
 

@@ -65,8 +65,8 @@ Namespace DAL.Silos.ClientPrice_Insert
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim oConn As New QUAVIRA.Common.DAL.Framework.Connection
-                Dim sqlComm As New SqlCommand
+                Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+                Dim cmd As New SqlCommand
                 ' The start is taken in ticks of 100 nanoseconds before the connection opens, so
                 ' any interval measured from it includes the connect time.
                 Dim startTicks As Long = DateTime.Now.Ticks
@@ -78,22 +78,22 @@ Namespace DAL.Silos.ClientPrice_Insert
 
                 Try
 
-                    If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                           _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' A failed open becomes a general exception. The catch below records it on
                         ' the result, so the caller gets a result back instead of an exception.
-                        Throw New System.Exception(oConn.ConnectionError)
+                        Throw New System.Exception(conn.ConnectionError)
                     End If
 
-                    sqlComm.Connection = oConn.Conn
-                    sqlComm.CommandType = CommandType.StoredProcedure
-                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_Insert)
-                    sqlComm.CommandText = result.ProcName
-                    sqlComm.Parameters.AddRange(parameters.ToArray)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientPrice_Insert)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    sqlComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
                     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
@@ -107,12 +107,12 @@ Namespace DAL.Silos.ClientPrice_Insert
                     ' Detaching the handler stops the connection from holding this instance and
                     ' from appending later messages to a builder that has already been handed to
                     ' the result.
-                    If (sqlComm.Connection IsNot Nothing) Then RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If (cmd.Connection IsNot Nothing) Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     ' This runs in Finally, so every listed cache is cleared after each call,
                     ' whether the procedure succeeded or failed.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    If oConn IsNot Nothing Then oConn.CloseConn()
-                    oConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 ' Database and connection failures are reported through the result rather than

@@ -313,31 +313,31 @@ Public Class API
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim dbConn As New Framework.Connection
-            Dim dbCmd As SqlClient.SqlCommand
+            Dim conn As New Framework.Connection
+            Dim cmd As SqlClient.SqlCommand
             Dim dateTime As Long = Date.Now.Ticks
 
             Try
 
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                dbCmd = New SqlClient.SqlCommand() With {
-                    .Connection = dbConn.Conn,
+                cmd = New SqlClient.SqlCommand() With {
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceipt),
                     .CommandText = icud.ProcName
                 }
 
-                dbCmd.Parameters.AddRange(parameters.ToArray)
-                dbCmd.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
                 ' A missing id is treated as a failed save even though the procedure ran without
                 ' error.
-                If dbCmd.Parameters("@ClientReceiptID").Value Is DBNull.Value Then
+                If cmd.Parameters("@ClientReceiptID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for ClientReceiptID")
                 Else
-                    icud.ReturnValue = CType(dbCmd.Parameters("@ClientReceiptID").Value, Integer?)
+                    icud.ReturnValue = CType(cmd.Parameters("@ClientReceiptID").Value, Integer?)
                 End If
 
                 icud.Finalise(webUserName, dateTime, Nothing, Nothing, Nothing, False)
@@ -350,8 +350,8 @@ Public Class API
                 ' Runs whether the save succeeded or failed, so cached lists are never served
                 ' after a save attempt that may have changed data.
                 CacheExpiry.ExpireSaveRelatedCache()
-                dbConn?.CloseConn()
-                dbConn.Dispose()
+                conn?.CloseConn()
+                conn.Dispose()
             End Try
 
             Return icud

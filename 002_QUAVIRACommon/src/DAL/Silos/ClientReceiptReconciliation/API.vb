@@ -181,19 +181,19 @@ IsWWAgency)
           ByVal ClientReceiptID As Integer?, ByVal SalesOrderID As Integer?
         ) As DAL.Framework.ProcResult
             Dim result As DAL.Framework.ProcResult
-            Dim SQLParams As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             ' Errors while building parameters are outside the inner Try. They propagate to the
             ' caller rather than being recorded in a result.
             Try
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
                 ' The procedure writes the saved SalesOrderID back through this InputOutput
                 ' parameter.
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
                 ' Save DB data
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
@@ -202,7 +202,7 @@ IsWWAgency)
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientReceiptReconciliation), .CommandText = result.ProcName}
-                    cmd.Parameters.AddRange(SQLParams.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' A save that returns no SalesOrderID counts as a failure, even though the
                     ' procedure itself ran. The lookup relies on the parameter being named with
@@ -236,16 +236,16 @@ IsWWAgency)
           ByVal ClientReceiptID As Integer?, ByVal SalesOrderID As Integer?
         ) As DAL.Framework.ProcResult
             Dim result As DAL.Framework.ProcResult
-            Dim SQLParams As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim webUserName As String = Nothing
 
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientReceiptID", SqlDbType.Int, ParameterDirection.Input, ClientReceiptID))
                 ' Unlike Save, SalesOrderID is input only here, and no value is read back.
-                SQLParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = SQLParams, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteClientReceiptReconciliation", .RootName = "ClientReceiptReconciliation", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE}
                 Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -253,7 +253,7 @@ IsWWAgency)
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientReceiptReconciliation), .CommandText = result.ProcName}
-                    cmd.Parameters.AddRange(SQLParams.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     result.Finalise(webUserName, startTicks)
                 Catch ex As SqlClient.SqlException

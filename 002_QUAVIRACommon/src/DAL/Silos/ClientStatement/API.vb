@@ -135,7 +135,7 @@ Public Class API
     LocationID As Integer?,
     Notes As String) As Framework.ProcResult
 
-    Dim params As New List(Of SqlClient.SqlParameter)
+    Dim parameters As New List(Of SqlClient.SqlParameter)
     Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Now
@@ -143,10 +143,10 @@ Public Class API
     Try
 
       ' InputOutput so the procedure's ID can be read back after execution.
-      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
-      params.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-      params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-      Dim result As New Framework.ProcResult With {.ProcName = "usp_SaveClientStatement", .RootName = "ClientStatement", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE}
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_SaveClientStatement", .RootName = "ClientStatement", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
       RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -156,7 +156,7 @@ Public Class API
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientStatement), .CommandText = result.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         ' A missing output ID counts as a failure through the generic catch.
         If cmd.Parameters("@ClientStatementID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientStatementID")
@@ -182,15 +182,15 @@ Public Class API
 
   Public Function Delete(ClientStatementID As Integer?) As Framework.ProcResult
 
-    Dim params As New List(Of SqlClient.SqlParameter)
+    Dim parameters As New List(Of SqlClient.SqlParameter)
     Dim webUserName As String = Nothing
 
     RENNONOR.LastActivityDateTime = Now
 
     Try
 
-      params.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
-      Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteClientStatement", .RootName = "ClientStatement", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+      Dim result As New Framework.ProcResult With {.ProcName = "usp_DeleteClientStatement", .RootName = "ClientStatement", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
 
       RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -200,7 +200,7 @@ Public Class API
       Try
         If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
         cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientStatement), .CommandText = result.ProcName}
-        cmd.Parameters.AddRange(params.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
         cmd.ExecuteNonQuery()
         result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
       Catch exSQL As SqlClient.SqlException

@@ -47,20 +47,20 @@ Public Class API
         Optional ClientID As Integer? = Nothing,
         Optional ClientStatementID As Integer? = Nothing) As QUAVIRA.Common.DAL.Framework.ProcResult
 
-        Dim sqlParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Add the parameters.
-            sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.InputOutput, ClientStatementID))
 
             ' Create the procresult for this method call.
             Dim procResult As New DAL.Framework.ProcResult With {
                 .ProcName = "usp_ProcessClientStatement_Generate",
                 .RootName = "ClientStatement_Generate",
-                .Parameters = sqlParameters,
+                .Parameters = parameters,
                 .ProcType = ProcType.PROCESS
             }
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -79,7 +79,7 @@ Public Class API
                 ' 2094 selects this procedure's timeout setting.
                 cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_Generate)
                 cmd.CommandText = procResult.ProcName
-                cmd.Parameters.AddRange(sqlParameters.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

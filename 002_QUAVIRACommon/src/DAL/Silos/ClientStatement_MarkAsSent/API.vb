@@ -34,18 +34,18 @@ Public Class API
   ''' Finalise rather than thrown.
   ''' </summary>
   Public Function Execute(Optional ClientStatementID As Integer? = Nothing) As ProcResult
-    Dim _plist As New List(Of SqlParameter)
+    Dim parameters As New List(Of SqlParameter)
     Dim webUserName As String = Nothing
     RENNONOR.LastActivityDateTime = Date.Now
     Try
-      _plist.Add(ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
+      parameters.Add(ParameterHelper.CreateParameter("ClientStatementID", SqlDbType.Int, ParameterDirection.Input, ClientStatementID))
       Dim _result As New ProcResult With {.ProcName = "usp_ProcessClientStatement_MarkAsSent",
                                                       .RootName = "ClientStatement_MarkAsSent",
-                                                      .Parameters = _plist,
+                                                      .Parameters = parameters,
                                                       .ProcType = ProcType.PROCESS}
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim _cn As New Connection
-      Dim _cm As New SqlCommand
+      Dim conn As New Connection
+      Dim cmd As New SqlCommand
       ' Start time in ticks, which Finalise receives for timing.
       Dim startTicks As Long = Date.Now.Ticks
       ' Server info messages for this call are collected here and attached to the result as
@@ -53,18 +53,18 @@ Public Class API
       _infoMessage = New StringBuilder
 
       Try
-        If Not _cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-          Throw New Exception(_cn.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          Throw New Exception(conn.ConnectionError)
         Else
-          _cm.Connection = _cn.Conn
-          _cm.CommandType = CommandType.StoredProcedure
-          _cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_MarkAsSent)
-          _cm.CommandText = _result.ProcName
-          _cm.Parameters.AddRange(_plist.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_MarkAsSent)
+          cmd.CommandText = _result.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
           ' Attached before ExecuteNonQuery so that messages raised by the procedure are captured.
           ' It is removed in Finally.
-          AddHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          _cm.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
           _result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         End If
       Catch _sqlExc As SqlException
@@ -73,11 +73,11 @@ Public Class API
         _result.Finalise(webUserName, startTicks, Nothing, _exc, Nothing, False)
       Finally
         _result.Information = _infoMessage
-        If _cm.Connection IsNot Nothing Then RemoveHandler _cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
         ' Runs in Finally, so the statement caches are cleared even when the call fails.
         CacheExpiry.ExpireProcessRelatedCache()
-        If _cn IsNot Nothing Then _cn.CloseConn()
-        _cn.Dispose()
+        If conn IsNot Nothing Then conn.CloseConn()
+        conn.Dispose()
       End Try
       Return _result
     Finally

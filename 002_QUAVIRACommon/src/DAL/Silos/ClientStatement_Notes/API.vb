@@ -42,29 +42,29 @@ Public Class API
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim thisConnection As New Connection
-			Dim sqlCmd As New SqlCommand
+			Dim conn As New Connection
+			Dim cmd As New SqlCommand
 			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
 				' Each call starts a new buffer, so server messages from an earlier call are not
 				' reported again.
 				_infoMessage = new Text.StringBuilder
-				If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+				If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
 										_appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-					Throw New Exception(thisConnection.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				sqlCmd.Connection = thisConnection.Conn
-				sqlCmd.CommandType = CommandType.StoredProcedure
-				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_Notes)
-				sqlCmd.CommandText = procResult.ProcName
-				sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClientStatement_Notes)
+				cmd.CommandText = procResult.ProcName
+				cmd.Parameters.AddRange(sqlParameters.ToArray)
 
 				' The handler is attached before execution so that messages raised while the
 				' procedure runs are captured.
-				AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
-				sqlCmd.ExecuteNonQuery()
+				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				cmd.ExecuteNonQuery()
 
 				procResult.Finalise(webUserName, startTicks)
 
@@ -76,14 +76,14 @@ Public Class API
 				' This is set in Finally, so the messages gathered before a failure still reach
 				' the caller.
 				procResult.Information = _infoMessage
-				If sqlCmd.Connection IsNot Nothing Then
-					RemoveHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				If cmd.Connection IsNot Nothing Then
+					RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				End If
 				' Statement caches are cleared whether or not the procedure succeeded, so later
 				' reads go back to the database.
 				CacheExpiry.ExpireProcessRelatedCache
-				thisConnection?.CloseConn
-				thisConnection.Dispose
+				conn?.CloseConn
+				conn.Dispose
 			End Try
 
 			Return procResult

@@ -158,27 +158,27 @@ Public Class API
                         }
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim thisConnection As New Connection
-			Dim sqlCmd As SqlCommand
+			Dim conn As New Connection
+			Dim cmd As SqlCommand
 			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
-				If thisConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+				If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
 										_appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-					Throw New Exception(thisConnection.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
-				sqlCmd = New SqlCommand() With {
-					.Connection = thisConnection.Conn,
+				cmd = New SqlCommand() With {
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientType),
 					.CommandText = procResult.ProcName
 				}
 
-				sqlCmd.Parameters.AddRange(sqlParameters.ToArray)
-				sqlCmd.ExecuteNonQuery()
+				cmd.Parameters.AddRange(sqlParameters.ToArray)
+				cmd.ExecuteNonQuery()
 				'Don't rely upon Return Values, assign direct from the output parameter instead
-				If sqlCmd.Parameters("@ClientTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientTypeID")
-				procResult.ReturnValue = sqlCmd.Parameters("@ClientTypeID").Value
+				If cmd.Parameters("@ClientTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ClientTypeID")
+				procResult.ReturnValue = cmd.Parameters("@ClientTypeID").Value
 
 				procResult.Finalise(webUserName, startTicks)
 
@@ -189,8 +189,8 @@ Public Class API
 			Finally
 				' Runs in Finally, so caches are expired even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache
-				thisConnection?.CloseConn
-				thisConnection.Dispose
+				conn?.CloseConn
+				conn.Dispose
 			End Try
 
 			Return procResult

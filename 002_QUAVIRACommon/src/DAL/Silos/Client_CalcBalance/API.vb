@@ -32,15 +32,15 @@ Namespace DAL.Silos.Client_CalcBalance
 
 
 		Public Function Execute(Optional ByVal ClientID As Integer? = Nothing) As ProcResult
-			Dim paramList As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = Date.Now
 
 			Try
-				paramList.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+				parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 
-				Dim result As New ProcResult() With {.ProcName = "usp_ProcessClient_CalcBalance", .RootName = "Client_CalcBalance", .Parameters = paramList, .ProcType = Enums.ProcType.PROCESS}
+				Dim result As New ProcResult() With {.ProcName = "usp_ProcessClient_CalcBalance", .RootName = "Client_CalcBalance", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 
 				RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -59,7 +59,7 @@ Namespace DAL.Silos.Client_CalcBalance
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_CalcBalance)
 					cmd.CommandText = result.ProcName
-					cmd.Parameters.AddRange(paramList.ToArray())
+					cmd.Parameters.AddRange(parameters.ToArray())
 
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

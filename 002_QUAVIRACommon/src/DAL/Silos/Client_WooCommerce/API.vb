@@ -31,46 +31,46 @@ Public Class API
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
     Public Function Execute(Optional ByVal ClientID As Integer? = Nothing, Optional ByVal FirstName As String = Nothing, Optional ByVal LastName As String = Nothing, Optional ByVal WooCommerceCustomerID As Integer? = Nothing, Optional ByVal EmailAddress As String = Nothing, Optional ByVal Address1 As String = Nothing, Optional ByVal Address2 As String = Nothing, Optional ByVal Country As String = Nothing, Optional ByVal County As String = Nothing, Optional ByVal Postcode As String = Nothing, Optional ByVal Town As String = Nothing) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCustomerID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCustomerID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.InputOutput, ClientID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCustomerID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCustomerID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_ProcessClient_WooCommerce",
                 .RootName = "Client_WooCommerce",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
                 ' Reset per call so Information holds only this run's messages.
                 _infoMessage = New StringBuilder
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessClient_WooCommerce),
                     .CommandText = objResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 ' A DBNull output is treated as a failure.
@@ -89,8 +89,8 @@ Public Class API
                 If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 CacheExpiry.ExpireProcessRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objResult

@@ -132,37 +132,37 @@ Public Class API
 
 #Region "Save Functions"
     Public Function Save(ByVal ColourID As Integer?, ByVal ColourName As String) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             'build params
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.InputOutput, ColourID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourName", SqlDbType.VarChar, ParameterDirection.Input, ColourName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.InputOutput, ColourID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourName", SqlDbType.VarChar, ParameterDirection.Input, ColourName))
 
             Dim objSaveResult As New ProcResult With {
                 .ProcName = "usp_SaveColour",
                 .RootName = "Colour",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
                 'get connections
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveColour),
                     .CommandText = objSaveResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A DBNull output is treated as a failed save. Looking up "@ColourID" throws if no
                 ' parameter has exactly that name, and that exception lands in the general Catch.
@@ -181,8 +181,8 @@ Public Class API
                 ' succeeded or failed.
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objSaveResult
@@ -198,37 +198,37 @@ Public Class API
     ''' before assuming the row is gone.
     ''' </summary>
     Public Function Delete(ByVal ColourID As Integer?) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
             'build params
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
 
             'build objDeleteResult
             Dim objDeleteResult As New ProcResult With {
                 .ProcName = "usp_DeleteColour",
                 .RootName = "Colour",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteColour),
                     .CommandText = objDeleteResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 objDeleteResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
@@ -239,8 +239,8 @@ Public Class API
                 ' As with Save, related caches are expired even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objDeleteResult

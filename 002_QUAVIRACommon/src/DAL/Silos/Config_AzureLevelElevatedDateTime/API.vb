@@ -34,14 +34,14 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional IsElevated As Boolean = False) As ProcResult
         Dim _result As ProcResult
-        Dim _parameters = New List(Of SqlClient.SqlParameter)
+        Dim parameters = New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         ' Reset last activity
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
-            With _parameters
+            With parameters
                 ' The parameter is sent as a SQL bit. When the caller passes nothing, the call
                 ' records the level as not raised.
                 .Add(Helpers.ParameterHelper.CreateParameter("IsElevated", SqlDbType.Bit, ParameterDirection.Input, IsElevated))
@@ -50,7 +50,7 @@ Public Class API
             'Initialise result
             _result = New ProcResult With {.ProcName = "usp_System_ProcessConfig_AzureLevelElevatedDateTime" _
                                             , .RootName = "Config_AzureLevelElevatedDateTime" _
-                                            , .Parameters = _parameters _
+                                            , .Parameters = parameters _
                                             , .ProcType = ProcType.PROCESS}
 
             ' The hourglass is shown inside the outer Try, so the outer Finally hides it again
@@ -58,8 +58,8 @@ Public Class API
             RENNONOR.ShowDALHourGlass?.Invoke()
 
 
-            Dim _connection As New Connection
-            Dim _command As New SqlClient.SqlCommand
+            Dim conn As New Connection
+            Dim cmd As New SqlClient.SqlCommand
 
             ' The start time is taken before the connection opens, so the reported timing includes
             ' the time spent connecting.
@@ -70,24 +70,24 @@ Public Class API
                 'Initialise info message capture
                 _infoMessage = New StringBuilder
 
-                If _connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
                     ' Throwing here sends a failed connection to the general Catch, so the error
                     ' is stored in the result instead of reaching the caller.
-                    Throw New Exception(_connection.ConnectionError)
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                _command.Connection = _connection.Conn
-                _command.CommandType = CommandType.StoredProcedure
-                _command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
-                _command.CommandText = _result.ProcName
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_AzureLevelElevatedDateTime)
+                cmd.CommandText = _result.ProcName
 
-                _command.Parameters.AddRange(_parameters.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' The handler must be attached before the command runs, or messages the server
                 ' sends during execution are lost.
-                AddHandler _command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                _command.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 _result.Finalise(webUserName, startTicks)
 
@@ -102,15 +102,15 @@ Public Class API
 
                 'Capture information messages and free handler
                 _result.Information = _infoMessage
-                If _command.Connection IsNot Nothing Then RemoveHandler _command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 'Expire relevant caches
                 CacheExpiry.ExpireProcessRelatedCache()
 
                 ' Drop connection and command
-                If _connection IsNot Nothing Then _connection.CloseConn()
+                If conn IsNot Nothing Then conn.CloseConn()
 
-                _connection.Dispose()
+                conn.Dispose()
 
             End Try
 

@@ -43,7 +43,7 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
       '-------------------------------------------------------------------------
 
       ' Create array of parameters
-      Dim oParams As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
       ' Never assigned, so every Finalise call receives Nothing as the bulk update key.
       Dim webUserName As String = Nothing
 
@@ -56,17 +56,17 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
       Try
 
         ' Specify the parameters
-        oParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWebsiteActionNotification", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsWebsiteActionNotification))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWebsiteActionNotification", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsWebsiteActionNotification))
 
         ' Execute proc
-        Dim oProcResult As New Framework.ProcResult With {.ProcName = "usp_ProcessConfig_IsWebsiteActionNotification", .RootName = "Config_IsWebsiteActionNotification", .Parameters = oParams, .ProcType = Enums.ProcType.PROCESS}
+        Dim oProcResult As New Framework.ProcResult With {.ProcName = "usp_ProcessConfig_IsWebsiteActionNotification", .RootName = "Config_IsWebsiteActionNotification", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
         ' The null-conditional call makes this a no-op when no hourglass handler is set. The same
         ' applies to the hide call.
         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         ' Initialise members
-        Dim oConn As New Framework.Connection
-        Dim oComm As New SqlClient.SqlCommand
+        Dim conn As New Framework.Connection
+        Dim cmd As New SqlClient.SqlCommand
 
         ' Taken before the connection opens, so the elapsed time passed to Finalise includes
         ' connecting as well as running the proc.
@@ -79,20 +79,20 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
         Try
 
           ' Open the connection
-          If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
             ' Turns a failed open into an exception so the general Catch records it in the result.
             ' The caller gets a ProcResult, not an exception.
-            Throw New Exception(oConn.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
           End If
 
           ' Execute the proc
-          With oComm
-            .Connection = oConn.Conn
+          With cmd
+            .Connection = conn.Conn
             .CommandType = Data.CommandType.StoredProcedure
             ' The timeout comes from the data layer for this key, not from the command's default.
             .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsWebsiteActionNotification)
             .CommandText = oProcResult.ProcName
-            .Parameters.AddRange(oParams.ToArray)
+            .Parameters.AddRange(parameters.ToArray)
             ' Attached only after the connection is open, so only messages raised while the proc
             ' runs are collected.
             AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -113,11 +113,11 @@ Namespace DAL.Silos.Config_IsWebsiteActionNotification
           oProcResult.Information = _infoMessage
           ' Connection is still Nothing when OpenConn fails, so the check avoids a null reference
           ' here. Detaching the handler stops the connection holding a reference to this instance.
-          If oComm.Connection IsNot Nothing Then RemoveHandler oComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           ' Expire related cache
           CacheExpiry.ExpireProcessRelatedCache()
-          If (Not oConn Is Nothing) Then oConn.CloseConn()
-          oConn.Dispose()
+          If (Not conn Is Nothing) Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         ' Return results from the proc call

@@ -47,7 +47,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 		Public Function Execute() As ProcResult
 			' The procedure takes no parameters, so this list stays empty but is still passed to
 			' the command and recorded on the result.
-			Dim procParams As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
@@ -57,12 +57,12 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 
 				procResult.ProcName = "usp_System_ProcessConfig_ReSetIsDeploymentInProgress"
 				procResult.RootName = "Config_ReSetIsDeploymentInProgress"
-				procResult.Parameters = procParams
+				procResult.Parameters = parameters
 				procResult.ProcType = Enums.ProcType.PROCESS
 
 				RENNONOR.ShowDALHourGlass?.Invoke()
 
-				Dim wwConn As New Connection()
+				Dim conn As New Connection()
 				Dim cmd As New SqlCommand
 				Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -72,13 +72,13 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 					' from the next.
 					_infoMessage = New StringBuilder
 
-					If wwConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-						cmd.Connection = wwConn.Conn
+					If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+						cmd.Connection = conn.Conn
 						cmd.CommandType = CommandType.StoredProcedure
 						cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_ReSetIsDeploymentInProgress)
 						cmd.CommandText = procResult.ProcName
 
-						cmd.Parameters.AddRange(procParams.ToArray())
+						cmd.Parameters.AddRange(parameters.ToArray())
 
 						' The handler is attached before the procedure runs so that messages
 						' printed during execution are captured.
@@ -90,7 +90,7 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 					Else
 						' A failure to open is raised here so the general handler below records it
 						' as a non-SQL error.
-						Throw New Exception(wwConn.ConnectionError)
+						Throw New Exception(conn.ConnectionError)
 					End If
 
 				Catch ex1 As SqlException
@@ -114,11 +114,11 @@ Namespace DAL.Silos.Config_ReSetIsDeploymentInProgress
 					' successful ones.
 					CacheExpiry.ExpireProcessRelatedCache()
 
-					If wwConn IsNot Nothing Then
-						wwConn.CloseConn()
+					If conn IsNot Nothing Then
+						conn.CloseConn()
 					End If
 
-					wwConn.Dispose()
+					conn.Dispose()
 				End Try
 
 				Return procResult

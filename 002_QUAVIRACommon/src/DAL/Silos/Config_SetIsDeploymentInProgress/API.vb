@@ -26,7 +26,7 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
 
     Public Function Execute() As ProcResult
 
-      Dim parList As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
       ' This stays Nothing on every call, so Finalise never receives a web user name.
       Dim webUserName As String = Nothing
@@ -38,13 +38,13 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
         Dim r As New ProcResult With {
           .ProcName = "usp_System_ProcessConfig_SetIsDeploymentInProgress",
           .RootName = "Config_SetIsDeploymentInProgress",
-          .Parameters = parList,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim c As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlClient.SqlCommand
 
         ' Ticks are taken before the connection opens, so the timing includes the connect time.
@@ -57,13 +57,13 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
           ' carried over. The handler is attached before ExecuteNonQuery so that messages raised
           ' while the procedure runs are caught.
           _infoMessage = New Text.StringBuilder
-          If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-          cmd.Connection = c.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_SetIsDeploymentInProgress)
           cmd.CommandText = r.ProcName
-          cmd.Parameters.AddRange(parList.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -96,9 +96,9 @@ Namespace DAL.Silos.Config_SetIsDeploymentInProgress
           ' or failed.
           CacheExpiry.ExpireProcessRelatedCache()
 
-          If c IsNot Nothing Then c.CloseConn()
+          If conn IsNot Nothing Then conn.CloseConn()
 
-          c.Dispose()
+          conn.Dispose()
 
         End Try
 

@@ -199,65 +199,65 @@ Public Class API
     ''' </summary>
     Public Function Save(ByVal ClientID As Integer?, ByVal ContactID As Integer?, ByVal EmailAddress As String, ByVal FirstName As String, ByVal HomePhone As String, ByVal IsActive As Boolean, ByVal IsInvoiceContact As Boolean, ByVal IsKeyContact As Boolean, ByVal IsPOContact As Boolean, ByVal LastName As String, ByVal MobilePhone As String, ByVal Notes As String, ByVal OfficePhone As String, ByVal Position As String, ByVal SupplierID As Integer?, ByVal TitleID As Integer?, ByVal IsStatementContact As Boolean) As ProcResult
         Const CallingMemberName As String = NameOf(Save)
-        Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             'Set up parameters
-            SQLParameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
             ' InputOutput so that the procedure can hand back the ID the contact was saved under.
-            SQLParameters.Add(ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.InputOutput, ContactID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
-            SQLParameters.Add(ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
-            SQLParameters.Add(ParameterHelper.CreateParameter("HomePhone", SqlDbType.VarChar, ParameterDirection.Input, HomePhone))
-            SQLParameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            SQLParameters.Add(ParameterHelper.CreateParameter("IsInvoiceContact", SqlDbType.Bit, ParameterDirection.Input, IsInvoiceContact))
-            SQLParameters.Add(ParameterHelper.CreateParameter("IsKeyContact", SqlDbType.Bit, ParameterDirection.Input, IsKeyContact))
-            SQLParameters.Add(ParameterHelper.CreateParameter("IsPOContact", SqlDbType.Bit, ParameterDirection.Input, IsPOContact))
-            SQLParameters.Add(ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
-            SQLParameters.Add(ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
-            SQLParameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            SQLParameters.Add(ParameterHelper.CreateParameter("OfficePhone", SqlDbType.VarChar, ParameterDirection.Input, OfficePhone))
-            SQLParameters.Add(ParameterHelper.CreateParameter("Position", SqlDbType.VarChar, ParameterDirection.Input, Position))
-            SQLParameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.Input, TitleID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("IsStatementContact", SqlDbType.Bit, ParameterDirection.Input, IsStatementContact))
+            parameters.Add(ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.InputOutput, ContactID))
+            parameters.Add(ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+            parameters.Add(ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
+            parameters.Add(ParameterHelper.CreateParameter("HomePhone", SqlDbType.VarChar, ParameterDirection.Input, HomePhone))
+            parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(ParameterHelper.CreateParameter("IsInvoiceContact", SqlDbType.Bit, ParameterDirection.Input, IsInvoiceContact))
+            parameters.Add(ParameterHelper.CreateParameter("IsKeyContact", SqlDbType.Bit, ParameterDirection.Input, IsKeyContact))
+            parameters.Add(ParameterHelper.CreateParameter("IsPOContact", SqlDbType.Bit, ParameterDirection.Input, IsPOContact))
+            parameters.Add(ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
+            parameters.Add(ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
+            parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(ParameterHelper.CreateParameter("OfficePhone", SqlDbType.VarChar, ParameterDirection.Input, OfficePhone))
+            parameters.Add(ParameterHelper.CreateParameter("Position", SqlDbType.VarChar, ParameterDirection.Input, Position))
+            parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+            parameters.Add(ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.Input, TitleID))
+            parameters.Add(ParameterHelper.CreateParameter("IsStatementContact", SqlDbType.Bit, ParameterDirection.Input, IsStatementContact))
 
             'Set up ProcResult object
             Dim myProcResult As New ProcResult() With {
                 .ProcName = "usp_SaveContact",
                 .RootName = "Contact",
-                .Parameters = SQLParameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Using myConn As New Connection
-                Dim myCommand As SqlClient.SqlCommand
+            Using conn As New Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally below clears related caches after failures as well as successes.
                 Try
-                    If Not myConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(myConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    myCommand = New SqlClient.SqlCommand() With {
-                        .Connection = myConn.Conn,
+                    cmd = New SqlClient.SqlCommand() With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContact),
                         .CommandText = myProcResult.ProcName
                     }
-                    myCommand.Parameters.AddRange(SQLParameters.ToArray)
-                    myCommand.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' A missing ID is raised here so the general handler records it through
                     ' Finalise. A save never reports success without an ID.
-                    If myCommand.Parameters("@ContactID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ContactID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for ContactID")
                     End If
 
-                    myProcResult.ReturnValue = CType(myCommand.Parameters("@ContactID").Value, Integer?)
+                    myProcResult.ReturnValue = CType(cmd.Parameters("@ContactID").Value, Integer?)
                     myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
@@ -267,7 +267,7 @@ Public Class API
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()
-                    myConn?.CloseConn()
+                    conn?.CloseConn()
                 End Try
 
             End Using
@@ -285,41 +285,41 @@ Public Class API
     ''' </summary>
     Public Function Delete(ByVal ContactID As Integer?) As ProcResult
         Const CallingMemberName As String = NameOf(Delete)
-        Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             'Set up parameters
-            SQLParameters.Add(ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
+            parameters.Add(ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
 
             'Set up ProcResult object
             Dim myProcResult As New ProcResult() With {
                 .ProcName = "usp_DeleteContact",
                 .RootName = "Contact",
-                .Parameters = SQLParameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Using myConn As New Connection
-                Dim myCommand As SqlClient.SqlCommand
+            Using conn As New Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally below clears delete-related caches whether or not the delete
                 ' succeeded.
                 Try
-                    If Not myConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(myConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    myCommand = New SqlClient.SqlCommand() With {
-                        .Connection = myConn.Conn,
+                    cmd = New SqlClient.SqlCommand() With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContact),
                         .CommandText = myProcResult.ProcName
                     }
-                    myCommand.Parameters.AddRange(SQLParameters.ToArray)
-                    myCommand.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
@@ -329,7 +329,7 @@ Public Class API
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    myConn?.CloseConn()
+                    conn?.CloseConn()
                 End Try
 
             End Using

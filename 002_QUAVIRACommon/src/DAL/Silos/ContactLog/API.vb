@@ -147,24 +147,24 @@ Namespace DAL.Silos.ContactLog
         ''' Deletes one entry by ID, then clears the related caches.
         ''' </summary>
         Public Function Delete(ByVal ContactLogID As Integer?) As ProcResult
-            Dim SQLParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Now
             Try
-                SQLParams.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.Input, ContactLogID))
-                Dim Result As New ProcResult With {.ProcName = "usp_DeleteContactLog", .RootName = "ContactLog", .Parameters = SQLParams, .ProcType = Enums.ProcType.DELETE}
+                parameters.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.Input, ContactLogID))
+                Dim Result As New ProcResult With {.ProcName = "usp_DeleteContactLog", .RootName = "ContactLog", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
                 ' Shown after the parameter is built. The outer Finally hides it on every path.
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim db As New Connection
-                Dim comm As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim startTicks As Long = Now.Ticks
                 Try
-                    If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(db.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    comm = New SqlCommand With {.Connection = db.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = Result.ProcName}
-                    comm.Parameters.AddRange(SQLParams.ToArray)
-                    comm.ExecuteNonQuery()
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = Result.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     Result.Finalise(webUserName, startTicks)
                 Catch exSQL As SqlException
                     Result.Finalise(webUserName, startTicks, , , exSQL)
@@ -174,8 +174,8 @@ Namespace DAL.Silos.ContactLog
                     ' Runs in Finally, so the related caches are cleared whether the delete
                     ' succeeded or failed.
                     CacheExpiry.ExpireDeleteRelatedCache()
-                    db?.CloseConn()
-                    db.Dispose() 'Includes call to CloseConn
+                    conn?.CloseConn()
+                    conn.Dispose() 'Includes call to CloseConn
                 End Try
                 Return Result
             Finally

@@ -62,20 +62,20 @@ Namespace DAL.Silos.ContactLog_Client
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                    Dim sqlCmd As New SqlCommand With {
+                    Dim cmd As New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Client),
                         .CommandText = result.ProcName
                     }
-                    sqlCmd.Parameters.AddRange(parameters.ToArray)
-                    sqlCmd.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
 
                     ' This exception is caught below and recorded in the result. Callers must
                     ' check the ProcResult, because failures are never thrown from Save.
-                    If sqlCmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
+                    If cmd.Parameters("@ContactLogID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ContactLogID")
 
-                    result.ReturnValue = DirectCast(sqlCmd.Parameters("@ContactLogID").Value, Integer?)
+                    result.ReturnValue = DirectCast(cmd.Parameters("@ContactLogID").Value, Integer?)
 
                     ' This is reached only after the ID is read back. SQL errors and other errors
                     ' go to separate Finalise overloads.

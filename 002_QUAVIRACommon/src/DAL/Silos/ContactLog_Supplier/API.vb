@@ -28,7 +28,7 @@ Public Class API
 
     Public Function Save(ByVal ActionByUID As Integer?, ByVal ActionDate As Date?, ByVal ActionPriorityID As Integer?, ByVal AddedByUID As Integer?, ByVal AddedDateTime As DateTime?, ByVal CompletedByUID As Integer?, ByVal CompletedDateTime As DateTime?, ByVal ContactLogID As Integer?, ByVal ContactName As String, ByVal Notes As String, ByVal Subject As String, ByVal SupplierID As Integer?) As ProcResult
         Const CallingMemberName As String = NameOf(Save)
-        Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         ' Stamped before any work, so a failed save still counts as activity.
@@ -36,57 +36,57 @@ Public Class API
 
         Try
             'Set up parameters
-            SQLParameters.Add(ParameterHelper.CreateParameter("ActionByUID", SqlDbType.Int, ParameterDirection.Input, ActionByUID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("ActionDate", SqlDbType.Date, ParameterDirection.Input, ActionDate))
-            SQLParameters.Add(ParameterHelper.CreateParameter("ActionPriorityID", SqlDbType.Int, ParameterDirection.Input, ActionPriorityID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("AddedByUID", SqlDbType.Int, ParameterDirection.Input, AddedByUID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("AddedDateTime", SqlDbType.DateTime, ParameterDirection.Input, AddedDateTime))
-            SQLParameters.Add(ParameterHelper.CreateParameter("CompletedByUID", SqlDbType.Int, ParameterDirection.Input, CompletedByUID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("CompletedDateTime", SqlDbType.DateTime, ParameterDirection.Input, CompletedDateTime))
+            parameters.Add(ParameterHelper.CreateParameter("ActionByUID", SqlDbType.Int, ParameterDirection.Input, ActionByUID))
+            parameters.Add(ParameterHelper.CreateParameter("ActionDate", SqlDbType.Date, ParameterDirection.Input, ActionDate))
+            parameters.Add(ParameterHelper.CreateParameter("ActionPriorityID", SqlDbType.Int, ParameterDirection.Input, ActionPriorityID))
+            parameters.Add(ParameterHelper.CreateParameter("AddedByUID", SqlDbType.Int, ParameterDirection.Input, AddedByUID))
+            parameters.Add(ParameterHelper.CreateParameter("AddedDateTime", SqlDbType.DateTime, ParameterDirection.Input, AddedDateTime))
+            parameters.Add(ParameterHelper.CreateParameter("CompletedByUID", SqlDbType.Int, ParameterDirection.Input, CompletedByUID))
+            parameters.Add(ParameterHelper.CreateParameter("CompletedDateTime", SqlDbType.DateTime, ParameterDirection.Input, CompletedDateTime))
             ' InputOutput so that the procedure can hand back the ID the entry was saved under.
-            SQLParameters.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.InputOutput, ContactLogID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("ContactName", SqlDbType.VarChar, ParameterDirection.Input, ContactName))
-            SQLParameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            SQLParameters.Add(ParameterHelper.CreateParameter("Subject", SqlDbType.VarChar, ParameterDirection.Input, Subject))
-            SQLParameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+            parameters.Add(ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.InputOutput, ContactLogID))
+            parameters.Add(ParameterHelper.CreateParameter("ContactName", SqlDbType.VarChar, ParameterDirection.Input, ContactName))
+            parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(ParameterHelper.CreateParameter("Subject", SqlDbType.VarChar, ParameterDirection.Input, Subject))
+            parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
             'Set up ProcResult object
             Dim myProcResult As New ProcResult() With {
                 .ProcName = "usp_SaveContactLog_Supplier",
                 .RootName = "ContactLog_Supplier",
-                .Parameters = SQLParameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE}
 
             ' Hidden again in the outer Finally, so the indicator is cleared on every exit path.
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Using myConn As New Connection
-                Dim myCommand As SqlClient.SqlCommand
+            Using conn As New Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' The Finally below clears related caches after failures as well as successes, so
                 ' no path keeps cached reads taken before this call.
                 Try
-                    If Not myConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(myConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    myCommand = New SqlClient.SqlCommand() With {
-                        .Connection = myConn.Conn,
+                    cmd = New SqlClient.SqlCommand() With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Supplier),
                         .CommandText = myProcResult.ProcName
                     }
-                    myCommand.Parameters.AddRange(SQLParameters.ToArray)
-                    myCommand.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' A missing ID is raised here so the general handler records it through
                     ' Finalise. A save never reports success without an ID.
-                    If myCommand.Parameters("@ContactLogID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ContactLogID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for ContactLogID")
                     End If
 
                     ' The output parameter is read only after ExecuteNonQuery, because its value
                     ' is set when the procedure finishes.
-                    myProcResult.ReturnValue = CType(myCommand.Parameters("@ContactLogID").Value, Integer?)
+                    myProcResult.ReturnValue = CType(cmd.Parameters("@ContactLogID").Value, Integer?)
                     myProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
@@ -96,7 +96,7 @@ Public Class API
                 Finally
                     ' Expire the cache:
                     CacheExpiry.ExpireSaveRelatedCache()
-                    myConn?.CloseConn()
+                    conn?.CloseConn()
                 End Try
 
             End Using

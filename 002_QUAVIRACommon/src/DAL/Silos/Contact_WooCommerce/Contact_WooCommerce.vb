@@ -30,7 +30,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 
 		Public Function Execute(Optional ClientID As Integer? = Nothing, Optional ContactID As Integer? = Nothing, Optional EmailAddress As String = Nothing, Optional FirstName As String = Nothing, Optional LastName As String = Nothing, Optional MobilePhone As String = Nothing) As Framework.ProcResult
 
-			Dim params As New List(Of SqlClient.SqlParameter)
+			Dim parameters As New List(Of SqlClient.SqlParameter)
 			Dim webUserName As String = Nothing
 
 			' Stamped before anything else, so a call that fails still counts as activity.
@@ -40,19 +40,19 @@ Namespace DAL.Silos.Contact_WooCommerce
 			' or the result throws.
 			Try
 
-				params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
 				' InputOutput, so the procedure's value for ContactID comes back and is read into
 				' ReturnValue after execution.
-				params.Add(Helpers.ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.InputOutput, ContactID))
-				params.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
-				params.Add(Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
-				params.Add(Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
-				params.Add(Helpers.ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.InputOutput, ContactID))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("FirstName", SqlDbType.VarChar, ParameterDirection.Input, FirstName))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("LastName", SqlDbType.VarChar, ParameterDirection.Input, LastName))
+				parameters.Add(Helpers.ParameterHelper.CreateParameter("MobilePhone", SqlDbType.VarChar, ParameterDirection.Input, MobilePhone))
 
 				Dim pd As New Framework.ProcResult With {
 					.ProcName = "usp_ProcessContact_WooCommerce",
 					.RootName = "Contact_WooCommerce",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = ProcType.PROCESS
 				}
 
@@ -79,7 +79,7 @@ Namespace DAL.Silos.Contact_WooCommerce
 						.CommandType = CommandType.StoredProcedure
 						.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessContact_WooCommerce)
 						.CommandText = pd.ProcName
-						.Parameters.AddRange(params.ToArray)
+						.Parameters.AddRange(parameters.ToArray)
 					End With
 
 					' Attached before execution, so this run's server messages are collected.

@@ -186,16 +186,16 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("SageCurrency", SqlDbType.Int, ParameterDirection.Input, SageCurrency))
             Dim result As New ProcResult With {.ProcName = "usp_SaveCurrency", .RootName = "Currency", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
-            Dim sqlcmd As SqlCommand
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
             Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                sqlcmd = New SqlCommand()
-                With sqlcmd
-                    .Connection = dbConn.Conn
+                cmd = New SqlCommand()
+                With cmd
+                    .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCurrency)
                     .CommandText = result.ProcName
@@ -219,10 +219,10 @@ Public Class API
                 ' In Finally, so related cache is expired even when the save fails or the
                 ' connection never opens.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If Not dbConn Is Nothing Then
-                    dbConn.CloseConn()
+                If Not conn Is Nothing Then
+                    conn.CloseConn()
                 End If
-                dbConn.Dispose()
+                conn.Dispose()
             End Try
 
             ' Database and connection errors are recorded in result rather than thrown.
@@ -244,16 +244,16 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
             Dim result As New ProcResult With {.ProcName = "usp_DeleteCurrency", .RootName = "Currency", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
-            Dim sqlcmd As SqlCommand
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
             Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                sqlcmd = New SqlCommand()
-                With sqlcmd
-                    .Connection = dbConn.Conn
+                cmd = New SqlCommand()
+                With cmd
+                    .Connection = conn.Conn
                     .CommandType = CommandType.StoredProcedure
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteCurrency)
                     .CommandText = result.ProcName
@@ -269,10 +269,10 @@ Public Class API
             Finally
                 ' Related cache is expired whether or not the delete succeeded.
                 CacheExpiry.ExpireDeleteRelatedCache()
-                If Not dbConn Is Nothing Then
-                    dbConn.CloseConn()
+                If Not conn Is Nothing Then
+                    conn.CloseConn()
                 End If
-                dbConn.Dispose()
+                conn.Dispose()
             End Try
 
             Return result

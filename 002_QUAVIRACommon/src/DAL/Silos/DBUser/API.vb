@@ -126,27 +126,27 @@ Namespace DAL.Silos.DBUser
             End Try
         End Function
         Public Function Save(DBUserID As Integer?, DisplayName As String, EmailAddress As String, IsActive As Boolean, OfficePhone As String, UserInitials As String, UserName As String, UserRoleID As Integer?, HasTwoFactor As Boolean, CurrentLocationID As Integer?, IsAccountManager As Boolean) As DAL.Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Create parameters
-                params.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
-                params.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
-                params.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-                params.Add(Helpers.ParameterHelper.CreateParameter("OfficePhone", SqlDbType.VarChar, ParameterDirection.Input, OfficePhone))
-                params.Add(Helpers.ParameterHelper.CreateParameter("UserInitials", SqlDbType.VarChar, ParameterDirection.Input, UserInitials))
-                params.Add(Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
-                params.Add(Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("HasTwoFactor", SqlDbType.Bit, ParameterDirection.Input, HasTwoFactor))
-                params.Add(Helpers.ParameterHelper.CreateParameter("CurrentLocationID", SqlDbType.Int, ParameterDirection.Input, CurrentLocationID))
-                params.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("EmailAddress", SqlDbType.VarChar, ParameterDirection.Input, EmailAddress))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("OfficePhone", SqlDbType.VarChar, ParameterDirection.Input, OfficePhone))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("UserInitials", SqlDbType.VarChar, ParameterDirection.Input, UserInitials))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("HasTwoFactor", SqlDbType.Bit, ParameterDirection.Input, HasTwoFactor))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("CurrentLocationID", SqlDbType.Int, ParameterDirection.Input, CurrentLocationID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("IsAccountManager", SqlDbType.Bit, ParameterDirection.Input, IsAccountManager))
                 ' Create Save Cache Item
                 Dim SaveCacheItem As New DAL.Framework.ProcResult
                 SaveCacheItem.ProcName = "usp_Permissions_SaveDBUser"
                 SaveCacheItem.RootName = "DBUser"
-                SaveCacheItem.Parameters = params
+                SaveCacheItem.Parameters = parameters
                 SaveCacheItem.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
@@ -155,7 +155,7 @@ Namespace DAL.Silos.DBUser
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser), .CommandText = SaveCacheItem.ProcName}
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' Looking up "@DBUserID" needs CreateParameter to have named the parameter
                     ' with an @ prefix, because the collection indexer throws for an unknown name.
@@ -182,17 +182,17 @@ Namespace DAL.Silos.DBUser
             End Try
         End Function
         Public Function Delete(DBUserID As Integer?) As DAL.Framework.ProcResult
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Create parameters
-                params.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
+                parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.Input, DBUserID))
                 ' Create Delete Cache Item
                 Dim DeleteCacheItem As New DAL.Framework.ProcResult
                 DeleteCacheItem.ProcName = "usp_Permissions_DeleteDBUser"
                 DeleteCacheItem.RootName = "DBUser"
-                DeleteCacheItem.Parameters = params
+                DeleteCacheItem.Parameters = parameters
                 DeleteCacheItem.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.DELETE
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Framework.Connection
@@ -201,7 +201,7 @@ Namespace DAL.Silos.DBUser
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser), .CommandText = DeleteCacheItem.ProcName}
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     DeleteCacheItem.Finalise(webUserName, startTicks)
                 Catch ex As SqlException

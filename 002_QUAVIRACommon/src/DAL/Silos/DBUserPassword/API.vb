@@ -42,7 +42,7 @@ Public Class API
     End Sub
 
     Public Function Save(ByVal DBUserID As Integer?, ByVal UserPassword As String, ByVal WebUID As Integer?) As ProcResult
-        Dim sqlParams As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
@@ -50,12 +50,12 @@ Public Class API
 
             ' InputOutput so the stored procedure can hand back the ID, which is read after
             ' execution.
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
-            sqlParams.Add(Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
 
             ' The parameter list includes the password in plain text.
-            Dim procResult As ProcResult = New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserPassword", .RootName = "DBUserPassword", .IsHideParameterText = True, .Parameters = sqlParams, .ProcType = ProcType.SAVE}
+            Dim procResult As ProcResult = New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserPassword", .RootName = "DBUserPassword", .IsHideParameterText = True, .Parameters = parameters, .ProcType = ProcType.SAVE}
 
 
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -72,7 +72,7 @@ Public Class API
 
                 cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserPassword), .CommandText = procResult.ProcName}
 
-                cmd.Parameters.AddRange(sqlParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 ' Checked before the cast so a missing ID gives a clear message instead of an

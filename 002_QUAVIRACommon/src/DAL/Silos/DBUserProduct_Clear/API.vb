@@ -32,7 +32,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
 #Region " Execute "
         Public Function Execute() As ProcResult
 
-            Dim sqlParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
             Dim webUserName As String
 
@@ -40,7 +40,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
             Try
 
-                Dim procResult As New ProcResult() With {.ProcName = "usp_ProcessDBUserProduct_Clear", .RootName = "DBUserProduct_Clear", .Parameters = sqlParams, .ProcType = Constants.Enums.ProcType.PROCESS}
+                Dim procResult As New ProcResult() With {.ProcName = "usp_ProcessDBUserProduct_Clear", .RootName = "DBUserProduct_Clear", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
                 ' Hidden again in the outer Finally, so the hourglass never stays on after this
                 ' call.
@@ -49,7 +49,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
 
                 Dim conn As New Connection()
 
-                Dim dbComm As New SqlCommand()
+                Dim cmd As New SqlCommand()
 
                 Dim startTicks = Date.Now.Ticks
                 Try
@@ -60,15 +60,15 @@ Namespace DAL.Silos.DBUserProduct_Clear
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     'onto processing
-                    dbComm.Connection = conn.Conn
-                    dbComm.CommandType = CommandType.StoredProcedure
-                    dbComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessDBUserProduct_Clear)
-                    dbComm.CommandText = procResult.ProcName
-                    dbComm.Parameters.AddRange(sqlParams.ToArray)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessDBUserProduct_Clear)
+                    cmd.CommandText = procResult.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    AddHandler dbComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    dbComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     procResult.Finalise(webUserName, startTicks)
 
@@ -85,7 +85,7 @@ Namespace DAL.Silos.DBUserProduct_Clear
                     procResult.Information = _infoMessage
                     ' Connection is checked because it stays Nothing when OpenConn fails before it
                     ' is assigned.
-                    If dbComm.Connection IsNot Nothing Then RemoveHandler dbComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' Runs in Finally, so product caches are expired even when the procedure
                     ' failed.

@@ -138,18 +138,18 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsWindowsUser", SqlDbType.Bit, ParameterDirection.Input, IsWindowsUser))
             Dim result As New ProcResult With {.ProcName = "usp_Permissions_SaveDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
+            Dim conn As New Connection
             Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                Dim sqlcmd As New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
                                                   .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRole)}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
-                sqlcmd.ExecuteNonQuery()
-                If sqlcmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
-                result.ReturnValue = DirectCast(sqlcmd.Parameters("@UserRoleID").Value, Integer?)
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@UserRoleID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleID")
+                result.ReturnValue = DirectCast(cmd.Parameters("@UserRoleID").Value, Integer?)
                 result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
                 result.Finalise(webUserName, startTicks, , , ex)
@@ -157,8 +157,8 @@ Public Class API
                 result.Finalise(webUserName, startTicks, , ex)
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
-                dbConn.CloseConn()
-                dbConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
             Return result
         Finally
@@ -174,16 +174,16 @@ Public Class API
             parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserRoleID", SqlDbType.Int, ParameterDirection.Input, UserRoleID))
             Dim result As New ProcResult With {.ProcName = "usp_Permissions_DeleteDBUserRole", .RootName = "DBUserRole", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Connection
+            Dim conn As New Connection
             Dim startTicks = Date.Now.Ticks
             Try
-                If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                Dim sqlcmd As New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
+                Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandText = result.ProcName,
                                                   .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUserRole)}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
-                sqlcmd.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
                 result.Finalise(webUserName, startTicks)
             Catch ex As SqlException
                 result.Finalise(webUserName, startTicks, , , ex)
@@ -191,8 +191,8 @@ Public Class API
                 result.Finalise(webUserName, startTicks, , ex)
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
-                dbConn.CloseConn()
-                dbConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
             Return result
         Finally

@@ -196,7 +196,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
                             ByVal UserRoleSecurityID As Integer?
         ) As ProcResult
 
-            Dim sqlParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
             Dim webUserName As String
 
@@ -205,18 +205,18 @@ Namespace DAL.Silos.DBUserRoleSecurity
             Try
 
                 'Add Parameters
-                sqlParams.Add(ParameterHelper.CreateParameter("PermissionTypeID", SqlDbType.Int, ParameterDirection.Input, PermissionTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("PermissionTypeID", SqlDbType.Int, ParameterDirection.Input, PermissionTypeID))
                 ' InputOutput lets the procedure write the resulting ID back, and it is read after
                 ' execution.
-                sqlParams.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleSecurityID))
+                parameters.Add(ParameterHelper.CreateParameter("UserRoleSecurityID", SqlDbType.Int, ParameterDirection.InputOutput, UserRoleSecurityID))
 
-                Dim procResult As New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .Parameters = sqlParams, .ProcType = Constants.Enums.ProcType.SAVE}
+                Dim procResult As New ProcResult() With {.ProcName = "usp_Permissions_SaveDBUserRoleSecurity", .RootName = "DBUserRoleSecurity", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Connection()
 
-                Dim dbComm As SqlCommand
+                Dim cmd As SqlCommand
                 Dim startTicks = Date.Now.Ticks
 
                 Try
@@ -224,13 +224,13 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                     'onto processing
-                    dbComm = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRoleSecurity), .CommandText = procResult.ProcName}
-                    dbComm.Parameters.AddRange(sqlParams.ToArray)
-                    dbComm.ExecuteNonQuery()
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRoleSecurity), .CommandText = procResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' CType on DBNull would throw a cast error, so an empty output gets a clear
                     ' message instead.
-                    If dbComm.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
-                    procResult.ReturnValue = CType(dbComm.Parameters("@UserRoleSecurityID").Value, Integer)
+                    If cmd.Parameters("@UserRoleSecurityID").Value Is DBNull.Value Then Throw New Exception("No value was returned for UserRoleSecurityID")
+                    procResult.ReturnValue = CType(cmd.Parameters("@UserRoleSecurityID").Value, Integer)
 
                     procResult.Finalise(webUserName, startTicks)
 

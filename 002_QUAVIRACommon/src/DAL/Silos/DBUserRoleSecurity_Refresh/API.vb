@@ -31,7 +31,7 @@ Public Class API
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
     Public Function Execute() As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
@@ -40,27 +40,27 @@ Public Class API
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_Permissions_ProcessDBUserRoleSecurity_Refresh",
                 .RootName = "DBUserRoleSecurity_Refresh",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
                 ' Reset per call so Information holds only this run's messages.
                 _infoMessage = New StringBuilder
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUserRoleSecurity_Refresh),
                     .CommandText = objResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
                 objResult.Finalise(webUserName, StartTicks)
@@ -73,8 +73,8 @@ Public Class API
                 If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 CacheExpiry.ExpireProcessRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objResult

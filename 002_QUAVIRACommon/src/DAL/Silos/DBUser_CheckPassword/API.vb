@@ -24,20 +24,20 @@ Namespace DAL.Silos.DBUser_CheckPassword
 		End Sub
 
 		Public Function Execute(Optional DBUserID As Integer? = Nothing, Optional UserPassword As String = Nothing, Optional WebUID As Integer? = Nothing) As Framework.ProcResult
-			Dim parameterList As New List(Of SqlClient.SqlParameter)
+			Dim parameters As New List(Of SqlClient.SqlParameter)
 			Dim webUserName As String = Nothing
 			QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				' InputOutput, so the procedure may replace the ID passed in. The value is read
 				' back as @DBUserID after the call.
-				parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
-				parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
-				parameterList.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
+				parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WebUID", SqlDbType.Int, ParameterDirection.Input, WebUID))
 				Dim processCacheItem As New Framework.ProcResult With {
 					.ProcName = "usp_Permissions_ProcessDBUser_CheckPassword",
 					.RootName = "DBUser_CheckPassword",
 					.IsHideParameterText = True,
-					.Parameters = parameterList,
+					.Parameters = parameters,
 					.ProcType = DAL.Constants.Enums.ProcType.PROCESS
 				}
 				QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -55,7 +55,7 @@ Namespace DAL.Silos.DBUser_CheckPassword
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_CheckPassword)
 					cmd.CommandText = processCacheItem.ProcName
-					cmd.Parameters.AddRange(parameterList.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					cmd.ExecuteNonQuery()
 					' A null ID from the procedure gives a ReturnValue of Nothing.

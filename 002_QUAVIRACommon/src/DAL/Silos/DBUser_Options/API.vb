@@ -30,37 +30,37 @@ Public Class API
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
     Public Function Save(Optional ByVal DBUserID As Integer? = Nothing, Optional ByVal IsAutoCollapseLeftMenu As Boolean? = Nothing, Optional ByVal IsAutoCollapseFilterPanel As Boolean? = Nothing, Optional ByVal HasChangeLog As Boolean? = Nothing) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseLeftMenu", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseLeftMenu))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseFilterPanel", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseFilterPanel))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("HasChangeLog", SqlDbType.Bit, ParameterDirection.Input, HasChangeLog))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DBUserID", SqlDbType.Int, ParameterDirection.InputOutput, DBUserID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseLeftMenu", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseLeftMenu))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsAutoCollapseFilterPanel", SqlDbType.Bit, ParameterDirection.Input, IsAutoCollapseFilterPanel))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("HasChangeLog", SqlDbType.Bit, ParameterDirection.Input, HasChangeLog))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_Permissions_SaveDBUser_Options",
                 .RootName = "DBUser_Options",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser_Options),
                     .CommandText = objResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A DBNull output is treated as a failure.
                 If cmd.Parameters("@DBUserID").Value Is System.DBNull.Value Then
@@ -76,8 +76,8 @@ Public Class API
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objResult

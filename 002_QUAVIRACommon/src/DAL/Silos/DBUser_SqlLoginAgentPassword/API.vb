@@ -29,34 +29,34 @@ Public Class API
     ''' SQL and connection errors are recorded on the result through Finalise and are not thrown.
     ''' </summary>
     Public Function Execute(Optional UserPassword As String = Nothing) As ProcResult
-        Dim parms As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Const webUserName As String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try
-            parms.Add(ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
+            parameters.Add(ParameterHelper.CreateParameter("UserPassword", SqlDbType.VarChar, ParameterDirection.Input, UserPassword))
 
             Dim result As New ProcResult With {
                 .ProcName = "usp_Permissions_ProcessDBUser_SqlLoginAgentPassword",
                 .RootName = "DBUser_SqlLoginAgentPassword",
-                .Parameters = parms,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
-            Dim sqlComm As New SqlClient.SqlCommand
+            Dim cmd As New SqlClient.SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
                 ' A fresh builder for each call. The handler appends the server's informational
                 ' messages raised during ExecuteNonQuery.
                 _infoMessage = New Text.StringBuilder
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
-                sqlComm.Connection = conn.Conn
-                sqlComm.CommandType = CommandType.StoredProcedure
-                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
-                sqlComm.CommandText = result.ProcName
-                sqlComm.Parameters.AddRange(parms.ToArray)
-                AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                sqlComm.ExecuteNonQuery()
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_SqlLoginAgentPassword)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray)
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                cmd.ExecuteNonQuery()
                 result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch sqlExp As SqlException
                 result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExp, False)
@@ -68,7 +68,7 @@ Public Class API
                 result.Information = _infoMessage
                 ' The handler is removed so it does not keep writing to this API's builder on
                 ' later use of the connection.
-                If sqlComm.Connection IsNot Nothing Then RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Caches are cleared even when the proc failed, so the next reads go back to the
                 ' database.
                 CacheExpiry.ExpireProcessRelatedCache()

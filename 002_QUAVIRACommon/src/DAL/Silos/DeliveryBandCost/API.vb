@@ -198,28 +198,28 @@ Public Class API
 			r.ProcType = Constants.Enums.ProcType.SAVE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dbConnection As New Connection
-			Dim dbCommand As SqlClient.SqlCommand
+			Dim conn As New Connection
+			Dim cmd As SqlClient.SqlCommand
 			Dim startTicks As Long = Date.Now.Ticks
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				dbCommand = New SqlClient.SqlCommand()
-				dbCommand.Connection = dbConnection.Conn
-				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryBandCost)
-				dbCommand.CommandText = r.ProcName
-				dbCommand.Parameters.AddRange(parameters.ToArray)
+				cmd = New SqlClient.SqlCommand()
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryBandCost)
+				cmd.CommandText = r.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
-				dbCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 				' A null output is thrown so that it ends in the general catch and Finalise
 				' records it.
-				If dbCommand.Parameters("@DeliveryBandCostID").Value Is DBNull.Value Then
+				If cmd.Parameters("@DeliveryBandCostID").Value Is DBNull.Value Then
 					Throw New Exception("No value was returned for DeliveryBandCostID")
 				Else
-					r.ReturnValue = CType(dbCommand.Parameters("@DeliveryBandCostID").Value, Integer?)
+					r.ReturnValue = CType(cmd.Parameters("@DeliveryBandCostID").Value, Integer?)
 				End If
 
 				r.Finalise(webUserName, startTicks)
@@ -231,8 +231,8 @@ Public Class API
 			Finally
 			' This runs even when the save failed. A throw here would escape before r is returned.
 			CacheExpiry.ExpireSaveRelatedCache()
-			If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-			dbConnection.Dispose()
+			If conn IsNot Nothing Then conn.CloseConn()
+			conn.Dispose()
 			End Try
 
 			Return r
@@ -261,22 +261,22 @@ Public Class API
 			r.ProcType = Constants.Enums.ProcType.DELETE
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dbConnection As New Connection
-			Dim dbCommand As SqlClient.SqlCommand
+			Dim conn As New Connection
+			Dim cmd As SqlClient.SqlCommand
 			Dim startTicks As Long = Date.Now.Ticks
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
-				dbCommand = New SqlClient.SqlCommand()
-				dbCommand.Connection = dbConnection.Conn
-				dbCommand.CommandType = CommandType.StoredProcedure
-				dbCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryBandCost)
-				dbCommand.CommandText = r.ProcName
-				dbCommand.Parameters.AddRange(parameters.ToArray)
+				cmd = New SqlClient.SqlCommand()
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryBandCost)
+				cmd.CommandText = r.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
-				dbCommand.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
 				r.Finalise(webUserName, startTicks)
 
@@ -288,8 +288,8 @@ Public Class API
 			' This runs even when the delete failed. A throw here would escape before r is
 			' returned.
 			CacheExpiry.ExpireDeleteRelatedCache()
-			If dbConnection IsNot Nothing Then dbConnection.CloseConn()
-			dbConnection.Dispose()
+			If conn IsNot Nothing Then conn.CloseConn()
+			conn.Dispose()
 			End Try
 
 

@@ -145,22 +145,22 @@ Namespace DAL.Silos.DeliveryItemCost
                              ProductTypeID As Integer?
                              ) As ProcResult
 
-            Dim _Parameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' InputOutput, so the ID the procedure sets comes back in this parameter after
                 ' execution.
-                _Parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryItemCostID))
-                _Parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
-                _Parameters.Add(ParameterHelper.CreateParameter("ItemCost", SqlDbType.Money, ParameterDirection.Input, ItemCost))
-                _Parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryItemCostID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+                parameters.Add(ParameterHelper.CreateParameter("ItemCost", SqlDbType.Money, ParameterDirection.Input, ItemCost))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
                 Dim _procResult As New ProcResult() With {
                 .ProcName = "usp_SaveDeliveryItemCost",
                 .RootName = "DeliveryItemCost",
-                .Parameters = _Parameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
@@ -181,7 +181,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryItemCost),
                     .CommandText = _procResult.ProcName
                 }
-                    cmd.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     ' The name carries the '@' prefix here. A DBNull output is treated as a failed
@@ -218,17 +218,17 @@ Namespace DAL.Silos.DeliveryItemCost
         Public Function Delete(DeliveryItemCostID As Integer?
                                ) As ProcResult
 
-            Dim _Parameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
 
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Input only, unlike Save, because nothing is returned.
-                _Parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryItemCostID))
+                parameters.Add(ParameterHelper.CreateParameter("DeliveryItemCostID", SqlDbType.Int, ParameterDirection.Input, DeliveryItemCostID))
                 Dim _procResult As New ProcResult() With {
                 .ProcName = "usp_DeleteDeliveryItemCost",
                 .RootName = "DeliveryItemCost",
-                .Parameters = _Parameters,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -247,7 +247,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryItemCost),
                     .CommandText = _procResult.ProcName
                 }
-                    cmd.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     _procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)

@@ -228,7 +228,7 @@ Public Class API
 
     Public Function Save(DeliveryCostTypeID As Integer?, DeliveryMethodID As Integer?, DeliveryMethodName As String, FlatCost As Decimal?, IsActive As Boolean, PackingCostUpTo12Item As Decimal?, PackingCostUpTo1Item As Decimal?, PackingCostUpTo3Item As Decimal?, PackingCostUpTo6Item As Decimal?, ShippingCostFirstBatch As Decimal?, ShippingCostSubsequentBatch As Decimal?) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
@@ -237,23 +237,23 @@ Public Class API
         ' instead of being recorded in a ProcResult.
         Try
 
-            params.Add(ParameterHelper.CreateParameter("DeliveryCostTypeID", SqlDbType.Int, ParameterDirection.Input, DeliveryCostTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryCostTypeID", SqlDbType.Int, ParameterDirection.Input, DeliveryCostTypeID))
             ' InputOutput so the procedure can hand back the row's ID, which is read back after
             ' the call.
-            params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryMethodID))
-            params.Add(ParameterHelper.CreateParameter("DeliveryMethodName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryMethodName))
-            params.Add(ParameterHelper.CreateParameter("FlatCost", SqlDbType.Money, ParameterDirection.Input, FlatCost))
-            params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo12Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo12Item))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo1Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo1Item))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo3Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo3Item))
-            params.Add(ParameterHelper.CreateParameter("PackingCostUpTo6Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo6Item))
-            params.Add(ParameterHelper.CreateParameter("ShippingCostFirstBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostFirstBatch))
-            params.Add(ParameterHelper.CreateParameter("ShippingCostSubsequentBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostSubsequentBatch))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryMethodID))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodName", SqlDbType.VarChar, ParameterDirection.Input, DeliveryMethodName))
+            parameters.Add(ParameterHelper.CreateParameter("FlatCost", SqlDbType.Money, ParameterDirection.Input, FlatCost))
+            parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo12Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo12Item))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo1Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo1Item))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo3Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo3Item))
+            parameters.Add(ParameterHelper.CreateParameter("PackingCostUpTo6Item", SqlDbType.Money, ParameterDirection.Input, PackingCostUpTo6Item))
+            parameters.Add(ParameterHelper.CreateParameter("ShippingCostFirstBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostFirstBatch))
+            parameters.Add(ParameterHelper.CreateParameter("ShippingCostSubsequentBatch", SqlDbType.Money, ParameterDirection.Input, ShippingCostSubsequentBatch))
 
             Dim pResult As New ProcResult With {.ProcName = "usp_SaveDeliveryMethod",
                                                 .RootName = "DeliveryMethod",
-                                                .Parameters = params,
+                                                .Parameters = parameters,
                                                 .ProcType = Constants.Enums.ProcType.SAVE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -276,7 +276,7 @@ Public Class API
                                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryMethod),
                                            .CommandText = pResult.ProcName}
 
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 ' If no ID comes back, the general Catch records the failure and ReturnValue stays
@@ -327,18 +327,18 @@ Public Class API
 
     Public Function Delete(DeliveryMethodID As Integer?) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
-            params.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
+            parameters.Add(ParameterHelper.CreateParameter("DeliveryMethodID", SqlDbType.Int, ParameterDirection.Input, DeliveryMethodID))
 
             Dim pResult As New ProcResult With {.ProcName = "usp_DeleteDeliveryMethod",
                                                 .RootName = "DeliveryMethod",
-                                                .Parameters = params,
+                                                .Parameters = parameters,
                                                 .ProcType = Constants.Enums.ProcType.DELETE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -361,7 +361,7 @@ Public Class API
                                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryMethod),
                                            .CommandText = pResult.ProcName}
 
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 pResult.Finalise(webUserName, startTicks)

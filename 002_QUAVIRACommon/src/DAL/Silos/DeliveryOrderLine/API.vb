@@ -216,42 +216,42 @@ Namespace DAL.Silos.DeliveryOrderLine
                            ) As ProcResult
 
       ' Errors are recorded on the ProcResult and not thrown to the caller.
-      Dim parameterlist As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         'Add parameters for each required field.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ApproxWeight", SqlDbType.Decimal, ParameterDirection.Input, ApproxWeight))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionDate", SqlDbType.Date, ParameterDirection.Input, CollectionDate))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionLocation", SqlDbType.VarChar, ParameterDirection.Input, CollectionLocation))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLocation", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLocation))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ApproxWeight", SqlDbType.Decimal, ParameterDirection.Input, ApproxWeight))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionDate", SqlDbType.Date, ParameterDirection.Input, CollectionDate))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CollectionLocation", SqlDbType.VarChar, ParameterDirection.Input, CollectionLocation))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLocation", SqlDbType.VarChar, ParameterDirection.Input, DeliveryLocation))
         ' InputOutput lets a Nothing ID ask the procedure to create a line. The procedure writes
         ' the new or existing ID back here.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryOrderLineID))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryServiceLevelID", SqlDbType.Int, ParameterDirection.Input, DeliveryServiceLevelID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, DeliveryOrderLineID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryServiceLevelID", SqlDbType.Int, ParameterDirection.Input, DeliveryServiceLevelID))
         ' Money type keeps prices in SQL Server's fixed money scale.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("LinePrice", SqlDbType.Money, ParameterDirection.Input, LinePrice))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfCases", SqlDbType.Int, ParameterDirection.Input, NoOfCases))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfPallets", SqlDbType.Int, ParameterDirection.Input, NoOfPallets))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("Note", SqlDbType.VarChar, ParameterDirection.Input, Note))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("RedsExcVAT", SqlDbType.Money, ParameterDirection.Input, RedsExcVAT))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("RelatedPurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderID))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReleaseCode", SqlDbType.VarChar, ParameterDirection.Input, ReleaseCode))
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("LinePrice", SqlDbType.Money, ParameterDirection.Input, LinePrice))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfCases", SqlDbType.Int, ParameterDirection.Input, NoOfCases))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("NoOfPallets", SqlDbType.Int, ParameterDirection.Input, NoOfPallets))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Note", SqlDbType.VarChar, ParameterDirection.Input, Note))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RedsExcVAT", SqlDbType.Money, ParameterDirection.Input, RedsExcVAT))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RelatedPurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ReleaseCode", SqlDbType.VarChar, ParameterDirection.Input, ReleaseCode))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
 
 
         Dim pResult As New ProcResult
         pResult.ProcName = "usp_SaveDeliveryOrderLine"
         pResult.RootName = "DeliveryOrderLine"
-        pResult.Parameters = parameterlist
+        pResult.Parameters = parameters
         pResult.ProcType = Enums.ProcType.SAVE
 
         RENNONOR.ShowDALHourGlass?.Invoke
 
         Dim conn As New Connection
-        Dim command As SqlCommand
+        Dim cmd As SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
@@ -261,23 +261,23 @@ Namespace DAL.Silos.DeliveryOrderLine
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command = New SqlCommand
-          With command
+          cmd = New SqlCommand
+          With cmd
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDeliveryOrderLine)
             .CommandText = pResult.ProcName
           End With
 
-          command.Parameters.AddRange(parameterlist.ToArray)
-          command.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           ' A missing output ID counts as failure, so ReturnValue is set only when an ID came
           ' back.
-          If command.Parameters("@DeliveryOrderLineID").Value Is DBNull.Value Then
+          If cmd.Parameters("@DeliveryOrderLineID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for DeliveryOrderLineID")
           Else
-            pResult.ReturnValue = command.Parameters("@DeliveryOrderLineID").Value
+            pResult.ReturnValue = cmd.Parameters("@DeliveryOrderLineID").Value
           End If
 
           'checks for success / failure
@@ -318,25 +318,25 @@ Namespace DAL.Silos.DeliveryOrderLine
     Public Function Delete(ByVal DeliveryOrderLineID As Integer?) As ProcResult
 
       ' Input only; a Nothing ID is passed on to the procedure unchanged.
-      Dim parameterlist As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
       Try
         'Add parameters for each required field.
-        parameterlist.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
+        parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DeliveryOrderLineID", SqlDbType.Int, ParameterDirection.Input, DeliveryOrderLineID))
 
 
         Dim pResult As New ProcResult
         pResult.ProcName = "usp_DeleteDeliveryOrderLine"
         pResult.RootName = "DeliveryOrderLine"
-        pResult.Parameters = parameterlist
+        pResult.Parameters = parameters
         pResult.ProcType = Enums.ProcType.DELETE
 
         RENNONOR.ShowDALHourGlass?.Invoke
 
         Dim conn As New Connection
-        Dim command As SqlCommand
+        Dim cmd As SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
@@ -344,16 +344,16 @@ Namespace DAL.Silos.DeliveryOrderLine
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command = New SqlCommand
-          With command
+          cmd = New SqlCommand
+          With cmd
             .Connection = conn.Conn
             .CommandType = CommandType.StoredProcedure
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDeliveryOrderLine)
             .CommandText = pResult.ProcName
           End With
 
-          command.Parameters.AddRange(parameterlist.ToArray)
-          command.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           'checks for success / failure
           pResult.Finalise(webUserName, startTicks)

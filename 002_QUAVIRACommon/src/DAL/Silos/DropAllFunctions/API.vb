@@ -27,34 +27,34 @@ Namespace DAL.Silos.DropAllFunctions
     End Property
 
     Public Function Execute() As ProcResult
-      Dim ParamList As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
         Dim tmpProcResult As New ProcResult With {.ProcName = "usp_Admin_ProcessDropAllFunctions", .RootName = "DropAllFunctions",
-          .Parameters = ParamList, .ProcType = Enums.ProcType.PROCESS}
+          .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim MyConnection As New Connection
-        Dim MyCommand As New SqlCommand
+        Dim conn As New Connection
+        Dim cmd As New SqlCommand
         Dim startTicks = DateTime.Now.Ticks
         Try
           ' A fresh buffer per call keeps messages from an earlier run out of this result.
           _infoMessage = New Text.StringBuilder
-          If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(MyConnection.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
-          MyCommand.Connection = MyConnection.Conn
-          MyCommand.CommandType = System.Data.CommandType.StoredProcedure
-          MyCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
-          MyCommand.CommandText = tmpProcResult.ProcName
-          MyCommand.Parameters.AddRange(ParamList.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = System.Data.CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
+          cmd.CommandText = tmpProcResult.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
           ' The handler is attached before ExecuteNonQuery so that server messages raised by the
           ' procedure are captured.
-          AddHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          MyCommand.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
           'Check for success
           tmpProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch sex As SqlException
@@ -67,11 +67,11 @@ Namespace DAL.Silos.DropAllFunctions
           tmpProcResult.Information = _infoMessage
           ' Connection is only assigned after OpenConn succeeds, so it is Nothing when the open
           ' failed.
-          If MyCommand.Connection IsNot Nothing Then RemoveHandler MyCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           ' Runs whether the procedure succeeded or not.
           CacheExpiry.ExpireProcessRelatedCache()
-          If MyConnection IsNot Nothing Then MyConnection.CloseConn()
-          MyConnection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
         Return tmpProcResult
       Finally

@@ -174,39 +174,39 @@ Namespace DAL.Silos.ErrorLog
 
     Public Function Save(ErrorLogID As Integer?, ErrorNo As Integer?, ErrorText As String, ErrorTypeID As Integer?, EventName As String,
                          ExecutionTime As Integer?, ParameterText As String, WebUserName As String) As ProcResult
-      Dim ParamList As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim ProcError As String = Nothing
 
       Try
         ' ErrorLogID is both sent and read back. The value the procedure leaves in it becomes
         ' ReturnValue.
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorLogID", SqlDbType.Int, ParameterDirection.InputOutput, ErrorLogID))
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorNo", SqlDbType.Int, ParameterDirection.Input, ErrorNo))
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
-        ParamList.Add(ParameterHelper.CreateParameter("ErrorTypeID", SqlDbType.Int, ParameterDirection.Input, ErrorTypeID))
-        ParamList.Add(ParameterHelper.CreateParameter("EventName", SqlDbType.VarChar, ParameterDirection.Input, EventName))
-        ParamList.Add(ParameterHelper.CreateParameter("ExecutionTime", SqlDbType.Int, ParameterDirection.Input, ExecutionTime))
-        ParamList.Add(ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
-        ParamList.Add(ParameterHelper.CreateParameter("WebUserName", SqlDbType.VarChar, ParameterDirection.Input, WebUserName))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorLogID", SqlDbType.Int, ParameterDirection.InputOutput, ErrorLogID))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorNo", SqlDbType.Int, ParameterDirection.Input, ErrorNo))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
+        parameters.Add(ParameterHelper.CreateParameter("ErrorTypeID", SqlDbType.Int, ParameterDirection.Input, ErrorTypeID))
+        parameters.Add(ParameterHelper.CreateParameter("EventName", SqlDbType.VarChar, ParameterDirection.Input, EventName))
+        parameters.Add(ParameterHelper.CreateParameter("ExecutionTime", SqlDbType.Int, ParameterDirection.Input, ExecutionTime))
+        parameters.Add(ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
+        parameters.Add(ParameterHelper.CreateParameter("WebUserName", SqlDbType.VarChar, ParameterDirection.Input, WebUserName))
 
         Dim tmpProcResult As New ProcResult With {.ProcName = "usp_System_SaveErrorLog", .RootName = "ErrorLog",
-          .Parameters = ParamList, .ProcType = Enums.ProcType.SAVE}
+          .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim MyConnection As New Connection
+        Dim conn As New Connection
         Dim ExecutionTicks = DateTime.Now.Ticks
         Try
-          If Not MyConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(MyConnection.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
-          Dim MyCommand As New SqlCommand With {.Connection = MyConnection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog), .CommandText = tmpProcResult.ProcName}
-          MyCommand.Parameters.AddRange(ParamList.ToArray)
-          MyCommand.ExecuteNonQuery()
+          Dim cmd As New SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog), .CommandText = tmpProcResult.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
           'Check for success then set ReturnValue
-          If MyCommand.Parameters("@ErrorLogID").Value Is DBNull.Value Then
+          If cmd.Parameters("@ErrorLogID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for ErrorLogID")
           End If
-          tmpProcResult.ReturnValue = DirectCast(MyCommand.Parameters("@ErrorLogID").Value, Integer?)
+          tmpProcResult.ReturnValue = DirectCast(cmd.Parameters("@ErrorLogID").Value, Integer?)
           tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, Nothing, False)
         Catch sex As SqlException
           tmpProcResult.Finalise(ProcError, ExecutionTicks, Nothing, Nothing, sex, False)
@@ -215,8 +215,8 @@ Namespace DAL.Silos.ErrorLog
         Finally
           ' Caches are cleared even when the save failed, since this runs in Finally.
           CacheExpiry.ExpireSaveRelatedCache()
-          If MyConnection IsNot Nothing Then MyConnection.CloseConn()
-          MyConnection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
         Return tmpProcResult
       Finally

@@ -13,44 +13,44 @@ Partial Public Class API
     ''' through the returned ProcResult rather than thrown.
     ''' </summary>
     Public Function Save(Optional ByVal JobID As Integer? = Nothing, Optional ByVal EventTypeID As Integer? = Nothing, Optional ByVal EventStatusID As Integer? = Nothing, Optional ByVal ScheduleID As Integer? = Nothing, Optional ByVal SchedulerID As Integer? = Nothing, Optional ByVal ScheduleDateTime As DateTime? = Nothing, Optional ByVal SchedulerName As String = Nothing, Optional ByVal ScheduleName As String = Nothing, Optional ByVal RequestedByUID As Integer? = Nothing, Optional ByVal ParameterText As String = Nothing, Optional ByVal EventLogID As Integer? = Nothing) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventTypeID", SqlDbType.Int, ParameterDirection.Input, EventTypeID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, EventStatusID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduleID", SqlDbType.Int, ParameterDirection.Input, ScheduleID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SchedulerID", SqlDbType.Int, ParameterDirection.Input, SchedulerID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduleDateTime", SqlDbType.DateTime, ParameterDirection.Input, ScheduleDateTime))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SchedulerName", SqlDbType.VarChar, ParameterDirection.Input, SchedulerName))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduleName", SqlDbType.VarChar, ParameterDirection.Input, ScheduleName))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("RequestedByUID", SqlDbType.Int, ParameterDirection.Input, RequestedByUID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventTypeID", SqlDbType.Int, ParameterDirection.Input, EventTypeID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EventStatusID", SqlDbType.Int, ParameterDirection.Input, EventStatusID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduleID", SqlDbType.Int, ParameterDirection.Input, ScheduleID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SchedulerID", SqlDbType.Int, ParameterDirection.Input, SchedulerID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduleDateTime", SqlDbType.DateTime, ParameterDirection.Input, ScheduleDateTime))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SchedulerName", SqlDbType.VarChar, ParameterDirection.Input, SchedulerName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ScheduleName", SqlDbType.VarChar, ParameterDirection.Input, ScheduleName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RequestedByUID", SqlDbType.Int, ParameterDirection.Input, RequestedByUID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ParameterText", SqlDbType.VarChar, ParameterDirection.Input, ParameterText))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_System_SaveEventLog",
                 .RootName = "EventLog",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveEventLog),
                     .CommandText = objResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A DBNull output is treated as a failure.
                 If cmd.Parameters("@EventLogID").Value Is System.DBNull.Value Then
@@ -64,8 +64,8 @@ Partial Public Class API
             Catch ex As Exception
                 objResult.Finalise(webUserName, StartTicks, , ex)
             Finally
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objResult

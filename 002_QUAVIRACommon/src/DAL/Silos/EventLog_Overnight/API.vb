@@ -39,7 +39,7 @@ Namespace DAL.Silos.EventLog_Overnight
         Public Function Execute() As ProcResult
 
             Dim processrslt As ProcResult
-            Dim sParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -48,13 +48,13 @@ Namespace DAL.Silos.EventLog_Overnight
                 processrslt = New ProcResult With {
                     .ProcName = "usp_System_ProcessEventLog_Overnight",
                     .RootName = "EventLog_Overnight",
-                    .Parameters = sParams,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.PROCESS
                 }
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim DataBaseConn As New Connection
-                Dim sqlCmd As New SqlCommand
+                Dim conn As New Connection
+                Dim cmd As New SqlCommand
                 ' Start ticks are taken before the connection opens, so the duration passed to
                 ' Finalise includes connect time.
                 Dim startTicks = DateTime.Now.Ticks
@@ -63,14 +63,14 @@ Namespace DAL.Silos.EventLog_Overnight
                 _infoMessage = New StringBuilder
                 Try
 
-                    If Not DataBaseConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataBaseConn.ConnectionError)
-                    sqlCmd.Connection = DataBaseConn.Conn
-                    sqlCmd.CommandType = CommandType.StoredProcedure
-                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessEventLog_Overnight)
-                    sqlCmd.CommandText = processrslt.ProcName
-                    sqlCmd.Parameters.AddRange(sParams.ToArray)
-                    AddHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
-                    sqlCmd.ExecuteNonQuery()
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessEventLog_Overnight)
+                    cmd.CommandText = processrslt.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+                    cmd.ExecuteNonQuery()
                     processrslt.Finalise(webUserName, startTicks, , , , False)
 
                 Catch ex As SqlException
@@ -81,12 +81,12 @@ Namespace DAL.Silos.EventLog_Overnight
                     processrslt.Information = _infoMessage
                     ' Connection is only set after OpenConn succeeds, so after a failed open there
                     ' is no handler to remove.
-                    If sqlCmd.Connection IsNot Nothing Then RemoveHandler sqlCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
                     ' Runs in Finally, so the dependent caches are cleared even when the procedure
                     ' fails.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
-                    DataBaseConn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
                 Return processrslt
 

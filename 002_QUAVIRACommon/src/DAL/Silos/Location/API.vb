@@ -149,7 +149,7 @@ Namespace DAL.Silos.Location
     End Function
 
     Public Function Save(ByVal AddressText As String, ByVal ContactText As String, ByVal DefaultStockLocationID As Integer?, ByVal DepartmentCode As String, ByVal IsActive As Boolean, ByVal LocationID As Integer?, ByVal LocationName As String, ByVal LocationTypeID As Integer?, ByVal RemoteServerID As Integer?, ByVal SortOrder As Integer?, ByVal SupplierID As Integer?) As ProcResult
-      Dim saveParams As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
@@ -157,45 +157,45 @@ Namespace DAL.Silos.Location
       Try
 
         ' create the sql parameters
-        saveParams.Add(ParameterHelper.CreateParameter("AddressText", SqlDbType.VarChar, ParameterDirection.Input, AddressText))
-        saveParams.Add(ParameterHelper.CreateParameter("ContactText", SqlDbType.VarChar, ParameterDirection.Input, ContactText))
-        saveParams.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
-        saveParams.Add(ParameterHelper.CreateParameter("DepartmentCode", SqlDbType.VarChar, ParameterDirection.Input, DepartmentCode))
-        saveParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+        parameters.Add(ParameterHelper.CreateParameter("AddressText", SqlDbType.VarChar, ParameterDirection.Input, AddressText))
+        parameters.Add(ParameterHelper.CreateParameter("ContactText", SqlDbType.VarChar, ParameterDirection.Input, ContactText))
+        parameters.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
+        parameters.Add(ParameterHelper.CreateParameter("DepartmentCode", SqlDbType.VarChar, ParameterDirection.Input, DepartmentCode))
+        parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
         ' InputOutput lets a caller pass no value for a new location and receive the id the
         ' procedure assigns.
-        saveParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.InputOutput, LocationID))
-        saveParams.Add(ParameterHelper.CreateParameter("LocationName", SqlDbType.VarChar, ParameterDirection.Input, LocationName))
-        saveParams.Add(ParameterHelper.CreateParameter("LocationTypeID", SqlDbType.Int, ParameterDirection.Input, LocationTypeID))
-        saveParams.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID))
-        saveParams.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
-        saveParams.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-        Dim saveResult As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = saveParams, .ProcType = Enums.ProcType.SAVE}
+        parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.InputOutput, LocationID))
+        parameters.Add(ParameterHelper.CreateParameter("LocationName", SqlDbType.VarChar, ParameterDirection.Input, LocationName))
+        parameters.Add(ParameterHelper.CreateParameter("LocationTypeID", SqlDbType.Int, ParameterDirection.Input, LocationTypeID))
+        parameters.Add(ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.Input, RemoteServerID))
+        parameters.Add(ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+        parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+        Dim saveResult As New ProcResult With {.ProcName = "usp_SaveLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
         ' inform any linked UIs that data access is starting
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConnection As New Connection
-        Dim cmdSQL As SqlCommand
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
           ' open the connection and create the procedure command object
-          If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
-          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = saveResult.ProcName}
-          cmdSQL.Parameters.AddRange(saveParams.ToArray)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = saveResult.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           ' execute the procedure
-          cmdSQL.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           ' get the value for any output parameters that have been explicitly identified
-          If cmdSQL.Parameters("@LocationID").Value Is DBNull.Value Then
+          If cmd.Parameters("@LocationID").Value Is DBNull.Value Then
             ' A missing id is treated as a failed save. The general catch records it, and the
             ' caller sees it only through the returned result.
             Throw New Exception("No value was returned for LocationID")
           Else
-            saveResult.ReturnValue = CType(cmdSQL.Parameters("@LocationID").Value, Integer?)
+            saveResult.ReturnValue = CType(cmd.Parameters("@LocationID").Value, Integer?)
           End If
 
           ' update the process result and write to the query audit
@@ -211,8 +211,8 @@ Namespace DAL.Silos.Location
           CacheExpiry.ExpireSaveRelatedCache()
 
           ' dispose of any resources
-          dbConnection?.CloseConn()
-          dbConnection.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
         End Try
 
         ' SQL and other errors are recorded on the result rather than rethrown, so callers must
@@ -224,7 +224,7 @@ Namespace DAL.Silos.Location
     End Function
 
     Public Function Delete(ByVal LocationID As Integer?) As ProcResult
-      Dim deleteParams As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
@@ -232,27 +232,27 @@ Namespace DAL.Silos.Location
       Try
 
         ' create the sql parameters
-        deleteParams.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
         ' Errors from the procedure are recorded on this result rather than rethrown, so callers
         ' must check it.
-        Dim deleteResult As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = deleteParams, .ProcType = Enums.ProcType.DELETE}
+        Dim deleteResult As New ProcResult With {.ProcName = "usp_DeleteLocation", .RootName = "Location", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
 
         ' inform any linked UIs that data access is starting
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConnection As New Connection
-        Dim cmdSQL As SqlCommand
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
 
         Try
 
           ' open the connection and create the procedure command object
-          If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
-          cmdSQL = New SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteLocation), .CommandText = deleteResult.ProcName}
-          cmdSQL.Parameters.AddRange(deleteParams.ToArray)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+          cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteLocation), .CommandText = deleteResult.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           ' execute the procedure
-          cmdSQL.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           ' update the process result and write to the query audit
           deleteResult.Finalise(webUserName, startTicks)
@@ -267,8 +267,8 @@ Namespace DAL.Silos.Location
           CacheExpiry.ExpireDeleteRelatedCache()
 
           ' dispose of any resources
-          dbConnection?.CloseConn()
-          dbConnection.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
         End Try
 
         Return deleteResult

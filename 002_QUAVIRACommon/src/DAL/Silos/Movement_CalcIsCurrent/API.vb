@@ -47,7 +47,7 @@ Public Class API
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim db As New Connection()
+            Dim conn As New Connection()
             Dim cmd As New SqlCommand()
             Dim startTicks As Long = Date.Now.Ticks
 
@@ -56,9 +56,9 @@ Public Class API
                 ' Messages the procedure prints while it runs are collected here and returned as
                 ' result.Information.
                 _infoMessage = New StringBuilder
-                If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(db.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                cmd.Connection = db.Conn
+                cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_CalcIsCurrent)
                 cmd.CommandText = result.ProcName
@@ -83,8 +83,8 @@ Public Class API
                 ' fails or times out.
                 CacheExpiry.ExpireProcessRelatedCache()
 
-                If db IsNot Nothing Then db.CloseConn()
-                db.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return result

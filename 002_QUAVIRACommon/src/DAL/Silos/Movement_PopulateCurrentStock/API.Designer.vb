@@ -38,24 +38,24 @@ Public Class API
                             Optional StockLocationID As Int32? = Nothing,
                             Optional IsScheduled As Boolean = False) As ProcResult
 
-        Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
+        Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)()
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Create parameters
-            params.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("IsScheduled", SqlDbType.Bit, ParameterDirection.Input, IsScheduled))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsScheduled", SqlDbType.Bit, ParameterDirection.Input, IsScheduled))
 
             Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessMovement_PopulateCurrentStock",
                 .RootName = "Movement_PopulateCurrentStock",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
 
@@ -73,7 +73,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PopulateCurrentStock)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

@@ -33,19 +33,19 @@ Public Class API
 
     Public Function Execute(Optional SalesOrderID As Int32? = Nothing) As ProcResult
 
-        Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
+        Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)()
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Create parameters
-            params.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
             Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessMovement_PopulateSalesOrderStock",
                 .RootName = "Movement_PopulateSalesOrderStock",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
 
@@ -63,7 +63,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PopulateSalesOrderStock)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

@@ -46,32 +46,32 @@ Public Class API
                             Optional RejectQty As Decimal? = Nothing,
                             Optional SupplierID As Int32? = Nothing) As ProcResult
 
-        Dim params As New List(Of System.Data.SqlClient.SqlParameter)()
+        Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)()
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             ' Create parameters
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryQty", SqlDbType.Decimal, ParameterDirection.Input, DeliveryQty))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryRotationNo", SqlDbType.[VarChar], ParameterDirection.Input, DeliveryRotationNo))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryStockLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryStockLocationID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
-            params.Add(Helpers.ParameterHelper.CreateParameter("FaultyQty", SqlDbType.Decimal, ParameterDirection.Input, FaultyQty))
-            params.Add(Helpers.ParameterHelper.CreateParameter("NonDeliveryQty", SqlDbType.Decimal, ParameterDirection.Input, NonDeliveryQty))
-            params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.[VarChar], ParameterDirection.Input, Notes))
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
-            params.Add(Helpers.ParameterHelper.CreateParameter("RejectQty", SqlDbType.Decimal, ParameterDirection.Input, RejectQty))
-            params.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryFromDate", SqlDbType.Date, ParameterDirection.Input, DeliveryFromDate))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryQty", SqlDbType.Decimal, ParameterDirection.Input, DeliveryQty))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryRotationNo", SqlDbType.[VarChar], ParameterDirection.Input, DeliveryRotationNo))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryStockLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryStockLocationID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryToDate", SqlDbType.Date, ParameterDirection.Input, DeliveryToDate))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("FaultyQty", SqlDbType.Decimal, ParameterDirection.Input, FaultyQty))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("NonDeliveryQty", SqlDbType.Decimal, ParameterDirection.Input, NonDeliveryQty))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.[VarChar], ParameterDirection.Input, Notes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderNo", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderNo))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("RejectQty", SqlDbType.Decimal, ParameterDirection.Input, RejectQty))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
             Dim result As New ProcResult With {
                 .ProcName = "usp_ProcessMovement_PurchaseStockDelivery",
                 .RootName = "Movement_PurchaseStockDelivery",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.PROCESS
             }
 
@@ -89,7 +89,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockDelivery)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

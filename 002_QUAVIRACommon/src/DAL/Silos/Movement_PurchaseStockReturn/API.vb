@@ -43,7 +43,7 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
     Public Function Execute(Optional ByVal Notes As String = Nothing, Optional ByVal PurchaseOrderLineID As Integer? = Nothing, Optional ByVal ReturnQty As Decimal? = Nothing, Optional ByVal ReturnStockLocationID As Integer? = Nothing, Optional ByVal RotationNo As String = Nothing) As ProcResult
 
       Dim presult As ProcResult
-      Dim sqlparams As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = DateTime.Now
@@ -51,19 +51,19 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
       Try
 
         'add all the sql params
-        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
-        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ReturnQty", SqlDbType.Decimal, ParameterDirection.Input, ReturnQty))
-        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ReturnStockLocationID", SqlDbType.Int, ParameterDirection.Input, ReturnStockLocationID))
-        sqlparams.Add(Helpers.ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ReturnQty", SqlDbType.Decimal, ParameterDirection.Input, ReturnQty))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ReturnStockLocationID", SqlDbType.Int, ParameterDirection.Input, ReturnStockLocationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("RotationNo", SqlDbType.VarChar, ParameterDirection.Input, RotationNo))
 
         'create a proc result
-        presult = New ProcResult() With {.ProcName = "usp_ProcessMovement_PurchaseStockReturn", .RootName = "Movement_PurchaseStockReturn", .Parameters = sqlparams, .ProcType = Constants.Enums.ProcType.PROCESS}
+        presult = New ProcResult() With {.ProcName = "usp_ProcessMovement_PurchaseStockReturn", .RootName = "Movement_PurchaseStockReturn", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim oConn As New Connection()
-        Dim oComm As New SqlCommand
+        Dim conn As New Connection()
+        Dim cmd As New SqlCommand
         ' Taken before connecting, so any duration measured from it includes the connect time. One
         ' second is 10,000,000 ticks.
         Dim startTicks As Long = DateTime.Now.Ticks
@@ -71,24 +71,24 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
         Try
 
           _infoMessage = New StringBuilder()
-          If Not oConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(oConn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          oComm.Connection = oConn.Conn
-          oComm.CommandType = CommandType.StoredProcedure
-          oComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn)
 
-          oComm.CommandText = presult.ProcName
+          cmd.CommandText = presult.ProcName
 
           'add the parameters to the params collection
-          oComm.Parameters.AddRange(sqlparams.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
           ' Attached before executing so that every info message the procedure raises is
           ' collected, one line each.
-          AddHandler oComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           'execute the command
-          oComm.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           presult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
@@ -101,19 +101,19 @@ Namespace DAL.Silos.Movement_PurchaseStockReturn
         Finally
           presult.Information = _infoMessage
           ' Connection is still Nothing if opening failed, and RemoveHandler would then throw.
-          If oComm.Connection IsNot Nothing Then
-            RemoveHandler oComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If cmd.Connection IsNot Nothing Then
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
 
           ' Runs on success and on failure alike. This resolves to the CacheExpiry in this
           ' namespace, which is the shorter return list.
           CacheExpiry.ExpireProcessRelatedCache()
 
-          If oConn IsNot Nothing Then
-            oConn.CloseConn()
+          If conn IsNot Nothing Then
+            conn.CloseConn()
           End If
 
-          oConn.Dispose()
+          conn.Dispose()
 
         End Try
 

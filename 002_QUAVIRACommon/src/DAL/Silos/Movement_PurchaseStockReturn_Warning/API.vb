@@ -44,7 +44,7 @@ Public Class API
         '
         Dim result As ProcResult
 
-        Dim paramList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         ' Update the Last Activity
@@ -56,15 +56,15 @@ Public Class API
         Try
 
             ' Build expected stored procedure parameters list
-            paramList.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID",
+            parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderLineID",
                                                       Data.SqlDbType.Int,
                                                       Data.ParameterDirection.Input,
                                                       PurchaseOrderLineID))
-            paramList.Add(ParameterHelper.CreateParameter("ReturnQty",
+            parameters.Add(ParameterHelper.CreateParameter("ReturnQty",
                                                       Data.SqlDbType.Decimal,
                                                       Data.ParameterDirection.Input,
                                                       ReturnQty))
-            paramList.Add(ParameterHelper.CreateParameter("RotationNo",
+            parameters.Add(ParameterHelper.CreateParameter("RotationNo",
                                                       Data.SqlDbType.VarChar,
                                                       Data.ParameterDirection.Input,
                                                       RotationNo))
@@ -73,7 +73,7 @@ Public Class API
             result = New ProcResult With {
                 .ProcName = "usp_ProcessMovement_PurchaseStockReturn_Warning",
                 .RootName = "Movement_PurchaseStockReturn_Warning",
-                .Parameters = paramList,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
             }
 
@@ -81,37 +81,37 @@ Public Class API
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             ' Open the database connection
-            Dim dbAccess As Connection = New Connection
+            Dim conn As Connection = New Connection
             ' Create the stored procedure command
-            Dim sqlComm As New SqlClient.SqlCommand
+            Dim cmd As New SqlClient.SqlCommand
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
                 ' Read all of the external SP's text:* messages
                 _infoMessage = New StringBuilder()
-                If dbAccess.OpenConn(_appDbCredentials.Server,
+                If conn.OpenConn(_appDbCredentials.Server,
                                      _appDbCredentials.Database,
                                      _appDbCredentials.UserName,
                                      _appDbCredentials.Password) = False Then
                     ' Thrown inside the inner Try, so a failed connection is recorded by Finalise
                     ' like any other error instead of escaping.
-                    Throw New Exception(dbAccess.ConnectionError)
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 ' Build the stored procedure command
-                sqlComm.Connection = dbAccess.Conn
-                sqlComm.CommandType = Data.CommandType.StoredProcedure
-                sqlComm.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn_Warning)
-                sqlComm.CommandText = result.ProcName
-                sqlComm.Parameters.AddRange(paramList.ToArray())
+                cmd.Connection = conn.Conn
+                cmd.CommandType = Data.CommandType.StoredProcedure
+                cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockReturn_Warning)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray())
 
                 ' The handler must be attached before ExecuteNonQuery or the procedure's messages
                 ' are lost. _infoMessage is an instance field replaced on every call, so one API
                 ' instance should not run Execute concurrently.
-                AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 ' Execute the stored procedure  
-                sqlComm.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 ' SQL and other errors are passed to Finalise and not rethrown, so callers learn
                 ' of a failure only through the returned result.
@@ -127,18 +127,18 @@ Public Class API
                 result.Information = _infoMessage
                 ' Connection is assigned only after OpenConn succeeds, so it is still Nothing when
                 ' opening fails.
-                If sqlComm.Connection IsNot Nothing Then
-                    RemoveHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then
+                    RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 End If
 
                 ' Expire any cache related to this process
                 CacheExpiry.ExpireProcessRelatedCache()
 
                 ' Close the database connection
-                If dbAccess IsNot Nothing Then
-                    dbAccess.CloseConn()
+                If conn IsNot Nothing Then
+                    conn.CloseConn()
                 End If
-                dbAccess.Dispose()
+                conn.Dispose()
             End Try
 
             ' Return the results

@@ -38,55 +38,55 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 		''' IsSaleProcess defaults to Nothing, which for a Boolean is False, not null.
 		''' </summary>
 		Public Function Execute(Optional DispatchQty As Decimal? = Nothing, Optional DispatchStockLocationID As Int32? = Nothing, Optional IsSaleProcess As Boolean = Nothing, Optional Notes As String = Nothing, Optional SalesOrderID As Int32? = Nothing, Optional SalesOrderLineID As Int32? = Nothing) As ProcResult
-			Dim pList As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 
 			'Update LastActivityDateTime so we know when we last used an API. (May not have asked for any data from the SS).
 			RENNONOR.LastActivityDateTime = DateTime.Now
 			Try
 
-				pList.Add(ParameterHelper.CreateParameter("DispatchQty", SqlDbType.Decimal, ParameterDirection.Input, DispatchQty))
-				pList.Add(ParameterHelper.CreateParameter("DispatchStockLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchStockLocationID))
-				pList.Add(ParameterHelper.CreateParameter("IsSaleProcess", SqlDbType.Bit, ParameterDirection.Input, IsSaleProcess))
-				pList.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+				parameters.Add(ParameterHelper.CreateParameter("DispatchQty", SqlDbType.Decimal, ParameterDirection.Input, DispatchQty))
+				parameters.Add(ParameterHelper.CreateParameter("DispatchStockLocationID", SqlDbType.Int, ParameterDirection.Input, DispatchStockLocationID))
+				parameters.Add(ParameterHelper.CreateParameter("IsSaleProcess", SqlDbType.Bit, ParameterDirection.Input, IsSaleProcess))
+				parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 				' InputOutput, so the procedure can hand back the order id, which is read after
 				' execution.
-				pList.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
-				pList.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+				parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+				parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
 
 				Dim result As New ProcResult With {
 					.ProcName = "usp_ProcessMovement_SaleStockDispatch",
 					.RootName = "Movement_SaleStockDispatch",
-					.Parameters = pList,
+					.Parameters = parameters,
 					.ProcType = Enums.ProcType.PROCESS
 				}
 
 				RENNONOR.ShowDALHourGlass?.Invoke()
 
-				Dim DBConn As New Connection
-				Dim SQLCmd As New SqlCommand
+				Dim conn As New Connection
+				Dim cmd As New SqlCommand
 				Dim startTicks As Long = DateTime.Now.Ticks
 				Try
 					' A fresh buffer on each call keeps one call's server messages out of the next
 					' call's result.
 					_infoMessage = New StringBuilder()
-					Dim isConnected As Boolean = DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
+					Dim isConnected As Boolean = conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 					If Not isConnected Then
-						Throw New Exception(DBConn.ConnectionError)
+						Throw New Exception(conn.ConnectionError)
 					End If
-					SQLCmd.Connection = DBConn.Conn
-					SQLCmd.CommandType = CommandType.StoredProcedure
-					SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_SaleStockDispatch)
-					SQLCmd.CommandText = result.ProcName
-					SQLCmd.Parameters.AddRange(pList.ToArray)
-					AddHandler SQLCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+					cmd.Connection = conn.Conn
+					cmd.CommandType = CommandType.StoredProcedure
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_SaleStockDispatch)
+					cmd.CommandText = result.ProcName
+					cmd.Parameters.AddRange(parameters.ToArray)
+					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-					SQLCmd.ExecuteNonQuery()
+					cmd.ExecuteNonQuery()
 					' A null order id becomes Nothing rather than failing the Int32? cast.
-					If SQLCmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+					If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
 						result.ReturnValue = Nothing
 					Else
-						result.ReturnValue = CType(SQLCmd.Parameters("@SalesOrderID").Value, Int32?)
+						result.ReturnValue = CType(cmd.Parameters("@SalesOrderID").Value, Int32?)
 					End If
 
 					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -98,10 +98,10 @@ Namespace DAL.Silos.Movement_SaleStockDispatch
 					' Runs on success or failure, so server messages and cache expiry happen
 					' either way.
 					result.Information = _infoMessage
-					If SQLCmd.Connection IsNot Nothing Then RemoveHandler SQLCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+					If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					CacheExpiry.ExpireProcessRelatedCache()
-					If DBConn IsNot Nothing Then DBConn.CloseConn()
-					DBConn.Dispose()
+					If conn IsNot Nothing Then conn.CloseConn()
+					conn.Dispose()
 				End Try
 				Return result
 			Finally

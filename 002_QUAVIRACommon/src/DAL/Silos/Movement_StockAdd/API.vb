@@ -48,14 +48,14 @@ Public Class API
 
 			RENNONOR.ShowDALHourGlass?.Invoke
 
-			Dim client As New Framework.Connection
+			Dim conn As New Framework.Connection
 			Dim cmd As New SqlClient.SqlCommand
 			Dim startTicks As Long = DateTime.Now.Ticks
 			_infoMessage = New StringBuilder
 			Try
 				' A failed open throws here so the general Catch records the connection error.
-				If client.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(client.ConnectionError)
-				cmd.Connection = client.Conn
+				If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
+				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockAdd)
 				cmd.CommandText = Result.ProcName
@@ -84,8 +84,8 @@ Public Class API
 				' Detached before closing so the connection keeps no reference to this instance.
 				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				CacheExpiry.ExpireProcessRelatedCache
-				If client IsNot Nothing Then client.CloseConn()
-				client.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return Result

@@ -69,8 +69,8 @@ Public Class API
 			If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
 			'Create a new connection and an instance of a command object...
-			Dim oDBConn As New Connection
-			Dim oDBComm As New SqlClient.SqlCommand
+			Dim conn As New Connection
+			Dim cmd As New SqlClient.SqlCommand
 
 			'Get ticks in order to start a stopwatch for timing the process...
 			Dim startTicks As Long = Date.Now.Ticks
@@ -79,35 +79,35 @@ Public Class API
 
 				_infoMessage = New StringBuilder
 				'Try opening the connection...
-				If Not oDBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Turns an open failure into an exception so the general catch records the
 					' connection error text in the result.
-					Throw New Exception(oDBConn.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Set the command for execution...
-				oDBComm.Connection = oDBConn.Conn
-				oDBComm.CommandType = CommandType.StoredProcedure
-				oDBComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockMove)
-				oDBComm.CommandText = retObject.ProcName
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockMove)
+				cmd.CommandText = retObject.ProcName
 
 				'Add the parameter collection...
-				oDBComm.Parameters.AddRange(Parameters.ToArray())
+				cmd.Parameters.AddRange(Parameters.ToArray())
 
 				'Add the info message delegate...
 				' The handler writes to an instance field, so two calls on the same instance must
 				' not overlap.
-				AddHandler oDBComm.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+				AddHandler cmd.Connection.InfoMessage, New System.Data.SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
 				'Execute the stored procedure...
-				oDBComm.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
 				'GET THE OUTPUT PARAMETER VALUE(S)...
-				If oDBComm.Parameters("@ProductID").Value Is DBNull.Value Then
+				If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
 					' A NULL output becomes Nothing instead of failing the conversion to Integer?.
 					retObject.ReturnValue = Nothing
 				Else
-					retObject.ReturnValue = CType(oDBComm.Parameters("@ProductID").Value, Integer?)
+					retObject.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
 				End If
 
 				'Finalise the result...
@@ -129,14 +129,14 @@ Public Class API
 				retObject.Information = _infoMessage
 
 				'Remove the info message delegate (if we have a connection)
-				If oDBComm.Connection IsNot Nothing Then RemoveHandler oDBComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
 				'Expire the cache irrespective of what happens with the SP...
 				CacheExpiry.ExpireProcessRelatedCache()
 
 				'Safely close and dispose of the connection...
-				If oDBConn IsNot Nothing Then oDBConn.CloseConn()
-				oDBConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 

@@ -41,41 +41,41 @@ Namespace DAL.Silos.Overnight
 
       Public Function Execute() As ProcResult
          Dim a_ProcResult As ProcResult
-         Dim SqlParameterList As New List(Of SqlParameter)
+         Dim parameters As New List(Of SqlParameter)
 
          Dim webUserName As String = Nothing
 
          RENNONOR.LastActivityDateTime = DateTime.Now
          Try
-            a_ProcResult = New ProcResult With {.ProcName = "usp_System_ProcessOvernight", .RootName = "Overnight", .Parameters = SqlParameterList, .ProcType = Constants.Enums.ProcType.PROCESS}
+            a_ProcResult = New ProcResult With {.ProcName = "usp_System_ProcessOvernight", .RootName = "Overnight", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim a_I_Connection = New Framework.Connection
-            Dim objComm As New SqlClient.SqlCommand
+            Dim conn = New Framework.Connection
+            Dim cmd As New SqlClient.SqlCommand
 
             Dim startTicks As Long = DateTime.Now.Ticks
             Try
                ' Initialise the StringBuilder so we collect any InfoMessages, then hook up a method to handle the event
                _infoMessage = New StringBuilder()
-               If Not a_I_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+               If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                   ' A failed open is raised as a plain Exception, so it reaches the general
                   ' handler carrying the connection error text.
-                  Throw New Exception(a_I_Connection.ConnectionError)
+                  Throw New Exception(conn.ConnectionError)
                End If
 
-               objComm.Connection = a_I_Connection.Conn
-               objComm.CommandType = CommandType.StoredProcedure
-               objComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessOvernight)
-               objComm.CommandText = a_ProcResult.ProcName
-               objComm.Parameters.AddRange(SqlParameterList.ToArray())
+               cmd.Connection = conn.Conn
+               cmd.CommandType = CommandType.StoredProcedure
+               cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessOvernight)
+               cmd.CommandText = a_ProcResult.ProcName
+               cmd.Parameters.AddRange(parameters.ToArray())
 
                ' The handler is attached before ExecuteNonQuery so that messages raised during the
                ' run are captured. The builder is created fresh on each run.
-               AddHandler objComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+               AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                ' Run the proc
-               objComm.ExecuteNonQuery()
+               cmd.ExecuteNonQuery()
 
                a_ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch e As SqlClient.SqlException
@@ -91,15 +91,15 @@ Namespace DAL.Silos.Overnight
 
                ' Connection is still Nothing when OpenConn fails, so the handler is removed only
                ' when one was attached.
-               If objComm.Connection IsNot Nothing Then
-                  RemoveHandler objComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+               If cmd.Connection IsNot Nothing Then
+                  RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                End If
 
                ' Clear all cache groups allowing new values to be calculated
                CacheExpiry.ExpireProcessRelatedCache()
 
-               If a_I_Connection IsNot Nothing Then a_I_Connection.CloseConn()
-               a_I_Connection.Dispose()
+               If conn IsNot Nothing Then conn.CloseConn()
+               conn.Dispose()
             End Try
 
             Return a_ProcResult

@@ -179,26 +179,26 @@ Namespace DAL.Silos.PickList
 
             'Init
             '=====
-            Dim ParamList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="FromLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=FromLocationID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="FromLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=FromLocationID))
                 ' InputOutput so the procedure can return the saved PickListID in the same
                 ' parameter.
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.InputOutput, value:=PickListID))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PopulateWithSuggestion", sqlType:=SqlDbType.Bit, direction:=ParameterDirection.Input, value:=PopulateWithSuggestion))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="StockTypeID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=StockTypeID))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="ToLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=ToLocationID))
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="Notes", sqlType:=SqlDbType.VarChar, direction:=ParameterDirection.Input, value:=Notes))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.InputOutput, value:=PickListID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PopulateWithSuggestion", sqlType:=SqlDbType.Bit, direction:=ParameterDirection.Input, value:=PopulateWithSuggestion))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="StockTypeID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=StockTypeID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="ToLocationID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=ToLocationID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="Notes", sqlType:=SqlDbType.VarChar, direction:=ParameterDirection.Input, value:=Notes))
 
 
                 'Set the ProcResult
                 '===================
-                Dim ProcResult As New ProcResult With {.ProcName = "usp_SavePickList", .RootName = "PickList", .Parameters = ParamList, .ProcType = ProcType.SAVE}
+                Dim ProcResult As New ProcResult With {.ProcName = "usp_SavePickList", .RootName = "PickList", .Parameters = parameters, .ProcType = ProcType.SAVE}
 
 
                 'Execute the save procedure
@@ -210,7 +210,7 @@ Namespace DAL.Silos.PickList
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePickList), .CommandText = ProcResult.ProcName}
-                    cmd.Parameters.AddRange(ParamList.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     'Returned Dataset validation
@@ -252,19 +252,19 @@ Namespace DAL.Silos.PickList
 
             'Init
             '=====
-            Dim ParamList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
 
 
                 'Set the ProcResult
                 '===================
-                Dim ProcResult As New ProcResult With {.ProcName = "usp_DeletePickList", .RootName = "PickList", .Parameters = ParamList, .ProcType = ProcType.DELETE}
+                Dim ProcResult As New ProcResult With {.ProcName = "usp_DeletePickList", .RootName = "PickList", .Parameters = parameters, .ProcType = ProcType.DELETE}
 
                 'Execute the Save SP
                 '===================
@@ -275,7 +275,7 @@ Namespace DAL.Silos.PickList
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePickList), .CommandText = ProcResult.ProcName}
-                    cmd.Parameters.AddRange(ParamList.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
 
                     'Returned Dataset validation

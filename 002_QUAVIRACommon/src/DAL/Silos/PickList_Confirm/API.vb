@@ -43,18 +43,18 @@ Namespace DAL.Silos.PickList_Confirm
 
             'Init
             '=====
-            Dim ParamList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             'Set the last API activity timestamp (for app IFDLE operations e.g. @Version back office checking)
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                ParamList.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
+                parameters.Add(ParameterHelper.CreateParameter(fieldName:="PickListID", sqlType:=SqlDbType.Int, direction:=ParameterDirection.Input, value:=PickListID))
 
                 'Set the ProcResult
                 '===================
-                Dim ProcResult As New ProcResult With {.ProcName = "usp_ProcessPickList_Confirm", .RootName = "PickList_Confirm", .Parameters = ParamList, .ProcType = ProcType.PROCESS}
+                Dim ProcResult As New ProcResult With {.ProcName = "usp_ProcessPickList_Confirm", .RootName = "PickList_Confirm", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
                 'Execute the Save SP
                 '===================
@@ -71,7 +71,7 @@ Namespace DAL.Silos.PickList_Confirm
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPickList_Confirm)
                     cmd.CommandText = ProcResult.ProcName
-                    cmd.Parameters.AddRange(ParamList.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     'Handler needs to go where cmd Is instantiated
                     ' SqlConnection raises InfoMessage for PRINT and low-severity messages. The

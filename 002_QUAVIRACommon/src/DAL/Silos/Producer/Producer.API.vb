@@ -149,36 +149,36 @@ Public Class API
     ''' Errors are recorded on the result, not thrown.
     ''' </summary>
     Public Function Save(IsActive As Boolean, ProducerID As Integer?, ProducerName As String, Notes As String) As ProcResult
-        Dim sqlparams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
             ' InputOutput so the procedure can write back the ProducerID, which becomes the
             ' ReturnValue.
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.InputOutput, ProducerID))
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerName", SqlDbType.VarChar, ParameterDirection.Input, ProducerName))
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.InputOutput, ProducerID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerName", SqlDbType.VarChar, ParameterDirection.Input, ProducerName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 
-            Dim proc As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = sqlparams, .ProcType = ProcType.SAVE}
+            Dim proc As New ProcResult With {.ProcName = "usp_SaveProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.SAVE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
 
             Try
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 cmd = New SqlCommand With {
-                    .Connection = cn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProducer),
                     .CommandText = proc.ProcName
                 }
-                cmd.Parameters.AddRange(sqlparams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' Without this check the cast below would throw a less specific error when the
                 ' procedure leaves the output empty.
@@ -195,8 +195,8 @@ Public Class API
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the save fails.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return proc
         Finally
@@ -208,31 +208,31 @@ Public Class API
     ''' Deletes a producer. Errors are recorded on the returned result, not thrown.
     ''' </summary>
     Public Function Delete(ProducerID As Integer?) As ProcResult
-        Dim sqlparams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
-            sqlparams.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
 
-            Dim proc As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = sqlparams, .ProcType = ProcType.DELETE}
+            Dim proc As New ProcResult With {.ProcName = "usp_DeleteProducer", .RootName = "Producer", .Parameters = parameters, .ProcType = ProcType.DELETE}
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
 
             Try
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 cmd = New SqlCommand With {
-                    .Connection = cn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProducer),
                     .CommandText = proc.ProcName
                 }
-                cmd.Parameters.AddRange(sqlparams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 proc.Finalise(webUserName, startTicks)
@@ -243,8 +243,8 @@ Public Class API
             Finally
                 ' Runs in Finally, so related cached data is cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return proc
         Finally

@@ -185,35 +185,35 @@ Public Class API
 		'@VATTypeID int - Input
 		'@Vintage int - Input
 
-		Dim sqlParams As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 
 		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			sqlParams.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
-			sqlParams.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductCode", SqlDbType.VarChar, ParameterDirection.Input, ProductCode))
+			parameters.Add(ParameterHelper.CreateParameter("ColourID", SqlDbType.Int, ParameterDirection.Input, ColourID))
+			parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+			parameters.Add(ParameterHelper.CreateParameter("ProducerID", SqlDbType.Int, ParameterDirection.Input, ProducerID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductCode", SqlDbType.VarChar, ParameterDirection.Input, ProductCode))
 			' ProductID is sent in and read back after the call, and the value read back becomes
 			' ReturnValue.
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductStrength", SqlDbType.Decimal, ParameterDirection.Input, ProductStrength))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductVolume", SqlDbType.Decimal, ParameterDirection.Input, ProductVolume))
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductWeight", SqlDbType.Decimal, ParameterDirection.Input, ProductWeight))
-			sqlParams.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
-			sqlParams.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, VATTypeID))
-			sqlParams.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
+			parameters.Add(ParameterHelper.CreateParameter("ProductStrength", SqlDbType.Decimal, ParameterDirection.Input, ProductStrength))
+			parameters.Add(ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductVolume", SqlDbType.Decimal, ParameterDirection.Input, ProductVolume))
+			parameters.Add(ParameterHelper.CreateParameter("ProductWeight", SqlDbType.Decimal, ParameterDirection.Input, ProductWeight))
+			parameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+			parameters.Add(ParameterHelper.CreateParameter("VATTypeID", SqlDbType.Int, ParameterDirection.Input, VATTypeID))
+			parameters.Add(ParameterHelper.CreateParameter("Vintage", SqlDbType.Int, ParameterDirection.Input, Vintage))
 
 			Dim _ProcResult As New ProcResult With {
 				.ProcName = "usp_SaveProduct",
 				.RootName = "Product",
-				.Parameters = sqlParams,
+				.Parameters = parameters,
 				.ProcType = ProcType.SAVE
 				}
 
@@ -221,21 +221,21 @@ Public Class API
 			' the outer Finally still calls Hide.
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dataLayerConn As New Connection
+			Dim conn As New Connection
 			Dim cmd As SqlCommand
 			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
-				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 				cmd = New SqlCommand With {
-					.Connection = dataLayerConn.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct),
 					.CommandText = _ProcResult.ProcName
 				}
 
-				cmd.Parameters.AddRange(sqlParams.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 				cmd.ExecuteNonQuery()
 
 				' Add any output variables to the .ReturnValue property if required
@@ -259,8 +259,8 @@ Public Class API
 				' Save-related cache is expired in Finally, so it runs even when the save fails.
 				CacheExpiry.ExpireSaveRelatedCache()
 
-				If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
-				dataLayerConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 
@@ -277,39 +277,39 @@ Public Class API
 
 		'@ProductID int - Input
 
-		Dim sqlParams As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 
 		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 
 			Dim _ProcResult As New ProcResult With {
 				.ProcName = "usp_DeleteProduct",
 				.RootName = "Product",
-				.Parameters = sqlParams,
+				.Parameters = parameters,
 				.ProcType = ProcType.DELETE
 				}
 
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dataLayerConn As New Connection
+			Dim conn As New Connection
 			Dim cmd As SqlCommand
 			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
-				If Not dataLayerConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dataLayerConn.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 				cmd = New SqlCommand With {
-					.Connection = dataLayerConn.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProduct),
 					.CommandText = _ProcResult.ProcName
 					}
 
-				cmd.Parameters.AddRange(sqlParams.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				cmd.ExecuteNonQuery()
 
@@ -326,8 +326,8 @@ Public Class API
 				' fails.
 				CacheExpiry.ExpireDeleteRelatedCache()
 
-				If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
-				dataLayerConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 
 			End Try
 

@@ -181,7 +181,7 @@ Namespace DAL.Silos.ProductCategory
 
 		Public Function Save(ProductCategoryID As Integer?, ProductCategoryName As String, ProductTypeID As Integer?) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
@@ -190,14 +190,14 @@ Namespace DAL.Silos.ProductCategory
 
 				' InputOutput lets the procedure hand back the category ID, which is read after
 				' execution.
-				params.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductCategoryID))
-				params.Add(CreateParameter("ProductCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductCategoryName))
-				params.Add(CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
+				parameters.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductCategoryID))
+				parameters.Add(CreateParameter("ProductCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductCategoryName))
+				parameters.Add(CreateParameter("ProductTypeID", SqlDbType.Int, ParameterDirection.Input, ProductTypeID))
 
 				Dim result As New ProcResult With {
 					.ProcName = "usp_SaveProductCategory",
 					.RootName = "ProductCategory",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Enums.ProcType.SAVE
 				}
 
@@ -220,7 +220,7 @@ Namespace DAL.Silos.ProductCategory
 						.CommandText = result.ProcName
 					}
 
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
 					' If the procedure returns no ID, the general handler below records the save
@@ -255,19 +255,19 @@ Namespace DAL.Silos.ProductCategory
 
 		Public Function Delete(ProductCategoryID As Integer?) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
 
-				params.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+				parameters.Add(CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
 
 				Dim result As New ProcResult With {
 					.ProcName = "usp_DeleteProductCategory",
 					.RootName = "ProductCategory",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Enums.ProcType.DELETE
 				}
 
@@ -290,7 +290,7 @@ Namespace DAL.Silos.ProductCategory
 						.CommandText = result.ProcName
 					}
 
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
 					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)

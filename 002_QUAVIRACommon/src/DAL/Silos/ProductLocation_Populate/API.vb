@@ -31,19 +31,19 @@ Namespace DAL.Silos.ProductLocation_Populate
             (Optional ProductID As Integer? = Nothing _
             ) As ProcResult
 
-            Dim sqlParameters As List(Of SqlParameter) = New List(Of SqlParameter)
+            Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
 
-                sqlParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter(
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter(
                 "ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 
                 Execute = New ProcResult With {
                     .ProcName = "usp_ProcessProductLocation_Populate",
                     .RootName = "ProductLocation_Populate",
-                    .Parameters = sqlParameters,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.PROCESS
                 }
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -66,7 +66,7 @@ Namespace DAL.Silos.ProductLocation_Populate
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductLocation_Populate)
                     cmd.CommandText = Execute.ProcName
-                    cmd.Parameters.AddRange(sqlParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before ExecuteNonQuery so that PRINT and low-severity RAISERROR
                     ' output from the procedure is collected.

@@ -162,20 +162,20 @@ Public Class API
 
     Public Function Save(ByVal ClientTypeID As Integer?, ByVal ProductID As Integer?, ByVal StockTypeID As Integer?, ByVal ItemPrice As Decimal?, ByVal ProductPriceID As Integer?) As ProcResult
 
-        Dim SQLParameters As New List(Of SqlParameter)()
+        Dim parameters As New List(Of SqlParameter)()
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
-            SQLParameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            SQLParameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("ClientTypeID", SqlDbType.Int, ParameterDirection.Input, ClientTypeID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
             ' Sent as SQL money, which keeps four decimal places.
-            SQLParameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+            parameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
             ' InputOutput so the procedure can hand back the ID of the saved row.
-            SQLParameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ProductPriceID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.InputOutput, ProductPriceID))
 
-            Dim result As New ProcResult() With {.ProcName = "usp_SaveProductPrice", .RootName = "ProductPrice", .Parameters = SQLParameters, .ProcType = Enums.ProcType.SAVE}
+            Dim result As New ProcResult() With {.ProcName = "usp_SaveProductPrice", .RootName = "ProductPrice", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
@@ -190,7 +190,7 @@ Public Class API
                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPrice),
                 .CommandText = result.ProcName
             }
-                cmd.Parameters.AddRange(SQLParameters.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
                 ' A missing output ID is thrown into the generic Catch, so ReturnValue is only set
                 ' when the procedure supplied an ID.
@@ -222,14 +222,14 @@ Public Class API
 
     Public Function Delete(ByVal ProductPriceID As Integer?) As ProcResult
 
-        Dim SQLParameters As New List(Of SqlParameter)()
+        Dim parameters As New List(Of SqlParameter)()
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
-            SQLParameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.Input, ProductPriceID))
+            parameters.Add(ParameterHelper.CreateParameter("ProductPriceID", SqlDbType.Int, ParameterDirection.Input, ProductPriceID))
 
-            Dim result As New ProcResult() With {.ProcName = "usp_DeleteProductPrice", .RootName = "ProductPrice", .Parameters = SQLParameters, .ProcType = Enums.ProcType.DELETE}
+            Dim result As New ProcResult() With {.ProcName = "usp_DeleteProductPrice", .RootName = "ProductPrice", .Parameters = parameters, .ProcType = Enums.ProcType.DELETE}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As SqlCommand
@@ -244,7 +244,7 @@ Public Class API
                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductPrice),
                 .CommandText = result.ProcName
             }
-                cmd.Parameters.AddRange(SQLParameters.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
                 result.Finalise(webUserName, StartTicks)
             Catch se As SqlException

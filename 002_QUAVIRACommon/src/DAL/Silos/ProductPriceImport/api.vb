@@ -36,22 +36,22 @@ Namespace DAL.Silos.ProductPriceImport
                               ItemPrice As Decimal?,
                               ProductPriceID As Integer?) As Framework.ProcResult
             Dim output As New Framework.ProcResult
-            Dim parColl As New System.Collections.Generic.List(Of SqlParameter)
+            Dim parameters As New System.Collections.Generic.List(Of SqlParameter)
             Dim webUserName As String = Nothing
             ' Set before anything else, so a failed save still counts as activity.
             Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("isValid", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, isValid))
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ErrorMessage", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ErrorMessage))
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RowNo", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, RowNo))
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", System.Data.SqlDbType.Money, System.Data.ParameterDirection.Input, ItemPrice))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("isValid", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, isValid))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ErrorMessage", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ErrorMessage))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("RowNo", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, RowNo))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", System.Data.SqlDbType.Money, System.Data.ParameterDirection.Input, ItemPrice))
                 ' InputOutput, so the stored procedure can send back the id of the record it
                 ' saved.
-                parColl.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductPriceID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductPriceID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductPriceID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductPriceID))
                 output = New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductPriceImport",
                                                                       .RootName = "ProductPriceImport",
-                                                          .Parameters = parColl,
+                                                          .Parameters = parameters,
                                                           .ProcType = Constants.Enums.ProcType.SAVE}
 
                 ' The null-conditional call does nothing when no handler is assigned. The outer
@@ -68,7 +68,7 @@ Namespace DAL.Silos.ProductPriceImport
 
                     cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductPriceImport), .CommandText = output.ProcName}
 
-                    cmd.Parameters.AddRange(parColl.ToArray())
+                    cmd.Parameters.AddRange(parameters.ToArray())
                     cmd.ExecuteNonQuery()
 
                     ' A NULL id is treated as a failed save. The thrown exception is caught below

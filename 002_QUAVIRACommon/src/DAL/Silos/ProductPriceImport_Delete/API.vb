@@ -47,12 +47,12 @@ Public Class API
 
     Public Function Execute() As ProcResult
 
-        Dim SQLParameters As New List(Of SqlParameter)()
+        Dim parameters As New List(Of SqlParameter)()
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
 
-            Dim result As New ProcResult() With {.ProcName = "usp_ProcessProductPriceImport_Delete", .RootName = "ProductPriceImport_Delete", .Parameters = SQLParameters, .ProcType = Enums.ProcType.PROCESS}
+            Dim result As New ProcResult() With {.ProcName = "usp_ProcessProductPriceImport_Delete", .RootName = "ProductPriceImport_Delete", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
             RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As New SqlCommand
@@ -71,7 +71,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductPriceImport_Delete)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(SQLParameters.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 ' The server's PRINT and low-severity messages arrive through the connection's
                 ' InfoMessage event rather than as results, so they are collected here.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

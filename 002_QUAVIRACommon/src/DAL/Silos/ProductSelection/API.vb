@@ -230,7 +230,7 @@ Namespace DAL.Silos.ProductSelection
 
 
             ' populate ProcResult params
-            Dim params As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             ' track last activity for the api
@@ -238,54 +238,54 @@ Namespace DAL.Silos.ProductSelection
 
             Try
 
-                params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-                params.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
+                parameters.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+                parameters.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
                 ' The value is read back as @ProductID after execution, so its direction must stay
                 ' InputOutput.
-                params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
-                params.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
-                params.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductName", SqlDbType.VarChar, ParameterDirection.Input, ProductName))
+                parameters.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
 
                 Dim procResultToReturn As New ProcResult With {
                 .ProcName = "usp_SaveProductSelection",
                 .RootName = "ProductSelection",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.SAVE
             }
 
                 ' show the hourglass
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim dbConnection As New Connection
-                Dim dbCommand As SqlCommand
+                Dim conn As New Connection
+                Dim cmd As SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
 
 
                 Try
                     ' open the database
-                    If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConnection.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    dbCommand = New SqlCommand With {
-                    .Connection = dbConnection.Conn,
+                    cmd = New SqlCommand With {
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelection),
                     .CommandText = procResultToReturn.ProcName
                 }
 
-                    dbCommand.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' save the data
-                    dbCommand.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     ' if an ID was passed or created assign it
-                    If dbCommand.Parameters("@ProductID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
                         ' Throwing here routes a missing ID through the same Finalise path as
                         ' database errors.
                         Throw New Exception("No value was returned for ProductID")
                     Else
-                        procResultToReturn.ReturnValue = dbCommand.Parameters("@ProductID").Value
+                        procResultToReturn.ReturnValue = cmd.Parameters("@ProductID").Value
                     End If
 
                     ' finalise the procResult
@@ -301,10 +301,10 @@ Namespace DAL.Silos.ProductSelection
                     CacheExpiry.ExpireSaveRelatedCache()
 
                     ' close the connection
-                    If dbConnection IsNot Nothing Then
-                        dbConnection.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConnection.Dispose()
+                    conn.Dispose()
                 End Try
 
                 ' return the procResult

@@ -181,24 +181,24 @@ Namespace DAL.Silos.ProductSubCategory
 
         Public Function Save(ProductCategoryID As Integer?, ProductSubCategoryID As Integer?, ProductSubCategoryName As String) As DAL.Framework.ProcResult
 
-            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim result As DAL.Framework.ProcResult
             Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductCategoryID))
                 ' The procedure writes the sub-category ID back through this parameter, and it is
                 ' read after ExecuteNonQuery.
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductSubCategoryID))
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductSubCategoryName))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.InputOutput, ProductSubCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryName", SqlDbType.VarChar, ParameterDirection.Input, ProductSubCategoryName))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductSubCategory", .RootName = "ProductSubCategory", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_SaveProductSubCategory", .RootName = "ProductSubCategory", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
-                Dim command As SqlClient.SqlCommand
+                Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
@@ -207,18 +207,18 @@ Namespace DAL.Silos.ProductSubCategory
                         Throw New Exception(conn.ConnectionError)
                     Else
 
-                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSubCategory), .CommandText = result.ProcName}
-                        command.Parameters.AddRange(params.ToArray)
+                        cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSubCategory), .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
 
-                        command.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
                         ' A missing output ID is treated as a failure. The exception goes to the
                         ' general Catch, so the result reports an error and is not thrown to the
                         ' caller.
-                        If command.Parameters("@ProductSubCategoryID").Value Is DBNull.Value Then
+                        If cmd.Parameters("@ProductSubCategoryID").Value Is DBNull.Value Then
                             Throw New Exception("No value was returned for ProductSubCategoryID")
                         Else
-                            result.ReturnValue = CType(command.Parameters("@ProductSubCategoryID").Value, Integer?)
+                            result.ReturnValue = CType(cmd.Parameters("@ProductSubCategoryID").Value, Integer?)
                         End If
 
                         result.Finalise(webUserName, startTicks)
@@ -255,20 +255,20 @@ Namespace DAL.Silos.ProductSubCategory
 
         Public Function Delete(ProductSubCategoryID As Integer?) As DAL.Framework.ProcResult
 
-            Dim params As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim result As DAL.Framework.ProcResult
             Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
-                params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductSubCategoryID", SqlDbType.Int, ParameterDirection.Input, ProductSubCategoryID))
 
-                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteProductSubCategory", .RootName = "ProductSubCategory", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.DELETE}
+                result = New DAL.Framework.ProcResult With {.ProcName = "usp_DeleteProductSubCategory", .RootName = "ProductSubCategory", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.DELETE}
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New DAL.Framework.Connection
-                Dim command As SqlClient.SqlCommand
+                Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
@@ -277,10 +277,10 @@ Namespace DAL.Silos.ProductSubCategory
                         Throw New Exception(conn.ConnectionError)
                     Else
 
-                        command = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductSubCategory), .CommandText = result.ProcName}
-                        command.Parameters.AddRange(params.ToArray)
+                        cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductSubCategory), .CommandText = result.ProcName}
+                        cmd.Parameters.AddRange(parameters.ToArray)
 
-                        command.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
                         result.Finalise(webUserName, startTicks)
 

@@ -196,7 +196,7 @@ Namespace DAL.Silos.ProductTag
 
 
             'Initialise SQL parameters
-            Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
             'Register input parameter values
             Dim webUserName As String = Nothing
@@ -205,13 +205,13 @@ Namespace DAL.Silos.ProductTag
             Try
                 ' The lookup further down uses "@ProductTagID", so the name CreateParameter
                 ' produces must match it exactly.
-                SQLParameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTagID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("ProductTagName", SqlDbType.VarChar, ParameterDirection.Input, ProductTagName))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.InputOutput, ProductTagID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTagName", SqlDbType.VarChar, ParameterDirection.Input, ProductTagName))
 
                 'Instantiate proc result object
                 Dim procResult As New ProcResult With {.ProcName = "usp_SaveProductTag",
                                                          .RootName = "ProductTag",
-                                                         .Parameters = SQLParameters,
+                                                         .Parameters = parameters,
                                                          .ProcType = Constants.Enums.ProcType.SAVE}
 
                 ' Show HourGlass if assigned (may be called from ISP service thru DAL Facade)
@@ -236,7 +236,7 @@ Namespace DAL.Silos.ProductTag
                                                .CommandText = procResult.ProcName}
 
                     ' Create sql parameters
-                    cmd.Parameters.AddRange(SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Execute procedure
                     cmd.ExecuteNonQuery()
@@ -286,19 +286,19 @@ Namespace DAL.Silos.ProductTag
 
 
             'Initialise SQL parameters
-            Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
 
             'Register input parameter values
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                SQLParameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductTagID", SqlDbType.Int, ParameterDirection.Input, ProductTagID))
 
                 'Instantiate proc result object
                 Dim procResult As New ProcResult With {.ProcName = "usp_DeleteProductTag",
                                                          .RootName = "ProductTag",
-                                                         .Parameters = SQLParameters,
+                                                         .Parameters = parameters,
                                                          .ProcType = Constants.Enums.ProcType.DELETE}
 
                 ' Show HourGlass if assigned (may be called from ISP service thru DAL Facade)
@@ -323,7 +323,7 @@ Namespace DAL.Silos.ProductTag
                                                .CommandText = procResult.ProcName}
 
                     ' Create sql parameters
-                    cmd.Parameters.AddRange(SQLParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Execute procedure
                     cmd.ExecuteNonQuery()

@@ -198,7 +198,7 @@ Public Class API
 		) As ProcResult
 
 		'Init the result object
-		Dim params As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 		Dim result As ProcResult
 		Dim webUserName As String = Nothing
 		Dim startTicks As Long
@@ -209,22 +209,22 @@ Public Class API
 		'Put a try block around everthing so we can be sure the hour glass will be taken off the screen
 		Try
 			'Parameters
-			params.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
-			params.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.InputOutput,ProductTagID))
-			params.Add(ParameterHelper.CreateParameter("SortOrder",Data.SqlDbType.Int,Data.ParameterDirection.Input,SortOrder))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.InputOutput,ProductTagID))
+			parameters.Add(ParameterHelper.CreateParameter("SortOrder",Data.SqlDbType.Int,Data.ParameterDirection.Input,SortOrder))
 
 			'The result obj holds all the info about the db proc
 			result = New ProcResult() With {
 				.ProcName = "usp_SaveProductTagItem",
 				.RootName = "ProductTagItem",
-				.Parameters = params,
+				.Parameters = parameters,
 				.ProcType = Enums.ProcType.SAVE
 			}
 
 			'Put an hourglass on the screen
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dc As New Connection, cmd As SqlCommand
+			Dim conn As New Connection, cmd As SqlCommand
 
 			'Time the proc
 			startTicks = DateTime.Now.Ticks
@@ -232,22 +232,22 @@ Public Class API
 			' The Finally below clears the related caches even when the command fails or the
 			' connection never opens.
 			Try
-				If Not dc.OpenConn(
+				If Not conn.OpenConn(
 						_appDbCredentials.Server,
 						_appDbCredentials.Database,
 						_appDbCredentials.UserName,
 						_appDbCredentials.Password
 					) Then
-					Throw New Exception(dc.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Add the parameters to the cmd object
 				cmd = New SqlCommand
-				cmd.Connection = dc.Conn
+				cmd.Connection = conn.Conn
 				cmd.CommandType = Data.CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductTagItem)
 				cmd.CommandText = result.ProcName
-				cmd.Parameters.AddRange(params.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				'Execute the command
 				cmd.ExecuteNonQuery()
@@ -269,8 +269,8 @@ Public Class API
 				'Expire any cached data which could have been affected by the Save
 				CacheExpiry.ExpireSaveRelatedCache()
 
-				If dc IsNot Nothing Then dc.CloseConn()
-				dc.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			'Return any new data added during the save
@@ -292,7 +292,7 @@ Public Class API
 		) As ProcResult
 
 		'Init the result object
-		Dim params As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 		Dim result As ProcResult
 		Dim webUserName As String = Nothing
 		Dim startTicks As Long
@@ -303,21 +303,21 @@ Public Class API
 		'Put a try block around everthing so we can be sure the hour glass will be taken off the screen
 		Try
 			'Parameters
-			params.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
-			params.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductTagID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("ProductTagID",Data.SqlDbType.Int,Data.ParameterDirection.Input,ProductTagID))
 
 			'The result obj holds all the info about the db proc
 			result = New ProcResult() With {
 				.ProcName = "usp_DeleteProductTagItem",
 				.RootName = "ProductTagItem",
-				.Parameters = params,
+				.Parameters = parameters,
 				.ProcType = Enums.ProcType.DELETE
 			}
 
 			'Put an hourglass on the screen
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dc As New Connection, cmd As SqlCommand
+			Dim conn As New Connection, cmd As SqlCommand
 
 			'Time the proc
 			startTicks = DateTime.Now.Ticks
@@ -325,22 +325,22 @@ Public Class API
 			' The Finally below clears the related caches whether or not the delete succeeded.
 			Try
 				'Open the connection
-				If Not dc.OpenConn(
+				If Not conn.OpenConn(
 						_appDbCredentials.Server,
 						_appDbCredentials.Database,
 						_appDbCredentials.UserName,
 						_appDbCredentials.Password
 					) Then
-					Throw New Exception(dc.ConnectionError)
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				'Add the parameters to the cmd object
 				cmd = New SqlCommand
-				cmd.Connection = dc.Conn
+				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
 				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductTagItem)
 				cmd.CommandText = result.ProcName
-				cmd.Parameters.AddRange(params.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				'Execute the command
 				cmd.ExecuteNonQuery()
@@ -354,8 +354,8 @@ Public Class API
 				'Expire any cached data which could have been affected by the Delete
 				CacheExpiry.ExpireDeleteRelatedCache()
 
-				If dc IsNot Nothing Then dc.CloseConn()
-				dc.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			'Return any new data added during the delete

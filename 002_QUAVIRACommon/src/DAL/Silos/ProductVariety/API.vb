@@ -125,36 +125,36 @@ Public Class API
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
     Public Function Save(Optional ByVal ProductID As Integer? = Nothing, Optional ByVal SortOrder As Integer? = Nothing, Optional ByVal VarietyID As Integer? = Nothing) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SortOrder", SqlDbType.Int, ParameterDirection.Input, SortOrder))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_SaveProductVariety",
                 .RootName = "ProductVariety",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductVariety),
                     .CommandText = objResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A DBNull output is treated as a failure.
                 If cmd.Parameters("@ProductID").Value Is System.DBNull.Value Then
@@ -170,8 +170,8 @@ Public Class API
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objResult
@@ -187,35 +187,35 @@ Public Class API
     ''' related caches are expired whether or not it succeeded.
     ''' </summary>
     Public Function Delete(Optional ByVal ProductID As Integer? = Nothing, Optional ByVal VarietyID As Integer? = Nothing) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VarietyID", SqlDbType.Int, ParameterDirection.Input, VarietyID))
 
             Dim objResult As New ProcResult With {
                 .ProcName = "usp_DeleteProductVariety",
                 .RootName = "ProductVariety",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand = Nothing
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductVariety),
                     .CommandText = objResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 objResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
@@ -225,8 +225,8 @@ Public Class API
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objResult

@@ -23,44 +23,44 @@ Public Class API
     ''' Finalise. On success, ReturnValue holds the ProductID the procedure sends back.
     ''' </summary>
     Public Function Save(AllowSplitCaseTransfer As System.Boolean,BarCodeCaseNo As System.String,BarCodeNo As System.String,DeliveryLeadTimeDays As System.Nullable(Of System.Int32),ProductID As System.Nullable(Of System.Int32),ProductURL As System.String,CanBeBottled As System.Boolean) As QUAVIRA.Common.DAL.Framework.ProcResult
-        Dim Params_ As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+        Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
         Dim webUserName As System.String = Nothing
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = System.DateTime.Now
         Try
 
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("AllowSplitCaseTransfer", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, AllowSplitCaseTransfer))
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BarCodeCaseNo", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, BarCodeCaseNo))
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BarCodeNo", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, BarCodeNo))
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLeadTimeDays", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, DeliveryLeadTimeDays))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("AllowSplitCaseTransfer", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, AllowSplitCaseTransfer))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BarCodeCaseNo", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, BarCodeCaseNo))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("BarCodeNo", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, BarCodeNo))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("DeliveryLeadTimeDays", System.Data.SqlDbType.Int, System.Data.ParameterDirection.Input, DeliveryLeadTimeDays))
             ' InputOutput, so the procedure can send the product's ID back through this same
             ' parameter.
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductURL", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ProductURL))
-            Params_.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CanBeBottled", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, CanBeBottled))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductURL", System.Data.SqlDbType.VarChar, System.Data.ParameterDirection.Input, ProductURL))
+            parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CanBeBottled", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, CanBeBottled))
 
-            Dim results_ As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProduct_Additional", .RootName = "Product_Additional", .Parameters = Params_, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+            Dim results_ As New QUAVIRA.Common.DAL.Framework.ProcResult With {.ProcName = "usp_SaveProduct_Additional", .RootName = "Product_Additional", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
             ' The outer Try/Finally hides the hourglass on every path once it is shown. The
             ' ?.Invoke calls do nothing when no handler is set.
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim __Connection As New QUAVIRA.Common.DAL.Framework.Connection
-            Dim dbComm_ As System.Data.SqlClient.SqlCommand
+            Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
+            Dim cmd As System.Data.SqlClient.SqlCommand
             ' Start time in ticks, handed to Finalise on every path so the call's duration can be
             ' recorded.
             Dim startTicks As Long = System.DateTime.Now.Ticks
             Try
                 ' A failed open becomes an ordinary exception. The general Catch below records it
                 ' in the result.
-                If Not (__Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
-                    Throw New System.Exception(__Connection.ConnectionError)
+                If Not (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)) Then
+                    Throw New System.Exception(conn.ConnectionError)
                 End If
-                dbComm_ = New System.Data.SqlClient.SqlCommand With {.Connection = __Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Additional), .CommandText = results_.ProcName}
-                dbComm_.Parameters.AddRange(Params_.ToArray)
-                dbComm_.ExecuteNonQuery()
+                cmd = New System.Data.SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Additional), .CommandText = results_.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
                 ' The name "@ProductID" must match the name the helper gave the parameter. A
                 ' DBNull here counts as a failed save.
-                If dbComm_.Parameters("@ProductID").Value Is DBNull.Value Then Throw New System.Exception("No value was returned for ProductID")
-                results_.ReturnValue = DirectCast(dbComm_.Parameters("@ProductID").Value, Integer?)
+                If cmd.Parameters("@ProductID").Value Is DBNull.Value Then Throw New System.Exception("No value was returned for ProductID")
+                results_.ReturnValue = DirectCast(cmd.Parameters("@ProductID").Value, Integer?)
                 results_.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch sqlE_ As System.Data.SqlClient.SqlException
                 results_.Finalise(webUserName, startTicks, Nothing, Nothing, sqlE_, False)
@@ -70,8 +70,8 @@ Public Class API
                 ' Runs on success and on failure, so related cache entries expire even when the
                 ' save did not complete.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If __Connection IsNot Nothing Then __Connection.CloseConn()
-                __Connection.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return results_
         Finally

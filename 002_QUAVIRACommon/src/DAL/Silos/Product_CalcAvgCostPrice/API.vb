@@ -36,30 +36,30 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
 
         ' Shown inside the outer Try, so the outer Finally always hides it again.
         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim dbConn As New DAL.Framework.Connection
-        Dim command As New SqlClient.SqlCommand
+        Dim conn As New DAL.Framework.Connection
+        Dim cmd As New SqlClient.SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
           _infoMessage = New StringBuilder
           'Open database connection
-          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
-            Then Throw New Exception(dbConn.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) _
+            Then Throw New Exception(conn.ConnectionError)
 
-          command.Connection = dbConn.Conn
-          command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProduct_CalcAvgCostPrice)
-          command.CommandText = result.ProcName
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProduct_CalcAvgCostPrice)
+          cmd.CommandText = result.ProcName
 
           'For update/insert, we don't need to load any recordset from the db
-          command.Parameters.AddRange(parameters.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           'Use info message approach to capture error message and return as exception
           ' Attached before ExecuteNonQuery so messages printed while the process runs are
           ' collected.
-          AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-          command.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           result.Finalise(webUserName, startTicks)
         Catch sqlEx As SqlClient.SqlException
@@ -70,14 +70,14 @@ Namespace DAL.Silos.Product_CalcAvgCostPrice
           ' Assigned in Finally, so messages printed before an error still reach the caller.
           result.Information = _infoMessage
           ' Connection is still Nothing if opening failed before it was assigned, hence the check.
-          If command.Connection IsNot Nothing Then RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           'For the benefit of the cache maintenance
           CacheExpiry.ExpireProcessRelatedCache()
 
-          If dbConn IsNot Nothing Then dbConn.CloseConn()
-          dbConn.Dispose()
-          command.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
+          cmd.Dispose()
         End Try
         Return result
       Finally

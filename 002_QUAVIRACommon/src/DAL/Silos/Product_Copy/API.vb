@@ -26,33 +26,33 @@ Namespace DAL.Silos.Product_Copy
 #Region "Process"
         Public Function Execute(Optional NewProductID As Integer? = Nothing, Optional ProductID As Integer? = Nothing) As ProcResult
             Const PROC_NAME = "usp_ProcessProduct_Copy"
-            Dim cmdParameters As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                cmdParameters.Add(ParameterHelper.CreateParameter("NewProductID", SqlDbType.Int, ParameterDirection.InputOutput, NewProductID))
-                cmdParameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                Dim procResult As New ProcResult With {.ProcName = PROC_NAME, .RootName = "Product_Copy", .Parameters = cmdParameters, .ProcType = Enums.ProcType.PROCESS}
+                parameters.Add(ParameterHelper.CreateParameter("NewProductID", SqlDbType.Int, ParameterDirection.InputOutput, NewProductID))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                Dim procResult As New ProcResult With {.ProcName = PROC_NAME, .RootName = "Product_Copy", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
                 RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim con As New QUAVIRA.Common.DAL.Framework.Connection
+                Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
                 Dim cmd As New SqlClient.SqlCommand
                 ' Taken before connecting, so the timing passed to Finalise includes the time
                 ' spent opening the connection.
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
                     _infoMessage = New System.Text.StringBuilder
-                    If Not con.OpenConn(_appDbCredentials.Server,
+                    If Not conn.OpenConn(_appDbCredentials.Server,
                                         _appDbCredentials.Database,
                                         _appDbCredentials.UserName,
                                         _appDbCredentials.Password) Then
                         ' Caught below and recorded on the result like any other failure.
-                        Throw New Exception(con.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    cmd.Connection = con.Conn
+                    cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProduct_Copy)
                     cmd.CommandText = procResult.ProcName
-                    cmd.Parameters.AddRange(cmdParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     ' Attached before the call so messages raised while the procedure runs are
                     ' collected; the Finally block detaches it again so the connection stops
                     ' calling into this instance.
@@ -78,8 +78,8 @@ Namespace DAL.Silos.Product_Copy
                     ' Placed in Finally, so the dependent caches are cleared whether the copy
                     ' succeeded, failed or never reached the server.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    If con IsNot Nothing Then con.CloseConn()
-                    con.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
                 Return procResult
             Finally

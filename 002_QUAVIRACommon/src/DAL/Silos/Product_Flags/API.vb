@@ -38,7 +38,7 @@ Namespace DAL.Silos.Product_Flags
          Dim procR As ProcResult
 
          'Make the parameter list
-         Dim paramList As New List(Of System.Data.SqlClient.SqlParameter)
+         Dim parameters As New List(Of System.Data.SqlClient.SqlParameter)
          Dim webUserName As String = Nothing
 
          ' Stamped before any work, so a failed save still counts as activity.
@@ -47,25 +47,25 @@ Namespace DAL.Silos.Product_Flags
          Try
 
             'Add the search parameters
-            paramList.Add(ParameterHelper.CreateParameter("IsAgency", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsAgency))
-            paramList.Add(ParameterHelper.CreateParameter("IsBiodynamic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsBiodynamic))
-            paramList.Add(ParameterHelper.CreateParameter("IsFineWine", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsFineWine))
-            paramList.Add(ParameterHelper.CreateParameter("IsOrganic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsOrganic))
-            paramList.Add(ParameterHelper.CreateParameter("IsSparkling", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsSparkling))
-            paramList.Add(ParameterHelper.CreateParameter("IsVegan", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegan))
-            paramList.Add(ParameterHelper.CreateParameter("IsVegetarian", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegetarian))
-            paramList.Add(ParameterHelper.CreateParameter("IsVindies", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVindies))
+            parameters.Add(ParameterHelper.CreateParameter("IsAgency", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsAgency))
+            parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsBiodynamic))
+            parameters.Add(ParameterHelper.CreateParameter("IsFineWine", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsFineWine))
+            parameters.Add(ParameterHelper.CreateParameter("IsOrganic", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsOrganic))
+            parameters.Add(ParameterHelper.CreateParameter("IsSparkling", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsSparkling))
+            parameters.Add(ParameterHelper.CreateParameter("IsVegan", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegan))
+            parameters.Add(ParameterHelper.CreateParameter("IsVegetarian", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVegetarian))
+            parameters.Add(ParameterHelper.CreateParameter("IsVindies", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsVindies))
             ' InputOutput so the proc can send the product id back; it is read from this parameter
             ' after the call.
-            paramList.Add(ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
-            paramList.Add(ParameterHelper.CreateParameter("IsPending", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsPending))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", System.Data.SqlDbType.Int, System.Data.ParameterDirection.InputOutput, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("IsPending", System.Data.SqlDbType.Bit, System.Data.ParameterDirection.Input, IsPending))
 
-            procR = New ProcResult() With {.ProcName = "usp_SaveProduct_Flags", .RootName = "Product_Flags", .Parameters = paramList, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
+            procR = New ProcResult() With {.ProcName = "usp_SaveProduct_Flags", .RootName = "Product_Flags", .Parameters = parameters, .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE}
 
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim Connection As New QUAVIRA.Common.DAL.Framework.Connection
-            Dim SQLComm As System.Data.SqlClient.SqlCommand
+            Dim cmd As System.Data.SqlClient.SqlCommand
 
             'time it
             Dim startTicks As Long = DateTime.Now.Ticks
@@ -80,18 +80,18 @@ Namespace DAL.Silos.Product_Flags
                End If
 
                'Create a command object to run the stored proc
-               SQLComm = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = procR.ProcName}
-               SQLComm.Parameters.AddRange(paramList.ToArray)
+               cmd = New System.Data.SqlClient.SqlCommand() With {.Connection = Connection.Conn, .CommandType = System.Data.CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_Flags), .CommandText = procR.ProcName}
+               cmd.Parameters.AddRange(parameters.ToArray)
 
                'Run the proc
-               SQLComm.ExecuteNonQuery()
+               cmd.ExecuteNonQuery()
 
                ' A missing id is treated as a failure, so a result without an id never reaches
                ' Finalise as a success.
-               If SQLComm.Parameters("@ProductID").Value Is DBNull.Value Then
+               If cmd.Parameters("@ProductID").Value Is DBNull.Value Then
                   Throw New Exception("No value was returned for ProductID")
                Else
-                  procR.ReturnValue = CType(SQLComm.Parameters("@ProductID").Value, Integer?)
+                  procR.ReturnValue = CType(cmd.Parameters("@ProductID").Value, Integer?)
                End If
 
                procR.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)

@@ -49,52 +49,52 @@ Public Class API
             ByVal IsWebIfStock As Boolean
         ) As ProcResult
 
-        Dim params = New List(Of SqlParameter)
+        Dim parameters = New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
-            params.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
+            parameters.Add(ParameterHelper.CreateParameter("LongTastingNote", SqlDbType.VarChar, ParameterDirection.Input, LongTastingNote))
             ' InputOutput so the procedure can write back the ID of the saved product, which is
             ' read after execution.
-            params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
-            params.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
-            params.Add(ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, IsAgency))
-            params.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, IsBiodynamic))
-            params.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, IsFineWine))
-            params.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, IsOrganic))
-            params.Add(ParameterHelper.CreateParameter("IsPending", SqlDbType.Bit, ParameterDirection.Input, IsPending))
-            params.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, IsSparkling))
-            params.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, IsVegan))
-            params.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, IsVegetarian))
-            params.Add(ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, IsVindies))
-            params.Add(ParameterHelper.CreateParameter("IsWebAlways", SqlDbType.Bit, ParameterDirection.Input, IsWebAlways))
-            params.Add(ParameterHelper.CreateParameter("IsWebIfStock", SqlDbType.Bit, ParameterDirection.Input, IsWebIfStock))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.InputOutput, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("ShortTastingNote", SqlDbType.VarChar, ParameterDirection.Input, ShortTastingNote))
+            parameters.Add(ParameterHelper.CreateParameter("IsAgency", SqlDbType.Bit, ParameterDirection.Input, IsAgency))
+            parameters.Add(ParameterHelper.CreateParameter("IsBiodynamic", SqlDbType.Bit, ParameterDirection.Input, IsBiodynamic))
+            parameters.Add(ParameterHelper.CreateParameter("IsFineWine", SqlDbType.Bit, ParameterDirection.Input, IsFineWine))
+            parameters.Add(ParameterHelper.CreateParameter("IsOrganic", SqlDbType.Bit, ParameterDirection.Input, IsOrganic))
+            parameters.Add(ParameterHelper.CreateParameter("IsPending", SqlDbType.Bit, ParameterDirection.Input, IsPending))
+            parameters.Add(ParameterHelper.CreateParameter("IsSparkling", SqlDbType.Bit, ParameterDirection.Input, IsSparkling))
+            parameters.Add(ParameterHelper.CreateParameter("IsVegan", SqlDbType.Bit, ParameterDirection.Input, IsVegan))
+            parameters.Add(ParameterHelper.CreateParameter("IsVegetarian", SqlDbType.Bit, ParameterDirection.Input, IsVegetarian))
+            parameters.Add(ParameterHelper.CreateParameter("IsVindies", SqlDbType.Bit, ParameterDirection.Input, IsVindies))
+            parameters.Add(ParameterHelper.CreateParameter("IsWebAlways", SqlDbType.Bit, ParameterDirection.Input, IsWebAlways))
+            parameters.Add(ParameterHelper.CreateParameter("IsWebIfStock", SqlDbType.Bit, ParameterDirection.Input, IsWebIfStock))
             ' Built before connecting, so a failed save still returns a result carrying the
             ' procedure name and parameters.
             Dim ret = New ProcResult With {
                 .ProcName = "usp_SaveProduct_TastingNotes",
                 .RootName = "Product_TastingNotes",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = ProcType.SAVE
             }
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim cn = New Connection
+            Dim conn = New Connection
             Dim cmd As SqlCommand
             Dim startTicks As Long = DateTime.Now.Ticks
             Try
                 ' A failed open is rethrown so the general handler below records the connection
                 ' error.
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 cmd = New SqlCommand With {
-                    .Connection = cn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct_TastingNotes),
                     .CommandText = ret.ProcName
                 }
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 cmd.ExecuteNonQuery()
 
                 ' A save that returns no ProductID is treated as a failure.
@@ -112,8 +112,8 @@ Public Class API
                 ' Runs in Finally, so related caches are expired whether or not the save
                 ' succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             ' Always returned, so callers check its outcome rather than catching exceptions from
             ' the command.

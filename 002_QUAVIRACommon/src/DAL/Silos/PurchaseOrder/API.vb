@@ -214,14 +214,14 @@ Public Class API
         }
 
       RENNONOR.ShowDALHourGlass?.Invoke()
-      Dim cn As New DAL.Framework.Connection
+      Dim conn As New DAL.Framework.Connection
       Dim cmd As Data.SqlClient.SqlCommand
       Dim startTicks As Int64 = DateTime.Now.Ticks
       Try
-        If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
         cmd = New Data.SqlClient.SqlCommand With {
-            .Connection = cn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrder),
             .CommandText = pr.ProcName
@@ -246,8 +246,8 @@ Public Class API
       Finally
         ' In Finally, so related caches are expired whether the save succeeded or failed.
         CacheExpiry.ExpireSaveRelatedCache()
-        cn?.CloseConn()
-        cn.Dispose()
+        conn?.CloseConn()
+        conn.Dispose()
 
       End Try
 

@@ -197,16 +197,16 @@ Public Class API
 			}
 
 			ShowDALHourGlass?.Invoke
-			Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
+			Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
 			Dim startTicks As Long = Now.Ticks
 			Dim cmd As SqlCommand
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				cmd = New SqlCommand() With {
-					.Connection = dbConnection.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrderCreditLine),
 					.CommandText = pr.ProcName
@@ -228,8 +228,8 @@ Public Class API
 				' Runs whether the save succeeded or failed, so related caches are cleared even
 				' after an error.
 				CacheExpiry.ExpireSaveRelatedCache()
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return pr
@@ -258,16 +258,16 @@ Public Class API
 			}
 
 			ShowDALHourGlass?.Invoke
-			Dim dbConnection As New QUAVIRA.Common.DAL.Framework.Connection
+			Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
 			Dim startTicks As Long = Now.Ticks
 			Dim cmd As SqlCommand
 			Try
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
 
 				cmd = New SqlCommand() With {
-					.Connection = dbConnection.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePurchaseOrderCreditLine),
 					.CommandText = pr.ProcName
@@ -285,8 +285,8 @@ Public Class API
 				' Runs whether the delete succeeded or failed, so related caches are cleared even
 				' after an error.
 				CacheExpiry.ExpireDeleteRelatedCache()
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return pr

@@ -25,7 +25,7 @@ Partial Public Class API
         Dim proc As New Framework.ProcResult
         ' Errors while opening, executing or reading the ID come back in the ProcResult through
         ' Finalise. An exception while building parameters escapes to the caller.
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         ' A save counts as activity even if it fails.
@@ -34,24 +34,24 @@ Partial Public Class API
         Try
 
             ' create parameters
-            params.Add(Helpers.ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
-            params.Add(Helpers.ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("DeliveryRotationNo", SqlDbType.VarChar, ParameterDirection.Input, DeliveryRotationNo))
-            params.Add(Helpers.ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
-            params.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            params.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("DeliveryRotationNo", SqlDbType.VarChar, ParameterDirection.Input, DeliveryRotationNo))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
             ' InputOutput: pass Nothing for a new line. The procedure writes the line ID back, and
             ' it is read after execution.
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderLineID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
-            params.Add(Helpers.ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderLineID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("StockTypeID", SqlDbType.Int, ParameterDirection.Input, StockTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
             ' set procedure attributes
             proc.ProcName = "usp_SavePurchaseOrderLine"
             proc.ProcType = Constants.Enums.ProcType.SAVE
-            proc.Parameters = params
+            proc.Parameters = parameters
             proc.RootName = "PurchaseOrderLine"
 
             ' show hour glass
@@ -59,7 +59,7 @@ Partial Public Class API
 
             ' define infrastructure
             Dim conn As New Framework.Connection
-            Dim sqlCmd As SqlClient.SqlCommand
+            Dim cmd As SqlClient.SqlCommand
             ' Taken before the connection opens, so the logged time includes connect time.
             Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -69,19 +69,19 @@ Partial Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' create stored procedure command
-                sqlCmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(318), .CommandText = proc.ProcName}
+                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(318), .CommandText = proc.ProcName}
 
                 ' add parameters
-                sqlCmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' execute procedure
-                sqlCmd.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 ' get ident
-                If sqlCmd.Parameters("@PurchaseOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderLineID")
+                If cmd.Parameters("@PurchaseOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for PurchaseOrderLineID")
                 ' ReturnValue holds the saved line's ID. A DBNull here is reported as a failure
                 ' even though the procedure has already run.
-                proc.ReturnValue = sqlCmd.Parameters("@PurchaseOrderLineID").Value
+                proc.ReturnValue = cmd.Parameters("@PurchaseOrderLineID").Value
 
                 ' finalise dal
                 proc.Finalise(webUserName, startTicks)
@@ -123,7 +123,7 @@ Partial Public Class API
         ' define procedure
         Dim proc As New Framework.ProcResult
         ' Same flow as Save, but with no output parameter and no ReturnValue.
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -131,12 +131,12 @@ Partial Public Class API
         Try
 
             ' create parameters
-            params.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderLineID))
 
             ' set procedure attributes
             proc.ProcName = "usp_DeletePurchaseOrderLine"
             proc.ProcType = Constants.Enums.ProcType.DELETE
-            proc.Parameters = params
+            proc.Parameters = parameters
             proc.RootName = "PurchaseOrderLine"
 
             ' show hour glass
@@ -144,7 +144,7 @@ Partial Public Class API
 
             ' define infrastructure
             Dim conn As New Framework.Connection
-            Dim sqlCmd As SqlClient.SqlCommand
+            Dim cmd As SqlClient.SqlCommand
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
@@ -153,13 +153,13 @@ Partial Public Class API
                 If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
                 ' create stored procedure command
-                sqlCmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(30), .CommandText = proc.ProcName}
+                cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(30), .CommandText = proc.ProcName}
 
                 ' add parameters
-                sqlCmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' execute procedure
-                sqlCmd.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 ' finalise dal
                 proc.Finalise(webUserName, startTicks)

@@ -36,26 +36,26 @@ Public Class API
                           Optional SalesOrderID As Integer? = Nothing) As ProcResult
 
     'prepare parameters
-    Dim cmdParms As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+    Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
     Dim webUserName As String = Nothing : RENNONOR.LastActivityDateTime = System.DateTime.Now
 
     'show the hourglass
     Try
 
       'add parameters to list
-      cmdParms.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-      cmdParms.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+      parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
       Dim result As New ProcResult With {.ProcName = "usp_ProcessPurchaseOrderLine_CalcTotals",
                                          .RootName = "PurchaseOrderLine_CalcTotals",
-                                         .Parameters = cmdParms,
+                                         .Parameters = parameters,
                                          .ProcType = Constants.Enums.ProcType.PROCESS}
 
       'show the hourglass
       RENNONOR.ShowDALHourGlass?.Invoke
 
-      Dim _let As New Framework.Connection
-      Dim sqlCmd As New SqlClient.SqlCommand
+      Dim conn As New Framework.Connection
+      Dim cmd As New SqlClient.SqlCommand
 
       Dim startTicks As Long = System.DateTime.Now.Ticks
       ' If the connection fails to open, no handler is attached and the command never runs, but
@@ -66,22 +66,22 @@ Public Class API
         _infoMessage = New System.Text.StringBuilder
 
         'open the connection
-        If Not _let.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(_let.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New System.Exception(conn.ConnectionError)
 
         'create the sql command
-        sqlCmd.Connection = _let.Conn
-        sqlCmd.CommandType = CommandType.StoredProcedure
-        sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrderLine_CalcTotals)
-        sqlCmd.CommandText = result.ProcName
+        cmd.Connection = conn.Conn
+        cmd.CommandType = CommandType.StoredProcedure
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrderLine_CalcTotals)
+        cmd.CommandText = result.ProcName
 
         'add parameters and execute stored proc
-        sqlCmd.Parameters.AddRange(cmdParms.ToArray)
+        cmd.Parameters.AddRange(parameters.ToArray)
 
         'add event to capture print statement information messages
-        AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
         'execute the proc
-        sqlCmd.ExecuteNonQuery()
+        cmd.ExecuteNonQuery()
 
         'finalise the result
         result.Finalise(webUserName, startTicks)
@@ -98,14 +98,14 @@ Public Class API
         result.Information = _infoMessage
 
         'remove event
-        If sqlCmd.Connection IsNot Nothing Then RemoveHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
         'expire the cache
         CacheExpiry.ExpireProcessRelatedCache
 
         'close any open connection
-        If _let IsNot Nothing Then _let.CloseConn()
-        _let.Dispose()
+        If conn IsNot Nothing Then conn.CloseConn()
+        conn.Dispose()
 
       End Try
 

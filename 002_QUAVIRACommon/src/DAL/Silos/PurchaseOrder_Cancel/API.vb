@@ -29,14 +29,14 @@ Public Class API
     ''' </summary>
     Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As Framework.ProcResult
         
-        Dim _fiParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         
         Try
         
-            _fiParameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
             Dim _procResult As New Framework.ProcResult
 
@@ -44,13 +44,13 @@ Public Class API
 
                 .ProcName = "usp_ProcessPurchaseOrder_Cancel"
                 .RootName = "PurchaseOrder_Cancel"
-                .Parameters = _fiParameters
+                .Parameters = parameters
                 .ProcType = Constants.Enums.ProcType.PROCESS
 
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             
-                Dim ConnObj As New DAL.Framework.Connection
-                Dim cmdObj As New SqlClient.SqlCommand
+                Dim conn As New DAL.Framework.Connection
+                Dim cmd As New SqlClient.SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
 
                 ' Assigned before the handler is attached, so messages raised during
@@ -59,21 +59,21 @@ Public Class API
 
                 Try
                 
-                    If Not ConnObj.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         ' Thrown only so the general Catch below reports a failed open through
                         ' Finalise.
-                        Throw New Exception(ConnObj.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     Else
                         
-                        cmdObj.Connection = ConnObj.Conn
-                        cmdObj.CommandType = CommandType.StoredProcedure
-                        cmdObj.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Cancel)
-                        cmdObj.CommandText = .ProcName
-                        cmdObj.Parameters.AddRange(_fiParameters.ToArray)
+                        cmd.Connection = conn.Conn
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Cancel)
+                        cmd.CommandText = .ProcName
+                        cmd.Parameters.AddRange(parameters.ToArray)
                 
-                        AddHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     
-                        cmdObj.ExecuteNonQuery()
+                        cmd.ExecuteNonQuery()
 
                         .Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
@@ -94,15 +94,15 @@ Public Class API
                 
                     ' Detached so later use of the connection no longer appends to this instance's
                     ' builder.
-                    If cmdObj?.Connection IsNot Nothing Then
-                        RemoveHandler cmdObj.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd?.Connection IsNot Nothing Then
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
                 
                     ' Runs even after a failed or partial cancel, so screens reload from the
                     ' database whatever the outcome.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    ConnObj?.CloseConn()
-                    ConnObj.Dispose()
+                    conn?.CloseConn()
+                    conn.Dispose()
 
                 End Try
             

@@ -41,7 +41,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
     ''' </summary>
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
 
-      Dim params As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
       Dim webUserName As String = Nothing
 
       RENNONOR.LastActivityDateTime = Now
@@ -49,14 +49,14 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
 
 #Region "Create parameters"
 
-        params.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+        parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
 #End Region
 
         Dim ProcResult As New ProcResult() With {
             .ProcName = "usp_ProcessPurchaseOrder_Confirm",
             .RootName = "PurchaseOrder_Confirm",
-            .Parameters = params,
+            .Parameters = parameters,
             .ProcType = Constants.Enums.ProcType.PROCESS
          }
 
@@ -79,7 +79,7 @@ Namespace DAL.Silos.PurchaseOrder_Confirm
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Confirm)
           cmd.CommandText = ProcResult.ProcName
-          cmd.Parameters.AddRange(params.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cmd.ExecuteNonQuery()

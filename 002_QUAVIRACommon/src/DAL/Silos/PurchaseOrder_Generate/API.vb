@@ -55,48 +55,48 @@ Public Class API
 		Optional ByVal SupplierQuoteID As Integer? = Nothing _
 	) As ProcResult
 
-		Dim pList As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
-			pList.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
-			pList.Add(ParameterHelper.CreateParameter("PurchaseByUID", SqlDbType.Int, ParameterDirection.Input, PurchaseByUID))
+			parameters.Add(ParameterHelper.CreateParameter("DeliveryLocationID", SqlDbType.Int, ParameterDirection.Input, DeliveryLocationID))
+			parameters.Add(ParameterHelper.CreateParameter("PurchaseByUID", SqlDbType.Int, ParameterDirection.Input, PurchaseByUID))
 			' InputOutput so the procedure can write the new order's ID back; it is read after
 			' ExecuteNonQuery.
-			pList.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
-			pList.Add(ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
-			pList.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
+			parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, PurchaseOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("ScheduledDeliveryDate", SqlDbType.Date, ParameterDirection.Input, ScheduledDeliveryDate))
+			parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
 			Dim procResult = New ProcResult() With { _
 				.ProcName = "usp_ProcessPurchaseOrder_Generate", _
 				.RootName = "PurchaseOrder_Generate", _
-				.Parameters = pList, _
+				.Parameters = parameters, _
 				.ProcType = Enums.ProcType.PROCESS _
 			}
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim scope As New Connection()
-			Dim cmdQuery As New SqlCommand()
+			Dim conn As New Connection()
+			Dim cmd As New SqlCommand()
 			Dim startTicks = DateTime.Now.Ticks
 			Try
 				' The buffer is an instance field, so each call replaces the one from the
 				' previous call.
 				_infoMessage = New System.Text.StringBuilder
-				If Not scope.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(scope.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				Else
-					cmdQuery.Connection = scope.Conn
-					cmdQuery.CommandType = CommandType.StoredProcedure
-					cmdQuery.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Generate)
-					cmdQuery.CommandText = procResult.ProcName
-					cmdQuery.Parameters.AddRange(pList.ToArray)
+					cmd.Connection = conn.Conn
+					cmd.CommandType = CommandType.StoredProcedure
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Generate)
+					cmd.CommandText = procResult.ProcName
+					cmd.Parameters.AddRange(parameters.ToArray)
 					' Attached before execution so PRINT messages raised during the procedure are
 					' collected.
-					AddHandler cmdQuery.Connection.InfoMessage, AddressOf Proc_InfoMessage
-					cmdQuery.ExecuteNonQuery()
-					If cmdQuery.Parameters("@PurchaseOrderID").Value Is System.DBNull.Value Then
+					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+					cmd.ExecuteNonQuery()
+					If cmd.Parameters("@PurchaseOrderID").Value Is System.DBNull.Value Then
 						procResult.ReturnValue = Nothing
 					Else
-						procResult.ReturnValue = CType(cmdQuery.Parameters("@PurchaseOrderID").Value, Integer?)
+						procResult.ReturnValue = CType(cmd.Parameters("@PurchaseOrderID").Value, Integer?)
 					End If
 					procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				End If
@@ -107,14 +107,14 @@ Public Class API
 			Finally
 				' Set in Finally so messages printed before a failure still reach the caller.
 				procResult.Information = _infoMessage
-				If cmdQuery.Connection IsNot Nothing Then
-					RemoveHandler cmdQuery.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				If cmd.Connection IsNot Nothing Then
+					RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				End If
 				' Runs on every outcome, including failure, because the procedure may have changed
 				' data held in other caches.
 				CacheExpiry.ExpireProcessRelatedCache()
-				If scope IsNot Nothing Then scope.CloseConn()
-				scope.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 			Return procResult
 		Finally

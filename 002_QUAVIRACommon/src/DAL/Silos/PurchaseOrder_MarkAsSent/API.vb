@@ -24,15 +24,15 @@ Public Class API
     ''' check the result rather than catch.
     ''' </summary>
     Public Function Execute(Optional PurchaseOrderID As Integer? = Nothing) As ProcResult
-        Dim paramList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         LastActivityDateTime = Date.Now
         Try
             ' initialise the parameters
-            paramList.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
-            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_MarkAsSent", .RootName = "PurchaseOrder_MarkAsSent", .Parameters = paramList, .ProcType = Constants.Enums.ProcType.PROCESS}
+            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_MarkAsSent", .RootName = "PurchaseOrder_MarkAsSent", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
             ShowDALHourGlass?.Invoke()
 
             ' open a connection ... don't use a transaction as SPs will create their own
@@ -50,7 +50,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_MarkAsSent)
                 cmd.CommandText = res.ProcName
-                cmd.Parameters.AddRange(paramList.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' Collects the informational messages the procedure raises. They are returned in
                 ' res.Information.

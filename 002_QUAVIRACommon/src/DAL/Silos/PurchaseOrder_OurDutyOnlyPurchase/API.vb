@@ -24,17 +24,17 @@ Public Class API
     ''' differ from the one returned.
     ''' </summary>
     Public Function Execute(Optional NewPurchaseOrderID As Integer? = Nothing, Optional PurchaseOrderID As Integer? = Nothing, Optional SupplierID As Integer? = Nothing) As ProcResult
-        Dim paramList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         LastActivityDateTime = Date.Now
         Try
             ' initialise the parameters
-            paramList.Add(ParameterHelper.CreateParameter("NewPurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, NewPurchaseOrderID))
-            paramList.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
-            paramList.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+            parameters.Add(ParameterHelper.CreateParameter("NewPurchaseOrderID", SqlDbType.Int, ParameterDirection.InputOutput, NewPurchaseOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
-            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_OurDutyOnlyPurchase", .RootName = "PurchaseOrder_OurDutyOnlyPurchase", .Parameters = paramList, .ProcType = Constants.Enums.ProcType.PROCESS}
+            Dim res = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_OurDutyOnlyPurchase", .RootName = "PurchaseOrder_OurDutyOnlyPurchase", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
             ShowDALHourGlass?.Invoke()
 
             ' open a connection ... don't use a transaction as SPs will create their own
@@ -50,7 +50,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_OurDutyOnlyPurchase)
                 cmd.CommandText = res.ProcName
-                cmd.Parameters.AddRange(paramList.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

@@ -31,7 +31,7 @@ Public Class API
 
         Dim returnValue As Framework.ProcResult
 
-        Dim parameterList As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
 
         ' This is stamped before connecting, so a failed attempt still counts as activity.
@@ -39,19 +39,19 @@ Public Class API
 
         Try
 
-            '### Add the incoming Params to our parameterList collection
-            parameterList.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+            '### Add the incoming Params to our parameters collection
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
             '### Instantiate the ProcResult class to hold & track results of calling the DB (after the call is made)
-            returnValue = New Framework.ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_ReOpen", .RootName = "PurchaseOrder_ReOpen", .Parameters = parameterList, .ProcType = ProcType.PROCESS}
+            returnValue = New Framework.ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_ReOpen", .RootName = "PurchaseOrder_ReOpen", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
             ' It is shown inside the outer Try so the outer Finally always hides it, whatever
             ' fails below.
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             '### Instantiate the Connection class to connect to the DB
-            Dim myConnection As New Framework.Connection
-            Dim myCmd As New SqlCommand
+            Dim conn As New Framework.Connection
+            Dim cmd As New SqlCommand
 
             Dim startTicks As Int64 = Date.Now.Ticks
             _infoMessage = New Text.StringBuilder
@@ -60,23 +60,23 @@ Public Class API
 
                 ' OpenConn reports failure by returning False rather than by throwing. Throwing
                 ' here sends its error text into the ProcResult through the general Catch.
-                If myConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                    Throw New Exception(myConnection.ConnectionError)
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                myCmd.Connection = myConnection.Conn
-                myCmd.CommandType = CommandType.StoredProcedure
-                myCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_ReOpen)
-                myCmd.CommandText = returnValue.ProcName
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_ReOpen)
+                cmd.CommandText = returnValue.ProcName
 
-                myCmd.Parameters.AddRange(parameterList.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' The handler is attached before ExecuteNonQuery, so low-severity server messages
                 ' such as PRINT output raised during the procedure are collected.
-                AddHandler myCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 '### Now perform the Execution of the Proc
-                myCmd.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 '### If no failure in the query executing, we get to this point. 
                 '### Notify the user that the query completed and that we have some results to work with
@@ -99,14 +99,14 @@ Public Class API
                 returnValue.Information = _infoMessage
                 ' Detach so this instance's handler is not called by the connection after the call
                 ' ends.
-                If myCmd.Connection IsNot Nothing Then RemoveHandler myCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 '### Now that we may have added a new CacheItem, Lets remove any out of date ListCache and/or ItemCache that we have stored
                 CacheExpiry.ExpireProcessRelatedCache()
 
                 '### Clean up the Connection (which will trap/swallow any Conn closing errors when its Disposed of)
-                If myConnection IsNot Nothing Then myConnection.CloseConn()
-                myConnection.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
 
             End Try
 

@@ -35,7 +35,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
         ''' </summary>
         Public Function Execute(Optional ByVal PurchaseOrderID As Integer? = Nothing) As ProcResult
 
-            Dim paramList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
             Dim results As ProcResult
 
@@ -43,10 +43,10 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
             Try
 
                 ' Add any parameters produced by the Stored Proc Tool
-                paramList.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
+                parameters.Add(CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 
                 ' Create the return object and add the parameters
-                results = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_SetAsPending", .RootName = "PurchaseOrder_SetAsPending", .Parameters = paramList, .ProcType = ProcType.PROCESS}
+                results = New ProcResult With {.ProcName = "usp_ProcessPurchaseOrder_SetAsPending", .RootName = "PurchaseOrder_SetAsPending", .Parameters = parameters, .ProcType = ProcType.PROCESS}
 
                 ' Code to handle a lengthy process
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -54,7 +54,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                 ' Create the database connection
                 Dim conn As New Framework.Connection
                 ' Created before the Try so that the Finally block can inspect its Connection.
-                Dim sqlCmd As New SqlCommand
+                Dim cmd As New SqlCommand
                 Dim startTicks As Long = Date.Now.Ticks
                 Try
 
@@ -65,7 +65,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                         Throw New Exception(conn.ConnectionError)
                     End If
 
-                    With sqlCmd
+                    With cmd
 
                         ' Set up the command object used to run the stored procedure
                         .Connection = conn.Conn
@@ -76,7 +76,7 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                         .CommandText = results.ProcName
 
                         ' Add the parameters produced by the Stored Proc Tool
-                        .Parameters.AddRange(paramList.ToArray)
+                        .Parameters.AddRange(parameters.ToArray)
 
                         ' Execute the stored proc
                         ' Attached before ExecuteNonQuery so that PRINT and low-severity messages
@@ -101,8 +101,8 @@ Namespace DAL.Silos.PurchaseOrder_SetAsPending
                     ' Connection is still Nothing if opening failed before it was assigned.
                     ' Detaching stops later messages on that connection from reaching this
                     ' instance.
-                    If sqlCmd.Connection IsNot Nothing Then
-                        RemoveHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Runs after both success and failure, so related cached data is expired even

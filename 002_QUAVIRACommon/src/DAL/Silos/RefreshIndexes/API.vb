@@ -61,16 +61,16 @@ Public Class API
             REM Show hour glass
             RENNONOR.ShowDALHourGlass?.Invoke()
             REM Instantiate base DB Objects
-            Dim c As New Connection
+            Dim conn As New Connection
             Dim cmd As New SqlCommand
             REM Set the current time for cache item, query start time, process result and query duration for handling response
             Dim startTicks As Long = Date.Now.Ticks
             Try
                 _infoMessage = New StringBuilder
                 REM Open the Connection (using passed credentials and connection string)
-                If Not c.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(c.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                 REM Initialise the command using the connection and set the procedure 
-                cmd.Connection = c.Conn
+                cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshIndexes)
                 cmd.CommandText = result.ProcName
@@ -93,8 +93,8 @@ Public Class API
                 If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Runs whether or not the procedure succeeded.
                 Cacheexpiry.ExpireProcessRelatedCache()
-                If Not c Is Nothing Then c.CloseConn()
-                c.Dispose()
+                If Not conn Is Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return result
         Finally

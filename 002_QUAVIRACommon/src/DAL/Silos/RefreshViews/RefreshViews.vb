@@ -33,7 +33,7 @@ Namespace DAL.Silos.RefreshViews
     Public Function Execute() As Framework.ProcResult
       'setup the process
       Dim result As Framework.ProcResult
-      Dim sqlParameters As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
       Dim webUserName As String = Nothing
 
       ' The activity time is stamped before any work starts, so calls that fail still count as
@@ -47,39 +47,39 @@ Namespace DAL.Silos.RefreshViews
                {
                 .ProcName = "usp_Admin_ProcessRefreshViews",
                 .RootName = "RefreshViews",
-                .Parameters = sqlParameters,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
                }
 
         ' The outer Finally hides the indicator on every path, including a failed connection.
         RENNONOR.ShowDALHourGlass?.Invoke()
         'procedure can run
-        Dim cnnDB As New Framework.Connection
-        Dim cmdInsert As New SqlClient.SqlCommand
+        Dim conn As New Framework.Connection
+        Dim cmd As New SqlClient.SqlCommand
         Dim startTicks As Int64 = Date.Now.Ticks
 
         Try
           _infoMessage = New System.Text.StringBuilder
           ' OpenConn reports failure through its return value rather than by throwing, so the
           ' error is rethrown here for the generic Catch to record in the result.
-          If Not cnnDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(cnnDB.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          cmdInsert.Connection = cnnDB.Conn
-          cmdInsert.CommandType = CommandType.StoredProcedure
-          cmdInsert.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshViews)
-          cmdInsert.CommandText = result.ProcName
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshViews)
+          cmd.CommandText = result.ProcName
 
-          cmdInsert.Parameters.AddRange(sqlParameters.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           'handle the process info message
           ' The handler must be attached before execution; each server message raised during the
           ' call is appended to _infoMessage.
-          AddHandler cmdInsert.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
           'execute the proc
-          cmdInsert.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           'finalise the result
           result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -94,18 +94,18 @@ Namespace DAL.Silos.RefreshViews
           result.Information = _infoMessage
           ' The handler is detached in Finally, so it is removed whether or not the procedure
           ' failed.
-          If Not cmdInsert.Connection Is Nothing Then
-            RemoveHandler cmdInsert.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          If Not cmd.Connection Is Nothing Then
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
 
           'expire cache (donot reload, lazy)
           CacheExpiry.ExpireProcessRelatedCache()
 
           'tidy connections
-          If Not cnnDB Is Nothing Then
-            cnnDB.CloseConn()
+          If Not conn Is Nothing Then
+            conn.CloseConn()
           End If
-          cnnDB.Dispose()
+          conn.Dispose()
         End Try
 
         ' Errors are captured in the result rather than thrown, so callers must check the result.

@@ -16,7 +16,7 @@ Namespace DAL.Silos.Region
                         As Framework.ProcResult
       'setup the process
       Dim result As Framework.ProcResult
-      Dim sqlParameters As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
       Dim webUserName As String = Nothing
 
       ' The activity time is stamped before any work starts, so failed deletes also count as
@@ -25,14 +25,14 @@ Namespace DAL.Silos.Region
 
       Try
         'setup parameters
-        sqlParameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
+        parameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.Input, RegionID))
 
         'load procResult
         result = New Framework.ProcResult With
                {
                 .ProcName = "usp_DeleteRegion",
                 .RootName = "Region",
-                .Parameters = sqlParameters,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.DELETE
                }
 
@@ -40,22 +40,22 @@ Namespace DAL.Silos.Region
         ' connection fails.
         RENNONOR.ShowDALHourGlass?.Invoke()
         'procedure can run
-        Dim cnnDB As New Framework.Connection
-        Dim cmdDB As SqlClient.SqlCommand
+        Dim conn As New Framework.Connection
+        Dim cmd As SqlClient.SqlCommand
         Dim startTicks As Int64 = Date.Now.Ticks
 
         Try
           ' OpenConn signals failure through its return value, so the error is rethrown here and
           ' recorded in the result by the generic Catch.
-          If Not cnnDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(cnnDB.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          cmdDB = New SqlClient.SqlCommand With {.Connection = cnnDB.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(31), .CommandText = result.ProcName}
-          cmdDB.Parameters.AddRange(sqlParameters.ToArray)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(31), .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           'execute the proc
-          cmdDB.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           'finalise the result
           result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -70,8 +70,8 @@ Namespace DAL.Silos.Region
           CacheExpiry.ExpireDeleteRelatedCache()
 
           'tidy connections
-          If Not cnnDB Is Nothing Then cnnDB.CloseConn()
-          cnnDB.Dispose()
+          If Not conn Is Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         ' Failures are carried in the result, not thrown, and the cache-expiry call in Finally

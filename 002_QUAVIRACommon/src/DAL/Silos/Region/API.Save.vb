@@ -19,7 +19,7 @@ Namespace DAL.Silos.Region
                        As Framework.ProcResult
       'setup the process
       Dim result As Framework.ProcResult
-      Dim sqlParameters As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
       Dim webUserName As String = Nothing
 
       ' The activity time is stamped before any work starts, so failed saves also count as
@@ -28,51 +28,51 @@ Namespace DAL.Silos.Region
 
       Try
         'setup parameters
-        sqlParameters.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, ParentRegionID))
-        sqlParameters.Add(ParameterHelper.CreateParameter("RegionCode", SqlDbType.VarChar, ParameterDirection.Input, RegionCode))
+        parameters.Add(ParameterHelper.CreateParameter("ParentRegionID", SqlDbType.Int, ParameterDirection.Input, ParentRegionID))
+        parameters.Add(ParameterHelper.CreateParameter("RegionCode", SqlDbType.VarChar, ParameterDirection.Input, RegionCode))
         ' This is InputOutput because the procedure writes the saved row's id back into this
         ' parameter, which is read after execution.
-        sqlParameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.InputOutput, RegionID))
-        sqlParameters.Add(ParameterHelper.CreateParameter("RegionName", SqlDbType.VarChar, ParameterDirection.Input, RegionName))
-        sqlParameters.Add(ParameterHelper.CreateParameter("RegionTypeID", SqlDbType.Int, ParameterDirection.Input, RegionTypeID))
+        parameters.Add(ParameterHelper.CreateParameter("RegionID", SqlDbType.Int, ParameterDirection.InputOutput, RegionID))
+        parameters.Add(ParameterHelper.CreateParameter("RegionName", SqlDbType.VarChar, ParameterDirection.Input, RegionName))
+        parameters.Add(ParameterHelper.CreateParameter("RegionTypeID", SqlDbType.Int, ParameterDirection.Input, RegionTypeID))
 
         'load procResult
         result = New Framework.ProcResult With
                {
                 .ProcName = "usp_SaveRegion",
                 .RootName = "Region",
-                .Parameters = sqlParameters,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.SAVE
                }
 
         RENNONOR.ShowDALHourGlass?.Invoke()
         'procedure can run
-        Dim cnnDB As New Framework.Connection
-        Dim cmdDB As SqlClient.SqlCommand
+        Dim conn As New Framework.Connection
+        Dim cmd As SqlClient.SqlCommand
         Dim startTicks As Int64 = Date.Now.Ticks
 
         Try
           ' OpenConn signals failure through its return value, so the error is rethrown here for
           ' the generic Catch to record in the result.
-          If Not cnnDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(cnnDB.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          cmdDB = New SqlClient.SqlCommand With {.Connection = cnnDB.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(319), .CommandText = result.ProcName}
-          cmdDB.Parameters.AddRange(sqlParameters.ToArray)
+          cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(319), .CommandText = result.ProcName}
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           'execute the proc
-          cmdDB.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
           ' The lookup uses "@RegionID", so the parameter created above must carry that name.
           ' DBNull means no id came back, and throwing here records a failure instead of returning
           ' success with no id.
-          If cmdDB.Parameters("@RegionID").Value Is DBNull.Value Then
+          If cmd.Parameters("@RegionID").Value Is DBNull.Value Then
             Throw New Exception("No value was returned for RegionID")
           Else
             ' A boxed Int32 unboxes to Nullable(Of Int32); a value of any other type throws
             ' InvalidCastException, which the generic Catch records.
-            result.ReturnValue = DirectCast(cmdDB.Parameters("@RegionID").Value, Nullable(Of Int32))
+            result.ReturnValue = DirectCast(cmd.Parameters("@RegionID").Value, Nullable(Of Int32))
           End If
 
           'finalise the result
@@ -88,8 +88,8 @@ Namespace DAL.Silos.Region
           CacheExpiry.ExpireSaveRelatedCache()
 
           'tidy connections
-          If Not cnnDB Is Nothing Then cnnDB.CloseConn()
-          cnnDB.Dispose()
+          If Not conn Is Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         ' Errors are recorded in the result rather than thrown, so callers must check it.

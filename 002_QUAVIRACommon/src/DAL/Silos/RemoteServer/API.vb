@@ -128,28 +128,28 @@ Public Class API
     Public Function Save(RemoteServerID As Integer?, ServerTypeID As Integer?, RemoteServerName As String, ServerName As String, DisplayName As String,
                          UserName As String, LoginPassword As String, Port As Integer?, IsSecure As Boolean, EmailSignature As String) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim result As ProcResult
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.InputOutput, RemoteServerID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerTypeID", SqlDbType.Int, ParameterDirection.Input, ServerTypeID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerName", SqlDbType.VarChar, ParameterDirection.Input, RemoteServerName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerName", SqlDbType.VarChar, ParameterDirection.Input, ServerName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("LoginPassword", SqlDbType.VarChar, ParameterDirection.Input, LoginPassword))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("Port", SqlDbType.Int, ParameterDirection.Input, Port))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSecure", SqlDbType.Bit, ParameterDirection.Input, IsSecure))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailSignature", SqlDbType.VarChar, ParameterDirection.Input, EmailSignature))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerID", SqlDbType.Int, ParameterDirection.InputOutput, RemoteServerID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerTypeID", SqlDbType.Int, ParameterDirection.Input, ServerTypeID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RemoteServerName", SqlDbType.VarChar, ParameterDirection.Input, RemoteServerName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ServerName", SqlDbType.VarChar, ParameterDirection.Input, ServerName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DisplayName", SqlDbType.VarChar, ParameterDirection.Input, DisplayName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("UserName", SqlDbType.VarChar, ParameterDirection.Input, UserName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("LoginPassword", SqlDbType.VarChar, ParameterDirection.Input, LoginPassword))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Port", SqlDbType.Int, ParameterDirection.Input, Port))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsSecure", SqlDbType.Bit, ParameterDirection.Input, IsSecure))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("EmailSignature", SqlDbType.VarChar, ParameterDirection.Input, EmailSignature))
 
-            result = New ProcResult With {.ProcName = "usp_System_SaveRemoteServer", .RootName = "RemoteServer", .Parameters = params, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
+            result = New ProcResult With {.ProcName = "usp_System_SaveRemoteServer", .RootName = "RemoteServer", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.SAVE}
 
             ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
-            Dim command As SqlCommand
+            Dim cmd As SqlCommand
             Dim startTicks As Long = DateTime.Now.Ticks
 
             Try
@@ -157,14 +157,14 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveRemoteServer), .CommandText = result.ProcName}
-                command.Parameters.AddRange(params.ToArray)
-                command.ExecuteNonQuery()
+                cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveRemoteServer), .CommandText = result.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
 
-                If command.Parameters("@RemoteServerID").Value Is DBNull.Value Then
+                If cmd.Parameters("@RemoteServerID").Value Is DBNull.Value Then
                     Throw New Exception("No value was returned for RemoteServerID")
                 End If
-                result.ReturnValue = CType(command.Parameters("@RemoteServerID").Value, Integer?)
+                result.ReturnValue = CType(cmd.Parameters("@RemoteServerID").Value, Integer?)
 
                 result.Finalise(webUserName, startTicks)
             Catch ex As SqlException

@@ -57,7 +57,7 @@ Public Class API
 #Region " Define variables "
 
         Dim processResult As Framework.ProcResult
-        Dim SQLParameters As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
 #End Region
@@ -69,13 +69,13 @@ Public Class API
             processResult = New Framework.ProcResult With {
                                                                 .ProcName = "usp_Permissions_ProcessRevokeAndGrant",
                                                                 .RootName = "RevokeAndGrant",
-                                                                .Parameters = SQLParameters,
+                                                                .Parameters = parameters,
                                                                 .ProcType = Constants.Enums.ProcType.PROCESS
                                                                 }
 
 #Region " Alter database  "
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim dbConn As New Framework.Connection
+            Dim conn As New Framework.Connection
             Dim SQLCommand As New SqlClient.SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
@@ -85,14 +85,14 @@ Public Class API
                 _infoMessage = New System.Text.StringBuilder
                 ' A False return is turned into an exception so that Finalise records
                 ' ConnectionError like any other failure.
-                If dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                    Throw New Exception(dbConn.ConnectionError)
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
-                SQLCommand.Connection = dbConn.Conn
+                SQLCommand.Connection = conn.Conn
                 SQLCommand.CommandType = CommandType.StoredProcedure
                 SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessRevokeAndGrant)
                 SQLCommand.CommandText = processResult.ProcName
-                SQLCommand.Parameters.AddRange(SQLParameters.ToArray)
+                SQLCommand.Parameters.AddRange(parameters.ToArray)
                 AddHandler SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 SQLCommand.ExecuteNonQuery()
                 processResult.Finalise(webUserName, startTicks)
@@ -113,10 +113,10 @@ Public Class API
                 End If
                 ' This runs on both success and failure.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If dbConn IsNot Nothing Then
-                    dbConn.CloseConn()
+                If conn IsNot Nothing Then
+                    conn.CloseConn()
                 End If
-                dbConn.Dispose()
+                conn.Dispose()
             End Try
 #End Region
 

@@ -47,17 +47,17 @@ Namespace DAL.Silos.Sage_ExportErrorSalesInvoice
 
 
 				' set up parameters and defaults
-				Dim parametersList As New List(Of SqlParameter)
+				Dim parameters As New List(Of SqlParameter)
 				Dim webUserName As String = Nothing
 
 				' FIRST GENERATION (track changes in template)
-				parametersList.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
-				parametersList.Add(ParameterHelper.CreateParameter("ID", SqlDbType.Int, ParameterDirection.Input, ID))
+				parameters.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
+				parameters.Add(ParameterHelper.CreateParameter("ID", SqlDbType.Int, ParameterDirection.Input, ID))
 
 				Dim procResult = New Framework.ProcResult() With {
 					.ProcName = "usp_ProcessSage_ExportErrorSalesInvoice",
 					.RootName = "Sage_ExportErrorSalesInvoice",
-					.Parameters = parametersList,
+					.Parameters = parameters,
 					.ProcType = Constants.Enums.ProcType.PROCESS
 				}
 
@@ -84,7 +84,7 @@ Namespace DAL.Silos.Sage_ExportErrorSalesInvoice
 
 					' execute stored proc using parameter array
 					cmd.CommandText = procResult.ProcName
-					cmd.Parameters.AddRange(parametersList.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

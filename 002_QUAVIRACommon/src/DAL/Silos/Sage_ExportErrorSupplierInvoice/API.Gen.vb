@@ -47,17 +47,17 @@ Namespace DAL.Silos.Sage_ExportErrorSupplierInvoice
 
 
 				' set up parameters and defaults
-				Dim parametersList As New List(Of SqlParameter)
+				Dim parameters As New List(Of SqlParameter)
 				Dim webUserName As String = Nothing
 
 				' FIRST GENERATION (track changes in template)
-				parametersList.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
-				parametersList.Add(ParameterHelper.CreateParameter("ID", SqlDbType.Int, ParameterDirection.Input, ID))
+				parameters.Add(ParameterHelper.CreateParameter("ErrorText", SqlDbType.VarChar, ParameterDirection.Input, ErrorText))
+				parameters.Add(ParameterHelper.CreateParameter("ID", SqlDbType.Int, ParameterDirection.Input, ID))
 
 				Dim procResult = New Framework.ProcResult() With {
 					.ProcName = "usp_ProcessSage_ExportErrorSupplierInvoice",
 					.RootName = "Sage_ExportErrorSupplierInvoice",
-					.Parameters = parametersList,
+					.Parameters = parameters,
 					.ProcType = Constants.Enums.ProcType.PROCESS
 				}
 
@@ -84,7 +84,7 @@ Namespace DAL.Silos.Sage_ExportErrorSupplierInvoice
 
 					' execute stored proc using parameter array
 					cmd.CommandText = procResult.ProcName
-					cmd.Parameters.AddRange(parametersList.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 

@@ -65,7 +65,7 @@ Namespace DAL.Silos.Sage_ImportClearTables
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database operation *****************************************************************************
-                Dim con As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlCommand = New SqlCommand
                 ' Taken before the connection is opened, so the recorded duration includes
                 ' connecting. Ticks are 100 ns, so one second is 10,000,000 ticks.
@@ -75,11 +75,11 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     _infoMessage = New System.Text.StringBuilder
                     ' A failed open is turned into an exception so the general Catch records the
                     ' connection error in the result like any other failure.
-                    If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         'Throwing an error here will result in the catch block being hit.
-                        Throw New Exception(con.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    cmd.Connection = con.Conn
+                    cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_ImportClearTables)
                     cmd.CommandText = result.ProcName
@@ -111,8 +111,8 @@ Namespace DAL.Silos.Sage_ImportClearTables
                     CacheExpiry.ExpireProcessRelatedCache()
 
                     'Close the connection.
-                    If con IsNot Nothing Then con.CloseConn()
-                    con.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
                 '************************* *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** ***
 

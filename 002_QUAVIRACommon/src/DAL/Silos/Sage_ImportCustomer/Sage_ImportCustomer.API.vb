@@ -88,21 +88,21 @@ Namespace DAL.Silos.Sage_ImportCustomer
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '*** Process database save operation ************************************************************************
-                Dim con As New Framework.Connection
+                Dim conn As New Framework.Connection
                 ' Started before the open, so timing covers connecting too. 10,000,000 ticks make
                 ' one second.
                 Dim startTicks As Long = Date.Now.Ticks
                 Try
                     ' A failed open is thrown so the general Catch stores the connection error in
                     ' the result.
-                    If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         'Throwing an error here will result in the catch block being hit.
-                        Throw New Exception(con.ConnectionError)
+                        Throw New Exception(conn.ConnectionError)
                     End If
                     ' No InfoMessage handler is attached here, so server messages are not
                     ' collected into the result.
                     Dim cmd As SqlCommand = New SqlCommand With {
-                        .Connection = con.Conn,
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSage_ImportCustomer),
                         .CommandText = result.ProcName
@@ -128,8 +128,8 @@ Namespace DAL.Silos.Sage_ImportCustomer
                     CacheExpiry.ExpireSaveRelatedCache()
 
                     'Close the connection.
-                    If con IsNot Nothing Then con.CloseConn()
-                    con.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
                 '************************* *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** *** ***
 

@@ -44,25 +44,25 @@ Public Class API
 
 			' Each argument maps to a stored procedure parameter of the same name, so renaming one
 			' here needs the same change in the procedure.
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
 			' The outer Finally hides the hourglass on every exit path, including a failure while
 			' the parameters are built.
 			Try
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ACCOUNT_REF", SqlDbType.VarChar, ParameterDirection.Input, ACCOUNT_REF))
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("DETAILS", SqlDbType.VarChar, ParameterDirection.Input, DETAILS))
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("FIRST_SPLIT", SqlDbType.Int, ParameterDirection.Input, FIRST_SPLIT))
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("INTERNAL_REF", SqlDbType.VarChar, ParameterDirection.Input, INTERNAL_REF))
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("INV_REF", SqlDbType.VarChar, ParameterDirection.Input, INV_REF))
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("RECORDNUMBER", SqlDbType.Int, ParameterDirection.Input, RECORDNUMBER))
-				params.Add(DAL.Helpers.ParameterHelper.CreateParameter("TYPE", SqlDbType.Int, ParameterDirection.Input, TYPE))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ACCOUNT_REF", SqlDbType.VarChar, ParameterDirection.Input, ACCOUNT_REF))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("DETAILS", SqlDbType.VarChar, ParameterDirection.Input, DETAILS))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("FIRST_SPLIT", SqlDbType.Int, ParameterDirection.Input, FIRST_SPLIT))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("INTERNAL_REF", SqlDbType.VarChar, ParameterDirection.Input, INTERNAL_REF))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("INV_REF", SqlDbType.VarChar, ParameterDirection.Input, INV_REF))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("RECORDNUMBER", SqlDbType.Int, ParameterDirection.Input, RECORDNUMBER))
+				parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TYPE", SqlDbType.Int, ParameterDirection.Input, TYPE))
 
 				Dim procResult As New Framework.ProcResult With {
 					.ProcName = "usp_SaveSage_ImportTransaction",
 					.RootName = "Sage_ImportTransaction",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Constants.Enums.ProcType.SAVE
 				}
 
@@ -86,7 +86,7 @@ Public Class API
                         .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSage_ImportTransaction),
                         .CommandText = procResult.ProcName
                     }
-                    cmd.Parameters.AddRange(params.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
                     ' capture the timing for reporting
                     procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)

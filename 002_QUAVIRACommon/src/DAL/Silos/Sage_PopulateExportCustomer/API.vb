@@ -40,7 +40,7 @@ Public Class API
 		Public Function Execute(
 							) As Framework.ProcResult
 
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
@@ -48,7 +48,7 @@ Public Class API
 				Dim procResult As New Framework.ProcResult With {
 					.ProcName = "usp_ProcessSage_PopulateExportCustomer",
 					.RootName = "Sage_PopulateExportCustomer",
-					.Parameters = params,
+					.Parameters = parameters,
 					.ProcType = Constants.Enums.ProcType.PROCESS
 				}
 
@@ -68,7 +68,7 @@ Public Class API
 					cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateExportCustomer)
                     cmd.CommandText = procResult.ProcName
-                    cmd.Parameters.AddRange(params.ToArray())
+                    cmd.Parameters.AddRange(parameters.ToArray())
 
                     ' Collects PRINT output and other informational server messages, which raise
                     ' no exception.

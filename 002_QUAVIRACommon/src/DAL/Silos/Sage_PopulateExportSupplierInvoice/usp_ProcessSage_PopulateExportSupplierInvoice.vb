@@ -30,7 +30,7 @@ Public Class API
     End Sub
 
     Public Function Execute() As ProcResult
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim result As ProcResult
         Dim webUserName As String = Nothing
 
@@ -41,7 +41,7 @@ Public Class API
             result = New ProcResult With {
                 .ProcName = "usp_ProcessSage_PopulateExportSupplierInvoice",
                 .RootName = "Sage_PopulateExportSupplierInvoice",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = DAL.Constants.Enums.ProcType.PROCESS
             }
             ' This is inside the Try so the outer Finally hides the indicator again, even if
@@ -65,7 +65,7 @@ Public Class API
                 ' seconds.
                 cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateExportSupplierInvoice)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 ' Attached before execution so PRINT output and low-severity server messages
                 ' raised during the run are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

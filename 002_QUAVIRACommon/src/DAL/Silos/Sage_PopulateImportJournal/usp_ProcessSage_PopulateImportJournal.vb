@@ -29,7 +29,7 @@ Public Class API
     End Sub
 
     Public Function Execute() As ProcResult
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim result As ProcResult
         Dim webUserName As String = Nothing
 
@@ -40,7 +40,7 @@ Public Class API
             result = New ProcResult With {
                 .ProcName = "usp_ProcessSage_PopulateImportJournal",
                 .RootName = "Sage_PopulateImportJournal",
-                .Parameters = params,
+                .Parameters = parameters,
                 .ProcType = DAL.Constants.Enums.ProcType.PROCESS
             }
             ' This is inside the Try so the outer Finally hides the indicator again, even if
@@ -64,7 +64,7 @@ Public Class API
                 ' seconds.
                 cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSage_PopulateImportJournal)
                 cmd.CommandText = result.ProcName
-                cmd.Parameters.AddRange(params.ToArray())
+                cmd.Parameters.AddRange(parameters.ToArray())
                 ' Attached before execution so PRINT output and low-severity server messages
                 ' raised during the run are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -176,28 +176,28 @@ Public Class API
             ' Shown only after the parameters are built; the outer Finally hides it even if
             ' building fails first.
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim sc As New Connection
-            Dim sqlComm As SqlCommand
+            Dim conn As New Connection
+            Dim cmd As SqlCommand
             Dim startTicks As Long = Date.Now.Ticks
             Try
-                If sc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    sqlComm = New SqlCommand With {
-                        .Connection = sc.Conn,
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    cmd = New SqlCommand With {
+                        .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder),
                         .CommandText = ReturnItem.ProcName
                     }
-                    sqlComm.Parameters.AddRange(Parameters.ToArray)
-                    sqlComm.ExecuteNonQuery()
+                    cmd.Parameters.AddRange(Parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' DBNull means the procedure gave no order number; this counts as a failure
                     ' even though the command ran.
-                    If sqlComm.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
                         Throw New Exception("No value was returned for SalesOrderID")
                     End If
-                    ReturnItem.ReturnValue = sqlComm.Parameters("@SalesOrderID").Value
+                    ReturnItem.ReturnValue = cmd.Parameters("@SalesOrderID").Value
                     ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Else
-                    Throw New Exception(sc.ConnectionError)
+                    Throw New Exception(conn.ConnectionError)
                 End If
             Catch ex As SqlException
                 ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
@@ -206,8 +206,8 @@ Public Class API
             Finally
                 ' Runs whether or not the save succeeded, before the connection is closed.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If sc IsNot Nothing Then sc.CloseConn()
-                sc.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return ReturnItem
         Finally

@@ -116,29 +116,29 @@ Public Class API
 	End Function
 
 	Public Function Delete(ByVal SalesOrderLineID As Integer?) As Framework.ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim parameters As New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
 			' A Nothing ID is passed through as the parameter value; nothing here checks it.
-			params.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
+			parameters.Add(Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.Input, SalesOrderLineID))
 
-			Dim res As New Framework.ProcResult With {.ProcName = "usp_DeleteSalesOrderLine", .RootName = "SalesOrderLine", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE}
+			Dim res As New Framework.ProcResult With {.ProcName = "usp_DeleteSalesOrderLine", .RootName = "SalesOrderLine", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dbConnection As New Framework.Connection
-			Dim dbCmd As SqlClient.SqlCommand
+			Dim conn As New Framework.Connection
+			Dim cmd As SqlClient.SqlCommand
 			Dim startTicks As Long = System.DateTime.Now.Ticks
 
 			Try
 
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-				dbCmd = New SqlClient.SqlCommand With {.Connection = dbConnection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSalesOrderLine), .CommandText = res.ProcName}
-				dbCmd.Parameters.AddRange(params.ToArray)
-				dbCmd.ExecuteNonQuery()
+				cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSalesOrderLine), .CommandText = res.ProcName}
+				cmd.Parameters.AddRange(parameters.ToArray)
+				cmd.ExecuteNonQuery()
 
 				res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
@@ -150,8 +150,8 @@ Public Class API
 				' or fails.
 				CacheExpiry.ExpireDeleteRelatedCache()
 
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return res

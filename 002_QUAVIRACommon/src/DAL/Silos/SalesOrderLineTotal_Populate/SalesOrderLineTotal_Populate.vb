@@ -20,36 +20,36 @@ Public Class API
 	End Sub
 
 	Public Function Execute() As Framework.ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim parameters As New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 
 		RENNONOR.LastActivityDateTime = System.DateTime.Now
 
 		Try
-			Dim res As New Framework.ProcResult With {.ProcName = "usp_ProcessSalesOrderLineTotal_Populate", .RootName = "SalesOrderLineTotal_Populate", .Parameters = params, .ProcType = Constants.Enums.ProcType.PROCESS}
+			Dim res As New Framework.ProcResult With {.ProcName = "usp_ProcessSalesOrderLineTotal_Populate", .RootName = "SalesOrderLineTotal_Populate", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
-			Dim dbConnection As New Framework.Connection
-			Dim dbCmd As New SqlClient.SqlCommand
+			Dim conn As New Framework.Connection
+			Dim cmd As New SqlClient.SqlCommand
 			Dim startTicks As Long = System.DateTime.Now.Ticks
 
 			Try
 
 				' A new builder on each run, so messages from an earlier run are not carried over.
 				_infoMessage = New System.Text.StringBuilder
-				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(dbConnection.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-				dbCmd.Connection = dbConnection.Conn
-				dbCmd.CommandType = CommandType.StoredProcedure
-				dbCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLineTotal_Populate)
-				dbCmd.CommandText = res.ProcName
-				dbCmd.Parameters.AddRange(params.ToArray)
+				cmd.Connection = conn.Conn
+				cmd.CommandType = CommandType.StoredProcedure
+				cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLineTotal_Populate)
+				cmd.CommandText = res.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 
 				' SqlClient raises InfoMessage for server messages below error severity, such as
 				' PRINT output. They are collected for the result.
-				AddHandler dbCmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+				AddHandler cmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
-				dbCmd.ExecuteNonQuery()
+				cmd.ExecuteNonQuery()
 
 				res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
@@ -62,13 +62,13 @@ Public Class API
 
 				' A new delegate for the same method on the same instance is equal to the added
 				' one, so this detaches the earlier handler.
-				If dbCmd.Connection IsNot Nothing Then RemoveHandler dbCmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+				If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 				' Runs in Finally, so the comparison cache is cleared even when the procedure
 				' fails.
 				CacheExpiry.ExpireProcessRelatedCache()
 
-				dbConnection?.CloseConn()
-				dbConnection.Dispose()
+				conn?.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return res

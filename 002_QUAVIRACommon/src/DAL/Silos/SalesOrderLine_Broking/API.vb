@@ -28,22 +28,22 @@ Public Class API
 	End Sub
 
     Public Function Save(BatchSize As Integer?, BrokingItemPrice As Decimal?, ItemPrice As Decimal?, ItemQty As Decimal?, Notes As String, ProductID As Integer?, SalesOrderID As Integer?, SalesOrderLineID As Integer?) As ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim parameters As New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			params.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
-			params.Add(ParameterHelper.CreateParameter("BrokingItemPrice", SqlDbType.Money, ParameterDirection.Input, BrokingItemPrice))
-			params.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
-			params.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
-			params.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-			params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+			parameters.Add(ParameterHelper.CreateParameter("BrokingItemPrice", SqlDbType.Money, ParameterDirection.Input, BrokingItemPrice))
+			parameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+			parameters.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+			parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 			' InputOutput, so the line id goes in with the call and the procedure's value is read
 			' back from it after execution.
-			params.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
 
-			Dim procRes = New ProcResult With{.ProcName = "usp_SaveSalesOrderLine_Broking", .RootName = "SalesOrderLine_Broking", .Parameters = params, .ProcType = Enums.ProcType.SAVE}
+			Dim procRes = New ProcResult With{.ProcName = "usp_SaveSalesOrderLine_Broking", .RootName = "SalesOrderLine_Broking", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Using conn As New Connection
@@ -54,7 +54,7 @@ Public Class API
 					' like any other error.
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 					cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_Broking), .CommandText = procRes.ProcName}
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 					cmd.ExecuteNonQuery()
 
 					' A null id is turned into a failure, so ReturnValue is only ever set from a

@@ -29,13 +29,13 @@ Public Class API
 	End Sub
 
     Public Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
-		Dim params As New List(Of SqlClient.SqlParameter)
+		Dim parameters As New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
-			Dim procRes = New ProcResult With{.ProcName = "usp_ProcessSalesOrderLine_CalcTotals", .RootName = "SalesOrderLine_CalcTotals", .Parameters = params, .ProcType = Enums.ProcType.PROCESS}
+			Dim procRes = New ProcResult With{.ProcName = "usp_ProcessSalesOrderLine_CalcTotals", .RootName = "SalesOrderLine_CalcTotals", .Parameters = parameters, .ProcType = Enums.ProcType.PROCESS}
 			RENNONOR.ShowDALHourGlass?.Invoke()
 
 			Using conn As New Connection
@@ -52,7 +52,7 @@ Public Class API
 					cmd.CommandType = CommandType.StoredProcedure
 					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrderLine_CalcTotals)
 					cmd.CommandText = procRes.ProcName
-					cmd.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 
 					' Attached before execution so messages raised while the procedure runs are
 					' captured.

@@ -31,45 +31,45 @@ Public Class API
 	Public Function Save(ByVal BatchSize As Integer?, ByVal ItemListPrice As Decimal?, ByVal ItemPrice As Decimal?, ByVal ItemQty As Decimal?, ByVal Notes As String,
 	ByVal ProductID As Integer?, ByVal SalesOrderID As Integer?, ByVal SalesOrderLineID As Integer?, ByVal RequestedQty As Decimal?, ByVal WooCommerceID As Integer?, ByVal DispatchRotationNo As String, ByVal RelatedPurchaseOrderLineID As Integer?) As ProcResult
 		Dim webUserName As String = Nothing
-		Dim params As New List(Of SqlParameter)
+		Dim parameters As New List(Of SqlParameter)
 
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
-			params.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
-			params.Add(ParameterHelper.CreateParameter("ItemListPrice", SqlDbType.Money, ParameterDirection.Input, ItemListPrice))
-			params.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
-			params.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
-			params.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-			params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-			params.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+			parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+			parameters.Add(ParameterHelper.CreateParameter("ItemListPrice", SqlDbType.Money, ParameterDirection.Input, ItemListPrice))
+			parameters.Add(ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+			parameters.Add(ParameterHelper.CreateParameter("ItemQty", SqlDbType.Decimal, ParameterDirection.Input, ItemQty))
+			parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+			parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 			' InputOutput: the value passed in reaches the procedure, and the id the procedure
 			' sets is read back after execution.
-			params.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
-			params.Add(ParameterHelper.CreateParameter("RequestedQty", SqlDbType.Decimal, ParameterDirection.Input, RequestedQty))
-			params.Add(ParameterHelper.CreateParameter("WooCommerceID", SqlDbType.Int, ParameterDirection.Input, WooCommerceID))
-			params.Add(ParameterHelper.CreateParameter("DispatchRotationNo", SqlDbType.VarChar, ParameterDirection.Input, DispatchRotationNo))
-			params.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderLineID))
+			parameters.Add(ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
+			parameters.Add(ParameterHelper.CreateParameter("RequestedQty", SqlDbType.Decimal, ParameterDirection.Input, RequestedQty))
+			parameters.Add(ParameterHelper.CreateParameter("WooCommerceID", SqlDbType.Int, ParameterDirection.Input, WooCommerceID))
+			parameters.Add(ParameterHelper.CreateParameter("DispatchRotationNo", SqlDbType.VarChar, ParameterDirection.Input, DispatchRotationNo))
+			parameters.Add(ParameterHelper.CreateParameter("RelatedPurchaseOrderLineID", SqlDbType.Int, ParameterDirection.Input, RelatedPurchaseOrderLineID))
 
-			Dim savepacket As New ProcResult With {.ProcName = "usp_SaveSalesOrderLine_DutyPaid", .RootName = "SalesOrderLine_DutyPaid", .Parameters = params, .ProcType = Enums.ProcType.SAVE}
+			Dim savepacket As New ProcResult With {.ProcName = "usp_SaveSalesOrderLine_DutyPaid", .RootName = "SalesOrderLine_DutyPaid", .Parameters = parameters, .ProcType = Enums.ProcType.SAVE}
 
 			' Hidden by the outer Finally on every exit path.
 			RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim DataConn As New Connection
+			Dim conn As New Connection
 			Dim startTicks As Long = Date.Now.Ticks
 
 			' The Finally of this block expires related caches whether the save succeeded or
 			' failed, then closes the connection.
 			Try
 				' Open connection...
-				If Not DataConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(DataConn.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
 				Dim cmd As New SqlCommand With {
-					.Connection = DataConn.Conn,
+					.Connection = conn.Conn,
 					.CommandType = CommandType.StoredProcedure,
 					.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_DutyPaid),
 					.CommandText = savepacket.ProcName
 				}
-				cmd.Parameters.AddRange(params.ToArray)
+				cmd.Parameters.AddRange(parameters.ToArray)
 				cmd.ExecuteNonQuery()
 
 				' A null id counts as a failure. The exception is caught below and recorded on
@@ -87,8 +87,8 @@ Public Class API
 				' Expire cache...
 				CacheExpiry.ExpireSaveRelatedCache()
 				' Close connection...
-				If DataConn IsNot Nothing Then DataConn.CloseConn()
-				DataConn.Dispose()
+				If conn IsNot Nothing Then conn.CloseConn()
+				conn.Dispose()
 			End Try
 
 			Return savepacket

@@ -28,32 +28,32 @@ Public Class API
   ''' ReturnValue holds the line number written back by the procedure.
   ''' </summary>
   Public Function Save(ItemPrice As System.Nullable(Of Decimal), Notes As String, SalesOrderID As System.Nullable(Of Int32), SalesOrderLineID As System.Nullable(Of Int32), WooCommerceVoucherNo As String) As Framework.ProcResult
-    Dim Params As New List(Of SqlClient.SqlParameter)
+    Dim parameters As New List(Of SqlClient.SqlParameter)
     Dim webUserName As String = Nothing
 
     ' Stamped before the call, so a failed save still counts as activity.
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
-      Params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
-      Params.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-      Params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ItemPrice", SqlDbType.Money, ParameterDirection.Input, ItemPrice))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
       ' InputOutput: the value sent in is replaced by the one the procedure writes back.
-      Params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
-      Params.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceVoucherNo", SqlDbType.VarChar, ParameterDirection.Input, WooCommerceVoucherNo))
-      Dim ProcResult As New Framework.ProcResult() With {.ProcName = "usp_SaveSalesOrderLine_GiftVoucher", .RootName = "SalesOrderLine_GiftVoucher", .Parameters = Params, .ProcType = Common.DAL.Constants.Enums.ProcType.SAVE}
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SalesOrderLineID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderLineID))
+      parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceVoucherNo", SqlDbType.VarChar, ParameterDirection.Input, WooCommerceVoucherNo))
+      Dim ProcResult As New Framework.ProcResult() With {.ProcName = "usp_SaveSalesOrderLine_GiftVoucher", .RootName = "SalesOrderLine_GiftVoucher", .Parameters = parameters, .ProcType = Common.DAL.Constants.Enums.ProcType.SAVE}
       RENNONOR.ShowDALHourGlass?.Invoke()
       Dim Connection As New Framework.Connection
-      Dim Command As SqlClient.SqlCommand
+      Dim cmd As SqlClient.SqlCommand
       Dim startTicks As Long = DateTime.Now.Ticks
       Try
         If Not Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(Connection.ConnectionError)
-        Command = New SqlClient.SqlCommand With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_GiftVoucher), .CommandText = ProcResult.ProcName}
-        Command.Parameters.AddRange(Params.ToArray)
-        Call Command.ExecuteNonQuery()
+        cmd = New SqlClient.SqlCommand With {.Connection = Connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrderLine_GiftVoucher), .CommandText = ProcResult.ProcName}
+        cmd.Parameters.AddRange(parameters.ToArray)
+        Call cmd.ExecuteNonQuery()
         ' A procedure that returns no line number is treated as a failure and handled by the
         ' general catch.
-        If Command.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
-        ProcResult.ReturnValue = CType(Command.Parameters("@SalesOrderLineID").Value, System.Nullable(Of Int32))
+        If cmd.Parameters("@SalesOrderLineID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderLineID")
+        ProcResult.ReturnValue = CType(cmd.Parameters("@SalesOrderLineID").Value, System.Nullable(Of Int32))
         Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
       Catch DBEx As SqlClient.SqlException
         Call ProcResult.Finalise(webUserName, startTicks, Nothing, Nothing, DBEx, False)

@@ -72,7 +72,7 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
         RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
-        Dim command As New SqlCommand
+        Dim cmd As New SqlCommand
 
         ' Taken before the connection opens, so timing measured from it includes the open.
         Dim startTime As Long = DateTime.Now.Ticks
@@ -86,23 +86,23 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command.Connection = conn.Conn
-          command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddFromClientPrice)
-          command.CommandText = result.ProcName
-          command.Parameters.AddRange(parameters.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddFromClientPrice)
+          cmd.CommandText = result.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
 
-          AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          command.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
 
           ' The lookup uses the "@" name, so it must match the name CreateParameter gives the
           ' parameter. A NULL from the procedure becomes Nothing rather than 0.
-          If command.Parameters("@SalesOrderID").Value Is DBNull.Value Then
+          If cmd.Parameters("@SalesOrderID").Value Is DBNull.Value Then
             result.ReturnValue = Nothing
           Else
             ' A boxed Integer unboxes straight to Integer?. Any other type throws
             ' InvalidCastException, which the general Catch records.
-            result.ReturnValue = DirectCast(command.Parameters("@SalesOrderID").Value, Integer?)
+            result.ReturnValue = DirectCast(cmd.Parameters("@SalesOrderID").Value, Integer?)
           End If
 
           result.Finalise(webUserName,
@@ -127,10 +127,10 @@ Namespace DAL.Silos.SalesOrder_AddFromClientPrice
                                 False)
         Finally
           result.Information = _infoMessage
-          If command.Connection IsNot Nothing Then
+          If cmd.Connection IsNot Nothing Then
             ' Detaching stops this instance receiving messages raised later on the same
             ' connection.
-            RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
           ' This runs whether the procedure succeeded or failed.
           CacheExpiry.ExpireProcessRelatedCache()

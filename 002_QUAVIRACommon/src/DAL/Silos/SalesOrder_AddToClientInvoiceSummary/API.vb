@@ -63,7 +63,7 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
         RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
-        Dim command As New SqlCommand
+        Dim cmd As New SqlCommand
 
         Dim startTime As Long = DateTime.Now.Ticks
 
@@ -76,14 +76,14 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
             Throw New Exception(conn.ConnectionError)
           End If
 
-          command.Connection = conn.Conn
-          command.CommandType = CommandType.StoredProcedure
-          command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddToClientInvoiceSummary)
-          command.CommandText = result.ProcName
-          command.Parameters.AddRange(parameters.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_AddToClientInvoiceSummary)
+          cmd.CommandText = result.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
 
-          AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          command.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
 
           ' ReturnValue is never set on this path; success is recorded only through Finalise.
           result.Finalise(webUserName,
@@ -108,9 +108,9 @@ Namespace DAL.Silos.SalesOrder_AddToClientInvoiceSummary
                                 False)
         Finally
           result.Information = _infoMessage
-          If command.Connection IsNot Nothing Then
+          If cmd.Connection IsNot Nothing Then
             ' Detached so later messages on this connection don't reach this instance.
-            RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
           ' Cache expiry runs even when the procedure failed.
           CacheExpiry.ExpireProcessRelatedCache()

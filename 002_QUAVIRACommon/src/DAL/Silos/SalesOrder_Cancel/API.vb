@@ -42,13 +42,13 @@ Public Class API
         Optional ByVal SalesOrderID As Integer? = Nothing
     ) As ProcResult
 
-        Dim inputParamList As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             'Setup input params
-            inputParamList.Add(ParameterHelper.CreateParameter(
+            parameters.Add(ParameterHelper.CreateParameter(
             "SalesOrderID",
             SqlDbType.Int,
             ParameterDirection.Input,
@@ -59,7 +59,7 @@ Public Class API
             Dim proc As New ProcResult With {
                 .ProcName = "usp_ProcessSalesOrder_Cancel",
                 .RootName = "SalesOrder_Cancel",
-                .Parameters = inputParamList,
+                .Parameters = parameters,
                 .ProcType = Enums.ProcType.PROCESS
             }
 
@@ -85,7 +85,7 @@ Public Class API
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_Cancel)
 
                 cmd.CommandText = proc.ProcName
-                cmd.Parameters.AddRange(inputParamList.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
 
                 ' Attached before execution so server messages raised during the run are
                 ' collected.

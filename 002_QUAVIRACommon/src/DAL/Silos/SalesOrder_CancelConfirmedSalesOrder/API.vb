@@ -38,26 +38,26 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
         Public Function Execute(
             Optional SalesOrderID As Integer? = Nothing) As ProcResult
 
-            Dim plParams As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             ' Stamped before the call, so activity is recorded even when the call fails.
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                plParams.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
                 Dim PR As New ProcResult _
         With {
             .ProcName = "usp_ProcessSalesOrder_CancelConfirmedSalesOrder",
             .RootName = "SalesOrder_CancelConfirmedSalesOrder",
-            .Parameters = plParams,
+            .Parameters = parameters,
             .ProcType = Enums.ProcType.PROCESS
         }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim oSQLConn As New Framework.Connection
-                Dim oSQLComm As New SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As New SqlCommand
                 ' Start time in ticks of 100 ns, not milliseconds.
                 Dim startTicks As Long = DateTime.Now.Ticks
 
@@ -67,22 +67,22 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
                     _infoMessage = New System.Text.StringBuilder
                     ' OpenConn reports failure by returning False, so its message is rethrown here
                     ' to be caught and recorded below.
-                    If Not oSQLConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(oSQLConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    oSQLComm.Connection = oSQLConn.Conn
-                    oSQLComm.CommandType = CommandType.StoredProcedure
-                    oSQLComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_CancelConfirmedSalesOrder)
-                    oSQLComm.CommandText = PR.ProcName
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_CancelConfirmedSalesOrder)
+                    cmd.CommandText = PR.ProcName
 
-                    oSQLComm.Parameters.AddRange(plParams.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' Attached before executing, so messages raised while the procedure runs are
                     ' captured.
-                    AddHandler oSQLComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    oSQLComm.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     PR.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
@@ -94,19 +94,19 @@ Namespace DAL.Silos.SalesOrder_CancelConfirmedSalesOrder
                     ' Set in Finally so server messages come back on failure as well as on
                     ' success.
                     PR.Information = _infoMessage
-                    If oSQLComm.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Detached so later messages on the same connection are not appended to
                         ' this buffer.
-                        RemoveHandler oSQLComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     'remove any related caching that may now be invalid.
                     CacheExpiry.ExpireProcessRelatedCache()
                     ' Caches are cleared whether the procedure succeeded or failed.
-                    If oSQLConn IsNot Nothing Then
-                        oSQLConn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    oSQLConn.Dispose()
+                    conn.Dispose()
 
                 End Try
 

@@ -29,40 +29,40 @@ Namespace DAL.Silos.SalesOrder_Confirm
     End Sub
     Function Execute(Optional SalesOrderID As Integer? = Nothing) As ProcResult
       Dim result As ProcResult
-      Dim sqlParams As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
+      Dim parameters As New System.Collections.Generic.List(Of System.Data.SqlClient.SqlParameter)
       Dim webUserName As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now
       Try
-        sqlParams.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+        parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
         result = New ProcResult() With {
           .ProcName = "usp_ProcessSalesOrder_Confirm",
           .RootName = "SalesOrder_Confirm",
-          .Parameters = sqlParams,
+          .Parameters = parameters,
           .ProcType = Enums.ProcType.PROCESS
         }
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim dal As New Connection
-        Dim sqlCmd As New SqlCommand
+        Dim conn As New Connection
+        Dim cmd As New SqlCommand
         Dim startTicks As Long = System.DateTime.Now.Ticks
 
         Try
           ' A new builder is made for each call, so messages from an earlier call are not carried
           ' over.
           _infoMessage = New StringBuilder
-          If Not dal.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
-            Throw New System.Exception(dal.ConnectionError)
+          If Not conn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password) Then
+            Throw New System.Exception(conn.ConnectionError)
           End If
 
-          sqlCmd.Connection = dal.Conn
-          sqlCmd.CommandType = CommandType.StoredProcedure
-          sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_Confirm)
-          sqlCmd.CommandText = result.ProcName
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_Confirm)
+          cmd.CommandText = result.ProcName
 
-          sqlCmd.Parameters.AddRange(sqlParams.ToArray())
+          cmd.Parameters.AddRange(parameters.ToArray())
           ' Server messages below error severity, such as PRINT output, arrive through InfoMessage
           ' instead of as exceptions. The handler collects them for Information.
-          AddHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
-          sqlCmd.ExecuteNonQuery()
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          cmd.ExecuteNonQuery()
 
           result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch ex As SqlException
@@ -73,17 +73,17 @@ Namespace DAL.Silos.SalesOrder_Confirm
           ' This is set in Finally so that messages printed before a failure still reach the
           ' caller.
           result.Information = _infoMessage
-          If sqlCmd.Connection IsNot Nothing Then
+          If cmd.Connection IsNot Nothing Then
             ' Detaches the handler that was attached before execution.
-            RemoveHandler sqlCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
           ' Runs on success and on failure alike, so related caches are expired after every
           ' confirmation attempt.
           CacheExpiry.ExpireProcessRelatedCache()
-          If dal IsNot Nothing Then
-            dal.CloseConn()
+          If conn IsNot Nothing Then
+            conn.CloseConn()
           End If
-          dal.Dispose()
+          conn.Dispose()
         End Try
         Return result
       Finally

@@ -40,28 +40,28 @@ Public Class API
 
         'Updates the base table SalesOrder_DeliveryAddress
 
-        Dim SP As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
 
-            SP.Add(ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
-            SP.Add(ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
-            SP.Add(ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
-            SP.Add(ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
-            SP.Add(ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
-            SP.Add(ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+            parameters.Add(ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+            parameters.Add(ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+            parameters.Add(ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
+            parameters.Add(ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+            parameters.Add(ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+            parameters.Add(ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
             ' This parameter is InputOutput so the procedure can hand the order id back. Save
             ' returns that id in ReturnValue.
-            SP.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
-            SP.Add(ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
 
             Dim procResult As New ProcResult With
                 {
                     .ProcName = "usp_SaveSalesOrder_DeliveryAddress",
                     .RootName = "SalesOrder_DeliveryAddress",
-                    .Parameters = SP,
+                    .Parameters = parameters,
                     .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
             }
 
@@ -84,7 +84,7 @@ Public Class API
                             .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_DeliveryAddress),
                             .CommandText = procResult.ProcName
                         }
-                cmd.Parameters.AddRange(SP.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 ' A DBNull id counts as a failure rather than as a result.

@@ -39,7 +39,7 @@ Public Class API
 
         Dim cmd As SqlCommand = Nothing
         Dim webUserName As String = Nothing
-        Dim oParms = New List(Of SqlParameter)
+        Dim parameters = New List(Of SqlParameter)
         Dim procName As String = Nothing
         Dim rtn As New ProcResult
         Dim startTicks As Long
@@ -48,40 +48,40 @@ Public Class API
         Global.QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
-            oParms.Add(ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
-            oParms.Add(ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
-            oParms.Add(ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
-            oParms.Add(ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
-            oParms.Add(ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
-            oParms.Add(ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
+            parameters.Add(ParameterHelper.CreateParameter("Address1", SqlDbType.VarChar, ParameterDirection.Input, Address1))
+            parameters.Add(ParameterHelper.CreateParameter("Address2", SqlDbType.VarChar, ParameterDirection.Input, Address2))
+            parameters.Add(ParameterHelper.CreateParameter("Address3", SqlDbType.VarChar, ParameterDirection.Input, Address3))
+            parameters.Add(ParameterHelper.CreateParameter("Country", SqlDbType.VarChar, ParameterDirection.Input, Country))
+            parameters.Add(ParameterHelper.CreateParameter("County", SqlDbType.VarChar, ParameterDirection.Input, County))
+            parameters.Add(ParameterHelper.CreateParameter("Postcode", SqlDbType.VarChar, ParameterDirection.Input, Postcode))
             ' In/out parameter: the procedure writes the order ID back into it, and that value is
             ' read after the call.
-            oParms.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
-            oParms.Add(ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
+            parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.InputOutput, SalesOrderID))
+            parameters.Add(ParameterHelper.CreateParameter("Town", SqlDbType.VarChar, ParameterDirection.Input, Town))
 
             procName = "usp_SaveSalesOrder_InvoiceAddress"
 
             rtn.ProcName = procName
             rtn.RootName = "SalesOrder_InvoiceAddress"
-            rtn.Parameters = oParms
+            rtn.Parameters = parameters
             rtn.ProcType = Constants.Enums.ProcType.SAVE
 
             Global.QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim dba As New Framework.Connection
+            Dim conn As New Framework.Connection
             ' Taken before the connection is opened, so the reported timing includes connect time.
             startTicks = DateTime.Now.Ticks
             Try
-                If dba.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                    Throw New Exception(dba.ConnectionError)
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 cmd = New System.Data.SqlClient.SqlCommand
-                cmd.Connection = dba.Conn
+                cmd.Connection = conn.Conn
                 cmd.CommandType = System.Data.CommandType.StoredProcedure
                 cmd.CommandTimeout = Global.QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSalesOrder_InvoiceAddress)
                 cmd.CommandText = rtn.ProcName
-                cmd.Parameters.AddRange(oParms.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
 
                 ' The lookup depends on the parameter being named "@SalesOrderID" in the command's
@@ -105,8 +105,8 @@ Public Class API
                 ' Runs on failure too, so the related caches are emptied even when nothing was
                 ' saved.
                 CacheExpiry.ExpireSaveRelatedCache()
-                If dba IsNot Nothing Then dba.CloseConn()
-                dba.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return rtn

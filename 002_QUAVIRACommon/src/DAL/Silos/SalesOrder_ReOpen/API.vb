@@ -124,7 +124,7 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                 Optional SalesOrderID As Integer? = Nothing
             ) As ProcResult
 
-            Dim paramList As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             ' webUserName is never assigned here, so every
             ' Finalise call receives Nothing for it.
             Dim webUserName As String = Nothing
@@ -136,12 +136,12 @@ Namespace DAL.Silos.SalesOrder_ReOpen
             ' exception raised before the inner Try.
             Try
 
-                paramList.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
+                parameters.Add(ParameterHelper.CreateParameter("SalesOrderID", SqlDbType.Int, ParameterDirection.Input, SalesOrderID))
 
                 Dim procResult As New ProcResult With {
                     .ProcName = "usp_ProcessSalesOrder_ReOpen",
                     .RootName = "SalesOrder_ReOpen",
-                    .Parameters = paramList,
+                    .Parameters = parameters,
                     .ProcType = Enums.ProcType.PROCESS
                 }
 
@@ -149,7 +149,7 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                 ' assigned.
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim cn As New Connection
+                Dim conn As New Connection
                 Dim cmd As New SqlCommand
                 ' Ticks are 100-nanosecond units, so a 2.5-second call spans 25,000,000 ticks.
                 ' Finalise uses this start value to time the call.
@@ -159,13 +159,13 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                     ' OpenConn reports failure by returning False. Throwing here sends that
                     ' failure to the generic Exception handler below, so it is finalised like any
                     ' other error.
-                    If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(cn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                    cmd.Connection = cn.Conn
+                    cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSalesOrder_ReOpen)
                     cmd.CommandText = procResult.ProcName
-                    cmd.Parameters.AddRange(paramList.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     ' The handler must be attached before ExecuteNonQuery, so that messages the
                     ' procedure raises while running are collected.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -195,8 +195,8 @@ Namespace DAL.Silos.SalesOrder_ReOpen
                     ' The caches are cleared on every outcome, failure included, because this runs
                     ' in Finally. It also runs before the connection is closed.
                     CacheExpiry.ExpireProcessRelatedCache()
-                    If cn IsNot Nothing Then cn.CloseConn()
-                    cn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return procResult

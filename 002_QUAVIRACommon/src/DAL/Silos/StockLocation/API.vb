@@ -190,7 +190,7 @@ Namespace DAL.Silos.StockLocation
     ) As ProcResult
 
       'set params
-      Dim Params As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
       Dim webUserName As String = Nothing
 
@@ -198,40 +198,40 @@ Namespace DAL.Silos.StockLocation
 
       Try
 
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
         ' InputOutput, so the ID passed in is sent to the procedure and the saved ID is read back
         ' after execution.
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.InputOutput, StockLocationID))
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationName", SqlDbType.VarChar, ParameterDirection.Input, StockLocationName))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.InputOutput, StockLocationID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationName", SqlDbType.VarChar, ParameterDirection.Input, StockLocationName))
 
         'create result object
         Dim apcr As New ProcResult
         apcr.ProcName = "usp_SaveStockLocation"
         apcr.RootName = "StockLocation"
-        apcr.Parameters = Params
+        apcr.Parameters = parameters
         apcr.ProcType = Constants.Enums.ProcType.SAVE
 
         'execute query
         'create connection object
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
         Dim cmd As SqlClient.SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
         Try
           Try
 
             'open connection
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(cn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             'create command
             cmd = New SqlClient.SqlCommand()
-            cmd.Connection = cn.Conn
+            cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockLocation)
             cmd.CommandText = apcr.ProcName
-            cmd.Parameters.AddRange(Params.ToArray())
+            cmd.Parameters.AddRange(parameters.ToArray())
 
             'execute command
             cmd.ExecuteNonQuery()
@@ -254,8 +254,8 @@ Namespace DAL.Silos.StockLocation
           ' Related cache is expired whether or not the save succeeded, and before the connection
           ' is closed.
           CacheExpiry.ExpireSaveRelatedCache()
-          If cn IsNot Nothing Then cn.CloseConn()
-          cn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         'return our save data object
@@ -275,7 +275,7 @@ Namespace DAL.Silos.StockLocation
     ) As ProcResult
 
       'set params
-      Dim Params As New List(Of SqlClient.SqlParameter)
+      Dim parameters As New List(Of SqlClient.SqlParameter)
 
       Dim webUserName As String = Nothing
 
@@ -283,36 +283,36 @@ Namespace DAL.Silos.StockLocation
 
       Try
 
-        Params.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+        parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
 
         'create result object
         Dim apcr As New ProcResult
         apcr.ProcName = "usp_DeleteStockLocation"
         apcr.RootName = "StockLocation"
-        apcr.Parameters = Params
+        apcr.Parameters = parameters
         apcr.ProcType = Constants.Enums.ProcType.DELETE
 
         'execute query
         'create connection object
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim cn As New QUAVIRA.Common.DAL.Framework.Connection
+        Dim conn As New QUAVIRA.Common.DAL.Framework.Connection
         Dim cmd As SqlClient.SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
         Try
           Try
 
             'open connection
-            If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-              Throw New Exception(cn.ConnectionError)
+            If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+              Throw New Exception(conn.ConnectionError)
             End If
 
             'create command
             cmd = New SqlClient.SqlCommand()
-            cmd.Connection = cn.Conn
+            cmd.Connection = conn.Conn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockLocation)
             cmd.CommandText = apcr.ProcName
-            cmd.Parameters.AddRange(Params.ToArray())
+            cmd.Parameters.AddRange(parameters.ToArray())
 
             'execute command
             cmd.ExecuteNonQuery()
@@ -327,8 +327,8 @@ Namespace DAL.Silos.StockLocation
         Finally
           ' Related cache is expired whether or not the delete succeeded.
           CacheExpiry.ExpireDeleteRelatedCache()
-          If cn IsNot Nothing Then cn.CloseConn()
-          cn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
         End Try
 
         'return our delete data object

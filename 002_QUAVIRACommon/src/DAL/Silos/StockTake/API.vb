@@ -187,20 +187,20 @@ Namespace DAL.Silos.StockTake
 		 ByVal StockTakeTypeID As Int32?
 		 ) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-				params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+				parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
 				' InputOutput: the procedure writes a StockTakeID back into this parameter, and it
 				' becomes ReturnValue.
-				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeID))
-				params.Add(ParameterHelper.CreateParameter("StockTakeTypeID", SqlDbType.Int, ParameterDirection.Input, StockTakeTypeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeTypeID", SqlDbType.Int, ParameterDirection.Input, StockTakeTypeID))
 				Dim procResult As New ProcResult With {
 				 .ProcName = "usp_SaveStockTake",
 				 .RootName = "StockTake",
-				 .Parameters = params,
+				 .Parameters = parameters,
 				 .ProcType = Enums.ProcType.SAVE
 				}
 
@@ -208,7 +208,7 @@ Namespace DAL.Silos.StockTake
 
 				Dim conn As New Connection
 				Dim startTicks As Long = Date.Now.Ticks
-				Dim comm As SqlCommand
+				Dim cmd As SqlCommand
 				Try
 					'2: Open DB connection 
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -217,22 +217,22 @@ Namespace DAL.Silos.StockTake
 					End If
 
 					'4: Setup command object (sql stored proc command, parameters) 
-					comm = New SqlCommand
-					With comm
+					cmd = New SqlCommand
+					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
 						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTake)
 						.CommandText = procResult.ProcName
 					End With
-					comm.Parameters.AddRange(params.ToArray)
-					comm.ExecuteNonQuery()
+					cmd.Parameters.AddRange(parameters.ToArray)
+					cmd.ExecuteNonQuery()
 
 					' The lookup name carries the @ prefix and must match the name CreateParameter
 					' gave. A NULL output is treated as a failed save.
-					If comm.Parameters("@StockTakeID").Value Is DBNull.Value Then
+					If cmd.Parameters("@StockTakeID").Value Is DBNull.Value Then
 						Throw New Exception("No value was returned for StockTakeID")
 					Else
-						procResult.ReturnValue = DirectCast(comm.Parameters("@StockTakeID").Value, Integer?)
+						procResult.ReturnValue = DirectCast(cmd.Parameters("@StockTakeID").Value, Integer?)
 					End If
 					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
@@ -257,16 +257,16 @@ Namespace DAL.Silos.StockTake
 #Region "Delete"
 		Public Function Delete(ByVal StockTakeID As Int32?) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
 				Dim procResult As New ProcResult With {
 				 .ProcName = "usp_DeleteStockTake",
 				 .RootName = "StockTake",
-				 .Parameters = params,
+				 .Parameters = parameters,
 				 .ProcType = Enums.ProcType.DELETE
 				}
 
@@ -274,7 +274,7 @@ Namespace DAL.Silos.StockTake
 
 				Dim conn As New Connection
 				Dim startTicks As Long = Date.Now.Ticks
-				Dim comm As SqlCommand
+				Dim cmd As SqlCommand
 				Try
 					'2: Open DB connection 
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -283,15 +283,15 @@ Namespace DAL.Silos.StockTake
 					End If
 
 					'4: Setup command object (sql stored proc command, parameters) 
-					comm = New SqlCommand
-					With comm
+					cmd = New SqlCommand
+					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
 						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTake)
 						.CommandText = procResult.ProcName
 					End With
-					comm.Parameters.AddRange(params.ToArray)
-					comm.ExecuteNonQuery()
+					cmd.Parameters.AddRange(parameters.ToArray)
+					cmd.ExecuteNonQuery()
 
 					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException

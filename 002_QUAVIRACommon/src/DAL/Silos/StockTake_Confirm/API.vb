@@ -44,25 +44,25 @@ Namespace DAL.Silos.StockTake_Confirm
 		 Optional StockTakeID As Integer? = Nothing
 		) As ProcResult
 
-			Dim params As New List(Of SqlParameter)
+			Dim parameters As New List(Of SqlParameter)
 
 			Dim webUserName As String = Nothing
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 
-				params.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
+				parameters.Add(ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
 
 				Dim procResult As New ProcResult With {
 				 .ProcName = "usp_ProcessStockTake_Confirm",
 				 .RootName = "StockTake_Confirm",
-				 .Parameters = params,
+				 .Parameters = parameters,
 				 .ProcType = Enums.ProcType.PROCESS
 				}
 
 				RENNONOR.ShowDALHourGlass?.Invoke()
 
 				Dim conn As New Connection
-				Dim comm As New SqlCommand
+				Dim cmd As New SqlCommand
 				Dim startTicks As Long = Date.Now.Ticks
 				Try
 					_infoMessage = New System.Text.StringBuilder
@@ -71,22 +71,22 @@ Namespace DAL.Silos.StockTake_Confirm
 						'Failed to open the connection
 						Throw New Exception(conn.ConnectionError)
 					End If
-					With comm
+					With cmd
 						.Connection = conn.Conn
 						.CommandType = CommandType.StoredProcedure
 						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessStockTake_Confirm)
 						.CommandText = procResult.ProcName
 					End With
-					comm.Parameters.AddRange(params.ToArray)
+					cmd.Parameters.AddRange(parameters.ToArray)
 
 					'get the printed output message from the Stored Procedure
 					' Must be attached before ExecuteNonQuery so that messages raised during
 					' execution are captured. By default SqlClient delivers PRINT and low-severity
 					' messages through InfoMessage.
-					AddHandler comm.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+					AddHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
 					'Now execute procedure
-					comm.ExecuteNonQuery()
+					cmd.ExecuteNonQuery()
 
 					procResult.Finalise(webUserName, startTicks)
 				Catch sqlEx As SqlException
@@ -98,11 +98,11 @@ Namespace DAL.Silos.StockTake_Confirm
 					procResult.Information = _infoMessage
 
 					'get rid of the handlers we don't need them anymore
-					If comm.Connection IsNot Nothing Then
+					If cmd.Connection IsNot Nothing Then
 						' A new delegate to the same method on the same instance compares equal,
 						' so this detaches the handler added above. Connection is Nothing when
 						' opening failed, because it is set only after OpenConn succeeds.
-						RemoveHandler comm.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
+						RemoveHandler cmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 					End If
 
 					' In Finally, so a failed confirm still clears every related cache.

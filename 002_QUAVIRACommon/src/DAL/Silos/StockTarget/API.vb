@@ -142,24 +142,24 @@ Public Class API
 
     Public Function Save(ByVal DefaultStockLocationID? As Integer, ByVal LocationID? As Integer, ByVal MaxQty? As Decimal, ByVal MinQty? As Decimal, ByVal ProductID? As Integer, ByVal StockTargetID? As Integer, IsMoveStock As Boolean, ByVal RowVersionID? As Long) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-            params.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
-            params.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
-            params.Add(ParameterHelper.CreateParameter("MaxQty", SqlDbType.Decimal, ParameterDirection.Input, MaxQty))
-            params.Add(ParameterHelper.CreateParameter("MinQty", SqlDbType.Decimal, ParameterDirection.Input, MinQty))
-            params.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-            params.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.InputOutput, StockTargetID))
-            params.Add(ParameterHelper.CreateParameter("IsMoveStock", SqlDbType.Bit, ParameterDirection.Input, IsMoveStock))
-            params.Add(ParameterHelper.CreateParameter("RowVersionID", SqlDbType.BigInt, ParameterDirection.Input, RowVersionID))
+            parameters.Add(ParameterHelper.CreateParameter("DefaultStockLocationID", SqlDbType.Int, ParameterDirection.Input, DefaultStockLocationID))
+            parameters.Add(ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+            parameters.Add(ParameterHelper.CreateParameter("MaxQty", SqlDbType.Decimal, ParameterDirection.Input, MaxQty))
+            parameters.Add(ParameterHelper.CreateParameter("MinQty", SqlDbType.Decimal, ParameterDirection.Input, MinQty))
+            parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+            parameters.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.InputOutput, StockTargetID))
+            parameters.Add(ParameterHelper.CreateParameter("IsMoveStock", SqlDbType.Bit, ParameterDirection.Input, IsMoveStock))
+            parameters.Add(ParameterHelper.CreateParameter("RowVersionID", SqlDbType.BigInt, ParameterDirection.Input, RowVersionID))
 
             Dim procResult As New ProcResult With {
                      .ProcName = "usp_SaveStockTarget",
                      .RootName = "StockTarget",
-                     .Parameters = params,
+                     .Parameters = parameters,
                      .ProcType = Enums.ProcType.SAVE
             }
 
@@ -178,7 +178,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTarget)
                 cmd.CommandText = procResult.ProcName
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' StockTargetID is InputOutput and the procedure must set it. A null is reported
                 ' as a failure through Finalise and is not rethrown.
@@ -211,17 +211,17 @@ Public Class API
     ''' </summary>
     Public Function Delete(ByVal StockTargetID? As Integer) As ProcResult
 
-        Dim params As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
 
         Try
-            params.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
+            parameters.Add(ParameterHelper.CreateParameter("StockTargetID", SqlDbType.Int, ParameterDirection.Input, StockTargetID))
 
             Dim procResult As New ProcResult With {
                      .ProcName = "usp_DeleteStockTarget",
                      .RootName = "StockTarget",
-                     .Parameters = params,
+                     .Parameters = parameters,
                      .ProcType = Enums.ProcType.DELETE
             }
 
@@ -240,7 +240,7 @@ Public Class API
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTarget)
                 cmd.CommandText = procResult.ProcName
-                cmd.Parameters.AddRange(params.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 procResult.Finalise(webUserName, startTicks)
 

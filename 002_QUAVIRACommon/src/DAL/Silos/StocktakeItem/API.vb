@@ -140,7 +140,7 @@ Namespace DAL.Silos.StocktakeItem
         ''' succeeded.
         ''' </summary>
         Public Function Save(ByVal ActualItemQty As Decimal?, ByVal ProductID As Integer?, ByVal StockLocationID As Integer?, ByVal StockTakeID As Integer?, ByVal StockTakeItemID As Integer?) As Framework.ProcResult
-            Dim iParams As New List(Of SqlClient.SqlParameter)
+            Dim parameters As New List(Of SqlClient.SqlParameter)
             Dim iResult As Framework.ProcResult
             ' Flag this for the logging object
             Dim webUserName As String = Nothing
@@ -148,37 +148,37 @@ Namespace DAL.Silos.StocktakeItem
             QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ActualItemQty", SqlDbType.Decimal, ParameterDirection.Input, ActualItemQty))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeID", SqlDbType.Int, ParameterDirection.Input, StockTakeID))
                 ' InputOutput so the procedure can write the id back. It is read below as
                 ' "@StockTakeItemID", so the two names must stay in step.
-                iParams.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeItemID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeItemID))
+                parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("StockTakeItemID", SqlDbType.Int, ParameterDirection.InputOutput, StockTakeItemID))
                 iResult = New QUAVIRA.Common.DAL.Framework.ProcResult With {
                     .ProcName = "usp_SaveStocktakeItem",
                     .RootName = "StocktakeItem",
-                    .Parameters = iParams,
+                    .Parameters = parameters,
                     .ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.SAVE
             }
                 QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-                Dim dbConn As New Framework.Connection
-                Dim sqlcmd As SqlClient.SqlCommand
+                Dim conn As New Framework.Connection
+                Dim cmd As SqlClient.SqlCommand
                 Dim msecsBeforeCall As Long = Date.Now.Ticks
                 Try
-                    If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(dbConn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
-                    sqlcmd = New SqlClient.SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = iResult.ProcName}
-                    sqlcmd.Parameters.AddRange(iParams.ToArray)
-                    sqlcmd.ExecuteNonQuery()
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem), .CommandText = iResult.ProcName}
+                    cmd.Parameters.AddRange(parameters.ToArray)
+                    cmd.ExecuteNonQuery()
                     ' Read output params here.... specifically the Return Value if required
-                    If sqlcmd.Parameters("@StockTakeItemID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@StockTakeItemID").Value Is DBNull.Value Then
                         ' A missing id counts as a failure. The general Catch below finalises it
                         ' instead of letting it reach the caller.
                         Throw New Exception("No value was returned for " & "StockTakeItemID")
                     End If
-                    iResult.ReturnValue = sqlcmd.Parameters("@StockTakeItemID").Value
+                    iResult.ReturnValue = cmd.Parameters("@StockTakeItemID").Value
                     iResult.Finalise(webUserName, New Long?(msecsBeforeCall))
                 Catch sqlEx As SqlClient.SqlException
                     iResult.Finalise(webUserName, New Long?(msecsBeforeCall), , , sqlEx)
@@ -187,10 +187,10 @@ Namespace DAL.Silos.StocktakeItem
                 Finally
                     ' We need to expire cache here if we reach this point.
                     CacheExpiry.ExpireSaveRelatedCache()
-                    If dbConn IsNot Nothing Then
-                        dbConn.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
-                    dbConn.Dispose()
+                    conn.Dispose()
                 End Try
                 Return iResult
             Finally

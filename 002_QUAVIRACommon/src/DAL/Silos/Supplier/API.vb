@@ -173,41 +173,41 @@ Public Class API
     VATNo As String,
     AWRSCode As String) As Framework.ProcResult
 
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
         Try
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAccountNo", SqlDbType.VarChar, ParameterDirection.Input, BankAccountNo))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAddress", SqlDbType.VarChar, ParameterDirection.Input, BankAddress))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankName", SqlDbType.VarChar, ParameterDirection.Input, BankName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankSortCode", SqlDbType.VarChar, ParameterDirection.Input, BankSortCode))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("MainAddressID", SqlDbType.Int, ParameterDirection.Input, MainAddressID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("OperationCountryID", SqlDbType.Int, ParameterDirection.Input, OperationCountryID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierName", SqlDbType.VarChar, ParameterDirection.Input, SupplierName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierShortName", SqlDbType.VarChar, ParameterDirection.Input, SupplierShortName))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATCountryID", SqlDbType.Int, ParameterDirection.Input, VATCountryID))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("AWRSCode", SqlDbType.VarChar, ParameterDirection.Input, AWRSCode))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAccountNo", SqlDbType.VarChar, ParameterDirection.Input, BankAccountNo))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankAddress", SqlDbType.VarChar, ParameterDirection.Input, BankAddress))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankName", SqlDbType.VarChar, ParameterDirection.Input, BankName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("BankSortCode", SqlDbType.VarChar, ParameterDirection.Input, BankSortCode))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("MainAddressID", SqlDbType.Int, ParameterDirection.Input, MainAddressID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("OperationCountryID", SqlDbType.Int, ParameterDirection.Input, OperationCountryID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierName", SqlDbType.VarChar, ParameterDirection.Input, SupplierName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierShortName", SqlDbType.VarChar, ParameterDirection.Input, SupplierShortName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATCountryID", SqlDbType.Int, ParameterDirection.Input, VATCountryID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("VATNo", SqlDbType.VarChar, ParameterDirection.Input, VATNo))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("AWRSCode", SqlDbType.VarChar, ParameterDirection.Input, AWRSCode))
 
             Dim procResult = New Framework.ProcResult() With {
             .ProcName = "usp_SaveSupplier",
             .RootName = "Supplier",
-            .Parameters = params,
+            .Parameters = parameters,
             .ProcType = DAL.Constants.Enums.ProcType.SAVE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New Framework.Connection
-            Dim sqlComm As SqlCommand
+            Dim cmd As SqlCommand
             Dim startTicks As Long
 
             startTicks = DateTime.Now.Ticks
@@ -217,18 +217,18 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                sqlComm = New SqlCommand With {
+                cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplier),
                 .CommandText = procResult.ProcName
                 }
-                sqlComm.Parameters.AddRange(params.ToArray())
-                sqlComm.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray())
+                cmd.ExecuteNonQuery()
 
                 ' The lookup name must match the name CreateParameter gives the parameter, or the
                 ' indexer throws.
-                Dim returnID = sqlComm.Parameters("@SupplierID").Value
+                Dim returnID = cmd.Parameters("@SupplierID").Value
                 ' A missing ID becomes an exception so the call is recorded as failed through
                 ' Finalise.
                 If returnID Is DBNull.Value Then
@@ -263,25 +263,25 @@ Public Class API
 #Region "Delete"
 
     Public Function Delete(SupplierID As Int32?) As Framework.ProcResult
-        Dim params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
 
         RENNONOR.LastActivityDateTime = Date.Now()
 
         Try
-            params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
 
             Dim procResult = New Framework.ProcResult() With {
             .ProcName = "usp_DeleteSupplier",
             .RootName = "Supplier",
-            .Parameters = params,
+            .Parameters = parameters,
             .ProcType = DAL.Constants.Enums.ProcType.DELETE
             }
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
             Dim conn As New Framework.Connection
-            Dim sqlComm As SqlCommand
+            Dim cmd As SqlCommand
             Dim startTicks As Long
 
             startTicks = DateTime.Now.Ticks
@@ -291,14 +291,14 @@ Public Class API
                     Throw New Exception(conn.ConnectionError)
                 End If
 
-                sqlComm = New SqlCommand With {
+                cmd = New SqlCommand With {
                 .Connection = conn.Conn,
                 .CommandType = CommandType.StoredProcedure,
                 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplier),
                 .CommandText = procResult.ProcName
                 }
-                sqlComm.Parameters.AddRange(params.ToArray())
-                sqlComm.ExecuteNonQuery()
+                cmd.Parameters.AddRange(parameters.ToArray())
+                cmd.ExecuteNonQuery()
 
                 procResult.Finalise(webUserName, startTicks)
             Catch ex As SqlException

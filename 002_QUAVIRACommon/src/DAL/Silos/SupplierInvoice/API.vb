@@ -166,23 +166,23 @@ Namespace DAL.Silos.SupplierInvoice
         End Function
 
         Public Function Save(ByVal CurrencyID As Int32?, ByVal InvoiceDate As Date?, ByVal InvoiceID As Int32?, ByVal InvoiceNo As String, ByVal Notes As String, ByVal SupplierID As Int32?, ByVal TotalExcVAT As Decimal?, ByVal TotalIncVAT As Decimal?, ByVal TotalVAT As Decimal?) As ProcResult
-            Dim SQLParameters As New List(Of SqlParameter), webUserName As String = Nothing
+            Dim parameters As New List(Of SqlParameter), webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                SQLParameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceDate", SqlDbType.Date, ParameterDirection.Input, InvoiceDate))
+                parameters.Add(ParameterHelper.CreateParameter("CurrencyID", SqlDbType.Int, ParameterDirection.Input, CurrencyID))
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceDate", SqlDbType.Date, ParameterDirection.Input, InvoiceDate))
                 ' InputOutput, so the id the stored procedure leaves in this parameter is read
                 ' back after execution.
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.InputOutput, InvoiceID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceNo", SqlDbType.VarChar, ParameterDirection.Input, InvoiceNo))
-                SQLParameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
-                SQLParameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
-                SQLParameters.Add(ParameterHelper.CreateParameter("TotalExcVAT", SqlDbType.Money, ParameterDirection.Input, TotalExcVAT))
-                SQLParameters.Add(ParameterHelper.CreateParameter("TotalIncVAT", SqlDbType.Money, ParameterDirection.Input, TotalIncVAT))
-                SQLParameters.Add(ParameterHelper.CreateParameter("TotalVAT", SqlDbType.Money, ParameterDirection.Input, TotalVAT))
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.InputOutput, InvoiceID))
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceNo", SqlDbType.VarChar, ParameterDirection.Input, InvoiceNo))
+                parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+                parameters.Add(ParameterHelper.CreateParameter("TotalExcVAT", SqlDbType.Money, ParameterDirection.Input, TotalExcVAT))
+                parameters.Add(ParameterHelper.CreateParameter("TotalIncVAT", SqlDbType.Money, ParameterDirection.Input, TotalIncVAT))
+                parameters.Add(ParameterHelper.CreateParameter("TotalVAT", SqlDbType.Money, ParameterDirection.Input, TotalVAT))
                 Dim pr As New ProcResult With {.ProcName = "usp_SaveSupplierInvoice",
                                            .RootName = "SupplierInvoice",
-                                           .Parameters = SQLParameters,
+                                           .Parameters = parameters,
                                            .ProcType = [Constants].Enums.ProcType.SAVE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection(),
@@ -194,7 +194,7 @@ Namespace DAL.Silos.SupplierInvoice
                                                .CommandType = CommandType.StoredProcedure,
                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierInvoice),
                                                .CommandText = pr.ProcName}
-                        cmd.Parameters.AddRange(SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(parameters.ToArray)
                         cmd.ExecuteNonQuery()
                         ' The indexer throws when no parameter is named @InvoiceID, which ends in
                         ' the general Catch.
@@ -231,13 +231,13 @@ Namespace DAL.Silos.SupplierInvoice
         ''' row count is checked.
         ''' </summary>
         Public Function Delete(ByVal InvoiceID As Int32?) As ProcResult
-            Dim SQLParameters As New List(Of SqlParameter), webUserName As String = Nothing
+            Dim parameters As New List(Of SqlParameter), webUserName As String = Nothing
             RENNONOR.LastActivityDateTime = Date.Now
             Try
-                SQLParameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, InvoiceID))
+                parameters.Add(ParameterHelper.CreateParameter("InvoiceID", SqlDbType.Int, ParameterDirection.Input, InvoiceID))
                 Dim pr As New ProcResult With {.ProcName = "usp_DeleteSupplierInvoice",
                                            .RootName = "SupplierInvoice",
-                                           .Parameters = SQLParameters,
+                                           .Parameters = parameters,
                                            .ProcType = [Constants].Enums.ProcType.DELETE}
                 RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection(),
@@ -249,7 +249,7 @@ Namespace DAL.Silos.SupplierInvoice
                                                .CommandType = CommandType.StoredProcedure,
                                                .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierInvoice),
                                                .CommandText = pr.ProcName}
-                        cmd.Parameters.AddRange(SQLParameters.ToArray)
+                        cmd.Parameters.AddRange(parameters.ToArray)
                         cmd.ExecuteNonQuery()
                         pr.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
                     Else

@@ -198,22 +198,22 @@ Namespace DAL.Silos.SupplierPrice
             ) As ProcResult
 
             ' _Result is assigned before the inner Try, so every Catch has an object to finalise.
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
+            Dim _Result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                _Parameters.Add(ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
-                _Parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
-                _Parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
+                parameters.Add(ParameterHelper.CreateParameter("BatchPrice", SqlDbType.Money, ParameterDirection.Input, BatchPrice))
+                parameters.Add(ParameterHelper.CreateParameter("BatchSize", SqlDbType.Int, ParameterDirection.Input, BatchSize))
+                parameters.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
                 ' The parameter is InputOutput so the proc can write the saved row's ID back; it
                 ' is read after execution.
-                _Parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierPriceID))
-                _Parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierPriceID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierQuoteID", SqlDbType.Int, ParameterDirection.Input, SupplierQuoteID))
 
                 _Result = New ProcResult() With {.ProcName = "usp_SaveSupplierPrice" _
                                                  , .RootName = "SupplierPrice" _
-                                                 , .Parameters = _Parameters _
+                                                 , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.SAVE _
                                                  }
 
@@ -222,33 +222,33 @@ Namespace DAL.Silos.SupplierPrice
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '' Load Data from source table:-
-                Dim _Conn As New Connection, _Command As SqlClient.SqlCommand
+                Dim conn As New Connection, cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
                                                               , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice) _
                                                               , .CommandText = _Result.ProcName _
                                                               }
-                    _Command.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    _Command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     '' So now we can finally handle the SupplierPriceID's value:-
-                    If _Command.Parameters("@SupplierPriceID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@SupplierPriceID").Value Is DBNull.Value Then
                         ' A missing ID is treated as a failed save. This exception is recorded by
                         ' the general Catch rather than raised to the caller.
                         Throw New Exception("No value was returned for SupplierPriceID")
                     End If
                     ' The indexer finds the parameter only if it was created under the name
                     ' "@SupplierPriceID". Otherwise it throws and the save is reported as failed.
-                    _Result.ReturnValue = CType(_Command.Parameters("@SupplierPriceID").Value, Integer?)
+                    _Result.ReturnValue = CType(cmd.Parameters("@SupplierPriceID").Value, Integer?)
 
                     _Result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
@@ -261,9 +261,9 @@ Namespace DAL.Silos.SupplierPrice
                     CacheExpiry.ExpireSaveRelatedCache()
 
                     '' Close the DB when we are done:-
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
+                    If conn IsNot Nothing Then conn.CloseConn()
                     ' The related caches above are expired even when the save failed or threw.
-                    _Conn.Dispose()
+                    conn.Dispose()
                 End Try
 
                 Return _Result
@@ -278,41 +278,41 @@ Namespace DAL.Silos.SupplierPrice
             ByVal SupplierPriceID? As Integer
             ) As ProcResult
 
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
+            Dim _Result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                _Parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, SupplierPriceID))
+                parameters.Add(ParameterHelper.CreateParameter("SupplierPriceID", SqlDbType.Int, ParameterDirection.Input, SupplierPriceID))
 
                 _Result = New ProcResult() With {.ProcName = "usp_DeleteSupplierPrice" _
                                                  , .RootName = "SupplierPrice" _
-                                                 , .Parameters = _Parameters _
+                                                 , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.DELETE _
                                                  }
 
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '' Load Data from source table:-
-                Dim _Conn As New Connection, _Command As SqlClient.SqlCommand
+                Dim conn As New Connection, cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _Command = New SqlClient.SqlCommand With {.Connection = _Conn.Conn _
+                    cmd = New SqlClient.SqlCommand With {.Connection = conn.Conn _
                                                               , .CommandType = CommandType.StoredProcedure _
                                                               , .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierPrice) _
                                                               , .CommandText = _Result.ProcName _
                                                               }
-                    _Command.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' The affected-row count is ignored, so success means the proc raised no
                     ' error, not that a row was removed.
-                    _Command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     _Result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
@@ -324,8 +324,8 @@ Namespace DAL.Silos.SupplierPrice
                     ' took effect.
                     CacheExpiry.ExpireDeleteRelatedCache()
                     '' Close the DB when we are done:-
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
-                    _Conn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return _Result

@@ -29,16 +29,16 @@ Partial Public Class API
 
       Call RENNONOR.ShowDALHourGlass?.Invoke()
 
-      Dim cnt As New Connection()
+      Dim conn As New Connection()
       Dim cmd As SqlCommand
       Dim startTicks As Long = DateTime.Now.Ticks
       ' The inner Finally clears the related import caches after every attempt, including failed
       ' connections and failed saves.
       Try
-        If Not cnt.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-          Throw New Exception(cnt.ConnectionError)
+        If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+          Throw New Exception(conn.ConnectionError)
         Else
-          cmd = New SqlCommand() With {.Connection = cnt.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPriceImport), .CommandText = ret.ProcName}
+          cmd = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPriceImport), .CommandText = ret.ProcName}
 
           'Add parameters as SqlParameters into the request body
           cmd.Parameters.AddRange(Parameters.ToArray)
@@ -66,11 +66,11 @@ Partial Public Class API
                 'Expire related caches
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If cnt IsNot Nothing Then
-                    cnt.CloseConn()
+                If conn IsNot Nothing Then
+                    conn.CloseConn()
                 End If
 
-                cnt.Dispose()
+                conn.Dispose()
             End Try
 
       Return ret

@@ -40,21 +40,21 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
         Public Function Execute() As ProcResult
 
             ' The proc takes no parameters, so this list stays empty.
-            Dim _Result As ProcResult, _Parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
+            Dim _Result As ProcResult, parameters As New List(Of SqlClient.SqlParameter), webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 _Result = New ProcResult() With {.ProcName = "usp_ProcessSupplierPriceImport_Delete" _
                                                  , .RootName = "SupplierPriceImport_Delete" _
-                                                 , .Parameters = _Parameters _
+                                                 , .Parameters = parameters _
                                                  , .ProcType = Enums.ProcType.PROCESS _
                                                  }
 
                 If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
                 '' Load Data from source table:-
-                Dim _Conn As New Connection, _Command As New System.Data.SqlClient.SqlCommand
+                Dim conn As New Connection, cmd As New System.Data.SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
@@ -62,21 +62,21 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
                     ' The builder is reset before the handler is attached so messages from earlier
                     ' calls are not carried over.
                     _infoMessage = New Text.StringBuilder
-                    If Not _Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                        Throw New Exception(_Conn.ConnectionError)
+                    If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
-                    _Command.Connection = _Conn.Conn
-                    _Command.CommandType = CommandType.StoredProcedure
-                    _Command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPriceImport_Delete)
-                    _Command.CommandText = _Result.ProcName
-                    _Command.Parameters.AddRange(_Parameters.ToArray)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPriceImport_Delete)
+                    cmd.CommandText = _Result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
                     ' InfoMessage delivers PRINT output and low-severity messages, which
                     ' ExecuteNonQuery would otherwise discard.
-                    AddHandler _Command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-                    _Command.ExecuteNonQuery()
+                    cmd.ExecuteNonQuery()
 
                     _Result.Finalise(webUserName, startTicks)
                 Catch SQLEx As SqlException
@@ -91,13 +91,13 @@ Namespace DAL.Silos.SupplierPriceImport_Delete
 
                     ' Connection is only set once the open succeeded. Detaching stops this
                     ' instance from collecting messages from later use of that connection.
-                    If _Command.Connection IsNot Nothing Then RemoveHandler _Command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     '' Cache expiry for all product related
                     CacheExpiry.ExpireProcessRelatedCache()
                     '' Close the DB when we are done:-
-                    If _Conn IsNot Nothing Then _Conn.CloseConn()
-                    _Conn.Dispose()
+                    If conn IsNot Nothing Then conn.CloseConn()
+                    conn.Dispose()
                 End Try
 
                 Return _Result

@@ -31,14 +31,14 @@ Namespace DAL.Silos.SupplierPrice_Commit
 
         Public Function Execute() As ProcResult
 
-            Dim procParameters As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             ' Set before the Try, so activity is recorded even when the run fails.
             RENNONOR.LastActivityDateTime = Date.Now
 
             Try
-                Dim procResult As New ProcResult With {.ProcName = "usp_ProcessSupplierPrice_Commit", .RootName = "SupplierPrice_Commit", .Parameters = procParameters, .ProcType = Constants.Enums.ProcType.PROCESS}
+                Dim procResult As New ProcResult With {.ProcName = "usp_ProcessSupplierPrice_Commit", .RootName = "SupplierPrice_Commit", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.PROCESS}
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
@@ -57,7 +57,7 @@ Namespace DAL.Silos.SupplierPrice_Commit
                     cmd.CommandType = Data.CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierPrice_Commit)
                     cmd.CommandText = procResult.ProcName
-                    cmd.Parameters.AddRange(procParameters.ToArray)
+                    cmd.Parameters.AddRange(parameters.ToArray)
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()

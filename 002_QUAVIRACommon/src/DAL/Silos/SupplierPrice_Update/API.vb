@@ -73,19 +73,19 @@ Namespace DAL.Silos.SupplierPrice_Update
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim cache As New Framework.Connection
+                Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
-                    If (cache.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False) Then
-                        Throw New Exception(cache.ConnectionError)
+                    If (conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False) Then
+                        Throw New Exception(conn.ConnectionError)
                     End If
 
                     cmd = New SqlClient.SqlCommand
 
                     With cmd
-                        .Connection = cache.Conn
+                        .Connection = conn.Conn
                         .CommandType = CommandType.StoredProcedure
 
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierPrice_Update)
@@ -117,11 +117,11 @@ Namespace DAL.Silos.SupplierPrice_Update
                     ' fails.
                     CacheExpiry.ExpireSaveRelatedCache()
 
-                    If cache IsNot Nothing Then
-                        cache.CloseConn()
+                    If conn IsNot Nothing Then
+                        conn.CloseConn()
                     End If
 
-                    cache.Dispose()
+                    conn.Dispose()
                 End Try
 
                 Return result

@@ -123,17 +123,17 @@ Public Class API
     ''' </summary>
     Public Function Save(SupplierTypeID As Integer?,
                          SupplierTypeName As String) As Framework.ProcResult
-        Dim Params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
         Try  'We need to show the HourGlass if called from a DAL Method
-            Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierTypeID))
-            Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeName", SqlDbType.VarChar, ParameterDirection.Input, SupplierTypeName))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.InputOutput, SupplierTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeName", SqlDbType.VarChar, ParameterDirection.Input, SupplierTypeName))
 
 
             ' Errors from building the parameters above escape to the caller. Database errors are
             ' captured by Finalise instead.
-            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_SaveSupplierType", .RootName = "SupplierType", .Parameters = Params, .ProcType = Constants.Enums.ProcType.SAVE}
+            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_SaveSupplierType", .RootName = "SupplierType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
             Dim Conn As New Framework.Connection
 
@@ -145,7 +145,7 @@ Public Class API
                                          .CommandType = CommandType.StoredProcedure,
                                          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierType),
                                          .CommandText = Result.ProcName}
-                SqlCommand.Parameters.AddRange(Params.ToArray)
+                SqlCommand.Parameters.AddRange(parameters.ToArray)
                 SqlCommand.ExecuteNonQuery()
                 ' A DBNull ID is treated as a failed save even if ExecuteNonQuery raised nothing.
                 If SqlCommand.Parameters("@SupplierTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SupplierTypeID")
@@ -175,15 +175,15 @@ Public Class API
     ''' Nothing is read back, so success means only that the procedure raised no error.
     ''' </summary>
     Public Function Delete(SupplierTypeID As Integer?) As Framework.ProcResult
-        Dim Params As New List(Of SqlClient.SqlParameter)
+        Dim parameters As New List(Of SqlClient.SqlParameter)
         Dim webUserName As String = Nothing
         Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try  'We need to show the HourGlass if called from a DAL Method
-            Params.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
+            parameters.Add(Helpers.ParameterHelper.CreateParameter("SupplierTypeID", SqlDbType.Int, ParameterDirection.Input, SupplierTypeID))
 
 
-            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_DeleteSupplierType", .RootName = "SupplierType", .Parameters = Params, .ProcType = Constants.Enums.ProcType.DELETE}
+            Dim  Result As New Framework.ProcResult With {.ProcName = "usp_DeleteSupplierType", .RootName = "SupplierType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke
             Dim Conn As New Framework.Connection
 
@@ -195,7 +195,7 @@ Public Class API
                                          .CommandType = CommandType.StoredProcedure,
                                          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierType),
                                          .CommandText = Result.ProcName}
-                SqlCommand.Parameters.AddRange(Params.ToArray)
+                SqlCommand.Parameters.AddRange(parameters.ToArray)
                 SqlCommand.ExecuteNonQuery()
 
 

@@ -255,7 +255,7 @@ Namespace DAL.Silos.TillReconciliation
                          Notes As String,
                          TillReconciliationID As Integer?) As ProcResult
 
-      Dim l_SQLParameters As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       Const cl_ProcName As String = "usp_SaveTillReconciliation"
 
@@ -265,57 +265,57 @@ Namespace DAL.Silos.TillReconciliation
 
       Try
 
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CardsActualBalance", SqlDbType.Money, ParameterDirection.Input, CardsActualBalance))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashActualBalance", SqlDbType.Money, ParameterDirection.Input, CashActualBalance))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashBanked", SqlDbType.Money, ParameterDirection.Input, CashBanked))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashFromSafe", SqlDbType.Money, ParameterDirection.Input, CashFromSafe))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashSpent", SqlDbType.Money, ParameterDirection.Input, CashSpent))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("CashToSafe", SqlDbType.Money, ParameterDirection.Input, CashToSafe))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesActualBalance", SqlDbType.Money, ParameterDirection.Input, ChequesActualBalance))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesBanked", SqlDbType.Money, ParameterDirection.Input, ChequesBanked))
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CardsActualBalance", SqlDbType.Money, ParameterDirection.Input, CardsActualBalance))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashActualBalance", SqlDbType.Money, ParameterDirection.Input, CashActualBalance))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashBanked", SqlDbType.Money, ParameterDirection.Input, CashBanked))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashFromSafe", SqlDbType.Money, ParameterDirection.Input, CashFromSafe))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashSpent", SqlDbType.Money, ParameterDirection.Input, CashSpent))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("CashToSafe", SqlDbType.Money, ParameterDirection.Input, CashToSafe))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesActualBalance", SqlDbType.Money, ParameterDirection.Input, ChequesActualBalance))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("ChequesBanked", SqlDbType.Money, ParameterDirection.Input, ChequesBanked))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
         ' InputOutput so the ID set by the procedure comes back in this parameter.
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
 
         Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation",
-                                                 .Parameters = l_SQLParameters,
+                                                 .Parameters = parameters,
                                                  .ProcType = ProcType.SAVE}
 
         ' Placed inside the outer Try so the Hide in its Finally always pairs with this Show.
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim l_Connection As New Connection
-        Dim ClientSQLConnection As SqlCommand
+        Dim conn As New Connection
+        Dim cmd As SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
-          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                        _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-            Throw New Exception(l_Connection.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
           End If
 
-          ClientSQLConnection = New SqlCommand With
+          cmd = New SqlCommand With
             {
-              .Connection = l_Connection.Conn,
+              .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTillReconciliation),
               .CommandText = l_ProcResult.ProcName
             }
 
-          ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
-          ClientSQLConnection.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           ' ADO.NET reports an SQL NULL output as DBNull.Value, not Nothing. Throwing here marks
           ' the result failed even though the procedure has already run.
-          If ClientSQLConnection.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
+          If cmd.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
 
             Throw New Exception("No value was returned for TillReconciliationID")
 
           Else
 
-            l_ProcResult.ReturnValue = ClientSQLConnection.Parameters("@TillReconciliationID").Value
+            l_ProcResult.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
 
           End If
 
@@ -331,8 +331,8 @@ Namespace DAL.Silos.TillReconciliation
           ' In Finally, so a failed or timed-out save still forces the next Get and list load to
           ' read from the database.
           CacheExpiry.ExpireSaveRelatedCache()
-          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
-          l_Connection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
 
         End Try
 
@@ -352,7 +352,7 @@ Namespace DAL.Silos.TillReconciliation
     ''' </summary>
     Public Function Delete(ByVal TillReconciliationID As Integer?) As ProcResult
 
-      Dim l_SQLParameters As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       Const cl_ProcName As String = "usp_DeleteTillReconciliation"
 
@@ -362,37 +362,37 @@ Namespace DAL.Silos.TillReconciliation
 
       Try
 
-        l_SQLParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.Input, TillReconciliationID))
 
         Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation",
-                                                 .Parameters = l_SQLParameters,
+                                                 .Parameters = parameters,
                                                  .ProcType = ProcType.DELETE}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim l_Connection As New Connection
+        Dim conn As New Connection
 
-        Dim ClientSQLConnection As SqlCommand
+        Dim cmd As SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
-          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                        _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-            Throw New Exception(l_Connection.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
           End If
 
-          ClientSQLConnection = New SqlCommand With
+          cmd = New SqlCommand With
             {
-              .Connection = l_Connection.Conn,
+              .Connection = conn.Conn,
               .CommandType = CommandType.StoredProcedure,
               .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTillReconciliation),
               .CommandText = l_ProcResult.ProcName
             }
 
-          ClientSQLConnection.Parameters.AddRange(l_SQLParameters.ToArray)
-          ClientSQLConnection.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           l_ProcResult.Finalise(webUserName, startTicks)
 
@@ -406,8 +406,8 @@ Namespace DAL.Silos.TillReconciliation
 
           ' Cleared on failure too, as in Save.
           CacheExpiry.ExpireDeleteRelatedCache()
-          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
-          l_Connection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
 
         End Try
 

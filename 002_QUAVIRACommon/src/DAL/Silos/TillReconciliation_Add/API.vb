@@ -38,7 +38,7 @@ Namespace DAL.Silos.TillReconciliation_Add
     Public Function Execute(Optional LocationID As Integer? = Nothing,
                             Optional TillReconciliationID As Integer? = Nothing) As ProcResult
 
-      Dim l_LinqParameters As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
 
       Const cl_ProcName As String = "usp_ProcessTillReconciliation_Add"
 
@@ -48,50 +48,50 @@ Namespace DAL.Silos.TillReconciliation_Add
 
       Try
 
-        l_LinqParameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("LocationID", SqlDbType.Int, ParameterDirection.Input, LocationID))
         ' A NULL output here gives ReturnValue Nothing instead of a failure, unlike Save.
-        l_LinqParameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
+        parameters.Add(Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
 
         Dim l_ProcResult As New ProcResult With {.ProcName = cl_ProcName,
                                                  .RootName = "TillReconciliation_Add",
-                                                 .Parameters = l_LinqParameters,
+                                                 .Parameters = parameters,
                                                  .ProcType = ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke()
-        Dim l_Connection As New Connection
-        Dim ClientSQLConnection As New SqlCommand
+        Dim conn As New Connection
+        Dim cmd As New SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
           ' A fresh builder for each call. It has to exist before the handler is attached, because
           ' messages arrive during ExecuteNonQuery.
           _infoMessage = New Text.StringBuilder
-          If Not l_Connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                                        _appDbCredentials.UserName, _appDbCredentials.Password) Then
 
-            Throw New Exception(l_Connection.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
           End If
 
-          ClientSQLConnection.Connection = l_Connection.Conn
-          ClientSQLConnection.CommandType = CommandType.StoredProcedure
-          ClientSQLConnection.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Add)
-          ClientSQLConnection.CommandText = l_ProcResult.ProcName
-          ClientSQLConnection.Parameters.AddRange(l_LinqParameters.ToArray)
+          cmd.Connection = conn.Conn
+          cmd.CommandType = CommandType.StoredProcedure
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Add)
+          cmd.CommandText = l_ProcResult.ProcName
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           ' InfoMessage carries PRINT output and low-severity messages raised by the procedure,
           ' which would otherwise be lost.
-          AddHandler ClientSQLConnection.Connection.InfoMessage, AddressOf Proc_InfoMessage
+          AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
-          ClientSQLConnection.ExecuteNonQuery()
+          cmd.ExecuteNonQuery()
 
-          If ClientSQLConnection.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
+          If cmd.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
 
             l_ProcResult.ReturnValue = Nothing
 
           Else
 
-            l_ProcResult.ReturnValue = ClientSQLConnection.Parameters("@TillReconciliationID").Value
+            l_ProcResult.ReturnValue = cmd.Parameters("@TillReconciliationID").Value
 
           End If
 
@@ -109,17 +109,17 @@ Namespace DAL.Silos.TillReconciliation_Add
           l_ProcResult.Information = _infoMessage
 
           ' Disconnect the Proc_InfoMessage event handler
-          If ClientSQLConnection.Connection IsNot Nothing Then
+          If cmd.Connection IsNot Nothing Then
             ' Detached before the connection closes so the connection holds no reference to this
             ' instance.
-            RemoveHandler ClientSQLConnection.Connection.InfoMessage, AddressOf Proc_InfoMessage
+            RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           End If
 
           ' Runs on failure too.
           CacheExpiry.ExpireProcessRelatedCache()
 
-          If l_Connection IsNot Nothing Then l_Connection.CloseConn()
-          l_Connection.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn()
+          conn.Dispose()
 
         End Try
 

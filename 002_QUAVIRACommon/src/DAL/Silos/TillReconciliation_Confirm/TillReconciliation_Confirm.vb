@@ -32,7 +32,7 @@ Namespace DAL.Silos.TillReconciliation_Confirm
 
         Public Function Execute(Optional TillReconciliationID As Integer? = Nothing) As Framework.ProcResult
 
-            Dim paramCollection As New List(Of SqlParameter)
+            Dim parameters As New List(Of SqlParameter)
             Dim webUserName As String = Nothing
 
             RENNONOR.LastActivityDateTime = DateTime.Now
@@ -41,19 +41,19 @@ Namespace DAL.Silos.TillReconciliation_Confirm
 
                 ' InputOutput, so the procedure can hand back a reconciliation id in the same
                 ' parameter.
-                paramCollection.Add(DAL.Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
+                parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TillReconciliationID", SqlDbType.Int, ParameterDirection.InputOutput, TillReconciliationID))
 
                 Dim result As New Framework.ProcResult With {
                     .ProcName = "usp_ProcessTillReconciliation_Confirm",
                     .RootName = "TillReconciliation_Confirm",
-                    .Parameters = paramCollection,
+                    .Parameters = parameters,
                     .ProcType = ProcType.PROCESS
                 }
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim conn As New Framework.Connection
-                Dim _sqlCommand As New SqlCommand
+                Dim cmd As New SqlCommand
                 Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
@@ -63,21 +63,21 @@ Namespace DAL.Silos.TillReconciliation_Confirm
                     _infoMessage = New StringBuilder
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
 
-                    _sqlCommand.Connection = conn.Conn
-                    _sqlCommand.CommandType = CommandType.StoredProcedure
-                    _sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Confirm)
-                    _sqlCommand.CommandText = result.ProcName
-                    _sqlCommand.Parameters.AddRange(paramCollection.ToArray)
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessTillReconciliation_Confirm)
+                    cmd.CommandText = result.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray)
 
-                    AddHandler _sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                    _sqlCommand.ExecuteNonQuery()
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    cmd.ExecuteNonQuery()
 
                     ' A NULL output is returned as Nothing, because DBNull cannot be converted to
                     ' Integer?.
-                    If _sqlCommand.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
+                    If cmd.Parameters("@TillReconciliationID").Value Is DBNull.Value Then
                         result.ReturnValue = Nothing
                     Else
-                        result.ReturnValue = CType(_sqlCommand.Parameters("@TillReconciliationID").Value, Integer?)
+                        result.ReturnValue = CType(cmd.Parameters("@TillReconciliationID").Value, Integer?)
                     End If
 
                     result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
@@ -94,10 +94,10 @@ Namespace DAL.Silos.TillReconciliation_Confirm
 
                     ' Set in Finally, so messages printed before a failure still reach the caller.
                     result.Information = _infoMessage
-                    If _sqlCommand.Connection IsNot Nothing Then
+                    If cmd.Connection IsNot Nothing Then
                         ' Detach the handler so it does not stay attached to the connection after
                         ' this call.
-                        RemoveHandler _sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                        RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
 
                     ' Runs even when the procedure failed, so the cached lists are always cleared

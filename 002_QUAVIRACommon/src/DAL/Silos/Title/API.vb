@@ -119,37 +119,37 @@ Public Class API
 
 #Region "Save Functions"
     Public Function Save(ByVal TitleID As Integer?, ByVal TitleName As String) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
             'build params
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.InputOutput, TitleID))
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleName", SqlDbType.VarChar, ParameterDirection.Input, TitleName))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.InputOutput, TitleID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleName", SqlDbType.VarChar, ParameterDirection.Input, TitleName))
 
             Dim objSaveResult As New ProcResult With {
                 .ProcName = "usp_SaveTitle",
                 .RootName = "Title",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.SAVE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
                 'get connections
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTitle),
                     .CommandText = objSaveResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 If cmd.Parameters("@TitleID").Value Is System.DBNull.Value Then
                     Throw New Exception("No value was returned for TitleID")
@@ -164,8 +164,8 @@ Public Class API
             Finally
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objSaveResult
@@ -177,37 +177,37 @@ Public Class API
 
 #Region "Delete Functions"
     Public Function Delete(ByVal TitleID As Integer?) As ProcResult
-        Dim procParams As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         LastActivityDateTime = DateTime.Now
 
         Try
             'build params
-            procParams.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.Input, TitleID))
+            parameters.Add(DAL.Helpers.ParameterHelper.CreateParameter("TitleID", SqlDbType.Int, ParameterDirection.Input, TitleID))
 
             'build objDeleteResult
             Dim objDeleteResult As New ProcResult With {
                 .ProcName = "usp_DeleteTitle",
                 .RootName = "Title",
-                .Parameters = procParams,
+                .Parameters = parameters,
                 .ProcType = Constants.Enums.ProcType.DELETE
             }
 
             ShowDALHourGlass?.Invoke()
-            Dim objConn As New Connection
+            Dim conn As New Connection
             Dim cmd As SqlCommand
             Dim StartTicks As Long = DateTime.Now.Ticks
             Try
-                If Not objConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(objConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
                 cmd = New SqlCommand With {
-                    .Connection = objConn.Conn,
+                    .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
                     .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTitle),
                     .CommandText = objDeleteResult.ProcName
                 }
-                cmd.Parameters.AddRange(procParams.ToArray)
+                cmd.Parameters.AddRange(parameters.ToArray)
                 cmd.ExecuteNonQuery()
                 objDeleteResult.Finalise(webUserName, StartTicks)
             Catch ex As SqlException
@@ -217,8 +217,8 @@ Public Class API
             Finally
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                If objConn IsNot Nothing Then objConn.CloseConn()
-                objConn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return objDeleteResult

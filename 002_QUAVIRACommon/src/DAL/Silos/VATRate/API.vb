@@ -212,13 +212,13 @@ Public Class API
                        VATRate As Decimal?,
                        VATRateID As Integer?,
                        VATTypeID As Integer?) As Framework.ProcResult
-    Dim paramList As New List(Of SqlClient.SqlParameter)
+    Dim parameters As New List(Of SqlClient.SqlParameter)
     Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
     Try
-      With paramList
+      With parameters
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("VATRate", SqlDbType.Decimal, ParameterDirection.Input, VATRate))
@@ -231,7 +231,7 @@ Public Class API
       Dim procResult As New Framework.ProcResult With {
         .ProcName = "usp_SaveVATRate",
         .RootName = "VATRate",
-        .Parameters = paramList,
+        .Parameters = parameters,
         .ProcType = DAL.Constants.Enums.ProcType.SAVE
       }
 
@@ -240,7 +240,7 @@ Public Class API
 #Region " Update One Or More Records "
 
       Using conn As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
+        Dim cmd As SqlClient.SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
@@ -249,17 +249,17 @@ Public Class API
                            _appDbCredentials.UserName,
                            _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-          sqlCmd = New SqlClient.SqlCommand With {
+          cmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATRate),
             .CommandText = procResult.ProcName
           }
-          sqlCmd.Parameters.AddRange(paramList.ToArray)
-          sqlCmd.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
-          If sqlCmd.Parameters("@VATRateID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATRateID")
-          procResult.ReturnValue = CType(sqlCmd.Parameters("@VATRateID").Value, Integer?)
+          If cmd.Parameters("@VATRateID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATRateID")
+          procResult.ReturnValue = CType(cmd.Parameters("@VATRateID").Value, Integer?)
           procResult.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
@@ -284,20 +284,20 @@ Public Class API
   End Function
 
   Public Function Delete(VATRateID As Integer?) As Framework.ProcResult
-    Dim paramList As New List(Of SqlClient.SqlParameter)
+    Dim parameters As New List(Of SqlClient.SqlParameter)
     Dim webUserName As String = Nothing
 
     Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
     Try
-      With paramList
+      With parameters
         .Add(DAL.Helpers.ParameterHelper.CreateParameter("VATRateID", SqlDbType.Int, ParameterDirection.Input, VATRateID))
       End With
 
       Dim procResult As New Framework.ProcResult With {
         .ProcName = "usp_DeleteVATRate",
         .RootName = "VATRate",
-        .Parameters = paramList,
+        .Parameters = parameters,
         .ProcType = DAL.Constants.Enums.ProcType.DELETE
       }
 
@@ -306,7 +306,7 @@ Public Class API
 #Region " Delete Items From DB "
 
       Using conn As New Framework.Connection
-        Dim sqlCmd As SqlClient.SqlCommand
+        Dim cmd As SqlClient.SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
@@ -315,14 +315,14 @@ Public Class API
                            _appDbCredentials.UserName,
                            _appDbCredentials.Password) = False Then Throw New Exception(conn.ConnectionError)
 
-          sqlCmd = New SqlClient.SqlCommand With {
+          cmd = New SqlClient.SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATRate),
             .CommandText = procResult.ProcName
           }
-          sqlCmd.Parameters.AddRange(paramList.ToArray)
-          sqlCmd.ExecuteNonQuery()
+          cmd.Parameters.AddRange(parameters.ToArray)
+          cmd.ExecuteNonQuery()
 
           procResult.Finalise(webUserName, startTicks)
 

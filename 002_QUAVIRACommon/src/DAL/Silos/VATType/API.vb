@@ -169,20 +169,20 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("VATTypeName", Data.SqlDbType.VarChar, Data.ParameterDirection.Input, VATTypeName))
             Dim procresult As Framework.ProcResult = New Framework.ProcResult() With {.ProcName = "usp_SaveVATType", .RootName = "VATType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE}
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim sqlConnectionWrapper As Framework.Connection = New Framework.Connection()
+            Dim conn As Framework.Connection = New Framework.Connection()
             Dim startTicks As Long = DateTime.Now.Ticks
             Try
-                If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
-                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATType), .CommandText = procresult.ProcName}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATType), .CommandText = procresult.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
                 ' After the call the VATTypeID output must hold a value. A DBNull is recorded as a
                 ' failure even if the procedure ran.
-                sqlcmd.ExecuteNonQuery()
+                cmd.ExecuteNonQuery()
 
                 'Get the PRIMARY KEY if not set (Insert)
-                If sqlcmd.Parameters("@VATTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATTypeID")
+                If cmd.Parameters("@VATTypeID").Value Is DBNull.Value Then Throw New Exception("No value was returned for VATTypeID")
                 ' ReturnValue holds the key exactly as the procedure returned it.
-                procresult.ReturnValue = CType(sqlcmd.Parameters("@VATTypeID").Value, Nullable(Of Integer))
+                procresult.ReturnValue = CType(cmd.Parameters("@VATTypeID").Value, Nullable(Of Integer))
 
                 procresult.Finalise(webUserName, startTicks)
 
@@ -196,9 +196,9 @@ Public Class API
                 ' This sits in Finally, so related caches are expired even when the save failed.
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                sqlConnectionWrapper?.CloseConn()
+                conn?.CloseConn()
 
-                sqlConnectionWrapper.Dispose()
+                conn.Dispose()
             End Try
             ' Database and connection errors are reported through procresult and are not rethrown.
             Return procresult
@@ -224,13 +224,13 @@ Public Class API
 
             Dim procresult As Framework.ProcResult = New Framework.ProcResult() With {.ProcName = "usp_DeleteVATType", .RootName = "VATType", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.DELETE}
             QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim sqlConnectionWrapper As Framework.Connection = New Framework.Connection()
+            Dim conn As Framework.Connection = New Framework.Connection()
             Dim startTicks As Long = DateTime.Now.Ticks
             Try
-                If Not sqlConnectionWrapper.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(sqlConnectionWrapper.ConnectionError)
-                Dim sqlcmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = sqlConnectionWrapper.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATType), .CommandText = procresult.ProcName}
-                sqlcmd.Parameters.AddRange(parameters.ToArray)
-                sqlcmd.ExecuteNonQuery()
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
+                Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATType), .CommandText = procresult.ProcName}
+                cmd.Parameters.AddRange(parameters.ToArray)
+                cmd.ExecuteNonQuery()
 
                 procresult.Finalise(webUserName, startTicks)
 
@@ -244,9 +244,9 @@ Public Class API
                 ' This sits in Finally, so related caches are expired even when the delete failed.
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                sqlConnectionWrapper?.CloseConn()
+                conn?.CloseConn()
 
-                sqlConnectionWrapper.Dispose()
+                conn.Dispose()
             End Try
             ' Database and connection errors are reported through procresult and are not rethrown.
             Return procresult

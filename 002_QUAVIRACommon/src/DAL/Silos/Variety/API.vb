@@ -181,20 +181,20 @@ Public Class API
 
             If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
-            Dim SqlConn As New Framework.Connection
+            Dim conn As New Framework.Connection
 
             Dim SqlCommand As SqlClient.SqlCommand
 
             startTicks = Date.Now.Ticks
 
             Try
-                If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(SqlConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 SqlCommand = New SqlClient.SqlCommand
                 With SqlCommand
-                    .Connection = SqlConn.Conn
+                    .Connection = conn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
                     .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVariety)
                     .CommandText = item.ProcName
@@ -221,8 +221,8 @@ Public Class API
                 ' Runs in Finally, so the caches are cleared whether or not the save succeeded.
                 CacheExpiry.ExpireSaveRelatedCache()
 
-                SqlConn.CloseConn()
-                SqlConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return item
@@ -253,20 +253,20 @@ Public Class API
 
             If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
-            Dim SqlConn As New Framework.Connection
+            Dim conn As New Framework.Connection
 
             Dim SqlCommand As SqlClient.SqlCommand
 
             startTicks = Date.Now.Ticks
 
             Try
-                If Not SqlConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(SqlConn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
                 SqlCommand = New SqlClient.SqlCommand
                 With SqlCommand
-                    .Connection = SqlConn.Conn
+                    .Connection = conn.Conn
                     .CommandType = System.Data.CommandType.StoredProcedure
                     .CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVariety)
                     .CommandText = item.ProcName
@@ -287,8 +287,8 @@ Public Class API
                 ' Runs in Finally, so the caches are cleared even when the delete fails.
                 CacheExpiry.ExpireDeleteRelatedCache()
 
-                SqlConn.CloseConn()
-                SqlConn.Dispose()
+                conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return item

@@ -31,41 +31,41 @@ Public Class API
 		Optional CategoryID As Integer? = Nothing, 
 		Optional WooCommerceCategoryID As Integer? = Nothing
 	) As DAL.Framework.ProcResult
-		Dim SqlParameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
+		Dim parameters As List(Of SqlClient.SqlParameter) = New List(Of SqlClient.SqlParameter)
 		Dim webUserName As String = Nothing
 		Dim Proc As DAL.Framework.ProcResult
 		
 		QUAVIRA.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
-			SqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CategoryID", SqlDbType.Int, ParameterDirection.Input, CategoryID))
-			SqlParameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCategoryID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCategoryID))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("CategoryID", SqlDbType.Int, ParameterDirection.Input, CategoryID))
+			parameters.Add(QUAVIRA.Common.DAL.Helpers.ParameterHelper.CreateParameter("WooCommerceCategoryID", SqlDbType.Int, ParameterDirection.Input, WooCommerceCategoryID))
 			Proc = New DAL.Framework.ProcResult
 			With Proc
 				.ProcName = "usp_ProcessWooCommerceExport_CategorySent"
 				.RootName = "WooCommerceExport_CategorySent"
-				.Parameters = SqlParameters
+				.Parameters = parameters
 				.ProcType = DAL.Constants.Enums.ProcType.PROCESS
 			End With
 			
 			QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
-			Dim dc As DAL.Framework.Connection = New DAL.Framework.Connection
-			Dim command As SqlClient.SqlCommand = New SqlClient.SqlCommand
+			Dim conn As DAL.Framework.Connection = New DAL.Framework.Connection
+			Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand
 			Dim startTicks As Long = DateTime.Now.Ticks
 			Try
 				' A fresh builder for each call collects the informational messages (PRINT output
 				' and low-severity RAISERROR) raised during this execution.
 				_infoMessage = New Text.StringBuilder
-				If Not dc.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-					Throw New Exception(dc.ConnectionError)
+				If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+					Throw New Exception(conn.ConnectionError)
 				End If
-				command.Connection = dc.Conn
-				command.CommandType = System.Data.CommandType.StoredProcedure
-				command.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_CategorySent)
-				command.CommandText = Proc.ProcName
-				command.Parameters.AddRange(SqlParameters.ToArray)
+				cmd.Connection = conn.Conn
+				cmd.CommandType = System.Data.CommandType.StoredProcedure
+				cmd.CommandTimeout = QUAVIRA.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_CategorySent)
+				cmd.CommandText = Proc.ProcName
+				cmd.Parameters.AddRange(parameters.ToArray)
 				
-				AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-				command.ExecuteNonQuery()
+				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+				cmd.ExecuteNonQuery()
 				Proc.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch ex As SqlClient.SqlException
 				Proc.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
@@ -75,17 +75,17 @@ Public Class API
 				Proc.Information = _infoMessage
 				' Connection is set only after OpenConn succeeds, so it is Nothing when opening
 				' failed.
-				If command.Connection IsNot Nothing Then
+				If cmd.Connection IsNot Nothing Then
 					' Detached so the connection no longer calls back into this instance.
-					RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+					RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				End If
 				' Runs in Finally, so the Category and ProductCategory caches are cleared even
 				' when the procedure failed. The ProductAttribute cache is left as is.
 				CacheExpiry.ExpireProcessRelatedCache
-				If dc IsNot Nothing Then
-					dc.CloseConn
+				If conn IsNot Nothing Then
+					conn.CloseConn
 				End If
-				dc.Dispose
+				conn.Dispose
 			End Try
 			Return Proc
 		Finally

@@ -41,7 +41,7 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
         Dim returnValue As New ProcResult With {.ProcName = "usp_ProcessWooCommerceExport_ProductSent", .RootName = "WooCommerceExport_ProductSent", .Parameters = parameters, .ProcType = DAL.Constants.Enums.ProcType.PROCESS}
 
         RENNONOR.ShowDALHourGlass?.Invoke
-        Dim db As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlCommand
         Dim startTicks As Long = Date.Now.Ticks
 
@@ -49,11 +49,11 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           ' A fresh builder is created before the handler is attached, so only this run's server
           ' messages are collected.
           _infoMessage = New StringBuilder
-          If Not db.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-            Throw New Exception(db.ConnectionError)
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+            Throw New Exception(conn.ConnectionError)
           End If
 
-          cmd.Connection = db.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_ProductSent)
           cmd.CommandText = returnValue.ProcName
@@ -82,8 +82,8 @@ Namespace DAL.Silos.WooCommerceExport_ProductSent
           ' Runs whether or not the procedure succeeded, so the next product read always queries
           ' the database again.
           CacheExpiry.ExpireProcessRelatedCache()
-          db?.CloseConn()
-          db.Dispose()
+          conn?.CloseConn()
+          conn.Dispose()
         End Try
 
         Return returnValue

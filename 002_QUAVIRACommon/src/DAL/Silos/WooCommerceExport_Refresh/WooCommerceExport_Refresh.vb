@@ -27,35 +27,35 @@ Public Class API
     End Property
     Public Function Execute() As ProcResult
         ' Stays empty; the procedure is given no arguments.
-        Dim _Parameters As New List(Of SqlParameter)
+        Dim parameters As New List(Of SqlParameter)
         Dim webUserName As String = Nothing
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             Dim response As New ProcResult
             response.ProcName = "usp_ProcessWooCommerceExport_Refresh"
             response.RootName = "WooCommerceExport_Refresh"
-            response.Parameters = _Parameters
+            response.Parameters = parameters
             response.ProcType = QUAVIRA.Common.DAL.Constants.Enums.ProcType.PROCESS
 
             RENNONOR.ShowDALHourGlass?.Invoke()
-            Dim p_DBConnection As New Connection
-            Dim p_SQLCommand As New SqlCommand
+            Dim conn As New Connection
+            Dim cmd As New SqlCommand
             Dim startTicks = Date.Now.Ticks
             Try
                 _infoMessage = New StringBuilder
-                If p_DBConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
-                    Throw New Exception(p_DBConnection.ConnectionError)
+                If conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then
+                    Throw New Exception(conn.ConnectionError)
                 Else
-                    p_SQLCommand.Connection = p_DBConnection.Conn
-                    p_SQLCommand.CommandType = CommandType.StoredProcedure
-                    p_SQLCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_Refresh)
-                    p_SQLCommand.CommandText = response.ProcName
-                    p_SQLCommand.Parameters.AddRange(_Parameters.ToArray())
+                    cmd.Connection = conn.Conn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_Refresh)
+                    cmd.CommandText = response.ProcName
+                    cmd.Parameters.AddRange(parameters.ToArray())
                     '    Attach the info message event handler
                     ' SQL Server delivers PRINT output and low-severity RAISERROR messages through
                     ' InfoMessage instead of raising them as errors.
-                    AddHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                    p_SQLCommand.ExecuteNonQuery()
+                    AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                    cmd.ExecuteNonQuery()
                     response.Finalise(webUserName, startTicks)
                 End If
             Catch sqlEx As SqlException
@@ -65,12 +65,12 @@ Public Class API
             Finally
                 response.Information = _infoMessage
                 ' Detached so later messages on this connection are not appended to this builder.
-                If p_SQLCommand.Connection IsNot Nothing Then RemoveHandler p_SQLCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 ' Inside the Finally, so the caches are cleared whether the procedure succeeded or
                 ' failed.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
-                p_DBConnection.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
             Return response
         Finally

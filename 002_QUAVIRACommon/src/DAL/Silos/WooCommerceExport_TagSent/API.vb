@@ -19,7 +19,7 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
     ''' </summary>
     Function Execute(Optional TagID As Integer? = Nothing, Optional WooCommerceTagID As Integer? = Nothing) As ProcResult
 
-      Dim procParams As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       ' Activity is stamped before any work, so a call that fails still counts as activity.
@@ -29,36 +29,36 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
       ' the connection throws.
       Try
 
-        procParams.Add(CreateParameter("TagID", SqlDbType.Int, ParameterDirection.Input, TagID))
-        procParams.Add(CreateParameter("WooCommerceTagID", SqlDbType.Int, ParameterDirection.Input, WooCommerceTagID))
+        parameters.Add(CreateParameter("TagID", SqlDbType.Int, ParameterDirection.Input, TagID))
+        parameters.Add(CreateParameter("WooCommerceTagID", SqlDbType.Int, ParameterDirection.Input, WooCommerceTagID))
 
         '  careful what is returned in the info buffer. Usually used for Print statements
         '  do not just return all the context info
         Execute = New ProcResult With {
           .ProcName = "usp_ProcessWooCommerceExport_TagSent",
           .RootName = "WooCommerceExport_TagSent",
-          .Parameters = procParams,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConn As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
         Try
           ' A new buffer is made for each call, so print output from an earlier run never shows up
           ' in this result.
           _infoMessage = New Text.StringBuilder
-          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                  _appDbCredentials.Password) Then _
-            Throw New Exception(dbConn.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
-          cmd.Connection = dbConn.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceExport_TagSent)
           cmd.CommandText = Execute.ProcName
-          cmd.Parameters.AddRange(procParams.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -80,8 +80,8 @@ Namespace DAL.Silos.WooCommerceExport_TagSent
           If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           ' The tag caches are cleared whether or not the procedure succeeded.
           CacheExpiry.ExpireProcessRelatedCache
-          If dbConn IsNot Nothing Then dbConn.CloseConn
-          dbConn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn
+          conn.Dispose()
         End Try
 
       Finally

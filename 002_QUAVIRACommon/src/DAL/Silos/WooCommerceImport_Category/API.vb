@@ -18,44 +18,44 @@ Namespace DAL.Silos.WooCommerceImport_Category
     ''' </summary>
     Function Save(CategoryName As String, ParentWooCommerceCategoryID As Integer?, WooCommerceCategoryID As Integer?) As ProcResult
 
-      Dim procParams As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       ' The outer Try makes sure the hourglass is hidden even if setting up the parameters throws.
       Try
-        procParams.Add(CreateParameter("CategoryName", SqlDbType.VarChar, ParameterDirection.Input, CategoryName))
-        procParams.Add(CreateParameter("ParentWooCommerceCategoryID", SqlDbType.Int, ParameterDirection.Input,
+        parameters.Add(CreateParameter("CategoryName", SqlDbType.VarChar, ParameterDirection.Input, CategoryName))
+        parameters.Add(CreateParameter("ParentWooCommerceCategoryID", SqlDbType.Int, ParameterDirection.Input,
                                        ParentWooCommerceCategoryID))
         ' This is InputOutput so the procedure can hand the category ID back after the save.
-        procParams.Add(CreateParameter("WooCommerceCategoryID", SqlDbType.Int, ParameterDirection.InputOutput,
+        parameters.Add(CreateParameter("WooCommerceCategoryID", SqlDbType.Int, ParameterDirection.InputOutput,
                                        WooCommerceCategoryID))
 
         Save = New ProcResult With {
           .ProcName = "usp_SaveWooCommerceImport_Category",
           .RootName = "WooCommerceImport_Category",
-          .Parameters = procParams,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.SAVE
         }
 
         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConn As New Connection
+        Dim conn As New Connection
         Dim cmd As SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
         Try
-          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                  _appDbCredentials.Password) Then _
-            Throw New Exception(dbConn.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
           cmd = New SqlCommand With {
-            .Connection = dbConn.Conn,
+            .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
             .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveWooCommerceImport_Category),
             .CommandText = Save.ProcName
           }
-          cmd.Parameters.AddRange(procParams.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           cmd.ExecuteNonQuery()
 
@@ -78,8 +78,8 @@ Namespace DAL.Silos.WooCommerceImport_Category
           ' This runs on success and failure alike, so the category export cache never outlives a
           ' save attempt.
           CacheExpiry.ExpireSaveRelatedCache
-          If dbConn IsNot Nothing Then dbConn.CloseConn
-          dbConn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn
+          conn.Dispose()
         End Try
 
       Finally

@@ -18,7 +18,7 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
     ''' </summary>
     Function Execute() As ProcResult
 
-      Dim procParams As New List(Of SqlParameter)
+      Dim parameters As New List(Of SqlParameter)
       Dim webUserName As String = Nothing
 
       Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
@@ -30,29 +30,29 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
         Execute = New ProcResult With {
           .ProcName = "usp_ProcessWooCommerceImport_ClearCategory",
           .RootName = "WooCommerceImport_ClearCategory",
-          .Parameters = procParams,
+          .Parameters = parameters,
           .ProcType = Constants.Enums.ProcType.PROCESS
         }
 
         ' Shown inside the outer Try so the Finally below always hides it again.
         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
-        Dim dbConn As New Connection
+        Dim conn As New Connection
         Dim cmd As New SqlCommand
         Dim startTicks As Long = DateTime.Now.Ticks
         Try
           ' A new buffer is made for each run, so print output from an earlier run never shows up
           ' in this result.
           _infoMessage = New Text.StringBuilder
-          If Not dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
+          If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName,
                                  _appDbCredentials.Password) Then _
-            Throw New Exception(dbConn.ConnectionError)
+            Throw New Exception(conn.ConnectionError)
 
-          cmd.Connection = dbConn.Conn
+          cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
           cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_ClearCategory)
           cmd.CommandText = Execute.ProcName
-          cmd.Parameters.AddRange(procParams.ToArray)
+          cmd.Parameters.AddRange(parameters.ToArray)
 
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -75,8 +75,8 @@ Namespace DAL.Silos.WooCommerceImport_ClearCategory
           ' This runs after failures too, so the category export cache is dropped after every
           ' attempt.
           CacheExpiry.ExpireProcessRelatedCache
-          If dbConn IsNot Nothing Then dbConn.CloseConn
-          dbConn.Dispose()
+          If conn IsNot Nothing Then conn.CloseConn
+          conn.Dispose()
         End Try
 
       Finally

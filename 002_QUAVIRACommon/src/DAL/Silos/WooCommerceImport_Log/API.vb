@@ -211,31 +211,31 @@ Public Class API
 
             RENNONOR.ShowDALHourGlass?.Invoke()
 
-            Dim cn As New Connection
-            Dim command As New SqlClient.SqlCommand()
+            Dim conn As New Connection
+            Dim cmd As New SqlClient.SqlCommand()
             Dim startTicks As Long = Now.Ticks
 
             Try
                 ' Reset on each call. Being an instance field, it is shared by all calls on this
                 ' instance.
                 _infoMessage = New StringBuilder()
-                If Not cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
-                    Throw New Exception(cn.ConnectionError)
+                If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
+                    Throw New Exception(conn.ConnectionError)
                 End If
 
-                command.Connection = cn.Conn
-                command.CommandType = CommandType.StoredProcedure
-                command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_Log)
-                command.CommandText = result.ProcName
-                command.Parameters.AddRange(parameters.ToArray)
+                cmd.Connection = conn.Conn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessWooCommerceImport_Log)
+                cmd.CommandText = result.ProcName
+                cmd.Parameters.AddRange(parameters.ToArray)
                 ' Attached before executing so that messages printed by the procedure are
                 ' collected. It is detached in Finally on every path.
-                AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
-                command.ExecuteNonQuery()
-                If command.Parameters("@LogID").Value Is DBNull.Value Then
+                AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                cmd.ExecuteNonQuery()
+                If cmd.Parameters("@LogID").Value Is DBNull.Value Then
                     result.ReturnValue = Nothing
                 Else
-                    result.ReturnValue = DirectCast(command.Parameters("@LogID").Value, Integer?)
+                    result.ReturnValue = DirectCast(cmd.Parameters("@LogID").Value, Integer?)
                 End If
 
                 result.Finalise(webUserName, startTicks)
@@ -248,14 +248,14 @@ Public Class API
                 ' Set even when the call failed, so messages printed before the error are still
                 ' returned.
                 result.Information = _infoMessage
-                If command.Connection IsNot Nothing Then
-                    RemoveHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
+                If cmd.Connection IsNot Nothing Then
+                    RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 End If
                 ' Runs even when the call failed, so the listed caches reload from the database on
                 ' their next Get.
                 CacheExpiry.ExpireProcessRelatedCache()
-                If cn IsNot Nothing Then cn.CloseConn()
-                cn.Dispose()
+                If conn IsNot Nothing Then conn.CloseConn()
+                conn.Dispose()
             End Try
 
             Return result
