@@ -68,7 +68,7 @@ Namespace DAL.Silos.ActionFilter
 					Dim dt As New DataTable
 					' Taken before the connection opens, so ExecutionTime includes connection
 					' time.
-					Dim timer As Long = DateTime.Now.Ticks
+					Dim startTicks As Long = DateTime.Now.Ticks
 					result.Parameters = result.SQLParameters
 
 					Try
@@ -92,11 +92,11 @@ Namespace DAL.Silos.ActionFilter
 						CacheItemList.Add(result)
 
 						' Finalise
-						result.Finalise(webUserName, timer)
+						result.Finalise(webUserName, startTicks)
 					Catch ex As SqlException
-						result.Finalise(webUserName, timer, sqlException:=ex)
+						result.Finalise(webUserName, startTicks, sqlException:=ex)
 					Catch ex As Exception
-						result.Finalise(webUserName, timer, exception:=ex)
+						result.Finalise(webUserName, startTicks, exception:=ex)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()

@@ -66,7 +66,7 @@ Namespace DAL.Silos.ActionPriority
 					Dim dt As New DataTable
 					' Started before the connection opens, so the logged time covers opening the
 					' connection too.
-					Dim timer As Long = DateTime.Now.Ticks
+					Dim startTicks As Long = DateTime.Now.Ticks
 					result.Parameters = result.SQLParameters
 
 					Try
@@ -90,11 +90,11 @@ Namespace DAL.Silos.ActionPriority
 						CacheItemList.Add(result)
 
 						' Finalise
-						result.Finalise(webUserName, timer)
+						result.Finalise(webUserName, startTicks)
 					Catch ex As SqlException
-						result.Finalise(webUserName, timer, sqlException:=ex)
+						result.Finalise(webUserName, startTicks, sqlException:=ex)
 					Catch ex As Exception
-						result.Finalise(webUserName, timer, exception:=ex)
+						result.Finalise(webUserName, startTicks, exception:=ex)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()

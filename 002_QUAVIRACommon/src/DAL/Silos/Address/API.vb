@@ -119,7 +119,7 @@ Namespace DAL.Silos.Address
                     Dim ad As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
                     ' Start time in ticks, handed to Finalise with the outcome.
-                    Dim execution_time As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     'Add the parameters found by our list to the object giving the call.
                     requiredCacheItem.Parameters = requiredCacheItem.SQLParameters
@@ -172,14 +172,14 @@ Namespace DAL.Silos.Address
                         'Add our new result to our cache store
                         CacheItemList.Add(requiredCacheItem)
 
-                        requiredCacheItem.Finalise(webUserName, execution_time)
+                        requiredCacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
                         ' SQL errors and other exceptions go to different Finalise arguments so
                         ' Finalise can tell them apart.
-                        requiredCacheItem.Finalise(webUserName, execution_time, Nothing, Nothing, ex)
+                        requiredCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        requiredCacheItem.Finalise(webUserName, execution_time, Nothing, ex, Nothing)
+                        requiredCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                     Finally
                         'Disconnect from Database, destroy all leftover structures
                         If conn IsNot Nothing Then conn.CloseConn()

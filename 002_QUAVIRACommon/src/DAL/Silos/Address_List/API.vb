@@ -92,7 +92,7 @@ Public Class API
                 Dim command As SqlCommand
                 Dim adaptor As New SqlDataAdapter
                 Dim dataTable As New DataTable
-                Dim startTime As Long = System.DateTime.Now.Ticks
+                Dim startTicks As Long = System.DateTime.Now.Ticks
                 cachedItem.Parameters = cachedItem.SQLParameters
                 Try
                     ShowDALHourGlass?.Invoke()
@@ -138,15 +138,15 @@ Public Class API
                     CacheItemList.Add(cachedItem)
 
                     'report success.
-                    cachedItem.Finalise(webUserName, startTime)
+                    cachedItem.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
                     ' On failure Finalise reports the error and nothing is added to the cache, so
                     ' the next call queries again.
-                    cachedItem.Finalise(webUserName, startTime, , , ex)
+                    cachedItem.Finalise(webUserName, startTicks, , , ex)
 
                 Catch ex As Exception
-                    cachedItem.Finalise(webUserName, startTime, , ex)
+                    cachedItem.Finalise(webUserName, startTicks, , ex)
 
                 Finally
                     'Cleardown.

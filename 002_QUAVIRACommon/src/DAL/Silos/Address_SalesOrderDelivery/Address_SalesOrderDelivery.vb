@@ -72,7 +72,7 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                     Dim Comm As SqlCommand
                     Dim DA As New SqlDataAdapter
                     Dim DT As New DataTable
-                    Dim t1 As Long = Now.Ticks
+                    Dim startTicks As Long = Now.Ticks
                     ret.Parameters = ret.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -102,11 +102,11 @@ Namespace DAL.Silos.Address_SalesOrderDelivery
                         ret.MasterData = DT
                         ' Only a fetch that got this far is cached.
                         CacheItemList.Add(ret)
-                        ret.Finalise(webUserName, t1, Nothing, Nothing, Nothing, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        ret.Finalise(webUserName, t1, Nothing, Nothing, ex, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        ret.Finalise(webUserName, t1, Nothing, ex, Nothing, False)
+                        ret.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         Conn?.CloseConn()
                         Conn.Dispose()

@@ -103,7 +103,7 @@ Public Class API
                 Dim objDataTable As New DataTable
                 ' The timestamp is taken before the connection opens, so the time passed to
                 ' Finalise covers both the open and the fill.
-                Dim queryTimestamp = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 searchCacheItem.Parameters = searchCacheItem.SQLParameters
                 Try
                     ' MOD START 42734
@@ -142,15 +142,15 @@ Public Class API
                         ' This is reached only after a successful fill, so failed loads never
                         ' enter the cache.
                         CacheItemList.Add(searchCacheItem)
-                        searchCacheItem.Finalise(webUserName, queryTimestamp, Nothing, Nothing, Nothing, False)
+                        searchCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     End If
 
                 Catch ex As SqlException
                     ' SqlException and other exceptions go to different Finalise arguments, which
                     ' lets callers tell database errors apart from other failures.
-                    searchCacheItem.Finalise(webUserName, queryTimestamp, Nothing, Nothing, ex, False)
+                    searchCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    searchCacheItem.Finalise(webUserName, queryTimestamp, Nothing, ex, Nothing, False)
+                    searchCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If objConnection IsNot Nothing Then
                         objConnection.CloseConn()

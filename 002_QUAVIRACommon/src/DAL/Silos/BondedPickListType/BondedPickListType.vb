@@ -115,7 +115,7 @@ Public Class API
                 Dim cmSQL As SqlCommand
                 Dim adpSQL As New SqlDataAdapter
                 Dim tblDB As New DataTable
-                Dim startTick As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' Each read of SQLParameters builds a new list, so this stored list and the one
                 ' given to the command are separate lists.
@@ -152,12 +152,12 @@ Public Class API
                     CacheItemList.Add(masterCacheItem)
 
                     'Finalise the cache item
-                    masterCacheItem.Finalise(webUserName, startTick)
+                    masterCacheItem.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    masterCacheItem.Finalise(webUserName, startTick, Nothing, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    masterCacheItem.Finalise(webUserName, startTick, Nothing, ex)
+                    masterCacheItem.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' Free resources
                     If cnSql IsNot Nothing Then cnSql.CloseConn()

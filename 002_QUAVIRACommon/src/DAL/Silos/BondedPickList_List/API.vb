@@ -134,7 +134,7 @@ Namespace DAL.Silos.BondedPickList_List
 					Dim daData As New SqlClient.SqlDataAdapter
 					Dim dtData As New DataTable
 
-					Dim BeginTicks As Long = DateTime.Now.Ticks
+					Dim startTicks As Long = DateTime.Now.Ticks
 
 					oWhere.Parameters = oWhere.SQLParameters
 					Try
@@ -175,12 +175,12 @@ Namespace DAL.Silos.BondedPickList_List
 
 						End If
 
-						oWhere.Finalise(webUserName, BeginTicks)
+						oWhere.Finalise(webUserName, startTicks)
 
 					Catch sex As SqlClient.SqlException
-						oWhere.Finalise(webUserName, BeginTicks, SQLException:=sex)
+						oWhere.Finalise(webUserName, startTicks, SQLException:=sex)
 					Catch ex As Exception
-						oWhere.Finalise(webUserName, BeginTicks, Exception:=ex)
+						oWhere.Finalise(webUserName, startTicks, Exception:=ex)
 					Finally
 						If cnnWW IsNot Nothing Then cnnWW.CloseConn()
 						cnnWW.Dispose()

@@ -96,7 +96,7 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                     Dim sqlCommand As SqlClient.SqlCommand
                     Dim dataAdapter As New SqlClient.SqlDataAdapter
                     Dim dataTable As New DataTable
-                    Dim methodStartTickCount As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -141,12 +141,12 @@ Namespace DAL.Silos.BondedStockPurchaseDetails
                         ' Only successful fills are cached, so a failed query is tried again on
                         ' the next call.
                         CacheItemList.Add(cacheItem)
-                        cacheItem.Finalise(webUserName, methodStartTickCount, Nothing, Nothing, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        cacheItem.Finalise(webUserName, methodStartTickCount, Nothing, Nothing, ex, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItem.Finalise(webUserName, methodStartTickCount, Nothing, ex, Nothing, False)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         connection.CloseConn()
                         connection.Dispose()

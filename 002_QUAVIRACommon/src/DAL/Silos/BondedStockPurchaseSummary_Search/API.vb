@@ -93,7 +93,7 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                     Dim daCmd As SqlCommand
                     Dim da As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim timeElapsed As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -119,11 +119,11 @@ Namespace DAL.Silos.BondedStockPurchaseSummary_Search
                         ' Reached only after a fill without an exception, so a failed load is
                         ' never cached.
                         CacheItemList.Add(result)
-                        result.Finalise(webUserName, timeElapsed)
+                        result.Finalise(webUserName, startTicks)
                     Catch ex As SqlException
-                        result.Finalise(webUserName, timeElapsed, Nothing, Nothing, ex)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        result.Finalise(webUserName, timeElapsed, Nothing, ex)
+                        result.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         If cn IsNot Nothing Then
                             cn.CloseConn()

@@ -93,7 +93,7 @@ Public Class API
                 Dim cmd As SqlClient.SqlCommand
                 Dim da As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim executionDateTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 requestItem.Parameters = requestItem.SQLParameters
 
@@ -140,16 +140,16 @@ Public Class API
                     'Add cache item into cache item list
                     CacheItemList.Add(requestItem)
 
-                    requestItem.Finalise(webUserName, executionDateTime, Nothing, Nothing, Nothing, False)
+                    requestItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
 
                     ' SQL errors take their own Finalise argument, apart from other exceptions.
-                    requestItem.Finalise(webUserName, executionDateTime, Nothing, Nothing, ex, False)
+                    requestItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception
 
-                    requestItem.Finalise(webUserName, executionDateTime, Nothing, ex, Nothing, False)
+                    requestItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
 

@@ -231,7 +231,7 @@ Public Class API
                 Dim rowAdapter As New SqlClient.SqlDataAdapter
                 Dim rowData As New DataTable 'holds the master list
                 ' Passed to Finalise on both success and failure.
-                Dim sqlStartedAt As Int64 = DateTime.Now.Ticks  'date required to populate cache item and/or the log table
+                Dim startTicks As Int64 = DateTime.Now.Ticks  'date required to populate cache item and/or the log table
                 Dim sqlRows As Integer 'rows returned by the proc
 
                 result.Parameters = result.SQLParameters
@@ -272,12 +272,12 @@ Public Class API
                     ' the next call.
                     Me.CacheItemList.Add(result)
 
-                    result.Finalise(webUserName, sqlStartedAt, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlExc As SqlClient.SqlException
-                    result.Finalise(webUserName, sqlStartedAt, Nothing, Nothing, sqlExc, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExc, False)
                 Catch exc As Exception
-                    result.Finalise(webUserName, sqlStartedAt, Nothing, exc, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, exc, Nothing, False)
 
                 Finally
                     If db IsNot Nothing Then db.CloseConn()

@@ -135,7 +135,7 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                     Dim dt As New DataTable
 
                     ' Get the Start DateTime
-                    Dim Start As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     ' Set the Master DataTable Parameters to the same as the Search Parameters
                     cacheItem.Parameters = cacheItem.SQLParameters
@@ -191,14 +191,14 @@ Namespace DAL.Silos.BondedStockSaleSummary_Search
                         CacheItemList.Add(cacheItem)
 
                         ' Finalise the cache item (SUCCESS)
-                        cacheItem.Finalise(webUserName, Start)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
                         ' Finalise the cache item (FAILURE)
-                        cacheItem.Finalise(webUserName, Start, Nothing, Nothing, ex)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
                         ' Finalise the cache item (FAILURE)
-                        cacheItem.Finalise(webUserName, Start, Nothing, ex, Nothing)
+                        cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing)
                     Finally
                         ' Close Connection if open
                         If connection IsNot Nothing Then connection.CloseConn()

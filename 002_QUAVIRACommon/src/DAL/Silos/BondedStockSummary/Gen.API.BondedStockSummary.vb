@@ -81,7 +81,7 @@ Namespace DAL.Silos.BondedStockSummary
           Dim oSQLComm As SqlClient.SqlCommand
           Dim oAdapter As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim iStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           'just the once!
           _cacheItem.Parameters = _cacheItem.SQLParameters
@@ -123,14 +123,14 @@ Namespace DAL.Silos.BondedStockSummary
             ' cache the item
             CacheItemList.Add(_cacheItem)
 
-            _cacheItem.Finalise(webUserName, iStart, Nothing, Nothing, Nothing, False)
+            _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlClient.SqlException
             ' On failure the item is never added to the cache, so the next call queries the
             ' database again.
-            _cacheItem.Finalise(webUserName, iStart, Nothing, Nothing, ex, False)
+            _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            _cacheItem.Finalise(webUserName, iStart, Nothing, ex, Nothing, False)
+            _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             ' Runs on every path, so the connection is closed even when Fill throws.
             oDBConn.CloseConn()

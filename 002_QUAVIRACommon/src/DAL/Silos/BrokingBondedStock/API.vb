@@ -103,7 +103,7 @@ Namespace DAL.Silos.BrokingBondedStock
                         Dim sqlComm As SqlCommand
                         Dim da As New SqlDataAdapter
                         Dim proxyData As New DataTable
-                        Dim start As Long = Now.Ticks
+                        Dim startTicks As Long = Now.Ticks
 
                         cacheResult.Parameters = cacheResult.SQLParameters
 
@@ -136,12 +136,12 @@ Namespace DAL.Silos.BrokingBondedStock
                             ' nothing in the list.
                             cacheResult.MasterData = proxyData
                             CacheItemList.Add(cacheResult)
-                            cacheResult.Finalise(webUserName, start)
+                            cacheResult.Finalise(webUserName, startTicks)
 
                         Catch sqlEx As SqlException
-                            cacheResult.Finalise(webUserName, start, Nothing, Nothing, sqlEx)
+                            cacheResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
                         Catch ex As Exception
-                            cacheResult.Finalise(webUserName, start, Nothing, ex)
+                            cacheResult.Finalise(webUserName, startTicks, Nothing, ex)
                         Finally
                             dbConn.CloseConn()
                             dbConn.Dispose()

@@ -116,7 +116,7 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                     Dim command As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
                     Dim table As New DataTable
-                    Dim dtStart As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     CacheItem.Parameters = CacheItem.SQLParameters
 
@@ -164,12 +164,12 @@ Namespace DAL.Silos.BrokingStock_CombinedList
                         ' Only a successfully filled entry is cached; failed fetches never are.
                         CacheItemList.Add(CacheItem)
 
-                        CacheItem.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        CacheItem.Finalise(webUserName, dtStart, Nothing, Nothing, ex, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        CacheItem.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()

@@ -91,7 +91,7 @@ Public Class API
                 Dim DA As New SqlClient.SqlDataAdapter
                 Dim DT As New DataTable
                 ' Start ticks are passed to Finalise along with the result.
-                Dim ProcStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 CacheItem.Parameters = CacheItem.SQLParameters
 
@@ -135,7 +135,7 @@ Public Class API
                         ' cached and the next call queries again.
                         Me.CacheItemList.Add(CacheItem)
 
-                        CacheItem.Finalise(webUserName, ProcStartTime, Nothing, Nothing, Nothing, False)
+                        CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Else
                         ' A connection failure is raised as a general Exception, so the handler
@@ -146,9 +146,9 @@ Public Class API
                 Catch ex As SqlException
                     ' SqlExceptions and other exceptions go to different Finalise arguments, so
                     ' callers can tell database errors from others.
-                    CacheItem.Finalise(webUserName, ProcStartTime, Nothing, Nothing, ex, False)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex2 As Exception
-                    CacheItem.Finalise(webUserName, ProcStartTime, Nothing, ex2, Nothing, False)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()

@@ -75,7 +75,7 @@ Namespace DAL.Silos.ClientPrice
                     Dim sqlCommand As System.Data.SqlClient.SqlCommand
                     Dim adap As New System.Data.SqlClient.SqlDataAdapter
                     Dim table As New System.Data.DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     'Step 4C) Set proc Params
                     cacheItem.Parameters = cacheItem.SQLParameters
@@ -115,14 +115,14 @@ Namespace DAL.Silos.ClientPrice
                         ' the next Get queries again.
                         Me.CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(webUserName, startTime)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
                         ' SqlException must be caught before Exception. It goes into a different
                         ' Finalise argument than other errors.
-                        cacheItem.Finalise(webUserName, startTime, , , ex)
+                        cacheItem.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        cacheItem.Finalise(webUserName, startTime, , ex)
+                        cacheItem.Finalise(webUserName, startTicks, , ex)
                     Finally
                         If dbConnection IsNot Nothing Then dbConnection.CloseConn()
                         dbConnection.Dispose()

@@ -81,7 +81,7 @@ Public Class API
                 Dim cmd As SqlClient.SqlCommand
                 Dim da As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim procStartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 cacheItem.Parameters = cacheItem.SQLParameters 'Set cacheitem params explicitly
 
@@ -106,11 +106,11 @@ Public Class API
                     ' The item is cached only after the fill succeeds, so a failed query is
                     ' retried on the next call. The truncated set is cached too.
                     CacheItemList.Add(cacheItem)
-                    cacheItem.Finalise(webUserName, procStartTime, , , )
+                    cacheItem.Finalise(webUserName, startTicks, , , )
                 Catch sqlEx As SqlClient.SqlException
-                    cacheItem.Finalise(webUserName, procStartTime, , , sqlEx)
+                    cacheItem.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    cacheItem.Finalise(webUserName, procStartTime, , ex)
+                    cacheItem.Finalise(webUserName, startTicks, , ex)
                 Finally
                     AppDBConnection?.CloseConn()
                     AppDBConnection.Dispose()

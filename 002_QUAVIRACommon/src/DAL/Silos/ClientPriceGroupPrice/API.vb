@@ -93,7 +93,7 @@ Public Class API
           Dim dt As New DataTable
           Dim cmd As SqlCommand
           ' Ticks are captured before connecting, so the recorded timing includes connection time.
-          Dim startTime As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           'Map the parameters
           item.Parameters = item.SQLParameters
@@ -142,12 +142,12 @@ Public Class API
             CacheItemList.Add(item)
 
             'Finalise the item
-            item.Finalise(webUserName, startTime)
+            item.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
-            item.Finalise(webUserName, startTime, Nothing, Nothing, ex)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            item.Finalise(webUserName, startTime, Nothing, ex)
+            item.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn?.CloseConn()
           End Try

@@ -223,7 +223,7 @@ Namespace DAL.Silos.ClientPrice_List
                     Dim sqlCom As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter
                     Dim sqlDataTable As New DataTable
-                    Dim sqlStartTime As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -257,15 +257,15 @@ Namespace DAL.Silos.ClientPrice_List
                                 ' Only a successful fill reaches the cache; a failed query is
                                 ' never stored.
                                 CacheItemList.Add(result)
-                                result.Finalise(webUserName, sqlStartTime, Nothing, Nothing, Nothing, False)
+                                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                             End With
                         End If
                     Catch ex As SqlException
                         ' SQL errors and other errors are recorded in different Finalise
                         ' arguments. Neither is rethrown; the caller sees them through Success.
-                        result.Finalise(webUserName, sqlStartTime, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(webUserName, sqlStartTime, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         DBConn?.CloseConn()
                         DBConn.Dispose()

@@ -111,7 +111,7 @@ IsWWAgency
                     Dim cmd As SqlClient.SqlCommand
                     Dim da As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim sqlStartTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     i.Parameters = i.SQLParameters
                     Try
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -134,11 +134,11 @@ IsWWAgency
                         ' The item is cached only after the fill succeeds. A failed query leaves
                         ' nothing in the cache.
                         CacheItemList.Add(i)
-                        i.Finalise(webUserName, sqlStartTime)
+                        i.Finalise(webUserName, startTicks)
                     Catch ex As SqlClient.SqlException
-                        i.Finalise(webUserName, sqlStartTime, , , ex)
+                        i.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        i.Finalise(webUserName, sqlStartTime, , ex)
+                        i.Finalise(webUserName, startTicks, , ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()

@@ -86,7 +86,7 @@ Public Class API
         Dim sqlComm As SqlCommand
         Dim da As New SqlDataAdapter
         Dim dt As New DataTable
-        Dim fetchStarted As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
         item.Parameters = item.SQLParameters
         Try
           Try
@@ -126,13 +126,13 @@ Public Class API
             Me.CacheItemList.Add(item)
             ' Errors are not rethrown here. They go to Finalise, and callers learn of them through
             ' item.Success.
-            item.Finalise(webUserName, fetchStarted, Nothing, Nothing, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch sex As SqlException
             ' Some sql error
-            item.Finalise(webUserName, fetchStarted, Nothing, Nothing, sex, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
           Catch ex As Exception
-            item.Finalise(webUserName, fetchStarted, Nothing, ex, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           End Try
         Finally
           If conn IsNot Nothing Then

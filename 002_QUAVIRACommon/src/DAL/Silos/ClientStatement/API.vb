@@ -77,7 +77,7 @@ Public Class API
         Dim cmd As SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
         Dim dt As New Data.DataTable
-        Dim starttime = DateTime.Now.Ticks
+        Dim startTicks = DateTime.Now.Ticks
         cacheItem.Parameters = cacheItem.SQLParameters
 
         Try
@@ -101,11 +101,11 @@ Public Class API
           ' Added only after the rows are in place; a load that throws is not cached and the next
           ' call queries again.
           CacheItemList.Add(cacheItem)
-          cacheItem.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
         Catch exSQL As SqlClient.SqlException
-          cacheItem.Finalise(webUserName, starttime, Nothing, Nothing, exSQL, False)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
         Catch ex As Exception
-          cacheItem.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()

@@ -68,7 +68,7 @@ Public Class API
                 Dim comm As SqlClient.SqlCommand
                 Dim adp As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim startTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 sqlItem.Parameters = sqlItem.SQLParameters
 
                 Try
@@ -99,11 +99,11 @@ Public Class API
                     ' Only successful fills are cached, so a failed call is retried on the next
                     ' Get.
                     Me.CacheItemList.Add(sqlItem)
-                    sqlItem.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                    sqlItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlEx As SqlClient.SqlException
-                    sqlItem.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx, False)
+                    sqlItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    sqlItem.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                    sqlItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

@@ -162,7 +162,7 @@ Public Class API
                 Dim cmd As SqlClient.SqlCommand
                 Dim da As New SqlClient.SqlDataAdapter()
                 Dim dt As New DataTable()
-                Dim startOfGet As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 currentCacheItem.Parameters = currentCacheItem.SQLParameters
 
                 Try
@@ -194,11 +194,11 @@ Public Class API
 
                     ' Add the entry to the cache for use next time.
                     CacheItemList.Add(currentCacheItem)
-                    currentCacheItem.Finalise(webUserName, startOfGet)
+                    currentCacheItem.Finalise(webUserName, startTicks)
                 Catch sqlEx As SqlClient.SqlException
-                    currentCacheItem.Finalise(webUserName, startOfGet, sqlexception:=sqlEx)
+                    currentCacheItem.Finalise(webUserName, startTicks, sqlexception:=sqlEx)
                 Catch ex As Exception
-                    currentCacheItem.Finalise(webUserName, startOfGet, exception:=ex)
+                    currentCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     ' Runs on success and failure, so the connection and adapter are released
                     ' either way.

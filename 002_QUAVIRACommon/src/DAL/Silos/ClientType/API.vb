@@ -78,7 +78,7 @@ Public Class API
 				Dim sqlCmd As SqlCommand
 				Dim dataAdapter As New SqlDataAdapter
 				Dim dataTable As New DataTable
-				Dim ticksStart As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				cacheItem.Parameters = cacheItem.SQLParameters
 				Try
@@ -112,12 +112,12 @@ Public Class API
 					cacheItem.MasterData = dataTable
 					'Add this new cache item
 					CacheItemList.Add(cacheItem)
-					cacheItem.Finalise(webUserName, ticksStart)
+					cacheItem.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					cacheItem.Finalise(webUserName, ticksStart, sqlException:=ex)
+					cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
 				Catch ex As Exception
-					cacheItem.Finalise(webUserName, ticksStart, exception:=ex)
+					cacheItem.Finalise(webUserName, startTicks, exception:=ex)
 				Finally
 					thisConnection?.CloseConn
 					thisConnection.Dispose

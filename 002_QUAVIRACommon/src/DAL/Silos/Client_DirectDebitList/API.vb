@@ -83,7 +83,7 @@ Namespace DAL.Silos.Client_DirectDebitList
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startTimestamp = Date.Now.Ticks
+                    Dim startTicks = Date.Now.Ticks
                     item.Parameters = item.SQLParameters
 
                     Try
@@ -117,11 +117,11 @@ Namespace DAL.Silos.Client_DirectDebitList
                         ' Reached only on success, so failures are never cached and the next call
                         ' queries again.
                         CacheItemList.Add(item)
-                        item.Finalise(webUserName, startTimestamp, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
-                        item.Finalise(webUserName, startTimestamp, Nothing, Nothing, ex, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        item.Finalise(webUserName, startTimestamp, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

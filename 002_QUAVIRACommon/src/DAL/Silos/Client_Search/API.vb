@@ -153,7 +153,7 @@ Namespace DAL.Silos.Client_Search
                         Dim sda = New SqlClient.SqlDataAdapter
                         Dim dtResults = New DataTable
 
-                        Dim firstFetchDateTime As Long = Date.Now.Ticks
+                        Dim startTicks As Long = Date.Now.Ticks
                         cacheItem.Parameters = cacheItem.SQLParameters
 
                         Try
@@ -194,12 +194,12 @@ Namespace DAL.Silos.Client_Search
                             ' cached.
                             CacheItemList.Add(cacheItem)
 
-                            cacheItem.Finalise(webUserName, firstFetchDateTime, Nothing, Nothing, Nothing, False)
+                            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                         Catch ex As SqlClient.SqlException
-                            cacheItem.Finalise(webUserName, firstFetchDateTime, Nothing, Nothing, ex, False)
+                            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                         Catch ex As Exception
-                            cacheItem.Finalise(webUserName, firstFetchDateTime, Nothing, ex, Nothing, False)
+                            cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                         Finally
                             ' Runs whether or not the fill succeeded, so the connection and
                             ' adapter are released on every path.

@@ -120,7 +120,7 @@ Namespace DAL.Silos.Config
                     Dim cmd As SqlCommand
                     Dim dad As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim executeID As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -165,12 +165,12 @@ Namespace DAL.Silos.Config
                         ' add cache item to collection
                         CacheItemList.Add(cacheItem)
 
-                        cacheItem.Finalise(webUserName, executeID)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch eX As SqlException
-                        cacheItem.Finalise(webUserName, executeID, , , eX)
+                        cacheItem.Finalise(webUserName, startTicks, , , eX)
                     Catch ex As Exception
-                        cacheItem.Finalise(webUserName, executeID, , ex)
+                        cacheItem.Finalise(webUserName, startTicks, , ex)
                     Finally
                         ' Runs whether the fill succeeded or not, so the connection is closed and
                         ' disposed on both paths.
@@ -241,7 +241,7 @@ Namespace DAL.Silos.Config
 
                 Dim dbconn As New Framework.Connection
                 Dim cmd As SqlCommand
-                Dim executeID As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
 
@@ -269,12 +269,12 @@ Namespace DAL.Silos.Config
                     If cmd.Parameters("@ConfigID").Value Is DBNull.Value Then Throw New Exception("No value was returned for ConfigID")
                     procResult.ReturnValue = cmd.Parameters("@ConfigID").Value
 
-                    procResult.Finalise(webUserName, executeID)
+                    procResult.Finalise(webUserName, startTicks)
 
                 Catch eX As SqlException
-                    procResult.Finalise(webUserName, executeID, , , eX)
+                    procResult.Finalise(webUserName, startTicks, , , eX)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, executeID, , ex)
+                    procResult.Finalise(webUserName, startTicks, , ex)
                 Finally
                     ' expire cache
                     CacheExpiry.ExpireSaveRelatedCache()

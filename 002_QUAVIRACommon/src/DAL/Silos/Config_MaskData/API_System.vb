@@ -71,7 +71,7 @@ Namespace DAL.Silos.Config_MaskData
 
                 ' Taken before the connection opens, so the recorded time includes connecting.
                 ' Ticks are 100 ns each, e.g. 2 seconds is 20,000,000 ticks.
-                Dim sproc_StartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 Try
                     _infoMessage = New System.Text.StringBuilder
@@ -89,16 +89,16 @@ Namespace DAL.Silos.Config_MaskData
                     AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     dbCmd.ExecuteNonQuery()
-                    procResult.Finalise(webUserName, sproc_StartTime, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException  ' Handle the SQL exception
                     ' This catch must stay ahead of the general one, or SqlException would be
                     ' caught there and passed in the wrong Finalise slot. SQL errors go in the
                     ' fifth argument, all others in the fourth.
-                    procResult.Finalise(webUserName, sproc_StartTime, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As Exception                         ' Handle all other exceptions
-                    procResult.Finalise(webUserName, sproc_StartTime, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     procResult.Information = _infoMessage

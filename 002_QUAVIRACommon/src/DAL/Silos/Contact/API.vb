@@ -117,7 +117,7 @@ Public Class API
                     Dim myCommand As SqlClient.SqlCommand
                     Dim da As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim myStartDateTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     myCacheItem.Parameters = myCacheItem.SQLParameters
 
@@ -158,12 +158,12 @@ Public Class API
                         CacheItemList.Add(myCacheItem)
 
                         ' Wrap up the Save Process:
-                        myCacheItem.Finalise(webUserName, myStartDateTime, Nothing, Nothing, Nothing, False)
+                        myCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlClient.SqlException
-                        myCacheItem.Finalise(webUserName, myStartDateTime, Nothing, Nothing, ex, False)
+                        myCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        myCacheItem.Finalise(webUserName, myStartDateTime, Nothing, ex, Nothing, False)
+                        myCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         myConn?.CloseConn()
                         da?.Dispose()

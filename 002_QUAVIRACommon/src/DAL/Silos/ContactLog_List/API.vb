@@ -110,7 +110,7 @@ Public Class API
         Dim comm As SqlCommand
         Dim adpt As New SqlDataAdapter
         Dim dt As New DataTable
-        Dim start As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         CacheItem.Parameters = CacheItem.SQLParameters
 
@@ -153,12 +153,12 @@ Public Class API
           ' Only loads that got this far are cached; a failure before this line adds nothing.
           CacheItemList.Add(CacheItem)
 
-          CacheItem.Finalise(webUserName, start, Nothing, Nothing, Nothing, False)
+          CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
-          CacheItem.Finalise(webUserName, start, Nothing, Nothing, ex, False)
+          CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          CacheItem.Finalise(webUserName, start, Nothing, ex, Nothing, False)
+          CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           If conn IsNot Nothing Then conn.CloseConn()
           conn.Dispose()

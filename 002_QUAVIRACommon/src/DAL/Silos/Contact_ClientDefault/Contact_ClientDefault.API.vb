@@ -89,7 +89,7 @@ Public Class API
         Dim sqlCmd As SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
-        Dim timeStarted As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         result.Parameters = result.SQLParameters
 
@@ -133,13 +133,13 @@ Public Class API
           ' cached.
           Me.CacheItemList.Add(result)
 
-          result.Finalise(webUserName, timeStarted)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex1 As SqlClient.SqlException
-          result.Finalise(webUserName, timeStarted, , , ex1)
+          result.Finalise(webUserName, startTicks, , , ex1)
 
         Catch ex2 As Exception
-          result.Finalise(webUserName, timeStarted, , ex2)
+          result.Finalise(webUserName, startTicks, , ex2)
 
         Finally
           If conn IsNot Nothing Then conn.CloseConn()

@@ -98,7 +98,7 @@ Public Class API
                 Dim sqlcmd As SqlCommand
                 Dim da As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim queryStartTime = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 o.Parameters = o.SQLParameters
 
                 Try
@@ -134,13 +134,13 @@ Public Class API
                     ' cache.
                     Me.CacheItemList.Add(o)
 
-                    o.Finalise(webUserName, queryStartTime)
+                    o.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
                     ' SqlException and other exceptions go to different Finalise arguments; keep
                     ' the SqlException catch first or it would never be reached.
-                    o.Finalise(webUserName, queryStartTime, , , ex)
+                    o.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    o.Finalise(webUserName, queryStartTime, , ex)
+                    o.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If Not dbConn Is Nothing Then
                         dbConn.CloseConn()

@@ -67,7 +67,7 @@ Namespace DAL.Silos.DBUser
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
                     Dim results As New DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     ' Set before executing so Finalise can log the parameters on the failure paths
                     ' too.
                     CacheItem.Parameters = CacheItem.SQLParameters ' required for logging
@@ -99,11 +99,11 @@ Namespace DAL.Silos.DBUser
                         ' added, so the next call queries again. Truncated results are cached
                         ' along with their IsMaxRows flag.
                         CacheItemList.Add(CacheItem)
-                        CacheItem.Finalise(webUserName, startTime)
+                        CacheItem.Finalise(webUserName, startTicks)
                     Catch ex As SqlException
-                        CacheItem.Finalise(webUserName, startTime, SqlException:=ex)
+                        CacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
                     Catch ex As Exception
-                        CacheItem.Finalise(webUserName, startTime, exception:=ex)
+                        CacheItem.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

@@ -100,7 +100,7 @@ Namespace DAL.Silos.DBUserRoleSecurity
                     Dim dt As DataTable = New DataTable
 
                     ' Set to current date time
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     useFromCache.Parameters = useFromCache.SQLParameters
 
@@ -149,15 +149,15 @@ Namespace DAL.Silos.DBUserRoleSecurity
                         'Add to list
                         CacheItemList.Add(useFromCache)
 
-                        useFromCache.Finalise(webUserName, startTime)
+                        useFromCache.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
 
-                        useFromCache.Finalise(webUserName, startTime, , , ex)
+                        useFromCache.Finalise(webUserName, startTicks, , , ex)
 
                     Catch ex As Exception
 
-                        useFromCache.Finalise(webUserName, startTime, , ex)
+                        useFromCache.Finalise(webUserName, startTicks, , ex)
 
                     Finally
 

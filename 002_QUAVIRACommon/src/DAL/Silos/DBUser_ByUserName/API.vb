@@ -67,7 +67,7 @@ Namespace DAL.Silos.DBUser_ByUserName
 					Dim cmd As SqlClient.SqlCommand
 					Dim sdap As New SqlClient.SqlDataAdapter
 					Dim dt As New DataTable
-					Dim startedDateTime As Long = Date.Now.Ticks
+					Dim startTicks As Long = Date.Now.Ticks
 					userCacheItem.Parameters = userCacheItem.SQLParameters
 					Try
 						QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -95,11 +95,11 @@ Namespace DAL.Silos.DBUser_ByUserName
 						' The item is added only after the fill succeeds, so a failed query is
 						' never cached.
 						Me.CacheItemList.Add(userCacheItem)
-						userCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, Nothing, False)
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 					Catch exSql As SqlClient.SqlException
-						userCacheItem.Finalise(webUserName, startedDateTime, Nothing, Nothing, exSql, False)
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
 					Catch ex As Exception
-						userCacheItem.Finalise(webUserName, startedDateTime, Nothing, ex, Nothing, False)
+						userCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						conn?.CloseConn()
 						conn.Dispose()

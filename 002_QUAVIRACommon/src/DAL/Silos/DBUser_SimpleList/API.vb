@@ -87,7 +87,7 @@ Public Class API
                 Dim sqlComm As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim timeStarted As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 item.Parameters = item.SQLParameters
                 Try
                     QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -118,11 +118,11 @@ Public Class API
                     ' Only a successful fill reaches this line, so a failed query never enters the
                     ' cache.
                     CacheItemList.Add(item)
-                    item.Finalise(webUserName, timeStarted, Nothing, Nothing, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch sqlExp As SqlException
-                    item.Finalise(webUserName, timeStarted, Nothing, Nothing, sqlExp, False)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlExp, False)
                 Catch exp As Exception
-                    item.Finalise(webUserName, timeStarted, Nothing, exp, Nothing, False)
+                    item.Finalise(webUserName, startTicks, Nothing, exp, Nothing, False)
                 Finally
                     conn.CloseConn() 'Always close the connection
                     conn.Dispose()

@@ -91,7 +91,7 @@ Public Class API
 				Dim dbTable As New DataTable
 				' Timing starts before the connection opens, so the time passed to Finalise
 				' includes connecting.
-				Dim curDataLayerGetDataStartTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				newCacheItem.Parameters = newCacheItem.SQLParameters
 
@@ -134,14 +134,14 @@ Public Class API
 					' never cached.
 					CacheItemList.Add(newCacheItem)
 
-					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks)
+					newCacheItem.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlClient.SqlException
 					' SqlException goes in a different optional slot from other exceptions, so
 					' Finalise can tell them apart.
-					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks, , , ex)
+					newCacheItem.Finalise(webUserName, startTicks, , , ex)
 				Catch ex As Exception
-					newCacheItem.Finalise(webUserName, curDataLayerGetDataStartTicks, , ex)
+					newCacheItem.Finalise(webUserName, startTicks, , ex)
 				Finally
 					If dbConnection IsNot Nothing Then dbConnection.CloseConn()
 					dbConnection.Dispose()

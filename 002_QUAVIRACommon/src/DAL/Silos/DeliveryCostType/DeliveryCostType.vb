@@ -69,7 +69,7 @@ Namespace DAL.Silos.DeliveryCostType
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     _cacheItem.Parameters = _cacheItem.SQLParameters
                     Try
                         RENNONOR.ShowDALHourGlass?.Invoke()
@@ -100,13 +100,13 @@ Namespace DAL.Silos.DeliveryCostType
                         ' Only a successful fill reaches this line, so failed reads are never
                         ' cached.
                         CacheItemList.Add(_cacheItem)
-                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SQL errors go in a different Finalise argument from other errors;
                         ' neither is rethrown, and callers check Success.
-                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        _cacheItem.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

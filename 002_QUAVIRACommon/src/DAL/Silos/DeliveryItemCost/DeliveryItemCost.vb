@@ -77,7 +77,7 @@ Namespace DAL.Silos.DeliveryItemCost
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     ' Kept on the item so Finalise and the max-rows handler can see which filter
                     ' produced the data.
                     _cacheItem.Parameters = _cacheItem.SQLParameters
@@ -109,13 +109,13 @@ Namespace DAL.Silos.DeliveryItemCost
                         _cacheItem.MasterData = dt
                         ' Reached only after a successful fill, so errors are never cached.
                         CacheItemList.Add(_cacheItem)
-                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlException
                         ' SqlException and other exceptions go in different Finalise arguments;
                         ' nothing is rethrown, so callers must check Success.
-                        _cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, ex, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        _cacheItem.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                        _cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

@@ -122,7 +122,7 @@ Public Class API
                 Dim da As New SqlDataAdapter
                 Dim masterTable As New DataTable
 
-                Dim fetchStart As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 item.Parameters = item.SQLParameters
 
@@ -173,15 +173,15 @@ Public Class API
                     ' Added only on the success path, so a failed fetch is never cached.
                     CacheItemList.Add(item)
 
-                    item.Finalise(webUserName, fetchStart)
+                    item.Finalise(webUserName, startTicks)
 
                 Catch sEx As SqlException
 
-                    item.Finalise(webUserName, fetchStart, Nothing, Nothing, sEx)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sEx)
 
                 Catch ex As Exception
 
-                    item.Finalise(webUserName, fetchStart, Nothing, ex)
+                    item.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
 

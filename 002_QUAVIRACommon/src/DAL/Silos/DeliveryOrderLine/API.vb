@@ -82,7 +82,7 @@ Namespace DAL.Silos.DeliveryOrderLine
           Dim selectCmd As SqlCommand
           Dim adapter As SqlDataAdapter = New SqlDataAdapter
           Dim newMasterData As DataTable = New DataTable
-          Dim timeExecStart As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           'set up the cacheitem parameters
           cacheEntry.Parameters = cacheEntry.SQLParameters
@@ -127,7 +127,7 @@ Namespace DAL.Silos.DeliveryOrderLine
               ' Reached only after a successful fill, so a failed read never adds to the cache.
               Me.CacheItemList.Add(cacheEntry)
 
-              cacheEntry.Finalise(webUserName, timeExecStart)
+              cacheEntry.Finalise(webUserName, startTicks)
 
             Else
               ' Sends the connection message to the general handler, so it ends up in Finalise
@@ -138,10 +138,10 @@ Namespace DAL.Silos.DeliveryOrderLine
           Catch exSql As SqlException
             ' Handled before the general Exception because it is more specific. It goes to a
             ' different Finalise argument.
-            cacheEntry.Finalise(webUserName, timeExecStart, , , exSql)
+            cacheEntry.Finalise(webUserName, startTicks, , , exSql)
 
           Catch ex As Exception
-            cacheEntry.Finalise(webUserName, timeExecStart, , ex)
+            cacheEntry.Finalise(webUserName, startTicks, , ex)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()

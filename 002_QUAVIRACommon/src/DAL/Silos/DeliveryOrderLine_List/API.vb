@@ -103,7 +103,7 @@ Public Class API
                 Dim cmd As SqlCommand
                 Dim adapter As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim l_DALStartDateTime As Long = DateTime.Now.Ticks     'We use this to get namingy consistent Event Logging time entries
+                Dim startTicks As Long = DateTime.Now.Ticks     'We use this to get namingy consistent Event Logging time entries
 
                 l_CacheItem.Parameters = l_CacheItem.SQLParameters
 
@@ -144,14 +144,14 @@ Public Class API
                     ' never cached, so the next call queries again.
                     CacheItemList.Add(l_CacheItem)
 
-                    l_CacheItem.Finalise(webUserName, l_DALStartDateTime, Nothing, Nothing, Nothing, False)
+                    l_CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlException
                     ' Errors are recorded on the item through Finalise rather than thrown; callers
                     ' check Success.
-                    l_CacheItem.Finalise(webUserName, l_DALStartDateTime, Nothing, Nothing, sqlEx, False)
+                    l_CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    l_CacheItem.Finalise(webUserName, l_DALStartDateTime, Nothing, ex, Nothing, False)
+                    l_CacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If l_Conn IsNot Nothing Then
                         l_Conn.CloseConn()

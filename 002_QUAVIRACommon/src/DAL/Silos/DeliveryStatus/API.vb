@@ -66,7 +66,7 @@ Namespace DAL.Silos.DeliveryStatus
                     Dim da As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
-                    Dim sqlExecutedAt = Date.Now.Ticks
+                    Dim startTicks = Date.Now.Ticks
                     newCacheItem.Parameters = newCacheItem.SQLParameters
                     Try
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -107,13 +107,13 @@ Namespace DAL.Silos.DeliveryStatus
                         ' Added only after the fill and trim succeed.
                         CacheItemList.Add(newCacheItem)
 
-                        newCacheItem.Finalise(webUserName, sqlExecutedAt, Nothing, Nothing, Nothing, False)
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch sqlX As SqlClient.SqlException
-                        newCacheItem.Finalise(webUserName, sqlExecutedAt, Nothing, Nothing, sqlX, False)
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
 
                     Catch x As Exception
-                        newCacheItem.Finalise(webUserName, sqlExecutedAt, Nothing, x, Nothing, False)
+                        newCacheItem.Finalise(webUserName, startTicks, Nothing, x, Nothing, False)
 
                     Finally
                         conn?.CloseConn()

@@ -67,7 +67,7 @@ Namespace DAL.Silos.EventLog_Sage
                     Dim sqlCmd As SqlCommand
                     Dim sqlDA As New SqlDataAdapter
                     Dim sqlDT As New DataTable
-                    Dim exeDuration = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
                     processrslt.Parameters = processrslt.SQLParameters
                     Try
                         ' The indicator is shown only on a cache miss, but the outer Finally hides
@@ -97,12 +97,12 @@ Namespace DAL.Silos.EventLog_Sage
                         ' Reached only after a successful fill, so failed loads never enter the
                         ' cache.
                         CacheItemList.Add(processrslt)
-                        processrslt.Finalise(webUserName, exeDuration, , , , False)
+                        processrslt.Finalise(webUserName, startTicks, , , , False)
 
                     Catch ex As SqlException
-                        processrslt.Finalise(webUserName, exeDuration, , , ex, False)
+                        processrslt.Finalise(webUserName, startTicks, , , ex, False)
                     Catch ex As Exception
-                        processrslt.Finalise(webUserName, exeDuration, , ex, , False)
+                        processrslt.Finalise(webUserName, startTicks, , ex, , False)
                     Finally
                         If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
                         DataBaseConn.Dispose()

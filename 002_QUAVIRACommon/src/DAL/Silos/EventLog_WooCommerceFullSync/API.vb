@@ -60,7 +60,7 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                     Dim sqlCmd As SqlCommand
                     Dim sqlDA As New SqlDataAdapter
                     Dim sqlDT As New DataTable
-                    Dim exeDuration = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
                     processrslt.Parameters = processrslt.SQLParameters
                     Try
                         ' Shown only when the database is hit; the outer Finally hides it on every
@@ -88,12 +88,12 @@ Namespace DAL.Silos.EventLog_WooCommerceFullSync
                         processrslt.MasterData = sqlDT
                         ' Only a successful fill is cached.
                         CacheItemList.Add(processrslt)
-                        processrslt.Finalise(webUserName, exeDuration, , , , False)
+                        processrslt.Finalise(webUserName, startTicks, , , , False)
 
                     Catch ex As SqlException
-                        processrslt.Finalise(webUserName, exeDuration, , , ex, False)
+                        processrslt.Finalise(webUserName, startTicks, , , ex, False)
                     Catch ex As Exception
-                        processrslt.Finalise(webUserName, exeDuration, , ex, , False)
+                        processrslt.Finalise(webUserName, startTicks, , ex, , False)
                     Finally
                         If DataBaseConn IsNot Nothing Then DataBaseConn.CloseConn()
                         DataBaseConn.Dispose()

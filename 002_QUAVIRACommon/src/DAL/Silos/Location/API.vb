@@ -80,7 +80,7 @@ Namespace DAL.Silos.Location
           Dim cmdSQL As SqlCommand
           Dim adpSQL As New SqlDataAdapter
           Dim dstSQL As New DataTable
-          Dim SQLTicks As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           ' copy the latest values to the sql param objects
           cacheItem.Parameters = cacheItem.SQLParameters
@@ -120,12 +120,12 @@ Namespace DAL.Silos.Location
             CacheItemList.Add(cacheItem)
 
             ' update the cache item and the query audit
-            cacheItem.Finalise(webUserName, SQLTicks)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
-            cacheItem.Finalise(webUserName, SQLTicks, sQLException:=ex)
+            cacheItem.Finalise(webUserName, startTicks, sQLException:=ex)
           Catch ex As Exception
-            cacheItem.Finalise(webUserName, SQLTicks, exception:=ex)
+            cacheItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
             dbConnection?.CloseConn()
             dbConnection.Dispose()

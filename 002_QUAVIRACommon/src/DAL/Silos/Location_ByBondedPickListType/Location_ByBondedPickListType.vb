@@ -94,7 +94,7 @@ Namespace DAL.Silos.Location_ByBondedPickListType
                     Dim cm As SqlClient.SqlCommand
                     Dim dp As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim t As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     ' Keeps a record of the values sent with this query on the item.
                     result.Parameters = result.SQLParameters
@@ -144,14 +144,14 @@ Namespace DAL.Silos.Location_ByBondedPickListType
                             ' failed query never adds a cache entry.
                             CacheItemList.Add(result)
 
-                            result.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
-                        result.Finalise(webUserName, t, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(webUserName, t, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If cn IsNot Nothing Then
                             cn.CloseConn()

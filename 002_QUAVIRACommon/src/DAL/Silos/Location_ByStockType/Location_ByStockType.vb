@@ -96,7 +96,7 @@ Namespace DAL.Silos.Location_ByStockType
                     Dim cm As SqlClient.SqlCommand
                     Dim dp As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim t As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     result.Parameters = result.SQLParameters
 
@@ -136,14 +136,14 @@ Namespace DAL.Silos.Location_ByStockType
                             ' failed queries are not cached.
                             CacheItemList.Add(result)
 
-                            result.Finalise(webUserName, t, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
-                        result.Finalise(webUserName, t, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(webUserName, t, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If cn IsNot Nothing Then
                             cn.CloseConn()

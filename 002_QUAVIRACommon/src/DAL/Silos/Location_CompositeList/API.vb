@@ -62,7 +62,7 @@ Namespace DAL.Silos.Location_CompositeList
           Dim SQLComm As SqlCommand
           Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()
           Dim apiData As DataTable = New DataTable()
-          Dim startDate As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           lrs.Parameters = lrs.SQLParameters()
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -83,11 +83,11 @@ Namespace DAL.Silos.Location_CompositeList
             lrs.MasterData = apiData
             ' Only a filled result reaches this line, so a failed call is never cached.
             CacheItemList.Add(lrs)
-            lrs.Finalise(webUserName, startDate, Nothing, Nothing, Nothing, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            lrs.Finalise(webUserName, startDate, Nothing, Nothing, sqlex, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            lrs.Finalise(webUserName, startDate, Nothing, ex, Nothing, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             appDBConn?.CloseConn()
             appDBConn.Dispose()

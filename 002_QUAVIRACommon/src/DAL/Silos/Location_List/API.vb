@@ -70,7 +70,7 @@ Namespace DAL.Silos.Location_List
           Dim SQLComm As SqlCommand
           Dim DataAdapt As SqlDataAdapter = New SqlDataAdapter()
           Dim apiData As DataTable = New DataTable()
-          Dim startDate As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           lrs.Parameters = lrs.SQLParameters()
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -90,11 +90,11 @@ Namespace DAL.Silos.Location_List
             End If
             lrs.MasterData = apiData
             CacheItemList.Add(lrs)
-            lrs.Finalise(webUserName, startDate, Nothing, Nothing, Nothing, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            lrs.Finalise(webUserName, startDate, Nothing, Nothing, sqlex, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            lrs.Finalise(webUserName, startDate, Nothing, ex, Nothing, False)
+            lrs.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             appDBConn?.CloseConn()
             appDBConn.Dispose()

@@ -95,7 +95,7 @@ Namespace DAL.Silos.Movement
           Dim cmd As SqlClient.SqlCommand
           Dim da As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim sqlStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           newItem.Parameters = newItem.SQLParameters
 
@@ -133,12 +133,12 @@ Namespace DAL.Silos.Movement
             ' Only a successful load reaches this point, so failures are never cached.
             CacheItemList.Add(newItem)
 
-            newItem.Finalise(webUserName, sqlStart)
+            newItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
-            newItem.Finalise(webUserName, sqlStart, sqlException:=ex)
+            newItem.Finalise(webUserName, startTicks, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(webUserName, sqlStart, exception:=ex)
+            newItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
             dbOperator?.CloseConn()
             dbOperator.Dispose()

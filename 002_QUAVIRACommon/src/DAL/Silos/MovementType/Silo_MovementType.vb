@@ -72,7 +72,7 @@ Namespace DAL.Silos.MovementType
           Dim cmd As System.Data.SqlClient.SqlCommand
           Dim da As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim sqlStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           newItem.Parameters = newItem.SQLParameters
 
@@ -111,12 +111,12 @@ Namespace DAL.Silos.MovementType
             ' Only a load that got this far is cached. A failed load is returned but never stored.
             CacheItemList.Add(newItem)
 
-            newItem.Finalise(webUserName, sqlStart)
+            newItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
-            newItem.Finalise(webUserName, sqlStart, sqlException:=ex)
+            newItem.Finalise(webUserName, startTicks, sqlException:=ex)
           Catch ex As Exception
-            newItem.Finalise(webUserName, sqlStart, exception:=ex)
+            newItem.Finalise(webUserName, startTicks, exception:=ex)
           Finally
             dbOperator?.CloseConn()
             dbOperator.Dispose()

@@ -102,7 +102,7 @@ Public Class API
                 Dim da As New SqlDataAdapter
 
                 MasterData = New DataTable
-                Dim procStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 cacheResult.Parameters = cacheResult.SQLParameters
 
                 Try
@@ -139,12 +139,12 @@ Public Class API
                     cacheResult.MasterData = MasterData
                     ' Only a completed fill reaches this line, so a failed query is never cached.
                     CacheItemList.Add(cacheResult)
-                    cacheResult.Finalise(webUserName, procStartTicks, Nothing, Nothing, Nothing, False)
+                    cacheResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlex As SqlException
-                    cacheResult.Finalise(webUserName, procStartTicks, Nothing, Nothing, sqlex, False)
+                    cacheResult.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
                 Catch ex As Exception
-                    cacheResult.Finalise(webUserName, procStartTicks, Nothing, ex, Nothing, False)
+                    cacheResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If db IsNot Nothing Then db.CloseConn()
                     db.Dispose()

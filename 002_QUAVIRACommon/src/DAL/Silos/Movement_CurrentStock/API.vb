@@ -182,7 +182,7 @@ Public Class API
           Dim da As New SqlDataAdapter
           Dim dt As New DataTable
           ' Start tick count. Finalise receives it to time the call.
-          Dim ms As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           'Run the stored proc to get the master data for this item for this user
           .Parameters = .SQLParameters 'Copy parameters for SQLParameters to Parameters so that it shows on GUI
@@ -232,13 +232,13 @@ Public Class API
             CacheItemList.Add(details)
 
             'Time how long it took
-            .Finalise(webUserName, ms)
+            .Finalise(webUserName, startTicks)
 
           Catch ex As SqlException
             ' SQL errors go in a different Finalise argument from other exceptions.
-            .Finalise(webUserName, ms, Nothing, Nothing, ex)
+            .Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            .Finalise(webUserName, ms, Nothing, ex)
+            .Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             ' Runs on failure too, so the connection is always released.
             dbconn?.CloseConn()

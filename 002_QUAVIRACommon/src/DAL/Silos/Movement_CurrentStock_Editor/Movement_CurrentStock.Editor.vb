@@ -66,7 +66,7 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
           Dim da As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim GetItemsStartTicks As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           ' Keeps the values this result was loaded with alongside the cached rows.
           cacheItemToReturn.Parameters = cacheItemToReturn.SQLParameters
 
@@ -97,11 +97,11 @@ Namespace DAL.Silos.Movement_CurrentStock_Editor
 
             ' Only reached when the fill succeeds, so failed loads are never cached.
             CacheItemList.Add(cacheItemToReturn)
-            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEX As SqlClient.SqlException
-            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEX, False)
           Catch ex As Exception
-            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, ex, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             conn?.CloseConn()
             conn.Dispose()

@@ -120,7 +120,7 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
           Dim da As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim GetItemsStartTicks As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           cacheItemToReturn.Parameters = cacheItemToReturn.SQLParameters
 
           Try
@@ -148,11 +148,11 @@ Namespace DAL.Silos.Movement_DiscontinuationStock
 
             ' Only successful loads reach the cache.
             CacheItemList.Add(cacheItemToReturn)
-            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEX As SqlClient.SqlException
-            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, Nothing, sqlEX, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEX, False)
           Catch ex As Exception
-            cacheItemToReturn.Finalise(webUserName, GetItemsStartTicks, Nothing, ex, Nothing, False)
+            cacheItemToReturn.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             conn?.CloseConn()
             conn.Dispose()

@@ -179,7 +179,7 @@ Public Class API
           Dim cmd As SqlClient.SqlCommand
           Dim dt As New DataTable
 
-          Dim startDate As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           result.Parameters = result.SQLParameters
 
@@ -217,11 +217,11 @@ Public Class API
             CacheItemList.Add(result)
 
             ' Finalise data access operation.
-            result.Finalise(webUserName, startDate, Nothing, Nothing, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch ex As SqlClient.SqlException
-            result.Finalise(webUserName, startDate, Nothing, Nothing, ex, False)
+            result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            result.Finalise(webUserName, startDate, Nothing, ex, Nothing, False)
+            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()

@@ -282,7 +282,7 @@ Public Class API
                 ' Create the stored procedure reader/adapter
                 Dim sqlAdapt As New SqlClient.SqlDataAdapter
                 Dim dbData As New Data.DataTable
-                Dim timeStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 ' Build expected stored procedure parameters list
 
                 dbCacheItem.Parameters = dbCacheItem.SQLParameters
@@ -333,13 +333,13 @@ Public Class API
 
                     ' Only reached once the item is in the cache. A failed fetch is never added,
                     ' so the next call goes back to the database.
-                    dbCacheItem.Finalise(webUserName, timeStart, Nothing, Nothing, Nothing, False)
+                    dbCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch sqlEx As SqlClient.SqlException
                     ' Process (hide) any SQL Server specific errors
-                    dbCacheItem.Finalise(webUserName, timeStart, Nothing, Nothing, sqlEx, False)
+                    dbCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
                 Catch ex As Exception
-                    dbCacheItem.Finalise(webUserName, timeStart, Nothing, ex, Nothing, False)
+                    dbCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If dbAccess IsNot Nothing Then
                         dbAccess.CloseConn()

@@ -121,7 +121,7 @@ Public Class API
                 Dim DT As New DataTable
 
                 ' Start time in ticks, passed to Finalise for timing.
-                Dim SW As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 NewCache.Parameters = NewCache.SQLParameters
 
                 Try
@@ -162,12 +162,12 @@ Public Class API
                     ' cached.
                     CacheItemList.Add(NewCache)
 
-                    NewCache.Finalise(webUserName, SW)
+                    NewCache.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
-                    NewCache.Finalise(webUserName, SW, , , ex)
+                    NewCache.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    NewCache.Finalise(webUserName, SW, , ex)
+                    NewCache.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If Conn IsNot Nothing Then Conn.CloseConn()
                     Conn.Dispose()

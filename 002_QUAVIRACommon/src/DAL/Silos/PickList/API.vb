@@ -102,7 +102,7 @@ Namespace DAL.Silos.PickList
                     Dim dt As New DataTable
                     ' Ticks at the start are passed to Finalise, which records the duration
                     ' against them.
-                    Dim startTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     ' SQLParameters builds new SqlParameter objects on every read. A SqlParameter
                     ' can belong to only one parameter collection, so Parameters and the command
                     ' each get their own set.
@@ -137,14 +137,14 @@ Namespace DAL.Silos.PickList
                         ' the next call retries.
                         itemCache.MasterData = dt
                         CacheItemList.Add(itemCache) 'Add all cache to cache list
-                        itemCache.Finalise(webUserName, startTime)
+                        itemCache.Finalise(webUserName, startTicks)
 
                     Catch sex As SqlException
                         ' SqlException must be caught before Exception so it reaches Finalise as
                         ' sqlEx.
-                        itemCache.Finalise(webUserName, startTime, sqlException:=sex)
+                        itemCache.Finalise(webUserName, startTicks, sqlException:=sex)
                     Catch ex As Exception
-                        itemCache.Finalise(webUserName, startTime, exception:=ex)
+                        itemCache.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

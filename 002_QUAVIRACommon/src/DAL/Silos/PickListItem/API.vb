@@ -121,7 +121,7 @@ Public Class API
         Dim sqlCmd As SqlCommand
         Dim sda As New SqlDataAdapter
         Dim dt As New DataTable
-        Dim sStart As Long = DateTime.Now.Ticks
+        Dim startTicks As Long = DateTime.Now.Ticks
 
         NewItem.Parameters = NewItem.SQLParameters
         Try
@@ -160,13 +160,13 @@ Public Class API
           ' unchanged.
           CacheItemList.Add(NewItem)
 
-          NewItem.Finalise(webUserName, sStart, Nothing, Nothing, Nothing, False)
+          NewItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlException
           ' SQL errors go in their own Finalise argument, separate from general exceptions.
-          NewItem.Finalise(webUserName, sStart, Nothing, Nothing, ex, False)
+          NewItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
         Catch ex As Exception
-          NewItem.Finalise(webUserName, sStart, Nothing, ex, Nothing, False)
+          NewItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
         Finally
           w?.CloseConn()
           w.Dispose()
@@ -223,7 +223,7 @@ Public Class API
       RENNONOR.ShowDALHourGlass?.Invoke()
       Dim w As New Connection
       Dim sqlCmd As SqlCommand
-      Dim sStart As Long = DateTime.Now.Ticks
+      Dim startTicks As Long = DateTime.Now.Ticks
       Try
         If Not w.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(w.ConnectionError)
 
@@ -244,12 +244,12 @@ Public Class API
         End If
         saveResult.ReturnValue = CType(sqlCmd.Parameters("@PickListItemID").Value, Int32?)
 
-        saveResult.Finalise(webUserName, sStart, Nothing, Nothing, Nothing, False)
+        saveResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
       Catch ex As SqlException
-        saveResult.Finalise(webUserName, sStart, Nothing, Nothing, ex, False)
+        saveResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
       Catch ex As Exception
-        saveResult.Finalise(webUserName, sStart, Nothing, ex, Nothing, False)
+        saveResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
       Finally
         ' This runs even when the save fails. It clears the list on RENNONOR.DataLayer.PickListItem,
         ' so later Get calls re-query.

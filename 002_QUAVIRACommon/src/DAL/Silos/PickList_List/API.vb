@@ -104,7 +104,7 @@ Namespace DAL.Silos.PickList_List
                     Dim da As New SqlDataAdapter, dt As New DataTable
 
                     'start execution timer here
-                    Dim sw = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
 
                     item.Parameters = item.SQLParameters
                     Try
@@ -138,12 +138,12 @@ Namespace DAL.Silos.PickList_List
                         ' leaves the cache unchanged.
                         CacheItemList.Add(item)
 
-                        item.Finalise(webUserName, sw)
+                        item.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
-                        item.Finalise(webUserName, sw, Nothing, Nothing, ex)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        item.Finalise(webUserName, sw, Nothing, ex)
+                        item.Finalise(webUserName, startTicks, Nothing, ex)
                     Finally
                         connection?.CloseConn()
                         connection.Dispose()

@@ -80,7 +80,7 @@ Public Class API
                 Dim cmd1 As SqlCommand
                 Dim da1 As New SqlDataAdapter
                 Dim dt1 As New DataTable
-                Dim ProcStartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 item.Parameters = item.SQLParameters
 
                 Try
@@ -115,12 +115,12 @@ Public Class API
                     ' Added to the cache only after a successful fill, so failed lookups are never
                     ' cached and are retried on the next call.
                     CacheItemList.Add(item)
-                    item.Finalise(webUserName, ProcStartTime)
+                    item.Finalise(webUserName, startTicks)
 
                 Catch sqlex As SqlException
-                    item.Finalise(webUserName, ProcStartTime, Nothing, Nothing, sqlex)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex)
                 Catch ex As Exception
-                    item.Finalise(webUserName, ProcStartTime, Nothing, ex)
+                    item.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     If cn1 IsNot Nothing Then
                         cn1.CloseConn()

@@ -68,7 +68,7 @@ Namespace DAL.Silos.Producer_List
           Dim oSqlAdaptor As New SqlClient.SqlDataAdapter
           Dim oDT As New DataTable
           Dim oSqlCommand As SqlClient.SqlCommand
-          Dim StartLoad As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           oCacheItem.Parameters = oCacheItem.SQLParameters
 
@@ -104,13 +104,13 @@ Namespace DAL.Silos.Producer_List
             oCacheItem.MasterData = oDT  'master data has the full list of items
 
             CacheItemList.Add(oCacheItem)
-            oCacheItem.Finalise(webUserName, StartLoad, Nothing, Nothing, Nothing, False)
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch sex As SqlClient.SqlException
-            oCacheItem.Finalise(webUserName, StartLoad, Nothing, Nothing, sex, False)
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sex, False)
 
           Catch ex As Exception
-            oCacheItem.Finalise(webUserName, StartLoad, Nothing, ex, Nothing, False)
+            oCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
           Finally
             oConnection?.CloseConn()

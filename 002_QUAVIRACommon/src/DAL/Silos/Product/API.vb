@@ -74,7 +74,7 @@ Public Class API
 				Dim sqlCmd As SqlCommand
 				Dim da As New SqlDataAdapter
 				Dim dt As New DataTable
-				Dim timerCounter As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				nci.Parameters = nci.SQLParameters
 
@@ -116,12 +116,12 @@ Public Class API
 					' served from the cache.
 					CacheItemList.Add(nci)
 
-					nci.Finalise(webUserName, timerCounter, Nothing)
+					nci.Finalise(webUserName, startTicks, Nothing)
 
 				Catch ex As SqlException
-					nci.Finalise(webUserName, timerCounter, Nothing, , ex)
+					nci.Finalise(webUserName, startTicks, Nothing, , ex)
 				Catch ex As Exception
-					nci.Finalise(webUserName, timerCounter, Nothing, ex)
+					nci.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					If dataLayerConn IsNot Nothing Then dataLayerConn.CloseConn()
 					dataLayerConn.Dispose()

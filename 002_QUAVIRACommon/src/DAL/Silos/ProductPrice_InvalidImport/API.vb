@@ -64,7 +64,7 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
             .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_InvalidImport)
           End With
           Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
-          Dim cmd As SqlCommand, starttime As Long = Date.Now.Ticks
+          Dim cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
           cacheitem.Parameters = cacheitem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
@@ -83,11 +83,11 @@ Namespace DAL.Silos.ProductPrice_InvalidImport
             cacheitem.MasterData = dtbl
             ' Cached only after a successful fill, so failures are not reused.
             CacheItemList.Add(cacheitem)
-            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
-            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, sqlex, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            cacheitem.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             connx?.CloseConn : connx.Dispose : daap.Dispose
           End Try

@@ -146,7 +146,7 @@ Namespace DAL.Silos.ProductPrice_List
             .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductPrice_List)
           End With
           Dim connx As New Connection, daap As New SqlDataAdapter, dtbl As New DataTable
-          Dim cmd As SqlCommand, starttime As Long = Date.Now.Ticks
+          Dim cmd As SqlCommand, startTicks As Long = Date.Now.Ticks
           cacheitem.Parameters = cacheitem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke
@@ -169,13 +169,13 @@ Namespace DAL.Silos.ProductPrice_List
             ' The item is added only after a successful fill, so a failure leaves the cache
             ' unchanged.
             CacheItemList.Add(cacheitem)
-            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlex As SqlException
             ' Exceptions are not rethrown. Finalise gets them in a slot by type, and callers check
             ' Success.
-            cacheitem.Finalise(webUserName, starttime, Nothing, Nothing, sqlex, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            cacheitem.Finalise(webUserName, starttime, Nothing, ex, Nothing, False)
+            cacheitem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             ' Closes the connection and disposes the adapter whether or not the fill succeeded.
             connx?.CloseConn : connx.Dispose : daap.Dispose

@@ -132,7 +132,7 @@ Namespace DAL.Silos.ProductSelection
                     Dim dbDataTable As New DataTable
 
                     ' track performance
-                    Dim dbStartMs As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     ' assign parameters
                     cacheItemFromGet.Parameters = cacheItemFromGet.SQLParameters
@@ -175,14 +175,14 @@ Namespace DAL.Silos.ProductSelection
                         CacheItemList.Add(cacheItemFromGet)
 
                         ' finalise the get
-                        cacheItemFromGet.Finalise(webUserName, dbStartMs)
+                        cacheItemFromGet.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
                         ' SqlException must be caught before Exception, because it derives from
                         ' it. It is passed in its own Finalise slot.
-                        cacheItemFromGet.Finalise(webUserName, dbStartMs, , , ex)
+                        cacheItemFromGet.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        cacheItemFromGet.Finalise(webUserName, dbStartMs, , ex)
+                        cacheItemFromGet.Finalise(webUserName, startTicks, , ex)
                     Finally
                         ' close the connection
                         If dbConnection IsNot Nothing Then : dbConnection.CloseConn()

@@ -97,7 +97,7 @@ Namespace DAL.Silos.ProductSubCategory
                     Dim command As SqlClient.SqlCommand
                     Dim adapter As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim queryStartTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -133,17 +133,17 @@ Namespace DAL.Silos.ProductSubCategory
                             ' never cached.
                             CacheItemList.Add(cacheItem)
 
-                            cacheItem.Finalise(webUserName, queryStartTicks)
+                            cacheItem.Finalise(webUserName, startTicks)
 
                         End If
 
                     Catch ex As SqlClient.SqlException
 
-                        cacheItem.Finalise(webUserName, queryStartTicks, SqlException:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, SqlException:=ex)
 
                     Catch ex As Exception
 
-                        cacheItem.Finalise(webUserName, queryStartTicks, Exception:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, Exception:=ex)
 
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()

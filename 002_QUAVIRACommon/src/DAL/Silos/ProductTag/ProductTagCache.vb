@@ -97,7 +97,7 @@ Namespace DAL.Silos.ProductTag
                     Dim cmd As SqlCommand
                     Dim da As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim startDate As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     'Load dynamic sql parameters from procedure meta data
                     cacheItem.Parameters = cacheItem.SQLParameters
@@ -145,12 +145,12 @@ Namespace DAL.Silos.ProductTag
                         CacheItemList.Add(cacheItem)
 
                         'Finalise proc result
-                        cacheItem.Finalise(webUserName, startDate)
+                        cacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlException
-                        cacheItem.Finalise(webUserName, startDate, sqlException:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
                     Catch ex As Exception
-                        cacheItem.Finalise(webUserName, startDate, exception:=ex)
+                        cacheItem.Finalise(webUserName, startTicks, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

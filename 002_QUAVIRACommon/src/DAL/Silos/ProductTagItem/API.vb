@@ -47,7 +47,7 @@ Public Class API
 		defaultItem.RootDisplayName = "ProductTagItem"
 
 		Dim webUserName As String = Nothing
-		Dim timerStart As Long
+		Dim startTicks As Long
 
 		'**********************************************************************************
 		'** Check to see if required data has been cached and return if it has
@@ -98,7 +98,7 @@ Public Class API
 				Dim dt As New DataTable
 
 				'Time the proc
-				timerStart = DateTime.Now.Ticks
+				startTicks = DateTime.Now.Ticks
 				' SQLParameters builds a fresh list on every read, so the command below gets its
 				' own SqlParameter objects. A SqlParameter can belong to only one collection.
 				defaultItem.Parameters = defaultItem.SQLParameters
@@ -152,13 +152,13 @@ Public Class API
 					CacheItemList.Add(defaultItem)
 
 					'Finalise proc result
-					defaultItem.Finalise(webUserName,timerStart,Nothing,Nothing,Nothing,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,Nothing,False)
 
 				Catch sex As SqlException
 					' SqlException is caught first so it lands in its own argument of Finalise.
-					defaultItem.Finalise(webUserName,timerStart,Nothing,Nothing,sex,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,Nothing,sex,False)
 				Catch ex As Exception
-					defaultItem.Finalise(webUserName,timerStart,Nothing,ex,Nothing,False)
+					defaultItem.Finalise(webUserName,startTicks,Nothing,ex,Nothing,False)
 				Finally
 					' Runs on success and on failure so the connection is always closed.
 					If DataController IsNot Nothing Then DataController.CloseConn()

@@ -101,14 +101,14 @@ Partial Public Class API
         Using Conn As New QUAVIRA.Common.DAL.Framework.Connection
 
           'Performance monitoring
-          Dim guid As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           Dim Cmd As SqlClient.SqlCommand
           Dim sda As New SqlClient.SqlDataAdapter
           Dim DT As New DataTable
 
           'Performance monitoring
-          guid = Date.Now.Ticks
+          startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
 
           Try
@@ -146,17 +146,17 @@ Partial Public Class API
             CacheItemList.Add(cacheItem)
 
             'log performance of successful refresh
-            cacheItem.Finalise(webUserName, guid)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
 
             'log performance of failed refresh
-            cacheItem.Finalise(webUserName, guid, , , ex)
+            cacheItem.Finalise(webUserName, startTicks, , , ex)
 
           Catch ex As Exception
 
             'log performance of failed refresh
-            cacheItem.Finalise(webUserName, guid, , ex)
+            cacheItem.Finalise(webUserName, startTicks, , ex)
 
           Finally
 

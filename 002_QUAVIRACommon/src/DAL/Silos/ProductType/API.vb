@@ -85,7 +85,7 @@ Namespace DAL.Silos.ProductType
                     item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType)
 
                     Dim conn As New Framework.Connection, sqlComm As SqlCommand, sqlDataAdapter As New SqlDataAdapter, dt As New DataTable
-                    Dim startTick As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     item.Parameters = item.SQLParameters
 
                     Try
@@ -121,12 +121,12 @@ Namespace DAL.Silos.ProductType
                         ' line leaves the cache unchanged.
                         CacheItemList.Add(item)
 
-                        item.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        item.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
+                        item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        item.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
+                        item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()
@@ -187,7 +187,7 @@ Namespace DAL.Silos.ProductType
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTick As Long = Date.Now.Ticks
+                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     sqlComm = New SqlCommand With {
@@ -208,12 +208,12 @@ Namespace DAL.Silos.ProductType
                         procResult.ReturnValue = DirectCast(sqlComm.Parameters("@ProductTypeID").Value, Integer?)
                     End If
 
-                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' This runs in Finally, so related caches are expired even when the save fails
                     ' or no ID comes back.
@@ -257,7 +257,7 @@ Namespace DAL.Silos.ProductType
 
                 RENNONOR.ShowDALHourGlass?.Invoke()
 
-                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTick As Long = Date.Now.Ticks
+                Dim conn As New Framework.Connection, sqlComm As SqlCommand, startTicks As Long = Date.Now.Ticks
                 Try
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
                     sqlComm = New SqlCommand With {
@@ -270,12 +270,12 @@ Namespace DAL.Silos.ProductType
 
                     sqlComm.ExecuteNonQuery()
 
-                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    procResult.Finalise(webUserName, startTick, Nothing, Nothing, ex, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    procResult.Finalise(webUserName, startTick, Nothing, ex, Nothing, False)
+                    procResult.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     ' Related caches are expired whether or not the delete succeeded.
                     CacheExpiry.ExpireDeleteRelatedCache()

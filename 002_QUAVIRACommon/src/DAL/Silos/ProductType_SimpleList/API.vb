@@ -101,7 +101,7 @@ Public Class API
         Dim DT As New DataTable
 
         'Performance monitoring
-        Dim guid As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
         cacheItem.Parameters = cacheItem.SQLParameters
 
         Try
@@ -137,17 +137,17 @@ Public Class API
           CacheItemList.Add(cacheItem)
 
           'log performance of successful refresh
-          cacheItem.Finalise(webUserName, guid)
+          cacheItem.Finalise(webUserName, startTicks)
 
         Catch ex As SqlClient.SqlException
 
           'log performance of failed refresh
-          cacheItem.Finalise(webUserName, guid, , , ex)
+          cacheItem.Finalise(webUserName, startTicks, , , ex)
 
         Catch ex As Exception
 
           'log performance of failed refresh
-          cacheItem.Finalise(webUserName, guid, , ex)
+          cacheItem.Finalise(webUserName, startTicks, , ex)
 
         Finally
 

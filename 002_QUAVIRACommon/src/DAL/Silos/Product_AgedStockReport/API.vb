@@ -173,7 +173,7 @@ Public Class API
 				Dim cmd As SqlCommand
 				Dim ap As New SqlDataAdapter
 				Dim dt As New DataTable
-				Dim start_ticks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 
 				result.Parameters = result.SQLParameters
 
@@ -208,12 +208,12 @@ Public Class API
 					' Added only after a successful fill, so failed loads are never cached.
 					CacheItemList.Add(result)
 
-					result.Finalise(webUserName, start_ticks)
+					result.Finalise(webUserName, startTicks)
 
 				Catch ex As SqlException
-					result.Finalise(webUserName, start_ticks, Nothing, Nothing, ex)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
 				Catch ex As Exception
-					result.Finalise(webUserName, start_ticks, Nothing, ex)
+					result.Finalise(webUserName, startTicks, Nothing, ex)
 				Finally
 					cn?.CloseConn()
 					cn.Dispose()

@@ -110,7 +110,7 @@ Namespace DAL.Silos.Product_ByClientID
                     Dim SqlCommand As SqlClient.SqlCommand
                     Dim dt As New DataTable
                     ' Start time of the load, passed to Finalise on success and on failure.
-                    Dim StartTick As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     tempCacheItem.Parameters = tempCacheItem.SQLParameters
 
 
@@ -144,15 +144,15 @@ Namespace DAL.Silos.Product_ByClientID
                         Me.CacheItemList.Add(tempCacheItem)
 
 
-                        tempCacheItem.Finalise(webUserName, StartTick, , , , False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , , , False)
 
 
                     Catch ex0 As SqlClient.SqlException
                         ' Errors go to Finalise instead of propagating, so the caller gets the
                         ' item back rather than an exception.
-                        tempCacheItem.Finalise(webUserName, StartTick, , , ex0, False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , , ex0, False)
                     Catch ex As Exception
-                        tempCacheItem.Finalise(webUserName, StartTick, , ex, , False)
+                        tempCacheItem.Finalise(webUserName, startTicks, , ex, , False)
                     Finally
                         If connection IsNot Nothing Then connection.CloseConn()
                         connection.Dispose()

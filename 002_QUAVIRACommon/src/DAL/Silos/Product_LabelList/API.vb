@@ -66,7 +66,7 @@ Public Class API
           Dim adaptor As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim logUsage As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -99,12 +99,12 @@ Public Class API
             cacheItem.MasterData = dt
             ' Added only after a successful fill, so a failed query leaves nothing in the cache.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(webUserName, logUsage)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch ex As SqlClient.SqlException
-            cacheItem.Finalise(webUserName, logUsage, Nothing, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            cacheItem.Finalise(webUserName, logUsage, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn?.CloseConn()
             conn.Dispose()

@@ -176,7 +176,7 @@ Namespace DAL.Silos.Product_Search
                     Dim Cmd As SqlClient.SqlCommand
                     Dim DataAdapter As New SqlClient.SqlDataAdapter
                     Dim DataTable As New DataTable
-                    Dim StartMs As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     NewCacheItem.Parameters = NewCacheItem.SQLParameters
                     Try
                         Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -218,13 +218,13 @@ Namespace DAL.Silos.Product_Search
                         ' Only a fill that completes is cached. A failed search is never added to
                         ' the list.
                         CacheItemList.Add(NewCacheItem)
-                        NewCacheItem.Finalise(webUserName, StartMs)
+                        NewCacheItem.Finalise(webUserName, startTicks)
 
                     Catch ex As SqlClient.SqlException
-                        NewCacheItem.Finalise(webUserName, StartMs, , , ex)
+                        NewCacheItem.Finalise(webUserName, startTicks, , , ex)
 
                     Catch ex As Exception
-                        NewCacheItem.Finalise(webUserName, StartMs, , ex)
+                        NewCacheItem.Finalise(webUserName, startTicks, , ex)
 
                     Finally
                         If Conn IsNot Nothing Then Conn.CloseConn()

@@ -102,7 +102,7 @@ Public Class API
                 Dim cmd As SqlCommand
                 Dim da = New SqlDataAdapter
                 Dim dt = New DataTable
-                Dim spStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 cacheEntry.Parameters = cacheEntry.SQLParameters
                 Try
 
@@ -140,12 +140,12 @@ Public Class API
                     ' call.
                     CacheItemList.Add(cacheEntry)
 
-                    cacheEntry.Finalise(webUserName, spStart, Nothing, Nothing, Nothing, False)
+                    cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
-                    cacheEntry.Finalise(webUserName, spStart, Nothing, Nothing, ex, False)
+                    cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    cacheEntry.Finalise(webUserName, spStart, Nothing, ex, Nothing, False)
+                    cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()

@@ -97,7 +97,7 @@ Public Class API
 
         Dim cn As New DAL.Framework.Connection, cmd As Data.SqlClient.SqlCommand
         Dim da As New Data.SqlClient.SqlDataAdapter, dt As New Data.DataTable
-        Dim sqlStartTime As Int64 = DateTime.Now.Ticks
+        Dim startTicks As Int64 = DateTime.Now.Ticks
 
         ci.Parameters = ci.SQLParameters
         Try
@@ -129,13 +129,13 @@ Public Class API
           ci.MasterData = dt
           CacheItemList.Add(ci)
 
-          ci.Finalise(webUserName, sqlStartTime)
+          ci.Finalise(webUserName, startTicks)
 
         Catch sqlEx As Data.SqlClient.SqlException
-          ci.Finalise(webUserName, sqlStartTime, sqlException:=sqlEx)
+          ci.Finalise(webUserName, startTicks, sqlException:=sqlEx)
 
         Catch ex As Exception
-          ci.Finalise(webUserName, sqlStartTime, exception:=ex)
+          ci.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
           cn?.CloseConn()

@@ -105,7 +105,7 @@ Partial Public Class API
                 Dim dataAdapter As New SqlClient.SqlDataAdapter
                 Dim data As New DataTable
                 ' Taken before the connection opens, so the logged duration includes connect time.
-                Dim logStartTicks As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 ' Kept on the item for Finalise. The command gets its own list from a second read
                 ' of SQLParameters, because a SqlParameter can belong to only one parameter
@@ -150,14 +150,14 @@ Partial Public Class API
                     CacheItemList.Add(CacheItem)
 
                     ' finalise cache item
-                    CacheItem.Finalise(webUserName, logStartTicks)
+                    CacheItem.Finalise(webUserName, startTicks)
 
                 Catch SqlEx As SqlClient.SqlException
                     ' finalise cache item
-                    CacheItem.Finalise(webUserName, logStartTicks, Nothing, Nothing, SqlEx)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, SqlEx)
                 Catch ex As Exception
                     ' finalise cache item
-                    CacheItem.Finalise(webUserName, logStartTicks, Nothing, ex)
+                    CacheItem.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     ' close connection
                     If Not conn Is Nothing Then conn.CloseConn()

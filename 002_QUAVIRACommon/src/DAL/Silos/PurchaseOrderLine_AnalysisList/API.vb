@@ -98,7 +98,7 @@ Public Class API
                     Dim da As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
 
-                    Dim spStartTime = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
 
                     cacheItemInstance.Parameters = cacheItemInstance.SQLParameters
 
@@ -135,12 +135,12 @@ Public Class API
                         ' Reached only after Fill succeeds, so a failed load is never cached.
                         CacheItemList.Add(cacheItemInstance)
 
-                        cacheItemInstance.Finalise(webUserName, spStartTime, Nothing, Nothing, Nothing, False)
+                        cacheItemInstance.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch ex As SqlException
-                        cacheItemInstance.Finalise(webUserName, spStartTime, Nothing, Nothing, ex, False)
+                        cacheItemInstance.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        cacheItemInstance.Finalise(webUserName, spStartTime, Nothing, ex, Nothing, False)
+                        cacheItemInstance.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If dbconnection IsNot Nothing Then dbconnection.CloseConn()
                         dbconnection.Dispose

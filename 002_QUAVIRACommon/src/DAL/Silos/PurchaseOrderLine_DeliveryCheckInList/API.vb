@@ -93,7 +93,7 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
         Dim sqlCmd As SqlClient.SqlCommand
         Dim ad As New SqlClient.SqlDataAdapter
         Dim dt As New System.Data.DataTable
-        Dim TracLogStartTicks As Long = System.DateTime.Now.Ticks
+        Dim startTicks As Long = System.DateTime.Now.Ticks
         result.Parameters = result.SQLParameters
         Try
           RENNONOR.ShowDALHourGlass?.Invoke
@@ -121,14 +121,14 @@ AndAlso item.DeliveryToDate.ExactMatch(DeliveryToDate) Then
           CacheItemList.Add(result)
 
           'finalise the result
-          result.Finalise(webUserName, TracLogStartTicks)
+          result.Finalise(webUserName, startTicks)
 
         Catch ex_OR As SqlClient.SqlException
           ' Failed queries are finalised but never reach the cache, so the next call queries
           ' again.
-          result.Finalise(webUserName, TracLogStartTicks, sqlException:=ex_OR)
+          result.Finalise(webUserName, startTicks, sqlException:=ex_OR)
         Catch ex_SY As Exception
-          result.Finalise(webUserName, TracLogStartTicks, exception:=ex_SY)
+          result.Finalise(webUserName, startTicks, exception:=ex_SY)
         Finally
           If _let IsNot Nothing Then _let.CloseConn()
           _let.Dispose()

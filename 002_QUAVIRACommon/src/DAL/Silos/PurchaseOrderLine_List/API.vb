@@ -86,7 +86,7 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                     Dim command As SqlCommand
                     Dim adapter As New SqlDataAdapter
                     Dim MasterData As New DataTable
-                    Dim ActivityTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     outputItem.Parameters = outputItem.SQLParameters
                     Try
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -112,7 +112,7 @@ Namespace DAL.Silos.PurchaseOrderLine_List
                             ' Only a load that got this far is cached; failed loads are never
                             ' added, so the next call queries again.
                             CacheItemList.Add(outputItem)
-                            outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, Nothing, False)
+                            outputItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                         Else
                             ' Raised so that the general catch below records ConnectionError
                             ' through Finalise.
@@ -121,10 +121,10 @@ Namespace DAL.Silos.PurchaseOrderLine_List
 
                     Catch ex As SqlException
                         ' SQL errors and other errors go to different Finalise arguments.
-                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, ex, False)
+                        outputItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                     Catch ex As System.Exception
-                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, ex, Nothing, False)
+                        outputItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()

@@ -101,7 +101,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                     Dim command As SqlCommand
                     Dim adapter As New SqlDataAdapter
                     Dim MasterData As New DataTable
-                    Dim ActivityTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     outputItem.Parameters = outputItem.SQLParameters
                     Try
                         QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -125,7 +125,7 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                             ' Only a load that got this far is cached; failed loads are never
                             ' added.
                             CacheItemList.Add(outputItem)
-                            outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, Nothing, False)
+                            outputItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                         Else
                             ' Raised so that the general catch records ConnectionError through
                             ' Finalise.
@@ -133,10 +133,10 @@ Namespace DAL.Silos.PurchaseOrderLine_Search
                         End If
 
                     Catch ex As SqlException
-                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, Nothing, ex, False)
+                        outputItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                     Catch ex As System.Exception
-                        outputItem.Finalise(webUserName, ActivityTicks, Nothing, ex, Nothing, False)
+                        outputItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         If _DBConnection IsNot Nothing Then _DBConnection.CloseConn()

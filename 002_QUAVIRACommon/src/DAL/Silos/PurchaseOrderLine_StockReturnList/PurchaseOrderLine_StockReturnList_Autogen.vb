@@ -114,7 +114,7 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
           Dim sqlConn As New Framework.Connection
           Dim DA As New SqlDataAdapter
           Dim DT As New DataTable
-          Dim ts As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           cacheEntry.Parameters = cacheEntry.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -151,12 +151,12 @@ Namespace DAL.Silos.PurchaseOrderLine_StockReturnList
             ' next call retries.
             CacheItemList.Add(cacheEntry)
 
-            cacheEntry.Finalise(webUserName, ts, Nothing, Nothing, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlException
-            cacheEntry.Finalise(webUserName, ts, Nothing, Nothing, ex, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cacheEntry.Finalise(webUserName, ts, Nothing, ex, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If sqlConn IsNot Nothing Then
               sqlConn.CloseConn()

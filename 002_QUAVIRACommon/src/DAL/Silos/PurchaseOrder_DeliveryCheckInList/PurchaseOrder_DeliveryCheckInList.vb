@@ -169,7 +169,7 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
                         Dim dt As New DataTable
                         ' Taken before the connection opens, so the interval given to Finalise
                         ' includes connecting as well as the query.
-                        Dim qryStartTicks As Int64 = DateTime.Now.Ticks
+                        Dim startTicks As Int64 = DateTime.Now.Ticks
                         newCacheItem.Parameters = newCacheItem.SQLParameters
 
                         Try
@@ -211,14 +211,14 @@ Namespace DAL.Silos.PurchaseOrder_DeliveryCheckInList
 
                             ' Reached only after a successful fill, so failed reads are never
                             ' added to the cache.
-                            newCacheItem.Finalise(webUserName, qryStartTicks, Nothing, Nothing, Nothing, False)
+                            newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                         Catch ex As SqlException
                             ' SQL errors go to Finalise in a different argument position from
                             ' other errors.
-                            newCacheItem.Finalise(webUserName, qryStartTicks, Nothing, Nothing, ex, False)
+                            newCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                         Catch ex As Exception
-                            newCacheItem.Finalise(webUserName, qryStartTicks, Nothing, ex, Nothing, False)
+                            newCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                         Finally
                             ' Runs whether or not the fill succeeded.
                             sqlConn.CloseConn()

@@ -94,7 +94,7 @@ Public Class API
                 Dim iAdapt As New SqlClient.SqlDataAdapter
                 Dim iTable As New DataTable
                 ' Start time of the query, handed to Finalise.
-                Dim ts = DateTime.Now.Ticks
+                Dim startTicks = DateTime.Now.Ticks
                 r.Parameters = r.SQLParameters
                 Try
                     'Use the connection to the DB
@@ -134,11 +134,11 @@ Public Class API
                         'Nothing wrong so far
                         'Add to cache
                         CacheItemList.Add(r)
-                        r.Finalise(webUserName, ts, Nothing, Nothing, Nothing, False)
+                        r.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                     Catch ex As SqlClient.SqlException
-                        r.Finalise(webUserName, ts, Nothing, Nothing, ex, False)
+                        r.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        r.Finalise(webUserName, ts, Nothing, ex, Nothing, False)
+                        r.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     End Try
                 Finally
                     conn?.CloseConn()

@@ -97,7 +97,7 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                     Dim lSqlDataAdapter As New Data.SqlClient.SqlDataAdapter
                     Dim lDataTable As New DataTable
 
-                    Dim lStartDateTime As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     ' SQLParameters builds a new list on every read, so the command below gets a
                     ' different list from the one stored here.
                     lCacheItem.Parameters = lCacheItem.SQLParameters
@@ -132,15 +132,15 @@ Namespace DAL.Silos.PurchaseOrder_RecipientList
                         ' and the next call queries again.
                         CacheItemList.Add(lCacheItem)
 
-                        lCacheItem.Finalise(webUserName, lStartDateTime, Nothing, Nothing, Nothing, False)
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch tSqlException As SqlClient.SqlException
-                        lCacheItem.Finalise(webUserName, lStartDateTime, Nothing, Nothing, tSqlException, False)
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, tSqlException, False)
                         ' Exit Try falls through to the Success check below instead of returning
                         ' from inside the handler.
                         Exit Try
                     Catch tException As Exception
-                        lCacheItem.Finalise(webUserName, lStartDateTime, Nothing, tException, Nothing, False)
+                        lCacheItem.Finalise(webUserName, startTicks, Nothing, tException, Nothing, False)
                         Exit Try
                     Finally
                         lConnection?.CloseConn()

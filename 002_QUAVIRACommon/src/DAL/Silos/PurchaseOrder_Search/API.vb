@@ -90,7 +90,7 @@ Namespace DAL.Silos.PurchaseOrder_Search
                     Dim adapter As New SqlDataAdapter
                     Dim sqlDt As New DataTable
                     ' Start time in ticks, handed to Finalise along with the outcome.
-                    Dim startTime As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
 
                     ' Set parameters
                     results.Parameters = results.SQLParameters
@@ -139,14 +139,14 @@ Namespace DAL.Silos.PurchaseOrder_Search
                         CacheItemList.Add(results)
 
                         ' Process done
-                        results.Finalise(webUserName, startTime, Nothing, Nothing, Nothing, False)
+                        results.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch exSql As System.Data.SqlClient.SqlException
                         ' SQL errors
-                        results.Finalise(webUserName, startTime, Nothing, Nothing, exSql, False)
+                        results.Finalise(webUserName, startTicks, Nothing, Nothing, exSql, False)
                     Catch ex As Exception
                         ' Other errors
-                        results.Finalise(webUserName, startTime, Nothing, ex, Nothing, False)
+                        results.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                     Finally
                         ' Always close the DB connection if it's open

@@ -78,7 +78,7 @@ Public Class API
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim queryStartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 result.Parameters = result.SQLParameters
                 Try
                     REM Show hour glass
@@ -105,11 +105,11 @@ Public Class API
                     ' again.
                     CacheItemList.Add(result)
                     REM Finalise the data object
-                    result.Finalise(webUserName, queryStartTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                 Catch exSQL As SqlException
-                    result.Finalise(webUserName, queryStartTime, Nothing, Nothing, exSQL, False)
+                    result.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL, False)
                 Catch ex As Exception
-                    result.Finalise(webUserName, queryStartTime, Nothing, ex, Nothing, False)
+                    result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If Not c Is Nothing Then c.CloseConn()
                     c.Dispose()

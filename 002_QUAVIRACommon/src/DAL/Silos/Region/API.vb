@@ -114,7 +114,7 @@ Namespace DAL.Silos.Region
           Dim cmdDB As SqlClient.SqlCommand
           Dim adpDB As New SqlClient.SqlDataAdapter
           Dim dtDB As New DataTable
-          Dim starTicks As Int64 = Date.Now.Ticks
+          Dim startTicks As Int64 = Date.Now.Ticks
 
           'set parameters
           selectedItem.Parameters = selectedItem.SQLParameters
@@ -159,13 +159,13 @@ Namespace DAL.Silos.Region
             CacheItemList.Add(selectedItem)
 
             'finalise the result
-            selectedItem.Finalise(webUserName, starTicks, Nothing, Nothing, Nothing, False)
+            selectedItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlX As SqlClient.SqlException
             'finalise the result
-            selectedItem.Finalise(webUserName, starTicks, Nothing, Nothing, sqlX, False)
+            selectedItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlX, False)
           Catch ex As Exception
             'finalise the result
-            selectedItem.Finalise(webUserName, starTicks, Nothing, ex, Nothing, False)
+            selectedItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             'tidy connections/data
             If Not cnnDB Is Nothing Then cnnDB.CloseConn()

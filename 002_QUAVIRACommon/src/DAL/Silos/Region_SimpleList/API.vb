@@ -84,7 +84,7 @@ Namespace DAL.Silos.Region_SimpleList
                         Dim sqlDataAdapter = New SqlClient.SqlDataAdapter
                         Dim dataTable = New DataTable
                         Dim cmd As SqlClient.SqlCommand
-                        Dim startTickCount = Date.Now.Ticks
+                        Dim startTicks = Date.Now.Ticks
 
                         cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -123,14 +123,14 @@ Namespace DAL.Silos.Region_SimpleList
                                 ' applied afterwards by ApplyLinq.
                                 CacheItemList.Add(cacheItem)
 
-                                cacheItem.Finalise(webUserName, startTickCount)
+                                cacheItem.Finalise(webUserName, startTicks)
 
                             End If
 
                         Catch exSQL As SqlClient.SqlException
-                            cacheItem.Finalise(webUserName, startTickCount,,, exSQL)
+                            cacheItem.Finalise(webUserName, startTicks,,, exSQL)
                         Catch ex As Exception
-                            cacheItem.Finalise(webUserName, startTickCount,, ex)
+                            cacheItem.Finalise(webUserName, startTicks,, ex)
                         Finally
                             conn.CloseConn()
                             sqlDataAdapter.Dispose()

@@ -88,7 +88,7 @@ Public Class API
                 Dim ocmd As SqlCommand
                 Dim da As New SqlDataAdapter
                 Dim dt As New DataTable
-                Dim clockStart As Long = System.DateTime.Now.Ticks
+                Dim startTicks As Long = System.DateTime.Now.Ticks
 
                 ' SQL Server         
                 CurrentCacheItem.Parameters = CurrentCacheItem.SQLParameters
@@ -126,14 +126,14 @@ Public Class API
 
                     ' If the cache was successful, add to the cacheitemlist
                     CacheItemList.Add(CurrentCacheItem)
-                    CurrentCacheItem.Finalise(webUserName, clockStart, Nothing, Nothing, Nothing, False)
+                    CurrentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlException
                     ' SQL errors go in the fifth argument of Finalise, other errors in the fourth.
-                    CurrentCacheItem.Finalise(webUserName, clockStart, Nothing, Nothing, ex, False)
+                    CurrentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
                 Catch ex As System.Exception
-                    CurrentCacheItem.Finalise(webUserName, clockStart, Nothing, ex, Nothing, False)
+                    CurrentCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                 Finally
                     If oConn IsNot Nothing Then

@@ -74,7 +74,7 @@ Public Class API
                 Dim sqlComm As SqlCommand
                 Dim adapter As New SqlDataAdapter
                 Dim ListData As New DataTable
-                Dim StartTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 ReturnItem.Parameters = ReturnItem.SQLParameters
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
@@ -103,7 +103,7 @@ Public Class API
                         ReturnItem.MasterData = ListData
                         ' Only a successful fill reaches here, so failed loads are never cached.
                         CacheItemList.Add(ReturnItem)
-                        ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, Nothing, False)
+                        ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Else
                         Throw New Exception(sc.ConnectionError)
@@ -111,9 +111,9 @@ Public Class API
                 Catch ex As SqlException
                     ' SQL and general exceptions go to different Finalise arguments; keep that
                     ' split when adding handlers.
-                    ReturnItem.Finalise(webUserName, StartTime, Nothing, Nothing, ex, False)
+                    ReturnItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ReturnItem.Finalise(webUserName, StartTime, Nothing, ex, Nothing, False)
+                    ReturnItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If sc IsNot Nothing Then
                         sc.CloseConn()

@@ -80,7 +80,7 @@ Partial Public Class API
         Dim cmd As SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
-        Dim proc_ms = Date.Now.Ticks
+        Dim startTicks = Date.Now.Ticks
 
         cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -114,13 +114,13 @@ Partial Public Class API
           ' Added only after the fill succeeds, so a failed call leaves nothing in the cache.
           Me.CacheItemList.Add(cacheItem)
 
-          cacheItem.Finalise(webUserName, proc_ms, Nothing, Nothing, Nothing, Nothing)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, Nothing)
 
         Catch ex_sql As SqlClient.SqlException
-          cacheItem.Finalise(webUserName, proc_ms, Nothing, Nothing, ex_sql, Nothing)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex_sql, Nothing)
 
         Catch ex As Exception
-          cacheItem.Finalise(webUserName, proc_ms, Nothing, ex, Nothing, Nothing)
+          cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, Nothing)
 
         Finally
           If conn IsNot Nothing Then conn.CloseConn()

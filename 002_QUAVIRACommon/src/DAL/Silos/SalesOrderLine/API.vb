@@ -67,7 +67,7 @@ Public Class API
 				Dim dbCmd As SqlClient.SqlCommand
 				Dim dbDataAdaptor As New SqlClient.SqlDataAdapter
 				Dim dbDataTbl As New DataTable
-				Dim startProcedureRuntime As Long = System.DateTime.Now.Ticks
+				Dim startTicks As Long = System.DateTime.Now.Ticks
 				res.Parameters = res.SQLParameters
 
 				Try
@@ -91,11 +91,11 @@ Public Class API
 
 					res.MasterData = dbDataTbl
 					CacheItemList.Add(res)
-					res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, Nothing, False)
+					res.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					res.Finalise(webUserName, startProcedureRuntime, Nothing, Nothing, ex, False)
+					res.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					res.Finalise(webUserName, startProcedureRuntime, Nothing, ex, Nothing, False)
+					res.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					dbConnection?.CloseConn()
 					dbConnection.Dispose()

@@ -69,7 +69,7 @@ Public Class API
                     Dim Command As SqlClient.SqlCommand
                     Dim da As New SqlClient.SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim StartDateTime As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
                     result.Parameters = result.SQLParameters
                     Try
                         If QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
@@ -103,14 +103,14 @@ Public Class API
                             result.MasterData = dt
                             ' Only a successful fill is added, so failed loads are never cached.
                             CacheItemList.Add(result)
-                            result.Finalise(webUserName, StartDateTime, Nothing, Nothing, Nothing, False)
+                            result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                         End If
                     Catch ex As SqlClient.SqlException
                         ' Nothing is rethrown here. Callers must check Success on the returned
                         ' item.
-                        result.Finalise(webUserName, StartDateTime, Nothing, Nothing, ex, False)
+                        result.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                     Catch ex As Exception
-                        result.Finalise(webUserName, StartDateTime, Nothing, ex, Nothing, False)
+                        result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                     Finally
                         If conn IsNot Nothing Then conn.CloseConn()
                         conn.Dispose()

@@ -151,7 +151,7 @@ Public Class API
                 Dim sqlCmd As SqlClient.SqlCommand
                 Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim processingStartTimer As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 'Add all params
                 cacheItem.Parameters = cacheItem.SQLParameters
@@ -194,14 +194,14 @@ Public Class API
                     'Add to cache sollection
                     Me.CacheItemList.Add(cacheItem)
 
-                    cacheItem.Finalise(webUserName, processingStartTimer)
+                    cacheItem.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go to a different Finalise argument than other exceptions.
-                    cacheItem.Finalise(webUserName, processingStartTimer, Nothing, Nothing, ex)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex)
 
                 Catch ex As Exception
-                    cacheItem.Finalise(webUserName, processingStartTimer, Nothing, ex)
+                    cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
 
                 Finally
                     cn?.CloseConn()

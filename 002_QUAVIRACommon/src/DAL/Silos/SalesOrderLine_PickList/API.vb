@@ -87,7 +87,7 @@ Public Class API
                 Dim cmd As SqlClient.SqlCommand
                 Dim da As New SqlClient.SqlDataAdapter()
                 Dim dt As New DataTable
-                Dim processStartTicks As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 item.Parameters = item.SQLParameters
 
@@ -124,12 +124,12 @@ Public Class API
                     ' add item to cache
                     Me.CacheItemList.Add(item)
 
-                    item.Finalise(webUserName, processStartTicks)
+                    item.Finalise(webUserName, startTicks)
 
                 Catch exSQL As SqlClient.SqlException
-                    item.Finalise(webUserName, processStartTicks, Nothing, Nothing, exSQL)
+                    item.Finalise(webUserName, startTicks, Nothing, Nothing, exSQL)
                 Catch ex As Exception
-                    item.Finalise(webUserName, processStartTicks, Nothing, ex)
+                    item.Finalise(webUserName, startTicks, Nothing, ex)
                 Finally
                     If Not cn Is Nothing Then
                         cn.CloseConn()

@@ -215,7 +215,7 @@ Public Class API
                 Dim SQLCommand As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter
                 Dim dt As New DataTable
-                Dim started As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
                 ci.Parameters = ci.SQLParameters
                 Try
                     RENNONOR.ShowDALHourGlass?.Invoke()
@@ -253,13 +253,13 @@ Public Class API
                     ' Items enter the list only after MasterData is set.
                     Me.CacheItemList.Add(ci)
 
-                    ci.Finalise(webUserName, started, Nothing, Nothing, Nothing, False)
+                    ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go in their own Finalise argument, apart from other exceptions.
-                    ci.Finalise(webUserName, started, Nothing, Nothing, ex, False)
+                    ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
                 Catch ex As Exception
-                    ci.Finalise(webUserName, started, Nothing, ex, Nothing, False)
+                    ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()

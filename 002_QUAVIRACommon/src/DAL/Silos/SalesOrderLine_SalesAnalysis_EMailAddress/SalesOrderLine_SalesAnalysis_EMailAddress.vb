@@ -322,7 +322,7 @@ Public Class API
 				Dim _sqlCommand As SqlCommand
 				Dim _sqlDataAdapter As New SqlDataAdapter()
 				Dim _dataTable As New DataTable()
-				Dim _startTicks As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				_cacheItem.Parameters = _cacheItem.SQLParameters
 
 				Try
@@ -359,13 +359,13 @@ Public Class API
 					' Added only after a successful Fill, so a failed query is never cached and
 					' the next call tries again.
 					CacheItemList.Add(_cacheItem)
-					_cacheItem.Finalise(webUserName, _startTicks, Nothing, Nothing, Nothing, False)
+					_cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
 					' SQL errors and other errors go in separate Finalise arguments, so callers
 					' can tell a database failure from a local one.
-					_cacheItem.Finalise(webUserName, _startTicks, Nothing, Nothing, ex, False)
+					_cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					_cacheItem.Finalise(webUserName, _startTicks, Nothing, ex, Nothing, False)
+					_cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					_conn?.CloseConn()
 					_conn.Dispose()

@@ -85,7 +85,7 @@ Namespace DAL.Silos.SalesOrderLine_Search
                     Dim connection As New DAL.Framework.Connection
                     Dim dap As New Data.SqlClient.SqlDataAdapter
                     Dim dataTable As New DataTable
-                    Dim methodTicks = DateTime.Now.Ticks
+                    Dim startTicks = DateTime.Now.Ticks
 
                     searchItem.Parameters = searchItem.SQLParameters
 
@@ -127,12 +127,12 @@ Namespace DAL.Silos.SalesOrderLine_Search
 
                         ' Reached only after a successful fill, so a failed fetch is never cached.
                         CacheItemList.Add(searchItem)
-                        searchItem.Finalise(webUserName, methodTicks)
+                        searchItem.Finalise(webUserName, startTicks)
 
                     Catch ex As Data.SqlClient.SqlException
-                        searchItem.Finalise(webUserName, methodTicks, , , ex)
+                        searchItem.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        searchItem.Finalise(webUserName, methodTicks, , ex)
+                        searchItem.Finalise(webUserName, startTicks, , ex)
                     Finally
                         If connection IsNot Nothing Then connection.CloseConn()
                         connection.Dispose()

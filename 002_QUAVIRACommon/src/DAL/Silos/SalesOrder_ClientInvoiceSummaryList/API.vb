@@ -98,7 +98,7 @@ Public Class API
         Dim command As SqlCommand
         Dim dataAdapter As New SqlDataAdapter
         Dim MasterDataTable As New DataTable
-        Dim ProcStartDateTime As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         currentCacheItem.Parameters = currentCacheItem.SQLParameters
 
@@ -133,13 +133,13 @@ Public Class API
 
           ' Only a successful fill reaches the cache; a failure never does.
           CacheItemList.Add(currentCacheItem)
-          currentCacheItem.Finalise(webUserName, ProcStartDateTime, Nothing, Nothing, Nothing, False)
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch odbcEx As SqlException
-          currentCacheItem.Finalise(webUserName, ProcStartDateTime, Nothing, Nothing, odbcEx, False)
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, odbcEx, False)
 
         Catch ex As Exception
-          currentCacheItem.Finalise(webUserName, ProcStartDateTime, Nothing, ex, Nothing, False)
+          currentCacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
           ' Runs on every path, so the connection is closed even when the fill fails.

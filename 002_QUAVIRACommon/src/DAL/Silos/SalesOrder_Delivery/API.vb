@@ -78,7 +78,7 @@ Public Class API
 
 				Dim comm As SqlClient.SqlCommand
 				' Start time in ticks, handed to Finalise with the outcome.
-				Dim sw As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 
 				Try
 					If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
@@ -91,11 +91,11 @@ Public Class API
 					If comm.Parameters("@SalesOrderID").Value Is DBNull.Value Then Throw New Exception("No value was returned for SalesOrderID")
 					pr.ReturnValue = CType(comm.Parameters("@SalesOrderID").Value, Integer?)
 
-					pr.Finalise(webUserName, sw, Nothing, Nothing, Nothing, False)
+					pr.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As SqlClient.SqlException
-					pr.Finalise(webUserName, sw, Nothing, Nothing, sqlEx, False)
+					pr.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As Exception
-					pr.Finalise(webUserName, sw, Nothing, ex, Nothing, False)
+					pr.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					' Runs on success and failure alike, even when the connection never opened, so
 					' the caches are cleared after every attempt.

@@ -148,7 +148,7 @@ Namespace DAL.Silos.SalesOrder_DispatchList
           Dim sqlCommand1 As SqlClient.SqlCommand
           Dim masterDataAdapter As New SqlClient.SqlDataAdapter
           Dim resultTable As New DataTable
-          Dim queryStartTick As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           item.Parameters = item.SQLParameters
           Try
@@ -182,14 +182,14 @@ Namespace DAL.Silos.SalesOrder_DispatchList
             item.MasterData = resultTable
             ' Only a load that got this far is cached; a failed query never enters CacheItemList.
             CacheItemList.Add(item)
-            item.Finalise(webUserName, queryStartTick, Nothing, Nothing, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch exc As SqlClient.SqlException
             ' Errors are not rethrown. Finalise records them on the item, and the caller checks
             ' Success.
-            item.Finalise(webUserName, queryStartTick, Nothing, Nothing, exc, False)
+            item.Finalise(webUserName, startTicks, Nothing, Nothing, exc, False)
           Catch exc As Exception
-            item.Finalise(webUserName, queryStartTick, Nothing, exc, Nothing, False)
+            item.Finalise(webUserName, startTicks, Nothing, exc, Nothing, False)
           Finally
             If sqlServerConnection IsNot Nothing Then
               sqlServerConnection.CloseConn()

@@ -80,7 +80,7 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
             Dim Cn As New Connection, Cmd As SqlCommand, Da As New SqlDataAdapter, Dt As New DataTable
             ' Taken before the connection opens, so the timing passed to Finalise includes connect
             ' time.
-            Dim DateTimeQueryStart As Long = Date.Now.Ticks
+            Dim startTicks As Long = Date.Now.Ticks
             cacheItem.Parameters = cacheItem.SQLParameters
             Try
                 RENNONOR.ShowDALHourGlass?.Invoke()
@@ -106,11 +106,11 @@ Public Function [Get](Optional ByVal SalesOrderID As Integer? = Nothing) As Cach
                 cacheItem.MasterData = Dt
                 ' Added only after a successful fill, so a failed query never enters the cache.
                 CacheItemList.Add(cacheItem)
-                cacheItem.Finalise(webUserName, DateTimeQueryStart, Nothing, Nothing, Nothing, False)
+                cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
             Catch ex As SqlClient.SqlException
-                cacheItem.Finalise(webUserName, DateTimeQueryStart, Nothing, Nothing, ex, False)
+                cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
             Catch ex As Exception
-                cacheItem.Finalise(webUserName, DateTimeQueryStart, Nothing, ex, Nothing, False)
+                cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
             Finally
                 Cn?.CloseConn() : Cn?.Dispose()
                 Da?.Dispose()

@@ -56,7 +56,7 @@ Public Function [Get](
 			Dim SQLCmd As SqlCommand
 			Dim SQLAdp As New SqlDataAdapter
 			Dim DT As New DataTable
-			Dim DALCallStart As Long = DateTime.Now.Ticks
+			Dim startTicks As Long = DateTime.Now.Ticks
 			DALCache.Parameters = DALCache.SQLParameters
 			Try
 				RENNONOR.ShowDALHourGlass?.Invoke()
@@ -79,11 +79,11 @@ Public Function [Get](
 					DALCache.MasterData = DT
 					' Only successful fills are cached.
 					CacheItemList.Add(DALCache)
-					DALCache.Finalise(webUserName, DALCallStart, Nothing, Nothing, Nothing, False)
+					DALCache.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 			Catch sqlEx As SqlException
-				DALCache.Finalise(webUserName, DALCallStart, Nothing, Nothing, sqlEx, False)
+				DALCache.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 			Catch ex As Exception
-				DALCache.Finalise(webUserName, DALCallStart, Nothing, ex, Nothing, False)
+				DALCache.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 			Finally
 				If DBCon IsNot Nothing Then DBCon.CloseConn()
 				DBCon.Dispose()

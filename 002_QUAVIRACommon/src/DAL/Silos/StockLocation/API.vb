@@ -100,7 +100,7 @@ Namespace DAL.Silos.StockLocation
           Dim cmd As SqlClient.SqlCommand
           Dim sqlDA As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
-          Dim MillisecondsStart As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
 
           ci.Parameters = ci.SQLParameters
 
@@ -144,14 +144,14 @@ Namespace DAL.Silos.StockLocation
               CacheItemList.Add(ci)
 
               'finalise
-              ci.Finalise(webUserName, MillisecondsStart)
+              ci.Finalise(webUserName, startTicks)
 
             Catch pSqlEx As SqlClient.SqlException
               ' Errors are recorded on the cache item rather than thrown. Callers must check
               ' Success. A failed fetch is never added to the cache.
-              ci.Finalise(webUserName, MillisecondsStart, sqlException:=pSqlEx)
+              ci.Finalise(webUserName, startTicks, sqlException:=pSqlEx)
             Catch ex As Exception
-              ci.Finalise(webUserName, MillisecondsStart, exception:=ex)
+              ci.Finalise(webUserName, startTicks, exception:=ex)
             End Try
           Finally
             ' Runs whether or not the connection opened, so close and dispose happen on every

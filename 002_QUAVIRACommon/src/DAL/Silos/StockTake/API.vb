@@ -98,7 +98,7 @@ Namespace DAL.Silos.StockTake
 					Dim da As New SqlDataAdapter
 					Dim dt As New DataTable
 
-					Dim procStartTicks As Long = Date.Now.Ticks
+					Dim startTicks As Long = Date.Now.Ticks
 					ciStockTake.Parameters = ciStockTake.SQLParameters
 
 					Try
@@ -147,12 +147,12 @@ Namespace DAL.Silos.StockTake
 						CacheItemList.Add(ciStockTake)
 
 						'Finished - call finalise routine
-						ciStockTake.Finalise(webUserName, procStartTicks)
+						ciStockTake.Finalise(webUserName, startTicks)
 
 					Catch sqlEx As SqlException
-						ciStockTake.Finalise(webUserName, procStartTicks, Nothing, Nothing, sqlEx)
+						ciStockTake.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
 					Catch ex As Exception
-						ciStockTake.Finalise(webUserName, procStartTicks, Nothing, ex)
+						ciStockTake.Finalise(webUserName, startTicks, Nothing, ex)
 					Finally
 						conn?.CloseConn
 						conn.Dispose

@@ -78,7 +78,7 @@ Public Class API
             Dim cmd As SqlCommand
             Dim da As New SqlDataAdapter
             Dim dt As New DataTable
-            Dim startTime As Long = DateTime.Now.Ticks
+            Dim startTicks As Long = DateTime.Now.Ticks
 
         cacheItem.Parameters = cacheItem.SQLParameters
 
@@ -112,12 +112,12 @@ Public Class API
             ' Added only after a successful fill, so a failed query is retried on the next call.
             Me.CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(webUserName, startTime)
+            cacheItem.Finalise(webUserName, startTicks)
 
         Catch sqlEx As SqlClient.SqlException
-            cacheItem.Finalise(webUserName, startTime, Nothing, Nothing, sqlEx)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
         Catch ex As Exception
-            cacheItem.Finalise(webUserName, startTime, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
         Finally
             conn.CloseConn()
             conn.Dispose()

@@ -83,7 +83,7 @@ Public Class API
                 Dim dbCommand As System.Data.SqlClient.SqlCommand
                 Dim dbAdaptor As New System.Data.SqlClient.SqlDataAdapter
                 Dim dbResults As New DataTable
-                Dim stackStartTick As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
                 cacheitem.Parameters = cacheitem.SQLParameters
 
                 Try
@@ -122,14 +122,14 @@ Public Class API
                     CacheItemList.Add(cacheitem)
 
                     'Record successful call  
-                    cacheitem.Finalise(webUserName, stackStartTick)
+                    cacheitem.Finalise(webUserName, startTicks)
 
                 Catch ex As System.Data.SqlClient.SqlException
                     'Record SQL error
-                    cacheitem.Finalise(webUserName, stackStartTick, , , ex)
+                    cacheitem.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
                     'Record other error
-                    cacheitem.Finalise(webUserName, stackStartTick, , ex)
+                    cacheitem.Finalise(webUserName, startTicks, , ex)
                 Finally
                     'Release db object
                     If dbConn IsNot Nothing Then

@@ -95,7 +95,7 @@ Public Class API
         Dim cmd As SqlClient.SqlCommand
         Dim dadapter = New SqlClient.SqlDataAdapter
         Dim dtable = New DataTable
-        Dim queryStartDT As Long = Date.Now.Ticks()
+        Dim startTicks As Long = Date.Now.Ticks()
 
         ' use cacheitem sql parameters for basic query (use these afterward for memory query level)
         item.Parameters = item.SQLParameters
@@ -127,12 +127,12 @@ Public Class API
 
           ' finally, add the item to the cache
           CacheItemList.Add(item)
-          item.Finalise(webUserName, queryStartDT, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex1 As SqlClient.SqlException
-          item.Finalise(webUserName, queryStartDT, Nothing, Nothing, ex1, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, ex1, False)
         Catch ex2 As Exception
-          item.Finalise(webUserName, queryStartDT, Nothing, ex2, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, ex2, Nothing, False)
         Finally
           If conn IsNot Nothing Then
             conn.CloseConn()

@@ -141,7 +141,7 @@ Namespace DAL.Silos.StocktakeItem_List
                         Dim dt As New DataTable
                         ' Holds Ticks (100-nanosecond units), not milliseconds, and Finalise
                         ' receives it as the start time.
-                        Dim startMs As Long = Date.Now.Ticks
+                        Dim startTicks As Long = Date.Now.Ticks
                         result.Parameters = result.SQLParameters
 
                         Try
@@ -185,16 +185,16 @@ Namespace DAL.Silos.StocktakeItem_List
                                 ' this line, so it is never cached.
                                 CacheItemList.Add(result)
 
-                                result.Finalise(webUserName, startMs, Nothing, Nothing, Nothing, False)
+                                result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
                             End If
 
                         Catch sqlEx As SqlException
                             ' Finalise takes the SqlException and a general Exception in separate
                             ' arguments.
-                            result.Finalise(webUserName, startMs, Nothing, Nothing, sqlEx, False)
+                            result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 
                         Catch ex As Exception
-                            result.Finalise(webUserName, startMs, Nothing, ex, Nothing, False)
+                            result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
                         Finally
                             ' Runs even when OpenConn returned False.

@@ -92,7 +92,7 @@ Namespace DAL.Silos.StocktakeItem_Totals
           Dim da As New SqlClient.SqlDataAdapter
           Dim dt As New DataTable
 
-          Dim sTime As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
           ' The command below gets a separate list from a second read of SQLParameters.
           ci.Parameters = ci.SQLParameters
 
@@ -126,17 +126,17 @@ Namespace DAL.Silos.StocktakeItem_Totals
               ' Items are added only after Fill completes.
               CacheItemList.Add(ci) ' Add to cache
 
-              ci.Finalise(webUserName, sTime, Nothing, Nothing, Nothing, False) '1)
+              ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False) '1)
             Else
               Throw New Exception(con.ConnectionError)
             End If
 
           Catch ex As SqlException
             ' SQL errors go in the fifth Finalise argument and other errors in the fourth.
-            ci.Finalise(webUserName, sTime, Nothing, Nothing, ex, False) '2)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False) '2)
 
           Catch ex As Exception
-            ci.Finalise(webUserName, sTime, Nothing, ex, Nothing, False) '3)
+            ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False) '3)
 
           Finally
             If con IsNot Nothing Then con.CloseConn()

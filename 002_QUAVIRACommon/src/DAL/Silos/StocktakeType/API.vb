@@ -64,7 +64,7 @@ Public Class API
 				Dim queryCommand As System.Data.SqlClient.SqlCommand
 				Dim sqlDataAdaptor As New System.Data.SqlClient.SqlDataAdapter
 				Dim queryTable As New Data.DataTable
-				Dim queryStart As Long = Date.Now.Ticks
+				Dim startTicks As Long = Date.Now.Ticks
 				result.Parameters = result.SQLParameters
 				Try
 					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -93,11 +93,11 @@ Public Class API
 					' Reached only after a successful fill, so failed queries are never cached.
 					Me.CacheItemList.Add(result)
 
-					result.Finalise(webUserName, queryStart, Nothing, Nothing, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch sqlEx As Data.SqlClient.SqlException
-					result.Finalise(webUserName, queryStart, Nothing, Nothing, sqlEx, False)
+					result.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
 				Catch ex As System.Exception
-					result.Finalise(webUserName, queryStart, Nothing, ex, Nothing, False)
+					result.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					If dalConnection IsNot Nothing Then dalConnection.CloseConn()
 					dalConnection.Dispose()

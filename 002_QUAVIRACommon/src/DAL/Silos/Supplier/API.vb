@@ -79,7 +79,7 @@ Public Class API
                 Dim SQLComm As SqlCommand = Nothing
                 Dim SQLDA As New SqlDataAdapter
                 Dim tmpDataTable As New DataTable
-                Dim queryStartTime As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 cacheItemToLoad.Parameters = cacheItemToLoad.SQLParameters
 
@@ -119,11 +119,11 @@ Public Class API
                     ' Only a successful fill reaches this point, so a failed load is never cached.
                     CacheItemList.Add(cacheItemToLoad)
 
-                    cacheItemToLoad.Finalise(webUserName, queryStartTime)
+                    cacheItemToLoad.Finalise(webUserName, startTicks)
                 Catch ex As SqlException
-                    cacheItemToLoad.Finalise(webUserName, queryStartTime, , , ex)
+                    cacheItemToLoad.Finalise(webUserName, startTicks, , , ex)
                 Catch ex As Exception
-                    cacheItemToLoad.Finalise(webUserName, queryStartTime, , ex)
+                    cacheItemToLoad.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If conn IsNot Nothing Then
                         conn.CloseConn()

@@ -92,7 +92,7 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 					Dim cmd As SqlCommand
 					Dim da As SqlDataAdapter = New SqlDataAdapter
 					Dim dt As DataTable = New DataTable
-					Dim connectionStarted = Date.Now.Ticks
+					Dim startTicks = Date.Now.Ticks
 					' ci.Parameters and the command each get their own list, since one
 					' SqlParameter can sit in only one collection.
 					ci.Parameters = ci.SQLParameters
@@ -118,11 +118,11 @@ Namespace DAL.Silos.SupplierInvoiceReconciliation
 						ci.MasterData = dt
 						' Only a filled table is cached, so a failed fetch never enters the list.
 						Me.CacheItemList.Add(ci)
-						ci.Finalise(webUserName, connectionStarted)
+						ci.Finalise(webUserName, startTicks)
 					Catch ex As SqlException
-						ci.Finalise(webUserName, connectionStarted, sqlException:=ex)
+						ci.Finalise(webUserName, startTicks, sqlException:=ex)
 					Catch ex As Exception
-						ci.Finalise(webUserName, connectionStarted, exception:=ex)
+						ci.Finalise(webUserName, startTicks, exception:=ex)
 					Finally
 						If Not conn Is Nothing Then conn.CloseConn()
 						conn.Dispose()

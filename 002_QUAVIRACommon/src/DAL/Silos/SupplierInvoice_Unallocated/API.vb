@@ -94,7 +94,7 @@ Public Class API
         Dim cmd As SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
         Dim dt As Data.DataTable = New DataTable()
-        Dim tickStart = DateTime.Now.Ticks
+        Dim startTicks = DateTime.Now.Ticks
 
         ret.Parameters = ret.SQLParameters
 
@@ -132,16 +132,16 @@ Public Class API
             Me.CacheItemList.Add(ret)
 
             'Debug: code executed to populate cache
-            ret.Finalise(webUserName, tickStart)
+            ret.Finalise(webUserName, startTicks)
           End If
 
         Catch ex As SqlClient.SqlException
           ' The exception is stored through Finalise, and the failed item is never cached.
-          ret.Finalise(webUserName, tickStart, sqlException:=ex)
+          ret.Finalise(webUserName, startTicks, sqlException:=ex)
 
         Catch ex As Exception
           'Unhandled exception
-          ret.Finalise(webUserName, tickStart, exception:=ex)
+          ret.Finalise(webUserName, startTicks, exception:=ex)
 
         Finally
           If cnt IsNot Nothing Then

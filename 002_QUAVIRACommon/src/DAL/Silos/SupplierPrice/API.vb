@@ -99,7 +99,7 @@ Namespace DAL.Silos.SupplierPrice
                     Dim _Conn As New Connection, _Command As SqlClient.SqlCommand, _DataAdapter As New SqlClient.SqlDataAdapter, _DataTable As New Data.DataTable
                     ' This is taken before the connection opens, so the timing passed to Finalise
                     ' includes connect time.
-                    Dim _startTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     ' The same parameter list is recorded on the result and sent to the proc
                     ' below.
@@ -147,14 +147,14 @@ Namespace DAL.Silos.SupplierPrice
                         '' Add to the Cache:-
                         CacheItemList.Add(_Result)
 
-                        _Result.Finalise(webUserName, _startTicks)
+                        _Result.Finalise(webUserName, startTicks)
                     Catch SQLEx As SqlException
                         ' SqlException must be caught before Exception. Otherwise the general
                         ' handler would take it and the SQL error slot of Finalise would stay
                         ' empty.
-                        _Result.Finalise(webUserName, _startTicks, , , SQLEx)
+                        _Result.Finalise(webUserName, startTicks, , , SQLEx)
                     Catch ex As Exception
-                        _Result.Finalise(webUserName, _startTicks, , ex)
+                        _Result.Finalise(webUserName, startTicks, , ex)
                     Finally
                         '' Close the DB when we are done:-
                         If _Conn IsNot Nothing Then _Conn.CloseConn()

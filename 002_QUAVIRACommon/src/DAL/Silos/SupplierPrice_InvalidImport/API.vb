@@ -42,7 +42,7 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
       Dim dataLayer As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
       Dim sqlDataAdapater As SqlDataAdapter
-      Dim sqlExecTime As Long
+      Dim startTicks As Long
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
       Try
@@ -68,7 +68,7 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
           dataLayer = New DAL.Framework.Connection
           sqlDataAdapater = New SqlClient.SqlDataAdapter
           dt = New DataTable
-          sqlExecTime = Date.Now.Ticks
+          startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -94,11 +94,11 @@ Namespace DAL.Silos.SupplierPrice_InvalidImport
             ' Only a fully loaded table is cached; a failed load is reported through Finalise and
             ' never stored.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEx As System.Data.SqlClient.SqlException
-            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, sqlEx, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, ex, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             dataLayer?.CloseConn()
             dataLayer.Dispose()

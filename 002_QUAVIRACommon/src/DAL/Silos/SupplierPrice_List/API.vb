@@ -48,7 +48,7 @@ Namespace DAL.Silos.SupplierPrice_List
       Dim dataLayer As DAL.Framework.Connection
       Dim sqlCommand As SqlCommand
       Dim sqlDataAdapater As SqlDataAdapter
-      Dim sqlExecTime As Long
+      Dim startTicks As Long
       Dim dt As DataTable
       RENNONOR.LastActivityDateTime = Date.Now
       Try
@@ -112,7 +112,7 @@ Namespace DAL.Silos.SupplierPrice_List
           dataLayer = New DAL.Framework.Connection
           sqlDataAdapater = New SqlClient.SqlDataAdapter
           dt = New DataTable
-          sqlExecTime = Date.Now.Ticks
+          startTicks = Date.Now.Ticks
           cacheItem.Parameters = cacheItem.SQLParameters
           Try
             RENNONOR.ShowDALHourGlass?.Invoke()
@@ -137,11 +137,11 @@ Namespace DAL.Silos.SupplierPrice_List
             cacheItem.MasterData = dt
             ' Only a successful load is cached; failures go through Finalise.
             CacheItemList.Add(cacheItem)
-            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
           Catch sqlEx As System.Data.SqlClient.SqlException
-            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, Nothing, sqlEx, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx, False)
           Catch ex As Exception
-            cacheItem.Finalise(webUserName, sqlExecTime, Nothing, ex, Nothing, False)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             dataLayer?.CloseConn()
             dataLayer.Dispose()

@@ -84,7 +84,7 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                     Dim dt As New DataTable
                     ' NB. BeginLoadData
                     ' Improves performance by turning off Notification, Index maintenance, and Constraints. Calling the BeginLoadData method before using the Fill method or Load method loads data into a DataTable efficiently
-                    Dim starttick As Long = Date.Now.Ticks
+                    Dim startTicks As Long = Date.Now.Ticks
                     ' Add parameters if any
                     Item.Parameters = Item.SQLParameters
                     ' Initialise the command
@@ -119,11 +119,11 @@ Namespace DAL.Silos.SupplierPrice_SimpleList
                         Item.MasterData = dt
                         ' Cache this item
                         CacheItemList.Add(Item)
-                        Item.Finalise(webUserName, starttick)
+                        Item.Finalise(webUserName, startTicks)
                     Catch ex As SqlException
-                        Item.Finalise(webUserName, starttick, , , ex)
+                        Item.Finalise(webUserName, startTicks, , , ex)
                     Catch ex As Exception
-                        Item.Finalise(webUserName, starttick, , ex)
+                        Item.Finalise(webUserName, startTicks, , ex)
                     Finally
                         If Not conn Is Nothing Then
                             conn.CloseConn()

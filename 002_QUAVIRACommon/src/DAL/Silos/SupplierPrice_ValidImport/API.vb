@@ -80,7 +80,7 @@ Public Class API
                 Dim da As New SqlDataAdapter
                 Dim dt As New DataTable
                 ' Start time in ticks, passed to Finalise on every outcome.
-                Dim th As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' Set the parameters
                 ci.Parameters = ci.SQLParameters
@@ -127,17 +127,17 @@ Public Class API
 
                     ' Reached only after a successful fill, so a failed query never leaves an
                     ' entry in the cache.
-                    ci.Finalise(webUserName, th)
+                    ci.Finalise(webUserName, startTicks)
 
                 Catch ex As SqlException
 
                     ' SQL errors go in their own Finalise argument, separate from other
                     ' exceptions.
-                    ci.Finalise(webUserName, th, , , ex)
+                    ci.Finalise(webUserName, startTicks, , , ex)
 
                 Catch ex As Exception
 
-                    ci.Finalise(webUserName, th, , ex, , False)
+                    ci.Finalise(webUserName, startTicks, , ex, , False)
 
                 Finally
                     If conn IsNot Nothing Then conn.CloseConn()

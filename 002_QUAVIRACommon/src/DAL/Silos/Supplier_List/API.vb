@@ -92,7 +92,7 @@ Namespace DAL.Silos.Supplier_List
           Dim Cmd As SqlCommand
           Dim da As New SqlDataAdapter()
           Dim dt As New DataTable
-          Dim startTimeTicks As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
           cacheEntry.Parameters = cacheEntry.SQLParameters
 
           Try
@@ -131,12 +131,12 @@ Namespace DAL.Silos.Supplier_List
             ' Only a list that loaded without error is cached; a failed load is never added.
             CacheItemList.Add(cacheEntry)
 
-            cacheEntry.Finalise(webUserName, startTimeTicks, Nothing, Nothing, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch ex As SqlException
-            cacheEntry.Finalise(webUserName, startTimeTicks, Nothing, Nothing, ex, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
           Catch ex As Exception
-            cacheEntry.Finalise(webUserName, startTimeTicks, Nothing, ex, Nothing, False)
+            cacheEntry.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If conn IsNot Nothing Then
               conn.CloseConn()

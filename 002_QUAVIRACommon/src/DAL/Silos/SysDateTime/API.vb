@@ -68,7 +68,7 @@ Public Class API
                 Dim _MasterDT As New DataTable
 
                 ' Captured before connecting, so the time passed to Finalise includes the query.
-                Dim _CacheItemCreationDateTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 CacheData.Parameters = CacheData.SQLParameters
 
@@ -113,16 +113,16 @@ Public Class API
                     ' queries again.
                     CacheItemList.Add(CacheData)
 
-                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime)
+                    CacheData.Finalise(webUserName, startTicks)
 
 
                 Catch sqlex As SqlException
 
-                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime, , , sqlex)
+                    CacheData.Finalise(webUserName, startTicks, , , sqlex)
 
                 Catch ex As Exception
 
-                    CacheData.Finalise(webUserName, _CacheItemCreationDateTime, , ex)
+                    CacheData.Finalise(webUserName, startTicks, , ex)
 
                 Finally
 

@@ -84,7 +84,7 @@ Namespace DAL.Silos.TillReconciliation_List
                     Dim _sqlCommand As SqlCommand
                     Dim _sqlAdapter As New SqlDataAdapter
                     Dim dt As New DataTable
-                    Dim uTicks As Long = DateTime.Now.Ticks
+                    Dim startTicks As Long = DateTime.Now.Ticks
 
                     ' Each read of SQLParameters builds new SqlParameter objects, so the set added
                     ' to the command is separate from the stored one.
@@ -125,15 +125,15 @@ Namespace DAL.Silos.TillReconciliation_List
                         ' call.
                         CacheItemList.Add(tmpCacheItem)
 
-                        tmpCacheItem.Finalise(webUserName, uTicks, Nothing, Nothing, Nothing, False)
+                        tmpCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
                     Catch SQLEx As SqlException
 
-                        tmpCacheItem.Finalise(webUserName, uTicks, Nothing, Nothing, SQLEx, False)
+                        tmpCacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, SQLEx, False)
 
                     Catch Ex As Exception
 
-                        tmpCacheItem.Finalise(webUserName, uTicks, Nothing, Ex, Nothing, False)
+                        tmpCacheItem.Finalise(webUserName, startTicks, Nothing, Ex, Nothing, False)
 
                     Finally
 

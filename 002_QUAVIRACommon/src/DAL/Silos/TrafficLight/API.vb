@@ -45,7 +45,7 @@ Namespace DAL.Silos.TrafficLight
 					Dim APICommand As SqlCommand
 					Dim APIDataAdapter As New SqlDataAdapter
 					Dim DT As New DataTable
-					Dim dtStart = Date.Now.Ticks
+					Dim startTicks = Date.Now.Ticks
 					newItem.Parameters = newItem.SQLParameters
 					Try
 						' The hourglass is hidden in the outer Finally. That also runs on cache
@@ -76,11 +76,11 @@ Namespace DAL.Silos.TrafficLight
 						' The item is cached only after a successful fill, so a failed load is
 						' retried on the next call.
 						CacheItemList.Add(newItem)
-						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
+						newItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 					Catch sqlEX As SqlException
-						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEX, False)
+						newItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEX, False)
 					Catch ex As Exception
-						newItem.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
+						newItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						If APIConn IsNot Nothing Then APIConn.CloseConn()
 						APIConn.Dispose()

@@ -52,7 +52,7 @@ Namespace DAL.Silos.TwoFactorDevice
 					Dim APICommand As SqlCommand
 					Dim APIDataAdapter As New SqlDataAdapter
 					Dim DT As New DataTable
-					Dim dtStart = Date.Now.Ticks
+					Dim startTicks = Date.Now.Ticks
 					' Each SQLParameters call builds new SqlParameter objects. A parameter can
 					' belong to only one SqlParameterCollection, so the command must not reuse the
 					' ones stored in Parameters.
@@ -79,11 +79,11 @@ Namespace DAL.Silos.TwoFactorDevice
 						' Only successful loads are cached, so a failure is retried on the next
 						' call.
 						CacheItemList.Add(newItem)
-						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, Nothing, False)
+						newItem.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 					Catch sqlEX As SqlException
-						newItem.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEX, False)
+						newItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEX, False)
 					Catch ex As Exception
-						newItem.Finalise(webUserName, dtStart, Nothing, ex, Nothing, False)
+						newItem.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 					Finally
 						If APIConn IsNot Nothing Then APIConn.CloseConn()
 						APIConn.Dispose()

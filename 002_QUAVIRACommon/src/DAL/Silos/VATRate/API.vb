@@ -113,7 +113,7 @@ Public Class API
           Dim sqlCmd As SqlClient.SqlCommand
           Dim sqlDataAdapter As New SqlClient.SqlDataAdapter
           Dim dtResult As New DataTable
-          Dim dtStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
 
           ' Parameters is set before the call so that Finalise has them for the report even when
           ' the call fails.
@@ -158,12 +158,12 @@ Public Class API
             ' cache.
             CacheItemList.Add(cacheItem)
 
-            cacheItem.Finalise(webUserName, dtStart)
+            cacheItem.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlClient.SqlException
-            cacheItem.Finalise(webUserName, dtStart, Nothing, Nothing, sqlEx)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, Nothing, sqlEx)
           Catch ex As Exception
-            cacheItem.Finalise(webUserName, dtStart, Nothing, ex)
+            cacheItem.Finalise(webUserName, startTicks, Nothing, ex)
           Finally
             conn.CloseConn()
             sqlDataAdapter.Dispose()

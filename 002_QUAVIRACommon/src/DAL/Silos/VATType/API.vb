@@ -70,7 +70,7 @@ Public Class API
                 Dim dtFetched As New DataTable()
 
                 ' Start time for Finalise's timing.
-                Dim dtStart As Long = DateTime.Now.Ticks
+                Dim startTicks As Long = DateTime.Now.Ticks
 
                 lookforcacheitem.Parameters = lookforcacheitem.SQLParameters
 
@@ -110,14 +110,14 @@ Public Class API
                     CacheItemList.Add(lookforcacheitem)
 
                     ' The item is already visible to other callers before Finalise runs.
-                    lookforcacheitem.Finalise(webUserName, dtStart)
+                    lookforcacheitem.Finalise(webUserName, startTicks)
 
                 Catch e As Data.SqlClient.SqlException
                     ' A SqlException goes in a different Finalise slot than other exceptions.
-                    lookforcacheitem.Finalise(webUserName, dtStart, , , e)
+                    lookforcacheitem.Finalise(webUserName, startTicks, , , e)
 
                 Catch ex As Exception
-                    lookforcacheitem.Finalise(webUserName, dtStart, , ex)
+                    lookforcacheitem.Finalise(webUserName, startTicks, , ex)
 
                 Finally
                     sqlConnectionWrapper?.CloseConn()

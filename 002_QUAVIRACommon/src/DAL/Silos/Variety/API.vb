@@ -76,7 +76,7 @@ Public Class API
                 Dim SqlDataTable As New DataTable
                 ' Started before the connection opens, so the timing passed to Finalise includes
                 ' connecting.
-                Dim startDateTime As Long = Date.Now.Ticks
+                Dim startTicks As Long = Date.Now.Ticks
 
                 ' SQLParameters creates new SqlParameter objects on every read. The list kept here
                 ' is therefore separate from the one attached to the command below.
@@ -121,12 +121,12 @@ Public Class API
                     ' the next call retries.
                     CacheItemList.Add(newCacheItem)
 
-                    newCacheItem.Finalise(webUserName, startDateTime)
+                    newCacheItem.Finalise(webUserName, startTicks)
 
                 Catch sqlEx As SqlException
-                    newCacheItem.Finalise(webUserName, startDateTime, sqlException:=sqlEx)
+                    newCacheItem.Finalise(webUserName, startTicks, sqlException:=sqlEx)
                 Catch ex As Exception
-                    newCacheItem.Finalise(webUserName, startDateTime, exception:=ex)
+                    newCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     SqlConn.CloseConn()
                     SqlConn.Dispose()

@@ -119,7 +119,7 @@ Public Class API
         Dim cmd As SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
         Dim dt As New DataTable
-        Dim timerStart As Long = Date.Now.Ticks
+        Dim startTicks As Long = Date.Now.Ticks
 
         item.Parameters = item.SQLParameters
         Try   'These two catch statements are purely to make it easier when debugging.
@@ -149,13 +149,13 @@ Public Class API
           ' Added only after a successful fill, so failed calls are never cached.
           CacheItemList.Add(item)
 
-          item.Finalise(webUserName, timerStart, Nothing, Nothing, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
         Catch ex As SqlClient.SqlException
-          item.Finalise(webUserName, timerStart, Nothing, Nothing, ex, False)
+          item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 
         Catch ex As Exception
-          item.Finalise(webUserName, timerStart, Nothing, ex, Nothing, False)
+          item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 
         Finally
           If dc IsNot Nothing Then

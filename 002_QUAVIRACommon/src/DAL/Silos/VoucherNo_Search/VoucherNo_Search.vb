@@ -92,7 +92,7 @@ Namespace DAL.Silos.VoucherNo_Search
           Dim cmd As SqlCommand
           Dim da As New SqlDataAdapter
           Dim dt As New DataTable
-          Dim audStart As Long = Date.Now.Ticks
+          Dim startTicks As Long = Date.Now.Ticks
           ' This is set before the Try, so the item records its parameters even when the load
           ' fails.
           ci.Parameters = ci.SQLParameters
@@ -146,13 +146,13 @@ Namespace DAL.Silos.VoucherNo_Search
             CacheItemList.Add(ci)
 
             ' Success!
-            ci.Finalise(webUserName, audStart, Nothing, Nothing, Nothing, False)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 
           Catch sqlex As SqlException
             ' SQL errors and other errors go to different Finalise arguments.
-            ci.Finalise(webUserName, audStart, Nothing, Nothing, sqlex, False)
+            ci.Finalise(webUserName, startTicks, Nothing, Nothing, sqlex, False)
           Catch ex As Exception
-            ci.Finalise(webUserName, audStart, Nothing, ex, Nothing, False)
+            ci.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
           Finally
             If Not (cn Is Nothing) Then cn.CloseConn()
             cn.Dispose()

@@ -126,7 +126,7 @@ Public Class API
 				Dim command As SqlClient.SqlCommand
 				Dim DA As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter
 				Dim DT As DataTable = New DataTable
-				Dim BeginTicks As Long = DateTime.Now.Ticks
+				Dim startTicks As Long = DateTime.Now.Ticks
 				item.Parameters = item.SQLParameters
 				Try
 					QUAVIRA.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
@@ -155,11 +155,11 @@ Public Class API
 					item.MasterData = DT
 					' Cached only once the fill has worked; query failures add nothing.
 					CacheItemList.Add(item)
-					item.Finalise(webUserName, BeginTicks, Nothing, Nothing, Nothing, False)
+					item.Finalise(webUserName, startTicks, Nothing, Nothing, Nothing, False)
 				Catch ex As SqlClient.SqlException
-					item.Finalise(webUserName, BeginTicks, Nothing, Nothing, ex, False)
+					item.Finalise(webUserName, startTicks, Nothing, Nothing, ex, False)
 				Catch ex As Exception
-					item.Finalise(webUserName, BeginTicks, Nothing, ex, Nothing, False)
+					item.Finalise(webUserName, startTicks, Nothing, ex, Nothing, False)
 				Finally
 					If dc IsNot Nothing Then
 						dc.CloseConn

@@ -73,7 +73,7 @@ Public Class API
                 Dim p_SqlCommand As SqlCommand
                 Dim p_SqlAdapter As New SqlDataAdapter
                 Dim p_Table As New DataTable
-                Dim SProcStartTime = Date.Now.Ticks
+                Dim startTicks = Date.Now.Ticks
                 _Item.Parameters = _Item.SQLParameters
                 '    Get data
                 Try
@@ -103,14 +103,14 @@ Public Class API
                         ' Added only after a completed fill; a failed load is returned uncached
                         ' and the next call runs the procedure again.
                         CacheItemList.Add(_Item)
-                        _Item.Finalise(webUserName, SProcStartTime)
+                        _Item.Finalise(webUserName, startTicks)
                     Else
                         Throw New Exception(p_DBConnection.ConnectionError)
                     End If
                 Catch sqlEx As SqlException
-                    _Item.Finalise(webUserName, SProcStartTime, , , sqlEx)
+                    _Item.Finalise(webUserName, startTicks, , , sqlEx)
                 Catch ex As Exception
-                    _Item.Finalise(webUserName, SProcStartTime, , ex)
+                    _Item.Finalise(webUserName, startTicks, , ex)
                 Finally
                     If p_DBConnection IsNot Nothing Then p_DBConnection.CloseConn()
                     p_DBConnection.Dispose()

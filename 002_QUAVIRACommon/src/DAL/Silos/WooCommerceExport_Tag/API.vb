@@ -56,7 +56,7 @@ Namespace DAL.Silos.WooCommerceExport_Tag
           Dim cmd As SqlCommand
           Dim dataAdaptor As New SqlDataAdapter
           Dim dataTable As New DataTable
-          Dim queryStartTicks As Long = DateTime.Now.Ticks
+          Dim startTicks As Long = DateTime.Now.Ticks
           result.Parameters = result.SQLParameters
           Try
 
@@ -92,12 +92,12 @@ Namespace DAL.Silos.WooCommerceExport_Tag
             ' Only a load that got this far is cached. A failed query never leaves an entry.
             CacheItemList.Add(result)
 
-            result.Finalise(webUserName, queryStartTicks)
+            result.Finalise(webUserName, startTicks)
 
           Catch sqlEx As SqlException
-            result.Finalise(webUserName, queryStartTicks, sqlException:=sqlEx)
+            result.Finalise(webUserName, startTicks, sqlException:=sqlEx)
           Catch ex As Exception
-            result.Finalise(webUserName, queryStartTicks, exception:=ex)
+            result.Finalise(webUserName, startTicks, exception:=ex)
           Finally
             If dbConn IsNot Nothing Then dbConn.CloseConn
             dbConn.Dispose()

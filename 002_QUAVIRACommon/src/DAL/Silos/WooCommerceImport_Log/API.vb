@@ -99,7 +99,7 @@ Public Class API
                 Dim command As SqlClient.SqlCommand
                 Dim dataAdapter As New SqlClient.SqlDataAdapter
                 Dim dtReturn As New DataTable
-                Dim sourceStartTicks As Long = Now.Ticks
+                Dim startTicks As Long = Now.Ticks
 
                 currentItem.Parameters = currentItem.SQLParameters
 
@@ -135,12 +135,12 @@ Public Class API
                     ' the next call queries again.
                     CacheItemList.Add(currentItem)
 
-                    currentItem.Finalise(webUserName, sourceStartTicks)
+                    currentItem.Finalise(webUserName, startTicks)
 
                 Catch sqlex As SqlClient.SqlException
-                    currentItem.Finalise(webUserName, sourceStartTicks, sqlException:=sqlex)
+                    currentItem.Finalise(webUserName, startTicks, sqlException:=sqlex)
                 Catch ex As Exception
-                    currentItem.Finalise(webUserName, sourceStartTicks, exception:=ex)
+                    currentItem.Finalise(webUserName, startTicks, exception:=ex)
                 Finally
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()

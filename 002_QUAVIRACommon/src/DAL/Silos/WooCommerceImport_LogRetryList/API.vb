@@ -80,7 +80,7 @@ Public Class API
                     Using da As New SqlClient.SqlDataAdapter
                         Dim cmd As SqlClient.SqlCommand
                         Dim dt As New DataTable
-                        Dim start As Long = DateTime.Now.Ticks
+                        Dim startTicks As Long = DateTime.Now.Ticks
 
                         ' Set before the Try so the item records what was sent even when the fetch
                         ' fails.
@@ -119,12 +119,12 @@ Public Class API
                             ' Only a completed fill is cached. A failed fetch leaves the list
                             ' unchanged.
                             CacheItemList.Add(inputCacheItem)
-                            inputCacheItem.Finalise(webUserName, start)
+                            inputCacheItem.Finalise(webUserName, startTicks)
 
                         Catch ex As SqlClient.SqlException
-                            inputCacheItem.Finalise(webUserName, start, sqlException:=ex)
+                            inputCacheItem.Finalise(webUserName, startTicks, sqlException:=ex)
                         Catch ex As Exception
-                            inputCacheItem.Finalise(webUserName, start, exception:=ex)
+                            inputCacheItem.Finalise(webUserName, startTicks, exception:=ex)
                         Finally
                             conn.CloseConn()
                         End Try
